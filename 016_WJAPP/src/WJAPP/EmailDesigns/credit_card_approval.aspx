@@ -1,0 +1,26 @@
+<%@ Page language="vb" autoeventwireup="false" inherits="WJAPP.EmailDesigns.credit_card_approval" codebehind="credit_card_approval.aspx.vb" %>
+<%@ import namespace="System.IO" %>
+<%@ import namespace="System.Web.UI" %>
+<%@ import namespace="System.Data" %>
+<!-- #include file="../web2/inc/inc_stylessl.aspx"-->
+</head>
+<!-- #include file="inc/debug.aspx"-->
+<body bgcolor="#FFFFFF" leftmargin="5" topmargin="5" marginwidth="5" marginheight="5">
+  <!-- #include file="inc/table_head.aspx"-->
+  <tr>
+    <td width="5" ><img src="" width="5" height="1"></td>
+    <td width="395" valign="top"><%=emailHeading%></td>
+    <td width="25" ><img src="" width="25" height="1"></td>
+  </tr>
+
+  <tr>
+    <td>&nbsp;</td>
+    <td colspan="3">
+      <b>to: <%=vendorName%> <%=row("VendorName")%></b>
+      <br />
+      <b>invoice #: <%=row("InvoiceNumber")%></b>
+      <BR /><%=u.formatCurrency(u.DBNumber(row("Amount")), row("CurrencyID"))%> <%=row("CurrencyID")%>
+      <br><br><a href="<%=editLink%>">|39770|Review & Approve Transaction|</a>
+    </td>
+  </tr>
+  <!-- #include file="inc/table_foot.aspx"-->

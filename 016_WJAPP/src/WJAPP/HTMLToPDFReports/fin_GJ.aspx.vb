@@ -1,0 +1,84 @@
+Imports MELVOTRO.f
+Imports MELVOTRO.u
+
+Namespace WJAPP.HTMLToPDFReports
+    Public Class fin_GJ
+        Inherits WJAPP.Framework.HTMLToPDFReportBase
+
+        Protected i As Long
+        Protected reportLogo As String = ""
+        Protected grpEntityKey As WJAPP.Framework.HTMLToPDFReportBase.Grouping
+
+        Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+
+            If Not initRequest(True) Then setResponseAccessDenied()
+
+            Dim glCompanyKey As Long = OverrideBlank(io("GLCompanyKey"), -1, "")
+
+            d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
+            d.AddParameter("@StartDate", SqlDbType.DateTime, DBValue(io("StartDate")))
+            d.AddParameter("@EndDate", SqlDbType.DateTime, DBValue(io("EndDate")))
+            d.AddParameter("@GLCompanyKey", SqlDbType.Int, glCompanyKey)
+            d.AddParameter("@Entity", DBValue(io("Entity")), 0, 0)
+            d.AddParameter("@CashBasisMode", SqlDbType.Int, OverrideBlank(io("CashBasisMode"), 0, ""))
+            d.AddParameter("@IncludeUnposted", SqlDbType.Int, OverrideBlank(io("IncludeUnposted"), 0, ""))
+            d.AddParameter("@UserKey", SqlDbType.Int, userKey)
+            reportData = d.ExecuteArrayList("spRptGeneralJournal").ToArray
+
+
+            Me.addCondition("Date Range: " & formatDate(io("StartDate"), DateFormat.ShortFormat) & " to " & formatDate(io("EndDate"), DateFormat.ShortFormat), 100)
+
+            If OverrideBlank(io("GLAccountKey"), 0, "") > 0 Then Me.addCondition("Account: " & f.GetAccountName(io("GLAccountKey")), 100)
+            If OverrideBlank(io("Entity")).Length > 0 Then Me.addCondition("Transaction Type: " & io("Entity"), 100)
+
+
+            '
+            ' A company should only be added to the conditions if Company reporting is turned on.
+            '
+            If f.GetPreference(companyKey, "UseGLCompany") = 1 Then
+
+                If glCompanyKey <> -1 Then
+
+                    Select Case glCompanyKey
+
+                        Case 0
+                            Me.addCondition("No Company Specified", 100)
+
+                        Case Else
+                            Dim glCompanyRow As DataRow = f.GetGLCompanyRow(glCompanyKey)
+                            Me.addCondition("Company: " & OverrideNull(glCompanyRow("GLCompanyName")), 100)
+                            reportLogo = OverrideNull(glCompanyRow("ReportLogo"))
+
+                    End Select
+
+                Else
+
+                    Me.addCondition("All Companies", 100)
+
+                End If
+
+            End If
+
+
+            If OverrideBlank(io("CashBasisMode"), 0, "") > 0 Then
+                Me.addCondition("Cash Basis Mode", 100)
+            Else
+                Me.addCondition("Accrual Basis Mode", 100)
+            End If
+
+            If OverrideBlank(io("IncludeUnposted"), 0, "") > 0 Then
+                Me.addCondition("Include Unposting History", 100)
+            End If
+
+            grpEntityKey = addGrouping("EntityKey", "")
+
+        End Sub
+        Protected Function getAccountName(ByVal dataItem As com.TheSilentGroup.Fluorine.ASObject) As String
+
+            Return OverrideBlank(dataItem("AccountNumber")) & " - " & OverrideBlank(dataItem("AccountName"))
+
+
+        End Function
+
+    End Class
+End Namespace

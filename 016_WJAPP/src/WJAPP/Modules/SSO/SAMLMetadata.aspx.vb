@@ -1,0 +1,22 @@
+Option Explicit On
+
+Imports System.Web
+Imports System.Web.UI
+
+Namespace WJAPP.Modules.SSO
+Public Class SAMLMetadata
+  Inherits AppPage
+
+  Protected msPrefix As String
+  Protected msAppPath As String
+
+  Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Dim lsHost As String
+    lsHost = Request.Url.Host
+    msPrefix = lsHost.Substring(0, lsHost.IndexOf("."))
+
+    msAppPath = u.AppVirtualPath
+  End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace WJAPP.Services
+Partial Public Class SlackHandler
+
+End Class
+End Namespace

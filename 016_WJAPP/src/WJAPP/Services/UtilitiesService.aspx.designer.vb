@@ -1,0 +1,5 @@
+Namespace WJAPP.Services
+Partial Public Class UtilitiesService
+
+End Class
+End Namespace

@@ -1,0 +1,897 @@
+Partial Public Class WBXMLCoder
+
+#Region "Attribute Value Token"
+
+	''' <summary>
+	''' Fills Attribute_Value_Tokens with the attribute values that Global_XML_Type encodes as one
+	''' byte. Each entry is a string, its token byte and a group number. It only adds: nothing is
+	''' cleared first, so entries already in the collection stay.
+	''' </summary>
+	Private Sub Populate_Attribute_Value_Collection()
+		' A type with no Case here adds nothing, so its attribute values get no single-byte tokens
+		' from this table.
+		Select Case Me.Global_XML_Type
+			Case DTD_Class.enum_XML_Type.UAProf
+				With Me.Attribute_Value_Tokens
+
+					.Add("rdf:Statement", &H85, 0)
+
+					.Add("http://", &H86, 0)
+					.Add("http://www.", &H87, 0)
+					.Add("https://", &H88, 0)
+					.Add("https://www.", &H89, 0)
+					.Add("www.", &H8A, 0)
+
+					.Add(".com/", &H8B, 0)
+					.Add(".edu/", &H8C, 0)
+					.Add(".net/", &H8D, 0)
+					.Add(".org/", &H8E, 0)
+
+
+					' The group number separates equal bytes. &H85 is "rdf:Statement" in group 0
+					' but "No" in groups 1 and 2, so a byte means nothing without its group.
+					.Add("No", &H85, 1)
+					.Add("Yes", &H86, 1)
+
+					.Add("No", &H85, 2)
+					.Add("Yes", &H86, 2)
+
+				End With
+
+			Case DTD_Class.enum_XML_Type.Three_GPP_IOTA_MMC
+				With Me.Attribute_Value_Tokens
+					' Unlike most types here, these bytes lie below &H80, from &H30 to &H3F. &H3C
+					' is not assigned.
+					.Add("browser:", &H30, 0)
+					.Add("ui:", &H31, 0)
+					.Add("phone:", &H32, 0)
+					.Add("pxlogical", &H33, 0)
+					.Add(".pxauthinfo", &H34, 0)
+					.Add(".pxphysical", &H35, 0)
+					.Add("napdef", &H36, 0)
+					.Add(".napauthinfo", &H37, 0)
+					.Add(".validity", &H38, 0)
+					.Add("bootstrap", &H39, 0)
+					.Add("clientidentity", &H3A, 0)
+					.Add("boot", &H3B, 0)
+					.Add("cdma", &H3D, 0)
+					.Add(".is683", &H3E, 0)
+					.Add(".result", &H3F, 0)
+				End With
+
+			Case DTD_Class.enum_XML_Type.Nokia_Landmarks
+				With Me.Attribute_Value_Tokens
+
+					' Some entries are whole namespace or schema addresses, so an attribute
+					' holding exactly that address becomes a single byte.
+					.Add("1/0/", &H85, 0)
+					.Add("http://www.w3.org/2001/XMLSchema-instance", &H86, 0)
+					' This string is a single space. It can only match if the space reaches the
+					' lookup untrimmed.
+					.Add(" ", &H87, 0)
+					.Add("lmx.xsd", &H88, 0)
+					.Add("http://www.nokia.com/schemas/location/landmarks/", &H89, 0)
+
+				End With
+
+			' These channel types are matched only to add nothing. An unmatched type also adds
+			' nothing, so the table is the same either way.
+			Case DTD_Class.enum_XML_Type.CHANNEL_1_0, DTD_Class.enum_XML_Type.CHANNEL_1_1, DTD_Class.enum_XML_Type.CHANNEL_1_2
+
+			Case DTD_Class.enum_XML_Type.SI_1_0, DTD_Class.enum_XML_Type.SL_1_0, DTD_Class.enum_XML_Type.CO_1_0
+				With Me.Attribute_Value_Tokens
+					' These bytes stand for the same strings in WML, slash included. EMN below
+					' gives the same bytes to the names without the slash.
+					.Add(".com/", &H85, 0)
+					.Add(".edu/", &H86, 0)
+					.Add(".net/", &H87, 0)
+					.Add(".org/", &H88, 0)
+
+				End With
+
+			Case DTD_Class.enum_XML_Type.EMN_1_0
+				With Me.Attribute_Value_Tokens
+
+					' No trailing slash here, unlike the SI, SL and CO entries that share &H85 to
+					' &H88.
+					.Add(".com", &H85, 0)
+					.Add(".edu", &H86, 0)
+					.Add(".net", &H87, 0)
+					.Add(".org", &H88, 0)
+
+				End With
+
+			Case DTD_Class.enum_XML_Type.DRMREL_1_0
+				With Me.Attribute_Value_Tokens
+
+					.Add("http://odrl.net/1.1/ODRL-EX", &H85, 0)
+					.Add("http://odrl.net/1.1/ODRL-DD", &H86, 0)
+
+					.Add("http://www.w3.org/2000/09/xmldsig#/", &H87, 0)
+
+				End With
+
+			Case DTD_Class.enum_XML_Type.PROV_1_0
+				With Me.Attribute_Value_Tokens
+					' The bytes come in runs with gaps: &H8D to &H8F, &H96 to &H99, &H9F to &HA1
+					' and &HB9 to &HC4 are unassigned. Each string keeps its own fixed byte, so
+					' adding or removing a line must not renumber its neighbours.
+					.Add("IPV4", &H85, 0)
+					.Add("IPV6", &H86, 0)
+					.Add("E164", &H87, 0)
+					.Add("ALPHA", &H88, 0)
+					.Add("APN", &H89, 0)
+					.Add("SCODE", &H8A, 0)
+					.Add("TETRA-ITSI", &H8B, 0)
+					.Add("MAN", &H8C, 0)
+
+					.Add("ANALOG-MODEM", &H90, 0)
+					.Add("V.120", &H91, 0)
+					.Add("V.110", &H92, 0)
+					.Add("X.31", &H93, 0)
+					.Add("BIT-TRANSPARENT", &H94, 0)
+					.Add("DIRECT-ASYNCHRONOUS-DATA-SERVICE", &H95, 0)
+
+					.Add("PAP", &H9A, 0)
+					.Add("CHAP", &H9B, 0)
+					.Add("HTTP-BASIC", &H9C, 0)
+					.Add("HTTP-DIGEST", &H9D, 0)
+					.Add("WTLS-SS", &H9E, 0)
+
+					.Add("GSM-USSD", &HA2, 0)
+					.Add("GSM-SMS", &HA3, 0)
+					.Add("ANSI-136-GUTS", &HA4, 0)
+					.Add("IS-95-CDMA-SMS", &HA5, 0)
+					.Add("IS-95-CDMA-CSD", &HA6, 0)
+					.Add("IS-95-CDMA-PACKET", &HA7, 0)
+					.Add("ANSI-136-CSD", &HA8, 0)
+					.Add("ANSI-136-GPRS", &HA9, 0)
+					.Add("GSM-CSD", &HAA, 0)
+					.Add("GSM-GPRS", &HAB, 0)
+					.Add("AMPS-CDPD", &HAC, 0)
+					.Add("PDC-CSD", &HAD, 0)
+					.Add("PDC-PACKET", &HAE, 0)
+					.Add("IDEN-SMS", &HAF, 0)
+					.Add("IDEN-CSD", &HB0, 0)
+					.Add("IDEN-PACKET", &HB1, 0)
+					.Add("FLEX/REFLEX", &HB2, 0)
+					.Add("PHS-SMS", &HB3, 0)
+					.Add("PHS-CSD", &HB4, 0)
+					.Add("TETRA-SDS", &HB5, 0)
+					.Add("TETRA-PACKET", &HB6, 0)
+					.Add("ANSI-136-GHOST", &HB7, 0)
+					.Add("MOBITEX-MPAK", &HB8, 0)
+					' This byte stands apart from the run ending at &HB8 before it.
+					.Add("AUTOBAUDING", &HC5, 0)
+
+					.Add("CL-WSP", &HCA, 0)
+					.Add("CO-WSP", &HCB, 0)
+					.Add("CL-SEC-WSP", &HCC, 0)
+					.Add("CO-SEC-WSP", &HCD, 0)
+					.Add("CL-SEC-WTA", &HCE, 0)
+					.Add("CO-SEC-WTA", &HCF, 0)
+					.Add("OTA-HTTP-TO", &HD0, 0)
+					.Add("OTA-HTTP-TLS-TO", &HD1, 0)
+					.Add("OTA-HTTP-PO", &HD2, 0)
+					.Add("OTA-HTTP-TLS-PO", &HD3, 0)
+
+					' Group 1 repeats three group 0 strings with their group 0 bytes. It also adds
+					' APPSRV and OBEX at &H8D and &H8E, which are unassigned in group 0.
+					.Add("IPV6", &H86, 1)
+					.Add("E164", &H87, 1)
+					.Add("ALPHA", &H88, 1)
+					.Add("APPSRV", &H8D, 1)
+					.Add("OBEX", &H8E, 1)
+					.Add("AAA", &HE0, 1)
+					.Add("HA", &HE1, 1)
+				End With
+
+			Case DTD_Class.enum_XML_Type.WML_1_0
+				With Me.Attribute_Value_Tokens
+					' WML 1.0 differs from the later WML table. &H95 is "onclick" here but
+					' "onpick" later, and "reset" and "set" (&H9B, &H9C) appear only here.
+					.Add(".com/", &H85, 0)
+					.Add(".edu/", &H86, 0)
+					.Add(".net/", &H87, 0)
+					.Add(".org/", &H88, 0)
+					.Add("accept", &H89, 0)
+					.Add("bottom", &H8A, 0)
+					.Add("clear", &H8B, 0)
+					.Add("delete", &H8C, 0)
+					.Add("help", &H8D, 0)
+					.Add("http://", &H8E, 0)
+					.Add("http://www.", &H8F, 0)
+					.Add("https://", &H90, 0)
+					.Add("https://www.", &H91, 0)
+					' &H92 is not assigned in either WML table.
+					.Add("middle", &H93, 0)
+					.Add("nowrap", &H94, 0)
+					.Add("onclick", &H95, 0)
+					.Add("onenterbackward", &H96, 0)
+					.Add("onenterforward", &H97, 0)
+					.Add("ontimer", &H98, 0)
+					.Add("options", &H99, 0)
+					.Add("password", &H9A, 0)
+					.Add("reset", &H9B, 0)
+					.Add("set", &H9C, 0)
+					.Add("text", &H9D, 0)
+					.Add("top", &H9E, 0)
+					.Add("unknown", &H9F, 0)
+					.Add("wrap", &HA0, 0)
+					.Add("Www.", &HA1, 0)
+
+				End With
+
+			' These four types share one table, so a change here changes all four.
+			Case DTD_Class.enum_XML_Type.WML_1_1, DTD_Class.enum_XML_Type.WML_1_2, DTD_Class.enum_XML_Type.WML_1_3, DTD_Class.enum_XML_Type.WTA_WML_1_2
+				With Me.Attribute_Value_Tokens
+
+					.Add(".com/", &H85, 0)
+					.Add(".edu/", &H86, 0)
+					.Add(".net/", &H87, 0)
+					.Add(".org/", &H88, 0)
+					.Add("accept", &H89, 0)
+					.Add("bottom", &H8A, 0)
+					.Add("clear", &H8B, 0)
+					.Add("delete", &H8C, 0)
+					.Add("help", &H8D, 0)
+					.Add("http://", &H8E, 0)
+					.Add("http://www.", &H8F, 0)
+					.Add("https://", &H90, 0)
+					.Add("https://www.", &H91, 0)
+					.Add("middle", &H93, 0)
+					.Add("nowrap", &H94, 0)
+					.Add("onpick", &H95, 0)
+					.Add("onenterbackward", &H96, 0)
+					.Add("onenterforward", &H97, 0)
+					.Add("ontimer", &H98, 0)
+					.Add("options", &H99, 0)
+					.Add("password", &H9A, 0)
+					.Add("text", &H9D, 0)
+					.Add("top", &H9E, 0)
+					.Add("unknown", &H9F, 0)
+					.Add("wrap", &HA0, 0)
+					.Add("www.", &HA1, 0)
+
+				End With
+
+				'Wireless Village Client Service and Presence specifications
+				'http://www.openmobilealliance.org/tech/affiliates/wv/wv-v1_0.html
+			Case DTD_Class.enum_XML_Type.WV_CSP_1_0
+				With Me.Attribute_Value_Tokens
+
+					' Many values have a short form added right after the long one with the same
+					' byte. For example "False" and "F" are both &H8F. Encoding either gives the
+					' same byte, so a lookup by byte finds two strings.
+					.Add("AccessType", &H85, 0)
+					.Add("ActiveUsers", &H86, 0)
+					.Add("Admin", &H87, 0)
+					.Add("application/", &H88, 0)
+					.Add("application/vnd.wap.mms-message", &H89, 0)
+					.Add("application/x-sms", &H8A, 0)
+					.Add("BASE64", &H8B, 0)
+					.Add("Closed", &H8C, 0)
+					.Add("Default", &H8D, 0)
+					.Add("DisplayName", &H8E, 0)
+					.Add("False", &H8F, 0)
+					.Add("F", &H8F, 0)
+					.Add("Get", &H90, 0)
+					.Add("G", &H90, 0)
+					.Add("Group", &H91, 0)
+					.Add("GR", &H91, 0)
+					.Add("http://", &H92, 0)
+					.Add("https://", &H93, 0)
+					.Add("image/", &H94, 0)
+					.Add("Inband", &H95, 0)
+					.Add("Instant Messaging", &H96, 0)
+					.Add("IM", &H96, 0)
+					.Add("MaxActiveUsers", &H97, 0)
+					.Add("Mod", &H98, 0)
+					.Add("Name", &H99, 0)
+					.Add("None", &H9A, 0)
+					.Add("Notify/Get", &H9B, 0)
+					.Add("N", &H9B, 0)
+					.Add("Open", &H9C, 0)
+					.Add("Outband", &H9D, 0)
+					.Add("Presence", &H9E, 0)
+					.Add("PR", &H9E, 0)
+					.Add("Private", &H9F, 0)
+					.Add("PrivateMessaging", &HA0, 0)
+					.Add("PrivilegeLevel", &HA1, 0)
+					.Add("Public", &HA2, 0)
+					.Add("Push", &HA3, 0)
+					.Add("P", &HA3, 0)
+					.Add("Request", &HA4, 0)
+					.Add("Response", &HA5, 0)
+					.Add("ScreenName", &HA6, 0)
+					.Add("Searchable", &HA7, 0)
+					.Add("Set", &HA8, 0)
+					.Add("S", &HA8, 0)
+					.Add("Shared Content", &HA9, 0)
+					.Add("SC", &HA9, 0)
+					.Add("text/", &HAA, 0)
+					.Add("text/plain", &HAB, 0)
+					.Add("text/x-vCalendar", &HAC, 0)
+					.Add("text/x-vCard", &HAD, 0)
+					.Add("Topic", &HAE, 0)
+					.Add("True", &HAF, 0)
+					.Add("T", &HAF, 0)
+					.Add("Type", &HB0, 0)
+					.Add("Unset", &HB1, 0)
+					.Add("U", &HB1, 0)
+					.Add("User", &HB2, 0)
+					.Add("US", &HB2, 0)
+					.Add("www.wireless-village.org", &HB3, 0)
+
+					' Group 1 uses &H85 onward again, so these bytes overlap group 0 and are told
+					' apart only by the group number.
+					.Add("GROUP_ID", &H85, 1)
+					.Add("GROUP_NAME", &H86, 1)
+					.Add("GROUP_TOPIC", &H87, 1)
+					.Add("GROUP_USER_ID_JOINED", &H88, 1)
+					.Add("HTTP", &H89, 1)
+					.Add("SMS", &H8A, 1)
+					.Add("STCP", &H8B, 1)
+					.Add("SUDP", &H8C, 1)
+					.Add("USER_ALIAS", &H8D, 1)
+					.Add("USER_EMAIL_ADDRESS", &H8E, 1)
+					.Add("USER_FIRST_NAME", &H8F, 1)
+					.Add("USER_ID", &H90, 1)
+					.Add("USER_LAST_NAME", &H91, 1)
+					.Add("USER_MOBILE_NUMBER", &H92, 1)
+					.Add("WAPSMS", &H93, 1)
+					.Add("WAPUDP", &H94, 1)
+					.Add("WSP", &H95, 1)
+
+
+					' Group 5 starts at &H85 again. "IM" and "SMS" here take other bytes than the
+					' same strings in groups 0 and 1.
+					.Add("ANGRY", &H85, 5)
+					.Add("ANXIOUS", &H86, 5)
+					.Add("ASHAMED", &H87, 5)
+					.Add("AUDIO_CALL", &H88, 5)
+					.Add("AVAILABLE", &H89, 5)
+					.Add("BORED", &H8A, 5)
+					.Add("CALL", &H8B, 5)
+					.Add("CLI", &H8C, 5)
+					.Add("COMPUTER", &H8D, 5)
+					.Add("DISCREET", &H8E, 5)
+					.Add("EMAIL", &H8F, 5)
+					.Add("EXCITED", &H90, 5)
+					.Add("HAPPY", &H91, 5)
+					.Add("IM", &H92, 5)
+					.Add("IM_OFFLINE", &H93, 5)
+					.Add("IM_ONLINE", &H94, 5)
+					.Add("IN_LOVE", &H95, 5)
+					.Add("INVINCIBLE", &H96, 5)
+					.Add("JEALOUS", &H97, 5)
+					.Add("MMS", &H98, 5)
+					.Add("MOBILE_PHONE", &H99, 5)
+					.Add("NOT_AVAILABLE", &H9A, 5)
+					.Add("OTHER", &H9B, 5)
+					.Add("PDA", &H9C, 5)
+					.Add("SAD", &H9D, 5)
+					.Add("SLEEPY", &H9E, 5)
+					.Add("SMS", &H9F, 5)
+					.Add("VIDEO_CALL", &HA0, 5)
+					.Add("VIDEO_STREAM", &HA1, 5)
+
+				End With
+
+				'Wireless Village Client Service and Presence specifications
+				'http://www.openmobilealliance.org/tech/affiliates/wv/wv-v1_1.html
+			Case DTD_Class.enum_XML_Type.WV_CSP_1_1
+				With Me.Attribute_Value_Tokens
+
+					' From 1.1 the shared values are numbered from &H0, not &H85. "AccessType" is
+					' &H85 in 1.0 but &H0 here, so one version's table cannot serve another.
+					.Add("AccessType", &H0, 0)
+					.Add("ActiveUsers", &H1, 0)
+					.Add("Admin", &H2, 0)
+					.Add("application/", &H3, 0)
+					.Add("application/vnd.wap.mms-message", &H4, 0)
+					.Add("application/x-sms", &H5, 0)
+					' "AutoJoin" is new in 1.1 and takes &H6, so every later value is one higher
+					' than its 1.0 position. "BASE64" is &H8B in 1.0, &H7 here.
+					.Add("AutoJoin", &H6, 0)
+					.Add("BASE64", &H7, 0)
+					.Add("Closed", &H8, 0)
+					.Add("Default", &H9, 0)
+					.Add("DisplayName", &HA, 0)
+					.Add("False", &HB, 0)
+					.Add("F", &HB, 0)
+					.Add("Get", &HC, 0)
+					.Add("G", &HC, 0)
+					.Add("Group", &HD, 0)
+					.Add("GR", &HD, 0)
+					.Add("http://", &HE, 0)
+					.Add("https://", &HF, 0)
+					.Add("image/", &H10, 0)
+					.Add("Inband", &H11, 0)
+					.Add("Instant Messaging", &H12, 0)
+					.Add("IM", &H12, 0)
+					.Add("MaxActiveUsers", &H13, 0)
+					.Add("Mod", &H14, 0)
+					.Add("Name", &H15, 0)
+					.Add("None", &H16, 0)
+					.Add("Notify/Get", &H17, 0)
+					.Add("N", &H17, 0)
+					.Add("Open", &H18, 0)
+					.Add("Outband", &H19, 0)
+					.Add("Presence", &H1A, 0)
+					.Add("PR", &H1A, 0)
+					.Add("Private", &H1B, 0)
+					.Add("PrivateMessaging", &H1C, 0)
+					.Add("PrivilegeLevel", &H1D, 0)
+					.Add("Public", &H1E, 0)
+					.Add("Push", &H1F, 0)
+					.Add("P", &H1F, 0)
+					.Add("Request", &H20, 0)
+					.Add("Response", &H21, 0)
+					.Add("Restricted", &H22, 0)
+					.Add("ScreenName", &H23, 0)
+					.Add("Searchable", &H24, 0)
+					.Add("Set", &H25, 0)
+					.Add("S", &H25, 0)
+					.Add("Shared Content", &H26, 0)
+					.Add("SC", &H26, 0)
+					.Add("text/", &H27, 0)
+					.Add("text/plain", &H28, 0)
+					.Add("text/x-vCalendar", &H29, 0)
+					.Add("text/x-vCard", &H2A, 0)
+					.Add("Topic", &H2B, 0)
+					.Add("True", &H2C, 0)
+					.Add("T", &H2C, 0)
+					.Add("Type", &H2D, 0)
+					.Add("Unset", &H2E, 0)
+					.Add("U", &H2E, 0)
+					.Add("User", &H2F, 0)
+					.Add("US", &H2F, 0)
+					.Add("www.wireless-village.org", &H30, 0)
+
+					' Group 1 continues at &H3D rather than restarting. "GROUP_USER_ID_OWNER" at
+					' &H41 shifts the rest by one against 1.0.
+					.Add("GROUP_ID", &H3D, 1)
+					.Add("GROUP_NAME", &H3E, 1)
+					.Add("GROUP_TOPIC", &H3F, 1)
+					.Add("GROUP_USER_ID_JOINED", &H40, 1)
+					.Add("GROUP_USER_ID_OWNER", &H41, 1)
+					.Add("HTTP", &H42, 1)
+					.Add("SMS", &H43, 1)
+					.Add("STCP", &H44, 1)
+					.Add("SUDP", &H45, 1)
+					.Add("USER_ALIAS", &H46, 1)
+					.Add("USER_EMAIL_ADDRESS", &H47, 1)
+					.Add("USER_FIRST_NAME", &H48, 1)
+					.Add("USER_ID", &H49, 1)
+					.Add("USER_LAST_NAME", &H4A, 1)
+					.Add("USER_MOBILE_NUMBER", &H4B, 1)
+					.Add("USER_ONLINE_STATUS", &H4C, 1)
+					.Add("WAPSMS", &H4D, 1)
+					.Add("WAPUDP", &H4E, 1)
+					.Add("WSP", &H4F, 1)
+
+
+					' Group 5 runs &H5B to &H77 without a gap.
+					.Add("ANGRY", &H5B, 5)
+					.Add("ANXIOUS", &H5C, 5)
+					.Add("ASHAMED", &H5D, 5)
+					.Add("AUDIO_CALL", &H5E, 5)
+					.Add("AVAILABLE", &H5F, 5)
+					.Add("BORED", &H60, 5)
+					.Add("CALL", &H61, 5)
+					.Add("CLI", &H62, 5)
+					.Add("COMPUTER", &H63, 5)
+					.Add("DISCREET", &H64, 5)
+					.Add("EMAIL", &H65, 5)
+					.Add("EXCITED", &H66, 5)
+					.Add("HAPPY", &H67, 5)
+					.Add("IM", &H68, 5)
+					.Add("IM_OFFLINE", &H69, 5)
+					.Add("IM_ONLINE", &H6A, 5)
+					.Add("IN_LOVE", &H6B, 5)
+					.Add("INVINCIBLE", &H6C, 5)
+					.Add("JEALOUS", &H6D, 5)
+					.Add("MMS", &H6E, 5)
+					.Add("MOBILE_PHONE", &H6F, 5)
+					.Add("NOT_AVAILABLE", &H70, 5)
+					.Add("OTHER", &H71, 5)
+					.Add("PDA", &H72, 5)
+					.Add("SAD", &H73, 5)
+					.Add("SLEEPY", &H74, 5)
+					.Add("SMS", &H75, 5)
+					.Add("VIDEO_CALL", &H76, 5)
+					.Add("VIDEO_STREAM", &H77, 5)
+
+				End With
+
+				'Wireless Village Client Service and Presence specifications
+				'http://www.openmobilealliance.org/tech/affiliates/wv/wv-v1_2.html
+			Case DTD_Class.enum_XML_Type.WV_CSP_1_2
+				With Me.Attribute_Value_Tokens
+
+					' 1.2 keeps every 1.1 byte for the shared strings. New strings sit in name
+					' order but take new bytes, such as "AutoDelete" &H31, so the lines are not in
+					' byte order.
+					.Add("AccessType", &H0, 0)
+					.Add("ActiveUsers", &H1, 0)
+					.Add("Admin", &H2, 0)
+					.Add("application/", &H3, 0)
+					.Add("application/vnd.wap.mms-message", &H4, 0)
+					.Add("application/x-sms", &H5, 0)
+					.Add("AutoDelete", &H31, 0)
+					.Add("AutoJoin", &H6, 0)
+					.Add("BASE64", &H7, 0)
+					.Add("Closed", &H8, 0)
+					.Add("Default", &H9, 0)
+					.Add("DisplayName", &HA, 0)
+					.Add("False", &HB, 0)
+					.Add("F", &HB, 0)
+					.Add("Get", &HC, 0)
+					.Add("G", &HC, 0)
+					.Add("Group membership", &H32, 0)
+					.Add("GM", &H32, 0)
+					.Add("Group", &HD, 0)
+					.Add("GR", &HD, 0)
+					.Add("GRANTED", &H35, 0)
+					.Add("http://", &HE, 0)
+					.Add("https://", &HF, 0)
+					.Add("image/", &H10, 0)
+					.Add("Inband", &H11, 0)
+					.Add("Instant Messaging", &H12, 0)
+					.Add("IM", &H12, 0)
+					.Add("MaxActiveUsers", &H13, 0)
+					.Add("Mod", &H14, 0)
+					.Add("Name", &H15, 0)
+					.Add("None", &H16, 0)
+					.Add("Notify/Get", &H17, 0)
+					.Add("N", &H17, 0)
+					.Add("Open", &H18, 0)
+					.Add("Outband", &H19, 0)
+					.Add("PENDING", &H36, 0)
+					.Add("Presence", &H1A, 0)
+					.Add("PR", &H1A, 0)
+					.Add("Private", &H1B, 0)
+					.Add("PrivateMessaging", &H1C, 0)
+					.Add("PrivilegeLevel", &H1D, 0)
+					.Add("Public", &H1E, 0)
+					.Add("Push", &H1F, 0)
+					.Add("P", &H1F, 0)
+					.Add("Request", &H20, 0)
+					.Add("Response", &H21, 0)
+					.Add("Restricted", &H22, 0)
+					.Add("ScreenName", &H23, 0)
+					.Add("Searchable", &H24, 0)
+					.Add("Set", &H25, 0)
+					.Add("S", &H25, 0)
+					.Add("Shared Content", &H26, 0)
+					.Add("SC", &H26, 0)
+					.Add("ShowID", &H37, 0)
+					.Add("text/", &H27, 0)
+					.Add("text/plain", &H28, 0)
+					.Add("text/x-vCalendar", &H29, 0)
+					.Add("text/x-vCard", &H2A, 0)
+					.Add("Topic", &H2B, 0)
+					.Add("True", &H2C, 0)
+					.Add("T", &H2C, 0)
+					.Add("Type", &H2D, 0)
+					.Add("Unset", &H2E, 0)
+					.Add("U", &H2E, 0)
+					.Add("User", &H2F, 0)
+					.Add("US", &H2F, 0)
+					.Add("Validity", &H33, 0)
+					.Add("www.wireless-village.org", &H30, 0)
+
+					' These values sit in group 0 but keep the bytes they had in groups 1 and 5 in
+					' 1.1. "GROUP_ID" is still &H3D.
+					.Add("GROUP_ID", &H3D, 0)
+					.Add("GROUP_NAME", &H3E, 0)
+					.Add("GROUP_TOPIC", &H3F, 0)
+					.Add("GROUP_USER_ID_JOINED", &H40, 0)
+					.Add("GROUP_USER_ID_AUTOJOIN", &H50, 0)
+					.Add("GROUP_USER_ID_OWNER", &H41, 0)
+					.Add("HTTP", &H42, 0)
+					.Add("SMS", &H43, 0)
+					.Add("STCP", &H44, 0)
+					.Add("SUDP", &H45, 0)
+					.Add("USER_ALIAS", &H46, 0)
+					.Add("USER_EMAIL_ADDRESS", &H47, 0)
+					.Add("USER_FIRST_NAME", &H48, 0)
+					.Add("USER_ID", &H49, 0)
+					.Add("USER_LAST_NAME", &H4A, 0)
+					.Add("USER_MOBILE_NUMBER", &H4B, 0)
+					.Add("USER_ONLINE_STATUS", &H4C, 0)
+					.Add("WAPSMS", &H4D, 0)
+					.Add("WAPUDP", &H4E, 0)
+					.Add("WSP", &H4F, 0)
+
+					' Here "SSMS" is &HA4 and "SHTTP" &HA5. The 1.3 table gives the two bytes the
+					' other way round, so each version's list must be edited on its own.
+					.Add("SSMS", &HA4, 0)
+					.Add("SHTTP", &HA5, 0)
+
+					.Add("ANGRY", &H5B, 0)
+					.Add("ANXIOUS", &H5C, 0)
+					.Add("ASHAMED", &H5D, 0)
+					.Add("AUDIO_CALL", &H5E, 0)
+					.Add("AVAILABLE", &H5F, 0)
+					.Add("BORED", &H60, 0)
+					.Add("CALL", &H61, 0)
+					.Add("CLI", &H62, 0)
+					.Add("COMPUTER", &H63, 0)
+					.Add("DISCREET", &H64, 0)
+					.Add("EMAIL", &H65, 0)
+					.Add("EXCITED", &H66, 0)
+					.Add("HAPPY", &H67, 0)
+					.Add("IM", &H68, 0)
+					.Add("IM_OFFLINE", &H69, 0)
+					.Add("IM_ONLINE", &H6A, 0)
+					.Add("IN_LOVE", &H6B, 0)
+					.Add("INVINCIBLE", &H6C, 0)
+					.Add("JEALOUS", &H6D, 0)
+					.Add("MMS", &H6E, 0)
+					.Add("MOBILE_PHONE", &H6F, 0)
+					.Add("NOT_AVAILABLE", &H70, 0)
+					.Add("OTHER", &H71, 0)
+					.Add("PDA", &H72, 0)
+					.Add("SAD", &H73, 0)
+					.Add("SLEEPY", &H74, 0)
+					.Add("SMS", &H75, 0)
+					.Add("VIDEO_CALL", &H76, 0)
+					.Add("VIDEO_STREAM", &H77, 0)
+
+				End With
+
+			Case DTD_Class.enum_XML_Type.WV_CSP_1_3
+				With Me.Attribute_Value_Tokens
+
+					' 1.3 lists entries by long name, not by byte. Bytes run up to &HBA, and long
+					' forms with their abbreviations share a byte as before.
+					.Add("Authorization-Changed", &H52, 0)
+					.Add("AC", &H52, 0)
+					.Add("AccessType", &H0, 0)
+					.Add("ActiveUsers", &H1, 0)
+					.Add("Admin", &H2, 0)
+					.Add("Authorization-Needed-Contact-List", &H3C, 0)
+					.Add("ANC", &H3C, 0)
+					.Add("Authorization-Needed-Default-List", &H51, 0)
+					.Add("AND", &H51, 0)
+					.Add("Authorization-Needed-User", &H5A, 0)
+					.Add("ANU", &H5A, 0)
+					' "Application" and "AP" take &H68, a byte the 1.2 presence list gives to
+					' "IM".
+					.Add("Application", &H68, 0)
+					.Add("AP", &H68, 0)
+					.Add("application/", &H3, 0)
+					.Add("application/vnd.wap.mms-message", &H4, 0)
+					.Add("application/x-sms", &H5, 0)
+					.Add("Aqua", &H8F, 0)
+					.Add("Added-To-Contact-List", &H90, 0)
+					.Add("ATCL", &H90, 0)
+					.Add("AutoDelete", &H31, 0)
+					.Add("AutoJoin", &H6, 0)
+					.Add("BASE64", &H7, 0)
+					' Font sizes, styles and colours take &H79 to &H90 and are spread through the
+					' name order.
+					.Add("Big", &H7B, 0)
+					.Add("Black", &H80, 0)
+					.Add("Block-List-Changed", &H53, 0)
+					.Add("BLC", &H53, 0)
+					.Add("Block-List-UsageChange", &H54, 0)
+					.Add("BLUC", &H54, 0)
+					.Add("Blue", &H8D, 0)
+					.Add("Bold", &H7D, 0)
+					.Add("Contact-List-Changed", &H91, 0)
+					.Add("CLC", &H91, 0)
+					.Add("Contact-List-Created", &H55, 0)
+					.Add("CLCR", &H55, 0)
+					.Add("Contact-List-Deleted", &H56, 0)
+					.Add("CLD", &H56, 0)
+					.Add("Closed", &H8, 0)
+					.Add("Default", &H9, 0)
+					.Add("DENIED", &H34, 0)
+					.Add("DETECT", &HAB, 0)
+					.Add("DisplayName", &HA, 0)
+					.Add("DoNotNotify", &HA6, 0)
+					.Add("ExtendConversation", &HA0, 0)
+					.Add("EC", &HA0, 0)
+					.Add("ExtendGroup", &HBA, 0)
+					.Add("EG", &HBA, 0)
+					.Add("False", &HB, 0)
+					.Add("F", &HB, 0)
+					.Add("FORKALL", &HAC, 0)
+					.Add("Fuchsia", &H87, 0)
+					.Add("Get", &HC, 0)
+					.Add("G", &HC, 0)
+					.Add("Group-Created", &H57, 0)
+					.Add("GC", &H57, 0)
+					.Add("Group-Deleted", &H58, 0)
+					.Add("GD", &H58, 0)
+					.Add("Grant-List-Changed", &H59, 0)
+					.Add("GLC", &H59, 0)
+					.Add("Grant-List-UsageChange", &HA1, 0)
+					.Add("GLUC", &HA1, 0)
+					.Add("Group membership", &H32, 0)
+					.Add("GM", &H32, 0)
+					.Add("Group-MemberAccess-Updated", &HA7, 0)
+					.Add("GMAU", &HA7, 0)
+					.Add("Group-Membership-Granted", &HA8, 0)
+					.Add("GMG", &HA8, 0)
+					.Add("Group-Membership-Revoked", &HA9, 0)
+					.Add("GMR", &HA9, 0)
+					.Add("Group-Members-Updated", &HAA, 0)
+					.Add("GMU", &HAA, 0)
+					' &HD, which 1.2 gives to "Group", belongs here to "Group-Removed" and its
+					' abbreviation "GR".
+					.Add("Group-Removed", &HD, 0)
+					.Add("GR", &HD, 0)
+					.Add("GRANTED", &H35, 0)
+					.Add("Gray", &H82, 0)
+					.Add("Green", &H88, 0)
+					.Add("http://", &HE, 0)
+					.Add("https://", &HF, 0)
+					.Add("Huge", &H7C, 0)
+					.Add("Invitation-Accepted", &HA2, 0)
+					.Add("IA", &HA2, 0)
+					.Add("Invitation-Cancelled", &HA3, 0)
+					.Add("IC", &HA3, 0)
+					.Add("image/", &H10, 0)
+					.Add("Inband", &H11, 0)
+					.Add("Instant Messaging", &H12, 0)
+					.Add("IM", &H12, 0)
+					.Add("Invitation-Rejected", &H9F, 0)
+					.Add("IR", &H9F, 0)
+					.Add("Italic", &H7E, 0)
+					.Add("Lime", &H89, 0)
+					.Add("Maroon", &H84, 0)
+					.Add("MaxActiveUsers", &H13, 0)
+					.Add("Medium", &H7A, 0)
+					.Add("Mod", &H14, 0)
+					.Add("Name", &H15, 0)
+					.Add("Navy", &H8C, 0)
+					.Add("None", &H16, 0)
+					.Add("Notify/Get", &H17, 0)
+					.Add("N", &H17, 0)
+					.Add("OnlineETEMHandling-Updated", &HAD, 0)
+					.Add("OEU", &HAD, 0)
+					.Add("Olive", &H8A, 0)
+					.Add("Open", &H18, 0)
+					.Add("Outband", &H19, 0)
+					.Add("PENDING", &H36, 0)
+					.Add("PublicProfile-Updated", &H3A, 0)
+					.Add("PPU", &H3A, 0)
+					.Add("Presence", &H1A, 0)
+					.Add("PR", &H1A, 0)
+					.Add("Private", &H1B, 0)
+					.Add("PrivateMessaging", &H1C, 0)
+					.Add("PrivilegeLevel", &H1D, 0)
+					.Add("Public", &H1E, 0)
+					.Add("Purple", &H86, 0)
+					.Add("Push", &H1F, 0)
+					.Add("P", &H1F, 0)
+					.Add("Red", &H85, 0)
+					.Add("Request", &H20, 0)
+					.Add("Response", &H21, 0)
+					.Add("Restricted", &H22, 0)
+					.Add("RequireInvitation", &H38, 0)
+					.Add("ScreenName", &H23, 0)
+					.Add("Searchable", &H24, 0)
+					.Add("Set", &H25, 0)
+					.Add("S", &H25, 0)
+					.Add("Shared Content", &H26, 0)
+					.Add("SC", &H26, 0)
+					.Add("SERVERLOGIC", &HAE, 0)
+					.Add("ShowID", &H37, 0)
+					.Add("Silver", &H81, 0)
+					.Add("Small", &H79, 0)
+					.Add("Session-Priority-Adjusted", &H3B, 0)
+					.Add("SPA", &H3B, 0)
+					.Add("Teal", &H8E, 0)
+					.Add("text/", &H27, 0)
+					.Add("text/plain", &H28, 0)
+					.Add("text/x-vCalendar", &H29, 0)
+					.Add("text/x-vCard", &H2A, 0)
+					' "Tiny" is &H39, apart from the other sizes at &H79 to &H7C.
+					.Add("Tiny", &H39, 0)
+					.Add("Topic", &H2B, 0)
+					.Add("True", &H2C, 0)
+					.Add("T", &H2C, 0)
+					.Add("Type", &H2D, 0)
+					.Add("Unset", &H2E, 0)
+					.Add("U", &H2E, 0)
+					.Add("Underline", &H7F, 0)
+					.Add("User", &H2F, 0)
+					.Add("US", &H2F, 0)
+					.Add("Validity", &H33, 0)
+					.Add("White", &H83, 0)
+					.Add("www.openmobilealliance.org", &H78, 0)
+					.Add("www.wireless-village.org", &H30, 0)
+					.Add("Yellow", &H8B, 0)
+
+					.Add("GROUP_ID", &H3D, 0)
+					.Add("GROUP_NAME", &H3E, 0)
+					.Add("GROUP_TOPIC", &H3F, 0)
+					.Add("GROUP_USER_ID_JOINED", &H40, 0)
+					.Add("GROUP_USER_ID_AUTOJOIN", &H50, 0)
+					.Add("GROUP_USER_ID_OWNER", &H41, 0)
+					.Add("HTTP", &H42, 0)
+					.Add("PP_AGE", &HAF, 0)
+					.Add("PP_CITY", &HB0, 0)
+					.Add("PP_COUNTRY", &HB1, 0)
+					.Add("PP_FRIENDLY_NAME", &HB2, 0)
+					.Add("PP_FREE_TEXT", &HB3, 0)
+					.Add("PP_GENDER", &HB4, 0)
+					.Add("PP_INTENTION", &HB5, 0)
+					.Add("PP_INTERESTS", &HB6, 0)
+					.Add("PP_MARITAL_STATUS", &HB7, 0)
+					.Add("PRIORITYREJECT", &H9A, 0)
+					.Add("PRIORITYSTORE", &H9B, 0)
+					.Add("REJECT", &H9C, 0)
+					.Add("SENDREJECT", &H9D, 0)
+					.Add("SENDSTORE", &H9E, 0)
+					.Add("SHTTP", &HA4, 0)
+					.Add("SMS", &H43, 0)
+					.Add("SSMS", &HA5, 0)
+					.Add("STCP", &H44, 0)
+					.Add("SUDP", &H45, 0)
+					.Add("USER_AGE_MAX", &HB8, 0)
+					.Add("USER_AGE_MIN", &HB9, 0)
+					.Add("USER_ALIAS", &H46, 0)
+					.Add("USER_CITY", &H93, 0)
+					.Add("USER_COUNTRY", &H94, 0)
+					.Add("USER_EMAIL_ADDRESS", &H47, 0)
+					.Add("USER_FIRST_NAME", &H48, 0)
+					.Add("USER_FRIENDLY_NAME", &H95, 0)
+					.Add("USER_GENDER", &H96, 0)
+					.Add("USER_ID", &H49, 0)
+					.Add("USER_INTENTION", &H97, 0)
+					.Add("USER_INTERESTS_HOBBIES", &H98, 0)
+					.Add("USER_LAST_NAME", &H4A, 0)
+					.Add("USER_MARITAL_STATUS", &H99, 0)
+					.Add("USER_MOBILE_NUMBER", &H4B, 0)
+					.Add("USER_ONLINE_STATUS", &H4C, 0)
+					.Add("WAPSMS", &H4D, 0)
+					.Add("WAPUDP", &H4E, 0)
+					.Add("WSP", &H4F, 0)
+
+					.Add("ANGRY", &H5B, 0)
+					.Add("ANXIOUS", &H5C, 0)
+					.Add("ASHAMED", &H5D, 0)
+					.Add("AUDIO_CALL", &H5E, 0)
+					.Add("AVAILABLE", &H5F, 0)
+					.Add("BORED", &H60, 0)
+					.Add("CALL", &H61, 0)
+					.Add("CLI", &H62, 0)
+					.Add("COMPUTER", &H63, 0)
+					.Add("DISCREET", &H64, 0)
+					.Add("EMAIL", &H65, 0)
+					.Add("EXCITED", &H66, 0)
+					.Add("HAPPY", &H67, 0)
+					' &H68 is not added in this presence list; in 1.3 that byte stands for
+					' "Application" and "AP".
+					.Add("IM_OFFLINE", &H69, 0)
+					.Add("IM_ONLINE", &H6A, 0)
+					.Add("IN_LOVE", &H6B, 0)
+					.Add("INVINCIBLE", &H6C, 0)
+					.Add("JEALOUS", &H6D, 0)
+					.Add("MMS", &H6E, 0)
+					.Add("MOBILE_PHONE", &H6F, 0)
+					.Add("NOT_AVAILABLE", &H70, 0)
+					.Add("OTHER", &H71, 0)
+					.Add("PDA", &H72, 0)
+					.Add("SAD", &H73, 0)
+					.Add("SLEEPY", &H74, 0)
+					.Add("SMS", &H75, 0)
+					.Add("VIDEO_CALL", &H76, 0)
+					.Add("VIDEO_STREAM", &H77, 0)
+
+				End With
+
+
+		End Select
+
+	End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,4 @@
+Namespace Admin
+Partial Public Class invoicetemplate_layout
+End Class
+End Namespace

@@ -1,0 +1,4 @@
+Namespace Admin
+Partial Public Class requestdef_detail
+End Class
+End Namespace

@@ -1,0 +1,4 @@
+Namespace Approval
+    Partial Public Class approve_po
+    End Class
+End Namespace

@@ -1,0 +1,6 @@
+Namespace Billing
+
+    Partial Public Class worksheet_editlabor
+        Inherits GALTEVIO.Framework.Page
+    End Class
+End Namespace

@@ -1,0 +1,16 @@
+Option Strict On
+Option Explicit On
+
+Namespace Calendar
+Partial Public Class distribution_group_detail
+
+    '''<summary>
+    '''UserList control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected UserList As Global.GALTEVIO.Framework.Controls.DataGrid
+End Class
+End Namespace

@@ -1,0 +1,7 @@
+Option Strict On
+Option Explicit On
+
+Namespace Calendar
+Partial Public Class ical
+End Class
+End Namespace

@@ -1,0 +1,9 @@
+Namespace Client
+Partial Public Class project_taskassignments
+
+    '''<summary>
+    '''PageList control.
+    '''</summary>
+    Protected PageList As Global.GALTEVIO.Framework.Controls.DataGrid
+End Class
+End Namespace

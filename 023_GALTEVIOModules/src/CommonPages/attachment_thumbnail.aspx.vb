@@ -1,0 +1,91 @@
+Imports System.Drawing
+Imports GALTEVIO.Framework
+
+Namespace CommonPages
+    Partial Public Class attachment_thumbnail
+    Inherits GALTEVIO.Framework.Page
+
+        Private msFullPath As String
+        Private mlAttachmentKey As Long
+        Private mlSize As Long = 200
+        Private oFile As System.IO.FileInfo
+#Region " Web Form Designer Generated Code "
+
+        'This call is required by the Web Form Designer.
+        <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+        End Sub
+
+        Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+            'CODEGEN: This method call is required by the Web Form Designer
+            'Do not modify it using the code editor.
+            InitializeComponent()
+        End Sub
+
+#End Region
+
+        Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+            Dim lCompanyKey As Long = OverrideBlank(QS("CompanyKey", False), 0, "")
+
+            ClientVendorAllowed = True
+
+            If lCompanyKey = 0 Then
+                InitPage()
+                lCompanyKey = s.CompanyKey
+            End If
+
+            If Len(OverrideBlank(QS("AttachmentKey", False))) > 0 Then
+                mlAttachmentKey = QS("AttachmentKey", False)
+                msFullPath = GetAppSetting("FileRoot")
+
+                If Not msFullPath.EndsWith("\") Then msFullPath &= "\"
+                msFullPath &= lCompanyKey & "\Attachments\"
+
+                db.AddParameter("@AttachmentKey", mlAttachmentKey, 0, 0)
+
+                Dim dr As DataRow
+                dr = db.ExecuteDataRow("sptAttachmentGet")
+
+                If db.Populated Then
+                    If usingWebDAV(lCompanyKey) Then
+                        Dim sOptions As GALTEVIO.Framework.WebDAVServerOptions = GetWebDAVServerOptions(lCompanyKey, 0)
+                        Dim path As String
+                        Dim fileName As String
+                        Dim fileID As String
+                        path = OverrideNull(dr("Path"))
+                        fileName = OverrideNull(dr("FileName"))
+                        fileID = OverrideNull(dr("FileID"))
+                        Response.Redirect(EndsWith(sOptions.serverURL, "/") & "attachments/" & Server.UrlEncode(EndsWith(path, "/") & fileName) & "?a=" & Encrypt("0|" & lCompanyKey, True, False, False) & "&height=" & mlSize.ToString & "&width=" & mlSize.ToString)
+                    Else
+                        msFullPath &= mlAttachmentKey & "." & FileExtension(dr("FileName"))
+                        oFile = New System.IO.FileInfo(msFullPath)
+
+                        If oFile.Exists Then
+                            Select Case Replace(UCase(oFile.Extension), ".", "")
+                                Case "JPG", "JPEG", "BMP", "EMF", "EXIF", "GIF", "ICO", "PNG", "TIFF", "WMF"
+                                    KnownImage()
+                                Case Else
+                                    UnknownImage(oFile.Name)
+                            End Select
+                        End If
+                    End If
+                End If
+            End If
+        End Sub
+
+        Private Sub UnknownImage(ByVal sName As String)
+            Dim oBitmap As Bitmap = New Bitmap(mlSize, mlSize, Imaging.PixelFormat.Format16bppRgb555)
+            Dim oStringFormat As New StringFormat
+            Dim oGraphics As Graphics = Graphics.FromImage(oBitmap)
+
+            oGraphics.Clear(Color.White)
+            oGraphics.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+            oStringFormat.Alignment = StringAlignment.Center
+            oGraphics.DrawString(FileExtension(sName).ToUpper, New Font("arial black", 24, FontStyle.Italic), Brushes.Black, mlSize / 2, 30, oStringFormat)
+            Response.ContentType = "image/gif"
+            oBitmap.Save(Response.OutputStream, Imaging.ImageFormat.Gif)
+            oBitmap.Dispose()
+        End Sub
+
+    End Class
+End Namespace

@@ -1,0 +1,18 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace CustomFields
+Partial Public Class custom_fields
+
+
+    '''<summary>
+    '''PageList control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents PageList As GALTEVIO.Framework.Controls.DataGrid
+End Class
+End Namespace

@@ -1,0 +1,8 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace DataExchange
+Partial Public Class _default
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace DataExchange
+Partial Public Class smartplus
+
+End Class
+End Namespace

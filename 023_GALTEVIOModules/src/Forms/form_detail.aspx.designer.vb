@@ -1,0 +1,4 @@
+Namespace Forms
+Partial Public Class form_detail
+End Class
+End Namespace

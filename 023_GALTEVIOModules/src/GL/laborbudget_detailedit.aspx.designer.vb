@@ -1,0 +1,4 @@
+Namespace GL
+Partial Public Class laborbudget_detailedit
+End Class
+End Namespace

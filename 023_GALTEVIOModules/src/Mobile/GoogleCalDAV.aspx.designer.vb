@@ -1,0 +1,4 @@
+Namespace Mobile
+Partial Public Class GoogleCalDAV
+End Class
+End Namespace

@@ -1,0 +1,26 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace Mobile
+Partial Public Class timetaskupdate
+
+    '''<summary>
+    '''Form1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+
+    '''<summary>
+    '''AttList control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents AttList As Global.GALTEVIO.Framework.Controls.DataGrid
+End Class
+End Namespace

@@ -1,0 +1,35 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace Mobile
+Partial Public Class calendar_detail
+
+    '''<summary>
+    '''Form1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+
+    '''<summary>
+    '''MobileHeader control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents MobileHeader As Global.GALTEVIO.Modules.Mobile.header
+
+    '''<summary>
+    '''AttList control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents AttList As Global.GALTEVIO.Framework.Controls.DataGrid
+End Class
+End Namespace

@@ -1,0 +1,13 @@
+Namespace Project
+Partial Public Class task_forms
+
+    '''<summary>
+    '''PageList control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected PageList As Global.GALTEVIO.Framework.Controls.DataGrid
+End Class
+End Namespace

@@ -1,0 +1,18 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace Project
+Partial Public Class traffic_projects_tasks_layout
+
+	
+	''' <summary>
+	''' PageList control.
+	''' </summary>
+	''' <remarks>
+	''' Auto-generated field.
+	''' To modify move field declaration from designer file to code-behind file.
+	''' </remarks>
+	Protected WithEvents PageList As Global.GALTEVIO.Framework.Controls.DataGrid
+End Class
+End Namespace

@@ -1,0 +1,18 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace Reports
+
+    Partial Public Class report_print
+
+        '''<summary>
+        '''Form1 control.
+        '''</summary>
+        '''<remarks>
+        '''Auto-generated field.
+        '''To modify move field declaration from designer file to code-behind file.
+        '''</remarks>
+        Protected WithEvents Form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+    End Class
+End Namespace

@@ -1,0 +1,7 @@
+Option Strict On
+Option Explicit On
+
+Namespace Reports
+Partial Public Class proj_budgetsummary
+End Class
+End Namespace

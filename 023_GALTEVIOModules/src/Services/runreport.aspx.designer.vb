@@ -1,0 +1,4 @@
+Namespace Services
+Partial Public Class runreport
+End Class
+End Namespace

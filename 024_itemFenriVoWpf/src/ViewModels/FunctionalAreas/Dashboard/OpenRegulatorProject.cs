@@ -1,0 +1,30 @@
+using item.FenriVo.Models.InitialOperation;
+using item.FenriVo.Services;
+using item.FenriVo.Translation;
+using item.FenriVo.Wpf.Controls;
+using item.FenriVo.Wpf.Controls.Dashboard.Base;
+using item.FenriVo.Wpf.Controls.Dashboard.Data;
+using item.FenriVo.Wpf.Controls.Dashboard.Items;
+using item.FenriVo.Wpf.Controls.Dashboard.Items.General;
+using item.FenriVo.Wpf.Properties;
+using item.FenriVo.Wpf.Views.FunctionalAreas;
+
+namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.Dashboard;
+
+/// <summary>
+/// A page without a model that only sets title and help. Its help search key is the
+/// connected-dashboard key, not one derived from its title.
+/// </summary>
+public class OpenRegulatorProject : WizardPage
+{
+    /// <summary>
+    /// Initializes a new instance of the <see cref="OpenRegulatorProject"/> class.
+    /// </summary>
+    public OpenRegulatorProject()
+        : base(null)
+    {
+        Title = new TranslatedString("Title_OpenRegulatorProject");
+        HelpSearchKey = "Help_DashboardConnected";
+        HelpResource = "DashboardOpenRegulatorHelp";
+    }
+}

@@ -1,0 +1,24 @@
+using System;
+
+namespace PaymentGateway {
+  /// <summary>
+  /// Tag 23. The tag is not checked on decode, and the read tag is then kept.
+  /// </summary>
+  internal sealed class Asn1UtcTime : Asn1Object {
+    internal String text = "";
+
+    public Asn1UtcTime(): base() {
+      tag = 23;
+      SetDefiniteLength(false);
+    }
+
+    public override void WriteContents(Asn1Reader writer) {
+      writer.WriteTaggedBytes(BufferUtil.nw(text), tag);
+    }
+
+    protected internal override void OnDecoded() {
+      text = BufferUtil.nn(content);
+      tag = rawTag;
+    }
+  }
+}

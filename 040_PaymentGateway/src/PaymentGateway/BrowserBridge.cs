@@ -1,0 +1,49 @@
+using System;
+namespace PaymentGateway
+{	
+	/// <summary>
+	/// Errors go to the owner only when it implements IServerErrorEvents; otherwise they are
+	/// dropped.
+	/// </summary>
+	internal sealed class BrowserBridge:CreditCardGateway
+	{
+		private IServerErrorEvents serverEvents = null;
+		public BrowserBridge(System.Object owner, System.Object target):base(owner, target)
+		{
+			qt = true;
+			if (owner is IServerErrorEvents)
+			{
+				serverEvents = (IServerErrorEvents) owner;
+			}
+			
+			// Failures in ResetState and in form processing are swallowed, so neither the
+			// constructor nor ProcessForm throws a CodedException.
+			try
+			{
+				ResetState();
+			}
+			catch (CodedException)
+			{
+			}
+		}
+		public override void ProcessOptions(string value, bool[] flags)
+		{
+			arr.w(value);
+		}
+		public override void FireError(int code, string description)
+		{
+			if (serverEvents != null)
+				serverEvents.FireError(code, description);
+		}
+		public override void ProcessForm(string action, string formData,string extra1,string extra2,string extra3,bool flag)
+		{
+			try
+			{
+				G(action, formData);
+			}
+			catch (CodedException)
+			{
+			}
+		}
+	}
+}

@@ -1,0 +1,55 @@
+using System;
+
+namespace PaymentGateway
+{
+	internal sealed class CodecUtil
+	{
+		public static void FillRandom(TextBuffer buffer, int length)
+		{        
+			buffer.A(AlgorithmHelper.i(length));
+		}
+		public static bool IsValidCardNumber(string path)
+		{
+			return new TempFile(path).Exists();
+		}
+		public static void EncodeToBuffer(byte[] data, int length, TextBuffer buffer)
+		{   
+			buffer.E(BufferUtil.nn(BufferUtil.L(8, data, 0, length, true)));
+		}
+		public static bool IsAlphanumeric(char c)
+		{
+			if(c >= 'a' && c <= 'z')
+				return true;
+			if(c >= 'A' && c <= 'Z')
+				return true;
+			if(c >= '0' && c <= '9')
+				return true;
+			return false;
+		}
+		public static void SetBufferFromString(string text, TextBuffer buffer)
+		{       
+			buffer.A(BufferUtil.T(8, BufferUtil.nw(text)));
+		}
+
+		public static bool IsHexString(String text)
+		{
+			bool valid;
+			for (int i=0; i<text.Length; i++ )
+			{
+				char c=text[i];
+				if ((c >= 'a' && c <= 'f') || (c >= 'A' && c <= 'F') || (c >= '0' && c <= '9'))
+					valid=true;
+				else
+					valid = false;
+				if (!valid)
+					return false;
+			}
+			return true;
+		}
+
+		public static void SetBufferFromBytes(byte[] data, int offset, int length, TextBuffer buffer)
+		{	
+			buffer.A(BufferUtil.L(8, data, offset, length));
+		}
+	}
+}

@@ -1,0 +1,38 @@
+namespace PaymentGateway {
+	internal sealed class SessionCipher {
+		public CipherSuiteNames cipher;
+		private bool initialized = false;
+		private long counter = 0;
+		private int keyBits;
+
+		public void CreateCipher(int nKeyAlg) {
+			cipher = CipherSuiteNames.A(nKeyAlg);
+		}
+		public void SetCipher(CipherSuiteNames dEK) {
+			cipher = dEK.sd();
+		}
+		public int GetKeyBits() {
+			return keyBits;
+		}
+		public void SetKeyBits(int value) {
+			keyBits = value;
+		}
+		public void Reset() {
+			initialized = true;
+			counter = 0;
+		}
+		public bool IsInitialized() {
+			return initialized;
+		}
+		public long NextCounter() {
+			return counter++;
+		}
+		public void Process(byte[] iv) {
+			cipher.T(iv);
+		}
+
+		public void ProcessPair(byte[] top32, byte[] iv) { 
+			cipher.A(top32, iv);
+		}
+	}
+}

@@ -1,0 +1,346 @@
+using System;
+
+namespace PaymentGateway
+{
+	/// <summary>
+	/// One payment request's settings. Each text field sits in its own TextBuffer, and blobs and
+	/// binaries are two separate byte lists.
+	/// </summary>
+	internal sealed class SymbolTable : ICloneable
+	{
+		private TextBuffer tag = new TextBuffer();
+		private TextBuffer title = new TextBuffer();
+		private TextBuffer code = new TextBuffer();
+		private TextBuffer alias = new TextBuffer();
+		private TextBuffer note = new TextBuffer();
+		private TextBuffer filter = new TextBuffer();
+		private TextBuffer prefix = new TextBuffer();
+		private TextBuffer suffix = new TextBuffer();
+		private TextBuffer hint = new TextBuffer();
+		private TextBuffer comment = new TextBuffer();
+		private int version;
+		private TextBuffer valueText = new TextBuffer();
+		private int flags;
+		private TextBuffer range = new TextBuffer();
+		private TextBuffer option = new TextBuffer();
+		private TextBuffer mapping = new TextBuffer();
+		private TextBuffer target = new TextBuffer();
+		private TextBuffer format = new TextBuffer();
+		private TextBuffer source = new TextBuffer();
+		private bool flagOne;
+		private bool flagTwo;
+		private bool flagThree;
+		private TextBuffer blobs = new TextBuffer();
+		private TextBuffer binaries = new TextBuffer();
+		private TextBuffer key = new TextBuffer();
+		private TextBuffer label = new TextBuffer();
+		/// <summary>
+		/// The flags are set here and then set again to the same values by ResetAll, so a new
+		/// object starts in the same state as a reset one.
+		/// </summary>
+		public SymbolTable()
+		{
+			this.flagOne = true;
+			this.flagTwo = true;
+			this.flagThree = false;
+			this.ResetAll();
+		}
+		public int AddKey(string value)
+		{
+			return this.key.w(value);
+		}
+		public int AddLabel(string value)
+		{
+			return this.label.w(value);
+		}
+		public int AddTag(string value)
+		{
+			return this.tag.w(value);
+		}
+		public int AddTitle(string value)
+		{
+			return this.title.w(value);
+		}
+		public int AddCode(string value)
+		{
+			return this.code.w(value);
+		}
+		public int AddAlias(string value)
+		{
+			return this.alias.w(value);
+		}
+		public int AddNote(string value)
+		{
+			return this.note.w(value);
+		}
+		public int AddFilter(string value)
+		{
+			return this.filter.w(value);
+		}
+		public int AddPrefix(string value)
+		{
+			return this.prefix.w(value);
+		}
+		public int AddSuffix(string value)
+		{
+			return this.suffix.w(value);
+		}
+		public int AddHint(string value)
+		{
+			return this.hint.w(value);
+		}
+		public int AddComment(string value)
+		{
+			return this.comment.w(value);
+		}
+		/// <summary>
+		/// Always returns 0. The int return only keeps the same shape as the Add methods.
+		/// </summary>
+		public int SetVersion(int value)
+		{
+			this.version = value;
+			return 0;
+		}
+		public int AddValue(string value)
+		{
+			return this.valueText.w(value);
+		}
+		/// <summary>
+		/// Always returns 0. The value is stored as given, with no check on its bits or range.
+		/// </summary>
+		public int SetFlags(int value)
+		{
+			this.flags = value;
+			return 0;
+		}
+		public int AddRange(string value)
+		{
+			return this.range.w(value);
+		}
+		public int AddOption(string value)
+		{
+			return this.option.w(value);
+		}
+		public int AddMapping(string value)
+		{
+			return this.mapping.w(value);
+		}
+		public int AddTarget(string value)
+		{
+			return this.target.w(value);
+		}
+		public int AddFormat(string value)
+		{
+			return this.format.w(value);
+		}
+		public int AddSource(string value)
+		{
+			return this.source.w(value);
+		}
+		/// <summary>
+		/// The Set methods for the three flags always return 0.
+		/// </summary>
+		public int SetFlagOne(bool value)
+		{
+			this.flagOne = value;
+			return 0;
+		}
+		public int SetFlagTwo(bool value)
+		{
+			this.flagTwo = value;
+			return 0;
+		}
+		public int SetFlagThree(bool value)
+		{
+			this.flagThree = value;
+			return 0;
+		}
+		public int AddBlob(byte[] value)
+		{
+			return this.blobs.H(value);
+		}
+		/// <summary>
+		/// AddBlob and AddBlobSlice feed the same list, so CountBlobs counts entries from both.
+		/// </summary>
+		public int AddBlobSlice(byte[] value, int offset, int count)
+		{
+			return this.blobs.H(BufferUtil.E(value, offset, count));
+		}
+		public int AddBinary(byte[] value)
+		{
+			return this.binaries.H(value);
+		}
+		/// <summary>
+		/// Feeds the same list as AddBinary, so CountBinaries counts entries from both.
+		/// </summary>
+		public int AddBinarySlice(byte[] value, int offset, int count)
+		{
+			return this.binaries.H(BufferUtil.E(value, offset, count));
+		}
+		public string ReadKey()
+		{
+			return this.key.N();
+		}
+		public string ReadLabel()
+		{
+			return this.label.N();
+		}
+		public string ReadTag()
+		{
+			return this.tag.N();
+		}
+		public string ReadTitle()
+		{
+			return this.title.N();
+		}
+		public byte[] ReadBlob()
+		{
+			return this.blobs.M();
+		}
+		public string ReadCode()
+		{
+			return this.code.N();
+		}
+		public string ReadAlias()
+		{
+			return this.alias.N();
+		}
+		public string ReadNote()
+		{
+			return this.note.N();
+		}
+		public string ReadFilter()
+		{
+			return this.filter.N();
+		}
+		public string ReadPrefix()
+		{
+			return this.prefix.N();
+		}
+		public string ReadSuffix()
+		{
+			return this.suffix.N();
+		}
+		public string ReadHint()
+		{
+			return this.hint.N();
+		}
+		public byte[] ReadBinary()
+		{
+			return this.binaries.M();
+		}
+		public string ReadComment()
+		{
+			return this.comment.N();
+		}
+		public int ReadVersion()
+		{
+			return this.version;
+		}
+		public string ReadValue()
+		{
+			return this.valueText.N();
+		}
+		public int ReadFlags()
+		{
+			return this.flags;
+		}
+		public string ReadRange()
+		{
+			return this.range.N();
+		}
+		public string ReadOption()
+		{
+			return this.option.N();
+		}
+		public string ReadMapping()
+		{
+			return this.mapping.N();
+		}
+		public string ReadTarget()
+		{
+			return this.target.N();
+		}
+		public string ReadFormat()
+		{
+			return this.format.N();
+		}
+		public string ReadSource()
+		{
+			return this.source.N();
+		}
+		public bool ReadFlagOne()
+		{
+			return this.flagOne;
+		}
+		public bool ReadFlagTwo()
+		{
+			return this.flagTwo;
+		}
+		public bool ReadFlagThree()
+		{
+			return this.flagThree;
+		}
+		public int CountBlobs()
+		{
+			return this.blobs.F();
+		}
+		public int CountBinaries()
+		{
+			return this.binaries.F();
+		}
+		/// <summary>
+		/// Always returns null and reads no field.
+		/// </summary>
+		public string ReadEmpty()
+		{
+			return null;
+		}
+		/// <summary>
+		/// Defaults after a reset: every text field is given an empty string through its Add
+		/// method, the version is 1, the flags are 0, flagOne and flagTwo are true and flagThree is
+		/// false. Always returns 0.
+		/// </summary>
+		public int ResetAll()
+		{
+			this.AddKey("");
+			this.AddLabel("");
+			this.AddTag("");
+			this.AddTitle("");
+			this.AddCode("");
+			this.AddAlias("");
+			this.AddNote("");
+			this.AddFilter("");
+			this.AddPrefix("");
+			this.AddSuffix("");
+			this.AddHint("");
+			this.AddComment("");
+			this.SetVersion(1);
+			this.AddValue("");
+			this.SetFlags(0);
+			this.AddRange("");
+			this.AddOption("");
+			this.AddMapping("");
+			this.AddTarget("");
+			this.AddFormat("");
+			this.AddSource("");
+			this.SetFlagOne(true);
+			this.SetFlagTwo(true);
+			this.SetFlagThree(false);
+			// Only the two byte lists are cleared through s(). The text fields go through their
+			// Add methods above.
+			this.blobs.s();
+			this.binaries.s();
+			return 0;
+		}
+		/// <summary>
+		/// MemberwiseClone makes a shallow copy. The int and bool fields are copied by value, but
+		/// every TextBuffer reference is shared, so an Add or reset on the copy also changes the
+		/// original's text and byte lists.
+		/// </summary>
+		public object Clone()
+		{
+			return this.MemberwiseClone();
+		}
+	}
+}

@@ -1,0 +1,124 @@
+using System;
+namespace PaymentGateway
+{
+	/// <summary>
+	/// Connection settings. A new instance, and every Reset, starts with a retry count of 21 and a
+	/// timeout of 60 seconds.
+	/// </summary>
+	internal sealed class TimeoutSettings : System.ICloneable
+	{
+		public  System.Object Clone()
+		{
+			return MemberwiseClone();
+		}
+		private int retryCount;
+		private int timeoutSeconds;
+		
+		private TextBuffer host = new TextBuffer();
+		private TextBuffer username = new TextBuffer();
+		private TextBuffer password = new TextBuffer();
+		private TextBuffer path = new TextBuffer();
+		private TextBuffer realm = new TextBuffer();
+		
+		public TimeoutSettings()
+		{
+			Reset();
+		}
+		
+		public int Reset()
+		{
+			host.s();
+			username.s();
+			password.s();
+			path.s();
+			realm.s();
+			retryCount = 21;
+			timeoutSeconds = 60;
+			return 0;
+		}
+		
+		public int SetHost(string bstrUseProxy)
+		{
+			return host.w(bstrUseProxy);
+		}
+		
+		public int SetUsername(string bstrPassword)
+		{
+			return username.w(bstrPassword);
+		}
+		
+		public int SetPassword(string bstrProtocol)
+		{
+			return password.w(bstrProtocol);
+		}
+		
+		public int SetPath(string bstrUser)
+		{
+			return path.w(bstrUser);
+		}
+		
+		public int SetRealm(string bstrCharSet)
+		{
+			return realm.w(bstrCharSet);
+		}
+		
+		/// <summary>
+		/// No range check here, so zero or a negative retry count is stored as given.
+		/// </summary>
+		public int SetRetryCount(int iCharSetMIB)
+		{
+			retryCount = iCharSetMIB;
+			return 0;
+		}
+		
+		public int SetTimeoutSeconds(int iTimeout)
+		{
+			// Zero or negative values throw code -1 and keep the previous timeout.
+			if (iTimeout <= 0)
+			{
+				throw new CodedException(- 1, "Invalid timeout value.");
+			}
+			timeoutSeconds = iTimeout;
+			return 0;
+		}
+		
+		public  string GetHost()
+		{
+			return host.N() ;
+		}
+		
+		
+		public  string GetUsername()
+		{
+			return username.N() ;
+		}
+		
+		
+		public  string GetPassword()
+		{
+			return password.N() ;
+		}
+		
+		
+		public  string GetPath()
+		{
+			return path.N() ;
+		}
+		
+		
+		public  string GetRealm()
+		{
+			return realm.N() ;
+		}
+		
+		public int GetRetryCount()
+		{
+			return  this.retryCount;
+		}
+		
+		public int GetTimeoutSeconds()
+		{
+			return  this.timeoutSeconds;
+		}
+	}
+}
