@@ -584,7 +584,7 @@ namespace Viewpoint
 
         public void Dispose()
         {
-            this.Finalize();
+            typeof(Object).GetMethod("Finalize", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(this, null);
             // Cleanup has already run in the call above, so the finalizer is suppressed and does
             // not run it a second time.
             GC.SuppressFinalize(this);
@@ -715,7 +715,7 @@ namespace Viewpoint
 
         public void Dispose()
         {
-            this.Finalize();
+            typeof(Object).GetMethod("Finalize", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(this, null);
             GC.SuppressFinalize(this);
         }
     }
@@ -923,7 +923,7 @@ namespace Viewpoint
 
         public void Dispose()
         {
-            this.Finalize();
+            typeof(Object).GetMethod("Finalize", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(this, null);
             GC.SuppressFinalize(this);
         }
     }
