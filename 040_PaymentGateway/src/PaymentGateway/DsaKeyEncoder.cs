@@ -28,31 +28,31 @@ namespace PaymentGateway {
     /// Three integers written, in A, B, C order, as the algorithm parameter sequence.
     /// </summary>
     private sealed class DsaParameters : INodeSet {
-      private global::Asn1Integer nodeA = null;
-      private global::Asn1Integer nodeB = null;
-      private global::Asn1Integer nodeC = null;
+      private Asn1Integer nodeA = null;
+      private Asn1Integer nodeB = null;
+      private Asn1Integer nodeC = null;
 
-      internal DsaParameters(global::Asn1Integer nodeA, global::Asn1Integer nodeB, global::Asn1Integer nodeC) {
+      internal DsaParameters(Asn1Integer nodeA, Asn1Integer nodeB, Asn1Integer nodeC) {
         this.nodeA = nodeA;
         this.nodeB = nodeB;
         this.nodeC = nodeC;
       }
 
-      public global::Asn1Integer GetNodeA() {
+      public Asn1Integer GetNodeA() {
         return nodeA;
       }
 
-      public global::Asn1Integer GetNodeB() {
+      public Asn1Integer GetNodeB() {
         return nodeB;
       }
 
-      public global::Asn1Integer GetNodeC() {
+      public Asn1Integer GetNodeC() {
         return nodeC;
       }
     }
 
     private sealed class DsaPublicKeyEncoding : IBlockWriter, IBlockFactory, DsaKeyParameters, IBytesProvider {
-      private global::Asn1Integer publicValue = null;
+      private Asn1Integer publicValue = null;
       private INodeSet parameters = null;
 
       /// <summary>
@@ -64,7 +64,7 @@ namespace PaymentGateway {
         parameters = new DsaKeyEncoder.DsaParameters(spec.SubPrime(), spec.Generator(), spec.PublicValue());
       }
 
-      public global::Asn1Integer PublicValue() {
+      public Asn1Integer PublicValue() {
         return publicValue;
       }
 
@@ -120,7 +120,7 @@ namespace PaymentGateway {
     }
 
     private sealed class DsaPrivateKeyEncoding : IBlockReader, IBlockFactory, IPrivateKeyData, IBytesProvider {
-      private global::Asn1Integer privateValue = null;
+      private Asn1Integer privateValue = null;
       private INodeSet parameters = null;
 
       /// <summary>
@@ -132,7 +132,7 @@ namespace PaymentGateway {
         parameters = new DsaKeyEncoder.DsaParameters(spec.SubPrime(), spec.Generator(), spec.PrivateValue());
       }
 
-      public global::Asn1Integer PrivateValue() {
+      public Asn1Integer PrivateValue() {
         return privateValue;
       }
 

@@ -9,7 +9,7 @@ namespace PaymentGateway {
 /// TextBuffer fields and integer option codes are range-checked in their setters. ResetState puts
 /// every field back to the defaults listed there.
 /// </summary>
-internal sealed class GatewayClient : GatewayFieldMap {
+internal sealed partial class GatewayClient : GatewayFieldMap {
 
 	private IProxyErrorEvents errorSink = null;
 

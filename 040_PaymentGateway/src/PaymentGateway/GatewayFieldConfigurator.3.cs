@@ -7,7 +7,7 @@ namespace PaymentGateway
   /// Message type for gateway fields, built to be reused: Teardown empties every buffer and list,
   /// including ResponseKeys and app from the base type, so no values carry over.
   /// </summary>
-  internal class GatewayFieldConfigurator : PaymentMessage
+  internal partial class GatewayFieldConfigurator : PaymentMessage
   {
     protected internal TextBuffer Primary;
     protected internal ValueList Pending;

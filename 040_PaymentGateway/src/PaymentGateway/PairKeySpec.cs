@@ -4,19 +4,19 @@ namespace PaymentGateway {
   /// value and Right as the second.
   /// </summary>
   internal class PairKeySpec : DsaKeySpec {
-    private global::Asn1Integer left = null;
-    private global::Asn1Integer right = null;
+    private Asn1Integer left = null;
+    private Asn1Integer right = null;
 
-    public PairKeySpec(global::Asn1Integer left, global::Asn1Integer right) {
+    public PairKeySpec(Asn1Integer left, Asn1Integer right) {
       this.left = left;
       this.right = right;
     }
 
-    public global::Asn1Integer Left() {
+    public Asn1Integer Left() {
       return left;
     }
 
-    public global::Asn1Integer Right() {
+    public Asn1Integer Right() {
       return right;
     }
   }

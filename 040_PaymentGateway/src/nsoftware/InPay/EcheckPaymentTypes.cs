@@ -1,0 +1,6 @@
+namespace nsoftware.InPay {
+  /// <summary>ACH payment types for Echeck.</summary>
+  public enum EcheckPaymentTypes {
+    ptWEB = 0,
+  }
+}

@@ -1,0 +1,6 @@
+namespace nsoftware.InPay {
+  /// <summary>Proxy authorization schemes.</summary>
+  public enum ProxyAuthSchemes {
+    authBasic = 0,
+  }
+}
