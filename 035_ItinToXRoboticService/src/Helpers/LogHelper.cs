@@ -3,6 +3,7 @@ using Serilog;
 using Serilog.Core;
 using Serilog.Formatting.Json;
 using System;
+using System.Configuration;
 using System.Diagnostics;
 using System.IO;
 
@@ -30,8 +31,10 @@ namespace ItinToXRoboticService.Helpers
                     // Rolled files older than 21 days are deleted; with no count limit, age alone
                     // decides what is kept.
                     var retentionPeriod = new TimeSpan(21, 0, 0, 0);
-                    SerilogHelper.InitLogger("ItinToXRobotLog", @"C:\Navitas\ItinToXRobotic\Logs");
-                    string loggerFile = Path.Combine(@"C:\Navitas\ItinToXRobotic\Logs", "ItinToXRobotLog-.json");
+                    // The LogFolder setting names the folder; a relative one is taken from the executable's folder.
+                    string logFolder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ConfigurationManager.AppSettings["LogFolder"] ?? @"C:\Navitas\ItinToXRobotic\Logs");
+                    SerilogHelper.InitLogger("ItinToXRobotLog", logFolder);
+                    string loggerFile = Path.Combine(logFolder, "ItinToXRobotLog-.json");
 
                     // The lazy check is not locked, so two threads arriving together could each
                     // build a logger; the last assignment wins.
@@ -67,23 +70,26 @@ namespace ItinToXRoboticService.Helpers
                     }
                     _windowsEventLog.Source = "NavitasI2XRobot";
                     _windowsEventLog.Log = "Navitas Itinerary Log";
-                    // Entries older than 28 days are overwritten once the log is full.
-                    _windowsEventLog.ModifyOverflowPolicy(OverflowAction.OverwriteAsNeeded, 28);
-                    _windowsEventLog.MaximumKilobytes = 1048576;
+                    // Entries older than 28 days are overwritten once the log is full. Only the
+                    // Windows event log has these settings; Mono's event logs refuse them.
+                    if (Environment.OSVersion.Platform == PlatformID.Win32NT)
+                    {
+                        _windowsEventLog.ModifyOverflowPolicy(OverflowAction.OverwriteAsNeeded, 28);
+                        _windowsEventLog.MaximumKilobytes = 1048576;
+                    }
                 }
                 return _windowsEventLog;
             }
         }
 
-        internal static void AddToLog(ILogger logger, string message, bool ErrorMsg, Exception ex = null)
+        internal static void AddToLog(ILogger logger, string message, bool ErrorMsg = false, Exception ex = null)
         {
             // Longer messages are skipped for the event log, which limits entry size, but they
             // still reach the Serilog file below.
             if (message.Length < 30000)
             {
-                // The bitwise OR binds tighter than the conditional, so any call with ErrorMsg
-                // true, or without an exception, is written as Information.
-                WindowsEventLog.WriteEntry(message, ex == null | ErrorMsg ? EventLogEntryType.Information : EventLogEntryType.Error);
+                // A call marked as an error, or given an exception, is written as an Error entry.
+                WindowsEventLog.WriteEntry(message, ex == null && !ErrorMsg ? EventLogEntryType.Information : EventLogEntryType.Error);
             }
 
             if (null == ex)
