@@ -8,10 +8,6 @@ using System.Xml.Serialization;
 using CYNOTEC.TPS.Common.Model.Types;
 using CYNOTEC.TPS.VisualScripting;
 using CYNOTEC.TPS.VisualScripting.ElementInterface;
-using CYNOTEC.TPS.VisualScripting.ElementInterface.Basics;
-using CYNOTEC.TPS.VisualScripting.ElementInterface.EditSessions;
-using CYNOTEC.TPS.VisualScripting.ElementInterface.Resources;
-using CYNOTEC.TPS.VisualScripting.ElementLibrary;
 using System.ComponentModel;
 using CYNOTEC.TPS.Common.Model.API;
 

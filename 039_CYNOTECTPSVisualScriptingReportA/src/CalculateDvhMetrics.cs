@@ -188,17 +188,17 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             var volume = metric.EvaluationPoint;
             // Any point unit other than cc is read as a relative volume, so a percentage point
             // such as D 10% asks for the dose at 10 % of the structure volume.
-            var volumePresentation = (metric.PointUnit == Unit.CubicCentimeter) ? VolumePresentation.AbsoluteCm3 : VolumePresentation.Relative;
+            var volumePresentation = (metric.PointUnit == DvhMetrics.Unit.CubicCentimeter) ? VolumePresentation.AbsoluteCm3 : VolumePresentation.Relative;
             // Gy or cGy asks for an absolute dose; any other output unit asks for a relative dose.
-            var doseValuePresentation = (metric.OutputUnit == Unit.Gy || metric.OutputUnit == Unit.cGy) ? DoseValuePresentation.Absolute : DoseValuePresentation.Relative;
+            var doseValuePresentation = (metric.OutputUnit == DvhMetrics.Unit.Gy || metric.OutputUnit == DvhMetrics.Unit.cGy) ? DoseValuePresentation.Absolute : DoseValuePresentation.Relative;
 
             DoseValue doseAtVolume = planSetup.GetDoseAtVolume(structure, volume, volumePresentation, doseValuePresentation);
 
             // The API picks Gy or cGy from the system setting, so an objective written in the
             // other absolute unit throws here instead of reporting a value in the wrong unit.
-            if (((doseAtVolume.Unit == DoseValue.DoseUnit.Gy) && (metric.OutputUnit != Unit.Gy)) ||
-                ((doseAtVolume.Unit == DoseValue.DoseUnit.cGy) && (metric.OutputUnit != Unit.cGy)) ||
-                ((doseAtVolume.Unit == DoseValue.DoseUnit.Percent) && (metric.OutputUnit != Unit.Percentage)))
+            if (((doseAtVolume.Unit == DoseValue.DoseUnit.Gy) && (metric.OutputUnit != DvhMetrics.Unit.Gy)) ||
+                ((doseAtVolume.Unit == DoseValue.DoseUnit.cGy) && (metric.OutputUnit != DvhMetrics.Unit.cGy)) ||
+                ((doseAtVolume.Unit == DoseValue.DoseUnit.Percent) && (metric.OutputUnit != DvhMetrics.Unit.Percentage)))
             {
                 throw new ApplicationException("Dose units do not match: system uses " + doseAtVolume.Unit + ", but script has " + metric.OutputUnit);
             }
@@ -212,13 +212,13 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             // Only dose units can be an evaluation point for a volume query; a cc point throws.
             switch (metric.PointUnit)
             {
-                case Unit.Gy:
+                case DvhMetrics.Unit.Gy:
                     doseValue = new DoseValue(metric.EvaluationPoint, DoseValue.DoseUnit.Gy);
                     break;
-                case Unit.cGy:
+                case DvhMetrics.Unit.cGy:
                     doseValue = new DoseValue(metric.EvaluationPoint, DoseValue.DoseUnit.cGy);
                     break;
-                case Unit.Percentage:
+                case DvhMetrics.Unit.Percentage:
                     doseValue = new DoseValue(metric.EvaluationPoint, DoseValue.DoseUnit.Percent);
                     break;
                 default:
@@ -226,7 +226,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             }
 
             // A cc output gives absolute volume, and any other output gives relative volume.
-            VolumePresentation presentation = (metric.OutputUnit == Unit.CubicCentimeter) ? VolumePresentation.AbsoluteCm3 : VolumePresentation.Relative;
+            VolumePresentation presentation = (metric.OutputUnit == DvhMetrics.Unit.CubicCentimeter) ? VolumePresentation.AbsoluteCm3 : VolumePresentation.Relative;
 
             double volume = planSetup.GetVolumeAtDose(structure, doseValue, presentation);
             return volume;
@@ -296,7 +296,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             var objectiveWithoutEvalPoint = validator.GetDvhMetricWithoutEvalPoint(metric.DvhObjective);
             if (objectiveWithoutEvalPoint != null)
             {
-                var settings = objectiveWithoutEvalPoint.Value.OutputUnit == Unit.Gy || objectiveWithoutEvalPoint.Value.OutputUnit == Unit.cGy ? DoseValuePresentation.Absolute : DoseValuePresentation.Relative;
+                var settings = objectiveWithoutEvalPoint.Value.OutputUnit == DvhMetrics.Unit.Gy || objectiveWithoutEvalPoint.Value.OutputUnit == DvhMetrics.Unit.cGy ? DoseValuePresentation.Absolute : DoseValuePresentation.Relative;
 
                 // A bin width of 1 is passed; only the min, mean and max doses are read from the
                 // result.
@@ -325,9 +325,9 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
 
                 // The same unit check as for the dose at a volume: a Gy objective on a cGy system
                 // throws.
-                if (((outputValue.Unit == DoseValue.DoseUnit.Gy) && (objectiveWithoutEvalPoint.Value.OutputUnit != Unit.Gy)) ||
-                  ((outputValue.Unit == DoseValue.DoseUnit.cGy) && (objectiveWithoutEvalPoint.Value.OutputUnit != Unit.cGy)) ||
-                  ((outputValue.Unit == DoseValue.DoseUnit.Percent) && (objectiveWithoutEvalPoint.Value.OutputUnit != Unit.Percentage)))
+                if (((outputValue.Unit == DoseValue.DoseUnit.Gy) && (objectiveWithoutEvalPoint.Value.OutputUnit != DvhMetrics.Unit.Gy)) ||
+                  ((outputValue.Unit == DoseValue.DoseUnit.cGy) && (objectiveWithoutEvalPoint.Value.OutputUnit != DvhMetrics.Unit.cGy)) ||
+                  ((outputValue.Unit == DoseValue.DoseUnit.Percent) && (objectiveWithoutEvalPoint.Value.OutputUnit != DvhMetrics.Unit.Percentage)))
                 {
                     throw new ApplicationException("Dose units do not match: system uses " + outputValue.Unit + ", but script has " + objectiveWithoutEvalPoint.Value.OutputUnit);
                 }
@@ -336,13 +336,13 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
 
                 switch (objectiveWithoutEvalPoint.Value.OutputUnit)
                 {
-                    case Unit.Gy:
+                    case DvhMetrics.Unit.Gy:
                         calculationUnit = "Gy";
                         break;
-                    case Unit.cGy:
+                    case DvhMetrics.Unit.cGy:
                         calculationUnit = "cGy";
                         break;
-                    case Unit.Percentage:
+                    case DvhMetrics.Unit.Percentage:
                         calculationUnit = "%";
                         break;
                 }
@@ -364,12 +364,12 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
                             var volumeAtDose = CalculateVolumeAtDose(structure, planSetup, dvhObjective.Value);
                             switch (dvhObjective.Value.OutputUnit)
                             {
-                                case Unit.Percentage:
+                                case DvhMetrics.Unit.Percentage:
                                     // Percentage and cc results are both rounded to one decimal,
                                     // so 45.67 becomes "45.7".
                                     calculationResult = System.Math.Round(volumeAtDose, 1).ToString(CultureInfo.InvariantCulture);
                                     break;
-                                case Unit.CubicCentimeter:
+                                case DvhMetrics.Unit.CubicCentimeter:
                                     calculationResult = System.Math.Round(volumeAtDose, 1).ToString(CultureInfo.InvariantCulture);
                                     break;
                                 default:
@@ -393,16 +393,16 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
 
                 switch (dvhObjective.Value.OutputUnit)
                 {
-                    case Unit.Gy:
+                    case DvhMetrics.Unit.Gy:
                         calculationUnit = "Gy";
                         break;
-                    case Unit.cGy:
+                    case DvhMetrics.Unit.cGy:
                         calculationUnit = "cGy";
                         break;
-                    case Unit.CubicCentimeter:
+                    case DvhMetrics.Unit.CubicCentimeter:
                         calculationUnit = "cc";
                         break;
-                    case Unit.Percentage:
+                    case DvhMetrics.Unit.Percentage:
                         calculationUnit = "%";
                         break;
                 }

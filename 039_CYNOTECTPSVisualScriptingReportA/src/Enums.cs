@@ -9,7 +9,8 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
     public enum CaptionModeEnum
     {
         Default,
-        Custom
+        Custom,
+        CalculationResultId
     }
 
     public enum Operator
@@ -56,7 +57,8 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
         Cm3,
         Seconds,
         Megavolts,
-        AirKermaStrength
+        AirKermaStrength,
+        NonNeeded
     }
 
     /// <summary>

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using CYNOTEC.TPS.Common.Model.API;
 using CYNOTEC.TPS.VisualScripting.ElementInterface;
-using CYNOTEC.TPS.VisualScripting.ElementLibrary;
 
 namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
 {

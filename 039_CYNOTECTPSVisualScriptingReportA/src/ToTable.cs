@@ -5,7 +5,6 @@ using System.Linq;
 using System.Windows.Controls;
 using CYNOTEC.TPS.Common.Model.Types;
 using CYNOTEC.TPS.VisualScripting.ElementInterface;
-using CYNOTEC.TPS.VisualScripting.ElementLibrary;
 
 namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
 {

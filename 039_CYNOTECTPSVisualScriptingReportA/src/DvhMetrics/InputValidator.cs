@@ -232,7 +232,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack.DvhMetrics
                 switch (operationWithEvaluationPoint)
                 {
                     case OperationWithEvaluationPoint.Volume:
-                        operationOutputUnit = (operationOutput == "%") ? Unit.Percentage : Unit.cc;
+                        operationOutputUnit = (operationOutput == "%") ? Unit.Percentage : Unit.CubicCentimeter;
                         break;
 
                     case OperationWithEvaluationPoint.Dose:
@@ -329,7 +329,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack.DvhMetrics
                         break;
 
                     case OperationWithEvaluationPoint.Dose:
-                        pointUnit = (pointUnitOfOperation == "cc") ? Unit.cc : Unit.Percentage;
+                        pointUnit = (pointUnitOfOperation == "cc") ? Unit.CubicCentimeter : Unit.Percentage;
                         break;
 
                     default:

@@ -2,7 +2,7 @@ using System;
 using System.Linq;
 using System.Windows.Media.Imaging;
 using FieldDetailAP.Models;
-using FieldDetailDesignViewModel;
+using static FieldDetailAP.ViewModels.FieldDetailDesignViewModel;
 using ImageTesting.Services;
 using CYNOTEC.TPS.Common.Model.API;
 using System.Windows.Media;

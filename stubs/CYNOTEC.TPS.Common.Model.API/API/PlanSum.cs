@@ -1,0 +1,10 @@
+// Stands in for PlanSum of the treatment-planning host's scripting API (CYNOTEC.TPS.Common.Model.API): a plain holder of the data a caller sets.
+using System.Collections.Generic;
+
+namespace CYNOTEC.TPS.Common.Model.API
+{
+    public class PlanSum : PlanningItem
+    {
+        public IEnumerable<PlanSetup> PlanSetups { get; set; }
+    }
+}

@@ -1,0 +1,9 @@
+// Stands in for DoseValuePresentation of the treatment-planning host's scripting API (CYNOTEC.TPS.Common.Model.Types).
+namespace CYNOTEC.TPS.Common.Model.Types
+{
+    public enum DoseValuePresentation
+    {
+        Relative,
+        Absolute
+    }
+}
