@@ -4,7 +4,7 @@ using System.Linq;
 using System.Windows;
 using System.Diagnostics;
 using System.Reflection;
-using item.Translation;
+using item.FenriVo.Translation;
 using System.IO;
 using IWshRuntimeLibrary;
 namespace SymeZa

@@ -40,6 +40,7 @@ namespace item.FenriVo.Interop.DataDefinition
             // dependency sets and is not rebuilt later.
             AddDefinitions();
             BuildIndex();
+            _objectService.ComObjectChanged += ObjectChanged;
         }
 
         /// <summary>

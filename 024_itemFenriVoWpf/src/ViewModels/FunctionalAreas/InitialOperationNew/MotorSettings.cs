@@ -6,7 +6,7 @@ using item.ControllerCore;
 using item.FenriVo.Models.DataObjects;
 using item.FenriVo.Models.InitialOperationNew;
 using item.FenriVo.Services;
-using item.FenriVo.Wpf.Controls.ILMUControl;
+using static item.FenriVo.Wpf.Controls.ILMUControl;
 using JetBrains.Annotations;
 using TriniDat.AFW.Shared;
 using TriniDat.AFW.Wpf;

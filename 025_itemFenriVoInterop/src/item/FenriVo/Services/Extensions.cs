@@ -1,7 +1,6 @@
 using item.ControllerCore;
 using System.Collections.Concurrent;
 using System.Runtime.CompilerServices;
-using TriniDat.AFW.Core.Services;
 
 namespace item.FenriVo.Services
 {

@@ -1,0 +1,6 @@
+namespace item.FenriVo.Models.DataObjects
+{
+    public class UIntData : NumericalData<uint>
+    {
+    }
+}

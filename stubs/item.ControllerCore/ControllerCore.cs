@@ -1,0 +1,53 @@
+// Stands in for the controller device: a plain controller that keeps the object values written to it.
+using System.Collections.Generic;
+
+namespace item.ControllerCore
+{
+    public class ControllerCore : IControllerCore
+    {
+        private readonly Dictionary<ComObjectType, ComObjectValue> _objects = new Dictionary<ComObjectType, ComObjectValue>();
+        private readonly Dictionary<(ComObjectType, int), ComObjectValue> _indexed = new Dictionary<(ComObjectType, int), ComObjectValue>();
+
+        public event ComObjectChangedHandler ComObjectChanged;
+
+        public string Name { get; set; } = "";
+
+        public ComObjectValue GetComObjectValue(ComObjectType objectId)
+        {
+            lock (_objects)
+            {
+                return _objects.TryGetValue(objectId, out var value) ? value : new ComObjectValue(objectId, 0);
+            }
+        }
+
+        public T GetComObjectValue<T>(ComObjectType objectId) => GetComObjectValue(objectId).GetValue<T>();
+
+        public ComObjectValue GetComObjectValue(ComObjectType indexId, int index, ComObjectType objectId)
+        {
+            lock (_objects)
+            {
+                _objects[indexId] = new ComObjectValue(indexId, (uint)index);
+                return _indexed.TryGetValue((objectId, index), out var value) ? value : new ComObjectValue(objectId, 0);
+            }
+        }
+
+        public void WriteComObject(ComObjectType objectId, object value)
+        {
+            lock (_objects)
+            {
+                _objects[objectId] = new ComObjectValue(objectId, value);
+            }
+            ComObjectChanged?.Invoke(this, GetComObjectValue(objectId));
+        }
+
+        public void WriteComObject(ComObjectType indexId, int index, ComObjectType objectId, object value)
+        {
+            lock (_objects)
+            {
+                _objects[indexId] = new ComObjectValue(indexId, (uint)index);
+                _indexed[(objectId, index)] = new ComObjectValue(objectId, value);
+            }
+            ComObjectChanged?.Invoke(this, new ComObjectValue(objectId, value));
+        }
+    }
+}

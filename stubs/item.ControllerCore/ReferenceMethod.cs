@@ -1,0 +1,28 @@
+// Stands in for item.ControllerCore.ReferenceMethod: the controller's homing methods.
+namespace item.ControllerCore
+{
+    public enum ReferenceMethod
+    {
+        NoDrive = 0,
+        DirMinusLimitService,
+        DirMinusLimitZphase,
+        DirPlusLimitService,
+        DirPlusLimitZphase,
+        DirMinusEndswitchService,
+        DirMinusEndswitchZphase,
+        DirPlusEndswitchService,
+        DirPlusEndswitchZphase,
+        DirMinusReferenceService,
+        DirMinusReferenceZphase,
+        DirPlusReferenceService,
+        DirPlusReferenceZphase,
+        ZeroPulse,
+        ZeroPulseInverted,
+        ZeroPulseNegative,
+        ZeroPulseInvertedNegative,
+        LimitSwitchRef,
+        LimitSwitchRefInverted,
+        LimitSwitchRefNegative,
+        LimitSwitchRefInvertedNegative,
+    }
+}

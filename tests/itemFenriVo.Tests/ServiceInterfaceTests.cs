@@ -1,0 +1,93 @@
+using item.ControllerCore;
+using item.FenriVo.Interop;
+using item.FenriVo.Interop.DataWrapper;
+using item.FenriVo.Models.DataObjects;
+using item.FenriVo.Services;
+using Ninject;
+using Xunit;
+
+namespace itemFenriVo.Tests
+{
+    public class ServiceInterfaceTests
+    {
+        private readonly ControllerCore _controller = new ControllerCore();
+
+        [Fact]
+        public void ConnectAppliesRangesAndADependencyChangeRecomputesThem()
+        {
+            _controller.WriteComObject(ComObjectType.CompareDigitalOutputPulsesPerUnit, 2.0);
+            var service = new ServiceInterface(_controller);
+            service.Connect(ComDeviceType.USB, true);
+
+            var trigger = service.GetDoubleWrapper(ComObjectType.CompareDigitalOutputTriggerPoints1);
+            Assert.Equal(0.006, trigger.Minimum.Value, 6);
+            Assert.Equal(4242640.68, trigger.Maximum.Value, 2);
+
+            service.WriteComObject(ComObjectType.CompareDigitalOutputPulsesPerUnit, 1.0);
+            Assert.Equal(2121320.34, trigger.Maximum.Value, 2);
+        }
+
+        [Fact]
+        public void MotorConfigurationIsWrittenReadBackAndUserEditsAreSent()
+        {
+            var service = new ServiceInterface(_controller);
+            service.SetMotorConfiguration(1, 6, true).Wait();
+
+            var configuration = service.GetMotorConfiguration();
+            Assert.Equal(6, configuration.TransmissionPosition.Value);
+            Assert.True(configuration.IsDirectionInverted.Value);
+            Assert.False(configuration.AxisApplicationType.HasChanged);
+
+            configuration.AxisApplicationType.Value = 2;
+            Assert.True(configuration.AxisApplicationType.HasChanged);
+            service.WriteChanges();
+            Assert.Equal(2, _controller.GetComObjectValue<int>(ComObjectType.AxisApplicationType));
+            Assert.False(configuration.AxisApplicationType.HasChanged);
+        }
+
+        [Fact]
+        public void ArrayWrapperWritesEachChangedIndexThroughTheIndexObject()
+        {
+            var array = new DoubleArrayWrapper(new UIntWrapper(ComObjectType.HallJerkTime), new DoubleWrapper(ComObjectType.HallJerkScale), 0, 1);
+            array.Values[1] = 2.5;
+            Assert.True(array.HasChanged);
+
+            ((IDataWrapper)array).WriteChanges(_controller);
+
+            Assert.Equal(2.5, _controller.GetComObjectValue(ComObjectType.HallJerkTime, 1, ComObjectType.HallJerkScale).GetValue<double>());
+            Assert.Empty(array.Changes);
+            Assert.False(array.HasChanged);
+        }
+
+        [Fact]
+        public void LongWrapperSignExtendsTheLowWord()
+        {
+            var high = new IntData();
+            var low = new IntData();
+            var value = new LongWrapper(high, low);
+            high.Value = 1;
+            low.Value = -1;
+            Assert.Equal(4294967295L, value.Value);
+        }
+
+        [Fact]
+        public void ReferenceMethodMapsToKeyDirectionAndZeroPulse()
+        {
+            Assert.Equal("Text_EndSwitch", ReferenceMethod.DirPlusEndswitchZphase.GetTranslationKey());
+            Assert.True(ReferenceMethod.DirPlusEndswitchZphase.IsPositive());
+            Assert.True(ReferenceMethod.DirPlusEndswitchZphase.IsZeroPulse());
+            Assert.Equal("Text_NoDrive", ReferenceMethod.ZeroPulse.GetTranslationKey());
+            Assert.False(ReferenceMethod.DirMinusLimitService.IsPositive());
+            Assert.False(ReferenceMethod.DirMinusLimitService.IsZeroPulse());
+        }
+
+        [Fact]
+        public void ServiceModuleSharesOneServiceInstance()
+        {
+            using (var kernel = new StandardKernel(new ServiceModule()))
+            {
+                Assert.Same(kernel.Get<IServiceInterface>(), kernel.Get<IServiceInterface>());
+            }
+        }
+    }
+}
