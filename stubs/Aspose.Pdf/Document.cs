@@ -1,0 +1,10 @@
+// Stands in for Aspose.Pdf's Document (PDF renderer stand-in): opens a PDF for its pages and their sizes.
+namespace Aspose.Pdf
+{
+    public class Document
+    {
+        public Document(string fileName) { Pages = new PageCollection(PdfFile.PageSizes(fileName)); }
+
+        public PageCollection Pages { get; }
+    }
+}
