@@ -379,7 +379,7 @@ Public Class DayMgr
         End If
     End Sub
 
-    Public Function IsWorkDay(ByVal dteDate As Date, ByVal bCompany As Boolean, ByVal bProject As Boolean, ByVal bPersonal As Boolean) As Boolean
+    Public Function IsWorkDay(ByVal dteDate As Date, Optional ByVal bCompany As Boolean = True, Optional ByVal bProject As Boolean = True, Optional ByVal bPersonal As Boolean = False) As Boolean
         Dim bCompanyDay As Boolean
         Dim bProjectDay As Boolean
         Dim bPersonalDay As Boolean

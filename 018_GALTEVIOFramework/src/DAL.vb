@@ -9,6 +9,14 @@ Imports com.TheSilentGroup.Fluorine
 Public Class DAL
 
     ''' <summary>
+    ''' Kind of value passed where OverrideNull takes its rounding; a number keeps two decimals,
+    ''' the default.
+    ''' </summary>
+    Public Enum DbType
+        DBNumber = 2
+    End Enum
+
+    ''' <summary>
     ''' The command and its parameters are reused by every call until RemoveParameters clears them,
     ''' so parameters from one execution carry into the next.
     ''' </summary>
@@ -280,7 +288,7 @@ Public Class DAL
 
 
     Public Sub AddParameter(ByVal Name As String,
-                              ByVal Value As Long, Optional ByVal Precision As Short = 0, Optional ByVal Scale As Short = 0)
+                              ByVal Value As Long, Optional ByVal Precision As Integer = 0, Optional ByVal Scale As Integer = 0)
 
         ' Creates and appends a new SQLParameter to the Command 
         ' parameter collection. 
@@ -301,7 +309,7 @@ Public Class DAL
     End Sub
 
     Public Sub AddParameter(ByVal Name As String,
-                              ByVal Value As Object, Optional ByVal Precision As Short = 0, Optional ByVal Scale As Short = 0)
+                              ByVal Value As Object, Optional ByVal Precision As Integer = 0, Optional ByVal Scale As Integer = 0)
 
         ' Creates and appends a new SQLParameter to the Command 
         ' parameter collection. 
@@ -362,6 +370,17 @@ Public Class DAL
 
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' A typed parameter with an Integer value, as in AddParameter("@Mode", SqlDbType.Int, 16, 1);
+    ''' without it such a call would match the (Name, Value, Precision, Scale) form as well.
+    ''' </summary>
+    Public Sub AddParameter(ByVal Name As String,
+                            ByVal Type As SqlDbType,
+                            ByVal Size As Integer,
+                            ByVal Value As Integer)
+        AddParameter(Name, Type, Size, CObj(Value), 0, 0)
     End Sub
 
     Public Sub AddParameter(ByVal Name As String,

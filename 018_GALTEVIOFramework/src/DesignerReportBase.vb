@@ -33,7 +33,7 @@ Public MustInherit Class DesignerReportBase
 	End Function
 
 	Protected Sub generateReport(ByVal entity As String, Optional ByVal layoutKeyField As String = "layoutKey")
-		generateReport(entity, l.OverrideBlank(parms(layoutKeyField), 0, ""))
+		generateReport(entity, u.OverrideBlank(parms(layoutKeyField), 0, ""))
 	End Sub
 
 	''' <summary>
@@ -133,7 +133,7 @@ Public MustInherit Class DesignerReportBase
 		' properties are looked up by name.
 		If section Is Nothing Then section = getSection("Detail")
 		For Each c As Object In section.Controls
-			If l.OverrideBlank(c.Name) > "" Then
+			If u.OverrideBlank(c.Name) > "" Then
 				lp = getControlLayoutProperties(c.Name)
 				If lp.configData.Item(propertyName) = value Then a.Add(c)
 			End If
@@ -207,8 +207,8 @@ Public MustInherit Class DesignerReportBase
 			For Each fv In fvs
 				' Closing brackets are doubled so a field name stays one bracketed column name.
 				' Quotes in string values are doubled the same way further down.
-				fieldName = Replace(prefix & l.OverrideNull(fv.Item("FieldName")), "]", "]]")
-				displayType = l.OverrideNull(fv.Item("DisplayType"), 0)
+				fieldName = Replace(prefix & u.OverrideNull(fv.Item("FieldName")), "]", "]]")
+				displayType = u.OverrideNull(fv.Item("DisplayType"), 0)
 				' Display types 1 and 2 become decimal(24,4) and 3 becomes datetime. Any other
 				' type falls back to varchar(8000).
 				Select Case CInt(displayType)
@@ -250,8 +250,8 @@ Public MustInherit Class DesignerReportBase
 		If Not errorsExist Then
 			' Set record values
 			For Each fv In fvs
-				fieldName = l.OverrideNull(fv.Item("FieldName"))
-				displayType = l.OverrideNull(fv.Item("DisplayType"), 0)
+				fieldName = u.OverrideNull(fv.Item("FieldName"))
+				displayType = u.OverrideNull(fv.Item("DisplayType"), 0)
 				' The column uses the prefixed name, while the lookup in vCFValues uses the bare
 				' field name. Empty values are skipped, so those columns stay null.
 				s = "update " & tempTableName & " set [" & Replace(prefix & fieldName, "]", "]]") & "] = FieldValue" & _

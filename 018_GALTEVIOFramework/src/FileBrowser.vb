@@ -357,7 +357,7 @@ Public Class FileBrowser
                                     item("url") = fileUrl
                                 End If
                             End If
-                        Case WebDAV.ServerType.AMAZON, Is >= WebDAV.ServerType.WMJAMAZON
+                        Case WebDAV.ServerType.AMAZON, Is >= WebDAV.ServerType.DORLEMEX_AMAZON_BASE
                             Dim amazonPath As String = ""
 
                             If uploadFolder.StartsWith("/") And uploadFolder.Length > 0 Then uploadFolder = uploadFolder.Substring(1)

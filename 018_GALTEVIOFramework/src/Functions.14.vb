@@ -627,9 +627,9 @@ Partial Public Class Functions
             .Columns.Add(New DataColumn("ShortDatePattern"))
             .Columns.Add(New DataColumn("TimePattern"))
         End With
-        Dim tmpObj As Globalization.CultureInfo
+        Dim tmpObj As System.Globalization.CultureInfo
 
-        For Each ci As Globalization.CultureInfo In Globalization.CultureInfo.GetCultures(Globalization.CultureTypes.InstalledWin32Cultures)
+        For Each ci As System.Globalization.CultureInfo In System.Globalization.CultureInfo.GetCultures(System.Globalization.CultureTypes.InstalledWin32Cultures)
 
             tmpObj = u.ci(ci.LCID)
             Dim dr As DataRow = dt.NewRow()

@@ -102,6 +102,7 @@ Partial Public Class Functions
     End Sub
 
     Public Enum redirectEntity As Integer
+        Generic = 0
         Activity = 1
         Expense = 2
         Estimate = 3

@@ -220,7 +220,7 @@ Public Class MacWebDAV
     ' ".../source/x" and ".../source/x/y.mov" is returned. A file with no folder goes straight
     ' into the source folder.
     sourceFolderID = pathEndsWith(sourceFolderID, False) & folderPath
-    Dim response As InternalMoveCopyResponse = internalMoveCopy(moveCopyMode.COPY, "resource", getFullPath(filePath, True), sourceFolderID, "", WebDAV.OverwriteOption.NONE, True, False, False)
+    Dim response As InternalMoveCopyResponse = internalMoveCopy(moveCopyMode.COPY, "resource", getFullPath(filePath, True), sourceFolderID, "", WebDAV.OverwriteOption.DO_NOT_OVERWRITE, True, False, False)
     If response.success Then
       Return pathEndsWith(sourceFolderID, False) & fileName
     End If

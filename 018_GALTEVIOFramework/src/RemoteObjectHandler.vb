@@ -9,6 +9,7 @@ Imports System.Xml
 ''' run, except appendError, checkAccess and automationList, which cope with a missing response.
 ''' </summary>
 Public Class RemoteObjectHandler
+    Inherits Utilities
     Public response As ASObject
     Public companyKey As Long
     Public userKey As Long

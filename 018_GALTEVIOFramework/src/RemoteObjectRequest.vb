@@ -3,7 +3,7 @@ Imports com.TheSilentGroup.Fluorine
 Public Class RemoteObjectRequest
 
     Inherits ASObject
-    Private u As New Utilities
+    Private Shared u As New Utilities
 
     Sub New(ByVal companyKey As Long, ByVal userKey As Long)
 
@@ -73,7 +73,7 @@ Public Class RemoteObjectRequest
     ''' <summary>
     ''' A missing table or wrong type gives Nothing instead of throwing.
     ''' </summary>
-    Function getDataTable(response As ASObject, Optional tableName As String = "table") As DataTable
+    Shared Function getDataTable(response As ASObject, Optional tableName As String = "table") As DataTable
         If response IsNot Nothing AndAlso response.item("data") IsNot Nothing Then
             Try
                 Return CType(response.item("data")(tableName), DataTable)
@@ -84,7 +84,7 @@ Public Class RemoteObjectRequest
             Return Nothing
         End If
     End Function
-    Function getDataRow(response As ASObject, Optional tableName As String = "table") As DataRow
+    Shared Function getDataRow(response As ASObject, Optional tableName As String = "table") As DataRow
         Dim tbl As DataTable = getDataTable(response, tableName)
         If tbl IsNot Nothing AndAlso tbl.Rows.Count > 0 Then Return tbl.Rows(0)
 
@@ -93,33 +93,50 @@ Public Class RemoteObjectRequest
     ''' <summary>
     ''' Never returns Nothing; without a row the caller gets an empty ASObject.
     ''' </summary>
-    Function getASObjectFromFirstRow(response As ASObject, Optional tableName As String = "table") As ASObject
+    Shared Function getASObjectFromFirstRow(response As ASObject, Optional tableName As String = "table", Optional includeNullColumnValue As Boolean = True) As ASObject
         Dim row As DataRow = getDataRow(response, tableName)
         Dim obj As ASObject
-        If row IsNot Nothing Then obj = buildASObjectFromDataRow(row)
+        If row IsNot Nothing Then obj = getASObjectFromDataRow(row, includeNullColumnValue)
         If obj Is Nothing Then
             Return New ASObject
         Else
             Return obj
         End If
     End Function
-    Function getArrayFromDataTable(dt As DataTable) As Array
+    Shared Function getArrayFromDataTable(dt As DataTable, Optional includeNullColumnValue As Boolean = True) As Array
         Dim arr As New ArrayList
         If dt IsNot Nothing Then
             For Each row As DataRow In dt.Rows
-                arr.Add(buildASObjectFromDataRow(row))
+                arr.Add(getASObjectFromDataRow(row, includeNullColumnValue))
             Next
         End If
         Return arr.ToArray
     End Function
-    Function getArrayFromDataTable(response As ASObject, Optional tableName As String = "table") As Array
-        Return getArrayFromDataTable(getDataTable(response, tableName))
+    Shared Function getArrayFromDataTable(response As ASObject, Optional tableName As String = "table", Optional includeNullColumnValue As Boolean = True) As Array
+        Return getArrayFromDataTable(getDataTable(response, tableName), includeNullColumnValue)
+    End Function
+    Shared Function getListOfASObjectFromDataTable(dt As DataTable, Optional includeNullColumnValue As Boolean = False) As List(Of ASObject)
+        Dim list As New List(Of ASObject)
+        If dt IsNot Nothing Then
+            For Each row As DataRow In dt.Rows
+                list.Add(getASObjectFromDataRow(row, includeNullColumnValue))
+            Next
+        End If
+        Return list
+    End Function
+    ''' <summary>
+    ''' The rows of the named table; none when the table is missing.
+    ''' </summary>
+    Shared Function getRows(response As ASObject, Optional tableName As String = "table") As Array
+        Dim tbl As DataTable = getDataTable(response, tableName)
+        If tbl Is Nothing Then Return New DataRow() {}
+        Return tbl.Select()
     End Function
     ''' <summary>
     ''' Errors count only when held as an Array or ArrayList with at least one entry; any other type
     ''' reads as no errors.
     ''' </summary>
-    Function responseErrorsExist(response As ASObject) As Boolean
+    Shared Function responseErrorsExist(response As ASObject) As Boolean
         If response IsNot Nothing AndAlso response.item("errors") IsNot Nothing Then
             Dim errors As Array
             If TypeOf response.item("errors") Is Array Then
@@ -133,7 +150,7 @@ Public Class RemoteObjectRequest
         End If
         Return False
     End Function
-    Function getResponseErrorMessage(response As ASObject) As String
+    Shared Function getResponseErrorMessage(response As ASObject) As String
         Dim message As String = ""
         If response IsNot Nothing AndAlso response.item("errors") IsNot Nothing Then
             Dim errors As Array
@@ -155,7 +172,41 @@ Public Class RemoteObjectRequest
         Return message
     End Function
 
-    Function buildASObjectFromDataRow(row As DataRow) As ASObject
+    ''' <summary>
+    ''' One entry per column; a DBNull column is left out unless includeNullColumnValue is set.
+    ''' </summary>
+    Shared Function getASObjectFromDataRow(row As DataRow, Optional includeNullColumnValue As Boolean = False) As ASObject
+        Dim obj As New ASObject
+        If row IsNot Nothing Then
+            For Each dataColumn As DataColumn In row.Table.Columns
+                If includeNullColumnValue OrElse Not IsDBNull(row(dataColumn.ColumnName)) Then obj(dataColumn.ColumnName) = row(dataColumn.ColumnName)
+            Next
+        End If
+        Return obj
+    End Function
+    Shared Function getASObjectFromDataRow(row As DataRowView, Optional includeNullColumnValue As Boolean = False) As ASObject
+        If row Is Nothing Then Return New ASObject
+        Return getASObjectFromDataRow(row.Row, includeNullColumnValue)
+    End Function
+    Shared Function getASObjectFromDataRow(tbl As DataTable, Optional includeNullColumnValue As Boolean = False) As ASObject
+        If tbl Is Nothing OrElse tbl.Rows.Count = 0 Then Return New ASObject
+        Return getASObjectFromDataRow(tbl.Rows(0), includeNullColumnValue)
+    End Function
+    Shared Function getASObjectFromDataRows(listOfRows As ArrayList) As ASObject
+        Return buildASObjectFromDataRows(listOfRows)
+    End Function
+    ''' <summary>
+    ''' Copies every entry of mergeThis into mergeInto; an entry of the same key is overwritten.
+    ''' </summary>
+    Shared Sub mergeASObjects(mergeThis As ASObject, ByRef mergeInto As ASObject)
+        If mergeThis Is Nothing Then Return
+        If mergeInto Is Nothing Then mergeInto = New ASObject
+        For Each key As Object In mergeThis.Keys
+            mergeInto(key) = mergeThis(key)
+        Next
+    End Sub
+
+    Shared Function buildASObjectFromDataRow(row As DataRow) As ASObject
         Dim obj As New ASObject
 
         If row IsNot Nothing Then
@@ -169,7 +220,7 @@ Public Class RemoteObjectRequest
     ''' <summary>
     ''' Reads only the first row; an empty or missing table gives an empty object.
     ''' </summary>
-    Function buildASObjectFromDataRow(tbl As DataTable) As ASObject
+    Shared Function buildASObjectFromDataRow(tbl As DataTable) As ASObject
         Dim obj As New ASObject
         Dim row As DataRow
 
@@ -182,7 +233,7 @@ Public Class RemoteObjectRequest
 
         Return obj
     End Function
-    Function buildASObjectFromDataRows(listOfRows As ArrayList) As ASObject
+    Shared Function buildASObjectFromDataRows(listOfRows As ArrayList) As ASObject
         Dim obj As New ASObject
 
         If listOfRows IsNot Nothing Then

@@ -269,7 +269,7 @@ Partial Public Class Utilities
                  }
             Dim bValid As Boolean = Date.TryParseExact(oDate, Formats,
                               System.Globalization.CultureInfo.InvariantCulture,
-                              Globalization.DateTimeStyles.None, Nothing)
+                              System.Globalization.DateTimeStyles.None, Nothing)
 
             If bValid = True Then
                 Return True
@@ -539,12 +539,12 @@ Partial Public Class Utilities
         Return IsDBNull(oValue)
     End Function
 
-    Public Function OverrideNull(oValue As Object) As String
+    Public Overloads Function OverrideNull(oValue As Object) As String
         If IsDBNull(oValue) Then Return ""
         Return OverrideBlank(oValue)
     End Function
 
-    Public Function OverrideNull(oValue As Object, oOverride As String) As String
+    Public Overloads Function OverrideNull(oValue As Object, oOverride As String) As String
         ' DBNull gives the override. Other values, including Nothing, are passed to OverrideBlank.
         If IsDBNull(oValue) Then Return oOverride
         Return OverrideBlank(oValue, oOverride)
@@ -553,7 +553,7 @@ Partial Public Class Utilities
     ''' <summary>
     ''' Numeric values are passed on with RoundTo, which defaults to 2 decimals.
     ''' </summary>
-    Public Function OverrideNull(oValue As Object, oOverride As Double, Optional RoundTo As Short = 2) As Double
+    Public Overloads Function OverrideNull(oValue As Object, oOverride As Double, Optional RoundTo As Short = 2) As Double
         If IsDBNull(oValue) Then Return oOverride
         Return OverrideBlank(oValue, oOverride, "", RoundTo)
     End Function

@@ -67,7 +67,7 @@ Partial Public Class Utilities
     Private Const Teens = "eleven    twelve    thirteen  fourteen  fifteen   sixteen   seventeen eighteen  nineteen  "
     Private Const Tens = "        twenty  thirty  forty   fifty   sixty   seventy eighty  ninety  "
     Private Const USThousands = "thousand    million     billion     trillion    quadrillion "
-    Private certPolicy As New CertAllPolicy
+    Private certPolicy As New Sync.GoogleSyncV3.CertAllPolicy
 
     Private Shared ReadOnly reportFormulaToken As New Regex("(?<ws>\s+)|(?<col>\[[^\[\]]*\])|(?<lit>#[^#']*#)|(?<num>[0-9]*\.?[0-9]+)|(?<sys>@@[A-Za-z]+)|(?<word>[A-Za-z_][A-Za-z0-9_]*)|(?<cmt>--|/\*|\*/)|(?<op><=|>=|<>|!=|[()+\-*/%=<>,])|(?<bad>.)", RegexOptions.Singleline)
     Private Shared ReadOnly reportFormulaWords As New HashSet(Of String)("case when then else end null is not and or like between in as over partition by order asc desc isnull nullif coalesce iif cast convert format round floor ceiling abs getdate datediff dateadd datepart datename year quarter month day left right len substring charindex replace str char upper lower ltrim rtrim sum avg min max count row_number yy yyyy qq q mm m dayofyear dy y dd d week wk ww weekday dw hour hh minute mi n second ss s iso_week isowk isoww varchar nvarchar nchar int bigint decimal numeric money float date datetime smalldatetime bit".Split(" "c), StringComparer.OrdinalIgnoreCase)
@@ -120,8 +120,8 @@ Partial Public Class Utilities
     End Sub
 
     Public Sub logEmailToDB(ByVal emailID As String, ByVal companyKey As Long, ByVal userKey As Long, ByVal emailFromAddress As String, ByVal emailToAddress As String, _
-                            ByVal subject As String, ByVal body As String, ByVal callingApplicationID As String, ByVal message As String, ByVal smtpServer As String, _
-                            ByVal fileName As String, Optional ByVal EmailFlag As Int16 = 0, Optional ByVal NotificationID As String = "", Optional ByVal SendEmail As Integer = 1, Optional ByVal SendNotification As Integer = 0, _
+                            ByVal subject As String, ByVal body As String, ByVal callingApplicationID As String, ByVal message As String, Optional ByVal smtpServer As String = "", _
+                            Optional ByVal fileName As String = "", Optional ByVal EmailFlag As Int16 = 0, Optional ByVal NotificationID As String = "", Optional ByVal SendEmail As Integer = 1, Optional ByVal SendNotification As Integer = 0, _
                             Optional ByVal Entity As String = "", Optional ByVal EntityKey As Long = 0, Optional ByVal urlKey As Long = 0, Optional ByVal resendEmailSendLogKey As Long = 0)
         Dim myStoredProcedure As New DAL
         myStoredProcedure.RemoveParameters()

@@ -573,6 +573,9 @@ Public Class WebDAV
         MAC
         AMAZON
         DORLEMEX_AMAZON_BASE = 100
+        DORLEMEX_AMAZON_ELEVEN = 101
+        DORLEMEX_AMAZON_TWELVE = 102
+        INVALID_SERVER = -1
     End Enum
     ''' <summary>
     ''' Takes the length of the first run of two or more dots and replaces every occurrence of

@@ -115,7 +115,7 @@ Public Class rptTemplate
         ' every record, so a bold row would otherwise carry over.
         If boldField.Length > 0 Then
             Dim bold As Boolean = False
-            If OverrideNull(Fields(boldField).Value) = boldValue Then
+            If u.OverrideNull(Fields(boldField).Value) = boldValue Then
                 bold = True
             End If
             For Each c In Detail1.Controls
@@ -136,7 +136,7 @@ Public Class rptTemplate
                     ' firstColumnDataField.
                     If c.Name = "txt" & firstColumnDataField Then
                         ' For example, level 3 with the 0.1 default puts the box 0.3 inches in.
-                        indent = OverrideNull(Fields(levelField).Value, 0, 2) * indentAmount
+                        indent = u.OverrideNull(Fields(levelField).Value, 0, 2) * indentAmount
                         c.Left = indent
                         c.Width = c.Width - indent
                     End If
@@ -146,10 +146,10 @@ Public Class rptTemplate
         If exportTypeExcel Then
             For Each c In Detail1.Controls
                 If TypeOf (c) Is DataDynamics.ActiveReports.TextBox Then
-                    Dim str As String = OverrideBlank(c.value)
+                    Dim str As String = u.OverrideBlank(c.value)
                     ' Only an exact "M/d/yyyy" output format is converted to the local date.
                     If c.OutputFormat = "M/d/yyyy" Then
-                        str = ToLocalDate(str, culture)
+                        str = u.ToLocalDate(str, culture)
                         c.value = str
                     Else
                         ' Line breaks become two spaces so each value stays on one spreadsheet

@@ -406,7 +406,7 @@ Public Class Recurrence
                 ' The string converts back to a Date at midnight, so any loop time on the start
                 ' day passes.
                 If dteLoopDate >= dteEventStartDate.ToShortDateString Then
-                    loopinterval = DateDiff(DateInterval.Day, dteEventStartDate.ToShortDateString, dteLoopDate)
+                    loopinterval = DateDiff(DateInterval.Day, CDate(dteEventStartDate.ToShortDateString), dteLoopDate)
                     ' The remainder is taken only past DayNumber, so DayNumber itself still
                     ' matches. With DayNumber 3: day 0 gives 0 and matches, day 3 gives 3 and
                     ' matches, day 4 gives 1 and does not, day 6 gives 0 and matches.

@@ -150,7 +150,7 @@ Namespace CommonFunctions
                     Dim parentCompanyKey As Long = 0
                     Dim selfAndParent As Long = 0
                     If includeParentCompany Then
-                        Dim drC As DataRow = companyHelper.GetCompanyRow(restictCompanyKey)
+                        Dim drC As DataRow = f.GetCompanyRow(restictCompanyKey)
                         If Not drC Is Nothing Then
                             parentCompanyKey = u.OverrideNull(drC("ParentCompanyKey"), 0L)
                         End If
@@ -625,7 +625,7 @@ Namespace CommonFunctions
 
                     sql &= "ORDER BY u.UserName"
 
-                    dh.AutoCloseConnection = True
+                    d.AutoCloseConnection = True
 
 
                 Case "taskUserOnly"

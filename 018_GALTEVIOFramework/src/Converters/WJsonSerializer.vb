@@ -234,7 +234,7 @@ Public Class WJsonSerializer
         timeConverter.DateTimeFormat = timeFormat
         ' The converter formats DateTime values with timeFormat. Output is always compact,
         ' whatever formatOutput says.
-        result = JsonConvert.SerializeObject(val, Formatting.None, timeConverter)
+        result = JsonConvert.SerializeObject(val, Newtonsoft.Json.Formatting.None, timeConverter)
         Return result
     End Function
 
@@ -242,9 +242,9 @@ Public Class WJsonSerializer
         Dim strWriter As New StringWriterWithEncoding(New System.Text.StringBuilder(), System.Text.Encoding.UTF8)
         Dim jsonWriter As New JsonTextWriter(strWriter)
         If formatOutput Then
-            jsonWriter.Formatting = Formatting.Indented
+            jsonWriter.Formatting = Newtonsoft.Json.Formatting.Indented
         Else
-            jsonWriter.Formatting = Formatting.None
+            jsonWriter.Formatting = Newtonsoft.Json.Formatting.None
         End If
         jsonWriter.WriteStartArray()
         For Each dr As DataRow In val.Rows
@@ -278,9 +278,9 @@ Public Class WJsonSerializer
         Dim strWriter As New StringWriterWithEncoding(New System.Text.StringBuilder(), System.Text.Encoding.UTF8)
         Dim jsonWriter As New JsonTextWriter(strWriter)
         If formatOutput Then
-            jsonWriter.Formatting = Formatting.Indented
+            jsonWriter.Formatting = Newtonsoft.Json.Formatting.Indented
         Else
-            jsonWriter.Formatting = Formatting.None
+            jsonWriter.Formatting = Newtonsoft.Json.Formatting.None
         End If
         jsonWriter.WriteStartObject()
         For Each d As DataColumn In row.Table.Columns
@@ -332,9 +332,9 @@ Public Class WJsonSerializer
         Dim [dO] As ASObject
         Dim bFirst As Boolean = True
         If formatOutput Then
-            jsonWriter.Formatting = Formatting.Indented
+            jsonWriter.Formatting = Newtonsoft.Json.Formatting.Indented
         Else
-            jsonWriter.Formatting = Formatting.None
+            jsonWriter.Formatting = Newtonsoft.Json.Formatting.None
         End If
         jsonWriter.WriteStartArray()
         Dim oCount As Long = val.Length - 1

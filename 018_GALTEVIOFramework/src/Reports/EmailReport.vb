@@ -12,45 +12,45 @@ Public Class EmailReport
         If Not MyBase.initRequest(request, True, False) Then Return response
         Dim pathToReports As String = ""
         Dim saveLocal As Boolean = False
-        If l.GetAppSetting("CommonFilePath").Length > 0 Then
+        If u.GetAppSetting("CommonFilePath").Length > 0 Then
             ' Saving locally only applies when CommonFilePath is set and SaveReportsLocal is blank
             ' or 0. Otherwise the file is looked up under the mapped report folder.
-            If l.OverrideBlank(l.GetAppSetting("SaveReportsLocal"), 0L) = 0 Then
+            If u.OverrideBlank(u.GetAppSetting("SaveReportsLocal"), 0L) = 0 Then
                 saveLocal = True
             Else
-                pathToReports = l.MapPath("")
+                pathToReports = u.MapPath("")
             End If
         Else
-            pathToReports = l.MapPath("")
+            pathToReports = u.MapPath("")
         End If
 
-        Dim sFromAddr As String = l.OverrideBlank(parms("From"))
+        Dim sFromAddr As String = u.OverrideBlank(parms("From"))
         If sFromAddr.Length = 0 Then
             appendError("Invalid From Address")
             Return response
         End If
-        Dim deleteWhendone As Boolean = l.OverrideBlank(parms("ForClientStatements"), 0L) <> 0
-        Dim toAddr As String = l.Replace(l.OverrideBlank(parms("To")), ",", ";")
-        Dim ccAddr As String = l.Replace(l.OverrideBlank(parms("Cc")), ",", ";")
-        Dim bccAddr As String = l.Replace(l.OverrideBlank(parms("Bcc")), ",", ";")
-        Dim sendInd As Boolean = l.OverrideBlank(parms("SendIndividualEmails"), True)
-        Dim filespec As String = l.OverrideBlank(parms("FileName"))
-        Dim Subject As String = l.OverrideBlank(parms("Subject"))
-        Dim Body As String = l.OverrideBlank(parms("Body"))
+        Dim deleteWhendone As Boolean = u.OverrideBlank(parms("ForClientStatements"), 0L) <> 0
+        Dim toAddr As String = u.Replace(u.OverrideBlank(parms("To")), ",", ";")
+        Dim ccAddr As String = u.Replace(u.OverrideBlank(parms("Cc")), ",", ";")
+        Dim bccAddr As String = u.Replace(u.OverrideBlank(parms("Bcc")), ",", ";")
+        Dim sendInd As Boolean = u.OverrideBlank(parms("SendIndividualEmails"), True)
+        Dim filespec As String = u.OverrideBlank(parms("FileName"))
+        Dim Subject As String = u.OverrideBlank(parms("Subject"))
+        Dim Body As String = u.OverrideBlank(parms("Body"))
 
         ' A "QS=" name carries an encrypted path. Only the part after the marker is decrypted and
         ' then trimmed.
         Dim i As Integer = filespec.IndexOf("QS=")
         If i >= 0 Then
             filespec = filespec.Substring(i + 3)
-            filespec = l.Decrypt(filespec, True)
-            filespec = l.Replace(filespec, "/", "\")
+            filespec = u.Decrypt(filespec, True)
+            filespec = u.Replace(filespec, "/", "\")
             filespec = filespec.Substring(18)
         End If
         ' A local file name is used as decoded. Every other name must resolve inside the report
         ' folder.
         If Not saveLocal Then
-            filespec = ResolveInFolder(l.EndsWith(pathToReports, "\"), filespec)
+            filespec = ResolveInFolder(u.EndsWith(pathToReports, "\"), filespec)
             If filespec.Length = 0 Then
                 appendError("Invalid File Name")
                 Return response

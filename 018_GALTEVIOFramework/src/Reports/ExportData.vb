@@ -11,7 +11,7 @@ Public Class ExportData
     Protected Overrides Sub buildSheet()
         Dim cell As DataDynamics.SpreadBuilder.Cells.DDCell
         reportName = "Export"
-        Dim label As String = l.OverrideBlank(parms("label"))
+        Dim label As String = u.OverrideBlank(parms("label"))
         Dim columns As Array = parms("columns")
         Dim data As Array = parms("data")
         Dim rowNum As Int32
@@ -31,7 +31,7 @@ Public Class ExportData
         For colNum = 0 To columns.Length - 1
             col = columns(colNum)
             If Not col Is Nothing Then
-                value = l.OverrideBlank(col("headerText"))
+                value = u.OverrideBlank(col("headerText"))
                 If value.Length > 0 Then
                     cell = xl.addCell(rowNum, colNum, value)
                     cell.FontBold = True
@@ -44,20 +44,20 @@ Public Class ExportData
             For colNum = 0 To columns.Length - 1
                 col = columns(colNum)
                 If Not col Is Nothing Then
-                    Dim datafield As String = l.OverrideBlank(col("dataField"))
+                    Dim datafield As String = u.OverrideBlank(col("dataField"))
                     If datafield.Length > 0 Then
                         dataRow = data(dataNum)
                         If Not dataRow Is Nothing Then
-                            If l.OverrideBlank(col("dataType")) = "checkbox" Then
+                            If u.OverrideBlank(col("dataType")) = "checkbox" Then
                                 ' Only "1" shows as Yes. Blank and any other value show as No.
-                                If l.OverrideBlank(dataRow(datafield)) = "1" Then
+                                If u.OverrideBlank(dataRow(datafield)) = "1" Then
                                     value = "Yes"
                                 Else
                                     value = "No"
                                 End If
 
                             Else
-                                value = l.OverrideBlank(dataRow(datafield))
+                                value = u.OverrideBlank(dataRow(datafield))
                             End If
                             ' An empty value leaves the cell blank.
                             If value.Length > 0 Then xl.addCell(rowNum, colNum, value)

@@ -17,7 +17,7 @@ Public Class FlexGridPrint
         reportName = "GridPrint"
 
         'see if we have to print multiple sheets, 1 for each section
-        If l.OverrideBlank(parms("multipleSheets"), False, "") Then
+        If u.OverrideBlank(parms("multipleSheets"), False, "") Then
             Dim baseLabel As String = parms("label")
 
             rpt = New ActiveReportBase
@@ -28,7 +28,7 @@ Public Class FlexGridPrint
                     ' createReport reads the label from parms, so it is overwritten per section.
                     ' baseLabel is captured first so section labels don't pile up, e.g. "Sales
                     ' North", then "Sales South".
-                    parms("label") = baseLabel & " " & l.OverrideBlank(section("label"))
+                    parms("label") = baseLabel & " " & u.OverrideBlank(section("label"))
 
                     Dim tpl As rptTemplate = createReport(section("data"))
                     ' Each section template is run on its own before its pages are copied. The
@@ -66,8 +66,8 @@ Public Class FlexGridPrint
         dv = New DataView
         dv.Table = New DataTable("RptData")
 
-        Dim label As String = l.OverrideBlank(parms("label"))
-        Dim description As String = l.OverrideBlank(parms("description"))
+        Dim label As String = u.OverrideBlank(parms("label"))
+        Dim description As String = u.OverrideBlank(parms("description"))
 
         If parms("exportType") = ReportRunManager.exportType.EXCEL Then rpt.exportTypeExcel = True
 
@@ -83,9 +83,9 @@ Public Class FlexGridPrint
             With rpt
                 .title = description
                 .title2 = label
-                .levelField = l.OverrideBlank(parms("levelField"))
-                .boldField = l.OverrideBlank(parms("boldField"), "")
-                .boldValue = l.OverrideBlank(parms("boldValue"), "1")
+                .levelField = u.OverrideBlank(parms("levelField"))
+                .boldField = u.OverrideBlank(parms("boldField"), "")
+                .boldValue = u.OverrideBlank(parms("boldValue"), "1")
                 If parms("exportType") = ReportRunManager.exportType.EXCEL Then .indentAmount = 0.2
 
                 Dim hasTotals As Boolean
@@ -123,13 +123,13 @@ Public Class FlexGridPrint
                         If Not group Is Nothing Then
                             group("startColumn") = curCol
                             Dim totalWidth As Double = 0.0
-                            Dim span As Integer = l.OverrideBlank(group("count"), 0L, "")
+                            Dim span As Integer = u.OverrideBlank(group("count"), 0L, "")
 
                             ' If the span runs past the last column, the width stays 0, but curCol
                             ' still advances by the span.
                             If (curCol + span <= theCols.Length) Then
                                 For y As Integer = curCol To (curCol + span - 1)
-                                    totalWidth = totalWidth + l.OverrideBlank(theCols(y)("width"), 0.0, "", 2)
+                                    totalWidth = totalWidth + u.OverrideBlank(theCols(y)("width"), 0.0, "", 2)
                                 Next
                             End If
 
@@ -155,11 +155,11 @@ Public Class FlexGridPrint
                     theCol = theCols(field)
 
                     If Not IsNothing(theCol) Then
-                        columnField = l.OverrideBlank(theCol("dataField"))
-                        dataType = l.OverrideBlank(theCol("dataType"))
-                        width = l.OverrideBlank(theCol("width"), 0.0, "", 2)
-                        columnText = l.OverrideBlank(theCol("headerText"))
-                        textAlign = l.OverrideBlank(theCol("textAlign"), "left").ToLower
+                        columnField = u.OverrideBlank(theCol("dataField"))
+                        dataType = u.OverrideBlank(theCol("dataType"))
+                        width = u.OverrideBlank(theCol("width"), 0.0, "", 2)
+                        columnText = u.OverrideBlank(theCol("headerText"))
+                        textAlign = u.OverrideBlank(theCol("textAlign"), "left").ToLower
 
                         If columnField.Length > 0 Then
 
@@ -176,12 +176,12 @@ Public Class FlexGridPrint
                                 ' column index equals that group's start column. It is checked
                                 ' before the width test, so a zero-width start column still emits
                                 ' the heading.
-                                If field = l.OverrideBlank(group("startColumn"), 0L, "") Then
+                                If field = u.OverrideBlank(group("startColumn"), 0L, "") Then
                                     Dim tbox As New DataDynamics.ActiveReports.TextBox()
                                     tbox.Top = 0.0
                                     tbox.Left = spos2
-                                    tbox.Width = l.OverrideBlank(group("width"), 0.0, "", 2)
-                                    tbox.Text = l.OverrideBlank(group("headerText"))
+                                    tbox.Width = u.OverrideBlank(group("width"), 0.0, "", 2)
+                                    tbox.Text = u.OverrideBlank(group("headerText"))
                                     tbox.Height = 0.15
                                     tbox.MultiLine = True
                                     tbox.CanGrow = True
@@ -273,7 +273,7 @@ Public Class FlexGridPrint
                                     If Not IsNothing(total) Then
 
                                         tb2 = New DataDynamics.ActiveReports.TextBox()
-                                        tb2.Text = l.OverrideBlank(total)
+                                        tb2.Text = u.OverrideBlank(total)
                                         ' Placed inside the report footer, whose height was set to
                                         ' 0.5 when totals exist.
                                         tb2.Top = 0.21
@@ -337,18 +337,18 @@ Public Class FlexGridPrint
                             For field = 0 To theCols.Length - 1
                                 theCol = theCols(field)
                                 If Not IsNothing(theCol) Then
-                                    columnField = l.OverrideBlank(theCol("dataField"))
+                                    columnField = u.OverrideBlank(theCol("dataField"))
                                     If columnField.Length > 0 Then
                                         ' Only the value "1" shows as Yes. Anything else,
                                         ' including blank, shows as No.
-                                        If l.OverrideBlank(theCol("dataType")) = "checkbox" Then
-                                            If l.OverrideBlank(rowdata(columnField)) = "1" Then
+                                        If u.OverrideBlank(theCol("dataType")) = "checkbox" Then
+                                            If u.OverrideBlank(rowdata(columnField)) = "1" Then
                                                 dr.Item(columnField) = "Yes"
                                             Else
                                                 dr.Item(columnField) = "No"
                                             End If
                                         Else
-                                            dr.Item(columnField) = l.OverrideBlank(rowdata(columnField))
+                                            dr.Item(columnField) = u.OverrideBlank(rowdata(columnField))
                                         End If
 
                                         'need to put quotes around value if exporting CSV (since a user could enter a comma in the value)

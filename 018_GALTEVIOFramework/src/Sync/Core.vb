@@ -1813,6 +1813,23 @@ Namespace Sync
 
 #Region "Update Item"
 
+        ''' <summary>
+        ''' Deletes the device's contact from the application when contact deletes are synced.
+        ''' </summary>
+        Private Sub dorlemexDeleteContact(ByVal contactItem As Contact)
+            Try
+                If syncDeleteContacts AndAlso contactItem.applicationItemKey > 0 Then
+                    d.RemoveParameters()
+                    d.AddParameter("@UserKey", contactItem.applicationItemKey)
+                    d.AddParameter("@ModifiedByKey", userKey)
+                    d.AddParameter("@Application", application)
+                    d.ExecNonQuery("sptUserDeleteContact")
+                End If
+            Catch ex As Exception
+                u.EmailError("Error on Sync", ex.Message & ex.StackTrace)
+            End Try
+        End Sub
+
         Public Sub dorlemexUpdateContact(ByVal contactItem As Contact, ByVal folder As Folder)
             Dim strError As String
 

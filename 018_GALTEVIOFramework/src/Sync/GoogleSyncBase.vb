@@ -16,7 +16,7 @@ Namespace Sync
 ''' </summary>
 Public MustInherit Class GoogleSyncBase
 #Region " Declarations "
-    Private txtWatch As TextBox
+    Private txtWatch As System.Windows.Forms.TextBox
     ''' <summary>
     ''' The values are ordered because logMessage compares them with miLoggingLevel. Extreme has no
     ''' case below, so it is never written even when allowed.

@@ -958,7 +958,7 @@ Namespace Sync
         ''' Known namespace URIs get the fixed prefixes declared on the multistatus root; any other
         ''' URI gets an empty prefix.
         ''' </summary>
-        Private Function XMLAppendChild(ByVal doc As XmlDocument, ByVal node As XmlNode, ByVal childName As String, Optional ByVal namespaceURI As String = D_NAMESPACE_URI, Optional ByVal value As String = "", Optional ByVal CDATA As Boolean = False) As Xml.XmlElement
+        Private Function XMLAppendChild(ByVal doc As XmlDocument, ByVal node As XmlNode, ByVal childName As String, Optional ByVal namespaceURI As String = D_NAMESPACE_URI, Optional ByVal value As String = "", Optional ByVal CDATA As Boolean = False) As XmlElement
             ' return a specific prefix when a known namespaceURI is used
             Dim xPref As String = ""
             Select Case namespaceURI
@@ -977,7 +977,7 @@ Namespace Sync
         ''' Copies the requested property's local name and namespace so the answer echoes the
         ''' element the client asked for.
         ''' </summary>
-        Private Function XMLAppendChild(ByVal doc As XmlDocument, ByVal node As XmlNode, ByVal copyNode As XmlNode, Optional ByVal value As String = "", Optional ByVal CDATA As Boolean = False) As Xml.XmlElement
+        Private Function XMLAppendChild(ByVal doc As XmlDocument, ByVal node As XmlNode, ByVal copyNode As XmlNode, Optional ByVal value As String = "", Optional ByVal CDATA As Boolean = False) As XmlElement
             Return Me.XMLAppendChild(doc, node, copyNode.LocalName, copyNode.NamespaceURI, value, CDATA)
         End Function
         ''' <summary>

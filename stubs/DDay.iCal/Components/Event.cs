@@ -52,5 +52,7 @@ namespace DDay.iCal.Components
         public RecurrencePattern[] RRule { get; set; }
         public RecurrenceDates[] ExDate { get; set; }
         public System.Collections.Generic.List<Alarm> Alarms { get; }
+        /// <summary>An event whose start is a date without a time lasts whole days.</summary>
+        public bool IsAllDay { get { return DTStart != null && DTStart.IsDateOnly; } }
     }
 }

@@ -175,7 +175,7 @@ Public Class DesignerEngine
 
     End Sub
 
-    Public Function createControl(props As GALTEVIO.Framework.Reports.LayoutItem) As ARControl
+    Public Function createControl(props As GALTEVIO.Framework.Reports.ReportDesigner.LayoutItem) As ARControl
         Dim ctl As ARControl = Nothing
         ' Type is lowercased, so stored types match in any case. Unknown types return Nothing.
         Select Case props.type.ToLower

@@ -37,7 +37,7 @@ Namespace Reports.ReportDesigner
         ''' Returns the sptLayoutGetDetail tables for one layout and entity.
         ''' </summary>
         Protected Function GetReportDetail(ByVal LayoutKey As Long, ByVal Entity As String) As DataSet
-            With db
+            With d
                 .RemoveParameters()
                 .AddParameter("@LayoutKey", LayoutKey)
                 .AddParameter("@Entity", Entity)
@@ -60,21 +60,21 @@ Namespace Reports.ReportDesigner
             ' appendError and not rethrown.
             Dim layoutKey As Long = -9999
             Try
-                With db
+                With d
                     .RemoveParameters()
                     ' A missing LayoutKey is sent as 0. Whatever the procedure returns becomes the
                     ' layout key.
-                    .AddParameter("@LayoutKey", SQL.DBValue(layout("LayoutKey"), 0))
+                    .AddParameter("@LayoutKey", u.DBValue(layout("LayoutKey"), 0))
                     .AddParameter("@CompanyKey", companyKey)
-                    .AddParameter("@LayoutName", SQL.DBValue(layout("LayoutName")))
+                    .AddParameter("@LayoutName", u.DBValue(layout("LayoutName")))
                     ' The entity is always written as "billing", whatever the client sends.
                     .AddParameter("@Entity", "billing")
                     ' Blank values fall back to these defaults: Active 1, TaskDetailOption 0,
                     ' TaskShowTransactions 0 and EstLineFormat 2.
-                    .AddParameter("@Active", SQL.OverrideBlank(layout("Active"), 1))
-                    .AddParameter("@TaskDetailOption", SQL.OverrideBlank(layout("TaskDetailOption"), 0))
-                    .AddParameter("@TaskShowTransactions", SQL.OverrideBlank(layout("TaskShowTransactions"), 0))
-                    .AddParameter("@EstLineFormat", SQL.OverrideBlank(layout("EstLineFormat"), 2))
+                    .AddParameter("@Active", u.OverrideBlank(layout("Active"), 1))
+                    .AddParameter("@TaskDetailOption", u.OverrideBlank(layout("TaskDetailOption"), 0))
+                    .AddParameter("@TaskShowTransactions", u.OverrideBlank(layout("TaskShowTransactions"), 0))
+                    .AddParameter("@EstLineFormat", u.OverrideBlank(layout("EstLineFormat"), 2))
                     .ExecNonQuery("sptLayoutUpdate")
                     layoutKey = .ReturnValue
                 End With
@@ -108,27 +108,27 @@ Namespace Reports.ReportDesigner
                 If Not report Is Nothing Then
                     ' A page setup with a blank Entity is skipped silently, with no error added.
                     If OverrideBlank(report("Entity")) <> "" Then
-                        With db
+                        With d
                             .RemoveParameters()
-                            .AddParameter("@LayoutReportKey", SQL.DBValue(report("LayoutReportKey"), 0))
+                            .AddParameter("@LayoutReportKey", u.DBValue(report("LayoutReportKey"), 0))
                             ' This is the key returned by UpdateLayoutHeader, so the header must
                             ' be saved before its page setup.
-                            .AddParameter("@LayoutKey", SQL.DBValue(layoutKey))
-                            .AddParameter("@Entity", SQL.DBValue(report("Entity")))
-                            .AddParameter("@PaperType", SQL.DBValue(report("PaperType")))
-                            .AddParameter("@PaperWidth", SQL.DBValue(report("PaperWidth")))
-                            .AddParameter("@PaperHeight", SQL.DBValue(report("PaperHeight")))
-                            .AddParameter("@PaperOrientation", SQL.DBValue(report("PaperOrientation")))
+                            .AddParameter("@LayoutKey", u.DBValue(layoutKey))
+                            .AddParameter("@Entity", u.DBValue(report("Entity")))
+                            .AddParameter("@PaperType", u.DBValue(report("PaperType")))
+                            .AddParameter("@PaperWidth", u.DBValue(report("PaperWidth")))
+                            .AddParameter("@PaperHeight", u.DBValue(report("PaperHeight")))
+                            .AddParameter("@PaperOrientation", u.DBValue(report("PaperOrientation")))
 
-                            .AddParameter("@MarginTop", SQL.DBValue(report("MarginTop")))
-                            .AddParameter("@MarginBottom", SQL.DBValue(report("MarginBottom")))
-                            .AddParameter("@MarginLeft", SQL.DBValue(report("MarginLeft")))
-                            .AddParameter("@MarginRight", SQL.DBValue(report("MarginRight")))
+                            .AddParameter("@MarginTop", u.DBValue(report("MarginTop")))
+                            .AddParameter("@MarginBottom", u.DBValue(report("MarginBottom")))
+                            .AddParameter("@MarginLeft", u.DBValue(report("MarginLeft")))
+                            .AddParameter("@MarginRight", u.DBValue(report("MarginRight")))
 
                             .AddParameter("@Watermark", SqlDbType.Image, bImage)
-                            .AddParameter("@WatermarkSizeMode", SQL.DBValue(report("WatermarkSizeMode")))
+                            .AddParameter("@WatermarkSizeMode", u.DBValue(report("WatermarkSizeMode")))
 
-                            .AddParameter("@WatermarkAlignment", SQL.DBValue(report("WatermarkAlignment")))
+                            .AddParameter("@WatermarkAlignment", u.DBValue(report("WatermarkAlignment")))
 
                             .ExecNonQuery("sptLayoutReportUpdate")
                             reportKey = .ReturnValue
@@ -147,36 +147,36 @@ Namespace Reports.ReportDesigner
         ''' </summary>
         Protected Sub UpdateLayoutSection(ByVal section As ASObject, ByVal reportKey As Long)
             Try
-                With db
+                With d
                     .RemoveParameters()
                     ' reportKey comes from UpdateLayoutReport. Sections therefore depend on the
                     ' page setup being saved first, and a -9999 result is passed through
                     ' unchanged.
-                    .AddParameter("@LayoutReportKey", SQL.DBValue(reportKey))
-                    .AddParameter("@ElementID", SQL.DBValue(section("ElementID")))
-                    .AddParameter("@ParentID", SQL.DBValue(section("ParentID")))
-                    .AddParameter("@ReportTag", SQL.DBValue(section("ReportTag")))
-                    .AddParameter("@Type", SQL.DBValue(section("Type")))
-                    .AddParameter("@Name", SQL.DBValue(section("Name")))
+                    .AddParameter("@LayoutReportKey", u.DBValue(reportKey))
+                    .AddParameter("@ElementID", u.DBValue(section("ElementID")))
+                    .AddParameter("@ParentID", u.DBValue(section("ParentID")))
+                    .AddParameter("@ReportTag", u.DBValue(section("ReportTag")))
+                    .AddParameter("@Type", u.DBValue(section("Type")))
+                    .AddParameter("@Name", u.DBValue(section("Name")))
 
-                    .AddParameter("@BackColor", SQL.DBValue(section("BackColor")))
-                    .AddParameter("@BorderColor", SQL.DBValue(section("BorderColor")))
-                    .AddParameter("@BorderStyle", SQL.DBValue(section("BorderStyle")))
-                    .AddParameter("@BorderLeft", SQL.DBBoolValue(section("BorderLeft")))
-                    .AddParameter("@BorderRight", SQL.DBBoolValue(section("BorderRight")))
-                    .AddParameter("@BorderTop", SQL.DBBoolValue(section("BorderTop")))
-                    .AddParameter("@BorderBottom", SQL.DBBoolValue(section("BorderBottom")))
-                    .AddParameter("@BorderThickness", SQL.DBValue(section("BorderThickness")))
+                    .AddParameter("@BackColor", u.DBValue(section("BackColor")))
+                    .AddParameter("@BorderColor", u.DBValue(section("BorderColor")))
+                    .AddParameter("@BorderStyle", u.DBValue(section("BorderStyle")))
+                    .AddParameter("@BorderLeft", u.DBBoolValue(section("BorderLeft")))
+                    .AddParameter("@BorderRight", u.DBBoolValue(section("BorderRight")))
+                    .AddParameter("@BorderTop", u.DBBoolValue(section("BorderTop")))
+                    .AddParameter("@BorderBottom", u.DBBoolValue(section("BorderBottom")))
+                    .AddParameter("@BorderThickness", u.DBValue(section("BorderThickness")))
 
-                    .AddParameter("@Shadow", SQL.DBBoolValue(section("Shadow")))
+                    .AddParameter("@Shadow", u.DBBoolValue(section("Shadow")))
 
-                    .AddParameter("@X", SQL.DBValue(section("X")))
-                    .AddParameter("@Y", SQL.DBValue(section("Y")))
-                    .AddParameter("@Height", SQL.DBValue(section("Height")))
-                    .AddParameter("@Width", SQL.DBValue(section("Width")))
-                    .AddParameter("@CanGrow", SQL.DBBoolValue(section("CanGrow")))
-                    .AddParameter("@CanShrink", SQL.DBBoolValue(section("CanShrink")))
-                    .AddParameter("@PrintAtBottom", SQL.DBBoolValue(section("PrintAtBottom")))
+                    .AddParameter("@X", u.DBValue(section("X")))
+                    .AddParameter("@Y", u.DBValue(section("Y")))
+                    .AddParameter("@Height", u.DBValue(section("Height")))
+                    .AddParameter("@Width", u.DBValue(section("Width")))
+                    .AddParameter("@CanGrow", u.DBBoolValue(section("CanGrow")))
+                    .AddParameter("@CanShrink", u.DBBoolValue(section("CanShrink")))
+                    .AddParameter("@PrintAtBottom", u.DBBoolValue(section("PrintAtBottom")))
 
                     .ExecNonQuery("sptLayoutSectionUpdate")
                 End With
@@ -202,68 +202,68 @@ Namespace Reports.ReportDesigner
             Next
 
             Try
-                With db
+                With d
                     .RemoveParameters()
                     .AddParameter("@LayoutReportKey", reportKey)
 
-                    .AddParameter("@ElementID", SQL.DBValue(item("ElementID")))
-                    .AddParameter("@ParentID", SQL.DBValue(item("ParentID")))
-                    .AddParameter("@ReportTag", SQL.DBValue(item("ReportTag")))
+                    .AddParameter("@ElementID", u.DBValue(item("ElementID")))
+                    .AddParameter("@ParentID", u.DBValue(item("ParentID")))
+                    .AddParameter("@ReportTag", u.DBValue(item("ReportTag")))
 
-                    .AddParameter("@Type", SQL.DBValue(item("Type")))
-                    .AddParameter("@Name", SQL.DBValue(item("Name")))
-                    .AddParameter("@BackColor", SQL.DBValue(item("BackColor")))
-                    .AddParameter("@BorderColor", SQL.DBValue(item("BorderColor")))
-                    .AddParameter("@BorderStyle", SQL.DBValue(item("BorderStyle")))
-                    .AddParameter("@BorderLeft", SQL.DBBoolValue(item("BorderLeft")))
-                    .AddParameter("@BorderRight", SQL.DBBoolValue(item("BorderRight")))
-                    .AddParameter("@BorderTop", SQL.DBBoolValue(item("BorderTop")))
-                    .AddParameter("@BorderBottom", SQL.DBBoolValue(item("BorderBottom")))
-                    .AddParameter("@BorderThickness", SQL.DBValue(item("BorderThickness")))
+                    .AddParameter("@Type", u.DBValue(item("Type")))
+                    .AddParameter("@Name", u.DBValue(item("Name")))
+                    .AddParameter("@BackColor", u.DBValue(item("BackColor")))
+                    .AddParameter("@BorderColor", u.DBValue(item("BorderColor")))
+                    .AddParameter("@BorderStyle", u.DBValue(item("BorderStyle")))
+                    .AddParameter("@BorderLeft", u.DBBoolValue(item("BorderLeft")))
+                    .AddParameter("@BorderRight", u.DBBoolValue(item("BorderRight")))
+                    .AddParameter("@BorderTop", u.DBBoolValue(item("BorderTop")))
+                    .AddParameter("@BorderBottom", u.DBBoolValue(item("BorderBottom")))
+                    .AddParameter("@BorderThickness", u.DBValue(item("BorderThickness")))
 
-                    .AddParameter("@Shadow", SQL.DBBoolValue(item("Shadow")))
+                    .AddParameter("@Shadow", u.DBBoolValue(item("Shadow")))
 
-                    .AddParameter("@X", SQL.DBValue(item("X")))
-                    .AddParameter("@Y", SQL.DBValue(item("Y")))
-                    .AddParameter("@Height", SQL.DBValue(item("Height")))
-                    .AddParameter("@Width", SQL.DBValue(item("Width")))
-                    .AddParameter("@Text", SQL.DBValue(item("Text")))
+                    .AddParameter("@X", u.DBValue(item("X")))
+                    .AddParameter("@Y", u.DBValue(item("Y")))
+                    .AddParameter("@Height", u.DBValue(item("Height")))
+                    .AddParameter("@Width", u.DBValue(item("Width")))
+                    .AddParameter("@Text", u.DBValue(item("Text")))
 
-                    .AddParameter("@ForeColor", SQL.DBValue(item("ForeColor")))
+                    .AddParameter("@ForeColor", u.DBValue(item("ForeColor")))
 
-                    .AddParameter("@FontFamily", SQL.DBValue(item("FontFamily")))
-                    .AddParameter("@FontSize", SQL.DBValue(item("FontSize")))
-                    .AddParameter("@FontItalic", SQL.DBBoolValue(item("FontItalic")))
-                    .AddParameter("@FontBold", SQL.DBBoolValue(item("FontBold")))
-                    .AddParameter("@FontUnderline", SQL.DBBoolValue(item("FontUnderline")))
-                    .AddParameter("@TextAlign", SQL.DBValue(item("TextAlign")))
+                    .AddParameter("@FontFamily", u.DBValue(item("FontFamily")))
+                    .AddParameter("@FontSize", u.DBValue(item("FontSize")))
+                    .AddParameter("@FontItalic", u.DBBoolValue(item("FontItalic")))
+                    .AddParameter("@FontBold", u.DBBoolValue(item("FontBold")))
+                    .AddParameter("@FontUnderline", u.DBBoolValue(item("FontUnderline")))
+                    .AddParameter("@TextAlign", u.DBValue(item("TextAlign")))
 
-                    .AddParameter("@LineColor", SQL.DBValue(item("LineColor")))
-                    .AddParameter("@LineStyle", SQL.DBValue(item("LineStyle")))
-                    .AddParameter("@LineWeight", SQL.DBValue(item("LineWeight")))
-                    .AddParameter("@X1", SQL.DBValue(item("X1")))
-                    .AddParameter("@Y1", SQL.DBValue(item("Y1")))
-                    .AddParameter("@X2", SQL.DBValue(item("X2")))
-                    .AddParameter("@Y2", SQL.DBValue(item("Y2")))
-                    .AddParameter("@CornerRadius", SQL.DBValue(item("CornerRadius")))
-                    .AddParameter("@ShapeType", SQL.OverrideBlank(item("ShapeType")))
+                    .AddParameter("@LineColor", u.DBValue(item("LineColor")))
+                    .AddParameter("@LineStyle", u.DBValue(item("LineStyle")))
+                    .AddParameter("@LineWeight", u.DBValue(item("LineWeight")))
+                    .AddParameter("@X1", u.DBValue(item("X1")))
+                    .AddParameter("@Y1", u.DBValue(item("Y1")))
+                    .AddParameter("@X2", u.DBValue(item("X2")))
+                    .AddParameter("@Y2", u.DBValue(item("Y2")))
+                    .AddParameter("@CornerRadius", u.DBValue(item("CornerRadius")))
+                    .AddParameter("@ShapeType", u.OverrideBlank(item("ShapeType")))
 
                     .AddParameter("@ImageData", SqlDbType.Image, bImage)
-                    .AddParameter("@ImageAlignment", SQL.DBValue(item("ImageAlignment")))
-                    .AddParameter("@ImageMode", SQL.DBValue(item("ImageMode")))
+                    .AddParameter("@ImageAlignment", u.DBValue(item("ImageAlignment")))
+                    .AddParameter("@ImageMode", u.DBValue(item("ImageMode")))
 
-                    .AddParameter("@DataField", SQL.DBValue(item("DataField")))
+                    .AddParameter("@DataField", u.DBValue(item("DataField")))
 
-                    .AddParameter("@ConfigData", SQL.DBValue(item("ConfigData")))
+                    .AddParameter("@ConfigData", u.DBValue(item("ConfigData")))
 
-                    .AddParameter("@WordWrap", SQL.DBBoolValue(item("WordWrap")))
-                    .AddParameter("@CanGrow", SQL.DBBoolValue(item("CanGrow")))
-                    .AddParameter("@CanShrink", SQL.DBBoolValue(item("CanShrink")))
+                    .AddParameter("@WordWrap", u.DBBoolValue(item("WordWrap")))
+                    .AddParameter("@CanGrow", u.DBBoolValue(item("CanGrow")))
+                    .AddParameter("@CanShrink", u.DBBoolValue(item("CanShrink")))
 
-                    .AddParameter("@DataType", SQL.DBValue(item("DataType")))
+                    .AddParameter("@DataType", u.DBValue(item("DataType")))
                     ' A blank DecimalPlaces is stored as 0.
-                    .AddParameter("@DecimalPlaces", SQL.OverrideBlank(item("DecimalPlaces"), 0))
-                    .AddParameter("@ShowCurrencySymbol", SQL.DBBoolValue(item("ShowCurrencySymbol")))
+                    .AddParameter("@DecimalPlaces", u.OverrideBlank(item("DecimalPlaces"), 0))
+                    .AddParameter("@ShowCurrencySymbol", u.DBBoolValue(item("ShowCurrencySymbol")))
 
                     .ExecNonQuery("sptLayoutItemsUpdate")
                 End With
@@ -281,7 +281,7 @@ Namespace Reports.ReportDesigner
             If initRequest(request) = False Then Return response
 
 
-            With db
+            With d
                 .RemoveParameters()
 
                 ' A missing key is sent as 0.
@@ -327,13 +327,13 @@ Namespace Reports.ReportDesigner
             ' Keys of 0 or below, including a missing key, skip the copy, and newLayoutKey is not
             ' set.
             If layoutkey > 0 Then
-                With db
+                With d
                     .RemoveParameters()
 
                     .AddParameter("@LayoutKey", layoutkey)
                     .ExecNonQuery("sptLayoutCopy")
                     ' A null return value is reported as 0.
-                    response("newLayoutKey") = OverrideNull(db.ReturnValue, 0)
+                    response("newLayoutKey") = OverrideNull(d.ReturnValue, 0)
                 End With
             End If
 

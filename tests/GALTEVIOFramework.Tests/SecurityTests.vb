@@ -1,0 +1,86 @@
+Imports System.Text
+Imports com.TheSilentGroup.Fluorine
+Imports GALTEVIO.Framework
+
+<Collection("web context")>
+Public Class SecurityTests
+
+    Public Sub New()
+        WebContext.EnsureKeyRing()
+    End Sub
+
+    <Fact>
+    Public Sub AuthTicket_MintedTicketParses_TamperedOrOutOfScopeIsRefused()
+        Dim ticket As String = AuthTicket.Mint(42, 7, AuthTicket.SCOPE_SESSION, DateTime.UtcNow.AddMinutes(5), "x")
+        Dim claims As AuthTicket.Claims = Nothing
+        Assert.True(AuthTicket.TryParseV2(ticket, Nothing, claims))
+        Assert.Equal(42L, claims.UserKey)
+        Assert.Equal(7L, claims.CompanyKey)
+
+        ' One changed character in the body fails the tag.
+        Dim i As Integer = ticket.Length - 5
+        Dim tampered As String = ticket.Substring(0, i) & If(ticket(i) = "A"c, "B", "A") & ticket.Substring(i + 1)
+        Assert.False(AuthTicket.TryParseV2(tampered, Nothing, claims))
+        Assert.Null(claims)
+        ' A session ticket does not open a webdav-only door, and an expired one opens nothing.
+        Assert.False(AuthTicket.TryParseV2(ticket, AuthTicket.SCOPE_WEBDAV, claims))
+        Dim expired As String = AuthTicket.Mint(42, 7, AuthTicket.SCOPE_SESSION, DateTime.UtcNow.AddMinutes(-1))
+        Assert.False(AuthTicket.TryParseV2(expired, Nothing, claims))
+    End Sub
+
+    <Fact>
+    Public Sub KeyRing_RefusesAnotherPurpose()
+        Dim sealedText As String = KeyRing.Protect("a", Encoding.UTF8.GetBytes("secret"))
+        Assert.Equal("secret", Encoding.UTF8.GetString(KeyRing.Unprotect("a", sealedText)))
+        Assert.Null(KeyRing.Unprotect("b", sealedText))
+    End Sub
+
+    <Fact>
+    Public Sub Encrypt_NewMethod_RoundTrip()
+        ' Utilities' new method goes through Encryptor2 (AES).
+        Dim u As New Utilities()
+        Dim cipher As String = u.Encrypt("Straße 12", True, True)
+        Assert.NotEqual("Straße 12", cipher)
+        Assert.Equal("Straße 12", u.Decrypt(cipher, True, True))
+        Assert.Equal("", u.Encrypt("", True, True))
+    End Sub
+
+    <Fact>
+    Public Sub DispatchGate_EnforceRefusesMissingOrBadTicket_LogAndOffLetThrough()
+        Dim target As New CalendarManager()
+        Dim noTicket As New ASObject()
+        ' An expired ticket is as invalid as a forged one; a valid one goes on to the user check in
+        ' the database.
+        Dim badTicket As New ASObject()
+        badTicket("authentication") = AuthTicket.Mint(42, 7, AuthTicket.SCOPE_SESSION, DateTime.UtcNow.AddMinutes(-1))
+        Try
+            WebContext.Begin("DispatchAuth", "enforce")
+            Assert.True(DispatchGate.Refuse(target, "CalendarManager", "getEvents", noTicket))
+            Assert.True(DispatchGate.Refuse(target, "CalendarManager", "getEvents", badTicket))
+            HttpContextApplication("DispatchAuth", "log")
+            Assert.False(DispatchGate.Refuse(target, "CalendarManager", "getEvents", noTicket))
+            HttpContextApplication("DispatchAuth", "off")
+            Assert.False(DispatchGate.Refuse(target, "CalendarManager", "getEvents", noTicket))
+        Finally
+            WebContext.End("DispatchAuth")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ValidateRegistration_RefusesWithoutKey()
+        Try
+            WebContext.Begin()
+            Dim handler As New RemoteObjectHandler()
+            Assert.False(handler.ValidateRegistration())
+            Assert.Equal("Invalid Registration Code", handler.msRegistrationError)
+            Assert.Null(System.Web.HttpContext.Current.Application("AppRegistrationKey"))
+        Finally
+            WebContext.End()
+        End Try
+    End Sub
+
+    Private Shared Sub HttpContextApplication(key As String, value As String)
+        System.Web.HttpContext.Current.Application(key) = value
+    End Sub
+
+End Class
