@@ -202,10 +202,10 @@ Position -= 2;
 child = OpenConstructed();
 builder = new ByteArrayBuilder();
 while (!child.IsEndOfData()) {
-builder.K(child.ReadValueBytes());
+builder.Append(child.ReadValueBytes());
 }
 child.CloseConstructed();
-return builder.D();
+return builder.ToArray();
 }
     }
 

@@ -138,7 +138,7 @@ namespace PaymentGateway
 		/// and returns the empty string. Read-only names that are not being read drop to the final
 		/// else and reach the base class.
 		/// </summary>
-		protected internal override string GetProperty(IParameterSource parameter)
+		protected internal override string ResolveField(IParameterSource parameter)
 		{
 			if (parameter.V("CertValidityTime"))
 			{
@@ -309,7 +309,7 @@ namespace PaymentGateway
 			}
 			else
 			{
-				return base.GetProperty(parameter);
+				return base.ResolveField(parameter);
 			}
 			return "";
 		}

@@ -63,7 +63,7 @@ public
 		try {
 			formatted = date.ToString(format, UsFormat);
 			// Removes the colon from a numeric offset, so +05:30 becomes +0530.
-			result = RegexUtil.h(formatted, "([+-]\\d\\d):(\\d\\d)", "$1$2");
+			result = RegexUtil.Replace(formatted, "([+-]\\d\\d):(\\d\\d)", "$1$2");
                 }
         catch (Exception) {
             throw new CodedException(202, "Could not understand date format string.");

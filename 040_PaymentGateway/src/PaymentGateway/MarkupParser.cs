@@ -106,7 +106,7 @@ namespace PaymentGateway
             Init();
         }
 
-        protected internal override string GetOption(IParameterSource param)
+        protected internal override string ResolveField(IParameterSource param)
         {
             if (param.V("IgnoreBadAttributePrefixes"))
             {
@@ -196,7 +196,7 @@ namespace PaymentGateway
             }
             else
             {
-                return base.GetOption(param);
+                return base.ResolveField(param);
             }
             return "";
         }

@@ -40,7 +40,7 @@ namespace PaymentGateway {
         public void WriteSize(int value) { engine.b(value); }
         public void WriteOffset(int value) { engine.d(value); }
         public void WriteName(String value) { engine.K(value); }
-        protected internal override String BuildValue(IParameterSource parameter) {
+        protected internal override String ResolveField(IParameterSource parameter) {
             if (parameter.V("NameOnCard")) {
                 if (parameter.i()) return engine.y();
             } else if (parameter.V("ExceptionsOnValidate")) {
@@ -48,7 +48,7 @@ namespace PaymentGateway {
                 exceptionsOnValidate = parameter.t();
                 return "";
             }
-            return base.BuildValue(parameter);
+            return base.ResolveField(parameter);
         }
     }
 }

@@ -1,0 +1,13 @@
+namespace PaymentGateway {
+  /// <summary>One parsed configuration string handed to ResolveField.</summary>
+  internal interface IParameterSource {
+    /// <summary>Whether the setting has this name (case-insensitive).</summary>
+    bool V(string name);
+
+    /// <summary>Whether the setting is read (no "=value" was given).</summary>
+    bool i();
+
+    /// <summary>The value as a boolean ("True" or "1").</summary>
+    bool t();
+  }
+}
