@@ -1,4 +1,7 @@
+using System.Reflection;
+using System.Windows;
 using item.FenriVo.Services;
+using item.FenriVo.Translation;
 using Ninject;
 
 namespace item.FenriVo.Wpf
@@ -9,6 +12,8 @@ namespace item.FenriVo.Wpf
     /// </summary>
     public class Application : System.Windows.Application
     {
+        private static ResourceDictionary _helpResources;
+
         public Application()
         {
             Dispatcher = new GuiDispatcher(base.Dispatcher);
@@ -18,7 +23,48 @@ namespace item.FenriVo.Wpf
 
         public static IKernel Kernel { get; protected set; }
 
+        /// <summary>
+        /// The version (major.minor.build) and the revision of the application's assembly.
+        /// </summary>
+        public static string VersionString => AppVersion.ToString(3);
+
+        public static string BuildString => AppVersion.Revision.ToString();
+
+        private static System.Version AppVersion => (Assembly.GetEntryAssembly() ?? typeof(Application).Assembly).GetName().Version;
+
         public static T Create<T>() => Kernel.Get<T>();
+
+        /// <summary>
+        /// Puts the help documents of the language in the application's resources in place of the
+        /// ones loaded before.
+        /// </summary>
+        public static void LoadHelpResources(string languageCode)
+        {
+            var resources = Current?.Resources;
+            if (resources == null)
+            {
+                return;
+            }
+            if (_helpResources != null)
+            {
+                resources.MergedDictionaries.Remove(_helpResources);
+            }
+            _helpResources = TranslationEngine.LoadHelpResources(languageCode);
+            resources.MergedDictionaries.Add(_helpResources);
+        }
+
+        /// <summary>
+        /// Warns that the axis is about to move; Accept goes on.
+        /// </summary>
+        public static MessageResult ShowMovementWarning()
+        {
+            return new ErrorMessage("Title_Caution", "Warning_Movement")
+            {
+                Icon = MessageIcon.Warning,
+                HasRetryButton = true,
+                RetryKey = "Button_Cancel",
+            }.RunOnce();
+        }
 
         private class GuiDispatcher : IGuiDispatcher
         {

@@ -1,7 +1,6 @@
 using item.ControllerCore;
 using item.FenriVo.Services;
 using item.FenriVo.Translation;
-using item.FenriVo.Wpf.Extensions;
 using item.FenriVo.Wpf.ViewModels;
 using item.FenriVo.Wpf.ViewModels.DialogModels;
 using item.FenriVo.Wpf.ViewModels.FunctionalAreas;
@@ -25,7 +24,6 @@ using System.Windows.Input;
 using Ninject;
 using TriniDat.AFW.Shared;
 using TriniDat.AFW.Wpf;
-using TriniDat.AFW.Wpf.Controls;
 using TriniDat.AFW.Wpf.Windows;
 using item.FenriVo.Models;
 using item.FenriVo.Models.DataObjects;
@@ -322,7 +320,7 @@ namespace item.FenriVo.Wpf
 
 			ParameterAreas = new List<FunctionalArea>
 			{
-				Application.Create<BasicConfiguration>(),
+				Application.Create<ViewModels.FunctionalAreas.BasicConfiguration>(),
 				ParameterGroups.SafetyParameters,
 				ParameterGroups.DeviceParameters,
 				ParameterGroups.InOutParameters,

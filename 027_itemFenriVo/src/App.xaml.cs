@@ -8,7 +8,9 @@ namespace item.FenriVo
 {
     /// <summary>
     /// Starts the tool: the translation engine, then the kernel with the view-model bindings
-    /// (WpfModule) and the controller service (ServiceModule), then the main window.
+    /// (WpfModule) and the controller service (ServiceModule), then the main window showing the
+    /// main view model (which hooks the window's Closing, so the window is the application's
+    /// main window first).
     /// </summary>
     public partial class App
     {
@@ -18,6 +20,7 @@ namespace item.FenriVo
             TranslationEngine.Initialize();
             Kernel = new StandardKernel(new WpfModule(), new ServiceModule());
             MainWindow = new MainWindow();
+            MainWindow.DataContext = Create<MainViewModel>();
             MainWindow.Show();
         }
 

@@ -18,5 +18,9 @@ namespace Winnovative
         public float TopMargin { get; set; }
 
         public float BottomMargin { get; set; }
+
+        public bool ShowHeader { get; set; }
+
+        public bool ShowFooter { get; set; }
     }
 }

@@ -5,6 +5,8 @@ namespace Winnovative
     {
         public static readonly PdfPageSize Letter = new PdfPageSize(612f, 792f);
 
+        public static readonly PdfPageSize A4 = new PdfPageSize(595f, 842f);
+
         public PdfPageSize(float width, float height)
         {
             Width = width;

@@ -85,5 +85,17 @@ namespace item.ControllerCore
         AxisApplicationType,
         TransmissionPosition,
         MotorDirectionInverted,
+        // Status objects the tool's models read by name.
+        StatusWord,
+        ControllerLockStatus,
+        ClearanceTypeSelector,
+        DigitalInputs,
+        Movement,
+        MovementStatus,
+        IdentMOKStatus,
+        FirmwareVersion,
+        FirmwareRevision,
+        FirmwareSubRevision,
+        SerialNumber,
     }
 }

@@ -3,10 +3,12 @@ namespace item.ControllerCore
 {
     public enum ComStatus
     {
-        Undefined = 0,
-        Offline,
-        Connecting,
-        InProgress,
-        Connected,
+        // The values are those of the connection status object: 0 not connected, 1 connected,
+        // 2 connecting.
+        Undefined = -1,
+        Offline = 0,
+        Connected = 1,
+        InProgress = 2,
+        Connecting = InProgress,
     }
 }

@@ -10,6 +10,11 @@ namespace item.ControllerCore
 
         public event ComObjectChangedHandler ComObjectChanged;
 
+        /// <summary>
+        /// The errors and warnings the controller has logged.
+        /// </summary>
+        public ErrorDump Errors { get; } = new ErrorDump();
+
         public string Name { get; set; } = "";
 
         public ComObjectValue GetComObjectValue(ComObjectType objectId)
@@ -48,6 +53,25 @@ namespace item.ControllerCore
                 _indexed[(objectId, index)] = new ComObjectValue(objectId, value);
             }
             ComObjectChanged?.Invoke(this, new ComObjectValue(objectId, value));
+        }
+
+        public ErrorDump ReadErrorBuffer()
+        {
+            var dump = new ErrorDump();
+            lock (Errors)
+            {
+                dump.Errors.AddRange(Errors.Errors);
+                dump.Warnings.AddRange(Errors.Warnings);
+            }
+            return dump;
+        }
+
+        public void ClearErrors()
+        {
+            lock (Errors)
+            {
+                Errors.Errors.Clear();
+            }
         }
     }
 }

@@ -18,5 +18,9 @@ namespace item.ControllerCore
         void WriteComObject(ComObjectType objectId, object value);
 
         void WriteComObject(ComObjectType indexId, int index, ComObjectType objectId, object value);
+
+        ErrorDump ReadErrorBuffer();
+
+        void ClearErrors();
     }
 }

@@ -24,5 +24,19 @@ namespace item.ControllerCore
         LimitSwitchRefInverted,
         LimitSwitchRefNegative,
         LimitSwitchRefInvertedNegative,
+        // The same methods under the names of the drive configuration.
+        AfterClosedLoop = NoDrive,
+        NegativeLimitStop = DirMinusLimitService,
+        ZeroPulseNegativeLimitStop = DirMinusLimitZphase,
+        PositiveLimitStop = DirPlusLimitService,
+        ZeroPulsePositiveLimitStop = DirPlusLimitZphase,
+        NegativeEndSwitch = DirMinusEndswitchService,
+        ZeroPulseNegativeEndSwitch = DirMinusEndswitchZphase,
+        PositiveEndSwitch = DirPlusEndswitchService,
+        ZeroPulsePositiveEndSwitch = DirPlusEndswitchZphase,
+        NegativeSwitchRising = DirMinusReferenceService,
+        NegativeSwitchFalling = DirMinusReferenceZphase,
+        PositiveSwitchRising = DirPlusReferenceService,
+        PositiveSwitchFalling = DirPlusReferenceZphase,
     }
 }

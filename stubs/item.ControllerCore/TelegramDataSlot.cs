@@ -5,10 +5,16 @@ namespace item.ControllerCore
 {
     public class TelegramDataSlot
     {
-        public int PNU { get; set; }
+        public ProfiBusPNU PNU { get; set; }
+
+        public int SubIndex { get; set; }
+
+        public int Slot { get; set; }
+
+        public int Offset { get; set; }
         public string Name { get; set; }
         public object Value { get; set; }
-        public int Length { get; set; }
+        public ushort Length { get; set; }
         public Type DataType { get; set; }
     }
 }

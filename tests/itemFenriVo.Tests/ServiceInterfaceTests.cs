@@ -82,6 +82,45 @@ namespace itemFenriVo.Tests
         }
 
         [Fact]
+        public void ConnectLoadsTheControllerAndEnablingSetsStatusBit12()
+        {
+            var service = new ServiceInterface(_controller);
+            var loaded = false;
+            service.DataLoaded += () => loaded = true;
+            service.Connect(ComDeviceType.USB, true);
+            service.LoadFromController().Wait();
+
+            var status = service.GetStatusModel();
+            Assert.True(loaded);
+            Assert.Equal(1, status.ConnectionStatus.Value);
+            Assert.True(status.HasValidData.Value);
+            Assert.NotNull(status.ProductData.Controller);
+            Assert.Same(status.StatusWord, service.GetDrivePrerequisites().StatusWord);
+
+            service.EnableController().Wait();
+            Assert.True(status.StatusWord.Values[12]);
+            service.DisableController().Wait();
+            Assert.False(status.StatusWord.Values[12]);
+        }
+
+        [Fact]
+        public void SettingsSavedToAFileAreReadBackAsChanges()
+        {
+            var file = System.IO.Path.GetTempFileName();
+            var service = new ServiceInterface(_controller);
+            var model = service.GetSafetyMonitoring();
+            model.WarnTemperature.Value = 65.5;
+            service.SaveToFile(file).Wait();
+
+            model.WarnTemperature.Value = 1;
+            service.OpenFromFile(file).Wait();
+            System.IO.File.Delete(file);
+
+            Assert.Equal(65.5, model.WarnTemperature.Value);
+            Assert.True(model.WarnTemperature.HasChanged);
+        }
+
+        [Fact]
         public void ServiceModuleSharesOneServiceInstance()
         {
             using (var kernel = new StandardKernel(new ServiceModule()))

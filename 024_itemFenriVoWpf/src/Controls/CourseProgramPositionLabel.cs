@@ -1,12 +1,9 @@
-using item.FenriVo.Wpf.Managers;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Threading;
 using LanriRen.AFW.Shared;
-using LanriRen.Industry.Moveo.Languages.Models.Global;
 
-using CT = item.FenriVo.Wpf.CommonTools;
 
 namespace item.FenriVo.Wpf.Controls
 {

@@ -13,6 +13,8 @@ namespace item.FenriVo.Wpf.ViewModels
   public abstract class FunctionalArea : ViewModel<object>
   {
     private bool _isActive;
+    private bool _isEnabled = true;
+    private bool _isLocked;
     private TranslatedString _title;
     private Options _options;
 
@@ -38,6 +40,32 @@ namespace item.FenriVo.Wpf.ViewModels
           _isActive = value;
           OnPropertyChanged(() => IsActive);
         }
+      }
+    }
+
+    /// <summary>
+    /// A disabled area cannot be shown.
+    /// </summary>
+    public bool IsEnabled
+    {
+      get => _isEnabled;
+      set
+      {
+        _isEnabled = value;
+        OnPropertyChanged(() => IsEnabled);
+      }
+    }
+
+    /// <summary>
+    /// A locked area is shown only once the user unlocks it.
+    /// </summary>
+    public bool IsLocked
+    {
+      get => _isLocked;
+      set
+      {
+        _isLocked = value;
+        OnPropertyChanged(() => IsLocked);
       }
     }
 

@@ -61,6 +61,10 @@ namespace item.FenriVo.Wpf.ViewModels
       }
     }
 
+    public bool HasHorizontalScrollBar { get; set; }
+
+    public bool HasVerticalScrollBar { get; set; } = true;
+
     public VisibilityMode VisibilityMode
     {
       get => _visibilityMode;

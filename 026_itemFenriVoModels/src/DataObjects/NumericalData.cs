@@ -27,6 +27,11 @@ namespace item.FenriVo.Models.DataObjects
             }
         }
 
+        /// <summary>
+        /// The physical unit the value is given in (e.g. "mm", "A"); empty for none.
+        /// </summary>
+        public string Unit { get; set; } = "";
+
         public T? ControllerMinimum { get; protected set; }
 
         public T? ControllerMaximum { get; protected set; }

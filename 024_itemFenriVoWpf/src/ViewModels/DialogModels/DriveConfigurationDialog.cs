@@ -4,13 +4,10 @@ using item.ControllerCore;
 using item.FenriVo.Models;
 using item.FenriVo.Services;
 using item.FenriVo.Translation;
-using item.FenriVo.Wpf.ViewModels.FunctionalAreas.Motor;
-using item.FenriVo.Wpf.ViewModels.FunctionalAreas.Positioning.ReferenceDrive;
+using static item.FenriVo.Wpf.ViewModels.FunctionalAreas.Positioning.ReferenceDrive;
 using TriniDat.AFW.Wpf;
 using TriniDat.AFW.Shared;
-using TriniDat.AFW.Wpf.Themes;
 using System.Linq.Expressions;
-using TriniDat.AFW.Wpf.Themes.Icons;
 using System.ComponentModel;
 using item.FenriVo.Models.DataObjects;
 

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows.Input;
-using TriniDat.AFW.Core;
 using TriniDat.AFW.Shared;
 using TriniDat.AFW.Wpf;
 using TriniDat.AFW.Wpf.Internal;

@@ -1,5 +1,4 @@
 using item.FenriVo.Translation;
-using item.FenriVo.Wpf.Views.Resources;
 
 namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.Dashboard;
 

@@ -2,12 +2,7 @@ using item.FenriVo.Models.InitialOperation;
 using item.FenriVo.Services;
 using item.FenriVo.Translation;
 using item.FenriVo.Wpf.Controls;
-using item.FenriVo.Wpf.Controls.Dashboard.Base;
-using item.FenriVo.Wpf.Controls.Dashboard.Data;
-using item.FenriVo.Wpf.Controls.Dashboard.Items;
-using item.FenriVo.Wpf.Controls.Dashboard.Items.General;
 using item.FenriVo.Wpf.Properties;
-using item.FenriVo.Wpf.Views.FunctionalAreas;
 
 namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.Dashboard;
 

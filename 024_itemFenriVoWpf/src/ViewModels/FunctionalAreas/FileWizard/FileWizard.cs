@@ -6,7 +6,6 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.FileWizard
     using System;
     using System.Threading.Tasks;
     using System.Windows.Input;
-    using TriniDat.AFW.Core;
     using ItemController = item.FenriVo.Models.FileWizard.FileWizard;
 
     /// <summary>

@@ -9,7 +9,7 @@ using item.FenriVo.Models.DataObjects;
 using item.FenriVo.Models.InitialOperationNew;
 using item.FenriVo.Services;
 using item.FenriVo.Translation;
-using item.FenriVo.Translation.TranslationEngine;
+using static item.FenriVo.Translation.TranslationEngine;
 using JetBrains.Annotations;
 
 namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.InitialOperationNew

@@ -2,7 +2,7 @@ using item.ControllerCore;
 using item.FenriVo.Models.InitialOperationNew;
 using item.FenriVo.Services;
 using item.FenriVo.Translation;
-using item.FenriVo.Translation.TranslationEngine;
+using static item.FenriVo.Translation.TranslationEngine;
 using JetBrains.Annotations;
 using System.ComponentModel;
 using System.Linq.Expressions;

@@ -1,0 +1,9 @@
+namespace item.FenriVo.Wpf
+{
+    public enum MessageButton
+    {
+        OK,
+        OKCancel,
+        YesNo,
+    }
+}

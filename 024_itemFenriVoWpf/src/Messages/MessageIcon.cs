@@ -1,0 +1,9 @@
+namespace item.FenriVo.Wpf
+{
+    public enum MessageIcon
+    {
+        Information,
+        Warning,
+        Error,
+    }
+}

@@ -1,0 +1,6 @@
+namespace item.FenriVo.Models.InitialOperation
+{
+    public class LimitSwitchData : Product
+    {
+    }
+}

@@ -1,0 +1,9 @@
+namespace item.FenriVo.Models.InitialOperation
+{
+    public enum LimitSwitchType
+    {
+        None,
+        Opener,
+        Closer,
+    }
+}

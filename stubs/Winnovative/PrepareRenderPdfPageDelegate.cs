@@ -1,0 +1,5 @@
+// Stands in for Winnovative's PrepareRenderPdfPageDelegate: called before each page is rendered.
+namespace Winnovative
+{
+    public delegate void PrepareRenderPdfPageDelegate(PrepareRenderPdfPageParams eventParams);
+}

@@ -1,0 +1,11 @@
+// Stands in for Winnovative's ViewerPageLayout: how a PDF viewer lays out the pages.
+namespace Winnovative
+{
+    public enum ViewerPageLayout
+    {
+        SinglePage,
+        OneColumn,
+        TwoColumnLeft,
+        TwoColumnRight,
+    }
+}
