@@ -55,7 +55,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub cmdCCTest_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdCCTest_Click(sender As System.Object, e As System.EventArgs) Handles cmdCCTest.Click
         Dim oCC As New DORLEMEXSupport.Support.CreditCard
         Dim args As New Hashtable
 
@@ -72,7 +72,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
         Dim amex As New nsoftware.InEBank.Ccstatement
 
         amex.RuntimeLicense = "<runtime-license>"
@@ -127,7 +127,7 @@ Public Class Form1
         End Try
     End Sub
 
-    Private Sub Button2_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Button2_Click(sender As System.Object, e As System.EventArgs) Handles Button2.Click
         Dim m_oUtil As New DORLEMEXSupport.Support.Utilities
 
         Dim Sql As String = "select p.CompanyKey, t.ProjectKey, pred.*  " & _
@@ -288,7 +288,7 @@ Public Class Form1
         Me.btnRemoveFiles.Enabled = True
     End Sub
 
-    Private Sub Button3_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Button3_Click(sender As System.Object, e As System.EventArgs) Handles Button3.Click
         Dim oPL As New DORLEMEXSupport.PlaidConnect("")
         Dim attempt As New DORLEMEXSupport.PlaidResponse(Nothing)
 

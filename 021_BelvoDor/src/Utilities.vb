@@ -475,7 +475,7 @@ Public Class Utilities
         If Len(oValue.ToString) = 0 Then Return System.DBNull.Value
         Return oValue
     End Function
-    Public Function DBValue(ByVal oValue, ByVal AltNullVal As Long) As Object
+    Public Function DBValue(ByVal oValue As Object, ByVal AltNullVal As Long) As Object
         If IsNothing(oValue) Then Return System.DBNull.Value
         If Len(oValue.ToString) = 0 Then Return System.DBNull.Value
         If oValue = AltNullVal Then Return System.DBNull.Value
@@ -512,7 +512,7 @@ Public Class Utilities
     ''' <param name="sErrorText"></param>
     ''' <returns></returns>
     ''' <remarks>If DBNull or Nothing, adds the error text to the error object, and returns false</remarks>
-    Public Function Required(ByVal sValue, _
+    Public Function Required(ByVal sValue As Object, _
             ByVal sErrorText As String) As Boolean
         If sValue Is Nothing Then
             ' The error text is added even when it is empty, so ErrorCount rises whatever text is
@@ -560,7 +560,7 @@ Public Class Utilities
     ''' <returns>Returns True if the value is valid, or False, and adds the error text to the ErrorText</returns>
     ''' <remarks></remarks>
     Public Function ValidateType(ByVal ValidType As ValidTypes, _
-            ByVal sValue, _
+            ByVal sValue As Object, _
             ByVal sErrorText As String) As Boolean
         If sValue Is Nothing Then
             ErrorAdd(sErrorText)
@@ -682,7 +682,7 @@ Public Class Utilities
     ''' <returns></returns>
     ''' <remarks>Due to various assumptions that are checked, the validations
     '''   is not guaranteed</remarks>
-    Public Function ValidateNumber(ByVal oNumber, _
+    Public Function ValidateNumber(ByVal oNumber As Object, _
         Optional ByVal sError As String = "") As Boolean
 
         If oNumber Is Nothing Then
@@ -720,7 +720,7 @@ Public Class Utilities
             ' key missing from both returns "". Outside a request HttpContext.Current is Nothing,
             ' so the outer Catch returns "" even for keys that exist in web.config.
             If HttpContext.Current.Application(sKey) Is Nothing Then
-                Dim Settings As New Configuration.AppSettingsReader
+                Dim Settings As New System.Configuration.AppSettingsReader
                 Try
                     sValue = Settings.GetValue(sKey, GetType(String))
                 Catch
@@ -825,25 +825,25 @@ Public Class Utilities
     ''' <param name="oOverride"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function OverrideNull(ByVal oValue, ByVal oOverride As String) As String
+    Public Function OverrideNull(ByVal oValue As Object, ByVal oOverride As String) As String
         If IsDBNull(oValue) Then Return oOverride
         If IsNothing(oValue) Then Return oOverride
         Return CStr(oValue)
     End Function
-    Public Function OverrideNull(ByVal oValue, ByVal oOverride As Double, Optional ByVal RoundTo As Short = 2) As Double
+    Public Function OverrideNull(ByVal oValue As Object, ByVal oOverride As Double, Optional ByVal RoundTo As Short = 2) As Double
         If IsDBNull(oValue) Then Return oOverride
         If IsNothing(oValue) Then Return oOverride
         ' Math.Round rounds halves to even: 0.125 to 2 places gives 0.12.
         Return Math.Round(CDbl(oValue), RoundTo)
     End Function
-    Public Function OverrideNull(ByVal oValue, ByVal oOverride As Long) As Long
+    Public Function OverrideNull(ByVal oValue As Object, ByVal oOverride As Long) As Long
         If IsDBNull(oValue) Then Return oOverride
         If IsNothing(oValue) Then Return oOverride
         ' The implicit conversion to Long also rounds halves to even (2.5 gives 2, 3.5 gives 4),
         ' and non-numeric text throws.
         Return oValue
     End Function
-    Public Function OverrideNull(ByVal oValue, ByVal oOverride As Date) As Date
+    Public Function OverrideNull(ByVal oValue As Object, ByVal oOverride As Date) As Date
         If IsDBNull(oValue) Then Return oOverride
         If IsNothing(oValue) Then Return oOverride
         Return CDate(oValue)
@@ -861,7 +861,7 @@ Public Class Utilities
     ''' <param name="sOverride"></param>
     ''' <returns>Returns the override string if the original value is blank</returns>
     ''' <remarks></remarks>
-    Public Function OverrideBlank(ByVal sValue, ByVal sOverride As String) As String
+    Public Function OverrideBlank(ByVal sValue As Object, ByVal sOverride As String) As String
         If IsNothing(sValue) Then Return sOverride
         If sValue.ToString.Length = 0 Then Return sOverride
         Return sValue.ToString
@@ -875,7 +875,7 @@ Public Class Utilities
     ''' <param name="sErrMsg"></param>
     ''' <returns>Returns the override value if the original value is blank or non-numeric</returns>
     ''' <remarks></remarks>
-    Public Function OverrideBlank(ByVal sValue, ByVal sOverride As Long, Optional ByVal sErrMsg As String = "") As Long
+    Public Function OverrideBlank(ByVal sValue As Object, ByVal sOverride As Long, Optional ByVal sErrMsg As String = "") As Long
         If IsNothing(sValue) Then Return sOverride
         If sValue.ToString.Length = 0 Then Return sOverride
         If Not IsNumeric(sValue) Then
@@ -895,7 +895,7 @@ Public Class Utilities
     ''' <param name="sErrMsg"></param>
     ''' <returns>Returns the override value if the original value is blank or non-numeric</returns>
     ''' <remarks></remarks>
-    Public Function OverrideBlank(ByVal sValue, ByVal sOverride As Double, Optional ByVal sErrMsg As String = "", Optional ByVal RoundTo As Short = 2) As Double
+    Public Function OverrideBlank(ByVal sValue As Object, ByVal sOverride As Double, Optional ByVal sErrMsg As String = "", Optional ByVal RoundTo As Short = 2) As Double
         If IsNothing(sValue) Then Return sOverride
         If sValue.ToString.Length = 0 Then Return sOverride
         ' Here a non-numeric value returns sOverride, and a numeric one is rounded to RoundTo
@@ -915,7 +915,7 @@ Public Class Utilities
     ''' <param name="sErrMsg"></param>
     ''' <returns>Returns the override value if the original value is blank or non-numeric</returns>
     ''' <remarks></remarks>
-    Public Function OverrideBlank(ByVal sValue, ByVal sOverride As Date, Optional ByVal sErrMsg As String = "") As Date
+    Public Function OverrideBlank(ByVal sValue As Object, ByVal sOverride As Date, Optional ByVal sErrMsg As String = "") As Date
         If IsNothing(sValue) Then Return sOverride
         If sValue.ToString.Length = 0 Then Return sOverride
         If Not IsDate(sValue) Then
@@ -934,7 +934,7 @@ Public Class Utilities
     ''' <param name="sErrMsg"></param>
     ''' <returns>Returns the override value if the original value is blank or non-boolean</returns>
     ''' <remarks></remarks>
-    Public Function OverrideBlank(ByVal sValue, ByVal sOverride As Boolean, Optional ByVal sErrMsg As String = "") As Boolean
+    Public Function OverrideBlank(ByVal sValue As Object, ByVal sOverride As Boolean, Optional ByVal sErrMsg As String = "") As Boolean
         If IsNothing(sValue) Then Return sOverride
         If sValue.ToString.Length = 0 Then Return sOverride
         ' Only "true" or "false", in any letter case, convert. "1" or "yes" records sErrMsg and
@@ -1421,7 +1421,7 @@ Public Class Utilities
     ''' <param name="val"></param>
     ''' <remarks></remarks>
     Public Sub DDCtlSetList(ByRef ctl As System.Web.UI.WebControls.DropDownList, _
-            ByVal val)
+            ByVal val As Object)
         Dim li As System.Web.UI.WebControls.ListItem
         ' Matching is on Value, exact and case-sensitive. An item already selected stays selected,
         ' and a DropDownList with two selected items throws when rendered, so the old selection
@@ -1441,7 +1441,7 @@ Public Class Utilities
     ''' <param name="sDisplayText"></param>
     ''' <remarks></remarks>
     Public Sub DDCtlSetList(ByRef ctl As System.Web.UI.WebControls.DropDownList, _
-            ByVal val, ByVal sDisplayText As String)
+            ByVal val As Object, ByVal sDisplayText As String)
         Dim li As System.Web.UI.WebControls.ListItem
         li = ctl.Items.FindByValue(val.ToString)
         If Not IsNothing(li) Then
@@ -2323,7 +2323,7 @@ Public Class Utilities
             Optional ByVal sStringQualifier As String = """")
         Dim sData As String
         Dim X As Char
-        Dim i, intFieldCount As Long
+        Dim i, intFieldCount As Integer
         Dim fOpenField As Boolean
         Dim fFirstChar As Boolean = True
         Dim sPreviousChar As Char
@@ -2549,7 +2549,7 @@ Public Class Utilities
     ''' Visual Basic Strings.Replace. Matching is therefore ordinal and case-sensitive, Nothing or
     ''' DBNull input gives "", and an empty SearchFor makes String.Replace throw.
     ''' </summary>
-    Public Function Replace(ByVal Search, ByVal SearchFor As String, ByVal ReplaceWith As String) As String
+    Public Function Replace(ByVal Search As Object, ByVal SearchFor As String, ByVal ReplaceWith As String) As String
         If Search Is Nothing Then Return ""
         If IsDBNull(Search) Then Return ""
         Replace = OverrideBlank(Search.ToString.Replace(SearchFor, ReplaceWith))

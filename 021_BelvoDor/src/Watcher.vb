@@ -215,4 +215,92 @@ Private Function ProcRunning() As Boolean
 End Function
 
 
+''' <summary>
+''' Runs on each tick: while the configuration program is open the services are left alone; else
+''' waiting service files are swapped in, and a stopped service is started. Once the restart time
+''' has passed (app.config RestartServices), every service is stopped and started again.
+''' </summary>
+Private Sub Timer1_Elapsed(ByVal sender As Object, ByVal e As Timers.ElapsedEventArgs) Handles Timer1.Elapsed
+    Timer1.Enabled = False
+    Try
+        CheckServices(e.SignalTime)
+    Catch ex As Exception
+        LogMessage("Timer1_Elapsed: " + ex.Message)
+    Finally
+        Timer1.Enabled = True
+    End Try
+End Sub
+
+Public Sub CheckServices(ByVal dteNow As Date)
+    If ProcRunning() Then Exit Sub
+    UpdateServiceFiles()
+    If mbRestartServices And dteNow >= mdteRestartTime Then
+        LogMessage("Restarting all services")
+        StopAllServices()
+        StartAllServices()
+        mdteRestartTime = dteNow.AddHours(24)
+        LogMessage("Restart Time set to: " + CStr(mdteRestartTime))
+        Exit Sub
+    End If
+    Dim en As IDictionaryEnumerator = mhServices.GetEnumerator
+    Do While en.MoveNext
+        Dim svc As ServiceController = GetSvc(CStr(en.Key))
+        If svc Is Nothing Then
+            LogMessage("Service " & en.Key & " is not installed")
+        ElseIf svc.Status = ServiceControllerStatus.Stopped Then
+            LogMessage("Service " & en.Key & " is stopped, starting it")
+            StartSvc(svc)
+        End If
+    Loop
+End Sub
+
+' A new version of a service's exe waits in the Update folder; its service is stopped while the
+' file is swapped and started again afterwards.
+Private Sub UpdateServiceFiles()
+    If Not Directory.Exists(msPath & "Update") Then Exit Sub
+    For Each sNew As String In Directory.GetFiles(msPath & "Update")
+        Dim sFile As String = Path.GetFileName(sNew)
+        Dim sName As String = GetServiceNameFromEXE(sFile)
+        Dim svc As ServiceController = Nothing
+        If sName <> "" Then svc = GetSvc(sName)
+        StopSvc(svc)
+        LogMessage(UpdateSvcFile(sFile))
+        StartSvc(svc)
+    Next
+End Sub
+
+Private Function BackUpandDeleteFile(ByVal sFile As String) As Boolean
+    Try
+        Directory.CreateDirectory(msPath & "Backup")
+        If File.Exists(msPath & sFile) Then
+            File.Copy(msPath & sFile, msPath & "Backup\" & sFile, True)
+            File.Delete(msPath & sFile)
+        End If
+        Return True
+    Catch ex As Exception
+        LogMessage("BackUpandDeleteFile: " + ex.Message)
+        Return False
+    End Try
+End Function
+
+Private Function UpdateFile(ByVal sFile As String) As Boolean
+    Try
+        File.Copy(msPath & "Update\" & sFile, msPath & sFile, True)
+        File.Delete(msPath & "Update\" & sFile)
+        Return True
+    Catch ex As Exception
+        LogMessage("UpdateFile: " + ex.Message)
+        Return False
+    End Try
+End Function
+
+Private Sub RestoreFile(ByVal sFile As String)
+    Try
+        If File.Exists(msPath & "Backup\" & sFile) Then File.Copy(msPath & "Backup\" & sFile, msPath & sFile, True)
+    Catch ex As Exception
+        LogMessage("RestoreFile: " + ex.Message)
+    End Try
+End Sub
+
+
 End Class

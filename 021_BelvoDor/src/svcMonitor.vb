@@ -1,0 +1,33 @@
+Imports System.ServiceProcess
+Imports System.Configuration
+
+''' <summary>
+''' The BelvoDor monitor service: it starts a Watcher over the services listed in services.xml
+''' beside the exe, checking every Interval minutes (app.config, 5 when blank).
+''' </summary>
+Public Class svcMonitor
+    Inherits System.ServiceProcess.ServiceBase
+
+    Private oWatcher As Watcher
+
+    Public Sub New()
+        MyBase.New()
+        Me.ServiceName = "BelvoDor"
+    End Sub
+
+    <MTAThread()> _
+    Public Shared Sub Main()
+        System.ServiceProcess.ServiceBase.Run(New System.ServiceProcess.ServiceBase() {New svcMonitor})
+    End Sub
+
+    Protected Overrides Sub OnStart(ByVal args() As String)
+        Dim u As New Utilities
+        oWatcher = New Watcher(AppDomain.CurrentDomain.BaseDirectory)
+        oWatcher.Init(u.OverrideBlank(ConfigurationManager.AppSettings("Interval"), 5, ""))
+    End Sub
+
+    Protected Overrides Sub OnStop()
+        If Not IsNothing(oWatcher) Then oWatcher.StopWatch()
+    End Sub
+
+End Class
