@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Configuration;
 using System.Diagnostics;
 using System.Linq;
 using System.Net.Http;
@@ -26,15 +27,15 @@ namespace GALTEVIO.FrameworkCS.Utility.AI
     {
         // ── Config ────────────────────────────────────────────────────────────
 
-        private const string EMBEDDING_URL = "https://embed.ai-services.example/embed";
-        private const string QDRANT_HOST   = "https://qdrant.ai-services.example";
+        private static readonly string EMBEDDING_URL = ConfigurationManager.AppSettings["AIEmbeddingUrl"] ?? "https://embed.ai-services.example/embed";
+        private static readonly string QDRANT_HOST = ConfigurationManager.AppSettings["AIQdrantUrl"] ?? "https://qdrant.ai-services.example";
         private const string COLLECTION_NAME = "localhost_372_pm";
         private const int    TOP_K           = 5;   // hard cap per vector query
 
         // Gemini synthesis
         private const string GEMINI_SYNTHESIS_MODEL = "gemini-3.8-flash";
-        private const string GEMINI_BASE_URL =
-            "https://generativelanguage.googleapis.com/v1beta/models/";
+        private static readonly string GEMINI_BASE_URL =
+            ConfigurationManager.AppSettings["AIGeminiBaseUrl"] ?? "https://generativelanguage.googleapis.com/v1beta/models/";
 
         // ── Instance state ────────────────────────────────────────────────────
 

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Configuration;
 using Newtonsoft.Json;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
@@ -28,7 +29,7 @@ namespace GALTEVIO.FrameworkCS.Utility.AI
         public (string Response, int InputTokens, int OutputTokens) Summarize(string prompt)
         {
             // The API key travels in the query string, so this URL must not be logged as is.
-            string url = "https://generativelanguage.googleapis.com/v1beta/models/gemini-3.8-flash:generateContent?key=" + _apiKey;
+            string url = (ConfigurationManager.AppSettings["AIGeminiBaseUrl"] ?? "https://generativelanguage.googleapis.com/v1beta/models/") + "gemini-3.8-flash:generateContent?key=" + _apiKey;
 
             // 使用 Framework 的 HTTPService 和 ASObject 來發送 POST
             ASObject root = new ASObject();
@@ -49,7 +50,7 @@ namespace GALTEVIO.FrameworkCS.Utility.AI
             string json = _jsonSer.SerializeASObject(root, _timeFormat);
 
             // 使用 HTTPService 發送 POST 請求
-            string rawResponse = HTTPService.Send(url, json, HTTPService.HTTPMethod.POST, "application/json") as string;
+            string rawResponse = HTTPService.Send(url, json, HTTPService.HTTPMethod.HTTP_POST, "application/json") as string;
 
             // 檢查是否為空或為錯誤訊息
             if (string.IsNullOrWhiteSpace(rawResponse))

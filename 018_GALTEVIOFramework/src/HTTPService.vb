@@ -133,6 +133,15 @@ Public Class HTTPService
             If debugHTTPSend Then
                 u.writeToLog("<<d> preparing request", "httpsend.wjlog")
             End If
+            req.AllowAutoRedirect = allowAutoRedirect
+            req.Accept = "*/*"
+            req.KeepAlive = True
+            If userAgent.Length > 0 Then
+                req.UserAgent = userAgent
+            Else
+                ' The default agent string carries the executing assembly's four-part version.
+                req.UserAgent = "EvrebexPlatinum/" & System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString()
+            End If
             ' For example, HTTP_PROPFIND becomes "PROPFIND" and HTTP_DELETE becomes "DELETE".
             req.Method = Method.ToString.Substring(5)
             If debugHTTPSend Then
@@ -230,15 +239,6 @@ Public Class HTTPService
         End Try
 
         Try
-            req.AllowAutoRedirect = allowAutoRedirect
-            req.Accept = "*/*"
-            req.KeepAlive = True
-            If userAgent.Length > 0 Then
-                req.UserAgent = userAgent
-            Else
-                ' The default agent string carries the executing assembly's four-part version.
-                req.UserAgent = "EvrebexPlatinum/" & System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString()
-            End If
 
             If debugHTTPSend Then
                 u.writeToLog("<<j> GetResponse", "httpsend.wjlog")
