@@ -11,7 +11,19 @@ namespace Chilkat
 
         private Xml(XmlElement element) { _element = element; }
 
-        public string Tag { get { return _element.Name; } }
+        public string Tag
+        {
+            get { return _element.Name; }
+            set
+            {
+                // A renamed element is a new element with the same attributes and children.
+                var renamed = _element.OwnerDocument.CreateElement(value);
+                foreach (XmlAttribute a in _element.Attributes) renamed.SetAttribute(a.Name, a.Value);
+                while (_element.HasChildNodes) renamed.AppendChild(_element.FirstChild);
+                if (_element.ParentNode != null) _element.ParentNode.ReplaceChild(renamed, _element);
+                _element = renamed;
+            }
+        }
         public string Content { get { return _element.InnerText; } set { _element.InnerText = value ?? ""; } }
         public int NumChildren { get { return _element.SelectNodes("*").Count; } }
         public string LastErrorText { get; private set; } = "";
@@ -23,6 +35,37 @@ namespace Chilkat
             catch (XmlException ex) { LastErrorText = ex.Message; return false; }
             _element = doc.DocumentElement;
             return true;
+        }
+
+        public bool LoadXmlFile(string path)
+        {
+            try { return LoadXml(System.IO.File.ReadAllText(path)); }
+            catch (System.IO.IOException ex) { LastErrorText = ex.Message; return false; }
+        }
+
+        /// <summary>Writes the whole document this element belongs to.</summary>
+        public bool SaveXml(string path)
+        {
+            try { System.IO.File.WriteAllText(path, _element.OwnerDocument.DocumentElement.OuterXml); return true; }
+            catch (System.IO.IOException ex) { LastErrorText = ex.Message; return false; }
+        }
+
+        public Xml GetChildWithTag(string tag) { return FindChild(tag); }
+
+        /// <summary>Appends a copy of tree (and its children) as the last child.</summary>
+        public bool AddChildTree(Xml tree)
+        {
+            _element.AppendChild(_element.OwnerDocument.ImportNode(tree._element, true));
+            return true;
+        }
+
+        /// <summary>Reorders the children with the tag by the attribute's text (ordinal), others stay in front.</summary>
+        public void SortRecordsByAttribute(string tag, string attrName, bool ascending)
+        {
+            var records = new System.Collections.Generic.List<XmlElement>();
+            foreach (XmlNode n in _element.SelectNodes(tag)) records.Add((XmlElement)n);
+            records.Sort((a, b) => (ascending ? 1 : -1) * string.CompareOrdinal(a.GetAttribute(attrName), b.GetAttribute(attrName)));
+            foreach (var r in records) _element.AppendChild(r);
         }
 
         public bool AddAttribute(string name, string value)
