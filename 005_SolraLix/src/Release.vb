@@ -337,6 +337,25 @@ Partial Public Class Release
 
   End Function
 
+  ''' <summary>
+  ''' True when every named file of the release is on disk with data (see VerifyFile).
+  ''' </summary>
+  Private Function VerifyFilesForRelease(ByVal ReleaseKey As Long) As Boolean
+
+    Dim dv As DataView = msRelease.ReleaseFile.Copy.DefaultView
+    Dim dr As DataRowView
+
+    dv.RowFilter = "ReleaseKey = " & ReleaseKey
+    For Each dr In dv
+      If u.OverrideNull(dr("FileName")).Length > 0 AndAlso Not VerifyFile(dr("ReleaseFileKey")) Then
+        Return False
+      End If
+    Next
+
+    Return True
+
+  End Function
+
 #End Region
 
 #Region "Installation - Single Release"

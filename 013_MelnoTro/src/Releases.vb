@@ -56,9 +56,10 @@ Public Class Releases
 
         BindGrid(moRelease.BindReleaseGrid)
 
-        ' CurrentRowIndex is -1 when the grid has no rows, and then installing is disabled.
+        ' CurrentRowIndex is -1 when the grid has no rows (Mono's DataGrid gives 0, so the rows are
+        ' counted too), and then installing is disabled.
         mlCurrentRow = dgRelease.CurrentRowIndex
-        If mlCurrentRow >= 0 Then
+        If mlCurrentRow >= 0 AndAlso CType(dgRelease.DataSource, DataView).Count > 0 Then
             moRelease.ReleaseKey = dgRelease.Item(mlCurrentRow, 0).ToString
             moRelease.BuildReleaseNotes()
             Me.txtRelNotes.Text = moRelease.msReleaseNotes
@@ -92,6 +93,7 @@ Public Class Releases
         dgTBC.Width = 0
         dgTBC.MappingName = "ReleaseKey"
         dgTS.GridColumnStyles.Add(dgTBC)
+        ' The style is added once; the columns below join it.
         dgRelease.TableStyles.Add(dgTS)
         dgTBC = Nothing
 
@@ -102,7 +104,6 @@ Public Class Releases
         dgTBC.HeaderText = "Release ID"
         dgTBC.MappingName = "ReleaseID"
         dgTS.GridColumnStyles.Add(dgTBC)
-        dgRelease.TableStyles.Add(dgTS)
         dgTBC = Nothing
 
         'Date Installed
@@ -113,7 +114,6 @@ Public Class Releases
         dgTBC.MappingName = "DateInstalled"
         dgTBC.Width = 175
         dgTS.GridColumnStyles.Add(dgTBC)
-        dgRelease.TableStyles.Add(dgTS)
         dgTBC = Nothing
 
         ' This must equal the table name of the bound view, or the column styles are ignored.
@@ -308,10 +308,13 @@ Public Class Releases
             mailman.SmtpSsl = CBool(moSettings.SMTPSSL)
 
             email.AddTo("install@updates.example", "install@updates.example")
-            email.From = "Update Manager"
+            ' Sent from the recipient's own address, as the Settings test e-mail does without a From.
+            email.From = "Update Manager <install@updates.example>"
             email.Subject = "Installer Error"
             ' mlReleaseKey is assigned only in cmdInstall_Click.
             email.Body = moRelease.GetLogText(mlReleaseKey)
+
+            mailman.SendEmail(email)
 
         Catch ex As Exception
 

@@ -656,6 +656,37 @@ Partial Public Class Utilities
         Return sDropDown
     End Function
 
+    ' From 021: Release.InstallWeb (005) calls it.
+    Public Sub SetFolderReadonly(ByVal FolderPath As String, ByRef SetReadOnly As Boolean, Optional ByVal IncludeSubfolders As Boolean = True)
+        Dim i As Integer
+        Try
+            FolderPath = EndsWith(FolderPath, "\")
+            If IncludeSubfolders Then
+                Dim sFolders() As String = IO.Directory.GetDirectories(FolderPath)
+                If sFolders.Length > 0 Then
+                    For i = 0 To sFolders.GetUpperBound(0)
+                        SetFolderReadonly(sFolders(i), SetReadOnly, IncludeSubfolders)
+                    Next
+                End If
+            End If
+            Dim sFiles() As String = IO.Directory.GetFiles(FolderPath)
+            For i = 0 To sFiles.GetUpperBound(0)
+                Try
+                    If SetReadOnly Then
+                        ' SetAttributes replaces all attributes, so ReadOnly also clears Hidden,
+                        ' Archive and the rest, and Normal clears them all. Only files change,
+                        ' folders keep their attributes, and failures are ignored per file.
+                        IO.File.SetAttributes(sFiles(i), IO.FileAttributes.ReadOnly)
+                    Else
+                        IO.File.SetAttributes(sFiles(i), IO.FileAttributes.Normal)
+                    End If
+                Catch ex As Exception
+                End Try
+            Next
+        Catch ex As Exception
+        End Try
+    End Sub
+
 #End Region
 
 End Class

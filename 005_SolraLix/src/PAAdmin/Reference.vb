@@ -165,4 +165,36 @@ Partial Public Class GetEncryptedSizeCompletedEventArgs
     End Property
 End Class
 
+'''<remarks/>
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>  _
+Public Delegate Sub GetReleaseInfoCompletedEventHandler(ByVal sender As Object, ByVal e As GetReleaseInfoCompletedEventArgs)
+
+'''<remarks/>
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>  _
+Public Delegate Sub GetDORLEMEXReleaseInfoCompletedEventHandler(ByVal sender As Object, ByVal e As GetDORLEMEXReleaseInfoCompletedEventArgs)
+
+'''<remarks/>
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>  _
+Public Delegate Sub GetReleaseInfoX64CompletedEventHandler(ByVal sender As Object, ByVal e As GetReleaseInfoX64CompletedEventArgs)
+
+'''<remarks/>
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>  _
+Public Delegate Sub GetReleaseFileCompletedEventHandler(ByVal sender As Object, ByVal e As GetReleaseFileCompletedEventArgs)
+
+'''<remarks/>
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>  _
+Public Delegate Sub GetReleaseFileX64CompletedEventHandler(ByVal sender As Object, ByVal e As GetReleaseFileX64CompletedEventArgs)
+
+'''<remarks/>
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>  _
+Public Delegate Sub GetEncryptedSizeCompletedEventHandler(ByVal sender As Object, ByVal e As GetEncryptedSizeCompletedEventArgs)
+
+'''<remarks/>
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>  _
+Public Delegate Sub UpdateDownloadedCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+
+'''<remarks/>
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>  _
+Public Delegate Sub UpdateInstaledCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+
 End Namespace
