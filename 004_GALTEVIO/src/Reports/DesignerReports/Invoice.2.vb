@@ -5,7 +5,7 @@ Imports GrapeCity.ActiveReports
 
 Namespace Reports.DesignerReports
 Partial Public Class Invoice
-	Inherits GALTEVIO.Reports.Framework.DesignerReportBase
+	Inherits GALTEVIO.DesignerReportBase
 
 #Region "Member Variables"
 

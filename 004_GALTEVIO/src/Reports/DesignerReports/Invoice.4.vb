@@ -13,6 +13,7 @@ Namespace Reports.DesignerReports
 Partial Public Class Invoice
 
   Inherits DesignerReportBase
+  Private db As GALTEVIO.Framework.DAL = d
 
 
 #Region " Member Variables "
@@ -349,7 +350,7 @@ Partial Public Class Invoice
     If Not otherTaxes Is Nothing Then
       ' Taxes are broken out only when the subreport sits in the detail section; anywhere else it
       ' is hidden.
-      If CType(otherTaxes, ARControl).Parent.Type = Section.SectionType.Detail Then
+      If CType(otherTaxes, ARControl).Parent.Type = GrapeCity.ActiveReports.Document.Section.SectionType.Detail Then
         ' Only tax rows with Type above 2 are shown here.
         dvOtherTaxes.RowFilter = "Type > 2 AND InvoiceLineKey IN ('" & invoiceLineKeys & "')"
         If dvOtherTaxes.Count > 0 Then
@@ -366,7 +367,7 @@ Partial Public Class Invoice
 
   Private Sub allTaxesBreakout_Detail(ByVal lineDisplayOption As DisplayOption, ByVal invoiceLineKeys As String)
     If Not allTaxes Is Nothing Then
-      If CType(allTaxes, ARControl).Parent.Type = Section.SectionType.Detail Then
+      If CType(allTaxes, ARControl).Parent.Type = GrapeCity.ActiveReports.Document.Section.SectionType.Detail Then
         dvAllTaxes.RowFilter = "InvoiceLineKey IN ('" & invoiceLineKeys & "')"
         If dvAllTaxes.Count > 0 And lineDisplayOption <> DisplayOption.NO_DETAIL Then
           CType(allTaxes, ARControl).Visible = True
@@ -403,7 +404,7 @@ Partial Public Class Invoice
     Dim lp As LayoutItem
 
     If Not expenses Is Nothing Then 'There is an expense subreport on the report.
-      If CType(expenses, ARControl).Parent.Type = Section.SectionType.Detail And lineDisplayOption <> DisplayOption.NO_DETAIL Then
+      If CType(expenses, ARControl).Parent.Type = GrapeCity.ActiveReports.Document.Section.SectionType.Detail And lineDisplayOption <> DisplayOption.NO_DETAIL Then
         expenseData = Nothing
         lp = getControlLayoutProperties(CType(expenses, ARControl).Name)
         summaryOption = 0 'No summary

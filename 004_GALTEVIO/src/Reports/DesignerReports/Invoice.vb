@@ -47,6 +47,12 @@ Partial Public Class Invoice
     ''' A later change to the app setting affects only reports created afterward.
     ''' </summary>
     Public performanceLoggingOn As Boolean = u.OverrideBlank(u.GetAppSetting("PerformanceLogging"), False, "")
+    Private perfLogger As New GALTEVIO.Framework.Functions
+    Private ReadOnly Property report As GALTEVIO.Reports.Framework.ReportDesigner.DesignerActiveReportBase
+        Get
+            Return de.report
+        End Get
+    End Property
 
 #Region "Subtotal Headers/Footers"
 

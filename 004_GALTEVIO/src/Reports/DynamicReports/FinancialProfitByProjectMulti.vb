@@ -5,6 +5,7 @@ Namespace Reports.DynamicReports
 
 	Public Class FinancialProfitByProjectMulti
 		Inherits DynamicReportBase
+		Private bizCustomReport As New GALTEVIO.Framework.Functions
 
 		Public Overrides Sub run(ByRef rptSvc As Services, ByRef d As GALTEVIO.Framework.DAL)
 			Dim errNumber As Int64

@@ -682,7 +682,7 @@ Namespace Reports.Framework
 
             For Each row As DataRow In detailRecords.Rows
                 'IF GROUPING FUNCTION = Sum GET THE GRAND TOTAL
-                grandTotal += u.OverrideBlank(row.Item(fieldName), 0.0, "", Utilities.FORMAT.NUMBER)
+                grandTotal += u.OverrideBlank(row.Item(fieldName), 0.0, "")
                 rowCount += 1
             Next
 
@@ -1489,7 +1489,7 @@ Namespace Reports.Framework
         Private Function getPayentAmountByBox(ByVal payeeRow As DataRowView, ByVal amountCode As String) As String
             Dim paymentAmount As String = ""
 
-            If u.OverrideBlank(payeeRow.Item("Box1099")) = amountCode Then paymentAmount = numbersOnly(u.FormatNumber(u.OverrideBlank(payeeRow.Item("PaymentAmount"), 0.0, "", Utilities.FORMAT.NUMBER), 1033, 2))
+            If u.OverrideBlank(payeeRow.Item("Box1099")) = amountCode Then paymentAmount = numbersOnly(u.FormatNumber(u.OverrideBlank(payeeRow.Item("PaymentAmount"), 0.0, ""), 1033, 2))
 
             Return paymentAmount
         End Function

@@ -108,7 +108,7 @@ Public Class FlexGridPrint
             Dim glCompanyKey As Long = CLng(u.OverrideBlank(parms("glCompanyKey"), 0, ""))
             sql &= " and  GLCompanyKey = " & glCompanyKey.ToString(Globalization.CultureInfo.InvariantCulture)
             d.RemoveParameters(False)
-            Dim dr As Data.DataRow = d.ExecuteDataRow(CommandType.Text, sql)
+            Dim dr As System.Data.DataRow = d.ExecuteDataRow(CommandType.Text, sql)
             ' The logo is set only when a row came back and its ReportLogo is not null.
             If d.Populated And Not dr.IsNull("ReportLogo") Then
                 t.glCompanyLogo = u.OverrideNull(dr("ReportLogo"), "")

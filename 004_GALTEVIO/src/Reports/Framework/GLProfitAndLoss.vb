@@ -659,12 +659,12 @@ Public Class GLProfitAndLoss
     End Function
 
     ''' <summary>
-    ''' Returns -1 for Expense and Loss accounts and 1 for every other type.
+    ''' Returns -1 for Expenses and ExpensesOther accounts and 1 for every other type.
     ''' </summary>
     Private Function getEbitdaMultiplier(glAcctType As GLAccountType) As Integer
         Dim NetIncome As Integer = 1
         Select Case glAcctType
-            Case GLAccountType.Expense, GLAccountType.Loss
+            Case GLAccountType.Expenses, GLAccountType.ExpensesOther
                 NetIncome = -1
             Case Else
         End Select

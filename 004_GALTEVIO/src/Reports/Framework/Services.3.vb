@@ -5,8 +5,6 @@ Imports GALTEVIO.Framework
 Namespace Reports.Framework
 Partial Public Class Services
 	Inherits RemoteObjectHandler
-	Private Const MONTH_TO_DATE_CONDITION As String = " BETWEEN  (CONVERT (CHAR(4), DATEPART(yy, @@@GETDATE@@@)) + '-' + CONVERT (CHAR(2), DATEPART(mm, @@@GETDATE@@@)) + '-01') AND @@@GETDATE@@@"
-	Private Const YEAR_TO_DATE_CONDITION As String = " BETWEEN  (CONVERT (CHAR(4), DATEPART(yy, @@@GETDATE@@@)) + '-01-01') AND @@@GETDATE@@@"
 
 	Private Sub buildListingWhere()
 

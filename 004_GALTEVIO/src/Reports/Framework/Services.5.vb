@@ -16,6 +16,7 @@ Imports GrapeCity.ActiveReports.Export.Html
 Namespace Reports.Framework
 	Partial Public Class Services
 		Inherits RemoteObjectHandler
+		Private db As GALTEVIO.Framework.DAL = d
 
 #Region " Private Variables "
 

@@ -274,7 +274,7 @@ Namespace Reports.Framework
             Next
             rptGroups = xmlReport.SelectSingleNode("report/groups")
 
-            If rptOH Is Nothing Then rptOH = Activator.CreateInstance("GALTEVIO", "GALTEVIO.Reports.DynamicReports." & reportID)
+            If rptOH Is Nothing Then rptOH = Activator.CreateInstance("WJRpt", "GALTEVIO.Reports.DynamicReports." & reportID)
             rptExec = rptOH.Unwrap()
             With rptExec
                 .run(Me, d)

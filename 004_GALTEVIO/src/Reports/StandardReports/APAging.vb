@@ -218,14 +218,14 @@ Public Class APAging
 			d.AddParameter("@Payments", SqlDbType.TinyInt, u.OverrideBlank(parms("Payments"), 0))
 			d.AddParameter("@AgingDateOption", SqlDbType.TinyInt, u.OverrideBlank(parms("AgingDateOption"), 1))
 			d.AddParameter("@APAccountKey", u.DBValue(parms("APAccountKey"), -1))
-			d.AddParameter("@Days1", SqlDbType.SmallInt, days1)
-			d.AddParameter("@Days2", SqlDbType.SmallInt, days2)
-			d.AddParameter("@Days3", SqlDbType.SmallInt, days3)
+			d.AddParameter("@Days1", SqlDbType.SmallInt, CObj(days1))
+			d.AddParameter("@Days2", SqlDbType.SmallInt, CObj(days2))
+			d.AddParameter("@Days3", SqlDbType.SmallInt, CObj(days3))
 			d.AddParameter("@SummaryOnly", SqlDbType.TinyInt, summaryView)
 			d.AddParameter("@UserKey", userKey)
 			d.AddParameter("@CurrencyID", SqlDbType.VarChar, 10, u.DBValue(parms("CurrencyID")))
 
-			d.AddParameter("@CustomizationBarbarian", SqlDbType.Int, customizationBarbarian)
+			d.AddParameter("@CustomizationBarbarian", SqlDbType.Int, CObj(customizationBarbarian))
 			d.AddParameter("@PaidByClientDate", SqlDbType.DateTime, u.DBValue(parms("PaidByClientDate")))
 
 			dv = d.ExecuteDataView("spRptVoucherAging")

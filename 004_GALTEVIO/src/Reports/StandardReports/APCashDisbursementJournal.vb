@@ -8,6 +8,7 @@ Imports System.Resources
 Namespace Reports.StandardReports
 Public Class APCashDisbursementJournal
     Inherits StandardReportBase
+    Private spParams As GALTEVIO.Framework.DAL = d
 
     Public Overrides Function run(request As ASObject) As ASObject
 

@@ -6,6 +6,7 @@ Imports com.TheSilentGroup.Fluorine
 Namespace Reports.StandardReports
 Public Class APCheckListing
     Inherits StandardReportBase
+    Private spParams As GALTEVIO.Framework.DAL = d
 
     Public Overrides Function run(request As ASObject) As ASObject
 

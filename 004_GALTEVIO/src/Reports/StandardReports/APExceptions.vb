@@ -7,6 +7,7 @@ Imports com.TheSilentGroup.Fluorine
 Namespace Reports.StandardReports
 Public Class APExceptions
     Inherits StandardReportBase
+    Private spParams As GALTEVIO.Framework.DAL = d
 
     Public Overrides Function run(request As ASObject) As ASObject
 loadLanguage("{'S_34923':{'text':'Invoices Greater than PO','DE':'Rechnungen größer als PO','stringKey':34923,'ES':'Facturas mayores que PO','FR':'Factures supérieures à PO'},'S_34922':{'text':'Invoices Greater than ','DE':'Rechnungen größer als ','stringKey':34922,'ES':'Facturas mayores que ','FR':'Factures supérieures à '},'S_34921':{'text':'End Date: ','DE':'Enddatum: ','stringKey':34921,'ES':'Fecha de finalización: ','FR':'Date de fin: '},'S_34920':{'text':'Start Date: ','DE':'Startdatum: ','stringKey':34920,'ES':'Fecha de inicio: ','FR':'Date de début: '},'S_34926':{'text':'Home Currency','DE':'Home Währung','stringKey':34926,'ES':'Moneda local','FR':'Monnaie d’accueil'},'S_34925':{'text':'Currency = ','DE':'Währung = ','stringKey':34925,'ES':'Moneda ? ','FR':'Monnaie '},'S_34924':{'text':'Days Overdue ','DE':'Überfällige Tage ','stringKey':34924,'ES':'Días vencidos ','FR':'Jours en retard '}}")

@@ -17,6 +17,7 @@ Namespace Reports.StandardReports
 ''' </summary>
 Public Class APPurchaseJournal
     Inherits StandardReportBase
+    Private spParams As GALTEVIO.Framework.DAL = d
 
     Public Overrides Function run(request As ASObject) As ASObject
 

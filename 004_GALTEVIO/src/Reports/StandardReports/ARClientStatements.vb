@@ -8,6 +8,7 @@ Namespace Reports.StandardReports
 ''' </summary>
 Public Class ARClientStatements
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private DB As GALTEVIO.Framework.DAL = d
 
     ''' <summary>
     ''' Reads the request parameters, runs the statement queries and fills the response with a
@@ -119,7 +120,7 @@ Public Class ARClientStatements
                             Else
                                 DB.AddParameter("@GLCompanyKey", -1)
                             End If
-                            DB.AddParameter("@AdvBillMultiplier", SqlDbType.Int, -1)
+                            DB.AddParameter("@AdvBillMultiplier", SqlDbType.Int, CObj(-1))
                             DB.AddParameter("@UserKey", userKey)
                             DB.AddParameter("@AccountManager", SqlDbType.Int, DBValue(parms("AccountManagerKey"), 0))
                             DB.AddParameter("@CurrencyID", SqlDbType.VarChar, 6, DBValue(parms("CurrencyID")))
@@ -163,7 +164,7 @@ Public Class ARClientStatements
                             DB.AddParameter("@ClassKey", SqlDbType.Int, DBNull.Value)
                             DB.AddParameter("@ProjectKey", SqlDbType.Int, DBValue(parms("ProjectKey"), -1))
                             DB.AddParameter("@PostStatus", SqlDbType.TinyInt, OverrideBlank(parms("PostStatus"), 0))
-                            DB.AddParameter("@AdvBill", SqlDbType.TinyInt, 0)
+                            DB.AddParameter("@AdvBill", SqlDbType.TinyInt, CObj(0))
                             DB.AddParameter("@Receipts", SqlDbType.TinyInt, OverrideBlank(parms("Receipts"), 0))
                             DB.AddParameter("@AgingDateOption", SqlDbType.TinyInt, OverrideBlank(parms("AgingDateOption"), 1))
                             DB.AddParameter("@OlderThan", 0)
@@ -269,7 +270,7 @@ Public Class ARClientStatements
                     Else
                         DB.AddParameter("@GLCompanyKey", -1)
                     End If
-                    DB.AddParameter("@AdvBillMultiplier", SqlDbType.Int, -1)
+                    DB.AddParameter("@AdvBillMultiplier", SqlDbType.Int, CObj(-1))
                     DB.AddParameter("@UserKey", userKey)
                     DB.AddParameter("@AccountManager", SqlDbType.Int, DBValue(parms("AccountManagerKey"), 0))
                     DB.AddParameter("@CurrencyID", SqlDbType.VarChar, 6, DBValue(parms("CurrencyID")))
@@ -312,7 +313,7 @@ Public Class ARClientStatements
                         DB.AddParameter("@ClassKey", SqlDbType.Int, DBNull.Value)
                         DB.AddParameter("@ProjectKey", SqlDbType.Int, DBValue(parms("ProjectKey"), -1))
                         DB.AddParameter("@PostStatus", SqlDbType.TinyInt, OverrideBlank(parms("PostStatus"), 0))
-                        DB.AddParameter("@AdvBill", SqlDbType.TinyInt, 0)
+                        DB.AddParameter("@AdvBill", SqlDbType.TinyInt, CObj(0))
                         DB.AddParameter("@Receipts", SqlDbType.TinyInt, OverrideBlank(parms("Receipts"), 0))
                         DB.AddParameter("@AgingDateOption", SqlDbType.TinyInt, OverrideBlank(parms("AgingDateOption"), 1))
                         DB.AddParameter("@OlderThan", 0)

@@ -22,10 +22,10 @@ Namespace Reports.StandardReports
 			Dim PortraitLayout As Integer
 			Dim userSession As New GALTEVIO.Framework.DBSession
 			userSession.Load("user", userKey, False)
-			GroupBy1 = GALTEVIO.u.OverrideBlank(parms.Item("GroupBy1"), 0, "")
-			GroupBy2 = GALTEVIO.u.OverrideBlank(parms.Item("GroupBy2"), 0, "")
-			GroupBy3 = GALTEVIO.u.OverrideBlank(parms.Item("GroupBy3"), 0, "")
-			PortraitLayout = GALTEVIO.u.OverrideBlank(parms.Item("PortraitLayout"), 0, "")
+			GroupBy1 = Helper.OverrideBlank(parms.Item("GroupBy1"), 0, "")
+			GroupBy2 = Helper.OverrideBlank(parms.Item("GroupBy2"), 0, "")
+			GroupBy3 = Helper.OverrideBlank(parms.Item("GroupBy3"), 0, "")
+			PortraitLayout = Helper.OverrideBlank(parms.Item("PortraitLayout"), 0, "")
 			' Zero turns a grouping level off. When level one is set, any repeated non-zero code
 			' stops the report before the layout is touched.
 			If GroupBy1 > 0 And (GroupBy2 > 0 Or GroupBy3 > 0) Then
@@ -37,7 +37,7 @@ Namespace Reports.StandardReports
 					Return response
 				End If
 			End If
-			rpt.txtDatePrinted.Value = GALTEVIO.u.FormatDate(Now, Me.culture, 0)
+			rpt.txtDatePrinted.Value = Helper.FormatDate(Now, Me.culture, 0)
 			If PortraitLayout = 1 Then
 				rpt.PortraitLayout = True
 				rpt.PageSettings.Orientation = GrapeCity.ActiveReports.Document.Section.PageOrientation.Portrait
@@ -200,17 +200,17 @@ Namespace Reports.StandardReports
 
 			d.RemoveParameters(False)
 			d.AddParameter("@CompanyKey", SqlDbType.Int, Me.companyKey)
-			d.AddParameter("@FromInvoiceNumber", SqlDbType.VarChar, 35, GALTEVIO.u.DBValue(parms.Item("StartInvoiceNumber")), 0, 0)
-			d.AddParameter("@ToInvoiceNumber", SqlDbType.VarChar, 35, GALTEVIO.u.DBValue(parms.Item("EndInvoiceNumber")), 0, 0)
-			d.AddParameter("@FromInvoiceDate", SqlDbType.SmallDateTime, GALTEVIO.u.DBValue(parms.Item("StartDate")))
-			d.AddParameter("@ToInvoiceDate", SqlDbType.SmallDateTime, GALTEVIO.u.DBValue(parms.Item("EndDate")))
-			d.AddParameter("@ClientKey", SqlDbType.Int, GALTEVIO.u.DBValue(parms.Item("ClientKey"), -1))
-			d.AddParameter("@ProjectKey", SqlDbType.Int, GALTEVIO.u.DBValue(parms.Item("ProjectKey"), -1))
-			d.AddParameter("@AccountManagerKey", SqlDbType.Int, GALTEVIO.u.DBValue(parms.Item("AccountManagerKey"), -1))
+			d.AddParameter("@FromInvoiceNumber", SqlDbType.VarChar, 35, Helper.DBValue(parms.Item("StartInvoiceNumber")), 0, 0)
+			d.AddParameter("@ToInvoiceNumber", SqlDbType.VarChar, 35, Helper.DBValue(parms.Item("EndInvoiceNumber")), 0, 0)
+			d.AddParameter("@FromInvoiceDate", SqlDbType.SmallDateTime, Helper.DBValue(parms.Item("StartDate")))
+			d.AddParameter("@ToInvoiceDate", SqlDbType.SmallDateTime, Helper.DBValue(parms.Item("EndDate")))
+			d.AddParameter("@ClientKey", SqlDbType.Int, Helper.DBValue(parms.Item("ClientKey"), -1))
+			d.AddParameter("@ProjectKey", SqlDbType.Int, Helper.DBValue(parms.Item("ProjectKey"), -1))
+			d.AddParameter("@AccountManagerKey", SqlDbType.Int, Helper.DBValue(parms.Item("AccountManagerKey"), -1))
 			' A blank value sends 1, so labour is included but not listed among the filters, which
 			' only names values above zero.
-			d.AddParameter("@IncludeLabor", SqlDbType.Int, GALTEVIO.u.OverrideBlank(parms.Item("IncludeLabor"), 1, ""))
-			d.AddParameter("@IncludeExpenses", SqlDbType.Int, GALTEVIO.u.OverrideBlank(parms.Item("IncludeExpenses"), 1, ""))
+			d.AddParameter("@IncludeLabor", SqlDbType.Int, Helper.OverrideBlank(parms.Item("IncludeLabor"), 1, ""))
+			d.AddParameter("@IncludeExpenses", SqlDbType.Int, Helper.OverrideBlank(parms.Item("IncludeExpenses"), 1, ""))
 			d.AddParameter("@UserKey", SqlDbType.Int, Me.userKey)
 			dv = d.ExecuteDataView("spRptInvoiceBackup")
 
@@ -225,9 +225,9 @@ Namespace Reports.StandardReports
 			' the ascending sort on dv alone.
 			Dim rs As DataView = dv.Table.Copy.DefaultView
 			rs.Sort = "AccountManager DESC, ClientName DESC, InvoiceNumber DESC"
-			rpt.msLastAccountManager = GALTEVIO.u.OverrideNull(rs.Item(0).Item("AccountManager"), "")
-			rpt.msLastClientName = GALTEVIO.u.OverrideNull(rs.Item(0).Item("ClientName"), "")
-			rpt.msLastInvoiceNumber = GALTEVIO.u.OverrideNull(rs.Item(0).Item("InvoiceNumber"), "")
+			rpt.msLastAccountManager = Helper.OverrideNull(rs.Item(0).Item("AccountManager"), "")
+			rpt.msLastClientName = Helper.OverrideNull(rs.Item(0).Item("ClientName"), "")
+			rpt.msLastInvoiceNumber = Helper.OverrideNull(rs.Item(0).Item("InvoiceNumber"), "")
 			rs.Dispose()
 			rpt.AutoNbrVisible = userSession.HasCustomization("selnorex")
 			rpt.conditions = conditions
@@ -240,7 +240,7 @@ Namespace Reports.StandardReports
 
 			' The 5000-row cap applies only to scheduled runs. The error it adds blocks runReport,
 			' and no data source is set.
-			If GALTEVIO.u.OverrideNull(calendarReportKey, 0L) > 0 And dv.Count > 5000 Then
+			If Helper.OverrideNull(calendarReportKey, 0L) > 0 And dv.Count > 5000 Then
 				appendError("Your scheduled report was not sent because it exceeded the 5000 line limit.", "row", "", "")
 			Else
 				rpt.DataSource = dv

@@ -14,6 +14,7 @@ Namespace Reports.StandardReports
 #Region " A/R Pending Invoices "
 Public Class ARPNSalesJournal
 	Inherits StandardReportBase
+	Private rs As GALTEVIO.Framework.DAL = d
 
 	Public Overrides Function run(ByVal request As ASObject) As ASObject
 		If Not initReport(request) Then Return response
@@ -99,6 +100,7 @@ End Class
 #Region " A/R Sales Journal "
 Public Class ARSalesJournal
 	Inherits StandardReportBase
+	Private rs As GALTEVIO.Framework.DAL = d
 
 	Public Overrides Function run(ByVal request As ASObject) As ASObject
 		loadLanguage("{'S_35012':{'text':'No Company Specified','DE':'Kein Unternehmen angegeben','stringKey':35012,'ES':'Ninguna empresa especificada','FR':'Aucune société spécifiée'},'S_35013':{'text':'Company: ','DE':'Unternehmen: ','stringKey':35013,'ES':'Empresa: ','FR':'Société: '},'S_35010':{'text':'Income Accounts Only','DE':'Nur Einkommenskonten','stringKey':35010,'ES':'Solo cuentas de ingresos','FR':'Comptes de revenu seulement'},'S_35011':{'text':'All Companies','DE':'Alle Unternehmen','stringKey':35011,'ES':'Todas las empresas','FR':'Toutes les entreprises'},'S_35008':{'text':'From ','DE':'Von ','stringKey':35008,'ES':'De ','FR':'De '},'S_35009':{'text':'Customer: ','DE':'Kunde: ','stringKey':35009,'ES':'Cliente: ','FR':'Client: '}}")
@@ -175,13 +177,15 @@ End Class
 #Region " A/R Sales Tax Analysis "
 Public Class ARSalesTaxAnalysis
 	Inherits StandardReportBase
+	Private rs As GALTEVIO.Framework.DAL = d
+	Private f As New GALTEVIO.Framework.Functions
 
 	Public Overrides Function run(ByVal request As ASObject) As ASObject
 		loadLanguage("{'S_35020':{'text':'Show Collected Taxes','DE':'Gesammelte Steuern anzeigen','stringKey':35020,'ES':'Mostrar impuestos recaudados','FR':'Afficher les taxes collectées'},'S_35021':{'text':'Show Paid Taxes','DE':'Bezahlte Steuern anzeigen','stringKey':35021,'ES':'Mostrar impuestos pagados','FR':'Afficher les impôts payés'},'S_35024':{'text':'Show Tax Applied Lines Only','DE':'Nur Steuer-angewendete Positionen anzeigen','stringKey':35024,'ES':'Mostrar solo líneas aplicadas de impuestos','FR':'Afficher les lignes appliquées d’impôt seulement'},'S_35016':{'text':'Company Is Blank ','DE':'Unternehmen ist leer ','stringKey':35016,'ES':'La empresa está en blanco ','FR':'Société est vide '},'S_35017':{'text':'Company: ','DE':'Unternehmen: ','stringKey':35017,'ES':'Empresa: ','FR':'Société: '},'S_35014':{'text':'From ','DE':'Von ','stringKey':35014,'ES':'De ','FR':'De '},'S_35015':{'text':'Sales Tax ID: ','DE':'Umsatzsteuer-ID: ','stringKey':35015,'ES':'Identificación fiscal de ventas: ','FR':'ID de taxe de vente: '},'S_35018':{'text':'Currency = ','DE':'Währung = ','stringKey':35018,'ES':'Moneda ? ','FR':'Monnaie '},'S_35019':{'text':'Home Currency','DE':'Home Währung','stringKey':35019,'ES':'Moneda local','FR':'Monnaie d’accueil'},'S_35022':{'text':'Paid Invoices Only','DE':'Nur bezahlte Rechnungen','stringKey':35022,'ES':'Solo facturas pagadas','FR':'Factures payées uniquement'},'S_35023':{'text':'All Invoices (Paid/Unpaid) ','DE':'Alle Rechnungen (bezahlt/unbezahlt) ','stringKey':35023,'ES':'Todas las facturas (pagadas/no pagadas) ','FR':'Toutes les factures (payées/impayées) '}}")
 		If Not initReport(request) Then Return response
 		' Only a value of exactly 1 adds the currency line to the conditions.
 		Dim iMultiCurrency As Integer = OverrideBlank(parms("MultiCurrency"), 0, "")
-		Dim bUseAvalara As Long = OverrideBlank(GetPreference(companyKey, "AvalaraEnabled"), 0, "")
+		Dim bUseAvalara As Long = OverrideBlank(f.GetPreference(companyKey, "AvalaraEnabled"), 0, "")
 		reportName = "ARSalesTaxAnalysis"
 		rpt = New rptSalesTaxAnalysis
 		' Temp tables starting with # live only as long as the connection that made them, so the

@@ -12,6 +12,8 @@ Namespace Reports.StandardReports
 	''' </summary>
 	Public Class ARInvoiceLineItemSummary
 		Inherits GALTEVIO.Reports.Framework.StandardReportBase
+		Private cDP As New GALTEVIO.Framework.Functions
+		Private cDBA As GALTEVIO.Framework.DAL = d
 
 		Public Overrides Overloads Function run(ByVal request As ASObject) As ASObject
 			' Each string key used by addCondition below, in the form "|key|fallback text|value",
@@ -137,6 +139,8 @@ Namespace Reports.StandardReports
 	''' </summary>
 	Public Class ARInvoiceSummary
 		Inherits GALTEVIO.Reports.Framework.StandardReportBase
+		Private cDP As New GALTEVIO.Framework.Functions
+		Private cDBA As GALTEVIO.Framework.DAL = d
 
 		Public Overrides Overloads Function run(ByVal request As ASObject) As ASObject
 			loadLanguage("{'S_35000':{'text':'All Companies','DE':'Alle Unternehmen','stringKey':35000,'ES':'Todas las empresas','FR':'Toutes les entreprises'},'S_35001':{'text':'Start Date: ','DE':'Startdatum: ','stringKey':35001,'ES':'Fecha de inicio: ','FR':'Date de début: '},'S_35006':{'text':'Open Invoices Only','DE':'Nur Rechnungen öffnen','stringKey':35006,'ES':'Abrir solo facturas','FR':'Factures ouvertes uniquement'},'S_35007':{'text':'Paid Invoices Only','DE':'Nur bezahlte Rechnungen','stringKey':35007,'ES':'Solo facturas pagadas','FR':'Factures payées uniquement'},'S_34999':{'text':'Company Is Blank','DE':'Unternehmen ist leer','stringKey':34999,'ES':'La empresa está en blanco','FR':'Société est vide'},'S_34998':{'text':'Company: ','DE':'Unternehmen: ','stringKey':34998,'ES':'Empresa: ','FR':'Société: '},'S_35004':{'text':'Home Currency','DE':'Home Währung','stringKey':35004,'ES':'Moneda local','FR':'Monnaie d’accueil'},'S_35005':{'text':'All Invoices','DE':'Alle Rechnungen','stringKey':35005,'ES':'Todas las facturas','FR':'Toutes les factures'},'S_35002':{'text':'End Date: ','DE':'Enddatum: ','stringKey':35002,'ES':'Fecha de finalización: ','FR':'Date de fin: '},'S_35003':{'text':'Currency = ','DE':'Währung = ','stringKey':35003,'ES':'Moneda ? ','FR':'Monnaie '}}")

@@ -49,8 +49,8 @@ Public Class BillingDeposits
             rpt.DataSource = dv
 
             ' UserData is used to pass information back to the client side.
-            rpt.UserData = {
-                 {New ASObject From {{"name", "DepositKey"}, {"dataField", "DepositKey"}, {"dataType", "long"}, {"formatString", ""}},
+            rpt.UserData = New Object() {
+                 New ASObject() {New ASObject From {{"name", "DepositKey"}, {"dataField", "DepositKey"}, {"dataType", "long"}, {"formatString", ""}},
                   New ASObject From {{"name", "DepositKey"}, {"dataField", "DepositKey"}, {"dataType", "long"}, {"formatString", ""}},
                   New ASObject From {{"name", "DepositID"}, {"dataField", "DepositID"}, {"dataType", "string"}, {"formatString", ""}},
                   New ASObject From {{"name", "GLAccountKey"}, {"dataField", "GLAccountKey"}, {"dataType", "long"}, {"formatString", ""}},

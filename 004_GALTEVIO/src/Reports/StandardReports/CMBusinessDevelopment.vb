@@ -10,6 +10,8 @@ Namespace Reports.StandardReports
   ''' </summary>
   Public Class CMBusinessDevelopment
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private localDAL As GALTEVIO.Framework.DAL = d
+    Private UTIL As GALTEVIO.Framework.Utilities = Me
 
     ''' <summary>
     ''' Set only inside GetMarketingListInfo. That call must come before the conditions are added,

@@ -9,6 +9,8 @@ Namespace Reports.StandardReports
   ''' </summary>
   Public Class CMDowngradedOpportunities
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private localDAL As GALTEVIO.Framework.DAL = d
+    Private UTIL As GALTEVIO.Framework.Utilities = Me
 
     Public Overrides Function run(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
       loadLanguage("{'S_35048':{'text':'Stages: ','DE':'Phasen: ','stringKey':35048,'ES':'Etapas: ','FR':'Étapes: '},'S_35049':{'text':'Stages: All','DE':'Stufen: Alle','stringKey':35049,'ES':'Etapas: Todos','FR':'Étapes: Tous'},'S_35053':{'text':'Downgrade in Opportunity Probability greater than ','DE':'Downgrade in Opportunity-Wahrscheinlichkeit größer als ','stringKey':35053,'ES':'Degradación en Probabilidad de Oportunidad mayor que ','FR':'Déclassement de probabilité d’opportunité supérieure à '}," & _
@@ -99,12 +101,12 @@ Namespace Reports.StandardReports
       localDAL.AddParameter("@AsOfDate", SqlDbType.DateTime, asOfDate)
       localDAL.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
       localDAL.AddParameter("@ContactCompanyKey", SqlDbType.Int, ContactCompanyKey)
-      localDAL.AddParameter("@CheckAmount", SqlDbType.Int, CheckAmount)
-      localDAL.AddParameter("@AmountPercChange", SqlDbType.Int, AmountPercChange)
-      localDAL.AddParameter("@CheckProbability", SqlDbType.Int, CheckProbability)
-      localDAL.AddParameter("@ProbabilityPercChange", SqlDbType.Int, ProbabilityPercChange)
-      localDAL.AddParameter("@CheckEstCloseDate", SqlDbType.Int, CheckEstCloseDate)
-      localDAL.AddParameter("@EstCloseDateChange", SqlDbType.Int, EstCloseDateChange)
+      localDAL.AddParameter("@CheckAmount", SqlDbType.Int, CObj(CheckAmount))
+      localDAL.AddParameter("@AmountPercChange", SqlDbType.Int, CObj(AmountPercChange))
+      localDAL.AddParameter("@CheckProbability", SqlDbType.Int, CObj(CheckProbability))
+      localDAL.AddParameter("@ProbabilityPercChange", SqlDbType.Int, CObj(ProbabilityPercChange))
+      localDAL.AddParameter("@CheckEstCloseDate", SqlDbType.Int, CObj(CheckEstCloseDate))
+      localDAL.AddParameter("@EstCloseDateChange", SqlDbType.Int, CObj(EstCloseDateChange))
 
       Dim dv As DataView = localDAL.ExecuteDataView("spRptCMDowngradedOpps")
 

@@ -8,6 +8,8 @@ Namespace Reports.StandardReports
   ''' </summary>
   Public Class ContactActivityProjectNote
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private localDAL As GALTEVIO.Framework.DAL = d
+    Private UTIL As GALTEVIO.Framework.Utilities = Me
 
     Public Overrides Function run(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
       Dim blnCalledFromASPX As Boolean = UTIL.OverrideBlank(request("aspxCaller"), False)

@@ -6,6 +6,8 @@ Namespace Reports.StandardReports
 	''' <remarks>This report represents a Pyramid Labor type report with a Campaign level sort</remarks>
 	Public Class CustomPyramidLabor
 		Inherits Framework.ExcelBuilderBase
+		Private cache As New GALTEVIO.Framework.Functions
+		Private db As GALTEVIO.Framework.DAL = d
 
 
 #Region "Create the Excel File"

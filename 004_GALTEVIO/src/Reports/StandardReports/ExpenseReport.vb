@@ -4,6 +4,8 @@ Namespace Reports.StandardReports
 
     Public Class ExpenseReport
         Inherits StandardReportBase
+        Private cache As New GALTEVIO.Framework.Functions
+        Private db As GALTEVIO.Framework.DAL = d
 
         ''' <summary>
         ''' Builds the expense report for one expense envelope. If initReport fails, the response is

@@ -6,6 +6,7 @@ Namespace Reports.StandardReports
 ''' </summary>
 Public Class FarmPostageAvailable
   Inherits GALTEVIO.Reports.Framework.StandardReportBase
+  Private db As GALTEVIO.Framework.DAL = d
 
 
   Public Overrides Function run(request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject

@@ -4,6 +4,8 @@ Imports GALTEVIO.Reports.Framework
 Namespace Reports.StandardReports
 Public Class FinancialBoyScoutExport
     Inherits StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
+    Private Trap As GALTEVIO.Framework.Utilities = Me
 
     Public Overrides Function run(request As ASObject) As ASObject
         If Not Me.initReport(request) Then Return response

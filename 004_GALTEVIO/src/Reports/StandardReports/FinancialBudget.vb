@@ -8,6 +8,8 @@ Imports GALTEVIO.Reports.Rpt
 Namespace Reports.StandardReports
 Public Class FinancialBudget
     Inherits StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
+    Private Trap As GALTEVIO.Framework.Utilities = Me
 
 #Region "Custom Logic"
 #End Region

@@ -7,6 +7,7 @@ Namespace Reports.StandardReports
 
     Partial Public Class FinancialCorporatePL
         Inherits StandardReportBase
+        Private DBInterface As New GALTEVIO.Framework.Functions
 
         Public Function getReport(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 

@@ -336,7 +336,7 @@ Partial Public Class FinancialCorporatePL
     ''' ShowInactiveInCriteria preference is set.
     ''' </summary>
     Private Function getOneColumnPerList(ByVal OneColumnPer As Integer) As DataTable
-        Dim includeInactive As Boolean = OverrideBlank(GetPreference(companyKey, "ShowInactiveInCriteria"), False, "")
+        Dim includeInactive As Boolean = OverrideBlank(f.GetPreference(companyKey, "ShowInactiveInCriteria"), False, "")
         Dim tableName As String = ""
         Dim nameField As String = ""
         Select Case OneColumnPer

@@ -7,6 +7,7 @@ Namespace Reports.StandardReports
 Partial Public Class FinancialCorporatePL
 
   Inherits GALTEVIO.Reports.Framework.StandardReportBase
+  Private db As GALTEVIO.Framework.DAL = d
 
   ''' <summary>
   ''' Remoting entry point for one period; a columnNumber of -1 (the default) means a single column,

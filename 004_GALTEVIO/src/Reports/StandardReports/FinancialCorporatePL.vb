@@ -36,7 +36,7 @@ Partial Public Class FinancialCorporatePL
         If loaded("loaded") = False Then
             packageSetup(data, "", "", "FirstMonth,UseGLCompany", "", "")
 
-            Dim rights As New Framework.Rights(userKey, False)
+            Dim rights As New GALTEVIO.Framework.Rights(userKey, False)
             data("init")("rights") = rights.loadRights("", "all")
         End If
 
@@ -136,7 +136,7 @@ Partial Public Class FinancialCorporatePL
                 tabLabel = parms("Tab1Label")
             Else ' project
                 Dim projectLabel As String = parms("Tab1Label")
-                Dim projectKey As Long = f.ValidProject(companyKey, projectLabel, userKey)
+                Dim projectKey As Long = f.ValidProject(companyKey, projectLabel, userKey, ProjectActiveStatus.All)
 
                 If projectKey > 0 Then
                     row = f.GetProjectRow(projectKey)

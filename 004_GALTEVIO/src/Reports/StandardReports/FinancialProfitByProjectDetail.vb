@@ -1295,7 +1295,7 @@ Public Class FinancialProfitByProjectDetail
 
 
     Private Function getPLTree(ByVal parms As ASObject) As GLProfitAndLoss
-        Dim PLout As New GLProfitAndLoss(GLProfitAndLoss.ProfitAndLossType.PROJECT, companyKey)
+        Dim PLout As New GLProfitAndLoss(GLProfitAndLoss.ProfitAndLossType.PROJECT, companyKey, False, False, False)
         Dim dtPlatinumdata As DataTable
 
         Dim runMode As Integer = parms("RunMode")

@@ -67,8 +67,8 @@ Public Class FinancialStatementCashFlow : Inherits StandardReportBase
 
             For Each rRates As Object In RevalueRates
                 ' A blank rate defaults to 1.0, so that currency's amounts are not revalued.
-                Dim PrevRate As Double = u.OverrideBlank(rRates("PreviousRate"), 1.0, "", DataFormats.Decimal)
-                Dim CurrRate As Double = u.OverrideBlank(rRates("CurrentRate"), 1.0, "", DataFormats.Decimal)
+                Dim PrevRate As Double = u.OverrideBlank(rRates("PreviousRate"), 1.0, "", DataType.Decimal)
+                Dim CurrRate As Double = u.OverrideBlank(rRates("CurrentRate"), 1.0, "", DataType.Decimal)
                 Dim CurrID As String = u.OverrideBlank(rRates("CurrencyID"), "")
                 sql = "insert #revaluerate (CurrencyID , PreviousRate, CurrentRate) values ( "
                 ' Single quotes are doubled so the currency ID stays inside the SQL string

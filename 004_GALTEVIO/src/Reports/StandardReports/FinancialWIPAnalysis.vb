@@ -247,10 +247,10 @@ Namespace Reports.StandardReports
                 d.AddParameter("@OfficeKey", SqlDbType.Int, officeKey)
                 d.AddParameter("@ClientKey", SqlDbType.Int, clientKey)
                 d.AddParameter("@AccountManager", SqlDbType.Int, accountManager)
-                d.AddParameter("@WIPAgingType", SqlDbType.Int, wipAgingType)
-                d.AddParameter("@Days1", SqlDbType.Int, days1)
-                d.AddParameter("@Days2", SqlDbType.Int, days2)
-                d.AddParameter("@Days3", SqlDbType.Int, days3)
+                d.AddParameter("@WIPAgingType", SqlDbType.Int, CObj(wipAgingType))
+                d.AddParameter("@Days1", SqlDbType.Int, CObj(days1))
+                d.AddParameter("@Days2", SqlDbType.Int, CObj(days2))
+                d.AddParameter("@Days3", SqlDbType.Int, CObj(days3))
                 dv = d.ExecuteDataView("spRptWIPAnalysisProjects")
                 ' Restore auto-close so later commands release the connection, and with it the
                 ' temp table.
@@ -466,7 +466,7 @@ Namespace Reports.StandardReports
                 d.AddParameter("@Entity", SqlDbType.VarChar, entity)
                 d.AddParameter("@StartAgingDate", startAgingDate)
                 d.AddParameter("@EndAgingDate", endAgingDate)
-                d.AddParameter("@WIPAging", SqlDbType.Int, wipAgingType)
+                d.AddParameter("@WIPAging", SqlDbType.Int, CObj(wipAgingType))
                 If useGLCompany Then
                     If glCompanyKeys.Length > 0 Then
                         d.AddParameter("@GLCompanyKey", -2)
@@ -521,7 +521,7 @@ Namespace Reports.StandardReports
             d.AddParameter("@Entity", SqlDbType.VarChar, entity)
             d.AddParameter("@StartAgingDate", startAgingDate)
             d.AddParameter("@EndAgingDate", endAgingDate)
-            d.AddParameter("@WIPAging", SqlDbType.Int, wipAgingType)
+            d.AddParameter("@WIPAging", SqlDbType.Int, CObj(wipAgingType))
             If useGLCompany Then
                 If glCompanyKeys.Length > 0 Then
                     d.AddParameter("@GLCompanyKey", -2)

@@ -10,7 +10,8 @@ Imports GALTEVIO.Reports
 
 Namespace Reports.StandardReports
 Public Class GLGeneralJournal
-    Inherits StandardReportBase
+    Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
 
 
     Public Overrides Function run(request As ASObject) As ASObject

@@ -14,6 +14,7 @@ Namespace Reports.StandardReports
 
 Public Class GLMissingTransactions
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
 
     Public Overrides Function run(ByVal request As ASObject) As ASObject
 
@@ -37,7 +38,7 @@ Public Class GLMissingTransactions
 
 
             db.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
-            db.AddParameter("@GLCompanyKey", SqlDbType.Int, glCompanyKey)
+            db.AddParameter("@GLCompanyKey", SqlDbType.Int, CObj(glCompanyKey))
             db.AddParameter("@StartDate", SqlDbType.DateTime, DBValue(parms("StartDate")))
             db.AddParameter("@EndDate", SqlDbType.DateTime, DBValue(parms("EndDate")))
             db.AddParameter("@UserKey", SqlDbType.Int, userKey)

@@ -14,6 +14,7 @@ Namespace Reports.StandardReports
 
 Public Class GLPreposting_Tans
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
 
     Public Overrides Function run(ByVal request As ASObject) As ASObject
 
@@ -37,14 +38,14 @@ Public Class GLPreposting_Tans
             db.AddParameter("@StartDate", SqlDbType.DateTime, DBValue(parms("StartDate")))
             db.AddParameter("@EndDate", SqlDbType.DateTime, DBValue(parms("EndDate")))
             db.AddParameter("@VendorInvoices", SqlDbType.TinyInt, DBValue(parms("VendorInvoices")))
-            db.AddParameter("@GLCompanyKey", SqlDbType.Int, glCompanyKey)
+            db.AddParameter("@GLCompanyKey", SqlDbType.Int, CObj(glCompanyKey))
             db.AddParameter("@Payments", SqlDbType.TinyInt, DBValue(parms("Payments")))
             db.AddParameter("@ClientInvoices", SqlDbType.TinyInt, DBValue(parms("ClientInvoices")))
             db.AddParameter("@Receipts", SqlDbType.TinyInt, DBValue(parms("Receipts")))
             db.AddParameter("@JournalEntries", SqlDbType.TinyInt, DBValue(parms("JournalEntries")))
             db.AddParameter("@CreditCardCharges", SqlDbType.TinyInt, DBValue(parms("CreditCardCharges")))
             db.AddParameter("@UserKey", SqlDbType.Int, userKey)
-            db.AddParameter("@CreatedByKey", SqlDbType.Int, createdbykey)
+            db.AddParameter("@CreatedByKey", SqlDbType.Int, CObj(createdbykey))
             dv = db.ExecuteDataView("spRptGLPrePost")
 
             If OverrideBlank(parms("VendorInvoices"), 0, "") > 0 Then

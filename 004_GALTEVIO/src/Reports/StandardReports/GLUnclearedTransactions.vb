@@ -14,6 +14,7 @@ Namespace Reports.StandardReports
 
 Public Class GLUnclearedTransactions
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
 
     Public Overrides Function run(ByVal request As ASObject) As ASObject
 

@@ -15,6 +15,7 @@ Namespace Reports.StandardReports
 
 Public Class LeadSnapshot
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
 
     Public Overrides Function run(ByVal request As ASObject) As ASObject
 

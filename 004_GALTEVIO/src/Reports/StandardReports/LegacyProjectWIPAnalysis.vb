@@ -15,6 +15,7 @@ Namespace Reports.StandardReports
 ''' </summary>
 Public Class LegacyProjectWIPAnalysis
 	Inherits StandardReportBase
+	Private DB As GALTEVIO.Framework.DAL = d
 
 	Public Overrides Function run(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 		If Not Me.initReport(request) Then

@@ -6,7 +6,7 @@ Public Class MediaDiscrepancy
 	Inherits Framework.StandardReportBase
 
 	Private notToWrap As Boolean = False
-	Public Overrides Function run(request As Fluorine.ASObject) As Fluorine.ASObject
+	Public Overrides Function run(request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 
 		' The condition texts below take the form |key|default text|value, and their keys match
 		' the entries loaded here. The Media Plan condition uses key 0, which has no entry.

@@ -4,6 +4,7 @@ Imports GALTEVIO.Framework
 Namespace Reports.StandardReports
 Public Class MediaInsertionOrder
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private dal As GALTEVIO.Framework.DAL = d
 #Region " Methods "
 
     Public Overrides Function run(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
@@ -473,12 +474,12 @@ Public Class MediaInsertionOrder
                 drs("OldDetailOrderDateString") = dateString
             End If
             If Not IsDBNull(drs("RateLabel")) Then
-                newCost = Helper.FormatNumber(Helper.OverrideNull(drs("UnitCost"), 0.00R, 2), culture)
-                newRate = Helper.FormatNumber(Helper.OverrideNull(drs("UnitRate"), 0.00R, 2), culture)
+                newCost = FormatNumber(Helper.OverrideNull(drs("UnitCost"), 0.00R, 2), culture)
+                newRate = FormatNumber(Helper.OverrideNull(drs("UnitRate"), 0.00R, 2), culture)
                 dateString = "Gross: " & newRate & ", Net: " & newCost
                 drs("RateString") = dateString
-                oldCost = Helper.FormatNumber(Helper.OverrideNull(drs("OldUnitCost"), 0.00R, 2), culture)
-                oldRate = Helper.FormatNumber(Helper.OverrideNull(drs("OldUnitRate"), 0.00R, 2), culture)
+                oldCost = FormatNumber(Helper.OverrideNull(drs("OldUnitCost"), 0.00R, 2), culture)
+                oldRate = FormatNumber(Helper.OverrideNull(drs("OldUnitRate"), 0.00R, 2), culture)
                 dateString = ""
                 If Helper.OverrideNull(drs("OldUnitRate"), 0.00R, 4) <> 0.00 And newRate <> oldRate Then
                     dateString = "Gross was: " & oldRate
@@ -507,7 +508,7 @@ Public Class MediaInsertionOrder
                         dateString = dateString & ". " & Helper.OverrideNull(drsPC("Comments"), "")
                     End If
                 Else
-                    strValue = Helper.FormatNumber(drsPC("OldValue"), culture)
+                    strValue = FormatNumber(drsPC("OldValue"), culture)
                     If Helper.OverrideNull(drsPC("FieldName"), "") = "TotalCost" Then
                         strValue = "The net cost of premium " & premID & " was " & strValue
                     Else

@@ -7,6 +7,9 @@ Imports GrapeCity.ActiveReports
 Namespace Reports.StandardReports
 Public Class ProjectActualsByMonth
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private lookupFunctions As New GALTEVIO.Framework.Functions
+    Private db As GALTEVIO.Framework.DAL = d
+    Private fn As GALTEVIO.Framework.Utilities = Me
 
 
     Public Overrides Function run(ByVal request As ASObject) As ASObject
@@ -84,7 +87,7 @@ Public Class ProjectActualsByMonth
             db.AddParameter("@StartingMonth", SqlDbType.Int, fn.DBValue(parms("StartingMonth")))
             db.AddParameter("@StartingYear", SqlDbType.Int, fn.DBValue(parms("StartingYear")))
             db.AddParameter("@CurrencyID", SqlDbType.VarChar, 10, fn.DBValue(parms("CurrencyID")), 0, 0)
-            db.AddParameter("@LaborExpense", SqlDbType.Int, iLaborExpense)
+            db.AddParameter("@LaborExpense", SqlDbType.Int, CObj(iLaborExpense))
             db.AddParameter("@IncludeNonBillable", SqlDbType.Int, fn.DBValue(parms("IncludeNonBillable")))
             db.AddParameter("@IncludeDoNotPostWIP", SqlDbType.Int, fn.DBValue(parms("IncludeDoNotPostWIP")))
             db.AddParameter("@UserKey", SqlDbType.Int, userKey)

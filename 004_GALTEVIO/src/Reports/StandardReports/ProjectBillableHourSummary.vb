@@ -4,6 +4,8 @@ Imports com.TheSilentGroup.Fluorine
 Namespace Reports.StandardReports
 Public Class ProjectBillableHourSummary
     Inherits Framework.StandardReportBase
+    Private General As New GALTEVIO.Framework.Functions
+    Private db As GALTEVIO.Framework.DAL = d
 
 #Region " public mProjectBillableHourSummary(ByVal Request As ASObject) As ASObject "
 
@@ -24,12 +26,12 @@ Public Class ProjectBillableHourSummary
 
         dbTeam.Load("user", userKey, False)
 
-        Dim glCompanies As String = Functions.OverrideBlank(parms("GLCompanyKeys"), "")
+        Dim glCompanies As String = OverrideBlank(parms("GLCompanyKeys"), "")
 
-        Dim departmentKeys As String = Functions.OverrideBlank(parms("DepartmentKeys"), "")
-        Dim officeKeys As String = Functions.OverrideBlank(parms("OfficeKeys"), "")
-        Dim userKeys As String = Functions.OverrideBlank(parms("UserKeys"), "")
-        Dim teams As String = Functions.OverrideBlank(parms("TeamKeys"), "")
+        Dim departmentKeys As String = OverrideBlank(parms("DepartmentKeys"), "")
+        Dim officeKeys As String = OverrideBlank(parms("OfficeKeys"), "")
+        Dim userKeys As String = OverrideBlank(parms("UserKeys"), "")
+        Dim teams As String = OverrideBlank(parms("TeamKeys"), "")
         Dim googleFinancials As Boolean = parms("GoogleFinancials")
 
         Dim oficeNames As String = ""

@@ -30,8 +30,8 @@ Namespace Reports.StandardReports
 
             d.RemoveParameters(False)
             d.AddParameter("@CompanyKey", SqlDbType.Int, Me.companyKey)
-            d.AddParameter("@UserKey", SqlDbType.Int, lUser)
-            d.AddParameter("@DepartmentKey", SqlDbType.Int, lDept)
+            d.AddParameter("@UserKey", SqlDbType.Int, CObj(lUser))
+            d.AddParameter("@DepartmentKey", SqlDbType.Int, CObj(lDept))
             d.AddParameter("@GroupByDept", SqlDbType.TinyInt, bGroupByDept)
             d.AddParameter("@StartDate", SqlDbType.SmallDateTime, 16, u.DBValue(startDate), 0, 0)
             d.AddParameter("@EndDate", SqlDbType.SmallDateTime, 16, u.DBValue(endDate), 0, 0)

@@ -13,6 +13,7 @@ Namespace Reports.StandardReports
 ''' </summary>
 Public Class ProjectBillingWorksheet
 	Inherits GALTEVIO.Reports.Framework.StandardReportBase
+	Private db As GALTEVIO.Framework.DAL = d
 
 	''' <summary>
 	''' Set only when an invoice number is given. 0 means the number did not resolve.

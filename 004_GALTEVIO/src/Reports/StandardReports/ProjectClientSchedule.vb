@@ -19,7 +19,7 @@ Namespace Reports.StandardReports
 				Return Me.response
 			End If
 
-			Dim includePlanStartDate As Boolean = GALTEVIO.u.OverrideBlank(parms("includePlanStartDate"), False)
+			Dim includePlanStartDate As Boolean = Helper.OverrideBlank(parms("includePlanStartDate"), False)
 
 			MyBase.reportName = "ProjectClientSchedule"
 			Me.rpt = New rptProjectClientSchedule
@@ -39,8 +39,8 @@ Namespace Reports.StandardReports
 
 			Dim row As DataRow
 
-			Dim includeAssignedUsers As Boolean = GALTEVIO.u.OverrideBlank(parms("includeAssignedUsers"), False)
-			Me.initialsOnly = GALTEVIO.u.OverrideBlank(parms("initialsOnly"), False)
+			Dim includeAssignedUsers As Boolean = Helper.OverrideBlank(parms("includeAssignedUsers"), False)
+			Me.initialsOnly = Helper.OverrideBlank(parms("initialsOnly"), False)
 
 			If includeAssignedUsers Then
 				Dim assignedUsers As Array = parms("assignedUsers")
@@ -49,8 +49,8 @@ Namespace Reports.StandardReports
 						Dim htUser As fluorine.ASObject = assignedUsers(idxUser)
 						If Not htUser Is Nothing Then
 							row = dtAssignedUsers.NewRow
-							row("TaskKey") = GALTEVIO.u.OverrideBlank(htUser("TaskKey"), 0, "")
-							row("UserKey") = GALTEVIO.u.OverrideBlank(htUser("UserKey"), 0, "")
+							row("TaskKey") = Helper.OverrideBlank(htUser("TaskKey"), 0, "")
+							row("UserKey") = Helper.OverrideBlank(htUser("UserKey"), 0, "")
 							dtAssignedUsers.Rows.Add(row)
 						End If
 					Next
@@ -60,8 +60,8 @@ Namespace Reports.StandardReports
 				' the database instead.
 				If parms("userList") Is Nothing Then
 					MyBase.d.RemoveParameters()
-					MyBase.d.AddParameter("@ProjectKey", GALTEVIO.u.OverrideBlank(parms("projectKey"), 0, ""))
-					userList = GALTEVIO.u.getArrayFromDataTable(MyBase.d.ExecuteDataTable("spProjectLoadAssignedUsers"))
+					MyBase.d.AddParameter("@ProjectKey", Helper.OverrideBlank(parms("projectKey"), 0, ""))
+					userList = Helper.getArrayFromDataTable(MyBase.d.ExecuteDataTable("spProjectLoadAssignedUsers"))
 				Else
 					userList = parms("userList")
 				End If
@@ -70,9 +70,9 @@ Namespace Reports.StandardReports
 						Dim htUser As fluorine.ASObject = userList(idxUser)
 						If Not htUser Is Nothing Then
 							row = dtUserList.NewRow
-							row("UserKey") = GALTEVIO.u.OverrideBlank(htUser("UserKey"), 0, "")
-							row("Initials") = GALTEVIO.u.OverrideBlank(htUser("Initials"))
-							row("UserName") = GALTEVIO.u.OverrideBlank(htUser("UserName"))
+							row("UserKey") = Helper.OverrideBlank(htUser("UserKey"), 0, "")
+							row("Initials") = Helper.OverrideBlank(htUser("Initials"))
+							row("UserName") = Helper.OverrideBlank(htUser("UserName"))
 							dtUserList.Rows.Add(row)
 						End If
 					Next
@@ -103,17 +103,17 @@ Namespace Reports.StandardReports
 					ht = tasks(i)
 					If Not ht Is Nothing Then
 						row = dt.NewRow
-						row("TaskKey") = GALTEVIO.u.OverrideBlank(ht("TaskKey"), 0, "")
-						row("TaskName") = GALTEVIO.u.OverrideBlank(ht("TaskName"))
-						row("Description") = GALTEVIO.u.OverrideBlank(ht("Description"))
-						row("PlanStart") = GALTEVIO.u.DBDateValue(ht("PlanStart"), False)
-						row("PlanComplete") = GALTEVIO.u.DBDateValue(ht("PlanComplete"), False)
-						row("ProjectOrder") = GALTEVIO.u.OverrideBlank(ht("ProjectOrder"), 0, "")
-						row("DueBy") = GALTEVIO.u.OverrideBlank(ht("DueBy"))
-						row("TaskType") = GALTEVIO.u.OverrideBlank(ht("TaskType"), 0, "")
+						row("TaskKey") = Helper.OverrideBlank(ht("TaskKey"), 0, "")
+						row("TaskName") = Helper.OverrideBlank(ht("TaskName"))
+						row("Description") = Helper.OverrideBlank(ht("Description"))
+						row("PlanStart") = Helper.DBDateValue(ht("PlanStart"), False)
+						row("PlanComplete") = Helper.DBDateValue(ht("PlanComplete"), False)
+						row("ProjectOrder") = Helper.OverrideBlank(ht("ProjectOrder"), 0, "")
+						row("DueBy") = Helper.OverrideBlank(ht("DueBy"))
+						row("TaskType") = Helper.OverrideBlank(ht("TaskType"), 0, "")
 
 						If includeAssignedUsers Then
-							row("AssignedUsers") = Me.getAssignedUsers(GALTEVIO.u.OverrideBlank(ht("TaskKey"), 0, ""))
+							row("AssignedUsers") = Me.getAssignedUsers(Helper.OverrideBlank(ht("TaskKey"), 0, ""))
 						End If
 
 						dt.Rows.Add(row)
@@ -121,7 +121,7 @@ Namespace Reports.StandardReports
 				Next
 			End If
 
-			Dim teamKey As Long = GALTEVIO.u.OverrideBlank(Me.parms("teamKey"), 0, "")
+			Dim teamKey As Long = Helper.OverrideBlank(Me.parms("teamKey"), 0, "")
 			Dim teamName As String = ""
 			If teamKey > 0 Then
 				Me.d.RemoveParameters()
@@ -141,11 +141,11 @@ Namespace Reports.StandardReports
 
 			Me.rpt.DataSource = Me.dv
 
-			Me.rpt.clientLabel = GALTEVIO.u.OverrideBlank(parms("clientLabel"), "Client")
-			Me.rpt.clientFullName = GALTEVIO.u.OverrideBlank(parms("clientFullName"))
-			Me.rpt.projectFullName = GALTEVIO.u.OverrideBlank(parms("projectFullName"))
+			Me.rpt.clientLabel = Helper.OverrideBlank(parms("clientLabel"), "Client")
+			Me.rpt.clientFullName = Helper.OverrideBlank(parms("clientFullName"))
+			Me.rpt.projectFullName = Helper.OverrideBlank(parms("projectFullName"))
 			Me.rpt.includeAssignedUsers = includeAssignedUsers
-			Me.rpt.includeDueComment = GALTEVIO.u.OverrideBlank(parms("includeDueComment"), False)
+			Me.rpt.includeDueComment = Helper.OverrideBlank(parms("includeDueComment"), False)
 			Me.rpt.includePlanStartDate = includePlanStartDate
 			Me.rpt.teamName = teamName
 
@@ -171,15 +171,15 @@ Namespace Reports.StandardReports
 				Dim arrUsers As New ArrayList
 				Dim userKey As Long
 				For Each drv As DataRowView In Me.dvAssignedUsers
-					userKey = GALTEVIO.u.OverrideNull(drv("UserKey"), 0)
+					userKey = Helper.OverrideNull(drv("UserKey"), 0)
 					' A user key with no entry in the user list is skipped. If a key appears more
 					' than once, only the first matching row is used.
 					Me.dvUserList.RowFilter = "UserKey = " & userKey
 					If Me.dvUserList.Count > 0 Then
 						If Me.initialsOnly Then
-							arrUsers.Add(GALTEVIO.u.OverrideNull(Me.dvUserList(0)("Initials")))
+							arrUsers.Add(Helper.OverrideNull(Me.dvUserList(0)("Initials")))
 						Else
-							arrUsers.Add(GALTEVIO.u.OverrideNull(Me.dvUserList(0)("UserName")))
+							arrUsers.Add(Helper.OverrideNull(Me.dvUserList(0)("UserName")))
 						End If
 					End If
 				Next

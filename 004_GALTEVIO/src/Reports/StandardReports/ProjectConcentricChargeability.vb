@@ -107,7 +107,7 @@ Namespace Reports.StandardReports
 				d.AddParameter("@Month", SqlDbType.Int, tmpCurMo)
 				d.AddParameter("@NumberOfMonths", SqlDbType.Int, tmpCurNbrOfMo)
 				d.AddParameter("@IncludeNonBillable", SqlDbType.TinyInt, u.OverrideBlank(parms("IncludeNonBillable"), 0L, ""))
-				d.AddParameter("@ActiveOnly", SqlDbType.TinyInt, 0)
+				d.AddParameter("@ActiveOnly", SqlDbType.TinyInt, CObj(0))
 
 				' US 4517
 				d.AddParameter("@Contractor", u.DBValue(parms("Contractor"), -1L), 0S, 0S)
@@ -136,7 +136,7 @@ Namespace Reports.StandardReports
 					d.AddParameter("@Month", SqlDbType.Int, prevMo)
 					d.AddParameter("@NumberOfMonths", SqlDbType.Int, prevNbrOfMo)
 					d.AddParameter("@IncludeNonBillable", SqlDbType.TinyInt, u.OverrideBlank(parms("IncludeNonBillable"), 0L, ""))
-					d.AddParameter("@ActiveOnly", SqlDbType.TinyInt, 0)
+					d.AddParameter("@ActiveOnly", SqlDbType.TinyInt, CObj(0))
 
 					' US 4517
 					d.AddParameter("@Contractor", u.DBValue(parms("Contractor"), -1L), 0S, 0S)

@@ -39,7 +39,7 @@ Namespace Reports.StandardReports
 			' or the print culture is 14337.
 			If nUsesCurrencySymbol = 0 Or nPrintCulture = 14337 Then bRemoveCurrencyFormats = True
 
-			d.AddParameter("@EstimateKey", Data.SqlDbType.Int, parms.Item("EstimateKey"))
+			d.AddParameter("@EstimateKey", System.Data.SqlDbType.Int, parms.Item("EstimateKey"))
 			dv = d.ExecuteDataView("sptEstimateReportHeader")
 			If d.Populated Then
 

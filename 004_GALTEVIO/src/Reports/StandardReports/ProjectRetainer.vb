@@ -13,6 +13,7 @@ Namespace Reports.StandardReports
     ''' </summary>
     Public Class ProjectRetainer
         Inherits Framework.StandardReportBase
+        Private db As GALTEVIO.Framework.DAL = d
 
         Public Overrides Function run(ByVal request As ASObject) As ASObject
             If Me.initReport(request, False, False) Then

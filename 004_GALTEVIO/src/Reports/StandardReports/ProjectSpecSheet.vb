@@ -6,6 +6,7 @@ Imports GrapeCity.ActiveReports
 
 Namespace Reports.StandardReports
 Public Class ProjectSpecSheet : Inherits StandardReportBase
+    Private dbCommand As GALTEVIO.Framework.DAL = d
 
     Public Overrides Function run(ByVal request As ASObject) As ASObject
         ' Any value other than a true aspxCaller is treated as False and passed to initReport.

@@ -9,6 +9,7 @@ Namespace Reports.StandardReports
 ''' Scoreboard over a date range; every option chosen is also added as a printed condition line.
 ''' </summary>
 Public Class ProjectSummaryScoreboard : Inherits StandardReportBase
+    Private dbCommand As GALTEVIO.Framework.DAL = d
 
 	Public Overrides Function run(ByVal request As ASObject) As ASObject
 		' Translations for the condition labels; the numbers in the addCondition strings below

@@ -5,6 +5,7 @@ Namespace Reports.StandardReports
 	
 	Public Class PurchasingCheckRunProof
 		Inherits GALTEVIO.Reports.Framework.StandardReportBase
+		Private cdo As GALTEVIO.Framework.DAL = d
 	
 		Public Overrides Function run(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
 

@@ -6,6 +6,7 @@ Namespace Reports.StandardReports
 	
 	Public Class PurchasingPrintChecks
 		Inherits GALTEVIO.Reports.Framework.StandardReportBase
+		Private cdo As GALTEVIO.Framework.DAL = d
 	
 		Public Overrides Function run(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
 

@@ -5,6 +5,8 @@ Namespace Reports.StandardReports
 
     Public Class PurchasingPurchaseOrder
         Inherits GALTEVIO.Reports.Framework.StandardReportBase
+        Private dbpref As New GALTEVIO.Framework.Functions
+        Private cdo As GALTEVIO.Framework.DAL = d
          
         Public Overrides Function run(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
 

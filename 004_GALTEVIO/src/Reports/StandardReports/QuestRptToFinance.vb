@@ -14,6 +14,7 @@ Namespace Reports.StandardReports
     ''' </summary>
     Public Class QuestRptToFinance
         Inherits Framework.StandardReportBase
+        Private db As GALTEVIO.Framework.DAL = d
 
         Public Overrides Function run(ByVal request As ASObject) As ASObject
             ' The condition labels below use the keys loaded here, as "|key|default text|value". A
@@ -62,7 +63,7 @@ Namespace Reports.StandardReports
                 Dim dvAttDetails As DataView = reportDS.Tables(2).DefaultView
 
                 ' One WebDAV client is built and reused for every attachment link.
-                Dim options As GALTEVIO.Framework.WebDAVServerOptions = Framework.WebDAVServer.GetWebDAVServerOptions(companyKey, 0)
+                Dim options As GALTEVIO.Framework.WebDAVServerOptions = Helper.GetWebDAVServerOptions(companyKey, 0)
                 Dim webAPI As GALTEVIO.Framework.AmazonWebDAV = GALTEVIO.Framework.AmazonWebDAV.getAmazonWD(userKey, companyKey, Nothing, options, Nothing)
                 Dim linkPath As String
                 Dim fileName As String

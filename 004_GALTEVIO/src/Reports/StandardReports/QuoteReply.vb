@@ -9,6 +9,8 @@ Namespace Reports.StandardReports
     ''' </summary>
     Public Class QuoteReply
         Inherits Framework.StandardReportBase
+        Private preferences As New GALTEVIO.Framework.Functions
+        Private db As GALTEVIO.Framework.DAL = d
         Public Overrides Function run(ByVal request As ASObject) As ASObject
             If Me.initReport(request, False, False) Then
                 reportName = "QuoteReply"

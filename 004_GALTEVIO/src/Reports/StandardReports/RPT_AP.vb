@@ -5,6 +5,7 @@ Namespace Reports.StandardReports
 
 Public Class APVendorInvoiceDetail
 	Inherits StandardReportBase
+	Private Database As GALTEVIO.Framework.DAL = d
 	
 	Public Overrides Function run(request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 		MyBase.loadLanguage("{'S_34949':{'text':'Only Paid Invoices','DE':'Nur bezahlte Rechnungen','stringKey':34949,'ES':'Solo facturas pagadas','FR':'Seules les factures payées'},'S_34948':{'text':'Approver: ','DE':'Genehmiger: ','stringKey':34948,'ES':'Aprobador: ','FR':'Approbateur: '},'S_34953':{'text':'Only Invoices Billed to Client','DE':'Nur Rechnungen, die dem Kunden in Rechnung gestellt werden','stringKey':34953,'ES':'Solo facturas facturadas al cliente','FR':'Seules les factures facturées au client'},'S_34952':{'text':'Open Invoices Only','DE':'Nur Rechnungen öffnen','stringKey':34952,'ES':'Abrir solo facturas','FR':'Factures ouvertes uniquement'},'S_34951':{'text':'Invoice Date <= ','DE':'Rechnungsdatum ','stringKey':34951,'ES':'Fecha de la factura <- ','FR':'Date de la facture '},'S_34950':{'text':'Invoice Date >= ','DE':'Rechnungsdatum >= ','stringKey':34950,'ES':'Fecha de la factura >- ','FR':'Date de la facture '},'S_34955':{'text':'Home Currency','DE':'Home Währung','stringKey':34955,'ES':'Moneda local','FR':'Monnaie d’accueil'},'S_34954':{'text':'Currency = ','DE':'Währung = ','stringKey':34954,'ES':'Moneda ? ','FR':'Monnaie '},'S_34943':{'text':'Status: Rejected','DE':'Status: Abgelehnt','stringKey':34943,'ES':'Estado: Rechazado','FR':'Statut: Rejeté'},'S_34942':{'text':'Status: Sent for Approval','DE':'Status: Zur Genehmigung gesendet','stringKey':34942,'ES':'Estado: Enviado para aprobación','FR':'Statut: Envoyé pour approbation'},'S_34941':{'text':'Status: Not Sent For Approval','DE':'Status: Nicht zur Genehmigung gesendet','stringKey':34941,'ES':'Estado: No enviado para aprobación','FR':'Statut: Non envoyé pour approbation'},'S_34940':{'text':'Vendor: ','DE':'Anbieter: ','stringKey':34940,'ES':'Proveedor: ','FR':'Fournisseur: '},'S_34947':{'text':'Company: ','DE':'Unternehmen: ','stringKey':34947,'ES':'Empresa: ','FR':'Société: '},'S_34946':{'text':'Office Name: ','DE':'Name des Büros: ','stringKey':34946,'ES':'Nombre de la oficina: ','FR':'Nom du bureau: '},'S_34945':{'text':'Status: Posted','DE':'Status: Gepostet','stringKey':34945,'ES':'Estado: Registrado','FR':'Statut: Publié'},'S_34944':{'text':'Status: Approved, Not Posted','DE':'Status: Genehmigt, nicht gepostet','stringKey':34944,'ES':'Estatus: Aprobado, No Publicado','FR':'Statut: Approuvé, non affiché'}}")
@@ -23,7 +24,7 @@ Public Class APVendorInvoiceDetail
 		Dim sQuery As String="Select * from vVoucherDetail Where CompanyKey = " & companyKey
 		If OverrideBlank(parms("VendorKey"), 0, "") > 0 Then
 			sQuery &= " and VendorKey = " & OverrideBlank(parms("VendorKey"), 0, "")
-			addCondition("|34940|Vendor: |" & Framework.UiTools.GetCompanyName(parms("VendorKey")), 100)
+			addCondition("|34940|Vendor: |" & Helper.GetCompanyName(parms("VendorKey")), 100)
 		End If
 		If OverrideBlank(parms("Status"), 0, "") > 0 Then
 			Select Case parms("Status")
@@ -46,16 +47,16 @@ Public Class APVendorInvoiceDetail
 		End If
 		If OverrideBlank(parms("OfficeKey"), 0, "")  > 0 Then
 			sQuery &= " and OfficeKey = " & OverrideBlank(parms("OfficeKey"), 0, "")
-			addCondition("|34946|Office Name: |" & Framework.UiTools.GetOfficeName(parms("OfficeKey")), 100)
+			addCondition("|34946|Office Name: |" & Helper.GetOfficeName(parms("OfficeKey")), 100)
 		End If
 		If OverrideBlank(parms("GLCompanyKey"), 0, "") > 0 Then
 			sQuery &= " and GLCompanyKey = " & OverrideBlank(parms("GLCompanyKey"), 0, "")
-			addCondition("|34947|Company: |" & Framework.UiTools.GetGLCompanyName(parms("GLCompanyKey")), 100)
+			addCondition("|34947|Company: |" & Helper.GetGLCompanyName(parms("GLCompanyKey")), 100)
 		End If
 		If ch Then sQuery &= " and GLCompanyKey in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") "
 		If OverrideBlank(parms("Approver"), 0, "") > 0 Then
 			sQuery &= " and ApprovedByKey = " & OverrideBlank(parms("Approver"), 0, "")
-			addCondition("|34948|Approver: |" & Framework.UiTools.GetUserName(parms("Approver")), 100)
+			addCondition("|34948|Approver: |" & Helper.GetUserName(parms("Approver")), 100)
 		End If
 		
 		'check paid by client parameter
@@ -126,6 +127,7 @@ End Class
 
 Public Class APPurchaseOrderListing
 	Inherits StandardReportBase
+	Private Database As GALTEVIO.Framework.DAL = d
 	
 	Public Overrides Function run(request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 		MyBase.loadLanguage("{'S_34933':{'text':'Vendor: ','DE':'Anbieter: ','stringKey':34933,'ES':'Proveedor: ','FR':'Fournisseur: '},'S_34932':{'text':'PO Number like: ','DE':'PO-Nummer wie: ','stringKey':34932,'ES':'Número de pedido como: ','FR':'Numéro PO comme: '},'S_34937':{'text':'Only Open Orders','DE':'Nur offene Aufträge','stringKey':34937,'ES':'Sólo órdenes abiertas','FR':'Seules les commandes ouvertes'},'S_34936':{'text':'Overbilled Lines Only','DE':'Nur überrechnungte Linien','stringKey':34936,'ES':'Solo líneas sobrefacturadas','FR':'Lignes surfacturées seulement'},'S_34935':{'text':'PO Date <= ','DE':'PO-Datum ','stringKey':34935,'ES':'Fecha de pedido de compra <- ','FR':'Po Date '},'S_34934':{'text':'PO Date >= ','DE':'PO-Datum >= ','stringKey':34934,'ES':'Fecha del pedido de compra >- ','FR':'Date PO '},'S_34939':{'text':'Home Currency','DE':'Home Währung','stringKey':34939,'ES':'Moneda local','FR':'Monnaie d’accueil'},'S_34938':{'text':'Currency = ','DE':'Währung = ','stringKey':34938,'ES':'Moneda ? ','FR':'Monnaie '}}")
@@ -147,7 +149,7 @@ Public Class APPurchaseOrderListing
 		Else
 			If OverrideBlank(parms("VendorKey"), 0, "") > 0 Then
 				sQuery &= " and VendorKey = " & OverrideBlank(parms("VendorKey"), 0, "")
-				addCondition("|34933|Vendor: |" & Framework.UiTools.GetCompanyName(parms("VendorKey")), 100)
+				addCondition("|34933|Vendor: |" & Helper.GetCompanyName(parms("VendorKey")), 100)
 			End If
 			If ValueExists(parms("StartDate")) Then
 				sQuery &= " and PODate >= '" & SQLEscape(parms("StartDate")) & "'"

@@ -8,6 +8,7 @@ Imports GALTEVIO.Enumerations
 Namespace Reports.StandardReports
     Public Class SecurityGroups
         Inherits StandardReportBase
+        Private db As GALTEVIO.Framework.DAL = d
 
         Public Sub New()
             MyBase.New()

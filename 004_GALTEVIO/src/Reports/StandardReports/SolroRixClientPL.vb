@@ -65,7 +65,7 @@ Namespace Reports.StandardReports
                 d.RemoveParameters()
 
                 d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
-                d.AddParameter("@AddUsers", SqlDbType.Int, 1)
+                d.AddParameter("@AddUsers", SqlDbType.Int, CObj(1))
 
                 If useGLCompany Then
                     d.AddParameter("@GLCompanyKey", glCompanyKey)
@@ -123,7 +123,7 @@ Namespace Reports.StandardReports
                 d.RemoveParameters()
 
                 d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
-                d.AddParameter("@AddUsers", SqlDbType.Int, 1)
+                d.AddParameter("@AddUsers", SqlDbType.Int, CObj(1))
 
                 If useGLCompany Then
                     d.AddParameter("@GLCompanyKey", glCompanyKey)

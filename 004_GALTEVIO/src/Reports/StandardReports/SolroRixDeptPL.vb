@@ -11,6 +11,8 @@ Namespace Reports.StandardReports
   ''' </summary>
   Public Class SolroRixDeptPL
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private gl As New GALTEVIO.Framework.Functions
+    Private db As GALTEVIO.Framework.DAL = d
 
     Private useGLCompany As Boolean
     Private glReportLogo As String = String.Empty

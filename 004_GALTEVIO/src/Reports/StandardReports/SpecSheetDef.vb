@@ -10,6 +10,7 @@ Namespace Reports.StandardReports
   ''' </summary>
   Public Class SpecSheetDef
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private UTIL As GALTEVIO.Framework.Utilities = Me
 
     Public Overrides Function run(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 

@@ -5,6 +5,7 @@ Imports com.TheSilentGroup.Fluorine
 Namespace Reports.StandardReports
 	Public Class TaskAssignmentSheet
 		Inherits StandardReportBase
+		Private db As GALTEVIO.Framework.DAL = d
 		Public Sub New()
 			MyBase.New()
 		End Sub

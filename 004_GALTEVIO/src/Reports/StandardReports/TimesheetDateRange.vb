@@ -6,6 +6,7 @@ Imports System.Data
 Namespace Reports.StandardReports
 	Public Class TimesheetDateRange
 		Inherits StandardReportBase
+		Private db As GALTEVIO.Framework.DAL = d
 		Public Sub New()
 			MyBase.New()
 		End Sub

@@ -10,6 +10,7 @@ Namespace Reports.StandardReports
 ''' </summary>
 Public Class TrafficProjectStatus
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
     Public Sub New()
 
     End Sub

@@ -8,6 +8,7 @@ Namespace Reports.StandardReports
 ''' </summary>
 Public Class TrafficProjectTasks
     Inherits GALTEVIO.Reports.Framework.StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
     Public Sub New()
 
     End Sub

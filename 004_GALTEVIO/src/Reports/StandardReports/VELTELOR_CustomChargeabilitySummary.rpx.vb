@@ -2,10 +2,10 @@ Namespace Reports.StandardReports
 Partial Public Class rptVELTELORChargeabilitySummary
     Inherits GALTEVIO.Reports.Framework.ActiveReportBase
 
-    Private WithEvents C_BillableHours, D_BillableHours, D_HoursNonBillableClient, D_HoursNonBillableInternal, D_HoursTotal, D_BilledAndUnbilledRevenue, D_AverageBillRate As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private WithEvents C_BillablePercentOfHoursWorked, C_HoursNonBillableClient, C_HoursNonBillableInternal, C_HoursTotal, C_BilledAndUnbilledRevenue, C_AverageBillRate As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private WithEvents GT_BillablePercentOfHoursWorked, GT_BillableHours, GT_HoursNonBillableClient, GT_HoursNonBillableInternal, GT_HoursTotal, GT_BilledAndUnbilledRevenue, GT_AverageBillRate As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private WithEvents M_BillablePercentOfHoursWorked, M_BillableHours, M_HoursNonBillableClient, M_HoursNonBillableInternal, M_HoursTotal, M_BilledAndUnbilledRevenue, M_AverageBillRate As GrapeCity.ActiveReports.SectionReportModel.TextBox
+    Private WithEvents C_BillableHours As GrapeCity.ActiveReports.SectionReportModel.TextBox
+    Private WithEvents C_BillablePercentOfHoursWorked As GrapeCity.ActiveReports.SectionReportModel.TextBox
+    Private WithEvents GT_BillablePercentOfHoursWorked As GrapeCity.ActiveReports.SectionReportModel.TextBox
+    Private WithEvents M_BillablePercentOfHoursWorked As GrapeCity.ActiveReports.SectionReportModel.TextBox
 
   Private Sub Detail_Format(sender As System.Object, e As System.EventArgs) Handles Detail.Format
 

@@ -7,6 +7,7 @@ Namespace Reports.StandardReports
 ''' lines come from spRptWIPPosting.
 ''' </summary>
 Public Class WIPPost : Inherits StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
   Public Overrides Function run(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
     loadLanguage("{'S_35500':{'text':'Posting Date: ','DE':'Buchungsdatum: ','stringKey':35500,'ES':'Fecha de contabilización: ','FR':'Date d’affichage: '},'S_35501':{'text':'Select Transactions Through: ','DE':'Wählen Sie Transaktionen durch: ','stringKey':35501,'ES':'Seleccione Transacciones a través de: ','FR':'Sélectionnez les transactions par : '}}")
     Dim aspxCaller As Boolean = OverrideBlank(request("aspxCaller"), False)

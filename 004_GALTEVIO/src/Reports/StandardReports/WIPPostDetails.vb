@@ -6,6 +6,7 @@ Namespace Reports.StandardReports
 ''' Lists the accrual-basis transactions of one WIP posting using the rptWIPPost layout.
 ''' </summary>
 Public Class WIPPostDetails : Inherits StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
   Public Overrides Function run(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
     Dim aspxCaller As Boolean = OverrideBlank(request("aspxCaller"), False)
     If Not initReport(request, aspxCaller) Then Return response

@@ -7,6 +7,7 @@ Namespace Reports.StandardReports
 ''' and it is mapped to a message instead of listing rows.
 ''' </summary>
 Public Class WIPPrePost : Inherits StandardReportBase
+    Private db As GALTEVIO.Framework.DAL = d
   Public Overrides Function run(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
     loadLanguage("{'S_35503':{'text':'Select Transactions Through: ','DE':'Wählen Sie Transaktionen durch: ','stringKey':35503,'ES':'Seleccione Transacciones a través de: ','FR':'Sélectionnez les transactions par : '},'S_35502':{'text':'Posting Date: ','DE':'Buchungsdatum: ','stringKey':35502,'ES':'Fecha de contabilización: ','FR':'Date d’affichage: '}}")
     Dim aspxCaller As Boolean = OverrideBlank(request("aspxCaller"), False)

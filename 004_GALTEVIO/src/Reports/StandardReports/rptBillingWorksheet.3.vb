@@ -66,41 +66,6 @@ Partial Public Class rptBillingWorksheet
 
 #Region "Internal Functions"
 
-	''' <summary>
-	''' Controls here are named again as plain string keys in the language table passed to
-	''' loadLanguage. If one is renamed without changing its key there, the compiler cannot catch
-	''' the mismatch.
-	''' </summary>
-	Private Property TextBox1 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox2 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox3 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox4 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox5 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox8 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox10 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox11 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox13 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox14 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox15 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox16 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox20 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox24 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox28 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox32 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox33 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox34 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox35 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	''' <summary>
-	''' This exact spelling is also the key used in the language table. Rename both together or
-	''' neither.
-	''' </summary>
-	Private Property txtTotalQuanitity As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property txtTotalCost As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property txtTotalBillableCost As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property txtTotalAmountBilled As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property txtTotalUnbilledAmount As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property TextBox40 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-	Private Property txtCurrencySummary As GrapeCity.ActiveReports.SectionReportModel.TextBox
 
 	''' <summary>
 	''' Constructor for class

@@ -8,6 +8,7 @@ Imports System.Drawing.Printing
 Namespace Reports.StandardReports
 Partial Public Class rptBillingWorksheet
     Inherits ActiveReportBase
+    Private oDB As GALTEVIO.Framework.DAL = d
 
     Private Sub rptBillingWorksheet_ReportStart(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ReportStart
         ' The report logo is only replaced when a company logo is configured.

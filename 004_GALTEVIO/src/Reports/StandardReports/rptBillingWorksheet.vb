@@ -44,6 +44,7 @@ Namespace Reports.StandardReports
         ''' </summary>
         Public customizationSelnorex As Boolean
         Public customizationSideways As Boolean
+        Public customizationSpark44 As Boolean
 
         Public useBillingTitles As Boolean
         Public dvTrans As System.Data.DataView

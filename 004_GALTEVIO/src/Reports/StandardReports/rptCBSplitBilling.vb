@@ -748,11 +748,11 @@ Public Class rptCBSplitBilling
             .Bottom = 0
         End With
 
-        sLogoPath = GALTEVIO.Common.LogoPath(rootPath, "", Nothing)
+        sLogoPath = Helper.LogoPath(rootPath, "", Nothing)
 
         ' The image file has no extension, for example "invoice7" for key 7. If the file is
         ' missing, no background is drawn and the page header stays at height 0.
-        If GALTEVIO.Common.FileExists(sLogoPath & "invoice" & mlInvoiceTemplateKey) Then
+        If Helper.FileExists(sLogoPath & "invoice" & mlInvoiceTemplateKey) Then
 
             Dim aByte As Byte() = IO.File.ReadAllBytes(sLogoPath & "invoice" & mlInvoiceTemplateKey)
 

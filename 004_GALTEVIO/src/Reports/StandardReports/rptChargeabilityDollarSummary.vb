@@ -5,6 +5,7 @@ Namespace Reports.StandardReports
 ''' </summary>
 Public Class rptChargeabilityDollarSummary
     Inherits GALTEVIO.Reports.Framework.ActiveReportBase
+    Private k As GALTEVIO.Framework.Utilities = m
 
     ''' <summary>
     ''' These are read only in ReportStart. Changing them after the report has started has no effect

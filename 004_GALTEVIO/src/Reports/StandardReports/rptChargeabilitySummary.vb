@@ -2,6 +2,7 @@ Imports GrapeCity.ActiveReports.SectionReportModel
 
 Namespace Reports.StandardReports
 Public Class rptChargeabilitySummary
+    Private k As GALTEVIO.Framework.Utilities = m
     Public Sub New()
         MyBase.New()
         InitializeComponent()

@@ -84,25 +84,6 @@ Partial Public Class rptEstimate
     Private WithEvents GroupFooter1 As GrapeCity.ActiveReports.SectionReportModel.GroupFooter = Nothing
     Private WithEvents EstimateFooter As GrapeCity.ActiveReports.SectionReportModel.GroupFooter = Nothing
     Private WithEvents ReportFooter As GrapeCity.ActiveReports.SectionReportModel.ReportFooter = Nothing
-    ''' <summary>
-    ''' These are auto-implemented properties rather than fields, but they also start as Nothing.
-    ''' Their names also appear as keys in the language table.
-    ''' </summary>
-    Private Property txtLaborTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtExpensesTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtEstimateTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtSalesTaxAmountO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtSalesTaxSubtotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtSalesTax2AmountO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtGrandTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtContingencyO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtContGrandTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtClientProjectNumber As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApproverSign As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApprover2Sign As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApprover2 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApproverDate As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApprover2Date As GrapeCity.ActiveReports.SectionReportModel.TextBox
 
     ''' <summary>
     ''' Builds the report's sections and controls, then loads the translated labels.

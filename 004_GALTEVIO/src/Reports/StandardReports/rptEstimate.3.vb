@@ -165,8 +165,8 @@ Namespace Reports.StandardReports
                     If miEstBreakoutExpenses = 0 And miNumExpenses > 1 Then miEstBreakoutExpenses = 1  'Also force breakout expenses to be on if user allowed multiple expense details and forgot to set the breakoutsetting.
                 End If
             End If
-            txtEstimateDate.Value = m.FormatDate(Fields("EstimateDate").Value, culture, m.mock.FormatDateTypes.Date)
-            txtDeliveryDate.Value = m.FormatDate(Fields("DeliveryDate").Value, culture, m.mock.FormatDateTypes.Date)
+            txtEstimateDate.Value = m.FormatDate(Fields("EstimateDate").Value, culture, m.FormatDateTypes.Date)
+            txtDeliveryDate.Value = m.FormatDate(Fields("DeliveryDate").Value, culture, m.FormatDateTypes.Date)
 
             ' This must run after the delivery date is formatted. An empty date moves the estimate
             ' date up into the delivery date's slot.
@@ -319,7 +319,7 @@ Namespace Reports.StandardReports
                         ' time zone conversion is done.
                         txtApproverDate.Value = localize("|35871|Approved on |") & CDate(Fields("InternalApproval").Value).ToString("MMMM d, yyyy HH:mm tt") & " ET"
                     Else
-                        txtApproverDate.Value = localize("|35871|Approved on |") & m.FormatDate(Fields("InternalApproval").Value, culture, m.mock.FormatDateTypes.Date)
+                        txtApproverDate.Value = localize("|35871|Approved on |") & m.FormatDate(Fields("InternalApproval").Value, culture, m.FormatDateTypes.Date)
                     End If
                 End If
 
@@ -334,7 +334,7 @@ Namespace Reports.StandardReports
                     If mbCustomizationSelnorex Then
                         txtApprover2Date.Value = localize("|35871|Approved on |") & CDate(Fields("ExternalApproval").Value).ToString("MMMM d, yyyy HH:mm tt") & " ET"
                     Else
-                        txtApprover2Date.Value = localize("|35871|Approved on |") & m.FormatDate(Fields("ExternalApproval").Value, culture, m.mock.FormatDateTypes.Date)
+                        txtApprover2Date.Value = localize("|35871|Approved on |") & m.FormatDate(Fields("ExternalApproval").Value, culture, m.FormatDateTypes.Date)
                     End If
                 Else
                     If sExternalApproverName.Length = 0 Then

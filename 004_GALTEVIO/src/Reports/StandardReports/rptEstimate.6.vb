@@ -11,7 +11,6 @@ Partial Public Class rptEstimate
 
 #Region " Member Variables "
 
-	Private Property GroupHeader1 As GrapeCity.ActiveReports.SectionReportModel.GroupHeader
 #End Region
 
 #Region " Events "

@@ -15,6 +15,11 @@ Imports GALTEVIO.DTO
 Namespace Reports.StandardReports
     Partial Public Class rptEstimate
         Inherits ActiveReportBase
+        Private ReadOnly Property mDataAccess As GALTEVIO.Framework.DAL
+            Get
+                Return d
+            End Get
+        End Property
 
 #Region "Estimate Data"
 

@@ -66,25 +66,6 @@ Partial Public Class rptEstimateActualized
     Private WithEvents GroupFooter1 As GrapeCity.ActiveReports.SectionReportModel.GroupFooter = Nothing
     Private WithEvents EstimateFooter As GrapeCity.ActiveReports.SectionReportModel.GroupFooter = Nothing
     Private WithEvents ReportFooter As GrapeCity.ActiveReports.SectionReportModel.ReportFooter = Nothing
-    ''' <summary>
-    ''' These are auto-implemented properties rather than fields. They are not WithEvents and, like
-    ''' the fields above, hold Nothing until something assigns them.
-    ''' </summary>
-    Private Property txtLaborTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtExpensesTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtEstimateTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtSalesTaxAmountO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtSalesTaxSubtotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtSalesTax2AmountO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtGrandTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtContingencyO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtContGrandTotalO As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtClientProjectNumber As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApproverSign As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApprover2Sign As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApprover2 As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApproverDate As GrapeCity.ActiveReports.SectionReportModel.TextBox
-    Private Property txtApprover2Date As GrapeCity.ActiveReports.SectionReportModel.TextBox
 
     ''' <summary>
     ''' The constructor builds the layout first and then passes the caption map. Every control field

@@ -1179,7 +1179,7 @@ Partial Public Class rptExpenseReport
         Dim oFunctions As New GALTEVIO.Framework.Functions
         Dim preferencerow As DataRow = oFunctions.GetPreferenceRow(mlCompanyKey)
         ' A null preference counts as 0, and only a value of 1 turns on sales tax lines.
-        If GALTEVIO.Framework.OverrideNull(preferencerow("UseSalesTaxOnExpenseReports"), 0) = 1 Then
+        If OverrideNull(preferencerow("UseSalesTaxOnExpenseReports"), 0) = 1 Then
             useSalesTax = True
         End If
 
@@ -1212,7 +1212,7 @@ Partial Public Class rptExpenseReport
 
         Field9.OutputFormat = sQtyFormat
 
-        msForeignCurrencyID = GALTEVIO.Framework.OverrideBlank(Me.Fields("CurrencyID").Value, "")
+        msForeignCurrencyID = OverrideBlank(Me.Fields("CurrencyID").Value, "")
 
         ' Runs after the quantity and unit cost formats are set, so those assignments do not
         ' overwrite anything it changes.
@@ -1256,7 +1256,7 @@ Partial Public Class rptExpenseReport
         ' Attachments print only when the user's rights include this customization and the
         ' AttachmentRoot setting is not blank. In every other case srDetail is hidden.
         If oRights.hasCustomization("printExpenseReportAttatchments") Then
-            If GALTEVIO.Framework.GetAppSetting("AttachmentRoot").Length = 0 Then
+            If GetAppSetting("AttachmentRoot").Length = 0 Then
                 srDetail.Visible = False
             Else
                 ' The DAL object is reused, so its parameters are reset before the envelope key is
@@ -1301,7 +1301,7 @@ Partial Public Class rptExpenseReport
             ' A tax slot shows only when its Taxable flag is 1 and its tax ID is not blank. Each
             ' slot is checked on its own and switched both on and off, because every detail row
             ' reuses the same controls.
-            If GALTEVIO.Framework.OverrideBlank(Me.Fields("Taxable1").Value, 0, "") = 1 And GALTEVIO.Framework.OverrideBlank(Me.Fields("SalesTax1ID").Value, "").Length > 0 Then
+            If OverrideBlank(Me.Fields("Taxable1").Value, 0, "") = 1 And OverrideBlank(Me.Fields("SalesTax1ID").Value, "").Length > 0 Then
                 txtSalesTax1Amount.Visible = True
                 txtSalesTax1ID.Visible = True
             Else
@@ -1309,7 +1309,7 @@ Partial Public Class rptExpenseReport
                 txtSalesTax1ID.Visible = False
             End If
 
-            If GALTEVIO.Framework.OverrideBlank(Me.Fields("Taxable2").Value, 0, "") = 1 And GALTEVIO.Framework.OverrideBlank(Me.Fields("SalesTax2ID").Value, "").Length > 0 Then
+            If OverrideBlank(Me.Fields("Taxable2").Value, 0, "") = 1 And OverrideBlank(Me.Fields("SalesTax2ID").Value, "").Length > 0 Then
                 txtSalesTax2Amount.Visible = True
                 txtSalesTax2ID.Visible = True
             Else
@@ -1322,8 +1322,8 @@ Partial Public Class rptExpenseReport
         ' The text is cleared when there is no project number, so the previous row's project does
         ' not carry over. For example, number P100 with name "Office move" shows "P100 - Office
         ' move".
-        If GALTEVIO.Framework.OverrideNull(Me.Fields("ProjectNumber").Value).Length > 0 Then
-            Project.Text = GALTEVIO.Framework.OverrideNull(Me.Fields("ProjectNumber").Value) & " - " & GALTEVIO.Framework.OverrideNull(Me.Fields("ProjectName").Value)
+        If OverrideNull(Me.Fields("ProjectNumber").Value).Length > 0 Then
+            Project.Text = OverrideNull(Me.Fields("ProjectNumber").Value) & " - " & OverrideNull(Me.Fields("ProjectName").Value)
         Else
             Project.Text = ""
         End If

@@ -164,20 +164,20 @@ Public Class rptJobJacket
         'Client Header
         txtAddress.Text = GALTEVIO.Reports.Framework.Common.FormatAddress(Fields.Item("Address1").Value, Fields.Item("Address2").Value, Fields.Item("Address3").Value, Fields.Item("City").Value, Fields.Item("State").Value, Fields.Item("PostalCode").Value, Fields.Item("Country").Value)
 
-        If Common.OverrideBlank(Fields.Item("LoggedCompanyName").Value, "").Length > 0 Then
+        If Helper.OverrideBlank(Fields.Item("LoggedCompanyName").Value, "").Length > 0 Then
             txtCompanyName.Text = Fields.Item("LoggedCompanyName").Value
         End If
 
         ' This is assigned after LoggedCompanyName, so GLCompanyName wins when both are non-blank.
         ' When both are blank, the header keeps its design-time text.
-        If Common.OverrideBlank(Fields.Item("GLCompanyName").Value, "").Length > 0 Then
+        If Helper.OverrideBlank(Fields.Item("GLCompanyName").Value, "").Length > 0 Then
             txtCompanyName.Text = Fields.Item("GLCompanyName").Value
         End If
 
         Dim bHasKeyPeople As Boolean = False
         ' Any non-blank name shows its label and name pair and turns on the Key People heading.
         ' Blank names leave their rows hidden at zero height.
-        If Common.OverrideBlank(Fields.Item("KeyPeople1Name").Value, "").Length > 0 Then
+        If Helper.OverrideBlank(Fields.Item("KeyPeople1Name").Value, "").Length > 0 Then
             If Not (bHasKeyPeople) Then
                 bHasKeyPeople = True
             End If
@@ -185,7 +185,7 @@ Public Class rptJobJacket
             KeyPeopleLabel1.Visible = True
             KeyPeople1Name.Visible = True
         End If
-        If Common.OverrideBlank(Fields.Item("KeyPeople2Name").Value, "").Length > 0 Then
+        If Helper.OverrideBlank(Fields.Item("KeyPeople2Name").Value, "").Length > 0 Then
             If Not (bHasKeyPeople) Then
                 bHasKeyPeople = True
             End If
@@ -194,7 +194,7 @@ Public Class rptJobJacket
             KeyPeople2Name.Visible = True
         End If
 
-        If Common.OverrideBlank(Fields.Item("KeyPeople3Name").Value, "").Length > 0 Then
+        If Helper.OverrideBlank(Fields.Item("KeyPeople3Name").Value, "").Length > 0 Then
             If Not (bHasKeyPeople) Then
                 bHasKeyPeople = True
             End If
@@ -202,7 +202,7 @@ Public Class rptJobJacket
             KeyPeopleLabel3.Visible = True
             KeyPeople3Name.Visible = True
         End If
-        If Common.OverrideBlank(Fields.Item("KeyPeople4Name").Value, "").Length > 0 Then
+        If Helper.OverrideBlank(Fields.Item("KeyPeople4Name").Value, "").Length > 0 Then
             If Not (bHasKeyPeople) Then
                 bHasKeyPeople = True
             End If
@@ -210,7 +210,7 @@ Public Class rptJobJacket
             KeyPeopleLabel4.Visible = True
             KeyPeople4Name.Visible = True
         End If
-        If Common.OverrideBlank(Fields.Item("KeyPeople5Name").Value, "").Length > 0 Then
+        If Helper.OverrideBlank(Fields.Item("KeyPeople5Name").Value, "").Length > 0 Then
             If Not (bHasKeyPeople) Then
                 bHasKeyPeople = True
             End If
@@ -218,7 +218,7 @@ Public Class rptJobJacket
             KeyPeopleLabel5.Visible = True
             KeyPeople5Name.Visible = True
         End If
-        If Common.OverrideBlank(Fields.Item("KeyPeople6Name").Value, "").Length > 0 Then
+        If Helper.OverrideBlank(Fields.Item("KeyPeople6Name").Value, "").Length > 0 Then
             If Not (bHasKeyPeople) Then
                 bHasKeyPeople = True
             End If
@@ -232,7 +232,7 @@ Public Class rptJobJacket
         End If
 
         'Get Custom Fields
-        GetCF(Common.OverrideNull(Fields.Item("CustomFieldKey").Value, 0L))
+        GetCF(Helper.OverrideNull(Fields.Item("CustomFieldKey").Value, 0L))
 
         'Tasks
         Dim strSQL As String
@@ -243,14 +243,14 @@ Public Class rptJobJacket
 
         ' A null ProjectKey is sent as 0. Only rows with ScheduleTask = 1 are taken, in
         ' ProjectOrder.
-        strSQL = "Select * from vTaskSummary (nolock) Where ScheduleTask = 1 and ProjectKey = " & Common.OverrideNull(Fields.Item("ProjectKey").Value, 0L) & " order by ProjectOrder"
+        strSQL = "Select * from vTaskSummary (nolock) Where ScheduleTask = 1 and ProjectKey = " & Helper.OverrideNull(Fields.Item("ProjectKey").Value, 0L) & " order by ProjectOrder"
         dv = d.ExecuteDataView(CommandType.Text, strSQL)
 
 
         Dim rollupfilter As String = "MoneyTask = 1"
         ' This runs before the summary-only RowFilter below, so the rollup sees every scheduled
         ' task row and not just the ones left visible.
-        Common.RollupValues(dv, "TaskKey", "SummaryTaskKey", "EstHours", "EstHours", rollupfilter)
+        Helper.RollupValues(dv, "TaskKey", "SummaryTaskKey", "EstHours", "EstHours", rollupfilter)
 
 
         If Me.miShowSummaryTasksOnly = 1 Then

@@ -11,7 +11,7 @@ Namespace Reports.StandardReports
 #Region "Variables"
         Dim sImageName As String
         Dim img As System.Drawing.Image
-        Dim u As New Framework.Utilities
+        Dim u As New GALTEVIO.Framework.Utilities
 #End Region
 #Region "Public Properties"
         Public sPath As String

@@ -1665,7 +1665,7 @@ Public Class rptLGJobJacket
         srTasks.Visible = False
 
         'Tasks
-        If (s.Right("prjviewtasks", True) Or (s.ClientVendorLogin And s.Right("client_schedule", True))) Then
+        If (s.Right("prjviewtasks") Or (s.ClientVendorLogin And s.Right("client_schedule"))) Then
             If d.Populated Then
                 If dv.Count > 0 Then
                     ' Integer to Boolean: miShowSchedule = 0 builds the subreport but keeps it

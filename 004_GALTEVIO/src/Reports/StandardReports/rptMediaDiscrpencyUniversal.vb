@@ -1069,7 +1069,7 @@ Public Class rptMediaDiscrpencyUniversal
         ' filter set by a header Format handler.
         If miHideDetails = 1 Then
 
-            lnPOKey = Fluorine.Conversion.OverrideNull(Me.Fields("PurchaseOrderKey").Value, 0L)
+            lnPOKey = Helper.OverrideNull(Me.Fields("PurchaseOrderKey").Value, 0L)
             mdvInvoices.RowFilter = "PurchaseOrderKey = " & lnPOKey
 
             ' Copies the label into the footer of the deepest level, matching the footer chosen in
@@ -1083,7 +1083,7 @@ Public Class rptMediaDiscrpencyUniversal
                 txtFooter1.Text = txtHeader1.Text
             End If
         Else
-            lnPOKey = Fluorine.Conversion.OverrideNull(Me.Fields("PurchaseOrderDetailKey").Value, 0L)
+            lnPOKey = Helper.OverrideNull(Me.Fields("PurchaseOrderDetailKey").Value, 0L)
             mdvInvoices.RowFilter = "PurchaseOrderDetailKey = " & lnPOKey
         End If
 
@@ -1093,7 +1093,7 @@ Public Class rptMediaDiscrpencyUniversal
                 ' sPaidFilter is reset for every row, so after the loop it reflects only the last
                 ' matching row.
                 sPaidFilter = String.Empty
-                If Fluorine.Conversion.OverrideNull(drvInvoice("Paid"), 0L) = 1 Then sPaidFilter = "pd."
+                If Helper.OverrideNull(drvInvoice("Paid"), 0L) = 1 Then sPaidFilter = "pd."
             Next
 
         End If
@@ -1124,37 +1124,37 @@ Public Class rptMediaDiscrpencyUniversal
 
             Select Case sGroupBy1
                 Case "CompanyName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("CompanyName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("CompanyName").Value, "")
                     ' Single quotes are doubled for the RowFilter literal. For example, Kids'
                     ' Radio becomes 'Kids'' Radio'.
                     sGroupRowFilter = "CompanyName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter
                 Case "StationName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("StationName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("StationName").Value, "")
                     sGroupRowFilter = "StationName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter
                 Case "ProjectName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("ProjectName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("ProjectName").Value, "")
                     sGroupRowFilter = "ProjectName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter
                 Case "EstimateName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("EstimateName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("EstimateName").Value, "")
                     sGroupRowFilter = "EstimateName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter
                 Case "TransactionType"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("TransactionType").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("TransactionType").Value, "")
                     sGroupRowFilter = "TransactionType = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter
                 Case "TransactionMonth"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("TransactionMonth").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("TransactionMonth").Value, "")
                     sGroupRowFilter = "TransactionMonth = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter
                 Case "MarketName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("MarketName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("MarketName").Value, "")
                     sGroupRowFilter = "MarketName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter
                 Case "ItemName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("ItemName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("ItemName").Value, "")
                     sGroupRowFilter = "ItemName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter
             End Select
@@ -1172,36 +1172,36 @@ Public Class rptMediaDiscrpencyUniversal
 
             Select Case sGroupBy2
                 Case "CompanyName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("CompanyName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("CompanyName").Value, "")
                     ' For example: "CompanyName = 'A' AND StationName = 'B'".
                     sGroup2RowFilter &= " AND CompanyName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter
                 Case "StationName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("StationName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("StationName").Value, "")
                     sGroup2RowFilter &= " AND StationName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter
                 Case "ProjectName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("ProjectName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("ProjectName").Value, "")
                     sGroup2RowFilter &= " AND ProjectName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter
                 Case "EstimateName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("EstimateName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("EstimateName").Value, "")
                     sGroup2RowFilter &= " AND EstimateName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter
                 Case "TransactionType"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("TransactionType").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("TransactionType").Value, "")
                     sGroup2RowFilter &= " AND TransactionType = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter
                 Case "TransactionMonth"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("TransactionMonth").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("TransactionMonth").Value, "")
                     sGroup2RowFilter &= " AND TransactionMonth = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter
                 Case "MarketName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("MarketName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("MarketName").Value, "")
                     sGroup2RowFilter &= " AND MarketName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter
                 Case "ItemName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("ItemName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("ItemName").Value, "")
                     sGroup2RowFilter &= " AND ItemName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter
             End Select
@@ -1219,36 +1219,36 @@ Public Class rptMediaDiscrpencyUniversal
 
             Select Case sGroupBy3
                 Case "CompanyName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("CompanyName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("CompanyName").Value, "")
                     sGroup3RowFilter &= " AND CompanyName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     ' For example: "CompanyName = 'A' AND StationName = 'B' AND ItemName = 'C'".
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter & sGroup3RowFilter
                 Case "StationName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("StationName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("StationName").Value, "")
                     sGroup3RowFilter &= " AND StationName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter & sGroup3RowFilter
                 Case "ProjectName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("ProjectName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("ProjectName").Value, "")
                     sGroup3RowFilter &= " AND ProjectName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter & sGroup3RowFilter
                 Case "EstimateName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("EstimateName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("EstimateName").Value, "")
                     sGroup3RowFilter &= " AND EstimateName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter & sGroup3RowFilter
                 Case "TransactionType"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("TransactionType").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("TransactionType").Value, "")
                     sGroup3RowFilter &= " AND TransactionType = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter & sGroup3RowFilter
                 Case "TransactionMonth"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("TransactionMonth").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("TransactionMonth").Value, "")
                     sGroup3RowFilter &= " AND TransactionMonth = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter & sGroup3RowFilter
                 Case "MarketName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("MarketName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("MarketName").Value, "")
                     sGroup3RowFilter &= " AND MarketName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter & sGroup3RowFilter
                 Case "ItemName"
-                    lsFilterValue = Conversion.OverrideNull(Me.Fields("ItemName").Value, "")
+                    lsFilterValue = Helper.OverrideNull(Me.Fields("ItemName").Value, "")
                     sGroup3RowFilter &= " AND ItemName = '" & Replace(lsFilterValue, "'", "''") & "'"
                     mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter & sGroup3RowFilter
             End Select

@@ -24,28 +24,6 @@ Partial Public Class rptProjectBudgetSummary
 	Private WithEvents PageFooter As SectionReportModel.PageFooter = Nothing
 	Private WithEvents ReportFooter As SectionReportModel.ReportFooter = Nothing
       Public ds As GrapeCity.ActiveReports.Data.OleDBDataSource = Nothing
-      Private Property TextBox12 As TextBox
-      Private Property TextBox1 As TextBox
-      Private Property TextBox6 As TextBox
-      Private Property TextBox13 As TextBox
-      Private Property TextBox14 As TextBox
-      Private Property TextBox15 As TextBox
-      Private Property TextBox18 As TextBox
-      Private Property TextBox19 As TextBox
-      Private Property TextBox16 As TextBox
-      Private Property TextBox17 As TextBox
-      Private Property TextBox20 As TextBox
-      Private Property TextBox21 As TextBox
-      Private Property TextBox22 As TextBox
-      Private Property TextBox23 As TextBox
-      Private Property TextBox24 As TextBox
-      Private Property TextBox25 As TextBox
-      Private Property TextBox26 As TextBox
-      Private Property TextBox27 As TextBox
-      Private Property TextBox28 As TextBox
-      Private Property TextBox29 As TextBox
-      Private Property TextBox30 As TextBox
-      Private Property TextBox31 As TextBox
 
       Public Sub New()
             MyBase.New()

@@ -29,6 +29,7 @@ Public Class rptProjectCostDetail
     Public customizationSelnorex As Boolean
 
     Public customizationSideways As Boolean
+    Public customizationSpark44 As Boolean
     Public useBillingTitles As Boolean
 
 

@@ -340,15 +340,15 @@ Namespace Reports.StandardReports
             If rptType = SnapshotType.Project Then
                 ' Each part goes through OverrideNull before the "+" joins, so a null column
                 ' becomes the fallback value rather than a DBNull in the concatenation.
-                Me.txtProjectNumber.Text = WJFramework.m.OverrideNull(Me.rowProject("ProjectNumber")) + "-" + WJFramework.m.OverrideNull(Me.rowProject("ProjectName"))
-                Me.txtClient.Text = WJFramework.m.OverrideNull(Me.rowProject("CustomerID")) + "-" + WJFramework.m.OverrideNull(Me.rowProject("ClientName"))
+                Me.txtProjectNumber.Text = m.OverrideNull(Me.rowProject("ProjectNumber")) + "-" + m.OverrideNull(Me.rowProject("ProjectName"))
+                Me.txtClient.Text = m.OverrideNull(Me.rowProject("CustomerID")) + "-" + m.OverrideNull(Me.rowProject("ClientName"))
 
                 'C360-2368 - Do not show project status on campaign
-                Me.txtStatus.Text = WJFramework.m.OverrideNull(Me.rowProject("ProjectStatus"))
-                Me.txtBillingStatus.Text = WJFramework.m.OverrideNull(Me.rowProject("ProjectBillingStatus"))
+                Me.txtStatus.Text = m.OverrideNull(Me.rowProject("ProjectStatus"))
+                Me.txtBillingStatus.Text = m.OverrideNull(Me.rowProject("ProjectBillingStatus"))
             Else
-                Me.txtProjectNumber.Text = WJFramework.m.OverrideNull(Me.rowProject("CampaignID")) + "-" + WJFramework.m.OverrideNull(Me.rowProject("CampaignName"))
-                Me.txtClient.Text = WJFramework.m.OverrideNull(Me.rowProject("CustomerID")) + "-" + WJFramework.m.OverrideNull(Me.rowProject("CompanyName"))
+                Me.txtProjectNumber.Text = m.OverrideNull(Me.rowProject("CampaignID")) + "-" + m.OverrideNull(Me.rowProject("CampaignName"))
+                Me.txtClient.Text = m.OverrideNull(Me.rowProject("CustomerID")) + "-" + m.OverrideNull(Me.rowProject("CompanyName"))
             End If
             'C360-2368 End
         End Sub

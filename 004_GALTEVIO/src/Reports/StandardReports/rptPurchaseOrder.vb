@@ -88,7 +88,7 @@ Namespace Reports.StandardReports
         Private Sub rptPurchaseOrder_ReportStart(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ReportStart
             setLogo(Image1, msGLCompanyLogo)
             addNumericControlEventHandlers(Nothing)
-            moPrevFields = New PrevReportFields
+            moPrevFields = New GALTEVIO.Reports.Framework.PrevReportFields
             'Set the Unit Cost decimal place formatting for the report
             Dim sBaseUnitCostFormat, sBaseQtyFormat As String
             Dim i As Integer

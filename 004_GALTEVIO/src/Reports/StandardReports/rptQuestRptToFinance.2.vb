@@ -10,26 +10,6 @@ Namespace Reports.StandardReports
 Partial Public Class rptQuestRptToFinance
     Inherits GALTEVIO.Reports.Framework.ActiveReportBase
 
-    Private Property txtLinks As TextBox
-    Private Property txtLinks2 As TextBox
-    Private Property txtLinks3 As TextBox
-    Private Property txtLinks4 As TextBox
-    Private Property txtLinks5 As TextBox
-    Private Property txtLinks6 As TextBox
-    Private Property txtLinks7 As TextBox
-    Private Property txtLinks8 As TextBox
-    Private Property txtLinks9 As TextBox
-    Private Property txtLinks10 As TextBox
-    Private Property txtLinksGF As TextBox
-    Private Property txtLinks2GF As TextBox
-    Private Property txtLinks3GF As TextBox
-    Private Property txtLinks4GF As TextBox
-    Private Property txtLinks5GF As TextBox
-    Private Property txtLinks6GF As TextBox
-    Private Property txtLinks7GF As TextBox
-    Private Property txtLinks8GF As TextBox
-    Private Property txtLinks9GF As TextBox
-    Private Property txtLinks10GF As TextBox
 
     Private Sub rptQuestRptToFinance_ReportStart(sender As Object, e As EventArgs) Handles Me.ReportStart
 

@@ -16,7 +16,7 @@ Public Class rptSecurityGroups
     Public securityGroupLevel As Int32
 
 
-    Private Sub rptAPAging_ReportStart(sender As Object, e As EventArgs)
+    Private Sub rptAPAging_ReportStart(sender As Object, e As EventArgs) Handles Me.ReportStart
         setLayout(Me, localize("|36074|Security Group|"), 1, "", 1, Nothing, "")
     End Sub
 

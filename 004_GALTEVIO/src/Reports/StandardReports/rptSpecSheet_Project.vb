@@ -325,7 +325,7 @@ Public Class rptSpecSheet_Project
                 rpt.txtCaption.ForeColor = Drawing.Color.DimGray
                 rpt.txtCaption.Top = 0
                 rpt.txtCaption.Width = 7
-                rpt.txtCaption.WrapMode = Document.Section.WrapMode.WordWrap
+                rpt.txtCaption.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.WordWrap
                 rpt.txtFieldValue.ForeColor = Drawing.Color.Black
                 rpt.txtFieldValue.Top = 0.156
                 rpt.txtFieldValue.Left = 0

@@ -19,9 +19,9 @@ Partial Public Class rptTasks_ByUser
         ' stay on one spreadsheet line; printed output keeps wrapping.
         If Me.reportExportType = Framework.ReportRunManager.exportType.EXCEL Then
             With Me
-                txtProjectName.WrapMode = Document.Section.WrapMode.NoWrap
-                txtSummaryTask.WrapMode = Document.Section.WrapMode.NoWrap
-                txtTaskName.WrapMode = Document.Section.WrapMode.NoWrap
+                txtProjectName.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
+                txtSummaryTask.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
+                txtTaskName.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
             End With
         End If
 

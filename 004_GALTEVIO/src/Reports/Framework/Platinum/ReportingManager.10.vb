@@ -6,6 +6,7 @@ Imports GALTEVIO.Reports.Framework.Platinum.ReportingManager
 Namespace Reports.Framework.Platinum
     Partial Public Class ReportingManager
         Inherits RemoteObjectHandler
+        Private Dm As GALTEVIO.Framework.DAL = d
 
 #Region "Private Variables"
 

@@ -16,6 +16,7 @@ Namespace Reports.Framework.Platinum
 
 Partial Public Class ReportingManager
 	Inherits GALTEVIO.Framework.RemoteObjectHandler
+	Private pref As New GALTEVIO.Framework.Functions
 
 #Region " Variables "
 

@@ -18,6 +18,7 @@ Namespace Reports.Framework.Platinum
 
 Partial Public Class ReportingManager
 	Inherits RemoteObjectHandler
+	Private db As GALTEVIO.Framework.DAL = d
 
 	''' <summary>
 	''' Builds #tRpt, fills it with projects matching the chosen options and records those options

@@ -6,6 +6,7 @@ Namespace Reports.Framework.Platinum
 
    Partial Public Class ReportingManager
       Inherits GALTEVIO.Framework.RemoteObjectHandler
+      Private cn As GALTEVIO.Framework.DAL = d
 
 #Region "< ProfitByClient Methods >"
       Private Sub selectClientPLMultiData()

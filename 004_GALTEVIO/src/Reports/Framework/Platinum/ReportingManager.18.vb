@@ -925,21 +925,6 @@ Namespace Reports.Framework.Platinum
 			End If
 		End Sub
 
-		''' <summary>
-		''' Splits on commas and keeps only entries that parse as Long, rejoined with commas.
-		''' Example: "12, 7,x" gives "12,7". Empty or all-invalid input gives an empty string. Every
-		''' key list spliced into SQL text passes through here first.
-		''' </summary>
-		Private Function toSafeKeyList(ByVal keys As String) As String
-			Dim safeKeys As New List(Of String)
-			Dim keyValue As Long
-			For Each key As String In keys.Split(","c)
-				If Long.TryParse(key, keyValue) Then
-					safeKeys.Add(keyValue.ToString)
-				End If
-			Next
-			Return String.Join(",", safeKeys)
-		End Function
 #End Region
 	End Class
 End Namespace

@@ -10,6 +10,7 @@ Imports GALTEVIO.Reports.Framework
 Namespace Reports.Framework.Platinum
 Partial Public Class ReportingManager
     Inherits GALTEVIO.Framework.RemoteObjectHandler
+    Private sqlh As GALTEVIO.Framework.DAL = d
 
 #Region " Report Creation & Viewing "
 

@@ -10,7 +10,6 @@ Partial Public Class ReportingManager
 
 #Region " Class Fields"
 
-    Private Const MAX_CF As Int32 = 10
 
 #End Region
 

@@ -20,7 +20,7 @@ Partial Public Class ReportingManager
 	''' <summary>
 	'''  Build and add the additional calculated fields section to temp table Sql
 	''' </summary>
-	Public Sub addTempTableCalcFields(ByRef sql As Text.StringBuilder)
+	Public Sub addTempTableCalcFields(ByRef sql As System.Text.StringBuilder)
 		Dim field As ASObject
 		Dim fldSql As String
 
@@ -58,7 +58,7 @@ Partial Public Class ReportingManager
 	''' <summary>
 	'''  Build and add the additional custom fields section to temp table Sql
 	''' </summary>
-	Public Sub addTempTableCustomFields(ByRef sql As Text.StringBuilder)
+	Public Sub addTempTableCustomFields(ByRef sql As System.Text.StringBuilder)
 		Dim field As ASObject
 		Dim fldSql As String
 		Dim cfAdded As New Hashtable
@@ -191,7 +191,7 @@ Partial Public Class ReportingManager
 	End Function
 
 	Private Sub updateReportStats(Reportkey As Long)
-		Dim sql As New Text.StringBuilder
+		Dim sql As New System.Text.StringBuilder
 		Dim uSQL As String
 		Try
 			uSQL = "UPDATE tReport SET RunCnt = ISNULL(RunCnt, 0) + 1, DateLastRun = GETDATE() WHERE ReportKey = '" & Reportkey & "'"
@@ -202,7 +202,7 @@ Partial Public Class ReportingManager
 	End Sub
 
 	Private Sub updateAPIReportStats(Reportkey As Long)
-		Dim sql As New Text.StringBuilder
+		Dim sql As New System.Text.StringBuilder
 		Dim uSQL As String
 		Try
 			uSQL = "UPDATE tReport SET RunCntAPI = ISNULL(RunCntAPI, 0) + 1, DateLastRunAPI = GETDATE() WHERE ReportKey = '" & Reportkey & "'"
@@ -213,7 +213,7 @@ Partial Public Class ReportingManager
 	End Sub
 
 	Private Sub updateDynamicCustomFields()
-		Dim sql As New Text.StringBuilder
+		Dim sql As New System.Text.StringBuilder
 		Dim CF_GroupName, CF_SubGroup, tmpCF_KeyField As String
 		tmpCF_KeyField = String.Empty
 		CF_GroupName = String.Empty

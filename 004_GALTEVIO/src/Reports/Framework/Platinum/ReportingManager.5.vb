@@ -255,7 +255,7 @@ Partial Public Class ReportingManager
     End Function
 
     Private Function XMLToASObject(val As String, Optional stringIsPath As Boolean = False) As ASObject
-        Dim doc As New Xml.XmlDocument
+        Dim doc As New System.Xml.XmlDocument
         If stringIsPath Then
             doc.Load(val)
         Else
@@ -263,13 +263,13 @@ Partial Public Class ReportingManager
         End If
         Return XMLToASObject(doc.DocumentElement)
     End Function
-    Private Function XMLToASObject(node As Xml.XmlNode) As ASObject
+    Private Function XMLToASObject(node As System.Xml.XmlNode) As ASObject
         'Translates the List definition xml into an AS object
         Dim rtnObj As New ASObject
         Try
             rtnObj("nodeName") = node.Name
             If Not node.Attributes Is Nothing Then
-                For Each attr As Xml.XmlAttribute In node.Attributes
+                For Each attr As System.Xml.XmlAttribute In node.Attributes
                     rtnObj(attr.Name) = HttpUtility.HtmlDecode(attr.Value)
                 Next
             End If
@@ -278,7 +278,7 @@ Partial Public Class ReportingManager
                 rtnObj("innerText") = HttpUtility.HtmlDecode(node.InnerText)
             Else
                 If Not node.ChildNodes Is Nothing Then
-                    For Each childNode As Xml.XmlNode In node.ChildNodes
+                    For Each childNode As System.Xml.XmlNode In node.ChildNodes
                         Dim child As ASObject = XMLToASObject(childNode)
                         children.Add(child)
                     Next
@@ -296,22 +296,22 @@ Partial Public Class ReportingManager
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function XMLToASObject2Level(val As String) As ASObject
-        Dim doc As New Xml.XmlDocument
+        Dim doc As New System.Xml.XmlDocument
         doc.LoadXml(val)
-        Dim xmlNode As Xml.XmlNode = doc.DocumentElement
+        Dim xmlNode As System.Xml.XmlNode = doc.DocumentElement
         Dim rtnObj As New ASObject
 
         Try
             rtnObj("nodeName") = xmlNode.Name
             If Not xmlNode.Attributes Is Nothing Then
-                For Each attr As Xml.XmlAttribute In xmlNode.Attributes
+                For Each attr As System.Xml.XmlAttribute In xmlNode.Attributes
                     If Not attr.Name.StartsWith("_") Then
                         rtnObj(attr.Name) = HttpUtility.HtmlDecode(attr.Value)
                     End If
                 Next
             End If
             Dim children As New ArrayList
-            Dim child As Xml.XmlNode = xmlNode.FirstChild
+            Dim child As System.Xml.XmlNode = xmlNode.FirstChild
             Do While Not child Is Nothing
                 children.Add(XMLChildToASObject(child))  'only want one level
                 child = child.NextSibling
@@ -325,13 +325,13 @@ Partial Public Class ReportingManager
 
     End Function
 
-    Private Function XMLChildToASObject(node As Xml.XmlNode) As ASObject
+    Private Function XMLChildToASObject(node As System.Xml.XmlNode) As ASObject
         'converts the list definition XML into the AS Object format
         Dim rtnObj As New ASObject
         Try
             rtnObj("nodeName") = node.Name
             If Not node.Attributes Is Nothing Then
-                For Each attr As Xml.XmlAttribute In node.Attributes
+                For Each attr As System.Xml.XmlAttribute In node.Attributes
                     If Not attr.Name.StartsWith("_") Then
                         rtnObj(attr.Name) = HttpUtility.HtmlDecode(attr.Value)
                     End If
@@ -353,7 +353,7 @@ Partial Public Class ReportingManager
     ''' <remarks></remarks>
     Public Function ASObjectToXMLString(val As ASObject) As String
         'Translates an AS object into the List definition xml
-        Dim rtnVal As New Text.StringBuilder
+        Dim rtnVal As New System.Text.StringBuilder
         Dim innerText As String = ""
         Try
             If OverrideBlank(val("nodeName")).Length > 0 Then

@@ -1,0 +1,14 @@
+Imports GrapeCity.ActiveReports
+
+Namespace Reports.StandardReports
+
+    ''' <summary>
+    ''' Layout of the AR cash receipts journal (ARCashReceiptsJournal): prints the fields of its data source.
+    ''' </summary>
+    Public Class rptARCashJournal
+        Inherits GALTEVIO.Reports.Framework.FieldListReport
+
+
+    End Class
+
+End Namespace
