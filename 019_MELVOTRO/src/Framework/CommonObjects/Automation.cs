@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
 using GALTEVIO.Framework.Converters;
-using MELVOTRO.framework.coreObjects;
 using MELVOTRO.framework.commonObjects;
 
 namespace MELVOTRO.framework.commonObjects

@@ -101,7 +101,7 @@ namespace MELVOTRO.Framework.CommonObjects
 			// In parentChildMode only the parent fields are validated here, and the child lines
 			// get their own Validation instance inside the loop. The isImport flag on the row
 			// chooses Import mode; any other value chooses Synchronization.
-			v = new GALTEVIO.Framework.Validation(ref entityHandler, ref columnMapValidationHeader, ref validateRow, userKey, (parentChildMode ? GALTEVIO.Framework.Validation.ValidationFieldScope.Parent : GALTEVIO.Framework.Validation.ValidationFieldScope.AllFields), (u.OverrideBlank(rowData["isImport"], false) ? GALTEVIO.Framework.Validation.ValidationMode.Import : GALTEVIO.Framework.Validation.ValidationMode.Synchronization));
+			v = new GALTEVIO.Framework.Validation(ref entityHandler, ref columnMapValidationHeader, ref validateRow, userKey, (parentChildMode ? GALTEVIO.Framework.Validation.ValidationFieldScope.HeaderFieldsOnly : GALTEVIO.Framework.Validation.ValidationFieldScope.AllFields), (u.OverrideBlank(rowData["isImport"], false) ? GALTEVIO.Framework.Validation.ValidationMode.Import : GALTEVIO.Framework.Validation.ValidationMode.Api));
 			// The handler is passed by ref and may be replaced, so it is copied back into
 			// entityModule.
 			entityModule = entityHandler;
@@ -109,7 +109,7 @@ namespace MELVOTRO.Framework.CommonObjects
 
 			updateFields(ref EditRow, ref validateRow); //translate all fields
 
-			if (validateEntity(impType, ref EditRow, entityModule, (parentChildMode ? GALTEVIO.Framework.Validation.ValidationFieldScope.Parent : GALTEVIO.Framework.Validation.ValidationFieldScope.AllFields)))
+			if (validateEntity(impType, ref EditRow, entityModule, (parentChildMode ? GALTEVIO.Framework.Validation.ValidationFieldScope.HeaderFieldsOnly : GALTEVIO.Framework.Validation.ValidationFieldScope.AllFields)))
 			{ //which fields to validate
 				if (!u.OverrideBlank(rowData["skip_cf_validation"], false))
 				{
@@ -334,7 +334,7 @@ namespace MELVOTRO.Framework.CommonObjects
 							// The child scope validates the detail fields against the detail
 							// column map. The handler reference is again copied back after
 							// construction.
-							v = new GALTEVIO.Framework.Validation(ref entityHandler, ref columnMapValidationDetail, ref validateDetail, userKey, GALTEVIO.Framework.Validation.ValidationFieldScope.Child, (System.Convert.ToBoolean(u.OverrideBlank(rowData["isImport"])) ? GALTEVIO.Framework.Validation.ValidationMode.Import : GALTEVIO.Framework.Validation.ValidationMode.Synchronization));
+							v = new GALTEVIO.Framework.Validation(ref entityHandler, ref columnMapValidationDetail, ref validateDetail, userKey, GALTEVIO.Framework.Validation.ValidationFieldScope.DetailFieldsOnly, (System.Convert.ToBoolean(u.OverrideBlank(rowData["isImport"])) ? GALTEVIO.Framework.Validation.ValidationMode.Import : GALTEVIO.Framework.Validation.ValidationMode.Api));
 							entityModule = entityHandler;
 							v.errorColumn = "errors";
 

@@ -5,7 +5,7 @@ using System.Data;
 using System.Linq;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.Validation;
+using static GALTEVIO.Framework.Validation;
 namespace MELVOTRO.Framework.CommonObjects
 {
     public partial class EDI
@@ -38,7 +38,7 @@ namespace MELVOTRO.Framework.CommonObjects
         /// are copied from row to rec. Otherwise every row column is copied, and the three
         /// custom-field columns named by CF1Key, CF2Key and CF3Key are merged rather than replaced.
         /// </summary>
-        private void updateFields(ref ASObject rec, ref ASObject row, ValidationFieldScope validationScope = ValidationFieldScope.All)
+        private void updateFields(ref ASObject rec, ref ASObject row, ValidationFieldScope validationScope = ValidationFieldScope.AllFields)
         {
             string columnName = "";
             string projectCF1 = "";
@@ -59,7 +59,7 @@ namespace MELVOTRO.Framework.CommonObjects
             {
                 projectCF3 = System.Convert.ToString(row["CF3Key"]);
             }
-            if (validationScope == ValidationFieldScope.HeadersOnly)
+            if (validationScope == ValidationFieldScope.HeaderFieldsOnly)
             {
                 // details is always carried over in the header-only pass, whether or not it
                 // appears in columnMapValidationHeader.

@@ -15,7 +15,7 @@ namespace MELVOTRO.Framework.CommonObjects
         /// true. The module is called by reflection, so it must expose public methods with those
         /// exact names that return bool and take the single argument v.
         /// </summary>
-        bool validateEntity(ImportType ImportType, ref ASObject Row, object EntityModule = null, GALTEVIO.Framework.Validation.ValidationFieldScope ValidationScope = GALTEVIO.Framework.Validation.ValidationFieldScope.Header)
+        bool validateEntity(ImportType ImportType, ref ASObject Row, object EntityModule = null, GALTEVIO.Framework.Validation.ValidationFieldScope ValidationScope = GALTEVIO.Framework.Validation.ValidationFieldScope.HeaderFieldsOnly)
         {
             v.row = Row;
             ArrayList Args = new ArrayList();

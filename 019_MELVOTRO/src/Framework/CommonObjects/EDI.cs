@@ -1,4 +1,3 @@
-using MELVOTRO.Framework.Structs;
 
 namespace MELVOTRO.Framework.CommonObjects
 {

@@ -128,7 +128,7 @@ namespace MELVOTRO.framework.commonObjects
 			actionData.Add(eActionItem);
 		}
 
-		public void addRuleItem(long ruleKey, Boolean conditionsMet)
+		public void addRuleItem(long ruleKey, Boolean conditionsMet = true)
 		{
 			RuleItem eRuleItem = new RuleItem();
 			eRuleItem.ruleKey = ruleKey;

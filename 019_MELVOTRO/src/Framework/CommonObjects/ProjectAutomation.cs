@@ -7,7 +7,6 @@ using System.Data.SqlClient;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using System.Web;
-using MELVOTRO.framework.utility;
 using System.Linq;
 using System.Diagnostics;
 

@@ -5,10 +5,6 @@ using System.Text;
 using com.TheSilentGroup.Fluorine;
 using System.Data;
 using GALTEVIO.Framework;
-using WJ.Application;
-using WJ.Application.CS;
-using WJ.Application.CS.Admin;
-using WJ.Application.CS.Presentation;
 
 namespace MELVOTRO.Modules.Admin
 {

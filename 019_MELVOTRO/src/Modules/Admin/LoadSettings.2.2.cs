@@ -5,7 +5,6 @@ using System.Web;
 using GALTEVIO;
 using GALTEVIO.Framework;
 using System.Drawing;
-using WJReporter;
 using System.Net.Mail;
 
 namespace MELVOTRO.Modules.Admin

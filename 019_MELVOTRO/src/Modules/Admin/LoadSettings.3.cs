@@ -1,8 +1,6 @@
 using System;
 using System.Collections;
 using System.Data;
-using WJFramework;
-using WJFrameworkCS;
 using com.TheSilentGroup.Fluorine;
 
 namespace MELVOTRO.Modules.Admin

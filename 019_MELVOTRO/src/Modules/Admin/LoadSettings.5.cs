@@ -9,8 +9,6 @@ using System.Xml.Xsl;
 
 using MELVOTRO;
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.Admin;
-using GALTEVIO.Framework.Framework;
 
 namespace MELVOTRO.Modules.Admin
 {

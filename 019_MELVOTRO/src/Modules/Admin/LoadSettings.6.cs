@@ -12,7 +12,7 @@ namespace MELVOTRO.Modules.Admin
     /// links each company's payment terms by description. The outcome goes to msbStatus as one HTML
     /// line per call.
     /// </summary>
-    public class LoadSettings : RemoteObjectHandler
+    public partial class LoadSettings : RemoteObjectHandler
     {
 
         /// <summary>
@@ -20,11 +20,6 @@ namespace MELVOTRO.Modules.Admin
         /// read here.
         /// </summary>
         private ASObject tables;
-        /// <summary>
-        /// HTML status log shared with the caller. Each step appends a line that starts with a
-        /// &lt;br&gt;.
-        /// </summary>
-        public StringBuilder msbStatus;
 
         #region InsertPreferences
         /// <summary>

@@ -5,7 +5,6 @@ using System.Data;
 using System.Data.SqlClient;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.Cryptography;
 using System.Web;
 using Chilkat;
 
@@ -16,14 +15,8 @@ namespace MELVOTRO.Modules.Admin
     /// clears the helper's parameters first, so one call never carries values left over from the
     /// one before.
     /// </summary>
-    public class LoadSettings : RemoteObjectHandler
+    public partial class LoadSettings : RemoteObjectHandler
     {
-        /// <summary>
-        /// Maps each caller-side report group key to the identity the database gave that group.
-        /// InsertReportGroups fills it, so other data can refer to groups by the caller's own
-        /// numbering.
-        /// </summary>
-        private ASObject reportGroupKeymap = null;
 
         protected void InsertLeadStage(string sLeadStageName, long lDisplayOrder)
         {

@@ -2,14 +2,13 @@ using System;
 using com.TheSilentGroup.Fluorine;
 using System.Data;
 using GALTEVIO.Framework;
-using WJRpt.Reports;
 using Microsoft.VisualBasic;
-using WJRpt;
 
 namespace MELVOTRO.Modules.Dash
 {
     public class Metrics : GALTEVIO.Framework.RemoteObjectHandler
     {
+        private DAL db { get { return d; } }
 
         public override bool initRequest(ASObject request, bool validateTicket = true, bool validateClientLogin = false)
         {

@@ -7,14 +7,11 @@ using System.Runtime;
 using System.Collections.Generic;
 using System.Xml;
 using System.IO;
-using GALTEVIO.Framework.Financial;
 using GALTEVIO.Framework;
 using GALTEVIO.Framework.Converters;
-using MELVOTRO.Data;
 using Chilkat;
 using com.TheSilentGroup.Fluorine;
 using System.Web;
-using com.silentgroup.fluorineapp;
 using GALTEVIO;
 
 namespace MELVOTRO.Modules.JaldeLio
@@ -952,7 +949,7 @@ namespace MELVOTRO.Modules.JaldeLio
 
     public ASObject getActivationsForServer(ASObject request)
     {
-      if (!initRequest(request, true, false)) return response;
+      if (!initRequest(request, true, false)) return this.response;
 
       ASObject serverRow = (ASObject)parms["server"];
       ASObject batch = (ASObject)parms["batch"];
@@ -2078,7 +2075,7 @@ namespace MELVOTRO.Modules.JaldeLio
         return;
       }
 
-      WriteToFile(@"D:\Websites\Admin Plat\platinum\jaldelio\logs\billing.wjlog", System.DateTime.Now.ToString() + " " + msg, true);
+      WriteToFile(u.OverrideBlank(u.GetAppSetting("BillingLogFile"), @"D:\Websites\Admin Plat\platinum\jaldelio\logs\billing.wjlog"), System.DateTime.Now.ToString() + " " + msg, true);
 
     }
     private void WriteToFile(string sPath, string sText, bool bAppend = false)

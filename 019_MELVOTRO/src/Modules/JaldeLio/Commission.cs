@@ -223,7 +223,7 @@ namespace MELVOTRO.Modules.JaldeLio
                 return;
             }
             else
-                WriteToFile("D:\\Websites\\Admin Plat\\platinum\\jaldelio\\logs\\commission.wjlog", System.DateTime.Now.ToString() + " " + msg, true); 
+                WriteToFile(u.OverrideBlank(u.GetAppSetting("CommissionLogFile"), "D:\\Websites\\Admin Plat\\platinum\\jaldelio\\logs\\commission.wjlog"), System.DateTime.Now.ToString() + " " + msg, true); 
         }
 
         private void WriteToFile(string sPath, string sText, bool bAppend = false)

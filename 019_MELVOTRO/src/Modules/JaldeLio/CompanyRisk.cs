@@ -3,7 +3,6 @@ using System.Collections;
 using System.Data;
 using GALTEVIO.Framework;
 using com.TheSilentGroup.Fluorine;
-using WJFrameworkCS;
 using System.Web;
 using System.Web.SessionState;
 

@@ -1,6 +1,5 @@
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using MELVOTRO.Modules.WJIssues;
 
 namespace MELVOTRO.Modules.JaldeLio
 {

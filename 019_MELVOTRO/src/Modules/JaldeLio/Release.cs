@@ -1,7 +1,5 @@
-using DAL.DBAccess;
 using System;
 using System.Data;
-using GALTEVIO.DataAccess;
 using GALTEVIO.Framework;
 using com.TheSilentGroup.Fluorine;
 using Chilkat;

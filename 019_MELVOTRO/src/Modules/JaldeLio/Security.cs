@@ -6,7 +6,6 @@ using System;
 using System.Data;
 using System.Web;
 using GALTEVIO.Framework;
-using MELVOTRO.Modules.WJRegistration;
 
 namespace MELVOTRO.Modules.JaldeLio
 {

@@ -265,7 +265,7 @@ namespace MELVOTRO.Modules.Media
             string spotLinkID = "";
 
             // If this is a fieldScope validation, then skip - not relevant.
-            if (validation.fieldScope != Validation.ValidationFieldScope.FieldLevelOnly)
+            if (validation.fieldScope != Validation.ValidationFieldScope.HeaderFieldsOnly)
             {
                 // This is an Import - set the proper field value for special processing in the Import
                 validation.setFieldValue("Import", true);
@@ -289,7 +289,7 @@ namespace MELVOTRO.Modules.Media
         {
             try {
                 // Required checks are skipped for field-level-only validation.
-                if (validation.fieldScope != Validation.ValidationFieldScope.FieldLevelOnly)
+                if (validation.fieldScope != Validation.ValidationFieldScope.HeaderFieldsOnly)
                 {
                     validation.required("SpotLinkID");
                     validation.required("MediaPlanDetailKey");

@@ -1,6 +1,6 @@
 using System;
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.DataManager;
+using static GALTEVIO.Framework.DataManager;
 using com.TheSilentGroup.Fluorine;
 
 namespace MELVOTRO.Modules.Projects
@@ -36,6 +36,19 @@ namespace MELVOTRO.Modules.Projects
             response["keyMap"] = updateDM(unboxASObject(parms, "lines"), "lines", "AssignmentKey", ref update, updateProjectStaffRates, deleteProjectStaffRates, false);
 
             return setResponse();
+        }
+
+        /// <summary>
+        /// The entry under key as an ASObject; a plain Hashtable is copied into one.
+        /// </summary>
+        private ASObject unboxASObject(ASObject source, string key)
+        {
+            object value = source[key];
+            if (value == null || value is ASObject) return (ASObject)value;
+            ASObject result = new ASObject();
+            foreach (System.Collections.DictionaryEntry entry in (System.Collections.Hashtable)value)
+                result[entry.Key] = entry.Value;
+            return result;
         }
 
         private long updateProjectStaffRates(ASObject dataItem)

@@ -204,7 +204,7 @@ public class BillingItem : GALTEVIO.Framework.RemoteObjectHandler, GALTEVIO.Fram
 			validation.validLength("ID", (long)100);
 			validation.validLength("WorkTypeName", (long)200);
 			validation.validNumber("StandardPrice", 0.00);
-			validation.setEntityKey("GLAccountKey", f.ValidGLAccount(validation.s.CompanyKey, validation.getFieldValue("GLAccountKey"), GALTEVIO.Framework.GLAccountType.Debits));
+			validation.setEntityKey("GLAccountKey", f.ValidGLAccount(validation.s.CompanyKey, validation.getFieldValue("GLAccountKey"), GALTEVIO.Framework.GLAccountType.All, false));
 			validation.setEntityKey("ClassKey", f.ValidClassID(validation.s.CompanyKey, validation.getFieldValue("ClassKey")));
 			validation.setEntityKey("DepartmentKey", f.ValidDepartment(validation.s.CompanyKey, validation.getFieldValue("DepartmentKey")));
 			validation.validNumber("DisplayOrder", 0.00);

@@ -9,7 +9,6 @@ using System.IO;
 using System.Web;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using WJFramework.Reports;
 
 #endregion
 

@@ -173,9 +173,9 @@ namespace MELVOTRO.Modules.Admin.Billing
 			validation.validLength("SalesTaxID", 100);
 			validation.validLength("SalesTaxName", 100);
 			validation.validLength("Description", 300);
-			validation.setEntityKey("PayTo", fn.ValidVendor(validation.s.CompanyKey, validation.getFieldValue("PayTo")));
-			validation.setEntityKey("PayableGLAccountKey", fn.ValidGLAccount(validation.s.CompanyKey, validation.getFieldValue("PayableGLAccountKey"), GLAccountType.Unknown, false));
-			validation.setEntityKey("APPayableGLAccountKey", fn.ValidGLAccount(validation.s.CompanyKey, validation.getFieldValue("APPayableGLAccountKey"), GLAccountType.Unknown, false));
+			validation.setEntityKey("PayTo", fn.ValidVendor(validation.s.CompanyKey, validation.getFieldValue("PayTo"), 0));
+			validation.setEntityKey("PayableGLAccountKey", fn.ValidGLAccount(validation.s.CompanyKey, validation.getFieldValue("PayableGLAccountKey"), GLAccountType.All, false));
+			validation.setEntityKey("APPayableGLAccountKey", fn.ValidGLAccount(validation.s.CompanyKey, validation.getFieldValue("APPayableGLAccountKey"), GLAccountType.All, false));
 			validation.validNumber("TaxRate", 100, false);
 			validation.validBoolean("PiggyBackTax", 0);
 			validation.validBoolean("Active", 0);

@@ -23,7 +23,7 @@ namespace MELVOTRO.Modules.Admin.Billing
         //-------------------------------------------------------------------------------
         public Fluorine.ASObject loadServiceRateSheets(Fluorine.ASObject request)
         {
-            if (!initRequest(ref request, true)) { return response; };
+            if (!initRequest(request, true)) { return response; };
 #if ! WJAPI
             if (!checkAccess("", 0, "adminsetup_timeoptions", true)) { return setResponseAccessDenied(); }
 #endif
@@ -37,7 +37,7 @@ namespace MELVOTRO.Modules.Admin.Billing
 
         public Fluorine.ASObject updateServiceRateSheet(Fluorine.ASObject request)
         {
-            if (!initRequest(ref request, true)) { return response; };
+            if (!initRequest(request, true)) { return response; };
             if (!hasRight("adminsetup_timeoptions", true)) { return setResponseAccessDenied(); }
 
             Fluorine.ASObject rateSheet = (Fluorine.ASObject)((Fluorine.ASObject)parms)["rateSheet"];
@@ -124,7 +124,7 @@ namespace MELVOTRO.Modules.Admin.Billing
 
         public Fluorine.ASObject loadServiceRateSheetDetails(Fluorine.ASObject request)
         {
-            if (!initRequest(ref request, true)) { return response; };
+            if (!initRequest(request, true)) { return response; };
 #if ! WJAPI
             if (!checkAccess("", 0, "adminsetup_timeoptions", true)) { return setResponseAccessDenied(); }
 #endif
@@ -145,7 +145,7 @@ namespace MELVOTRO.Modules.Admin.Billing
 
         public Fluorine.ASObject deleteServiceRateSheetDetails(Fluorine.ASObject request)
         {
-            if (!initRequest(ref request, true)) { return response; };
+            if (!initRequest(request, true)) { return response; };
 #if ! WJAPI
             if (!checkAccess("", 0, "adminsetup_timeoptions", true)) { return setResponseAccessDenied(); }
 #endif
@@ -180,7 +180,7 @@ namespace MELVOTRO.Modules.Admin.Billing
         public Fluorine.ASObject updateServiceRateSheetDetails(Fluorine.ASObject request)
         {
 
-            if (!initRequest(ref request, true)) { return response; };
+            if (!initRequest(request, true)) { return response; };
             string info = parmsForTest;
 
 #if ! WJAPI
@@ -313,7 +313,7 @@ namespace MELVOTRO.Modules.Admin.Billing
         }
         public Fluorine.ASObject saveAdjustments(Fluorine.ASObject request)
         {
-            if (!initRequest(ref request, true)) { return response; };
+            if (!initRequest(request, true)) { return response; };
 #if ! WJAPI
             if (!checkAccess("", 0, "adminsetup_timeoptions", true)) { return setResponseAccessDenied(); }
 #endif
@@ -356,7 +356,7 @@ namespace MELVOTRO.Modules.Admin.Billing
         public object exportServiceRateSheet(Fluorine.ASObject request)
         {
 
-            if (!initRequest(ref request, true, /*bypassAuthentication*/ false)) { return response; };
+            if (!initRequest(request, true, /*bypassAuthentication*/ false)) { return response; };
 #if ! WJAPI
             if (!hasRight("dataexchange", true)) { return setResponseAccessDenied(); }
 #endif
@@ -419,7 +419,7 @@ namespace MELVOTRO.Modules.Admin.Billing
         public object getRateSheetByName(Fluorine.ASObject request)
         {
 
-            if (!initRequest(ref request, true)) { return response; };
+            if (!initRequest(request, true)) { return response; };
 
             d.RemoveParameters();
             d.AddParameter("@CompanyKey", companyKey);
@@ -465,7 +465,7 @@ namespace MELVOTRO.Modules.Admin.Billing
 
 
 
-            if (!initRequest(ref request, true)) { return response; };
+            if (!initRequest(request, true)) { return response; };
             Fluorine.ASObject rateSheetLogin = updateServiceRateSheet(request);
             object serviceRateSheetKey = response["key"];
             Fluorine.ASObject serviceRateSheetLines = (Fluorine.ASObject)((Fluorine.ASObject)parms)["lines"];
@@ -480,7 +480,7 @@ namespace MELVOTRO.Modules.Admin.Billing
 
         public Boolean prepImport(ref WJF.Validation validation)
         {
-            if (validation.fieldScope == WJF.Validation.ValidationFieldScope.Line)
+            if (validation.fieldScope == WJF.Validation.ValidationFieldScope.HeaderFieldsOnly)
             {
                 validation.validLength("RateSheetName", 100);
                 validation.validBoolean("Active");
@@ -502,7 +502,7 @@ namespace MELVOTRO.Modules.Admin.Billing
 
         public Boolean validateData(ref WJF.Validation validation)
         {
-            if (validation.fieldScope == WJF.Validation.ValidationFieldScope.Line)
+            if (validation.fieldScope == WJF.Validation.ValidationFieldScope.HeaderFieldsOnly)
             {
                 //----------Start Required Fields Here----------
 

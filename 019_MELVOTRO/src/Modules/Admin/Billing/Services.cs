@@ -412,7 +412,7 @@ namespace MELVOTRO.Modules.Admin.Billing {
       validation.validLength("Description5", 100);
       validation.setEntityKey("WorkTypeKey", (Int64)f.ValidBillingItem(validation.getFieldValue("WorkTypeKey"), validation.companyKey));
       validation.validLength("InvoiceDescription", 100);
-      validation.setEntityKey("SalesAccountKey", (Int64)f.ValidGLAccount(validation.companyKey, validation.getFieldValue("SalesAccountKey")));
+      validation.setEntityKey("SalesAccountKey", (Int64)f.ValidGLAccount(validation.companyKey, validation.getFieldValue("SalesAccountKey"), GALTEVIO.Framework.GLAccountType.All, false));
       validation.setEntityKey("ClassKey", (Int64)f.ValidClassID(validation.companyKey, validation.getFieldValue("ClassKey")));
       validation.validNumber("HourlyCost", (Double)0);
       validation.validBoolean("Taxable", (Object)false);

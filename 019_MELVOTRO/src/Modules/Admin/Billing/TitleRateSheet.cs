@@ -299,7 +299,7 @@ namespace MELVOTRO.Modules.Admin.Billing
 
         public Boolean prepImport(ref Validation validation)
         {
-            if (validation.fieldScope == Validation.ValidationFieldScope.Header)
+            if (validation.fieldScope == Validation.ValidationFieldScope.HeaderFieldsOnly)
             {
                 validation.validLength("RateSheetName", 100);
                 validation.validBoolean("Active", true);
@@ -317,7 +317,7 @@ namespace MELVOTRO.Modules.Admin.Billing
 
         public Boolean validateData(ref Validation validation)
         {
-            if (validation.fieldScope == Validation.ValidationFieldScope.Header)
+            if (validation.fieldScope == Validation.ValidationFieldScope.HeaderFieldsOnly)
             {
                 validation.required("RateSheetName");
             }

@@ -3,11 +3,7 @@ using System.Data;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
 using MELVOTRO.Framework;
-using MELVOTRO.Framework.File;
-using MELVOTRO.Framework.Mail;
-using MELVOTRO.Framework.Template;
 using MELVOTRO.Framework.Utility;
-using MELVOTRO.Framework.Security;
 
 
 namespace MELVOTRO.Modules.Admin.Company

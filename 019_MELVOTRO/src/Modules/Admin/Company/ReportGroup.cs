@@ -2,11 +2,7 @@ using System;
 using System.Data;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using MELVOTRO.Framework.File;
-using MELVOTRO.Framework.Mail;
-using MELVOTRO.Framework.Template;
 using MELVOTRO.Framework.Utility;
-using MELVOTRO.Framework.Security;
 
 namespace MELVOTRO.Modules.Admin.Company
 {

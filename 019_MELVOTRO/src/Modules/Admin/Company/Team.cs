@@ -2,11 +2,7 @@ using System;
 using System.Data;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using MELVOTRO.Framework.File;
-using MELVOTRO.Framework.Mail;
-using MELVOTRO.Framework.Template;
 using MELVOTRO.Framework.Utility;
-using MELVOTRO.Framework.Security;
 
 
 namespace MELVOTRO.Modules.Admin.Company
@@ -256,7 +252,7 @@ namespace MELVOTRO.Modules.Admin.Company
 
 			validation.validLength("TeamName", ((long)200));
 			validation.validBoolean("Active", true);
-			validation.setEntityKey("UserKey", f.validUser(validation.companyKey, validation.getFieldValue("UserKey"), UserType.User,-1) , false);			
+			validation.setEntityKey("UserKey", f.validUser(validation.companyKey, validation.getFieldValue("UserKey"), UserType.Employee,-1) , false);			
 			
 			return !validation.rowErrorsExist;
 		}

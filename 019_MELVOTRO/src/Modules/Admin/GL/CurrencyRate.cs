@@ -179,7 +179,7 @@ namespace MELVOTRO.Modules.Admin.GL
             {
                 d.RemoveParameters(false);
                 d.AddParameter("@CompanyKey", companyKey, 0, 0);
-                d.AddParameter("@UserKey", 0, 0, 0);
+                d.AddParameter("@UserKey", 0L, 0, 0);
                 d.AddParameter("@GLCompanyKey", glCompanyKey, 0, 0);
                 d.AddParameter("@CurrencyID", fromCurr, 0, 0);
                 d.AddParameter("@StartDate", effDate, 0, 0);
@@ -202,7 +202,7 @@ namespace MELVOTRO.Modules.Admin.GL
 
 
                 d.RemoveParameters(false);
-                d.AddParameter("@CurrencyRateKey", 0, 0, 0);
+                d.AddParameter("@CurrencyRateKey", 0L, 0, 0);
                 d.AddParameter("@CompanyKey", companyKey, 0, 0);
                 d.AddParameter("@GLCompanyKey", glCompanyKey, 0, 0);
                 d.AddParameter("@EffectiveDate", commonEffDate, 0, 0);
@@ -243,9 +243,9 @@ namespace MELVOTRO.Modules.Admin.GL
                 else
                 {
                     d.RemoveParameters(false);
-                    d.AddParameter("@CurrencyRateKey", 0, 0, 0);
+                    d.AddParameter("@CurrencyRateKey", 0L, 0, 0);
                     d.AddParameter("@CompanyKey", companyKey, 0, 0);
-                    d.AddParameter("@GLCompanyKey", 0, 0, 0);
+                    d.AddParameter("@GLCompanyKey", 0L, 0, 0);
                     d.AddParameter("@EffectiveDate", commonEffDate, 0, 0);
                     d.AddParameter("@ExchangeRate", dRate, 0, 0);
                     d.AddParameter("@CurrencyID", fromCurr, 0, 0);
@@ -276,7 +276,7 @@ namespace MELVOTRO.Modules.Admin.GL
                     msg = "";
                     d.RemoveParameters(false);
                     d.AddParameter("@CompanyKey", companyKey, 0, 0);
-                    d.AddParameter("@UserKey", 0, 0, 0);
+                    d.AddParameter("@UserKey", 0L, 0, 0);
                     d.AddParameter("@GLCompanyKey", u.DBValue(dt.Rows[x]["GLCompanyKey"], 0), 0, 0);
                     d.AddParameter("@CurrencyID", fromCurr, 0, 0);
                     d.AddParameter("@StartDate", effDate, 0, 0);
@@ -291,7 +291,7 @@ namespace MELVOTRO.Modules.Admin.GL
                     if (string.IsNullOrEmpty(msg))
                     {
                         d.RemoveParameters(false);
-                        d.AddParameter("@CurrencyRateKey", 0, 0, 0);
+                        d.AddParameter("@CurrencyRateKey", 0L, 0, 0);
                         d.AddParameter("@CompanyKey", companyKey, 0, 0);
                         d.AddParameter("@GLCompanyKey", u.DBValue(dt.Rows[x]["GLCompanyKey"], 0), 0, 0);
                         d.AddParameter("@EffectiveDate", commonEffDate, 0, 0);

@@ -3,12 +3,10 @@ using System.Collections;
 using System.Data;
 using System.Data.SqlClient;
 using GALTEVIO.Framework;
-using MELVOTRO.Framework.Transaction;
 using MELVOTRO.Framework.Utility;
 using System.Collections.Generic;
 using com.TheSilentGroup.Fluorine;
 using System.IO;
-using MELVOTRO.Framework.Utility.GlobalIndex;
 
 namespace MELVOTRO.Modules.Admin.GL
 {

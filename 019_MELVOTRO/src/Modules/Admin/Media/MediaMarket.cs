@@ -3,7 +3,7 @@
 using System;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.DataManager;
+using static GALTEVIO.Framework.DataManager;
 
 // Import functions from framework
 

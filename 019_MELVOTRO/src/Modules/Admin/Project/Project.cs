@@ -1,16 +1,12 @@
 using System;
 using System.Collections;
-using CEO;
-using CEO.FileIO;
 using com.TheSilentGroup.Fluorine;
 using System.Data;
 using System.Web;
 using System.Web.Configuration;
 using System.Security.Cryptography;
 using System.Web.Security;
-using ezData;
 using GALTEVIO.Framework;
-using ccs_exporter;
 
 namespace MELVOTRO.Modules.Admin.Project
 {

@@ -3,7 +3,6 @@ using System.Collections;
 using System.Data;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.Extensions;
 
 namespace MELVOTRO.Modules.Admin.Purchasing
 {
@@ -336,7 +335,7 @@ namespace MELVOTRO.Modules.Admin.Purchasing
         /// <returns></returns>
         public bool prepImport(ref Validation validation)
         {
-            if (validation.fieldScope == Validation.ValidationFieldScope.FIELD)
+            if (validation.fieldScope == Validation.ValidationFieldScope.HeaderFieldsOnly)
             {
                 validation.validLength("RateSheetName", 100);
                 validation.validBoolean("Active");                
@@ -345,7 +344,7 @@ namespace MELVOTRO.Modules.Admin.Purchasing
                 Functions f = new Functions();
 
                 validation.setEntityKey("ItemKey",
-                    f.ValidItem(validation.companyKey, validation.getFieldValue("ItemKey"))
+                    f.ValidItem(validation.companyKey, validation.getFieldValue("ItemKey"), ItemType.All)
                 );
 
                 validation.validNumber("Markup");
@@ -356,7 +355,7 @@ namespace MELVOTRO.Modules.Admin.Purchasing
 
         public bool validateData(ref Validation validation)
         {
-            if (validation.fieldScope == Validation.ValidationFieldScope.FIELD)
+            if (validation.fieldScope == Validation.ValidationFieldScope.HeaderFieldsOnly)
             {
                 validation.required("RateSheetName");                   
             }

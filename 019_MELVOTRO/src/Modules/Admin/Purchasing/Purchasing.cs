@@ -4,7 +4,7 @@ using System;
 using System.Data;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.DataManager;
+using static GALTEVIO.Framework.DataManager;
 
 // Import functions from framework
 

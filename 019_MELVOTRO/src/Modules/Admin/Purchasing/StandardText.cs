@@ -4,7 +4,7 @@ using System;
 using System.Collections;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.DataManager;
+using static GALTEVIO.Framework.DataManager;
 using MELVOTRO;
 
 // Import functions from framework
