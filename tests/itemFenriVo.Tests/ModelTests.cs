@@ -1,5 +1,6 @@
 using System;
 using item.ControllerCore;
+using item.FenriVo.Interop.DataWrapper;
 using item.FenriVo.Models.Parameters.Interop;
 using Xunit;
 
@@ -25,6 +26,23 @@ namespace itemFenriVo.Tests
             Assert.Equal("WORD", telegram[1].Type);
             Assert.Equal("DINT", telegram[2].Type);
             Assert.False(telegram[2].UseHexFormat);
+        }
+
+        [Fact]
+        public void LimitsAreTheTighterOfControllerAndFrontEndAndAReadIsNoEdit()
+        {
+            var value = new DoubleWrapper(ComObjectType.CompareDigitalOutputTriggerLength);
+            ((IDataWrapper)value).ReadValues(new ComObjectValue(ComObjectType.CompareDigitalOutputTriggerLength, 7.0) { MinValue = -10, MaxValue = 10 });
+            Assert.Equal(-10, value.Minimum);
+            Assert.False(value.HasChanged);
+
+            value.SetFrontendMinimum(-20);
+            value.SetFrontendMaximum(5);
+            Assert.Equal(-10, value.Minimum);
+            Assert.Equal(5, value.Maximum);
+
+            value.Value = 3;
+            Assert.True(value.HasChanged);
         }
     }
 }

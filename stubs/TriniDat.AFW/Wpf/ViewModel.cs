@@ -10,7 +10,7 @@ namespace TriniDat.AFW.Wpf
     {
         protected ViewModel()
         {
-            CommandHandler = new CommandHandler();
+            CommandHandler = new CommandHandler(this);
         }
 
         protected CommandHandler CommandHandler { get; private set; }

@@ -199,6 +199,8 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.ParameterPages.Motor
         public CommandLine(IServiceInterface service) : base(service.GetCommandLine())
         {
             VisibilityMode = VisibilityMode.Expert;
+            // Writes raw controller objects: opens only after the user confirms the warning (UnlockExpertPageCommand).
+            IsLocked = true;
 
             Title = new TranslatedString("Title_CommandLine");
             HelpSearchKey = "Help_CommandLine";
