@@ -276,7 +276,7 @@ Public Module Common
                         End If
                     End If
                 Next
-                sPath = Join(newPath.ToArray(GetType(System.String)), delimiter)
+                sPath = Join(CType(newPath.ToArray(GetType(System.String)), String()), delimiter)
                 ' put back DAV file path if should have it
                 If isDAVpath Then
                     ' The prefix restored here is the lowercased DAV path, so the original casing

@@ -19,13 +19,13 @@ Public Class CopyHandler
             Dim d As String = u.OverrideBlank(request.Headers("destination"))
             Dim path As ProjectPath
             Dim target As String
-            path = ObtaVia.DORLEMEX.getProjectPath(d)
+            path = DORLEMEX.getProjectPath(d)
 
             If TypeOf item Is ITHit.WebDAV.Server.IFolder Then
                 target = path.path
                 ' Permissions are looked up for path.path with path.fileName removed.
                 target = sec.removeFileName(path.path, path.fileName)
-                Dim pmCopy As permissionsMap = sec.getSecurityForPath("", target)
+                Dim pmCopy As SecurityItem = sec.getSecurityForPath("", target)
                 If pmCopy.addFolder Then
                     process = True
                 Else
@@ -34,7 +34,7 @@ Public Class CopyHandler
             Else
                 target = path.fileName
                 Dim tpath As String = sec.removeFileName(path.path, target)
-                Dim pmCopy As permissionsMap = sec.getSecurityForPath("", tpath)
+                Dim pmCopy As SecurityItem = sec.getSecurityForPath("", tpath)
                 If pmCopy.addFile Then
                     process = True
                 Else

@@ -360,11 +360,11 @@ Public Class Folder
     ''' </summary>
     Private Shared Function isDirectChild(ByVal baseFolder As String, ByVal path As String) As Boolean
         ' The appended backslash stops a sibling such as "C:\ab" from matching the prefix "C:\a".
-        Dim basePath As String = System.IO.Path.GetFullPath(baseFolder).TrimEnd("\"c, "/"c) & "\"
+        Dim basePath As String = System.IO.Path.GetFullPath(baseFolder).TrimEnd("\"c, "/"c) & System.IO.Path.DirectorySeparatorChar
         Dim target As String = System.IO.Path.GetFullPath(path).TrimEnd("\"c, "/"c)
         If Not target.StartsWith(basePath, StringComparison.OrdinalIgnoreCase) Then Return False
         If target.Length <= basePath.Length Then Return False
-        Return target.IndexOf("\"c, basePath.Length) < 0
+        Return target.IndexOf(System.IO.Path.DirectorySeparatorChar, basePath.Length) < 0
     End Function
 
     ''' <summary>

@@ -231,8 +231,6 @@ Public Class ProppatchHandler
 
 
   Private Function search(ByVal searchText As String, ByVal searchAllProjects As Boolean, ByVal projectFolderPath As String) As Array
-    Dim sqlCon As New OleDbConnection("Provider=MSIDXS.1")
-    sqlCon.Open()
     Dim sqlString As String = "SELECT Path, FileName, Write, Size FROM "
     Dim indexingServer As String = u.GetAppSetting("IndexingServer")
     If indexingServer.Length > 0 Then
@@ -257,8 +255,11 @@ Public Class ProppatchHandler
       " OR CONTAINS('""" + u.DBSafe(searchText) + "*""')" + _
       ")"
     Me.writeMessage("Search SQL Query: " + sqlString, LogLevel.Debug)
-    Dim sqlCmd As New OleDbCommand(sqlString, sqlCon)
     Try
+      ' Without the Indexing Service (or OleDb) the connection fails and the search answers an empty list.
+      Dim sqlCon As New OleDbConnection("Provider=MSIDXS.1")
+      Dim sqlCmd As New OleDbCommand(sqlString, sqlCon)
+      sqlCon.Open()
       Dim sqlDR As OleDbDataReader = sqlCmd.ExecuteReader()
       Dim resultList As New ArrayList()
       While sqlDR.Read()

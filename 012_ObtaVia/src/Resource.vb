@@ -202,7 +202,7 @@ Public Class Resource
             Return New ConflictResponse()
         End If
 
-        Dim destination As String = Path.Combine(dest_folder.GetFullPath(), destName)
+        Dim destination As String = System.IO.Path.Combine(dest_folder.GetFullPath(), destName)
 
         Dim fullPath As String = destination.ToLower
         writeMessage("Resource MoveTo fullPath: " & fullPath, LogLevel.Debug)
@@ -236,7 +236,7 @@ Public Class Resource
             writeMessage("Resource CopyTo return ConflictResponse", LogLevel.Debug)
             Return New ConflictResponse()
         End If
-        Dim destination As String = Path.Combine(dest_folder.GetFullPath(), destName)
+        Dim destination As String = System.IO.Path.Combine(dest_folder.GetFullPath(), destName)
         If Not Common.pathIsAllowed(destination.ToLower, DORLEMEX) Then
             writeMessage("Resource CopyTo return NotAllowedResponse", LogLevel.Debug)
             Return New NotAllowedResponse()

@@ -21,7 +21,7 @@ Public Class SecurityItem
     Public Sub New(ByVal allAccess As Boolean)
         'This overload will create the item when the user has all access enabled on the folder
         Dim row As New ASObject
-        If allAccess Then row("AllAccess") = 1
+        If allAccess Then row("AllAccess") = True
         init(row)
     End Sub
 

@@ -123,9 +123,9 @@ Inherits Engine
 
     Private Function isInsideFolder(ByVal rootPath As String, ByVal candidatePath As String) As Boolean
         Try
-            Dim root As String = IO.Path.GetFullPath(rootPath).TrimEnd("\"c)
-            Dim full As String = IO.Path.GetFullPath(candidatePath).TrimEnd("\"c)
-            Return full.Equals(root, StringComparison.OrdinalIgnoreCase) OrElse full.StartsWith(root & "\", StringComparison.OrdinalIgnoreCase)
+            Dim root As String = IO.Path.GetFullPath(rootPath).TrimEnd("\"c, IO.Path.DirectorySeparatorChar)
+            Dim full As String = IO.Path.GetFullPath(candidatePath).TrimEnd("\"c, IO.Path.DirectorySeparatorChar)
+            Return full.Equals(root, StringComparison.OrdinalIgnoreCase) OrElse full.StartsWith(root & IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception
             Return False
         End Try

@@ -1,0 +1,1 @@
+<%@ Application Inherits="ObtaVia.Global_asax" Language="C#" %>
