@@ -4,6 +4,7 @@ using System.Data;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
 using GALTEVIO.Framework.CommonFunctions;
+using CommonFunctions = GALTEVIO.Framework.CommonFunctions;
 
 namespace MELVOTRO.Modules.Admin
 {
