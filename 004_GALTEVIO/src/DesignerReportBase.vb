@@ -22,6 +22,14 @@ Public MustInherit Class DesignerReportBase
         SUB_ITEM_DETAIL = 2
         TRANSACTIONS = 3
         HIDDEN = 4
+        ' The invoice's own print options (its default when a line has none, and detail by date).
+        InvoicePo = 5
+        DetailByDate = 6
+    End Enum
+
+    ''' <summary>Invoice line types as stored in LineType: 1 is a header (summary) line, 2 a detail line.</summary>
+    Public Enum LineType As Byte
+        Header = 1
     End Enum
 
 

@@ -28,6 +28,15 @@ Friend Module Helper
         [Decimal] = 2
     End Enum
 
+    ''' <summary>
+    ''' Date patterns as the layouts name them, passed where FormatDate takes the culture.
+    ''' EEEEMMMMdyyyy (weekday, month name, day, year) is the long date of the session's culture,
+    ''' so it stands for culture -1 and the call asks for the long date.
+    ''' </summary>
+    Public Enum DateFormatEnum
+        EEEEMMMMdyyyy = -1
+    End Enum
+
     Public Function OverrideNull(ByVal oValue As Object) As String
         Return utilities.OverrideNull(oValue)
     End Function

@@ -204,6 +204,8 @@ Partial Public Class Utilities
                     Return Format(dt, ci(Culture).DateTimeFormat.ShortDatePattern)
                 Case 1 'long date
                     Return Format(dt, ci(Culture).DateTimeFormat.LongDatePattern)
+                Case 2 'SQL string, read by SQL Server in any culture
+                    Return getSQLDate(dt)
             End Select
         Catch ex As Exception
             logError("u.FormatDate error: " & ex.Message & vbCrLf & "Stack Trace: " & ex.StackTrace)

@@ -40,4 +40,23 @@ Public Class LayoutTests
         Assert.Equal(New String() {"Cover|10|8", "Insert|5|4", "Gatefold|7|6"}, Printed(rpt).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub DiscrepancyLineListsItsPaidNetAndGrossInvoices()
+        Dim lines As New DataTable
+        lines.Columns.Add("PurchaseOrderDetailKey", GetType(Integer))
+        lines.Columns.Add("PurchaseOrderNumber", GetType(String))
+        lines.Rows.Add(7, "PO7")
+        Dim invoices As New DataTable
+        For Each c In {"PurchaseOrderDetailKey", "InvoiceType", "Paid"}
+            invoices.Columns.Add(c, GetType(Integer))
+        Next
+        invoices.Columns.Add("InvoiceNumber", GetType(String))
+        invoices.Rows.Add(7, 1, 1, "N1")
+        invoices.Rows.Add(7, 0, 0, "G1")
+        invoices.Rows.Add(8, 1, 0, "N2")
+        Dim rpt As New rptMediaDiscrpency With {.DataSource = lines, .mdvInvoices = invoices.DefaultView, .sGroupBy1 = "", .sGroupBy2 = "", .sGroupBy3 = ""}
+        rpt.Run()
+        Assert.Contains("PO7||||||pd. N1|||| G1||||||", Printed(rpt))
+    End Sub
+
 End Class

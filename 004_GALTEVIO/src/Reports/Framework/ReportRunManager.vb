@@ -107,6 +107,9 @@ Public Class ReportRunManager
 		CSV = 9
 		TEXT = 10
 		EXCEL_97 = 11
+		' The listing's own choices: a CSV file written to the report folder, and Excel run in the background.
+		FILE_CSV = 12
+		EXCEL_BG = 13
 	End Enum
 
 	Public Sub initReport(ByVal companyKey As Long, ByVal userKey As Long, ByVal culture As Integer, ByVal timeZoneIndex As Integer, Optional ByVal aspxCaller As Boolean = False, Optional ByVal folderNameSalt As String = "", Optional ByVal calendarReportKey As Long = 0, Optional ByVal doNotUseURLEncoding As Boolean = False, Optional ByVal EmailV2 As Boolean = False)
@@ -287,7 +290,7 @@ Public Class ReportRunManager
 			Case ReportRunManager.exportType.PDF
 				fileName += ".pdf"
 				ExportPDF(rpt)
-			Case ReportRunManager.exportType.EXCEL
+			Case ReportRunManager.exportType.EXCEL, ReportRunManager.exportType.EXCEL_BG
 				fileName += ".xlsx"
 				ExportExcel(rpt)
 			Case ReportRunManager.exportType.EXCEL_BUILDER

@@ -69,7 +69,7 @@ Partial Public Class rptMediaDiscrpency
                 For Each drv In mdvInvoices
                     ' A null InvoiceType reads as 0; any type other than NET goes to the gross
                     ' list.
-                    If OverrideNull(drv("InvoiceType"), 0L) = gridSearchResults.InvoiceType.NET Then
+                    If OverrideNull(drv("InvoiceType"), 0L) = EdiInvoiceType.NET Then
                         ' The first number starts the list and later ones get ", ", giving e.g.
                         ' "101, 102".
                         If Len(sNetNo) = 0 Then

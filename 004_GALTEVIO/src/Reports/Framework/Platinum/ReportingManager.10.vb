@@ -362,9 +362,9 @@ Namespace Reports.Framework.Platinum
                         apiLimit = AlterAPIReportLimit.ToString()
                     End If
                     If rptFields.children.GetType() = Type.GetType("System.Collections.ArrayList") Then
-                        limitString = " top " & Framework.getReportApiLimit(rptFields.children.count, apiLimit) & " "
+                        limitString = " top " & f.getReportApiLimit(rptFields.children.count, apiLimit) & " "
                     Else
-                        limitString = " top " & Framework.getReportApiLimit(rptFields.children.length, apiLimit) & " "
+                        limitString = " top " & f.getReportApiLimit(rptFields.children.length, apiLimit) & " "
                     End If
                 End If
                 sqlSelect.Insert(0, "select " + limitString)

@@ -26,7 +26,7 @@ Partial Public Class ReportingManager
     ''' <param name="dataType">Field data type</param>
     ''' <returns>Condition segment</returns>
     Private Function buildLastFiscalYearCondition(ByVal fldInfo As Object, ByVal dataType As Object) As String
-        Dim firstMonth As Integer = Functions.OverrideBlank(f.GetPreferenceRow(Me.companyKey)("FirstMonth"), 1, "")
+        Dim firstMonth As Integer = u.OverrideBlank(f.GetPreferenceRow(Me.companyKey)("FirstMonth"), 1, "")
         Dim startDte As DateTime = New DateTime(Users_Today.Year - 1, firstMonth, 1)
         Dim endDte As DateTime = startDte.AddYears(1).AddDays(-1)
         Dim value As String
@@ -51,7 +51,7 @@ Partial Public Class ReportingManager
     ''' <returns></returns>
     Private Function buildLastFiscalQuarterCondition(ByVal fldInfo As Object, ByVal dataType As Object) As String
         Dim curDate As DateTime = Me.Today
-        Dim firstMonth As Integer = Functions.OverrideBlank(f.GetPreferenceRow(Me.companyKey)("FirstMonth"), 1, "")
+        Dim firstMonth As Integer = u.OverrideBlank(f.GetPreferenceRow(Me.companyKey)("FirstMonth"), 1, "")
         Dim startDte As DateTime = New DateTime(curDate.Year, firstMonth, 1)
         Dim endDte As Date
         Dim value As String
@@ -95,15 +95,15 @@ Partial Public Class ReportingManager
                     arrTLSegment.Add(asName)
                 End If
             End If
-            If Functions.OverrideNull(rptDef("GroupBy"), 0) = 1 Then
-                If Functions.OverrideBlank(fld("calculated"), "0") = "1" Then
+            If u.OverrideNull(rptDef("GroupBy"), 0) = 1 Then
+                If u.OverrideBlank(fld("calculated"), "0") = "1" Then
                     sqlGroupBy.Append(delimiter & Me.getCalculatedFieldName(fld))
                 Else
                     sqlGroupBy.Append(delimiter & fieldNameWithBrackets(asName, False, False, True, False))
                 End If
             End If
             'sqlOrderBy from group definition
-            If Functions.OverrideBlank(fld("calculated"), 0, "") = 1 Then
+            If u.OverrideBlank(fld("calculated"), 0, "") = 1 Then
                 sqlOrderByGroups.Append(delimiter & "[" & Me.safeAsName(fld("name")) & "]")
             Else
                 sqlOrderByGroups.Append(delimiter & "[" & Me.safeAsName(fld("name")) & "]")
@@ -113,11 +113,11 @@ Partial Public Class ReportingManager
             End If
         Next
         'Add Standard GroupByFields to sql
-        If Functions.OverrideNull(rptDef("GroupBy"), 0) = 1 Then
+        If u.OverrideNull(rptDef("GroupBy"), 0) = 1 Then
             For Each fld In rptFields("children")
-                If Functions.OverrideBlank(fld("calcAfter"), 0, "") = 0 Then
-                    If Functions.OverrideBlank(fld("groupBy"), "3") = "3" Then
-                        If Functions.OverrideBlank(fld("calculated"), "0") = "1" Then
+                If u.OverrideBlank(fld("calcAfter"), 0, "") = 0 Then
+                    If u.OverrideBlank(fld("groupBy"), "3") = "3" Then
+                        If u.OverrideBlank(fld("calculated"), "0") = "1" Then
                             sqlGroupBy.Append(delimiter & Me.getCalculatedFieldName(fld))
                         Else
                             asName = fld("name")
@@ -150,7 +150,7 @@ Partial Public Class ReportingManager
     Private Function getCalculatedFieldName(ByVal fld As ASObject) As String
         Dim formula As String = fld("innerText")
 
-        Return Functions.scrubFreeSQLParameter(fixCalculatedCF(formula), True).Replace("#", "'")
+        Return u.scrubFreeSQLParameter(fixCalculatedCF(formula), True).Replace("#", "'")
     End Function
     'This function creates sql orderby statement
     Private Sub buildListingOrderBy()
@@ -440,7 +440,7 @@ Partial Public Class ReportingManager
                 & "CustomFieldKey"
         Select Case dataType
             Case "numeric", "number"
-                If Functions.OverrideBlank(cfProp("condition"), 0, "") = 26 Then
+                If u.OverrideBlank(cfProp("condition"), 0, "") = 26 Then
                     Dim cf As ASObject = getCFObject(fieldName)
                     If cf("multiCheckBox") = 1 Then
                         joinStr &= ",'|' + REPLACE(cast (FieldValue as decimal(24,6)),',','|') + '|' as FieldValue"
@@ -454,7 +454,7 @@ Partial Public Class ReportingManager
                 joinStr &= ", FieldValue2 from vCFValuesNull " _
                 & "Where Entity ='" & sqlEntity & "' and EntityKey = " & companyKey & " and FieldName = '" & sqlFieldName & "'"
             Case "date"
-                If Functions.OverrideBlank(cfProp("condition"), 0, "") = 26 Then
+                If u.OverrideBlank(cfProp("condition"), 0, "") = 26 Then
                     Dim cf As ASObject = getCFObject(fieldName)
                     If cf("multiCheckBox") = 1 Then
                         joinStr &= ",'|' + REPLACE(case LEN(FieldValue) when 0 then null else cast (FieldValue as datetime) end" & ",',','|') + '|' as FieldValue"
@@ -468,7 +468,7 @@ Partial Public Class ReportingManager
                 joinStr &= ", FieldValue2 from vCFValues " _
                     & "Where Entity ='" & sqlEntity & "' and EntityKey = " & companyKey & " and FieldName = '" & sqlFieldName & "'"
             Case Else   'string, boolean
-                If Functions.OverrideBlank(cfProp("condition"), 0, "") = 26 Then
+                If u.OverrideBlank(cfProp("condition"), 0, "") = 26 Then
                     Dim cf As ASObject = getCFObject(fieldName)
                     If cf("multiCheckBox") = 1 Then
                         joinStr &= ",'|' + REPLACE(FieldValue,',','|') + '|' as FieldValue"

@@ -149,7 +149,7 @@ Partial Public Class ReportingManager
                         Case Else
 
                             If OverrideBlank(otherOptions("saveRecent"), True) Then
-                                logAppHistory(companyKey, userKey, "Reports", "reports.custom", reportKey, report("Name"), , "i-reports")
+                                f.logAppHistory(companyKey, userKey, "Reports", "reports.custom", reportKey, report("Name"), "", "i-reports")
                             End If
 
                             If tmpRights.hasRight("reportsdesign") Then

@@ -10,7 +10,7 @@ Partial Public Class ReportingManager
    Inherits GALTEVIO.Framework.RemoteObjectHandler
 
    '---------------------------------------------------------
-   Private Function canRunReport(ByVal reportKey As Long, ByVal view As ASObject) As Boolean
+   Private Function canRunReport(ByVal reportKey As Long, Optional ByVal view As ASObject = Nothing) As Boolean
       Dim clientLogin = view IsNot Nothing AndAlso OverrideBlank(CType(view, Hashtable)("ClientLogin"), False, "")
       Return checkAccess("tReport", reportKey, "", True, False, clientLogin, "")
    End Function
@@ -61,7 +61,7 @@ Partial Public Class ReportingManager
    ' Validate fields, groups, and conditions.
    Private Function reportDefinitionError(ByVal fields As Object, ByVal groups As Object, ByVal conditions As Object) As String
       Dim defSets = {fields, groups, conditions}
-      For f = 0 To defSets.Length - 1
+      For f As Integer = 0 To defSets.Length - 1
          Dim isFieldSet = f = 2
          For Each item As ASObject In definitionItems(defSets(f))
             Dim itemName = OverrideBlank(item("name"))

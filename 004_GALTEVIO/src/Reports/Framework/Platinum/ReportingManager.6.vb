@@ -83,7 +83,7 @@ Namespace Reports.Framework.Platinum
             Case "projects.request.edit"
                data("key") = f.ValidProjectRequestID(companyKey, parms("id"))
             Case "campaigns.dashboard.dash"
-               data("key") = f.ValidCampaign(companyKey, 0, parms("id"))
+               data("key") = f.ValidCampaign(companyKey, 0, parms("id"), 0)
             Case "projects.estimates.edit"
                data("key") = f.ValidEstimate(companyKey, parms("id"), 0)
             Case "purchasing.purchaseorders.edit"

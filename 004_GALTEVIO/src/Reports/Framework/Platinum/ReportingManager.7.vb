@@ -136,7 +136,7 @@ Partial Public Class ReportingManager
             If currentUserClientLogin = True Then
                 currentClientLoginCompanyKey = secur.userASObject("CompanyKey")
                 If currentClientLoginCompanyKey > 0 Then
-                    Dim companyRow As DataRow = _facades.GetCompanyRow(currentClientLoginCompanyKey)
+                    Dim companyRow As DataRow = f.GetCompanyRow(currentClientLoginCompanyKey)
                     If OverrideBlank(companyRow("ParentCompany"), 0, "") = 1 Then
                         currentClientLoginCompanyIsParent = True
                         currentClientLoginParentCompanyKey = currentClientLoginCompanyKey
