@@ -4,7 +4,6 @@ using System.Data;
 using System.Linq;
 using System.Web;
 using com.TheSilentGroup.Fluorine;
-using WJFramework;
 
 namespace WJAPI.API
 {

@@ -1,9 +1,9 @@
 using System;
 using System.Collections;
 using System.Data;
+using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.Modules.CM;
 
 namespace WJAPI.API
 {

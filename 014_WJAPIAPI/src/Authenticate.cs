@@ -41,7 +41,7 @@ namespace WJAPI.API
                     if (u.OverrideBlank(parameters["userId"]).Length == 0)
                     {
                         _results.Clear();
-                        _results.Add("error", responseErrors(Convert.ToInt32("-902"), "contact", StatusCodes.forbidden));
+                        _results.Add("error", responseErrors(Convert.ToInt32("-902"), "contact", StatusCodes.FORBIDDEN));
 
                         _results.Add("data", parameters);
                         appendError(_results);
@@ -50,7 +50,7 @@ namespace WJAPI.API
                     {
                         _results.Clear();
                         _results.Add("error",
-                            responseErrors(Convert.ToInt32("-903"), "contact", StatusCodes.forbidden));
+                            responseErrors(Convert.ToInt32("-903"), "contact", StatusCodes.FORBIDDEN));
 
                         _results.Add("data", parameters);
                         appendError(_results);

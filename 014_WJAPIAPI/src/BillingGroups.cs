@@ -10,26 +10,10 @@ using System.Security.Principal;
 using System.Security.Cryptography;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO;
-using GALTEVIO.Data;
 using GALTEVIO.Framework;
 using MELVOTRO.Framework;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.Framework.Data;
-using MELVOTRO.Service.SMS;
-using MELVOTRO.Modules.Security;
-using MELVOTRO.Modules.Security.Users.DataMapping;
-using MELVOTRO.Modules.Security.CompanyAccess.DataMapping;
-using MELVOTRO.Modules.Admin.Company.DataMapping;
-using MELVOTRO.Modules.Admin.Requests.WorkOrders;
 using MELVOTRO.Modules.Admin.Billing;
-using MELVOTRO.Modules.Production;
-using MELVOTRO.Modules.Inventory;
-using MELVOTRO.Modules.InvoiceReceipt;
-using MELVOTRO.Modules.EDI;
-using MELVOTRO.Modules.Admin.PurchaseOrders.DataMapping;
-using MELVOTRO.Modules.Purchasing.Vendors.DataMapping;
-using WJAPI.Plugins;
-using WJAPI.Framework;
 
 #endregion Using directives
 

@@ -4,13 +4,9 @@ using System.Data.SqlClient;
 using System.Web;
 using System.Data;
 using System.Collections.Generic;
-using MELVOTRO.Modules.Core;
-using MELVOTRO.Modules.Shared;
 using MELVOTRO.Modules.Admin;
 using MELVOTRO.Framework.CommonObjects;
 using MELVOTRO.Modules.Admin.Purchasing;
-using MELVOTRO.Modules.Admin.Accounting;
-using MELVOTRO.Framework.DataObjects;
 
 using GALTEVIO.Framework;
 using System.Resources;

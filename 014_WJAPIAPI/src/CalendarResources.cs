@@ -3,9 +3,7 @@ using System.Collections;
 using System.Data;
 using System.Web;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.Framework.Misc;
 using MELVOTRO.Modules.Admin.CM;
-using WJFramework.Objects;
 using GALTEVIO.Framework;
 using com.TheSilentGroup.Fluorine;
 

@@ -209,7 +209,7 @@ namespace WJAPI.API
 
             string entity = "";
             Hashtable entityMsgs = new Hashtable();
-            Converters.WJsonSerializer jserialize = new Converters.WJsonSerializer();
+            GALTEVIO.Framework.Converters.WJsonSerializer jserialize = new GALTEVIO.Framework.Converters.WJsonSerializer();
 
             int start;
 

@@ -4,23 +4,17 @@ using System.Data;
 using System.Collections.Generic;
 
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.CommonObjects;
 
-using GALTEVIO.BL.Framework;
 
 using MELVOTRO;
 using MELVOTRO.Framework;
 using MELVOTRO.Framework.CommonObjects;
 using MELVOTRO.Modules;
-using MELVOTRO.Modules.Items;
 using MELVOTRO.Modules.Admin;
 using MELVOTRO.Modules.Admin.Company;
-using MELVOTRO.Modules.Admin.Company.CommandProcessors;
 
 using com.TheSilentGroup.Fluorine;
 
-using Ext;
-using EXT = Ext;
 
 using WJAPI;
 using WJAPI.API;

@@ -2,9 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections;
 using System.Data;
-using GALTEVIO.Framework.UIObjects;
 using MELVOTRO.Framework.CommonObjects;
-using GALTEVIO.Framework.DB;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
 
@@ -59,7 +57,7 @@ namespace WJAPI.API
                 }
                 catch (Exception e)
                 {
-                    appendError("Unknown error: " + e.Message, "", 500, StatusCodes.INTERNAL_ERROR);
+                    appendError("Unknown error: " + e.Message, "", 500, StatusCodes.INTERNAL_SERVER_ERROR);
                 }
             }
         }
@@ -110,7 +108,7 @@ namespace WJAPI.API
             }
             catch (Exception e)
             {
-                appendError("Unknown error: " + e.Message, "", 500, StatusCodes.INTERNAL_ERROR);
+                appendError("Unknown error: " + e.Message, "", 500, StatusCodes.INTERNAL_SERVER_ERROR);
             }
         }
 

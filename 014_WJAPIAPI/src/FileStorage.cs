@@ -8,7 +8,6 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 
 using com.TheSilentGroup.Fluorine;
-using GALTEVIO.Framework.Cache;
 using GALTEVIO.Framework;
 
 namespace WJAPI.API

@@ -5,7 +5,6 @@ using System.Collections.Generic;
 using System.Data;
 using GALTEVIO.Framework;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.Modules.Admin.System;
 using MELVOTRO.Modules.Admin.GL;
 using com.TheSilentGroup.Fluorine;
 

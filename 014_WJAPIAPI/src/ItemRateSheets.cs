@@ -8,7 +8,6 @@ using MELVOTRO.Framework;
 using MELVOTRO.Framework.CommonObjects;
 using MELVOTRO.Modules.Admin.Purchasing;
 using GALTEVIO.Framework;
-using MELVOTRO.Modules.Sales;
 using com.TheSilentGroup.Fluorine;
 
 namespace WJAPI.API

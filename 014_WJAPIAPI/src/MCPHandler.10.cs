@@ -7,15 +7,8 @@ using System.Diagnostics;
 using System.Web;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
-using GALTEVIO.Framework.Communication;
-using GALTEVIO.Framework.WsManagement;
-using static MELVOTRO.API.Constants;
 using BlockoutDays = GALTEVIO.Framework.CommonFunctions.BlockoutDays;
 using ListManager = GALTEVIO.Framework.CommonFunctions.ListManager;
-using Node = GALTEVIO.Framework.Navigator.Node;
-using OS = GALTEVIO.Framework.Navigator.OS;
-using Security = GALTEVIO.Framework.Menu.Security;
-using ValidationHelper = GALTEVIO.Framework.Communication.ValidationHelper;
 
 #endregion
 

@@ -3,7 +3,6 @@ using System.Collections;
 using System.Data;
 using System.Web;
 using com.TheSilentGroup.Fluorine;
-using App_Code;
 
 namespace WJAPI.API
 {

@@ -300,7 +300,7 @@ namespace WJAPI.API
 
                 // The display hint points at companyKey and companyName, which are read from the
                 // returned company row rather than from the request arguments.
-                string display = makeDetailDisplay(new object[] { makeSection(isNew ? "Company Created" : "Company Updated",
+                ASObject display = makeDetailDisplay(new object[] { makeSection(isNew ? "Company Created" : "Company Updated",
                     makeField("companyKey", "Company Key", null), makeField("companyName", "Name", null)) },
                     "Show as a confirmation card. State whether the company was created or updated. Include the companyKey.");
 
@@ -446,7 +446,7 @@ namespace WJAPI.API
 
                 ((Hashtable)wrapper).Add("company", company);
 
-                string display = makeDetailDisplay(new object[] {
+                ASObject display = makeDetailDisplay(new object[] {
                     makeSection("Overview",
                         makeField("companyName", "Company", null),
                         makeField("customerID", "Customer ID", null),

@@ -3,8 +3,6 @@ using System.Data;
 using System.Web;
 using com.TheSilentGroup.Fluorine;
 using MELVOTRO;
-using WJFramework;
-using WJRpt;
 
 namespace WJAPI.API
 {
@@ -281,5 +279,17 @@ namespace WJAPI.API
 			}
 			catch (Exception ex) { writeToLog("ToolUpdateVendor: Exception - " + ex.GetType().Name + ": " + ex.Message); writeToLog("ToolUpdateVendor: StackTrace - " + ex.StackTrace); return ToolErrorResult(id, "Internal error: " + ex.Message); }
 		}
+		// Argument converters for the update tools: a blank or unreadable value goes to the
+		// procedure as NULL. Keys of 0 (ToIntKey) mean none; ToIntBit gives 1/0, ToBit true/false.
+		private static bool IsTrue(string v) { return v == "1" || v.Equals("true", StringComparison.OrdinalIgnoreCase) || v.Equals("yes", StringComparison.OrdinalIgnoreCase); }
+		private static object ToIntBit(string v) { return v.Length == 0 ? DBNull.Value : (object)(IsTrue(v) ? 1 : 0); }
+		private static object ToBit(string v) { return v.Length == 0 ? DBNull.Value : (object)IsTrue(v); }
+		private static object ToIntKey(string v) { int n; return int.TryParse(v, out n) && n > 0 ? (object)n : DBNull.Value; }
+		private static object ToInt(string v) { int n; return int.TryParse(v, out n) ? (object)n : DBNull.Value; }
+		private static object ToShort(string v) { short n; return short.TryParse(v, out n) ? (object)n : DBNull.Value; }
+		private static object ToByte(string v) { byte n; return byte.TryParse(v, out n) ? (object)n : DBNull.Value; }
+		private static object ToDecimal(string v) { decimal n; return decimal.TryParse(v, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out n) ? (object)n : DBNull.Value; }
+		private static object ToDouble(string v) { double n; return double.TryParse(v, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out n) ? (object)n : DBNull.Value; }
+		private static object ToDate(string v) { DateTime n; return DateTime.TryParse(v, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out n) ? (object)n : DBNull.Value; }
 	}
 }

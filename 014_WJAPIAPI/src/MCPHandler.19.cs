@@ -486,14 +486,14 @@ namespace WJAPI.API {
                 // Entries are grouped under a date heading by workDate. Comments appear in detail
                 // beneath each row rather than as a column.
                 ASObject timeDisplay = makeListDisplay("workDate", "Show '### {workDate}' as a date heading.", new object[] {
-                    makeColumn(heading: "User", value: "{firstName} {lastName}"),
-                    makeColumn(heading: "Project", value: "{projectNumber} – {projectName}"),
-                    makeColumn(valueKey: "taskID", heading: "Task"),
-                    makeColumn(valueKey: "serviceCode", heading: "Service"),
-                    makeColumn(valueKey: "actualHours", heading: "Hours"),
-                    makeColumn(valueKey: "startTime", heading: "Start"),
-                    makeColumn(valueKey: "endTime", heading: "End"),
-                    makeColumn(valueKey: "timesheetStatus", heading: "Status")
+                    makeColumn(null, "User", format: "{firstName} {lastName}"),
+                    makeColumn(null, "Project", format: "{projectNumber} – {projectName}"),
+                    makeColumn(field: "taskID", label: "Task"),
+                    makeColumn(field: "serviceCode", label: "Service"),
+                    makeColumn(field: "actualHours", label: "Hours"),
+                    makeColumn(field: "startTime", label: "Start"),
+                    makeColumn(field: "endTime", label: "End"),
+                    makeColumn(field: "timesheetStatus", label: "Status")
                 }, new object[] {
                     makeField("comments", "Comments")
                 }, "Group time entries by workDate. Under each date, render a table with columns: User, Project, Task, Service, Hours, Start, End, Status. If all entries belong to the same user, omit the User column. If comments is non-empty, show it as an indented line below each row.");
@@ -578,14 +578,14 @@ namespace WJAPI.API {
                 // There is no group key and no detail fields, so one flat table is drawn. The
                 // thresholds in the hint guide display only and are not enforced in this code.
                 ASObject utilDisplay = makeListDisplay(null, null, new object[] {
-                    makeColumn(valueKey: "groupName", heading: "Resource / Group"),
-                    makeColumn(valueKey: "headCount", heading: "Staff"),
-                    makeColumn(valueKey: "utilizationPct", heading: "Utilization %"),
-                    makeColumn(valueKey: "varianceVsTargetPct", heading: "vs Target"),
-                    makeColumn(valueKey: "utilizationDeltaPct", heading: "vs Prior"),
-                    makeColumn(valueKey: "billableHours", heading: "Billable Hrs"),
-                    makeColumn(valueKey: "basisHours", heading: "Capacity Hrs"),
-                    makeColumn(valueKey: "severity", heading: "Flag")
+                    makeColumn(field: "groupName", label: "Resource / Group"),
+                    makeColumn(field: "headCount", label: "Staff"),
+                    makeColumn(field: "utilizationPct", label: "Utilization %"),
+                    makeColumn(field: "varianceVsTargetPct", label: "vs Target"),
+                    makeColumn(field: "utilizationDeltaPct", label: "vs Prior"),
+                    makeColumn(field: "billableHours", label: "Billable Hrs"),
+                    makeColumn(field: "basisHours", label: "Capacity Hrs"),
+                    makeColumn(field: "severity", label: "Flag")
                 }, new object[0], "Render a single utilization table. The row with grain='agency' is the agency-wide headline — pin it to the top and bold it. Color the Flag / Utilization % cell by severity (red / yellow / green / gray). Healthy band is 72-82%; red below 65% (under-utilized) or above 90% (burnout risk). Show utilizationPct and both deltas as percentages with one decimal. windowStart/windowEnd and priorWindowStart/priorWindowEnd on each row describe the compared periods.");
 
                 writeToLog("ToolGetUtilization: Returning " + resultCount + " utilization rows");

@@ -7,7 +7,7 @@ namespace WJAPI.API
     using com.TheSilentGroup.Fluorine;
     using GALTEVIO.Framework;
 
-    public class MCPHandler : APIBase
+    public partial class MCPHandler : APIBase
     {
         private string ToolAddTimeEntry(object id, ASObject args)
         {

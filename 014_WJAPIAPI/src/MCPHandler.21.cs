@@ -319,7 +319,7 @@ namespace WJAPI.API
                 {
                     d.RemoveParameters(false);
                     d.AddParameter("@UserKey", userKey);
-                    DataRow tzRow = d.ExecuteDataRow("SELECT TimeZone FROM tUser (nolock) WHERE UserKey = @UserKey");
+                    DataRow tzRow = d.ExecuteDataRow(CommandType.Text, "SELECT TimeZone FROM tUser (nolock) WHERE UserKey = @UserKey");
                     if (tzRow != null)
                     {
                         int userTimeZone = (int)u.OverrideBlank(tzRow["TimeZone"], 0L);
@@ -391,7 +391,7 @@ namespace WJAPI.API
                         makeColumn("clientName", "Client"),
                         makeColumn("comments", "Details")
                     },
-                    rendering: "Group action log entries by date. Under each date render a table with " +
+                    instructions: "Group action log entries by date. Under each date render a table with " +
                                "columns: Action, By, Project, Client, Details. Omit Project/Client columns " +
                                "when blank or 'No Project'/'No Client'. Sort entries newest first.");
 
@@ -517,7 +517,7 @@ namespace WJAPI.API
                     "entity",
                     "Show '### {entity}' as a category heading (e.g. Active Projects, Invoices, Contacts).",
                     new object[] { makeColumn("entityName", "Item") },
-                    rendering: "Group search results by the 'entity' field. Under each type, render a simple " +
+                    instructions: "Group search results by the 'entity' field. Under each type, render a simple " +
                                "table showing entityName. Extra descriptive fields (companyName, customerID, " +
                                "projectNumber, phone1, etc.) vary by entity type — include them as additional " +
                                "columns when present on a row.");

@@ -36,13 +36,13 @@ namespace WJAPI.API
                 if (unknownError != null) return ToolErrorResult(id, unknownError);
 
                 long invoiceKey = mcpKeyArg(args["invoiceKey"]);
-                string invoiceNumber = CPublic.CVal.OverrideBlank(args["invoiceNumber"]);
-                string invoiceDateText = CPublic.CVal.OverrideBlank(args["invoiceDate"]);
-                string postingDateText = CPublic.CVal.OverrideBlank(args["postingDate"]);
-                string dueDateText = CPublic.CVal.OverrideBlank(args["dueDate"]);
-                string exchangeRateText = CPublic.CVal.OverrideBlank(args["exchangeRate"]);
-                string advanceBillText = CPublic.CVal.OverrideBlank(args["advanceBill"]);
-                writeToLog($"ToolAddUpdateClientInvoice: invoiceKey={invoiceKey}, invoiceNumber='{invoiceNumber}', clientID='{CPublic.CVal.OverrideBlank(args["clientID"])}'");
+                string invoiceNumber = u.OverrideBlank(args["invoiceNumber"]);
+                string invoiceDateText = u.OverrideBlank(args["invoiceDate"]);
+                string postingDateText = u.OverrideBlank(args["postingDate"]);
+                string dueDateText = u.OverrideBlank(args["dueDate"]);
+                string exchangeRateText = u.OverrideBlank(args["exchangeRate"]);
+                string advanceBillText = u.OverrideBlank(args["advanceBill"]);
+                writeToLog($"ToolAddUpdateClientInvoice: invoiceKey={invoiceKey}, invoiceNumber='{invoiceNumber}', clientID='{u.OverrideBlank(args["clientID"])}'");
 
                 DateTime? invoiceDate = parseDate(invoiceDateText);
                 DateTime? postingDate = parseDate(postingDateText);
@@ -63,44 +63,44 @@ namespace WJAPI.API
 
                 // Parameters are cleared first because the shared DAL object still holds
                 // parameters from any earlier call on it.
-                CPublic.DALObj.RemoveParameters(deleteFormattedReferences: false);
-                CPublic.DALObj.AddParameter("@CompanyKey", this.companyKey);
-                CPublic.DALObj.AddParameter("@UserKey", this.userKey);
+                d.RemoveParameters(false);
+                d.AddParameter("@CompanyKey", this.companyKey);
+                d.AddParameter("@UserKey", this.userKey);
                 // The key is narrowed to int for the procedure parameter. @InvoiceKey is left out
                 // entirely for an insert, not sent as null.
-                if (invoiceKey > 0) CPublic.DALObj.AddParameter("@InvoiceKey", (int)invoiceKey);
-                CPublic.DALObj.AddParameter("@InvoiceNumber", CPublic.CVal.DBValue(invoiceNumber));
-                CPublic.DALObj.AddParameter("@ClientID", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["clientID"])));
-                CPublic.DALObj.AddParameter("@ClientName", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["clientName"])));
-                CPublic.DALObj.AddParameter("@ProjectNumber", mcpOptStr(args, "projectNumber"));
-                CPublic.DALObj.AddParameter("@InvoiceDate", CPublic.CVal.DBDateValue(invoiceDate));
-                CPublic.DALObj.AddParameter("@PostingDate", CPublic.CVal.DBDateValue(postingDate));
-                CPublic.DALObj.AddParameter("@DueDate", CPublic.CVal.DBDateValue(dueDate));
-                CPublic.DALObj.AddParameter("@GLCompanyID", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["glCompanyID"])));
-                CPublic.DALObj.AddParameter("@OfficeID", mcpOptStr(args, "officeID"));
-                CPublic.DALObj.AddParameter("@ClassID", mcpOptStr(args, "classID"));
-                CPublic.DALObj.AddParameter("@ARAccountNumber", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["arAccountNumber"])));
-                CPublic.DALObj.AddParameter("@TermsDescription", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["termsDescription"])));
-                CPublic.DALObj.AddParameter("@SalesTaxID", mcpOptStr(args, "salesTaxID"));
-                CPublic.DALObj.AddParameter("@SalesTax2ID", mcpOptStr(args, "salesTax2ID"));
-                CPublic.DALObj.AddParameter("@ContactName", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["contactName"])));
-                CPublic.DALObj.AddParameter("@HeaderComment", mcpOptStr(args, "headerComment"));
-                CPublic.DALObj.AddParameter("@CurrencyID", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["currencyID"])));
+                if (invoiceKey > 0) d.AddParameter("@InvoiceKey", (int)invoiceKey);
+                d.AddParameter("@InvoiceNumber", u.DBValue(invoiceNumber));
+                d.AddParameter("@ClientID", u.DBValue(u.OverrideBlank(args["clientID"])));
+                d.AddParameter("@ClientName", u.DBValue(u.OverrideBlank(args["clientName"])));
+                d.AddParameter("@ProjectNumber", mcpOptStr(args, "projectNumber"));
+                d.AddParameter("@InvoiceDate", u.DBDateValue(invoiceDate));
+                d.AddParameter("@PostingDate", u.DBDateValue(postingDate));
+                d.AddParameter("@DueDate", u.DBDateValue(dueDate));
+                d.AddParameter("@GLCompanyID", u.DBValue(u.OverrideBlank(args["glCompanyID"])));
+                d.AddParameter("@OfficeID", mcpOptStr(args, "officeID"));
+                d.AddParameter("@ClassID", mcpOptStr(args, "classID"));
+                d.AddParameter("@ARAccountNumber", u.DBValue(u.OverrideBlank(args["arAccountNumber"])));
+                d.AddParameter("@TermsDescription", u.DBValue(u.OverrideBlank(args["termsDescription"])));
+                d.AddParameter("@SalesTaxID", mcpOptStr(args, "salesTaxID"));
+                d.AddParameter("@SalesTax2ID", mcpOptStr(args, "salesTax2ID"));
+                d.AddParameter("@ContactName", u.DBValue(u.OverrideBlank(args["contactName"])));
+                d.AddParameter("@HeaderComment", mcpOptStr(args, "headerComment"));
+                d.AddParameter("@CurrencyID", u.DBValue(u.OverrideBlank(args["currencyID"])));
                 // Zero or a negative rate is not sent, the same as giving no rate, so 0 cannot be
                 // used to clear a rate.
-                if (exchangeRate > 0) CPublic.DALObj.AddParameter("@ExchangeRate", exchangeRate);
+                if (exchangeRate > 0) d.AddParameter("@ExchangeRate", exchangeRate);
                 // Any positive number counts as true, and so does "true" in any case. Every other
                 // non-blank text sends 0, while blank sends no parameter at all, so the procedure
                 // can tell "not given" apart from "false".
-                if (advanceBillText.Length > 0) CPublic.DALObj.AddParameter("@AdvanceBill", (parseTinyInt(advanceBillText) > 0L || advanceBillText.ToLower() == "true") ? 1 : 0);
-                CPublic.DALObj.AddParameter("@LinesJson", CPublic.CVal.DBValue(linesJson));
-                CPublic.DALObj.AddParameter("@AdvanceBillsJson", CPublic.CVal.DBValue(advanceBillsJson));
-                CPublic.DALObj.AddParameter("@Approve", mcpFlag(args["approve"]) ? 1 : 0);
-                CPublic.DALObj.AddParameter("@Post", mcpFlag(args["post"]) ? 1 : 0);
+                if (advanceBillText.Length > 0) d.AddParameter("@AdvanceBill", (parseTinyInt(advanceBillText) > 0L || advanceBillText.ToLower() == "true") ? 1 : 0);
+                d.AddParameter("@LinesJson", u.DBValue(linesJson));
+                d.AddParameter("@AdvanceBillsJson", u.DBValue(advanceBillsJson));
+                d.AddParameter("@Approve", mcpFlag(args["approve"]) ? 1 : 0);
+                d.AddParameter("@Post", mcpFlag(args["post"]) ? 1 : 0);
 
                 writeToLog("ToolAddUpdateClientInvoice: Executing spApiAIInvoiceUpdate");
                 // result sets: [0] errors / warnings, [1] the invoice, [2] invoice lines, [3] advance bills applied
-                DataSet _dsCI = CPublic.DALObj.ExecuteDataset("spApiAIInvoiceUpdate");
+                DataSet _dsCI = d.ExecuteDataset("spApiAIInvoiceUpdate");
                 if (_dsCI == null || _dsCI.Tables.Count == 0)
                 {
                     writeToLog("ToolAddUpdateClientInvoice: No response from database");
@@ -143,8 +143,8 @@ namespace WJAPI.API
 
                 // Human-readable summary
                 DataRow _ciRow = _dsCI.Tables[1].Rows[0];
-                string _ciVerb = CPublic.CVal.OverrideBlank(_ciRow["statusLabel"]);
-                string _ciNumText = CPublic.CVal.OverrideBlank(_ciRow["invoiceNumber"]);
+                string _ciVerb = u.OverrideBlank(_ciRow["statusLabel"]);
+                string _ciNumText = u.OverrideBlank(_ciRow["invoiceNumber"]);
                 // The number can be blank until approval, so a placeholder is shown instead of an
                 // empty string.
                 string _ciNumDisplay = (_ciNumText.Length > 0) ? _ciNumText : "(number assigned on approval)";
@@ -157,10 +157,10 @@ namespace WJAPI.API
                 // such rows exist, the message from the last one is used.
                 foreach (DataRow _ciW in _dtCIErr.Rows)
                 {
-                    if (CPublic.CVal.OverrideBlank(_ciW["errorCode"]) == "POST_FAILED")
+                    if (u.OverrideBlank(_ciW["errorCode"]) == "POST_FAILED")
                     {
                         _ciPostFailed = true;
-                        _ciPostError = CPublic.CVal.OverrideBlank(_ciW["errorMessage"]);
+                        _ciPostError = u.OverrideBlank(_ciW["errorMessage"]);
                     }
                 }
                 // For example, verb "Created", status "Not Sent", total 1200, applied 200 and
@@ -168,8 +168,8 @@ namespace WJAPI.API
                 // advance bills applied $200.00, balance due $1,000.00." The currency symbol and
                 // grouping follow the thread culture.
                 string _ciSummary = "Client invoice " + _ciNumDisplay + " " + _ciVerb.ToLower()
-                    + " — " + CPublic.CVal.OverrideBlank(_ciRow["invoiceStatus"])
-                    + ((CPublic.CVal.OverrideBlank(_ciRow["posted"], 0L, "") == 1L) ? ", posted" : "")
+                    + " — " + u.OverrideBlank(_ciRow["invoiceStatus"])
+                    + ((u.OverrideBlank(_ciRow["posted"], 0L, "") == 1L) ? ", posted" : "")
                     + String.Format(", total {0:C}", _ciTotal)
                     + ((_ciAppliedAmt != 0) ? String.Format(", advance bills applied {0:C}", _ciAppliedAmt) : "")
                     + String.Format(", balance due {0:C}.", _ciBalance)
@@ -200,7 +200,7 @@ namespace WJAPI.API
                     + "If a warning has code POST_FAILED, say clearly that the invoice was saved but NOT posted, and why. "
                     + "Keep invoiceKey and each invoiceLineKey — use them to update this invoice later.");
 
-                writeToLog($"ToolAddUpdateClientInvoice: Completed — {_ciVerb}, invoiceKey={CPublic.CVal.OverrideBlank(_ciRow["invoiceKey"])}, lines={_ciLines.Count}, advanceBills={_ciAB.Count}");
+                writeToLog($"ToolAddUpdateClientInvoice: Completed — {_ciVerb}, invoiceKey={u.OverrideBlank(_ciRow["invoiceKey"])}, lines={_ciLines.Count}, advanceBills={_ciAB.Count}");
                 return ToolSuccessResult(id, _ciResp, _ciSummary, _ciDisplay);
             }
             catch (Exception ex)
@@ -224,22 +224,22 @@ namespace WJAPI.API
                 long advanceBillInvoiceKey = mcpKeyArg(args["invoiceKey"]);
                 // maxRows defaults to 100 when it is not given, and it is narrowed to int when
                 // sent.
-                long maxRows = CPublic.CVal.OverrideBlank(args["maxRows"], 100L, "");
+                long maxRows = u.OverrideBlank(args["maxRows"], 100L, "");
 
-                CPublic.DALObj.RemoveParameters(deleteFormattedReferences: false);
-                CPublic.DALObj.AddParameter("@CompanyKey", this.companyKey);
-                CPublic.DALObj.AddParameter("@UserKey", this.userKey);
-                CPublic.DALObj.AddParameter("@ClientID", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["clientID"])));
-                CPublic.DALObj.AddParameter("@ClientName", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["clientName"])));
-                if (advanceBillInvoiceKey > 0) CPublic.DALObj.AddParameter("@InvoiceKey", (int)advanceBillInvoiceKey);
-                CPublic.DALObj.AddParameter("@InvoiceNumber", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["invoiceNumber"])));
-                CPublic.DALObj.AddParameter("@GLCompanyID", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["glCompanyID"])));
-                CPublic.DALObj.AddParameter("@CurrencyID", CPublic.CVal.DBValue(CPublic.CVal.OverrideBlank(args["currencyID"])));
-                CPublic.DALObj.AddParameter("@MaxRows", (int)maxRows);
+                d.RemoveParameters(false);
+                d.AddParameter("@CompanyKey", this.companyKey);
+                d.AddParameter("@UserKey", this.userKey);
+                d.AddParameter("@ClientID", u.DBValue(u.OverrideBlank(args["clientID"])));
+                d.AddParameter("@ClientName", u.DBValue(u.OverrideBlank(args["clientName"])));
+                if (advanceBillInvoiceKey > 0) d.AddParameter("@InvoiceKey", (int)advanceBillInvoiceKey);
+                d.AddParameter("@InvoiceNumber", u.DBValue(u.OverrideBlank(args["invoiceNumber"])));
+                d.AddParameter("@GLCompanyID", u.DBValue(u.OverrideBlank(args["glCompanyID"])));
+                d.AddParameter("@CurrencyID", u.DBValue(u.OverrideBlank(args["currencyID"])));
+                d.AddParameter("@MaxRows", (int)maxRows);
 
                 writeToLog("ToolGetUnappliedAdvanceBills: Executing spApiAIGetUnappliedAdvanceBills");
                 // result sets: [0] errors / warnings, [1] scalar meta, [2] advance bill rows
-                DataSet _dsUAB = CPublic.DALObj.ExecuteDataset("spApiAIGetUnappliedAdvanceBills");
+                DataSet _dsUAB = d.ExecuteDataset("spApiAIGetUnappliedAdvanceBills");
                 if (_dsUAB == null || _dsUAB.Tables.Count == 0)
                 {
                     return ToolErrorResult(id, "No response from database.");

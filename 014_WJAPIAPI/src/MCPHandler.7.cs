@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Web;
 using com.TheSilentGroup.Fluorine;
-using libWJ;
 using GALTEVIO;
 using GALTEVIO.Framework;
 

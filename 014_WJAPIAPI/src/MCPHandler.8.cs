@@ -229,7 +229,7 @@ namespace WJAPI.API
 
         // Assembles a success tool result with an LLM-priming description and an _display hint.
         // _display goes first, then the data fields.
-        private string ToolSuccessResult(object id, ASObject toolData, string description, ASObject display)
+        private string ToolSuccessResult(object id, ASObject toolData, string description, ASObject display = null)
         {
             // A new object is built, so toolData itself is not changed. If toolData already has a
             // "_display" key, the Add below throws.
@@ -343,7 +343,7 @@ namespace WJAPI.API
         // Builds a _display object for flat or grouped list tools (Option 1).
         // Pass null/empty for groupBy when the tool always returns a flat list.
         // extraFields: additional output fields to include 
-        private ASObject makeListDisplay(string groupBy, string groupHeader, object[] columns, object[] extraFields, string instructions)
+        private ASObject makeListDisplay(string groupBy, string groupHeader, object[] columns, object[] extraFields = null, string instructions = null)
         {
             ASObject d = new ASObject();
             // Each key is added only when it has a value, so the renderer must treat missing keys
@@ -410,7 +410,7 @@ namespace WJAPI.API
         }
 
         // Detail-layout section grouping related fields.
-        private ASObject makeSection(string heading, object[] fields)
+        private ASObject makeSection(string heading, params object[] fields)
         {
             ASObject s = new ASObject();
             ((Hashtable)s).Add("heading", heading);
@@ -461,7 +461,7 @@ namespace WJAPI.API
 
         // Helper: builds one property ASObject.
         // name is attached as _name temporarily; MakeTool strips it.
-        private ASObject Prop(string name, string type, string description, bool required, object[] items = null, string[] enumValues = null)
+        private ASObject Prop(string name, string type, string description, bool required = false, object[] items = null, string[] enumValues = null)
         {
             // The required flag is not stored here. Required names are listed separately in
             // MakeTool.

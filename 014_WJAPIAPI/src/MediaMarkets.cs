@@ -3,13 +3,11 @@ using System.Collections;
 using System.Web;
 using GALTEVIO.Framework;
 using System.Data;
-using STU = MELVOTRO.STUtilities;
 using APPCSCOM = MELVOTRO.Framework.CommonObjects;
 using MELVOTRO;
 using com.TheSilentGroup.Fluorine;
 using MELVOTRO.Framework.CommonObjects;
 using System.Collections.Generic;
-using MELVOTRO.Modules.PackageChecking;
 using System.Linq;
 using MELVOTRO.Modules.Admin.Media;
 

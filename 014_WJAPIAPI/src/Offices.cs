@@ -5,8 +5,6 @@ using System.Collections.Generic;
 using System.Linq;
 using GALTEVIO.Framework;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.Framework.Enums;
-using MELVOTRO.Framework.Misc;
 using MELVOTRO.Modules.Admin.Company;
 using com.TheSilentGroup.Fluorine;
 
@@ -110,7 +108,7 @@ namespace WJAPI.API
 				}
 				// A missing or blank isZap is read as 0. Only the value 1 wraps the rows in an
 				// extra outer array.
-				string temp = this.u.OverrideBlank(
+				long temp = this.u.OverrideBlank(
 				this.request.QueryString["isZap"], (long)0, "");
 				if ((System.Convert.ToInt64(temp) == 1))
 				{

@@ -8,12 +8,8 @@ using System.Data;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.Framework.CommonObjects.Users;
-using MELVOTRO.Modules.Crm.CM;
 using MELVOTRO.Modules.Admin.CM;
-using MELVOTRO.Modules.Project.CM;
 
-using MailLib = MELVOTRO.Framework.CommonObjects.Mail;
 
 namespace WJAPI.API
 {

@@ -3,28 +3,13 @@ using System.Windows;
 using GALTEVIO.Framework;
 using System.Xml.Serialization;
 using System.Web;
-using MELVOTRO.Framework.CommonObjects.Caching;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.Modules.Admin.Util;
-using MELVOTRO.Modules.UserAreas.ProjectTeamHub;
-using MELVOTRO.Framework.CommonObjects.Analytics;
 using System.Collections;
 using System.Collections.Generic;
-using MELVOTRO.Modules.Jobs;
-using MELVOTRO.Modules.Contractors;
-using MELVOTRO.Modules.Admin.Projects;
 using System.Web.Services;
 using com.TheSilentGroup.Fluorine;
 using System.Data;
-using WJPRM = MELVOTRO.Framework.CommonObjects.CommonDefaultDataMappings;
-using GALTEVIO.Framework.RemoteObjects;
-using MELVOTRO.Modules.Jobs.Extras;
 using MELVOTRO.Modules.Admin.Billing;
-using GALTEVIO.Framework.Utilities;
-using GALTEVIO.Framework.Exporter;
-using MELVOTRO.Framework.CommonObjects.Reporting;
-using MELVOTRO.Modules.onDemand.LienWaiverLogs;
-using MELVOTRO.Framework.DataImport;
 
 
 namespace WJAPI.API

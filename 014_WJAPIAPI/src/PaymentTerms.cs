@@ -5,7 +5,6 @@ using System.Data;
 using com.TheSilentGroup.Fluorine;
 using MELVOTRO.Modules.Admin.Billing;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.Framework.General;
 using GALTEVIO.Framework;
 using PaymentTermsCO = MELVOTRO.Modules.Admin.Billing.PaymentTerms;
 

@@ -6,26 +6,9 @@
     using System.Web;
     using com.TheSilentGroup.Fluorine;
     using MELVOTRO.Framework.CommonObjects;
-    using MELVOTRO.Framework.Grids;
-    using WJRpt.Applications.Reporting.Print;
     using GALTEVIO.Framework;
     using MELVOTRO.Framework;
-    using MELVOTRO.Framework.Administration;
-    using MELVOTRO.Framework.AppAdmin;
-    using MELVOTRO.Framework.Exports;
-    using MELVOTRO.Framework.Feedback;
-    using MELVOTRO.Framework.FileTransfer;
-    using MELVOTRO.Framework.Security;
-    using MELVOTRO.Framework.Services;
-    using WJJ;
-    using s = WJJ.WJStrings;
-    using s1 = WJJ.WJStrings2;
-    using x = WJJ.WJXML;
-    using WJJ.WJXML;
-    using ud = WJJ.WJDates;
     using MELVOTRO.Framework.CommonObjects;
-    using MELVOTRO.Framework.Grids;
-    using MELVOTRO.Framework.Charts;
     using MELVOTRO.Modules.Admin.Project;
 
 
@@ -35,6 +18,9 @@ namespace WJAPI.API
 {
     public class ProjectStatusCodes : APIBase
     {
+        // Largest batch a POST/PUT takes, as in the other setup-list endpoints.
+        private const int maxArraySize = 100;
+
         public ProjectStatusCodes(string path)
         {
             this.path = path;

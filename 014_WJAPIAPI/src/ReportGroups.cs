@@ -6,9 +6,7 @@ using System.Data;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
 
-using GALTEVIO.Framework.CommonObjects;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.Modules.Purchasing;
 using MELVOTRO.Framework;
 using MELVOTRO.Modules.Admin.Company;
 

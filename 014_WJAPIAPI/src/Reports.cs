@@ -51,17 +51,17 @@ namespace WJAPI.API
                         {
 
                             //Check the api limits Report Limits
-                            system.RemoveParameters(false);
-                            system.AddParameter("CompanyKey", companyKey, 0, 0);
+                            d.RemoveParameters(false);
+                            d.AddParameter("CompanyKey", companyKey, 0, 0);
                             // The window is passed as a negative minute count (default 15, so
                             // -15), presumably so the stored procedure can count calls within the
                             // last N minutes. A positive per-account limit overrides the app
                             // setting.
-                            system.AddParameter("ThrottleInterval", -1 * (apiReportMinuteRateLimit > 0 ? apiReportMinuteRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportMinuteTrottle"), 15))), 0, 0);
-                            system.AddParameter("ActiveReports", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Output);
-                            system.ExecuteDataRow("sptApiLogReportGet");
+                            d.AddParameter("ThrottleInterval", -1 * (apiReportMinuteRateLimit > 0 ? apiReportMinuteRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportMinuteTrottle"), 15))), 0, 0);
+                            d.AddParameter("ActiveReports", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Output);
+                            d.ExecuteDataRow("sptApiLogReportGet");
                             //Check that active api reports are less than 5, only check every 15 minutes 
-                            if (Convert.ToInt32(u.OverrideNull(system.GetParameterValue("ActiveReports"), 0)) > (apiReportActiveRateLimit > 0 ? apiReportActiveRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportActiveThrottle"), 5))))
+                            if (Convert.ToInt32(u.OverrideNull(d.GetParameterValue("ActiveReports"), 0)) > (apiReportActiveRateLimit > 0 ? apiReportActiveRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportActiveThrottle"), 5))))
                             {
                                 ASObject Err = new ASObject();
                                 Err.Add("error", "You've exceeded the allowed number of active report API calls. Currently, you are allowed " + (apiReportActiveRateLimit > 0 ? apiReportActiveRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportActiveThrottle"), 5))).ToString() + " report calls every " + (apiReportMinuteRateLimit > 0 ? apiReportMinuteRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportMinuteTrottle"), 15))).ToString() + " minutes.");
@@ -371,9 +371,9 @@ namespace WJAPI.API
 
                                 byte[] encodedDataAsBytes = System.Web.HttpServerUtility.UrlTokenDecode(linkKey);
                                 long ukey = long.Parse(u.Decrypt(System.Text.Encoding.UTF8.GetString(encodedDataAsBytes), true, true));
-                                system.RemoveParameters(false);
-                                system.AddParameter("@UrlKey", ukey, 0, 0);
-                                DataRow r1 = system.ExecuteDataRow("sptUrlGet");
+                                d.RemoveParameters(false);
+                                d.AddParameter("@UrlKey", ukey, 0, 0);
+                                DataRow r1 = d.ExecuteDataRow("sptUrlGet");
 
                                 if (r1 != null)
                                 {
@@ -1291,12 +1291,12 @@ namespace WJAPI.API
                 // One lookup per pipe-separated name. Names that are not found are skipped, but
                 // the comma is still keyed on the loop index, so the first found key may get a
                 // leading comma.
-                system.RemoveParameters(false);
-                system.AddParameter("CompanyKey", companyKey, 0, 0);
-                system.AddParameter("ClassName", classes[i], 0, 0);
-                System.Data.DataRow r = system.ExecuteDataRow("sptClassGetByName");
+                d.RemoveParameters(false);
+                d.AddParameter("CompanyKey", companyKey, 0, 0);
+                d.AddParameter("ClassName", classes[i], 0, 0);
+                System.Data.DataRow r = d.ExecuteDataRow("sptClassGetByName");
 
-                if (system.Populated)
+                if (d.Populated)
                 {
                     if (i > 0)
                     {
@@ -1315,12 +1315,12 @@ namespace WJAPI.API
             for (int i = 0; i <= companies.Length - 1; i++)
             {
                 // Same scheme as getClassKeys, using GL company names.
-                system.RemoveParameters(false);
-                system.AddParameter("CompanyKey", companyKey, 0, 0);
-                system.AddParameter("GLCompanyName", companies[i], 0, 0);
-                System.Data.DataRow r = system.ExecuteDataRow("sptGLCompanyGetByGLCompanyName");
+                d.RemoveParameters(false);
+                d.AddParameter("CompanyKey", companyKey, 0, 0);
+                d.AddParameter("GLCompanyName", companies[i], 0, 0);
+                System.Data.DataRow r = d.ExecuteDataRow("sptGLCompanyGetByGLCompanyName");
 
-                if (system.Populated)
+                if (d.Populated)
                 {
                     if (i > 0)
                     {
@@ -1986,7 +1986,7 @@ namespace WJAPI.API
             //sales person
             if (parmSalesPerson.Length > 0)
             {
-                salesPersonKey = Convert.ToInt64(dw.validUser(companyKey, request.QueryString["salesPerson"], GALTEVIO.Framework.UserType.Login));
+                salesPersonKey = Convert.ToInt64(dw.validUser(companyKey, request.QueryString["salesPerson"], GALTEVIO.Framework.UserType.Employee));
                 if (salesPersonKey > 0)
                 {
                     dynamicOptions["SalesPersonKey"] = salesPersonKey;
@@ -2003,7 +2003,7 @@ namespace WJAPI.API
             //account managers
             if (parmAccountManager.Length > 0)
             {
-                accountManagerKey = Convert.ToInt64(dw.validUser(companyKey, parmAccountManager, GALTEVIO.Framework.UserType.Login));
+                accountManagerKey = Convert.ToInt64(dw.validUser(companyKey, parmAccountManager, GALTEVIO.Framework.UserType.Employee));
                 if (accountManagerKey > 0)
                 {
                     dynamicOptions["AccountManagerKey"] = accountManagerKey;
@@ -2181,11 +2181,11 @@ namespace WJAPI.API
 
 
             var layoutColumns = new List<ASObject>();
-            foreach (ASObject lay in ((System.Collections.Hashtable)((System.Collections.Hashtable)myRpt)["groups"])["children"])
+            foreach (ASObject lay in (System.Collections.IEnumerable)((System.Collections.Hashtable)((System.Collections.Hashtable)myRpt)["groups"])["children"])
             {
                 layoutColumns.Add(lay);
             }
-            foreach (ASObject lay in ((System.Collections.Hashtable)((System.Collections.Hashtable)myRpt)["columns"])["children"])
+            foreach (ASObject lay in (System.Collections.IEnumerable)((System.Collections.Hashtable)((System.Collections.Hashtable)myRpt)["columns"])["children"])
             {
                 layoutColumns.Add(lay);
             }
@@ -2795,10 +2795,10 @@ namespace WJAPI.API
                     {
                         List<long> projectKeys = new List<long>();
                         var strProjects = parmCampaignProjects.Split('|');
-                        system.RemoveParameters(false);
-                        system.AddParameter("@CompanyKey", companyKey, 0, 0);
-                        system.AddParameter("@CampaignID", parmCampaign, 0, 0);
-                        var campRow = u.getASObjectFromDataRow(system.ExecuteDataRow("sptCampaignGetByID"));
+                        d.RemoveParameters(false);
+                        d.AddParameter("@CompanyKey", companyKey, 0, 0);
+                        d.AddParameter("@CampaignID", parmCampaign, 0, 0);
+                        var campRow = u.getASObjectFromDataRow(d.ExecuteDataRow("sptCampaignGetByID"));
 
                         if (campRow != null)
                         {
@@ -2862,10 +2862,10 @@ namespace WJAPI.API
                     {
                         ASObject entity;
                         Int64 valid = 0;
-                        system.RemoveParameters(false);
-                        system.AddParameter("@CompanyKey", companyKey, 0, 0);
-                        system.AddParameter("@CampaignID", strCampaigns[i], 0, 0);
-                        entity = u.getASObjectFromDataRow(system.ExecuteDataRow("sptCampaignGetByID"));
+                        d.RemoveParameters(false);
+                        d.AddParameter("@CompanyKey", companyKey, 0, 0);
+                        d.AddParameter("@CampaignID", strCampaigns[i], 0, 0);
+                        entity = u.getASObjectFromDataRow(d.ExecuteDataRow("sptCampaignGetByID"));
                         if (entity != null)
                         {
                             valid = Convert.ToInt64(entity["CampaignKey"]);
@@ -3375,7 +3375,7 @@ namespace WJAPI.API
             //sales person
             if (parmSalesPerson.Length > 0)
             {
-                salesPersonKey = Convert.ToInt64(dw.validUser(companyKey, request.QueryString["salesPerson"], GALTEVIO.Framework.UserType.Login));
+                salesPersonKey = Convert.ToInt64(dw.validUser(companyKey, request.QueryString["salesPerson"], GALTEVIO.Framework.UserType.Employee));
                 if (salesPersonKey > 0)
                 {
                     dynamicOptions["SalesPersonKey"] = salesPersonKey;
@@ -3392,7 +3392,7 @@ namespace WJAPI.API
             //account managers
             if (parmAccountManager.Length > 0)
             {
-                accountManagerKey = Convert.ToInt64(dw.validUser(companyKey, parmAccountManager, GALTEVIO.Framework.UserType.Login));
+                accountManagerKey = Convert.ToInt64(dw.validUser(companyKey, parmAccountManager, GALTEVIO.Framework.UserType.Employee));
                 if (accountManagerKey > 0)
                 {
                     dynamicOptions["AccountManagerKey"] = accountManagerKey;
@@ -4009,7 +4009,7 @@ namespace WJAPI.API
                 var accountManagersList = parmAccountManagers.Split('|');
                 for (int i = 0; i <= accountManagersList.Length - 1; i++)
                 {
-                    accountManagerKeyLocal = Convert.ToInt64(dw.validUser(companyKey, accountManagersList[i], GALTEVIO.Framework.UserType.Login, -1, 0));
+                    accountManagerKeyLocal = Convert.ToInt64(dw.validUser(companyKey, accountManagersList[i], GALTEVIO.Framework.UserType.Employee, -1, 0));
                     if (accountManagerKeyLocal > 0)
                     {
                         accountManagerKeys.Add(accountManagerKeyLocal);
@@ -4036,7 +4036,7 @@ namespace WJAPI.API
                 var projectManagersList = parmProjectManagers.Split('|');
                 for (int i = 0; i <= projectManagersList.Length - 1; i++)
                 {
-                    projectManagerKeyLocal = Convert.ToInt64(dw.validUser(companyKey, projectManagersList[i], GALTEVIO.Framework.UserType.Login, -1, 0));
+                    projectManagerKeyLocal = Convert.ToInt64(dw.validUser(companyKey, projectManagersList[i], GALTEVIO.Framework.UserType.Employee, -1, 0));
                     if (projectManagerKeyLocal > 0)
                     {
                         projectManagerKeys.Add(projectManagerKeyLocal);
@@ -4059,7 +4059,7 @@ namespace WJAPI.API
             // billing manager
             if (sBillingManagerName.Length > 0)
             {
-                billingManagerKey = Convert.ToInt64(dw.validUser(companyKey, sBillingManagerName, GALTEVIO.Framework.UserType.Login, -1, 0));
+                billingManagerKey = Convert.ToInt64(dw.validUser(companyKey, sBillingManagerName, GALTEVIO.Framework.UserType.Employee, -1, 0));
                 if (billingManagerKey > 0)
                 {
                     dynamicOptions["BillingManagerKey"] = billingManagerKey;
@@ -4500,9 +4500,9 @@ namespace WJAPI.API
 
             }
 
-            system.RemoveParameters(false);
-            system.AddParameter("@CompanyKey", companyKey, 0, 0);
-            dtEntityList = system.ExecuteDataTable(sptEntityList);
+            d.RemoveParameters(false);
+            d.AddParameter("@CompanyKey", companyKey, 0, 0);
+            dtEntityList = d.ExecuteDataTable(sptEntityList);
             foreach (System.Data.DataRow r in dtEntityList.Rows)
             {
                 entity = new ASObject();
@@ -4524,20 +4524,20 @@ namespace WJAPI.API
         private String GetBudgetName(Int64 GLBudgetKey)
         {
             String BudgetName = "";
-            system.RemoveParameters(false);
-            system.AddParameter("@GLBudgetKey", GLBudgetKey, 0, 0);
-            System.Data.DataRow r = system.ExecuteDataRow("sptGLBudgetGet");
-            if (system.Populated) BudgetName = Convert.ToString(r["BudgetName"]);
+            d.RemoveParameters(false);
+            d.AddParameter("@GLBudgetKey", GLBudgetKey, 0, 0);
+            System.Data.DataRow r = d.ExecuteDataRow("sptGLBudgetGet");
+            if (d.Populated) BudgetName = Convert.ToString(r["BudgetName"]);
             return BudgetName;
         }
         private long getReportKeyByName(string name)
         {
             var result = 0L;
-            system.RemoveParameters(false);
-            system.AddParameter("@CompanyKey", companyKey, 0, 0);
-            system.AddParameter("ReportName", name, 0, 0);
-            DataRow r = system.ExecuteDataRow("sptReportGetByName");
-            if (system.Populated)
+            d.RemoveParameters(false);
+            d.AddParameter("@CompanyKey", companyKey, 0, 0);
+            d.AddParameter("ReportName", name, 0, 0);
+            DataRow r = d.ExecuteDataRow("sptReportGetByName");
+            if (d.Populated)
             {
                 result = Convert.ToInt64(r["ReportKey"]);
                 // A report the user cannot open is treated the same as one that does not exist.

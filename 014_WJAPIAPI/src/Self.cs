@@ -29,7 +29,7 @@ namespace WJAPI.API
             }
             catch (Exception ex)
             {
-                appendError("Unknown error: " + ex.Message, "", 500, StatusCodes.HTTP_500_Server_Error);
+                appendError("Unknown error: " + ex.Message, "", 500, StatusCodes.INTERNAL_SERVER_ERROR);
             }
         }
 

@@ -16,8 +16,8 @@ namespace WJAPI.API
         public override void getHandler()
         {
             d.RemoveParameters(false);
-            d.AddParameter("@UserKey", userKey, ADOAccessor.ParameterDirection.Input, ADOAccessor.SqlDbType.Unknown);
-            d.AddParameter("@RightID", "timeallservices", ADOAccessor.ParameterDirection.Input, ADOAccessor.SqlDbType.Unknown);
+            d.AddParameter("@UserKey", userKey, 0, 0);
+            d.AddParameter("@RightID", "timeallservices", 0, 0);
             d.ExecNonQuery("sptUserGetRight");
             DataTable dataTable;
             // A return value of 1 from the right check lets the user see every service for the
@@ -25,14 +25,14 @@ namespace WJAPI.API
             if (d.ReturnValue == 1L)
             {
                 d.RemoveParameters(false);
-                d.AddParameter("@CompanyKey", companyKey, ADOAccessor.ParameterDirection.Input, ADOAccessor.SqlDbType.Unknown);
+                d.AddParameter("@CompanyKey", companyKey, 0, 0);
                 dataTable = d.ExecuteDataTable("spGetServiceForCompany");
             }
             else
             {
                 d.RemoveParameters(false);
-                d.AddParameter("@CompanyKey", companyKey, ADOAccessor.ParameterDirection.Input, ADOAccessor.SqlDbType.Unknown);
-                d.AddParameter("@UserKey", userKey, ADOAccessor.ParameterDirection.Input, ADOAccessor.SqlDbType.Unknown);
+                d.AddParameter("@CompanyKey", companyKey, 0, 0);
+                d.AddParameter("@UserKey", userKey, 0, 0);
                 dataTable = d.ExecuteDataTable("spGetServiceForUserTime");
             }
             if (dataTable.Rows.Count > 0)

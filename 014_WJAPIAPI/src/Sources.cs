@@ -162,7 +162,7 @@ namespace WJAPI.API
             ASObject source = new ASObject();
 
             //Bulk processing
-            if (Convert.ToBoolean(parms["array"].Length > 100))
+            if (Convert.ToBoolean(((dynamic)parms["array"]).Length > 100))
             {
                 error.Clear();
                 error.Add("error", responseErrors(Convert.ToInt32("-500"), "sources"));
@@ -173,7 +173,7 @@ namespace WJAPI.API
             }
 
             // An empty array gets 400 and -501.
-            if (parms["array"].Length == 0)
+            if (((dynamic)parms["array"]).Length == 0)
             {
                 error.Clear();
                 error.Add("error", responseErrors(Convert.ToInt32("-501"), "sources"));
@@ -185,7 +185,7 @@ namespace WJAPI.API
 
             // Each item is imported on its own, so a failure records an error for that item and
             // the loop moves on. One request can return both successes and errors.
-            foreach (ASObject args in parms["array"])
+            foreach (ASObject args in (IEnumerable)parms["array"])
             {
                 output = new ASObject();
                 error = new ASObject();
@@ -236,7 +236,7 @@ namespace WJAPI.API
             ASObject source = new ASObject();
 
             //Bulk processing
-            if (Convert.ToBoolean(parms["array"].Length > 100))
+            if (Convert.ToBoolean(((dynamic)parms["array"]).Length > 100))
             {
                 error.Clear();
                 error.Add("error", responseErrors(Convert.ToInt32("-500"), "sources"));
@@ -246,7 +246,7 @@ namespace WJAPI.API
                 return;
             }
 
-            if (parms["array"].Length == 0)
+            if (((dynamic)parms["array"]).Length == 0)
             {
                 error.Clear();
                 error.Add("error", responseErrors(Convert.ToInt32("-501"), "sources"));
@@ -256,7 +256,7 @@ namespace WJAPI.API
                 return;
             }
 
-            foreach (ASObject args in parms["array"])
+            foreach (ASObject args in (IEnumerable)parms["array"])
             {
                 output = new ASObject();
                 error = new ASObject();

@@ -3,7 +3,6 @@ using System.Data;
 using System.Data.SqlClient;
 using System.Collections;
 using com.TheSilentGroup.Fluorine;
-using MELVOTRO.Framework.DataObjects;
 using MELVOTRO.Framework.CommonObjects;
 using MELVOTRO.Modules.Admin.Company;
 using GALTEVIO.Framework;

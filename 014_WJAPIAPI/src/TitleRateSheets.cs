@@ -7,11 +7,8 @@ using System.Linq;
 using System.Web;
 using GALTEVIO;
 using GALTEVIO.Framework;
-using GALTEVIO.SmartDataObject;
 using MELVOTRO.Framework.CommonObjects;
 using MELVOTRO.Modules.Admin.Billing;
-using static MELVOTRO.Framework.CommonObjects.RuleValidations;
-using static MELVOTRO.Modules.Admin.Billing.Countries;
 
 namespace WJAPI.API
 {
@@ -166,14 +163,14 @@ namespace WJAPI.API
 
             // A batch is limited to 100 sheets; a larger one is rejected as a whole with 429
             // before anything is imported.
-            if (parms["array"].Length > 100)
+            if (((dynamic)parms["array"]).Length > 100)
             {
                 digest.Clear();
                 digest.Add("error", responseErrors(Convert.ToInt32("-500"), "titleratesheets"));
                 appendError(digest);
                 setupResponse(context, StatusCodes.TOO_MANY_REQUESTS);
             }
-            else if (parms["array"].Length <= 0)
+            else if (((dynamic)parms["array"]).Length <= 0)
             {
                 digest.Clear();
                 digest.Add("error", responseErrors(Convert.ToInt32("-501"), "titleratesheets"));
@@ -182,7 +179,7 @@ namespace WJAPI.API
             }
             else
             {
-                foreach (ASObject entity in parms["array"])
+                foreach (ASObject entity in (IEnumerable)parms["array"])
                 {
                     digest = new ASObject();
                     results = new ASObject();
@@ -211,7 +208,7 @@ namespace WJAPI.API
                     {
                         // The new key is returned encrypted, the same form the get and delete
                         // handlers expect to decrypt.
-                        if (Convert.ToBoolean(results["data"].ContainsKey("TitleRateSheetKey")))
+                        if (Convert.ToBoolean(((ASObject)results["data"]).ContainsKey("TitleRateSheetKey")))
                         {
                             ASObject resultsData = new ASObject();
 
@@ -238,14 +235,14 @@ namespace WJAPI.API
 
             // Same rules as the post handler: 1 to 100 sheets per request, each one sent through
             // the import engine on its own.
-            if (parms["array"].Length > 100)
+            if (((dynamic)parms["array"]).Length > 100)
             {
                 digest.Clear();
                 digest.Add("error", responseErrors(Convert.ToInt32("-500"), "titleratesheets"));
                 appendError(digest);
                 setupResponse(context, StatusCodes.TOO_MANY_REQUESTS);
             }
-            else if (parms["array"].Length <= 0)
+            else if (((dynamic)parms["array"]).Length <= 0)
             {
                 digest.Clear();
                 digest.Add("error", responseErrors(Convert.ToInt32("-501"), "titleratesheets"));
@@ -254,7 +251,7 @@ namespace WJAPI.API
             }
             else
             {
-                foreach (ASObject entity in parms["array"])
+                foreach (ASObject entity in (IEnumerable)parms["array"])
                 {
                     digest = new ASObject();
                     results = new ASObject();
@@ -277,7 +274,7 @@ namespace WJAPI.API
                     }
                     else
                     {
-                        if (Convert.ToBoolean(results["data"].ContainsKey("TitleRateSheetKey")))
+                        if (Convert.ToBoolean(((ASObject)results["data"]).ContainsKey("TitleRateSheetKey")))
                         {
                             ASObject resultsData = new ASObject();
 

@@ -121,7 +121,7 @@ namespace WJAPI.API
 
             catch (Exception ex)
             {
-                appendError("Unknown error: " + ex.Message, "", 500, StatusCodes.HTTP_500_Server_Error);
+                appendError("Unknown error: " + ex.Message, "", 500, StatusCodes.INTERNAL_SERVER_ERROR);
             }
             finally { }
         }
@@ -155,7 +155,7 @@ namespace WJAPI.API
             }
             catch (Exception ex)
             {
-                appendError("Unknown error: " + ex.Message, "", 500, StatusCodes.HTTP_500_Server_Error);
+                appendError("Unknown error: " + ex.Message, "", 500, StatusCodes.INTERNAL_SERVER_ERROR);
             }
             finally { }
 
@@ -211,7 +211,7 @@ namespace WJAPI.API
             }
             catch (Exception ex)
             {
-                appendError("Unknown error: " + ex.Message, "", 500, StatusCodes.HTTP_500_Server_Error);
+                appendError("Unknown error: " + ex.Message, "", 500, StatusCodes.INTERNAL_SERVER_ERROR);
             }
 
             return userArrayStr;

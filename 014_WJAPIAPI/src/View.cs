@@ -1,6 +1,5 @@
 using com.TheSilentGroup.Fluorine;
 
-using POSLibrary;
 
 using System;
 using System.Collections;
@@ -58,6 +57,12 @@ namespace WJAPI.API
 			// This runs even when no key was given or loading failed, in which case rep is still
 			// the empty object created above.
 			data.Add("report", rep["data"]);
+		}
+
+		// POST is not supported by this endpoint.
+		public override void postHandler()
+		{
+			responseInvalid();
 		}
 
 		public override void putHandler()
@@ -206,8 +211,8 @@ namespace WJAPI.API
 			d.AddParameter("@UpdateByKey", userKey);
 			d.AddParameter("@DisplayType", u.DBValue(u.OverrideBlank(asReport["displayType"])));
 			d.AddParameter("@TabName", u.DBValue(asReport["tabName"]));
-			d.AddParameter("@DataTargetUpper", u.OverrideBlank(asReport["dataTargetUpper"], 0.00, "", POSLibrary.Types.DataType.DBDOUBLE));
-			d.AddParameter("@DataTargetLower", u.OverrideBlank(asReport["dataTargetLower"], 0.00, "", POSLibrary.Types.DataType.DBDOUBLE));
+			d.AddParameter("@DataTargetUpper", u.OverrideBlank(asReport["dataTargetUpper"], 0.00, "", 2));
+			d.AddParameter("@DataTargetLower", u.OverrideBlank(asReport["dataTargetLower"], 0.00, "", 2));
 			d.AddParameter("@MaxItemCount", u.OverrideBlank(asReport["maxItemCount"], 12, ""));
 			d.AddParameter("@XAxisLabel", u.DBValue(asReport["xAxisLabel"]));
 			d.AddParameter("@YAxisLabel", u.DBValue(asReport["yAxisLabel"]));

@@ -5,7 +5,6 @@ using System.Web;
 using System.IO;
 using com.TheSilentGroup.Fluorine;
 using MELVOTRO.Framework.CommonObjects;
-using MELVOTRO.FrameworkDB.BaseObjects;
 using GALTEVIO.Framework;
 using System.Web.Configuration;
 using System.Security.Cryptography;
@@ -172,7 +171,7 @@ namespace WJAPI.API
 
             // The batch size is checked before the empty check, so an oversized batch gets -500
             // with 429 TOO_MANY_REQUESTS; 101 rows fail whole, 100 rows are processed one by one.
-            if (Convert.ToBoolean(parms["array"].Length > 100))
+            if (Convert.ToBoolean(((dynamic)parms["array"]).Length > 100))
             {
                 keys.Clear();
                 keys.Add("error", responseErrors(Convert.ToInt32("-500"), "projectBillingCodes"));
@@ -182,7 +181,7 @@ namespace WJAPI.API
             }
             else
             {
-                if (Convert.ToBoolean(parms["array"].Length == 0))
+                if (Convert.ToBoolean(((dynamic)parms["array"]).Length == 0))
                 {
                     keys.Clear();
                     keys.Add("error", responseErrors(Convert.ToInt32("-501"), "projectBillingCodes"));
@@ -192,7 +191,7 @@ namespace WJAPI.API
                 }
                 else
                 {
-                    foreach (ASObject obj in parms["array"])
+                    foreach (ASObject obj in (IEnumerable)parms["array"])
                     {
                         // Fresh objects for each row keep one row's key or errors out of the next
                         // row's result.
@@ -252,7 +251,7 @@ namespace WJAPI.API
             ASObject row = new ASObject();
 
             // Same limits and per-row flow as postHandler; only the ProcessData flag differs.
-            if (Convert.ToBoolean(parms["array"].Length > 100))
+            if (Convert.ToBoolean(((dynamic)parms["array"]).Length > 100))
             {
                 keys.Clear();
                 keys.Add("error", responseErrors(Convert.ToInt32("-500"), "projectBillingCodes"));
@@ -262,7 +261,7 @@ namespace WJAPI.API
             }
             else
             {
-                if (Convert.ToBoolean(parms["array"].Length == 0))
+                if (Convert.ToBoolean(((dynamic)parms["array"]).Length == 0))
                 {
                     keys.Clear();
                     keys.Add("error", responseErrors(Convert.ToInt32("-501"), "projectBillingCodes"));
@@ -272,7 +271,7 @@ namespace WJAPI.API
                 }
                 else
                 {
-                    foreach (ASObject obj in parms["array"])
+                    foreach (ASObject obj in (IEnumerable)parms["array"])
                     {
                         keys = new ASObject();
                         rtn = new ASObject();

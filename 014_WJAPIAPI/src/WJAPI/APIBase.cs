@@ -433,7 +433,7 @@ namespace WJAPI
                 string rtnStr;
                 try
                 {
-                    rtnStr = ErrorStrings.getErrorString(entity: entity, number: Convert.ToInt32(message));
+                    rtnStr = ErrorStrings.getErrorString(entity: entity, errNumber: Convert.ToInt32(message));
                     string[] errorPieces = rtnStr.Split('|');
                     rtnStr = u.OverrideBlank((object)errorPieces[2], "");
                 }
@@ -548,7 +548,7 @@ namespace WJAPI
                         try
                         {
                             string test = Decrypt(u.OverrideBlank(src[srcField]));
-                            if (u.IsStringNumeric(ref test))
+                            if (u.IsStringNumeric(test))
                             {
                                 dest[destField] = long.Parse(Decrypt(u.OverrideBlank(src[srcField])));
                             }
@@ -678,7 +678,7 @@ namespace WJAPI
                 dest[string.Concat(theIndex, "Entity")] = cfEntity; // ex, Project, FieldDefs, Company
                 dest[string.Concat(theIndex, "EntityKeyField")] = entityCFFieldName; // ex, CompanyKey, FieldDefKey
 
-                var cf = cfm.loadCF(fieldSetKey, forPage: false, userKey: (int)userKey);
+                var cf = cfm.loadCF(fieldSetKey, 0, false, (int)userKey);
                 foreach (ASObject f in ((ArrayList)cf["fields"]))
                 {
                     if (context.Request.HttpMethod == "POST")
@@ -812,7 +812,7 @@ namespace WJAPI
                 dest[string.Concat(idx, "Entity")] = cfEntity; // ex, Project, FieldDefs, Company
                 dest[string.Concat(idx, "EntityKeyField")] = entityCFFieldName; // ex, CompanyKey, FieldDefKey
 
-                var cf = cfm.loadCF(fieldSetKey, forPage: false, userKey: (int)userKey);
+                var cf = cfm.loadCF(fieldSetKey, 0, false, (int)userKey);
                 foreach (ASObject f in ((ArrayList)cf["fields"]))
                 {
                     if (src.ContainsKey(cfPrefix + f["FieldName"]?.ToString()))
@@ -1362,10 +1362,10 @@ namespace WJAPI
                 var e = new EmailV2(companyKey, userKey);
                 var page = new ASObject();
                 page["apiLogKey"] = guid;
-                if (e.processEmailPage(mode: EmailV2.EmailType.ApiTodoError, pageKey: 0L, page: page, altCompanyLogo: false, altFormatting: null) > 0)
+                if (e.processEmailPage(EmailV2.EmailType.ApiStatus, 0L, page) > 0)
                 {
                     e.addTo(u.OverrideBlank(u.GetAppSetting("ApiLogEmails")), "dev@mail.example"); // don't override that's the whole point of todos!
-                    e.subject = e.localizeSubject("|36805|Api todo Error|", EmailV2.EmailType.ApiTodoError);
+                    e.subject = e.localizeSubject("|36805|Api todo Error|", EmailV2.EmailType.ApiStatus);
                     e.from = "api@mail.example";
                     e.sendMail("", "", 0L, "", 0L, true, true);
                 }
@@ -1398,6 +1398,7 @@ namespace WJAPI
 
             public enum StatusCodes
             {
+                UNKNOWN = 0,
                 MULTISTATUS = 207,
                 BAD_REQUEST = 400,
                 NOT_FOUND = 404,

@@ -3,7 +3,7 @@ using System.Collections;
 using System.Data;
 using com.TheSilentGroup.Fluorine;
 
-namespace GALNOLOR.API
+namespace WJAPI.API
 {
     public class AITime : APIBase
     {
@@ -45,7 +45,7 @@ namespace GALNOLOR.API
 
                 // The history entry is written before the query runs, so it is recorded even when
                 // the query later fails.
-                ag.logAppHistory(
+                dw.logAppHistory(
                     companyKey, userKey,
                     "AITime", "getaitime",
                     0, "getaitime", "startdate: " + startDate + ", enddate: " + endDate,
@@ -109,14 +109,14 @@ namespace GALNOLOR.API
 
                 // An empty array is rejected up front. Per-entry validation happens inside the
                 // loop.
-                if (parms["array"].Length == 0)
+                if (((dynamic)parms["array"]).Length == 0)
                 {
                     writeToLog("addTimeEntry: No time entries provided, returning BAD_REQUEST");
                     appendError("No time entries provided.", "", 400);
                     return;
                 }
 
-                int arrayCount = parms["array"].Length;
+                int arrayCount = ((dynamic)parms["array"]).Length;
                 writeToLog(string.Format("addTimeEntry: Processing {0} time entries", arrayCount));
 
                 int successCount = 0;
@@ -126,7 +126,7 @@ namespace GALNOLOR.API
                 // and continues with the next entry, so one request can yield a mix of successes
                 // and errors. Only an exception stops the loop, and entries stored before it stay
                 // stored.
-                foreach (ASObject asTime in parms["array"])
+                foreach (ASObject asTime in (IEnumerable)parms["array"])
                 {
                     ASObject result = new ASObject();
 
@@ -265,9 +265,9 @@ namespace GALNOLOR.API
 
                 // Only the first element of the array is used. An empty array still starts a
                 // timer, with no project, task or service parameters sent.
-                if (parms["array"].Length > 0)
+                if (((dynamic)parms["array"]).Length > 0)
                 {
-                    ASObject asObj = (ASObject)parms["array"][0];
+                    ASObject asObj = (ASObject)((dynamic)parms["array"])[0];
                     projectNumber = u.OverrideBlank(asObj["projectNumber"]);
                     taskId        = u.OverrideBlank(asObj["taskId"]);
                     serviceName   = u.OverrideBlank(asObj["serviceName"]);
@@ -325,7 +325,7 @@ namespace GALNOLOR.API
             {
                 writeToLog("submitTimesheet: Method started");
 
-                if (parms["array"].Length == 0)
+                if (((dynamic)parms["array"]).Length == 0)
                 {
                     writeToLog("submitTimesheet: No data provided, returning BAD_REQUEST");
                     appendError("workDate is required.", "", 400);
@@ -335,7 +335,7 @@ namespace GALNOLOR.API
                 // Only the first array element is read, and extra elements are ignored. The cast
                 // throws if that element is not an ASObject, and the exception is then reported as
                 // a 500.
-                ASObject asObj = (ASObject)parms["array"][0];
+                ASObject asObj = (ASObject)((dynamic)parms["array"])[0];
                 string workDate = u.OverrideBlank(asObj["workDate"]);
 
                 writeToLog("submitTimesheet: workDate = '" + workDate + "'");

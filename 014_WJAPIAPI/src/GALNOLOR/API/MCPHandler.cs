@@ -7,7 +7,7 @@ using System.Linq;
 using com.TheSilentGroup.Fluorine;
 using GALTEVIO.Framework;
 
-namespace GALNOLOR.API {
+namespace WJAPI.API {
 	public partial class MCPHandler : APIBase {
 		//TOOL: GetProjectFiles
 		private string ToolGetProjectFiles(object id, ASObject args) {
@@ -91,7 +91,7 @@ namespace GALNOLOR.API {
 									string relativePath = dorlemexPathPrefix + webDavPath;
 									// Each file gets its own non-expiring ticket scoped to that
 									// exact relative path, so a link opens only its own file.
-									string authTicket = u.getAuthTicket(userKey, companyKey, "webdav", AuthTicket.NO_EXPIRY, relativePath, u.getLegacyAuthToken(userKey, companyKey));
+									string authTicket = u.getAuthTicket(userKey, companyKey, "webdav", AuthTicket.NO_EXPIRY, relativePath, u.getLegacyAuthToken(userKey, companyKey, 5L, relativePath));
 									((Hashtable)fileRow)["downloadLink"] = dorlemexBaseUrl + relativePath + "?a=" + authTicket;
 								} else if (isBox) {
 									Array folderItems;
