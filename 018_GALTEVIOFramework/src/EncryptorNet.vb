@@ -76,6 +76,7 @@ Public Class EncryptorNet
 
     Dim byteHash As Byte() = GetLegalKey(Key)
     _CryptoService.Key = byteHash
+    _CryptoService.IV = byteHash
 
     Try
 

@@ -51,6 +51,42 @@ Public Class TaskUserHour
     End Sub
 
     ''' <summary>
+    ''' Today's date in the company's time zone (the timeZoneIndex given, else the company's,
+    ''' else 35), as ScheduleMgr reckons it.
+    ''' </summary>
+    Public Shared Function getCompanyToday(ByVal companyKey As Long, Optional ByVal connectionString As String = "", Optional ByVal timeZoneIndex As Integer = -1) As Date
+        Dim u As New Utilities
+        If timeZoneIndex < 0 Then
+            timeZoneIndex = 35
+            Dim d As New DAL
+            d.RemoveParameters()
+            d.AddParameter("@CompanyKey", companyKey)
+            Dim dr As DataRow = d.ExecuteDataRow("sptCompanyGet")
+            If dr IsNot Nothing Then timeZoneIndex = u.OverrideNull(dr("TimeZoneIndex"), 35)
+        End If
+        Return u.ToLocalTime(Now.ToUniversalTime(), timeZoneIndex).Date
+    End Function
+
+    ''' <summary>
+    ''' The day buckets from today on of every assignment in the list, one flat list; each bucket
+    ''' row carries its TaskUserKey.
+    ''' </summary>
+    Public Shared Function loadBucketListForTaskUserList(ByVal taskUsers As Array, ByVal keyField As String, ByVal connectionString As String, ByVal today As Date) As Array
+        Dim u As New Utilities
+        Dim buckets As New ArrayList
+        Dim done As New HashSet(Of Long)
+        For Each taskUser As Object In taskUsers
+            Dim taskUserKey As Long = u.OverrideBlank(taskUser(keyField), 0L, "")
+            If taskUserKey = 0 OrElse Not done.Add(taskUserKey) Then Continue For
+            Dim assignment As New ASObject
+            assignment("TaskUserKey") = taskUserKey
+            loadForAssignment(assignment, True, True, connectionString, Nothing, Nothing, "", today)
+            buckets.AddRange(CType(assignment("buckets"), Array))
+        Next
+        Return buckets.ToArray()
+    End Function
+
+    ''' <summary>
     ''' Spreads the assignment's hours again over the task's planned dates.
     ''' </summary>
     Public Sub recalcBucketRow(ByVal assignment As Object, ByVal planStart As Object, ByVal planComplete As Object, ByVal planDuration As Double)

@@ -43,22 +43,30 @@ Public Class TimeZones
     End Function
 
     ''' <summary>
-    ''' The rule in force this year gives the daylight changes; a fixed-date or missing rule
-    ''' leaves the zone on standard time.
+    ''' The rule in force this year gives the daylight changes; a missing rule leaves the zone on
+    ''' standard time.
     ''' </summary>
     Public Shared Function FromTimeZoneInfo(ByVal info As TimeZoneInfo, ByVal index As Integer) As Win32TimeZone
         Dim today As Date = Date.Today
         For Each rule As TimeZoneInfo.AdjustmentRule In info.GetAdjustmentRules()
-            If rule.DateStart <= today AndAlso rule.DateEnd >= today AndAlso rule.DaylightDelta <> TimeSpan.Zero _
-                AndAlso Not rule.DaylightTransitionStart.IsFixedDateRule AndAlso Not rule.DaylightTransitionEnd.IsFixedDateRule Then
+            ' Mono gives one rule for each daylight period of each year, with fixed dates.
+            If rule.DateStart.Year <= today.Year AndAlso rule.DateEnd.Year >= today.Year AndAlso rule.DaylightDelta <> TimeSpan.Zero Then
                 Return New Win32TimeZone(index, info.DisplayName, info.BaseUtcOffset, info.StandardName, Abbreviation(info.StandardName),
-                    rule.DaylightDelta, info.DaylightName, Abbreviation(info.DaylightName), ToChange(rule.DaylightTransitionStart), ToChange(rule.DaylightTransitionEnd))
+                    rule.DaylightDelta, info.DaylightName, Abbreviation(info.DaylightName), ToChange(rule.DaylightTransitionStart, rule.DateStart.Year), ToChange(rule.DaylightTransitionEnd, rule.DateEnd.Year))
             End If
         Next
         Return New Win32TimeZone(index, info.DisplayName, info.BaseUtcOffset, info.StandardName, Abbreviation(info.StandardName))
     End Function
 
-    Private Shared Function ToChange(ByVal t As TimeZoneInfo.TransitionTime) As DaylightTimeChange
+    Private Shared Function ToChange(ByVal t As TimeZoneInfo.TransitionTime, ByVal year As Integer) As DaylightTimeChange
+        If t.IsFixedDateRule Then
+            ' A fixed date becomes the weekday of the month it falls on in its year; the last one of
+            ' the month counts as the last (5). Mono ends a period at 01:59:59 for 02:00.
+            Dim day As New Date(year, t.Month, t.Day)
+            Dim time As TimeSpan = t.TimeOfDay.TimeOfDay
+            If time.Seconds = 59 Then time = time.Add(TimeSpan.FromSeconds(1))
+            Return New DaylightTimeChange(t.Month, day.DayOfWeek, If(t.Day + 7 > Date.DaysInMonth(year, t.Month), 5, (t.Day - 1) \ 7 + 1), time)
+        End If
         Return New DaylightTimeChange(t.Month, t.DayOfWeek, t.Week, t.TimeOfDay.TimeOfDay)
     End Function
 

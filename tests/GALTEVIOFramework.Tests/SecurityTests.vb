@@ -84,3 +84,41 @@ Public Class SecurityTests
     End Sub
 
 End Class
+
+<Collection("web context")>
+Public Class SignInTests
+
+    <Fact>
+    Public Sub EncryptorNet_Base64RoundTrip()
+        Dim crypt As New EncryptorNet()
+        Dim cipher As String = crypt.Encrypt("report 42", "k3y", False)
+        Assert.NotEqual("report 42", cipher)
+        Assert.Equal("report 42", New EncryptorNet().Decrypt(cipher, "k3y"))
+        Assert.NotEqual("report 42", New EncryptorNet().Decrypt(cipher, "other"))
+    End Sub
+
+    <Fact>
+    Public Sub DigestAuthentication_WithoutHeader_ChallengesWith401()
+        Dim context As System.Web.HttpContext = WebContext.Begin()
+        Try
+            Dim digest As New DigestAuthentication(context.Request, context.Response)
+            Assert.False(digest.authenticated())
+            Assert.Equal(401, context.Response.StatusCode)
+            Dim challenge As String = context.Response.Headers("WWW-Authenticate")
+            Assert.StartsWith("Digest realm=""Evrebex"", nonce=""", challenge)
+            Assert.Matches("nonce=""[0-9a-fA-F]{32}"", algorithm=""MD5"", qop=""auth""", challenge)
+        Finally
+            WebContext.End()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MacWebDAVDigestAuthentication_RefusesOtherSchemesWithoutLookup()
+        Dim digest As New MacWebDAVDigestAuthentication("Basic dXNlcjpwdw==", "127.0.0.1", "PROPFIND")
+        Assert.False(digest.authenticated())
+        Assert.Equal(0L, digest.userKey)
+        Assert.Equal(digest.nonceValue(), New MacWebDAVDigestAuthentication("", "127.0.0.1", "GET").nonceValue())
+        Assert.NotEqual(digest.nonceValue(), New MacWebDAVDigestAuthentication("", "127.0.0.2", "GET").nonceValue())
+    End Sub
+
+End Class

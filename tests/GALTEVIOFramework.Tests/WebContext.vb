@@ -1,4 +1,6 @@
+Imports System.Configuration
 Imports System.IO
+Imports System.Reflection
 Imports System.Web
 Imports Xunit
 
@@ -7,12 +9,24 @@ Imports Xunit
 ''' override appSettings there, as GetAppSetting reads them.
 ''' </summary>
 Friend Module WebContext
+    ' Mono's System.Web swaps the process's configuration system for its web one once, when it is
+    ' first touched; without a hosted site that one cannot read App.config (appSettings, mail
+    ' settings). The collection fixture lets the swap happen first and puts App.config's back.
+    Private ReadOnly ConfigSystem As FieldInfo = GetType(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
+    Private appConfigSystem As Object
+
     ''' <summary>
-    ''' KeyRing reads WJKeyRing (App.config) once and keeps it; read it before a request context
-    ''' switches the configuration system to web.config.
+    ''' KeyRing reads WJKeyRing (App.config) once and keeps it.
     ''' </summary>
     Friend Sub EnsureKeyRing()
         Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+    End Sub
+
+    Friend Sub Init()
+        EnsureKeyRing()
+        appConfigSystem = ConfigSystem.GetValue(Nothing)
+        Begin()
+        [End]()
     End Sub
 
     Friend Function Begin(ParamArray settings As String()) As HttpContext
@@ -31,5 +45,17 @@ Friend Module WebContext
             Next
         End If
         HttpContext.Current = Nothing
+        If appConfigSystem IsNot Nothing Then ConfigSystem.SetValue(Nothing, appConfigSystem)
     End Sub
 End Module
+
+<CollectionDefinition("web context")>
+Public Class WebContextCollection
+    Implements ICollectionFixture(Of WebContextSetup)
+End Class
+
+Public Class WebContextSetup
+    Public Sub New()
+        WebContext.Init()
+    End Sub
+End Class

@@ -1,5 +1,6 @@
 Imports System.Net
 Imports System.Text
+Imports com.TheSilentGroup.Fluorine
 
 Namespace Sync
 
@@ -8,10 +9,9 @@ Namespace Sync
     ''' calendar over CalDAV, signed in with the owner's Google token (GoogleToken).
     ''' </summary>
     Public Class GoogleCalDAV
+        Inherits RemoteObjectHandler
 
         Public Const CALDAV_ROOT As String = "https://apidata.googleusercontent.com/caldav/v2/"
-
-        Private u As New Utilities
 
         ''' <summary>
         ''' The page Google sends the user back to after granting calendar access.
@@ -19,6 +19,35 @@ Namespace Sync
         Public Shared Function getReturnURL() As String
             Dim u As New Utilities
             Return u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "services/GoogleCalDAV.aspx"
+        End Function
+
+        ''' <summary>
+        ''' The calendar folders that sync with Google over CalDAV: the user's own (data("personal"))
+        ''' and the company's public ones (data("public")), with GoogleLastSync in UTC, and whether
+        ''' the user holds a Google token (response("auth")).
+        ''' </summary>
+        Public Function getUserSetupData(ByVal request As ASObject) As ASObject
+            If Not initRequest(request) Then Return response
+            Dim sql As String = "SELECT f.CMFolderKey, f.FolderName, f.GoogleUserID, s.GoogleLastSync FROM tCMFolder f (NOLOCK) " &
+                "LEFT JOIN tSyncFolder s (NOLOCK) ON s.SyncFolderKey = f.GoogleSyncFolderKey " &
+                "WHERE f.CompanyKey = @CompanyKey AND ISNULL(f.GoogleCalDAVEnabled, 0) = 1 AND ISNULL(f.IsPublic, 0) = @IsPublic " &
+                "AND (@IsPublic = 1 OR f.UserKey = @UserKey) ORDER BY f.FolderName"
+            For Each kind As String In {"personal", "public"}
+                d.RemoveParameters(False)
+                d.AddParameter("@CompanyKey", companyKey, 0, 0)
+                d.AddParameter("@UserKey", userKey, 0, 0)
+                d.AddParameter("@IsPublic", If(kind = "public", 1, 0), 0, 0)
+                data(kind) = d.ExecuteDataTable(CommandType.Text, sql)
+            Next
+            response("auth") = New GoogleToken(userKey).isAuthenticated
+            Return setResponse()
+        End Function
+
+        ''' <summary>
+        ''' Pushes the queued meeting changes out; the queue is drained by SyncManager.
+        ''' </summary>
+        Public Function processSync(ByVal request As ASObject) As ASObject
+            Return New SyncManager().processSync(request)
         End Function
 
         ''' <summary>

@@ -1,4 +1,5 @@
 Imports System.Net
+Imports com.TheSilentGroup.Fluorine
 
 Namespace Sync
 
@@ -75,6 +76,80 @@ Namespace Sync
             Next
             Return table
         End Function
+
+        ''' <summary>
+        ''' True when the folder is set to pull its meetings from a feed.
+        ''' </summary>
+        Public Shared Function isPullCalendar(ByVal folderKey As Long) As Boolean
+            If folderKey <= 0 Then Return False
+            Dim u As New Utilities
+            Dim d As New DAL
+            d.RemoveParameters()
+            d.AddParameter("@CMFolderKey", folderKey)
+            Dim row As DataRow = d.ExecuteDataRow("sptCMFolderGetPullCalendarSettings")
+            Return row IsNot Nothing AndAlso u.OverrideNull(row("PullCalendar"), 0) = 1
+        End Function
+
+        ''' <summary>
+        ''' One meeting of the folder, with editLevel: a meeting pulled from a feed may only be viewed.
+        ''' </summary>
+        Public Function getEvent(ByVal calendarKey As Long) As ASObject
+            Dim ev As CalendarSyncEvent = New CalendarSync(userKey, companyKey, "icsImport", timeZoneIndex).getEvent(calendarKey)
+            Dim meeting As ASObject = If(ev.eventData, New ASObject)
+            meeting("editLevel") = If(meeting.Count > 0, CalendarSync.EVENT_EDIT_LEVEL_VIEW, CalendarSync.EVENT_EDIT_LEVEL_NONE)
+            Return meeting
+        End Function
+
+        ''' <summary>
+        ''' What one refresh of the feed read and added.
+        ''' </summary>
+        Public Class FeedStats
+            Public eventsRead As Integer
+            Public eventsAdded As Integer
+            Public errorMessage As String = ""
+            Public Function toASObject() As ASObject
+                Dim o As New ASObject
+                o("EventsRead") = eventsRead
+                o("EventsAdded") = eventsAdded
+                o("Error") = errorMessage
+                Return o
+            End Function
+        End Class
+
+        ''' <summary>
+        ''' Reads the folder's feed and adds the meetings the folder does not hold yet.
+        ''' </summary>
+        Public Function refreshFeed() As FeedStats
+            Dim stats As New FeedStats
+            Dim url As String = feedURL()
+            Dim text As String = If(url.Length = 0, "", download(url))
+            If text.Length = 0 Then
+                stats.errorMessage = "The feed could not be read"
+                Return stats
+            End If
+            addMeetingFronmICSText(folderKey, userKey, companyKey, timeZoneIndex, text, stats)
+            Return stats
+        End Function
+
+        ''' <summary>
+        ''' Adds each event of the iCalendar text to the folder as a meeting, unless an event of
+        ''' that UID is in the folder already.
+        ''' </summary>
+        Public Shared Sub addMeetingFronmICSText(ByVal folderKey As Long, ByVal userKey As Long, ByVal companyKey As Long, ByVal timeZoneIndex As Integer, ByVal icsText As String, Optional ByVal stats As FeedStats = Nothing)
+            If stats Is Nothing Then stats = New FeedStats
+            Dim parser As New icsParser()
+            If Not parser.load(icsText) Then
+                stats.errorMessage = parser.lastError
+                Return
+            End If
+            Dim csync As New CalendarSync(userKey, companyKey, "icsImport", timeZoneIndex)
+            For Each calEvent As Object In parser.events
+                Dim ev As New icsParserEventProperties(calEvent, icsParser.PARSER_COMPONENT.DDAY, timeZoneIndex, False, False)
+                stats.eventsRead += 1
+                If csync.getEvent(ev.UID, folderKey, False, "").eventData.Count > 0 Then Continue For
+                If csync.insertEvent(ev, folderKey, ev.UID) Then stats.eventsAdded += 1
+            Next
+        End Sub
 
         Private Function download(ByVal url As String) As String
             Try
