@@ -285,17 +285,17 @@ Partial Public Class WBXMLCoder
             'Entity might be present:
             For Entity_Pos = 1 To Entities.Count
                 'Check Entity_Item against two textual representations. If no match then try the numeric representation.
-                If InStr(Str, Entities.Entity_Full_Text.Item(Entity_Pos), CompareMethod.Text) > 0 Then
+                If InStr(Str, Entities.Entity_Full_Text(Entity_Pos), CompareMethod.Text) > 0 Then
                     'Full form found
-                    Entity_Search = Entities.Entity_Full_Text.Item(Entity_Pos)
+                    Entity_Search = Entities.Entity_Full_Text(Entity_Pos)
                     Entity_Found = True
-                    Processed_Post_Text = Entities.Encoded_Entity.Item(Entity_Pos)
+                    Processed_Post_Text = Entities.Encoded_Entity(Entity_Pos)
                     Exit For
-                ElseIf InStr(Str, Entities.Entity_Text.Item(Entity_Pos), CompareMethod.Text) > 0 Then
+                ElseIf InStr(Str, Entities.Entity_Text(Entity_Pos), CompareMethod.Text) > 0 Then
                     'Short form found
-                    Entity_Search = Entities.Entity_Text.Item(Entity_Pos)
+                    Entity_Search = Entities.Entity_Text(Entity_Pos)
                     Entity_Found = True
-                    Processed_Post_Text = Entities.Encoded_Entity.Item(Entity_Pos)
+                    Processed_Post_Text = Entities.Encoded_Entity(Entity_Pos)
                     Exit For
                 End If
             Next Entity_Pos
