@@ -81,4 +81,34 @@ Public Class ReportTests
         Assert.Contains("FIELD(S) MISSING", CStr(CType(CType(gap("errors"), ArrayList)(0), ASObject)("message")))
     End Sub
 
+    Private Shared Function ListingWhere(conditions As String) As Services
+        Dim svc As New Services()
+        svc.isSynchronous = True
+        svc.initRequest(New ASObject From {{"parameters", New ASObject From {{"userName", "me"}}}})
+        svc.permissions = New GALTEVIO.Framework.Rights(1, 1, False)
+        svc.restrictWhereClause = ""
+        Dim doc As New XmlDocument()
+        doc.LoadXml("<listing><S7><prompts>" & conditions & "</prompts></S7></listing>")
+        Dim setField = Sub(name As String, value As Object) GetType(Services).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(svc, value)
+        setField("reportKey", 7L) : setField("rptConditions", doc.DocumentElement)
+        setField("cfPrefix1", "CF_") : setField("cfEntity2", "") : setField("cfEntity3", "")
+        GetType(Services).GetMethod("buildListingWhere", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(svc, Nothing)
+        Return svc
+    End Function
+
+    <Fact>
+    Public Sub ListingWhere_JoinsConditionsByConnectorAndParentheses_RefusesUnbalanced()
+        Dim svc As Services = ListingWhere(
+            "<condition columnName='Client' condition='1' parameter1='Acme' dataType='string' leftParenthesis='(' andOr='or'/>" &
+            "<condition columnName='Amount' condition='3' parameter1='10' parameter2='20' dataType='numeric' rightParenthesis=')'/>" &
+            "<condition columnName='Owner' condition='26' parameter1='a|b' dataType='string'/>" &
+            "<condition columnName='Notes' condition='13' parameter1='' dataType='string'/>")
+        Dim sqlWhere = GetType(Services).GetField("sqlWhere", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Assert.Equal(" where  ([Client] = 'Acme' or [Amount] BETWEEN 10 AND 20) and [Owner] IN ('a', 'b')" & vbCrLf, sqlWhere.GetValue(svc).ToString())
+        Assert.False(svc.response.ContainsKey("errors"))
+
+        Dim bad As Services = ListingWhere("<condition columnName='Client' condition='1' parameter1='Acme' dataType='string' leftParenthesis='((' rightParenthesis=')'/>")
+        Assert.Contains("errors in your filter", CStr(CType(CType(bad.response("errors"), ArrayList)(0), ASObject)("message")))
+    End Sub
+
 End Class

@@ -334,7 +334,7 @@ Partial Public Class Services
 			rptGroups = xmlDoc.SelectSingleNode("report/groups")
 
 			If rptOH Is Nothing Then
-				rptOH = Activator.CreateInstance("GALTEVIO", "GALTEVIO.Reports.DynamicReports." & reportID)
+				rptOH = Activator.CreateInstance("WJRpt", "GALTEVIO.Reports.DynamicReports." & reportID)
 			End If
 			rptExec = rptOH.Unwrap
 

@@ -426,7 +426,7 @@ Namespace Reports
                     response("fileName") = _rptInit.folderName & "/report.csv"
                     response("fileQS") = "report_files/" & response("fileName")
                     response("useCommonFilePath") = _rptInit.useCommonFilePath
-                    Dim csv As Text.StringBuilder = CSVRunReport(dt.DefaultView, _rptInit.culture)
+                    Dim csv As StringBuilder = CSVRunReport(dt.DefaultView, _rptInit.culture)
                     Dim tsw As StreamWriter = File.CreateText(EndsWith(_rptInit.reportPath, "\") & response("fileName"))
                     tsw.Write(csv.ToString)
                     tsw.Close()
