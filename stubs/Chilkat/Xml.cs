@@ -24,7 +24,24 @@ namespace Chilkat
                 _element = renamed;
             }
         }
-        public string Content { get { return _element.InnerText; } set { _element.InnerText = value ?? ""; } }
+        public string Content
+        {
+            get { return _element.InnerText; }
+            set
+            {
+                _element.InnerText = "";
+                if (_cdata) _element.AppendChild(_element.OwnerDocument.CreateCDataSection(value ?? ""));
+                else _element.InnerText = value ?? "";
+            }
+        }
+
+        private bool _cdata;
+        /// <summary>When set, the element's text is written as a CDATA section.</summary>
+        public bool Cdata
+        {
+            get { return _cdata; }
+            set { var text = _element.InnerText; _cdata = value; Content = text; }
+        }
         public int NumChildren { get { return _element.SelectNodes("*").Count; } }
         public string LastErrorText { get; private set; } = "";
 

@@ -10,6 +10,12 @@ namespace nsoftware.InEBank
         public string EndDate { get; set; } = "";
         public List<TransactionDetail> Transactions { get; } = new List<TransactionDetail>();
 
+        protected override void OnOfxData(string ofx)
+        {
+            Transactions.Clear();
+            Transactions.AddRange(OfxReader.Transactions(ofx));
+        }
+
         public void GetStatement()
         {
             Transactions.Clear();

@@ -27,6 +27,21 @@ namespace nsoftware.InEBank
             return _config.TryGetValue(setting ?? "", out v) ? v : "";
         }
 
+        /// <summary>The OFX data last read (no bank sends any here).</summary>
+        protected string OfxData = "";
+
+        /// <summary>Writes the OFX data last received or read to a file.</summary>
+        public void WriteOFXDataFile(string path) { System.IO.File.WriteAllText(path, OfxData); }
+
+        /// <summary>Reads an OFX file saved earlier (e.g. downloaded from the bank's site) as if the bank had sent it.</summary>
+        public void ReadOFXDataFile(string path)
+        {
+            OfxData = System.IO.File.ReadAllText(path);
+            OnOfxData(OfxData);
+        }
+
+        protected virtual void OnOfxData(string ofx) { }
+
         protected void Request()
         {
             if (string.IsNullOrEmpty(FIUrl)) throw new InEBankException("FIUrl is not set.");

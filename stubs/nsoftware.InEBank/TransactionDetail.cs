@@ -7,5 +7,10 @@ namespace nsoftware.InEBank
         public string Date { get; set; } = "";
         public string Name { get; set; } = "";
         public string Memo { get; set; } = "";
+        public string FITID { get; set; } = "";
+        public string DatePosted { get; set; } = "";
+        public string TypeDescription { get; set; } = "";
+        public string CheckNumber { get; set; } = "";
+        public string PayeeName { get; set; } = "";
     }
 }

@@ -3,7 +3,7 @@ Imports GALTEVIO.Framework
 Imports PreMailer.Net
 Imports Newtonsoft.Json
 
-Namespace BELVIZA
+Namespace WJAPP
 ''' <summary>
 ''' Wraps one SMTP message. processEmailPage renders a design page into its HTML body, and several
 ''' rendered bodies can be stored by id and sent later with the same recipients and sender.
@@ -274,7 +274,7 @@ Public Class EmailV2
     'Figure out our URL here so we do not have to do it for every email
     Dim pagePath As String
     If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-      pagePath = "http://localhost/belviza/emailV2/emailDesigns/"
+      pagePath = "http://localhost/wjapp/emailV2/emailDesigns/"
     Else
       pagePath = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum/emailV2/emailDesigns/"
     End If

@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Namespace BELVIZA
+Namespace WJAPP
 Partial Public Class client_invoice_submit
 
     '''<summary>

@@ -1,4 +1,4 @@
-Namespace BELVIZA
+Namespace WJAPP
 Namespace Emails
 Public Class CreditCardReceipt
     Inherits Framework.MobilePage
@@ -36,7 +36,7 @@ Public Class CreditCardReceipt
         Dim sQS As String = u.Encrypt("aid=billing.creditcardreceipt.show&k=" & sInvoiceKeys) + sSettingKey
 
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-            msEditLink = f.insertUrl(companyKey, u.OverrideBlank(QS("UserKey"), 0), "http://localhost/BELVIZA?QS=" & sQS)
+            msEditLink = f.insertUrl(companyKey, u.OverrideBlank(QS("UserKey"), 0), "http://localhost/WJAPP?QS=" & sQS)
         Else
             msEditLink = f.insertUrl(companyKey, u.OverrideBlank(QS("UserKey"), 0), u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum?QS=" & sQS)
         End If

@@ -1,4 +1,4 @@
-Namespace BELVIZA
+Namespace WJAPP
 Namespace Emails
 Public Class ACH
 
@@ -29,7 +29,7 @@ Public Class ACH
         Dim sQS As String = u.Encrypt("aid=vendors.creditcards.show&k=" & lPaymentKey) + sSettingKey
 
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-            msEditLink = bi.insertUrl(companyKey, userKey, "http://localhost/BELVIZA?QS=" & sQS)
+            msEditLink = bi.insertUrl(companyKey, userKey, "http://localhost/WJAPP?QS=" & sQS)
         Else
             msEditLink = bi.insertUrl(companyKey, userKey, u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum?QS=" & sQS)
         End If

@@ -1,7 +1,7 @@
 Imports GALTEVIO.Framework
 
 
-Namespace BELVIZA
+Namespace WJAPP
 Namespace Emails
 Public Class EmailForm
     Inherits Framework.MobilePage
@@ -97,7 +97,7 @@ Public Class EmailForm
         Dim sQS As String = u.Encrypt("aid=user.forms.edit&k=" & mlFormKey)
 
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-            msEditLink = "http://localhost/BELVIZA?QS=" & sQS
+            msEditLink = "http://localhost/WJAPP?QS=" & sQS
         Else
             msEditLink = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum?QS=" & sQS
         End If

@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 
-Namespace BELVIZA
+Namespace WJAPP
 Public Class client_invoice_approval
 
     '''<summary>

@@ -1,4 +1,4 @@
-Namespace BELVIZA
+Namespace WJAPP
 #Region " Client Invoice Approval "
 
     Namespace Emails
@@ -40,7 +40,7 @@ Namespace BELVIZA
                 sQS = "aid=approvals.invoices.list&k=" & mlInvoiceKey
 
                 If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-                    msEditLink = "http://localhost/BELVIZA?" & sQS
+                    msEditLink = "http://localhost/WJAPP?" & sQS
                 Else
                     msEditLink = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum?" & sQS
                 End If
@@ -109,7 +109,7 @@ Namespace BELVIZA
                 sQS = "aid=approvals.invoices.list&k=" & mlInvoiceKey
 
                 If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-                    msEditLink = "http://localhost/BELVIZA?" & sQS
+                    msEditLink = "http://localhost/WJAPP?" & sQS
                 Else
                     msEditLink = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum?" & sQS
                 End If
@@ -179,7 +179,7 @@ Namespace BELVIZA
                 sQS = "aid=approvals.invoices.list&k=" & mlInvoiceKey
 
                 If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-                    msEditLink = "http://localhost/BELVIZA?" & sQS
+                    msEditLink = "http://localhost/WJAPP?" & sQS
                 Else
                     msEditLink = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum?" & sQS
                 End If

@@ -33,7 +33,7 @@ Namespace WJAPP
             addField(31, 56, "Payer Name", True, True, "ABACompanyName")
             addField(57, 62, "Payer User ID", True, True, "ABAUserID")
             addField(63, 74, "Description of entries", True, False, "Payment Data")
-            addField(75, 80, "Date to be processed", True, False, dt, 0, "", FieldAlignment.Left, DataFormat.yyMMdd)
+            addField(75, 80, "Date to be processed", True, False, dt, 0, "", FieldAlignment.Left, DataFormat.DATE_YYMMDD)
             addField(81, 120, "Blank", True, False, "", , " ")
 
             addField(1, 1, "Record Type", True, False, "1", 1)
@@ -41,7 +41,7 @@ Namespace WJAPP
             addField(9, 17, "Account Number", True, True, "BankAccountNumber", 1)
             addField(18, 18, "Indictor", True, False, "", 1, "")
             addField(19, 20, "Transaction Code", True, True, "TransactionCode", 1)
-            addField(21, 30, "Amount", True, True, "PaymentAmount", 1, 0, FieldAlignment.Right, DataFormat.Numeric)
+            addField(21, 30, "Amount", True, True, "PaymentAmount", 1, 0, FieldAlignment.Right, DataFormat.NUMERIC_ONLY)
             addField(31, 62, "Individual name", True, True, "VendorName", 1)
             addField(63, 80, "Lodement Reference", False, False, "", 1)
             addField(81, 87, "Trace BSB", True, True, "OBankRoutingNumber", 1)
@@ -53,10 +53,10 @@ Namespace WJAPP
             addField(2, 8, "BSB Number", True, False, "999-999", 7)
             addField(9, 20, "Blank", True, False, "", 7)
             addField(21, 30, "Net Total", True, False, "", 7, 0, FieldAlignment.Right)
-            addField(31, 40, "Credit Total", True, True, "CreditAmountSum", 7, 0, FieldAlignment.Right, DataFormat.Numeric)
-            addField(41, 50, "Debit Total", True, True, "DebitAmountSum", 7, 0, FieldAlignment.Right, DataFormat.Numeric)
+            addField(31, 40, "Credit Total", True, True, "CreditAmountSum", 7, 0, FieldAlignment.Right, DataFormat.NUMERIC_ONLY)
+            addField(41, 50, "Debit Total", True, True, "DebitAmountSum", 7, 0, FieldAlignment.Right, DataFormat.NUMERIC_ONLY)
             addField(51, 74, "Blank", False, False, "", 7)
-            addField(75, 80, "Record Count", True, True, "EntryCount", 7, 0, FieldAlignment.Right, DataFormat.Numeric)
+            addField(75, 80, "Record Count", True, True, "EntryCount", 7, 0, FieldAlignment.Right, DataFormat.NUMERIC_ONLY)
             addField(81, 120, "Blank", False, False, "", 7)
 
         End Sub

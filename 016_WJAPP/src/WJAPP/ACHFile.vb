@@ -54,7 +54,7 @@ Public Class ACHFile
 
 
         tomorrow = DateAdd(DateInterval.Day, 1, Today)
-        textFormat = IIf(u.OverrideBlank(options("allCaps"), False, ""), GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.uppercase,
+        textFormat = IIf(u.OverrideBlank(options("allCaps"), False, ""), GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.ALL_CAPS,
                          GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.none)
         idAlignment = u.OverrideBlank(options("idAlignment"), CInt(GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right), "")
 
@@ -121,8 +121,8 @@ Public Class ACHFile
         ' Without an alternate origin, originID is passed as a lookup name, so options("originID")
         ' must name a value loaded into the header row.
         addField(14, 23, "Immediate origin", True, Not useAlternateOrigin, originID, 1, "", idAlignment)
-        addField(24, 29, "File creation date", True, False, Today, 1, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.YYMMDD)
-        addField(30, 33, "File creation time", True, False, DateTime.Now, 1, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.HHMM)
+        addField(24, 29, "File creation date", True, False, Today, 1, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.DATE_YYMMDD)
+        addField(30, 33, "File creation time", True, False, DateTime.Now, 1, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.TIME_HHMM)
         addField(34, 34, "File ID modifier", True, False, "A", 1)
         ' Record size 094 and blocking factor 10 must agree with the 94-column layout and the
         ' ten-line padding in loadData.
@@ -146,8 +146,8 @@ Public Class ACHFile
         addField(41, 50, "Company identification", True, True, "ACHID", 2)
         addField(51, 53, "Standard entry class code", True, False, "CCD", 2)
         addField(54, 63, "Company entry description", False, False, "ACH Payment", 2, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, textFormat)
-        addField(64, 69, "Company descriptive date", True, False, Today, 2, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.YYMMDD)
-        addField(70, 75, "Effective entry date", True, False, tomorrow, 2, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.YYMMDD)
+        addField(64, 69, "Company descriptive date", True, False, Today, 2, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.DATE_YYMMDD)
+        addField(70, 75, "Effective entry date", True, False, tomorrow, 2, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.DATE_YYMMDD)
         addField(76, 78, "Settlement date", False, False, "", 2)
         addField(79, 79, "Originator status code", True, False, "1", 2)
         addField(80, 87, "ODFI identification", True, True, "BankRoutingNumber", 2)
@@ -158,7 +158,7 @@ Public Class ACHFile
         addField(2, 3, "Transaction code", True, True, "TransactionCode", 3)
         addField(4, 12, "RDFI identification", True, True, "BankRoutingNumber", 3)
         addField(13, 29, "DFI account number", True, True, "BankAccountNumber", 3)
-        addField(30, 39, "Amount", True, True, "PaymentAmount", 3, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.Amount)
+        addField(30, 39, "Amount", True, True, "PaymentAmount", 3, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.NUMERIC_ONLY)
         addField(40, 54, "Individual identification number", True, True, "VendorKey", 3, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right)
         addField(55, 76, "Individual name", True, True, "VendorName", 3, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, textFormat)
         addField(77, 78, "Discretionary data", False, False, "", 3, "", GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Left, textFormat)
@@ -175,8 +175,8 @@ Public Class ACHFile
         addField(2, 4, "Service code", True, False, batchServiceCode, 4)
         addField(5, 10, "Entry count", True, True, "EntryCount", 4, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right)
         addField(11, 20, "Entry hash", True, True, "EntryHash", 4, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right)
-        addField(21, 32, "Total debit entry dollar amount", True, True, "DebitAmountSum", 4, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.Amount)
-        addField(33, 44, "Total credit entry dollar amount", True, True, "CreditAmountSum", 4, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.Amount)
+        addField(21, 32, "Total debit entry dollar amount", True, True, "DebitAmountSum", 4, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.NUMERIC_ONLY)
+        addField(33, 44, "Total credit entry dollar amount", True, True, "CreditAmountSum", 4, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.NUMERIC_ONLY)
         addField(45, 54, "Company identification", True, True, "ACHID", 4)
         addField(55, 73, "Message authentication code", False, False, "", 4)
         addField(74, 79, "Reserved", False, False, "", 4)
@@ -191,8 +191,8 @@ Public Class ACHFile
         addField(8, 13, "Block count", True, True, "BlockCount", 5, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right)
         addField(14, 21, "Entry count", True, True, "EntryCount", 5, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right)
         addField(22, 31, "Entry hash", True, True, "EntryHash", 5, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right)
-        addField(32, 43, "Total debit entry dollar amount in file", True, True, "DebitAmountSum", 5, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.Amount)
-        addField(44, 55, "Total credit entry dollar amount in file", True, True, "CreditAmountSum", 5, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.Amount)
+        addField(32, 43, "Total debit entry dollar amount in file", True, True, "DebitAmountSum", 5, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.NUMERIC_ONLY)
+        addField(44, 55, "Total credit entry dollar amount in file", True, True, "CreditAmountSum", 5, 0, GALTEVIO.Reports.Framework.FixedWidthReport.FieldAlignment.Right, GALTEVIO.Reports.Framework.FixedWidthReport.DataFormat.NUMERIC_ONLY)
         addField(56, 94, "Reserved", False, False, "", 5)
 
         'BLOCK

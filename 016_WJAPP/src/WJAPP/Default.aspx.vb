@@ -266,7 +266,7 @@ Public Class _Default
             u.logDebug("[AUTH] admin login handoff refused: " & errorText)
             Return False
         End If
-        auth = u.getAuthTicket(adminLogin.UserKey, adminLogin.CompanyKey, "session")
+        auth = u.getAuthTicket(adminLogin.UserKey, adminLogin.CompanyKey, "session", TimeSpan.FromDays(5))
         isk = adminLogin.IssueKey
         bum = adminLogin.BrainUser
         Return True

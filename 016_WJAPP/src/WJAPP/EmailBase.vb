@@ -406,7 +406,7 @@ Public Class EmailBase
    Protected Function dataField(label As String,
                                 fieldName As String,
                                 Optional supressIfBlank As Boolean = False,
-                                Optional override = "",
+                                Optional override As Object = "",
                                 Optional dataItem As ASObject = Nothing,
                                 Optional labelColor As EmailTextColor = EmailTextColor.Muted,
                                 Optional valueColor As EmailTextColor = EmailTextColor.Normal,
@@ -420,7 +420,7 @@ Public Class EmailBase
 
    End Function
 
-   Protected Function idNameField(label As String, idFieldName As String, nameFieldName As String, Optional supressIfBlank As Boolean = False, Optional idOverride = "", Optional nameOverride = "", Optional dataItem As ASObject = Nothing, Optional labelColor As EmailTextColor = EmailTextColor.Muted, Optional valueColor As EmailTextColor = EmailTextColor.Normal, Optional textSize As EmailTextSize = EmailTextSize.Normal, Optional insideTableCell As Boolean = False, Optional alignValue As HorizontalAlign = HorizontalAlign.Left, Optional fullWidth As Boolean = False) As String
+   Protected Function idNameField(label As String, idFieldName As String, nameFieldName As String, Optional supressIfBlank As Boolean = False, Optional idOverride As Object = "", Optional nameOverride As Object = "", Optional dataItem As ASObject = Nothing, Optional labelColor As EmailTextColor = EmailTextColor.Muted, Optional valueColor As EmailTextColor = EmailTextColor.Normal, Optional textSize As EmailTextSize = EmailTextSize.Normal, Optional insideTableCell As Boolean = False, Optional alignValue As HorizontalAlign = HorizontalAlign.Left, Optional fullWidth As Boolean = False) As String
       If dataItem Is Nothing Then dataItem = row
       If dataItem Is Nothing Then Return ""
       Dim id As String = u.OverrideBlank(dataItem(idFieldName), idOverride)
@@ -432,13 +432,13 @@ Public Class EmailBase
 
    End Function
 
-   Protected Function formatDate(dateValue, Optional dateFormat As DateFormat = DateFormat.ShortFormat) As String
+   Protected Function formatDate(dateValue As Object, Optional dateFormat As DateFormat = DateFormat.ShortFormat) As String
       Return IIf(IsDate(dateValue), u.FormatDate(dateValue, permissions.Culture, dateFormat), "")
    End Function
    Protected Function formatDateTime(dateTimeValue) As String
       Return IIf(IsDate(dateTimeValue), u.FormatDateTime(dateTimeValue, permissions.Culture), "")
    End Function
-   Protected Function formatNumber(numberValue, Optional decimals As Short = 2) As String
+   Protected Function formatNumber(numberValue As Object, Optional decimals As Short = 2) As String
       Return u.FormatNumber(numberValue, permissions.Culture, decimals)
    End Function
 

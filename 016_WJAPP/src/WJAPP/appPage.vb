@@ -509,7 +509,7 @@ Public Class AppPage
         Dim x As ASObject
         Dim tza() = GALTEVIO.Framework.TimeZones.GetTimeZones
         Array.Sort(tza, New GALTEVIO.Framework.Win32TimeZoneComparer)
-        Dim dlst As Globalization.DaylightTime
+        Dim dlst As System.Globalization.DaylightTime
         For Each tz In tza
             x = New ASObject
             x.Add("timeZone", tz.DisplayName)

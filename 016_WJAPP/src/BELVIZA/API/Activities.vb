@@ -1,4 +1,4 @@
-Namespace BELVIZA.API
+Namespace WJAPP.API
 Public Class Activities
     Inherits APIBase
    
@@ -241,7 +241,7 @@ Public Class Activities
 
     Public Overrides Sub postHandler()
         log("Inside post handler", context.Request.HttpMethod, False)
-        dim EDI As New belviza.framework.EDI(Framework.EDI.ImportType.Activities, companyKey,userKey)
+        dim EDI As New wjapp.framework.EDI(Framework.EDI.ImportType.Activities, companyKey,userKey)
         Dim err As New com.TheSilentGroup.fluorine.ASObject
         Dim item As New com.TheSilentGroup.fluorine.ASObject
 
@@ -341,7 +341,7 @@ Public Class Activities
     End Sub
 
     Public Overrides Sub putHandler()
-        dim EDI As New belviza.framework.EDI(Framework.EDI.ImportType.Activities, companyKey,userKey)
+        dim EDI As New wjapp.framework.EDI(Framework.EDI.ImportType.Activities, companyKey,userKey)
         Dim err As New com.TheSilentGroup.fluorine.ASObject
         Dim item As New com.TheSilentGroup.fluorine.ASObject
         Dim res As New com.TheSilentGroup.fluorine.ASObject

@@ -3,7 +3,7 @@ Imports System.Web
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
     ''' <summary>
     ''' Receipt endpoint, one handler per HTTP verb. Receipt and client keys go out encrypted in
     ''' responses and are decrypted on the way in, so clients only ever handle encrypted keys.
@@ -22,7 +22,7 @@ Namespace BELVIZA.API
                 responseInvalid() 'output 403 not authorized
                 Exit Sub
             End If
-            Dim objPayment As New BELVIZA.Modules.Billing.Receipts
+            Dim objPayment As New WJAPP.Modules.Billing.Receipts
             Dim qs As New RemoteObjectRequest(Me.companyKey, Me.userKey)
             Dim result As New ASObject, resultdelete As ASObject, resultDeletes As New ASObject
             Dim CheckKey As Int64
@@ -86,7 +86,7 @@ Namespace BELVIZA.API
         Public Overrides Sub getHandler()
             Dim qsReturn As New ASObject
             Dim checkKey As Int64 = 0
-            Dim objPayment As New BELVIZA.Modules.Billing.Receipts
+            Dim objPayment As New WJAPP.Modules.Billing.Receipts
             Dim qs As New RemoteObjectRequest(Me.companyKey, Me.userKey)
             Dim qsParams As New ASObject
 
@@ -436,7 +436,7 @@ Namespace BELVIZA.API
         ''' </summary>
         Private Function voidPayments(parms As ASObject) As ASObject
             ' Implementation for voiding payments
-            Dim objReceipt As New BELVIZA.Modules.Billing.Receipts
+            Dim objReceipt As New WJAPP.Modules.Billing.Receipts
             Dim qs As New RemoteObjectRequest(Me.companyKey, Me.userKey)
             Dim result As New ASObject
             Dim CheckKey As Int64

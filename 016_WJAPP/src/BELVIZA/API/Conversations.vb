@@ -1,8 +1,8 @@
 Imports com.TheSilentGroup.Fluorine
-Imports BELVIZA.Modules
-Imports BELVIZA.Framework
+Imports WJAPP.Modules
+Imports WJAPP.Framework
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
 
 
     Public Class Conversations

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Web
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
 
 	''' <summary>
 	''' Serves binary proof responses outside the JSON response. Errors are still written as JSON.

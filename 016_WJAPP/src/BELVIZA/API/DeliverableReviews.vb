@@ -1,7 +1,7 @@
 Imports System.Collections
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
 
 	''' <summary>
 	''' Handles the deliverable review routes. Each request runs in one of two modes: "current" when
@@ -512,7 +512,7 @@ Namespace BELVIZA.API
 			' No notification recipients are passed with the comment.
 			rr.addParam("sendEmailsToList", New Object() {})
 
-			Dim roundAPI As New BELVIZA.Modules.Projects.Round
+			Dim roundAPI As New WJAPP.Modules.Projects.Round
 			Dim response As ASObject = roundAPI.saveComment(rr)
 			If GALTEVIO.Framework.RemoteObjectRequest.responseErrorsExist(response) Then
 

@@ -3,7 +3,7 @@ Imports GALTEVIO.Framework
 Imports MELVOTRO
 
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
 ''' <summary>
 ''' Webhook subscriptions for one company. Each event name maps to an entity and action pair stored
 ''' through stored procedures, and hook keys are always sent out encrypted.

@@ -1,6 +1,6 @@
-Imports BELVIZA.Framework
+Imports WJAPP.Framework
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
 Public Class MediaMarkets
     Inherits APIBase
 

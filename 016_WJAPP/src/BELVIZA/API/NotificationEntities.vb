@@ -1,21 +1,21 @@
 Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO.Framework
-Imports BELVIZA.Framework
+Imports WJAPP.Framework
 Imports GALTEVIO.Framework.BO
-Imports BELVIZA.Framework.API
-Imports BELVIZA.Framework.CommonObjects.BO
-Imports BELVIZA.Framework.WJAPI
-Imports BELVIZA.Framework.WJFramework
-Imports BELVIZA.FinancialObjects
-Imports BELVIZA.AdminObjects
-Imports BELVIZA.CRM
-Imports BELVIZA.Purchasing.BO
+Imports WJAPP.Framework.API
+Imports WJAPP.Framework.CommonObjects.BO
+Imports WJAPP.Framework.WJAPI
+Imports WJAPP.Framework.WJFramework
+Imports WJAPP.FinancialObjects
+Imports WJAPP.AdminObjects
+Imports WJAPP.CRM
+Imports WJAPP.Purchasing.BO
 Imports GALTEVIO
-Imports BELVIZA.Projects.BO
+Imports WJAPP.Projects.BO
 Imports System.Web.HttpUtility
-Imports BELVIZA.Framework.CommonObjects
+Imports WJAPP.Framework.CommonObjects
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
 
     ''' <summary>
     ''' API endpoint that resolves an encrypted notification key to its business record. It answers
@@ -290,7 +290,7 @@ Namespace BELVIZA.API
             ' Meetings use the calendar's own check on the loaded meeting. A meeting that cannot
             ' be loaded is denied.
             If notificationType = "calendar" OrElse notificationType = "meeting_approve" Then
-                Dim calendar As New BELVIZA.Framework.CommonObjects.Calendar(userKey, companyKey, "NotificationEntities")
+                Dim calendar As New WJAPP.Framework.CommonObjects.Calendar(userKey, companyKey, "NotificationEntities")
                 Dim meeting As ASObject = calendar.getMeeting(entityKey, False, DateTime.MinValue, 0L)
 
                 If meeting Is Nothing Then

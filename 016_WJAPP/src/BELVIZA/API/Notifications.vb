@@ -1,14 +1,14 @@
 Imports System.Web
 Imports STG
-Imports BELVIZA.Framework
+Imports WJAPP.Framework
 Imports System.Data.SqlClient
 Imports System.IO
-Imports namespacedeclarations = BELVIZA.Global
+Imports namespacedeclarations = WJAPP.Global
 Imports com.TheSilentGroup.Fluorine
-Imports BELVIZA.Framework.Common
-Imports BELVIZA.Framework.Companies
+Imports WJAPP.Framework.Common
+Imports WJAPP.Framework.Companies
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
 Public Class Notifications
 	Inherits APIBase
 
@@ -370,7 +370,7 @@ Public Class Notifications
 				title = "Request for Quote"
 				growlText = "You have received a response to your request for quote." & vbLf & "Click here to view your quote"
 			Case "calendar", "meeting_approve"
-				Dim userCalendar As New BELVIZA.Framework.CommonObjects.Calendar(notificationUserKey, companyKey, "APINotification")
+				Dim userCalendar As New WJAPP.Framework.CommonObjects.Calendar(notificationUserKey, companyKey, "APINotification")
 				Dim meetingData As ASObject = userCalendar.getMeeting(entityKey, False, Nothing, 0L)
 
 				' CObj forces a reference comparison on the ASObject result.

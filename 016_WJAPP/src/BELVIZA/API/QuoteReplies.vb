@@ -1,8 +1,8 @@
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
-Imports BELVIZA.Framework.Utility
+Imports WJAPP.Framework.Utility
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
 Public Class QuoteReplies
     Inherits APIBase
 

@@ -1,11 +1,11 @@
 Imports com.TheSilentGroup.Fluorine
-Imports BELVIZA.Modules
-Imports BELVIZA.Controls
-Imports BELVIZA.Framework
+Imports WJAPP.Modules
+Imports WJAPP.Controls
+Imports WJAPP.Framework
 Imports GALTEVIO.Framework
 Imports MELVOTRO.Framework
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
     ''' <summary>
     ''' Web API resource for retainer billing agreements. GET reads one retainer by its encrypted
     ''' key, POST and PUT both run the same import path, and DELETE works only when the

@@ -5,7 +5,7 @@ Imports com.TheSilentGroup.Fluorine
 Imports MELVOTRO.Framework.CommonObjects
 Imports MELVOTRO.Modules
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
     ''' <summary>
     ''' Web API resource for sales tax rates. GET lists rates or fetches one, POST and PUT import
     ''' batches of up to 100, and DELETE depends on AllowAPIDeletes.

@@ -1,13 +1,13 @@
 Imports System.Web
 Imports System.IO
 Imports GALTEVIO.Framework
-Imports BELVIZA.Framework
+Imports WJAPP.Framework
 Imports com.TheSilentGroup.Fluorine
 Imports MELVOTRO.Framework.CommonObjects
 Imports MELVOTRO.Modules
-Imports BELVIZA.Modules
+Imports WJAPP.Modules
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
     ''' <summary>
     ''' Read-only resource that returns the signed-in user's own profile. All other verbs respond
     ''' invalid.

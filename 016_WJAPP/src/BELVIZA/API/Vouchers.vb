@@ -1,9 +1,9 @@
 Imports System.Web
 
-Imports BELVIZA.Modules
-Imports BELVIZA.Framework
-Imports BELVIZA.Modules.Purchasing
-Imports BELVIZA.[Shared]
+Imports WJAPP.Modules
+Imports WJAPP.Framework
+Imports WJAPP.Modules.Purchasing
+Imports WJAPP.[Shared]
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
@@ -11,7 +11,7 @@ Imports System.Web.Script.Serialization
 
 Imports System.IO
 
-Namespace BELVIZA.API
+Namespace WJAPP.API
 Public Class Vouchers
     Inherits APIBase
 
@@ -33,7 +33,7 @@ Public Class Vouchers
         If allowDeletes = False Then
             responseInvalid()
         Else
-            Dim voucher As New BELVIZA.Modules.Purchasing.Voucher
+            Dim voucher As New WJAPP.Modules.Purchasing.Voucher
             ' This local request hides the inherited member, so the HTTP query string has to be
             ' read through Me.request.
             Dim request As New RemoteObjectRequest(companyKey, userKey)
@@ -74,7 +74,7 @@ Public Class Vouchers
 
     Public Overrides Sub getHandler()
         'Gets the specified voucher
-        Dim voucher As New BELVIZA.Modules.Purchasing.Voucher
+        Dim voucher As New WJAPP.Modules.Purchasing.Voucher
         Dim request As New RemoteObjectRequest(companyKey, userKey)
 
         Try
@@ -110,7 +110,7 @@ Public Class Vouchers
     End Sub
 
     Friend Function LoadAPIDetail(key As Int64) As APIEntityDetailResult
-        Dim voucher As New BELVIZA.Modules.Purchasing.Voucher
+        Dim voucher As New WJAPP.Modules.Purchasing.Voucher
         Dim request As New RemoteObjectRequest(companyKey, userKey)
 
         request.addParam("VoucherKey", key)
@@ -137,7 +137,7 @@ Public Class Vouchers
     ''' Any exception here is swallowed, so a failed conversation lookup still returns the invoice
     ''' detail, just without conversationCount.
     ''' </summary>
-    Private Sub addConversationCount(record As ASObject, voucher As BELVIZA.Modules.Purchasing.Voucher, key As Int64)
+    Private Sub addConversationCount(record As ASObject, voucher As WJAPP.Modules.Purchasing.Voucher, key As Int64)
         Try
             Dim request As New RemoteObjectRequest(companyKey, userKey)
             request.clearParams()

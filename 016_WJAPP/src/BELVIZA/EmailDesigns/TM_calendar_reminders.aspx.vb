@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 ''' <summary>
 ''' Reminder for a calendar event or an activity. The entity value chooses the heading and labels.
 ''' </summary>

@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 Public Class TM_diary_pop_error
 	Inherits EmailBase
 

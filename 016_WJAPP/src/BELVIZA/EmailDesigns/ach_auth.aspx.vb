@@ -1,11 +1,11 @@
 Imports Core = MELVOTRO.MELVOTRO
 
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
     ''' <summary>
     ''' Payment thank-you email for one check. Here key is the check key.
     ''' </summary>
     Public Class ach_auth
-        Inherits BELVIZA.EmailBase
+        Inherits WJAPP.EmailBase
 
         Protected checkAmount As Double
         Protected companyName As String

@@ -1,13 +1,13 @@
 Imports Core = MELVOTRO.MELVOTRO
 Imports com.TheSilentGroup
 
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
     ''' <summary>
     ''' Page behind the change request email. It gives the markup the change status, the spec sheets
     ''' and any approval-step instructions.
     ''' </summary>
     Public Class change_request
-        Inherits BELVIZA.EmailBase
+        Inherits WJAPP.EmailBase
 
         Protected approvalStepKey As Long
         Protected action As Long

@@ -1,13 +1,13 @@
 Imports Core = MELVOTRO.MELVOTRO
 Imports com.TheSilentGroup
 
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
     ''' <summary>
     ''' Invoice email page. Branding comes from either the GL company or the company, and
     ''' attachments are gathered from every listed invoice.
     ''' </summary>
     Public Class client_invoice
-        Inherits BELVIZA.EmailBase
+        Inherits WJAPP.EmailBase
 
         Protected body As String
         Protected footer As String

@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 ''' <summary>
 ''' Notice that a client invoice was approved. key is the invoice key.
 ''' </summary>

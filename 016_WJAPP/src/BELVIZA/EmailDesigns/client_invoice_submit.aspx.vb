@@ -1,11 +1,11 @@
 Imports Core = MELVOTRO.MELVOTRO
 
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
     ''' <summary>
     ''' Approval request email for one client invoice. Here key is the invoice key.
     ''' </summary>
     Public Class client_invoice_submit
-        Inherits BELVIZA.EmailBase
+        Inherits WJAPP.EmailBase
 
         Protected dtInvoiceDetails As DataTable
         Protected invoiceKey As Long

@@ -1,11 +1,11 @@
 Imports Core = MELVOTRO.MELVOTRO
 
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 ''' <summary>
 ''' Passes the caller's body and attachments from emailData to the layout, with no database lookups.
 ''' </summary>
 Public Class common_send_email
-    Inherits BELVIZA.EmailBase
+    Inherits WJAPP.EmailBase
 
     Protected body As String
     Protected attachments As Array

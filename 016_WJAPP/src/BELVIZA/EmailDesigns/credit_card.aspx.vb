@@ -1,8 +1,8 @@
 Imports Core = MELVOTRO.MELVOTRO
 
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 	Public Class credit_card
-		Inherits BELVIZA.EmailBase
+		Inherits WJAPP.EmailBase
 
 		Protected dtExpeneses As DataTable
 		Protected dtInvoices As DataTable

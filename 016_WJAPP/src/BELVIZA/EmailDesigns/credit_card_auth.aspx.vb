@@ -1,12 +1,12 @@
 Imports Core = MELVOTRO.MELVOTRO
 
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
     ''' <summary>
     ''' Card payment receipt email. It covers either the single check in key or the several checks a
     ''' caller passes in checkList.
     ''' </summary>
     Public Class credit_card_auth
-        Inherits BELVIZA.EmailBase
+        Inherits WJAPP.EmailBase
 
         Protected checkAmount As Double
         Protected companyName As String

@@ -1,13 +1,13 @@
 Imports Core = MELVOTRO.MELVOTRO
 Imports com.TheSilentGroup
 
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
     ''' <summary>
     ''' Email asking a client to pay invoices. It includes card and ACH payment links, company
     ''' branding and invoice attachments.
     ''' </summary>
     Public Class credit_card_receipt
-        Inherits BELVIZA.EmailBase
+        Inherits WJAPP.EmailBase
 
 
         Protected expiration As String

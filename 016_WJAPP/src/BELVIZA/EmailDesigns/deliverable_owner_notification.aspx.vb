@@ -1,8 +1,8 @@
 Imports Core = MELVOTRO.MELVOTRO
 
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
     Public Class deliverable_owner_notification
-        Inherits BELVIZA.EmailBase
+        Inherits WJAPP.EmailBase
 
 
         Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

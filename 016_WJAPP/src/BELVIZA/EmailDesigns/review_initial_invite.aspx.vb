@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 ''' <summary>
 ''' Renders the first review invitation for one or more review rounds. arr holds one row per
 ''' matching step assignee, or one row per round when no assignee row matches.

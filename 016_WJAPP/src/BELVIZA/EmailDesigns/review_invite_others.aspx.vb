@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 ''' <summary>
 ''' Invitation that the current user sends to others. Unlike the initial invite, roundKeys is read
 ''' from the selected source c.

@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 ''' <summary>
 ''' Notice that a spec sheet was added to, or revised on, a project or campaign.
 ''' </summary>

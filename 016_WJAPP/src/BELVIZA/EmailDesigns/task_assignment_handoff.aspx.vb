@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 Public Class task_assignment_handoff
 	Inherits EmailBase
 

@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 ''' <summary>
 ''' Notice that a task was updated. It shows the task's project link and, if there is one, its
 ''' summary task.

@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 ''' <summary>
 ''' Minimal email page: it only checks access and sets an empty heading.
 ''' </summary>

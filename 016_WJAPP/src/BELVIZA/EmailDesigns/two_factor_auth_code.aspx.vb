@@ -1,4 +1,4 @@
-Namespace BELVIZA.EmailDesigns
+Namespace WJAPP.EmailDesigns
 Public Class two_factor_auth_code
 	Inherits EmailBase
 

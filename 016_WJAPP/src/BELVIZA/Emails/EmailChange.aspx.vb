@@ -1,8 +1,8 @@
 Imports GALTEVIO.Framework
 
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 Public Class EmailChange
-    Inherits BELVIZA.Framework.MobilePage
+    Inherits WJAPP.Framework.MobilePage
 
     Protected mlChangeKey, mlCompanyKey, mlClientKey, mlChangeDefKey, mlEntityKey As Long
     Protected mlCustomFieldKey As Long     'custom field object key
@@ -42,7 +42,7 @@ Public Class EmailChange
         Dim request As String = u.Encrypt("aid=projects.change.edit&k=" & mlChangeKey, True)
 
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-            msEditLink = "http://localhost/BELVIZA?QS=" & request
+            msEditLink = "http://localhost/WJAPP?QS=" & request
         Else
             Dim siteAddress As String
             siteAddress = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/")

@@ -1,8 +1,8 @@
 Imports FCL = com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 Public Class ProjectSetup
-	Inherits BELVIZA.Framework.MobilePage
+	Inherits WJAPP.Framework.MobilePage
 	Protected mlUserKey As Long
 	Protected mlCompanyKey As Long
 	Protected mlProjectKey As Long
@@ -72,7 +72,7 @@ Public Class ProjectSetup
         Dim dr As DataRow = bi.GetProjectRow(mlProjectKey)
         Dim sWJURL As String
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-            sWJURL = "http://localhost/BELVIZA/default.aspx"
+            sWJURL = "http://localhost/WJAPP/default.aspx"
         Else
             sWJURL = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum/default.aspx"
         End If

@@ -4,9 +4,9 @@ Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Common
 Imports Newtonsoft.Json
 
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 Partial Class ReviewApprove
-	Inherits BELVIZA.Framework.MobilePage
+	Inherits WJAPP.Framework.MobilePage
 
     Protected mlRequestKey, mlCompanyKey As Long
     Protected msRequestID, msSubject, msMessageType As String
@@ -135,7 +135,7 @@ Partial Class ReviewApprove
         ' The install check ignores case. A development install links to localhost instead of the
         ' public site.
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-            msEditLink = "http://localhost/BELVIZA?QS=" & sQS
+            msEditLink = "http://localhost/WJAPP?QS=" & sQS
         Else
             msEditLink = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum/default.aspx?QS=" & sQS
         End If

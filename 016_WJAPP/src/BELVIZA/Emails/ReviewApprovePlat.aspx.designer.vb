@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 Partial Public Class ReviewApprovePlat
 
     Protected mlRequestKey As Long

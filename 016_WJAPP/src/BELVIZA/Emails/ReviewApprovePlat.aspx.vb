@@ -4,7 +4,7 @@ Imports GALTEVIO.Framework.Common
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup
 
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 Partial Public Class ReviewApprovePlat
     Inherits Framework.MobilePage
     Private rStep As DataRowView
@@ -120,7 +120,7 @@ Partial Public Class ReviewApprovePlat
         End If
         Dim query As String = u.Encrypt("aid=projects.deliverables.rounds.review&k=" & dr("ReviewRoundKey"), True, False, False) & paramString
         If u.GetAppSetting("InstallLocation").toUpper = "DEVELOPMENT" Then
-            msEditLink = "http://localhost/BELVIZA?QS=" & query
+            msEditLink = "http://localhost/WJAPP?QS=" & query
         Else
             msEditLink = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum?QS=" & query
 

@@ -1,9 +1,9 @@
 Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Common
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 Partial Class ReviewEachCommentPlat
-	Inherits BELVIZA.Framework.MobilePage
+	Inherits WJAPP.Framework.MobilePage
 
     Protected mlRequestKey, mlCompanyKey As Long
     Protected msRequestID, msSubject, msMessageType As String
@@ -90,7 +90,7 @@ Partial Class ReviewEachCommentPlat
         Dim sQS = u.Encrypt("aid=projects.deliverables.rounds.review&k=" & dr("ReviewRoundKey")) & sAuth
 
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-            msEditLink = "http://localhost/BELVIZA?QS=" & sQS
+            msEditLink = "http://localhost/WJAPP?QS=" & sQS
         Else
             msEditLink = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum/default.aspx?QS=" & sQS
         End If

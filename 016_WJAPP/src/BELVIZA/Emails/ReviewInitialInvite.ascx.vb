@@ -1,8 +1,8 @@
 Imports FCL = com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 Public Class ReviewInitialInvite
-    Inherits BELVIZA.Framework.MobilePage
+    Inherits WJAPP.Framework.MobilePage
     Protected mlRequestKey As Long
     Protected mlCompanyKey As Long
     Protected msRequestID As String
@@ -81,7 +81,7 @@ Public Class ReviewInitialInvite
         Dim drSettings As DataRow = bi.GetPreferenceRow(u.OverrideBlank(dr("CompanyKey"), 0))
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
             Dim sEnc As String = u.Encrypt("aid=projects.deliverables.rounds.review&k=" & dr("ReviewRoundKey"), True) & sAuthToken
-            msEditLink = bi.insertUrl(u.OverrideBlank(dr("CompanyKey"), 0), u.OverrideBlank(dr("AssignedUserKey"), 0), "http://localhost/BELVIZA?QS=" & sEnc, bi.getCompanyEmailExpirationDaysDefault(u.OverrideBlank(dr("CompanyKey"), 0)))
+            msEditLink = bi.insertUrl(u.OverrideBlank(dr("CompanyKey"), 0), u.OverrideBlank(dr("AssignedUserKey"), 0), "http://localhost/WJAPP?QS=" & sEnc, bi.getCompanyEmailExpirationDaysDefault(u.OverrideBlank(dr("CompanyKey"), 0)))
         Else
             Dim sEnc As String = ""
             If Not u.OverrideNull(drSettings("SSOURLPrefix")).Length = 0 Then

@@ -2,9 +2,9 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports GALTEVIO.Framework
 
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 Public Class ReviewInitialInviteNotify
-    Inherits BELVIZA.Framework.MobilePage
+    Inherits WJAPP.Framework.MobilePage
 
     Protected mlRequestKey As Long
     Protected mlCompanyKey As Long
@@ -77,7 +77,7 @@ Public Class ReviewInitialInviteNotify
         Dim request As String = u.Encrypt("aid=projects.deliverables.rounds.review&k=" & dr.Item("ReviewRoundKey"), True)
 
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-            msEditLink = "http://localhost/BELVIZA?QS=" & request
+            msEditLink = "http://localhost/WJAPP?QS=" & request
         Else
             Dim siteAddress As String
             siteAddress = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/")

@@ -3,7 +3,7 @@ Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Common
 Imports System.Data
 Imports System.Math
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
     ''' <summary>
     ''' Builds the spec sheet notice with project number, name and dates, formatted with the
     ''' recipient's culture.
@@ -54,7 +54,7 @@ Namespace BELVIZA.Emails
 
             Dim baseUrl As String
             If (u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT") Then
-                baseUrl = "http://localhost/BELVIZA/default.aspx"
+                baseUrl = "http://localhost/WJAPP/default.aspx"
             Else
                 baseUrl = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum/default.aspx"
             End If

@@ -1,4 +1,4 @@
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 ''' <summary>
 ''' Loads one API log row by the apiLogKey from the query, and only its Request text is read here.
 ''' </summary>

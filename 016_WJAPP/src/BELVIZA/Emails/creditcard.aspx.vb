@@ -1,4 +1,4 @@
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
 ''' <summary>
 ''' Builds the credit card voucher email and a signed link to the voucher.
 ''' </summary>
@@ -31,7 +31,7 @@ Public Class CreditCard
         ' them.
         Dim tempEncryptedLink As String = u.Encrypt("aid=vendors.creditcards.show&k=" & voucherKey, True) & sAuthorizationToken
         If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-            msEditLink = "http://localhost/BELVIZA?QS=" & tempEncryptedLink
+            msEditLink = "http://localhost/WJAPP?QS=" & tempEncryptedLink
         Else
             msEditLink = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum?QS=" & tempEncryptedLink
         End If

@@ -9,7 +9,7 @@ Imports GALTEVIO.Framework.Common
 Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Report
 
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
     ''' <summary>
     ''' Builds the review round invitation email: it reads the encrypted query string, loads the
     ''' rounds listed in RoundKeys and exposes fields, links and comments to the page.
@@ -107,7 +107,7 @@ Namespace BELVIZA.Emails
 
             tempEncryptedLink = "aid=projects.deliverables.rounds.review&k=" & dr.Item("ReviewRoundKey") & tempAuthorizationToken
             If u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
-                msEditLink = "http://localhost/BELVIZA/default.aspx?" & tempEncryptedLink
+                msEditLink = "http://localhost/WJAPP/default.aspx?" & tempEncryptedLink
             Else
                 msEditLink = u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") & "platinum/default.aspx?" & tempEncryptedLink
             End If

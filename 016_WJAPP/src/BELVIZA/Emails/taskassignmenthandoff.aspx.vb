@@ -1,6 +1,6 @@
 Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Common
-Namespace BELVIZA.Emails
+Namespace WJAPP.Emails
     ''' <summary>
     ''' Builds the task hand-off notice. The link depends on whether the recipient is the task's own
     ''' user.

@@ -4,7 +4,7 @@ Imports System.Web.HttpContext
 Imports com.TheSilentGroup.Fluorine
 Imports System.Web.HttpUtility
 Imports System.Data.SqlDbType
-Namespace BELVIZA.Framework
+Namespace WJAPP.Framework
 Partial Public Class EDI
 
 	''' <summary>

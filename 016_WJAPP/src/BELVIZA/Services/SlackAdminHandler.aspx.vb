@@ -5,9 +5,9 @@ Imports GALTEVIO.Framework.Enumerations
 Imports System.Text.RegularExpressions
 Imports GALTEVIO.Framework.Utilities
 
-Namespace BELVIZA.Services
+Namespace WJAPP.Services
 Public Class SlackAdminHandler
-	Inherits BELVIZA.Framework.ServicePage
+	Inherits WJAPP.Framework.ServicePage
 	Private parms As Specialized.NameValueCollection
 	Private ReadOnly jsonSer As New WJsonSerializer
 
@@ -85,7 +85,7 @@ Public Class SlackAdminHandler
 						companyHostedKey = CInt(u.OverrideBlank(row("HostedKey"), 0L, ""))
 
 						handlerRequest = IIf(UseSSL, "https://", "http://") & companyName & "/platinum/services/slackhandler.aspx?"
-						If companyName = "localhost/BELVIZA" Then
+						If companyName = "localhost/WJAPP" Then
 							handlerRequest = IIf(UseSSL, "https://", "http://") & companyName & "/services/slackhandler.aspx?"
 						End If
 
@@ -247,7 +247,7 @@ Public Class SlackAdminHandler
 						companyHostedKey = CInt(u.OverrideBlank(row("HostedKey"), 0L, ""))
 
 						handlerRequest = IIf(UseSSL, "https://", "http://") & companyName & "/platinum/services/slackhandler.aspx?"
-						If companyName = "localhost/BELVIZA" Then
+						If companyName = "localhost/WJAPP" Then
 							handlerRequest = IIf(UseSSL, "https://", "http://") & companyName & "/services/slackhandler.aspx?"
 						End If
 

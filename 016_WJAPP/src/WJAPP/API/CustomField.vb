@@ -89,5 +89,14 @@ Namespace WJAPP.API
 
 			Return x
 		End Function
+		Public Overrides Sub postHandler()
+			responseInvalid()
+		End Sub
+		Public Overrides Sub putHandler()
+			responseInvalid()
+		End Sub
+		Public Overrides Sub deleteHandler()
+			responseInvalid()
+		End Sub
 	End Class
 End Namespace

@@ -10,7 +10,7 @@ Imports System.Web.Script.Serialization
 
 Namespace WJAPP.API
     Public Class Requests
-        Inherits WJAPI.APIBase
+        Inherits APIBase
 #Region "Constructor..."
 
         Public Sub New(path As String)
@@ -305,7 +305,7 @@ Namespace WJAPP.API
     End Class
 
     Public Class RequestSpecSheets
-        Inherits WJAPI.APIBase
+        Inherits APIBase
 #Region "Constructor..."
 
         Public Sub New(path As String)

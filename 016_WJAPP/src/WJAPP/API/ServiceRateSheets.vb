@@ -1,5 +1,5 @@
 Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO = GALTEVIO.Framework
+Imports GALTEVIO.Framework
 Imports MELVOTRO.Modules.Admin
 Imports MELVOTRO.Framework
 
@@ -24,14 +24,14 @@ Namespace WJAPP.API
             End If
 
             Dim rateSheetObject As New Billing.ServiceRateSheet
-            Dim ro As New GALTEVIO.RemoteObjectRequest(companyKey, userKey)
+            Dim ro As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
             Dim result As New ASObject
             Dim ts As New ASObject
             Try
                 ' A missing query string and a blank key both give -504.
                 If request.QueryString.HasKeys Then
                     If Not request.QueryString.Item("serviceRateSheetKey") Is Nothing AndAlso request.QueryString.Item("serviceRateSheetKey").Length > 0 Then
-                        Dim dm As New GALTEVIO.DataManager
+                        Dim dm As New GALTEVIO.Framework.DataManager
                         Dim deletes As New ArrayList
                         Dim d As New ASObject
                         d.Item("ActivityTypeKey") = Decrypt(request.QueryString.Item("serviceRateSheetKey"))
@@ -65,7 +65,7 @@ Namespace WJAPP.API
             Dim rateSheetKey As Long = 0
             Dim rateSheetObject As New Billing.ServiceRateSheet
             Dim result As New ASObject
-            Dim ro As New GALTEVIO.RemoteObjectRequest(companyKey, userKey)
+            Dim ro As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
             Dim ds As New ASObject
             Dim p() As String = u.OverrideBlank(path).Split("/")
             Try

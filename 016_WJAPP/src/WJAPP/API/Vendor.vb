@@ -302,5 +302,11 @@ Namespace WJAPP.API
                 Next
             End If
         End Sub
+        Public Overrides Sub getHandler()
+            responseInvalid()
+        End Sub
+        Public Overrides Sub deleteHandler()
+            responseInvalid()
+        End Sub
     End Class
 End Namespace

@@ -1,5 +1,5 @@
 Imports WJAPP.API
-Imports GALTEVIO = GALTEVIO.Framework
+Imports GALTEVIO.Framework
 Imports WJAPP.Framework
 Imports com.TheSilentGroup.Fluorine
 
@@ -29,7 +29,7 @@ Namespace WJAPP.API
             End If
 
             Dim pc As New MELVOTRO.Modules.Admin.Purchasing.StandardText
-            Dim r As New GALTEVIO.RemoteObjectRequest(companyKey, userKey)
+            Dim r As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
             Dim response As New ASObject
             Try
                 ' A missing query string, a missing standardTextKey and an empty one all report
@@ -64,7 +64,7 @@ Namespace WJAPP.API
         ''' Gets the handler.
         ''' </summary>
         Public Overrides Sub getHandler()
-            Dim req As New GALTEVIO.RemoteObjectRequest(companyKey, userKey)
+            Dim req As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
             Dim args As Array = u.OverrideBlank(path).Split("/")
             Dim dt As New DataTable
             Dim standardTextKey As Long = 0

@@ -1,7 +1,7 @@
 Imports WJAPP.API
 Imports WJAPP.Framework
 Imports WJAPP.Modules.Media
-Imports GALTEVIO = GALTEVIO.Framework
+Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
 Namespace WJAPP.API
@@ -21,7 +21,7 @@ Namespace WJAPP.API
         ''' </summary>
         Public Overrides Sub getHandler()
             Dim result As New ASObject
-            Dim req As New GALTEVIO.RemoteObjectRequest(companyKey, userKey)
+            Dim req As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
             Dim nc As New Station
             ' stationKey wins when both are given, and stationID is looked up only without it. A
             ' present but empty value of either adds no data and no error.
@@ -187,7 +187,7 @@ Namespace WJAPP.API
             End If
 
             Dim nc As New Station
-            Dim r As New GALTEVIO.RemoteObjectRequest(companyKey, userKey)
+            Dim r As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
             Dim response As New ASObject
             Try
                 ' A missing query string, a missing stationKey and an empty one all report the

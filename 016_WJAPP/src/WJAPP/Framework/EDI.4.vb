@@ -35,7 +35,7 @@ Namespace WJAPP.Framework
                 Return existing
             End If
         End Function
-        Private Sub updateFields(ByRef rec As ASObject, ByRef row As ASObject, Optional ByVal validationScope As GALTEVIO.Framework.Validation.ValidationFieldScope = GALTEVIO.Framework.Validation.ValidationFieldScope.EntireFile)
+        Private Sub updateFields(ByRef rec As ASObject, ByRef row As ASObject, Optional ByVal validationScope As GALTEVIO.Framework.Validation.ValidationFieldScope = GALTEVIO.Framework.Validation.ValidationFieldScope.AllFields)
             Dim de As DictionaryEntry
             Dim fld As String
             Dim CFkey As String = ""

@@ -39,7 +39,7 @@ Public Class MobilePage
     Protected r As DataRow
     Protected f As New Functions
     Protected d As New DAL
-    Protected u As New Utilities
+    Protected u As New GALTEVIO.Framework.Utilities
     Protected permissions As Rights
     Protected isClientVendorLogin As Boolean = False
 

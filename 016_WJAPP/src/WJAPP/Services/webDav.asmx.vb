@@ -146,7 +146,7 @@ Namespace WJAPP.Services
             d.AddParameter("@ResponseCode", u.DBValue(u.OverrideBlank(parms.Item("responseCode"), 0L)))
             d.ExecNonQuery("sptWebDavLogUpdateResponse")
         End Sub
-        Public Function getSecurity(ByVal userKey As Long, ByVal projectNumber As String, ByVal path As String, Optional ByVal nullPath As Boolean = False) As DataTable
+        Public Function getSecurity(ByVal userKey As Long, ByVal projectNumber As String, ByVal path As String, Optional ByVal nullPath As Boolean = False) As DataTable Implements GALTEVIO.Framework.IWebDavService.getSecurity
             d.RemoveParameters()
             d.AddParameter("@UserKey", userKey)
             d.AddParameter("@ProjectNumber", projectNumber)
@@ -156,7 +156,7 @@ Namespace WJAPP.Services
         Private Sub getSecurity()
             addTable(getSecurity(u.OverrideBlank(parms.Item("userKey"), 0L), u.OverrideBlank(parms.Item("projectNumber")), u.OverrideBlank(parms.Item("path")), u.OverrideBlank(parms.Item("nullPath"), False)))
         End Sub
-        Public Sub updateSecurityPath()
+        Public Sub updateSecurityPath() Implements GALTEVIO.Framework.IWebDavService.updateSecurityPath
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", companyKey)
             d.AddParameter("@ProjectNumber", u.OverrideBlank(parms.Item("projectNumber")))
@@ -165,7 +165,7 @@ Namespace WJAPP.Services
             d.AddParameter("@IsCopy", u.DBBoolValue(u.OverrideBlank(parms.Item("isCopy"), False)))
             d.ExecNonQuery("sptWebDavSecurityUpdatePath")
         End Sub
-        Public Sub deleteSecurityPath()
+        Public Sub deleteSecurityPath() Implements GALTEVIO.Framework.IWebDavService.deleteSecurityPath
             u.logDebug("deleteSecurityLine: companyKey=" & companyKey.ToString & ", projectNumber = " & u.OverrideBlank(parms.Item("projectNumber")) & ", path = " & u.OverrideBlank(parms.Item("path")))
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", companyKey)

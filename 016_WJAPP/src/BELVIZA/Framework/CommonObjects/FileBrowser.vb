@@ -3,7 +3,7 @@ Imports System.Web
 Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Converters
 
-Namespace BELVIZA.Framework.CommonObjects
+Namespace WJAPP.Framework.CommonObjects
 ''' <summary>
 ''' A class designed to retrieve information from a WebDAV folder and return the information in a format that can be easily displayed in Flex.
 ''' </summary>
@@ -374,7 +374,7 @@ Public Class FileBrowser
                 Dim sendForReviewLink As String = u.BuildLink(u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") + "launch.aspx", "actionid=arRoundEdit&actionkey=0&initobjectparms=ProjectKey~filePath&initobjectvals=" & parms("projectKey") & "~" & url, False)
                 Dim sendForReviewLinkPlatinum As String
                 If u.GetAppSetting("InstallLocation").ToUpper() = "DEVELOPMENT" Then
-                    sendForReviewLinkPlatinum = u.BuildLink("http://localhost/belviza/", "aid=projects.deliverables.review&k=" & parms("projectKey") & "&io=" & json.SerializeASObject(newObj, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), False)
+                    sendForReviewLinkPlatinum = u.BuildLink("http://localhost/wjapp/", "aid=projects.deliverables.review&k=" & parms("projectKey") & "&io=" & json.SerializeASObject(newObj, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), False)
                 Else
                     sendForReviewLinkPlatinum = u.BuildLink(u.EndsWith(u.GetAppSetting("PublicSiteAddress"), "/") + "platinum/", "aid=projects.deliverables.review&k=" & parms("projectKey") & "&io=" & json.SerializeASObject(newObj, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), False)
                 End If

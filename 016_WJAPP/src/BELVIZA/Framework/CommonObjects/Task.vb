@@ -1,13 +1,13 @@
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Framework.CommonObjects
+Namespace WJAPP.Framework.CommonObjects
 
 Public Class Task
     Inherits GALTEVIO.Framework.RemoteObjectHandler
 
     Private Sub assignmentUpdatedRTN(ByVal taskUserKey As Long)
 
-        BELVIZA.Modules.Projects.Schedule.assignmentUpdatedRTN(companyKey, userKey, taskUserKey)
+        WJAPP.Modules.Projects.Schedule.assignmentUpdatedRTN(companyKey, userKey, taskUserKey)
 
         Return
 
@@ -15,7 +15,7 @@ Public Class Task
 
     Private Sub assignmentUpdatedRTN(ByVal taskKey As Long, Optional ByVal userKey As Long = 0)
 
-        BELVIZA.Modules.Projects.Schedule.assignmentUpdatedRTN(companyKey, Me.userKey, taskKey, userKey)
+        WJAPP.Modules.Projects.Schedule.assignmentUpdatedRTN(companyKey, Me.userKey, taskKey, userKey)
 
         Return
 
@@ -23,7 +23,7 @@ Public Class Task
 
     Private Sub scheduleUpdatedRTN(ByVal projectKey As Long)
 
-        BELVIZA.Modules.Projects.Schedule.scheduleUpdatedRTN(companyKey, userKey, projectKey, "")
+        WJAPP.Modules.Projects.Schedule.scheduleUpdatedRTN(companyKey, userKey, projectKey, "")
 
         Return
 
@@ -151,7 +151,7 @@ Public Class Task
 
         origPercComp = u.OverrideNull(dr.Item("PercComp"), 0)
 
-        Dim oAF As New BELVIZA.Framework.Utility.AppFavorite
+        Dim oAF As New WJAPP.Framework.Utility.AppFavorite
 
         If task.ContainsKey("AssignedHours") Then
 
@@ -732,7 +732,7 @@ Public Class Task
                                     Dim updatedProjectStatusKey As Long = u.OverrideNull(updatedProjectRow.Item("ProjectStatusKey"), 0)
 
                                     addAutomationEvent("project", "status", projectKey, originalProjectStatusKey, updatedProjectStatusKey)
-                                    BELVIZA.Modules.Projects.Setup.notifyProjectStatusUsers(projectKey, originalProjectStatusKey, updatedProjectStatusKey, companyKey, userKey, userEmail)
+                                    WJAPP.Modules.Projects.Setup.notifyProjectStatusUsers(projectKey, originalProjectStatusKey, updatedProjectStatusKey, companyKey, userKey, userEmail)
 
                                 End If
 
@@ -822,7 +822,7 @@ Public Class Task
                 Dim updatedProjectStatusKey As Long = u.OverrideNull(updatedProjectRow.Item("ProjectStatusKey"), 0)
 
                 addAutomationEvent("project", "status", projectKey, originalProjectStatusKey, updatedProjectStatusKey)
-                BELVIZA.Modules.Projects.Setup.notifyProjectStatusUsers(projectKey, originalProjectStatusKey, updatedProjectStatusKey, companyKey, userKey, userEmail)
+                WJAPP.Modules.Projects.Setup.notifyProjectStatusUsers(projectKey, originalProjectStatusKey, updatedProjectStatusKey, companyKey, userKey, userEmail)
 
             End If
 

@@ -2,7 +2,7 @@ Imports System.Web
 Imports System.Data.SqlClient
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Framework.CommonObjects
+Namespace WJAPP.Framework.CommonObjects
 
     Public Class TaskLookup
         Inherits GALTEVIO.Framework.RemoteObjectHandler

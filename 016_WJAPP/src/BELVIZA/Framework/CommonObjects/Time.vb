@@ -1,7 +1,7 @@
 Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO.Framework
 
-Namespace BELVIZA.Framework.CommonObjects
+Namespace WJAPP.Framework.CommonObjects
 
 Partial Public Class Time
     Inherits TransactionEntryBase

@@ -1,7 +1,7 @@
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 Imports System.Web
-Namespace BELVIZA.Framework.CommonObjects
+Namespace WJAPP.Framework.CommonObjects
 Public Class WebDAVUtils
     Public Shared Function initWebdav(ByVal companyKey As Long, ByVal userKey As Long, Optional ByVal projectKey As Long = 0) As ASObject
         Dim util As New GALTEVIO.Framework.Utilities

@@ -2,25 +2,12 @@ Imports System.Text
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Framework.Reporting
+Namespace WJAPP.Framework.Reporting
 Partial Public Class ReportingManager
     Inherits GALTEVIO.Framework.RemoteObjectHandler
 #Region "Global Variables"
-    Public restrictWhereClause As String
-    Public userFields As String()
-    Public userGroupBy As String()
-    Public dynamicConditions As String
-    Public culture As Long
-    Public glCompanyLogo As String
 
-    Private rptDef As ASObject  'holds the picture of how the report looks
-    Private rptOptions As ASObject  'stores the report options (dates, parms, etc)
 
-    Private sql As StringBuilder
-    Private sqlSelect As StringBuilder
-    Private sqlFrom As StringBuilder
-    Private sqlWhere As StringBuilder
-    Private sqlGroupBy As StringBuilder
 
 #End Region
 #Region "Client Select"

@@ -1,9 +1,9 @@
 Imports System.Data.SqlClient
 Imports System.Web
 Imports GALTEVIO.Framework.AppConstants
-Imports BELVIZA.Framework.db
+Imports WJAPP.Framework.db
 
-Namespace BELVIZA.Framework.Reporting
+Namespace WJAPP.Framework.Reporting
 Partial Public Class ReportingManager
     Inherits GALTEVIO.Framework.RemoteObjectHandler
 

@@ -16,19 +16,11 @@ Imports DataDynamics.ActiveReports.ExportProviders
 Imports DataDynamics.ActiveReports.Document
 Imports System.Drawing.Printing
 
-Namespace BELVIZA.Framework.Reporting
+Namespace WJAPP.Framework.Reporting
     Partial Public Class ReportingManager
         Inherits GALTEVIO.Framework.RemoteObjectHandler
 
 #Region "  Dynamic Report Shared Functions  "
-        Private exportType As Integer
-        Private rptFields As Object
-        Private rptView As ASObject
-        Private dt As DataTable
-        Private s As GALTEVIO.Framework.AppSession
-        Protected rpt As Object
-        Private isDynamicReport As Boolean
-        Private hideFields As String
 
         Private Sub convertUTCTimes()
             Dim localTime As Boolean
@@ -283,7 +275,7 @@ Namespace BELVIZA.Framework.Reporting
     End Class
 End Namespace
 
-Namespace BELVIZA
+Namespace WJAPP
     Public Class PostWip
 
     End Class

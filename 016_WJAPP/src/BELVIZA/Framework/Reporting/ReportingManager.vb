@@ -1,19 +1,14 @@
 Imports com.TheSilentGroup.Fluorine
 Imports System.Xml
-Imports BELVIZA.Framework.RealESignature
+Imports WJAPP.Framework.RealESignature
 Imports System.Data.SqlDbType
 Imports Google
 
-Namespace BELVIZA.Framework.Reporting
+Namespace WJAPP.Framework.Reporting
 
     Partial Public Class ReportingManager
         Inherits GALTEVIO.Framework.RemoteObjectHandler
 
-        Public views As ASObject
-        Private searches As ASObject
-        Private reportID As String
-        Private reportKey As Long
-        Private val As Object
 
         Public Function buildRestrictClause(ByVal reportDef As ASObject, ByVal options As ASObject) As String
 

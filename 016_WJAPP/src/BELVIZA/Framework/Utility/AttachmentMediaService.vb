@@ -8,7 +8,7 @@ Imports com.TheSilentGroup.Fluorine
 Imports System.Drawing
 Imports System.Drawing.Imaging
 
-Namespace BELVIZA.Framework.Utility
+Namespace WJAPP.Framework.Utility
 Public Class AttachmentMediaService
   ''' <summary>
   ''' This is the upper bound for both width and height. It is also part of the cache key.

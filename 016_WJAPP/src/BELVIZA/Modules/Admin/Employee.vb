@@ -1,14 +1,13 @@
 Imports GALTEVIO.Framework
-Imports BELVIZA.Framework
+Imports WJAPP.Framework
 Imports System.Web
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Admin
+Namespace WJAPP.Modules.Admin
 	Partial Public Class Employee
 		Inherits GALTEVIO.Framework.RemoteObjectHandler
 		Implements GALTEVIO.Framework.IValidation
 
-		Private _forAPI As Boolean = False
 
 		Public Sub New()
 
@@ -476,7 +475,7 @@ Namespace BELVIZA.Modules.Admin
 				Return response
 			End If
 
-			Dim dt As DataTable = BELVIZA.Framework.LookupUtils.initLoadTable("tGLCompany", userKey, companyKey, Nothing)
+			Dim dt As DataTable = WJAPP.Framework.LookupUtils.initLoadTable("tGLCompany", userKey, companyKey, Nothing)
 
 			addTable(dt, "glcompanyList", "")
 

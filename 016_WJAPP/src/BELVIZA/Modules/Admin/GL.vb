@@ -1,13 +1,13 @@
 #Region " Imports "
 Imports System.Data.SqlClient
 Imports GALTEVIO.Framework.Constants
-Imports BELVIZA.Framework
+Imports WJAPP.Framework
 Imports WJAPI.Utils
-Imports BELVIZA.Modules.Admin.Utils
-Imports BELVIZA.Modules.Admin
+Imports WJAPP.Modules.Admin.Utils
+Imports WJAPP.Modules.Admin
 #End Region
 
-Namespace BELVIZA.Modules.Admin
+Namespace WJAPP.Modules.Admin
 
     Partial Public Class GL
         Inherits GALTEVIO.Framework.RemoteObjectHandler

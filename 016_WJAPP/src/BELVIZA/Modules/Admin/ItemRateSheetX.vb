@@ -4,7 +4,7 @@ Imports com.TheSilentGroup.Fluorine
 Imports System.Text
 Imports System.Data.SqlClient
 
-Namespace BELVIZA.Modules.Admin
+Namespace WJAPP.Modules.Admin
 
 Public Class ItemRateSheetX
   Inherits RemoteObjectHandler
@@ -182,7 +182,7 @@ Public Class ItemRateSheetX
     db.RemoveParameters()
     db.AddParameter("@itemRateSheetKey", itemRateSheetKey.ToString)
 
-    Dim imn As New BELVIZA.Admin.ImportX
+    Dim imn As New WJAPP.Admin.ImportX
     Dim errors As New Text.StringBuilder
     Dim sql = imn.generateExportSQL(request, errors)
 

@@ -1,7 +1,7 @@
 Imports System.Web
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Admin
+Namespace WJAPP.Modules.Admin
 Partial Public Class LoadSettingsX
     Inherits GALTEVIO.Framework.RemoteObjectHandler
 
@@ -9,7 +9,6 @@ Partial Public Class LoadSettingsX
     ''' Maps the caller's report group key to the identity created for this company. It must be
     ''' assigned before InsertReportGroups runs, or the store on the map fails.
     ''' </summary>
-    Private reportGroupKeymap As ASObject
 
     ''' <summary>
     ''' Inserts one report group for the current company. It records the new identity under the

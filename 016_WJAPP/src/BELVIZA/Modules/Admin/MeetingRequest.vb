@@ -2,7 +2,7 @@ Imports System.Collections.Generic
 Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO.Framework
 
-Namespace BELVIZA.Modules.Admin
+Namespace WJAPP.Modules.Admin
 Public Class MeetingRequest : Inherits RemoteObjectHandler
 
   ''' <summary>

@@ -2,7 +2,7 @@ Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 Imports System.Web
 
-Namespace BELVIZA.Modules.Admin
+Namespace WJAPP.Modules.Admin
 Public Class RequestRejectReasonX
 	Inherits GALTEVIO.Framework.RemoteObjectHandler
 	Implements GALTEVIO.Framework.IValidation

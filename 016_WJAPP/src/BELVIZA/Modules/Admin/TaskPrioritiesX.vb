@@ -1,7 +1,7 @@
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Admin
+Namespace WJAPP.Modules.Admin
 Public Class TaskPrioritiesX
     Inherits GALTEVIO.Framework.RemoteObjectHandler
 

@@ -3,7 +3,7 @@ Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO
 Imports GALTEVIO.Framework
 
-Namespace BELVIZA.Modules.Billing
+Namespace WJAPP.Modules.Billing
     Public Class Deposits
         Inherits RemoteObjectHandler
 

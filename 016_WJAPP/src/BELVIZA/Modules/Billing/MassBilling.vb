@@ -7,7 +7,7 @@ Imports GALTEVIO.Extensions
 Imports GALTEVIO.Data.Command
 Imports System.Data.SqlClient
 
-Namespace BELVIZA.Modules.Billing
+Namespace WJAPP.Modules.Billing
 
     Partial Public Class MassBilling : Inherits GALTEVIO.Framework.RemoteObjectHandler
 

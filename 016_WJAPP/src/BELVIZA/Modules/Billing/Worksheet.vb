@@ -2,7 +2,7 @@ Option Explicit On
 
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Billing
+Namespace WJAPP.Modules.Billing
 Partial Public Class Worksheet
 	Inherits GALTEVIO.Framework.RemoteObjectHandler
 

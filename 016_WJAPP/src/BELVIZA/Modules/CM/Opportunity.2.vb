@@ -2,18 +2,18 @@ Imports System.Data.SqlClient
 Imports System.Web
 Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO.Framework
-Imports BELVIZA.Framework
-Imports BELVIZA.Modules
+Imports WJAPP.Framework
+Imports WJAPP.Modules
 Imports System.IO
 Imports WJAPI.Utility
 Imports System.Security.Cryptography
 Imports GALTEVIO.Framework.Utility
-Imports BELVIZA.Framework.CommonObjects
+Imports WJAPP.Framework.CommonObjects
 Imports ChilkatDotNet45
-Imports BELVIZA.Modules.External
+Imports WJAPP.Modules.External
 
 
-Namespace BELVIZA.Modules.CM
+Namespace WJAPP.Modules.CM
 
 Partial Public Class Opportunity
 	Inherits RemoteObjectHandler

@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.CM
+Namespace WJAPP.Modules.CM
 
 	Partial Public Class Opportunity
 		Inherits RemoteObjectHandler
@@ -226,7 +226,7 @@ Namespace BELVIZA.Modules.CM
 
 				'notification for new client if requested
 				If sendNewClient Then
-					Call BELVIZA.Framework.CommonObjects.Notifications.notifyNewClient(companyKey, userKey, Me.userEmail, campaign("ClientKey"), projectBased)
+					Call WJAPP.Framework.CommonObjects.Notifications.notifyNewClient(companyKey, userKey, Me.userEmail, campaign("ClientKey"), projectBased)
 				End If
 
 			End If

@@ -3,7 +3,7 @@ Imports System.Web
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.CM
+Namespace WJAPP.Modules.CM
 Partial Public Class Opportunity
   Inherits RemoteObjectHandler
   Implements IValidation

@@ -2,7 +2,7 @@ Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO.Framework
 
 
-Namespace BELVIZA.Modules.Campaigns
+Namespace WJAPP.Modules.Campaigns
     Public Class FixedFees
         Inherits RemoteObjectHandler
 

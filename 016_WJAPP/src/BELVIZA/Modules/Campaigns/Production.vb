@@ -2,7 +2,7 @@ Imports System.Web
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Campaigns
+Namespace WJAPP.Modules.Campaigns
 Public Class Production : Inherits RemoteObjectHandler
 
   Function getRecentCampaigns(ByVal request As ASObject) As ASObject
@@ -243,7 +243,7 @@ Public Class Production : Inherits RemoteObjectHandler
 
     addTable(ds.Tables(1), "segments")
 
-    Dim segmentLookup As Array = BELVIZA.Framework.LookupUtils.packageLookupList(ds.Tables(1), "SegmentName", "CampaignSegmentKey", "", "", , , , , "All")
+    Dim segmentLookup As Array = WJAPP.Framework.LookupUtils.packageLookupList(ds.Tables(1), "SegmentName", "CampaignSegmentKey", "", "", , , , , "All")
     data.Add("segmentLookup", segmentLookup)
 
     addTable(ds.Tables(3), "projects")
@@ -289,7 +289,7 @@ Public Class Production : Inherits RemoteObjectHandler
 
     addTable(ds.Tables(1), "segments")
 
-    Dim segmentLookup As Array = BELVIZA.Framework.LookupUtils.packageLookupList(ds.Tables(1), "SegmentName", "CampaignSegmentKey", "", "", , , , , "All")
+    Dim segmentLookup As Array = WJAPP.Framework.LookupUtils.packageLookupList(ds.Tables(1), "SegmentName", "CampaignSegmentKey", "", "", , , , , "All")
     data.Add("segmentLookup", segmentLookup)
 
     addTable(ds.Tables(3), "projects")
@@ -809,7 +809,7 @@ Public Class Production : Inherits RemoteObjectHandler
             copyData("projectKey") = newProjectKey
             CopySpecs("Project", templateKey, newProjectKey)
             ' copy assignments
-            Dim projSetup As New BELVIZA.Modules.Projects.Setup
+            Dim projSetup As New WJAPP.Modules.Projects.Setup
             Dim copyResult As ASObject
             Dim copyRequest2 As New RemoteObjectRequest(companyKey, userKey)
 
@@ -1547,7 +1547,7 @@ Public Class Production : Inherits RemoteObjectHandler
           copyData("projectKey") = newProjectKey
           CopySpecs("Project", templateKey, newProjectKey)
           ' copy assignments
-          Dim projSetup As New BELVIZA.Modules.Projects.Setup
+          Dim projSetup As New WJAPP.Modules.Projects.Setup
           Dim copyResult As ASObject
           Dim copyRequest2 As New RemoteObjectRequest(companyKey, userKey)
 

@@ -1,11 +1,11 @@
 Imports WJ = GALTEVIO.Framework
-Imports BELVIZA
+Imports WJAPP
 Imports System.Web
 Imports com.TheSilentGroup.Fluorine
 Imports System.Security.Cryptography
 Imports System.Web.Script.Serialization
 
-Namespace BELVIZA.Modules.Client
+Namespace WJAPP.Modules.Client
     Public Class Estimate
         Inherits WJ.RemoteObjectHandler
         Public Overloads Overrides Function initRequest(ByVal request As ASObject, Optional ByVal validateTicket As Boolean = True, Optional ByVal validateClientLogin As Boolean = False) As Boolean

@@ -1,11 +1,11 @@
 Imports WJ = GALTEVIO.Framework
-Imports BELVIZA
+Imports WJAPP
 Imports System.Web
 Imports com.TheSilentGroup.Fluorine
 Imports System.Security.Cryptography
 Imports System.Web.Script.Serialization
 
-Namespace BELVIZA.Modules.Client
+Namespace WJAPP.Modules.Client
     Public Class Invoice
         Inherits WJ.RemoteObjectHandler
 

@@ -1,6 +1,6 @@
 Imports GALTEVIO.Framework
 
-Namespace BELVIZA.Modules.Client
+Namespace WJAPP.Modules.Client
 Public Class Project
     Inherits RemoteObjectHandler
 

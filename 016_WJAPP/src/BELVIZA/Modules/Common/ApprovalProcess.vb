@@ -1,7 +1,7 @@
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Common
+Namespace WJAPP.Modules.Common
 ''' <summary>
 ''' Instances hold state between calls: the methods read Steps, CurrentStep, Users and
 ''' ApprovalMoveStatus left by earlier calls, so one instance should track one record at a time.

@@ -4,14 +4,12 @@ Imports GALTEVIO.Framework
 Imports System.Data.SqlClient
 Imports System.Data
 Imports System.Net.Mail
-Imports BELVIZA.Modules.Common
+Imports WJAPP.Modules.Common
 
-Namespace BELVIZA.Modules.Common
+Namespace WJAPP.Modules.Common
 Partial Public Class Common
     Inherits GALTEVIO.Framework.RemoteObjectHandler
 
-    Const APP_PAIRING_EXPIRATION_MINUTES As Integer = 10
-    Private publicSiteUrl As String
 
     Public Sub updateUser(user)
         Dim f As New Functions

@@ -4,11 +4,11 @@ Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.BusinessLogic
 Imports GALTEVIO.Framework.Common
 Imports com.TheSilentGroup.Fluorine
-Imports BELVIZA.Framework
-Imports BELVIZA.Modules.Vouchers
+Imports WJAPP.Framework
+Imports WJAPP.Modules.Vouchers
 
-Imports BELVIZA.Modules.Projects
-Namespace BELVIZA.Modules.Common
+Imports WJAPP.Modules.Projects
+Namespace WJAPP.Modules.Common
 Partial Public Class Common
 	Inherits RemoteObjectHandler
 
@@ -245,7 +245,7 @@ Partial Public Class Common
 				DAL.Addparameter("@ChangeKey", entityKey)
 				dr = DAL.ExecuteDataRow("sptChangeGet")
 
-				Dim oChange As New BELVIZA.Modules.Projects.Change
+				Dim oChange As New WJAPP.Modules.Projects.Change
 				Dim conRequest As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
 				conRequest.clearParams()
 				conRequest.addParam("changeKey", entityKey)
@@ -262,7 +262,7 @@ Partial Public Class Common
 
 		If Not initRequest(request) Then Return response
 
-        Dim desktop As New BELVIZA.Framework.Desktop
+        Dim desktop As New WJAPP.Framework.Desktop
         ' The incoming request is passed through unchanged. The rows are read from
         ' data.TimeZones.rows in the Desktop response.
         Dim tResponse As ASObject = desktop.loadTimeZones(request)

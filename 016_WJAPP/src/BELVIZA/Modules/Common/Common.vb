@@ -3,7 +3,7 @@ Imports System.Web
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Common
+Namespace WJAPP.Modules.Common
 	Partial Public Class Common
         Inherits RemoteObjectHandler
 

@@ -1,6 +1,6 @@
 Imports System.Web.UI
 
-Namespace BELVIZA.Modules.Emails
+Namespace WJAPP.Modules.Emails
     Public Class styles
         Inherits System.Web.UI.Page
 

@@ -3,9 +3,9 @@ Imports GALTEVIO.Framework
 Imports System.Web
 
 Imports com.TheSilentGroup.Fluorine
-Imports BELVIZA.SharedAppFunctions
+Imports WJAPP.SharedAppFunctions
 
-Namespace BELVIZA.Modules.GL
+Namespace WJAPP.Modules.GL
 ''' <summary>
 ''' Lists transactions that are missing from the ledger for the logged-in company. The dates and GL
 ''' company come from the client's "search" object.

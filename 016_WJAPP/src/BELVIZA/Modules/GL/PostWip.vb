@@ -5,7 +5,7 @@ Imports MELVOTRO.Shared
 Imports MELVOTRO.TR.Shared
 Imports u = GALTEVIO.Framework.Utilities
 Imports f = MELVOTRO.SharedFunc
-Namespace BELVIZA.Modules.GL
+Namespace WJAPP.Modules.GL
 Public Class PostWip
 Inherits RemoteObjectHandler
     Public Overloads Function loadModule(request As ASObject) As ASObject

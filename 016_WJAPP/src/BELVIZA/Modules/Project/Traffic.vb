@@ -2,7 +2,7 @@ Imports GALTEVIO.Framework
 Imports System.Math
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Project
+Namespace WJAPP.Modules.Project
 Partial Public Class Traffic
     Inherits GALTEVIO.Framework.RemoteObjectHandler
 

@@ -1,16 +1,16 @@
-Imports BELVIZA.Framework.CommonObjects
+Imports WJAPP.Framework.CommonObjects
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO.Framework.Common
 Imports GALTEVIO.Framework.Common.ApprovalProcessV2
 Imports System.Web
-Imports BELVIZA.Modules.CM
+Imports WJAPP.Modules.CM
 Imports System.Web.UI
 Imports GALTEVIO.Framework.Common.ApprovalProcess
 Imports GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType
-Imports BELVIZA.Framework.CommonObjects.ApprovalProcess
+Imports WJAPP.Framework.CommonObjects.ApprovalProcess
 
-Namespace BELVIZA.Modules.Projects
+Namespace WJAPP.Modules.Projects
 Public Class Change
     Inherits RemoteObjectHandler
 

@@ -1,6 +1,6 @@
-Imports BELVIZA.Modules.[Shared]
+Imports WJAPP.Modules.[Shared]
 Imports com.TheSilentGroup.Fluorine
-Namespace BELVIZA.Modules.Projects
+Namespace WJAPP.Modules.Projects
 Public Class FixedFees
     Inherits GALTEVIO.Framework.RemoteObjectHandler
     Private Const kInvoiceByOnLine = "OneLine"

@@ -1,7 +1,7 @@
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup
 
-Namespace BELVIZA.Modules.Projects
+Namespace WJAPP.Modules.Projects
     Friend Class ProjectSlack
         Public Sub New
         End Sub

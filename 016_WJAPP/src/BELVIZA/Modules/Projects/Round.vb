@@ -1,7 +1,7 @@
 Imports GALTEVIO.Framework.Common
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Projects
+Namespace WJAPP.Modules.Projects
 	Partial Public Class Round
 		Inherits GALTEVIO.Framework.TransactionEntryBase
 
@@ -11,7 +11,7 @@ Namespace BELVIZA.Modules.Projects
 			Try
 				If Not initRequest(request) Then Return response
 
-				Dim oApproval As New BELVIZA.Framework.CommonObjects.ApprovalProcessV2App, _
+				Dim oApproval As New WJAPP.Framework.CommonObjects.ApprovalProcessV2App, _
 				oUtilities As New GALTEVIO.Framework.Functions
 
 				Dim dbSession As New GALTEVIO.Framework.DBSession
@@ -80,7 +80,7 @@ Namespace BELVIZA.Modules.Projects
 			Try
 				If Not initRequest(request) Then Return response
 
-				Dim oApproval As New BELVIZA.Framework.CommonObjects.ApprovalProcessV2App, _
+				Dim oApproval As New WJAPP.Framework.CommonObjects.ApprovalProcessV2App, _
 				oUtilities As New GALTEVIO.Framework.Functions,
 				dbSession As GALTEVIO.Framework.DBSession = Nothing
 

@@ -2,7 +2,7 @@ Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.DateTimeExtensions
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Projects
+Namespace WJAPP.Modules.Projects
 Partial Public Class Schedule
     Inherits TransactionEntryBase
 

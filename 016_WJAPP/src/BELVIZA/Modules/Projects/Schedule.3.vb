@@ -1,7 +1,7 @@
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 
-Namespace BELVIZA.Modules.Projects
+Namespace WJAPP.Modules.Projects
 Partial Public Class Schedule
     Inherits TransactionEntryBase
     Implements IValidation

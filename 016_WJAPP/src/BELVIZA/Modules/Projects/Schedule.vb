@@ -3,12 +3,11 @@ Imports com.TheSilentGroup.Fluorine
 Imports System.Data.SqlClient
 Imports GALTEVIO.Framework.Functions
 
-Namespace BELVIZA.Modules.Projects
+Namespace WJAPP.Modules.Projects
     Partial Public Class [Schedule]
         Inherits TransactionEntryBase
         Implements IValidation
 
-        Private _forAPI As Boolean
 
         Public Function loadToDos(request As ASObject) As ASObject
             If Not initRequest(request) Then Return response

@@ -17,19 +17,15 @@ Imports MELVOTRO.Modules.Projects.XO
 Imports System.IO
 Imports MELVOTRO.Utilities
 
-Namespace BELVIZA.Modules.Purchasing
+Namespace WJAPP.Modules.Purchasing
 Partial Public Class CreditCard
     Inherits GALTEVIO.Framework.RemoteObjectHandler
     Implements GALTEVIO.Framework.IValidation
 
-    Private htProjectKeys As Hashtable
 
 #Region "Constants"
 
-    Public Const LABOR_LINE_DESC As String = "**Labor Line**"
 
-    Const ACTION_UPDATED As String = "Updated"
-    Const ACTION_DELETED As String = "Deleted"
 #End Region
 
 

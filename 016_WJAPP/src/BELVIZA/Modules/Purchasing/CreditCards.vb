@@ -1,10 +1,8 @@
 Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO.Framework
 
-Namespace BELVIZA.Modules.Purchasing
+Namespace WJAPP.Modules.Purchasing
 Partial Public Class CreditCard : Inherits RemoteObjectHandler : Implements IValidation
-    Private bImport As Boolean
-    Private Const ACTION_APPROVED = "Approved"
     Public Function emailToVendor(ByVal request As ASObject) As ASObject
 
         If Not initRequest(request) Then Return response

@@ -2,13 +2,13 @@ Imports System.Data.SqlClient
 Imports System.Random
 Imports System.Math
 Imports GALTEVIO.Framework
-Imports BELVIZA.Framework
-Imports BELVIZA.Framework.Globals
-Imports BELVIZA.Modules.GLEntry
-Imports BELVIZA.Modules.Finance
+Imports WJAPP.Framework
+Imports WJAPP.Framework.Globals
+Imports WJAPP.Modules.GLEntry
+Imports WJAPP.Modules.Finance
 Imports System.Web
 
-Namespace BELVIZA.Modules.Purchasing
+Namespace WJAPP.Modules.Purchasing
 Partial Public Class PurchaseOrder
     Inherits RemoteObjectHandler
     Implements GALTEVIO.Framework.IValidation

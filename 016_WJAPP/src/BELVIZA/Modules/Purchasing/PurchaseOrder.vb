@@ -7,7 +7,7 @@ Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.HttpContext
 
-Namespace BELVIZA.Modules.Purchasing
+Namespace WJAPP.Modules.Purchasing
 	Partial Public Class PurchaseOrder
 		Inherits RemoteObjectHandler
 		Implements IValidation
@@ -166,7 +166,7 @@ Namespace BELVIZA.Modules.Purchasing
 					' The currency list is repackaged as a lookup list with an "All" entry and an
 					' "Is Blank" entry; every other list is returned as a raw table.
 					If lists(i) = "tCurrencyCompany" Then
-						data("lists").Add(lists(i), BELVIZA.Framework.LookupUtils.packageLookupList(dt, "Description", "CurrencyID", "", "", "", False, False, 0, "All", "", "", False, 0, "Is Blank"))
+						data("lists").Add(lists(i), WJAPP.Framework.LookupUtils.packageLookupList(dt, "Description", "CurrencyID", "", "", "", False, False, 0, "All", "", "", False, 0, "Is Blank"))
 					Else
 						data("lists").Add(lists(i), dt)
 					End If

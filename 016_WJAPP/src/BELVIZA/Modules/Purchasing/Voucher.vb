@@ -7,7 +7,7 @@ Imports GALTEVIO.Framework
 
 #End Region
 
-Namespace BELVIZA.Modules.Purchasing
+Namespace WJAPP.Modules.Purchasing
 
 	Partial Public Class Voucher
 		Inherits TransactionEntryBase
@@ -15,8 +15,6 @@ Namespace BELVIZA.Modules.Purchasing
 
 
 #Region " Constants "
-		Private Const ACTION_INSERTED As String = "Inserted"
-		Private Const ACTION_UPDATED As String = "Updated"
 #End Region
 
 

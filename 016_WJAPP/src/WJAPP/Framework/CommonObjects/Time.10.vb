@@ -34,7 +34,7 @@ Namespace WJAPP.Framework.CommonObjects
         ''' </summary>
         Private Class PhoneEntryList
             Implements IEntryList
-            Private u As New Utilities
+            Private u As New GALTEVIO.Framework.Utilities
             Private startDate As DateTime
             Private endDate As DateTime
             Private allowOverlap As Boolean

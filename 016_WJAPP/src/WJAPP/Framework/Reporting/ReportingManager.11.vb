@@ -1,5 +1,5 @@
 Imports WJAPP.Framework
-Imports GALTEVIO = GALTEVIO.Framework
+Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 Imports GoogleDfa = Google.Dfa
 Imports System.Data.SqlClient
@@ -9,7 +9,7 @@ Imports System.Text
 
 Namespace WJAPP.Framework.Reporting
 Partial Public Class ReportingManager
-    Inherits GALTEVIO.RemoteObjectHandler
+    Inherits GALTEVIO.Framework.RemoteObjectHandler
 
 
     ''' <summary>

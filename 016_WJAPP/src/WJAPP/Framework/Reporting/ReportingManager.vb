@@ -53,7 +53,7 @@ Partial Public Class ReportingManager
 
     Private sql, sqlSelect, sqlFrom, sqlWhere, sqlGroupBy, sqlOrderByGroups, sqlOrderBy As StringBuilder
     Private rptOH As ObjectHandle
-    Private rptExec As DynamicReportBase
+    Private rptExec As GALTEVIO.Reports.Framework.DynamicReportBase
     Private s As AppSession
 
     Private condDisplay As New StringBuilder

@@ -1,4 +1,4 @@
-Imports GALTEVIO = WJFramework
+Imports GALTEVIO.Framework
 Imports WJAPI
 Imports Google.Dfa
 Imports com.TheSilentGroup.Fluorine

@@ -1,12 +1,12 @@
-Imports GALTEVIO = GALTEVIO.Framework
+Imports GALTEVIO.Framework
 Imports System.Data.SqlDbType
 Imports com.TheSilentGroup.Fluorine
 
 Namespace WJAPP.Modules.Billing
 
     Partial Public Class ClientInvoice
-        Inherits GALTEVIO.RemoteObjectHandler
-        Implements GALTEVIO.IValidation
+        Inherits GALTEVIO.Framework.RemoteObjectHandler
+        Implements GALTEVIO.Framework.IValidation
 
 #Region "Payments"
 

@@ -7,7 +7,7 @@ Imports Aspose.Pdf.Devices
 Imports Aspose.Pdf.Text
 Imports System.Net.Mail
 Imports System.Web.Script.Serialization
-Imports GALTEVIO = GALTEVIO.Framework
+Imports GALTEVIO.Framework
 Imports cDataAccess = GALTEVIO.Framework.DataAccess
 Imports cFunctions = GALTEVIO.Framework.Functions
 Imports cUtilities = GALTEVIO.Framework.Utilities
@@ -16,8 +16,8 @@ Imports com.TheSilentGroup.Fluorine
 
 Namespace WJAPP.Modules.Billing
 Partial Public Class ClientInvoice
-    Inherits GALTEVIO.RemoteObjectHandler
-    Implements GALTEVIO.IValidation
+    Inherits GALTEVIO.Framework.RemoteObjectHandler
+    Implements GALTEVIO.Framework.IValidation
 
     Private Function checkRowForErrors(ByVal line As ASObject)
         Dim lKey As Long
@@ -146,7 +146,7 @@ Partial Public Class ClientInvoice
 
     Private Function ProcessCharge(ByVal CheckKey As Long) As Boolean
 
-        Dim oCharge As New GALTEVIO.ChargeMgr
+        Dim oCharge As New GALTEVIO.Framework.ChargeMgr
         Dim sAddress As String = ""
         Dim sAddress1 As String = ""
         Dim sAddress2 As String = ""
@@ -163,7 +163,7 @@ Partial Public Class ClientInvoice
         Dim sCVV As String = ""
         Dim sAuthCode As String = ""
         Dim sCardHolderName As String = ""
-        Dim f As New GALTEVIO.Functions
+        Dim f As New GALTEVIO.Framework.Functions
         Dim dr As DataRow
         Dim lClientKey As Long
         Dim lBillingAddress As Long

@@ -2077,7 +2077,7 @@ Public Class Activity
         End With
     End Function
 
-    Public Function validateData(ByRef validation As Validation) As Boolean
+    Public Function validateData(ByRef validation As Validation) As Boolean Implements GALTEVIO.Framework.IValidation.validateData
 
         With validation
             If .s.RestrictToGLCompany Then

@@ -5,7 +5,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Web
 Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO = GALTEVIO.Framework
+Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Extensions
 Imports WJAPP.Framework
 Imports WJAPP.Modules
@@ -17,7 +17,7 @@ Imports MELVOTRO
 
 Namespace WJAPP.Modules.Common
 Partial Public Class Common
-    Inherits GALTEVIO.RemoteObjectHandler
+    Inherits GALTEVIO.Framework.RemoteObjectHandler
 
 #Region " Members "
 
@@ -125,7 +125,7 @@ Partial Public Class Common
         Dim ret As String = ""
         Dim options As ASObject = parms.Item("options")
 
-        Dim tempSession As New GALTEVIO.DBSession
+        Dim tempSession As New GALTEVIO.Framework.DBSession
         tempSession.Load("user", userKey)
 
         Dim strCMFolder As String = ""

@@ -8,7 +8,6 @@ Imports WJAPP.DataAccess
 Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 Imports QRCoder
-Imports ASPOSE = Aspose.Pdf
 Imports nsoftware.InEBank
 Imports nsoftware.IPWorksSSL
 

@@ -5,7 +5,6 @@ Namespace WJAPP.Modules.DataExchange
     Partial Public Class strata
         Inherits System.Web.UI.Page
 
-        Public Const MIN_POSITIVE_CLIENT_LOGGING_VERSION As Integer = 256
 
         Private Sub UpdateMarkets(ByVal xRequest As System.Xml.XmlElement)
 

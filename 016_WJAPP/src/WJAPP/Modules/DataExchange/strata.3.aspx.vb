@@ -6,7 +6,6 @@ Imports GALTEVIO.Framework
 Namespace WJAPP.Modules.DataExchange
 Partial Public Class strata
 	Inherits System.Web.UI.Page
-    Public Const MIN_POSITIVE_CLIENT_LOGGING_VERSION As Integer = 256
 
     Private Sub UpdateBCOrders(xRequest As XmlElement)
         mbSuccessful = True

@@ -7,7 +7,6 @@ Imports System.Data.SqlClient
 Namespace WJAPP.Modules.DataExchange
 Partial Public Class strata
     Inherits System.Web.UI.Page
-    Public Const MIN_POSITIVE_CLIENT_LOGGING_VERSION As Integer = 256
 
 #Region " Strata "
 

@@ -10,7 +10,6 @@ Namespace WJAPP.Modules.DataExchange
 Partial Class strata
     Inherits System.Web.UI.Page
 
-    Public Const MIN_POSITIVE_CLIENT_LOGGING_VERSION As Integer = 256
 
     Private Sub UpdatePrintOrders(ByVal xRequest As XmlElement)
 

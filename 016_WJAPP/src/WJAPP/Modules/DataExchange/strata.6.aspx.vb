@@ -12,7 +12,6 @@ Namespace WJAPP.Modules.DataExchange
         Inherits System.Web.UI.Page
 
 #Region "Global Variables"
-        Public Const MIN_POSITIVE_CLIENT_LOGGING_VERSION As Integer = 256
 
 #End Region
 

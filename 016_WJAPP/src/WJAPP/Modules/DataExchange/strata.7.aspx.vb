@@ -22,7 +22,6 @@ Imports GALTEVIO.Framework.mosaicComp
 Namespace WJAPP.Modules.DataExchange
     Partial Public Class strata
         Inherits System.Web.UI.Page
-        Public Const MIN_POSITIVE_CLIENT_LOGGING_VERSION As Integer = 256
 
 #Region "Public Functions"
 

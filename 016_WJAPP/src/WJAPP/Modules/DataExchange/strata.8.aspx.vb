@@ -19,7 +19,6 @@ Partial Public Class strata
     Protected f As New GALTEVIO.Framework.Functions
     Protected s As New GALTEVIO.Framework.DBSession
 
-    Public Const MIN_POSITIVE_CLIENT_LOGGING_VERSION As Integer = 256
 
     Private xResponseDoc As New XmlDocument
    

@@ -4,7 +4,6 @@ Namespace WJAPP.Modules.DataExchange
 Partial Public Class strata
     Inherits System.Web.UI.Page
 
-  Public Const MIN_POSITIVE_CLIENT_LOGGING_VERSION As Integer = 16 * 16
 
   Private xResponse As XmlElement 
   Private mlUserKey As Long

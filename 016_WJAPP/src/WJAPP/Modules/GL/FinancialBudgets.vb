@@ -476,7 +476,7 @@ Public Class FinancialBudgets
 
         Return response
     End Function
-    Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean
+    Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
         Dim restrictByGLCompany As Boolean = False
         With validation
             restrictByGLCompany = (CBool(convertBoolean(.rights.Pref("RestrictToGLCompany"))))

@@ -12,7 +12,7 @@ Partial Public Class BroadcastOrder
     ''' detail row. Detail rows later read those values (HeaderGLCompanyKey, DefaultProjectKey,
     ''' ExchangeRate, SalesTaxKey). Returns True only when the row has no errors.
     ''' </summary>
-    Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean
+    Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
 
 
         Dim projectKey As Int64 = 0

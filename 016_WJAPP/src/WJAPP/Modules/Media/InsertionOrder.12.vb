@@ -15,7 +15,7 @@ Namespace WJAPP.Modules.Media
         ''' and SalesTax2Key, and only the header branch writes them here. Returns False once any
         ''' row error is recorded.
         ''' </summary>
-        Public Function prepImport(ByRef validation As Validation) As Boolean
+        Public Function prepImport(ByRef validation As Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
             Dim intCounter As Long = 0, lngOfficeKey As Long = 0, lngClientKey As Long = 0, lngGLCompanyKey As Long = 0, strCurrencyID As String = "", lngAddressKey As Long = 0
             Dim blnRestrictToGLCompany As Boolean = False, lngFieldSetKey As Long = 0
             Dim tempitem As New BroadcastOrder

@@ -174,7 +174,7 @@ Partial Public Class Estimate
     ''' <summary>
     ''' estimate import - validate lines after conversion
     ''' </summary>
-    Public Function validateData(ByRef validation As Validation) As Boolean
+    Public Function validateData(ByRef validation As Validation) As Boolean Implements GALTEVIO.Framework.IValidation.validateData
 
         Dim estType As Long
         Dim LineType As String = ""

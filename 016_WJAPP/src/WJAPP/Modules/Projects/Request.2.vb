@@ -13,7 +13,7 @@ Partial Public Class Request
     Inherits RemoteObjectHandler
     Implements IValidation
 
-    Public Function getSubjectV2(ByVal requestKey As Long, ByVal action As String, ByVal approval As Common.ApprovalProcessV2,
+    Public Function getSubjectV2(ByVal requestKey As Long, ByVal action As String, ByVal approval As GALTEVIO.Framework.Common.ApprovalProcessV2,
                                ByVal hasCustomization As Boolean, ByVal requestedBy As String,
                                ByVal actionType As Long) As String
         Dim requestRow As DataRow
@@ -126,7 +126,7 @@ Partial Public Class Request
         Return subject
     End Function
 
-    Public Function callNotifyApprovers(ByRef approval As Common.ApprovalProcessV2, ByVal entity As String, ByVal entityKeys As String, ByVal messageType As String, ByVal s As DBSession, Optional ByVal message As String = "", Optional ByVal subject As String = "", Optional ByVal fromRoot As Boolean = False, Optional ByVal sendToUserKey As Long = 0, Optional ByVal sendToAll As Boolean = False)
+    Public Function callNotifyApprovers(ByRef approval As GALTEVIO.Framework.Common.ApprovalProcessV2, ByVal entity As String, ByVal entityKeys As String, ByVal messageType As String, ByVal s As DBSession, Optional ByVal message As String = "", Optional ByVal subject As String = "", Optional ByVal fromRoot As Boolean = False, Optional ByVal sendToUserKey As Long = 0, Optional ByVal sendToAll As Boolean = False)
         Dim returnStatus As Integer = approval.NotifyApprovers(entity, entityKeys, messageType, s, message, subject, fromRoot, sendToUserKey, sendToAll, False)
         If returnStatus = 1 Then
             appendWarning("There are no approvers on the next step.  Please add at least 1 approver before continuing", "", 0, "")
@@ -137,7 +137,7 @@ Partial Public Class Request
 #Region "Displaying Detail"
 
     Public Shared Function getSubject(ByVal reviewRoundKey As Long, ByVal action As String,
-                               ByVal approval As Common.ApprovalProcessV2) As String
+                               ByVal approval As GALTEVIO.Framework.Common.ApprovalProcessV2) As String
         Dim roundRow As DataRow
         Dim subject As String = ""
         Dim status As String = ""

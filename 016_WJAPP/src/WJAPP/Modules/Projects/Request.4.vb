@@ -147,7 +147,7 @@ Partial Public Class Request
         Return setResponse()
 
     End Function
-    Function updateRequestCF(ByVal request As com.thesilentgroup.fluorine.AsObject) As com.thesilentgroup.fluorine.AsObject Implements GALTEVIO.Framework.IValidation.save
+    Function updateRequestCF(ByVal request As com.thesilentgroup.fluorine.AsObject) As com.thesilentgroup.fluorine.AsObject
         If Not Me.initRequest(request) Then Return Me.response
         Dim requestKey As Long = OverrideBlank(parms("RequestKey"), 0, "")
         'need to check rights to request record itself before allowing change

@@ -248,7 +248,7 @@ Namespace WJAPP.Modules.Projects
             Return setResponse()
         End Function
 
-        Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean
+        Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
             Dim f As New GALTEVIO.Framework.Functions
             Dim requestDefKey As Long = 0
             Dim reqKey As Long = 0

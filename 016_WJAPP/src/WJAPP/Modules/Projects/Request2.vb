@@ -184,7 +184,7 @@ Public Class Request2
         Return setResponse()
     End Function
 
-    Public Shared Function getSubject(reviewRoundKey As Long, action As String, approval As Common.ApprovalProcessV2) As String
+    Public Shared Function getSubject(reviewRoundKey As Long, action As String, approval As GALTEVIO.Framework.Common.ApprovalProcessV2) As String
         Dim subject As String = ""
         Dim action_string As String = ""
         Dim status_string As String = ""

@@ -216,7 +216,7 @@ Partial Class Schedule
         Return Not validation.rowErrorsExist
     End Function
 
-    Public Function validateData(ByRef validation As Validation) As Boolean
+    Public Function validateData(ByRef validation As Validation) As Boolean Implements GALTEVIO.Framework.IValidation.validateData
 
         With validation
             ' When no row is supplied, the project passed in the request parameters is validated.

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Web
-Imports GALTEVIO = WJFramework.WjFramework
+Imports GALTEVIO.Framework
 
 Imports com.TheSilentGroup.Fluorine
 

@@ -4,7 +4,7 @@ Imports System
 Imports System.Data
 Imports System.Data.SqlClient
 
-Imports GALTEVIO = GALTEVIO.Framework
+
 Imports com.TheSilentGroup.Fluorine
 Imports u = GALTEVIO.Framework.Util
 Imports Ntk.Edi.Vics

@@ -43,7 +43,7 @@ Partial Public Class PurchaseOrder
         WJUtilities.realTimeNotification(companyKey, loggedUserKey, v2Url, data)
     End Sub
 
-    Public Property EntityName() As Object Implements GALTEVIO.Framework.IValidation.EntityName
+    Public Property EntityName() As Object
         Get
             Return _EntityName
         End Get
@@ -51,7 +51,7 @@ Partial Public Class PurchaseOrder
             _EntityName = Value
         End Set
     End Property
-    Public Property EntityID() As Object Implements GALTEVIO.Framework.IValidation.EntityID
+    Public Property EntityID() As Object
         Get
             Return _EntityID
         End Get

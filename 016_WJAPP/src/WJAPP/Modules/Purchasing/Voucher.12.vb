@@ -8,7 +8,7 @@ Partial Public Class Voucher
     ''' keys, and every other scope handles one detail line. Returns False when any row error
     ''' exists.
     ''' </summary>
-    Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean
+    Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
         Dim glCompanyKey As Long = 0 'The single account level company from the GL Company Key
         Dim targetGLCompanyKey As Long = 0 'If we are at the account level and allowing cross company editing
         Dim useRestrictByCompany As Boolean = False

@@ -3,7 +3,7 @@ Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO
 Imports GALTEVIO.Framework
 
-Namespace BELVIZA.Modules.Billing.Dashboard
+Namespace WJAPP.Modules.Billing.Dashboard
     Public Class Dash
         Inherits RemoteObjectHandler
 

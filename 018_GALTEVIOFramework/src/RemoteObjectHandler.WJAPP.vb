@@ -1,0 +1,512 @@
+' RemoteObjectHandler members the WJAPP site (016) calls: its service classes reach the handler's DAL (d) under
+' the names below, its Utilities (u) and Functions (f) objects under the names after them, and call the
+' Functions members listed last without naming f.
+Partial Public Class RemoteObjectHandler
+
+    Protected ReadOnly Property db As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dbCommand As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dba As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property objData As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property oDB As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property cmd As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dataConnection As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property cn As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dataProxy As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dataAccess As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property QDS As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dataProvider As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property da As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dao As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dbh As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property connTx As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property DBParms As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property DataHelper As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property Datacommand As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dbData As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dm As DAL
+        Get
+            Return d
+        End Get
+    End Property
+
+    Protected ReadOnly Property Sql As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property Util As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property Utility As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property form As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property wjUtils As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property utils As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property GetDBContext As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property sp As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property fx As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property Master As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dl As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property ut As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property pm As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property bi As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property DBC As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property SEP As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property fw As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property fnc As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property dbRWManager As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property y_ As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property wjAppFWO As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property myCompany As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property frw As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property dbPO As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property goc As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property gu As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property adminDB As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property moduleCore As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property flds As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property AuditData As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property DataUtil As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property factory As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property adminData As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property proj As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property eventLogger As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property fun As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property fullCacheFuncs As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property dataFramework As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property moDBHelper As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected Function LogEvent(ParamArray args() As Object) As Object
+        Return CallByName(f, "LogEvent", CallType.Method, args)
+    End Function
+    Protected Function GetUserName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetUserName", CallType.Method, args)
+    End Function
+    Protected Function GetUserRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetUserRow", CallType.Method, args)
+    End Function
+    Protected Function GetProjectRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetProjectRow", CallType.Method, args)
+    End Function
+    Protected Function logAppHistory(ParamArray args() As Object) As Object
+        Return CallByName(f, "logAppHistory", CallType.Method, args)
+    End Function
+    Protected Function GetCompanyRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetCompanyRow", CallType.Method, args)
+    End Function
+    Protected Function validUser(ParamArray args() As Object) As Object
+        Return CallByName(f, "validUser", CallType.Method, args)
+    End Function
+    Protected Function GetClientAddress(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetClientAddress", CallType.Method, args)
+    End Function
+    Protected Function GetPreferenceRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetPreferenceRow", CallType.Method, args)
+    End Function
+    Protected Function GetInvoiceRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetInvoiceRow", CallType.Method, args)
+    End Function
+    Protected Function GetCampaignRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetCampaignRow", CallType.Method, args)
+    End Function
+    Protected Function GetCompanyAddress(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetCompanyAddress", CallType.Method, args)
+    End Function
+    Protected Function GetAvalaraTaxCode(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetAvalaraTaxCode", CallType.Method, args)
+    End Function
+    Protected Function GetProjectRequestRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetProjectRequestRow", CallType.Method, args)
+    End Function
+    Protected Function GetCompanyName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetCompanyName", CallType.Method, args)
+    End Function
+    Protected Function ValidVendor(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidVendor", CallType.Method, args)
+    End Function
+    Protected Function ValidSalesTax(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidSalesTax", CallType.Method, args)
+    End Function
+    Protected Function ValidGLCompany(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidGLCompany", CallType.Method, args)
+    End Function
+    Protected Function ValidClassID(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidClassID", CallType.Method, args)
+    End Function
+    Protected Function UserIsAdmin(ParamArray args() As Object) As Object
+        Return CallByName(f, "UserIsAdmin", CallType.Method, args)
+    End Function
+    Protected Function GetTaskRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetTaskRow", CallType.Method, args)
+    End Function
+    Protected Function GetProjectAddress(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetProjectAddress", CallType.Method, args)
+    End Function
+    Protected Function GetTitleRateSheetName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetTitleRateSheetName", CallType.Method, args)
+    End Function
+    Protected Function GetProjectName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetProjectName", CallType.Method, args)
+    End Function
+    Protected Function GetGLCompanyRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetGLCompanyRow", CallType.Method, args)
+    End Function
+    Protected Function ValidTaskPercentComplete(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidTaskPercentComplete", CallType.Method, args)
+    End Function
+    Protected Function ValidTask(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidTask", CallType.Method, args)
+    End Function
+    Protected Function ValidProjectNumber(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidProjectNumber", CallType.Method, args)
+    End Function
+    Protected Function ValidProject(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidProject", CallType.Method, args)
+    End Function
+    Protected Function ValidOffice(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidOffice", CallType.Method, args)
+    End Function
+    Protected Function ValidItem(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidItem", CallType.Method, args)
+    End Function
+    Protected Function RescheduleProject(ParamArray args() As Object) As Object
+        Return CallByName(f, "RescheduleProject", CallType.Method, args)
+    End Function
+    Protected Function GetOrderRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetOrderRow", CallType.Method, args)
+    End Function
+    Protected Function GetGLCompanyName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetGLCompanyName", CallType.Method, args)
+    End Function
+    Protected Function GetClientProductName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetClientProductName", CallType.Method, args)
+    End Function
+    Protected Function GetClientDivisionName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetClientDivisionName", CallType.Method, args)
+    End Function
+    Protected Function GetBillingGroupCode(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetBillingGroupCode", CallType.Method, args)
+    End Function
+    Protected Function GetActivityRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetActivityRow", CallType.Method, args)
+    End Function
+    Protected Function DeleteAttachments(ParamArray args() As Object) As Object
+        Return CallByName(f, "DeleteAttachments", CallType.Method, args)
+    End Function
+    Protected Function validFieldSetID(ParamArray args() As Object) As Object
+        Return CallByName(f, "validFieldSetID", CallType.Method, args)
+    End Function
+    Protected Function validClientProduct(ParamArray args() As Object) As Object
+        Return CallByName(f, "validClientProduct", CallType.Method, args)
+    End Function
+    Protected Function ValidOfficeRestrict(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidOfficeRestrict", CallType.Method, args)
+    End Function
+    Protected Function ValidLayout(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidLayout", CallType.Method, args)
+    End Function
+    Protected Function ValidGLCompanyRestrict(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidGLCompanyRestrict", CallType.Method, args)
+    End Function
+    Protected Function ValidDepartment(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidDepartment", CallType.Method, args)
+    End Function
+    Protected Function ValidClient(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidClient", CallType.Method, args)
+    End Function
+    Protected Function GetTimeRateSheetName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetTimeRateSheetName", CallType.Method, args)
+    End Function
+    Protected Function GetItemRateSheetName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetItemRateSheetName", CallType.Method, args)
+    End Function
+    Protected Function validStandardText(ParamArray args() As Object) As Object
+        Return CallByName(f, "validStandardText", CallType.Method, args)
+    End Function
+    Protected Function validService(ParamArray args() As Object) As Object
+        Return CallByName(f, "validService", CallType.Method, args)
+    End Function
+    Protected Function validPurchaseOrderType(ParamArray args() As Object) As Object
+        Return CallByName(f, "validPurchaseOrderType", CallType.Method, args)
+    End Function
+    Protected Function validClientDivision(ParamArray args() As Object) As Object
+        Return CallByName(f, "validClientDivision", CallType.Method, args)
+    End Function
+    Protected Function restrictToGLCompany(ParamArray args() As Object) As Object
+        Return CallByName(f, "restrictToGLCompany", CallType.Method, args)
+    End Function
+    Protected Function ValidUserTask(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidUserTask", CallType.Method, args)
+    End Function
+    Protected Function ValidMediaPlanVoucher(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidMediaPlanVoucher", CallType.Method, args)
+    End Function
+    Protected Function ValidMediaPlan(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidMediaPlan", CallType.Method, args)
+    End Function
+    Protected Function ValidItemRestrict(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidItemRestrict", CallType.Method, args)
+    End Function
+    Protected Function ValidCompanyMedia(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidCompanyMedia", CallType.Method, args)
+    End Function
+    Protected Function ValidClientProject(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidClientProject", CallType.Method, args)
+    End Function
+    Protected Function ValidCampaign(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidCampaign", CallType.Method, args)
+    End Function
+    Protected Function ValidBillingItem(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidBillingItem", CallType.Method, args)
+    End Function
+    Protected Function GetWebDAVServerOptions(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetWebDAVServerOptions", CallType.Method, args)
+    End Function
+    Protected Function GetProjectNumber(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetProjectNumber", CallType.Method, args)
+    End Function
+    Protected Function GetMediaEstimateRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetMediaEstimateRow", CallType.Method, args)
+    End Function
+    Protected Function GetLeadRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetLeadRow", CallType.Method, args)
+    End Function
+    Protected Function GetChangeRequestRow(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetChangeRequestRow", CallType.Method, args)
+    End Function
+    Protected Function GetAllocateOHKey(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetAllocateOHKey", CallType.Method, args)
+    End Function
+    Protected Function CopyDefaultDash(ParamArray args() As Object) As Object
+        Return CallByName(f, "CopyDefaultDash", CallType.Method, args)
+    End Function
+
+End Class

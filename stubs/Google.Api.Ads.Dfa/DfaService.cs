@@ -1,0 +1,11 @@
+// Stands in for Google.Api.Ads.Dfa.Lib.DfaService: the signatures of the DFA services by API version.
+namespace Google.Api.Ads.Dfa.Lib
+{
+    public static class DfaService
+    {
+        public static class v1_19
+        {
+            public static readonly ServiceSignature LoginRemoteService = new ServiceSignature(typeof(Dfa.v1_19.LoginRemoteService));
+        }
+    }
+}
