@@ -56,7 +56,7 @@ Public Class About
 
 
         Try
-            resXml.LoadXml(CStr(HTTPService.Send("http://admin.evrebex.example/services/utilities.aspx", "xml=" & xml.GetXml, HTTPService.HTTPMethod.Post, "", "", False, "", "", False, True, True, True)))
+            resXml.LoadXml(CStr(HTTPService.Send("http://admin.evrebex.example/services/utilities.aspx", "xml=" & xml.GetXml, HTTPService.HTTPMethod.HTTP_POST, "", "", False, "", "", False, True, True, True)))
             If resXml Is Nothing Then
                 setEndTime()
                 appendError("Unable to get release note information from the Evrebex server (1)", "row", "", "")

@@ -99,7 +99,7 @@ Partial Public Class Desktop
     d.AddParameter("@LoggedUserKey", userKey, 0, 0)
     dv = d.ExecuteDataView("sptCalendarGetEvents")
 
-    Dim cr As New Calendar.Recurrence()
+    Dim cr As New GALTEVIO.Framework.Calendar.Recurrence()
     ' The recurrence helper gets a copy of the rows taken before any occurrences are added
     ' below.
     cr.mdvEvents = dv.Table.Copy.DefaultView
@@ -213,7 +213,7 @@ Partial Public Class Desktop
       sQuery = WEATHERSERVER & "?m=live&citycode=" & sCityCode & "&unittype=" & sUnitType
       aoTemp = New ASObject
       'get back xml
-      aoResult = ser.DeserializeObject(Framework.HTTPService.Send(sQuery, "", Framework.HTTPService.HTTPMethod.GET, "application/xml; charset=utf8", "", False, "", "", False, True, True, True))
+      aoResult = ser.DeserializeObject(Framework.HTTPService.Send(sQuery, "", Framework.HTTPService.HTTPMethod.HTTP_GET, "application/xml; charset=utf8", "", False, "", "", False, True, True, True))
       aoTemp.Add("CurrIcon", "")
       aoTemp.Add("Condition", "")
       aoTemp.Add("Temperature", aoResult("t"))
@@ -224,7 +224,7 @@ Partial Public Class Desktop
       If refreshForecast Or u.OverrideBlank(Me.parms("forecast")).Length = 0 Then
         sQuery2 = WEATHERSERVER & "?m=forecast&citycode=" & sCityCode & "&unittype=" & sUnitType
 
-        Dim fcxml As String = Framework.HTTPService.Send(sQuery2, "", Framework.HTTPService.HTTPMethod.GET, "application/xml; charset=utf8", "", False, "", "", False, True, True, True)
+        Dim fcxml As String = Framework.HTTPService.Send(sQuery2, "", Framework.HTTPService.HTTPMethod.HTTP_GET, "application/xml; charset=utf8", "", False, "", "", False, True, True, True)
         aoData = ser.DeserializeObject(fcxml)
         Dim today As Date = Me.today
 

@@ -36,7 +36,7 @@ Partial Public Class Desktop
         logDebug(">>> getlocation - url")
         logDebug(url)
 
-        data = HTTPService.Send(url, "", HTTPService.HTTPMethod.GET, "", "", False, "", "", False, True, True, True)
+        data = HTTPService.Send(url, "", HTTPService.HTTPMethod.HTTP_GET, "", "", False, "", "", False, True, True, True)
         If data.Length > 0 Then
             r = s.DeserializeObject(data)
             For Each x In r("array")

@@ -161,7 +161,7 @@ Namespace Admin
 
 #Region " Import Methods "
         Private f As New Framework.Functions
-        Public Function prepImport(ByRef validation As Framework.Validation) As Boolean
+        Public Function prepImport(ByRef validation As Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
             With validation
                 .validLength("TeamName", 200)
                 .validBoolean("Active")
@@ -170,7 +170,7 @@ Namespace Admin
             Return Not validation.rowErrorsExist
         End Function
 
-        Public Function validateData(ByRef validation As Framework.Validation) As Boolean
+        Public Function validateData(ByRef validation As Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.validateData
             With validation
                 .required("TeamName")
             End With

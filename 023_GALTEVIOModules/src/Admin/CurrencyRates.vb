@@ -13,7 +13,7 @@ Namespace Admin
 		Dim f As New Functions
 #End Region
 
-		Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean
+		Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
 			Dim f As New GALTEVIO.Framework.Functions
 			With validation
 				.setEntityKey("GLCompanyKey", f.ValidGLCompany(.companyKey, .getFieldValue("GLCompanyKey")))

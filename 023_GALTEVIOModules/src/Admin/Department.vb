@@ -81,7 +81,7 @@ Public Class Department : Inherits GridEntryBase
         End Try
     End Function
 
-    Function prepImport(ByRef validation As Framework.Validation) As Boolean
+    Function prepImport(ByRef validation As Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
         Dim v = validation
         v.validLength("DepartmentName", 200L)
         v.validBoolean("Active", True)

@@ -221,7 +221,7 @@ Public Class Item
 	''' Checks an import row before it is saved. Lookup columns are resolved to keys only when the
 	''' column is present. Returns False if any row error was recorded.
 	''' </summary>
-	Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean
+	Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
 		Dim f As New GALTEVIO.Framework.Functions
 		With validation
 			.validLength("ItemID", 50)

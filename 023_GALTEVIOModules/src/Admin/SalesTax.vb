@@ -77,7 +77,7 @@ Namespace Admin
             Return True
         End Function
 #Region "Import Processing"
-        Public Function prepImport(ByRef validation As Validation) As Boolean
+        Public Function prepImport(ByRef validation As Validation) As Boolean Implements IValidation.prepImport
             Dim f As New Functions
             With validation
                 .validLength("SalesTaxID", 100)

@@ -56,7 +56,7 @@ Public Class approve_io
   Protected mcAppliedNet As Double
   Protected msStationID As String
   Protected msStationName As String
-  Protected moCF As New CustomFields
+  Protected moCF As New GALTEVIO.Framework.Controls.CustomFields
   Protected SpecList As DataGrid
   Protected msCustomFields As String
 

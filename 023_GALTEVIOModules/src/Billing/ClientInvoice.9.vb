@@ -334,16 +334,6 @@ Namespace Billing
             End If
         End Sub
 
-        Private Function SafeKeyList(ByVal sKeys As String) As String
-            If sKeys Is Nothing Then Return ""
-            Dim asKeys As New List(Of String)
-            For Each sKey As String In sKeys.Split(","c)
-                Dim lKey As Int64
-                If Int64.TryParse(sKey.Trim(), lKey) Then asKeys.Add(lKey.ToString())
-            Next
-            Return String.Join(",", asKeys)
-        End Function
-
         Private Sub GetList()
             Dim sSQL As String
             Dim dv As DataView

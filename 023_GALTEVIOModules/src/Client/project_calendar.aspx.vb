@@ -43,7 +43,7 @@ Public Class project_calendar
     Protected mlCompanyKey As Long
     Protected mlProjectKey As Long
     Protected mlTimeZoneIndex As Long
-    Protected moCal As GALTEVIO.Modules.Calendar.Calendar = New GALTEVIO.Modules.Calendar.Calendar
+    Protected moCal As GALTEVIO.Framework.Calendar.Calendar = New GALTEVIO.Framework.Calendar.Calendar
     Protected MonthCalendar As System.Web.UI.WebControls.Literal
     Protected MonthSummary As System.Web.UI.WebControls.Literal
     Protected MonthMDEvents As System.Web.UI.WebControls.Literal
@@ -208,7 +208,7 @@ Public Class project_calendar
         Dim sTmp As String
         Dim lDuration As Long
         Dim iDurationType As Short
-        Dim oRecurrence As Recurrence
+        Dim oRecurrence As GALTEVIO.Framework.Calendar.Recurrence
 
         ' The data object is shared across queries, so earlier parameters are cleared before these
         ' are added.
@@ -227,7 +227,7 @@ Public Class project_calendar
 
         oDV = d.ExecuteDataView("sptCalendarGetEvents")
 
-        oRecurrence = New Recurrence
+        oRecurrence = New GALTEVIO.Framework.Calendar.Recurrence
         If d.Populated Then
             ' The recurrence engine gets its own copy of the table, so the RowFilter set just
             ' below does not hide rows from it.
@@ -338,7 +338,7 @@ Public Class project_calendar
         Dim sTmp As String
         Dim lDuration As Long
         Dim iDurationType As Short
-        Dim oRecurrence As Recurrence
+        Dim oRecurrence As GALTEVIO.Framework.Calendar.Recurrence
 
         d.RemoveParameters(False)  'added this so we can loops back thru for multiple months!
 
@@ -351,7 +351,7 @@ Public Class project_calendar
 
         oDV = d.ExecuteDataView("sptCalendarGetResourceEvents")
 
-        oRecurrence = New Recurrence
+        oRecurrence = New GALTEVIO.Framework.Calendar.Recurrence
         If d.Populated Then
             oRecurrence.mdvEvents = oDV.Table.Copy.DefaultView
             oRecurrence.mlTimeZoneIndex = mlTimeZoneIndex

@@ -19,7 +19,7 @@ Partial Class opp_spec
 	Protected miStatus As Short
 	Protected mlContactCompanyKey As Long
 
-	Dim moCF As New CustomFields
+	Dim moCF As New GALTEVIO.Framework.Controls.CustomFields
 	Protected msCustomFields As String = "&nbsp;"
 
 	Protected msSpecSheetDefName As String

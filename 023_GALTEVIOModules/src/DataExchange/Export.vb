@@ -8,7 +8,7 @@ Imports System.IO
 Namespace DataExchange
 ''' <summary>
 ''' Exports one data set for a company as a Peachtree CSV, QuickBooks IIF or MYOB text file. Set s,
-''' CompanyKey, DataSet, ExportFormat and, where used, the dates and download flags, then call c().
+''' CompanyKey, DataSet, ExportFormat and, where used, the dates and download flags, then call GetData().
 ''' FileName then names the written file.
 ''' </summary>
 Public Class Export
@@ -31,7 +31,7 @@ Public Class Export
 	Private dvHeader, dvDetail As DataView
 	Private rHeader, rDetail As DataRowView
 	''' <summary>
-	''' sb and mbHasRecords are never reset, so each instance serves one call of c(); a second call
+	''' sb and mbHasRecords are never reset, so each instance serves one call of GetData(); a second call
 	''' appends to the first export's text.
 	''' </summary>
 	Private sb As New System.Text.StringBuilder
@@ -43,7 +43,7 @@ Public Class Export
 #Region " Properties "
 
 	''' <summary>
-	''' Empty until c() writes a file.
+	''' Empty until GetData() writes a file.
 	''' </summary>
 	Public ReadOnly Property FileName() As String
 		Get
@@ -98,8 +98,8 @@ Public Class Export
 
 #Region " Public "
 
-  Public Function c()
-    ' u gets the session here, so s must be set before c() is called.
+  Public Function GetData()
+    ' u gets the session here, so s must be set before GetData() is called.
     u.s = s
 
     Select Case msDataSet

@@ -10,7 +10,7 @@ Namespace ExpenseReport
 		Inherits GALTEVIO.Framework.RemoteObjectHandler
 		Implements GALTEVIO.Framework.IValidation
 
-		Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean
+		Public Function prepImport(ByRef validation As GALTEVIO.Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
 			Dim fn As New GALTEVIO.Framework.Functions
 
 			Dim projectKey As Long

@@ -32,8 +32,8 @@ Public Class Import
 	''' </summary>
 	Dim mbHasCFHeader As Boolean
 	Dim mbHasCFDetail As Boolean
-	Dim moCFH As CustomFields
-	Dim moCFD As CustomFields
+	Dim moCFH As GALTEVIO.Framework.Controls.CustomFields
+	Dim moCFD As GALTEVIO.Framework.Controls.CustomFields
 	Dim mlCFHKey As Long = 0
 	Dim mlCFDKey As Long = 0
 	''' <summary>

@@ -101,13 +101,13 @@ Namespace Global.GALTEVIO
 
         Public errorMessageCode As String
 
-        Public expenditureType As gov_privebex_ics_service_client_projectvalidation_domain_ExpenditureType
+        Public expenditureType As GALTEVIO.Framework.gov_privebex_ics_service_client_projectvalidation_domain_ExpenditureType
 
-        Public nonLaborResource As gov_privebex_ics_service_client_projectvalidation_domain_NonLaborResource
+        Public nonLaborResource As GALTEVIO.Framework.gov_privebex_ics_service_client_projectvalidation_domain_NonLaborResource
 
-        Public project As gov_privebex_ics_service_client_projectvalidation_domain_Project
+        Public project As GALTEVIO.Framework.gov_privebex_ics_service_client_projectvalidation_domain_Project
 
-        Public task As gov_privebex_ics_service_client_projectvalidation_domain_Task
+        Public task As GALTEVIO.Framework.gov_privebex_ics_service_client_projectvalidation_domain_Task
 
         Public valid As Boolean
     End Class

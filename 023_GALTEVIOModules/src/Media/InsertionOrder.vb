@@ -14,7 +14,7 @@ Namespace Media
             entityID = "Order Number"
         End Sub
 
-        Public Overrides Function deleteData(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
+        Public Overrides Function deleteData(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If initRequest(request, True) = False Then Return response
             Dim lPurchaseOrderKey As Long = oUtils.overrideBlank(parms("PurchaseOrderKey"), 0)
             Dim MultiselectPurchaseOrders As String = oUtils.overrideBlank(parms("PurchaseOrderKeys"), "")
@@ -187,7 +187,7 @@ Namespace Media
                     'implement notification using the basic email module
                     Dim notifyAry As New ArrayList
                     For Each s As String In .getFieldValue("NotificationContact").Split(";"c)
-                        Dim a As New Fluorine.ASObject
+                        Dim a As New com.TheSilentGroup.Fluorine.ASObject
                         n = oFunctions.validUser(.companyKey, s)
                         If n > 0 Then
                             a("UserKey") = n

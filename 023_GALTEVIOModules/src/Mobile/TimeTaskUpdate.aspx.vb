@@ -73,7 +73,7 @@ Partial Class timetaskupdate
     Protected msTimeSheetDD As String
     Protected mdRemaining As Double
     Protected mlCustomFieldKey As Long
-    Protected moCF As CustomFields = New CustomFields
+    Protected moCF As GALTEVIO.Framework.Controls.CustomFields = New GALTEVIO.Framework.Controls.CustomFields
     Protected msCustomFields As String
     Protected mbAllowTime As Boolean
     Protected mbHasAttachments As Boolean = False

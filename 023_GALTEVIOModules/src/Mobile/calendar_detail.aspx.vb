@@ -1481,7 +1481,7 @@ Partial Public Class calendar_detail
         Dim sTempName As String
         Dim lTempUserTimeZoneIndex As Long
 
-        Dim oCalendar As GALTEVIO.Modules.Calendar.Calendar
+        Dim oCalendar As GALTEVIO.Framework.Calendar.Calendar
 
         Dim lResourceKey As Long
         Dim sResourceName As String
@@ -1534,7 +1534,7 @@ Partial Public Class calendar_detail
             lResourceKey = u.OverrideNull(drv.Item("EntityKey"), 0)
             sResourceName = u.OverrideNull(drv.Item("AttendeeName"), "")
 
-            Dim oResourceCal As GALTEVIO.Modules.Calendar.Calendar = GetResourceCalendar(lResourceKey, mlTimeZoneIndex)
+            Dim oResourceCal As GALTEVIO.Framework.Calendar.Calendar = GetResourceCalendar(lResourceKey, mlTimeZoneIndex)
 
             If Not oResourceCal Is Nothing Then
                 Dim dv2 As DataView = oResourceCal.moRSEvents.Table.Copy.DefaultView
@@ -1564,7 +1564,7 @@ Partial Public Class calendar_detail
 
     End Sub
 
-    Protected Function GetAttendeeCalendar(ByVal lUserKey As Long, ByVal lUserTimeZoneIndex As Long) As GALTEVIO.Modules.Calendar.Calendar
+    Protected Function GetAttendeeCalendar(ByVal lUserKey As Long, ByVal lUserTimeZoneIndex As Long) As GALTEVIO.Framework.Calendar.Calendar
 
         'Return current view worth of events
         Dim dv As DataView
@@ -1575,7 +1575,7 @@ Partial Public Class calendar_detail
         Dim bMultiDayEvents As Integer = 1
         Dim bAllDayEvents As Integer = 1
 
-        Dim oCal As New GALTEVIO.Modules.Calendar.Calendar
+        Dim oCal As New GALTEVIO.Framework.Calendar.Calendar
         Dim oRecurrence As GALTEVIO.Modules.Calendar.Recurrence
 
         oCal.StartDate = ToLocalTime(mdteUTCEventStart, lUserTimeZoneIndex, mlEventTimeZoneIndex, dteCalendarDate).ToShortDateString
@@ -1657,7 +1657,7 @@ Partial Public Class calendar_detail
 
     End Function
 
-    Protected Function GetResourceCalendar(ByVal lCalendarResourceKey As Long, ByVal lUserTimeZoneIndex As Long) As GALTEVIO.Modules.Calendar.Calendar
+    Protected Function GetResourceCalendar(ByVal lCalendarResourceKey As Long, ByVal lUserTimeZoneIndex As Long) As GALTEVIO.Framework.Calendar.Calendar
 
         'Return current view worth of events
         Dim dv As DataView
@@ -1668,7 +1668,7 @@ Partial Public Class calendar_detail
         Dim bMultiDayEvents As Integer = 1
         Dim bAllDayEvents As Integer = 1
 
-        Dim oCal As New GALTEVIO.Modules.Calendar.Calendar
+        Dim oCal As New GALTEVIO.Framework.Calendar.Calendar
         Dim oRecurrence As GALTEVIO.Modules.Calendar.Recurrence
 
         oCal.StartDate = ToLocalTime(mdteUTCEventStart, lUserTimeZoneIndex).ToShortDateString

@@ -1,6 +1,6 @@
 Namespace Project
 Partial Public Class Estimate
-	Inherits GALTEVIO.Modules.TransactionEntryBase
+	Inherits TransactionEntryBase
 	Implements GALTEVIO.Framework.IValidation
 	
 	Public Overrides Function updateData(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject

@@ -25,7 +25,7 @@ Namespace Project
         Protected miStatus As Short
         Protected msCustomFields As String = "&nbsp;"
         Protected msSpecSheetDefName As String
-        Private moCF As New CustomFields
+        Private moCF As New GALTEVIO.Framework.Controls.CustomFields
 
 #Region "  Web Form Designer Generated Code  "
 

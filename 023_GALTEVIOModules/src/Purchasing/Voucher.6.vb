@@ -7,7 +7,7 @@ Imports System.String
 Namespace Purchasing
 
 	Partial Public Class Voucher
-		Inherits GALTEVIO.Modules.Purchasing.TransactionEntryBase
+		Inherits TransactionEntryBase
 		Implements GALTEVIO.Framework.IValidation
 
 		''' <summary>

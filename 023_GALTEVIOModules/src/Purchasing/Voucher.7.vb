@@ -16,7 +16,7 @@ Namespace Purchasing
 
 #Region " Public Methods "
 
-        Public Function prepImport(ByRef validation As Validation) As Boolean
+        Public Function prepImport(ByRef validation As Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
             Dim headerGLCompanyKey As Long = 0
             Dim targetGLCompanyKey As Long = 0
             Dim validRestrict As Boolean = False

@@ -40,7 +40,7 @@ Public Class approve_quotereply
     Protected mbHasDetail As Boolean = False
     Protected mbHasSpecs As Boolean = False
     Protected msCustomFields As String
-    Private moCF As New CustomFields
+    Private moCF As New GALTEVIO.Framework.Controls.CustomFields
     Protected miMultipleQty As Int32
     Protected msListClass As String
     Protected mlApprovedQty As Integer
@@ -577,7 +577,7 @@ Public Class approve_quotereply
 
         Dim lCFKey As Long
         Dim msComments As String
-        Dim moCF As New CustomFields
+        Dim moCF As New GALTEVIO.Framework.Controls.CustomFields
 
         lCFKey = u.OverrideNull(row("CustomFieldKey"), 0)
         If lCFKey > 0 Then

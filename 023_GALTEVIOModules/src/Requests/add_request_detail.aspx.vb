@@ -30,7 +30,7 @@ Partial Class add_request_detail
    Protected msClientID As String
 
    Dim mlFieldSetKey As Long
-   Dim moCF As New CustomFields
+   Dim moCF As New GALTEVIO.Framework.Controls.CustomFields
    Dim msPrefix As String
    Dim mlNextNum As Long
    Protected msCustomFields As String

@@ -43,7 +43,7 @@ Namespace Requests
 
     Protected msSubjectSufx As String = ""
     Private mlFieldSetKey As Long
-    Private moCF As New CustomFields
+    Private moCF As New GALTEVIO.Framework.Controls.CustomFields
     Private msPrefix As String
     Private mlNextNum As Long
     Protected msCustomFields As String
@@ -760,7 +760,7 @@ Namespace Requests
 
     Private Sub ResendForApproval()
 
-      Dim moCF As New CustomFields()
+      Dim moCF As New GALTEVIO.Framework.Controls.CustomFields()
       Dim drow As DataRow
       Dim moApproval As New GALTEVIO.Modules.Common.ApprovalProcess
 

@@ -32,7 +32,7 @@ Namespace Requests
 		Private mbCopy As Boolean
 		Protected msCustomFields As String = "&nbsp;"
 		Protected msSpecSheetDefName As String
-		Private moCF As New CustomFields
+		Private moCF As New GALTEVIO.Framework.Controls.CustomFields
 
 #End Region
 
@@ -576,7 +576,7 @@ Namespace Requests
 		End Sub
 
 		Private Sub ResendForApproval()
-			Dim oCF As New CustomFields
+			Dim oCF As New GALTEVIO.Framework.Controls.CustomFields
 			Dim nrow As DataRow
 			Dim oAP As New ApprovalProcess
 			oCF.Session = s

@@ -1371,7 +1371,7 @@ Public Class Activity
         Return sb.ToString
     End Function
 
-    Public Function sendEmailNotification(ByVal request As ASObject) As ASObject
+    Public Overloads Function sendEmailNotification(ByVal request As ASObject) As ASObject
 
         If Not initRequest(request, True, False) Then
             Return response

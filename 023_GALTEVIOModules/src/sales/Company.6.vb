@@ -22,7 +22,7 @@ Namespace sales
         ''' CustomerID must be seen before BillableClient is normalized. DefaultBillingMethod must
         ''' come before the retainer, and OneInvoicePer before DefaultARLineFormat.
         ''' </summary>
-        Public Function prepImport(ByRef validation As Framework.Validation) As Boolean
+        Public Function prepImport(ByRef validation As Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.prepImport
 
 
             With validation
@@ -316,7 +316,7 @@ Namespace sales
         ''' Runs the required-field rules. BillableClient = 1 needs a CustomerID and Vendor = 1
         ''' needs a VendorID. Blank flags count as 0.
         ''' </summary>
-        Function validateData(ByRef validation As GALTEVIO.Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.validate
+        Function validateData(ByRef validation As GALTEVIO.Framework.Validation) As Boolean Implements GALTEVIO.Framework.IValidation.validateData
 
             With validation
 

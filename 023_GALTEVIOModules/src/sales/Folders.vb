@@ -982,7 +982,7 @@ Public Class Folders
 
                 Case "tCalendar"
                     'pulls all google calendars.
-                    result = HTTPService.Send("https://www.googleapis.com/calendar/v3/users/me/calendarList", "", HTTPService.HTTPMethod.Get, "application/x-www-form-urlencoded", sHeaders, False, "", "", False, True, True, True)
+                    result = HTTPService.Send("https://www.googleapis.com/calendar/v3/users/me/calendarList", "", HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", sHeaders, False, "", "", False, True, True, True)
 
                     Dim oserializer As WJsonSerializer = New WJsonSerializer
                     oJson = New ASObject()
@@ -1015,7 +1015,7 @@ Public Class Folders
                     'pulls all google contact groups.
                     sAuthCodeResult = "access_token=" & oAuth2ProfileData("access_token")
 
-                    result = HTTPService.Send("https://www.google.com/m8/feeds/groups/default/full?" & sAuthCodeResult, "", HTTPService.HTTPMethod.Get, "application/x-www-form-urlencoded", sHeaders, False, "", "", False, True, True, True)
+                    result = HTTPService.Send("https://www.google.com/m8/feeds/groups/default/full?" & sAuthCodeResult, "", HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", sHeaders, False, "", "", False, True, True, True)
 
                     oJson = New XmlDocument()
                     oJson.LoadXml(result)

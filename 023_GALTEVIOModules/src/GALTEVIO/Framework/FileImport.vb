@@ -1074,10 +1074,10 @@ Public Class FileImport
                     If usingIValidation Then
                         ' v must be rebuilt for each row before updateFields, which reads
                         ' v.internalColumnsDetail.
-                        v = New Validation(EntityModule, columnMapValidationDetail, vrow, userKey, Validation.ValidationFieldScope.DetailFields)
+                        v = New Validation(EntityModule, columnMapValidationDetail, vrow, userKey, Validation.ValidationFieldScope.DetailFieldsOnly)
                     End If
                     'update header record
-                    updateFields(header, IIf(usingIValidation, vrow, dr), usingIValidation, Validation.ValidationFieldScope.DetailFields)
+                    updateFields(header, IIf(usingIValidation, vrow, dr), usingIValidation, Validation.ValidationFieldScope.DetailFieldsOnly)
 
                     'Update vaid info or fail entire record here before next step
                     Dim isValid As Boolean = validateEntity(ImportType, header, EntityModule)
@@ -1265,11 +1265,11 @@ Public Class FileImport
                     ' ImportRows, which asks GetCFKeyFieldName.
                     Dim vrow As ASObject = createValidateRow(header)
                     Dim usingIValidation As Boolean = entityModuleImplementsIValidation(EntityModule)
-                    If usingIValidation Then v = New Validation(EntityModule, columnMapValidationHeader, vrow, userKey, Validation.ValidationFieldScope.HeaderFields)
+                    If usingIValidation Then v = New Validation(EntityModule, columnMapValidationHeader, vrow, userKey, Validation.ValidationFieldScope.HeaderFieldsOnly)
 
-                    updateFields(headerRecord, IIf(usingIValidation, vrow, header), usingIValidation, Validation.ValidationFieldScope.HeaderFields)
+                    updateFields(headerRecord, IIf(usingIValidation, vrow, header), usingIValidation, Validation.ValidationFieldScope.HeaderFieldsOnly)
 
-                    Dim isValid As Boolean = validateEntity(ImportType, headerRecord, EntityModule, Validation.ValidationFieldScope.HeaderFields)
+                    Dim isValid As Boolean = validateEntity(ImportType, headerRecord, EntityModule, Validation.ValidationFieldScope.HeaderFieldsOnly)
 
                     If isValid Then
                         'Validate/save custom field info if exists
@@ -1311,10 +1311,10 @@ Public Class FileImport
                                         Dim detail As New ASObject
                                         ' Uses the d-th validation detail row; createValidateRow
                                         ' built those in the same order as dRows.
-                                        If usingIValidation Then v = New Validation(EntityModule, columnMapValidationDetail, CType(vrow, Hashtable)("details")(d), userKey, Validation.ValidationFieldScope.DetailFields)
+                                        If usingIValidation Then v = New Validation(EntityModule, columnMapValidationDetail, CType(vrow, Hashtable)("details")(d), userKey, Validation.ValidationFieldScope.DetailFieldsOnly)
 
-                                        updateFields(detail, IIf(usingIValidation, CType(vrow, Hashtable)("details")(d), dr), usingIValidation, Validation.ValidationFieldScope.DetailFields)
-                                        Dim isValidDetail As Boolean = validateEntity(ImportType, detail, EntityModule, Validation.ValidationFieldScope.DetailFields)
+                                        updateFields(detail, IIf(usingIValidation, CType(vrow, Hashtable)("details")(d), dr), usingIValidation, Validation.ValidationFieldScope.DetailFieldsOnly)
+                                        Dim isValidDetail As Boolean = validateEntity(ImportType, detail, EntityModule, Validation.ValidationFieldScope.DetailFieldsOnly)
 
                                         If isValidDetail Then
                                             ' Lines that pass validation get temporary keys -1,
@@ -1663,13 +1663,13 @@ Public Class FileImport
     ''' the validation row under internal names. Otherwise they are stored under column index,
     ''' followed by entityKeys.
     ''' </summary>
-    Private Sub updateFields(ByRef rec As ASObject, ByRef row As ASObject, Optional ByVal usingIValidation As Boolean = False, Optional ByVal validationScope As Validation.ValidationFieldScope = Validation.ValidationFieldScope.DetailFields)
+    Private Sub updateFields(ByRef rec As ASObject, ByRef row As ASObject, Optional ByVal usingIValidation As Boolean = False, Optional ByVal validationScope As Validation.ValidationFieldScope = Validation.ValidationFieldScope.DetailFieldsOnly)
         Dim dicEntry As DictionaryEntry
         Dim fieldName As String
 
         If usingIValidation Then
             'flatten detail keys into root row
-            If validationScope = Validation.ValidationFieldScope.HeaderFields Then
+            If validationScope = Validation.ValidationFieldScope.HeaderFieldsOnly Then
                 ' The details array is carried over so validateEntity and the line loop can reach
                 ' the lines.
                 CType(rec, Hashtable)("details") = CType(row, Hashtable)("details")
@@ -1706,7 +1706,7 @@ Public Class FileImport
             End If
         Else
             'Build Update Record Using Field Info & Entity Keys
-            If validationScope = Validation.ValidationFieldScope.HeaderFields Then
+            If validationScope = Validation.ValidationFieldScope.HeaderFieldsOnly Then
                 'add header fields
                 CType(rec, Hashtable)("details") = CType(row, Hashtable)("details")
                 For Each dicEntry In columnMap

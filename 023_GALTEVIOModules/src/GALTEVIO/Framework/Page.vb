@@ -53,7 +53,7 @@ Public Class Page
 
     Protected UsingCalendar As Boolean = False
     Protected miCalendarIndex As Integer = -1
-    Protected miTaskLookupRestrict As TaskRestriction = TaskRestriction.None
+    Protected miTaskLookupRestrict As TaskRestriction = TaskRestriction.NoRestrictions
     Protected msRegistrationError As String
 
     'FlashConstants
@@ -590,7 +590,7 @@ Public Class Page
                         ReqDoc.NewChild2("SiteID", u.GetAppSetting("InstallLocation"))
 
                         Try
-                            xml.LoadXml(HTTPService.Send("http://admin.product.example/services.aspx", "xml=" & ReqDoc.GetXml(), HTTPService.HTTPMethod.Post))
+                            xml.LoadXml(HTTPService.Send("http://admin.product.example/services.aspx", "xml=" & ReqDoc.GetXml(), HTTPService.HTTPMethod.HTTP_POST))
 
                             If (IsNothing(xml)) Then
                                 LogError("3 Not able to make Request " & vbCrLf & ReqDoc.LastErrorText)
@@ -771,7 +771,7 @@ Public Class Page
                     Response.Redirect(u.BuildLink(FallbackPage, "ProjectKey=" & glProjectKey))
                 End If
                 With ctlFormTabs
-                    .CCSection = CCSection.Project
+                    .CCSection = GALTEVIO.Framework.Controls.CCSection.Project
                     .Theme = mlTheme
                     .ProjectNumber = gsProjectNumber
                     .AddCrumb(gsProjectName)
@@ -808,7 +808,7 @@ Public Class Page
                         gsProjectNumber = row("ProjectNumber")
                         If ShowProjectLookup Then
                             With ctlFormTabs
-                                .CCSection = CCSection.Project
+                                .CCSection = GALTEVIO.Framework.Controls.CCSection.Project
                                 .Theme = mlTheme
                                 .ProjectNumber = gsProjectNumber
                                 .AddCrumb(gsProjectName)
@@ -918,7 +918,7 @@ Public Class Page
 
             Dim sEmail = "error.reports@support.example"
             If sEmail.Length > 0 Then
-                Dim smtp As New GALTEVIO.Framework.CommonFunctions.SMTP(s.CompanyKey)
+                Dim smtp As New GALTEVIO.Framework.SMTP(s.CompanyKey)
                 With smtp
                     .AddTo("systemerrors@support.example")
                     .Subject = "System Error: " & sInstallLocation

@@ -919,14 +919,14 @@ Public Class CustomFields
                                 Select Case drTmp("DisplayType")
                                     Case STCFDisplayType.Numeric
                                         If IsNumeric(sFieldValue) Then
-                                            sTmp = sTmp & ">" & FormatNumber(sFieldValue, 2, TriState.True, TriState.False, TriState.True)
+                                            sTmp = sTmp & ">" & Strings.FormatNumber(sFieldValue, 2, TriState.True, TriState.False, TriState.True)
                                         Else
                                             sTmp = sTmp & ">" & HttpUtility.HtmlEncode(sFieldValue) & "&nbsp;</td></tr>"
                                         End If
 
                                     Case STCFDisplayType.Currency
                                         If IsNumeric(sFieldValue) Then
-                                            sTmp = sTmp & ">" & FormatCurrency(sFieldValue, 2, TriState.True, TriState.True, TriState.True)
+                                            sTmp = sTmp & ">" & Strings.FormatCurrency(sFieldValue, 2, TriState.True, TriState.True, TriState.True)
                                         Else
                                             sTmp = sTmp & ">" + HttpUtility.HtmlEncode(sFieldValue) & "&nbsp;</td></tr>"
                                         End If
@@ -941,7 +941,7 @@ Public Class CustomFields
                                     Case Else
                                         ' The value is encoded first, so the <br> inserted for
                                         ' line breaks is the only markup in it.
-                                        sTmp = sTmp & ">" & Replace(HttpUtility.HtmlEncode(sFieldValue), Chr(13) & Chr(10), "<br>") & "&nbsp;"
+                                        sTmp = sTmp & ">" & Strings.Replace(HttpUtility.HtmlEncode(sFieldValue), Chr(13) & Chr(10), "<br>") & "&nbsp;"
 
                                 End Select
                             Else
@@ -1117,7 +1117,7 @@ Public Class CustomFields
                                     End If
 
                                 Case Else
-                                    sTmp = sTmp & ">" & Replace(HttpUtility.HtmlEncode(sFieldValue), Chr(13) & Chr(10), "<br>") & "&nbsp;</td></tr>"
+                                    sTmp = sTmp & ">" & Strings.Replace(HttpUtility.HtmlEncode(sFieldValue), Chr(13) & Chr(10), "<br>") & "&nbsp;</td></tr>"
 
                             End Select
                         End If
@@ -1595,9 +1595,9 @@ Public Class CustomFields
                 Select Case drTmp("DisplayType")
                     ' 1, 2 and 3 are the Numeric, Currency and DateFormat display types.
                     Case 1
-                        GetFormatedValue = FormatNumber(drTmp("FieldValue"), 2, TriState.True, TriState.False, TriState.True)
+                        GetFormatedValue = Strings.FormatNumber(drTmp("FieldValue"), 2, TriState.True, TriState.False, TriState.True)
                     Case 2
-                        GetFormatedValue = FormatCurrency(drTmp("FieldValue"), 2, TriState.True, TriState.True, TriState.True)
+                        GetFormatedValue = Strings.FormatCurrency(drTmp("FieldValue"), 2, TriState.True, TriState.True, TriState.True)
                     Case 3
                         GetFormatedValue = u.OverrideNull(drTmp("FieldValue"))
                         GetFormatedValue = u.ToLocalDate(GetFormatedValue, s.Culture)

@@ -110,7 +110,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                 If OverrideBlank(mailingSetup("AddActivityForClick"), 0, "") = 1 Then
                     If underTheshold() Then
                         resp = HTTPService.Send(HOST_URL & "/" & sysID & "/response/" & data("MailingID") & "/clicks", "",
-                                        HTTPService.HTTPMethod.GET, "application/x-www-form-urlencoded", "", False,
+                                        HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", "", False,
                                         mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                         emmaRequestCounter += 1
                     End If
@@ -139,7 +139,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                 If OverrideBlank(mailingSetup("AddActivityForOpens"), 0, "") = 1 Then
                     If underTheshold() Then
                         resp = HTTPService.Send(HOST_URL & "/" & sysID & "/response/" & data("MailingID") & "/opens", "",
-                                        HTTPService.HTTPMethod.GET, "application/x-www-form-urlencoded", "", False,
+                                        HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", "", False,
                                         mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                         emmaRequestCounter += 1
                     End If
@@ -212,7 +212,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
 
             If underTheshold() Then
                 resp = HTTPService.Send(HOST_URL & "/" & accountID & "/response/" & mailingID & "/deliveries?result=bounced", "",
-                                    HTTPService.HTTPMethod.GET, "application/x-www-form-urlencoded", "", False,
+                                    HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", "", False,
                                     mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                 emmaRequestCounter += 1
                 If resp.Length > 0 Then
@@ -232,7 +232,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
 
             If underTheshold() Then
                 resp = HTTPService.Send(HOST_URL & "/" & accountID & "/response/" & mailingID & "/optouts", "",
-                                    HTTPService.HTTPMethod.GET, "application/x-www-form-urlencoded", "", False,
+                                    HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", "", False,
                                     mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                 emmaRequestCounter += 1
                 If resp.Length > 0 Then
@@ -261,7 +261,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
 
                 If sysID.Length > 0 Then
                     c = New WJsonSerializer
-                    resp = HTTPService.Send(HOST_URL & "/" & sysID & "/mailings", "", HTTPService.HTTPMethod.GET, "application/x-www-form-urlencoded", "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
+                    resp = HTTPService.Send(HOST_URL & "/" & sysID & "/mailings", "", HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                     If resp.Length > 0 Then
                         answer = c.DeserializeObject(resp)
 
@@ -326,7 +326,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                     sysID = mailingSetup("SystemID")
                     If underTheshold() Then
                         'We are not looking for group IDs or anything specific. We want a full list of the groups.
-                        markKey = HTTPService.Send(HOST_URL & "/" & sysID & "/groups", "", HTTPService.HTTPMethod.GET, "application/json; charset=utf8",
+                        markKey = HTTPService.Send(HOST_URL & "/" & sysID & "/groups", "", HTTPService.HTTPMethod.HTTP_GET, "application/json; charset=utf8",
                                                    "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                         emmaRequestCounter += 1
                     End If
@@ -352,7 +352,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                         Try
 
                             If underTheshold() Then
-                                markKey = HTTPService.Send(HOST_URL & "/" & sysID & "/groups", c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.POST, "application/x-www-form-urlencoded",
+                                markKey = HTTPService.Send(HOST_URL & "/" & sysID & "/groups", c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_POST, "application/x-www-form-urlencoded",
                                                                        "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                                 emmaRequestCounter += 1
                             End If
@@ -406,7 +406,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                 If underTheshold() Then
                     ' The PUT sends the current ListName for an existing group, so renames in the
                     ' CRM reach Emma.
-                    resp = HTTPService.Send(HOST_URL & "/" & sysID & "/groups/" & membKey, c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.PUT, "application/x-www-form-urlencoded",
+                    resp = HTTPService.Send(HOST_URL & "/" & sysID & "/groups/" & membKey, c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_PUT, "application/x-www-form-urlencoded",
                                                    "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                     emmaRequestCounter += 1
                 End If
@@ -430,7 +430,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                 If a("member_ids").Count > 0 Then
                     If underTheshold() Then
                         resp = HTTPService.Send(HOST_URL & "/" & sysID & "/groups/" & data("ExternalMarketingKey") & "/members",
-                                          c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.PUT, "application/x-www-form-urlencoded",
+                                          c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_PUT, "application/x-www-form-urlencoded",
                                                                          "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                         emmaRequestCounter += 1
                     End If
@@ -459,7 +459,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                     a.Add("member_ids", members)
                     If underTheshold() Then
                         resp = HTTPService.Send(HOST_URL & "/" & sysID & "/groups/" & data("ExternalMarketingKey") & "/members/remove",
-                                          c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.PUT, "application/x-www-form-urlencoded",
+                                          c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_PUT, "application/x-www-form-urlencoded",
                                                                          "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                         emmaRequestCounter += 1
                     End If
@@ -478,7 +478,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                         Try
                             If underTheshold() Then
                                 resp = HTTPService.Send(HOST_URL & "/" & sysID & "/groups/" & data("ExternalMarketingKey") & "/members/remove",
-                                                c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.PUT, "application/x-www-form-urlencoded",
+                                                c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_PUT, "application/x-www-form-urlencoded",
                                                                                "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                                 emmaRequestCounter += 1
                             End If
@@ -510,7 +510,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                 b.Add("fields", getMemberInfo(data, Nothing))
                 b.Add("email", data("DEFAULT_Email"))
                 If underTheshold() Then
-                    resp = HTTPService.Send(HOST_URL & "/" & sysID & "/members/add", c.SerializeASObject(b, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.POST,
+                    resp = HTTPService.Send(HOST_URL & "/" & sysID & "/members/add", c.SerializeASObject(b, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_POST,
                                  "application/x-www-form-urlencoded", "", False, mailingSetup("UserID"), mailingSetup("Password"), True, True, True, True)
                     emmaRequestCounter += 1
                 End If
@@ -567,7 +567,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                         ' fieldsJSON for every later batch.
                         If OverrideBlank(fieldsJSON, "").Length = 0 Then
                             fieldsJSON = HTTPService.Send(HOST_URL & "/" & sysID & "/fields", "",
-                                                          HTTPService.HTTPMethod.GET, "application/x-www-form-urlencoded", "", False,
+                                                          HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", "", False,
                                                            mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                             emmaRequestCounter += 1
                         End If
@@ -596,7 +596,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                                 If underTheshold() Then
                                     Try
                                         resp = sendToEmma(HOST_URL & "/" & sysID & "/members/" & data(i)("IGNORE_ExternalMarketingKey").ToString,
-                                                           c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.PUT, "application/x-www-form-urlencoded",
+                                                           c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_PUT, "application/x-www-form-urlencoded",
                                                                                    mailingSetup("UserID"), mailingSetup("Password"), 0, True)
                                         emmaRequestCounter += 1
 
@@ -709,7 +709,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                         a.Add("member_ids", keysArr)
                         sysID = mailingSetup("SystemID")
                         If underTheshold() Then
-                            resp = HTTPService.Send(HOST_URL & "/" & sysID & "/members/delete", c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.PUT, "application/x-www-form-urlencoded",
+                            resp = HTTPService.Send(HOST_URL & "/" & sysID & "/members/delete", c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_PUT, "application/x-www-form-urlencoded",
                                         "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                             emmaRequestCounter += 1
                         End If
@@ -749,7 +749,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                             ' read only while it is 0.
                             If columnOrder = 0 Then
                                 resp = HTTPService.Send(HOST_URL & "/" & sysID & "/fields", "",
-                                                                HTTPService.HTTPMethod.GET, "application/x-www-form-urlencoded", "", False,
+                                                                HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", "", False,
                                                                 mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                                 columnOrder = c.DeserializeObject(resp)("array").Length
                             End If
@@ -763,7 +763,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
 
                                 Try
                                     'dont return anything. We are not parsing it, Will check for errors though.
-                                    resp = HTTPService.Send(HOST_URL & "/" & sysID & "/fields", c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.POST, "application/x-www-form-urlencoded",
+                                    resp = HTTPService.Send(HOST_URL & "/" & sysID & "/fields", c.SerializeASObject(a, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_POST, "application/x-www-form-urlencoded",
                                                                        "", False, mailingSetup("UserID"), mailingSetup("Password"), False, True, True, True)
                                     emmaRequestCounter += 1
                                 Catch ex As Exception
