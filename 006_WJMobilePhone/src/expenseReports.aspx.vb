@@ -48,7 +48,7 @@ Public Class expenseReports
     End Sub 'Page_Load
 
     Protected Function getSetup() As String
-        Dim rf As New Common.reportFilter()
+        Dim rf As New WJMobile.Common.reportFilter()
         Dim oSetup As ASObject = rf.getInitList(userKey, listID)
         Return SerializeASObject(oSetup)
     End Function 'getSetup
@@ -82,7 +82,7 @@ Public Class expenseReports
             oEnvelope("AllowApprove") = 0
         End If
 
-        oEnvelope("StatusName") = u.StatusName(dr("Status"))
+        oEnvelope("StatusName") = f.StatusName(dr("Status"))
         data("expenseEnvelope") = oEnvelope
 
         Dim dt As DataTable = de.ExecuteDataTable("sptExpenseReceiptsGet")
@@ -206,7 +206,7 @@ Public Class expenseReports
     End Sub '_save
 
     Private Sub getAttachmentFolder()
-        Dim opts As WebDAVServerOptions = u.GetWebDAVServerOptions(s.CompanyKey, 0)
+        Dim opts As WebDAVServerOptions = f.GetWebDAVServerOptions(s.CompanyKey, 0)
         Dim serverURL As String
         Dim authString As String = ""
         Dim fileBrowserType As String = ""

@@ -113,7 +113,7 @@ Public Class projects
         db.AddParameter("@ProjectKey", OverrideBlank(parms("ProjectKey"), 0, ""))
         row = db.ExecuteDataRow("sptProjectGetBasic")
         Dim scheduleMod As New GALTEVIO.Modules.Project.Schedule()
-        data("security") = scheduleMod.checkIfScheduleCanBeEdited(dt, session)
+        data("security") = scheduleMod.checkIfScheduleCanBeEdited(dt, Me.s)
         Dim diaryData As ASObject = getDiaryHistory(OverrideBlank(parms("ProjectKey"), 0, ""))
         ' diaryCount is best effort. If the history has no readable activities table, the count is
         ' left unset and the overview still returns.
@@ -141,9 +141,9 @@ Public Class projects
         db.RemoveParameters()
         db.AddParameter("ProjectKey", parms("ProjectKey"))
         ' Each option falls back to 1 when the session holds no value for it.
-        db.AddParameter("IncludeUnapprovedTrans", session.Session("IncludeUnapprovedTransactions", 1))
-        db.AddParameter("IncludeSalesTaxes", session.Session("snap_includesalestaxes", 1))
-        db.AddParameter("AllocateBy", session.Session("snap_allocateby", 1))
+        db.AddParameter("IncludeUnapprovedTrans", Me.s.Session("IncludeUnapprovedTransactions", 1))
+        db.AddParameter("IncludeSalesTaxes", Me.s.Session("snap_includesalestaxes", 1))
+        db.AddParameter("AllocateBy", Me.s.Session("snap_allocateby", 1))
 
         row = db.ExecuteDataRow("spProjectSnapshotFromRollup")
         Dim snap As ASObject = getASObjectFromDataRow(row)
@@ -252,7 +252,7 @@ Public Class projects
                     End If
 
                     If Not (OverrideNull(drUsers(i).Item("Hours"), 0.0, 2)) = 0 Then
-                        s = s & " (" & FormatNumber(drUsers(i).Item("Hours"), session.Culture, 2) & ")"
+                        s = s & " (" & FormatNumber(drUsers(i).Item("Hours"), Me.s.Culture, 2) & ")"
                     End If
                 Next
 
@@ -296,7 +296,7 @@ Public Class projects
             ' per loaded table, or times shift twice.
             For Each r As DataRow In oDT.Rows
                 Dim d As Date = r("DateUpdated")
-                d = ToLocalTime(d, CInt(session.TimeZoneIndex))
+                d = ToLocalTime(d, CInt(Me.s.TimeZoneIndex))
 
                 r.BeginEdit()
                 r("DateUpdated") = d
@@ -389,7 +389,7 @@ Public Class projects
         oResponse = oSchedule.quickTaskProjectGet(oRequest)
         ' Edit rights come from the project rows returned by quickTaskProjectGet. The client gets
         ' them under "security".
-        securityCheck = oSchedule.checkIfScheduleCanBeEdited(oResponse("data")("projects"), session)
+        securityCheck = oSchedule.checkIfScheduleCanBeEdited(oResponse("data")("projects"), Me.s)
         oResponse("security") = securityCheck
 
         If sendJSON Then

@@ -444,7 +444,7 @@ Public Class DayMgr
     ''' and project weekdays but not personal days. Monday to Friday of a Monday-to-Friday
     ''' project gives 5. An end before the start gives 0.
     ''' </summary>
-    Public Function CalcDuration(ByVal dteStart As Date, ByVal dteEnd As Date, ByVal lOrigDur As Long, Optional ByVal bWorkAnyDay As Boolean = False) As Long
+    Public Function CalcDuration(ByVal dteStart As Date, ByVal dteEnd As Date, Optional ByVal lOrigDur As Long = 1, Optional ByVal bWorkAnyDay As Boolean = False) As Long
         Dim lDurationDays As Long
         Dim lNewDur As Long
         Dim lDateDiff As Long

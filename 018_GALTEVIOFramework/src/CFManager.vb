@@ -120,6 +120,7 @@ Public Class CFManager
         SelectList = 13
         UserLookup = 14
         ContactLookup = 15
+        HTMLArea = 16
     End Enum
 
     Public Function getFieldSetKey(ByVal Entity As String, ByVal EntityKey As Long, Optional ByVal RequireFields As Int16 = 0) As Long
@@ -190,7 +191,7 @@ Public Class CFManager
     ''' customFieldKey 0 it returns the empty definitions of the set with their defaults; otherwise
     ''' it returns stored values. Culture 1033 is used when there is no user.
     ''' </summary>
-    Public Function loadCF(ByVal fieldSetKey As Long, ByVal customFieldKey As Long, ByVal requiredFieldsOnly As Boolean, ByVal userKey As Integer,
+    Public Function loadCF(Optional ByVal fieldSetKey As Long = 0, Optional ByVal customFieldKey As Long = 0, Optional ByVal requiredFieldsOnly As Boolean = False, Optional ByVal userKey As Integer = 0,
                            Optional ByVal displayEntity As String = "", Optional ByVal forCopy As Boolean = False, Optional ByVal priorCustomFieldKey As Long = 0) As ASObject
         Dim result As New ASObject
         Dim dt As DataTable

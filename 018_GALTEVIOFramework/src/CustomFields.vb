@@ -30,6 +30,8 @@ Public Class CustomFields
     Public Enum CMPDisplayMode
         DisplaySideBySide = 1
         DisplayStacked = 2
+        View = 3
+        ReadOnlybyDB = 4
     End Enum
 
     Public Enum STCFDisplayType

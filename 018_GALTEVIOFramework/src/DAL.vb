@@ -350,8 +350,8 @@ Public Class DAL
 
     Public Sub AddParameter(ByVal Name As String,
                             ByVal Type As SqlDbType,
-                            ByVal Size As Integer,
-                            ByVal Value As Object, Optional ByVal Precision As Short = 0, Optional ByVal Scale As Short = 0)
+                            Optional ByVal Size As Integer = 0,
+                            Optional ByVal Value As Object = Nothing, Optional ByVal Precision As Short = 0, Optional ByVal Scale As Short = 0)
 
         AddReturnValue()
 
@@ -381,6 +381,15 @@ Public Class DAL
                             ByVal Size As Integer,
                             ByVal Value As Integer)
         AddParameter(Name, Type, Size, CObj(Value), 0, 0)
+    End Sub
+
+    ''' <summary>
+    ''' A typed parameter with an Integer value and no size, as in AddParameter("@Active", SqlDbType.TinyInt, 1).
+    ''' </summary>
+    Public Sub AddParameter(ByVal Name As String,
+                            ByVal Type As SqlDbType,
+                            ByVal Value As Integer)
+        AddParameter(Name, Type, CObj(Value))
     End Sub
 
     Public Sub AddParameter(ByVal Name As String,
@@ -726,7 +735,7 @@ Public Class DAL
     ''' <summary>
     ''' With retryDeadlock False the command runs once with no deadlock handling.
     ''' </summary>
-    Public Function ExecNonQueryForAPI(ByVal sCommandText As String, retryDeadlock As Boolean, retryCount As Integer) As Long
+    Public Function ExecNonQueryForAPI(ByVal sCommandText As String, Optional retryDeadlock As Boolean = True, Optional retryCount As Integer = 10) As Long
         'Execute a Non Query Command and return the return value
 
         If retryDeadlock = False Then

@@ -87,6 +87,80 @@ Public Class EmailV2
         EmailTemplateProjectProgress = 391
         EmailTemplateProjectEvents = 392
         EmailTemplateProjectAssignments = 393
+        ACHAuthForm = 394
+        achCheckAuth = 395
+        ACHRcptAuth = 396
+        ACHRcptAuthNew = 397
+        APPROVAL_USER = 398
+        ApprovalPending = 399
+        ApprovalRequest = 400
+        ARStatement = 401
+        AttendeeStatusChange = 402
+        authCaptureAPIEntryErrors = 403
+        BillingWorksheet = 404
+        BillingWorksheetGenerated = 405
+        Calendar = 406
+        CalendarEventApproval = 407
+        CalendarInvitation = 408
+        CHANGE_UPDATE_STATUS_LAST_APPROVALSTEP_USER = 409
+        ChangeApproval = 410
+        checkAuth = 411
+        ClientInvoiceCreatorApprovedNotification = 412
+        ClientInvoiceCreatorRejectedNotification = 413
+        ClientInvoicePartial = 414
+        cntConvertLeadToCont = 415
+        CreditCard_Approve = 416
+        DeliverableAssigmnet = 417
+        DocumentsExpired = 418
+        eAuthRequired = 419
+        ESTIMATECOMPLETE = 420
+        etNewSpecSheet = 421
+        etNotification = 422
+        Expense = 423
+        Form = 424
+        GENERIC = 425
+        InvoiceAuthorizeEmail = 426
+        JournalEntry = 427
+        JournalEntryRejected = 428
+        MediaAOLApprover = 429
+        MediaBroadcastOrder = 430
+        MediaInsertionOrder = 431
+        mtCreditCardRejected = 432
+        NewACHFile = 433
+        NewClientInvoiceSubmittedForApproval = 434
+        NewItems = 435
+        None = 436
+        OrderAwaitingApproval = 437
+        PageID = 438
+        PO_Approval_Request = 439
+        PO_Ready_for_Approval = 440
+        projectAssignmentHandoffForExistingAssignee = 441
+        ProjectCampaignAdd = 442
+        ProjectChangedNotification = 443
+        ProjectRequestApplicationForm = 444
+        PROJECTREQUESTAPPROVALCOMPLETED = 445
+        PurchaseOrder = 446
+        PurchaseOrderApproved = 447
+        PurchaseOrderAwaitingApproval = 448
+        PurchaseOrderBrandedEmail = 449
+        quoteRecalled = 450
+        quoteReplyStatusChange = 451
+        ReceiptConfirmation = 452
+        ReceiptProcessor = 453
+        ResourceRequest = 454
+        TargetedEmail = 455
+        TaskAssigned = 456
+        TaskComplete = 457
+        TaskReady = 458
+        TaskUpdate = 459
+        Template = 460
+        TimeRequestForApproval = 461
+        VendorInvoice = 462
+        VendorInvoiceApproval = 463
+        VoucherRejected = 464
+        WelcomeMessage = 465
+        WJCloudAssignTasks = 466
+        ClientDeleted = 467
     End Enum
     Private Function getPageName(type As EmailType) As String
         Select Case type
@@ -212,6 +286,24 @@ Public Class EmailV2
                 Return "et_project_events.aspx"
             Case EmailType.EmailTemplateProjectAssignments
                 Return "et_project_assignments.aspx"
+            Case EmailType.ARStatement
+                Return getPageName(EmailType.ClientStatement)
+            Case EmailType.JournalEntry
+                Return getPageName(EmailType.EmailJE)
+            Case EmailType.JournalEntryRejected
+                Return getPageName(EmailType.EmailJERejected)
+            Case EmailType.VoucherRejected
+                Return getPageName(EmailType.EmailVoucherRejected)
+            Case EmailType.BillingWorksheetGenerated
+                Return getPageName(EmailType.BillingWorksheetsGenerate)
+            Case EmailType.ProjectCampaignAdd
+                Return getPageName(EmailType.CampaignProjectAdd)
+            Case EmailType.WelcomeMessage
+                Return getPageName(EmailType.WelcomeEmail)
+            Case EmailType.CreditCard_Approve
+                Return getPageName(EmailType.CreditCardApproval)
+            Case EmailType.NewACHFile
+                Return getPageName(EmailType.EmailACHFile)
             Case Else
                 Return ""
         End Select

@@ -212,7 +212,7 @@ Partial Public Class Functions
         End Select
     End Function
 
-    Public Sub ProjectRollup(lCompanyKey As Long, sProjectKeys As String, TranType As ProjectRollupTranType, iBaseRollup As Integer, iApproved As Integer, iUnbilled As Integer, iWriteOff As Integer, Optional iCompanyActiveOnly As Integer = 1, Optional iCompanyPurchasingOnly As Integer = 0)
+    Public Sub ProjectRollup(lCompanyKey As Long, sProjectKeys As String, Optional TranType As ProjectRollupTranType = ProjectRollupTranType.All, Optional iBaseRollup As Integer = 1, Optional iApproved As Integer = 1, Optional iUnbilled As Integer = 1, Optional iWriteOff As Integer = 1, Optional iCompanyActiveOnly As Integer = 1, Optional iCompanyPurchasingOnly As Integer = 0)
 
         ' Keys are pipe-separated, and empty or non-numeric pieces are skipped. For example,
         ' "12||abc|40" rolls up projects 12 and 40.

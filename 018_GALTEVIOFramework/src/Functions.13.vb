@@ -401,7 +401,7 @@ Partial Public Class Functions
         End If
     End Function
 
-    Public Function GetServiceDescription(ByVal lServiceKey As Long, ByVal sNotFound As String) As String
+    Public Function GetServiceDescription(ByVal lServiceKey As Long, Optional ByVal sNotFound As String = "") As String
         Dim dal As DAL = New DAL, row As DataRow
 
         dal.AddParameter("@ServiceKey", SqlDbType.Int, lServiceKey)
@@ -764,7 +764,7 @@ Partial Public Class Functions
     ''' option is "Default from Company" with value "0".
     ''' </summary>
     Public Function GetAddressDD(ByVal lAddressKey As Long, ByVal lCompanyKey As Long, _
-            ByVal sEntity As String, ByVal sEntityName As String, ByVal lEntityKey As Long, Optional ByVal bShowDefaultOption As Boolean = True) As String
+            Optional ByVal sEntity As String = "", Optional ByVal sEntityName As String = "", Optional ByVal lEntityKey As Long = 0, Optional ByVal bShowDefaultOption As Boolean = True) As String
         Dim dv As DataView, sDropDown As String
 
         d.RemoveParameters(False)

@@ -664,7 +664,7 @@ Partial Public Class Functions
 
     End Function
 
-    Public Function ProjectOverBudget(ByVal lProjectKey As Long, ByVal lTaskKey As Long, ByVal lItemKey As Long) As Integer
+    Public Function ProjectOverBudget(ByVal lProjectKey As Long, ByVal lTaskKey As Long, Optional ByVal lItemKey As Long = 0) As Integer
 
         d.RemoveParameters(False)
         d.AddParameter("@ProjectKey", u.DBValue(lProjectKey, 0L), 0, 0)
@@ -691,7 +691,7 @@ Partial Public Class Functions
 
     End Function
 
-    Public Function ValidTask(ByVal ProjectKey As Long, ByVal TaskID As String, ByVal Restrict As TaskRestriction, Optional ByVal OverrideIfBlank As Long = -1) As Long
+    Public Function ValidTask(ByVal ProjectKey As Long, ByVal TaskID As String, Optional ByVal Restrict As TaskRestriction = TaskRestriction.NoRestrictions, Optional ByVal OverrideIfBlank As Long = -1) As Long
 
         ' Len treats Nothing as empty, so a missing TaskID returns OverrideIfBlank, while a TaskID
         ' that is not found returns 0.

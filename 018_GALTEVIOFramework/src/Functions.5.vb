@@ -107,7 +107,7 @@ Partial Public Class Functions
     End Function
 
     Public Function ValidProject(ByVal CompanyKey As Long, ByVal ProjectNumber As String, ByVal UserKey As Long,
-                        ByVal ActiveOnly As ProjectActiveStatus,
+                        Optional ByVal ActiveOnly As ProjectActiveStatus = ProjectActiveStatus.ActiveOnly,
                         Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal AccountingType As Long = 1, Optional ByVal ValidateProjectKey As Long = 0) As Long
 
         ' Blank is decided by both inputs. A blank number with a non-zero ValidateProjectKey
@@ -179,7 +179,7 @@ Partial Public Class Functions
     End Function
 
     Public Function ValidProjectGLCompany(ByVal CompanyKey As Long, ByVal ProjectNumber As String, ByVal UserKey As Long, _
-                        ByVal ActiveOnly As ProjectActiveStatus, ByVal GLCompanyKey As Long, _
+                        Optional ByVal ActiveOnly As ProjectActiveStatus = ProjectActiveStatus.ActiveOnly, Optional ByVal GLCompanyKey As Long = 0, _
                         Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal AccountingType As Long = 1) As Long
 
         If Len(ProjectNumber) = 0 Then

@@ -236,7 +236,7 @@ Partial Public Class Functions
     ''' Same contract as ValidClient, but the procedure also receives the GL company, the user and
     ''' the search mode, which default to 0, 0 and "transactions".
     ''' </summary>
-    Public Function ValidClientRestrict(ByVal CompanyKey As Long, ByVal CustomerID As String, ByVal ActiveOnly As Short, Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal GLCompanyKey As Long = 0, Optional ByVal UserKey As Long = 0, Optional ByVal SearchMode As String = "transactions") As Long
+    Public Function ValidClientRestrict(ByVal CompanyKey As Long, ByVal CustomerID As String, Optional ByVal ActiveOnly As Short = 1, Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal GLCompanyKey As Long = 0, Optional ByVal UserKey As Long = 0, Optional ByVal SearchMode As String = "transactions") As Long
 
         If Len(CustomerID) = 0 Then
             Return OverrideIfBlank
@@ -332,7 +332,7 @@ Partial Public Class Functions
     ''' Scoped to the client and optionally to active campaigns. The ID is trimmed and cut to 50
     ''' characters.
     ''' </summary>
-    Public Function ValidCampaign(ByVal CompanyKey As Long, ByVal ClientKey As Long, ByVal CampaignID As String, ByVal ActiveOnly As Short, Optional ByVal OverrideIfBlank As Long = -1) As Long
+    Public Function ValidCampaign(ByVal CompanyKey As Long, ByVal ClientKey As Long, ByVal CampaignID As String, Optional ByVal ActiveOnly As Short = 1, Optional ByVal OverrideIfBlank As Long = -1) As Long
         If Len(CampaignID) = 0 Then
             Return OverrideIfBlank
         Else
@@ -409,7 +409,7 @@ Partial Public Class Functions
         End If
     End Function
 
-    Public Function ValidItem(ByVal CompanyKey As Long, ByVal ItemNameOrID As String, ByVal ItemType As ItemType, Optional ByVal OverrideIfBlank As Long = -1) As Long
+    Public Function ValidItem(ByVal CompanyKey As Long, ByVal ItemNameOrID As String, Optional ByVal ItemType As ItemType = ItemType.All, Optional ByVal OverrideIfBlank As Long = -1) As Long
         ' The blank check runs on the untrimmed string, so a whitespace-only name is not treated
         ' as blank and an empty string reaches the procedure. ItemNameOrID must not be Nothing,
         ' because .Length on Nothing throws.
@@ -433,7 +433,7 @@ Partial Public Class Functions
     ''' The ID is trimmed and cut to 50 characters. Only the procedure's return value is used, so
     ''' any non-positive value becomes 0.
     ''' </summary>
-    Public Function ValidItemID(ByVal CompanyKey As Long, ByVal ItemID As String, ByVal ItemType As ItemType, Optional ByVal OverrideIfBlank As Long = -1) As Long
+    Public Function ValidItemID(ByVal CompanyKey As Long, ByVal ItemID As String, Optional ByVal ItemType As ItemType = ItemType.All, Optional ByVal OverrideIfBlank As Long = -1) As Long
         If Len(ItemID) = 0 Then
             Return OverrideIfBlank
         Else
@@ -450,7 +450,7 @@ Partial Public Class Functions
         End If
     End Function
 
-    Public Function ValidItemRestrict(ByVal CompanyKey As Long, ByVal ItemID As String, ByVal ItemType As ItemType, Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal GLCompanyKey As Long = 0, Optional ByVal UserKey As Long = 0, Optional ByVal SearchMode As String = "transactions") As Long
+    Public Function ValidItemRestrict(ByVal CompanyKey As Long, ByVal ItemID As String, Optional ByVal ItemType As ItemType = ItemType.All, Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal GLCompanyKey As Long = 0, Optional ByVal UserKey As Long = 0, Optional ByVal SearchMode As String = "transactions") As Long
         ' ItemID must not be Nothing. It is sent untrimmed and uncut, unlike ValidItemID, so
         ' surrounding spaces reach the procedure.
         If ItemID.Length = 0 Then
@@ -515,7 +515,7 @@ Partial Public Class Functions
     ''' <summary>
     ''' The ID is trimmed and cut to 50 characters. Any non-positive return value becomes 0.
     ''' </summary>
-    Public Function ValidVendor(ByVal CompanyKey As Long, ByVal VendorID As String, ByVal ActiveOnly As Short, Optional ByVal OverrideIfBlank As Long = -1) As Long
+    Public Function ValidVendor(ByVal CompanyKey As Long, ByVal VendorID As String, Optional ByVal ActiveOnly As Short = 1, Optional ByVal OverrideIfBlank As Long = -1) As Long
         If Len(VendorID) = 0 Then
             Return OverrideIfBlank
         Else
@@ -554,7 +554,7 @@ Partial Public Class Functions
         End If
     End Function
 
-    Public Function ValidVendorRestrict(ByVal CompanyKey As Long, ByVal VendorID As String, ByVal ActiveOnly As Short, Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal GLCompanyKey As Long = 0, Optional ByVal UserKey As Long = 0, Optional ByVal SearchMode As String = "transactions") As Long
+    Public Function ValidVendorRestrict(ByVal CompanyKey As Long, ByVal VendorID As String, Optional ByVal ActiveOnly As Short = 1, Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal GLCompanyKey As Long = 0, Optional ByVal UserKey As Long = 0, Optional ByVal SearchMode As String = "transactions") As Long
         If Len(VendorID) = 0 Then
             Return OverrideIfBlank
         Else
@@ -639,7 +639,7 @@ Partial Public Class Functions
     ''' Blank input returns OverrideIfBlank. UserKey and GLCompanyKey default to 0 and pass through
     ''' DBValue before being sent.
     ''' </summary>
-    Function ValidGLAccount(ByVal CompanyKey As Long, ByVal AccountNumber As String, ByVal AccountType As GLAccountType, ByVal Rollup As Boolean, Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal UserKey As Long = 0, Optional ByVal GLCompanyKey As Long = 0) As Long
+    Function ValidGLAccount(ByVal CompanyKey As Long, ByVal AccountNumber As String, Optional ByVal AccountType As GLAccountType = GLAccountType.All, Optional ByVal Rollup As Boolean = False, Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal UserKey As Long = 0, Optional ByVal GLCompanyKey As Long = 0) As Long
         If Len(AccountNumber) = 0 Then
             Return OverrideIfBlank
         Else

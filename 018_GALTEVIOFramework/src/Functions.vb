@@ -30,7 +30,7 @@ Partial Public Class Functions
 
 #Region "Utility"
 
-    Public Sub logAppHistory(ByVal companyKey As Long, ByVal userKey As Long, ByVal Section As String, ByVal ActionID As String, ByVal ActionKey As Long, ByVal Label As String, ByVal Description As String, ByVal Icon As String, Optional ByVal CustomHTML As Boolean = False, Optional ByVal io As String = "")
+    Public Sub logAppHistory(ByVal companyKey As Long, ByVal userKey As Long, ByVal Section As String, ByVal ActionID As String, ByVal ActionKey As Long, ByVal Label As String, Optional ByVal Description As String = "", Optional ByVal Icon As String = "", Optional ByVal CustomHTML As Boolean = False, Optional ByVal io As String = "")
 
         ' The helper is shared across calls on this instance, so parameters left from an earlier
         ' command are cleared before this one is built.

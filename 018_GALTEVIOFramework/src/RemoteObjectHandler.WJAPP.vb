@@ -304,6 +304,71 @@ Partial Public Class RemoteObjectHandler
             Return d
         End Get
     End Property
+    Protected ReadOnly Property dal As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property Utilities As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected Function GetProjectStatus(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetProjectStatus", CallType.Method, args)
+    End Function
+    Protected Function GetBillingStatusName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetBillingStatusName", CallType.Method, args)
+    End Function
+    Protected Function GetTaskUser(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetTaskUser", CallType.Method, args)
+    End Function
+    Protected Function ValidCampaignByID(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidCampaignByID", CallType.Method, args)
+    End Function
+    ''' <summary>The layout's name, or "" when the key names no layout.</summary>
+    Protected Function GetLayoutName(ByVal layoutKey As Long) As String
+        Dim lookup As New DAL
+        lookup.AddParameter("@LayoutKey", layoutKey)
+        Dim row As DataRow = lookup.ExecuteDataRow(CommandType.Text, "SELECT LayoutName FROM tLayout (nolock) WHERE LayoutKey = @LayoutKey")
+        Return If(row Is Nothing, "", u.OverrideNull(row("LayoutName"), ""))
+    End Function
+    ' The handler's DAL (d) reached without naming it, as parts of the schedule service call it.
+    Protected Sub AddParameter(ParamArray args() As Object)
+        CallByName(d, "AddParameter", CallType.Method, args)
+    End Sub
+    Protected Sub RemoveParameters(ParamArray args() As Object)
+        CallByName(d, "RemoveParameters", CallType.Method, args)
+    End Sub
+    Protected Function ExecNonQuery(ParamArray args() As Object) As Object
+        Return CallByName(d, "ExecNonQuery", CallType.Method, args)
+    End Function
+    Protected ReadOnly Property ReturnValue As Long
+        Get
+            Return d.ReturnValue
+        End Get
+    End Property
+    Protected Sub AddParameterDec(ParamArray args() As Object)
+        CallByName(d, "AddParameterDec", CallType.Method, args)
+    End Sub
+    Protected Function ValidTaskConstraint(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidTaskConstraint", CallType.Method, args)
+    End Function
+    Protected Function getProjectWorkDays(ParamArray args() As Object) As Object
+        Return CallByName(f, "getProjectWorkDays", CallType.Method, args)
+    End Function
+    Protected Function ValidEstimate(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidEstimate", CallType.Method, args)
+    End Function
+    Protected Function ValidEstimateType(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidEstimateType", CallType.Method, args)
+    End Function
+    Protected Function ValidEstimateTemplate(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidEstimateTemplate", CallType.Method, args)
+    End Function
+    Protected Function ValidLaborTaxable(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidLaborTaxable", CallType.Method, args)
+    End Function
     Protected Function LogEvent(ParamArray args() As Object) As Object
         Return CallByName(f, "LogEvent", CallType.Method, args)
     End Function
@@ -507,6 +572,135 @@ Partial Public Class RemoteObjectHandler
     End Function
     Protected Function CopyDefaultDash(ParamArray args() As Object) As Object
         Return CallByName(f, "CopyDefaultDash", CallType.Method, args)
+    End Function
+    Protected ReadOnly Property log As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property logger As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property clevel As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property dbEvents As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property contextsec As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property clsFramework As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property [oF] As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property GLSetup As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property oData As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property qd As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property lm As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property [get] As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property acct As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property ObjectDB As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property lperDB As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected Function getFontList() As DataTable
+        Return f.getFontList()
+    End Function
+    Protected Function getPreference(ByVal companyKey As Long, ByVal setting As String) As Object
+        Return f.GetPreference(companyKey, setting)
+    End Function
+    Protected Function validPurchaseOrder(ParamArray args() As Object) As Object
+        Return CallByName(f, "validPurchaseOrder", CallType.Method, args)
+    End Function
+    Protected Function ValidVendorRestrict(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidVendorRestrict", CallType.Method, args)
+    End Function
+    Protected Function validCurrency(ParamArray args() As Object) As Object
+        Return CallByName(f, "validCurrency", CallType.Method, args)
+    End Function
+    Protected Function ValidMediaEstimate(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidMediaEstimate", CallType.Method, args)
+    End Function
+    Protected Function validPurchaseOrderLineType(ParamArray args() As Object) As Object
+        Return CallByName(f, "validPurchaseOrderLineType", CallType.Method, args)
+    End Function
+    Protected Function ValidGLAccount(ParamArray args() As Object) As Object
+        Return CallByName(f, "ValidGLAccount", CallType.Method, args)
+    End Function
+    ' The forms below take the calls that leave arguments out (", ,"), which a ParamArray cannot.
+    Protected Function ValidProject(ByVal CompanyKey As Long, ByVal ProjectNumber As String, ByVal UserKey As Long,
+                                    Optional ByVal ActiveOnly As ProjectActiveStatus = ProjectActiveStatus.ActiveOnly,
+                                    Optional ByVal OverrideIfBlank As Long = -1, Optional ByVal AccountingType As Long = 1, Optional ByVal ValidateProjectKey As Long = 0) As Long
+        Return f.ValidProject(CompanyKey, ProjectNumber, UserKey, ActiveOnly, OverrideIfBlank, AccountingType, ValidateProjectKey)
+    End Function
+    Protected Function ValidItemRestrict(ByVal CompanyKey As Long, ByVal ItemID As String, Optional ByVal ItemType As ItemType = ItemType.All, Optional ByVal OverrideIfBlank As Long = -1,
+                                         Optional ByVal GLCompanyKey As Long = 0, Optional ByVal UserKey As Long = 0, Optional ByVal SearchMode As String = "transactions") As Long
+        Return f.ValidItemRestrict(CompanyKey, ItemID, ItemType, OverrideIfBlank, GLCompanyKey, UserKey, SearchMode)
+    End Function
+    Protected Sub LogEvent(ByVal companyKey As Long, ByVal userKey As Long, ByVal Entity As String, ByVal EntityKey As Long, ByVal Action As String,
+                           Optional ByVal ProjectKey As Long = 0, Optional ByVal Comments As String = "", Optional ByVal Reference As String = "",
+                           Optional ByVal SourceCompanyID As String = "", Optional ByVal CampaignKey As Long = 0)
+        f.LogEvent(companyKey, userKey, Entity, EntityKey, Action, ProjectKey, Comments, Reference, SourceCompanyID, CampaignKey)
+    End Sub
+    Protected Sub logAppHistory(ByVal companyKey As Long, ByVal userKey As Long, ByVal Section As String, ByVal ActionID As String, ByVal ActionKey As Long,
+                                ByVal Label As String, Optional ByVal Description As String = "", Optional ByVal Icon As String = "",
+                                Optional ByVal CustomHTML As Boolean = False, Optional ByVal io As String = "")
+        f.logAppHistory(companyKey, userKey, Section, ActionID, ActionKey, Label, Description, Icon, CustomHTML, io)
+    End Sub
+    ''' <summary>
+    ''' updateDM for a list the caller holds as Object (parms("lines")): a DataManager is used as it is,
+    ''' anything else is read as the client's ASObject.
+    ''' </summary>
+    Public Function updateDM(ByVal dm As Object, ByVal tableName As String, ByVal primaryKeyField As String,
+                             Optional ByVal insertFunction As DataManager.UpdateMethodCall = Nothing, Optional ByVal updateFunction As DataManager.UpdateMethodCall = Nothing,
+                             Optional ByVal deleteFunction As DataManager.DeleteMethodCall = Nothing, Optional sortInserted As Boolean = False) As Array
+        Dim manager As DataManager = If(TypeOf dm Is DataManager, CType(dm, DataManager), New DataManager(CType(dm, com.TheSilentGroup.Fluorine.ASObject)))
+        Return manager.update(tableName, primaryKeyField, insertFunction, updateFunction, deleteFunction, sortInserted)
     End Function
 
 End Class

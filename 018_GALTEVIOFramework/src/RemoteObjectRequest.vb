@@ -36,7 +36,7 @@ Public Class RemoteObjectRequest
 
     End Sub
 
-    Sub addParam(paramName As String, value As Object)
+    Sub addParam(paramName As String, Optional value As Object = Nothing)
         ' This needs "parameters" to already hold an ASObject. The key-based constructor and
         ' clearParams set it; the empty constructor does not.
         Me.item("parameters")(paramName) = value

@@ -3478,7 +3478,7 @@ Public Class ScheduleMgr
   ' ==== end function UISetProjectOrder ============================================
 
 
-  Public Sub LoadTasksComplete(lProjectKey As Long, iScheduleDirection As Integer)
+  Public Sub LoadTasksComplete(lProjectKey As Long, Optional iScheduleDirection As Integer = 1)
 
     ' Order matters: the views feed LoadTasks, and LoadPredecessors needs the task list and
     ' children. LoadTasks(True) keeps only tasks with ScheduleTask = 1.

@@ -11,7 +11,7 @@ Public Class TaskUserHour
     Private ReadOnly userKey As Long
     Private ReadOnly connectionString As String
 
-    Public Sub New(ByVal application As String, ByVal companyKey As Long, ByVal userKey As Long, ByVal connectionString As String)
+    Public Sub New(ByVal application As String, ByVal companyKey As Long, ByVal userKey As Long, Optional ByVal connectionString As String = "")
         Me.application = application
         Me.companyKey = companyKey
         Me.userKey = userKey

@@ -316,7 +316,7 @@ Partial Public Class Utilities
     ''' Empty or Nothing input gives an empty string. If parsing fails, sErrMsg is added to the
     ''' errors when it is not empty, and the input is returned unchanged.
     ''' </summary>
-    Public Function ToSystemDate(ByVal sValue As String, ByVal sErrMsg As String, Optional ByVal CultureIndex As Integer = -1) As String
+    Public Function ToSystemDate(ByVal sValue As String, Optional ByVal sErrMsg As String = "", Optional ByVal CultureIndex As Integer = -1) As String
         Dim ret As String
         Dim dt As Date
         If IsNothing(sValue) Then Return ""

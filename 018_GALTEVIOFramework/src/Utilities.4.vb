@@ -69,7 +69,7 @@ Partial Public Class Utilities
         Next
 
     End Sub
-    Public Function TableToLocalTime(ByVal dt As DataTable, ByVal fields As String, ByVal index As Long, Optional ByVal userKey As Long = 0, Optional ByVal timeZoneIndexFieldName As String = Nothing) As DataTable
+    Public Function TableToLocalTime(ByVal dt As DataTable, ByVal fields As String, Optional ByVal index As Long = 0, Optional ByVal userKey As Long = 0, Optional ByVal timeZoneIndexFieldName As String = Nothing) As DataTable
         Dim overrideTimeZone As Long = 0
         ' The user's zone is looked up only when no index is passed. It also becomes the fallback
         ' for rows whose zone column is null. When an index is passed, that fallback stays 0.

@@ -495,7 +495,7 @@ Partial Public Class Utilities
     ''' Rewrites diary and activity history text as conversation text in place. The table must have
     ''' an "Action" column.
     ''' </summary>
-    Public Sub ActivityToConversation(ByRef dt As DataTable, ByVal commentField As String)
+    Public Sub ActivityToConversation(ByRef dt As DataTable, Optional ByVal commentField As String = "EntitySubject")
 
         Dim strAction As String
         Dim strComment As String

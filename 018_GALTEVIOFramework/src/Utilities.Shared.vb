@@ -18,6 +18,10 @@ Partial Public Class Utilities
     Public Enum DateDirection
         Newest = 1
         Oldest = 2
+        Down = Newest
+        Up = Oldest
+        Downstream = Newest
+        Upstream = Oldest
     End Enum
 
     Public Enum ValidTypes

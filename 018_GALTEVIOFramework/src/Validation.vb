@@ -6,6 +6,21 @@ Public Class Validation
         AllFields = 0
         HeaderFieldsOnly = 1
         DetailFieldsOnly = 2
+        Header = HeaderFieldsOnly
+        HeaderRow = HeaderFieldsOnly
+        fsHeader = HeaderFieldsOnly
+        headerFields = HeaderFieldsOnly
+        fieldsInFile = HeaderFieldsOnly
+        ROW = HeaderFieldsOnly
+        server = HeaderFieldsOnly
+        Master = HeaderFieldsOnly
+        fsHeaderOnly = HeaderFieldsOnly
+        field = HeaderFieldsOnly
+        Header_Only = HeaderFieldsOnly
+        Document = HeaderFieldsOnly
+        fSimple = HeaderFieldsOnly
+        Schedule = HeaderFieldsOnly
+        Assignments = DetailFieldsOnly
     End Enum
 
     Public Enum ValidationMode

@@ -275,7 +275,7 @@ Public Class WebDAV
     ''' The back-end listing is merged with the file history for the same folder. The history
     ''' lookup uses the caller's path, not the formatted one.
     ''' </summary>
-    Public Function getFolderItems(ByVal path As String, Optional folderID As String = "", Optional ByVal createMissingFolder As Boolean = True, Optional ByVal ignoreGeneralErrors As Boolean = False) As Array
+    Public Function getFolderItems(Optional ByVal path As String = "", Optional folderID As String = "", Optional ByVal createMissingFolder As Boolean = True, Optional ByVal ignoreGeneralErrors As Boolean = False) As Array
         Dim aFolderList As Array = wd.getFolderItems(wd.formatPath(path, folderID), createMissingFolder, ignoreGeneralErrors)
         Dim aFileList As Array = fh.getList(path)
         Return fh.mergeFileInfo(aFolderList, aFileList, "Name", "Type", WebDAV.ITEM_TYPE_RESOURCE)
@@ -344,7 +344,7 @@ Public Class WebDAV
 
         Return wd.deleteFile(wd.formatPath(path, itemID), relativePath)
     End Function
-    Public Function deleteFolder(ByVal path As String, itemID As String, Optional relativePath As Boolean = True) As Boolean
+    Public Function deleteFolder(ByVal path As String, Optional itemID As String = "", Optional relativePath As Boolean = True) As Boolean
         Return wd.deleteFolder(wd.formatPath(path, itemID), relativePath)
     End Function
     Public Function renameFile(ByVal path As String, itemID As String, ByVal newName As String, Optional relativePath As Boolean = True) As Boolean
@@ -451,7 +451,7 @@ Public Class WebDAV
             Return "error"
         End Try
     End Function
-    Public Sub clearReviewFolder(ByVal reviewDeliverableKey As Long, ByVal reviewRoundKey As Long)
+    Public Sub clearReviewFolder(ByVal reviewDeliverableKey As Long, Optional ByVal reviewRoundKey As Long = 0)
         wd.clearReviewFolder(reviewDeliverableKey, reviewRoundKey)
     End Sub
     Public Function generateReviewFile(ByVal reviewDeliverableKey As Long, ByVal reviewRoundKey As Long, ByVal filePath As String _
@@ -576,6 +576,30 @@ Public Class WebDAV
         DORLEMEX_AMAZON_ELEVEN = 101
         DORLEMEX_AMAZON_TWELVE = 102
         INVALID_SERVER = -1
+        WebDAV = DORLEMEX
+        Box = BOX_NET
+        MacLocal = MAC
+        AmazonS3 = AMAZON
+        SharePoint = 103
+        Wasabi = 104
+        WJFile = DORLEMEX_AMAZON_BASE
+        AmazonOne = DORLEMEX_AMAZON_BASE
+        WebDAVRW = DORLEMEX
+        NetGain = 5
+        WebDAVRO = 6
+        XML = 7
+        FileStorageWebservice = 8
+        FileStorageDB = 9
+        Other = 10
+        S3Compatible = 105
+        host = DORLEMEX
+        DropBox_Dev = 11
+        Custom = DORLEMEX_AMAZON_BASE
+        WebDAVBasic = DORLEMEX_AMAZON_BASE
+        OnDemand = DORLEMEX
+        OnPremise = MAC
+        Macserver = MAC
+        Generic = DORLEMEX
     End Enum
     ''' <summary>
     ''' Takes the length of the first run of two or more dots and replaces every occurrence of

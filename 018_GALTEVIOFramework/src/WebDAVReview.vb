@@ -12,6 +12,8 @@ Public Class WebDAVReview
         GENERATE
         UPLOAD
         COMPLETE
+        FINISHED = COMPLETE
+        GET_FILE = 4
     End Enum
     Public Sub New(wd As IReview)
         Me.wd = wd

@@ -59,6 +59,13 @@ Public Enum DefaultAccountType
     AdvanceBilling = 8
     PurchaseDiscounts = 9
     WIPExpense = 10
+    AccountsReceivable = AR
+    AR_Trade = AR
+    AccountPayable = AP
+    Advance_Billing = AdvanceBilling
+    Checking = Cash
+    ExpenseAccount = Expense
+    Billing = Sales
 End Enum
 
 ''' <summary>
@@ -84,6 +91,18 @@ Public Enum GLAccountType
     COGS = 50
     Expenses = 51
     ExpensesOther = 52
+    None = All
+    AccountsReceivable = AR
+    BalanceSheet = 60
+    Balance = BalanceSheet
+    BankAccount = Bank
+    OptCashBank = Bank
+    undefined = -1
+    BankTypes = Bank
+    CreditCardAccount = CreditCard
+    ExpenseType = Expenses
+    CostOfGoodsSold = COGS
+    Expense = Expenses
 End Enum
 
 
@@ -95,18 +114,47 @@ Public Enum TaskRestriction
     NoRestrictions
     BudgetOnly = 2
     VisibleToClient
+    UserCanEnter
+    Billable
+    PurchaseOrder
+    Media
+    Expense
+    OpenTasks
+    Active
+    AssignedOnly
+    ActiveBillableTransactionLevel
+    MoneyJobOnly
+    NoCostOrExpense
+    ActiveAndFuture
+    None = NoRestrictions
+    NotRestricted = NoRestrictions
+    Open = OpenTasks
+    TimeSheet = 16
+    ProForma = 17
+    All = NoRestrictions
+    User = UserCanEnter
+    restrictTask = BudgetOnly
+    LookupOnly = NoRestrictions
+    Any = NoRestrictions
+    AssignedTasksOnly = AssignedOnly
 End Enum
 
 Public Enum RecurringTasks
     AllOccurrences
     ActiveOnly
     ParentOnly
+    OnlyActiveRecurring = ActiveOnly
+    OnlyRecurTasksParent = ParentOnly
 End Enum
 
 Public Enum DisplayStatus
     Hidden = 1
     Minimized
     Maximized
+    closed = Hidden
+    Icon = Hidden
+    Maximize = Maximized
+    Minimize = Minimized
 End Enum
 ''' <summary>
 ''' Members are numbered implicitly from 0 to 10, so inserting one shifts every value after it.
@@ -123,6 +171,18 @@ Public Enum ProjectActiveStatus
     PlanningProject
     NotClosedIncludePlanProj
     ActiveOnlyIncludePlanProj
+    IfOrder
+    Active = ActiveOnly
+    ActiveProjects = ActiveOnly
+    Always = All
+    Anyone = All
+    kOpen = NotClosed
+    NonClosed = NotClosed
+    Expenses = Expense
+    None = All
+    Any = All
+    both = All
+    AllProjects = All
 End Enum
 ''' <summary>
 ''' MiscCost through Billing continue from Labor, taking the values 2 to 6.
@@ -135,6 +195,16 @@ Public Enum ProjectRollupTranType
     Voucher
     PurchaseOrder
     Billing
+    Other
+    BroadcastOrder
+    Invoice = Billing
+    ExpenseEntry = ExpenseReceipt
+    kAllAccrualTransactions = All
+    Time = Labor
+    SaveTime = Labor
+    Fees = Billing
+    syncAll = All
+    rollupFromTask = All
 End Enum
 ''' <summary>
 ''' Employee is 0, so it is also the default value of an unset field.
@@ -143,6 +213,12 @@ Public Enum UserType
     All = -1
     Employee
     Contact
+    None = All
+    AnyUser = All
+    OurCompany = Employee
+    User = 2
+    username = 3
+    Billing = Contact
 End Enum
 ''' <summary>
 ''' All is set to -1 explicitly, so Purchase through ExpenseReport keep the values 0 to 3.
@@ -153,6 +229,16 @@ Public Enum ItemType
     Broadcast
     ExpenseReport
     All = -1
+    Billing = 4
+    Component = 5
+    Service = 6
+    Media = 7
+    Media_Spot = 8
+    None = All
+    Inventory = 9
+    ExpenseType = 10
+    Undefined = All
+    Expense = ExpenseReport
 End Enum
 Friend Enum SignatureTypes
     HMACSHA1

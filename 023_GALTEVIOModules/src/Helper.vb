@@ -120,4 +120,35 @@ Friend Module Helper
         Return Forward("XMLAppendChildXML", args)
     End Function
 
+    Public Function getEncryptedAuthToken(ByVal ParamArray args() As Object) As Object
+        Return Forward("getEncryptedAuthToken", args)
+    End Function
+
+    Public Function parseAuth(ByVal auth As String, ByRef userKey As Long, ByRef companyKey As Long, Optional ByVal legacy As Boolean = False) As Boolean
+        If _utilities Is Nothing Then _utilities = New GALTEVIO.Framework.Utilities
+        Return _utilities.parseAuth(auth, userKey, companyKey, legacy)
+    End Function
+
+    Public Function FileExists(ByVal ParamArray args() As Object) As Object
+        Return Forward("FileExists", args)
+    End Function
+
+    Public Function ToLocalDate(ByVal ParamArray args() As Object) As Object
+        Return Forward("ToLocalDate", args)
+    End Function
+
+    ''' <summary>Each non-blank item of a delimited list (e.g. "12,40") as both key and value; repeats count once.</summary>
+    Public Function DelimitedListToHashTable(ByVal list As String, ByVal delimiter As String) As Hashtable
+        Dim ht As New Hashtable
+        For Each item As String In If(list, "").Split(New String() {delimiter}, StringSplitOptions.RemoveEmptyEntries)
+            item = item.Trim
+            If item.Length > 0 AndAlso Not ht.ContainsKey(item) Then ht.Add(item, item)
+        Next
+        Return ht
+    End Function
+
+    Public Function MimeType(ByVal ParamArray args() As Object) As Object
+        Return Forward("MimeType", args)
+    End Function
+
 End Module

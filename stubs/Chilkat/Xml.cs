@@ -116,6 +116,13 @@ namespace Chilkat
             return node == null ? null : new Xml(node);
         }
 
+        /// <summary>The text of the first child with the tag, or null when there is none.</summary>
+        public string GetChildContent(string tag)
+        {
+            var child = FindChild(tag);
+            return child == null ? null : child.Content;
+        }
+
         public string GetXml() { return _element.OuterXml; }
     }
 }

@@ -1,6 +1,8 @@
 // Stands in for Winnovative's HtmlToPdfConverter: writes the text of the HTML (header, body, footer) as a plain PDF; it lays out no HTML.
 using System.Collections.Generic;
 using System.IO;
+using System.Net;
+using System.Text;
 
 namespace Winnovative
 {
@@ -42,6 +44,26 @@ namespace Winnovative
             if (page.ShowFooter)
                 PdfFooterOptions.Elements.ForEach(x => lines.AddRange(HtmlText.Lines(x.HtmlString)));
             File.WriteAllBytes(outputFilePath, TextPdf.Write(lines, PdfDocumentOptions));
+        }
+
+        /// <summary>
+        /// Fetches the page at the URL and writes it as ConvertHtmlToFile does, returning the PDF's bytes.
+        /// </summary>
+        public byte[] ConvertUrl(string url)
+        {
+            string html;
+            using (var client = new WebClient { Encoding = Encoding.UTF8 })
+                html = client.DownloadString(url);
+            string path = Path.GetTempFileName();
+            try
+            {
+                ConvertHtmlToFile(html, url, path);
+                return File.ReadAllBytes(path);
+            }
+            finally
+            {
+                File.Delete(path);
+            }
         }
     }
 }

@@ -14,5 +14,7 @@ namespace Winnovative
         public string BaseUrl { get; private set; }
 
         public int HtmlViewerWidth { get; set; }
+
+        public bool FitHeight { get; set; }
     }
 }

@@ -22,5 +22,9 @@ namespace Winnovative
         public bool ShowHeader { get; set; }
 
         public bool ShowFooter { get; set; }
+
+        public bool TableHeaderRepeatEnabled { get; set; }
+
+        public float BottomSpacing { get; set; }
     }
 }

@@ -10,5 +10,9 @@ namespace Winnovative
         public List<HtmlToPdfVariableElement> Elements { get; } = new List<HtmlToPdfVariableElement>();
 
         public void AddElement(HtmlToPdfVariableElement element) => Elements.Add(element);
+
+        public List<LineElement> Lines { get; } = new List<LineElement>();
+
+        public void AddElement(LineElement element) => Lines.Add(element);
     }
 }

@@ -6,6 +6,7 @@ namespace nsoftware.InEBank
         batChecking,
         batSavings,
         batMoneyMarket,
-        batCreditLine
+        batCreditLine,
+        atChecking = batChecking
     }
 }

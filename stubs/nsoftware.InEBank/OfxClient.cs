@@ -30,6 +30,9 @@ namespace nsoftware.InEBank
         /// <summary>The OFX data last read (no bank sends any here).</summary>
         protected string OfxData = "";
 
+        /// <summary>The OFX data last received or read.</summary>
+        public string OFXResponse { get { return OfxData; } }
+
         /// <summary>Writes the OFX data last received or read to a file.</summary>
         public void WriteOFXDataFile(string path) { System.IO.File.WriteAllText(path, OfxData); }
 

@@ -44,7 +44,8 @@ namespace nsoftware.InEBank
                     CheckNumber = Value(t, "CHECKNUM"),
                     Name = name,
                     PayeeName = name,
-                    Memo = Value(t, "MEMO")
+                    Memo = Value(t, "MEMO"),
+                    Aggregate = m.Value
                 });
             }
             return list;

@@ -12,5 +12,7 @@ namespace nsoftware.InEBank
         public string TypeDescription { get; set; } = "";
         public string CheckNumber { get; set; } = "";
         public string PayeeName { get; set; } = "";
+        /// <summary>The whole STMTTRN element of the line, as the statement gave it.</summary>
+        public string Aggregate { get; set; } = "";
     }
 }

@@ -30,11 +30,11 @@ Public Class CanadianACHFile
         ' and saved in this constructor, so each construction uses up a number even if loadData
         ' later fails.
         fileSequenceNumber = session.getValue("fileSequenceNumber", 1, "CanadianACH")
-        textFormat = IIf(OverrideBlank(options.Item("allCaps"), False), DataFormat.reg, DataFormat.str)
+        textFormat = IIf(u.OverrideBlank(options.Item("allCaps"), False), DataFormat.ALL_CAPS, DataFormat.NONE)
 
         tomorrow = DateAdd(DateInterval.Day, 1, Today)
-        saturdayBusiness = OverrideBlank(options.Item("saturdayBusiness"), False)
-        cpaCode = OverrideBlank(options.Item("cpaCode"), 460)
+        saturdayBusiness = u.OverrideBlank(options.Item("saturdayBusiness"), False)
+        cpaCode = u.OverrideBlank(options.Item("cpaCode"), 460)
 
         'Move it to Monday if necessary
         Select Case tomorrow.DayOfWeek
@@ -57,29 +57,29 @@ Public Class CanadianACHFile
 
         'Record Type H Header
         addField(1, 1, "Record Type", , , "H")
-        addField(2, 11, "Originator ID Number", True, , "ACHID", , , FieldAlignment.Left, DataFormat.reg)
+        addField(2, 11, "Originator ID Number", True, True, "ACHID", , , FieldAlignment.Left, DataFormat.ALL_CAPS)
         addField(12, 12, "Payment Type", , , "C")
         addField(13, 15, "CPA Code", , , cpaCode)
-        addField(16, 21, "Payment Due Date", , , tomorrow, , , , DataFormat.YYMMDDnumber)
-        addField(22, 36, "Originator Short Name", True, , "CompanyName", , " ", FieldAlignment.Left, textFormat)
-        addField(37, 45, "Financial Institution ID/Transit Number for returned payments ", True, , "BankRoutingNumber")
-        addField(46, 57, "Account Number for returned payments", True, , "BankAccountNumber")
+        addField(16, 21, "Payment Due Date", , , tomorrow, , , , DataFormat.DATE_YYMMDD)
+        addField(22, 36, "Originator Short Name", True, True, "CompanyName", , " ", FieldAlignment.Left, textFormat)
+        addField(37, 45, "Financial Institution ID/Transit Number for returned payments ", True, True, "BankRoutingNumber")
+        addField(46, 57, "Account Number for returned payments", True, True, "BankAccountNumber")
         addField(58, 61, "File Creation Number", , , fileSequenceNumber.ToString(), , 0, FieldAlignment.Right)
         addField(62, 80, "Filler", , , "")
 
         'Record Type D Detail
         addField(1, 1, "Record Type", , , "D", 2)
-        addField(2, 24, "Payor/Payee Name", True, , "VendorName", 2, , , textFormat)
-        addField(25, 30, "Payment Due Date", , , tomorrow, 2, , , DataFormat.YYMMDD)
+        addField(2, 24, "Payor/Payee Name", True, True, "VendorName", 2, , , textFormat)
+        addField(25, 30, "Payment Due Date", , , tomorrow, 2, , , DataFormat.DATE_YYMMDD)
         addField(31, 49, "Originator Reference Number", False, True, "CheckNumber", 2, , , textFormat)
-        addField(50, 58, "Financial Institution ID and Transit Number ", True, , "BankRoutingNumber", 2)
-        addField(59, 70, "Payor/Payee Account Number", True, , "BankAccountNumber", 2)
-        addField(71, 80, "Payment Amount", , , "PaymentAmount", 2, 0, FieldAlignment.Right, DataFormat.money)
+        addField(50, 58, "Financial Institution ID and Transit Number ", True, True, "BankRoutingNumber", 2)
+        addField(59, 70, "Payor/Payee Account Number", True, True, "BankAccountNumber", 2)
+        addField(71, 80, "Payment Amount", , True, "PaymentAmount", 2, 0, FieldAlignment.Right, DataFormat.NUMERIC_ONLY)
 
         'Record Type T Trailer
         addField(1, 1, "Record Type", , , "T", 4)
-        addField(2, 9, "Total Number of Payments", True, , "EntryCount", 4, 0, FieldAlignment.Right)
-        addField(10, 23, "Total Value of Payments", True, , "DebitAmountSum", 4, 0, FieldAlignment.Right, DataFormat.money)
+        addField(2, 9, "Total Number of Payments", True, True, "EntryCount", 4, 0, FieldAlignment.Right)
+        addField(10, 23, "Total Value of Payments", True, True, "DebitAmountSum", 4, 0, FieldAlignment.Right, DataFormat.NUMERIC_ONLY)
         addField(24, 80, "Filler", , , "", 4)
 
         fileSequenceNumber += 1
@@ -124,8 +124,8 @@ Public Class CanadianACHFile
             For Each rowTemp In records.Rows()
                 rowCount += 1
                 row = New ASObject
-                row("BankRoutingNumber") = Decrypt(rowTemp.Item("BankRoutingNumber"))
-                row("BankAccountNumber") = Decrypt(rowTemp.Item("BankAccountNumber"))
+                row("BankRoutingNumber") = u.Decrypt(rowTemp.Item("BankRoutingNumber"))
+                row("BankAccountNumber") = u.Decrypt(rowTemp.Item("BankAccountNumber"))
                 row("VendorName") = rowTemp.Item("VendorName")
                 ' Payment key 123 becomes "ACH_123", which has to fit in the 19-character field at
                 ' positions 31 to 49.
@@ -137,7 +137,7 @@ Public Class CanadianACHFile
             Next
             ' The count covers detail rows only, not the header.
             rowFileTotals.Add("EntryCount", rowCount)
-            rowFileTotals.Add("DebitAmountSum", totalAmount)
+            rowFileTotals.Add("DebitAmountSum", Format(totalAmount, "0.00"))
             addRow(4, rowFileTotals)
         Catch ex As Exception
             appendError("There was a problem creating the ACH file")

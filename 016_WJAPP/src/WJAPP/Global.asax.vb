@@ -62,13 +62,13 @@ Public Class [Global]
 			Dim webConfig As System.Configuration.Configuration = _
 				webconfigContexIn
 			' The key is added only when it is missing, so a value already set in web.config is
-			' kept.
+			' kept, and the file is saved only then.
 			If webConfig.AppSettings.Settings("aspnet:MaxHttpCollectionKeys") Is Nothing Then
 				'Add <add key="aspnet:MaxHttpCollectionKeys" value="10000"></add> under <appSettings> and has access to modify file
 				webConfig.AppSettings.Settings.Add("aspnet:MaxHttpCollectionKeys", "10000")
+				'Save Values
+				webConfig.Save(System.Configuration.ConfigurationSaveMode.Modified)
 			End If
-			'Save Values
-			webConfig.Save(System.Configuration.ConfigurationSaveMode.Modified)
 			webConfig = Nothing
 		Catch ex As Exception
 			LogError("Error updating Web.config for aspnet:MaxHttpCollectionKeys: " & ex.Message)

@@ -13,9 +13,9 @@ Namespace WJAPP
 
             ' this code was taken from AuthCallback because we already decrypt the Key (link) parameter 
             '
-            If (OverrideBlank(Request.QueryString("link")).Length > 0) Then
+            If (u.OverrideBlank(Request.QueryString("link")).Length > 0) Then
 
-                Dim uparams As String = u.Decrypt(OverrideBlank(Request.QueryString("link")), True, False)
+                Dim uparams As String = u.Decrypt(u.OverrideBlank(Request.QueryString("link")), True, False)
                 Dim url As String = f.getUrl(uparams)
                 Response.Redirect(url)
 
@@ -26,21 +26,21 @@ Namespace WJAPP
                 ' page based on an ID that was previously encrypted and put into an 
                 ' email (ProjectRequest).  
                 '
-                If (OverrideBlank(Request.QueryString("key")).Length < 1) Then
+                If (u.OverrideBlank(Request.QueryString("key")).Length < 1) Then
                     Response.StatusCode = 400
                     Response.Write("Requried field KEY missing")
                     Response.End()
                     Throw New HttpException(400, "Requried field Key missing")
 
-                ElseIf (OverrideBlank(Request.QueryString("aid")).Length < 1) Then
+                ElseIf (u.OverrideBlank(Request.QueryString("aid")).Length < 1) Then
                     Response.StatusCode = 400
                     Response.Write("Requried field aid missing")
                     Response.End()
                     Throw New Exception("Requried field AID missing")
 
                 Else
-                    Dim recordid As Long = CLng(API.APIBase.Decrypt(OverrideBlank(Request.QueryString("key"))))
-                    Dim aid As String = OverrideBlank(Request.QueryString("aid"))
+                    Dim recordid As Long = CLng(API.APIBase.Decrypt(u.OverrideBlank(Request.QueryString("key"))))
+                    Dim aid As String = u.OverrideBlank(Request.QueryString("aid"))
                     Response.Redirect("default.aspx?aid=" & aid & "&k=" & recordid)
 
                 End If

@@ -23,7 +23,7 @@ Partial Class siteTest
         If u.OverrideBlank(Request.QueryString("Version"), 0) = 1 Then
             Response.Write(System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString & "    /    " & System.Web.HttpRuntime.ClrInstallDirectory)
             Response.Write("<br>")
-            Response.Write(My.Computer.Info.OSFullName.ToString & "    /    " & My.Computer.Info.OSVersion.ToString & "    /    " & My.Computer.Info.OSPlatform)
+            Response.Write(My.MyWebExtension.Computer.Info.OSFullName.ToString & "    /    " & My.MyWebExtension.Computer.Info.OSVersion.ToString & "    /    " & My.MyWebExtension.Computer.Info.OSPlatform)
             Response.Write("<br>")
             Response.Write(Request.ServerVariables("SERVER_SOFTWARE"))
         End If

@@ -1584,7 +1584,7 @@ Namespace Common
         ''' gives that owner's address, or systemEmail when it is blank. No rows give systemEmail.
         ''' Example: keys "12|15" become "12,15", and two owner rows give userEmail.
         ''' </summary>
-        Protected Function getFromAddress(ByVal roundKeys As String, ByVal userEmail As String, ByVal systemEmail As String) As String
+        Protected Function getFromAddress(ByVal roundKeys As String, ByVal userEmail As String, Optional ByVal systemEmail As String = "") As String
             Dim result As String = systemEmail
 
             d.RemoveParameters()

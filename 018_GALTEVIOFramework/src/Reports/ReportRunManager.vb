@@ -38,6 +38,7 @@ Public Class ReportRunManager
         CSV_DATA_ONLY = 8
         CSV = 9
         TEXT = 10
+        Threads = 11
 
     End Enum
 

@@ -79,7 +79,7 @@ Namespace Sync
         Public Const MODE_ADDRESS_OTHER As Integer = 3
 
 
-        Public Sub init(ByVal userKey As Long, ByVal companyKey As Long, ByVal timeZoneIndex As Integer, ByVal application As String, ByVal con As Object, ByVal add As Object, Optional ByVal userTZIndx As Long = 0)
+        Public Sub init(ByVal userKey As Long, ByVal companyKey As Long, ByVal timeZoneIndex As Integer, ByVal application As String, ByVal con As Object, Optional ByVal add As Object = Nothing, Optional ByVal userTZIndx As Long = 0)
             d = New DAL
             clearErrors()
 

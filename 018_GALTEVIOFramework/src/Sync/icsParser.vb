@@ -86,6 +86,8 @@ Public Class icsParser
 	Public Enum PARSER_COMPONENT
 		DDAY = 1
 		EW = 2
+		NDO = DDAY
+		Root = EW
 	End Enum
 
 End Class

@@ -260,7 +260,7 @@ Public Class ActivationHistory
         If initRequest(request) Then
             Dim folder As ASObject = CType(parms.Item("folder"), ASObject)
             Dim f As New Framework.Functions
-            Dim dav As New WebDAV(userKey, companyKey, HttpContext.Current.Server, response, f.GetWebDAVServerOptions(companyKey).optionsString)
+            Dim dav As New Framework.WebDAV(userKey, companyKey, HttpContext.Current.Server, response, f.GetWebDAVServerOptions(companyKey).optionsString)
 
             response.Item("size") = u.Round((dav.getAttachmentFolderSize(u.OverrideBlank(folder.Item("Name"))) / 1048576), 2)
 
@@ -292,7 +292,7 @@ Public Class ActivationHistory
                 f.DeleteAttachment(alAttachmentKey, companyKey, userKey)
             Else
                 u.logDebug(vbCrLf & "Delete Attachment from Activation History. Path: " & msPath & vbCrLf & "UserKey: " & vbCrLf & userKey.ToString & vbCrLf + vbCrLf)
-                Dim dav As New WebDAV(userKey, companyKey, HttpContext.Current.Server, response, f.GetWebDAVServerOptions(companyKey).optionsString)
+                Dim dav As New Framework.WebDAV(userKey, companyKey, HttpContext.Current.Server, response, f.GetWebDAVServerOptions(companyKey).optionsString)
                 dav.deleteFolder(dav.pathEndsWith(dav.webDAVServerURL, False) & "attachments/" & msPath)
 
             End If
@@ -310,7 +310,7 @@ Public Class ActivationHistory
                 Dim lReviewKey As Long = u.OverrideBlank(deliverable.Item("ReviewRoundKey"), 0)
                 Dim f As New Framework.Functions
                 u.logDebug(vbCrLf & "Delete Deliverable from Activation History. DeliverableKey: " & lDeliverableKey & vbCrLf & "RoundKey: " & lReviewKey & vbCrLf & "UserKey: " & vbCrLf & userKey.ToString & vbCrLf + vbCrLf)
-                Dim dav As New WebDAV(userKey, companyKey, HttpContext.Current.Server, response, f.GetWebDAVServerOptions(companyKey).optionsString)
+                Dim dav As New Framework.WebDAV(userKey, companyKey, HttpContext.Current.Server, response, f.GetWebDAVServerOptions(companyKey).optionsString)
                 Dim bDeleted As Boolean = dav.deleteFolder(dav.pathEndsWith(dav.webDAVServerURL, False) & "reviews/" & lDeliverableKey & "/" & lReviewKey)
                 If bDeleted Then
                     d.ExecNonQuery(CommandType.Text, "UPDATE tReviewRound SET FilesDeleted = 1 WHERE ReviewRoundKey = " & lReviewKey.ToString, True)

@@ -61,7 +61,7 @@ Public Class Employee
 
             tables = filterKeys.ToArray()
 
-            Dim cf As New CustomFields()
+            Dim cf As New Framework.CustomFields()
             cf.getData(data, "Employees", getDataSet.Tables(0), "UserKey", , companyKey)
         Catch ex As Exception
             appendError(ex.Message, "row", "", "")
@@ -158,7 +158,7 @@ Public Class Employee
         Dim addresses As ASObject = CType(dataItem("addresses"), ASObject)
         Dim glCompanies As Array = CType(IIf(dataItem("glCompanies") Is Nothing, dataItem("user")("glCompanies"), dataItem("glCompanies")), Array)
         Dim assignments As ASObject = CType(dataItem("projectAssignments"), ASObject)
-        Dim cf As New CustomFields()
+        Dim cf As New Framework.CustomFields()
 
         Try
             key = updateUser(user)
@@ -1063,7 +1063,7 @@ Public Class Employee
     Public Function updateRates(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
 
-        Dim updateStr As String = "UPDATE tAssignment SET HourlyRate = " & Val(parms("Rate")).ToString(Globalization.CultureInfo.InvariantCulture) & " WHERE ProjectKey IN (" & safeKeyList(parms("Keys")) & ") " & " and UserKey = @UserKey"
+        Dim updateStr As String = "UPDATE tAssignment SET HourlyRate = " & Val(parms("Rate")).ToString(System.Globalization.CultureInfo.InvariantCulture) & " WHERE ProjectKey IN (" & safeKeyList(parms("Keys")) & ") " & " and UserKey = @UserKey"
         d.RemoveParameters(False)
         d.AddParameter("@UserKey", u.OverrideBlank(parms("UserKey"), 0))
         d.ExecNonQuery(CommandType.Text, updateStr, True)

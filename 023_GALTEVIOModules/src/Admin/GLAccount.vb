@@ -27,7 +27,7 @@ Namespace Admin
                 .validLength("NextCheckNumber", 100)
                 .setEntityKey("AccountType", f.ValidGLAccountType(.getFieldValue("AccountType")))
                 .setEntityKey("AccountTypeCash", f.ValidGLAccountType(.getFieldValue("AccountTypeCash")))
-                .setEntityKey("ParentAccountKey", f.ValidGLAccount(.companyKey, .getFieldValue("ParentAccountKey"), ApplicationSpecific.GL_ACCOUNT_TYPE.DEFAULT, True, -1, 0, 0))
+                .setEntityKey("ParentAccountKey", f.ValidGLAccount(.companyKey, .getFieldValue("ParentAccountKey"), GLAccountType.All, True, -1, 0, 0))
                 .setEntityKey("VendorKey", f.ValidVendor(.companyKey, .getFieldValue("VendorKey")))
                 .validBoolean("PayrollExpense")
                 .validBoolean("FacilityExpense")
@@ -720,7 +720,7 @@ Namespace Admin
                 End If
 
             Catch ex As Exception
-                Dim fileName As String = CType(GALTEVIO.u.UniqueName(companyKey.ToString()), String)
+                Dim fileName As String = CType(u.UniqueName(companyKey.ToString()), String)
                 Try
                     If accountType = 23 Then
                         ccStatement.WriteOFXDataFile(u.EndsWith(HttpContext.Current.Server.MapPath("report_files"), "\") & fileName & ".html")

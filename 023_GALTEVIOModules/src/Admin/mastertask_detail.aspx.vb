@@ -192,7 +192,7 @@ Public Class mastertask_detail
 		mlTaskAssignmentTypeKey = 0
 		mlCustomFieldKey = 0
 		mlFieldSetKey = 0
-		moCF = New CustomFields
+		moCF = New Controls.CustomFields
 		' 2 is Medium in PriorityDD.
 		miPriority = 2
 	End Sub

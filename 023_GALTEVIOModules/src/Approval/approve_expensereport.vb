@@ -47,7 +47,7 @@ Namespace Approval
             mlExpenseEnvelopeKey = OverrideBlank(QS("ExpenseEnvelopeKey"), 0)
 
             ' Check Security
-            f.platinumRedirect(s.CompanyKey, Response, Framework.Functions.redirectEntity.ExpenseEnvelope, mlExpenseEnvelopeKey)
+            f.platinumRedirect(s.CompanyKey, Response, Framework.Functions.redirectEntity.Expense, mlExpenseEnvelopeKey)
 
             If Not IsPostBack Then
                 mbMobile = OverrideBlank(Request.QueryString("mobile"), OverrideBlank(QS("mobile"), 0)) <> 0

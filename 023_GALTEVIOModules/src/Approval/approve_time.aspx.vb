@@ -53,7 +53,7 @@ Partial Public Class approve_time
 
       Else
         ' check for mobile update
-        f.platinumRedirect(s.CompanyKey, Response, Functions.redirectEntity.TimeSheet, mlTimeSheetKey, True)
+        f.platinumRedirect(s.CompanyKey, Response, Functions.redirectEntity.Time, mlTimeSheetKey, True)
         ' end mobile check
         GetData()
         mbAddMode = False

@@ -771,6 +771,22 @@ Partial Class chargebackbatch_detail
     End If
   End Sub
 
+  ' The company's Chargebacks folder under FileRoot, as CheckExportFileExists builds it.
+  Private Function ExportRootDirectory() As String
+    Dim sPath As String = u.GetAppSetting("FileRoot")
+    If Not sPath.EndsWith("\") Then sPath &= "\"
+    Return sPath & s.Session("LoggedCompanyKey") & "\Chargebacks\"
+  End Function
+
+  Private Sub CreateExportRootDirectory()
+    IO.Directory.CreateDirectory(ExportRootDirectory())
+  End Sub
+
+  ' The batch's own folder, which GenerateExportFile writes Chargebacks_<batch>.DAT into.
+  Private Sub CreateExportDirectory()
+    IO.Directory.CreateDirectory(ExportRootDirectory() & CStr(mlCBBatchKey))
+  End Sub
+
   Private Function ExportFile(ByVal dv As DataView, ByVal sPath As String, ByVal dteAccountingDate As Date) As Integer
     Dim sSQL As String = ""
     Dim drv As DataRowView

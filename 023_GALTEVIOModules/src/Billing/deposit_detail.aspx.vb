@@ -158,7 +158,7 @@ Public Class deposit_detail
 
         If mbAddMode Then
             Required(msGLAccountNumber, "A GL Account number is required")
-            mlGLAccountKey = f.ValidGLAccount(mlCompanyKey, msGLAccountNumber, GLAccountType.BankTypes, False, -1, s.UserKey, 0)
+            mlGLAccountKey = f.ValidGLAccount(mlCompanyKey, msGLAccountNumber, GALTEVIO.Framework.GLAccountType.BankTypes, False, -1, s.UserKey, 0)
             If mlGLAccountKey = 0 Then u.ErrorAdd("The GL account number is not a valid bank account number")
         End If
 

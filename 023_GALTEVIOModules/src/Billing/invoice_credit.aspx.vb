@@ -516,7 +516,7 @@ Public Class invoice_credit
 
     Private Sub Print()
         AddParam("InvoiceKeys", CStr(mlInvoiceKey))
-        RunDORLEMEXReport(New Reports.StandardReports.BillingInvoice, True)
+        RunDORLEMEXReport(New GALTEVIO.Reports.StandardReports.BillingInvoice, True)
     End Sub
 
 

@@ -88,18 +88,18 @@ Partial Class worksheet_tm_popup
     UsingCalendar = True
     InitPage()
     miTaskLookupRestrict = Framework.TaskRestriction.AssignedTasksOnly
-    mbUseBillingTitles = moSession.Session("UseBillingTitles", False)
+    mbUseBillingTitles = s.Session("UseBillingTitles", False)
 
     mlBillingKey = OverrideBlank(QS("BillingKey", False), 0)
 
     mbUseCustomTransfers = Me.UseCustomTransfers()
-    mbAllowTransferDate = moSession.Session("AllowTransferDate", True)
+    mbAllowTransferDate = s.Session("AllowTransferDate", True)
 
     If Not IsPostBack Then
       Me.GetWorksheet()
       msEntity = OverrideBlank(QS("Entity", False))
       mlEntityKey = OverrideBlank(QS("EntityKey", False), 0)
-      mlUserKey = moSession.Session("LoggedUserKey", 0)
+      mlUserKey = s.Session("LoggedUserKey", 0)
       msSort = "TransactionDate"
       msKeys = ""
       mdBillPercent = 100
@@ -137,7 +137,7 @@ Partial Class worksheet_tm_popup
           If ErrorCount = 0 Then ProcessWorkSheet()
         Case "Process Transfer Costs"
           If Required(msToProjectNumber, "You must select a project to transfer the costs to") Then
-            mlToProjectKey = ValidProjectGLCompany(moSession.Session("LoggedCompanyKey", 0), msToProjectNumber, moSession.Session("LoggedUserKey", 0), , mlGLCompanyKey)
+            mlToProjectKey = f.ValidProjectGLCompany(s.Session("LoggedCompanyKey", 0), msToProjectNumber, s.Session("LoggedUserKey", 0), , mlGLCompanyKey)
             If mlToProjectKey = 0 Then ErrorAdd("The project you selected to transfer costs to is not valid")
             If mlToProjectKey = -1 Then ErrorAdd("The GL company on the project to transfer costs to is invalid")
           End If
@@ -157,10 +157,10 @@ Partial Class worksheet_tm_popup
       End Select
       Me.GetWorksheet()
     End If
-    If IsPostBack Then moSession.SetValue("ListUsePaging", OverrideBlank(Request.Form("ListUsePaging"), 0), False)
+    If IsPostBack Then s.SetValue("ListUsePaging", OverrideBlank(Request.Form("ListUsePaging"), 0), False)
     If Not mbUseBillingTitles Then PageList.RemoveItem("title")
     PageList.CurrentPage = OverrideBlank(Request.Form("PagePosition"), 1)
-    PageList.UsePaging = moSession.Session("ListUsePaging", False)
+    PageList.UsePaging = s.Session("ListUsePaging", False)
     Me.GetList()
     GetSummaryInfo()
 
@@ -194,9 +194,9 @@ Partial Class worksheet_tm_popup
     Dim sSQL As String = BuildSQL()
     Dim dv As DataView
 
-    moDBO.RemoveParameters(False)
-    dv = moDBO.ExecuteDataView(CommandType.Text, sSQL)
-    If moDBO.Populated Then
+    d.RemoveParameters(False)
+    dv = d.ExecuteDataView(CommandType.Text, sSQL)
+    If d.Populated Then
       msKeys = PackKeys(dv)
     End If
 
@@ -205,7 +205,7 @@ Partial Class worksheet_tm_popup
     g.ShowTotals = True
     PageList.Group = g
 
-    PageList.s = moSession
+    PageList.s = s
     PageList.Theme = mlTheme
     PageList.DataSource = dv
     DataBind()
@@ -219,11 +219,11 @@ Partial Class worksheet_tm_popup
 
     Select Case msEntity
       Case "Task"
-        moDBO.RemoveParameters(False)
-        moDBO.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
-        moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-        mdvSum = moDBO.ExecuteDataView("sptBillingGetTaskSummary")
-        If moDBO.Populated Then
+        d.RemoveParameters(False)
+        d.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
+        d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+        mdvSum = d.ExecuteDataView("sptBillingGetTaskSummary")
+        If d.Populated Then
           mdvSum.Table.Columns.Add("AmountBilled", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountToBeBilled", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountVariance", Type.GetType("System.Double"))
@@ -291,11 +291,11 @@ Partial Class worksheet_tm_popup
         End If
 
       Case "Service"
-        moDBO.RemoveParameters(False)
-        moDBO.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
-        moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-        mdvSum = moDBO.ExecuteDataView("sptBillingGetServiceSummary")
-        If moDBO.Populated Then
+        d.RemoveParameters(False)
+        d.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
+        d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+        mdvSum = d.ExecuteDataView("sptBillingGetServiceSummary")
+        If d.Populated Then
           mdvSum.Table.Columns.Add("EstimatedHours", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("EstimatedLabor", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountVariance", Type.GetType("System.Double"))
@@ -334,11 +334,11 @@ Partial Class worksheet_tm_popup
         End If
 
       Case "Title"
-        moDBO.RemoveParameters(False)
-        moDBO.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
-        moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-        mdvSum = moDBO.ExecuteDataView("sptBillingGetTitleSummary")
-        If moDBO.Populated Then
+        d.RemoveParameters(False)
+        d.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
+        d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+        mdvSum = d.ExecuteDataView("sptBillingGetTitleSummary")
+        If d.Populated Then
           mdvSum.Table.Columns.Add("EstimatedHours", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("EstimatedLabor", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountVariance", Type.GetType("System.Double"))
@@ -377,11 +377,11 @@ Partial Class worksheet_tm_popup
         End If
 
       Case "Expense"
-        moDBO.RemoveParameters(False)
-        moDBO.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
-        moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-        mdvSum = moDBO.ExecuteDataView("sptBillingGetExpenseSummary")
-        If moDBO.Populated Then
+        d.RemoveParameters(False)
+        d.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
+        d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+        mdvSum = d.ExecuteDataView("sptBillingGetExpenseSummary")
+        If d.Populated Then
           mdvSum.Table.Columns.Add("EstimatedExpenses", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountVariance", Type.GetType("System.Double"))
           For Each mrowSum In mdvSum
@@ -530,9 +530,9 @@ Partial Class worksheet_tm_popup
   End Function
 
   Private Sub GetWorksheet()
-    moDBO.RemoveParameters(False)
-    moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-    moBillingRow = moDBO.ExecuteDataRow("sptBillingGet")
+    d.RemoveParameters(False)
+    d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+    moBillingRow = d.ExecuteDataRow("sptBillingGet")
 
     mlBillingID = OverrideNull(moBillingRow("BillingID"), 0)
     msClientID = OverrideNull(moBillingRow("ClientID"), "")
@@ -578,7 +578,7 @@ Partial Class worksheet_tm_popup
       End If
     Next
 
-    If bLabor Or moSession.RequireTasks Then
+    If bLabor Or s.RequireTasks Then
       If Len(msToTaskID) = 0 Then ErrorAdd("You must select a task to transfer the costs to")
     End If
 
@@ -598,7 +598,7 @@ Partial Class worksheet_tm_popup
         If bExpense Then sDetailType = "tMiscCost"
         If bLabor Then sDetailType = "tTime"
       End If
-      mlToTaskKey = ValidTaskIDPercentComplete(sDetailType, 0, "", mlToProjectKey, msToTaskID, moSession.UserKey, -1)
+      mlToTaskKey = f.ValidTaskIDPercentComplete(sDetailType, 0, "", mlToProjectKey, msToTaskID, s.UserKey, -1)
 
       If mlToTaskKey <= 0 Then
         Select Case mlToTaskKey
@@ -619,7 +619,7 @@ Partial Class worksheet_tm_popup
     If ErrorCount > 0 Then Exit Sub
 
     ' Only process if user does NOT have the right to modify entries on completed tasks
-    If Not moSession.Right("prjTimeCompletedTask") And bLabor Then
+    If Not s.Right("prjTimeCompletedTask") And bLabor Then
 
       For lRow = 0 To sKeys.Length - 1
         sKey = sKeys(lRow)
@@ -627,7 +627,7 @@ Partial Class worksheet_tm_popup
           Select Case Left(sKey, 1)
             Case "L" ' Prefix for time details
               sTranID = Mid(sKey, 6)
-              lReturn = ValidTaskIDPercentComplete("tTime", 0, sTranID, mlToProjectKey, msToTaskID, moSession.UserKey, -1)
+              lReturn = f.ValidTaskIDPercentComplete("tTime", 0, sTranID, mlToProjectKey, msToTaskID, s.UserKey, -1)
 
               If lReturn = -3 Then
                 ErrorAdd("A task is 100% complete and you do not have the right to modify labor on completed tasks.")
@@ -643,7 +643,7 @@ Partial Class worksheet_tm_popup
     If ErrorCount > 0 Then Exit Sub
 
     ' Only process if user does NOT have the right to modify entries on completed tasks
-    If Not moSession.Right("prjExpenseCompletedTask") And bExpense Then
+    If Not s.Right("prjExpenseCompletedTask") And bExpense Then
 
       For lRow = 0 To sKeys.Length - 1
         sKey = sKeys(lRow)
@@ -667,7 +667,7 @@ Partial Class worksheet_tm_popup
               sTranID = Mid(sKey, 6)
           End Select
           If Not sDetailType = "tTime" Then
-            lReturn = ValidTaskIDPercentComplete(sDetailType, sTranID, "", mlToProjectKey, msToTaskID, moSession.UserKey, -1)
+            lReturn = f.ValidTaskIDPercentComplete(sDetailType, sTranID, "", mlToProjectKey, msToTaskID, s.UserKey, -1)
 
             If lReturn = -3 Then
               ErrorAdd("A task is 100% complete and you do not have the right to modify expense on completed tasks.")
@@ -703,11 +703,11 @@ Partial Class worksheet_tm_popup
     End If
 
     Try
-      moDBO.AutoCloseConnection = False
-      moDBO.RemoveParameters(False)
+      d.AutoCloseConnection = False
+      d.RemoveParameters(False)
 
-      moDBO.ExecNonQuery(CommandType.Text, "create table #tProcBillingKeys (Entity varchar(50), EntityKey varchar(50), Action int, BillingDetailKey int null, ErrorNumber int null, ActualRate money null) ", True)
-      moDBO.ExecNonQuery(CommandType.Text, "truncate table #tProcBillingKeys", True)
+      d.ExecNonQuery(CommandType.Text, "create table #tProcBillingKeys (Entity varchar(50), EntityKey varchar(50), Action int, BillingDetailKey int null, ErrorNumber int null, ActualRate money null) ", True)
+      d.ExecNonQuery(CommandType.Text, "truncate table #tProcBillingKeys", True)
 
       For lRow = 0 To sKeys.Length - 1
         sKey = sKeys(lRow)
@@ -730,21 +730,21 @@ Partial Class worksheet_tm_popup
               sDetailType = "tPurchaseOrderDetail"
               sTranID = Mid(sKey, 6)
           End Select
-          moDBO.ExecNonQuery(CommandType.Text, "insert #tProcBillingKeys values ('" & sDetailType & "','" & Replace(sTranID, "'", "''") & "'," & CDbl(sAction) & ", 0, 1, 0)", True)
+          d.ExecNonQuery(CommandType.Text, "insert #tProcBillingKeys values ('" & sDetailType & "','" & Replace(sTranID, "'", "''") & "'," & CDbl(sAction) & ", 0, 1, 0)", True)
         End If
       Next
 
-      If CDbl(sAction) = 5 And moSession.Right("billingedittran") Then
-        moDBO.AddParameter("@BillingKey", DBValue(Me.mlBillingKey), 0, 0)
-        moDBO.AddParameter("@UserKey", moSession.Session("LoggedUserKey", 0), 0, 0)
-        moDBO.AddParameter("@ToProjectKey", DBValue(mlToProjectKey), 0, 0)
-        moDBO.AddParameter("@ToTaskKey", DBValue(mlToTaskKey, 0), 0, 0)
-        moDBO.AddParameter("@TransferDate", SqlDbType.SmallDateTime, 16, DBValue(mdtePostingDate), 0, 0)
-        moDBO.AddParameter("@EditComments", Left(msEditComments, 2000), 0, 0)
+      If CDbl(sAction) = 5 And s.Right("billingedittran") Then
+        d.AddParameter("@BillingKey", DBValue(Me.mlBillingKey), 0, 0)
+        d.AddParameter("@UserKey", s.Session("LoggedUserKey", 0), 0, 0)
+        d.AddParameter("@ToProjectKey", DBValue(mlToProjectKey), 0, 0)
+        d.AddParameter("@ToTaskKey", DBValue(mlToTaskKey, 0), 0, 0)
+        d.AddParameter("@TransferDate", SqlDbType.SmallDateTime, 16, DBValue(mdtePostingDate), 0, 0)
+        d.AddParameter("@EditComments", Left(msEditComments, 2000), 0, 0)
 
-        moDBO.ExecNonQuery("spBillingProcessWorksheetTransfer")
-        If moDBO.ReturnValue < 0 Then
-          Select Case moDBO.ReturnValue
+        d.ExecNonQuery("spBillingProcessWorksheetTransfer")
+        If d.ReturnValue < 0 Then
+          Select Case d.ReturnValue
             Case -1
               ErrorAdd("This project no longer accept any time entries.")
             Case -2
@@ -762,18 +762,18 @@ Partial Class worksheet_tm_popup
           End Select
         End If
       Else
-        moDBO.AddParameter("@BillingKey", DBValue(Me.mlBillingKey), 0, 0)
-        moDBO.AddParameter("@UserKey", moSession.Session("LoggedUserKey", 0), 0, 0)
-        moDBO.AddParameter("@WriteOffReasonKey", DBValue(Me.mlWriteOffReasonKey), 0, 0)
-        moDBO.AddParameter("@BillPercentage", SqlDbType.Decimal, ParameterDirection.Input, 16, (Me.mdBillPercent / 100), 15, 8)
-        moDBO.AddParameter("@PostingDate", SqlDbType.SmallDateTime, 16, DBValue(mdtePostingDate), 0, 0)
-        moDBO.AddParameter("@ToProjectKey", DBValue(mlToProjectKey), 0, 0)
-        moDBO.AddParameter("@ToTaskKey", DBValue(mlToTaskKey, 0), 0, 0)
-        moDBO.AddParameter("@EditComments", Left(msEditComments, 2000), 0, 0)
+        d.AddParameter("@BillingKey", DBValue(Me.mlBillingKey), 0, 0)
+        d.AddParameter("@UserKey", s.Session("LoggedUserKey", 0), 0, 0)
+        d.AddParameter("@WriteOffReasonKey", DBValue(Me.mlWriteOffReasonKey), 0, 0)
+        d.AddParameter("@BillPercentage", SqlDbType.Decimal, ParameterDirection.Input, 16, (Me.mdBillPercent / 100), 15, 8)
+        d.AddParameter("@PostingDate", SqlDbType.SmallDateTime, 16, DBValue(mdtePostingDate), 0, 0)
+        d.AddParameter("@ToProjectKey", DBValue(mlToProjectKey), 0, 0)
+        d.AddParameter("@ToTaskKey", DBValue(mlToTaskKey, 0), 0, 0)
+        d.AddParameter("@EditComments", Left(msEditComments, 2000), 0, 0)
 
-        moDBO.ExecNonQuery("spBillingProcessWorksheet")
-        If moDBO.ReturnValue < 0 Then
-          Select Case moDBO.ReturnValue
+        d.ExecNonQuery("spBillingProcessWorksheet")
+        If d.ReturnValue < 0 Then
+          Select Case d.ReturnValue
             Case -1
               ErrorAdd("This project no longer accept any time entries.")
             Case -2
@@ -789,7 +789,7 @@ Partial Class worksheet_tm_popup
             Case -7
               ErrorAdd("There are time entries selected that have been transferred and cannot be processed.")
             Case Else
-              ErrorAdd("This action could not be performed " & moDBO.ReturnValue)
+              ErrorAdd("This action could not be performed " & d.ReturnValue)
           End Select
         End If
       End If
@@ -810,9 +810,9 @@ Partial Class worksheet_tm_popup
       Dim sEntity As String
 
       sSQL = "SELECT * FROM #tProcBillingKeys WHERE ErrorNumber < 0 "
-      moDBO.RemoveParameters(False)
-      dv = moDBO.ExecuteDataView(CommandType.Text, sSQL)
-      If moDBO.Populated Then
+      d.RemoveParameters(False)
+      dv = d.ExecuteDataView(CommandType.Text, sSQL)
+      If d.Populated Then
         For Each drv In dv
           lError = OverrideNull(drv("ErrorNumber"), 0)
           sEntity = OverrideNull(drv("Entity"), "")
@@ -940,22 +940,22 @@ Partial Class worksheet_tm_popup
     Select Case sType
       Case "INSERTION ORDER"
         sDate = OverrideNull(row("TransactionDate2"), "")
-        sDate = FormatDate(sDate, moSession.Culture, FormatCodes.None)
+        sDate = FormatDate(sDate, s.Culture, FormatCodes.None)
       Case "BROADCAST ORDER"
         sDate = OverrideNull(row("TransactionDate2"), "")
         If InStr(sDate, "+") Then
           Dim sDates() As String = Split(sDate, "+")
           sDate = sDates(0)
           Dim sMultiple As String = sDates(1)
-          sDate = FormatDate(sDate, moSession.Culture, FormatCodes.None)
-          sMultiple = FormatDate(sMultiple, moSession.Culture, FormatCodes.None)
+          sDate = FormatDate(sDate, s.Culture, FormatCodes.None)
+          sMultiple = FormatDate(sMultiple, s.Culture, FormatCodes.None)
           If sMultiple.Length > 0 Then sDate = sDate & " " & sMultiple
         Else
-          sDate = FormatDate(sDate, moSession.Culture, FormatCodes.None)
+          sDate = FormatDate(sDate, s.Culture, FormatCodes.None)
         End If
       Case Else
         sDate = OverrideNull(row("TransactionDate"), "")
-        sDate = FormatDate(sDate, moSession.Culture, FormatCodes.None)
+        sDate = FormatDate(sDate, s.Culture, FormatCodes.None)
     End Select
 
     Return sDate
@@ -968,13 +968,13 @@ Partial Class worksheet_tm_popup
     Select Case CInt(UCase(OverrideNull(row("BillingAction"), "")))
       Case 0 'Bill
         sDate = OverrideNull(row("AsOfDate"), "")
-        sDate = FormatDate(sDate, moSession.Culture, FormatCodes.None)
+        sDate = FormatDate(sDate, s.Culture, FormatCodes.None)
       Case 2 ' Mark as Billed
         sDate = OverrideNull(row("AsOfDate"), "")
-        sDate = FormatDate(sDate, moSession.Culture, FormatCodes.None)
+        sDate = FormatDate(sDate, s.Culture, FormatCodes.None)
       Case 5 ' Transfer
         sDate = OverrideNull(row("AsOfDate"), "")
-        sDate = FormatDate(sDate, moSession.Culture, FormatCodes.None)
+        sDate = FormatDate(sDate, s.Culture, FormatCodes.None)
       Case Else
         sDate = ""
     End Select
@@ -1046,31 +1046,31 @@ Partial Class worksheet_tm_popup
 
 #Region "DropDown Lists"
   Protected Function TaskDD() As String
-    moDBO.RemoveParameters(False)
-    moDBO.AddParameter("@BillingKey", mlBillingKey, 0, 0)
-    If mlEntityKey > 0 Then moDBO.AddParameter("@TaskKey", mlEntityKey, 0, 0)
-    Return DDSetSelected(DDBuildDropDown(moDBO.ExecuteDataView("sptBillingGetTaskList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
+    d.RemoveParameters(False)
+    d.AddParameter("@BillingKey", mlBillingKey, 0, 0)
+    If mlEntityKey > 0 Then d.AddParameter("@TaskKey", mlEntityKey, 0, 0)
+    Return DDSetSelected(DDBuildDropDown(d.ExecuteDataView("sptBillingGetTaskList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
   End Function
 
   Protected Function ServiceDD() As String
-    moDBO.RemoveParameters(False)
-    moDBO.AddParameter("@BillingKey", mlBillingKey, 0, 0)
-    If mlEntityKey > 0 Then moDBO.AddParameter("@ServiceKey", mlEntityKey, 0, 0)
-    Return DDSetSelected(DDBuildDropDown(moDBO.ExecuteDataView("sptBillingGetServiceList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
+    d.RemoveParameters(False)
+    d.AddParameter("@BillingKey", mlBillingKey, 0, 0)
+    If mlEntityKey > 0 Then d.AddParameter("@ServiceKey", mlEntityKey, 0, 0)
+    Return DDSetSelected(DDBuildDropDown(d.ExecuteDataView("sptBillingGetServiceList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
   End Function
 
   Protected Function TitleDD() As String
-    moDBO.RemoveParameters(False)
-    moDBO.AddParameter("@BillingKey", mlBillingKey, 0, 0)
-    If mlEntityKey > 0 Then moDBO.AddParameter("@TitleKey", mlEntityKey, 0, 0)
-    Return DDSetSelected(DDBuildDropDown(moDBO.ExecuteDataView("sptBillingGetTitleList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
+    d.RemoveParameters(False)
+    d.AddParameter("@BillingKey", mlBillingKey, 0, 0)
+    If mlEntityKey > 0 Then d.AddParameter("@TitleKey", mlEntityKey, 0, 0)
+    Return DDSetSelected(DDBuildDropDown(d.ExecuteDataView("sptBillingGetTitleList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
   End Function
 
   Protected Function ExpenseDD() As String
-    moDBO.RemoveParameters(False)
-    moDBO.AddParameter("@BillingKey", mlBillingKey, 0, 0)
-    If mlEntityKey > 0 Then moDBO.AddParameter("@ItemKey", mlEntityKey, 0, 0)
-    Dim dv As DataView = moDBO.ExecuteDataView("sptBillingGetExpenseList")
+    d.RemoveParameters(False)
+    d.AddParameter("@BillingKey", mlBillingKey, 0, 0)
+    If mlEntityKey > 0 Then d.AddParameter("@ItemKey", mlEntityKey, 0, 0)
+    Dim dv As DataView = d.ExecuteDataView("sptBillingGetExpenseList")
     Return DDSetSelected(DDBuildDropDown(dv, "EntityID", "EntityKey", "All", "0"), mlEntityKey)
   End Function
 
@@ -1089,10 +1089,10 @@ Partial Class worksheet_tm_popup
   End Function
 
   Protected Function WriteOffReasonDD() As String
-    moDBO.RemoveParameters(False)
-    moDBO.AddParameter("@CompanyKey", moSession.CompanyKey, 0, 0)
-    moDBO.AddParameter("@WriteOffReasonKey", mlWriteOffReasonKey, 0, 0)
-    Return DDSetSelected(DDBuildDropDown(moDBO.ExecuteDataView("sptWriteOffReasonGetActiveList"), "ReasonName", "WriteOffReasonKey", "", ""), mlWriteOffReasonKey)
+    d.RemoveParameters(False)
+    d.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
+    d.AddParameter("@WriteOffReasonKey", mlWriteOffReasonKey, 0, 0)
+    Return DDSetSelected(DDBuildDropDown(d.ExecuteDataView("sptWriteOffReasonGetActiveList"), "ReasonName", "WriteOffReasonKey", "", ""), mlWriteOffReasonKey)
   End Function
 
   Public Function GroupByDD() As String

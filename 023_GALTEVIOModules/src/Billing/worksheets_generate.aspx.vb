@@ -183,7 +183,7 @@ Public Class worksheets_generate
 					' and keeps it in the session so the next first load proposes the same gap.
 					' For example, today the 10th and due the 17th gives 7; a due date already
 					' past gives 0.
-					miDaysToReview = DateDiff(DateInterval.Day, Today, mdteDueDate)
+					miDaysToReview = DateDiff(DateInterval.Day, Today, CDate(mdteDueDate))
 					If miDaysToReview < 0 Then miDaysToReview = 0
 					s.SetValue("WS_DaysToReview", miDaysToReview, False)
 

@@ -24,19 +24,19 @@ Partial Class load_standard
 	End Sub
 
 	''' <summary>
-	''' The company comes from ContextData.CompanyKey, not mlCompanyKey, so these rows follow the
+	''' The company comes from s.CompanyKey, not mlCompanyKey, so these rows follow the
 	''' session's company.
 	''' </summary>
 	Protected Sub InsertMediaRevisionReason(msReasonID As String, msDescription As String)
 		' acsSystemList is shared by every insert, so the last call's parameters must be cleared
 		' first.
-		WJFramework.acsSystemList.RemoveParameters(False)
-		WJFramework.acsSystemList.AddParameter("@CompanyKey", SqlDbType.Int, 16, ContextData.CompanyKey)
-		WJFramework.acsSystemList.AddParameter("@ReasonID", SqlDbType.VarChar, 50, DBValue(msReasonID))
-		WJFramework.acsSystemList.AddParameter("@Description", SqlDbType.VarChar, 200, DBValue(msDescription))
-		WJFramework.acsSystemList.AddParameter("@Active", SqlDbType.TinyInt, 16, 1)
-		WJFramework.acsSystemList.AddIdentity("@oIdentity")
-		WJFramework.acsSystemList.ExecNonQuery("sptMediaRevisionReasonInsert")
+		d.RemoveParameters(False)
+		d.AddParameter("@CompanyKey", SqlDbType.Int, 16, s.CompanyKey)
+		d.AddParameter("@ReasonID", SqlDbType.VarChar, 50, DBValue(msReasonID))
+		d.AddParameter("@Description", SqlDbType.VarChar, 200, DBValue(msDescription))
+		d.AddParameter("@Active", SqlDbType.TinyInt, 16, 1)
+		d.AddIdentity("@oIdentity")
+		d.ExecNonQuery("sptMediaRevisionReasonInsert")
 	End Sub
 
 	''' <summary>
@@ -72,22 +72,22 @@ Partial Class load_standard
 	End Sub
 
 	Protected Sub InsertWidgetCompany(mlWidgetKey As String, msSettings As String)
-		WJFramework.acsSystemList.RemoveParameters(False)
-		WJFramework.acsSystemList.AddParameter("@WidgetKey", SqlDbType.Int, 16, mlWidgetKey)
-		WJFramework.acsSystemList.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
+		d.RemoveParameters(False)
+		d.AddParameter("@WidgetKey", SqlDbType.Int, 16, mlWidgetKey)
+		d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
 		' The size follows the value's length, so an empty setting is sent with size 0.
-		WJFramework.acsSystemList.AddParameter("@Settings", SqlDbType.Text, Len(msSettings), DBValue(msSettings))
-		WJFramework.acsSystemList.ExecNonQuery("sptWidgetCompanyUpdate")
+		d.AddParameter("@Settings", SqlDbType.Text, Len(msSettings), DBValue(msSettings))
+		d.ExecNonQuery("sptWidgetCompanyUpdate")
 	End Sub
 
 	Protected Sub InsertWidgetSecurity(mlWidgetKey As String, msGroupName As String, miCanView As Integer, miCanEdit As Integer)
-		WJFramework.acsSystemList.RemoveParameters(False)
-		WJFramework.acsSystemList.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
-		WJFramework.acsSystemList.AddParameter("@WidgetKey", SqlDbType.Int, 16, mlWidgetKey)
-		WJFramework.acsSystemList.AddParameter("@GroupName", SqlDbType.VarChar, 100, msGroupName)
-		WJFramework.acsSystemList.AddParameter("@CanView", SqlDbType.Int, 16, miCanView)
-		WJFramework.acsSystemList.AddParameter("@CanEdit", SqlDbType.Int, 16, miCanEdit)
-		WJFramework.acsSystemList.ExecNonQuery("spLoadStandardWidgetSecurity")
+		d.RemoveParameters(False)
+		d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
+		d.AddParameter("@WidgetKey", SqlDbType.Int, 16, mlWidgetKey)
+		d.AddParameter("@GroupName", SqlDbType.VarChar, 100, msGroupName)
+		d.AddParameter("@CanView", SqlDbType.Int, 16, miCanView)
+		d.AddParameter("@CanEdit", SqlDbType.Int, 16, miCanEdit)
+		d.ExecNonQuery("spLoadStandardWidgetSecurity")
 	End Sub
 
 	Public Sub LoadLayouts()
@@ -109,33 +109,33 @@ Partial Class load_standard
 	End Sub
 
 	Protected Sub InsertLayout(msLayoutName As String, msEntity As String, miTaskDetailOption As Integer)
-		WJFramework.acsSystemList.RemoveParameters(False)
-		WJFramework.acsSystemList.AddParameter("@CompanyKey", mlCompanyKey)
+		d.RemoveParameters(False)
+		d.AddParameter("@CompanyKey", mlCompanyKey)
 		' The VarChar size matches the value length. For "Invoice" it is 7.
-		WJFramework.acsSystemList.AddParameter("@LayoutName", SqlDbType.VarChar, Len(msLayoutName), msLayoutName)
-		WJFramework.acsSystemList.AddParameter("@Entity", msEntity)
-		WJFramework.acsSystemList.AddParameter("@Active", 1)
-		WJFramework.acsSystemList.AddParameter("@TaskDetailOption", miTaskDetailOption)
-		WJFramework.acsSystemList.ExecNonQuery("spLoadLayout")
+		d.AddParameter("@LayoutName", SqlDbType.VarChar, Len(msLayoutName), msLayoutName)
+		d.AddParameter("@Entity", msEntity)
+		d.AddParameter("@Active", 1)
+		d.AddParameter("@TaskDetailOption", miTaskDetailOption)
+		d.ExecNonQuery("spLoadLayout")
 	End Sub
 
 	Protected Sub InsertLayoutBilling(msLayoutName As String, msWorkTypeID As String, msItemID As String, msServiceCode As String,
 																		msParentWorkTypeID As String, msEntity As String, msParentEntity As String, miDisplayOption As Integer,
 																		miDisplayOrder As Integer, miLayoutOrder As Integer, miLayoutLevel As Integer)
-		WJFramework.acsSystemList.RemoveParameters(False)
-		WJFramework.acsSystemList.AddParameter("@CompanyKey", mlCompanyKey)
-		WJFramework.acsSystemList.AddParameter("@LayoutName", SqlDbType.VarChar, Len(msLayoutName), msLayoutName)
-		WJFramework.acsSystemList.AddParameter("@WorkTypeID", SqlDbType.VarChar, Len(msWorkTypeID), msWorkTypeID)
-		WJFramework.acsSystemList.AddParameter("@ItemID", SqlDbType.VarChar, Len(msItemID), msItemID)
-		WJFramework.acsSystemList.AddParameter("@ServiceCode", SqlDbType.VarChar, Len(msServiceCode), msServiceCode)
-		WJFramework.acsSystemList.AddParameter("@ParentWorkTypeID", SqlDbType.VarChar, Len(msParentWorkTypeID), msParentWorkTypeID)
-		WJFramework.acsSystemList.AddParameter("@Entity", msEntity)
-		WJFramework.acsSystemList.AddParameter("@ParentEntity", msParentEntity)
-		WJFramework.acsSystemList.AddParameter("@DisplayOption", miDisplayOption)
-		WJFramework.acsSystemList.AddParameter("@DisplayOrder", miDisplayOrder)
-		WJFramework.acsSystemList.AddParameter("@LayoutOrder", miLayoutOrder)
-		WJFramework.acsSystemList.AddParameter("@LayoutLevel", miLayoutLevel)
-		WJFramework.acsSystemList.ExecNonQuery("spLoadLayoutBilling")
+		d.RemoveParameters(False)
+		d.AddParameter("@CompanyKey", mlCompanyKey)
+		d.AddParameter("@LayoutName", SqlDbType.VarChar, Len(msLayoutName), msLayoutName)
+		d.AddParameter("@WorkTypeID", SqlDbType.VarChar, Len(msWorkTypeID), msWorkTypeID)
+		d.AddParameter("@ItemID", SqlDbType.VarChar, Len(msItemID), msItemID)
+		d.AddParameter("@ServiceCode", SqlDbType.VarChar, Len(msServiceCode), msServiceCode)
+		d.AddParameter("@ParentWorkTypeID", SqlDbType.VarChar, Len(msParentWorkTypeID), msParentWorkTypeID)
+		d.AddParameter("@Entity", msEntity)
+		d.AddParameter("@ParentEntity", msParentEntity)
+		d.AddParameter("@DisplayOption", miDisplayOption)
+		d.AddParameter("@DisplayOrder", miDisplayOrder)
+		d.AddParameter("@LayoutOrder", miLayoutOrder)
+		d.AddParameter("@LayoutLevel", miLayoutLevel)
+		d.ExecNonQuery("spLoadLayoutBilling")
 	End Sub
 
 	Public Sub LoadLayoutReports()
@@ -179,28 +179,28 @@ Partial Class load_standard
 		Try
 			If Not report Is Nothing Then
 				With report
-					acsSystemList.removeParameters(False)
-					acsSystemList.addParameter("@CompanyKey", mlCompanyKey)
-					acsSystemList.addParameter("@LayoutName", OverrideNull(.Item("LayoutName"), ""))
-					acsSystemList.addParameter("@Entity", OverrideNull(.Item("Entity"), ""))
-					acsSystemList.addParameter("@PaperType", OverrideNull(.Item("PaperType"), ""))
-					acsSystemList.addParameter("@PaperWidth", OverrideNull(.Item("PaperWidth"), 0))
-					acsSystemList.addParameter("@PaperHeight", OverrideNull(.Item("PaperHeight"), 0))
-					acsSystemList.addParameter("@PaperOrientation",
+					d.removeParameters(False)
+					d.addParameter("@CompanyKey", mlCompanyKey)
+					d.addParameter("@LayoutName", OverrideNull(.Item("LayoutName"), ""))
+					d.addParameter("@Entity", OverrideNull(.Item("Entity"), ""))
+					d.addParameter("@PaperType", OverrideNull(.Item("PaperType"), ""))
+					d.addParameter("@PaperWidth", OverrideNull(.Item("PaperWidth"), 0))
+					d.addParameter("@PaperHeight", OverrideNull(.Item("PaperHeight"), 0))
+					d.addParameter("@PaperOrientation",
 																		 OverrideNull(.Item("PaperOrientation"), ""))
-					acsSystemList.addParameter("@MarginTop", OverrideNull(.Item("MarginTop"), 0))
-					acsSystemList.addParameter("@MarginBottom",
+					d.addParameter("@MarginTop", OverrideNull(.Item("MarginTop"), 0))
+					d.addParameter("@MarginBottom",
 																		 OverrideNull(.Item("MarginBottom"), 0))
-					acsSystemList.addParameter("@MarginLeft", OverrideNull(.Item("MarginLeft"), 0))
-					acsSystemList.addParameter("@MarginRight", OverrideNull(.Item("MarginRight"), 0))
-					acsSystemList.addParameter("@Watermark", SqlDbType.Image, dbValue(.Item("Watermark")))
-					acsSystemList.addParameter("@WatermarkSizeMode",
+					d.addParameter("@MarginLeft", OverrideNull(.Item("MarginLeft"), 0))
+					d.addParameter("@MarginRight", OverrideNull(.Item("MarginRight"), 0))
+					d.addParameter("@Watermark", SqlDbType.Image, dbValue(.Item("Watermark")))
+					d.addParameter("@WatermarkSizeMode",
 																		 OverrideNull(.Item("WatermarkSizeMode"), ""))
-					acsSystemList.addParameter("@WatermarkAlignment",
+					d.addParameter("@WatermarkAlignment",
 																		 OverrideNull(.Item("WatermarkAlignment"), ""))
-					acsSystemList.execNonQuery("spLoadLayoutReport")
+					d.execNonQuery("spLoadLayoutReport")
 					' The procedure's return value is taken as the new report key.
-					iReturn = acsSystemList.ReturnValue
+					iReturn = d.ReturnValue
 				End With
 			End If
 		Catch ex As Exception
@@ -240,35 +240,35 @@ Partial Class load_standard
 	Protected Sub UpdateLayoutSection(reportKey As Long, section As DataRowView)
 		Try
 			With section
-				acsSystemList.removeParameters(False)
-				acsSystemList.addParameter("@LayoutReportKey", reportKey)
-				acsSystemList.addParameter("@ElementID", OverrideNull(.Item("ElementID"), 0))
-				acsSystemList.addParameter("@ParentID", OverrideNull(.Item("ParentID"), 0))
-				acsSystemList.addParameter("@ReportTag", OverrideNull(.Item("ReportTag"), ""))
-				acsSystemList.addParameter("@Type", OverrideNull(.Item("Type"), ""))
-				acsSystemList.addParameter("@Name", OverrideNull(.Item("Name"), ""))
+				d.removeParameters(False)
+				d.addParameter("@LayoutReportKey", reportKey)
+				d.addParameter("@ElementID", OverrideNull(.Item("ElementID"), 0))
+				d.addParameter("@ParentID", OverrideNull(.Item("ParentID"), 0))
+				d.addParameter("@ReportTag", OverrideNull(.Item("ReportTag"), ""))
+				d.addParameter("@Type", OverrideNull(.Item("Type"), ""))
+				d.addParameter("@Name", OverrideNull(.Item("Name"), ""))
 				' Color, size and position values go through dbValue with a default of 0. The
 				' other fields use OverrideNull.
-				acsSystemList.addParameter("@BackColor", dbValue(.Item("BackColor"), 0))
-				acsSystemList.addParameter("@BorderColor", dbValue(.Item("BorderColor"), 0))
-				acsSystemList.addParameter("@BorderStyle", dbValue(.Item("BorderStyle")))
-				acsSystemList.addParameter("@BorderLeft", OverrideNull(.Item("BorderLeft"), 0))
-				acsSystemList.addParameter("@BorderRight", OverrideNull(.Item("BorderRight"), 0))
-				acsSystemList.addParameter("@BorderTop", OverrideNull(.Item("BorderTop"), 0))
-				acsSystemList.addParameter("@BorderBottom", OverrideNull(.Item("BorderBottom"), 0))
-				acsSystemList.addParameter("@BorderThickness",
+				d.addParameter("@BackColor", dbValue(.Item("BackColor"), 0))
+				d.addParameter("@BorderColor", dbValue(.Item("BorderColor"), 0))
+				d.addParameter("@BorderStyle", dbValue(.Item("BorderStyle")))
+				d.addParameter("@BorderLeft", OverrideNull(.Item("BorderLeft"), 0))
+				d.addParameter("@BorderRight", OverrideNull(.Item("BorderRight"), 0))
+				d.addParameter("@BorderTop", OverrideNull(.Item("BorderTop"), 0))
+				d.addParameter("@BorderBottom", OverrideNull(.Item("BorderBottom"), 0))
+				d.addParameter("@BorderThickness",
 																	 dbValue(.Item("BorderThickness"), 0))
-				acsSystemList.addParameter("@Shadow", OverrideNull(.Item("Shadow"), 0))
+				d.addParameter("@Shadow", OverrideNull(.Item("Shadow"), 0))
 
-				acsSystemList.addParameter("@X", dbValue(.Item("X"), 0))
-				acsSystemList.addParameter("@Y", dbValue(.Item("Y"), 0))
-				acsSystemList.addParameter("@Height", dbValue(.Item("Height"), 0))
-				acsSystemList.addParameter("@Width", dbValue(.Item("Width"), 0))
+				d.addParameter("@X", dbValue(.Item("X"), 0))
+				d.addParameter("@Y", dbValue(.Item("Y"), 0))
+				d.addParameter("@Height", dbValue(.Item("Height"), 0))
+				d.addParameter("@Width", dbValue(.Item("Width"), 0))
 
-				acsSystemList.addParameter("@CanGrow", OverrideNull(.Item("CanGrow"), 0))
-				acsSystemList.addParameter("@CanShrink", OverrideNull(.Item("CanShrink"), 0))
-				acsSystemList.addParameter("@PrintAtBottom", OverrideNull(.Item("PrintAtBottom"), 0))
-				acsSystemList.execNonQuery("sptLayoutSectionUpdate")
+				d.addParameter("@CanGrow", OverrideNull(.Item("CanGrow"), 0))
+				d.addParameter("@CanShrink", OverrideNull(.Item("CanShrink"), 0))
+				d.addParameter("@PrintAtBottom", OverrideNull(.Item("PrintAtBottom"), 0))
+				d.execNonQuery("sptLayoutSectionUpdate")
 			End With
 		Catch ex As Exception
 			AppendError(ex.Message)

@@ -78,7 +78,7 @@ Public Class googlesync
         
         Dim byteData(Request.InputStream.Length) As Byte
         Request.InputStream.Read(byteData, 0, Request.InputStream.Length)
-        Dim bodyString As String = Utilities.ByteString(byteData, True)
+        Dim bodyString As String = u.ByteString(byteData, True)
 
         Try
             If bodyString.Length > 0 Then
@@ -86,8 +86,8 @@ Public Class googlesync
                     requestXML.LoadXml(bodyString)
 
                 Catch ex As Exception
-                    Utilities.logError(" **** GoogleSync LoadXML Error **** >> " & bodyString)
-                    Utilities.EmailError("System Error: " & Utilities.GetAppSetting("Location") & " Google", ex.Message & vbCrLf & ex.StackTrace)
+                    u.logError(" **** GoogleSync LoadXML Error **** >> " & bodyString)
+                    u.EmailError("System Error: " & u.GetAppSetting("Location") & " Google", ex.Message & vbCrLf & ex.StackTrace)
                     addError("GoogleSync cannot load the body xml: " & vbCrLf & bodyString.ToString())
                     Response.Write(ex.Message & vbCrLf & ex.StackTrace)
                     Response.End()
@@ -98,7 +98,7 @@ Public Class googlesync
                     Dim authKey As String = requestXML.SelectSingleNode("request/authentication").InnerText
 
                     If authKey.Length = 0 Then
-                        Utilities.logError(" **** GoogleSync Invalid Authentication Error **** >> " & bodyString)
+                        u.logError(" **** GoogleSync Invalid Authentication Error **** >> " & bodyString)
                         Throw New Exception("Invalid Authentication")
                     End If
                     If Authenticated(authKey) Then
@@ -166,7 +166,7 @@ Public Class googlesync
             End If
 
         Catch ex As Exception
-            Utilities.logError(" ****** Google.aspx: ******* " & ex.Message & vbCrLf & ex.StackTrace)
+            u.logError(" ****** Google.aspx: ******* " & ex.Message & vbCrLf & ex.StackTrace)
             Response.Write(ex.Message & vbCrLf & ex.StackTrace)
             Throw New Exception(ex.Message)
         End Try
@@ -187,17 +187,17 @@ Public Class googlesync
     End Sub
 
     Private Sub unauthorized()
-        Dim applicationCMFolderKey As Int64 = Utilities.OverrideBlank(Utilities.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "applicationCMFolderKey", Nothing), 0, "")
-        Dim userKey As Int64 = Utilities.OverrideBlank(Utilities.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "userKey", Nothing), 0, "")
+        Dim applicationCMFolderKey As Int64 = u.OverrideBlank(u.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "applicationCMFolderKey", Nothing), 0, "")
+        Dim userKey As Int64 = u.OverrideBlank(u.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "userKey", Nothing), 0, "")
 
         If Not requestXML.SelectSingleNode("request") Is Nothing Then
             If applicationCMFolderKey > 0 And userKey > 0 Then
-                If Utilities.OverrideBlank(Utilities.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "loginAttempts", Nothing), 0, "") = 29 Then
+                If u.OverrideBlank(u.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "loginAttempts", Nothing), 0, "") = 29 Then
                     sendEmail()
                 Else
 
-                    moDBHelper.RemoveParameters(False)
-                    moDBHelper.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = ISNULL(GoogleLoginAttempts,0) + 1 WHERE CMFolderKey = " & applicationCMFolderKey & " AND UserKey = " & userKey, True)
+                    d.RemoveParameters(False)
+                    d.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = ISNULL(GoogleLoginAttempts,0) + 1 WHERE CMFolderKey = " & applicationCMFolderKey & " AND UserKey = " & userKey, True)
                 End If
             End If
         End If
@@ -205,38 +205,38 @@ Public Class googlesync
     End Sub
     Private Sub sendEmail()
         Dim tmpSMTP As SMTP
-        Dim email As String = Utilities.OverrideBlank(Utilities.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "email", Nothing))
-        Dim applicationCMFolderKey As Int64 = Utilities.OverrideBlank(Utilities.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "applicationCMFolderKey", Nothing), 0, "")
-        Dim userKey As Int64 = Utilities.OverrideBlank(Utilities.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "userKey", Nothing), 0, "")
-        Dim server As String = Utilities.OverrideBlank(Utilities.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "server", Nothing))
+        Dim email As String = u.OverrideBlank(u.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "email", Nothing))
+        Dim applicationCMFolderKey As Int64 = u.OverrideBlank(u.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "applicationCMFolderKey", Nothing), 0, "")
+        Dim userKey As Int64 = u.OverrideBlank(u.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "userKey", Nothing), 0, "")
+        Dim server As String = u.OverrideBlank(u.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "server", Nothing))
         Dim htmlBody As String
 
-        moDBHelper.RemoveParameters(False)
-        moDBHelper.AddParameter("@CMFolderKey", applicationCMFolderKey, 0, 0)
-        moDBHelper.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
+        d.RemoveParameters(False)
+        d.AddParameter("@CMFolderKey", applicationCMFolderKey, 0, 0)
+        d.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
 
         'need to get sync folder name
-        Dim objrow As DataRow = moDBHelper.ExecuteDataRow("sptCMFolderGet")
+        Dim objrow As DataRow = d.ExecuteDataRow("sptCMFolderGet")
         htmlBody = "<p>Hello, unfortunately we were unable to authenticate with google. Please update your google credentials in evrebex if you wish to continue using this feature.</p>"
         htmlBody &= "<br/><p>Folder Name: " & objrow("FolderName") & " </p>"
         htmlBody &= "<br/><p>Server: " & server.Replace("http://", "").Replace("https://", "") & "</p>"
         htmlBody &= "<br/><a href='" & server & "'>Click Here To Login</a>"
 
-        tmpSMTP = New SMTP(moSession, Nothing)
+        tmpSMTP = New SMTP(s, Nothing)
 
-        If Len(Utilities.OverrideNull(email)) > 0 Then
+        If Len(u.OverrideNull(email)) > 0 Then
 
             With tmpSMTP
                 .Subject = "Google Sync Authorization Error"
                 .SetHTMLBody(htmlBody)
                 .Recipients.Clear()
                 .AddTo(email, "")
-                .From = moSession.SystemEmail("system@mailer.example")
+                .From = s.SystemEmail("system@mailer.example")
                 .SendMail("", "", 0)
             End With
 
-            moDBHelper.RemoveParameters(False)
-            moDBHelper.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = ISNULL(GoogleLoginAttempts,0) + 1, GoogleLastEmailSent = GetDate() WHERE CMFolderKey = " & applicationCMFolderKey & " AND UserKey = " & userKey, True)
+            d.RemoveParameters(False)
+            d.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = ISNULL(GoogleLoginAttempts,0) + 1, GoogleLastEmailSent = GetDate() WHERE CMFolderKey = " & applicationCMFolderKey & " AND UserKey = " & userKey, True)
 
         End If
 
@@ -248,10 +248,10 @@ Public Class googlesync
         Dim lastUser As Integer = 0
         Dim currentFolder As XmlElement
         Dim currentUser As XmlElement
-        moDBHelper.RemoveParameters(False)
-        moDBHelper.AddParameter("@CompanyKey", 0, 0, 0)
-        moDBHelper.AddParameter("@Application", "Google".ToLower, 0, 0)
-        dv = moDBHelper.ExecuteDataView("sptSyncFolderGet")
+        d.RemoveParameters(False)
+        d.AddParameter("@CompanyKey", 0, 0, 0)
+        d.AddParameter("@Application", "Google".ToLower, 0, 0)
+        dv = d.ExecuteDataView("sptSyncFolderGet")
         If mode = "getsingleuser" Then
             dv.RowFilter = "SyncFolderKey=" & Convert.ToInt64(requestXML.SelectSingleNode("request/singleFolderKey").InnerText).ToString(System.Globalization.CultureInfo.InvariantCulture)
         End If
@@ -266,24 +266,24 @@ Public Class googlesync
                     currentFolder = xmlDoc.CreateElement("folders")
 
                     currentFolder.SetAttribute("applicationUserKey", CStr(dr.Item("UserKey")))
-                    currentFolder.SetAttribute("systemEmail", Utilities.OverrideNull(dr.Item("SystemEmail"), ""))
-                    currentFolder.SetAttribute("companyKey", Utilities.Encrypt(CStr(dr.Item("CompanyKey")), True, False, False))
-                    currentFolder.SetAttribute("userKey", Utilities.Encrypt(CStr(dr.Item("UserKey")), True, False, False))
-                    currentFolder.SetAttribute("dorlemexID", Utilities.Encrypt(CStr(dr.Item("UserID")), True, False, False))
-                    currentFolder.SetAttribute("timeZoneIndex", CStr(Utilities.OverrideNull(dr.Item("TimeZoneIndex"), 35)))
-                    currentFolder.SetAttribute("email", Utilities.OverrideNull(dr.Item("email"), ""))
+                    currentFolder.SetAttribute("systemEmail", u.OverrideNull(dr.Item("SystemEmail"), ""))
+                    currentFolder.SetAttribute("companyKey", u.Encrypt(CStr(dr.Item("CompanyKey")), True, False, False))
+                    currentFolder.SetAttribute("userKey", u.Encrypt(CStr(dr.Item("UserKey")), True, False, False))
+                    currentFolder.SetAttribute("dorlemexID", u.Encrypt(CStr(dr.Item("UserID")), True, False, False))
+                    currentFolder.SetAttribute("timeZoneIndex", CStr(u.OverrideNull(dr.Item("TimeZoneIndex"), 35)))
+                    currentFolder.SetAttribute("email", u.OverrideNull(dr.Item("email"), ""))
 
                 End If
 
-                If Utilities.OverrideNull(dr.Item("FolderID")) <> "" Then
+                If u.OverrideNull(dr.Item("FolderID")) <> "" Then
 
                     currentUser = xmlDoc.CreateElement("folder")
-                    currentUser.SetAttribute("userID", Utilities.OverrideNull(dr.Item("GoogleUserID"), ""))
-                    currentUser.SetAttribute("password", Utilities.OverrideNull(dr.Item("GooglePassword"), ""))
-                    currentUser.SetAttribute("loginAttempts", CStr(Utilities.OverrideNull(dr.Item("GoogleLoginAttempts"), 0)))
-                    currentUser.SetAttribute("lastEmailSent", Utilities.OverrideNull(dr.Item("GoogleLastEmailSent"), Utilities.ShortDate(Now.AddDays(-1), "MM/dd/yyyy")))
+                    currentUser.SetAttribute("userID", u.OverrideNull(dr.Item("GoogleUserID"), ""))
+                    currentUser.SetAttribute("password", u.OverrideNull(dr.Item("GooglePassword"), ""))
+                    currentUser.SetAttribute("loginAttempts", CStr(u.OverrideNull(dr.Item("GoogleLoginAttempts"), 0)))
+                    currentUser.SetAttribute("lastEmailSent", u.OverrideNull(dr.Item("GoogleLastEmailSent"), u.ShortDate(Now.AddDays(-1), "MM/dd/yyyy")))
 
-                    If Utilities.OverrideBlank(dr.Item("Entity")) = LIST_tUser Then
+                    If u.OverrideBlank(dr.Item("Entity")) = LIST_tUser Then
                         currentUser.SetAttribute("apiVersion", CStr(2))
                     Else
                         currentUser.SetAttribute("apiVersion", CStr(1))
@@ -292,16 +292,16 @@ Public Class googlesync
                     currentUser.SetAttribute("clientSecret", "<google-client-secret>")
                     currentUser.SetAttribute("redirectURI", "urn:ietf:wg:oauth:2.0:oob")
 
-                    currentUser.AppendChild(generateChildNode("userKey", Utilities.OverrideNull(dr.Item("UserKey"))))
-                    currentUser.AppendChild(generateChildNode("googleAuthToken", Utilities.OverrideNull(dr.Item("GoogleAuthToken"))))
-                    currentUser.AppendChild(generateChildNode("googleCalDAVPublicUserKey", Utilities.OverrideNull(dr.Item("GoogleCalDAVPublicUserKey"))))
+                    currentUser.AppendChild(generateChildNode("userKey", u.OverrideNull(dr.Item("UserKey"))))
+                    currentUser.AppendChild(generateChildNode("googleAuthToken", u.OverrideNull(dr.Item("GoogleAuthToken"))))
+                    currentUser.AppendChild(generateChildNode("googleCalDAVPublicUserKey", u.OverrideNull(dr.Item("GoogleCalDAVPublicUserKey"))))
                     currentUser.AppendChild(generateChildNode("folderType", CStr(dr.Item("Entity"))))
                     currentUser.AppendChild(generateChildNode("applicationCMFolderKey", CStr(dr.Item("CMFolderKey"))))
                     currentUser.AppendChild(generateChildNode("folderName", CStr(dr.Item("SyncFolderName"))))
                     currentUser.AppendChild(generateChildNode("folderID", CStr(dr.Item("FolderID"))))
-                    currentUser.AppendChild(generateChildNode("syncDirection", CStr(Utilities.OverrideNull(dr.Item("SyncDirection"), 0))))
+                    currentUser.AppendChild(generateChildNode("syncDirection", CStr(u.OverrideNull(dr.Item("SyncDirection"), 0))))
                     currentUser.AppendChild(generateChildNode("syncFolderKey", CStr(dr.Item("SyncFolderKey"))))
-                    currentUser.AppendChild(generateChildNode("lastSync", Utilities.OverrideNull(dr.Item("LastSync"), "")))
+                    currentUser.AppendChild(generateChildNode("lastSync", u.OverrideNull(dr.Item("LastSync"), "")))
 
                     currentFolder.AppendChild(currentUser)
                 End If
@@ -318,7 +318,7 @@ Public Class googlesync
     End Sub
     Private Function validateClient() As Boolean
 
-        If Utilities.GetAppSetting("InstallLocation") = "Development" Then
+        If u.GetAppSetting("InstallLocation") = "Development" Then
             validateClient = True
 
         Else
@@ -350,19 +350,19 @@ Public Class googlesync
             For Each folderDetail As Object In requestXML.SelectNodes("request/folder")
 
                 If dvFolders Is Nothing Then
-                    dvFolders = moDBHelper.ExecuteDataView(System.Data.CommandType.Text, "SELECT * FROM tSyncFolder (NOLOCK) WHERE CompanyKey = " & mlCompanyKey.ToString & " AND UserKey = " & mlUserKey.ToString & " AND SyncApp = 1")
+                    dvFolders = d.ExecuteDataView(System.Data.CommandType.Text, "SELECT * FROM tSyncFolder (NOLOCK) WHERE CompanyKey = " & mlCompanyKey.ToString & " AND UserKey = " & mlUserKey.ToString & " AND SyncApp = 1")
                 End If
 
-                moDBHelper.RemoveParameters(False)
-                moDBHelper.AddParameter("userKey", mlUserKey, 0, 0)
-                moDBHelper.AddParameter("companyKey", mlCompanyKey, 0, 0)
-                moDBHelper.AddParameter("folderID", folderDetail.SelectSingleNode("permanentURL").InnerText, 0, 0)
-                moDBHelper.AddParameter("name", folderDetail.SelectSingleNode("name").InnerText, 0, 0)
-                moDBHelper.AddParameter("entity", folderDetail.SelectSingleNode("type").InnerText, 0, 0)
-                moDBHelper.AddParameter("syncApp", 1, 0, 0)
-                moDBHelper.ExecNonQuery("sptSyncFolderUpdate")
+                d.RemoveParameters(False)
+                d.AddParameter("userKey", mlUserKey, 0, 0)
+                d.AddParameter("companyKey", mlCompanyKey, 0, 0)
+                d.AddParameter("folderID", folderDetail.SelectSingleNode("permanentURL").InnerText, 0, 0)
+                d.AddParameter("name", folderDetail.SelectSingleNode("name").InnerText, 0, 0)
+                d.AddParameter("entity", folderDetail.SelectSingleNode("type").InnerText, 0, 0)
+                d.AddParameter("syncApp", 1, 0, 0)
+                d.ExecNonQuery("sptSyncFolderUpdate")
 
-                If moDBHelper.ErrorCount = 0 Then
+                If d.ErrorCount = 0 Then
 
                     dvFolders.RowFilter = "FolderID='" & CStr(folderDetail.SelectSingleNode("permanentURL").InnerText).Replace("'", "''") & "'"
                     If dvFolders.Count > 0 Then dvFolders.Delete(0)
@@ -374,7 +374,7 @@ Public Class googlesync
             Next
             If dvFolders.Count > 0 Then
                 For iLoop As Integer = 0 To dvFolders.Count - 1
-                    moDBHelper.ExecNonQuery(CommandType.Text, "DELETE tSyncFolder WHERE UserKey = " & dvFolders(iLoop).Item("UserKey").ToString & " AND CompanyKey = " & mlCompanyKey.ToString & " AND SyncFolderKey = " & dvFolders(iLoop).Item("SyncFolderKey").ToString, True)
+                    d.ExecNonQuery(CommandType.Text, "DELETE tSyncFolder WHERE UserKey = " & dvFolders(iLoop).Item("UserKey").ToString & " AND CompanyKey = " & mlCompanyKey.ToString & " AND SyncFolderKey = " & dvFolders(iLoop).Item("SyncFolderKey").ToString, True)
                 Next
             End If
         End If
@@ -402,18 +402,18 @@ Public Class googlesync
             Dim drUser As DataRow
 
             If Not requestXML.SelectSingleNode("request/folders/folder/details/applicationUserKey") Is Nothing Then
-                If Utilities.OverrideBlank(requestXML.SelectSingleNode("request/folders/folder/details/applicationUserKey").InnerText, 0, "") > 0 Then
-                    mlUserKey = Utilities.OverrideBlank(requestXML.SelectSingleNode("request/folders/folder/details/applicationUserKey").InnerText, 0, "")
-                    moDBHelper.RemoveParameters(False)
-                    moDBHelper.AddParameter("@UserKey", mlUserKey, 0, 0)
-                    drUser = moDBHelper.ExecuteDataRow("sptUserGet")
-                    If moDBHelper.Populated Then
+                If u.OverrideBlank(requestXML.SelectSingleNode("request/folders/folder/details/applicationUserKey").InnerText, 0, "") > 0 Then
+                    mlUserKey = u.OverrideBlank(requestXML.SelectSingleNode("request/folders/folder/details/applicationUserKey").InnerText, 0, "")
+                    d.RemoveParameters(False)
+                    d.AddParameter("@UserKey", mlUserKey, 0, 0)
+                    drUser = d.ExecuteDataRow("sptUserGet")
+                    If d.Populated Then
                         mlUserTimeZoneIndex = CType(drUser.Item("TimeZoneIndex"), Int64)
                     End If
 
                 End If
             End If
-            Select Case Utilities.OverrideBlank(requestXML.SelectSingleNode("request/folders/folder/details/folderType").InnerText, 0, "")
+            Select Case u.OverrideBlank(requestXML.SelectSingleNode("request/folders/folder/details/folderType").InnerText, 0, "")
                 Case 1
                     applicationName = "GoogleContacts"
                 Case 2
@@ -444,7 +444,7 @@ Public Class googlesync
                 Select Case folderCore.folderType
                     Case 1
                         applicationName = "GoogleContacts"
-                        folderCore.lastSync = Utilities.OverrideBlank(folderDetail.SelectSingleNode("details/lastSync").InnerText, Today.AddYears(-10), "")
+                        folderCore.lastSync = u.OverrideBlank(folderDetail.SelectSingleNode("details/lastSync").InnerText, Today.AddYears(-10), "")
                         For Each itemDetail As Object In folderDetail.SelectNodes("contact")
                             coreItem = New Framework.Sync.Contact
                             coreItem.anniversary = xmlValue(itemDetail.SelectSingleNode("anniversary"))
@@ -495,13 +495,13 @@ Public Class googlesync
                         Next
                     Case 2
                         applicationName = "Google"
-                        If Utilities.OverrideBlank(folderDetail.SelectSingleNode("details/lastSync").InnerText, "") > "" Then
+                        If u.OverrideBlank(folderDetail.SelectSingleNode("details/lastSync").InnerText, "") > "" Then
                             folderCore.firstSync = False
                         Else
                             folderCore.firstSync = True
                         End If
 
-                        folderCore.lastSync = Utilities.OverrideBlank(folderDetail.SelectSingleNode("details/lastSync").InnerText, Today.AddMonths(-12), "")
+                        folderCore.lastSync = u.OverrideBlank(folderDetail.SelectSingleNode("details/lastSync").InnerText, Today.AddMonths(-12), "")
 
                         For Each itemDetail As Object In folderDetail.SelectNodes("event")
                             eventItem = New Framework.Sync.icsParserEventProperties
@@ -532,7 +532,7 @@ Public Class googlesync
                                             eventItem.exDate &= exDateInfo(1).Substring(4, 2) & "/" & exDateInfo(1).Substring(6, 2) & "/" & exDateInfo(1).Substring(0, 4)
 
                                         Else
-                                            Utilities.logToFile(" **** GoogleSync Error (synchronize) -  exdate is missing from recurrence **** ", 1, "logfile.wjlog")
+                                            u.logToFile(" **** GoogleSync Error (synchronize) -  exdate is missing from recurrence **** ", 1, "logfile.wjlog")
                                         End If
                                     End If
                                 Next
@@ -552,7 +552,7 @@ Public Class googlesync
                                 End If
                                 eventItem.byMonthDay = CInt(hashPairHT.Item("BYMONTHDAY"))
                                 ' collect weekly values
-                                If Utilities.OverrideBlank(hashPairHT.Item("BYSETPOS"), 0, "") > 0 Then
+                                If u.OverrideBlank(hashPairHT.Item("BYSETPOS"), 0, "") > 0 Then
                                     eventItem.bySetPos = CInt(hashPairHT.Item("BYSETPOS"))
                                 Else
                                     If hashPairHT.Contains("BYDAY") Then
@@ -611,7 +611,7 @@ Public Class googlesync
                                 If eventItem.freq.ToUpper = "YEARLY" And hashPairHT.Item("BYMONTH") = Nothing Then
                                     eventItem.byMonth = eventItem.eventStart.Month
                                 Else
-                                    eventItem.byMonth = Utilities.OverrideBlank(hashPairHT.Item("BYMONTH"), 0, "")
+                                    eventItem.byMonth = u.OverrideBlank(hashPairHT.Item("BYMONTH"), 0, "")
                                 End If
                                 'need to adjust for the default values after all processing
 
@@ -625,7 +625,7 @@ Public Class googlesync
                                     End If
                                 Else
                                     If hashPairHT.Contains("BYSETPOS") Then
-                                        If Utilities.OverrideBlank(hashPairHT.Item("BYSETPOS"), 0, "") < 0 Then
+                                        If u.OverrideBlank(hashPairHT.Item("BYSETPOS"), 0, "") < 0 Then
                                             eventItem.bySetPos = CInt((hashPairHT.Item("BYSETPOS")))
                                         End If
                                     End If
@@ -666,7 +666,7 @@ Public Class googlesync
                             End If
                             eventItem.exchangeInstanceType = itemDetail.SelectSingleNode("instanceType").InnerText
                             eventItem.recurring = IIf(CBool(itemDetail.SelectSingleNode("isRecurring").InnerText), 1, 0)
-                            eventItem.reminderTime = Utilities.OverrideBlank(itemDetail.SelectSingleNode("reminderOffset").InnerText, 0, "")
+                            eventItem.reminderTime = u.OverrideBlank(itemDetail.SelectSingleNode("reminderOffset").InnerText, 0, "")
                             eventItem.showTimeAs = itemDetail.SelectSingleNode("busyStatus").InnerText
                             eventItem.subject = itemDetail.SelectSingleNode("subject").InnerText
 
@@ -702,12 +702,12 @@ Public Class googlesync
 
                 For Each exceptions As XmlElement In folderDetail.SelectNodes("exception")
                     eventItem = New Framework.Sync.icsParserEventProperties
-                    moDBHelper.RemoveParameters(False)
-                    moDBHelper.AddParameter("@CMFolderKey", folderCore.applicationCMFolderKey, 0, 0)
-                    moDBHelper.AddParameter("@DataStoreItemID", exceptions.SelectSingleNode("dataStoreItemID").InnerText, 0, 0)
-                    moDBHelper.AddParameter("@Entity", "tCalendar", 0, 0)
-                    Dim drParent As DataRow = moDBHelper.ExecuteDataRow("sptSyncItemGet")
-                    If moDBHelper.Populated Then
+                    d.RemoveParameters(False)
+                    d.AddParameter("@CMFolderKey", folderCore.applicationCMFolderKey, 0, 0)
+                    d.AddParameter("@DataStoreItemID", exceptions.SelectSingleNode("dataStoreItemID").InnerText, 0, 0)
+                    d.AddParameter("@Entity", "tCalendar", 0, 0)
+                    Dim drParent As DataRow = d.ExecuteDataRow("sptSyncItemGet")
+                    If d.Populated Then
 
                         eventItem.applicationItemKey = CType(drParent.Item("applicationItemKey"), Int64)
                         eventItem.exDate = exceptions.SelectSingleNode("exceptionDates").InnerText
@@ -748,7 +748,7 @@ Public Class googlesync
 
             Next
         Catch ex As Exception
-            Utilities.logToFile(" **** GoogleSync Error (synchronize - exception) - " & ex.Message & "**** ", 1, "logfile.wjlog")
+            u.logToFile(" **** GoogleSync Error (synchronize - exception) - " & ex.Message & "**** ", 1, "logfile.wjlog")
         End Try
 
     End Sub
@@ -824,10 +824,10 @@ Public Class googlesync
             syncCore.init(mlUserKey, mlCompanyKey, mlTimeZoneIndex, folderType, New sales.Contact, New sales.Address(mlCompanyKey, 0, LIST_tUser), 0)
             syncCore.syncFolderClientCommit(truthHV)
             Dim syncFolderKey As Int64 = CLng(Val(folderDetail.SelectSingleNode("details/syncFolderKey").InnerText))
-            moDBHelper.RemoveParameters(False)
-            moDBHelper.ExecNonQuery(CommandType.Text, "UPDATE tSyncFolder SET GoogleLastSync = GetUTCDate() WHERE SyncFolderKey = " & syncFolderKey.ToString, True)
-            moDBHelper.RemoveParameters(False)
-            moDBHelper.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = 0, GoogleLastEmailSent = NULL WHERE GoogleSyncFolderKey = " & syncFolderKey.ToString, True)
+            d.RemoveParameters(False)
+            d.ExecNonQuery(CommandType.Text, "UPDATE tSyncFolder SET GoogleLastSync = GetUTCDate() WHERE SyncFolderKey = " & syncFolderKey.ToString, True)
+            d.RemoveParameters(False)
+            d.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = 0, GoogleLastEmailSent = NULL WHERE GoogleSyncFolderKey = " & syncFolderKey.ToString, True)
         Next
 
     End Sub
@@ -949,9 +949,9 @@ Public Class googlesync
         currentItem.AppendChild(generateChildNode("endDateTime", eventItem.eventEnd))
         currentItem.AppendChild(generateChildNode("location", eventItem.location))
 
-        currentItem.AppendChild(generateChildNode("recurrenceRangeEnd", Utilities.OverrideNull(eventItem.recurringEndDate)))
+        currentItem.AppendChild(generateChildNode("recurrenceRangeEnd", u.OverrideNull(eventItem.recurringEndDate)))
         currentItem.AppendChild(generateChildNode("recurrenceRangeStart", eventItem.eventStart))
-        currentItem.AppendChild(generateChildNode("isPrivate", Utilities.OverrideNull(eventItem.isPrivate, 0)))
+        currentItem.AppendChild(generateChildNode("isPrivate", u.OverrideNull(eventItem.isPrivate, 0)))
         currentItem.AppendChild(generateChildNode("exceptions", eventItem.exDate))
         currentItem.AppendChild(generateChildNode("isRecurring", isRecurring(eventItem.recurring)))
         currentItem.AppendChild(generateChildNode("remindBeforehand", eventItem.reminderTime))
@@ -988,18 +988,18 @@ Public Class googlesync
         currentItem.AppendChild(generateChildNode("deleted", eventItem.deleted))
         currentItem.AppendChild(generateChildNode("sequence", eventItem.sequence))
         If eventItem.exchangeInstanceType = 3 Then
-            drParent = moDBHelper.ExecuteDataRow(System.Data.CommandType.Text, "SELECT GoogleUID, EventStart, EventEnd FROM tCalendar (NOLOCK) WHERE CalendarKey = " & eventItem.parentApplicationItemKey.ToString)
-            If moDBHelper.Populated Then
-                currentItem.AppendChild(generateChildNode("parentGoogleUID", Utilities.OverrideNull(drParent.Item("GoogleUID"))))
-                currentItem.AppendChild(generateChildNode("parentStartTime", Utilities.OverrideNull(drParent.Item("EventStart"))))
-                currentItem.AppendChild(generateChildNode("parentEndTime", Utilities.OverrideNull(drParent.Item("EventEnd"))))
+            drParent = d.ExecuteDataRow(System.Data.CommandType.Text, "SELECT GoogleUID, EventStart, EventEnd FROM tCalendar (NOLOCK) WHERE CalendarKey = " & eventItem.parentApplicationItemKey.ToString)
+            If d.Populated Then
+                currentItem.AppendChild(generateChildNode("parentGoogleUID", u.OverrideNull(drParent.Item("GoogleUID"))))
+                currentItem.AppendChild(generateChildNode("parentStartTime", u.OverrideNull(drParent.Item("EventStart"))))
+                currentItem.AppendChild(generateChildNode("parentEndTime", u.OverrideNull(drParent.Item("EventEnd"))))
             End If
         End If
         If eventItem.applicationItemKey > 0 Then
-            moDBHelper.RemoveParameters(False)
-            drParent = moDBHelper.ExecuteDataRow(CommandType.Text, "SELECT" & vbTab & "a.Status FROM (SELECT" & vbTab & "ca.EntityKey, ca.Status FROM" & vbTab & "tCalendar c (NOLOCK) LEFT JOIN tCalendarAttendee ca (NOLOCK) ON c.CalendarKey = ca.CalendarKey WHERE c.CalendarKey = " & eventItem.applicationItemKey.ToString & ") a WHERE a.EntityKey = " & mlUserKey.ToString)
-            If moDBHelper.Populated Then
-                currentItem.AppendChild(generateChildNode("attendeeStatus", Utilities.OverrideNull(drParent.Item("Status"))))
+            d.RemoveParameters(False)
+            drParent = d.ExecuteDataRow(CommandType.Text, "SELECT" & vbTab & "a.Status FROM (SELECT" & vbTab & "ca.EntityKey, ca.Status FROM" & vbTab & "tCalendar c (NOLOCK) LEFT JOIN tCalendarAttendee ca (NOLOCK) ON c.CalendarKey = ca.CalendarKey WHERE c.CalendarKey = " & eventItem.applicationItemKey.ToString & ") a WHERE a.EntityKey = " & mlUserKey.ToString)
+            If d.Populated Then
+                currentItem.AppendChild(generateChildNode("attendeeStatus", u.OverrideNull(drParent.Item("Status"))))
             Else
                 currentItem.AppendChild(generateChildNode("attendeeStatus", ""))
 
@@ -1008,10 +1008,10 @@ Public Class googlesync
             currentItem.AppendChild(generateChildNode("attendeeStatus", ""))
         End If
         If eventItem.parentApplicationItemKey > 0 Then
-            moDBHelper.RemoveParameters(False)
-            drParent = moDBHelper.ExecuteDataRow(CommandType.Text, "SELECT" & vbTab & "Entity FROM (SELECT" & vbTab & "EntityKey, CASE ca.Entity WHEN 'Attendee' THEN 1 ELSE 0 END as Entity FROM" & vbTab & "tCalendar c (NOLOCK) LEFT JOIN tCalendarAttendee ca (NOLOCK) ON c.CalendarKey = ca.CalendarKey WHERE(c.CalendarKey = " & eventItem.parentApplicationItemKey.ToString & ") ) a WHERE" & vbTab & "a.EntityKey = " & mlUserKey.ToString)
-            If moDBHelper.Populated Then
-                currentItem.AppendChild(generateChildNode("isAttendeeOnOriginal", Utilities.OverrideNull(drParent.Item("Entity"))))
+            d.RemoveParameters(False)
+            drParent = d.ExecuteDataRow(CommandType.Text, "SELECT" & vbTab & "Entity FROM (SELECT" & vbTab & "EntityKey, CASE ca.Entity WHEN 'Attendee' THEN 1 ELSE 0 END as Entity FROM" & vbTab & "tCalendar c (NOLOCK) LEFT JOIN tCalendarAttendee ca (NOLOCK) ON c.CalendarKey = ca.CalendarKey WHERE(c.CalendarKey = " & eventItem.parentApplicationItemKey.ToString & ") ) a WHERE" & vbTab & "a.EntityKey = " & mlUserKey.ToString)
+            If d.Populated Then
+                currentItem.AppendChild(generateChildNode("isAttendeeOnOriginal", u.OverrideNull(drParent.Item("Entity"))))
             Else
                 currentItem.AppendChild(generateChildNode("isAttendeeOnOriginal", 0))
             End If
@@ -1101,7 +1101,7 @@ Public Class googlesync
     Private Function validateClientVersion() As Boolean
 
 
-        If Utilities.GetAppSetting("InstallLocation") = "Development" Then
+        If u.GetAppSetting("InstallLocation") = "Development" Then
             validateClientVersion = True
 
         Else
@@ -1134,22 +1134,22 @@ Public Class googlesync
         Dim dr As DataRow
         Dim sError As String
 
-        moDBHelper.RemoveParameters(False)
-        moDBHelper.AddParameter("@UserID", Utilities.Decrypt(requestXML.SelectSingleNode("request/dorlemexUserID").InnerText, True, False), 0, 0)
+        d.RemoveParameters(False)
+        d.AddParameter("@UserID", u.Decrypt(requestXML.SelectSingleNode("request/dorlemexUserID").InnerText, True, False), 0, 0)
 
-        dr = moDBHelper.ExecuteDataRow("sptUserGetByID")
+        dr = d.ExecuteDataRow("sptUserGetByID")
         If dr Is Nothing Then
 
         Else
             Try
                 mlUserKey = CLng(dr.Item("UserKey"))
                 'User key will usually be -1 because we are syncing user info. In this case we have to use the CompanyKey, otherwise use the owner company
-                mlCompanyKey = CLng(Utilities.OverrideNull((dr.Item("OwnerCompanyKey")), dr.Item("CompanyKey")))
-                mlTimeZoneIndex = Utilities.OverrideNull(dr.Item("TimeZoneIndex"), Utilities.OverrideBlank(Utilities.GetAppSetting("SystemTimeZoneIndex"), 35, ""))
+                mlCompanyKey = CLng(u.OverrideNull((dr.Item("OwnerCompanyKey")), dr.Item("CompanyKey")))
+                mlTimeZoneIndex = u.OverrideNull(dr.Item("TimeZoneIndex"), u.OverrideBlank(u.GetAppSetting("SystemTimeZoneIndex"), 35, ""))
                 ' Admin flag
-                mbAdministrator = Utilities.DBBool(dr.Item("Administrator"))
+                mbAdministrator = u.DBBool(dr.Item("Administrator"))
                 ' Sync deletes contacts flag
-                miSyncDeletesContacts = Utilities.OverrideNull(dr.Item("SyncDeletesContacts"), 0)
+                miSyncDeletesContacts = u.OverrideNull(dr.Item("SyncDeletesContacts"), 0)
 
             Catch ex As Exception
                 sError = ex.Message
@@ -1168,7 +1168,7 @@ Public Class googlesync
     ''' -----------------------------------------------------------------------------
     Private Function Authenticated(ByVal authKey As String) As Boolean
         Try
-            If Utilities.Decrypt(authKey, True, False) = "<shared-secret>" Then
+            If u.Decrypt(authKey, True, False) = "<shared-secret>" Then
                 Return True
             Else
                 Return False
@@ -1241,7 +1241,7 @@ Public Class googlesync
 
         Next
 
-        If Utilities.OverrideBlank(username).Length = 0 Then
+        If u.OverrideBlank(username).Length = 0 Then
             ' can't proceed so bail
             AuthenticatedDigest = False
         End If

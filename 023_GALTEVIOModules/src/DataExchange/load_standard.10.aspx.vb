@@ -11,7 +11,7 @@ Partial Class load_standard
 	Protected Sub InsertGLAccount(ByVal sAccountNumber As String, ByVal sAccountName As String, ByVal lType As Long, ByVal iRollup As Integer, ByVal sParentAccountNumber As String)
 		' The parameter collection on d is shared by every call on this page. Clearing it first
 		' stops the previous call's parameters from being sent again.
-		d.RemoveParameters(0)
+		d.RemoveParameters(False)
 		d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
 		d.AddParameter("@AccountNumber", SqlDbType.VarChar, 100, sAccountNumber)
 		d.AddParameter("@AccountName", SqlDbType.VarChar, 200, sAccountName)
@@ -39,7 +39,7 @@ Partial Class load_standard
 	''' InsertTimeRateSheetDetail expects.
 	''' </summary>
 	Protected Function InsertTimeRateSheet(ByVal sTimeRateSheetName As String) As Long
-		d.RemoveParameters(0)
+		d.RemoveParameters(False)
 		d.AddParameter("@RateSheetName", SqlDbType.VarChar, 100, sTimeRateSheetName)
 		d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
 		d.AddParameter("@Active", SqlDbType.TinyInt, 1)
@@ -53,7 +53,7 @@ Partial Class load_standard
 	''' the sheet. Rates changed on tService later do not reach these rows.
 	''' </summary>
 	Protected Sub InsertTimeRateSheetDetail(ByVal lTimeRateSheetKey As Long)
-		d.RemoveParameters(0)
+		d.RemoveParameters(False)
 		' Only the two numeric keys are joined into the text, so the statement carries no
 		' caller-supplied strings.
 		Dim sSQL As String = "insert tTimeRateSheetDetail (TimeRateSheetKey, ServiceKey, "
@@ -72,7 +72,7 @@ Partial Class load_standard
 			ByVal iOverrideRate As Integer, ByVal iNonBillable As Integer, ByVal sStartDate As String, ByVal sCompleteDate As String, ByVal iWorkMon As Integer, ByVal iWorkTue As Integer, _
 			ByVal iWorkWed As Integer, ByVal iWorkThur As Integer, ByVal iWorkFri As Integer, ByVal iWorkSat As Integer, ByVal iWorkSun As Integer) As Object
 		'spLoadStandardProject
-		d.RemoveParameters(0)
+		d.RemoveParameters(False)
 		d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
 		d.AddParameter("@UserKey", SqlDbType.Int, 16, s.UserKey)
 		d.AddParameter("@ProjectName", SqlDbType.VarChar, 100, sProjectName)
@@ -122,7 +122,7 @@ Partial Class load_standard
 																											ByVal sActStart As String, ByVal sActComplete As String, ByVal iPercComp As Integer, ByVal iTaskConstraint As Integer,
 																											ByVal iScheduleTask As Integer, ByVal iMoneyTask As Integer, ByVal sBudgetTaskID As String, ByVal iTrackBudget As Integer, ByVal iHideFromClient As Integer, ByVal iAllowAnyone As Integer,
 																											ByVal sConstraintDate As String, ByVal iWorkAnyDay As Integer, ByVal iProjectOrder As Integer, ByVal iDisplayOrder As Integer, ByVal iTaskLevel As Integer, ByVal iPriority As Integer, ByVal iPercCompSeparate As Integer) As Long
-		d.RemoveParameters(0)
+		d.RemoveParameters(False)
 		d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
 		d.AddParameter("@ProjectNumber", SqlDbType.VarChar, 50, u.DBValue(sProjectNumber))
 		d.AddParameter("@TaskID", SqlDbType.VarChar, 30, u.DBValue(sTaskID))
@@ -168,7 +168,7 @@ Partial Class load_standard
 	''' are linked.
 	''' </summary>
 	Private Function InsertTaskPredecessor(ByVal lTaskKey As Long, ByVal lPredecessorKey As Long, ByVal sType As String, ByVal lLag As Long) As Long
-		d.RemoveParameters(0)
+		d.RemoveParameters(False)
 		d.AddParameter("@TaskKey", SqlDbType.Int, 16, lTaskKey)
 		d.AddParameter("@PredecessorKey", SqlDbType.Int, 16, lPredecessorKey)
 		d.AddParameter("@Type", SqlDbType.VarChar, 10, u.DBValue(sType))
@@ -197,7 +197,7 @@ Partial Class load_standard
 																  ByVal iRequired As Integer,
 																  ByVal iActive As Integer,
 																  ByVal iOnlyAuthorEdit As Integer) As Long
-		d.RemoveParameters(0)
+		d.RemoveParameters(False)
 		d.AddParameter("@OwnerEntityKey", SqlDbType.Int, 16, u.DBValue(lOwnerEntityKey))
 		d.AddParameter("@AssociatedEntity", SqlDbType.VarChar, 50, u.DBValue(sAssociatedEntity))
 		d.AddParameter("@FieldName", SqlDbType.VarChar, 75, u.DBValue(sFieldName))
@@ -231,7 +231,7 @@ Partial Class load_standard
 ''' not be mlCompanyKey.
 ''' </summary>
 Private Sub InsertStringCompany(ByVal lCompanyKey As Long, ByVal sStringID As String, ByVal sStringSingular As String, ByVal sStringPlural As String, ByVal sStringDropDown As String)
-	d.RemoveParameters(0)
+	d.RemoveParameters(False)
 	d.AddParameter("@CompanyKey", SqlDbType.Int, 16, lCompanyKey)
 	d.AddParameter("@StringID", SqlDbType.VarChar, 50, sStringID)
 	' Len returns 0 for both an empty string and Nothing, so either becomes NULL. Longer text is

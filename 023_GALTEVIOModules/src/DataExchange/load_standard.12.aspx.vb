@@ -591,7 +591,7 @@ Partial Class load_standard
 		Else
 			' Outside a refresh, the name starts with the session's company and user keys, for
 			' example "12-34-" followed by the time stamp.
-			bFileName = mySession.CompanyKey & "-" & mySession.UserKey & "-"
+			bFileName = s.CompanyKey & "-" & s.UserKey & "-"
 		End If
 
 		bFileName &= _YYYY & _MM & _DD & "-" & _HH & _MI & _SS

@@ -13,7 +13,7 @@ Partial Public Class load_standard
   ''' </summary>
   Protected Sub InsertFormLayout(ByVal sLayoutName As String)
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@LayoutName", SqlDbType.VarChar, 100, sLayoutName)
     d.AddIdentity()
     d.ExecNonQuery("sptFormLayoutInsert")
@@ -24,24 +24,24 @@ Partial Public Class load_standard
     ByVal miNotifyAuthorOnClose As Integer, ByVal miNotifyAuthorOnUpdate As Integer, ByVal miOnlyAuthorEdit As Integer, _
     ByVal mlDefaultFormLayoutKey As Long, ByVal msDisplayColor As String)
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@FormName", SqlDbType.VarChar, 100, msFormName)
     d.AddParameter("@FormPrefix", SqlDbType.VarChar, 10, msFormPrefix)
     d.AddParameter("@Description", SqlDbType.VarChar, 500, msDescription)
-    d.AddParameter("@WorkingLevel", SqlDbType.Int, , miWorkingLevel)
+    d.AddParameter("@WorkingLevel", SqlDbType.Int, 0, miWorkingLevel)
     ' A form created here always starts active; no argument can change that.
-    d.AddParameter("@Active", SqlDbType.Int, , 1)
-    d.AddParameter("@FormType", SqlDbType.Int, , miformType)
-    d.AddParameter("@OnlyAuthorCanClose", SqlDbType.Int, , miOnlyAuthorCanClose)
-    d.AddParameter("@OnlyAuthorEditDate", SqlDbType.Int, , miOnlyAuthorEditDate)
-    d.AddParameter("@OnlyAuthOrAssignCanEdit", SqlDbType.Int, , miOnlyAuthOrAssignCanEdit)
-    d.AddParameter("@NotifyAssignee", SqlDbType.Int, , miNotifyAssignee)
+    d.AddParameter("@Active", SqlDbType.Int, 0, 1)
+    d.AddParameter("@FormType", SqlDbType.Int, 0, miformType)
+    d.AddParameter("@OnlyAuthorCanClose", SqlDbType.Int, 0, miOnlyAuthorCanClose)
+    d.AddParameter("@OnlyAuthorEditDate", SqlDbType.Int, 0, miOnlyAuthorEditDate)
+    d.AddParameter("@OnlyAuthOrAssignCanEdit", SqlDbType.Int, 0, miOnlyAuthOrAssignCanEdit)
+    d.AddParameter("@NotifyAssignee", SqlDbType.Int, 0, miNotifyAssignee)
 
     'these will be obsoleted
-    d.AddParameter("@NotifyAuthorOnClose", SqlDbType.TinyInt, , miNotifyAuthorOnClose)
+    d.AddParameter("@NotifyAuthorOnClose", SqlDbType.TinyInt, 0, miNotifyAuthorOnClose)
     d.AddParameter("@NotifyAuthorOnUpdate", SqlDbType.TinyInt, 1, miNotifyAuthorOnUpdate)
     d.AddParameter("@OnlyAuthorEdit", SqlDbType.TinyInt, 1, miOnlyAuthorEdit)
-    d.AddParameter("@DefaultFormLayoutKey", SqlDbType.Int, , mlDefaultFormLayoutKey)
+    d.AddParameter("@DefaultFormLayoutKey", SqlDbType.Int, 0, mlDefaultFormLayoutKey)
     d.AddParameter("@DisplayColor", SqlDbType.VarChar, 20, msDisplayColor)
     d.AddIdentity()
     d.ExecNonQuery("sptFormDefInsert")
@@ -52,22 +52,22 @@ Partial Public Class load_standard
   ''' </summary>
   Protected Function InsertFieldSet(ByVal lEntityKey As Long, ByVal sEntity As String, ByVal sName As String) As Long
     d.RemoveParameters()
-    d.AddParameter("@OwnerEntityKey", SqlDbType.Int, , lEntityKey)
+    d.AddParameter("@OwnerEntityKey", SqlDbType.Int, 0, lEntityKey)
     d.AddParameter("@AssociatedEntity", SqlDbType.VarChar, 50, sEntity)
     d.AddParameter("@FieldSetName", SqlDbType.VarChar, 75, sName)
     ' The field set is recorded against the current session user, not against mlCompanyKey.
-    d.AddParameter("@UserKey", SqlDbType.Int, , s.UserKey)
+    d.AddParameter("@UserKey", SqlDbType.Int, 0, s.UserKey)
     d.AddIdentity()
     d.ExecNonQuery("spCF_tFieldSetInsert")
     InsertFieldSet = d.GetIdentity()
   End Function
   Protected Sub InsertFieldSetField(ByVal lFieldSetKey As Long, ByVal lFieldDefKey As Long, ByVal lDisplayOrder As Long)
     d.RemoveParameters()
-    d.AddParameter("@FieldSetKey", SqlDbType.Int, , lFieldSetKey)
-    d.AddParameter("@FieldDefKey", SqlDbType.Int, , lFieldDefKey)
+    d.AddParameter("@FieldSetKey", SqlDbType.Int, 0, lFieldSetKey)
+    d.AddParameter("@FieldDefKey", SqlDbType.Int, 0, lFieldDefKey)
     ' DisplayOrder goes out as TinyInt, so lDisplayOrder must be 0 to 255 even though the argument
     ' is a Long.
-    d.AddParameter("@DisplayOrder", SqlDbType.TinyInt, , lDisplayOrder)
+    d.AddParameter("@DisplayOrder", SqlDbType.TinyInt, 0, lDisplayOrder)
     d.ExecNonQuery("spCF_tFieldSetFieldInsert")
   End Sub
   Protected Sub InsertExpenseType(ByVal sExpenseID As String, ByVal sDescription As String, ByVal sExpenseAccountNumber As String, _
@@ -75,7 +75,7 @@ Partial Public Class load_standard
     'Optional values that are blank are passed as null.
 
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@Description", SqlDbType.VarChar, 100, sDescription)
     d.AddParameter("@ExpenseID", SqlDbType.VarChar, 50, sExpenseID)
     ' Or evaluates both sides, so a Nothing account number throws on Length even when
@@ -106,13 +106,13 @@ Partial Public Class load_standard
   End Sub
   Protected Sub InsertWorkType(ByVal sWorktypeID As String, ByVal sWorkTypeName As String, ByVal sAccountNumber As String)
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@WorkTypeID", SqlDbType.VarChar, 100, sWorktypeID)
     d.AddParameter("@WorkTypeName", SqlDbType.VarChar, 200, sWorkTypeName)
     ' Work types loaded here always get no description, a standard price of 0 and no class; only
     ' the ID, name and account come from the caller.
     d.AddParameter("@Description", SqlDbType.VarChar, 500, DBNull.Value)
-    d.AddParameter("@StandardPrice", SqlDbType.Money, , 0)
+    d.AddParameter("@StandardPrice", SqlDbType.Money, 0, 0)
 
     If sAccountNumber.Length = 0 Or miNoGLAccount = 1 Then
       d.AddParameter("@GLAccount", SqlDbType.VarChar, 100, DBNull.Value)
@@ -130,15 +130,15 @@ Partial Public Class load_standard
   Protected Sub InsertPOType(ByVal lCompanyKey As Long, ByVal sPurchaseOrderTypeName As String, ByVal sDescription As String, ByVal lHeaderFieldSetKey As Long, ByVal lDetailFieldSetKey As Long)
 
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , u.DBValue(lCompanyKey))
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, u.DBValue(lCompanyKey))
     d.AddParameter("@PurchaseOrderTypeName", SqlDbType.VarChar, 200, u.DBValue(sPurchaseOrderTypeName))
     d.AddParameter("@Description", SqlDbType.VarChar, 1000, u.DBValue(sDescription))
-    d.AddParameter("@HeaderFieldSetKey", SqlDbType.Int, , u.DBValue(lHeaderFieldSetKey))
-    d.AddParameter("@DetailFieldSetKey", SqlDbType.Int, , u.DBValue(lDetailFieldSetKey))
-    d.AddParameter("@StandardHeaderTextKey", SqlDbType.Int, , DBNull.Value)
-    d.AddParameter("@StandardFooterTextKey", SqlDbType.Int, , DBNull.Value)
+    d.AddParameter("@HeaderFieldSetKey", SqlDbType.Int, 0, u.DBValue(lHeaderFieldSetKey))
+    d.AddParameter("@DetailFieldSetKey", SqlDbType.Int, 0, u.DBValue(lDetailFieldSetKey))
+    d.AddParameter("@StandardHeaderTextKey", SqlDbType.Int, 0, DBNull.Value)
+    d.AddParameter("@StandardFooterTextKey", SqlDbType.Int, 0, DBNull.Value)
     ' Markup type 0 and active 1 are fixed. The labels are sent as empty strings rather than null.
-    d.AddParameter("@MarkupType", SqlDbType.SmallInt, , 0)
+    d.AddParameter("@MarkupType", SqlDbType.SmallInt, 0, 0)
     d.AddParameter("@SubjectLabel", SqlDbType.VarChar, 50, "")
     d.AddParameter("@QtyLabel", SqlDbType.VarChar, 50, "")
     d.AddParameter("@UnitCostLabel", SqlDbType.VarChar, 50, "")
@@ -148,7 +148,7 @@ Partial Public Class load_standard
     d.AddParameter("@UserDate4Label", SqlDbType.VarChar, 50, "")
     d.AddParameter("@UserDate5Label", SqlDbType.VarChar, 50, "")
     d.AddParameter("@UserDate6Label", SqlDbType.VarChar, 50, "")
-    d.AddParameter("@Active", SqlDbType.TinyInt, , 1)
+    d.AddParameter("@Active", SqlDbType.TinyInt, 0, 1)
     d.AddIdentity()
 
 
@@ -160,14 +160,14 @@ Partial Public Class load_standard
   ByVal cHourlyRate4 As Decimal, ByVal cHourlyRate5 As Decimal, ByVal sWorkTypeID As String, ByVal sGLAccountNumber As String, ByVal sClassID As String)
 
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@ServiceCode", SqlDbType.VarChar, 50, sServiceCode)
     d.AddParameter("@Description", SqlDbType.VarChar, 100, sDescription)
-    d.AddParameter("@HourlyRate1", SqlDbType.Money, , cHourlyRate1)
-    d.AddParameter("@HourlyRate2", SqlDbType.Money, , cHourlyRate2)
-    d.AddParameter("@HourlyRate3", SqlDbType.Money, , cHourlyRate3)
-    d.AddParameter("@HourlyRate4", SqlDbType.Money, , cHourlyRate4)
-    d.AddParameter("@HourlyRate5", SqlDbType.Money, , cHourlyRate5)
+    d.AddParameter("@HourlyRate1", SqlDbType.Money, 0, cHourlyRate1)
+    d.AddParameter("@HourlyRate2", SqlDbType.Money, 0, cHourlyRate2)
+    d.AddParameter("@HourlyRate3", SqlDbType.Money, 0, cHourlyRate3)
+    d.AddParameter("@HourlyRate4", SqlDbType.Money, 0, cHourlyRate4)
+    d.AddParameter("@HourlyRate5", SqlDbType.Money, 0, cHourlyRate5)
     ' Services loaded here are always active, and their five per-rate descriptions are always
     ' null.
     d.AddParameter("@Active", SqlDbType.TinyInt, 1, 1)
@@ -189,7 +189,7 @@ Partial Public Class load_standard
       d.AddParameter("@GLAccountNumber", SqlDbType.VarChar, 100, u.DBValue(sGLAccountNumber))
     End If
     d.AddParameter("@ClassID", SqlDbType.VarChar, 50, u.DBValue((sClassID)))
-    d.AddParameter("@HourlyCost", SqlDbType.Money, , cHourlyCost)
+    d.AddParameter("@HourlyCost", SqlDbType.Money, 0, cHourlyCost)
     d.ExecNonQuery("spLoadStandardService")
   End Sub
 
@@ -199,11 +199,11 @@ Partial Public Class load_standard
     ByVal sSalesAccountNumber As String, ByVal sClassID As String)
 
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@ItemID", SqlDbType.VarChar, 50, sItemID)
     d.AddParameter("@ItemName", SqlDbType.VarChar, 100, sItemName)
-    d.AddParameter("@UnitCost", SqlDbType.Money, , cUnitCost)
-    d.AddParameter("@UnitRate", SqlDbType.Money, , cUnitRate)
+    d.AddParameter("@UnitCost", SqlDbType.Money, 0, cUnitCost)
+    d.AddParameter("@UnitRate", SqlDbType.Money, 0, cUnitRate)
     ' A blank unit description is stored as null, not as an empty string.
     If sUnitDescription.Length = 0 Then
       d.AddParameter("@UnitDescription", SqlDbType.VarChar, 30, DBNull.Value)
@@ -236,19 +236,19 @@ Partial Public Class load_standard
     d.AddParameter("@QuantityOnHand", SqlDbType.Decimal, 16, dQuantityOnHand, 9, 3)
     ' sItemType is a String sent as Int, so it must hold whole-number text. Anything else fails
     ' when the value is converted.
-    d.AddParameter("@ItemType", SqlDbType.Int, , sItemType)
+    d.AddParameter("@ItemType", SqlDbType.Int, 0, sItemType)
     d.ExecNonQuery("spLoadStandardItem")
   End Sub
   Protected Sub InsertMediaMarket(ByVal sMarketID As String, ByVal sMarketName As String, _
     ByVal iRank As Integer, ByVal POKind As Integer)
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@MarketID", SqlDbType.VarChar, 50, sMarketID)
     d.AddParameter("@MarketName", SqlDbType.VarChar, 200, sMarketName)
     ' POKind is always sent as 1 and each market is always active.
-    d.AddParameter("@POKind", SqlDbType.Int, , 1)
-    d.AddParameter("@Active", SqlDbType.Int, , 1)
-    d.AddParameter("@Rank", SqlDbType.Int, , u.DBValue(iRank, 0))
+    d.AddParameter("@POKind", SqlDbType.Int, 0, 1)
+    d.AddParameter("@Active", SqlDbType.Int, 0, 1)
+    d.AddParameter("@Rank", SqlDbType.Int, 0, u.DBValue(iRank, 0))
     d.AddIdentity()
     d.ExecNonQuery("sptMediaMarketInsert")
   End Sub
@@ -262,7 +262,7 @@ Partial Public Class load_standard
   Optional ByVal msSubject6 As String = "", Optional ByVal msSubject7 As String = "", _
   Optional ByVal msSubject8 As String = "")
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@ProjectTypeName", SqlDbType.VarChar, 100, msProjectTypeName)
     d.AddParameter("@Description", SqlDbType.VarChar, 500, DBNull.Value)
     d.AddParameter("@Subject1", SqlDbType.VarChar, 200, msSubject1)
@@ -277,15 +277,15 @@ Partial Public Class load_standard
 
     ' Project types start with no number prefix and a next project number of 0.
     d.AddParameter("@ProjectNumPrefix", SqlDbType.VarChar, 20, DBNull.Value)
-    d.AddParameter("@NextProjectNum", SqlDbType.Int, , 0)
+    d.AddParameter("@NextProjectNum", SqlDbType.Int, 0, 0)
     d.ExecNonQuery("spLoadStandardProjectType")
   End Sub
   Protected Sub InsertWriteOffReason(ByVal msReasonName As String, ByVal msDescription As String)
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@ReasonName", SqlDbType.VarChar, 100, msReasonName)
     d.AddParameter("@Description", SqlDbType.VarChar, 4000, u.DBValue(msDescription))
-    d.AddParameter("@Active", SqlDbType.Int, , 1)
+    d.AddParameter("@Active", SqlDbType.Int, 0, 1)
     d.AddIdentity()
     d.ExecNonQuery("sptWriteOffReasonInsert")
   End Sub
@@ -296,11 +296,11 @@ Partial Public Class load_standard
   Protected Sub InsertBillingStatusCode(ByVal msProjectBillingStatusID As String, _
     ByVal msProjectBillingStatus As String, ByVal mlDisplayOrder As String)
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@ProjectBillingStatusID", SqlDbType.VarChar, 30, msProjectBillingStatusID)
     d.AddParameter("@ProjectBillingStatus", SqlDbType.VarChar, 200, msProjectBillingStatus)
-    d.AddParameter("@DisplayOrder", SqlDbType.Int, , mlDisplayOrder)
-    d.AddParameter("@Active", SqlDbType.Int, , 1)
+    d.AddParameter("@DisplayOrder", SqlDbType.Int, 0, mlDisplayOrder)
+    d.AddParameter("@Active", SqlDbType.Int, 0, 1)
     d.AddIdentity()
     d.ExecNonQuery("sptProjectBillingStatusInsert")
   End Sub
@@ -314,21 +314,21 @@ Partial Public Class load_standard
     ByVal iIncludeInForecast As Integer, ByVal iLocked As Integer, ByVal iOnHold As Integer)
 
     d.RemoveParameters()
-    d.AddParameter("@ProjectStatusKey", SqlDbType.Int, , 0)
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@ProjectStatusKey", SqlDbType.Int, 0, 0)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@ProjectStatusID", SqlDbType.VarChar, 30, msProjectStatusID)
     d.AddParameter("@ProjectStatus", SqlDbType.VarChar, 200, msProjectStatus)
-    d.AddParameter("@DisplayOrder", SqlDbType.Int, , mlDisplayOrder)
-    d.AddParameter("@StatusCategory", SqlDbType.Int, , miStatusCategory)
+    d.AddParameter("@DisplayOrder", SqlDbType.Int, 0, mlDisplayOrder)
+    d.AddParameter("@StatusCategory", SqlDbType.Int, 0, miStatusCategory)
     ' IsActive comes from the caller, while Active is always 1. They are separate parameters and
     ' are set independently.
-    d.AddParameter("@IsActive", SqlDbType.TinyInt, , miIsActive)
-    d.AddParameter("@Active", SqlDbType.TinyInt, , 1)
-    d.AddParameter("@TimeActive", SqlDbType.TinyInt, , iTimeActive)
-    d.AddParameter("@ExpenseActive", SqlDbType.TinyInt, , iExpenseActive)
-    d.AddParameter("@Locked", SqlDbType.TinyInt, , iLocked)
-    d.AddParameter("@OnHold", SqlDbType.TinyInt, , iOnHold)
-    d.AddParameter("@IncludeInForecast", SqlDbType.TinyInt, , iIncludeInForecast)
+    d.AddParameter("@IsActive", SqlDbType.TinyInt, 0, miIsActive)
+    d.AddParameter("@Active", SqlDbType.TinyInt, 0, 1)
+    d.AddParameter("@TimeActive", SqlDbType.TinyInt, 0, iTimeActive)
+    d.AddParameter("@ExpenseActive", SqlDbType.TinyInt, 0, iExpenseActive)
+    d.AddParameter("@Locked", SqlDbType.TinyInt, 0, iLocked)
+    d.AddParameter("@OnHold", SqlDbType.TinyInt, 0, iOnHold)
+    d.AddParameter("@IncludeInForecast", SqlDbType.TinyInt, 0, iIncludeInForecast)
     d.ExecNonQuery("sptProjectStatusUpdate")
   End Sub
   ''' <summary>
@@ -340,16 +340,16 @@ Partial Public Class load_standard
     ByVal iTimeSheetPeriod As Integer, ByVal iStartTimeOn As Integer, ByVal iAllowOverlap As Integer)
 
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
-    d.AddParameter("@ShowServicesOnGrid", SqlDbType.TinyInt, , iShowServicesOnGrid)
-    d.AddParameter("@ReqProjectOnTime", SqlDbType.TinyInt, , iReqProjectOnTime)
-    d.AddParameter("@ReqServiceOnTime", SqlDbType.TinyInt, , iReqServiceOnTime)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
+    d.AddParameter("@ShowServicesOnGrid", SqlDbType.TinyInt, 0, iShowServicesOnGrid)
+    d.AddParameter("@ReqProjectOnTime", SqlDbType.TinyInt, 0, iReqProjectOnTime)
+    d.AddParameter("@ReqServiceOnTime", SqlDbType.TinyInt, 0, iReqServiceOnTime)
     ' Period and start day are Int, while the other options are TinyInt flags limited to 0 to 255.
-    d.AddParameter("@TimeSheetPeriod", SqlDbType.Int, , iTimeSheetPeriod)
-    d.AddParameter("@StartTimeOn", SqlDbType.Int, , iStartTimeOn)
-    d.AddParameter("@AllowOverlap", SqlDbType.TinyInt, , iAllowOverlap)
-    d.AddParameter("@PrintAsGrid", SqlDbType.TinyInt, , 0)
-    d.AddParameter("@AllowCustomDates", SqlDbType.TinyInt, , 0)
+    d.AddParameter("@TimeSheetPeriod", SqlDbType.Int, 0, iTimeSheetPeriod)
+    d.AddParameter("@StartTimeOn", SqlDbType.Int, 0, iStartTimeOn)
+    d.AddParameter("@AllowOverlap", SqlDbType.TinyInt, 0, iAllowOverlap)
+    d.AddParameter("@PrintAsGrid", SqlDbType.TinyInt, 0, 0)
+    d.AddParameter("@AllowCustomDates", SqlDbType.TinyInt, 0, 0)
 
     d.ExecNonQuery("sptTimeOptionUpdate")
   End Sub
@@ -357,7 +357,7 @@ Partial Public Class load_standard
     ByVal sDescription As String, ByVal sPayTo As String, ByVal sPayableGLAccount As String, _
     ByVal dTaxRate As Decimal)
     d.RemoveParameters()
-    d.AddParameter("@CompanyKey", SqlDbType.Int, , mlCompanyKey)
+    d.AddParameter("@CompanyKey", SqlDbType.Int, 0, mlCompanyKey)
     d.AddParameter("@SalesTaxID", SqlDbType.VarChar, 100, u.DBValue(sSalesTaxID))
     d.AddParameter("@SalesTaxName", SqlDbType.VarChar, 100, u.DBValue(sSalesTaxName))
     d.AddParameter("@Description", SqlDbType.VarChar, 300, u.DBValue(sDescription))
@@ -375,7 +375,7 @@ Partial Public Class load_standard
       d.AddParameter("@APPayableGLAccount", SqlDbType.VarChar, 100, u.DBValue(sPayableGLAccount))
     End If
     d.AddParameterDec("@TaxRate", dTaxRate)
-    d.AddParameter("@Active", SqlDbType.Int, , 1)
+    d.AddParameter("@Active", SqlDbType.Int, 0, 1)
     d.ExecNonQuery("spLoadStandardSalesTax")
   End Sub
 

@@ -22,7 +22,7 @@ Partial Class load_standard
       ByVal miShowExpDate As Integer, ByVal miShowExpDescription As Integer, ByVal miShowExpItemDesc As Integer, ByVal miShowExpQty As Integer, ByVal miShowExpRate As Integer,
       ByVal miShowExpNet As Integer, ByVal miShowExpMarkup As Integer, ByVal miShowExpGross As Integer, ByVal miSortExpBy As Integer, ByVal miGroupExpByItem As Integer)
 
-    With moDB
+    With d
       ' Runs before any parameter is added. Both inserts share moDB and add parameters with the
       ' same names, such as @CompanyKey and @TemplateName.
       .RemoveParameters(False)
@@ -108,7 +108,7 @@ Partial Class load_standard
       ByVal miShowProjectDescription As Integer, ByVal miGroupByBillingItem As Integer, ByVal miShowAmountOnSummary As Integer,
       ByVal msFooterText As String, ByVal msContingencyText As String)
 
-    With moDB
+    With d
       ' Starts each estimate insert the same way as the invoice insert, before any parameter on
       ' the shared moDB is added.
       .RemoveParameters(False)

@@ -23,8 +23,8 @@ Namespace DataExchange
                 For Each vClientDefaultDR In vClientDefaultDT.Rows
 
                     ' load defaults   
-                    With moDBCmd
-                        ' moDBCmd is shared across loop passes. Parameters from the previous row
+                    With d
+                        ' d is shared across loop passes. Parameters from the previous row
                         ' must be cleared before adding this row's set, or the procedure call
                         ' would get duplicate names.
                         .RemoveParameters(False)
@@ -167,7 +167,7 @@ Namespace DataExchange
                     ' company has that exact description, nothing is updated and PaymentTermsKey
                     ' keeps whatever the procedure left.
                     tsSQL &= " and    b.TermsDescription = '" & Replace(OverrideNull(vClientDefaultDR("TermsDescription"), "Net 30"), "'", "''") & "' "
-                    moDBCmd.ExecNonQuery(CommandType.Text, tsSQL, True)
+                    d.ExecNonQuery(CommandType.Text, tsSQL, True)
                 Next
                 ' This is appended once after the loop ends. An empty Preferences table still
                 ' reports "Loaded".

@@ -61,7 +61,7 @@ Namespace DataExchange
 					mySQL = mySQL & " ,ExpenseNumPlaces = " & ToSqlNumber(OverrideNull(dr("ExpenseNumPlaces"), 4)) & " "
 
 					mySQL = mySQL & " where CompanyKey = " & mlCompanyKey
-					DataMgr.ExecNonQuery(CommandType.Text, mySQL, True)
+					d.ExecNonQuery(CommandType.Text, mySQL, True)
 
 
 					mySQL = "Update tPreference "
@@ -82,7 +82,7 @@ Namespace DataExchange
 					mySQL = mySQL & " ,UseTasks = 1 "
 					mySQL = mySQL & " ,RequireTasks = 1 "
 					mySQL = mySQL & " where CompanyKey = " & mlCompanyKey
-					DataMgr.ExecNonQuery(CommandType.Text, mySQL, True)
+					d.ExecNonQuery(CommandType.Text, mySQL, True)
 
 					''Terms
 					mySQL = "Update tPreference "
@@ -93,7 +93,7 @@ Namespace DataExchange
 					mySQL = mySQL & " where tPreference.CompanyKey = " & mlCompanyKey
 					mySQL = mySQL & " and    b.CompanyKey = " & mlCompanyKey
 					mySQL = mySQL & " and    b.TermsDescription = '" & Replace(OverrideNull(dr("TermsDescription"), "Net 30"), "'", "''") & "' "
-					DataMgr.ExecNonQuery(CommandType.Text, mySQL, True)
+					d.ExecNonQuery(CommandType.Text, mySQL, True)
 				Next
 				msbStatus.Append("<br>Loaded Preferences")
 			Catch ex As Exception

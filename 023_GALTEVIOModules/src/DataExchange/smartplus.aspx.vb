@@ -130,7 +130,7 @@ Namespace DataExchange
         Dim aResults As ASObject
         Dim xNode As XmlNode
 
-        aResults = f.validateLogin(sUserID, sPassword, getVersion, "")
+        aResults = f.validateLogin(sUserID, sPassword, About.getVersion(), "")
         If aResults("ErrorCode") <> 0 Then
             XMLAppendChild(xResponseDoc, xResponse, "Errors", "The system could not log in with the specified User ID and Password", False)
         Else

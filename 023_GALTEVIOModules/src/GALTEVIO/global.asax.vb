@@ -65,15 +65,15 @@ Public Class [Global]
         End Try
 
         ' The key is added only when absent, so a value already in Web.config is kept; 10000 is
-        ' only the value written when the key is missing.
+        ' only the value written when the key is missing, and the file is saved only then.
         Try
             Dim WebConfig As System.Configuration.Configuration
             WebConfig = System.Web.Configuration.WebConfigurationManager.OpenWebConfiguration("~")
             With WebConfig
                 If .AppSettings.Settings("aspnet:MaxHttpCollectionKeys") Is Nothing Then
                     .AppSettings.Settings.Add("aspnet:MaxHttpCollectionKeys", "10000")
+                    .Save(System.Configuration.ConfigurationSaveMode.Modified)
                 End If
-                .Save(System.Configuration.ConfigurationSaveMode.Modified)
             End With
         Catch ex As Exception
             LogError("Error updating Web.config for aspnet:MaxHttpCollectionKeys: " & ex.Message)

@@ -337,7 +337,7 @@ Public Class bc_headeraddr
     If mcNetAmount <= s.POLimit Then
       d.RemoveParameters()
       d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, , u.DBValue(mlPurchaseOrderKey))
-      d.AddParameter("@Status", SqlDbType.SmallInt, , 4)
+      d.AddParameter("@Status", SqlDbType.SmallInt, 0, 4)
       d.AddParameter("@ApprovedByKey", SqlDbType.Int, , s.UserKey)
       d.AddParameter("@ApprovalComments", SqlDbType.VarChar, 300, DBNull.Value)
       d.ExecNonQuery("sptPurchaseOrderUpdateStatus")
@@ -369,7 +369,7 @@ Public Class bc_headeraddr
   Private Sub SubmitForApproval()
     d.RemoveParameters()
     d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, , u.DBValue(mlPurchaseOrderKey))
-    d.AddParameter("@Status", SqlDbType.SmallInt, , 2)
+    d.AddParameter("@Status", SqlDbType.SmallInt, 0, 2)
     d.AddParameter("@ApprovedByKey", SqlDbType.Int, , DBNull.Value)
     d.AddParameter("@ApprovalComments", SqlDbType.VarChar, 300, DBNull.Value)
     d.ExecNonQuery("sptPurchaseOrderUpdateStatus")
@@ -400,7 +400,7 @@ Public Class bc_headeraddr
     If mcAppliedNet = 0 Then
       d.RemoveParameters()
       d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, , u.DBValue(mlPurchaseOrderKey))
-      d.AddParameter("@Status", SqlDbType.SmallInt, , 1)
+      d.AddParameter("@Status", SqlDbType.SmallInt, 0, 1)
       d.AddParameter("@ApprovedByKey", SqlDbType.Int, , DBNull.Value)
       d.AddParameter("@ApprovalComments", SqlDbType.VarChar, 300, DBNull.Value)
       d.ExecNonQuery("sptPurchaseOrderUpdateStatus")
@@ -421,7 +421,7 @@ Public Class bc_headeraddr
   Private Sub Reopen()
     d.RemoveParameters()
     d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, , u.DBValue(mlPurchaseOrderKey))
-    d.AddParameter("@Closed", SqlDbType.TinyInt, , 0)
+    d.AddParameter("@Closed", SqlDbType.TinyInt, 0, 0)
     d.AddParameter("@UserKey", SqlDbType.Int, , s.UserKey)
     d.ExecNonQuery("sptPurchaseOrderChangeClose")
     miClosed = 0

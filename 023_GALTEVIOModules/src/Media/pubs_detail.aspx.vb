@@ -230,7 +230,7 @@ Public Class pubs_detail
         End If
 
         If msItemID.Length > 0 Then
-            mlItemKey = f.ValidItemID(s.CompanyKey, msItemID, ItemType.Print, -1)
+            mlItemKey = f.ValidItemID(s.CompanyKey, msItemID, GALTEVIO.Framework.ItemType.Print, -1)
             If mlItemKey = 0 Then
                 u.ErrorAdd("The Print Item ID specified is invalid")
             End If

@@ -260,7 +260,7 @@ Partial Class stations_detail
             End If
         End If
         If msItemID.Length > 0 Then
-            mlItemKey = f.ValidItemID(s.CompanyKey, msItemID, ItemType.Media_Spot, -1L)
+            mlItemKey = f.ValidItemID(s.CompanyKey, msItemID, GALTEVIO.Framework.ItemType.Media_Spot, -1L)
             If mlItemKey = 0 Then
                 u.ErrorAdd("The Broadcast Item ID specified is invalid")
             End If

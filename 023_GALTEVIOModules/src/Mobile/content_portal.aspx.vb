@@ -62,7 +62,7 @@ Partial Public Class content_portal
             End If
         End If
 
-        Dim mobilePreferenceRow As DataRow = GALTEVIO.Data.CompanySetting.GetMobilePreferenceRow(Me.s.CompanyKey)
+        Dim mobilePreferenceRow As DataRow = f.GetMobilePreferenceRow(Me.s.CompanyKey)
         companyName = OverrideNull(mobilePreferenceRow("CompanyName")).Replace("'", "")
 
     End Sub

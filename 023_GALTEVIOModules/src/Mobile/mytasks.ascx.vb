@@ -357,7 +357,7 @@ Namespace Mobile
 
             'then reschedule the project so all the start and end dates stay correct
             For Each oProjectKey In colProjects
-                sm.ScheduleProject(oProjectKey)
+                sm.ScheduleProject(oProjectKey, Nothing)
             Next
 
             For Each oProjectKey In cST

@@ -78,7 +78,7 @@ Partial Public Class Diary
 		''*****************************************************
 		If Not initRequest(request, True) Then Return response
 
-		Dim cf As New CustomFields
+		Dim cf As New Framework.CustomFields
 		Dim ds As DataSet
 		Dim rootActivityKey As Long = 0
 		Dim activityKey As Long = OverrideBlank(parms.Item("ActivityKey"), 0)
@@ -309,7 +309,7 @@ Partial Public Class Diary
 
 		dal.AutoCloseConnection = True
 
-		Dim cf As New CustomFields
+		Dim cf As New Framework.CustomFields
 		If Not parms("cfData") Is Nothing Then
 			cf.saveDataInit(dal, parms("cfData"))
 			cf.setNewEntityKey(parms("data")("ActivityKey"), ActivityKey)

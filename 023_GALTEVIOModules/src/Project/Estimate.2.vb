@@ -3,6 +3,18 @@ Partial Public Class Estimate
 	Inherits TransactionEntryBase
 	Implements GALTEVIO.Framework.IValidation
 	
+	''' <summary>
+	''' Deletes the estimate named by EstimateKey through sptEstimateDelete, as deleteTemplates does for templates.
+	''' </summary>
+	Public Overrides Function deleteData(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
+		If Not initRequest(request, True) Then Return response
+		estimateKey = OverrideBlank(parms("EstimateKey"), 0)
+		db.RemoveParameters()
+		db.AddParameter("@EstimateKey", estimateKey)
+		db.ExecNonQuery(CommandType.StoredProcedure, "sptEstimateDelete")
+		Return setResponse()
+	End Function
+
 	Public Overrides Function updateData(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 		
 		' When initialization fails, response already holds the error to return.

@@ -127,7 +127,7 @@ Public Class ProjectRequest
 
             Dim customFieldKey As Int64 = u.OverrideNull(row("CustomFieldKey"), CLng(0))
             If customFieldKey > 0 Then
-                Dim cf As New CustomFields(customFieldKey)
+                Dim cf As New Framework.Controls.CustomFields(customFieldKey)
                 ' Sharing d puts the custom field copy inside this transaction, so a rollback
                 ' removes it too.
                 cf.DAL = d
@@ -182,7 +182,7 @@ Public Class ProjectRequest
 
                     customFieldKey = u.OverrideNull(saveRow("CustomFieldKey"), CLng(0))
                     If customFieldKey > 0 Then
-                        Dim cf As New CustomFields(customFieldKey)
+                        Dim cf As New Framework.Controls.CustomFields(customFieldKey)
                         cf.DAL = d
                         customFieldKey = cf.Copy(customFieldKey)
                     End If

@@ -416,5 +416,46 @@ Partial Public Class ProjectSetup
 
 #End Region
 
+#Region "Import"
+
+    ''' <summary>
+    ''' Project import (FileImport, ImportType.Projects): resolves the header's names and IDs to keys
+    ''' the way the other import modules do; a row is accepted only when no lookup added a row error.
+    ''' </summary>
+    Public Function prepImport(ByRef validation As Validation) As Boolean Implements IValidation.prepImport
+        With validation
+            .validBoolean("Template", False)
+            .validLength("ProjectName", 100)
+            .validLength("ProjectNumber", 100)
+            .validLength("ClientProjectNumber", 200)
+            If .s.RestrictToGLCompany Then
+                .setEntityKey("GLCompanyKey", f.ValidGLCompanyRestrict(.companyKey, .getFieldValue("GLCompanyKey"), .userKey))
+            Else
+                .setEntityKey("GLCompanyKey", f.ValidGLCompany(.companyKey, .getFieldValue("GLCompanyKey")))
+            End If
+            .setEntityKey("ClientKey", f.ValidClient(.companyKey, .getFieldValue("ClientKey")), False, "client")
+            .setEntityKey("CampaignKey", f.ValidCampaign(.companyKey, .getFieldValue("ClientKey", 0), .getFieldValue("CampaignKey")))
+            .setEntityKey("ProjectTypeKey", f.validProjectType(.companyKey, .getFieldValue("ProjectTypeKey")))
+            .setEntityKey("ProjectStatusKey", f.validProjectStatus(.companyKey, .getFieldValue("ProjectStatusKey")))
+            .setEntityKey("OfficeKey", f.ValidOffice(.companyKey, .getFieldValue("OfficeKey")))
+            .setEntityKey("AccountManager", f.validUser(.companyKey, .getFieldValue("AccountManager")))
+            .setEntityKey("ProjectManager", f.validUser(.companyKey, .getFieldValue("ProjectManager")))
+            .setEntityKey("UserKey", .userKey)
+        End With
+        Return Not validation.rowErrorsExist
+    End Function
+
+    Public Function validateData(ByRef validation As Validation) As Boolean Implements IValidation.validateData
+        With validation
+            .required("ProjectName")
+            .required("ClientKey")
+            .required("ProjectStatusKey")
+            If .s.RestrictToGLCompany Then .required("GLCompanyKey")
+        End With
+        Return Not validation.rowErrorsExist
+    End Function
+
+#End Region
+
 End Class
 End Namespace

@@ -388,7 +388,7 @@ Partial Public Class ProjectSetup
                 ' A new ImportScheduleMgr is used to schedule the project once the tasks are
                 ' inserted.
                 objScheduleMgr = New ImportScheduleMgr
-                objScheduleMgr.ScheduleProject(lngProjectKey)
+                objScheduleMgr.ScheduleProject(lngProjectKey, Nothing)
 
             End If
 

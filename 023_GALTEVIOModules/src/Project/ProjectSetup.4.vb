@@ -30,7 +30,7 @@ Partial Public Class ProjectSetup
 			Return response
 		End If
 
-		Dim cf As New CustomFields
+		Dim cf As New Framework.CustomFields
 		Dim projectData As ASObject = parms("project")
 		Dim projectKey As Long
 		Dim projectNumber As String = ""

@@ -36,7 +36,7 @@ Partial Public Class ProjectSetup
         Dim officeKey As Long = DBUtil.OverrideBlank(project("OfficeKey"), 0, "")
 
         Dim closedChanged As Boolean = False
-        Dim cf As New CustomFields
+        Dim cf As New Framework.CustomFields
         Dim f As New Functions
         Dim currentUser As New DBSession
         currentUser.Load("user", userKey, False)

@@ -275,7 +275,7 @@ Public Class Schedule
 			If bProblem = False Then
 				sm.SetTaskOrder(lProjectKey)
 
-				sm.ScheduleProject(lProjectKey, False)
+				sm.ScheduleProject(lProjectKey, Nothing, False)
 
 
 				If OverrideBlank(taskUsers.Item("SendNotifications"), 0, "") = 1 Then
@@ -304,7 +304,7 @@ Public Class Schedule
 		Dim sSql As String
 		Dim sError As String = ""
 		Dim dtNewKeys As DataTable
-		Dim cf As New CustomFields
+		Dim cf As New Framework.CustomFields
 		cf.saveDataInit(d, parms.Item("cfData"))
 
 		s.Load("user", userKey)
@@ -525,7 +525,7 @@ Public Class Schedule
 		Dim sSql As String
 		Dim sError As String = ""
 		Dim dtNewKeys As DataTable
-		Dim cf As New CustomFields
+		Dim cf As New Framework.CustomFields
 		Try
 			cf.saveDataInit(d, parms.Item("cfData"))
 		Catch ex As Exception
@@ -1600,7 +1600,7 @@ Public Class Schedule
 		data.Add("billingSchedule", d.ExecuteDataTable("spProjectLoadBillingSchedule"))
 		data.Add("splitBilling", d.ExecuteDataTable("spProjectLoadSplitBilling"))
 
-		Dim cf As New CustomFields
+		Dim cf As New Framework.CustomFields
 		cf.getData(response.Item("data"), "tasks", dt, "TaskKey", "TaskAssignmentTypeKey", 0, "CustomFieldKey")
 
 		setEndTime()

@@ -74,7 +74,7 @@ Namespace Purchasing
                 PaymentDate = Format(ValueDate, "ddMMyy")
 
                 Sql = "select isnull(BankAccountNumber, '') as BankAccountNumber from tGLAccount (nolock) where GLAccountKey = " & CashAccountKey
-                FromAccount = CStr(epsilon.ExecScalar(CommandType.Text, Sql))
+                FromAccount = CStr(d.ExecScalar(CommandType.Text, Sql))
 
                 getFolderPath()
                 getFileName()
@@ -82,12 +82,12 @@ Namespace Purchasing
                 'filter
                 InClause = InClause & " where PaymentKey in (" & getKeyList(SelectedKeys) & ")"
 
-                epsilon.RemoveParameters(False)
+                d.RemoveParameters(False)
                 Sql = "select count(*) as PaymentCount, Sum(PaymentAmount) as TotalAmount  from vPayment "
                 Sql &= InClause
 
-                DataRow = epsilon.ExecuteDataRow(CommandType.Text, Sql)
-                If epsilon.Populated Then
+                DataRow = d.ExecuteDataRow(CommandType.Text, Sql)
+                If d.Populated Then
                     TotalAmount = OverrideNull(DataRow("TotalAmount"), 0.0, 2)
                     PaymentCount = OverrideNull(DataRow("PaymentCount"), 0L)
                 Else
@@ -101,7 +101,7 @@ Namespace Purchasing
                 ' This ordering fixes the order of the payee blocks in the file.
                 Sql &= " ORDER BY PaymentDate, VendorID, PaymentKey "
 
-                DataView = epsilon.ExecuteDataView(CommandType.Text, Sql)
+                DataView = d.ExecuteDataView(CommandType.Text, Sql)
 
                 sb.Append("$FN:1" & vbCrLf)
                 ' Amounts use default Double-to-string conversion, so 150.50 is written as
@@ -211,25 +211,25 @@ Namespace Purchasing
 
 	        ' Keep the connection open so that the #bacs temp table, which lives only for this SQL
 	        ' Server session, is still there when the stored procedure runs.
-	        epsilon.AutoCloseConnection = False
+	        d.AutoCloseConnection = False
 	        Dim Sql As String
 
-	        epsilon.RemoveParameters(False)
+	        d.RemoveParameters(False)
 
 	        Sql = "create table #bacs (PaymentKey int null) "
-            epsilon.ExecNonQuery(CommandType.Text, Sql, True)
+            d.ExecNonQuery(CommandType.Text, Sql, True)
 
 	        Sql = "insert #bacs (PaymentKey) select PaymentKey from tPayment (nolock) where PaymentKey in (" & getKeyList(paymentKeys) & ")"
-            epsilon.ExecNonQuery(CommandType.Text, Sql, True)
+            d.ExecNonQuery(CommandType.Text, Sql, True)
 
-	        epsilon.AddParameter("@CompanyKey", companyKey, 0, 0)
-	        epsilon.AddParameter("@CashAccountKey", cashAccountKey, 0, 0)
-            epsilon.AddParameter("@Temporary", temporary, 0, 0)
-	        epsilon.AddParameter("@PostPayment", postPayment, 0, 0)
-            epsilon.ExecNonQuery("sptPaymentTempAssignNextBacsNumber")
+	        d.AddParameter("@CompanyKey", companyKey, 0, 0)
+	        d.AddParameter("@CashAccountKey", cashAccountKey, 0, 0)
+            d.AddParameter("@Temporary", temporary, 0, 0)
+	        d.AddParameter("@PostPayment", postPayment, 0, 0)
+            d.ExecNonQuery("sptPaymentTempAssignNextBacsNumber")
 
 	        ' Restore automatic closing once the session-scoped work is done.
-	        epsilon.AutoCloseConnection = True
+	        d.AutoCloseConnection = True
 
         End Sub
 
@@ -269,10 +269,10 @@ Namespace Purchasing
 	        appSession.Load("user", userKey, False)
 
             For Each PaymentKey In PaymentKeys
-                epsilon.RemoveParameters(False)
-                epsilon.AddParameter("@PaymentKey", PaymentKey, 0, 0)
-                PaymentDataRow = epsilon.ExecuteDataRow(CommandType.StoredProcedure, "sptPaymentGet")
-                If epsilon.Populated Then
+                d.RemoveParameters(False)
+                d.AddParameter("@PaymentKey", PaymentKey, 0, 0)
+                PaymentDataRow = d.ExecuteDataRow(CommandType.StoredProcedure, "sptPaymentGet")
+                If d.Populated Then
                     VendorID = OverrideNull(PaymentDataRow("VendorID"), "")
                     CheckNumber = OverrideNull(PaymentDataRow("CheckNumber"), "")
                 End If
@@ -280,7 +280,7 @@ Namespace Purchasing
                 If PostPayment > 0 Then
                     Comment &= " and payment posted"
                 End If
-                Trace.LogEvent(appSession, "Payment", CLng(PaymentKey), "Bacs Payment", 0L, Comment, CheckNumber, VendorID, 0L)
+                f.LogEvent(appSession, "Payment", CLng(PaymentKey), "Bacs Payment", 0L, Comment, CheckNumber, VendorID, 0L)
             Next
 
             Return setResponse()

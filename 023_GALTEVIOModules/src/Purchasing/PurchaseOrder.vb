@@ -1811,13 +1811,13 @@ Namespace Purchasing
             Dim report
             Select Case poKind
                 Case 0
-                    report = New Reports.StandardReports.PurchasingPurchaseOrder
+                    report = New GALTEVIO.Reports.StandardReports.PurchasingPurchaseOrder
                 Case 1
-                    report = New Reports.StandardReports.MediaInsertionOrder
+                    report = New GALTEVIO.Reports.StandardReports.MediaInsertionOrder
                 Case 2
-                    report = New Reports.StandardReports.MediaBroadcastOrder
+                    report = New GALTEVIO.Reports.StandardReports.MediaBroadcastOrder
                 Case Else
-                    report = New Reports.StandardReports.PurchasingPurchaseOrder
+                    report = New GALTEVIO.Reports.StandardReports.PurchasingPurchaseOrder
             End Select
 
             Dim parms As New ASObject

@@ -250,7 +250,7 @@ Partial Class check_confimprint
 		If Len(msCheckKeys) > 0 Then
 			AddParam("PaymentKeys", msCheckKeys)
 			AddParam("CheckStyle", CStr(mlCheckStyle))
-			RunDORLEMEXReport(New Reports.StandardReports.PurchasingPrintChecks, True, Nothing)
+			RunDORLEMEXReport(New GALTEVIO.Reports.StandardReports.PurchasingPrintChecks, True, Nothing)
 		End If
 
 	End Sub

@@ -86,7 +86,7 @@ Namespace Reports
             miReportOption = OverrideBlank(Request.Form("ReportOption"), 1)
             mlRetainerKey = OverrideBlank(Request.Form("RetainerKey"), 0)
 
-            With moDBLocal
+            With d
                 .RemoveParameters()
                 .AddParameter("@RetainerKey", mlRetainerKey)
                 oRow = .ExecuteDataRow("sptRetainerGet")
@@ -101,7 +101,7 @@ Namespace Reports
             ' Client ID is optional. When it is blank the lookup is skipped and mlClientKey stays
             ' 0.
             If msClientID.Length > 0 Then
-                mlClientKey = ValidClient(mcSession.CompanyKey, msClientID)
+                mlClientKey = f.ValidClient(s.CompanyKey, msClientID)
                 If mlClientKey <= 0 Then
                     ErrorAdd("Please enter a valid Client ID")
                 End If
@@ -142,9 +142,9 @@ Namespace Reports
         End Function
 
         Protected Function RetainerDD() As String
-            With moDBLocal
+            With d
                 .RemoveParameters()
-                .AddParameter("@CompanyKey", mcSession.CompanyKey)
+                .AddParameter("@CompanyKey", s.CompanyKey)
                 ' Only retainers for the session's company are listed.
                 Return DDSetSelected(DDBuildDropDown(.ExecuteDataView("sptRetainerGetList"), "Title", "RetainerKey"), mlRetainerKey)
             End With

@@ -73,7 +73,7 @@ Namespace Reports
                         ValidateMultipleEMail(msToEmail, "The email address specified is not valid")
 
                         If ErrorCount = 0 Then
-                            Dim sm As New GALTEVIO.Framework.SMTP(mcSession, Nothing)
+                            Dim sm As New GALTEVIO.Framework.SMTP(s, Nothing)
                             With sm
                                 .AddMultipleTo(msToEmail)
                                 ' SendIndividual is set to False only when there is a Cc or Bcc.
@@ -85,11 +85,11 @@ Namespace Reports
                                 End If
                                 .Subject = msSubject
                                 .Body = msBody
-                                .From = mcSession.Session("LoggedEmail")
+                                .From = s.Session("LoggedEmail")
                                 ' Falls back to the system address when the session has no logged
                                 ' email.
                                 If .From.Length = 0 Then
-                                    .From = mcSession.SystemEmail("system@mail.example")
+                                    .From = s.SystemEmail("system@mail.example")
                                 End If
                                 ' The attachment is mapped relative to this page. InReportFolder
                                 ' also checked this mapped path.
@@ -97,7 +97,7 @@ Namespace Reports
                                 If .SendMail("") Then
                                     ' The window closes only when the send succeeds. On failure
                                     ' the page renders again.
-                                    RegisterClientScriptBlock("OpenRefresh", CloseScript())
+                                    RegisterClientScriptBlock("OpenRefresh", f.CloseScript())
                                 End If
                             End With
                         End If

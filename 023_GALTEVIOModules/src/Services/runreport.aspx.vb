@@ -47,7 +47,7 @@ Partial Class runreport
             authenticateCompanyKey = Convert.ToInt32(args(2))
             authenticateIndividualKey = Convert.ToInt32(args(3))
 
-            Dim estimateRow As DataRow = EstimateMethod.GetEstimateRow(estimateKey)
+            Dim estimateRow As DataRow = f.GetEstimateRow(estimateKey)
             Dim layoutKey As Long = OverrideNull(estimateRow("LayoutKey"), 0L)
             Dim projectKey As Long = OverrideBlank(estimateRow("ProjectKey"), 0L, "")
 
@@ -59,11 +59,11 @@ Partial Class runreport
             If (layoutKey > 0) Then
                 report = New GALTEVIO.Reports.DesignerReports.Estimate
 
-                DaoMethod.RemoveParameters(False)
-                DaoMethod.AddParameter("Entity", "tEstimate", 0, 0)
-                DaoMethod.AddParameter("EntityKey", estimateKey, 0, 0)
+                d.RemoveParameters(False)
+                d.AddParameter("Entity", "tEstimate", 0, 0)
+                d.AddParameter("EntityKey", estimateKey, 0, 0)
 
-                For Each row As DataRowView In DaoMethod.ExecuteDataView("sptSpecSheetLinkGetList")
+                For Each row As DataRowView In d.ExecuteDataView("sptSpecSheetLinkGetList")
 
                     If (specsheets.Length > 0) Then specsheets &= ","
                     specsheets &= row("SpecSheetKey")

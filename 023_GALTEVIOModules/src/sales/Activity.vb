@@ -199,7 +199,7 @@ Public Class Activity
 
     Protected Sub updateCF()
 
-        Dim cf As New CustomFields
+        Dim cf As New Framework.CustomFields
 
         If Not parms("cfData") Is Nothing Then
             cf.saveDataInit(d, parms("cfData"))

@@ -93,7 +93,7 @@ Namespace sales
             addTable(ds.Tables(7), "tGLCompanyAccess", "")
 
             Dim tc As System.Data.DataTable = ds.Tables(0)
-            Dim cf As New CustomFields
+            Dim cf As New Framework.CustomFields
             cf.getData(response("data"), "Company", tc, "CompanyKey", , companyKey)
 
             setEndTime()
@@ -156,7 +156,7 @@ Namespace sales
             data.Add("tCompany", ds.Tables(0))
 
             Dim tl As System.Data.DataTable = ds.Tables(0)
-            Dim cf As New CustomFields
+            Dim cf As New Framework.CustomFields
             cf.getData(data, "Company", tl, "CompanyKey", , companyKey)
 
             result("data") = data
@@ -411,7 +411,7 @@ Namespace sales
 
         Public Function update(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If Not initRequest(request) Then Return response
-            Dim cf As New CustomFields
+            Dim cf As New Framework.CustomFields
 
             Dim targetCompanyKey As Long = updateCompany(parms("tCompany"))
 

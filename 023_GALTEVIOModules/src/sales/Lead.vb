@@ -41,7 +41,7 @@ Namespace sales
             resultData.Add("tMarketingListList", dsLead.Tables(2))
             resultData.Add("lastActivity", dsLead.Tables(3))
             resultData.Add("nextActivity", dsLead.Tables(4))
-            Dim cf As New CustomFields
+            Dim cf As New Framework.CustomFields
             cf.getData(resultData, "Company", dsLead.Tables(0), "UserLeadKey", "", companyKey, "CompanyCustomFieldKey")
             cf.getData(resultData, "Contact", dsLead.Tables(0), "UserLeadKey", "", companyKey, "UserCustomFieldKey")
             cf.getData(resultData, "Lead", dsLead.Tables(0), "UserLeadKey", "", companyKey, "OppCustomFieldKey")
@@ -57,7 +57,7 @@ Namespace sales
             d.AddParameter("@AllDetails", 0)
             Dim dsLead As DataSet = d.ExecuteDataset("sptUserLeadGet")
             resultData.Add("tUserLead", dsLead.Tables(0))
-            Dim cf As New CustomFields
+            Dim cf As New Framework.CustomFields
             cf.getData(resultData, "Company", dsLead.Tables(0), "UserLeadKey", "", companyKey, "CompanyCustomFieldKey")
             cf.getData(resultData, "Contact", dsLead.Tables(0), "UserLeadKey", "", companyKey, "UserCustomFieldKey")
             cf.getData(resultData, "Lead", dsLead.Tables(0), "UserLeadKey", "", companyKey, "OppCustomFieldKey")
@@ -80,7 +80,7 @@ Namespace sales
 
             currentLead = parms("lead")
 
-            Dim cf As New CustomFields
+            Dim cf As New Framework.CustomFields
 
             Dim leadKey As Long = updateLead(currentLead)
 
@@ -92,9 +92,9 @@ Namespace sales
 
                 updateAddresses(parms("addresses"), leadKey)
 
-                Dim companyCF As New CustomFields
-                Dim contactCF As New CustomFields
-                Dim opportunityCF As New CustomFields
+                Dim companyCF As New Framework.CustomFields
+                Dim contactCF As New Framework.CustomFields
+                Dim opportunityCF As New Framework.CustomFields
 
                 ' update custom fields
                 If Not parms("cfCompanyData") Is Nothing Then

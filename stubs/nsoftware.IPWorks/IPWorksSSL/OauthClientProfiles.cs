@@ -3,6 +3,6 @@ namespace nsoftware.IPWorksSSL
 {
     public enum OauthClientProfiles
     {
-        cfApplication, cfWebServer, cfDevice, cfMobile, cfBrowser, cfJWT, cpWeb = cfWebServer
+        cfApplication, cfWebServer, cfDevice, cfMobile, cfBrowser, cfJWT, cpWeb = cfWebServer, cpWebServer = cfWebServer
     }
 }

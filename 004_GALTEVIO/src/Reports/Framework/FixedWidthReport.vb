@@ -248,7 +248,7 @@ Namespace Reports.Framework
             DATE_DDMMYY
         End Enum
 
-        Protected Sub addField(ByVal startIndex As Short, ByVal endIndex As Short, ByVal fieldCaption As String, ByVal required As Boolean, ByVal valueIsFieldName As Boolean, ByVal fieldData As String, ByVal Optional recordType As Integer = 1 _
+        Protected Sub addField(ByVal startIndex As Short, ByVal endIndex As Short, ByVal fieldCaption As String, ByVal Optional required As Boolean = False, ByVal Optional valueIsFieldName As Boolean = False, ByVal Optional fieldData As String = "", ByVal Optional recordType As Integer = 1 _
                             , ByVal Optional placeHolder As String = "", ByVal Optional alignment As FieldAlignment = FieldAlignment.LEFT, ByVal Optional format As DataFormat = DataFormat.NONE _
                             , ByVal Optional recordTypeName As String = "", ByVal Optional groupingFunction As Short = 0, Optional ByVal voidOverrideValue As String = "", Optional ByVal voidOverride As Boolean = False)
             ' An empty placeholder becomes a space. Only the first character is kept, so 00 acts

@@ -214,7 +214,7 @@ Public Class Hooks
     ''' caller's token.
     ''' </summary>
     Public Function updateHook(item As Object) As DAL
-        Dim ut As New Utilities
+        Dim ut As New GALTEVIO.Framework.Utilities
         Dim entity As String = ""
         Dim action As String = ""
         Select Case ut.OverrideBlank(item("event"))

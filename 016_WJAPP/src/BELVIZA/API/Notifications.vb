@@ -90,7 +90,7 @@ Public Class Notifications
 		' SpecifyKind only relabels the stored value as UTC without shifting it. The output has
 		' seven fractional digits and a literal Z.
 		Dim dateAdded As DateTime = DateTime.SpecifyKind(Convert.ToDateTime(row("DateAdded")), DateTimeKind.Utc)
-		notification("dateAdded") = dateAdded.ToString("yyyy-MM-dd'T'HH:mm:ss.fffffff'Z'", Globalization.CultureInfo.InvariantCulture)
+		notification("dateAdded") = dateAdded.ToString("yyyy-MM-dd'T'HH:mm:ss.fffffff'Z'", System.Globalization.CultureInfo.InvariantCulture)
 		If status.Length > 0 Then
 			notification("status") = status
 		End If

@@ -89,7 +89,7 @@ Public Class ReviewInitialInviteNotify
 
         d.RemoveParameters()
         d.AddParameter("@reviewRoundKey", u.OverrideNull(dr.Item("ReviewRoundKey"), 0).ToString)
-        Dim tt As System.Array = u.getArrayFromDataTable(d.ExecuteDataTable(Data.CommandType.Text, "SELECT * FROM tReviewRoundFile (nolock) WHERE ReviewRoundKey = @reviewRoundKey"))
+        Dim tt As System.Array = u.getArrayFromDataTable(d.ExecuteDataTable(System.Data.CommandType.Text, "SELECT * FROM tReviewRoundFile (nolock) WHERE ReviewRoundKey = @reviewRoundKey"))
 
         Dim officeKey As Long = u.OverrideNull(dr.Item("OfficeKey"), 0)
         Dim woServerOptions As WebDAVServerOptions = bi.GetWebDAVServerOptions(mlCompanyKey, officeKey)

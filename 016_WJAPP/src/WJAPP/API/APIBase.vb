@@ -14,6 +14,7 @@ Namespace WJAPP.API
     ''' companyKey must be set before processRequest runs.
     ''' </summary>
     Public MustInherit Class APIBase
+        Inherits GALTEVIO.Framework.Utilities
         Protected d As New GALTEVIO.Framework.DAL
         Protected u As New GALTEVIO.Framework.Utilities
         Protected ag As New GALTEVIO.Framework.Functions
@@ -65,6 +66,8 @@ Namespace WJAPP.API
             MOVED_PERMANENTLY = 301
             UNAUTHORIZED = 401
             TOO_MANY_REQUESTS = 429
+            None = 0
+            Empty = None
         End Enum
         Public MustOverride Sub getHandler()
         Public MustOverride Sub postHandler()
@@ -327,7 +330,7 @@ Namespace WJAPP.API
         ''' <param name="entity"></param>
         ''' <param name="status"></param>
         ''' <returns></returns>
-        Public Function responseErrors(respObj As ASObject, entity As String, Optional status As APIBase.StatusCodes = APIBase.StatusCodes.BAD_REQUEST) As Array
+        Public Function responseErrors(respObj As ASObject, Optional entity As String = "", Optional status As APIBase.StatusCodes = APIBase.StatusCodes.BAD_REQUEST) As Array
             Dim arr As New ArrayList
             If Not respObj.Item("errors") Is Nothing Then
                 If respObj.Item("errors").Count > 0 Then

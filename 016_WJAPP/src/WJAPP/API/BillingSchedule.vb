@@ -16,7 +16,7 @@ Namespace WJAPP.API
             ' Deletes stay off unless AllowAPIDeletes converts to true. A missing or unconvertible
             ' setting falls back to False, so the request is answered as invalid before any key is
             ' read.
-            Dim allowDeletes = gu.convertBoolean(gu.GetAppSetting("AllowAPIDeletes"), False)
+            Dim allowDeletes = gu.convertBoolean(u.GetAppSetting("AllowAPIDeletes"), False)
             If Not allowDeletes Then
                 Me.responseInvalid()
                 Exit Sub
@@ -83,7 +83,7 @@ Namespace WJAPP.API
                 End If
                 ' With isZap=1 the row list is wrapped in one more array, giving a one-element
                 ' list whose only entry is the rows.
-                If gu.OverrideBlank(request.QueryString("isZap"), 0L) = 1 Then
+                If u.OverrideBlank(request.QueryString("isZap"), 0L) = 1 Then
                     Dim jsonArray As New ArrayList
                     jsonArray.Add(getArrayListFromDataTable(billingScheduleTable))
                     data.Add("billingScheduleItems", jsonArray)
@@ -139,7 +139,7 @@ Namespace WJAPP.API
 
                     If responseDataTmp.ContainsKey("errors") Then
                         Dim error_response As New ASObject
-                        If gu.OverrideBlank(billingRequest("gridKey")).Length > 0 Then
+                        If u.OverrideBlank(billingRequest("gridKey")).Length > 0 Then
                             ' Me.gridKey is set only when the item supplies one and is not cleared
                             ' inside the loop. A later failing item without gridKey keeps the
                             ' earlier value.

@@ -22,7 +22,7 @@ Namespace WJAPP.API
                 Exit Sub
             End If
 
-            Dim billingWorksheetKeyString As String = gu.OverrideBlank(request.QueryString("billingWorksheetKey")).Trim
+            Dim billingWorksheetKeyString As String = u.OverrideBlank(request.QueryString("billingWorksheetKey")).Trim
             If billingWorksheetKeyString.Length = 0 Then
                 appendError("billingWorksheetKey is required.", "", 0, StatusCodes.BAD_REQUEST)
                 setupResponse(context, StatusCodes.BAD_REQUEST)
@@ -80,7 +80,7 @@ Namespace WJAPP.API
         End Sub
 
         Private Function getSubRoute() As String
-            Dim pathSegments = gu.OverrideBlank(path).Split("/"c)
+            Dim pathSegments = u.OverrideBlank(path).Split("/"c)
             ' Only the fifth segment (index 4) is checked, lower-cased. For example, "a/b/c/d/e"
             ' splits into five pieces and yields "e". Paths with four or fewer pieces have no
             ' sub-route.

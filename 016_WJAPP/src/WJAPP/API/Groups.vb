@@ -136,7 +136,7 @@ Public Class Groups : Inherits APIBase
                             marketingListKey = dR("MarketingListKey")
                         End If
                         dR = Nothing
-                        dR = ab.GetUserRowByEmail(companyKey, request.QueryString("email"))
+                        dR = ag.GetUserRowByEmail(companyKey, request.QueryString("email"))
                         If Not IsNothing(dR) Then
                             userKey = dR("UserKey")
                         End If

@@ -14,7 +14,7 @@ Namespace WJAPP.API
 
         Public Overrides Sub getHandler()
             Dim ro As New GALTEVIO.Framework.RemoteObjectRequest(Me.companyKey, Me.userKey)
-            Dim pathPieces As Array = gu.OverrideBlank(path).Split("/"c)
+            Dim pathPieces As Array = u.OverrideBlank(path).Split("/"c)
             Dim projectKey As Long = 0
             Dim projectNumber As String = String.Empty
             Dim ps As New Modules.Projects.Setup(True)
@@ -60,7 +60,7 @@ Namespace WJAPP.API
                 staffRatesTable.Columns.Remove("userID")
                 staffRatesTable.Columns.Remove("email")
                 ' With isZap=1 the row list is wrapped in a one-element outer array.
-                If gu.OverrideBlank(request.QueryString("isZap"), 0L) = 1 Then
+                If u.OverrideBlank(request.QueryString("isZap"), 0L) = 1 Then
                     Dim jsonArray As New ArrayList
                     jsonArray.Add(getArrayListFromDataTable(staffRatesTable))
                     data.Add("projectStaffRates", jsonArray)
@@ -108,7 +108,7 @@ Namespace WJAPP.API
                     ' object above was already built with the caller's key.
                     Dim userKey As Integer = 0
 
-                    If gu.OverrideBlank(projectStaffRateRequest("userName"), "") <> "" Then
+                    If u.OverrideBlank(projectStaffRateRequest("userName"), "") <> "" Then
                         userKey = WJAPP.Framework.ValidData.validUser(companyKey, projectStaffRateRequest("userName"))
                     Else
                         Dim error_response As New ASObject
@@ -119,7 +119,7 @@ Namespace WJAPP.API
                         Continue For
                     End If
 
-                    If gu.OverrideBlank(projectStaffRateRequest("projectNumber"), "") <> "" Then
+                    If u.OverrideBlank(projectStaffRateRequest("projectNumber"), "") <> "" Then
                         projectKey = WJAPP.Framework.ValidData.ValidProjectNumber(companyKey, projectStaffRateRequest("projectNumber"), -1)
                     Else
                         Dim error_response As New ASObject
@@ -132,7 +132,7 @@ Namespace WJAPP.API
                     ' AssignmentKey is read from the existing project and user assignment row and
                     ' written onto the request item.
                     Dim dsAPU = WJAPP.Framework.ValidData.GetAssignedProjectUser(projectKey, userKey)
-                    Dim drAPU = gu.getASObjectFromDataRow(dsAPU)
+                    Dim drAPU = u.getASObjectFromDataRow(dsAPU)
                     ' The resolved keys are written into the request item itself, so a successful
                     ' response echoes them alongside the caller's fields.
                     projectStaffRateRequest("projectKey") = projectKey
@@ -146,7 +146,7 @@ Namespace WJAPP.API
 
                     If responseDataTmp.ContainsKey("errors") Then
                         Dim error_response As New ASObject
-                        If gu.OverrideBlank(projectStaffRateRequest("gridKey")).Length > 0 Then
+                        If u.OverrideBlank(projectStaffRateRequest("gridKey")).Length > 0 Then
                             ' Set only when the item supplies one and not cleared between items,
                             ' so a later failing item without gridKey keeps the earlier value.
                             Me.gridKey = projectStaffRateRequest("gridKey")

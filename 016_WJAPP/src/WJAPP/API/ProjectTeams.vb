@@ -122,7 +122,7 @@ Namespace WJAPP.API
             userKeyDB = CType(dt.Rows(0)("userKey"), Int64)
             projectKeyDB = CType(dt.Rows(0)("projectKey"), Int64)
 
-            Dim assignedUserData As DataRow = ab.GetAssignedProjectUser(projectKeyDB, userKeyDB)
+            Dim assignedUserData As DataRow = ag.GetAssignedProjectUser(projectKeyDB, userKeyDB)
             If assignedUserData Is Nothing Then
               data.Clear()
               data.Add("error", responseErrors(Convert.ToInt32("-905"), "projectAssignedUsers"))

@@ -229,7 +229,7 @@ Namespace WJAPP.API
             Dim dt As DataTable = data.Item("header")
             ' Keys are added with Add, so this expects one header row. "lines" is the whole lines
             ' table, not filtered per header row.
-            For Each r In dt.Rows
+            For Each r As DataRow In dt.Rows
                 result.Add("serviceRateSheetKey", Encrypt(r("TimeRateSheetKey")))
                 result.Add("rateSheetName", u.OverrideBlank(r("RateSheetName")))
                 result.Add("active", u.OverrideBlank(r("Active")))

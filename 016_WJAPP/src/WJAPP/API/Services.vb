@@ -19,7 +19,7 @@ Public Class Services
 
     Public Overrides Sub getHandler()
 
-        Dim time As New Time()
+        Dim time As New Framework.CommonObjects.Time()
         Dim result As New ASObject
         Dim data As New ASObject
         Dim ro As New RemoteObjectRequest(companyKey, userKey)
@@ -46,8 +46,8 @@ Public Class Services
                 Next
                 ' Only these five columns reach the client; every other column returned by
                 ' getServices is dropped.
-                GALTEVIO.Framework.Utilities.filterTableColumns(dt, "ServiceKey,ServiceCode,Description,HourlyCost,HourlyRate")
-                data("service") = GALTEVIO.Framework.Utilities.getArrayFromDataTable(dt)
+                u.filterTableColumns(dt, "ServiceKey,ServiceCode,Description,HourlyCost,HourlyRate")
+                data("service") = u.getArrayFromDataTable(dt)
 
         End If
 

@@ -469,7 +469,7 @@ Namespace WJAPP.API
 					d.RemoveParameters()
 					d.AddParameter("@CompanyKey", companyKey)
 					d.AddParameter("@UserKey", userKey)
-					d.AddParameter("@Date", Data.SqlDbType.SmallDateTime, 16, u.DBValue(dateWork))
+					d.AddParameter("@Date", SqlDbType.SmallDateTime, 16, u.DBValue(dateWork))
 					d.AddParameter("@TimeSheetKey", SqlDbType.Int, ParameterDirection.Output)
 					If isImport Then
 						d.AddParameter("@CreateNewTimeSheet", 1)
@@ -560,7 +560,7 @@ Namespace WJAPP.API
 										d.RemoveParameters()
 										d.AddParameter("@CompanyKey", companyKey)
 										d.AddParameter("@UserKey", userKey)
-										d.AddParameter("@Date", Data.SqlDbType.SmallDateTime, 16, u.DBValue(st("workDate")))
+										d.AddParameter("@Date", SqlDbType.SmallDateTime, 16, u.DBValue(st("workDate")))
 										d.AddParameter("@TimeSheetKey", SqlDbType.Int, ParameterDirection.Output)
 										If isImport Then
 											d.AddParameter("@CreateNewTimeSheet", 1)

@@ -125,7 +125,7 @@ Public Class TitleRateSheetsX
         Dim fields As ASObject = New ASObject
 
         Dim tblHead As DataTable = data("header")
-        For Each r In tblHead.Rows
+        For Each r As DataRow In tblHead.Rows
             ' The key is returned encrypted, which is the form the GET and DELETE handlers
             ' decrypt.
             record.Add("titleRateSheetKey", Encrypt(r("TitleRateSheetKey")))

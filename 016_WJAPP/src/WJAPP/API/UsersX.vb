@@ -116,10 +116,10 @@ Public Class UsersX
         Try
             Select Case type
                 Case GetByType.id
-                    lUserKey = ai.validUserID(companyKey, value)
+                    lUserKey = ag.validUserID(companyKey, value)
 
                 Case GetByType.email
-                    Dim r1 As DataRow = ai.GetUserRowByEmail(companyKey, value)
+                    Dim r1 As DataRow = ag.GetUserRowByEmail(companyKey, value)
                     lUserKey = r1("UserKey")
 
             End Select
@@ -146,7 +146,7 @@ Public Class UsersX
         Dim user As ASObject = Nothing
         Dim rowData As ArrayList = Nothing
         Try
-            row = ai.GetUserRow(lUserKey)
+            row = ag.GetUserRow(lUserKey)
             If Not row Is Nothing Then
                 user = New ASObject
                 result = New ASObject

@@ -331,7 +331,7 @@ Partial Class activity
 			' instead of the invoice editor.
 			If recipientIsClientVendor And visibleToClient Then
 				' Should change to actual customerKey.
-				invoiceLink = appLink("client.dash")
+				invoiceLink = appLink("client.dash", 0)
 			Else
 				invoiceLink = appLink("billing.invoices.edit", u.OverrideNull(row("InvoiceKey")))
 			End If

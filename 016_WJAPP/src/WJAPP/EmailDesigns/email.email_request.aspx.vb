@@ -53,7 +53,7 @@ Public Class email_request
 		
 			' Status values not listed here leave statusName empty.
 			select case status
-				case eProjectRequestStatus.NotSentForApproval
+				case Modules.Projects.Request.RequestStatus.NotSentForApproval
 					' Within NotSentForApproval, cancelled picks the label: 0 gives Not Sent for
 					' Approval and 1 gives Cancelled. Any other value leaves it empty.
 					select case cancelled
@@ -62,11 +62,11 @@ Public Class email_request
 						case 1
 							statusName = "Cancelled"
 					end select
-				case eProjectRequestStatus.SentForApproval 
+				case Modules.Projects.Request.RequestStatus.SentForApproval 
 					statusName = "Sent for Approval"
-				case eProjectRequestStatus.Rejected
+				case Modules.Projects.Request.RequestStatus.Rejected
 					statusName = "Rejected"
-				case eProjectRequestStatus.Approved 
+				case Modules.Projects.Request.RequestStatus.Approved 
 					statusName = "Approved" 
 			End Select 
 		end if

@@ -40,6 +40,33 @@ Namespace WJAPP.Framework
             d.ExecNonQuery(CommandType.Text, "insert tBrainLog (UserKey, CompanyKey, IssueKey, LoginName, BrainUser, Description, LogDate) values (@UserKey, @CompanyKey, @IssueKey, @LoginName, @BrainUser, @Description, getutcdate())")
         End Sub
 
+        ''' <summary>Marks an entity (e.g. an activity) read for the user, as the favourites list does.</summary>
+        Public Function markRead(ByVal entity As String, ByVal entityKey As String, ByVal userKey As Long) As Long
+            Return New AppFavorite().markRead(entity, entityKey, userKey)
+        End Function
+
+        ''' <summary>
+        ''' The time-zone list for the pickers: data("TimeZones")("rows"), one row per zone in Windows order.
+        ''' </summary>
+        Public Function loadTimeZones(ByVal request As ASObject) As ASObject
+            Dim zones As Win32TimeZone() = TimeZones.GetTimeZones()
+            Array.Sort(zones, New Win32TimeZoneComparer())
+            Dim rows As New ArrayList
+            For Each zone As Win32TimeZone In zones
+                rows.Add(New ASObject From {{"timeZone", zone.DisplayName}, {"index", zone.Index}, {"standardName", zone.StandardName},
+                                            {"standardOffset", zone.StandardOffset.TotalMinutes}, {"displayName", zone.DisplayName}})
+            Next
+            Dim data As New ASObject
+            data("TimeZones") = New ASObject From {{"rows", rows.ToArray}}
+            Return New ASObject From {{"data", data}}
+        End Function
+
+        ''' <summary>The user's notification settings (the rights group "notifications") go into data("notifications").</summary>
+        Public Shared Sub loadNotificationSettings(ByVal rights As Rights, ByVal data As ASObject)
+            Dim settings As ASObject = rights.getGroupSettings("notifications")
+            data("notifications") = If(settings IsNot Nothing AndAlso settings("notifications") IsNot Nothing, settings("notifications"), New ASObject)
+        End Sub
+
         Private Function userValue(ByVal dr As DataRow, ByVal column As String) As String
             If Not dr.Table.Columns.Contains(column) Then Return ""
             Return u.OverrideBlank(dr(column))

@@ -394,7 +394,7 @@ Inherits MobilePage
                     Dim fieldValue As String = u.OverrideBlank(io("FieldValue"))
                     ' HTML area values keep their markup and only pass through formatHTML. All
                     ' other display types are encoded.
-                    If io("DisplayType") = cfc.DisplayTypes.HTMLArea Then
+                    If io("DisplayType") = CFManager.STCFDisplayType.HTMLArea Then
                         fieldValue = formatHTML(fieldValue)
                     Else
                         fieldValue = HttpUtility.HtmlEncode(fieldValue)
@@ -402,7 +402,7 @@ Inherits MobilePage
                     Dim caption As String = HttpUtility.HtmlEncode(CStr(u.OverrideBlank(io("Caption"))))
                     ' Header entries are always printed and ignore supressIfBlank. Only data
                     ' fields can be suppressed.
-                    If io("DisplayType") = cfc.DisplayTypes.Header Then
+                    If io("DisplayType") = CFManager.STCFDisplayType.Separator Then
                         rv &= "<div class=""pad-t-m""></div>" &
                               "<div class=""pad-tb-s"""">" & caption & "</div>" &
                               "<div class=""pad-t-m""></div>"

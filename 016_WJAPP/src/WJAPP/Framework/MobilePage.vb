@@ -40,6 +40,11 @@ Public Class MobilePage
     Protected f As New Functions
     Protected d As New DAL
     Protected u As New GALTEVIO.Framework.Utilities
+    Protected ReadOnly Property bi As Functions
+        Get
+            Return f
+        End Get
+    End Property
     Protected permissions As Rights
     Protected isClientVendorLogin As Boolean = False
 

@@ -13,23 +13,23 @@ Namespace WJAPP.HTMLToPDFReports
 
             If Not initRequest(True) Then setResponseAccessDenied()
 
-            Dim glCompanyKey As Long = OverrideBlank(io("GLCompanyKey"), -1, "")
+            Dim glCompanyKey As Long = u.OverrideBlank(io("GLCompanyKey"), -1, "")
 
             d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
-            d.AddParameter("@StartDate", SqlDbType.DateTime, DBValue(io("StartDate")))
-            d.AddParameter("@EndDate", SqlDbType.DateTime, DBValue(io("EndDate")))
+            d.AddParameter("@StartDate", SqlDbType.DateTime, u.DBValue(io("StartDate")))
+            d.AddParameter("@EndDate", SqlDbType.DateTime, u.DBValue(io("EndDate")))
             d.AddParameter("@GLCompanyKey", SqlDbType.Int, glCompanyKey)
-            d.AddParameter("@Entity", DBValue(io("Entity")), 0, 0)
-            d.AddParameter("@CashBasisMode", SqlDbType.Int, OverrideBlank(io("CashBasisMode"), 0, ""))
-            d.AddParameter("@IncludeUnposted", SqlDbType.Int, OverrideBlank(io("IncludeUnposted"), 0, ""))
+            d.AddParameter("@Entity", u.DBValue(io("Entity")), 0, 0)
+            d.AddParameter("@CashBasisMode", SqlDbType.Int, u.OverrideBlank(io("CashBasisMode"), 0, ""))
+            d.AddParameter("@IncludeUnposted", SqlDbType.Int, u.OverrideBlank(io("IncludeUnposted"), 0, ""))
             d.AddParameter("@UserKey", SqlDbType.Int, userKey)
             reportData = d.ExecuteArrayList("spRptGeneralJournal").ToArray
 
 
             Me.addCondition("Date Range: " & formatDate(io("StartDate"), DateFormat.ShortFormat) & " to " & formatDate(io("EndDate"), DateFormat.ShortFormat), 100)
 
-            If OverrideBlank(io("GLAccountKey"), 0, "") > 0 Then Me.addCondition("Account: " & f.GetAccountName(io("GLAccountKey")), 100)
-            If OverrideBlank(io("Entity")).Length > 0 Then Me.addCondition("Transaction Type: " & io("Entity"), 100)
+            If u.OverrideBlank(io("GLAccountKey"), 0, "") > 0 Then Me.addCondition("Account: " & f.GetAccountName(io("GLAccountKey")), 100)
+            If u.OverrideBlank(io("Entity")).Length > 0 Then Me.addCondition("Transaction Type: " & io("Entity"), 100)
 
 
             '
@@ -46,8 +46,8 @@ Namespace WJAPP.HTMLToPDFReports
 
                         Case Else
                             Dim glCompanyRow As DataRow = f.GetGLCompanyRow(glCompanyKey)
-                            Me.addCondition("Company: " & OverrideNull(glCompanyRow("GLCompanyName")), 100)
-                            reportLogo = OverrideNull(glCompanyRow("ReportLogo"))
+                            Me.addCondition("Company: " & u.OverrideNull(glCompanyRow("GLCompanyName")), 100)
+                            reportLogo = u.OverrideNull(glCompanyRow("ReportLogo"))
 
                     End Select
 
@@ -60,13 +60,13 @@ Namespace WJAPP.HTMLToPDFReports
             End If
 
 
-            If OverrideBlank(io("CashBasisMode"), 0, "") > 0 Then
+            If u.OverrideBlank(io("CashBasisMode"), 0, "") > 0 Then
                 Me.addCondition("Cash Basis Mode", 100)
             Else
                 Me.addCondition("Accrual Basis Mode", 100)
             End If
 
-            If OverrideBlank(io("IncludeUnposted"), 0, "") > 0 Then
+            If u.OverrideBlank(io("IncludeUnposted"), 0, "") > 0 Then
                 Me.addCondition("Include Unposting History", 100)
             End If
 
@@ -75,7 +75,7 @@ Namespace WJAPP.HTMLToPDFReports
         End Sub
         Protected Function getAccountName(ByVal dataItem As com.TheSilentGroup.Fluorine.ASObject) As String
 
-            Return OverrideBlank(dataItem("AccountNumber")) & " - " & OverrideBlank(dataItem("AccountName"))
+            Return u.OverrideBlank(dataItem("AccountNumber")) & " - " & u.OverrideBlank(dataItem("AccountName"))
 
 
         End Function

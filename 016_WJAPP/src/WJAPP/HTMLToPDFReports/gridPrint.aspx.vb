@@ -40,14 +40,14 @@ Namespace WJAPP.HTMLToPDFReports
 			If Not initRequest(True) Then setResponseAccessDenied()
 
 			d.RemoveParameters(False)
-			d.AddParameter("@GridPrintKey", OverrideBlank(QS("k", False), 0, ""), 0, 0)
+			d.AddParameter("@GridPrintKey", u.OverrideBlank(QS("k", False), 0, ""), 0, 0)
 			Dim printJob As DataRow = d.ExecuteDataRow("sptGridPrintGet")
 			If printJob Is Nothing Then responseEnd()
 
-			If OverrideNull(printJob("CompanyKey"), 0) <> companyKey Or _
-			 OverrideNull(printJob("UserKey"), 0) <> userKey Then setResponseAccessDenied()
+			If u.OverrideNull(printJob("CompanyKey"), 0) <> companyKey Or _
+			 u.OverrideNull(printJob("UserKey"), 0) <> userKey Then setResponseAccessDenied()
 
-			Dim parmsData As String = OverrideNull(printJob("ReportParms"))
+			Dim parmsData As String = u.OverrideNull(printJob("ReportParms"))
 			If parmsData.Length > 0 Then
 				Dim serializer As WJsonSerializer = New WJsonSerializer()
 				parms = serializer.DeserializeObject(parmsData)
@@ -56,9 +56,9 @@ Namespace WJAPP.HTMLToPDFReports
 				columns = parms("columns")
 				headerGroups = parms("headerGroups")
 				groupedColumns = headerGroups.Length > 0
-				levelField = OverrideBlank(parms("levelField"))
-				boldField = OverrideBlank(parms("boldField"))
-				boldValue = OverrideBlank(parms("boldValue"), "1")
+				levelField = u.OverrideBlank(parms("levelField"))
+				boldField = u.OverrideBlank(parms("boldField"))
+				boldValue = u.OverrideBlank(parms("boldValue"), "1")
 
 				Try
 					totals = CType(parms("totals"), com.TheSilentGroup.Fluorine.ASObject)
@@ -76,10 +76,10 @@ Namespace WJAPP.HTMLToPDFReports
 
 						'build group width
 						Dim groupWidth As Double = 0.0
-                        Dim span As Integer = OverrideBlank(groupObj("count"), 0, "")
+                        Dim span As Integer = u.OverrideBlank(groupObj("count"), 0, "")
 						If Not (groupCounter + span > columns.Length) Then
                             For j As Integer = groupCounter To groupCounter + span - 1
-                                groupWidth += OverrideBlank(columns(j)("width"), 0.0, "", 2)
+                                groupWidth += u.OverrideBlank(columns(j)("width"), 0.0, "", 2)
                             Next
                         End If
                         groupObj("width") = groupWidth

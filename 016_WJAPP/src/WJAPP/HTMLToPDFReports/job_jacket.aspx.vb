@@ -30,25 +30,25 @@ Namespace WJAPP.HTMLToPDFReports
 
             If Not initRequest(True) Then setResponseAccessDenied()
 
-            Dim projectKey As Long = OverrideBlank(QS("k", False), 0, "")
+            Dim projectKey As Long = u.OverrideBlank(QS("k", False), 0, "")
             If (projectKey > 0) And Not checkAccess("tProject", projectKey, "", True, False, False, "") Then setResponseAccessDenied()
-            showSummaryTasksOnly = DBBool(OverrideBlank(io("ShowSummaryTasksOnly"), 0, ""))
+            showSummaryTasksOnly = u.DBBool(u.OverrideBlank(io("ShowSummaryTasksOnly"), 0, ""))
             showEstHours = hasRight("client_hours", True) And Not clientLogin
 
-            showCF = OverrideBlank(io("PrintCF"), True, "")
-            showProjectDates = OverrideBlank(io("displayProjectDates"), True, "")
+            showCF = u.OverrideBlank(io("PrintCF"), True, "")
+            showProjectDates = u.OverrideBlank(io("displayProjectDates"), True, "")
 
-            showDescription = OverrideBlank(io("PrintDescription"), True, "")
-            showSchedule = OverrideBlank(io("PrintSchedule"), True, "")
+            showDescription = u.OverrideBlank(io("PrintDescription"), True, "")
+            showSchedule = u.OverrideBlank(io("PrintSchedule"), True, "")
 
             showCreativeBrief = hasCustomization("legacycreativebrief")
 
             companyName = f.GetCompanyName(companyKey)
-            pageBreak = OverrideBlank(io("SpecSheetPageBreak"), True, "")
-            printFormat = OverrideBlank(io("PrintFormat"), False, "")
+            pageBreak = u.OverrideBlank(io("SpecSheetPageBreak"), True, "")
+            printFormat = u.OverrideBlank(io("PrintFormat"), False, "")
 
 
-            If OverrideBlank(io("LargePrint"), 0, "") = 1 Then
+            If u.OverrideBlank(io("LargePrint"), 0, "") = 1 Then
                 additionalHTMLClass = "mediumText"
             End If
 
@@ -56,13 +56,13 @@ Namespace WJAPP.HTMLToPDFReports
             d.AddParameter("@ProjectKey", projectKey, 0, 0)
             d.AddParameter("@GetKeyPeopleLabels", 1, 0, 0)
             Dim ds As DataSet = d.ExecuteDataset("spRptProjectGetJacket")
-            row = getASObjectFromDataRow(ds.Tables(0).Rows(0), False)
+            row = u.getASObjectFromDataRow(ds.Tables(0).Rows(0), False)
             If row Is Nothing Then responseEnd()
 
             'determine if key people labels are present
-            keyPeopleLabels = getASObjectFromDataRow(ds.Tables(1).Rows(0), False)
+            keyPeopleLabels = u.getASObjectFromDataRow(ds.Tables(1).Rows(0), False)
             For i = 1 To 6
-                If OverrideBlank(keyPeopleLabels("KeyPeople" & i.ToString & "Label")).Length > 0 Then
+                If u.OverrideBlank(keyPeopleLabels("KeyPeople" & i.ToString & "Label")).Length > 0 Then
                     showKeyPeople = True
                     Exit For
                 End If
@@ -73,14 +73,14 @@ Namespace WJAPP.HTMLToPDFReports
                 d.RemoveParameters(False)
                 Dim taskView As DataView
                 taskView = d.ExecuteDataView(CommandType.Text, "Select * from vTaskSummary (nolock) Where ScheduleTask = 1 and ProjectKey = " & projectKey.ToString & " order by ProjectOrder")
-                RollupValues(taskView, "TaskKey", "SummaryTaskKey", "EstHours", "EstHours", "MoneyTask = 1")
+                u.RollupValues(taskView, "TaskKey", "SummaryTaskKey", "EstHours", "EstHours", "MoneyTask = 1")
 
                 If showSummaryTasksOnly Then
                     taskView.RowFilter = "TaskType = 1 Or SummaryTaskKey = 0 "
                 End If
 
 
-                tasks = getArrayFromDataTable(taskView.ToTable)
+                tasks = u.getArrayFromDataTable(taskView.ToTable)
 
                 d.RemoveParameters(False)
                 d.AddParameter("@ProjectKey", projectKey, 0, 0)
@@ -89,7 +89,7 @@ Namespace WJAPP.HTMLToPDFReports
 
             If tasks Is Nothing Then tasks = New ArrayList().ToArray
 
-            Dim entity As String = OverrideBlank(io("entity"), "Project")
+            Dim entity As String = u.OverrideBlank(io("entity"), "Project")
 
             '---------------------------------------------------------------------------------------------
             ' campaign view
@@ -128,10 +128,10 @@ Namespace WJAPP.HTMLToPDFReports
             '---------------------------------------------------------------------------------------------
 
             d.RemoveParameters(False)
-            d.AddParameter("@KeyList", OverrideBlank(io("SpecSheetKey")), 0, 0)
+            d.AddParameter("@KeyList", u.OverrideBlank(io("SpecSheetKey")), 0, 0)
             specList = d.ExecuteArrayList("sptSpecSheetGetFromKeyList").ToArray
 
-            clientLabel = OverrideBlank(io("clientLabel"), "Client")
+            clientLabel = u.OverrideBlank(io("clientLabel"), "Client")
 
         End Sub
         Protected Function getAssignedInitals(ByVal taskKey As Long) As String
@@ -140,7 +140,7 @@ Namespace WJAPP.HTMLToPDFReports
             Dim initials As String = ""
             dvAssigned.RowFilter = "TaskKey = " & taskKey
             For Each drv As DataRowView In dvAssigned
-                initials &= OverrideNull(drv("Initials")) & ","
+                initials &= u.OverrideNull(drv("Initials")) & ","
             Next
             If Len(initials) > 0 Then
                 Return Left(initials, Len(initials) - 1)

@@ -15,8 +15,8 @@ Namespace WJAPP.HTMLToPDFReports
 
             If Not initRequest(True) Then setResponseAccessDenied()
 
-            Dim requestKey As Long = OverrideBlank(QS("k", False), 0, "")
-            printFormat = OverrideBlank(io("PrintFormat"), False, "")
+            Dim requestKey As Long = u.OverrideBlank(QS("k", False), 0, "")
+            printFormat = u.OverrideBlank(io("PrintFormat"), False, "")
 
             d.RemoveParameters(False)
             d.AddParameter("@RequestKey", requestKey, 0, 0)
@@ -31,9 +31,9 @@ Namespace WJAPP.HTMLToPDFReports
                 Dim attachmentListItem As com.TheSilentGroup.Fluorine.ASObject
                 For Each attachmentListItem In rs
                     If listOfAttachments.Length = 0 Then
-                        listOfAttachments = OverrideBlank(attachmentListItem("FileName"))
+                        listOfAttachments = u.OverrideBlank(attachmentListItem("FileName"))
                     Else
-                        listOfAttachments = listOfAttachments & vbCrLf & OverrideBlank(attachmentListItem("FileName"))
+                        listOfAttachments = listOfAttachments & vbCrLf & u.OverrideBlank(attachmentListItem("FileName"))
                     End If
                 Next
             End If

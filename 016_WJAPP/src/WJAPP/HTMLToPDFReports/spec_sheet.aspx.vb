@@ -22,14 +22,14 @@ Namespace WJAPP.HTMLToPDFReports
 
             If Not initRequest(True) Then setResponseAccessDenied()
 
-            Dim keyList As String = OverrideBlank(io("keyList"))
-            Dim projectKey As Long = OverrideBlank(io("projectKey"), 0, "")
-            Dim entity As String = OverrideBlank(io("entity"), "Project")
-            showProjectDates = OverrideBlank(io("displayProjectDates"), True, "")
-            pageBreak = OverrideBlank(io("SpecSheetPageBreak"), True, "")
-            printFormat = OverrideBlank(io("PrintFormat"), False, "")
+            Dim keyList As String = u.OverrideBlank(io("keyList"))
+            Dim projectKey As Long = u.OverrideBlank(io("projectKey"), 0, "")
+            Dim entity As String = u.OverrideBlank(io("entity"), "Project")
+            showProjectDates = u.OverrideBlank(io("displayProjectDates"), True, "")
+            pageBreak = u.OverrideBlank(io("SpecSheetPageBreak"), True, "")
+            printFormat = u.OverrideBlank(io("PrintFormat"), False, "")
 
-            clientLabel = OverrideBlank(io("clientLabel"))
+            clientLabel = u.OverrideBlank(io("clientLabel"))
 
             '---------------------------------------------------------------------------------------------
             ' campaign view
@@ -70,8 +70,8 @@ Namespace WJAPP.HTMLToPDFReports
             If specList Is Nothing Then responseEnd()
 
             'get logo
-            Dim glCompanyKey As Long = OverrideBlank(headerRow("GLCompanyKey"), -1, "")
-            If OverrideBlank(f.GetPreference(companyKey, "UseGLCompany"), 0, "") = 1 Then
+            Dim glCompanyKey As Long = u.OverrideBlank(headerRow("GLCompanyKey"), -1, "")
+            If u.OverrideBlank(f.GetPreference(companyKey, "UseGLCompany"), 0, "") = 1 Then
 
                 If glCompanyKey <> -1 Then
                     Select Case glCompanyKey
@@ -79,7 +79,7 @@ Namespace WJAPP.HTMLToPDFReports
                             Me.addCondition("No Company Specified", 100)
                         Case Else
                             Dim glCompanyRow As DataRow = f.GetGLCompanyRow(glCompanyKey)
-                            reportLogo = OverrideNull(glCompanyRow("ReportLogo"))
+                            reportLogo = u.OverrideNull(glCompanyRow("ReportLogo"))
                     End Select
                 Else
                     Me.addCondition("All Companies", 100)

@@ -577,7 +577,7 @@ Partial Class UtilitiesService
       Exit Sub
     End If
 
-    f.DeleteAttachment(iAttachmentKey, iCompanyKey)
+    f.DeleteAttachment(iAttachmentKey, iCompanyKey, mlUserKey)
 
   End Sub
 

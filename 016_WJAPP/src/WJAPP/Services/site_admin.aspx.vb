@@ -360,10 +360,10 @@ Class site_admin
             u.XMLAppendChild(xDoc, xDataRow, "userID", u.OverrideNull(drv("UserID")), False)
             u.XMLAppendChild(xDoc, xDataRow, "password", u.OverrideNull(drv("Password")), False)
             ' Null Administrator and Active values go out as 0.
-            u.XMLAppendChild(xDoc, xDataRow, "administrator", u.OverrideNull(drv("Administrator"), 0), False)
+            u.XMLAppendChild(xDoc, xDataRow, "administrator", CStr(u.OverrideNull(drv("Administrator"), 0)), False)
             u.XMLAppendChild(xDoc, xDataRow, "phone", u.OverrideNull(drv("Phone")), False)
             u.XMLAppendChild(xDoc, xDataRow, "title", u.OverrideNull(drv("Title")), False)
-            u.XMLAppendChild(xDoc, xDataRow, "active", u.OverrideNull(drv("Active"), 0), False)
+            u.XMLAppendChild(xDoc, xDataRow, "active", CStr(u.OverrideNull(drv("Active"), 0)), False)
             ' The key and company name are passed without OverrideNull, so they must not be null
             ' in the result.
             u.XMLAppendChild(xDoc, xDataRow, "userKey", drv("UserKey"), False)
@@ -534,7 +534,7 @@ Class site_admin
         End If
         ' Only this handler writes into the Response root. The other handlers write a DataSet or
         ' their own document straight to the output.
-        u.XMLAppendChild(xResponseDoc, xResponse, "FileStorage", dFolderSize, False)
+        u.XMLAppendChild(xResponseDoc, xResponse, "FileStorage", CStr(dFolderSize), False)
         u.XMLAppendChild(xResponseDoc, xResponse, "OpenFileStorageIssue", bOpenFileStorageIssue.ToString, False)
 
         xResponseDoc.Save(Response.OutputStream)

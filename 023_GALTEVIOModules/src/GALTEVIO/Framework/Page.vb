@@ -187,7 +187,7 @@ Public Class Page
 		AddScript("raiseEvent", "window.opener.raiseEvent('" & actionID & "');")
 	End Sub
 
-	Protected Sub AddListItemChangeScript(ByVal action As String, ByVal keyField As String, ByVal keyValue As Long)
+	Protected Sub AddListItemChangeScript(ByVal action As String, ByVal keyField As String, Optional ByVal keyValue As Long = 0)
 		AddScript("listItemChange", "window.opener.listItemChange('" & action & "','" & keyField & "','" & keyValue.ToString() & "');")
 	End Sub
 
@@ -199,7 +199,7 @@ Public Class Page
 		AddScript("errorShowAlert", "window.opener.errorShowAlert('" & msg & "');")
 	End Sub
 
-	Protected Sub AddField(ByVal Key As String, ByVal Value As String)
+	Protected Sub AddField(ByVal Key As String, Optional ByVal Value As String = "")
 		RegisterHiddenField(Key, Value)
 	End Sub
 

@@ -21,6 +21,6 @@ Partial Public Class copytimesheet
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents MobileHeader As Global.GALTEVIO.Modules.header
+    Protected WithEvents MobileHeader As Global.GALTEVIO.Modules.Mobile.header
 End Class
 End Namespace

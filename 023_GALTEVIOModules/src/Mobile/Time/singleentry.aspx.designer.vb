@@ -17,7 +17,7 @@ Partial Public Class singleentry
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents MobileHeader As Global.GALTEVIO.Framework.Controls.header
+    Protected WithEvents MobileHeader As Global.GALTEVIO.Modules.Mobile.header
 
     '''<summary>
     '''Table1 control.

@@ -91,7 +91,7 @@ Partial Class singleentry
             Response.Redirect("mytimesheets.aspx")
         End If
 
-        f.platinumRedirect(s.CompanyKey, Response, Framework.Functions.redirectEntity.timesheet, mlTimeSheetKey, True, "")
+        f.platinumRedirect(s.CompanyKey, Response, Framework.Functions.redirectEntity.Time, mlTimeSheetKey, True, "")
 
         If u.OverrideBlank(QS("TabClick", False)).Length > 0 Then
             s.SetValue("TimeLastPage", "Single", False)

@@ -19,7 +19,7 @@ Partial Public Class viewtimesheet
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents MobileHeader As Global.WjMobile.Components.header
+    Protected WithEvents MobileHeader As Global.GALTEVIO.Modules.Mobile.header
 
     '''<summary>
     '''Table1 control.

@@ -85,7 +85,7 @@ Public Class viewtimesheet
 
         If mlTimeSheetKey = 0 Then Response.Redirect("mytimesheets.aspx")
 
-        f.platinumRedirect(s.CompanyKey, Response, Framework.Functions.redirectEntity.Timesheet, mlTimeSheetKey, True, "")
+        f.platinumRedirect(s.CompanyKey, Response, Framework.Functions.redirectEntity.Time, mlTimeSheetKey, True, "")
 
         If IsPostBack Then
             AddParam("TimeSheetKey", mlTimeSheetKey)

@@ -27,8 +27,8 @@ Partial Public Class ReportingManager
         ' Project is Open".
         Dim sb As New System.Text.StringBuilder
         Dim funcs As New GALTEVIO.Framework.Functions
-        Dim startDate As String = db.DBSafe(rptOptions("StartDate"))
-        Dim endDate As String = db.DBSafe(rptOptions("EndDate"))
+        Dim startDate As String = DBSafe(rptOptions("StartDate"))
+        Dim endDate As String = DBSafe(rptOptions("EndDate"))
         Dim parmGLCompanyKey As Long = OverrideBlank(rptOptions("GLCompanyKey"), -1, "")
         Dim parmOfficeKey As Long = OverrideBlank(rptOptions("OfficeKey"), -1, "")
         Dim parmParentClientKey As Long = OverrideBlank(rptOptions("ParentClientKey"), -1, "")
@@ -398,8 +398,8 @@ Partial Public Class ReportingManager
         ' repeat the filters used in the insert, and @IncludeOther carries the value worked out
         ' above.
         db.AddParameter("@CompanyKey", companyKey, 0, 0)
-        db.AddParameter("@GLCompanyKey", SqlDbType.Int, 16, db.DBValue(parmGLCompanyKey, -1), 0, 0)
-        db.AddParameter("@OfficeKey", SqlDbType.Int, 16, db.DBValue(parmOfficeKey, -1), 0, 0)
+        db.AddParameter("@GLCompanyKey", SqlDbType.Int, 16, DBValue(parmGLCompanyKey, -1), 0, 0)
+        db.AddParameter("@OfficeKey", SqlDbType.Int, 16, DBValue(parmOfficeKey, -1), 0, 0)
         db.AddParameter("@StartDate", SqlDbType.SmallDateTime, 16, startDate, 0, 0)
         db.AddParameter("@EndDate", SqlDbType.SmallDateTime, 16, endDate, 0, 0)
         db.AddParameter("@AllocateBy", SqlDbType.SmallInt, 16, allocateKey, 0, 0)

@@ -76,7 +76,7 @@ Namespace WJAPP.Framework.Reporting
                                     ' Without a session the value is not shifted, but it is still
                                     ' rewritten as text below.
                                     If Not s Is Nothing Then
-                                        dtLocal = fn.ToLocalTime(dtLocal, CInt(permissions.TimeZone), -1, #1/1/1900#)
+                                        dtLocal = fn.ToLocalTime(dtLocal, CInt(permissions.TimeZoneIndex), -1, #1/1/1900#)
                                     End If
                                     ' The column now holds DateTime.ToString() text in the current
                                     ' culture's format rather than the original value.

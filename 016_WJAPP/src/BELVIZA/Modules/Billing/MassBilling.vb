@@ -10,6 +10,11 @@ Imports System.Data.SqlClient
 Namespace WJAPP.Modules.Billing
 
     Partial Public Class MassBilling : Inherits GALTEVIO.Framework.RemoteObjectHandler
+        Private ReadOnly Property command As GALTEVIO.Framework.DAL
+            Get
+                Return d
+            End Get
+        End Property
 
 
         Public Function loadCampaignFFUnbilledAmount(ByVal request As ASObject) As ASObject

@@ -5,6 +5,11 @@ Imports com.TheSilentGroup.Fluorine
 Namespace WJAPP.Modules.Billing
 Partial Public Class Worksheet
 	Inherits GALTEVIO.Framework.RemoteObjectHandler
+	Private ReadOnly Property ds As GALTEVIO.Framework.DAL
+	    Get
+	        Return d
+	    End Get
+	End Property
 
 #Region "===================================Billing Work Sheet Functions==================================="
 

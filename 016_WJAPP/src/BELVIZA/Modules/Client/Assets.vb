@@ -30,7 +30,7 @@ Namespace WJAPP.Modules.Client
 
             If Not checkAccess("client_assetedit") Then Return setResponseAccessDenied()
 
-            db.ClearParameters()
+            db.RemoveParameters()
             db.AddParameter("@AssetFavoriteKey", AssetFavoriteKey, 0, 0)
             db.AddParameter("@UserKey", userKey, 0, 0)
             db.AddParameter("@Favorites", OverrideBlank(parms("Favorites")), 3000, -1)

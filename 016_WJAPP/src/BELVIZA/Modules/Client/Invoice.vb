@@ -8,6 +8,11 @@ Imports System.Web.Script.Serialization
 Namespace WJAPP.Modules.Client
     Public Class Invoice
         Inherits WJ.RemoteObjectHandler
+        Private ReadOnly Property appCache As GALTEVIO.Framework.Functions
+            Get
+                Return f
+            End Get
+        End Property
 
         Public Overloads Overrides Function initRequest(ByVal request As ASObject, Optional ByVal validateTicket As Boolean = True, Optional ByVal validateClientLogin As Boolean = False) As Boolean
             Return MyBase.initRequest(request, validateTicket, True)

@@ -12,6 +12,11 @@ Namespace WJAPP.Modules.GL
 ''' </summary>
 Public Class MissingTransactions
     Inherits RemoteObjectHandler
+    Private Shadows ReadOnly Property f As DAL
+        Get
+            Return d
+        End Get
+    End Property
 
 
     Public Function loadModule(ByVal request As ASObject) As ASObject
@@ -77,6 +82,11 @@ End Class
 ''' </summary>
 Public Class PostTransactions
     Inherits RemoteObjectHandler
+    Private Shadows ReadOnly Property f As DAL
+        Get
+            Return d
+        End Get
+    End Property
 
 
     Public Function loadModule(ByVal request As ASObject) As ASObject

@@ -17,7 +17,7 @@ Partial Public Class Schedule
         Dim parentTask As ASObject = Nothing
         Dim nextOrder As Long = 0
         If Not dropTask Is Nothing Then
-            parentTask = getASObjectFromDataRow(oSched.GetTaskRow(u.OverrideBlank(dropTask("SummaryTaskKey"), 0, "")))
+            parentTask = getASObjectFromDataRow(f.GetTaskRow(u.OverrideBlank(dropTask("SummaryTaskKey"), 0, "")))
             nextOrder = u.OverrideBlank(parms("displayOrder"), 0, "")
         Else
             parentTask = New ASObject
@@ -82,7 +82,7 @@ Partial Public Class Schedule
         Dim nextOrder As Long = -1
         Dim projectKey As Long = u.OverrideBlank(copyTask("ProjectKey"), 0, "")
         If Not dropTask Is Nothing Then
-            parentTask = getASObjectFromDataRow(oSched.GetTaskRow(u.OverrideBlank(dropTask("SummaryTaskKey"), 0, "")))
+            parentTask = getASObjectFromDataRow(f.GetTaskRow(u.OverrideBlank(dropTask("SummaryTaskKey"), 0, "")))
             nextOrder = u.OverrideBlank(dropTask("DisplayOrder"), 0, "")
         End If
 
@@ -157,7 +157,7 @@ Partial Public Class Schedule
 
     Private Function getAutoIDTask(ByVal projectKey As Long) As Boolean
 
-        Dim projectRow As DataRow = oSched.GetProjectRow(projectKey)
+        Dim projectRow As DataRow = f.GetProjectRow(projectKey)
         If Not projectRow Is Nothing Then
             Return u.DBBool(u.OverrideNull(projectRow("AutoIDTask"), 0))
         End If
@@ -226,7 +226,7 @@ Partial Public Class Schedule
 
         Dim taskID As String = u.OverrideBlank(taskData("TaskID"))
         Dim cnt As Integer = 0
-        Do While oSched.ValidTaskID(req.projectKey, taskID) > 0 And cnt < 20
+        Do While f.ValidTaskID(req.projectKey, taskID) > 0 And cnt < 20
             taskID &= "_"
             cnt += 1
         Loop
@@ -261,7 +261,7 @@ Partial Public Class Schedule
                 .setTaskTrackBudgetFlag(taskKey, IIf(trackBudgetFlag = 1, 0, 1))
             End If
 
-            .saveScheduleMgr()
+            req.saveScheduleMgr()
         End With
 
         Dim oTaskASO As New ASObject

@@ -33,7 +33,7 @@ Partial Public Class PurchaseOrder
                 Return setResponseAccessDenied()
             End If
 
-            Dim preference As DataRow = PreferenceManager.GetPreferenceRow(companyKey)
+            Dim preference As DataRow = f.GetPreferenceRow(companyKey)
 
             ' With no preference row, POCheckBudget stays 0, so warnings are returned instead of
             ' the pre-save check.

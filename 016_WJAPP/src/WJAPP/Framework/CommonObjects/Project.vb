@@ -29,7 +29,7 @@ Namespace WJAPP.Framework.CommonObjects
                 endDate = u.OverrideBlank(parms("endDate"), "")
                 API = u.OverrideBlank(parms("api"), False)
 
-                validProjectKey = fn.ValidProject(companyKey, , userKey,,,, projectKey)
+                validProjectKey = fn.ValidProject(companyKey, "", userKey,,,, projectKey)
                 ' Valid is 0 when a positive key fails the access check; a zero or missing key is
                 ' forced to 0 just below.
                 If (projectKey > 0 And validProjectKey = 0) Then
@@ -108,7 +108,7 @@ Namespace WJAPP.Framework.CommonObjects
             Catch ex As Exception
                 ' Errors are recorded with appendError instead of thrown, so a failure returns out
                 ' holding only the entries added before it.
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -129,7 +129,7 @@ Namespace WJAPP.Framework.CommonObjects
                 out.Add("billingItems", d.ExecuteDataTable("spProjectLoadBillingItems"))
 
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -151,7 +151,7 @@ Namespace WJAPP.Framework.CommonObjects
                 out.Add("attachments", d.ExecuteDataTable("spProjectLoadAttachments"))
 
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -171,7 +171,7 @@ Namespace WJAPP.Framework.CommonObjects
                 out.Add("estimate", d.ExecuteDataTable("sptEstimateGetList"))
 
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -197,7 +197,7 @@ Namespace WJAPP.Framework.CommonObjects
                 out.Add("budgetTask", d.ExecuteDataTable("spRptProjectBudgetAnalysisOneProject"))
 
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -229,7 +229,7 @@ Namespace WJAPP.Framework.CommonObjects
                 out.Add("budgetItem", d.ExecuteDataTable("spRptProjectBudgetAnalysisOneProject"))
 
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -259,7 +259,7 @@ Namespace WJAPP.Framework.CommonObjects
                 out.Add("budgetItem", d.ExecuteDataTable("spRptProjectBudgetAnalysisOneProject"))
 
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -278,7 +278,7 @@ Namespace WJAPP.Framework.CommonObjects
                 out.Add("budgetItemProto", d.ExecuteDataTable("sptLayoutProjectItemRollup"))
 
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -294,7 +294,7 @@ Namespace WJAPP.Framework.CommonObjects
                 out.Add("misccost", d.ExecuteDataTable("sptMiscCostGetList"))
 
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -312,7 +312,7 @@ Namespace WJAPP.Framework.CommonObjects
                 out.Add("specsheets", d.ExecuteDataTable("spProjectLoadProjectSpecSheets"))
 
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             End Try
 
             Return out
@@ -402,7 +402,7 @@ Namespace WJAPP.Framework.CommonObjects
 
                 d.AutoCloseConnection = True
             Catch ex As Exception
-                appendError("Unknown error: " & ex.Message, s:="row")
+                appendError("Unknown error: " & ex.Message, entity:="row")
             Finally
             End Try
 
@@ -463,7 +463,7 @@ Namespace WJAPP.Framework.CommonObjects
                         result.Add(aso)
                     Next
                 Else
-                    appendError("-5", s:="row")
+                    appendError("-5", entity:="row")
                 End If
             End If
 

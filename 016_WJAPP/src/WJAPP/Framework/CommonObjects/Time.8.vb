@@ -181,7 +181,7 @@ Partial Public Class Time
 
   Public Function copyTime(request As ASObject) As ASObject
 
-    If initRequest(request, TransactionRequired:=True) = False Then Return response
+    If initRequest(request) = False Then Return response
 
 
     Dim timeSheetKey As Int64
@@ -330,7 +330,7 @@ Partial Public Class Time
     data.Item("TaskUserKey") = taskUserKey
 
     If projectKey > 0 And serviceKey > 0 Then 'use blank to handle ''
-      validProjectService = util.validProjectService(projectKey, serviceKey) <> 0
+      validProjectService = f.validProjectService(projectKey, serviceKey) <> 0
     End If
 
     data.Item("IsValid") = validProjectService
@@ -342,7 +342,7 @@ Partial Public Class Time
   Function validateProjectService(projectKey As Int64, serviceKey As Int64) As Boolean
 
     Dim validProjectService As Boolean = False
-    validProjectService = util.validProjectService(projectKey, serviceKey) <> 0
+    validProjectService = f.validProjectService(projectKey, serviceKey) <> 0
     Return validProjectService
 
   End Function

@@ -40,7 +40,7 @@ Namespace WJAPP.Framework.CommonObjects
 
             ' Int64 = Nothing compares to 0, so a missing or 0 UserKey falls back to the logged-in
             ' user. Access is checked after the fallback.
-            Dim userKey As Int64 = u.OverrideBlank(parms("UserKey"), Nothing, "")
+            Dim userKey As Int64 = u.OverrideBlank(parms("UserKey"), 0L, "")
             If userKey = Nothing Then userKey = Me.userKey
             If Not userCanAccessTime(userKey, False) Then Return setResponseAccessDenied()
 
@@ -142,7 +142,7 @@ Namespace WJAPP.Framework.CommonObjects
             If Not initRequest(request, True, False) Then Return response
 
             Dim phone As Boolean = u.OverrideBlank(parms("phone"), False, "")
-            Dim userKey As Int64 = u.OverrideBlank(parms("UserKey"), Nothing, "")
+            Dim userKey As Int64 = u.OverrideBlank(parms("UserKey"), 0L, "")
             If userKey = Nothing Then userKey = Me.userKey
             Dim rawTimeOnly As Boolean = u.OverrideBlank(parms("rawTimeOnly"), False, "")
 

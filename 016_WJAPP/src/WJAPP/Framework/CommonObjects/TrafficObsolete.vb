@@ -354,7 +354,7 @@ Namespace WJAPP.Framework.CommonObjects
                 d.RemoveParameters(False)
                 ' The query is sent as plain text with all values written inline, so no parameters
                 ' are added.
-                dt = d.ExecuteDataTable(Data.CommandType.Text, sqlSelect)
+                dt = d.ExecuteDataTable(CommandType.Text, sqlSelect)
 
                 ' Above the limit no table is added, and the response carries only the error.
                 If dt.Rows.Count > 100000 Then
@@ -394,7 +394,7 @@ Namespace WJAPP.Framework.CommonObjects
             sqlSelect &= " Where u.UserKey = " & UserKey
 
             d.RemoveParameters(False)
-            Dim restrict As Integer = d.ExecScalar(Data.CommandType.Text, sqlSelect)
+            Dim restrict As Integer = d.ExecScalar(CommandType.Text, sqlSelect)
 
             If restrict = 1 Then
                 Return True

@@ -89,10 +89,10 @@ Namespace WJAPP.Framework.Reporting
 
                 ' A null ViewKey becomes 0, which sends the report through the ReportID fallback
                 ' below.
-                viewKey = u.OverrideNull(Of Long)(report("ViewKey"), 0L)
-                columns = XMLToASObject2Level(u.OverrideNull(Of String)(report("FieldDefinition"), "<fields />"))
-                conditions = XMLToASObject2Level(u.OverrideNull(Of String)(report("ConditionDefinition"), "<conditions />"))
-                groups = XMLToASObject2Level(u.OverrideNull(Of String)(report("GroupByDefinition"), "<groups />"))
+                viewKey = u.OverrideNull(report("ViewKey"), 0L)
+                columns = XMLToASObject2Level(u.OverrideNull(report("FieldDefinition"), "<fields />"))
+                conditions = XMLToASObject2Level(u.OverrideNull(report("ConditionDefinition"), "<conditions />"))
+                groups = XMLToASObject2Level(u.OverrideNull(report("GroupByDefinition"), "<groups />"))
                 ' The raw XML definitions are dropped from the report and sent back only in parsed
                 ' form as columns, conditions and groups.
                 report.Remove("FieldDefinition")
@@ -175,7 +175,7 @@ Namespace WJAPP.Framework.Reporting
 
                     ' ShowTimeline is set only when the view has TimelineFields. Otherwise the
                     ' field stays absent.
-                    If u.OverrideBlank(Of Boolean)(viewResult("TimelineFields"), False, "") Then
+                    If u.OverrideBlank(viewResult("TimelineFields"), False, "") Then
                         report("ShowTimeline") = 1
                     End If
 

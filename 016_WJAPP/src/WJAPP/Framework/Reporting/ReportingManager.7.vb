@@ -326,7 +326,7 @@ Partial Public Class ReportingManager
 			If val > 0 Then
 				With functions.GetGLCompanyRow(glCompanyKey)
 					glCName = OverrideNull(.Item("GLCompanyName"), "")
-					glCompanyLogo = GALTEVIO.Framework.OverrideNull(.Item("ReportLogo"), "")
+					glCompanyLogo = OverrideNull(.Item("ReportLogo"), "")
 				End With
 			End If
 		Else

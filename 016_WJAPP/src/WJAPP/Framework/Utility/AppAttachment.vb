@@ -26,7 +26,7 @@ Namespace WJAPP.Framework.Utility
 						serverOptions = New WebDAVServerOptions(OverrideBlank(parms("optionsString")))
 					Else
 						'get company options
-						serverOptions = WebDAVUtils.GetWebDAVServerOptions(companyKey, 0L)
+						serverOptions = f.GetWebDAVServerOptions(companyKey, 0L)
 					End If
 
 					'Get File and  Path
@@ -79,7 +79,7 @@ Namespace WJAPP.Framework.Utility
 		'''<exclude/>
 		Public Function createBoxAttachmentFolder(ByVal request As ASObject) As ASObject
 			If initRequest(request, True, False) Then
-				Dim box As New BoxWebDav(userKey, companyKey, System.Web.HttpContext.Current.Server, WebDAVUtils.GetWebDAVServerOptions(companyKey, 0L), Nothing)
+				Dim box As New BoxWebDav(userKey, companyKey, System.Web.HttpContext.Current.Server, f.GetWebDAVServerOptions(companyKey, 0L), Nothing)
 				response("folderID") = box.createAttachmentFolder(OverrideBlank(parms("attachmentFolder")), True)
 				Return setResponse()
 			Else
@@ -162,7 +162,7 @@ Namespace WJAPP.Framework.Utility
 		'''<exclude/>
 		Public Function syncBoxAttachments(ByVal request As ASObject) As ASObject
 			If initRequest(request, True, False) Then
-				Dim box As New BoxWebDav(userKey, companyKey, System.Web.HttpContext.Current.Server, WebDAVUtils.GetWebDAVServerOptions(companyKey, 0L), Nothing)
+				Dim box As New BoxWebDav(userKey, companyKey, System.Web.HttpContext.Current.Server, f.GetWebDAVServerOptions(companyKey, 0L), Nothing)
 				response("syncBoxAttachmentsSuccess") = box.syncAttachments()
 				Return setResponse()
 			Else
@@ -179,7 +179,7 @@ Namespace WJAPP.Framework.Utility
 				Dim query As String = ""
 
 				'Get the WebDAV options parameter, if set
-				Dim serverOptions As WebDAVServerOptions = WebDAVUtils.GetWebDAVServerOptions(companyKey, 0L)
+				Dim serverOptions As WebDAVServerOptions = f.GetWebDAVServerOptions(companyKey, 0L)
 				If serverOptions.type = WebDAV.ServerType.Box Then
 					query = "UPDATE tAttachment SET Verified = 3 WHERE CompanyKey = " & companyKey
 					d.ExecNonQuery(CommandType.Text, query, True)

@@ -259,7 +259,7 @@ Partial Public Class Company
         db.AddParameter("@DefaultEnabled", 0, 0, 0)
         addTable(db.ExecuteDataTable("sptPreferenceRTNGet"), "rtn", "")
 
-        Dim dvri As WebDAVServerOptions = WebDAV.GetWebDAVServerOptions(companyKey, 0)
+        Dim dvri As WebDAVServerOptions = f.GetWebDAVServerOptions(companyKey, 0)
         data("preferences")("webDAVServerOptions") = dvri
 
         Return response

@@ -433,7 +433,7 @@ Namespace WJAPP.Modules.Admin
 
             intSetPassword = u.DBBoolValue(u.OverrideBlank(webdavServer("SetPassword"), False, ""))
             strNewPassword = ""
-            If intSetPassword = DBBool.True Then
+            If intSetPassword = 1 Then
 
                 strNewPassword = u.OverrideBlank(webdavServer("NewPassword"))
                 If strNewPassword.Length > 0 Then

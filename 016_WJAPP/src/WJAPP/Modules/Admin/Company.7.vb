@@ -341,7 +341,7 @@ Namespace WJAPP.Modules.Admin
       db.RemoveParameters(False)
       db.AddParameter("@CompanyKey", companyKey, 0, 0)
       Dim processors As DataTable = db.ExecuteDataTable("sptCCProcessorGetList")
-      If processors Is Nothing OrElse processors.Select("CCProcessorKey = " & key.ToString(Globalization.CultureInfo.InvariantCulture)).Length = 0 Then
+      If processors Is Nothing OrElse processors.Select("CCProcessorKey = " & key.ToString(System.Globalization.CultureInfo.InvariantCulture)).Length = 0 Then
         appendError("This CC Processor could not be deleted.", "delete", key, "")
         Return
       End If

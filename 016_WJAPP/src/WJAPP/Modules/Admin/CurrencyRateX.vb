@@ -13,6 +13,11 @@ Namespace WJAPP.Modules.Admin
 		Inherits RemoteObjectHandler
 		Implements IValidation
 		Dim certPolicy As CertAllPolicy = New CertAllPolicy
+		Private ReadOnly Property common As GALTEVIO.Framework.Functions
+			Get
+				Return f
+			End Get
+		End Property
 
 		Public Function loadCurrencyRates(ByVal request As ASObject) As ASObject
 			If Not initRequest(request, True, False) Then Return response

@@ -161,7 +161,7 @@ Namespace WJAPP.Modules.Admin
 
                         Dim newLevel As Long = u.OverrideBlank(user("RightLevel"), 0, "")
                         Dim Encryptor As New GALTEVIO.Framework.Encryptor
-                        Dim result As String = Encryptor.Decrypt(u.GetAppSetting("UserLevels"))
+                        Dim result As String = Encryptor.Decrypt(u.GetAppSetting("UserLevels"), "ENCRYPTION_KEY_PLACEHOLDER", True)
                         Dim testMaxLevelCount As Long = -1  'default to not limited number of users
                         If result.Length > 0 Then
                             Dim aResult As String() = result.Split(CChar("|"))

@@ -292,7 +292,7 @@ Namespace WJAPP.Modules.Admin
                                     notes &= "Updated Value3: " & options.Item("Value3Text") & "; "
                                 End If
                             End If
-                            f.LogEvent(companyKey, userKey, "Admin Employees", uKey, "Updated a Notification (Update Multiple)", 0, notes, f.GetUserName(uKey))
+                            f.LogEvent(companyKey, userKey, "Admin Employees", CLng(uKey), "Updated a Notification (Update Multiple)", 0, notes, f.GetUserName(uKey))
                         End If
                     Next
                 End If

@@ -161,7 +161,7 @@ Partial Public Class GL
             Next
         End If
 
-        For Each user In users
+        For Each user As Object In users
             createTableSQL = "insert #users(GLAccountKey, UserKey)"
             createTableSQL &= " values(@GLAccountKey"
             createTableSQL &= ", @UserKey"
@@ -274,7 +274,7 @@ Partial Public Class GL
             Return setResponseAccessDenied()
         End If
 
-        response("keyMap") = updateDM(parms("lines"), "lines", "GLAccountKey", New DataManager.UpdateMethodCall(AddressOf insertGLAccountLine), New DataManager.UpdateMethodCall(AddressOf updateGLAccountLine), New DataManager.DeleteMethodCall(AddressOf deleteGLAccountLine))
+        response("keyMap") = updateDM(parms("lines"), "lines", "GLAccountKey", New DataManager.UpdateMethodCall(AddressOf updateGLAccountLine), New DataManager.UpdateMethodCall(AddressOf updateGLAccountLine), New DataManager.DeleteMethodCall(AddressOf deleteGLAccountLine))
 
         Return setResponse()
     End Function

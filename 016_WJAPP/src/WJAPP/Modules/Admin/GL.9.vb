@@ -35,7 +35,7 @@ Partial Public Class GL
             If mCreditCardNumber.IndexOf("*") >= 0 Then
                 mCreditCardNumber = "*"
             Else
-                mCreditCardNumber = Encrypt(OverrideBlank(item("CreditCardNumber")), TRIM_VALUE:=True, ALLOW_ALL_SIZES:=False)
+                mCreditCardNumber = Encrypt(OverrideBlank(item("CreditCardNumber")))
             End If
         End If
         Dim mManualCCNumber As String = OverrideBlank(item("ManualCCNumber"))
@@ -43,7 +43,7 @@ Partial Public Class GL
             If mManualCCNumber.IndexOf("*") >= 0 Then
                 mManualCCNumber = "*"
             Else
-                mManualCCNumber = Encrypt(OverrideBlank(item("ManualCCNumber")), TRIM_VALUE:=True, ALLOW_ALL_SIZES:=False)
+                mManualCCNumber = Encrypt(OverrideBlank(item("ManualCCNumber")))
             End If
         End If
         Dim mManualCCV As String = OverrideBlank(item("ManualCCV"))
@@ -51,23 +51,23 @@ Partial Public Class GL
             If mManualCCV.IndexOf("*") >= 0 Then
                 mManualCCV = "*"
             Else
-                mManualCCV = Encrypt(OverrideBlank(item("ManualCCV")), TRIM_VALUE:=True, ALLOW_ALL_SIZES:=False)
+                mManualCCV = Encrypt(OverrideBlank(item("ManualCCV")))
             End If
         End If
         Dim mVCardUserID As String = OverrideBlank(item("VCardUserID"))
         If mVCardUserID.Length > 0 Then
-            mVCardUserID = Encrypt(mVCardUserID, TRIM_VALUE:=True, ALLOW_ALL_SIZES:=False)
+            mVCardUserID = Encrypt(mVCardUserID)
         End If
         Dim mVCardPW As String = OverrideBlank(item("VCardPW"))
         If mVCardPW.Length > 0 Then
-            mVCardPW = Encrypt(mVCardPW, TRIM_VALUE:=True, ALLOW_ALL_SIZES:=False)
+            mVCardPW = Encrypt(mVCardPW)
         Else
             mVCardPW = ""
         End If
-        Dim mCreditCardLogin As String = Encrypt(OverrideBlank(item("CreditCardLogin")), TRIM_VALUE:=True, ALLOW_ALL_SIZES:=False)
-        Dim mCreditCardPassword As String = Encrypt(OverrideBlank(item("CreditCardPassword")), TRIM_VALUE:=True, ALLOW_ALL_SIZES:=False)
+        Dim mCreditCardLogin As String = Encrypt(OverrideBlank(item("CreditCardLogin")))
+        Dim mCreditCardPassword As String = Encrypt(OverrideBlank(item("CreditCardPassword")))
 
-        db.RemoveParameters(RETURN_VALUE:=False)
+        db.RemoveParameters(False)
         db.AddParameter("@CompanyKey", companyKey)
         db.AddParameter("@GLAccountKey", OverrideBlank(item("GLAccountKey"), 0, ""))
         db.AddParameter("@AccountNumber", DBValue(item("AccountNumber")))
@@ -121,20 +121,20 @@ Partial Public Class GL
         Else
             pGLAccountKey = db.ReturnValue
             If mCCKeys.Length > 0 Then
-                db.RemoveParameters(RETURN_VALUE:=False)
+                db.RemoveParameters(False)
                 db.AddParameter("@GLAccountKey", pGLAccountKey)
                 db.ExecNonQuery("sptGLAccountCCUserDeleteAll")
 
                 Dim userKeys() = mCCKeys.Split(",")
                 For Each userKey In userKeys
-                    db.RemoveParameters(RETURN_VALUE:=False)
+                    db.RemoveParameters(False)
                     db.AddParameter("@GLAccountKey", pGLAccountKey)
                     db.AddParameter("@UserKey", userKey)
                     db.AddParameter("@Action", "insert")
                     db.ExecNonQuery("sptGLAccountCCUserUpdate")
                 Next
             Else
-                db.RemoveParameters(RETURN_VALUE:=False)
+                db.RemoveParameters(False)
                 db.AddParameter("@GLAccountKey", pGLAccountKey)
                 db.ExecNonQuery("sptGLAccountCCUserDeleteAll")
             End If
@@ -153,42 +153,42 @@ Partial Public Class GL
     Public Function updateGlAccountDisplayOrder(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
 
-        db.RemoveParameters(RETURN_VALUE:=False)
+        db.RemoveParameters(False)
         db.AddParameter("@CompanyKey", companyKey)
         db.AddParameter("@ParentAccountKey", 0)
         db.AddParameter("@CurrentOrder", 0)
         db.AddParameter("@CurrentLevel", -1)
         db.ExecNonQuery("sptGLAccountOrder")
 
-        db.RemoveParameters(RETURN_VALUE:=False)
+        db.RemoveParameters(False)
         db.AddParameter("@CompanyKey", companyKey)
         db.AddParameter("@ActiveOnly", 0)
         dt = db.ExecuteDataTable("sptGLAccountGetListTX")
         If db.Populated Then
             For Each row In dt.Rows
                 If OverrideNull(row("CreditCardNumber")).Length > 0 Then
-                    row("CreditCardNumber") = maskCCData(Decrypt(OverrideNull(row("CreditCardNumber")), TRIM_VALUE:=True), 4)
+                    row("CreditCardNumber") = maskCCData(Decrypt(OverrideNull(row("CreditCardNumber"))), 4)
                 End If
                 If OverrideNull(row("CreditCardLogin")).Length > 0 Then
-                    row("CreditCardLogin") = Decrypt(OverrideNull(row("CreditCardLogin")), TRIM_VALUE:=True)
+                    row("CreditCardLogin") = Decrypt(OverrideNull(row("CreditCardLogin")))
                 End If
                 If OverrideNull(row("CreditCardPassword")).Length > 0 Then
-                    row("CreditCardPassword") = Decrypt(OverrideNull(row("CreditCardPassword")), TRIM_VALUE:=True)
+                    row("CreditCardPassword") = Decrypt(OverrideNull(row("CreditCardPassword")))
                 End If
                 If OverrideNull(row("ManualCCNumber")).Length > 0 Then
-                    row("ManualCCNumber") = maskCCData(Decrypt(OverrideNull(row("ManualCCNumber")), TRIM_VALUE:=True), 4)
+                    row("ManualCCNumber") = maskCCData(Decrypt(OverrideNull(row("ManualCCNumber"))), 4)
                 End If
                 If OverrideNull(row("ManualCCV")).Length > 0 Then
-                    row("ManualCCV") = maskCCData(Decrypt(OverrideNull(row("ManualCCV")), TRIM_VALUE:=True))
+                    row("ManualCCV") = maskCCData(Decrypt(OverrideNull(row("ManualCCV"))))
                 End If
                 If OverrideNull(row("CardPoolID")).Length > 0 Then
-                    row("CardPoolID") = maskCCData(Decrypt(OverrideNull(row("CardPoolID")), TRIM_VALUE:=True))
+                    row("CardPoolID") = maskCCData(Decrypt(OverrideNull(row("CardPoolID"))))
                 End If
                 If OverrideNull(row("SenderID")).Length > 0 Then
-                    row("SenderID") = maskCCData(Decrypt(OverrideNull(row("SenderID")), TRIM_VALUE:=True))
+                    row("SenderID") = maskCCData(Decrypt(OverrideNull(row("SenderID"))))
                 End If
                 If OverrideNull(row("VCardUserID")).Length > 0 Then
-                    row("VCardUserID") = Decrypt(OverrideNull(row("VCardUserID")), TRIM_VALUE:=True)
+                    row("VCardUserID") = Decrypt(OverrideNull(row("VCardUserID")))
                 End If
             Next
             data.Add("glAccounts", dt)
@@ -201,7 +201,7 @@ Partial Public Class GL
         sql &= " inner  join tUser u (nolock) on glau.UserKey = u.UserKey"
         sql &= " inner  join tGLAccount gla (nolock) on glau.GLAccountKey = gla.GLAccountKey"
         sql &= " where  gla.CompanyKey = " & CStr(companyKey)
-        db.RemoveParameters(RETURN_VALUE:=False)
+        db.RemoveParameters(False)
         Dim accountUsers As DataTable = db.ExecuteDataTable(CommandType.Text, sql)
         data.Add("accountUsers", accountUsers)
 
@@ -219,8 +219,8 @@ Partial Public Class GL
                 item = accounts(n)
                 glAccountKey = OverrideBlank(item("GLAccountKey"), 0, "")
                 sql = "Update tGLAccount Set Active = 1 Where GLAccountKey = " & glAccountKey.ToString
-                db.RemoveParameters(RETURN_VALUE:=False)
-                db.ExecNonQuery(CommandType.Text, sql, RETRY_DEADLOCKS:=True)
+                db.RemoveParameters(False)
+                db.ExecNonQuery(CommandType.Text, sql)
             Next
         End If
         Return setResponse()
@@ -237,7 +237,7 @@ Partial Public Class GL
     Private Function updateMulitCompanyPayment(ByVal item As ASObject) As Long
         Dim pGLAccountKey As Long = item("GLAccountKey")
 
-        db.RemoveParameters(RETURN_VALUE:=False)
+        db.RemoveParameters(False)
         db.AddParameter("@CompanyKey", companyKey)
         db.AddParameter("@GLAccountKey", pGLAccountKey)
 
@@ -258,7 +258,7 @@ Partial Public Class GL
 
         Dim glAccountKey As Long = OverrideBlank(parms("GLAccountKey"), 0, "")
 
-        db.RemoveParameters(RETURN_VALUE:=False)
+        db.RemoveParameters(False)
         db.AddParameter("@GLAccountKey", glAccountKey)
         db.ExecNonQuery("sptGLAccountCleanup")
 

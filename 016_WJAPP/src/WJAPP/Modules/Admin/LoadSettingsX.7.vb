@@ -24,7 +24,7 @@ Partial Public Class LoadSettingsX
             Dim i As System.Collections.IEnumerator = dtLeadSource.GetEnumerator()
             While i.MoveNext
                 row = i.Current
-                lRet = InsertLeadStage(OverrideNull(row.Item("Name"), ""), OverrideNull(row.Item("DisplayOrder"), 0))
+                InsertLeadStage(OverrideNull(row.Item("Name"), ""), OverrideNull(row.Item("DisplayOrder"), 0))
 
             End While
             msbStatus.Append("<br>Loaded Lead Stage")
@@ -82,7 +82,7 @@ Partial Public Class LoadSettingsX
             Dim i As System.Collections.IEnumerator = dtReport.GetEnumerator()
             While i.MoveNext
                 row = i.Current
-                lRet = InsertReportGroups(OverrideNull(row.Item("ReportGroupKey"), 0), OverrideNull(row.Item("Name"), ""), OverrideNull(row.Item("DisplayOrder"), 0))
+                InsertReportGroups(OverrideNull(row.Item("ReportGroupKey"), 0), OverrideNull(row.Item("Name"), ""), OverrideNull(row.Item("DisplayOrder"), 0))
 
             End While
             msbStatus.Append("<br>Loaded Report Groups")
@@ -103,7 +103,7 @@ Partial Public Class LoadSettingsX
             Dim i As System.Collections.IEnumerator = dtAccount.GetEnumerator()
             While i.MoveNext
                 row = i.Current
-                lRet = InsertGLAccount(OverrideNull(row.Item("AccountNumber"), ""), OverrideNull(row.Item("AccountName"), ""), CLng(OverrideNull(row.Item("AccountType"), "")), CInt(OverrideNull(row.Item("Rollup"), 0)), OverrideNull(row.Item("ParentAccountNumber"), ""))
+                InsertGLAccount(OverrideNull(row.Item("AccountNumber"), ""), OverrideNull(row.Item("AccountName"), ""), CLng(OverrideNull(row.Item("AccountType"), "")), CInt(OverrideNull(row.Item("Rollup"), 0)), OverrideNull(row.Item("ParentAccountNumber"), ""))
 
             End While
             msbStatus.Append("<br>Loaded GL Accounts")
@@ -283,7 +283,7 @@ Partial Public Class LoadSettingsX
                     lSkillKey = InsertSkill(sSkill)
                 End If
                 ' When a skill insert fails, all its specialty rows are dropped.
-                If lSkillKey > 0 Then lRet = InsertSpecialty(lSkillKey, OverrideNull(row.Item("SpecialtyName"), ""))
+                If lSkillKey > 0 Then InsertSpecialty(lSkillKey, OverrideNull(row.Item("SpecialtyName"), ""))
             End While
             msbStatus.Append("<br>Loaded Skills")
 

@@ -181,7 +181,7 @@ Public Class Team
         teamKey = u.OverrideBlank(parms("teamKey"))
 
         If Not objArray Is Nothing Then
-            For Each User In objArray
+            For Each User As Object In objArray
                 If Not User("UserKey").Equals(DBNull.Value) Then
                     userKey = User("UserKey")
 

@@ -182,7 +182,7 @@ Public Class TeamX : Inherits RemoteObjectHandler : Implements IValidation
     usersHash.Add("UserKey", teamUserKey)
     teamUsers = {usersHash}
 
-    result = functions.ValidTeamName(companyKey, teamName)
+    result = f.ValidTeamName(companyKey, teamName)
     so.clearParams()
 
     so.addParam("users", teamUsers)
@@ -200,7 +200,7 @@ Public Class TeamX : Inherits RemoteObjectHandler : Implements IValidation
     With validation
       .validLength("TeamName", 200)
       .validBoolean("Active")
-      .setEntityKey("UserKey", functions.validUser(.companyKey, .getFieldValue("UserKey")))
+      .setEntityKey("UserKey", f.validUser(.companyKey, .getFieldValue("UserKey")))
     End With
     Return Not validation.rowErrorsExist
   End Function

@@ -146,8 +146,8 @@ Public Class TitleX
 		With validation
 			.validLength("ID", 50)
 			.validLength("TitleName", 500)
-			.validNumber("HourlyRate", Nothing, False)
-			.validNumber("HourlyCost", Nothing, False)
+			.validNumber("HourlyRate", maxSize:=Nothing, isInteger:=False)
+			.validNumber("HourlyCost", maxSize:=Nothing, isInteger:=False)
 			If .columnExists("DepartmentKey") Then
 				.setEntityKey("DepartmentKey", f.ValidDepartment(.s.CompanyKey, .getFieldValue("DepartmentKey")))
 			End If

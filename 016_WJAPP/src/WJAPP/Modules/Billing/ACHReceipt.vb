@@ -441,7 +441,7 @@ Namespace WJAPP.Modules.Billing
 
             If OverrideBlank(data("init")("prefs")("MultiCurrency"), CLng(0), "") = 1 Then
                 If OverrideBlank(data("init")("prefs")("DefaultCashAccountKey"), CLng(0), "") > 0 Then
-                    Dim accountDR As DataRow = GetAccountRow(OverrideBlank(data("init")("prefs")("DefaultCashAccountKey"), CLng(0), ""))
+                    Dim accountDR As DataRow = f.GetAccountRow(OverrideBlank(data("init")("prefs")("DefaultCashAccountKey"), CLng(0), ""))
                     If accountDR IsNot Nothing Then
                         If OverrideBlank(accountDR("CurrencyID"), "").Length > 0 Then
                             defaultData("CashCurrencyID") = accountDR("CurrencyID")
@@ -543,7 +543,7 @@ Namespace WJAPP.Modules.Billing
 
             Dim ACHLoginID As String = qrDR("ACHLoginID")
             Dim ACHTransactionKey As String = qrDR("ACHTransactionKey")
-            Dim referenceNumber As String = OverrideBlank(achDataAS("ReferenceNumber"), companyKey, "")
+            Dim referenceNumber As Long = OverrideBlank(achDataAS("ReferenceNumber"), companyKey, "")
 
             Try
                 ' ---send charge

@@ -242,7 +242,7 @@ Namespace WJAPP.Modules.Billing
                 Dim prefKeys As String = "UseCompanyFolders,ShowICTSetup,UseClass,RequireClasses,UseOffice,RequireOffice,UseBillingTitles,UseGLCompany,RestrictToGLCompany,RequireGLCompany,MultiCurrency,RequireUniqueIDOnProdDiv,Customizations,ShowProjectManager,EnableInvoiceEstimateLayouts,ProjectNumStyle,ACHLoginID,ShowClientPortalLogo,AvalaraEnabled"
                 Dim fieldSetList As String = "clientEdit"
                 packageSetup(data, dParms, secKeys, prefKeys, fieldSetList)
-                WebDAVUtils.initWebdav(companyKey, userKey, data)
+                GALTEVIO.Framework.WebDAVUtils.initWebdav(companyKey, userKey, data)
             End If
 
             db.RemoveParameters()
@@ -1759,7 +1759,7 @@ Namespace WJAPP.Modules.Billing
 
             With emailResult
                 .from = userEmail
-                .subject = .localizeSubject("|43493|A client has been deleted|", Constants.cEmailClientDeleted)
+                .subject = .localizeSubject("|43493|A client has been deleted|", EmailV2.EmailType.ClientDeleted)
                 For Each row As Object In dvNotify
                     Dim addToEmail As String = u.OverrideBlank(row.Item("Email"))
                     .addTo(addToEmail)
@@ -1767,7 +1767,7 @@ Namespace WJAPP.Modules.Billing
             End With
 
             ' The mail is sent only when processEmailPage returns a positive value.
-            If emailResult.processEmailPage(Constants.cEmailClientDeleted, clientKey, email, , emailData) > 0 Then
+            If emailResult.processEmailPage(EmailV2.EmailType.ClientDeleted, clientKey, email, , emailData) > 0 Then
                 emailResult.sendMail("newItems")
             End If
             emailResult = Nothing

@@ -20,6 +20,11 @@ Namespace WJAPP.Modules.Billing
 Partial Public Class ClientInvoice
     Inherits GALTEVIO.Framework.RemoteObjectHandler
     Implements GALTEVIO.Framework.IValidation
+    Private ReadOnly Property oData As Functions
+        Get
+            Return f
+        End Get
+    End Property
 
 #Region "Member Variables"
 

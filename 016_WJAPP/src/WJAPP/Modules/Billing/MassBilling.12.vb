@@ -4,6 +4,11 @@ Imports com.TheSilentGroup.Fluorine
 Namespace WJAPP.Modules.Billing
 Partial Public Class MassBilling
     Inherits GALTEVIO.Framework.RemoteObjectHandler
+    Private ReadOnly Property params As GALTEVIO.Framework.DAL
+        Get
+            Return d
+        End Get
+    End Property
 
 #Region "Private Functions"
 

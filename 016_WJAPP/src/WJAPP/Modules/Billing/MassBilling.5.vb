@@ -18,7 +18,7 @@ Partial Public Class MassBilling
 
         Dim criteria As ASObject = parms.item("criteria")
 
-        Dim AvalaraEnabled As Long = OverrideBlank(WJAPI.WJAPI.GetPreference(companyKey, "AvalaraEnabled"), 0)
+        Dim AvalaraEnabled As Long = OverrideBlank(f.GetPreference(companyKey, "AvalaraEnabled"), 0)
 
         For Each InvoiceKey As Integer In parms.item("InvoiceKeys")
 
@@ -92,7 +92,7 @@ Partial Public Class MassBilling
         End If
 
         Dim criteria As ASObject = parms.item("criteria")
-        Dim AvalaraEnabled As Long = OverrideBlank(WJAPI.WJAPI.GetPreference(companyKey, "AvalaraEnabled"), 0)
+        Dim AvalaraEnabled As Long = OverrideBlank(f.GetPreference(companyKey, "AvalaraEnabled"), 0)
         For Each InvoiceKey As Integer In parms.item("InvoiceKeys")
 
             db.RemoveParameters()

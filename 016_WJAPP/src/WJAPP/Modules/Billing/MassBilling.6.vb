@@ -7,6 +7,16 @@ Imports System.Data.SqlClient
 Namespace WJAPP.Modules.Billing
 Partial Public Class MassBilling
     Inherits GALTEVIO.Framework.RemoteObjectHandler
+    Private ReadOnly Property oCompany As GALTEVIO.Framework.Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Private ReadOnly Property oData As GALTEVIO.Framework.DAL
+        Get
+            Return d
+        End Get
+    End Property
 #Region "AVALARA INTEGRATION"
     ''' <summary>
     ''' Computes Avalara sales tax for one invoice and writes the per-line and invoice tax amounts.

@@ -9,6 +9,11 @@ Namespace WJAPP.Modules.Billing
     Public Class Retainer
         Inherits RemoteObjectHandler
         Implements IValidation
+        Private ReadOnly Property o As Utilities
+            Get
+                Return u
+            End Get
+        End Property
         Function loadDash(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
             If Not initRequest(request) Then Return response
             Dim criteriaOptions As Fluorine.ASObject

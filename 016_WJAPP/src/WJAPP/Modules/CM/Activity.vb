@@ -67,7 +67,7 @@ Public Class Activity
 
         'to trigger initialization of webdav since we do not initialize it on startup
         If loaded("loaded") = False Then
-            WebDAVUtils.initWebdav(companyKey, userKey, data)
+            WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(companyKey, userKey, data)
         End If
 
         Return setResponse()
@@ -168,7 +168,7 @@ Public Class Activity
 
         'to trigger initialization of webdav since we do not initialize it on startup
         If loaded("loaded") = False Then
-            WebDAVUtils.initWebdav(companyKey, userKey, data)
+            WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(companyKey, userKey, data)
         End If
         Return setResponse()
     End Function
@@ -201,7 +201,7 @@ Public Class Activity
 
         'to trigger initialization of webdav since we do not initialize it on startup
         If loaded("loaded") = False Then
-            WebDAVUtils.initWebdav(companyKey, userKey, data)
+            WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(companyKey, userKey, data)
         End If
 
         dm.RemoveParameters()
@@ -272,7 +272,7 @@ Public Class Activity
 
         'to trigger initialization of webdav since we do not initialize it on startup
         If loaded("loaded") = False Then
-            WebDAVUtils.initWebdav(companyKey, userKey, data)
+            WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(companyKey, userKey, data)
         End If
 
         Dim entityKey As Long = Utilities.OverrideBlank(parms("entityKey"), 0, "")
@@ -372,7 +372,7 @@ Public Class Activity
 
         'to trigger initialization of webdav since we do not initialize it on startup
         If loaded("loaded") = False Then
-            WebDAVUtils.initWebdav(companyKey, userKey, data)
+            WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(companyKey, userKey, data)
         End If
 
         dm.RemoveParameters()
@@ -1659,7 +1659,7 @@ Public Class Activity
 
 
             If Utilities.OverrideBlank(parms("loadWebDav"), 0, "") = 1 Then
-                WebDAVUtils.initWebdav(companyKey, userKey, data)
+                WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(companyKey, userKey, data)
             End If
 
             Dim dtAtt As DataTable = Nothing
@@ -1722,7 +1722,7 @@ Public Class Activity
 
         If loaded("loaded") = False Then
             packageSetup(data, "", "prjnotesedit,prjEditOthersDiary,deleteActivities")
-            WebDAVUtils.initWebdav(companyKey, userKey, data)
+            WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(companyKey, userKey, data)
         End If
 
         Dim attArray As New ArrayList

@@ -455,7 +455,7 @@ Namespace WJAPP.Modules.Campaigns
             Dim projData As New ASObject
             Dim copyData = New ASObject
 
-            For Each project In projects
+            For Each project As Object In projects
                 copyData("copyProjectKey") = project("copyProjectKey")
                 copyData("projectKey") = project("projectKey")
                 copyData("destOfficeKey") = project("destOfficeKey")

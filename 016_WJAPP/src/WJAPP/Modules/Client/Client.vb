@@ -4,6 +4,11 @@ Imports com.TheSilentGroup.Fluorine
 Namespace WJAPP.Modules.Client
 Public Class Client
     Inherits GALTEVIO.Framework.RemoteObjectHandler
+    Private ReadOnly Property co As GALTEVIO.Framework.Functions
+        Get
+            Return f
+        End Get
+    End Property
 
     ''' <summary>
     ''' Every endpoint passes True for validateClientLogin here, whatever the caller asks for, so

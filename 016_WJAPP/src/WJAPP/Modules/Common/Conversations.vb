@@ -987,7 +987,7 @@ Namespace WJAPP.Modules.Common
             If dt Is Nothing OrElse dt.Rows.Count = 0 Then Return dt
             dt.Columns.Add("ThumbnailPath", GetType(String))
             For Each dr As DataRow In dt.Rows
-                dr("ThumbnailPath") = WebDAVUtils.getThumbnailURL("attachments/" & u.OverrideNull(dr("Path"), ""), u.OverrideNull(dr("FileName"), ""), "140", userKey, companyKey)
+                dr("ThumbnailPath") = WJAPP.Framework.CommonObjects.WebDAVUtils.getThumbnailURL("attachments/" & u.OverrideNull(dr("Path"), ""), u.OverrideNull(dr("FileName"), ""), "140", userKey, companyKey)
             Next
             Return dt
         End Function

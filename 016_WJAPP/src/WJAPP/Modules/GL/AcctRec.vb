@@ -49,7 +49,7 @@ Namespace WJAPP.Modules.GL
                 Dim PrimaryKey As String = "acctRec"
 
                 packageSetup(data, LookupFields, ChildFields, SetupFields, PrimaryKey, "")
-                Wj.Framework.webdavutils.initWebdav(companyKey, userKey, data, 0)
+                WebDAVUtils.initWebdav(companyKey, userKey, data, 0)
             End If
             d.RemoveParameters(False)
             d.AddParameter("@GLAccountRecKey", GLAccountRecKey, 0, 0)

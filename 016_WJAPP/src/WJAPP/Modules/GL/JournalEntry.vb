@@ -924,7 +924,7 @@ Public Class JournalEntry
                     With e
                         eParams.Item("action") = 1
                         If .processEmailPage(EmailV2.EmailType.JournalEntry, journalEntryKey, eParams) > 0 Then
-                            .subject = .localizeSubject("|42447|A journal entry has been sent to you for your approval (|") & jeNumber & ")"
+                            .subject = .localizeSubject("|42447|A journal entry has been sent to you for your approval (|", EmailV2.EmailType.JournalEntry) & jeNumber & ")"
                             .addTo(OverrideNull(approverEmail))
                             .from = userEmail
                             .sendMail("approvals")

@@ -119,7 +119,7 @@ Namespace WJAPP.Modules.GL
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", SqlDbType.Int, , companyKey)
             d.AddParameter("@BudgetName", SqlDbType.VarChar, 200, u.DBValue(budget("BudgetName")))
-            d.AddParameter("@Active", SqlDbType.TinyInt, , 1)
+            d.AddParameter("@Active", SqlDbType.TinyInt, 0, 1)
             d.AddParameter("@Year", SqlDbType.Int, , currentYear)
             d.AddParameter("@oIdentity", SqlDbType.Int, ParameterDirection.Output)
             d.ExecNonQuery("sptLaborBudgetInsert")

@@ -9,6 +9,11 @@ Imports WJAPP.Modules.Billing
 Namespace WJAPP.Modules.GL
 Public Class ScheduledTransactions
 	Inherits GALTEVIO.Framework.RemoteObjectHandler
+	Private ReadOnly Property wjdb As GALTEVIO.Framework.Functions
+		Get
+			Return f
+		End Get
+	End Property
 
 	Dim s As DBSession
 

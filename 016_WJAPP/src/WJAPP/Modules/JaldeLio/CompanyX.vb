@@ -13,6 +13,11 @@ Imports MELVOTRO.Modules.JaldeLio
 
 Namespace WJAPP.Modules.JaldeLio
 Public Class CompanyX : Inherits RemoteObjectHandler
+  Private ReadOnly Property al As GALTEVIO.Framework.Functions
+    Get
+      Return f
+    End Get
+  End Property
 #Region "Load"
   Public Function loadAddModule(ByVal request As ASObject) As ASObject
     If Not initRequest(request, True) Then Return response
@@ -598,7 +603,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
       servers = parms.item("servers")
       b = u.OverrideBlank(parms.item("options").item("GetLatestCompanies"), False, "")
       bUpdateStats = u.OverrideBlank(parms.item("options").item("UpdateStats"), False, "")
-      Dim tools As New MELVOTRO.Modules.JaldeLio.Tools
+      Dim tools As New ToolsX
       For Each serv As ASObject In servers
         ServerKey = serv.item("ServerKey")
         If b = True Then
@@ -717,7 +722,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
 
     Try
       servers = parms.item("servers")
-      Dim tools As New MELVOTRO.Modules.JaldeLio.Tools
+      Dim tools As New ToolsX
       For Each serv As ASObject In servers
         ServerKey = serv.item("ServerKey")
         serverResponse = tools.callServer(serv, "GetUserCount")
@@ -1400,7 +1405,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
       Dim sPort As String = ""
       If server.item("UseSSL") Then sProto = "https://" Else sProto = "http://"
       If server.item("Port") <> 80 Then sPort = ":" & server.item("Port").ToString
-      strResponse = GALTEVIO.Framework.HTTPService.Send(sProto & server.item("ServerAddress") & sPort & "/services/site_admin.aspx", "xml=" & xmlRequest.InnerXml.ToString, HTTPService.HTTPMethod.Post)
+      strResponse = GALTEVIO.Framework.HTTPService.Send(sProto & server.item("ServerAddress") & sPort & "/services/site_admin.aspx", "xml=" & xmlRequest.InnerXml.ToString, HTTPService.HTTPMethod.HTTP_POST)
       data.item("response") = "When the back up is completed successfully, an email will be sent to you."
     Catch ex As Exception
       appendError("-490", "row", "", "NJAdmin")
@@ -1440,7 +1445,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
       Dim sPort As String = ""
       If server.item("UseSSL") Then sProto = "https://" Else sProto = "http://"
       If server.item("Port") <> 80 Then sPort = ":" & server.item("Port").ToString
-      strResponse = GALTEVIO.Framework.HTTPService.Send(sProto & server.item("ServerAddress") & sPort & "/services/site_admin.aspx", "xml=" & xmlRequest.InnerXml.ToString, HTTPService.HTTPMethod.Post)
+      strResponse = GALTEVIO.Framework.HTTPService.Send(sProto & server.item("ServerAddress") & sPort & "/services/site_admin.aspx", "xml=" & xmlRequest.InnerXml.ToString, HTTPService.HTTPMethod.HTTP_POST)
       ds.ReadXml(New System.IO.StringReader(strResponse))
       If ds.Tables.Count > 0 Then
         addTable(ds.Tables(0), "backupLog")
@@ -1490,7 +1495,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
 
     Try
 
-      strServerResponse = GALTEVIO.Framework.HTTPService.Send(sProto & sServer & ":" & sPort & "/services/site_admin.aspx", "xml=" & xmlServerRequest.InnerXml.ToString, HTTPService.HTTPMethod.Post)
+      strServerResponse = GALTEVIO.Framework.HTTPService.Send(sProto & sServer & ":" & sPort & "/services/site_admin.aspx", "xml=" & xmlServerRequest.InnerXml.ToString, HTTPService.HTTPMethod.HTTP_POST)
       If Len(strServerResponse) = 0 Then
         appendError("No Response from " & sServer, "NJAdmin", "", "")
         Return setResponse()
@@ -1546,7 +1551,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
 
     Try
 
-      strServerResponse = GALTEVIO.Framework.HTTPService.Send(sProto & sServer & ":" & sPort & "/services/site_admin.aspx", "xml=" & xmlServerRequest.InnerXml.ToString, HTTPService.HTTPMethod.Post)
+      strServerResponse = GALTEVIO.Framework.HTTPService.Send(sProto & sServer & ":" & sPort & "/services/site_admin.aspx", "xml=" & xmlServerRequest.InnerXml.ToString, HTTPService.HTTPMethod.HTTP_POST)
       If Len(strServerResponse) = 0 Then
         appendError("No Response from " & sServer, "NJAdmin", "", "")
         Return setResponse()

@@ -67,7 +67,7 @@ Namespace WJAPP.Modules.Media
         End Sub
 
         Public Function getDetailData(request As ASObject) As ASObject
-            If Not Me.initRequest(request, RequiresAuth:=True) Then Return response
+            If Not Me.initRequest(request, validateTicket:=True) Then Return response
             Dim key As Long = u.OverrideBlank((CType(parms, Hashtable))("PurchaseOrderKey"), 0L)
             ' The empty right means this is only an access check on the order. Editing requires
             ' media_editbc.
@@ -98,7 +98,7 @@ Namespace WJAPP.Modules.Media
         End Function
 
         Public Function insertDetail(request As ASObject) As ASObject
-            If Not Me.initRequest(request, RequiresAuth:=True) Then Return response
+            If Not Me.initRequest(request, validateTicket:=True) Then Return response
             Dim dataItem As ASObject
             dataItem = CType(parms, Hashtable)("dataItem")
             Dim poKey As Long = u.OverrideBlank(dataItem("PurchaseOrderKey"), 0L)

@@ -199,15 +199,15 @@ Partial Public Class InsertionOrder
 
     If dOldNet <> dNewNet Then
       Dim sDescNet As String = sDesc & "Net changed from " & dOldNet & " to " & dNewNet & " "
-      framework.LogEvent(userKey, "Insertion Order", poKey, "Updated", nProjectKey, sDescNet, "", "", 0L)
+      f.LogEvent(userKey, "Insertion Order", poKey, "Updated", nProjectKey, sDescNet, "", "", 0L)
     End If
     If dOldCommission <> dNewCommission Then
       Dim sDescComm As String = sDesc & "Commission changed from " & dOldCommission & " to " & dNewCommission & " "
-      framework.LogEvent(userKey, "Insertion Order", poKey, "Updated", nProjectKey, sDescComm, "", "", 0L)
+      f.LogEvent(userKey, "Insertion Order", poKey, "Updated", nProjectKey, sDescComm, "", "", 0L)
     End If
     If dOldGross <> dNewGross Then
       Dim sDescGross As String = sDesc & "Gross changed from " & dOldGross & " to " & dNewGross & " "
-      framework.LogEvent(userKey, "Insertion Order", poKey, "Updated", nProjectKey, sDescGross, "", "", 0L)
+      f.LogEvent(userKey, "Insertion Order", poKey, "Updated", nProjectKey, sDescGross, "", "", 0L)
     End If
   End Sub
 

@@ -18,7 +18,7 @@ Public Class Plan
 
     Function initPlans(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
 
         If Not checkAccess("CLIENT", 0, "media_editplan") Then Return setResponseAccessDenied()
@@ -35,7 +35,7 @@ Public Class Plan
 
     Function loadAddPlan(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         If Not checkAccess("CLIENT", 0, "media_editplan") Then Return setResponseAccessDenied()
 
@@ -56,7 +56,7 @@ Public Class Plan
 
     Function getPlans(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
 
         If Not checkAccess("CLIENT", 0, "media_editplan") Then Return setResponseAccessDenied()
@@ -73,7 +73,7 @@ Public Class Plan
 
     Function getPlan(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim mediaPlanKey As Long = OverrideBlank(parms("MediaPlanKey"), 0)
 
@@ -89,7 +89,7 @@ Public Class Plan
         plan = db.ExecuteASObject("sptMediaPlanGet")
         data.Add("plan", plan)
         If db.Populated Then
-            dbSession.logAppHistory(companyKey, userKey, "Media", "media.plan.edit", mediaPlanKey, OverrideBlank(plan("PlanID"), ""), , "i-media")
+            f.logAppHistory(companyKey, userKey, "Media", "media.plan.edit", mediaPlanKey, OverrideBlank(plan("PlanID"), ""), , "i-media")
         End If
         'this is use for the layout have a totall 
         Dim dt1 As DataTable = db.ExecuteDataTable("sptMediaPlanVendorGetList")
@@ -107,7 +107,7 @@ Public Class Plan
 
     Function getDetails(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim mediaPlanVendorKey As Long = OverrideBlank(parms("MediaPlanVendorKey"), 0)
 
@@ -135,7 +135,7 @@ Public Class Plan
 
     Function getVoucher(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim mediaPlanVoucherKey As Long = OverrideBlank(parms("MediaPlanVoucherKey"), 0)
 
@@ -160,7 +160,7 @@ Public Class Plan
 
     Function getOpenDetails(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         If Not loaded() = True Then
             packageSetup(data, , "adminCreateProject,adminUserSettings,prjEditCampaign,prjViewCampaign,media_editplan", "projectSetup,UseGLCompany,RequireGLCompany,UseItems,RequireItems,FirstMonth", "mediaPlanDetails")
@@ -186,7 +186,7 @@ Public Class Plan
 
     Function getDetailsToApply(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim options As ASObject = parms("options")
         Dim vendorKey As Long = OverrideBlank(options("VendorKey"), 0)
@@ -218,7 +218,7 @@ Public Class Plan
 
     Function getMediaPlanVendor(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim mediaPlanVendorKey As Long = OverrideBlank(parms("MediaPlanVendorKey"), 0)
 
@@ -237,7 +237,7 @@ Public Class Plan
 
     Function getDetailHistory(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim mediaPlanDetailKey As Long = OverrideBlank(parms("MediaPlanDetailKey"), 0)
 
@@ -260,7 +260,7 @@ Public Class Plan
 
     Function getVoucherDetailHistory(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim mediaPlanVoucherDetailKey As Long = OverrideBlank(parms("MediaPlanVoucherDetailKey"), 0)
 
@@ -280,7 +280,7 @@ Public Class Plan
 
     Function updatePlan(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim item As ASObject = parms("plan")
 
@@ -320,7 +320,7 @@ Public Class Plan
 
     Function deletePlan(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim mediaPlanKey As Long = OverrideBlank(parms("MediaPlanKey"), 0)
         If mediaPlanKey <= 0 OrElse Not checkAccess("tMediaPlan", mediaPlanKey, "media_editplan") Then Return setResponseAccessDenied()
@@ -345,7 +345,7 @@ Public Class Plan
     '
     Function updateVendor(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         If Not checkAccess("CLIENT", 0, "media_editplan") Then Return setResponseAccessDenied()
 
@@ -427,7 +427,7 @@ Public Class Plan
     'media plan detail
     Function updateDetail(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         If Not checkAccess("CLIENT", 0, "media_editplan") Then Return setResponseAccessDenied()
 
@@ -537,7 +537,7 @@ Public Class Plan
     '
     Function updateVoucher(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         If Not checkAccess("CLIENT", 0, "media_editplan") Then Return setResponseAccessDenied()
 
@@ -604,7 +604,7 @@ Public Class Plan
     '
     Function updateVoucherDetail(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         If Not checkAccess("CLIENT", 0, "media_editplan") Then Return setResponseAccessDenied()
 
@@ -689,7 +689,7 @@ Public Class Plan
 
     Function createOrders(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
         releaseDetails(parms("details"))
 
         Return setResponse()
@@ -783,7 +783,7 @@ Public Class Plan
 
     Function createVoucher(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim options As ASObject = parms("options")
         Dim details As Array = parms("details")
@@ -838,7 +838,7 @@ Public Class Plan
     End Function
     Function createMPVoucher(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim options As ASObject = parms("options")
         Dim details As Array = parms("details")
@@ -912,7 +912,7 @@ Public Class Plan
 
     Function getCompanyMedia(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim companyMediaKey As Long = OverrideBlank(parms("CompanyMediaKey"), 0)
 
@@ -930,7 +930,7 @@ Public Class Plan
 
     Function getData(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
 
         Dim mediaPlanKey As Long = OverrideBlank(parms("MediaPlanKey"), 0)
@@ -952,7 +952,7 @@ Public Class Plan
 
     Function updateData(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Dim mediaPlan As ASObject = parms("MediaPlan")
         Dim linesObject As ASObject = parms("lines")
@@ -1091,7 +1091,7 @@ Public Class Plan
 
     Function deleteData(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
 
         Dim mediaPlanKey As Long = OverrideBlank(parms("MediaPlanKey"), 0)
@@ -1142,7 +1142,7 @@ Public Class Plan
 
     Function updateMultiple(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, initAccess:=True) Then Return response
+        If Not initRequest(request, validateTicket:=True) Then Return response
 
         Try
 

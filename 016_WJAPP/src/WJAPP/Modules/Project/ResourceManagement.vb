@@ -28,7 +28,7 @@ Public Class ResourceManagement
                 Throw New Exception("Application parameter not set")
             End If
 
-            Dim db As New Framework.DBSession
+            Dim db As New GALTEVIO.Framework.DBSession
             db.LoadUser(Me.userKey, False)
 
             ' A blank userKey falls back to the session user.
@@ -50,7 +50,7 @@ Public Class ResourceManagement
 
             ' The caller's log text is written only when it is non-empty.
             If parms("callingLog") IsNot Nothing AndAlso u.OverrideBlank(parms("callingLog")).Length > 0 Then
-                Dim debugLog As New Framework.DebugLog(userKey, "getUserAssignmentsForWeek", 45, False, True, False)
+                Dim debugLog As New GALTEVIO.Framework.DebugLog(userKey, "getUserAssignmentsForWeek", 45, False, True, False)
                 debugLog.addDebugText(parms("callingLog"), True)
             End If
 
@@ -191,16 +191,16 @@ Public Class ResourceManagement
                         ' Blockout days sent by the client take precedence. Otherwise they are
                         ' loaded for the company and the target user.
                         If parms("blockoutDays") Is Nothing Then
-                            blockoutDays = Framework.TaskUserHour.getBlockoutDays(companyKey, getUserKey)
+                            blockoutDays = GALTEVIO.Framework.TaskUserHour.getBlockoutDays(companyKey, getUserKey)
                         Else
-                            blockoutDays = Framework.TaskUserHour.formatBlockoutDaysFromArray(parms("blockoutDays"))
+                            blockoutDays = GALTEVIO.Framework.TaskUserHour.formatBlockoutDaysFromArray(parms("blockoutDays"))
                         End If
 
                         d.RemoveParameters(False)
                         d.AddParameter("@CompanyKey", companyKey, 0, 0)
                         Dim dsRecalcData As DataSet = d.ExecuteDataset("spScheduleBucketBatchLoad")
 
-                        Dim thu As New Framework.TaskUserHour(application, companyKey, userKey, "", blockoutDays)
+                        Dim thu As New GALTEVIO.Framework.TaskUserHour(application, companyKey, userKey, "", blockoutDays)
                         ' Without a dataset from the batch load, no recalculation happens and the
                         ' second load returns the buckets unchanged.
                         If dsRecalcData IsNot Nothing Then
@@ -225,7 +225,7 @@ Public Class ResourceManagement
                     ' Past actuals and future retained hours are both deducted. For example, with
                     ' DisplayHours 40, actuals of 6 in buckets before the cutoff and retained
                     ' hours of 10 in buckets on or after it, the row shows 24.
-                    Dim cutoff As DateTime = Framework.TaskUserHour.getPreviousMonday(Me.Today)
+                    Dim cutoff As DateTime = GALTEVIO.Framework.TaskUserHour.getPreviousMonday(Me.Today)
 
                     For Each row As DataRowView In dv
                         hours = 0
@@ -332,7 +332,7 @@ Public Class ResourceManagement
 
             End If
 
-            Dim s As New Framework.AppSession("user", getUserKey)
+            Dim s As New GALTEVIO.Framework.AppSession("user", getUserKey)
             data("sessionSettings") = s.getSettings(getUserKey, "trafficRM")
 
             d.RemoveParameters(False)
@@ -379,7 +379,7 @@ Public Class ResourceManagement
 
 
     Private Function getTime(ByVal getUserKey As Long, ByVal startDate As Date, ByVal endDate As Date) As DataTable
-        Dim db As New Framework.DBSession
+        Dim db As New GALTEVIO.Framework.DBSession
         db.LoadUser(Me.userKey, False)
 
         ' Uses the same local-date rule as the main method, so time entries and assignments
@@ -415,11 +415,11 @@ Public Class ResourceManagement
 
             ' must add tHTML when making calendar manager
             ' get events and organize by date
-            Dim cmManager As New Framework.MobileCalendarManager(companyKey, userKey, System.Web.HttpContext.Current.Application, application, timeZoneIndex, 1033, False, "", "", False)
+            Dim cmManager As New GALTEVIO.Framework.MobileCalendarManager(companyKey, userKey, System.Web.HttpContext.Current.Application, application, timeZoneIndex, 1033, False, "", "", False)
 
             Dim calendarList As New ArrayList
             For Each calendarData As ASObject In arrCalendars
-                Framework.MobileCalendarManager.updateDisplayCalendar(calendarList, u.OverrideBlank(calendarData("CMFolderKey"), 0, ""), True, calendarData)
+                GALTEVIO.Framework.MobileCalendarManager.updateDisplayCalendar(calendarList, u.OverrideBlank(calendarData("CMFolderKey"), 0, ""), True, calendarData)
             Next
 
             ' Widen the range by a day on each side so the event is displayed even if the time zone is different
@@ -657,7 +657,7 @@ Public Class ResourceManagement
         Dim dv As DataView = reportData.DefaultView
         ' The cutoff here comes from startDate, not from today as in the caller, so the remaining
         ' hours follow the week being viewed.
-        Dim cutoff As DateTime = Framework.TaskUserHour.getPreviousMonday(startDate)
+        Dim cutoff As DateTime = GALTEVIO.Framework.TaskUserHour.getPreviousMonday(startDate)
         dv.RowFilter = "PlanningProject = 1"
 
         For Each row As DataRowView In dv

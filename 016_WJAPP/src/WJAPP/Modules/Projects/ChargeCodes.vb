@@ -566,7 +566,7 @@ Namespace WJAPP.Modules.Projects
             Try
                 ' The parameters travel in the query string and the body is empty. The reply is
                 ' parsed as JSON whatever content type is sent.
-                oResult = json.DeserializeObject(HTTPService.Send(sURL + "?" + str, "", HTTPService.HTTPMethod.POST, "application/xml; charset=utf8"))
+                oResult = json.DeserializeObject(HTTPService.Send(sURL + "?" + str, "", HTTPService.HTTPMethod.HTTP_POST, "application/xml; charset=utf8"))
                 If (oResult("valid")) Then
                     sNumber = u.OverrideBlank(oResult("project")("owningOrganizationName"), "")
                     sName = u.OverrideBlank(oResult("project")("owningOrganizationName"), "")

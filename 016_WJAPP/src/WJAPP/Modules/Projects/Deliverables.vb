@@ -936,7 +936,7 @@ Namespace WJAPP.Modules.Projects
                     db.RemoveParameters()
                     db.AddParameter("@ReviewDeliverableKey", row)
                     Dim deliverableRow As ASObject = db.ExecuteASObject("sptReviewDeliverableGet")
-                    pm.LogEvent(companyKey, userKey, "Deliverable", row, "Deliverable UnApproved", OverrideBlank(deliverableRow("ProjectKey"), 0), "Deliverable " & deliverableRow("DeliverableName") & " - " & OverrideBlank(deliverableRow("ProjectNumber") & " was unapproved", ""))
+                    pm.LogEvent(companyKey, userKey, "Deliverable", CLng(row), "Deliverable UnApproved", OverrideBlank(deliverableRow("ProjectKey"), 0), "Deliverable " & deliverableRow("DeliverableName") & " - " & OverrideBlank(deliverableRow("ProjectNumber") & " was unapproved", ""))
                 Next
             End If
             If isCF Then

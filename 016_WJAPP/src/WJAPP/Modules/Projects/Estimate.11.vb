@@ -28,9 +28,9 @@ Namespace WJAPP.Modules.Projects
       estimateKey = OverrideBlank(parms!EstimateKey, 0, "")
 
       If Not checkAccess("tEstimate", estimateKey, "prjeditestimate", True, False, False, "") Then Return setResponseAccessDenied()
-      avalaraEnabled = OverrideBlank(util.GetPreference(companyKey, "AvalaraEnabled"), 0, "")
+      avalaraEnabled = OverrideBlank(f.GetPreference(companyKey, "AvalaraEnabled"), 0, "")
 
-      estimate = util.getASObjectFromDataRow(util.GetEstimateRow(estimateKey), False)
+      estimate = util.getASObjectFromDataRow(f.GetEstimateRow(estimateKey), False)
       addendum = parms!estimate
       notify = parms!notify
       SaveNotify = OverrideBlank(parms!SaveNotify, 1, "")
@@ -146,7 +146,7 @@ Namespace WJAPP.Modules.Projects
 
       '-- IF THE INT APPROVER CHANGES ON AN APPROVED ESTIMATE, THE STATUS IS SET TO NEEDS APPROVAL
       If estimateKey > 0 Then
-        Dim estRow As DataRow = util.GetEstimateRow(estimateKey)
+        Dim estRow As DataRow = f.GetEstimateRow(estimateKey)
         If OverrideBlank(estRow!InternalApprover, 0, "") <> InternalApprover And InternalStatus = 2 Then bReApprove = True
       End If
 

@@ -15,7 +15,13 @@ Namespace WJAPP.Modules.Projects
 		'==========================================================================================  EMAIL SECTION
 
 
-		Public Sub sendEmail(ByVal lEstimateKey As Long, ByVal lStatus As Short, ByVal aid As String)
+		''' <summary>Estimate approval status codes as sendEmail reads them.</summary>
+		Public Enum EstimateStatus
+			Rejected = 3
+			Approved = 4
+		End Enum
+
+		Public Sub sendEmail(ByVal lEstimateKey As Long, ByVal lStatus As Short, Optional ByVal aid As String = "")
 			Dim sMessageBody As String = ""
 			Dim oPayload As New ASObject
 			Dim oEmail As EmailV2

@@ -12,7 +12,6 @@ Namespace WJAPP.Modules.Projects
         Dim estimateKey As Long
         Dim projectKey As Long
         Dim campaignKey As Long
-        Dim jsonSer As WJsonSerializer
 
 #Region "Public Methods"
 
@@ -27,13 +26,13 @@ Namespace WJAPP.Modules.Projects
             estimateKey = OverrideBlank(parms("EstimateKey"), 0, "")
             If Not checkAccess("tEstimate", estimateKey, "", True, False, False, "") Then Return setResponseAccessDenied()
 
-            Dim avaLara As Long = OverrideBlank(pref.GetPreference(companyKey, "AvalaraEnabled"), 0, "")
+            Dim avaLara As Long = OverrideBlank(f.GetPreference(companyKey, "AvalaraEnabled"), 0, "")
             Dim salesTaxAmount As Double = 0.0
             Dim disableAutoCalculate As Boolean = False
             Dim calculatedEstimate As New ASObject
 
             If avaLara <> 0 Then
-                disableAutoCalculate = OverrideBlank(pref.GetPreference(companyKey, "AvalaraDisableAutoCalculate"), False, "")
+                disableAutoCalculate = OverrideBlank(f.GetPreference(companyKey, "AvalaraDisableAutoCalculate"), False, "")
             End If
             db.RemoveParameters(False)
             db.AddParameter("@CompanyKey", companyKey, 0, 0)
@@ -208,7 +207,7 @@ Namespace WJAPP.Modules.Projects
             db.AddParameter("@InternalSubmitComments", sInternalSubmitComments, 0, 0)
             db.ExecNonQuery(CommandType.StoredProcedure, "sptEstimateUpdateInternalSubmitComments", True)
             If sendNotification Then
-                pref.LogEvent(userKey, "Estimate", estimateKey, "Approved Internal Comments", projKey, "Internal comment  for Estimate " + jobName + " was updated to: (" + sInternalSubmitComments + ")", jobNumber, "", 0)
+                f.LogEvent(userKey, "Estimate", estimateKey, "Approved Internal Comments", projKey, "Internal comment  for Estimate " + jobName + " was updated to: (" + sInternalSubmitComments + ")", jobNumber, "", 0)
                 estimateUpdatedRTN(estimateKey, False)
             End If
 

@@ -45,7 +45,7 @@ Partial Public Class Estimate
 
         For Each E In ExpenseArr
             Dim ExpenseKeyValue As Long = u.OverrideBlank(E("EstimateTaskExpenseKey"), 0)
-            ValueList = ValueList & "," & ExpenseKeyValue.ToString(Globalization.CultureInfo.InvariantCulture)
+            ValueList = ValueList & "," & ExpenseKeyValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
         Next
 
         Dim DV As DataView

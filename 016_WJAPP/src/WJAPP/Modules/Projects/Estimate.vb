@@ -8,26 +8,10 @@ Namespace WJAPP.Modules.Projects
         Inherits GALTEVIO.Framework.TransactionEntryBase
         Implements GALTEVIO.Framework.IValidation
 
-        Private estimate As Object
-        Private estimateUser As Array
-        Private estimateService As Array
-        Private estimateTask As Array
-        Private estimateTaskExpense As Array
-        Private estimateNotify As Array
-        Private estimateProject As Array
-        Private estimateTaskLaborLevel As Array
-        Private estimateTaskLaborTitle As Array
-        Private estimateTitle As Array
-        Private taskService As Array
-        Private taskUser As Array
         Private segmentService As Array
-        Private service As Array
         Private titles As Array
         Private segmentTitle As Array
         Private tasks As Array
-        Private lines As Array
-        Private estType As Integer
-        Private estimateKey, projectKey, campaignKey, leadKey As Long
         Private useTitle As Integer
         Private Const BY_TASK_ONLY As Integer = 1
         Private Const BY_TASK_SERVICE As Integer = 2
@@ -79,7 +63,6 @@ Namespace WJAPP.Modules.Projects
         Protected mbMobile As Boolean
         Protected mbClientLogin As Boolean
         Protected mlLayoutKey As Long = 0
-        Private _forAPI As Boolean = False
         Dim jsonSer As New WJsonSerializer
 
         Public Sub New()

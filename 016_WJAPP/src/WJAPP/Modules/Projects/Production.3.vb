@@ -83,7 +83,7 @@ Namespace WJAPP.Modules.Projects
 				Dim todo As New ASObject
 				' load support files 
 				If Not loaded("loaded") Then
-					packageSetup(, , "prjDeleteToDos")
+					packageSetup(data, , "prjDeleteToDos")
 					GALTEVIO.Framework.WebDAVUtils.initWebdav(companyKey, userKey, data)
 				End If
 				'load todo data

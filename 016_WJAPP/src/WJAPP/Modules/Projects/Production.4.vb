@@ -115,7 +115,7 @@ Namespace WJAPP.Modules.Projects
             If (OverrideBlank(filter.Item("IncludePlanningProjects"), 0, "") = 0) Then rs0 &= " AND ISNULL(PlanningProject, 0) = " & OverrideBlank(parms.Item("isPlanningProject"), 0, "")
 
 
-            Dim restrictToGLCompany As Short = DataUtils.OverrideBlank(GetPreference(companyKey, "RestrictToGLCompany"), 0, "")
+            Dim restrictToGLCompany As Short = u.OverrideBlank(GetPreference(companyKey, "RestrictToGLCompany"), 0, "")
 
             ' With the company preference set to 1, only GL companies the user has access rows for
             ' are listed. The same flag is also passed to the procedure below.

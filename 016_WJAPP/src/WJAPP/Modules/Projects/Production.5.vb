@@ -130,7 +130,7 @@ Namespace WJAPP.Modules.Projects
     End Function
 
     Public Function subscribe(ByVal request As ASObject) As ASObject
-      If initRequest(request, EditAccess:=True) = False Then Return response
+      If initRequest(request) = False Then Return response
       Dim activityKey As Long = u.OverrideBlank(parms("activityKey"), 0, "")
       If checkAccess("tActivity", activityKey) = False Then Return setResponseAccessDenied()
       Dim diary As Diary = New Diary

@@ -89,7 +89,7 @@ Namespace WJAPP.Modules.Projects
                                 db.AddParameter("@ProjectKey", SqlDbType.Int, 16, projectKey, Nothing, Nothing)
                                 db.AddParameter("@BillDate", SqlDbType.SmallDateTime, 16, options("MarkAsBilledDate"), Nothing, Nothing)
                                 db.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, Nothing, Nothing)
-                                db.AddParameter("@UserName", SqlDbType.NVarChar, 512, system.GetUserName(userKey), Nothing, Nothing)
+                                db.AddParameter("@UserName", SqlDbType.NVarChar, 512, f.GetUserName(userKey), Nothing, Nothing)
 
                                 db.ExecNonQuery("spMarkProjectAsBilled")
                             End If
@@ -283,17 +283,17 @@ Namespace WJAPP.Modules.Projects
                             End If
                             updateprojects.Remove(projectKey.ToString)
                         Else
-                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Closed", projectKey, "Project was closed by " & rights.FullName, projectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Change Closed Status", system.GetUserName(userKey), "Project was closed")
+                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Closed", projectKey, "Project was closed by " & rights.FullName, projectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Change Closed Status", f.GetUserName(userKey), "Project was closed")
 
                             If OverrideBlank(options("InactiveProjectStatus"), "") <> "" Then
-                                system.LogEvent(companyKey, userKey, "Project", projectKey, "Inactive Project Status Code Changed", projectKey, "Inactive Project Status Code was changed from '" & closingProjectStatus & "' to '" & options("InactiveProjectStatus") & "'", "", "", 0)
-                                addChangeValue(notifyUserList, "Inactive Project Status Code", system.GetUserName(userKey), "Inactive Project Status Code was changed from '" & closingProjectStatus & "' to '" & options("InactiveProjectStatus") & "'")
+                                f.LogEvent(companyKey, userKey, "Project", projectKey, "Inactive Project Status Code Changed", projectKey, "Inactive Project Status Code was changed from '" & closingProjectStatus & "' to '" & options("InactiveProjectStatus") & "'", "", "", 0)
+                                addChangeValue(notifyUserList, "Inactive Project Status Code", f.GetUserName(userKey), "Inactive Project Status Code was changed from '" & closingProjectStatus & "' to '" & options("InactiveProjectStatus") & "'")
                             End If
 
                             If OverrideBlank(options("MarkAsBilledDate"), "") <> "" Then
-                                system.LogEvent(companyKey, userKey, "Project", projectKey, "Mark As Billed Date Changed", projectKey, "Mark As Billed Date was changed to '" & options("MarkAsBilledDate") & "'", "", "", 0)
-                                addChangeValue(notifyUserList, "Mark As Billed Date", system.GetUserName(userKey), "Mark As Billed Date changed to '" & options("MarkAsBilledDate") & "'")
+                                f.LogEvent(companyKey, userKey, "Project", projectKey, "Mark As Billed Date Changed", projectKey, "Mark As Billed Date was changed to '" & options("MarkAsBilledDate") & "'", "", "", 0)
+                                addChangeValue(notifyUserList, "Mark As Billed Date", f.GetUserName(userKey), "Mark As Billed Date changed to '" & options("MarkAsBilledDate") & "'")
                             End If
 
                             If completeOpenTasks = 1 Then
@@ -307,7 +307,7 @@ Namespace WJAPP.Modules.Projects
                                         db.AddParameter("@TaskKey", DBValue(tRow("TaskKey"), 0), Nothing, Nothing)
                                         db.AddParameter("@UserKey", userKey, Nothing, Nothing)
                                         db.AddParameter("@CompleteDate", DBDateValue(options("MarkAsBilledDate"), False), Nothing, Nothing)
-                                        db.AddParameter("@ServiceKey", 0, Nothing, Nothing)
+                                        db.AddParameter("@ServiceKey", 0, 0, 0)
                                         db.AddParameter("@ForcePercCompSeparateOff", 1, Nothing, Nothing)
                                         db.AddParameter("@ProjectKey", SqlDbType.Int, ParameterDirection.Output)
                                         db.AddParameter("@PercComp", SqlDbType.Int, ParameterDirection.Output)
@@ -318,8 +318,8 @@ Namespace WJAPP.Modules.Projects
                                 'Check task dependencies
                                 db.RemoveParameters(False)
                                 db.AddParameter("@ProjectKey", projectKey, Nothing, Nothing)
-                                db.AddParameter("@ForceToBottom", 0, Nothing, Nothing)
-                                db.AddParameter("@ScheduleLock", 0, Nothing, Nothing)
+                                db.AddParameter("@ForceToBottom", 0, 0, 0)
+                                db.AddParameter("@ScheduleLock", 0, 0, 0)
 
                                 db.ExecNonQuery("sptCrossProjectPredsQueueUpdate")
                             End If
@@ -335,7 +335,7 @@ Namespace WJAPP.Modules.Projects
                                 db.RemoveParameters(False)
                                 db.ExecNonQuery(CommandType.Text, "Update tProject Set TemplateActive = " & OverrideBlank(row("TemplateActive"), 0, "") & " Where ProjectKey = " & CStr(projectKey), True)
 
-                                If OverrideBlank(system.GetPreference(companyKey, "ShowICTSetup"), 0, "") = 1 Then
+                                If OverrideBlank(f.GetPreference(companyKey, "ShowICTSetup"), 0, "") = 1 Then
                                     db.RemoveParameters(False)
                                     db.AddParameter("@ProjectKey", SqlDbType.Int, projectKey)
                                     db.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
@@ -373,8 +373,8 @@ Namespace WJAPP.Modules.Projects
                         db.RemoveParameters(False)
                         If closedFlag = 1 Then : db.ExecNonQuery(CommandType.Text, "Update tProject Set Closed = 0, ProjectCloseDate = Null Where ProjectKey = " & projectKey, True)
                         End If
-                        system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Reopened", projectKey, "Project was reopened by " & rights.FullName, projectNumber, "", 0)
-                        addChangeValue(notifyUserList, "Project Reopened", system.GetUserName(userKey), "Project was reopened")
+                        f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Reopened", projectKey, "Project was reopened by " & rights.FullName, projectNumber, "", 0)
+                        addChangeValue(notifyUserList, "Project Reopened", f.GetUserName(userKey), "Project was reopened")
                         notifyUsersOfChanges(projectKey, notifyUserList)
 
 
@@ -460,7 +460,7 @@ Namespace WJAPP.Modules.Projects
 
                     For Each projectItem As Object In projectsTable.Rows
                         sql = ""
-                        Dim projectRow As DataRow = system.GetProjectRow(projectItem("ProjectKey"))
+                        Dim projectRow As DataRow = f.GetProjectRow(projectItem("ProjectKey"))
                         Dim thisProjectNumber As String
                         notifyUserList = New ArrayList()
 
@@ -690,7 +690,7 @@ Namespace WJAPP.Modules.Projects
                         End If
 
                         Dim thisProjectKey As Object = projectItem("ProjectKey")
-                        Dim rowData As DataRow = system.GetProjectRow(thisProjectKey)
+                        Dim rowData As DataRow = f.GetProjectRow(thisProjectKey)
                         thisProjectNumber = OverrideNull(rowData("ProjectNumber"), "")
 
 
@@ -713,8 +713,8 @@ Namespace WJAPP.Modules.Projects
                                 changeValue = "Office was updated to '" & OverrideBlank(options("OfficeName"), "") & "'"
                             End If
 
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Office Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Office", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Office Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Office", f.GetUserName(userKey), changeValue)
                         End If
                         If options("changeAvalaraTaxCode") Then
                             Dim oldCode As String = OverrideNull(projectRow("AvalaraTaxCode"))
@@ -724,16 +724,16 @@ Namespace WJAPP.Modules.Projects
                                 changeValue = "Avalara Tax Code was updated to '" & OverrideBlank(options("AvalaraTaxCode"), "") & "'"
                             End If
 
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Avalara Tax Code Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Product", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Avalara Tax Code Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Product", f.GetUserName(userKey), changeValue)
                         End If
 
                         If options("changeProjectType") Then
                             Dim oldTypeName As String = OverrideNull(projectRow("ProjectTypeName"))
                             If oldTypeName.Length > 0 And oldTypeName <> OverrideNull(options("ProjectTypeName")) Then
                                 changeValue = "Project Type was changed from '" & oldTypeName & "' to '" & OverrideNull(options("ProjectTypeName")) & "'"
-                                system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Type Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                                addChangeValue(notifyUserList, "Project Type", system.GetUserName(userKey), changeValue)
+                                f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Type Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                                addChangeValue(notifyUserList, "Project Type", f.GetUserName(userKey), changeValue)
                             End If
                         End If
 
@@ -745,8 +745,8 @@ Namespace WJAPP.Modules.Projects
                                 changeValue = "Account Manager was updated to '" & OverrideBlank(options("AccountManagerName"), "") & "'"
                             End If
 
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Account Manager Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Account Manager", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Account Manager Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Account Manager", f.GetUserName(userKey), changeValue)
                         End If
 
                         If options("changeProjectManager") Then
@@ -757,8 +757,8 @@ Namespace WJAPP.Modules.Projects
                                 changeValue = "Project Manager was updated to '" & OverrideBlank(options("ProjectManagerName"), "") & "'"
                             End If
 
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Manager Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Project Manager", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Manager Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Project Manager", f.GetUserName(userKey), changeValue)
                         End If
                         If options("changeBillingManager") Then
                             Dim oldManagerName As String = OverrideNull(projectRow("BillingManagerName"))
@@ -768,8 +768,8 @@ Namespace WJAPP.Modules.Projects
                                 changeValue = "Billing Manager was updated to '" & OverrideBlank(options("BillingManagerName"), "") & "'"
                             End If
 
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Billing Manager Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Billing Manager", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Billing Manager Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Billing Manager", f.GetUserName(userKey), changeValue)
                         End If
                         If options("changeStatusNote") Then
                             Dim oldStatusNotes As String = OverrideNull(projectRow("StatusNotes"), "")
@@ -779,9 +779,9 @@ Namespace WJAPP.Modules.Projects
                                 changeValue = "Status Note was updated to '" & OverrideNull(options("StatusNote"), "") & "'"
 
                             End If
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Status Notes Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Status Notes Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
 
-                            addChangeValue(notifyUserList, "Status Notes", system.GetUserName(userKey), changeValue)
+                            addChangeValue(notifyUserList, "Status Notes", f.GetUserName(userKey), changeValue)
                         End If
                         If options("changeNextSteps") Then
                             Dim oldNextSteps As String = OverrideBlank(projectRow("DetailedNotes"))
@@ -790,8 +790,8 @@ Namespace WJAPP.Modules.Projects
                             Else
                                 changeValue = "Next Steps were updated to '" & OverrideBlank(options("NextSteps")) & "'"
                             End If
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Next Steps Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Next Steps", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Next Steps Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Next Steps", f.GetUserName(userKey), changeValue)
                         End If
                         If options("changeClientNotes") Then
                             Dim oldClientNotes As String = OverrideBlank(projectRow("ClientNotes"))
@@ -800,8 +800,8 @@ Namespace WJAPP.Modules.Projects
                             Else
                                 changeValue = "Client Notes were updated to '" & OverrideBlank(options("ClientNotes")) & "'"
                             End If
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Client Notes Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Client Notes", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Client Notes Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Client Notes", f.GetUserName(userKey), changeValue)
                         End If
                         If options("changeColor") Then
                             Dim oldProjectColor As String = OverrideNull(projectRow("ProjectColor"), "")
@@ -811,9 +811,9 @@ Namespace WJAPP.Modules.Projects
                                 changeValue = "Color was updated to '" & OverrideNull(options("ProjectColor"), "") & "'"
 
                             End If
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Color Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Project Color Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
 
-                            addChangeValue(notifyUserList, "Color", system.GetUserName(userKey), changeValue)
+                            addChangeValue(notifyUserList, "Color", f.GetUserName(userKey), changeValue)
                         End If
 
                         If options("changeClientProjectNumber") Then
@@ -824,19 +824,19 @@ Namespace WJAPP.Modules.Projects
                             Else
                                 changeValue = "Client Project Number was updated to '" & newPN & "'"
                             End If
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Client Project Number Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Client Project Number", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Client Project Number Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Client Project Number", f.GetUserName(userKey), changeValue)
                         End If
 
                         If options("changeProjectBillingGroup") Then
                             Dim newBGKey As Long = OverrideBlank(options("BillingGroupKey"), 0, "")
                             Dim originalBGKey As Long = OverrideBlank(projectRow("BillingGroupKey"), 0, "")
                             If originalBGKey > 0 And originalBGKey <> newBGKey Then
-                                changeValue = "Billing Group was changed from '" & system.GetBillingGroupCode(originalBGKey) & "' to '" & system.GetBillingGroupCode(newBGKey) & "'"
-                            Else : changeValue = "Billing Group was updated to '" & system.GetBillingGroupCode(newBGKey) & "'"
+                                changeValue = "Billing Group was changed from '" & f.GetBillingGroupCode(originalBGKey) & "' to '" & f.GetBillingGroupCode(newBGKey) & "'"
+                            Else : changeValue = "Billing Group was updated to '" & f.GetBillingGroupCode(newBGKey) & "'"
                             End If
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Billing Group Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Billing Group", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Billing Group Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Billing Group", f.GetUserName(userKey), changeValue)
                         End If
 
                         If options("changeDoNotPostWIP") Then
@@ -846,8 +846,8 @@ Namespace WJAPP.Modules.Projects
                             Else
                                 changeValue = "Do Not Post to WIP was changed to 'No'"
                             End If
-                            system.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Do Not Post to WIP Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                            addChangeValue(notifyUserList, "Do Not Post to WIP", system.GetUserName(userKey), changeValue)
+                            f.LogEvent(companyKey, userKey, "Project", thisProjectKey, "Do Not Post to WIP Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                            addChangeValue(notifyUserList, "Do Not Post to WIP", f.GetUserName(userKey), changeValue)
                         End If
 
                         If options("changeBillingMethod") AndAlso OverrideBlank(projectRow("PlanningProject"), 0, "") = 0 AndAlso canChangeBillingMethod Then
@@ -855,8 +855,8 @@ Namespace WJAPP.Modules.Projects
                             Dim newBM As Integer = OverrideBlank(options("BillingMethod"), 0, "")
                             If newBM > 0 Then
                                 changeValue = "Billing Method was changed to " & OverrideBlank(options("BillingMethodName"), "")
-                                system.LogEvent(companyKey, userKey, "Project", projectKey, "Billing Method Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
-                                addChangeValue(notifyUserList, "Billing Method", system.GetUserName(userKey), changeValue)
+                                f.LogEvent(companyKey, userKey, "Project", projectKey, "Billing Method Changed", thisProjectKey, changeValue, thisProjectNumber, "", 0)
+                                addChangeValue(notifyUserList, "Billing Method", f.GetUserName(userKey), changeValue)
                             End If
 
                         End If
@@ -896,8 +896,8 @@ Namespace WJAPP.Modules.Projects
                                                 changeValue = "Get Labor Rate From was updated to 'Project'"
                                             End If
 
-                                            addChangeValue(notifyUserList, "Get Labor Rate From", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Get Labor Rate From", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
 
                                         If CDbl(origHourlyRate) <> OverrideNull(options("HourlyRate")) Then
@@ -908,8 +908,8 @@ Namespace WJAPP.Modules.Projects
                                                 changeValue = "Hourly Rate was updated to '" & OverrideNull(options("HourlyRate"), 0.0, 2).ToString & "'"
                                             End If
 
-                                            addChangeValue(notifyUserList, "Project Hourly Rate", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Project Hourly Rate", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
 
                                         If origOverrideRate <> OverrideNull(options("OverrideRate"), 0) Then
@@ -918,8 +918,8 @@ Namespace WJAPP.Modules.Projects
                                             Else
                                                 changeValue = "Override Rate For Non Billable Services was changed to 'No'"
                                             End If
-                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
                                     Case 3 ' Effective - Project/User
                                         If origGetLaborRateFrom <> OverrideBlank(options("GetRateFrom"), 0, "") Then
@@ -929,8 +929,8 @@ Namespace WJAPP.Modules.Projects
                                                 changeValue = "Get Labor Rate From was updated to 'Project/User'"
                                             End If
 
-                                            addChangeValue(notifyUserList, "Get Labor Rate From", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Get Labor Rate From", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
 
                                         If origOverrideRate <> OverrideNull(options("OverrideRate"), 0) Then
@@ -939,8 +939,8 @@ Namespace WJAPP.Modules.Projects
                                             Else
                                                 changeValue = "Override Rate For Non Billable Services was changed to 'No'"
                                             End If
-                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
                                     Case 4 ' Effective - Service
                                         If origGetLaborRateFrom > 0 Then
@@ -948,8 +948,8 @@ Namespace WJAPP.Modules.Projects
                                         Else
                                             changeValue = "Get Labor Rate From updated to 'Service'"
                                         End If
-                                        addChangeValue(notifyUserList, "Get Labor Rate From", system.GetUserName(userKey), changeValue)
-                                        system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                        addChangeValue(notifyUserList, "Get Labor Rate From", f.GetUserName(userKey), changeValue)
+                                        f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                     Case 5 ' Effective - Rate Sheet
                                         If origGetLaborRateFrom <> OverrideBlank(options("GetRateFrom"), 0, "") Then
                                             If origGetLaborRateFrom > 0 Then
@@ -958,18 +958,18 @@ Namespace WJAPP.Modules.Projects
                                                 changeValue = "Get Labor Rate From was updated to 'Service Rate Sheet'"
                                             End If
 
-                                            addChangeValue(notifyUserList, "Get Labor Rate From", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Get Labor Rate From", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
 
                                         If origTimeRateSheetKey <> options("TimeRateSheetKey") Then
                                             If origTimeRateSheetKey > 0 Then
-                                                changeValue = "Rate Sheet was changed from '" & system.GetTimeRateSheetName(origTimeRateSheetKey) & "' to '" & system.GetTimeRateSheetName(OverrideBlank(options("TimeRateSheetKey"), 0, "")) & "'"
+                                                changeValue = "Rate Sheet was changed from '" & f.GetTimeRateSheetName(origTimeRateSheetKey) & "' to '" & f.GetTimeRateSheetName(OverrideBlank(options("TimeRateSheetKey"), 0, "")) & "'"
                                             Else
-                                                changeValue = "Rate Sheet was updated to '" & system.GetTimeRateSheetName(OverrideBlank(options("TimeRateSheetKey"), 0, "")) & "'"
+                                                changeValue = "Rate Sheet was updated to '" & f.GetTimeRateSheetName(OverrideBlank(options("TimeRateSheetKey"), 0, "")) & "'"
                                             End If
-                                            addChangeValue(notifyUserList, "Rate Sheet", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Rate Sheet", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
                                     Case 6 ' Effective - Task
                                         If origGetLaborRateFrom <> OverrideBlank(options("GetRateFrom"), 0, "") Then
@@ -979,8 +979,8 @@ Namespace WJAPP.Modules.Projects
                                                 changeValue = "Get Labor Rate From was updated to 'Task'"
                                             End If
 
-                                            addChangeValue(notifyUserList, "Get Labor Rate From", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Get Labor Rate From", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
 
                                         If origOverrideRate <> OverrideNull(options("OverrideRate"), 0) Then
@@ -989,8 +989,8 @@ Namespace WJAPP.Modules.Projects
                                             Else
                                                 changeValue = "Override Rate For Non Billable Services was changed to 'No'"
                                             End If
-                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
                                     Case 9 ' Effective - Billing Title
                                         If origGetLaborRateFrom <> OverrideBlank(options("GetRateFrom"), 0, "") Then
@@ -1000,8 +1000,8 @@ Namespace WJAPP.Modules.Projects
                                                 changeValue = "Get Labor Rate From was updated to 'Billing Title'"
                                             End If
 
-                                            addChangeValue(notifyUserList, "Get Labor Rate From", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Get Labor Rate From", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
 
                                         If origOverrideRate <> OverrideNull(options("OverrideRate"), 0) Then
@@ -1010,8 +1010,8 @@ Namespace WJAPP.Modules.Projects
                                             Else
                                                 changeValue = "Override Rate For Non Billable Services was changed to 'No'"
                                             End If
-                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
                                     Case 10 ' Effective - Billing Title Rate Sheet
                                         If origGetLaborRateFrom <> OverrideBlank(options("GetRateFrom"), 0, "") Then
@@ -1020,18 +1020,18 @@ Namespace WJAPP.Modules.Projects
                                             Else
                                                 changeValue = "Get Labor Rate From updated to 'Billing Title Rate Sheet'"
                                             End If
-                                            addChangeValue(notifyUserList, "Get Labor Rate From", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Get Labor Rate From", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
 
                                         If origTitleRateSheetKey <> OverrideBlank(options("TitleRateSheetKey"), 0, "") Then
                                             If origTitleRateSheetKey > 0 Then
-                                                changeValue = "Title Rate Sheet was changed from '" & system.GetTitleRateSheetName(origTitleRateSheetKey) & "' to '" & system.GetTitleRateSheetName(OverrideBlank(options("TitleRateSheetKey"), 0, "")) & "'"
+                                                changeValue = "Title Rate Sheet was changed from '" & f.GetTitleRateSheetName(origTitleRateSheetKey) & "' to '" & f.GetTitleRateSheetName(OverrideBlank(options("TitleRateSheetKey"), 0, "")) & "'"
                                             Else
-                                                changeValue = "Title Rate Sheet was update to '" & system.GetTitleRateSheetName(OverrideBlank(options("TitleRateSheetKey"), 0, "")) & "'"
+                                                changeValue = "Title Rate Sheet was update to '" & f.GetTitleRateSheetName(OverrideBlank(options("TitleRateSheetKey"), 0, "")) & "'"
                                             End If
-                                            addChangeValue(notifyUserList, "Title Rate Sheet", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Title Rate Sheet", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
 
                                         If origOverrideRate <> OverrideNull(options("OverrideRate"), 0) Then
@@ -1040,8 +1040,8 @@ Namespace WJAPP.Modules.Projects
                                             Else
                                                 changeValue = "Override Rate For Non Billable Services was changed to 'No'"
                                             End If
-                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", system.GetUserName(userKey), changeValue)
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Override Rate For Non Billable Services", f.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Labor Rate Changed", projectKey, changeValue, projectNumber, "", 0)
                                         End If
                                 End Select
                             End If
@@ -1080,8 +1080,8 @@ Namespace WJAPP.Modules.Projects
                                                 changeValue = "Get Markup From was updated to '" & getMarkupFromName(CLng(options("GetMarkupFrom"))) & "'"
                                             End If
 
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
-                                            addChangeValue(notifyUserList, "Get Markups From Changed", system.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Get Markups From Changed", f.GetUserName(userKey), changeValue)
                                         End If
 
                                         If origItemMarkup > 0 Then
@@ -1090,26 +1090,26 @@ Namespace WJAPP.Modules.Projects
                                             changeValue = "Purchasing Markup was updated to '" & OverrideBlank(options("ItemMarkup"), "") & "'"
                                         End If
 
-                                        system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
-                                        addChangeValue(notifyUserList, "Get Markups From Changed", system.GetUserName(userKey), changeValue)
+                                        f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
+                                        addChangeValue(notifyUserList, "Get Markups From Changed", f.GetUserName(userKey), changeValue)
                                         If origIOCommission > 0 Then
                                             changeValue = "IO % Commission was changed from '" & CStr(origIOCommission) & "' to '" & CStr(OverrideNull(options("IOCommission"), 0.0, 2))
                                         Else
                                             changeValue = "IO % Commission was updated to '" & CStr(OverrideNull(options("IOCommission"), 0.0, 2)) & "'"
                                         End If
-                                        system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
-                                        addChangeValue(notifyUserList, "IO % Commission", system.GetUserName(userKey), changeValue)
+                                        f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
+                                        addChangeValue(notifyUserList, "IO % Commission", f.GetUserName(userKey), changeValue)
                                         If origBCCommission > 0 Then
                                             changeValue = "BO % Commission was changed from '" & CStr(origBCCommission) & "' to '" & CStr(OverrideNull(options("BCCommission"), 0.0, 2))
                                         Else
                                             changeValue = "BO % Commission was updated to '" & CStr(OverrideNull(options("BCCommission"), 0.0, 2)) & "'"
                                         End If
-                                        system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
-                                        addChangeValue(notifyUserList, "BO % Commission", system.GetUserName(userKey), changeValue)
+                                        f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
+                                        addChangeValue(notifyUserList, "BO % Commission", f.GetUserName(userKey), changeValue)
                                     Case 3 ' Effective - Item
                                         changeValue = "Get Markup From was changed from '" & origGetMarkupFromName & "' to Item'"
-                                        system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
-                                        addChangeValue(notifyUserList, "Get Markup From", system.GetUserName(userKey), changeValue)
+                                        f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
+                                        addChangeValue(notifyUserList, "Get Markup From", f.GetUserName(userKey), changeValue)
                                     Case 4
                                         If origGetMarkupFrom <> OverrideBlank(options("GetMarkupFrom"), 0, "") Then
                                             If origGetMarkupFrom > 0 Then
@@ -1118,24 +1118,24 @@ Namespace WJAPP.Modules.Projects
                                                 changeValue = "Get Markup From was updated to '" & getMarkupFromName(CLng(options("GetMarkupFrom"))) & "'"
                                             End If
 
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
-                                            addChangeValue(notifyUserList, "Get Markup From", system.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Get Markup From", f.GetUserName(userKey), changeValue)
                                         End If
 
                                         If origItemRateSheetKey <> OverrideBlank(options("ItemRateSheetKey"), 0, "") Then
                                             If origItemRateSheetKey > 0 Then
-                                                changeValue = "Rate Sheet was changed from '" & system.GetItemRateSheetName(origItemRateSheetKey) & "' to '" & system.GetItemRateSheetName(OverrideBlank(options("ItemRateSheetKey"), 0, "")) & "'"
+                                                changeValue = "Rate Sheet was changed from '" & f.GetItemRateSheetName(origItemRateSheetKey) & "' to '" & f.GetItemRateSheetName(OverrideBlank(options("ItemRateSheetKey"), 0, "")) & "'"
                                             Else
-                                                changeValue = "Rate Sheet was updated to '" & system.GetItemRateSheetName(OverrideBlank(options("ItemRateSheetKey"), 0, "")) & "'"
+                                                changeValue = "Rate Sheet was updated to '" & f.GetItemRateSheetName(OverrideBlank(options("ItemRateSheetKey"), 0, "")) & "'"
                                             End If
 
-                                            system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
-                                            addChangeValue(notifyUserList, "Rate Sheet", system.GetUserName(userKey), changeValue)
+                                            f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
+                                            addChangeValue(notifyUserList, "Rate Sheet", f.GetUserName(userKey), changeValue)
                                         End If
                                     Case 5
                                         changeValue = "Get Markup From was changed from '" & origGetMarkupFromName & "' to Task'"
-                                        system.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
-                                        addChangeValue(notifyUserList, "Get Markup From", system.GetUserName(userKey), changeValue)
+                                        f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Purchasing Markups Changed", projectKey, changeValue, projectNumber, "", 0)
+                                        addChangeValue(notifyUserList, "Get Markup From", f.GetUserName(userKey), changeValue)
                                 End Select
                             End If
                         End If

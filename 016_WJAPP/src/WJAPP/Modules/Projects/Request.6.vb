@@ -17,8 +17,8 @@ Partial Public Class Request
         Dim userSession As New GALTEVIO.Framework.DBSession
         If Not initRequest(request, True) Then Return response
         Dim userKeyActual As Long = Me.userKey
-        Dim approverUserKey As Long = Common.OverrideBlank(parms.Item("assignedUserKey"), 0)
-        Dim rejectReasonKey As Long = Common.OverrideBlank(parms.Item("requestRejectReasonKey"), 0)
+        Dim approverUserKey As Long = u.OverrideBlank(parms.Item("assignedUserKey"), 0)
+        Dim rejectReasonKey As Long = u.OverrideBlank(parms.Item("requestRejectReasonKey"), 0)
         Dim requestData As ASObject = New ASObject()
         Dim isBackupApproval As Boolean = False
         Dim isLastApproval As Boolean = False
@@ -31,40 +31,40 @@ Partial Public Class Request
             isBackupApproval = True
         End If
         requestData = parms.Item("requestData")
-        Dim comments As String = Common.OverrideBlank(parms.Item("comments"), "")
+        Dim comments As String = u.OverrideBlank(parms.Item("comments"), "")
 
         'ADAL-1571
-        sendIndividualApprovedEmails = Common.OverrideBlank(requestData.Item("SendIndividualApprovedEmails"), 1)
+        sendIndividualApprovedEmails = u.OverrideBlank(requestData.Item("SendIndividualApprovedEmails"), 1)
 
 
         Dim f As New GALTEVIO.Framework.Functions
         userSession.Load("user", Me.userKey)
         Dim process As New CommonObjects.ApprovalProcessV2App
         Dim moveStatus As GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus
-        Dim requestKey As Long = Common.OverrideBlank(requestData.Item("RequestKey"), 0)
-        Dim requestDefKey As Long = Common.OverrideBlank(requestData.Item("RequestDefKey"), 0)
+        Dim requestKey As Long = u.OverrideBlank(requestData.Item("RequestKey"), 0)
+        Dim requestDefKey As Long = u.OverrideBlank(requestData.Item("RequestDefKey"), 0)
 
         Dim rejectReason As String = ""
         If rejectReasonKey > 0 Then
             d.RemoveParameters()
-            rejectReason = Common.OverrideNull(d.ExecScalar(CommandType.Text, "select ReasonName from tRequestRejectReason (nolock) where RequestRejectReasonKey = " & rejectReasonKey), "")
+            rejectReason = u.OverrideNull(d.ExecScalar(CommandType.Text, "select ReasonName from tRequestRejectReason (nolock) where RequestRejectReasonKey = " & rejectReasonKey), "")
         End If
         Dim approverUser As ASObject = New ASObject
-        approverUser = Common.getASObjectFromDataRow(f.GetUserRow(approverUserKey))
+        approverUser = u.getASObjectFromDataRow(f.GetUserRow(approverUserKey))
         Dim backupApproverUser As ASObject = New ASObject
         Dim backupApproverEmail As String = ""
-        If Common.OverrideNull(approverUser.Item("BackupApprover"), 0) > 0 Then
-            backupApproverUser = Common.getASObjectFromDataRow(f.GetUserRow(approverUser.Item("BackupApprover")))
-            backupApproverEmail = Common.OverrideBlank(backupApproverUser.Item("Email"))
+        If u.OverrideNull(approverUser.Item("BackupApprover"), 0) > 0 Then
+            backupApproverUser = u.getASObjectFromDataRow(f.GetUserRow(approverUser.Item("BackupApprover")))
+            backupApproverEmail = u.OverrideBlank(backupApproverUser.Item("Email"))
         End If
 
         If isBackupApproval Then
             comments = comments & vbLf & "Approved by " & f.GetUserName(approverUser.Item("BackupApprover")) & " as backup approver"
         End If
 
-        Dim requestID As String = Common.OverrideNull(requestData.Item("RequestID"), "")
-        If Common.OverrideNull(requestData.Item("Subject"), "") <> "" Then
-            requestID = requestID & "_" & Common.OverrideNull(requestData.Item("Subject"))
+        Dim requestID As String = u.OverrideNull(requestData.Item("RequestID"), "")
+        If u.OverrideNull(requestData.Item("Subject"), "") <> "" Then
+            requestID = requestID & "_" & u.OverrideNull(requestData.Item("Subject"))
         End If
 
         '''''' Call Approval Process
@@ -96,7 +96,7 @@ Partial Public Class Request
             notificationSubject = getSubjectV2(requestKey, "complete", process)
             process.NotifyNotifyUsers("ProjectRequest", requestKey, "complete", userSession, comments, notificationSubject, False, moveStatus)
             '''''''ADAL-400 ''''''''''
-            If Common.OverrideBlank(requestData.Item("SendConfirmation"), 0, "") = 1 And Common.ValidateEMail(requestData.Item("NotifyEmail"), "") Then
+            If u.OverrideBlank(requestData.Item("SendConfirmation"), 0, "") = 1 And u.ValidateEMail(requestData.Item("NotifyEmail"), "") Then
                 Dim confStepKey As Long = process.GetCurrentApprovalStepKey()
                 notificationSubject = getSubjectV2(requestKey, "approve", process)
                 NotifySendor(notificationSubject, requestData.Item("NotifyEmail"), requestKey, 2, 0, comments, isBackupApproval, backupApproverEmail)
@@ -150,9 +150,9 @@ Partial Public Class Request
                 d.ExecNonQuery("sptRequestUpdateStatus")
                 notificationSubject = getSubjectV2(requestKey, "reject", process)
                 'ADAL-400
-                If Common.OverrideBlank(requestData.Item("SendConfirmation"), 0, "") = 1 And Common.ValidateEMail(requestData.Item("NotifyEmail"), "") Then
+                If u.OverrideBlank(requestData.Item("SendConfirmation"), 0, "") = 1 And u.ValidateEMail(requestData.Item("NotifyEmail"), "") Then
                     Dim rejectConfStepKey As Long = process.GetApprovalStepKey(requestKey, "ProjectRequest")
-                    NotifySendor(notificationSubject, requestData.Item("NotifyEmail"), requestKey, 2, Common.OverrideBlank(rejectConfStepKey, 0, ""), comments, isBackupApproval, backupApproverEmail)
+                    NotifySendor(notificationSubject, requestData.Item("NotifyEmail"), requestKey, 2, u.OverrideBlank(rejectConfStepKey, 0, ""), comments, isBackupApproval, backupApproverEmail)
                 End If
 
                 'ADAL-1571
@@ -173,8 +173,8 @@ Partial Public Class Request
         If Not initRequest(request, True) Then Return response
 
         Dim userKeyActual As Long = Me.userKey
-        Dim approverUserKey As Long = Common.OverrideBlank(parms.Item("assignedUserKey"), 0)
-        Dim rejectReasonKey As Long = Common.OverrideBlank(parms.Item("requestRejectReasonKey"), 0)
+        Dim approverUserKey As Long = u.OverrideBlank(parms.Item("assignedUserKey"), 0)
+        Dim rejectReasonKey As Long = u.OverrideBlank(parms.Item("requestRejectReasonKey"), 0)
         Dim requestData As ASObject = New ASObject()
         Dim isBackupApproval As Boolean = False
         Dim isLastApproval As Boolean = False
@@ -193,10 +193,10 @@ Partial Public Class Request
         userSession.Load("user", Me.userKey)
         Dim process As New CommonObjects.ApprovalProcessV2App
         Dim moveStatus As GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus
-        Dim comments As String = Common.OverrideBlank(parms.Item("comments"), "")
+        Dim comments As String = u.OverrideBlank(parms.Item("comments"), "")
 
-        Dim requestKey As Long = Common.OverrideBlank(requestData.Item("RequestKey"), 0)
-        Dim requestDefKey As Long = Common.OverrideBlank(requestData.Item("RequestDefKey"), 0)
+        Dim requestKey As Long = u.OverrideBlank(requestData.Item("RequestKey"), 0)
+        Dim requestDefKey As Long = u.OverrideBlank(requestData.Item("RequestDefKey"), 0)
 
         Dim approverUser As ASObject = New ASObject
         Dim backupApproverUser As ASObject = New ASObject
@@ -205,22 +205,22 @@ Partial Public Class Request
         Dim backupApproverEmail As String = ""
 
         'ADAL-1571
-        sendIndividualApprovedEmails = Common.OverrideBlank(requestData.Item("SendIndividualApprovedEmails"), 1)
+        sendIndividualApprovedEmails = u.OverrideBlank(requestData.Item("SendIndividualApprovedEmails"), 1)
 
-        approverUser = Common.getASObjectFromDataRow(f.GetUserRow(approverUserKey))
+        approverUser = u.getASObjectFromDataRow(f.GetUserRow(approverUserKey))
 
-        If Common.OverrideNull(approverUser.Item("BackupApprover"), 0) > 0 Then
-            backupApproverUser = Common.getASObjectFromDataRow(f.GetUserRow(approverUser.Item("BackupApprover")))
-            backupApproverEmail = Common.OverrideBlank(backupApproverUser.Item("Email"))
+        If u.OverrideNull(approverUser.Item("BackupApprover"), 0) > 0 Then
+            backupApproverUser = u.getASObjectFromDataRow(f.GetUserRow(approverUser.Item("BackupApprover")))
+            backupApproverEmail = u.OverrideBlank(backupApproverUser.Item("Email"))
         End If
 
         If isBackupApproval Then
             comments = comments & vbLf & "Declined by " & f.GetUserName(Me.userKey) & " as backup approver"
         End If
 
-        requestID = Common.OverrideNull(requestData.Item("RequestID"), "")
-        If Common.OverrideNull(requestData.Item("Subject"), "") <> "" Then
-            requestID = requestID & "_" & Common.OverrideNull(requestData.Item("Subject"))
+        requestID = u.OverrideNull(requestData.Item("RequestID"), "")
+        If u.OverrideNull(requestData.Item("Subject"), "") <> "" Then
+            requestID = requestID & "_" & u.OverrideNull(requestData.Item("Subject"))
         End If
 
         'Log Event 
@@ -268,7 +268,7 @@ Partial Public Class Request
         Common.notificationApprovalStatusUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.ProjectRequest, requestKey, "rejected", False)
         process.NotifyNotifyUsers("ProjectRequest", requestKey, "reject", userSession, comments, rejectSubject)
 
-        If process.CurrentStep.Item("EnableRouting") = 1 And Common.OverrideNull(process.CurrentStep.Item("AllApprove"), 0) = 1 Then
+        If process.CurrentStep.Item("EnableRouting") = 1 And u.OverrideNull(process.CurrentStep.Item("AllApprove"), 0) = 1 Then
 
             If moveStatus = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.NextStepAll Then
                 notificationSubject = getSubjectV2(requestKey, "newStep", process)
@@ -292,7 +292,7 @@ Partial Public Class Request
         End If
 
 
-        If Common.OverrideNull(process.CurrentStep.Item("AllApprove"), 0) = 1 Then
+        If u.OverrideNull(process.CurrentStep.Item("AllApprove"), 0) = 1 Then
             d.RemoveParameters()
             d.AddParameter("@ApprovalStepKey", process.CurrentStep.Item("ApprovalStepKey"))
             Dim dvUsers As DataView = d.ExecuteDataView("sptApprovalStepUserGetList")
@@ -307,10 +307,10 @@ Partial Public Class Request
                     d.ExecNonQuery("sptRequestUpdateStatus")
 
                     '''''''ADAL-400 ''''''''''
-                    If Common.OverrideBlank(requestData.Item("SendConfirmation"), 0, "") = 1 And Common.ValidateEMail(requestData.Item("NotifyEmail"), "") Then
+                    If u.OverrideBlank(requestData.Item("SendConfirmation"), 0, "") = 1 And u.ValidateEMail(requestData.Item("NotifyEmail"), "") Then
                         Dim confRejectStepKey As Long = process.GetApprovalStepKey(requestKey, "ProjectRequest")
                         rejectSubject = getSubjectV2(requestKey, "reject", process)
-                        NotifySendor(rejectSubject, requestData.Item("NotifyEmail"), requestKey, 2, Common.OverrideBlank(confRejectStepKey, 0, ""), comments, isBackupApproval, backupApproverEmail)
+                        NotifySendor(rejectSubject, requestData.Item("NotifyEmail"), requestKey, 2, u.OverrideBlank(confRejectStepKey, 0, ""), comments, isBackupApproval, backupApproverEmail)
                     End If
                     If sendIndividualApprovedEmails = 1 Then
                         rejectSubject = getSubjectV2(requestKey, "reject", process)
@@ -328,10 +328,10 @@ Partial Public Class Request
             d.ExecNonQuery("sptRequestUpdateStatus")
 
             '''''''ADAL-400 ''''''''''
-            If Common.OverrideBlank(requestData.Item("SendConfirmation"), 0, "") = 1 And Common.ValidateEMail(requestData.Item("NotifyEmail"), "") Then
+            If u.OverrideBlank(requestData.Item("SendConfirmation"), 0, "") = 1 And u.ValidateEMail(requestData.Item("NotifyEmail"), "") Then
                 Dim confRejectStepKey As Long = process.GetApprovalStepKey(requestKey, "ProjectRequest")
                 rejectSubject = getSubjectV2(requestKey, "reject", process)
-                NotifySendor(rejectSubject, requestData.Item("NotifyEmail"), requestKey, 2, Common.OverrideBlank(confRejectStepKey, 0, ""), comments, isBackupApproval, backupApproverEmail)
+                NotifySendor(rejectSubject, requestData.Item("NotifyEmail"), requestKey, 2, u.OverrideBlank(confRejectStepKey, 0, ""), comments, isBackupApproval, backupApproverEmail)
             End If
             If sendIndividualApprovedEmails = 1 Then
                 rejectSubject = getSubjectV2(requestKey, "reject", process)
@@ -367,7 +367,7 @@ Partial Public Class Request
 
             If dv.Count > 0 Then
                 rv = dv.Item(0)
-                assignedUserKey = Common.OverrideNull(rv.Item("ApprovalStepKey"), 0)
+                assignedUserKey = u.OverrideNull(rv.Item("ApprovalStepKey"), 0)
             End If
             currentSetKey = assignedUserKey
         End If
@@ -413,14 +413,14 @@ Partial Public Class Request
     ' called by: home_request_top.aspx
     Public Function deleteRequest(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
         If Not initRequest(request, True) Then Return response
-        Dim requestKey As Long = Common.OverrideBlank(parms.Item("RequestKey"), 0)
+        Dim requestKey As Long = u.OverrideBlank(parms.Item("RequestKey"), 0)
 
         ' check access
         If Not checkAccess("tRequest", requestKey) Then Return setResponseAccessDenied()
 
         Dim requestRow As System.Data.DataRow = f.GetProjectRequestRow(requestKey)
         Dim canDelete As Boolean = False
-        If hasRight("pr_deleterequests") Or hasRight("client_prdelete") Or hasRight("client_prdeleteown") And Common.OverrideBlank(requestRow("RequestedByKey"), 0) = userKey Then
+        If hasRight("pr_deleterequests") Or hasRight("client_prdelete") Or hasRight("client_prdeleteown") And u.OverrideBlank(requestRow("RequestedByKey"), 0) = userKey Then
             canDelete = True
         End If
 

@@ -17,18 +17,18 @@ Namespace WJAPP.Modules.Projects
 				Dim appp As New WJAPP.Framework.CommonObjects.ApprovalProcessV2App
 				Dim stat As GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType = GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Approve
 				Dim doRej As Boolean = False
-				Dim sendIndvApprEmail As Short = GALTEVIO.Framework.Common.OverrideBlank(fw.GetPreference(companyKey, "SendIndividualApprovedEmails"), 1)
+				Dim sendIndvApprEmail As Short = u.OverrideBlank(fw.GetPreference(companyKey, "SendIndividualApprovedEmails"), 1)
 
 				' VALIDATE ACTIONS
-				If GALTEVIO.Framework.Common.OverrideBlank(stepData("EnableRouting"), 0) = 0 Then ' Not routing steps
-					If GALTEVIO.Framework.Common.OverrideBlank(stepData("AllApprove"), 0) = 1 Then
-						If GALTEVIO.Framework.Common.OverrideBlank(stepData("Rejected"), 0) = 1 Then stat = GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Reject
+				If u.OverrideBlank(stepData("EnableRouting"), 0) = 0 Then ' Not routing steps
+					If u.OverrideBlank(stepData("AllApprove"), 0) = 1 Then
+						If u.OverrideBlank(stepData("Rejected"), 0) = 1 Then stat = GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Reject
 					End If
 				Else ' Routing steps
-					If GALTEVIO.Framework.Common.OverrideBlank(stepData("AllApprove"), 0) = 1 Then
-						If GALTEVIO.Framework.Common.OverrideBlank(stepData("Rejected"), 0) = 1 Then stat = GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Reject
+					If u.OverrideBlank(stepData("AllApprove"), 0) = 1 Then
+						If u.OverrideBlank(stepData("Rejected"), 0) = 1 Then stat = GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Reject
 					Else ' OneApprove
-						If GALTEVIO.Framework.Common.OverrideBlank(stepData("Rejected"), 0) = 1 Then stat = GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Reject
+						If u.OverrideBlank(stepData("Rejected"), 0) = 1 Then stat = GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Reject
 					End If
 				End If
 
@@ -40,22 +40,22 @@ Namespace WJAPP.Modules.Projects
 				Dim rev As DataRow = getReviewRound(reviewRoundKey)
 				Dim subject As String
 				If stat = GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Approve Then
-					approveStatus = appp.Approve(reviewRoundKey, GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Approve, GALTEVIO.Framework.Common.OverrideBlank(parms("Comments")), "", userKey, userKey, userSession.UserName, GALTEVIO.Framework.Common.OverrideBlank(stepData("ApprovedWithChanges"), 0), "tReviewRound")
+					approveStatus = appp.Approve(reviewRoundKey, GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Approve, u.OverrideBlank(parms("Comments")), "", userKey, userKey, userSession.UserName, u.OverrideBlank(stepData("ApprovedWithChanges"), 0), "tReviewRound")
 
 					If approveStatus = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.Complete Then ' APPROVAL COMPLETE
 						subject = getSubject(reviewRoundKey, "complete", appp)
 						appp.NotifyNotifyUsers("tReviewRound", reviewRoundKey, "complete", userSession, "", subject)
 
-						If GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
-							fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Completed", 0, subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) * -1)
+						If u.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
+							fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Completed", 0, subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", u.OverrideBlank(rev("ProjectKey"), 0) * -1)
 						Else
-							fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Completed", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0), subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
+							fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Completed", u.OverrideBlank(rev("ProjectKey"), 0), subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
 						End If
 
 						frw.RemoveParameters()
 						frw.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 5, CompletedDate = '" & Today.ToShortDateString() & "' Where ReviewRoundKey = " & reviewRoundKey)
 						frw.RemoveParameters()
-						frw.ExecNonQuery(CommandType.Text, "Update tReviewDeliverable Set LastCompletedRoundKey = " & GALTEVIO.Framework.Common.SQLKey(parms("ReviewRoundKey")) & " Where ReviewDeliverableKey = " & GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0))
+						frw.ExecNonQuery(CommandType.Text, "Update tReviewDeliverable Set LastCompletedRoundKey = " & u.SQLKey(parms("ReviewRoundKey")) & " Where ReviewDeliverableKey = " & u.OverrideBlank(rev("ReviewDeliverableKey"), 0))
 
 						Return setResponse()
 
@@ -63,20 +63,20 @@ Namespace WJAPP.Modules.Projects
 						subject = getSubject(reviewRoundKey, "approve", appp)
 						appp.NotifyNotifyUsers("tReviewRound", reviewRoundKey, "approve", userSession, "", subject, False, approveStatus)
 
-						If GALTEVIO.Framework.Common.OverrideBlank(stepData("ApprovedWithChanges"), 0) = 1 Then
+						If u.OverrideBlank(stepData("ApprovedWithChanges"), 0) = 1 Then
 							subject = "Round on " & rev("DeliverableName") & " for project " & rev("ProjectNumber") & " - " & rev("ProjectName") & " was (APPROVED CHANGES NEEDED)"
 
-							If GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
-								fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Approved With Changes", 0, subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) * -1)
+							If u.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
+								fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Approved With Changes", 0, subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", u.OverrideBlank(rev("ProjectKey"), 0) * -1)
 							Else
-								fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Approved With Changes", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0), subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
+								fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Approved With Changes", u.OverrideBlank(rev("ProjectKey"), 0), subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
 
 							End If
 						Else
-							If GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
-								fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Approved", 0, subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) * -1)
+							If u.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
+								fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Approved", 0, subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", u.OverrideBlank(rev("ProjectKey"), 0) * -1)
 							Else
-								fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Approved", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0), subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
+								fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Approved", u.OverrideBlank(rev("ProjectKey"), 0), subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
 
 							End If
 						End If
@@ -86,10 +86,10 @@ Namespace WJAPP.Modules.Projects
 						subject = getSubject(reviewRoundKey, "newStep", appp)
 						appp.NotifyNotifyUsers("tReviewRound", reviewRoundKey, "newStep", userSession, "", subject)
 
-						If GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
-							fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Step Complete", 0, subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) * -1)
+						If u.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
+							fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Step Complete", 0, subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", u.OverrideBlank(rev("ProjectKey"), 0) * -1)
 						Else
-							fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Step Complete", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0), subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
+							fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Step Complete", u.OverrideBlank(rev("ProjectKey"), 0), subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
 						End If
 						subject = getSubject(reviewRoundKey, "send", appp)
 						appp.GetCurrentStep(reviewRoundKey, "tReviewRound")
@@ -131,7 +131,7 @@ Namespace WJAPP.Modules.Projects
 				Else ' Reject
 
 					subject = getSubject(reviewRoundKey, "reject", appp)
-					approveStatus = appp.Approve(reviewRoundKey, GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Reject, GALTEVIO.Framework.Common.OverrideBlank(parms("Comments")), subject, userKey, userKey, userSession.UserName, 0, "tReviewRound")
+					approveStatus = appp.Approve(reviewRoundKey, GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Reject, u.OverrideBlank(parms("Comments")), subject, userKey, userKey, userSession.UserName, 0, "tReviewRound")
 					appp.NotifyNotifyUsers("tReviewRound", reviewRoundKey, "reject", userSession, "", subject)
 
 					If appp.CurrentStep("EnableRouting") = 1 And appp.CurrentStep("AllApprove") = 1 Then
@@ -159,10 +159,10 @@ Namespace WJAPP.Modules.Projects
 							appp.NotifyNotifyUsers("tReviewRound", reviewRoundKey, "newStep", userSession, "", subject)
 						End If
 
-						If GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
-							fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Rejected", 0, subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0) * -1)
+						If u.OverrideBlank(rev("ProjectKey"), 0) < 0 Then
+							fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Rejected", 0, subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", u.OverrideBlank(rev("ProjectKey"), 0) * -1)
 						Else
-							fw.LogEvent(companyKey, userKey, "Deliverable", GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Rejected", GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectKey"), 0), subject, GALTEVIO.Framework.Common.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
+							fw.LogEvent(companyKey, userKey, "Deliverable", u.OverrideBlank(rev("ReviewDeliverableKey"), 0), "Round Rejected", u.OverrideBlank(rev("ProjectKey"), 0), subject, u.OverrideBlank(rev("ProjectNumber"), ""), "", 0)
 						End If
 					End If
 
@@ -193,10 +193,10 @@ Namespace WJAPP.Modules.Projects
 
 				' ////////////////////////////////////////////END APPROVAL COMPLETE
 				If rev IsNot Nothing Then
-					deliverableUpdatedRTN(GALTEVIO.Framework.Common.OverrideBlank(rev("ReviewDeliverableKey"), 0), False)
+					deliverableUpdatedRTN(u.OverrideBlank(rev("ReviewDeliverableKey"), 0), False)
 				End If
 			Catch ex As Exception
-				appendError(ex.Message & vbCrLf & GALTEVIO.Framework.Common.Encrypt(ex.StackTrace, True, False), "row")
+				appendError(ex.Message & vbCrLf & u.Encrypt(ex.StackTrace, True, False), "row")
 			End Try
 
 			Return setResponse()
@@ -212,7 +212,7 @@ Namespace WJAPP.Modules.Projects
 
 				' subject
 				Dim subject As String
-				If GALTEVIO.Framework.Common.OverrideBlank(parms("subject")).ToString.Length > 0 Then
+				If u.OverrideBlank(parms("subject")).ToString.Length > 0 Then
 					subject = parms("subject")
 				Else
 					subject = getSubject(parms("ReviewRoundKey"), "send", appp)
@@ -226,7 +226,7 @@ Namespace WJAPP.Modules.Projects
 				' Notify
 				callNotifyApprovers(appp, "tReviewRound", parms("keys"), "send", frw, parms("message"), subject, True)
 			Catch ex As Exception
-				appendError(ex.Message & vbCrLf & GALTEVIO.Framework.Common.Encrypt(ex.StackTrace, True, False), "row")
+				appendError(ex.Message & vbCrLf & u.Encrypt(ex.StackTrace, True, False), "row")
 			End Try
 			Return setResponse()
 		End Function
@@ -247,22 +247,22 @@ Namespace WJAPP.Modules.Projects
 				dvApStepsUsers.RowFilter = "ApprovalStepKey = " & approvalStepKey.ToString
 				dvApStepsNotifUsers.RowFilter = "ApprovalStepKey = " & approvalStepKey.ToString
 
-				r("TimeZoneIndex") = GALTEVIO.Framework.Common.OverrideNull(r("TimeZoneIndex"), timeZoneIndex)
-				If IsDate(GALTEVIO.Framework.Common.OverrideNull(r("DueDate"))) = True Then
-					r("DueDate") = GALTEVIO.Framework.Common.ToLocalTime(r("DueDate"), r("TimeZoneIndex"))
+				r("TimeZoneIndex") = u.OverrideNull(r("TimeZoneIndex"), timeZoneIndex)
+				If IsDate(u.OverrideNull(r("DueDate"))) = True Then
+					r("DueDate") = u.ToLocalTime(r("DueDate"), r("TimeZoneIndex"))
 				End If
 
 				For Each user As DataRowView In dvApStepsUsers
-					If GALTEVIO.Framework.Common.OverrideBlank(user("DueDate")).Length > 0 Then
-						user("DueDate") = GALTEVIO.Framework.Common.ToLocalTime(user("DueDate"), timeZoneIndex)
-						user("OriginalDueDate") = GALTEVIO.Framework.Common.ToLocalTime(user("DueDate"), timeZoneIndex)
+					If u.OverrideBlank(user("DueDate")).Length > 0 Then
+						user("DueDate") = u.ToLocalTime(user("DueDate"), timeZoneIndex)
+						user("OriginalDueDate") = u.ToLocalTime(user("DueDate"), timeZoneIndex)
 					End If
-					If GALTEVIO.Framework.Common.OverrideBlank(user("DateCompleted")).Length > 0 Then
-						user("DateCompleted") = GALTEVIO.Framework.Common.ToLocalTime(user("DateCompleted"), timeZoneIndex)
+					If u.OverrideBlank(user("DateCompleted")).Length > 0 Then
+						user("DateCompleted") = u.ToLocalTime(user("DateCompleted"), timeZoneIndex)
 					End If
-					If GALTEVIO.Framework.Common.OverrideBlank(user("NextReminder")).Length > 0 Then
-						user("OriginalNextReminder") = GALTEVIO.Framework.Common.ToLocalTime(user("NextReminder"), timeZoneIndex)
-						user("NextReminder") = GALTEVIO.Framework.Common.ToLocalTime(user("NextReminder"), timeZoneIndex)
+					If u.OverrideBlank(user("NextReminder")).Length > 0 Then
+						user("OriginalNextReminder") = u.ToLocalTime(user("NextReminder"), timeZoneIndex)
+						user("NextReminder") = u.ToLocalTime(user("NextReminder"), timeZoneIndex)
 					End If
 				Next
 

@@ -143,12 +143,12 @@ Partial Public Class Schedule
 
         If OverrideBlank(task("TaskKey"), 0) <= 0 And OverrideBlank(task("RecurringFreq"), 0) > 0 And Not OverrideBlank(parms("skipRecurringGeneration"), False) Then
             'recurring task 
-            Dim recurringRequest As New RemoteObjectRequest(companyKey, userKey)
+            Dim recurringRequest As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
             Dim sch As New Schedule()
             Dim recurringApplication As String = OverrideBlank(parms("application"))
             Dim projectWorkDays As com.TheSilentGroup.Fluorine.ASObject = getProjectWorkDays(taskProjectKey)
-            Dim blockoutDays As com.TheSilentGroup.Fluorine.ASObject = TaskUserHour.getBlockoutDays(companyKey, userKey)
-            Dim serializer As New Converters.WJsonSerializer
+            Dim blockoutDays As com.TheSilentGroup.Fluorine.ASObject = GALTEVIO.Framework.TaskUserHour.getBlockoutDays(companyKey, userKey)
+            Dim serializer As New GALTEVIO.Framework.Converters.WJsonSerializer
             Dim initialResponse As com.TheSilentGroup.Fluorine.ASObject
             Dim newObject As com.TheSilentGroup.Fluorine.ASObject
             Dim parentTaskKey As Long = OverrideBlank(task("TaskKey"), 0)
@@ -309,14 +309,14 @@ Partial Public Class Schedule
             Throw New Exception("Application parameter not set")
         End If
 
-        Dim rm As New RemoteObjectRequest(companyKey, userKey)
-        Dim dm As DataManager = Nothing
+        Dim rm As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
+        Dim dm As GALTEVIO.Framework.DataManager = Nothing
 
         If parms("assignments") IsNot Nothing Then
             Dim sm As New Schedule
             sm.automationList = automationList
 
-            dm = New DataManager(parms("assignments"))
+            dm = New GALTEVIO.Framework.DataManager(parms("assignments"))
             Dim percCompSeparate As Integer = OverrideBlank(task("PercCompSeparate"), 0)
             Dim keyMap As New ArrayList
 
@@ -365,10 +365,10 @@ Partial Public Class Schedule
             Next
 
             'this needs to be updated so the tuh records updated in task assignment are the same that are updated here 
-            Dim taskHours As New TaskUserHour(application, itemsToUpdate.ToArray, companyKey, userKey)
+            Dim taskHours As New GALTEVIO.Framework.TaskUserHour(application, itemsToUpdate.ToArray, companyKey, userKey)
             taskHours.save(keyMap.ToArray())
         Else
-            Dim tuh As New TaskUserHour(application, companyKey, userKey)
+            Dim tuh As New GALTEVIO.Framework.TaskUserHour(application, companyKey, userKey)
 
             tuh.recalcBuckets(newTaskKey)
         End If
@@ -402,7 +402,7 @@ Partial Public Class Schedule
             Dim projectNumber As String = GetProjectNumber(taskProjectKey)
 
             If OverrideBlank(oldTaskData("TrackBudget"), 0) <> OverrideBlank(task("TrackBudget"), 0) Then
-                Dim mgr As New ScheduleMgr
+                Dim mgr As New GALTEVIO.Framework.ScheduleMgr
                 With mgr
                     If Not .SetTrackBudget(taskProjectKey, taskKey, OverrideBlank(task("TrackBudget"), 0), OverrideBlank(task("ScheduleTask"), 0)) Then
                         RemoveParameters()
@@ -413,7 +413,7 @@ Partial Public Class Schedule
 
             If OverrideBlank(oldTaskData("PercComp"), 0) <> OverrideBlank(task("PercComp"), 0) Then
                 If OverrideBlank(task("PercComp"), 0) = 100 Then
-                    ActivityBase.copyRecurringTaskToDos(userKey, taskProjectKey, taskKey)
+                    GALTEVIO.Framework.ActivityBase.copyRecurringTaskToDos(userKey, taskProjectKey, taskKey)
                     LogEvent(companyKey, userKey, "Project", taskProjectKey, "Task Completed", taskProjectKey, "Task " & task("TaskID") & "-" & task("TaskName") & " was marked completed", projectNumber, "", 0)
 
                 Else
@@ -527,7 +527,7 @@ Partial Public Class Schedule
                     Notifications.sendAssignmentNotificationComplete(taskProjectKey, taskKey, userKey, userEmail, companyKey, automationList)
                 End If
 
-                ActivityBase.copyRecurringTaskToDos(userKey, taskProjectKey, taskKey)
+                GALTEVIO.Framework.ActivityBase.copyRecurringTaskToDos(userKey, taskProjectKey, taskKey)
 
                 addAutomationEvent("task", "taskCompleted", taskKey)
                 Notifications.sendAssignmentNotificationService(taskProjectKey, taskKey, userKey, userEmail, companyKey)

@@ -274,7 +274,7 @@ Namespace WJAPP.Modules.Projects
 			'Don't return whole schedule when it's API request (GALTEVIO-2119)!
 			If bReturnTaskRow Then
 				'Return a response to the screen
-				response("task") = getASObjectFromDataRow(Project.GetTaskRow(lTaskKey))
+				response("task") = getASObjectFromDataRow(f.GetTaskRow(lTaskKey))
 			End If
 
 			Return setResponse()

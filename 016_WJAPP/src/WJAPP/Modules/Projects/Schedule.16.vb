@@ -57,11 +57,11 @@ Partial Public Class Schedule
             sql = sql & "  UPDATE tActivity set DisplayOrder = " & CLng(OverrideBlank(item("DisplayOrder"), 0L, "")) & ", ActivityStatusKey = " & CLng(OverrideBlank(item("ActivityStatusKey"), 0L, "")) & ", Completed = " & CLng(OverrideBlank(item("Completed"), 0L, "")) & " WHERE ActivityKey = " & CLng(OverrideBlank(item("ActivityKey"), 0L, "")) & " AND CompanyKey = @CompanyKey" & vbCrLf
         Next
 
-        qd.RemoveParameters(False)
+        d.RemoveParameters(False)
         ' This one @CompanyKey parameter is shared by every statement in the batch, so it is
         ' declared once, after the loop.
-        qd.AddParameter("@CompanyKey", companyKey, 0, 0)
-        qd.ExecNonQuery(CommandType.Text, sql, True)
+        d.AddParameter("@CompanyKey", companyKey, 0, 0)
+        d.ExecNonQuery(CommandType.Text, sql, True)
 
         Return setResponse()
     End Function
@@ -140,10 +140,10 @@ Partial Public Class Schedule
         data("estimateKey") = maxEstimateKey
 
         ' Parameters left over from earlier calls on qd are cleared before this query.
-        qd.RemoveParameters(False)
-        qd.AddParameter("@ProjectKey", projectKey, 0, 0)
+        d.RemoveParameters(False)
+        d.AddParameter("@ProjectKey", projectKey, 0, 0)
 
-        addTable(qd.ExecuteDataTable("spProjectLoadTaskUsers"), "projectTaskUserData", "")
+        addTable(d.ExecuteDataTable("spProjectLoadTaskUsers"), "projectTaskUserData", "")
 
         Return setResponse()
 
@@ -157,14 +157,14 @@ Partial Public Class Schedule
         Dim planningProject As Long
         Dim estimateKey As Long
 
-        qd.RemoveParameters(False)
+        d.RemoveParameters(False)
         Dim sql As String = "select isnull(p.Retainer, 0) as Retainer, p.PlanningProject, e.EstimateKey from vEstimateApproved e "
         sql &= " inner join tProject p (nolock) on e.ProjectKey = p.ProjectKey "
         ' Only estimates with Approved = 0 qualify, so a project whose estimates are all approved
         ' assigns nothing.
         sql &= " where e.Approved = 0 and p.ProjectKey = " & projectKey
 
-        Dim dr As DataRow = qd.ExecuteDataRow(CommandType.Text, sql)
+        Dim dr As DataRow = d.ExecuteDataRow(CommandType.Text, sql)
 
         If dr IsNot Nothing Then
             retainer = OverrideNull(dr("Retainer"), 0L)
@@ -174,12 +174,12 @@ Partial Public Class Schedule
             ' Tasks are assigned only for retainer or planning projects, and only when an
             ' unapproved estimate was found.
             If (retainer = 1 Or planningProject = 1) And estimateKey > 0 Then
-                qd.RemoveParameters(False)
-                qd.AddParameter("@ProjectKey", SqlDbType.Int, 16, DBValue(projectKey, 0L), 0, 0)
-                qd.AddParameter("@EstimateKey", SqlDbType.Int, 16, estimateKey, 0, 0)
-                qd.AddParameter("@UsePermanentTables", SqlDbType.Int, 16, 1, 0, 0)
+                d.RemoveParameters(False)
+                d.AddParameter("@ProjectKey", SqlDbType.Int, 16, DBValue(projectKey, 0L), 0, 0)
+                d.AddParameter("@EstimateKey", SqlDbType.Int, 16, estimateKey, 0, 0)
+                d.AddParameter("@UsePermanentTables", SqlDbType.Int, 16, 1, 0, 0)
 
-                qd.ExecNonQuery("sptTaskAssignFromScheduleTemp")
+                d.ExecNonQuery("sptTaskAssignFromScheduleTemp")
             End If
         End If
 

@@ -30,7 +30,7 @@ Namespace WJAPP.Modules.Projects
 
             Dim loadBuckets As Boolean = u.OverrideBlank(parms("loadBuckets"), False)
 
-            Dim taskData As ASObject = u.getASObjectFromDataRow(wjad.GetTaskRow(u.OverrideBlank(parms("taskKey"), 0)))
+            Dim taskData As ASObject = u.getASObjectFromDataRow(f.GetTaskRow(u.OverrideBlank(parms("taskKey"), 0)))
             db.RemoveParameters()
             db.AddParameter("@TaskKey", u.OverrideBlank(parms("taskKey"), 0))
             Dim assignments() As Object = getArrayFromDataTable(db.ExecuteDataTable("sptTaskUserGetListForTask"))
@@ -215,7 +215,7 @@ Namespace WJAPP.Modules.Projects
 
             Dim taskKey As Long = u.OverrideBlank(parms("taskKey"), 0)
             Dim projectKey As Long = u.OverrideBlank(parms("projectKey"), 0)
-            Dim taskData As ASObject = getASObjectFromDataRow(wjad.GetTaskRow(taskKey))
+            Dim taskData As ASObject = getASObjectFromDataRow(f.GetTaskRow(taskKey))
             data("taskDetail") = taskData
 
             ' The task's project is used only when the caller sends no projectKey.
@@ -229,7 +229,7 @@ Namespace WJAPP.Modules.Projects
             Dim allowEdit As Boolean = False
             If hasRight("prjedittasks", True) Then allowEdit = True
 
-            Dim projectRow As ASObject = getASObjectFromDataRow(wjad.GetProjectRow(projectKey))
+            Dim projectRow As ASObject = getASObjectFromDataRow(f.GetProjectRow(projectKey))
             Dim scheduleLockedByKey As Long = u.OverrideBlank(projectRow("ScheduleLockedByKey"), 0)
 
             ' Either branch only sets allowEdit to True, so the lock never takes away edit rights
@@ -367,7 +367,7 @@ Namespace WJAPP.Modules.Projects
             db.AddParameter("@TaskID", "1")
             db.AddParameter("@TaskName", "Labor and Expenses")
             db.AddParameter("@Description", "")
-            db.AddParameter("@TaskType", SqlDbType.SmallInt, 16, TaskEntryType.StandardTask)
+            db.AddParameter("@TaskType", SqlDbType.SmallInt, 16, TaskTypeEnum.TrackingTask)
             db.AddParameter("@SummaryTaskKey", SqlDbType.Int, 16, 0)
             db.AddParameter("@HourlyRate", SqlDbType.Money, 16, 0)
             db.AddParameterDec("@Markup", 0)
@@ -386,7 +386,7 @@ Namespace WJAPP.Modules.Projects
             db.AddParameter("@ActStart", SqlDbType.SmallDateTime, 16, System.DBNull.Value)
             db.AddParameter("@ActComplete", SqlDbType.SmallDateTime, 16, System.DBNull.Value)
             db.AddParameter("@PercComp", SqlDbType.Int, 16, 0)
-            db.AddParameter("@TaskConstraint", SqlDbType.SmallInt, 16, AppInstance.eTaskConstraint.ASAP)
+            db.AddParameter("@TaskConstraint", SqlDbType.SmallInt, 16, TaskConstraintEnum.AsSoonAsPossible)
             db.AddParameter("@Comments", SqlDbType.VarChar, 4000, System.DBNull.Value)
             db.AddParameter("@ScheduleTask", SqlDbType.TinyInt, 16, 1)
             db.AddParameter("@TrackBudget", SqlDbType.TinyInt, 16, 1)

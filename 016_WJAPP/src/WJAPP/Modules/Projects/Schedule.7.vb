@@ -23,7 +23,7 @@ Namespace WJAPP.Modules.Projects
 
       Dim tEnd As DateTime
 
-      Dim cf As New Framework.CustomFields
+      Dim cf As New GALTEVIO.Framework.CustomFields
       cf.saveDataInit(d, parms.Item("cfData"))
 
       Dim msg As String = ""
@@ -233,7 +233,7 @@ Namespace WJAPP.Modules.Projects
         ta = getArrayFromDataTable(d.ExecuteDataTable(CommandType.Text, "SELECT * FROM #NewKeys WHERE Entity = 'tTaskUser'"), False)
 
         response.Item("taskUsers") = taskUserArray
-        Dim tuh As New Framework.TaskUserHour(application, taskUserArray, companyKey, userKey)
+        Dim tuh As New GALTEVIO.Framework.TaskUserHour(application, taskUserArray, companyKey, userKey)
         tuh.save(ta, Nothing)
 
         tEnd = Now
@@ -353,8 +353,8 @@ Namespace WJAPP.Modules.Projects
 
     '-------------------------------------------------------------------------------------------------------
     Public Shared Sub assignmentUpdatedRTN(ByVal companyKey As Long, ByVal loggedUserKey As Long, ByVal taskUserKey As Long)
-      Dim u As New Framework.Utilities
-      Dim d As New Framework.DAL
+      Dim u As New GALTEVIO.Framework.Utilities
+      Dim d As New GALTEVIO.Framework.DAL
       Dim taskUserRow As System.Data.DataRow
 
       d.RemoveParameters(False)
@@ -375,8 +375,8 @@ Namespace WJAPP.Modules.Projects
 
     '-------------------------------------------------------------------------------------------------------
     Public Shared Sub assignmentUpdatedRTN(ByVal companyKey As Long, ByVal loggedUserKey As Long, ByVal taskKey As Long, Optional ByVal userKey As Long = 0)
-      Dim u As New Framework.Utilities
-      Dim d As New Framework.DAL
+      Dim u As New GALTEVIO.Framework.Utilities
+      Dim d As New GALTEVIO.Framework.DAL
       Dim projectKey As Long
 
       ' update a task user, possibly for multiple .projects
@@ -429,7 +429,7 @@ Namespace WJAPP.Modules.Projects
     '-------------------------------------------------------------------------------------------------------
     Private Shared Sub assignmentUpdatedRTN(ByVal companyKey As Long, ByVal loggedUserKey As Long, ByVal projectKey As Long, ByVal taskKey As Long, ByVal userKey As Long, ByVal taskUserKeyList As Array)
 
-      Dim u As New Framework.Utilities
+      Dim u As New GALTEVIO.Framework.Utilities
       Dim parms As New ASObject
       parms.Item("projectKey") = projectKey
       parms.Item("taskKey") = taskKey
@@ -437,7 +437,7 @@ Namespace WJAPP.Modules.Projects
       parms.Item("taskUserKeyList") = taskUserKeyList
 
       ' Get userList for projects
-      Dim d As New Framework.DAL
+      Dim d As New GALTEVIO.Framework.DAL
       d.RemoveParameters(False)
       d.AddParameter("@ProjectKey", projectKey, 0, 0)
       ' Every user with a task assignment on the project receives the notification.

@@ -38,7 +38,7 @@ Partial Public Class Schedule
 
         ' A blank project key becomes 0, and the project number is still looked up with that key.
         pk = OverrideBlank(parms("projectKey"), 0L, "")
-        pn = dba.GetProjectNumber(pk)
+        pn = f.GetProjectNumber(pk)
         el = DirectCast(parms("logEvents"), Array)
         nl = DirectCast(parms("notifications"), Array)
 
@@ -58,7 +58,7 @@ Partial Public Class Schedule
                     ' This event is also raised when the value is blank, so automation sees a
                     ' cleared date as well as a changed one.
                     addAutomationEvent("project", "startDate", pk, "", FormatDate(OverrideBlank(log("value")), culture, 0), Nothing, False, Nothing)
-                    dba.LogEvent(companyKey, userKey, "Project", pk, "Project Start Date Changed", pk, msg, pn, "", 0L)
+                    f.LogEvent(companyKey, userKey, "Project", pk, "Project Start Date Changed", pk, msg, pn, "", 0L)
                 ElseIf log("field") = "CompleteDate" Then
                     If OverrideBlank(log("value")).Length > 0 Then
                         msg = "Complete Date was changed To " + FormatDate(OverrideBlank(log("value")), culture, 0)
@@ -68,7 +68,7 @@ Partial Public Class Schedule
                     ' CompleteDate is raised under the endDate event name, and this also happens
                     ' when the value is cleared.
                     addAutomationEvent("project", "endDate", pk, "", FormatDate(OverrideBlank(log("value")), culture, 0), Nothing, False, Nothing)
-                    dba.LogEvent(companyKey, userKey, "Project", pk, "Project Complete Date Changed", pk, msg, pn, "", 0L)
+                    f.LogEvent(companyKey, userKey, "Project", pk, "Project Complete Date Changed", pk, msg, pn, "", 0L)
                 End If
             Else
                 ' Blank keys become 0, which leaves the user side to the service fallback below.
@@ -80,12 +80,12 @@ Partial Public Class Schedule
 
                 ' User names are looked up only for keys above 0.
                 If ocm > 0 Then
-                    fromuser = dba.GetUserName(ocm)
+                    fromuser = f.GetUserName(ocm)
                 Else
                     fromuser = ""
                 End If
                 If ncm > 0 Then
-                    touser = dba.GetUserName(ncm)
+                    touser = f.GetUserName(ncm)
                 Else
                     touser = ""
                 End If
@@ -94,15 +94,15 @@ Partial Public Class Schedule
                 ' user key or the lookup returned nothing. For example, oldUserKey 0 with
                 ' oldServiceKey 12 logs service 12's description as the from side.
                 If fromuser.Length = 0 Then
-                    fromuser = dba.GetServiceDescription(pbt, "")
+                    fromuser = f.GetServiceDescription(pbt, "")
                 End If
                 If touser.Length = 0 Then
-                    touser = dba.GetServiceDescription(pdt, "")
+                    touser = f.GetServiceDescription(pdt, "")
                 End If
 
                 ' Either side of the message can be empty when neither a user nor a service
                 ' resolves.
-                dba.LogEvent(companyKey, userKey, "Project", pk, "Task Reassigned", pk, OverrideBlank(dba.GetTaskName(cbt)) + " was reassigned To " + touser + " from " + fromuser, pn, "", 0L)
+                f.LogEvent(companyKey, userKey, "Project", pk, "Task Reassigned", pk, OverrideBlank(f.GetTaskName(cbt)) + " was reassigned To " + touser + " from " + fromuser, pn, "", 0L)
             End If
         Next
 

@@ -140,12 +140,12 @@ Partial Public Class Schedule
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey, SqlDbType.Int)
         d.AddParameter("@Entity", "ToDo")
-        data("activityStatus") = packageLookupList(d.ExecuteDataTable("sptActivityStatusGetList"), "StatusName", _
+        data("activityStatus") = WJAPP.Framework.LookupUtils.packageLookupList(d.ExecuteDataTable("sptActivityStatusGetList"), "StatusName", _
                                                    "ActivityStatusKey", "", "Completed", "")
 
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey, SqlDbType.Int)
-        data("taskPriority") = packageLookupList(d.ExecuteDataTable("sptTaskPriorityGetList"), "PriorityName", _
+        data("taskPriority") = WJAPP.Framework.LookupUtils.packageLookupList(d.ExecuteDataTable("sptTaskPriorityGetList"), "PriorityName", _
                                                  "TaskPriorityKey", "", "IsDefault", "Active")
 
         Dim installationLocation As String = OverrideBlank(GetAppSetting("InstallLocation")).ToUpper()
@@ -187,7 +187,7 @@ Partial Public Class Schedule
         d.AddParameter("@Entity", "user")
         d.AddParameter("@UserKey", userKey)
         d.AddParameter("@ReturnAll", 0)
-        data("taskUserStatus") = packageLookupList(d.ExecuteDataTable("sptTaskUserStatusLoadDefaults"), "StatusName", "TaskUserStatusKey", "", "IsDefault", "")
+        data("taskUserStatus") = WJAPP.Framework.LookupUtils.packageLookupList(d.ExecuteDataTable("sptTaskUserStatusLoadDefaults"), "StatusName", "TaskUserStatusKey", "", "IsDefault", "")
 
         Return setResponse()
 
@@ -296,7 +296,7 @@ Partial Public Class Schedule
         If OverrideBlank(parms("projectKey"), 0, "") = 0 And OverrideBlank(parms("taskKey"), 0, "") > 0 Then
             d.RemoveParameters()
             d.AddParameter("@TaskKey", parms("taskKey"))
-            Dim dr As Data.DataRow = d.ExecuteDataRow("sptTaskGetForTime")
+            Dim dr As DataRow = d.ExecuteDataRow("sptTaskGetForTime")
             If d.Populated Then parms("projectKey") = dr("ProjectKey")
         End If
 
@@ -335,7 +335,7 @@ Partial Public Class Schedule
         'ToDo lookups
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey)
-        data("taskPriority") = packageLookupList(d.ExecuteDataTable("sptTaskPriorityGetList"), "PriorityName", _
+        data("taskPriority") = WJAPP.Framework.LookupUtils.packageLookupList(d.ExecuteDataTable("sptTaskPriorityGetList"), "PriorityName", _
                                                  "TaskPriorityKey", "", "IsDefault", "Active")
         Return setResponse()
 
@@ -379,7 +379,7 @@ Partial Public Class Schedule
         'Get the default task priority key to default in the priority dd for the task.
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey)
-        Dim dr As Data.DataRow = d.ExecuteDataRow("sptTaskPriorityGetDefault")
+        Dim dr As DataRow = d.ExecuteDataRow("sptTaskPriorityGetDefault")
         If Not dr Is Nothing Then response("defaultPriorityKey") = OverrideNull(dr("TaskPriorityKey"), 0)
 
         Return setResponse()

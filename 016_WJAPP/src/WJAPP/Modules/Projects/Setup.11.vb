@@ -329,7 +329,7 @@ Namespace WJAPP.Modules.Projects
                 End Select
                 Return response
             End If
-            objFunc.LogEvent(companyKey, userKey, "Project", projectKey, "Users Removed From Project", projectKey, objFunc.GetUserName(removedUserKey) & " has been removed from the project.", projectNumber, "", 0L)
+            f.LogEvent(companyKey, userKey, "Project", projectKey, "Users Removed From Project", projectKey, f.GetUserName(removedUserKey) & " has been removed from the project.", projectNumber, "", 0L)
             ' Echoed back so the client can drop the matching row.
             data.Add("AssignmentKey", u.OverrideBlank(parms("assignmentKey")))
             Return response

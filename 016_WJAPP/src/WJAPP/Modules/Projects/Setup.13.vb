@@ -207,14 +207,14 @@ Namespace WJAPP.Modules.Projects
         .validNumber("HourlyRate", 0, False)
         ' Sheet keys that do not belong to the chosen rate source are set to -1.
         Select Case nRateFrom
-          Case eRateFrom.ItemRateSheet
+          Case GetLaborRateFrom.ItemRateSheet
             .setEntityKey("ItemRateSheetKey", f.ValidItemRateSheet(.companyKey, .getFieldValue("ItemRateSheetKey")))
             .setEntityKey("TitleRateSheetKey", -1)
             .setEntityKey("TimeRateSheetKey", -1)
-          Case eRateFrom.ServiceRateSheet
+          Case GetLaborRateFrom.ServiceRateSheet
             .setEntityKey("TimeRateSheetKey", f.ValidServiceRateSheet(.companyKey, .getFieldValue("TimeRateSheetKey")))
             .setEntityKey("TitleRateSheetKey", -1)
-          Case eRateFrom.TitleRateSheet
+          Case GetLaborRateFrom.BillingTitleRateSheet
             .setEntityKey("TitleRateSheetKey", f.ValidTitleRateSheet(.companyKey, .getFieldValue("TitleRateSheetKey")))
             .setEntityKey("TimeRateSheetKey", -1)
           Case Else
@@ -228,7 +228,7 @@ Namespace WJAPP.Modules.Projects
         ' This runs after the rate-source step and decides ItemRateSheetKey last: unless markup
         ' comes from the item sheet it becomes -1, even when rates come from the item sheet.
         Select Case nMarkupFrom
-          Case eMarkupFrom.ItemRateSheet : .setEntityKey("ItemRateSheetKey", f.ValidItemRateSheet(.companyKey, sHourlyRateSheetKey))
+          Case MarkupFromName.ItemRateSheet : .setEntityKey("ItemRateSheetKey", f.ValidItemRateSheet(.companyKey, sHourlyRateSheetKey))
           Case Else : .setEntityKey("ItemRateSheetKey", -1)
         End Select
 

@@ -33,6 +33,13 @@ Namespace WJAPP.Modules.Projects
             Task = 6
             BillingTitle = 9
             BillingTitleRateSheet = 10
+            ItemRateSheet = 11
+        End Enum
+        ''' <summary>
+        ''' Decimal places an amount is rounded to (OverrideBlank's RoundTo).
+        ''' </summary>
+        Public Enum numberFormat
+            Dollar = 2
         End Enum
         Public Enum MarkupFromName
             Client = 1
@@ -68,7 +75,7 @@ Namespace WJAPP.Modules.Projects
         ''' one error row.
         ''' </summary>
         Public Function addProjectUserToSlackChannel(ByVal request As ASObject) As ASObject
-            Dim cmd As DBCommand
+            Dim cmd As DAL
             ' When initRequest fails, the response it prepared is returned as is.
             If Not initRequest(request, True, False) Then Return response
             Dim ss As SlackConnect = New SlackConnect(companyKey, timeZoneIndex, "")

@@ -373,7 +373,7 @@ Partial Public Class Setup
             If ow.usingWebDAV(companyKey) Then
                 itm = New GALTEVIO.Framework.WebDAV(userKey, _
                                                     companyKey, _
-                                                    HttpContext.Current.Server, , _
+                                                    HttpContext.Current.Server, Nothing, _
                                                     copyFromKey, , _
                                                     0)
                 folderList = itm.getFolderItems(, , True)
@@ -559,7 +559,7 @@ Partial Public Class Setup
                 ' "recurringTasks" holds the whole group, itself included. validateRecurringTasks
                 ' then sets PlanStart, PlanComplete and PlanDuration on those tasks, and the loop
                 ' below writes them back to tTask one by one.
-                Dim recurringParents As Array = MyBase.getArrayFromDataTable(.ExecuteDataTable("spScheduleGetRecurringTasks"), required:=False)
+                Dim recurringParents As Array = MyBase.getArrayFromDataTable(.ExecuteDataTable("spScheduleGetRecurringTasks"), False)
                 If Not recurringParents Is Nothing Then
                     Dim recurringChildren As ASObject = New ASObject
                     For Each recurringParent As ASObject In recurringParents

@@ -261,7 +261,7 @@ Partial Public Class Setup
         Else
 
           Dim sourceDav As New WebDAV(userKey, companyKey, HttpContext.Current.Server, , copyProjectKey)
-          Dim destDav As New WebDAV(userKey, companyKey, HttpContext.Current.Server, , projectKey, , copyProjectKey)
+          Dim destDav As New WebDAV(userKey, companyKey, HttpContext.Current.Server, Nothing, projectKey, , copyProjectKey)
           If Not destDav.copyProjectFolder(sourceDav) Then
             appendError("An error occurred copying the project files to the new project", "row")
             func.LogEvent(userKey, "DORLEMEX-Private", 0, "An error occurred copying the project files to the new project")

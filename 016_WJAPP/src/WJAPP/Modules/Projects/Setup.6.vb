@@ -45,27 +45,27 @@ Partial Public Class Setup
         End If
 
         If inWebDAVFlag Or lngAttKey > 0 Then
-            rf.RemoveParameters(False)
-            rf.AddParameter("@AssociatedEntity", "ProjectRequest", 0, 0)
-            rf.AddParameter("@EntityKey", requestKey, 0, 0)
-            dvList = rf.ExecuteDataView("sptAttachmentGetEntityList")
+            d.RemoveParameters(False)
+            d.AddParameter("@AssociatedEntity", "ProjectRequest", 0, 0)
+            d.AddParameter("@EntityKey", requestKey, 0, 0)
+            dvList = d.ExecuteDataView("sptAttachmentGetEntityList")
             ' Nothing is copied and no check runs unless the list query reports Populated.
-            If rf.Populated Then
+            If d.Populated Then
                 For Each drv In dvList
                     ' A null key becomes 0, so such rows fail the key check below and are skipped.
-                    lngAttOriginalKey = GALTEVIO.Framework.rf.OverrideNull(drv.Item("AttachmentKey"), 0)
-                    strAttFileName = GALTEVIO.Framework.rf.OverrideNull(drv.Item("FileName"))
+                    lngAttOriginalKey = u.OverrideNull(drv.Item("AttachmentKey"), 0)
+                    strAttFileName = u.OverrideNull(drv.Item("FileName"))
                     ' Rows without a key or a file name are not copied.
                     If lngAttOriginalKey > 0 And strAttFileName.Length > 0 Then
                         If inWebDAVFlag Then
-                            objWebDAV.copyAttachmentToProject(GALTEVIO.Framework.rf.OverrideNull(drv.Item("Path")), strAttFileName, GALTEVIO.Framework.rf.OverrideNull(drv.Item("FileID")), "")
+                            objWebDAV.copyAttachmentToProject(u.OverrideNull(drv.Item("Path")), strAttFileName, u.OverrideNull(drv.Item("FileID")), "")
                         Else
-                            strDestPath = GALTEVIO.Framework.rf.GetAppSetting("FileRoot")
+                            strDestPath = u.GetAppSetting("FileRoot")
                             If Not strDestPath.EndsWith("\") Then
                                 strDestPath &= "\"
                             End If
                             strDestPath &= companyKey & "\Attachments\"
-                            strDestPath &= lngAttOriginalKey & "." & GALTEVIO.Framework.rf.FileExtension(strAttFileName)
+                            strDestPath &= lngAttOriginalKey & "." & u.FileExtension(strAttFileName)
                         End If
                     End If
                 Next
@@ -89,11 +89,11 @@ Partial Public Class Setup
                         ' since the last pass are seen.
                         htTarget.Clear()
                         For Each objWebDAVFile As ASObject In arySource
-                            If GALTEVIO.Framework.rf.OverrideBlank(objWebDAVFile.Item("Type")) = "resource" Then
+                            If u.OverrideBlank(objWebDAVFile.Item("Type")) = "resource" Then
                                 ' Names are lowercased so the check below ignores case.
                                 ' "Report.PDF" in the folder counts as present for a row named
                                 ' "report.pdf".
-                                strAttFileName = GALTEVIO.Framework.rf.OverrideBlank(objWebDAVFile.Item("Name")).ToLower
+                                strAttFileName = u.OverrideBlank(objWebDAVFile.Item("Name")).ToLower
                                 ' Hashtable.Add throws on a key that is already there, so a name
                                 ' listed twice is added only once.
                                 If Not htTarget.Contains(strAttFileName) Then
@@ -103,7 +103,7 @@ Partial Public Class Setup
                         Next
 
                         For Each drv In dvList
-                            strAttFileName = GALTEVIO.Framework.rf.OverrideNull(drv.Item("FileName"))
+                            strAttFileName = u.OverrideNull(drv.Item("FileName"))
                             If Not htTarget.Contains(strAttFileName.ToLower) Then
                                 'This file is in fluorine, but not WebDAV
                                 If intWebDAVLoopMax = 0 Then
@@ -111,7 +111,7 @@ Partial Public Class Setup
 
                                     ' The retry copy passes an empty file ID, unlike the first
                                     ' copy.
-                                    objWebDAV.copyAttachmentToProject(GALTEVIO.Framework.rf.OverrideNull(drv.Item("Path")), strAttFileName, "", "")
+                                    objWebDAV.copyAttachmentToProject(u.OverrideNull(drv.Item("Path")), strAttFileName, "", "")
                                 Else
                                     ' On the second pass a file that is still missing is reported,
                                     ' not copied again. Each file gets at most one retry, so
@@ -159,24 +159,24 @@ Partial Public Class Setup
         End If
 
         If inWebDAVFlag Or lngAttKey > 0 Then
-            rf.RemoveParameters(False)
-            rf.AddParameter("@AssociatedEntity", "Lead", 0, 0)
-            rf.AddParameter("@EntityKey", leadKey, 0, 0)
-            dvList = rf.ExecuteDataView("sptAttachmentGetEntityList")
-            If rf.Populated Then
+            d.RemoveParameters(False)
+            d.AddParameter("@AssociatedEntity", "Lead", 0, 0)
+            d.AddParameter("@EntityKey", leadKey, 0, 0)
+            dvList = d.ExecuteDataView("sptAttachmentGetEntityList")
+            If d.Populated Then
                 For Each drv In dvList
-                    lngAttOriginalKey = GALTEVIO.Framework.rf.OverrideNull(drv.Item("AttachmentKey"), 0)
-                    strAttFileName = GALTEVIO.Framework.rf.OverrideNull(drv.Item("FileName"))
+                    lngAttOriginalKey = u.OverrideNull(drv.Item("AttachmentKey"), 0)
+                    strAttFileName = u.OverrideNull(drv.Item("FileName"))
                     If lngAttOriginalKey > 0 And strAttFileName.Length > 0 Then
                         If inWebDAVFlag Then
-                            objWebDAV.copyAttachmentToProject(GALTEVIO.Framework.rf.OverrideNull(drv.Item("Path")), strAttFileName, GALTEVIO.Framework.rf.OverrideNull(drv.Item("FileID")), "")
+                            objWebDAV.copyAttachmentToProject(u.OverrideNull(drv.Item("Path")), strAttFileName, u.OverrideNull(drv.Item("FileID")), "")
                         Else
-                            strDestPath = GALTEVIO.Framework.rf.GetAppSetting("FileRoot")
+                            strDestPath = u.GetAppSetting("FileRoot")
                             If Not strDestPath.EndsWith("\") Then
                                 strDestPath &= "\"
                             End If
                             strDestPath &= companyKey & "\Attachments\"
-                            strDestPath &= lngAttOriginalKey & "." & GALTEVIO.Framework.rf.FileExtension(strAttFileName)
+                            strDestPath &= lngAttOriginalKey & "." & u.FileExtension(strAttFileName)
                         End If
                     End If
                 Next
@@ -213,13 +213,13 @@ Partial Public Class Setup
         End If
 
         If inWebDAVFlag Or lngAttKey > 0 Then
-            rf.RemoveParameters(False)
-            rf.AddParameter("@AssociatedEntity", "tActivity", 0, 0)
-            rf.AddParameter("@EntityKey", activityKey, 0, 0)
-            dvList = rf.ExecuteDataView("sptAttachmentGetActivityList")
-            If rf.Populated Then
+            d.RemoveParameters(False)
+            d.AddParameter("@AssociatedEntity", "tActivity", 0, 0)
+            d.AddParameter("@EntityKey", activityKey, 0, 0)
+            dvList = d.ExecuteDataView("sptAttachmentGetActivityList")
+            If d.Populated Then
                 For Each drv In dvList
-                    lngAttOriginalKey = GALTEVIO.Framework.rf.OverrideNull(drv.Item("AttachmentKey"), 0)
+                    lngAttOriginalKey = u.OverrideNull(drv.Item("AttachmentKey"), 0)
                     ' And binds tighter than Or, so this reads (key matches and attKey > 0) or
                     ' attKey = 0. An attKey of 0 takes every attachment; a positive attKey takes
                     ' only that one.
@@ -228,29 +228,29 @@ Partial Public Class Setup
                         ' keeps keys 12 and 34 and skips 5. Each key needs a pipe on both sides,
                         ' so "12|34" would not match 12. An empty fileString skips nothing.
                         If fileString.Length > 0 AndAlso InStr(fileString, "|" & lngAttOriginalKey & "|") = 0 Then Continue For
-                        strAttFileName = GALTEVIO.Framework.rf.OverrideNull(drv.Item("FileName"))
+                        strAttFileName = u.OverrideNull(drv.Item("FileName"))
                         If lngAttOriginalKey > 0 And strAttFileName.Length > 0 Then
                             If inWebDAVFlag Then
-                                objWebDAV.copyAttachmentToProject(GALTEVIO.Framework.rf.OverrideNull(drv.Item("Path")), strAttFileName, GALTEVIO.Framework.rf.OverrideNull(drv.Item("FileID")), destPath)
+                                objWebDAV.copyAttachmentToProject(u.OverrideNull(drv.Item("Path")), strAttFileName, u.OverrideNull(drv.Item("FileID")), destPath)
                                 ' The list query's parameters are cleared first so they are not
                                 ' sent with the history update.
-                                rf.RemoveParameters(False)
+                                d.RemoveParameters(False)
                                 ' The L suffix sends 0 as a Long, not an Integer.
-                                rf.AddParameter("@SourceProjectKey", 0L, 0, 0)
-                                rf.AddParameter("@DestProjectKey", projectKey, 0, 0)
-                                rf.AddParameter("@DestPath", destPath, 0, 0)
-                                rf.AddParameter("@FileName", strAttFileName, 0, 0)
-                                rf.AddParameter("@Type", "attachment", 0, 0)
+                                d.AddParameter("@SourceProjectKey", 0L, 0, 0)
+                                d.AddParameter("@DestProjectKey", projectKey, 0, 0)
+                                d.AddParameter("@DestPath", destPath, 0, 0)
+                                d.AddParameter("@FileName", strAttFileName, 0, 0)
+                                d.AddParameter("@Type", "attachment", 0, 0)
                                 ' The size recorded is the one stored on the attachment row.
-                                rf.AddParameter("@FileSize", GALTEVIO.Framework.rf.OverrideNull(drv.Item("Size")), 0, 0)
-                                rf.ExecNonQuery("sptWebDavFileHistoryUpdateFileSize")
+                                d.AddParameter("@FileSize", u.OverrideNull(drv.Item("Size")), 0, 0)
+                                d.ExecNonQuery("sptWebDavFileHistoryUpdateFileSize")
                             Else
-                                strDestPath = GALTEVIO.Framework.rf.GetAppSetting("FileRoot")
+                                strDestPath = u.GetAppSetting("FileRoot")
                                 If Not strDestPath.EndsWith("\") Then
                                     strDestPath &= "\"
                                 End If
                                 strDestPath &= companyKey & "\Attachments\"
-                                strDestPath &= lngAttOriginalKey & "." & GALTEVIO.Framework.rf.FileExtension(strAttFileName)
+                                strDestPath &= lngAttOriginalKey & "." & u.FileExtension(strAttFileName)
                             End If
                         End If
                     End If
@@ -273,8 +273,8 @@ Partial Public Class Setup
 
                         htTarget.Clear()
                         For Each objWebDAVFile As ASObject In arySource
-                            If GALTEVIO.Framework.rf.OverrideBlank(objWebDAVFile.Item("Type")) = "resource" Then
-                                strAttFileName = GALTEVIO.Framework.rf.OverrideBlank(objWebDAVFile.Item("Name")).ToLower
+                            If u.OverrideBlank(objWebDAVFile.Item("Type")) = "resource" Then
+                                strAttFileName = u.OverrideBlank(objWebDAVFile.Item("Name")).ToLower
                                 If Not htTarget.Contains(strAttFileName) Then
                                     htTarget.Add(strAttFileName, strAttFileName)
                                 End If
@@ -282,8 +282,8 @@ Partial Public Class Setup
                         Next
 
                         For Each drv In dvList
-                            strAttFileName = GALTEVIO.Framework.rf.OverrideNull(drv.Item("FileName"))
-                            lngAttOriginalKey = GALTEVIO.Framework.rf.OverrideNull(drv.Item("AttachmentKey"), 0)
+                            strAttFileName = u.OverrideNull(drv.Item("FileName"))
+                            lngAttOriginalKey = u.OverrideNull(drv.Item("AttachmentKey"), 0)
                             ' The same key filter as the first pass is applied again, so the check
                             ' only considers rows that were meant to be copied.
                             If lngAttOriginalKey = attKey And attKey > 0 Or attKey = 0 Then
@@ -295,20 +295,20 @@ Partial Public Class Setup
                                             ' InStr returns the match position, and any nonzero
                                             ' position counts as True here.
                                             If InStr(fileString, "|" & lngAttOriginalKey & "|") Then
-                                                objWebDAV.copyAttachmentToProject(GALTEVIO.Framework.rf.OverrideNull(drv.Item("Path")), strAttFileName, "", destPath)
+                                                objWebDAV.copyAttachmentToProject(u.OverrideNull(drv.Item("Path")), strAttFileName, "", destPath)
                                             End If
                                         Else
-                                            objWebDAV.copyAttachmentToProject(GALTEVIO.Framework.rf.OverrideNull(drv.Item("Path")), strAttFileName, "", destPath)
+                                            objWebDAV.copyAttachmentToProject(u.OverrideNull(drv.Item("Path")), strAttFileName, "", destPath)
                                         End If
                                         'update the activity file history
-                                        rf.RemoveParameters(False)
-                                        rf.AddParameter("@SourceProjectKey", 0L, 0, 0)
-                                        rf.AddParameter("@DestProjectKey", projectKey, 0, 0)
-                                        rf.AddParameter("@DestPath", destPath, 0, 0)
-                                        rf.AddParameter("@FileName", strAttFileName, 0, 0)
-                                        rf.AddParameter("@Type", "attachment", 0, 0)
-                                        rf.AddParameter("@FileSize", GALTEVIO.Framework.rf.OverrideNull(drv.Item("Size")), 0, 0)
-                                        rf.ExecNonQuery("sptWebDavFileHistoryUpdateFileSize")
+                                        d.RemoveParameters(False)
+                                        d.AddParameter("@SourceProjectKey", 0L, 0, 0)
+                                        d.AddParameter("@DestProjectKey", projectKey, 0, 0)
+                                        d.AddParameter("@DestPath", destPath, 0, 0)
+                                        d.AddParameter("@FileName", strAttFileName, 0, 0)
+                                        d.AddParameter("@Type", "attachment", 0, 0)
+                                        d.AddParameter("@FileSize", u.OverrideNull(drv.Item("Size")), 0, 0)
+                                        d.ExecNonQuery("sptWebDavFileHistoryUpdateFileSize")
                                     Else
                                         appendError("Request file: " & strAttFileName & " could not be copied to project", "row", "", "")
                                     End If

@@ -57,7 +57,7 @@ Partial Public Class Setup
     Private Sub notifyUsersOfChanges(ByVal projectKey As Long, ByVal notifyChangedVals As ArrayList)
 
 
-        Projects.notifyUsersOfChanges(companyKey, userKey, userEmail, projectKey, notifyChangedVals)
+        f.notifyUsersOfChanges(companyKey, userKey, userEmail, projectKey, notifyChangedVals)
 
     End Sub
 
@@ -111,7 +111,7 @@ Partial Public Class Setup
                 Dim desc As String = String.Empty
                 'Log Event
                 Dim projectRow As DataRow
-                projectRow = Projects.GetProjectRow(newKey)
+                projectRow = f.GetProjectRow(newKey)
                 '-----------------------------------------------------
                 'Start of Custom Field Update
                 '-----------------------------------------------------
@@ -191,7 +191,7 @@ Partial Public Class Setup
                 Dim desc As String = String.Empty
                 'Log Event
                 Dim projectRow As DataRow
-                projectRow = Projects.GetProjectRow(newKey)
+                projectRow = f.GetProjectRow(newKey)
                 '-----------------------------------------------------
                 'Start of Custom Field Update
                 '-----------------------------------------------------

@@ -37,22 +37,22 @@ Namespace WJAPP.Modules.Projects
                 GALTEVIO.Framework.WebDAVUtils.initWebdav(companyKey, userKey, data, 0)
             End If
 
-            Dim avalaraEnabled = overrideBlank(appSession.getPreference(companyKey, "AvalaraEnabled"), 0)
+            Dim avalaraEnabled = overrideBlank(f.GetPreference(companyKey, "AvalaraEnabled"), 0)
             Dim avalaraDisableAutoCalculate As Boolean = False
             Dim salesTaxes As ASObject = New ASObject()
             Dim taxAmount As Double = 0.0
 
             If avalaraEnabled Then
-                avalaraDisableAutoCalculate = overrideBlank(appSession.getPreference(companyKey, "AvalaraDisableAutoCalculate"), False)
+                avalaraDisableAutoCalculate = overrideBlank(f.GetPreference(companyKey, "AvalaraDisableAutoCalculate"), False)
             End If
 
-            ds.RemoveParameters()
-            ds.AddParameter("@CompanyKey", companyKey)
-            ds.AddParameter("@EstimateKey", estimateKey)
-            ds.AddParameter("@ProjectKey", projectKey)
-            ds.AddParameter("@CampaignKey", campaignKey)
-            ds.AddParameter("@LeadKey", leadKey)
-            Dim dsData As DataSet = ds.ExecuteDataset("sptEstimateGetAllDetails")
+            d.RemoveParameters()
+            d.AddParameter("@CompanyKey", companyKey)
+            d.AddParameter("@EstimateKey", estimateKey)
+            d.AddParameter("@ProjectKey", projectKey)
+            d.AddParameter("@CampaignKey", campaignKey)
+            d.AddParameter("@LeadKey", leadKey)
+            Dim dsData As DataSet = d.ExecuteDataset("sptEstimateGetAllDetails")
             ' This expects at least one row in the first result set. An empty result throws here
             ' before any response is built.
             Dim dtData As DataRow = dsData.Tables(0).Rows(0)
@@ -81,20 +81,20 @@ Namespace WJAPP.Modules.Projects
             data.Add("estimateTaskLaborTitle", dsData.Tables(16))
             data.Add("estimateTitle", dsData.Tables(17))
             data.Add("segmentTitleCartesianProduct", dsData.Tables(18))
-            ds.RemoveParameters()
-            ds.AddParameter("@EstimateKey", estimateKey)
-            ds.AddParameter("@TaskKey", 0)
-            ds.AddParameter("@CampaignSegmentKey", 0)
-            Dim dtLaborDetail As DataTable = ds.ExecuteDataTable("sptEstimateTaskLaborGetDetail")
+            d.RemoveParameters()
+            d.AddParameter("@EstimateKey", estimateKey)
+            d.AddParameter("@TaskKey", 0)
+            d.AddParameter("@CampaignSegmentKey", 0)
+            Dim dtLaborDetail As DataTable = d.ExecuteDataTable("sptEstimateTaskLaborGetDetail")
 
             data.Add("estimateTaskLaborDetail", dtLaborDetail)
 
             'These are needed when adding labor items from the Add Labor popup
-            ds.RemoveParameters()
+            d.RemoveParameters()
             ' The project comes from the ProjectKey on the loaded estimate, not from the request
             ' parameter.
-            ds.AddParameter("@ProjectKey", estimateData("ProjectKey"))
-            data("project") = ds.ExecuteASObject("sptProjectGet")
+            d.AddParameter("@ProjectKey", estimateData("ProjectKey"))
+            data("project") = d.ExecuteASObject("sptProjectGet")
 
             data("calculatedByAvalara") = False
 
@@ -102,10 +102,10 @@ Namespace WJAPP.Modules.Projects
             ' attachments key is left out of the response.
             If estimateKey > 0 Then
                 'Add Attachments datatable
-                ds.RemoveParameters()
-                ds.AddParameter("@AssociatedEntity", "tEstimate")
-                ds.AddParameter("@EntityKey", estimateKey)
-                data.Add("attachments", ds.ExecuteDataTable("sptAttachmentGetEntityList"))
+                d.RemoveParameters()
+                d.AddParameter("@AssociatedEntity", "tEstimate")
+                d.AddParameter("@EntityKey", estimateKey)
+                data.Add("attachments", d.ExecuteDataTable("sptAttachmentGetEntityList"))
             End If
 
             If avalaraEnabled Then
@@ -144,7 +144,7 @@ Namespace WJAPP.Modules.Projects
             Dim logkey As String = ""
             If estimateData IsNot Nothing Then
                 logkey = overrideBlank(estimateData("EstimateNumber"), "Estimate") & " " & overrideBlank(estimateData("EstimateName"), "")
-                appSession.logAppHistory(companyKey, userKey, "Billing", "projects.estimates.edit", overrideBlank(parms("EstimateKey"), 0), logkey, "", "i-billing", False, "")
+                f.logAppHistory(companyKey, userKey, "Billing", "projects.estimates.edit", overrideBlank(parms("EstimateKey"), 0), logkey, "", "i-billing", False, "")
             End If
             data.Add("estimate", estimateData)
 
@@ -161,11 +161,11 @@ Namespace WJAPP.Modules.Projects
             Dim GLCompanyKey, ClientKey As Long
 
             If overrideBlank(campaignKey, 0) > 0 Then
-                Dim Campaign As ASObject = getASObjectFromDataRow(appSession.GetCampaignRow(campaignKey))
+                Dim Campaign As ASObject = getASObjectFromDataRow(f.GetCampaignRow(campaignKey))
                 GLCompanyKey = overrideBlank(Campaign("GLCompanyKey"), 0)
                 ClientKey = overrideBlank(Campaign("ClientKey"), 0)
             ElseIf overrideBlank(projectKey, 0) > 0 Then
-                Dim project As ASObject = getASObjectFromDataRow(appSession.GetProjectRow(projectKey))
+                Dim project As ASObject = getASObjectFromDataRow(f.GetProjectRow(projectKey))
                 GLCompanyKey = overrideBlank(project("GLCompanyKey"), 0)
                 ClientKey = overrideBlank(project("ClientKey"), 0)
             Else
@@ -173,8 +173,8 @@ Namespace WJAPP.Modules.Projects
             End If
 
 
-            Dim FromAddress As ASObject = appSession.GetCompanyAddress(GLCompanyKey, companyKey)
-            Dim ToAddress As ASObject = appSession.GetClientAddress(ClientKey, estimateAddressKey)
+            Dim FromAddress As ASObject = f.GetCompanyAddress(GLCompanyKey, companyKey)
+            Dim ToAddress As ASObject = f.GetClientAddress(ClientKey, estimateAddressKey)
 
             Addresses.Add("FromAddress", FromAddress)
             Addresses.Add("ToAddress", ToAddress)
@@ -196,26 +196,26 @@ Namespace WJAPP.Modules.Projects
             Dim manualLines As ArrayList = New ArrayList
             Dim invoiceItem As ASObject
 
-            Dim estimateRow As DataRow = appSession.GetEstimateRow(targetEstimateKey)
+            Dim estimateRow As DataRow = f.GetEstimateRow(targetEstimateKey)
 
             ' The estimate's owner is resolved as campaign first, then project, then lead. If none
             ' is set, GLCompanyKey and ClientKey stay 0.
             If overrideBlank(estimateRow("CampaignKey"), 0) > 0 Then
-                Dim Campaign As ASObject = getASObjectFromDataRow(appSession.GetCampaignRow(estimateRow("CampaignKey")))
+                Dim Campaign As ASObject = getASObjectFromDataRow(f.GetCampaignRow(estimateRow("CampaignKey")))
                 GLCompanyKey = overrideBlank(Campaign("GLCompanyKey"), 0)
                 ClientKey = overrideBlank(Campaign("ClientKey"), 0)
             ElseIf overrideBlank(estimateRow("ProjectKey"), 0) > 0 Then
-                Dim project As ASObject = getASObjectFromDataRow(appSession.GetProjectRow(estimateRow("ProjectKey")))
+                Dim project As ASObject = getASObjectFromDataRow(f.GetProjectRow(estimateRow("ProjectKey")))
                 GLCompanyKey = overrideBlank(project("GLCompanyKey"), 0)
                 ClientKey = overrideBlank(project("ClientKey"), 0)
             ElseIf overrideBlank(estimateRow("LeadKey"), 0) > 0 Then
-                Dim lead As ASObject = getASObjectFromDataRow(appSession.GetLeadRow(estimateRow("LeadKey")))
+                Dim lead As ASObject = getASObjectFromDataRow(f.GetLeadRow(estimateRow("LeadKey")))
                 GLCompanyKey = overrideBlank(lead("GLCompanyKey"), 0)
                 ClientKey = overrideBlank(lead("ClientKey"), 0)
             End If
 
             ' Tax exemption is read from the company row found by ClientKey.
-            Dim myCompany As ASObject = getASObjectFromDataRow(appSession.GetCompanyRow(ClientKey))
+            Dim myCompany As ASObject = getASObjectFromDataRow(f.GetCompanyRow(ClientKey))
 
             avalaraTransaction.Add("data", New ASObject())
 
@@ -232,21 +232,21 @@ Namespace WJAPP.Modules.Projects
             For i = 0 To LaborTransactions.Rows.Count - 1 Step 1
                 Dim laborItem As DataRow = LaborTransactions.Rows(i)
 
-                ds.RemoveParameters()
-                ds.AddParameter("@ClientKey", ClientKey)
-                ds.AddParameter("@CampaignKey", overrideBlank(estimateRow("CampaignKey"), 0))
-                ds.AddParameter("@ProjectKey", overrideBlank(estimateRow("ProjectKey"), 0))
+                d.RemoveParameters()
+                d.AddParameter("@ClientKey", ClientKey)
+                d.AddParameter("@CampaignKey", overrideBlank(estimateRow("CampaignKey"), 0))
+                d.AddParameter("@ProjectKey", overrideBlank(estimateRow("ProjectKey"), 0))
 
                 ' TaskKey is passed only when the source table has that column. Otherwise the
                 ' hierarchy lookup runs without a task.
                 If laborItem.Table.Columns.Contains("TaskKey") Then
-                    ds.AddParameter("@TaskKey", overrideBlank(laborItem("TaskKey"), 0))
+                    d.AddParameter("@TaskKey", overrideBlank(laborItem("TaskKey"), 0))
                 End If
 
-                ds.AddParameter("@Entity", "tService")
-                ds.AddParameter("@EntityKey", overrideBlank(laborItem("ServiceKey"), 0))
+                d.AddParameter("@Entity", "tService")
+                d.AddParameter("@EntityKey", overrideBlank(laborItem("ServiceKey"), 0))
 
-                taxCodeData = ds.ExecuteDataRow("sptAvalaraTaxCodeGetHierarchy")
+                taxCodeData = d.ExecuteDataRow("sptAvalaraTaxCodeGetHierarchy")
 
                 Dim AvalaraTaxCode As String = overrideBlank(taxCodeData("AvalaraTaxCode"), "")
                 ' If the hierarchy returns no level, it falls back to the service itself, so Ref1
@@ -284,19 +284,19 @@ Namespace WJAPP.Modules.Projects
             For j = 0 To ExpenseTransactions.Rows.Count - 1
                 Dim expenseItem As DataRow = ExpenseTransactions.Rows(j)
 
-                ds.RemoveParameters()
-                ds.AddParameter("@ClientKey", ClientKey)
-                ds.AddParameter("@CampaignKey", overrideBlank(estimateRow("CampaignKey"), 0))
-                ds.AddParameter("@ProjectKey", overrideBlank(estimateRow("ProjectKey"), 0))
+                d.RemoveParameters()
+                d.AddParameter("@ClientKey", ClientKey)
+                d.AddParameter("@CampaignKey", overrideBlank(estimateRow("CampaignKey"), 0))
+                d.AddParameter("@ProjectKey", overrideBlank(estimateRow("ProjectKey"), 0))
 
                 If expenseItem.Table.Columns.Contains("TaskKey") Then
-                    ds.AddParameter("@TaskKey", overrideBlank(expenseItem("TaskKey"), 0))
+                    d.AddParameter("@TaskKey", overrideBlank(expenseItem("TaskKey"), 0))
                 End If
 
-                ds.AddParameter("@Entity", "tItem")
-                ds.AddParameter("@EntityKey", overrideBlank(expenseItem("ItemKey"), 0))
+                d.AddParameter("@Entity", "tItem")
+                d.AddParameter("@EntityKey", overrideBlank(expenseItem("ItemKey"), 0))
 
-                taxCodeData = ds.ExecuteDataRow("sptAvalaraTaxCodeGetHierarchy")
+                taxCodeData = d.ExecuteDataRow("sptAvalaraTaxCodeGetHierarchy")
 
                 Dim AvalaraTaxCode As String = overrideBlank(taxCodeData("AvalaraTaxCode"), "")
                 ' Same fallback as for labor: the level defaults to the item and its key.

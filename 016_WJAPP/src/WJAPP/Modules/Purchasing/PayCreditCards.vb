@@ -75,7 +75,7 @@ Namespace WJAPP.Modules.Purchasing
                         If homeCurrency.Rows.Count > 0 Then
                             dt.Rows.Add(homeCurrency.Rows(0)("CurrencyID"), homeCurrency.Rows(0)("Description"))
                         End If
-                        data("lists").Add(lists(lookup), LookupUtils.packageLookupList(dt, "Description", "CurrencyID"))
+                        data("lists").Add(lists(lookup), WJAPP.Framework.LookupUtils.packageLookupList(dt, "Description", "CurrencyID"))
                     Else
                         data("lists").Add(lists(lookup), dt) 'This list does not need special packaging, add the key & dataTable
                     End If

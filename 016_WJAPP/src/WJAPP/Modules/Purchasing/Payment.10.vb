@@ -47,7 +47,7 @@ Namespace WJAPP.Modules.Purchasing
                     Dim tokenRequest As ASObject = New ASObject()
                     tokenRequest.Add("username", userName)
                     tokenRequest.Add("password", u.Decrypt(pass, True, True))
-                    Dim tokenJson As String = HTTPService.Send(url, jsonSer.SerializeASObject(tokenRequest, timeFormat), HTTPService.HTTPMethod.POST, accept)
+                    Dim tokenJson As String = HTTPService.Send(url, jsonSer.SerializeASObject(tokenRequest, timeFormat), HTTPService.HTTPMethod.HTTP_POST, accept)
                     Dim index As ASObject = jsonSer.DeserializeObject(tokenJson)
 
                     msCachedToken = index.Item("token")

@@ -63,7 +63,7 @@ Partial Public Class Payment : Inherits RemoteObjectHandler : Implements IValida
                     Dim invoice As ASObject = invoices(idx)
                     Dim ko As New ASObject
                     ko.Add("OldKey", u.OverrideBlank(invoice("PaymentDetailKey")))
-                    invoice("PaymentKey") = u.OverrideBlank(paymentKey, Nothing, "")
+                    invoice("PaymentKey") = u.OverrideBlank(paymentKey, 0L, "")
                     paymentDetailKey = u.OverrideBlank(updatePaymentDetail(invoice), 0, "")
                     ko.Add("NewKey", paymentDetailKey)
                     keyMap.Add(ko)
@@ -79,7 +79,7 @@ Partial Public Class Payment : Inherits RemoteObjectHandler : Implements IValida
                     Dim ccCharge As ASObject = ccCharges(idx)
                     Dim ko As New ASObject
                     ko.Add("OldKey", u.OverrideBlank(ccCharge("PaymentDetailKey")))
-                    ccCharge("PaymentKey") = u.OverrideBlank(paymentKey, Nothing, "")
+                    ccCharge("PaymentKey") = u.OverrideBlank(paymentKey, 0L, "")
                     paymentDetailKey = u.OverrideBlank(updatePaymentDetail(ccCharge), 0, "")
                     ko.Add("NewKey", paymentDetailKey)
                     keyMap.Add(ko)
@@ -95,7 +95,7 @@ Partial Public Class Payment : Inherits RemoteObjectHandler : Implements IValida
                     Dim expense As ASObject = expenses(idx)
                     Dim ko As New ASObject
                     ko.Add("OldKey", u.OverrideBlank(expense("PaymentDetailKey")))
-                    expense("PaymentKey") = u.OverrideBlank(paymentKey, Nothing, "")
+                    expense("PaymentKey") = u.OverrideBlank(paymentKey, 0L, "")
                     paymentDetailKey = u.OverrideBlank(insertExpenseDetail(expense), 0, "")
                     ko.Add("NewKey", paymentDetailKey)
                     keyMap.Add(ko)
@@ -241,7 +241,7 @@ Partial Public Class Payment : Inherits RemoteObjectHandler : Implements IValida
             db.AddParameter("@CashAmount", SqlDbType.Money, , u.OverrideBlank(val("CashAmount"), 0.0#, ""))
             db.AddParameter("@GLCExchangeRate", SqlDbType.Decimal, , u.OverrideBlank(val("GLCExchangeRate"), 1.0#, "", 6), 24, 7)
             db.AddParameter("@CashGLCExchangeRate", SqlDbType.Decimal, , u.OverrideBlank(val("CashGLCExchangeRate"), 1.0#, "", 6), 24, 7)
-            db.AddParameter("@PaymentType", SqlDbType.Int, , Payment.PaymentType.Checking)
+            db.AddParameter("@PaymentType", SqlDbType.Int, 0, Payment.PaymentType.Checking)
             db.AddParameter("@CreatedDate", Now.ToUniversalTime)
             db.AddParameter("@CreatedByKey", SqlDbType.Int, , userKey)
             db.ExecNonQuery("sptPaymentUpdate")

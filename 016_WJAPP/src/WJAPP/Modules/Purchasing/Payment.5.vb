@@ -7,6 +7,21 @@ Namespace WJAPP.Modules.Purchasing
     Partial Public Class Payment
         Inherits GALTEVIO.Framework.RemoteObjectHandler
         Implements GALTEVIO.Framework.IValidation
+        Private ReadOnly Property ds As GALTEVIO.Framework.DAL
+            Get
+                Return d
+            End Get
+        End Property
+        Private ReadOnly Property app As GALTEVIO.Framework.Functions
+            Get
+                Return f
+            End Get
+        End Property
+        Private ReadOnly Property evt As GALTEVIO.Framework.Functions
+            Get
+                Return f
+            End Get
+        End Property
 
 #Region "Methods"
 

@@ -170,7 +170,7 @@ Partial Public Class Payment
 			' This uses the same ACH-[first key]-[key] format as the file step, so both numbers
 			' match only when the same keys are passed in the same order.
 			Dim newCheckNumber As String = "ACH-" & firstKey & "-" & key
-			sql = "UPDATE tPayment SET CheckNumberTemp = '" & newCheckNumber & "' , CheckNumber = '" & newCheckNumber & "' , PaymentType = " & ePaymentType.ACH & " WHERE PaymentKey IN (" & key & ") AND CompanyKey = " & companyKey
+			sql = "UPDATE tPayment SET CheckNumberTemp = '" & newCheckNumber & "' , CheckNumber = '" & newCheckNumber & "' , PaymentType = " & PaymentType.ACH & " WHERE PaymentKey IN (" & key & ") AND CompanyKey = " & companyKey
 			d.RemoveParameters()
 			d.ExecNonQuery(CommandType.Text, sql, True)
 
@@ -301,7 +301,7 @@ Partial Public Class Payment
                     payment = Long.Parse(key)
 
                     Dim newCheckNumber As String = "ACH-" & firstKey & "-" & key
-                    sql = "UPDATE tPayment SET CheckNumberTemp = '" & newCheckNumber & "' , CheckNumber = '" & newCheckNumber & "' , PaymentType = " & ePaymentType.ACH & " WHERE PaymentKey IN (" & key & ") AND CompanyKey = " & companyKey
+                    sql = "UPDATE tPayment SET CheckNumberTemp = '" & newCheckNumber & "' , CheckNumber = '" & newCheckNumber & "' , PaymentType = " & PaymentType.ACH & " WHERE PaymentKey IN (" & key & ") AND CompanyKey = " & companyKey
                     d.RemoveParameters()
                     d.ExecNonQuery(CommandType.Text, sql, True)
 

@@ -127,7 +127,7 @@ Partial Public Class Payment
 
         Try
 
-            response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url, "", HTTPService.HTTPMethod.GET, contentType, authHeader, False, "", "", False, True, True, True, checkCSIFailure, "")))
+            response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url, "", HTTPService.HTTPMethod.HTTP_GET, contentType, authHeader, False, "", "", False, True, True, True, checkCSIFailure, "")))
 
             For Each obj As Object In response("array")
                 Dim vcardCompany As New ASObject
@@ -236,7 +236,7 @@ Partial Public Class Payment
                     u.logDebug(url & vCardBatchID.ToString & "/transactions")
                     u.logDebug(jsonSer.SerializeASObject(payment, timeFormat))
 
-                    response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url & vCardBatchID & "/transactions", jsonSer.SerializeASObject(payment, timeFormat), HTTPService.HTTPMethod.POST, contentType, headerString, splitHeader, "", "", False, True, True, True, True, "")))
+                    response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url & vCardBatchID & "/transactions", jsonSer.SerializeASObject(payment, timeFormat), HTTPService.HTTPMethod.HTTP_POST, contentType, headerString, splitHeader, "", "", False, True, True, True, True, "")))
 
                     Dim sql = "UPDATE tPayment SET VCardBatchID = " & vCardBatchID & ", CheckNumber = CheckNumberTemp, VCardCompanyID = @VCardCompanyID, VCardCompanyName = @VCardCompanyName WHERE PaymentKey = " & paymentKey
 
@@ -328,14 +328,14 @@ Partial Public Class Payment
                     End If
 
                     ' ---- Http Delete not available in IPWorks --------
-                    response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url & batchId & "/transactions", "", HTTPService.HTTPMethod.GET, conType, authString, seperateheader, "", "", False, True, True, True, True, "")))
+                    response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url & batchId & "/transactions", "", HTTPService.HTTPMethod.HTTP_GET, conType, authString, seperateheader, "", "", False, True, True, True, True, "")))
 
                     ' Every transaction in the batch whose checkNumber equals the payment's is
                     ' disabled. Matching is by check number, not by transaction ID.
                     For Each obj As Object In response("array")
                         If payment("checkNumber") = obj("checkNumber") Then
                             obj("enabled") = False
-                            HTTPService.Send(url & batchId & "/transactions/" & obj("id"), jsonSer.SerializeASObject(obj, timeFormat), HTTPService.HTTPMethod.PUT, conType, authString, seperateheader, "", "", False, True, True, True, True, "")
+                            HTTPService.Send(url & batchId & "/transactions/" & obj("id"), jsonSer.SerializeASObject(obj, timeFormat), HTTPService.HTTPMethod.HTTP_PUT, conType, authString, seperateheader, "", "", False, True, True, True, True, "")
                         End If
                     Next
 
@@ -415,7 +415,7 @@ Partial Public Class Payment
 
                 Try
 
-                    response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url & batchId & "/publish", "", HTTPService.HTTPMethod.POST, conType, authString, seperateheader, "", "", False, True, True, True, True, "")))
+                    response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url & batchId & "/publish", "", HTTPService.HTTPMethod.HTTP_POST, conType, authString, seperateheader, "", "", False, True, True, True, True, "")))
 
                     ' Errors returned in a normal response are reported, but the batch is still
                     ' marked published below.
@@ -457,7 +457,7 @@ Partial Public Class Payment
 
                 d.RemoveParameters(False)
                 ' This marks every payment carrying this batch ID, whatever its company key.
-                d.ExecNonQuery(CommandType.Text, "UPDATE tPayment SET VCardPublished = 1, PaymentType = " & CStr(MELVOTRO.Enumerations.PaymentType.VirtualCard) & " WHERE VCardBatchID = " & batchId, True)
+                d.ExecNonQuery(CommandType.Text, "UPDATE tPayment SET VCardPublished = 1, PaymentType = " & CStr(PaymentType.VCard) & " WHERE VCardBatchID = " & batchId, True)
 
                 f.LogEvent(userKey, "VCard", 0, "Publish", 0, "Published VCard BatchID " & batchId.ToString, "", "", 0)
 
@@ -500,7 +500,7 @@ Partial Public Class Payment
 
             If batchId = 0 Then
                 Try
-                    response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url, "", HTTPService.HTTPMethod.POST, contentType, headerString, splitHeader, "", "", False, True, True, True, True, "")))
+                    response = jsonSer.DeserializeObject(CStr(HTTPService.Send(url, "", HTTPService.HTTPMethod.HTTP_POST, contentType, headerString, splitHeader, "", "", False, True, True, True, True, "")))
 
                     batchId = response("id")
 
@@ -512,7 +512,7 @@ Partial Public Class Payment
                     ' The batch is created by the POST and then set to IN_PROCESS with the
                     ' customer ID by this PUT. If the PUT throws, the method still returns -1,
                     ' although the provider already holds the new batch.
-                    HTTPService.Send(url + batchId.ToString(), jsonSer.SerializeASObject(obj, timeFormat), HTTPService.HTTPMethod.PUT, contentType, headerString, splitHeader, "", "", False, True, True, True, True, "")
+                    HTTPService.Send(url + batchId.ToString(), jsonSer.SerializeASObject(obj, timeFormat), HTTPService.HTTPMethod.HTTP_PUT, contentType, headerString, splitHeader, "", "", False, True, True, True, True, "")
 
                     f.LogEvent(userKey, "VCard", 0, "Create", 0, "Created VCard BatchID " & batchId.ToString, "", "", 0)
 

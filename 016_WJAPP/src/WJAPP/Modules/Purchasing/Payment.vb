@@ -8,6 +8,10 @@ Namespace WJAPP.Modules.Purchasing
 
 #Region "DBSession, JsonSerializer, session settings and date format"
         Private s As New DBSession
+        ' The spTodayPurchasingOpenItems list of checks waiting to print (PurchasingToday's OpenItemQuery.PrintChecks).
+        Private Enum ListEnum
+            checkingCashAsset = 1
+        End Enum
         Private jsonSer As New WJsonSerializer
 
         Dim msSession As String = ""

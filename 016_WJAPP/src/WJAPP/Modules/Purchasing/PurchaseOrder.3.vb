@@ -52,7 +52,7 @@ Partial Public Class PurchaseOrder
         Dim purchaseOrderKey = u.OverrideBlank(parms("PurchaseOrderKey"), 0L)
         Dim purchaseOrderData = DirectCast(parms("purchaseOrder"), ASObject)
 
-        Dim la As New WJAPP.Modules.LoggedActivity
+        Dim la As New GALTEVIO.Framework.Functions
 
         Dim invnum As String = u.OverrideBlank(purchaseOrderData("InvoiceNumber"), "")
         Dim strvendorid As String = u.OverrideBlank(purchaseOrderData("VendorID"), "")

@@ -66,7 +66,7 @@ Namespace WJAPP.Modules.Purchasing
 			Dim comments As String = ""
 			Dim sqlCreateTempTable As String
 			Dim estimateName As String = ""
-			Dim prefRow As DataRow = db.GetPreferenceRow(companyKey)
+			Dim prefRow As DataRow = f.GetPreferenceRow(companyKey)
 			If prefRow IsNot Nothing Then
 				' A POCheckBudget of 1 turns on the project budget check below. Without a
 				' preference row it stays 0 and no check runs.
@@ -391,7 +391,7 @@ Namespace WJAPP.Modules.Purchasing
 						For Each dr3 As Object In dvTemp
 							estimateKey = u.OverrideNull(dr3("EstimateKey"), 0)
 						Next
-						Dim row As DataRow = db.GetEstimateRow(estimateKey)
+						Dim row As DataRow = f.GetEstimateRow(estimateKey)
 						If row IsNot Nothing Then
 							estimateName = u.OverrideNull(row.Item("EstimateName"), "")
 						End If
@@ -518,7 +518,7 @@ Namespace WJAPP.Modules.Purchasing
 						comments &= " was inserted"
 					End If
 
-					db.LogEvent(companyKey, userKey, getOrderType(u.OverrideBlank(data.Item("POKind"), 0)), key, "Inserted", u.OverrideBlank(data.Item("ProjectKey"), 0), comments, u.OverrideBlank(data.Item("PurchaseOrderNumber")), u.OverrideBlank(data.Item("VendorID"), ""), 0)
+					f.LogEvent(companyKey, userKey, getOrderType(u.OverrideBlank(data.Item("POKind"), 0)), key, "Inserted", u.OverrideBlank(data.Item("ProjectKey"), 0), comments, u.OverrideBlank(data.Item("PurchaseOrderNumber")), u.OverrideBlank(data.Item("VendorID"), ""), 0)
 					POUpdatedRTN(key)
 					If u.OverrideBlank(data.Item("ProjectKey"), 0) > 0 Then
 						' Budget warnings are returned only for orders tied to a project.

@@ -44,7 +44,7 @@ Partial Public Class PurchaseOrder
             End If
         End If
 
-        Dim drPref As DataRow = br.GetPreferenceRow(companyKey)
+        Dim drPref As DataRow = f.GetPreferenceRow(companyKey)
         If Not drPref Is Nothing Then
             POCheckBudget = form.OverrideNull(drPref("POCheckBudget"), 0)
         End If

@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="WJAPP.EmailDesigns.client_invoice_approval" %>

@@ -1,0 +1,1 @@
+<%@ Application Inherits="WJAPP.Global" Language="C#" %>

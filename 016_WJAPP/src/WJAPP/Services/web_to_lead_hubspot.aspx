@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="WJAPP.Services.web_to_lead_hubspot" %>

@@ -1,0 +1,45 @@
+Imports System.IO
+Imports System.Net
+
+' Utilities members the WJAPP (016) pages call.
+Partial Public Class Utilities
+
+    ''' <summary>
+    ''' httpPostXML with request headers (the hook feed passes the API tokens this way). A GET sends no body.
+    ''' </summary>
+    Public Function httpPostXMLWithHeaders(ByVal endPoint As String, ByVal postData As String, ByVal timeout As Long, ByVal postType As String, ByVal contentType As String, ByVal headers As IDictionary) As String
+        Try
+            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls Or SecurityProtocolType.Tls12
+            Dim request As HttpWebRequest = CType(WebRequest.Create(endPoint), HttpWebRequest)
+            request.ContentType = contentType
+            request.Method = postType
+            request.Timeout = CInt(timeout)
+            If headers IsNot Nothing Then
+                For Each key As Object In headers.Keys
+                    request.Headers(CStr(key)) = CStr(headers(key))
+                Next
+            End If
+            If Not String.Equals(postType, "GET", StringComparison.OrdinalIgnoreCase) Then
+                Dim bytes() As Byte = Text.Encoding.UTF8.GetBytes(postData)
+                request.ContentLength = bytes.Length
+                Using requestStream As Stream = request.GetRequestStream
+                    requestStream.Write(bytes, 0, bytes.Length)
+                End Using
+            End If
+            Using sr As New StreamReader(request.GetResponse.GetResponseStream(), Text.Encoding.UTF8)
+                Return sr.ReadToEnd()
+            End Using
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A project's billing method key (the values of WJAPP's Projects.Setup.BillingMethodName).
+    ''' </summary>
+    Public Enum BillingMethodKey
+        TimeMaterial = 1
+        FixedFee = 2
+    End Enum
+
+End Class

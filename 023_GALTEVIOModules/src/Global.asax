@@ -1,0 +1,1 @@
+<%@ Application Inherits="GALTEVIO.Global" Language="C#" %>

@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="GALTEVIO.Modules.Media.line_adjustment_io_pu" %>

@@ -1,0 +1,5 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="GALTEVIO.Modules.Mobile.Time.copytimesheet" %>
+<%@ Register TagPrefix="uc" TagName="header" Src="../header.ascx" %>
+<form id="Form1" runat="server">
+  <uc:header ID="MobileHeader" runat="server" />
+</form>

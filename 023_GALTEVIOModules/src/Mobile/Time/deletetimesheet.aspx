@@ -1,0 +1,6 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="GALTEVIO.Modules.Mobile.Time.deletetimesheet" %>
+<%@ Register TagPrefix="uc" TagName="header" Src="../header.ascx" %>
+<form id="Form1" runat="server">
+  <uc:header ID="MobileHeader" runat="server" />
+  <table id="tblTime" runat="server"></table>
+</form>

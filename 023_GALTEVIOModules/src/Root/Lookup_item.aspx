@@ -1,0 +1,6 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="GALTEVIO.Modules.Root.lookup_item" %>
+<%@ Register TagPrefix="wj" Namespace="GALTEVIO.Framework.Controls" Assembly="GALTEVIO.Modules" %>
+<form runat="server">
+  <wj:DataGrid ID="PageList" runat="server" />
+  <wj:DataGrid ID="PageFullList" runat="server" />
+</form>

@@ -1,0 +1,78 @@
+Imports System.IO
+Imports System.Web
+
+''' <summary>The JSON gateway Data.ashx: how it reads c/m and the parameters, and the dispatch gate in front of the handlers.</summary>
+Public Class ApiTests
+
+    ''' <summary>Data.ashx with access to its parameter reader.</summary>
+    Private Class Gateway
+        Inherits WJAPP.Framework.Data
+        Public Function ReadParams() As com.TheSilentGroup.Fluorine.ASObject
+            Return getRequestParams()
+        End Function
+        ''' <summary>Hands the page the request as Mono's Page keeps it when it serves one (its full pipeline needs a hosted site).</summary>
+        Public Sub Attach(context As HttpContext)
+            For Each name In {"_context", "_request", "_response", "_application"}
+                Dim field = GetType(System.Web.UI.Page).GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                Dim value As Object = If(name = "_context", context, If(name = "_request", context.Request, If(name = "_response", CObj(context.Response), context.Application)))
+                If field IsNot Nothing Then field.SetValue(Me, value)
+            Next
+        End Sub
+        Public Sub Serve()
+            Page_Load(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
+    ''' <summary>Runs the page for one request on 127.0.0.1 and returns what it wrote.</summary>
+    Private Shared Function Run(query As String, ParamArray settings As String()) As String
+        Dim page As New Gateway() ' Mono's Page reads its configuration when made; made outside a request it reads App.config.
+        Dim output As New StringWriter()
+        Dim context As New HttpContext(New HttpRequest("Data.ashx", "http://127.0.0.1/Data.ashx", query), New HttpResponse(output))
+        HttpContext.Current = context
+        Try
+            For i As Integer = 0 To settings.Length - 2 Step 2
+                context.Application(settings(i)) = settings(i + 1)
+            Next
+            page.Attach(context)
+            page.Serve()
+            Return output.ToString()
+        Finally
+            For i As Integer = 0 To settings.Length - 2 Step 2
+                context.Application.Remove(settings(i))
+            Next
+            HttpContext.Current = Nothing
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub GatewayRefusesAnUnauthenticatedCallToAnAppHandlerInEnforceMode()
+        ' A short class name is looked up in WJAPP; the handler is found and the gate stops the call.
+        Dim reply = Run("c=Modules.Projects.Brief&m=initBrief&app=internal", "DispatchAuth", "enforce")
+        Assert.Contains("Invalid Authentication", reply)
+    End Sub
+
+    <Fact>
+    Public Sub GatewayAlwaysRefusesServerOnlyHandlersAndForeignNamespaces()
+        ' WJFramework names the framework assembly; its Login handler is server-only even in the default log mode.
+        Assert.Contains("Invalid Authentication", Run("c=WJFramework.CommonFunctions.Login&m=login&app=internal"))
+        Dim reply = Run("c=GALTEVIO.Framework.CommonFunctions.Login&m=login&app=internal")
+        Assert.Contains("Invalid class", reply)
+        Assert.DoesNotContain("Invalid Authentication", reply)
+    End Sub
+
+    <Fact>
+    Public Sub GatewayReadsTheQueryParameters()
+        Dim page As New Gateway()
+        Dim context As New HttpContext(New HttpRequest("Data.ashx", "http://127.0.0.1/Data.ashx", "c=x&m=y&projectKey=12"), New HttpResponse(New StringWriter()))
+        HttpContext.Current = context
+        Try
+            page.Attach(context)
+            Dim parms = page.ReadParams()
+            Assert.Equal("12", parms("projectKey"))
+            Assert.Equal("y", parms("m"))
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Sub
+
+End Class
