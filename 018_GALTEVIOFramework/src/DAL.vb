@@ -6,7 +6,7 @@ Imports System.Xml
 Imports com.TheSilentGroup.Fluorine
 
 
-Public Class DAL
+Partial Public Class DAL
 
     ''' <summary>
     ''' Kind of value passed where OverrideNull takes its rounding; a number keeps two decimals,
@@ -381,6 +381,17 @@ Public Class DAL
                             ByVal Size As Integer,
                             ByVal Value As Integer)
         AddParameter(Name, Type, Size, CObj(Value), 0, 0)
+    End Sub
+
+    ''' <summary>
+    ''' A sized parameter with a precision given as an Integer, as in AddParameter("@EntityKey", SqlDbType.Int, 16, value, 0).
+    ''' </summary>
+    Public Sub AddParameter(ByVal Name As String,
+                            ByVal Type As SqlDbType,
+                            ByVal Size As Integer,
+                            ByVal Value As Object,
+                            ByVal Precision As Integer)
+        AddParameter(Name, Type, Size, Value, CShort(Precision), 0S)
     End Sub
 
     ''' <summary>

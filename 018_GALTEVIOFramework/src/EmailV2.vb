@@ -556,7 +556,7 @@ Public Class EmailV2
             mail.Subject = value
         End Set
     End Property
-    Public Function localizeSubject(value As String, type As EmailType) As String
+    Public Function localizeSubject(value As String, Optional type As EmailType = 0) As String
         If Not value.IndexOf("|") < 0 Then
             Dim vals() As String = value.Split("|")
             If vals.Length >= 3 Then

@@ -131,7 +131,7 @@ Partial Public Class Functions
 
 #Region " Charge Back Functions "
 
-    Public Function ValidateChargeBack(ByVal CompanyKey As Long, ByVal Type As String, ByVal Code As String, ByVal AddToDB As Boolean) As Long
+    Public Function ValidateChargeBack(ByVal CompanyKey As Long, ByVal Type As String, ByVal Code As String, Optional ByVal AddToDB As Boolean = False) As Long
         Dim result As Long
 
         d.RemoveParameters()

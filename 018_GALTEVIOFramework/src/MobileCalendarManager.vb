@@ -162,8 +162,10 @@ Public Class MobileCalendarManager
     Public Sub setD(ByVal d As DAL)
     End Sub
 
-    Public Function getAvailableCalendarList(Optional ByVal includeOtherUserCalendars As Boolean = True, Optional ByVal entity As String = "", Optional ByVal entityKey As Int64 = 0, Optional ByVal includePublicMeetings As TriState = TriState.UseDefault) As Array
+    Public Function getAvailableCalendarList(Optional ByVal includeOtherUserCalendars As Boolean = True, Optional ByVal entity As String = "", Optional ByVal entityKey As Int64 = 0, Optional ByVal includePublicMeetings As TriState = TriState.UseDefault, Optional ByVal userKey As Int64 = 0, Optional ByVal blockoutAttendees As TriState = TriState.UseDefault) As Array
         ro.clearParams()
+        ' userKey names the user whose list is read (the entityKey of entity "user").
+        If entityKey = 0 Then entityKey = userKey
         If entity.Length > 0 Then
             ro.addParam("entity", entity)
         End If
@@ -180,7 +182,12 @@ Public Class MobileCalendarManager
         Else
             ro.addParam("includePublicCalendars", u.BoolToDB(includePublicMeetings))
         End If
-        ro.addParam("includePublicBlockoutAttendeeCalendars", u.BoolToDB(includePublicBlockoutAttendeeCalendars))
+        ' blockoutAttendees overrides the instance setting for this call only, like includePublicMeetings.
+        If blockoutAttendees = TriState.UseDefault Then
+            ro.addParam("includePublicBlockoutAttendeeCalendars", u.BoolToDB(includePublicBlockoutAttendeeCalendars))
+        Else
+            ro.addParam("includePublicBlockoutAttendeeCalendars", u.BoolToDB(blockoutAttendees))
+        End If
 
         Dim o As ASObject = calMgr.getAvailableCalendarList(ro)
         ' A response with errors gives an empty list rather than an exception.

@@ -18,6 +18,16 @@ Partial Public Class RemoteObjectHandler
             Return d
         End Get
     End Property
+    Protected ReadOnly Property connection As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property sqlH As DAL
+        Get
+            Return d
+        End Get
+    End Property
     Protected ReadOnly Property EventLog As Functions
         Get
             Return f

@@ -648,6 +648,46 @@ Partial Public Class RemoteObjectHandler
             Return f
         End Get
     End Property
+    Protected ReadOnly Property ws As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected ReadOnly Property prefs As Functions
+        Get
+            Return f
+        End Get
+    End Property
+    Protected Function usingWebDAV(ParamArray args() As Object) As Object
+        Return CallByName(f, "usingWebDAV", CallType.Method, args)
+    End Function
+    Protected Function GetGLCompanyKey(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetGLCompanyKey", CallType.Method, args)
+    End Function
+    Protected Function GetLeadStatusName(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetLeadStatusName", CallType.Method, args)
+    End Function
+    Protected Function validCompanyName(ParamArray args() As Object) As Object
+        Return CallByName(f, "validCompanyName", CallType.Method, args)
+    End Function
+    Protected Function validProjectType(ParamArray args() As Object) As Object
+        Return CallByName(f, "validProjectType", CallType.Method, args)
+    End Function
+    Protected Function validFolderAdd(ParamArray args() As Object) As Object
+        Return CallByName(f, "validFolderAdd", CallType.Method, args)
+    End Function
+    Protected Function validLeadStageName(ParamArray args() As Object) As Object
+        Return CallByName(f, "validLeadStageName", CallType.Method, args)
+    End Function
+    Protected Function validLeadStatusName(ParamArray args() As Object) As Object
+        Return CallByName(f, "validLeadStatusName", CallType.Method, args)
+    End Function
+    Protected Function validLeadOutcome(ParamArray args() As Object) As Object
+        Return CallByName(f, "validLeadOutcome", CallType.Method, args)
+    End Function
+    Protected Function GetUserRight(ParamArray args() As Object) As Object
+        Return CallByName(f, "GetUserRight", CallType.Method, args)
+    End Function
     Protected Function getFontList() As DataTable
         Return f.getFontList()
     End Function

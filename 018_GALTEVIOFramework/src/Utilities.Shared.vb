@@ -22,6 +22,8 @@ Partial Public Class Utilities
         Up = Oldest
         Downstream = Newest
         Upstream = Oldest
+        MinDate = Newest
+        MaxDate = Oldest
     End Enum
 
     Public Enum ValidTypes

@@ -42,4 +42,14 @@ Partial Public Class Utilities
         FixedFee = 2
     End Enum
 
+    ''' <summary>The text with each fromDelimiter replaced by toDelimiter ("" for a blank value).</summary>
+    Public Function convertDelimiter(ByVal value As Object, ByVal fromDelimiter As String, ByVal toDelimiter As String) As String
+        Return OverrideBlank(value).Replace(fromDelimiter, toDelimiter)
+    End Function
+
+    ''' <summary>The whole text of the file at path (Production reads the HTML an unpacked e-mail was written to).</summary>
+    Public Function ReadFile(ByVal path As String) As String
+        Return System.IO.File.ReadAllText(path)
+    End Function
+
 End Class

@@ -21,11 +21,18 @@ Public Class Validation
         fSimple = HeaderFieldsOnly
         Schedule = HeaderFieldsOnly
         Assignments = DetailFieldsOnly
+        HeaderOnly = HeaderFieldsOnly
+        DetailOnly = DetailFieldsOnly
+        CustomFieldsHeader = 3
     End Enum
 
     Public Enum ValidationMode
         [Import] = 0
         Api = 1
+        ImportMode = [Import]
+        standard = [Import]
+        NormalMode = Api
+        cell = Api
     End Enum
 
     Dim remoteObjectHandler As RemoteObjectHandler = Nothing

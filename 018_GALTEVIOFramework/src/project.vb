@@ -137,6 +137,7 @@ Public Enum TaskRestriction
     LookupOnly = NoRestrictions
     Any = NoRestrictions
     AssignedTasksOnly = AssignedOnly
+    WBS_And_LastLevelTasks = 18
 End Enum
 
 Public Enum RecurringTasks
@@ -183,6 +184,7 @@ Public Enum ProjectActiveStatus
     Any = All
     both = All
     AllProjects = All
+    Active_OR_Pending = 12
 End Enum
 ''' <summary>
 ''' MiscCost through Billing continue from Labor, taking the values 2 to 6.
@@ -205,6 +207,7 @@ Public Enum ProjectRollupTranType
     Fees = Billing
     syncAll = All
     rollupFromTask = All
+    FlatFees = 9
 End Enum
 ''' <summary>
 ''' Employee is 0, so it is also the default value of an unset field.
@@ -219,6 +222,9 @@ Public Enum UserType
     User = 2
     username = 3
     Billing = Contact
+    Client = 4
+    Admin = 5
+    WebUser_CRM = 6
 End Enum
 ''' <summary>
 ''' All is set to -1 explicitly, so Purchase through ExpenseReport keep the values 0 to 3.

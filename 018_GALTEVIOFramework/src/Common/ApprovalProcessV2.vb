@@ -29,6 +29,11 @@ Namespace Common
 			Restart = 5
 			Reject = 6
 			SameStep_Paused = 7
+			' Names WJAPP's review rounds, requests and change orders compare against.
+			Rejected = Reject
+			Cancel = Cancelled
+			Completed = Complete
+			FullyComplete = Complete
 		End Enum
 
 		''' <summary>

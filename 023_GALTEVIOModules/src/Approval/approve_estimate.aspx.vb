@@ -173,9 +173,9 @@ Namespace Approval
           .Theme = mlTheme
 
           If s.ClientVendorLogin Then
-            .CCSection = Controls.CCSection.Client
+            .CCSection = Framework.Controls.CCSection.Client
           Else
-            .CCSection = Controls.CCSection.Staff
+            .CCSection = Framework.Controls.CCSection.Staff
           End If
 
           If miChangeOrder = 1 Then

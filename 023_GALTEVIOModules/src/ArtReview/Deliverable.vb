@@ -206,7 +206,7 @@ Namespace ArtReview
 			& " where ReviewDeliverableKey = " & key.ToString
 
 			d.RemoveParameters()
-			d.ExecNonQuery(Data.CommandType.Text, query)
+			d.ExecNonQuery(CommandType.Text, query)
 
 			Return setResponse()
 

@@ -234,7 +234,7 @@ Public Class invoice_line
                     If miBillFrom = 2 Then
                         miPostSalesUsingDetail = PostSalesDefault()
                     Else
-                        msSalesAccountNumber = Framework.DefaultAccountNumber(s.Session("LoggedCompanyKey", 0), DefaultAccountType.Billing, 0, 0)
+                        msSalesAccountNumber = f.DefaultAccountNumber(s.Session("LoggedCompanyKey", 0), DefaultAccountType.Billing, 0, 0)
                     End If
                 Case "ChangePostUsingDetail"
                     ' On an existing line, GetData reloads the saved values and overwrites the
@@ -247,7 +247,7 @@ Public Class invoice_line
                     ' Without detail posting the line needs its own sales account, so the company
                     ' billing default is filled in.
                     If miPostSalesUsingDetail = 0 Then
-                        msSalesAccountNumber = Framework.DefaultAccountNumber(s.Session("LoggedCompanyKey", 0), DefaultAccountType.Billing, 0, 0)
+                        msSalesAccountNumber = f.DefaultAccountNumber(s.Session("LoggedCompanyKey", 0), DefaultAccountType.Billing, 0, 0)
                     End If
                 Case "ChangeBillingItem"
                     SetBillingItemDefaults()
@@ -294,7 +294,7 @@ Public Class invoice_line
                     ' come from that project.
                     If Len(msProjectNumber) > 0 Then
                         mlProjectKey = ValidClientProject()
-                        row = GetProjectRow(mlProjectKey)
+                        row = f.GetProjectRow(mlProjectKey)
                         If Not row Is Nothing Then
                             mlOfficeKey = OverrideNull(row.Item("OfficeKey"), 0)
                             msClassID = OverrideNull(row.Item("ClassID"), "")
@@ -489,9 +489,9 @@ Public Class invoice_line
         ' Advance bills post to the advance billing account. Other invoices use the billing
         ' account, with the client taken into account.
         If DBBool(miAdvanceBill) Then
-            msSalesAccountNumber = DefaultAccountNumber(CType(s.Session("LoggedCompanyKey"), Long), DefaultAccountType.AdvanceBilling, 0, 0)
+            msSalesAccountNumber = f.DefaultAccountNumber(CType(s.Session("LoggedCompanyKey"), Long), DefaultAccountType.AdvanceBilling, 0, 0)
         Else
-            msSalesAccountNumber = DefaultAccountNumber(CType(s.Session("LoggedCompanyKey"), Long), DefaultAccountType.Billing, mlClientKey, 0)
+            msSalesAccountNumber = f.DefaultAccountNumber(CType(s.Session("LoggedCompanyKey"), Long), DefaultAccountType.Billing, mlClientKey, 0)
         End If
 
         msClassID = msHeaderClassID
@@ -651,7 +651,7 @@ Public Class invoice_line
                 ' A task is checked only when the project is valid, because the lookup needs the
                 ' project key.
                 If msTaskID.Length > 0 Then
-                    mlTaskKey = ValidTask(mlProjectKey, msTaskID, CType(miTaskLookupRestrict, TaskRestriction))
+                    mlTaskKey = f.ValidTask(mlProjectKey, msTaskID, CType(miTaskLookupRestrict, TaskRestriction))
                     If mlTaskKey = 0 Then
                         ErrorAdd("The selected task id is not valid")
                     End If
@@ -667,7 +667,7 @@ Public Class invoice_line
             ' When the line posts using detail, no sales account or class is kept on the line.
             If miPostSalesUsingDetail = 0 Then
                 If Len(msSalesAccountNumber) > 0 Then
-                    mlSalesAccountKey = ValidGLAccount(CType(s.Session("LoggedCompanyKey"), Long), msSalesAccountNumber)
+                    mlSalesAccountKey = f.ValidGLAccount(CType(s.Session("LoggedCompanyKey"), Long), msSalesAccountNumber)
                     If mlSalesAccountKey = 0 Then
                         ErrorAdd("You have selected an invalid sales account number")
                     End If
@@ -686,7 +686,7 @@ Public Class invoice_line
 
             If miPostSalesUsingDetail = 0 Then
                 If Len(msClassID) > 0 Then
-                    mlClassKey = ValidClassID(CType(s.Session("LoggedCompanyKey"), Long), msClassID)
+                    mlClassKey = f.ValidClassID(CType(s.Session("LoggedCompanyKey"), Long), msClassID)
                     If mlClassKey = 0 Then
                         ErrorAdd("You have selected an invalid class")
                     End If
@@ -1147,10 +1147,10 @@ Public Class invoice_line
     ''' It is cut to 4000 characters.
     ''' </summary>
     Private Sub GetLineDescriptionFromTask()
-        mlTaskKey = ValidTask(mlProjectKey, msTaskID, CType(miTaskLookupRestrict, TaskRestriction))
+        mlTaskKey = f.ValidTask(mlProjectKey, msTaskID, CType(miTaskLookupRestrict, TaskRestriction))
 
         If mlTaskKey > 0 Then
-            row = GetTaskRow(mlTaskKey)
+            row = f.GetTaskRow(mlTaskKey)
 
             If Not row Is Nothing Then
                 Dim iShowDescOnEst As Integer = CType(OverrideNull(row.Item("ShowDescOnEst"), 0), Integer)
@@ -1327,7 +1327,7 @@ Public Class invoice_line
 
 
         If d.ReturnValue < 0 Then
-            ErrorAdd(GetPostingErrorMessage("INVOICE", CType(d.ReturnValue, Integer), s.Session("GL_GLClosedDate")))
+            ErrorAdd(f.GetPostingErrorMessage("INVOICE", CType(d.ReturnValue, Integer), s.Session("GL_GLClosedDate")))
             Return False
         Else
             Response.Redirect(BuildLink("invoice_header.aspx", "InvoiceKey=" & mlInvoiceKey, False))
@@ -1360,7 +1360,7 @@ Public Class invoice_line
             End Select
             Return False
         Else
-            LogEvent(s, "Client Invoice", mlInvoiceKey, "Unposted", 0, _
+            f.LogEvent(s, "Client Invoice", mlInvoiceKey, "Unposted", 0, _
             "Invoice " & msInvoiceNumber & " was unposted", msInvoiceNumber, msClientID)
             miPosted = 0
             Return True
@@ -1439,7 +1439,7 @@ Public Class invoice_line
                     ErrorAdd("You can not unapprove an invoice with applied payments.")
             End Select
         Else
-            LogEvent(s, "Client Invoice", mlInvoiceKey, "Unapproved", 0, _
+            f.LogEvent(s, "Client Invoice", mlInvoiceKey, "Unapproved", 0, _
             "Invoice " & msInvoiceNumber & " was unapproved", msInvoiceNumber, msClientID)
             miInvoiceStatus = 1
         End If
@@ -1451,11 +1451,11 @@ Public Class invoice_line
     End Sub
 
     Protected Function OfficeDD() As String
-        Return GetOfficeDD(s.CompanyKey, 1, "", mlOfficeKey)
+        Return f.GetOfficeDD(s.CompanyKey, 1, "", mlOfficeKey)
     End Function
 
     Protected Function DepartmentDD() As String
-        Return GetDepartmentDD(s.CompanyKey, 1, "", mlDepartmentKey)
+        Return f.GetDepartmentDD(s.CompanyKey, 1, "", mlDepartmentKey)
     End Function
 
     Protected Function LineTypeDD() As String
@@ -1575,7 +1575,7 @@ Public Class invoice_line
         dv = d.ExecuteDataView("sptInvoiceLineGetTree")
         ' RollupValues fills RollupTotal from TotalAmount following ParentLineKey. FormatAmount
         ' shows it for summary lines.
-        RollupValues(dv, "InvoiceLineKey", "ParentLineKey", "TotalAmount", "RollupTotal")
+        u.RollupValues(dv, "InvoiceLineKey", "ParentLineKey", "TotalAmount", "RollupTotal")
 
         If mbHasNewLayoutDesign Then
 

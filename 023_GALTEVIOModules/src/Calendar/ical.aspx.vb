@@ -121,7 +121,7 @@ Public Class ical
                         If Not dvTasks Is Nothing Then
                             For Each r As DataRow In dvTasks.Table.Rows
                                 If Not projects.Contains(r("ProjectKey")) Then
-                                    evnt = New GALTEVIO.Framework.Sync.CalendarSyncEvent(r, userKey, GALTEVIO.Framework.Sync.CalendarSyncEvent.enEventType.TASK)
+                                    evnt = New GALTEVIO.Framework.Sync.CalendarSyncEvent(r, userKey, GALTEVIO.Framework.Sync.CalendarSyncEvent.enEventType.tasks)
                                     If evnt.eventLoaded Then
                                         If evnt.editLevel <> 0 Then
                                             icsText = cs.getICSTextIncludingChildren(evnt, s.SystemEmail("system@mailer.example"), False, False, -1, "")
@@ -147,7 +147,7 @@ Public Class ical
                 dvTasks = cs.getEvents(requestedUserKey + 2000000000, Today.AddMonths(-2), #1/1/2079#, False, subTaskOpts, #1/1/1901#)
                 If Not dvTasks Is Nothing Then
                     For Each r As DataRow In dvTasks.Table.Rows
-                        evnt = New GALTEVIO.Framework.Sync.CalendarSyncEvent(r, userKey, GALTEVIO.Framework.Sync.CalendarSyncEvent.enEventType.TASK)
+                        evnt = New GALTEVIO.Framework.Sync.CalendarSyncEvent(r, userKey, GALTEVIO.Framework.Sync.CalendarSyncEvent.enEventType.tasks)
                         If evnt.eventLoaded Then
                             If evnt.editLevel <> 0 Then
                                 icsText = cs.getICSTextIncludingChildren(evnt, s.SystemEmail("system@mailer.example"), False, False, -1, "")
@@ -186,7 +186,7 @@ Public Class ical
                             Dim dvForms As DataView = cs.getEvents(tblFolders.Rows(i)("UserKey") + 3000000000, Today.AddMonths(-2), #1/1/2079#, False, Nothing, #1/1/1901#)
                             If Not dvForms Is Nothing Then
                                 For Each r As DataRow In dvForms.Table.Rows
-                                    evnt = New GALTEVIO.Framework.Sync.CalendarSyncEvent(r, userKey, GALTEVIO.Framework.Sync.CalendarSyncEvent.enEventType.FORM)
+                                    evnt = New GALTEVIO.Framework.Sync.CalendarSyncEvent(r, userKey, GALTEVIO.Framework.Sync.CalendarSyncEvent.enEventType.forms)
                                     If evnt.eventLoaded Then
                                         If evnt.editLevel <> 0 Then
                                             icsText = cs.getICSTextIncludingChildren(evnt, s.SystemEmail("system@mailer.example"), False, False, -1, "")
@@ -209,7 +209,7 @@ Public Class ical
                     Dim dvForms As DataView = cs.getEvents(requestedUserKey + 3000000000, Today.AddMonths(-2), #1/1/2079#, False, Nothing, #1/1/1901#)
                     If Not dvForms Is Nothing Then
                         For Each r As DataRow In dvForms.Table.Rows
-                            evnt = New GALTEVIO.Framework.Sync.CalendarSyncEvent(r, userKey, GALTEVIO.Framework.Sync.CalendarSyncEvent.enEventType.FORM)
+                            evnt = New GALTEVIO.Framework.Sync.CalendarSyncEvent(r, userKey, GALTEVIO.Framework.Sync.CalendarSyncEvent.enEventType.forms)
                             If evnt.eventLoaded Then
                                 If evnt.editLevel <> 0 Then
                                     icsText = cs.getICSTextIncludingChildren(evnt, s.SystemEmail("system@mailer.example"), False, False, -1, "")

@@ -1261,14 +1261,14 @@ Namespace Common
 		''' </summary>
 		Public Function DisplayAvailability(ByVal mltheme As Long, _
 										ByVal UserKey As Long, _
-									   ByVal ProjectStatusKey As Long, _
-									   ByVal Title As String, _
-									   ByVal StartDate As Date, _
-									   ByVal NumSlots As Long, _
-									   ByVal ShowGantt As Boolean, _
-									   ByVal ShowEditLinks As Boolean, _
-									   ByVal TimeZoneIndex As Short, _
-									   ByVal iCultureIndex As Integer) As String
+									   Optional ByVal ProjectStatusKey As Long = 0, _
+									   Optional ByVal Title As String = "", _
+									   Optional ByVal StartDate As Date = Nothing, _
+									   Optional ByVal NumSlots As Long = 0, _
+									   Optional ByVal ShowGantt As Boolean = False, _
+									   Optional ByVal ShowEditLinks As Boolean = False, _
+									   Optional ByVal TimeZoneIndex As Short = 0, _
+									   Optional ByVal iCultureIndex As Integer = -1) As String
 
 			'*********Declaration Block*********************************************************************
 			Dim sb					As New StringBuilder

@@ -115,7 +115,7 @@ Partial Class approvals
     Private Sub GetData()
 
         Dim roReq As New GALTEVIO.Framework.RemoteObjectRequest(s.CompanyKey, s.UserKey)
-        Dim o As New Global.Approvals
+        Dim o As New GALTEVIO.Modules.Approvals
         Dim oData As New com.TheSilentGroup.Fluorine.ASObject
 
         oData = o.getApprovalLists(roReq)
@@ -395,7 +395,7 @@ Partial Class approvals
         Dim row As DataRowView
         Dim iAutoGenVoucherFromER As Short
         iAutoGenVoucherFromER = CShort(u.OverrideBlank(f.GetPreference(s.CompanyKey, "AutoGenVoucherFromER"), 0, ""))
-        Dim o As New Global.Approvals
+        Dim o As New GALTEVIO.Modules.Approvals
         o.s = s
 
         'Estimates status 4-approved, 3-rejected, 2-open(unapprove)

@@ -1576,7 +1576,7 @@ Partial Public Class calendar_detail
         Dim bAllDayEvents As Integer = 1
 
         Dim oCal As New GALTEVIO.Framework.Calendar.Calendar
-        Dim oRecurrence As GALTEVIO.Modules.Calendar.Recurrence
+        Dim oRecurrence As GALTEVIO.Framework.Calendar.Recurrence
 
         oCal.StartDate = ToLocalTime(mdteUTCEventStart, lUserTimeZoneIndex, mlEventTimeZoneIndex, dteCalendarDate).ToShortDateString
         oCal.EndDate = ToLocalTime(mdteUTCEventEnd, lUserTimeZoneIndex, mlEventTimeZoneIndex, dteCalendarDate).ToShortDateString
@@ -1590,7 +1590,7 @@ Partial Public Class calendar_detail
         d.AddParameter("@LoggedUserKey", s.UserKey)
         dv = d.ExecuteDataView("sptCalendarGetEvents")
 
-        oRecurrence = New GALTEVIO.Modules.Calendar.Recurrence
+        oRecurrence = New GALTEVIO.Framework.Calendar.Recurrence
 
         If d.Populated Then
 
@@ -1669,7 +1669,7 @@ Partial Public Class calendar_detail
         Dim bAllDayEvents As Integer = 1
 
         Dim oCal As New GALTEVIO.Framework.Calendar.Calendar
-        Dim oRecurrence As GALTEVIO.Modules.Calendar.Recurrence
+        Dim oRecurrence As GALTEVIO.Framework.Calendar.Recurrence
 
         oCal.StartDate = ToLocalTime(mdteUTCEventStart, lUserTimeZoneIndex).ToShortDateString
         oCal.EndDate = ToLocalTime(mdteUTCEventEnd, lUserTimeZoneIndex).ToShortDateString
@@ -1681,7 +1681,7 @@ Partial Public Class calendar_detail
         d.AddParameter("@EndDate", mdteUTCEventEnd)
         dv = d.ExecuteDataView("sptCalendarGetResourceEventList")
 
-        oRecurrence = New GALTEVIO.Modules.Calendar.Recurrence
+        oRecurrence = New GALTEVIO.Framework.Calendar.Recurrence
 
         If d.Populated Then
 

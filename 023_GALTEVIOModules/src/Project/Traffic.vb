@@ -276,7 +276,7 @@ Public Class Traffic
                 lUserKey = OverrideBlank(co("userKey"), 0, "")
 
 
-                Dim eArray() = co("events")
+                Dim eArray() As Object = co("events")
                 If Not eArray Is Nothing Then
                     For Each evt As ASObject In eArray
 

@@ -1953,9 +1953,9 @@ Namespace Purchasing
                     .setEntityKey("DepartmentKey", f.ValidDepartment(.companyKey, .getFieldValue("DepartmentKey"), -1), False, "")
 
                     If restrictToGLCompany And glCompanyKey > 0 Then
-                        .setEntityKey("ItemKey", f.ValidItemRestrict(.companyKey, .getFieldValue("ItemKey"), ItemType.All, -1, glCompanyKey, 0, "transactions"), False, "")
+                        .setEntityKey("ItemKey", f.ValidItemRestrict(.companyKey, .getFieldValue("ItemKey"), GALTEVIO.Framework.ItemType.All, -1, glCompanyKey, 0, "transactions"), False, "")
                     Else
-                        .setEntityKey("ItemKey", f.ValidItem(.companyKey, .getFieldValue("ItemKey"), ItemType.All, -1), False, "")
+                        .setEntityKey("ItemKey", f.ValidItem(.companyKey, .getFieldValue("ItemKey"), GALTEVIO.Framework.ItemType.All, -1), False, "")
                     End If
 
                     .setEntityKey("ClassKey", f.ValidClassID(.companyKey, .getFieldValue("ClassKey"), -1), False, "")

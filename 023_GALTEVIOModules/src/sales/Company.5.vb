@@ -122,7 +122,7 @@ Partial Public Class Company
         sqlquery = sqlquery & " Where u.UserKey = @UserKey"
         d.RemoveParameters(False)
         d.AddParameter("@UserKey", userKey, 0, 0)
-        resultSet = d.ExecScalar(Data.CommandType.Text, sqlquery)
+        resultSet = d.ExecScalar(CommandType.Text, sqlquery)
 
         If resultSet = 1 Then
             Return True
@@ -310,6 +310,17 @@ Partial Public Class Company
 
     End Function
 
+
+    ''' <summary>
+    ''' Clears the company's custom logo (tCompany.CustomLogo, which updateLogo sets). When the company row
+    ''' itself is being deleted (updateCompany False) the logo goes with the row.
+    ''' </summary>
+    Private Sub deleteLogoByKey(ByVal logoCompanyKey As Long, ByVal updateCompany As Boolean)
+        If Not updateCompany Then Return
+        d.RemoveParameters(False)
+        d.AddParameter("@CompanyKey", logoCompanyKey, 0, 0)
+        d.ExecNonQuery(CommandType.Text, "Update tCompany SET CustomLogo = NULL WHERE CompanyKey = @CompanyKey", True)
+    End Sub
 
     ' deletes the logo if any
     Public Function deleteLogo(ByVal request As ASObject) As ASObject

@@ -16,7 +16,7 @@ Namespace sales
 
         Public Function getDataMobile(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If Not initRequest(request) Then Return response
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
 
             DAL.RemoveParameters(False)
             DAL.AddParameter("@CompanyKey", targetCompanyKey)
@@ -30,8 +30,8 @@ Namespace sales
         Public Function getData(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If Not initRequest(request) Then Return response
 
-            Dim requestUserKey As Long = Functions.OverrideBlank(parms("UserKey"), 0)
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
+            Dim requestUserKey As Long = u.OverrideBlank(parms("UserKey"), 0)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
 
             DAL.RemoveParameters(False)
             DAL.AddParameter("@UserKey", requestUserKey)
@@ -40,13 +40,13 @@ Namespace sales
             Dim t As System.Data.DataTable = ds.Tables(0)
 
             If t.Rows.Count > 0 Then
-                If Functions.OverrideNull(t.Rows(0).Item("CCNumber")).Length > 0 Then
+                If u.OverrideNull(t.Rows(0).Item("CCNumber")).Length > 0 Then
                     Dim dataMask As String = ""
-                    Dim CCNumber As String = Functions.OverrideBlank(t.Rows(0).Item("CCNumber"))
+                    Dim CCNumber As String = u.OverrideBlank(t.Rows(0).Item("CCNumber"))
 
-                    If CCNumber.Length > 0 Then CCNumber = Functions.Decrypt(CCNumber)
+                    If CCNumber.Length > 0 Then CCNumber = u.Decrypt(CCNumber)
 
-                    For i As Integer = 0 To Functions.OverrideBlank(CCNumber).Length - 1
+                    For i As Integer = 0 To u.OverrideBlank(CCNumber).Length - 1
 
                         If i < CCNumber.Length - 4 Then
                             dataMask &= "*"
@@ -59,24 +59,24 @@ Namespace sales
                 End If
 
 
-                If Functions.OverrideNull(t.Rows(0).Item("EINNumber")).Length > 0 Then
-                    If Functions.GetUserRight(userKey, "viewEINNumber") Then
+                If u.OverrideNull(t.Rows(0).Item("EINNumber")).Length > 0 Then
+                    If f.GetUserRight(userKey, "viewEINNumber") Then
                         'No masking
                     Else
-                        t.Rows(0).Item("EINNumber") = Functions.maskCCData(t.Rows(0).Item("EINNumber"))
+                        t.Rows(0).Item("EINNumber") = u.maskCCData(t.Rows(0).Item("EINNumber"))
                     End If
                 End If
-                If Functions.OverrideNull(t.Rows(0).Item("BankAccountNumber")).Length > 0 Then
-                    Dim BankAccountNumber As String = Functions.OverrideBlank(t.Rows(0).Item("BankAccountNumber"))
+                If u.OverrideNull(t.Rows(0).Item("BankAccountNumber")).Length > 0 Then
+                    Dim BankAccountNumber As String = u.OverrideBlank(t.Rows(0).Item("BankAccountNumber"))
 
-                    If BankAccountNumber.Length > 0 Then BankAccountNumber = Functions.Decrypt(BankAccountNumber)
+                    If BankAccountNumber.Length > 0 Then BankAccountNumber = u.Decrypt(BankAccountNumber)
 
                     t.Rows(0).Item("BankAccountNumber") = BankAccountNumber
                 End If
-                If Functions.OverrideNull(t.Rows(0).Item("BankRoutingNumber")).Length > 0 Then
-                    Dim BankRoutingNumber As String = Functions.OverrideBlank(t.Rows(0).Item("BankRoutingNumber"))
+                If u.OverrideNull(t.Rows(0).Item("BankRoutingNumber")).Length > 0 Then
+                    Dim BankRoutingNumber As String = u.OverrideBlank(t.Rows(0).Item("BankRoutingNumber"))
 
-                    If BankRoutingNumber.Length > 0 Then BankRoutingNumber = Functions.Decrypt(BankRoutingNumber)
+                    If BankRoutingNumber.Length > 0 Then BankRoutingNumber = u.Decrypt(BankRoutingNumber)
 
                     t.Rows(0).Item("BankRoutingNumber") = BankRoutingNumber
                 End If
@@ -118,11 +118,11 @@ Namespace sales
             Dim t As System.Data.DataTable = ds.Tables(0)
 
             If t.Rows.Count > 0 Then
-                If Functions.OverrideNull(t.Rows(0).Item("CCNumber")).Length > 0 Then
+                If u.OverrideNull(t.Rows(0).Item("CCNumber")).Length > 0 Then
                     Dim dataMask As String = ""
-                    Dim CCNumber As String = Functions.OverrideBlank(t.Rows(0).Item("CCNumber"))
+                    Dim CCNumber As String = u.OverrideBlank(t.Rows(0).Item("CCNumber"))
 
-                    If CCNumber.Length > 0 Then CCNumber = Functions.Decrypt(CCNumber)
+                    If CCNumber.Length > 0 Then CCNumber = u.Decrypt(CCNumber)
 
                     For i As Integer = 0 To CCNumber.Length - 1
 
@@ -136,18 +136,18 @@ Namespace sales
                 End If
 
 
-                If Functions.OverrideNull(t.Rows(0).Item("BankAccountNumber")).Length > 0 Then
-                    Dim BankAccountNumber As String = Functions.OverrideBlank(t.Rows(0).Item("BankAccountNumber"))
+                If u.OverrideNull(t.Rows(0).Item("BankAccountNumber")).Length > 0 Then
+                    Dim BankAccountNumber As String = u.OverrideBlank(t.Rows(0).Item("BankAccountNumber"))
 
-                    If BankAccountNumber.Length > 0 Then BankAccountNumber = Functions.Decrypt(BankAccountNumber)
+                    If BankAccountNumber.Length > 0 Then BankAccountNumber = u.Decrypt(BankAccountNumber)
 
                     t.Rows(0).Item("BankAccountNumber") = BankAccountNumber
                 End If
 
-                If Functions.OverrideNull(t.Rows(0).Item("BankRoutingNumber")).Length > 0 Then
-                    Dim BankRoutingNumber As String = Functions.OverrideBlank(t.Rows(0).Item("BankRoutingNumber"))
+                If u.OverrideNull(t.Rows(0).Item("BankRoutingNumber")).Length > 0 Then
+                    Dim BankRoutingNumber As String = u.OverrideBlank(t.Rows(0).Item("BankRoutingNumber"))
 
-                    If BankRoutingNumber.Length > 0 Then BankRoutingNumber = Functions.Decrypt(BankRoutingNumber)
+                    If BankRoutingNumber.Length > 0 Then BankRoutingNumber = u.Decrypt(BankRoutingNumber)
 
                     t.Rows(0).Item("BankRoutingNumber") = BankRoutingNumber
                 End If
@@ -188,7 +188,7 @@ Namespace sales
             session.Load("user", userKey)
 
             Dim SessionCompanyKey As Long = session.CompanyKey
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
             Dim Admin As Boolean = session.Session("LoggedAdministrator")
             Dim sql As String = String.Empty
 
@@ -215,7 +215,7 @@ Namespace sales
         Public Function getOpportunitiesListing(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If Not initRequest(request) Then Return response
 
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
             Dim sql As String = ""
             sql = "SELECT * FROM vListing_Lead (nolock) WHERE ContactCompanyKey = " & targetCompanyKey
             dt = DAL.ExecuteDataTable(CommandType.Text, sql)
@@ -226,7 +226,7 @@ Namespace sales
         Public Function getFormsListing(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If Not initRequest(request) Then Return response
 
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
             Dim sql As String = ""
             sql = "SELECT * FROM vListing_Forms (nolock) WHERE AccessUserKey = " & userKey & " AND ClientCompanyKey = " & targetCompanyKey
             dt = DAL.ExecuteDataTable(CommandType.Text, sql)
@@ -238,11 +238,11 @@ Namespace sales
             If Not initRequest(request) Then Return response
 
             Dim Functions As New Functions
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
             Dim sql As String = ""
 
             sql = "SELECT * FROM vListing_Project (nolock)  "
-            If Functions.OverrideBlank(Functions.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
+            If u.OverrideBlank(Functions.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
                 sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") Order By [Project Number]"
             Else
                 sql &= "WHERE ClientKey = " & targetCompanyKey & " Order By [Project Number]"
@@ -262,11 +262,11 @@ Namespace sales
             If Not initRequest(request) Then Return response
 
             Dim Functions As New Functions
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
             Dim sql As String = ""
 
             sql = "SELECT * FROM vListing_Estimate (nolock) "
-            If Functions.OverrideBlank(Functions.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
+            If u.OverrideBlank(Functions.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
                 sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") Order By [Project Number], [Estimate Number]"
             Else
                 sql &= "WHERE ClientKey = " & targetCompanyKey & " Order By [Project Number], [Estimate Number]"
@@ -285,23 +285,23 @@ Namespace sales
         Public Function getInvoicesListing(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If Not initRequest(request) Then Return response
 
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
-            Dim InvoiceStartDate As DateTime = Functions.OverrideBlank(parms("InvoiceStartDate"), #1/1/1900#)
-            Dim InvoiceEndDate As DateTime = Functions.OverrideBlank(parms("InvoiceEndDate"), #1/1/1900#)
-            Dim PostingStartDate As DateTime = Functions.OverrideBlank(parms("PostingStartDate"), #1/1/1900#)
-            Dim PostingEndDate As DateTime = Functions.OverrideBlank(parms("PostingEndDate"), #1/1/1900#)
-            Dim CheckOpenAR As Boolean = Functions.OverrideBlank(parms("CheckOpenAR"), False)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
+            Dim InvoiceStartDate As DateTime = u.OverrideBlank(parms("InvoiceStartDate"), #1/1/1900#)
+            Dim InvoiceEndDate As DateTime = u.OverrideBlank(parms("InvoiceEndDate"), #1/1/1900#)
+            Dim PostingStartDate As DateTime = u.OverrideBlank(parms("PostingStartDate"), #1/1/1900#)
+            Dim PostingEndDate As DateTime = u.OverrideBlank(parms("PostingEndDate"), #1/1/1900#)
+            Dim CheckOpenAR As Boolean = u.OverrideBlank(parms("CheckOpenAR"), False)
 
             Dim fn As New Functions
             Dim sql As String = "SELECT * FROM vListing_Invoice (nolock) "
-            If Functions.OverrideBlank(fn.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
+            If u.OverrideBlank(fn.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
                 sql &= "WHERE ClientKey = " & targetCompanyKey.ToString & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") "
             Else
                 sql &= "WHERE ClientKey = " & targetCompanyKey.ToString
             End If
 
-            sql &= Functions.getSQLDateRange(InvoiceStartDate, InvoiceEndDate, "[Invoice Date]", True)
-            sql &= Functions.getSQLDateRange(PostingStartDate, PostingEndDate, "[Posting Date]", True)
+            sql &= u.getSQLDateRange(InvoiceStartDate, InvoiceEndDate, "[Invoice Date]", True)
+            sql &= u.getSQLDateRange(PostingStartDate, PostingEndDate, "[Posting Date]", True)
             If CheckOpenAR Then
                 sql &= " AND [Amount Open] <> 0"
             End If
@@ -316,22 +316,22 @@ Namespace sales
         Public Function getReceiptsListing(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If Not initRequest(request) Then Return response
 
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
-            Dim ReceivedStartDate As DateTime = Functions.OverrideBlank(parms("ReceivedStartDate"), #1/1/1900#)
-            Dim ReceivedEndDate As DateTime = Functions.OverrideBlank(parms("ReceivedEndDate"), #1/1/1900#)
-            Dim PostingStartDate As DateTime = Functions.OverrideBlank(parms("PostingStartDate"), #1/1/1900#)
-            Dim PostingEndDate As DateTime = Functions.OverrideBlank(parms("PostingEndDate"), #1/1/1900#)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
+            Dim ReceivedStartDate As DateTime = u.OverrideBlank(parms("ReceivedStartDate"), #1/1/1900#)
+            Dim ReceivedEndDate As DateTime = u.OverrideBlank(parms("ReceivedEndDate"), #1/1/1900#)
+            Dim PostingStartDate As DateTime = u.OverrideBlank(parms("PostingStartDate"), #1/1/1900#)
+            Dim PostingEndDate As DateTime = u.OverrideBlank(parms("PostingEndDate"), #1/1/1900#)
 
             Dim fn As New Functions
             Dim sql As String = "SELECT * FROM vListing_Receipts (nolock) "
-            If Functions.OverrideBlank(fn.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
+            If u.OverrideBlank(fn.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
                 sql &= "WHERE ClientKey = " & targetCompanyKey.ToString & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") "
             Else
                 sql &= "WHERE ClientKey = " & targetCompanyKey.ToString
             End If
 
-            sql &= Functions.getSQLDateRange(ReceivedStartDate, ReceivedEndDate, "[Date Received]", True)
-            sql &= Functions.getSQLDateRange(PostingStartDate, PostingEndDate, "[Posting Date]", True)
+            sql &= u.getSQLDateRange(ReceivedStartDate, ReceivedEndDate, "[Date Received]", True)
+            sql &= u.getSQLDateRange(PostingStartDate, PostingEndDate, "[Posting Date]", True)
 
             sql &= " ORDER BY [Date Received]"
 
@@ -345,23 +345,23 @@ Namespace sales
         Public Function getVInvoicesListing(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If Not initRequest(request) Then Return response
 
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
-            Dim InvoiceStartDate As DateTime = Functions.OverrideBlank(parms("InvoiceStartDate"), #1/1/1900#)
-            Dim InvoiceEndDate As DateTime = Functions.OverrideBlank(parms("InvoiceEndDate"), #1/1/1900#)
-            Dim PostingStartDate As DateTime = Functions.OverrideBlank(parms("PostingStartDate"), #1/1/1900#)
-            Dim PostingEndDate As DateTime = Functions.OverrideBlank(parms("PostingEndDate"), #1/1/1900#)
-            Dim CheckOpenAP As Boolean = Functions.OverrideBlank(parms("CheckOpenAP"), False)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
+            Dim InvoiceStartDate As DateTime = u.OverrideBlank(parms("InvoiceStartDate"), #1/1/1900#)
+            Dim InvoiceEndDate As DateTime = u.OverrideBlank(parms("InvoiceEndDate"), #1/1/1900#)
+            Dim PostingStartDate As DateTime = u.OverrideBlank(parms("PostingStartDate"), #1/1/1900#)
+            Dim PostingEndDate As DateTime = u.OverrideBlank(parms("PostingEndDate"), #1/1/1900#)
+            Dim CheckOpenAP As Boolean = u.OverrideBlank(parms("CheckOpenAP"), False)
 
             Dim fn As New Functions
             Dim sql As String = "SELECT * FROM vListing_Voucher (nolock) "
-            If Functions.OverrideBlank(fn.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
+            If u.OverrideBlank(fn.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
                 sql &= "WHERE VendorKey = " & targetCompanyKey.ToString & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") "
             Else
                 sql &= "WHERE VendorKey = " & targetCompanyKey.ToString
             End If
 
-            sql &= Functions.getSQLDateRange(InvoiceStartDate, InvoiceEndDate, "[Invoice Date]", True)
-            sql &= Functions.getSQLDateRange(PostingStartDate, PostingEndDate, "[Posting Date]", True)
+            sql &= u.getSQLDateRange(InvoiceStartDate, InvoiceEndDate, "[Invoice Date]", True)
+            sql &= u.getSQLDateRange(PostingStartDate, PostingEndDate, "[Posting Date]", True)
             If CheckOpenAP Then
                 sql &= " AND [Invoice Amount Open] <> 0"
             End If
@@ -377,19 +377,19 @@ Namespace sales
         Public Function getPaymentsListing(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If Not initRequest(request) Then Return response
 
-            Dim targetCompanyKey As Long = Functions.OverrideBlank(parms("CompanyKey"), 0)
-            Dim CheckStartDate As DateTime = Functions.OverrideBlank(parms("CheckStartDate"), #1/1/1900#)
-            Dim CheckEndDate As DateTime = Functions.OverrideBlank(parms("CheckEndDate"), #1/1/1900#)
+            Dim targetCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0)
+            Dim CheckStartDate As DateTime = u.OverrideBlank(parms("CheckStartDate"), #1/1/1900#)
+            Dim CheckEndDate As DateTime = u.OverrideBlank(parms("CheckEndDate"), #1/1/1900#)
 
             Dim fn As New Functions
             Dim sql As String = "SELECT * FROM vListing_Payment (nolock) "
-            If Functions.OverrideBlank(fn.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
+            If u.OverrideBlank(fn.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
                 sql &= "WHERE VendorKey = " & targetCompanyKey.ToString & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") "
             Else
                 sql &= "WHERE VendorKey = " & targetCompanyKey.ToString
             End If
 
-            sql &= Functions.getSQLDateRange(CheckStartDate, CheckEndDate, "[Check Date]", True)
+            sql &= u.getSQLDateRange(CheckStartDate, CheckEndDate, "[Check Date]", True)
 
             sql &= " ORDER BY [Check Number]"
 
@@ -402,7 +402,7 @@ Namespace sales
             If Not initRequest(request) Then Return response
             DAL.RemoveParameters(False)
             DAL.AddParameter("@CompanyKey", companyKey)
-            DAL.AddParameter("@SearchTerm", Functions.OverrideBlank(parms("SearchTerm")))
+            DAL.AddParameter("@SearchTerm", u.OverrideBlank(parms("SearchTerm")))
 
             dt = DAL.ExecuteDataTable("sptUserGetBySearchTerm")
             addTable(dt, "table")

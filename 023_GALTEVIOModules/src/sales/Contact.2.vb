@@ -11,26 +11,26 @@ Namespace sales
 
             With DB
                 .RemoveParameters(False)
-                .AddParameter("@UserKey", OverrideBlank(contact("UserKey"), 0, ""), SqlParameterDirection.Input)
-                .AddParameter("@CompanyKey", DBValue(contact("CompanyKey"), 0), SqlParameterDirection.Input)
-                .AddParameter("@FirstName", DBValue(contact("FirstName")), SqlParameterDirection.Input)
-                .AddParameter("@MiddleName", DBValue(contact("MiddleName")), SqlParameterDirection.Input)
-                .AddParameter("@LastName", DBValue(contact("LastName")), SqlParameterDirection.Input)
-                .AddParameter("@Salutation", DBValue(contact("Salutation")), SqlParameterDirection.Input)
-                .AddParameter("@UserCompanyName", DBValue(contact("UserCompanyName")), SqlParameterDirection.Input)
-                .AddParameter("@DepartmentKey", DBValue(contact("DepartmentKey"), 0), SqlParameterDirection.Input)
-                .AddParameter("@Phone1", DBValue(contact("Phone1")), SqlParameterDirection.Input)
-                .AddParameter("@Phone2", DBValue(contact("Phone2")), SqlParameterDirection.Input)
-                .AddParameter("@Cell", DBValue(contact("Cell")), SqlParameterDirection.Input)
-                .AddParameter("@Fax", DBValue(contact("Fax")), SqlParameterDirection.Input)
-                .AddParameter("@Pager", DBValue(contact("Pager")), SqlParameterDirection.Input)
-                .AddParameter("@Title", DBValue(contact("Title")), SqlParameterDirection.Input)
-                .AddParameter("@Email", DBValue(contact("Email")), SqlParameterDirection.Input)
-                .AddParameter("@SecurityGroupKey", DBValue(contact("SecurityGroupKey"), 0), SqlParameterDirection.Input)
-                .AddParameter("@OwnerKey", DBValue(contact("OwnerKey"), 0), SqlParameterDirection.Input)
+                .AddParameter("@UserKey", OverrideBlank(contact("UserKey"), 0, ""), ParameterDirection.Input)
+                .AddParameter("@CompanyKey", DBValue(contact("CompanyKey"), 0), ParameterDirection.Input)
+                .AddParameter("@FirstName", DBValue(contact("FirstName")), ParameterDirection.Input)
+                .AddParameter("@MiddleName", DBValue(contact("MiddleName")), ParameterDirection.Input)
+                .AddParameter("@LastName", DBValue(contact("LastName")), ParameterDirection.Input)
+                .AddParameter("@Salutation", DBValue(contact("Salutation")), ParameterDirection.Input)
+                .AddParameter("@UserCompanyName", DBValue(contact("UserCompanyName")), ParameterDirection.Input)
+                .AddParameter("@DepartmentKey", DBValue(contact("DepartmentKey"), 0), ParameterDirection.Input)
+                .AddParameter("@Phone1", DBValue(contact("Phone1")), ParameterDirection.Input)
+                .AddParameter("@Phone2", DBValue(contact("Phone2")), ParameterDirection.Input)
+                .AddParameter("@Cell", DBValue(contact("Cell")), ParameterDirection.Input)
+                .AddParameter("@Fax", DBValue(contact("Fax")), ParameterDirection.Input)
+                .AddParameter("@Pager", DBValue(contact("Pager")), ParameterDirection.Input)
+                .AddParameter("@Title", DBValue(contact("Title")), ParameterDirection.Input)
+                .AddParameter("@Email", DBValue(contact("Email")), ParameterDirection.Input)
+                .AddParameter("@SecurityGroupKey", DBValue(contact("SecurityGroupKey"), 0), ParameterDirection.Input)
+                .AddParameter("@OwnerKey", DBValue(contact("OwnerKey"), 0), ParameterDirection.Input)
                 .AddParameter("@CMFolderKey", DBValue(contact("CMFolderKey"), 0))
                 .AddParameter("@SystemID", DBValue(contact("SystemID")))
-                .AddParameter("@OwnerCompanyKey", companyKey, SqlParameterDirection.Input)
+                .AddParameter("@OwnerCompanyKey", companyKey, ParameterDirection.Input)
                 .AddParameter("@ContactMethod", DBValue(contact("ContactMethod"), 0))
                 .AddParameter("@DoNotCall", OverrideNull(contact("DoNotCall"), 0))
                 .AddParameter("@DoNotEmail", OverrideNull(contact("DoNotEmail"), 0))
@@ -112,8 +112,8 @@ Namespace sales
                     If OverrideBlank(contact("PrimaryContact"), 0, "") = 1 Or isPrimaryContact Then
                         With DB
                             .RemoveParameters(False)
-                            .AddParameter("@PrimaryContact", OverrideBlank(data("UserKey"), 0, ""), SqlParameterDirection.Input)
-                            .AddParameter("@CompanyKey", OverrideBlank(contact("CompanyKey"), 0, ""), SqlParameterDirection.Input)
+                            .AddParameter("@PrimaryContact", OverrideBlank(data("UserKey"), 0, ""), ParameterDirection.Input)
+                            .AddParameter("@CompanyKey", OverrideBlank(contact("CompanyKey"), 0, ""), ParameterDirection.Input)
                             .ExecNonQuery(CommandType.Text, "UPDATE tCompany SET PrimaryContact = @PrimaryContact WHERE CompanyKey = @CompanyKey", True)
                         End With
                     End If
@@ -136,20 +136,20 @@ Namespace sales
 
                         With DB
                             .RemoveParameters(False)
-                            .AddParameter("@UserKey", data("UserKey"), SqlParameterDirection.Input)
-                            .AddParameter("@UserID", DBValue(contact("UserID")), SqlParameterDirection.Input)
+                            .AddParameter("@UserKey", data("UserKey"), ParameterDirection.Input)
+                            .AddParameter("@UserID", DBValue(contact("UserID")), ParameterDirection.Input)
                             If OverrideNull(contact("NewPassword")).Length > 0 Then
                                 contact("Password") = Encrypt(contact("NewPassword"), True, False, False)
                             End If
-                            .AddParameter("@Password", DBValue(contact("Password")), SqlParameterDirection.Input)
-                            .AddParameter("@Active", OverrideNull(contact("Active"), 1), SqlParameterDirection.Input)
-                            .AddParameter("@ClientVendorLogin", OverrideNull(contact("ClientVendorLogin"), 0), SqlParameterDirection.Input)
-                            .AddParameter("@UpdatedByKey", userKey, SqlParameterDirection.Input)
-                            .AddParameter("@Locked", OverrideNull(contact("Locked"), 0), SqlParameterDirection.Input)
-                            .AddParameter("@ForcePwdChangeOnNextLogin", OverrideBlank(contact("ForcePwdChangeOnNextLogin"), 0, ""), SqlParameterDirection.Input)
+                            .AddParameter("@Password", DBValue(contact("Password")), ParameterDirection.Input)
+                            .AddParameter("@Active", OverrideNull(contact("Active"), 1), ParameterDirection.Input)
+                            .AddParameter("@ClientVendorLogin", OverrideNull(contact("ClientVendorLogin"), 0), ParameterDirection.Input)
+                            .AddParameter("@UpdatedByKey", userKey, ParameterDirection.Input)
+                            .AddParameter("@Locked", OverrideNull(contact("Locked"), 0), ParameterDirection.Input)
+                            .AddParameter("@ForcePwdChangeOnNextLogin", OverrideBlank(contact("ForcePwdChangeOnNextLogin"), 0, ""), ParameterDirection.Input)
                             .AddParameter("@MaxUserCount", System.Web.HttpContext.Current.Application("MaxUserCount"))
-                            .AddParameter("@RightLevel", contactRightLevel, SqlParameterDirection.Input)
-                            .AddParameter("@MaxLevelCount", oMaxLevelCount, SqlParameterDirection.Input)
+                            .AddParameter("@RightLevel", contactRightLevel, ParameterDirection.Input)
+                            .AddParameter("@MaxLevelCount", oMaxLevelCount, ParameterDirection.Input)
                             .ExecNonQuery("sptUserUpdateContactLogin")
 
                             If .ReturnValue < 0 Then
@@ -187,13 +187,13 @@ Namespace sales
                     If contact("SyncSetupModified") Then
                         With DB
                             .RemoveParameters(False)
-                            .AddParameter("@UserKey", data("UserKey"), SqlParameterDirection.Input)
-                            .AddParameter("@EmailMailBox", DBValue(contact("EmailMailBox")), SqlParameterDirection.Input)
-                            .AddParameter("@EmailUserID", DBValue(contact("EmailUserID")), SqlParameterDirection.Input)
+                            .AddParameter("@UserKey", data("UserKey"), ParameterDirection.Input)
+                            .AddParameter("@EmailMailBox", DBValue(contact("EmailMailBox")), ParameterDirection.Input)
+                            .AddParameter("@EmailUserID", DBValue(contact("EmailUserID")), ParameterDirection.Input)
                             If OverrideNull(contact("NewEmailPassword")).Length > 0 Then
                                 contact("EmailPassword") = Encrypt(contact("NewEmailPassword"), True, False, False)
                             End If
-                            .AddParameter("@EmailPassword", DBValue(contact("EmailPassword")), SqlParameterDirection.Input)
+                            .AddParameter("@EmailPassword", DBValue(contact("EmailPassword")), ParameterDirection.Input)
                             .ExecNonQuery("sptUserPreferenceEmailUpdate")
                         End With
                     End If
@@ -201,8 +201,8 @@ Namespace sales
                     If OverrideBlank(contact("UpdateCustomFieldKey"), 0, "") = 1 Then
                         With DB
                             .RemoveParameters(False)
-                            .AddParameter("@CustomFieldKey", OverrideBlank(contact("CustomFieldKey"), 0, ""), SqlParameterDirection.Input)
-                            .AddParameter("@UserKey", data("UserKey"), SqlParameterDirection.Input)
+                            .AddParameter("@CustomFieldKey", OverrideBlank(contact("CustomFieldKey"), 0, ""), ParameterDirection.Input)
+                            .AddParameter("@UserKey", data("UserKey"), ParameterDirection.Input)
                             .ExecNonQuery(CommandType.Text, "Update tUser Set CustomFieldKey = @CustomFieldKey Where UserKey = @UserKey", True)
                         End With
                     End If
@@ -211,10 +211,10 @@ Namespace sales
                     If OverrideBlank(contact("ConvertToEmployee"), False, "") Then
                         With DB
                             .RemoveParameters(False)
-                            .AddParameter("@UserKey", data("UserKey"), SqlParameterDirection.Input)
-                            .AddParameter("@UpdatedBy", userKey, SqlParameterDirection.Input)
-                            .AddParameter("@CompanyKey", companyKey, SqlParameterDirection.Input)
-                            .AddParameter("@ConvertToEmployee", 1, SqlParameterDirection.Input)
+                            .AddParameter("@UserKey", data("UserKey"), ParameterDirection.Input)
+                            .AddParameter("@UpdatedBy", userKey, ParameterDirection.Input)
+                            .AddParameter("@CompanyKey", companyKey, ParameterDirection.Input)
+                            .AddParameter("@ConvertToEmployee", 1, ParameterDirection.Input)
 
                             .ExecNonQuery("sptUserConvert")
 

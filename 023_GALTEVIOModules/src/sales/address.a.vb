@@ -22,7 +22,7 @@ Public Class Address
 	Private d As DAL = New DAL
 	Private u As Utilities = New Utilities
 
-	Public Sub New(ByVal ownerCompanyKey As Int64, ByVal companyKey As Int64, ByVal entity As String) 
+	Public Sub New(ByVal ownerCompanyKey As Int64, Optional ByVal companyKey As Int64 = 0, Optional ByVal entity As String = "") 
 		_ownerCompanyKey = ownerCompanyKey
 		_companyKey = companyKey
 		_entity = entity

@@ -56,6 +56,11 @@ namespace PaymentGateway {
       return data == null ? "" : DefaultEncoding.GetString(data);
     }
 
+    /// <summary>Bytes to text in the default encoding (as nn).</summary>
+    public static string nU(byte[] data) {
+      return nn(data);
+    }
+
     /// <summary>length bytes from offset to text in the default encoding.</summary>
     public static string Y(byte[] data, int offset, int length) {
       return DefaultEncoding.GetString(data, offset, length);

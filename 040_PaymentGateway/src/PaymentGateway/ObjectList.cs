@@ -76,6 +76,10 @@ namespace PaymentGateway{
 		    return this[index];
 		}
 
+        // The ASN.1 classes ask for the count and items as p and jS.
+        internal int p() { return Count; }
+        internal Object jS(int index) { return this[index]; }
+
         /// <summary>
         /// Removes only the first equal element and reports whether one was found.
         /// </summary>

@@ -25,6 +25,7 @@ namespace nsoftware.IPWorksSSL
         public string AuthorizationScope { get; set; } = "";
         public string AuthorizationCode { get; set; } = "";
         public string RefreshToken { get; set; } = "";
+        public string AccessToken { get; set; } = "";
         public string TransferredData { get; private set; } = "";
 
         public void AddParam(string name, string value) { _params.Add(new KeyValuePair<string, string>(name, value)); }

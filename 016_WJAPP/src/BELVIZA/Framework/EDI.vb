@@ -27,30 +27,30 @@ Partial Public Class EDI
 				entityKey = u.OverrideBlank(ImportedRow.Item("UserKey"), 0, "")
 				' Fallback order is explicit key, then e-mail, then "FirstName LastName". Each
 				' step runs only while no key is found, so the earliest match wins.
-				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("Email")).Length > 0 Then entityKey = f.validUser(companyKey, ImportedRow.Item("Email"), UserType.Contact, -1, 0)
-				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("FirstName")).Length > 0 And u.OverrideBlank(ImportedRow.Item("LastName")).Length > 0 Then entityKey = f.validUser(companyKey, ImportedRow.Item("FirstName") & " " & ImportedRow.Item("LastName"), UserType.Contact, -1, 0)
+				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("Email")).Length > 0 Then entityKey = f.validUser(companyKey, ImportedRow.Item("Email"), GALTEVIO.Framework.UserType.Contact, -1, 0)
+				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("FirstName")).Length > 0 And u.OverrideBlank(ImportedRow.Item("LastName")).Length > 0 Then entityKey = f.validUser(companyKey, ImportedRow.Item("FirstName") & " " & ImportedRow.Item("LastName"), GALTEVIO.Framework.UserType.Contact, -1, 0)
 				If entityKey > 0 Then
 
 					req.clearParams()
 					req.addParam("contactKey", entityKey)
 					req.addParam("companyKey", companyKey)
 					resp = entityModule.getContact(req)
-					itemAddress = RemoteObjectRequest.getArrayFromDataTable(resp, "addressListUser", False)
+					itemAddress = GALTEVIO.Framework.RemoteObjectRequest.getArrayFromDataTable(resp, "addressListUser", False)
 					' Addresses are read from the full response before resp is narrowed to the
 					' contact object, because the narrowing would drop them.
 					resp = resp.Item("data").Item("contact")
 				End If
 			Case EDI.ImportType.Users
 				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("UserID")).Length Then entityKey = f.validUserID(companyKey, ImportedRow.Item("UserID"), -1)
-				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("Email")).Length > 0 Then entityKey = f.validUser(companyKey, ImportedRow.Item("Email"), UserType.Admin, -1, 0)
-				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("FirstName")).Length > 0 And u.OverrideBlank(ImportedRow.Item("LastName")).Length > 0 Then entityKey = f.validUser(companyKey, ImportedRow.Item("FirstName") & " " & ImportedRow.Item("LastName"), UserType.Admin, -1, 0)
+				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("Email")).Length > 0 Then entityKey = f.validUser(companyKey, ImportedRow.Item("Email"), GALTEVIO.Framework.UserType.Admin, -1, 0)
+				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("FirstName")).Length > 0 And u.OverrideBlank(ImportedRow.Item("LastName")).Length > 0 Then entityKey = f.validUser(companyKey, ImportedRow.Item("FirstName") & " " & ImportedRow.Item("LastName"), GALTEVIO.Framework.UserType.Admin, -1, 0)
 				If entityKey > 0 Then
 					req.clearParams()
 					req.addParam("userKey", entityKey)
 					resp = entityModule.loadEditModule(req)
-					itemAddress = RemoteObjectRequest.getArrayFromDataTable(resp, "addresses", False)
-					Dim preferences = RemoteObjectRequest.getASObjectFromFirstRow(resp, "preferences", False)
-					resp = RemoteObjectRequest.getASObjectFromFirstRow(resp, "user", False)
+					itemAddress = GALTEVIO.Framework.RemoteObjectRequest.getArrayFromDataTable(resp, "addresses", False)
+					Dim preferences = GALTEVIO.Framework.RemoteObjectRequest.getASObjectFromFirstRow(resp, "preferences", False)
+					resp = GALTEVIO.Framework.RemoteObjectRequest.getASObjectFromFirstRow(resp, "user", False)
 					'add pref to resp
 					For Each Data As DictionaryEntry In preferences
 						If Not resp.ContainsKey(Data.Key) Then resp.Add(Data.Key, Data.Value)
@@ -270,7 +270,7 @@ Partial Public Class EDI
 					req.addParam("userLeadKey", entityKey)
 					req.addParam("companyKey", companyKey)
 					resp = entityModule.loadLead(req)
-					itemAddress = RemoteObjectRequest.getArrayFromDataTable(resp, "tAddress", False)
+					itemAddress = GALTEVIO.Framework.RemoteObjectRequest.getArrayFromDataTable(resp, "tAddress", False)
 					resp = resp.Item("data").Item("lead")
 				End If
 			Case EDI.ImportType.Company
@@ -293,7 +293,7 @@ Partial Public Class EDI
 							resp.item("data").item("company")("AddressKey") = defAddresskey
 						End If
 					End If
-					itemAddress = RemoteObjectRequest.getArrayFromDataTable(resp, "addressListCompany", False)
+					itemAddress = GALTEVIO.Framework.RemoteObjectRequest.getArrayFromDataTable(resp, "addressListCompany", False)
 					resp = resp.Item("data").Item("company")
 					' The ACH routing and account numbers are decrypted only when BillableClient
 					' is not 1. For billable clients they are returned as stored.
@@ -323,7 +323,7 @@ Partial Public Class EDI
 						d.RemoveParameters(False)
 						d.AddParameter("@CompanyKey", companyKey, 0, 0)
 						d.AddParameter("@ContactCompanyKey", f.validCompanyName(companyKey, ImportedRow.Item("LinkedCompanyName"), -1, 0), 0, 0)
-						d.AddParameter("@AccountManagerKey", f.validUser(companyKey, ImportedRow.Item("AccountManagerKey"), UserType.Admin, -1, 0), 0, 0)
+						d.AddParameter("@AccountManagerKey", f.validUser(companyKey, ImportedRow.Item("AccountManagerKey"), GALTEVIO.Framework.UserType.Admin, -1, 0), 0, 0)
 						d.AddParameter("@Subject", Left(ImportedRow.Item("Subject").Trim, 200), 0, 0)
 						ds = d.ExecuteDataset("sptLeadFindOpportunity")
 						If d.ReturnValue = 1 Then
@@ -705,7 +705,7 @@ Partial Public Class EDI
 				' named by GetEntity.
 				req.addParam(GetEntityID(ImportType), u.OverrideBlank(ImportedRow.Item(GetAliasEntityID(ImportType))))
 				resp = entityModule.getData(req)
-				resp = RemoteObjectRequest.getASObjectFromFirstRow(resp, GetEntity(ImportType, EntityUsage.GetData), False)
+				resp = GALTEVIO.Framework.RemoteObjectRequest.getASObjectFromFirstRow(resp, GetEntity(ImportType, EntityUsage.GetData), False)
 		End Select
 		' A non-empty resp is the only signal that a match was found. Every case must leave resp
 		' empty when nothing matched, or the row would be flagged for update against no record.

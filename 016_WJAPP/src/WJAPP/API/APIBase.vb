@@ -18,6 +18,10 @@ Namespace WJAPP.API
         Protected d As New GALTEVIO.Framework.DAL
         Protected u As New GALTEVIO.Framework.Utilities
         Protected ag As New GALTEVIO.Framework.Functions
+        ' The same DAL, utilities and functions under the other names the endpoints use.
+        Protected ReadOnly db As GALTEVIO.Framework.DAL = d, p As GALTEVIO.Framework.DAL = d
+        Protected ReadOnly app As GALTEVIO.Framework.Utilities = u, gu As GALTEVIO.Framework.Utilities = u
+        Protected ReadOnly companyData As GALTEVIO.Framework.Functions = ag
         Protected r As Rights
         Protected body As String = ""
         Protected jsonSer As New GALTEVIO.Framework.Converters.WJsonSerializer
@@ -584,6 +588,63 @@ Namespace WJAPP.API
             ' Add parent object validationFieldMap
             dest.Item("validationFieldMap") = validationFieldMap
         End Sub
+
+        ''' <summary>
+        ''' Sends each entry of the body (1 to 100) to the EDI import of the given type, the way the
+        ''' InsertionOrders endpoint does, and reports each entry on its own with its new key encrypted
+        ''' under the entity's name (e.g. purchaseOrderKey). parentChild sends the lines in "details".
+        ''' </summary>
+        Protected Sub importEntries(ByVal importType As WJAPP.Framework.EDI.ImportType, ByVal entity As String, ByVal keyField As String, Optional ByVal parentChild As Boolean = False)
+            Dim ei As New WJAPP.Framework.EDI(importType, companyKey, userKey)
+            Dim response As New ASObject
+            If parms("array").Length > 100 Then
+                response.Add("error", responseErrors("-900", entity, 0))
+                appendError(response)
+                setupResponse(context, StatusCodes.TOO_MANY_REQUESTS, 0, "application/json")
+            ElseIf parms("array").Length = 0 Then
+                response.Add("error", responseErrors("-901", entity, 0))
+                appendError(response)
+                setupResponse(context, StatusCodes.BAD_REQUEST, 0, "application/json")
+            Else
+                For Each entry As ASObject In parms("array")
+                    response = New ASObject
+                    ei.parentChildMode = parentChild
+                    Dim result As ASObject = ei.ProcessData(toImportRecord(entry), False)
+                    Dim key As Long = u.OverrideBlank(result(keyField), 0, "")
+                    If key > 0 Then response.Add(entity & "Key", Encrypt(key))
+                    If result.ContainsKey("errors") Then
+                        If u.OverrideBlank(entry("gridKey")).Length > 0 Then gridKey = entry("gridKey")
+                        response.Add("error", responseErrors(result, entity, StatusCodes.BAD_REQUEST))
+                        appendError(response)
+                    Else
+                        response.Add("data", entry)
+                        appendSuccess(response)
+                    End If
+                Next
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' The EDI record for one API entry: each field under its EDI (Pascal case) name, encrypted keys
+        ''' decrypted, and the "details" lines mapped the same way.
+        ''' </summary>
+        Protected Function toImportRecord(ByVal src As ASObject) As ASObject
+            Dim dest As New ASObject
+            dest("isImport") = isImport
+            For Each name As String In New ArrayList(src.Keys)
+                If name = "gridKey" Then Continue For
+                If name = "details" AndAlso TypeOf src(name) Is IEnumerable AndAlso Not TypeOf src(name) Is String Then
+                    Dim lines As New ArrayList
+                    For Each line As ASObject In src(name)
+                        lines.Add(toImportRecord(line))
+                    Next
+                    dest("details") = lines
+                ElseIf name.Length > 0 Then
+                    addField(dest, src, Char.ToUpper(name(0)) & name.Substring(1), name, name.EndsWith("Key"))
+                End If
+            Next
+            Return dest
+        End Function
 
         ''' <summary>
         ''' Adds the vendor key, ID, name and full name fields to the response, or only the encrypted companion

@@ -30,7 +30,7 @@ Public Class Data
             data.Add("ErrorMessage", "")
             oResponse("data") = data
             oResponse("tranID") = Request("tranID")
-            oRequest("TranID") = Request("tranID")
+            oRequest("tranID") = Request("tranID")
             oRequest("methodName") = Request("m")
             oRequest("url") = Request.Url.Host
             oRequest("requestToken") = Request("rt")

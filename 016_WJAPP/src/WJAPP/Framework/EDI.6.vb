@@ -32,6 +32,7 @@ Namespace WJAPP.Framework
         ProjectEstimates = 16
         ProjectChangeOrders = 17
         PurchaseOrders = 18
+        ReportTitles = 19
         VendorPayments = 20
         TimeSheets = 21
         ExpenseReports = 22
@@ -104,6 +105,49 @@ Namespace WJAPP.Framework
         ProjectUpdate = 125
         ProjectStaffRates = 127
         BillingSchedules = 135
+        ' The same imports under the names the BELVIZA piece (FindMatchingEntityRecord), the
+        ' EDI.3 save step use.
+        Users = Employees
+        GLAccount = GLAccounts
+        Terms = PaymentTerms
+        BillingItem = Services
+        Application = BillingItems
+        WorkTypes = BillingItems
+        VendorInvoice = Invoices
+        Voucher = Vouchers
+        task = ProjectTasks
+        Payment = VendorPayments
+        MiscCost = MiscProjectCosts
+        ProjectType = ProjectTypes
+        Department = Departments
+        Company = Companies
+        Opportunity = Opportunities
+        OpportunityStage = OpportunityStages
+        Activity = Activities
+        CrmAdvance = Todos
+        ActivityItem = Conversations
+        subscriptionModule = ServiceRateSheets
+        Subscriptions = ItemRateSheets
+        ReportGroup = ReportGroups
+        [Class] = Classes
+        Office = Offices
+        GLBudget = FinancialBudgets
+        BillingGroup = BillingGroups
+        PPDViewerSubscription = CreditCardTransactions
+        CrmCampaign = Deliverables
+        SpecSheet = ProjectSpecSheets
+        Quote = RequestSpecSheets
+        Assignments = ProjectTaskAssignments
+        Checks = Receipts
+        ProjectRequest = Request
+        Timesheet = TimeSheets
+        WorkOrder = Projects
+        AccountBalance = ProjectUpdate
+        StationList = Station
+        PubsList = Publication
+        MediaPlan = MediaPlans
+        MediaPlanVoucher = MediaPlanVouchers
+        WriteOffReason = WriteOffReasons
     End Enum
 
     Private Enum ValidateType

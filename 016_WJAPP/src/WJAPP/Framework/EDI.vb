@@ -2,6 +2,7 @@ Imports GALTEVIO.Framework.Web
 Imports System.Diagnostics
 Namespace WJAPP.Framework
 Partial Public Class EDI
+    Inherits GALTEVIO.Framework.Utilities
 #Region "Properties / Memeber Variables"
     Public s As New GALTEVIO.Framework.DBSession
     Public remoteObjectHandler As GALTEVIO.Framework.RemoteObjectHandler

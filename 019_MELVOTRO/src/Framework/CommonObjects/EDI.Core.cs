@@ -128,7 +128,14 @@ namespace MELVOTRO.Framework.CommonObjects
             SalesTaxRateFile = SalesTax,
             Service = Services,
             WJ_WEBSERVICES_API = Offices,
-            import_Users = Teams
+            import_Users = Teams,
+            ActivityType = ActivityTypes,
+            Department = Departments,
+            ReportGroup = ReportGroups,
+            ItemRateSX = ItemRateSheets,
+            ProjectBillCodes = ProjectBillingStatus,
+            APICompanyTypes = CompanyTypes,
+            SalesTaxRate = SalesTax
         }
 
         private enum EntityUsage

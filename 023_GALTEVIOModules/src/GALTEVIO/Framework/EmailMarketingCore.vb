@@ -220,7 +220,7 @@ Namespace Global.GALTEVIO.Framework
             For i = 0 To data.Length - 1
                 Select Case vendor
                     Case marketingVendor.myEmma
-                        emmaUpdateMember(data(i))
+                        updateMember(data(i))
                 End Select
             Next
         End Sub
@@ -230,7 +230,7 @@ Namespace Global.GALTEVIO.Framework
             For i = 0 To data.Rows.Count - 1
                 Select Case vendor
                     Case marketingVendor.myEmma
-                        emmaUpdateMember(data.Rows(i))
+                        updateMember(data.Rows(i))
                 End Select
             Next
         End Sub
@@ -240,7 +240,7 @@ Namespace Global.GALTEVIO.Framework
             For i = 0 To data.Length - 1
                 Select Case vendor
                     Case marketingVendor.myEmma
-                        emmaDeleteMember(data(i))
+                        deleteMember(data(i))
                 End Select
             Next
         End Sub
@@ -250,7 +250,7 @@ Namespace Global.GALTEVIO.Framework
             For i = 0 To data.Rows.Count - 1
                 Select Case vendor
                     Case marketingVendor.myEmma
-                        emmaDeleteMember(data.Rows(i))
+                        deleteMember(data.Rows(i))
                 End Select
             Next
         End Sub
@@ -258,21 +258,21 @@ Namespace Global.GALTEVIO.Framework
         Public Sub createGroups(ByVal vendor As marketingVendor, ByVal data As Object)
             Select Case vendor
                 Case marketingVendor.myEmma
-                    emmaCreateGroup(data)
+                    createGroup(data)
             End Select
         End Sub
 
         Public Sub updateGroups(ByVal vendor As marketingVendor, ByVal data As Object)
             Select Case vendor
                 Case marketingVendor.myEmma
-                    emmaUpdateGroup(data)
+                    updateGroups(data)
             End Select
         End Sub
 
         Public Sub addFields(ByVal vendor As marketingVendor)
             Select Case vendor
                 Case marketingVendor.myEmma
-                    emmaAddFields()
+                    addFields()
             End Select
         End Sub
 
@@ -557,7 +557,7 @@ Namespace Global.GALTEVIO.Framework
                 ' this call. An unknown remote key from the add path sends the whole list, member
                 ' by member, through findMissingMember.
                 If soapHeaderEx.Message = "The group id given is not mapped to an emma group." Then
-                    emmaCreateGroup(data)
+                    createGroup(data)
                 ElseIf soapHeaderEx.Message = "remote keys given do not exist in emma" Then
                     findMissingMember(data)
                 Else
@@ -656,7 +656,7 @@ Namespace Global.GALTEVIO.Framework
                 Try
                     Dim rowDR As DataRow = d.ExecuteDataRow(CommandType.Text, "SELECT * FROM vMailingMembers_EMMA WHERE IGNORE_ALWAYS_CompanyKey = " & companyKey.ToString & " AND IGNORE_ALWAYS_MemberID = '" & userKey.ToString.Replace("'", "''") & "'")
                     If Not rowDR Is Nothing Then
-                        emmaUpdateMember(rowDR)
+                        updateMember(rowDR)
                         myEmmaWS.addMemberToGroup(getLoginInfo(mailingSetup), userKey, data("MarketingListKey"))
                     End If
                 Catch ex As Exception

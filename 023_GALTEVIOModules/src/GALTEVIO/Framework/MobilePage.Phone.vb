@@ -1,18 +1,13 @@
 Namespace Global.GALTEVIO.Framework
 
     ''' <summary>
-    ''' The names the mobile site's pages (006) reach this page's DAL (d), Utilities (u) and session (s)
-    ''' under, and the Utilities helpers they call without naming u.
+    ''' The names the mobile site's pages (006) reach this page's DAL (d; DB is Page's db), Utilities (u)
+    ''' and session (s) under, and the Utilities helpers they call without naming u.
     ''' </summary>
     Partial Public Class MobilePage
 
         Protected dr As DataRow
 
-        Protected ReadOnly Property DB As DAL
-            Get
-                Return d
-            End Get
-        End Property
         Protected ReadOnly Property de As DAL
             Get
                 Return d

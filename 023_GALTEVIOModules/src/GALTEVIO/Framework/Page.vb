@@ -19,6 +19,12 @@ Public Class Page
 
 	' Common .NET class initializations
 	Protected d As New DAL                  ' data access object
+	''' <summary>The data access object under the name the attachment pages (and the mobile site's pages) use.</summary>
+	Protected ReadOnly Property db As DAL
+		Get
+			Return d
+		End Get
+	End Property
     Public s As New DBSession
 	Protected f As New Functions          ' function object - cache reduction
 	Protected u As New Utilities          ' utilities object

@@ -318,7 +318,7 @@ Namespace WJAPP.Modules.Admin
 
             ' Fonts and positive-pay layouts are packaged with the same lookup options, so both
             ' lists reach the client in one shape.
-            Dim font As ArrayList = LookupUtils.packageLookupList(getFontList(), "label", "data", "", "", "", False, False, 0, "All", "", "", False, 0, "Is Blank")
+            Dim font As Array = LookupUtils.packageLookupList(getFontList(), "label", "data", "", "", "", False, False, 0, "All", "", "", False, 0, "Is Blank")
 
             data.Add("font", font)
 

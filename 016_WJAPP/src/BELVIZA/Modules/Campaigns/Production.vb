@@ -439,7 +439,7 @@ Public Class Production : Inherits RemoteObjectHandler
         d.RemoveParameters()
         ProjectManagers = d.ExecuteArrayList(CommandType.Text, "Select UserKey, UserName from vUserName (nolock) where CompanyKey = " & companyKey & " And UserKey In (" & fltProjectManagerKeys & ")")
         delim = ""
-        For Each pm In ProjectManagers
+        For Each pm As Object In ProjectManagers
           fltProjectManagerNames += delim & pm("UserName")
           delim = "|"
         Next

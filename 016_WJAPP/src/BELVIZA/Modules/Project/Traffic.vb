@@ -43,7 +43,7 @@ Partial Public Class Traffic
             End If
 
             Dim userData As DataRow
-            userData = data_user.GetUserRow(u.OverrideBlank(parms("userKey"), 0L))
+            userData = f.GetUserRow(u.OverrideBlank(parms("userKey"), 0L))
             'Work tasks, reassign, and build data
             Dim updatedProjectsList As New ASObject 'ASObject instead of arraylist because sending an arraylist with long data in it fails. ASObject was already being sent with long data.
             Dim oldKeys As String = ""
@@ -68,7 +68,7 @@ Partial Public Class Traffic
 
                 Me.data("TaskUserKey") = newtaskuserkey
 
-                data_user.LogEvent(userKey, "Project", task("ProjectKey"), "Task Reassigned", task("ProjectKey"), task("TaskID") + " - " + task("TaskName") + " was reassigned to " + userData("UserName") + " from " + u.OverrideNull(task("AssignedTo"), "unassigned."), "", "")
+                f.LogEvent(userKey, "Project", task("ProjectKey"), "Task Reassigned", task("ProjectKey"), task("TaskID") + " - " + task("TaskName") + " was reassigned to " + userData("UserName") + " from " + u.OverrideNull(task("AssignedTo"), "unassigned."), "", "")
 
                 updatedProjectsList(u.OverrideBlank(task("ProjectKey"), 0L).ToString) = True
                 'Recalculate BucketAndHours <-> PhaseAmount since we only recalculated AssignedAmount <-> AssignedHours
@@ -83,13 +83,13 @@ Partial Public Class Traffic
 
                 'New assignmentkey for traffic boards
                 'Possible to have multiple entiries of the same project assignment if user hands over to two different people
-                Dim taskdata1 As DataRow = data_user.GetTaskUser(newtaskuserkey)
+                Dim taskdata1 As DataRow = f.GetTaskUser(newtaskuserkey)
                 serviceName = u.OverrideBlank(taskdata1("Service"), "")
 
                 'Handling of handover to self so as not to require building tempAssignedHours for recalcAssignmentHours()
                 Dim newAssignmentKey As Long
                 If Not taskUserKey = newtaskuserkey Then
-                    Dim newassignmentdata As DataRow = data_user.GetAssignedProjectUser(task("ProjectKey"), parms("userKey"))
+                    Dim newassignmentdata As DataRow = f.GetAssignedProjectUser(task("ProjectKey"), parms("userKey"))
                     newAssignmentKey = u.OverrideBlank(newassignmentdata("AssignmentKey"), 0L)
                 Else
                     newAssignmentKey = 0
@@ -273,7 +273,7 @@ Partial Public Class Traffic
         'Get any missing user information
         If initRequest(request) Then
             'Get the info requested
-            Me.data("user") = u.getASObjectFromDataRow(data_user.GetUserRow(parms("userKey")))
+            Me.data("user") = u.getASObjectFromDataRow(f.GetUserRow(parms("userKey")))
             Return setResponse()
         End If
         Return response

@@ -186,7 +186,7 @@ Public Class Change
         Dim dr As DataRow
         Dim entityData As New ASObject
         If isCampaign Then
-            dr = util.GetCampaignRow(entityKey)
+            dr = f.GetCampaignRow(entityKey)
             entityData("Entity") = entity
             entityData("EntityKey") = dr("CampaignKey")
             entityData("EntityNumber") = dr("CampaignID")
@@ -195,7 +195,7 @@ Public Class Change
             entityData("ClientKey") = dr("ClientKey")
             data("entityData") = entityData
         Else
-            dr = util.GetProjectRow(entityKey)
+            dr = f.GetProjectRow(entityKey)
             entityData("Entity") = entity
             entityData("EntityKey") = dr("ProjectKey")
             entityData("EntityNumber") = dr("ProjectNumber")
@@ -498,7 +498,7 @@ Public Class Change
 
         If Not checkAccess("tChange", changeKey) Then Return setResponseAccessDenied()
 
-        Dim dr0 As DataRow = util.GetChangeRequestRow(changeKey)
+        Dim dr0 As DataRow = f.GetChangeRequestRow(changeKey)
         If cfManager.validate(changeRequest("CF")) Then
 
             dal.RemoveParameters()
@@ -527,7 +527,7 @@ Public Class Change
         End If
         cfManager.save(changeRequest("CF"), "Change", changeKey, userKey)
         For Each r As String In cfManager.changedValues
-            util.LogEvent(companyKey, userKey, "Change Request", changeKey, "CF_Field Updated", 0, r, dr0("VersionNumber"))
+            f.LogEvent(companyKey, userKey, "Change Request", changeKey, "CF_Field Updated", 0, r, dr0("VersionNumber"))
         Next
 
         changeUpdatedRTN(changeKey)
@@ -775,7 +775,7 @@ Public Class Change
     End Function
 
     Private Sub autoApproveChangeRequest(ByVal changeKey As Long)
-        Dim dr As DataRow = util.GetChangeRequestRow(changeKey)
+        Dim dr As DataRow = f.GetChangeRequestRow(changeKey)
         dal.RemoveParameters()
         dal.AddParameter("@ChangeKey", changeKey)
         dal.AddParameter("@UserKey", userKey)
@@ -804,10 +804,10 @@ Public Class Change
         If cfManager.validate(changeCF) Then
             cfManager.save(changeCF, "Change", changeKey, userKey)
 
-            Dim dr0 As DataRow = util.GetChangeRequestRow(changeKey)
+            Dim dr0 As DataRow = f.GetChangeRequestRow(changeKey)
 
             For Each s As String In cfManager.changedValues
-                util.LogEvent(companyKey, userKey, "Change Request", changeKey, "CF_Field Updated", 0, s, dr0("VersionNumber"))
+                f.LogEvent(companyKey, userKey, "Change Request", changeKey, "CF_Field Updated", 0, s, dr0("VersionNumber"))
             Next
         Else
             response("errors") = cfManager.errors.ToArray
@@ -827,10 +827,10 @@ Public Class Change
         If cfManager.validate(changeEntityCF) Then
             cfManager.save(changeEntityCF, "ChangeEntity", changeKey, userKey)
 
-            Dim dr0 As DataRow = util.GetChangeRequestRow(changeKey)
+            Dim dr0 As DataRow = f.GetChangeRequestRow(changeKey)
 
             For Each s As String In cfManager.changedValues
-                util.LogEvent(companyKey, userKey, "Change Request", changeKey, "Entity CF_Field Updated", 0, s, dr0("VersionNumber"))
+                f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Entity CF_Field Updated", 0, s, dr0("VersionNumber"))
             Next
         Else
             response("errors") = cfManager.errors.ToArray
@@ -912,14 +912,14 @@ Public Class Change
                         msgSummary = "Spec Sheet Revised" & " - ID " & msgDetail & " - " & u.OverrideBlank(newSpecData("Subject"))
                     End If
                     If Entity = "Project" Then
-                        dr = util.GetProjectRow(EntityKey)
+                        dr = f.GetProjectRow(EntityKey)
                         msgCustomer = u.OverrideBlank(dr("ProjectNumber")) & "  -  " & u.OverrideBlank(dr("ProjectName"))
-                        util.LogEvent(companyKey, userKey, "Spec Sheets", data("specSheetKey"), TYPE, EntityKey, msgSummary, msgCustomer)
+                        f.LogEvent(companyKey, userKey, "Spec Sheets", data("specSheetKey"), TYPE, EntityKey, msgSummary, msgCustomer)
                     End If
                     If Entity = "Campaign" Then
-                        dr = util.GetCampaignRow(EntityKey)
+                        dr = f.GetCampaignRow(EntityKey)
                         msgCustomer = u.OverrideBlank(dr("CampaignID"))
-                        util.LogEvent(companyKey, userKey, "Spec Sheets", data("specSheetKey"), TYPE, 0, msgSummary, msgCustomer, "", EntityKey)
+                        f.LogEvent(companyKey, userKey, "Spec Sheets", data("specSheetKey"), TYPE, 0, msgSummary, msgCustomer, "", EntityKey)
                     End If
                 Else
                     'Call LoadSpecSheet to get the information on the revised spec sheet so the managers, openers and customer portal can display it.
@@ -938,12 +938,12 @@ Public Class Change
                     If u.OverrideBlank(curSpec("Subject")) <> u.OverrideBlank(parms("Subject")) Then
                         subjectChanged = True
                         msgSummary = "Spec Sheet Revised Updated" & " - ID " & msgDetail & " - Subject changed to: '" & u.OverrideBlank(parms("Subject")) & "' from '" & u.OverrideBlank(curSpec("Subject")) & "'"
-                        util.LogEvent(companyKey, userKey, "Spec Sheets", specSheetKey, "Spec Sheet Updated", 0, msgSummary, CStr(prefix))
+                        f.LogEvent(companyKey, userKey, "Spec Sheets", specSheetKey, "Spec Sheet Updated", 0, msgSummary, CStr(prefix))
                     End If
                     If u.OverrideBlank(curSpec("Description")) <> u.OverrideBlank(parms("Description")) Then
                         subjectChanged = True
                         msgSummary = "Spec Sheet Revised Updated" & " - ID " & msgDetail & " - " & u.OverrideBlank(curSpec("Subject")) & " - Description changed to: '" & u.OverrideBlank(parms("Description")) & "' from '" & u.OverrideBlank(curSpec("Description")) & "'"
-                        util.LogEvent(companyKey, userKey, "Spec Sheets", specSheetKey, "Spec Sheet Updated", 0, msgSummary, CStr(prefix))
+                        f.LogEvent(companyKey, userKey, "Spec Sheets", specSheetKey, "Spec Sheet Updated", 0, msgSummary, CStr(prefix))
                     End If
                 End If
             End If
@@ -1034,7 +1034,7 @@ Public Class Change
             If sendType = 1 Then
                 result = appP.SendForApprovalFromDef("ChangeRequest", changeDefKey, "tChange", changeKey, userKey)
             End If
-            Dim dr As DataRow = util.GetChangeRequestRow(changeKey)
+            Dim dr As DataRow = f.GetChangeRequestRow(changeKey)
             Dim changeData As New ASObject
             changeData = u.getASObjectFromDataRow(dr)
             Dim changeRequestSubject As String = u.OverrideBlank(dr("Subject"), "")
@@ -1057,9 +1057,9 @@ Public Class Change
                 data("changeData") = changeData
 
                 If u.OverrideBlank(dr("Entity"), "Project") <> "Project" Then
-                    util.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change Request Sent", 0, dr("ChangeName") & " was (SENT) for  approval on campaign " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""), u.OverrideBlank(dr("EntityKey"), 0, ""))
+                    f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change Request Sent", 0, dr("ChangeName") & " was (SENT) for  approval on campaign " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""), u.OverrideBlank(dr("EntityKey"), 0, ""))
                 Else
-                    util.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change request Sent", u.OverrideBlank(dr("EntityKey"), 0, ""), dr("ChangeName") & " was (SENT) for approval on Project " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""))
+                    f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change request Sent", u.OverrideBlank(dr("EntityKey"), 0, ""), dr("ChangeName") & " was (SENT) for approval on Project " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""))
                 End If
                 changeUpdatedRTN(changeKey)
             Else
@@ -1132,7 +1132,7 @@ Public Class Change
             customMessage = getSubject(changeKey, "sendNotify", appP)
             appP.NotifyNotifyUsers("tChange", changeKey, "sendNotify", ps, "", customMessage, , 1)
 
-            Dim dr As DataRow = util.GetChangeRequestRow(changeKey)
+            Dim dr As DataRow = f.GetChangeRequestRow(changeKey)
             Dim changeData As New ASObject
             changeData = u.getASObjectFromDataRow(dr)
             updateChangeStatus(changeKey, changeStatus.SentForApproval)
@@ -1145,9 +1145,9 @@ Public Class Change
             data("changeData") = changeData
 
             If u.OverrideBlank(dr("Entity"), "Project") <> "Project" Then
-                util.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change Request Sent", 0, dr("ChangeName") & " was (SENT) for  approval on campaign " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""), u.OverrideBlank(dr("EntityKey"), 0, ""))
+                f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change Request Sent", 0, dr("ChangeName") & " was (SENT) for  approval on campaign " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""), u.OverrideBlank(dr("EntityKey"), 0, ""))
             Else
-                util.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change request Sent", u.OverrideBlank(dr("EntityKey"), 0, ""), dr("ChangeName") & " was (SENT) for approval on Project " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""))
+                f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change request Sent", u.OverrideBlank(dr("EntityKey"), 0, ""), dr("ChangeName") & " was (SENT) for approval on Project " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""))
             End If
             changeUpdatedRTN(changeKey)
         Catch ex As Exception

@@ -734,8 +734,8 @@ Public Class Calendar
             End If
             ' Counters and API events are raised for every selected recipient, even those without
             ' a valid email address.
-            u.notificationCountUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.eventsInvitation, CalendarKey, ToUserKey,,,, opType, usageType)
-            u.publishAPINotificationEvent(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.eventsInvitation, CalendarKey, ToUserKey,, opType, usageType)
+            u.notificationCountUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.eventsInvitation, CalendarKey, ToUserKey, False, False, "", opType, usageType)
+            u.publishAPINotificationEvent(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.eventsInvitation, CalendarKey, ToUserKey, "", opType, usageType)
             ' growlOnly skips the email for changes but never for cancellations.
             If growlOnly And Not meetingCancelled Then Continue For
             With Email

@@ -96,7 +96,7 @@ Partial Public Class Employee
             End If
         Next
 
-        Dim vendor As New Purchasing.Vendor
+        Dim vendor As New WJAPP.Modules.Purchasing.Vendor
         Dim rro As New RemoteObjectRequest(companyKey, userKey)
         Dim utfResponse As New ASObject
 

@@ -705,7 +705,7 @@ Namespace WJAPP.Modules.Admin
 					appendError("You do not have the right to delete companies")
 					Return
 				Else
-					Dim Company As New Company
+					Dim Company As New WJAPP.Modules.CM.Company
 					Dim f As New GALTEVIO.Framework.Functions
 					Dim request As RemoteObjectRequest = New RemoteObjectRequest(companyKey, userKey)
 					For Each drvCompany In dvCompany

@@ -213,7 +213,7 @@ Partial Public Class Worksheet
         ' lines are rebuilt.
         updateWorksheetSettings(billingWorksheet)
 
-        If OverrideBlank(billingWorksheet("BillingMethod"), 0) = Enums.BillingMethod.FixedFee Then
+        If OverrideBlank(billingWorksheet("BillingMethod"), 0) = BillingMethodKey.FixedFee Then
             ' Fixed fee lines are only rebuilt when the display mode actually changed. Otherwise
             ' any manual edits to the existing lines are kept.
             If tblWorksheet.Rows(0).Item("FixedFeeDisplay") <> billingWorksheet("FixedFeeDisplay") Then

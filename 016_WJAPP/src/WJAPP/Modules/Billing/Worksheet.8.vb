@@ -7,7 +7,7 @@ Partial Public Class Worksheet
 
     Public Function commitMassChangeMaster(ByVal request As ASObject) As ASObject
 
-        If Not (initRequest(request, requireAuthentication:=True)) Then Return response
+        If Not (initRequest(request, True)) Then Return response
 
         Dim worksheets As Array = CType(parms.item("worksheets"), Array)
         Dim worksheet As ASObject
@@ -99,7 +99,7 @@ Partial Public Class Worksheet
 
     Public Function updateWorksheetStatus(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, requireAuthentication:=True, requireAccess:=False) Then Return response
+        If Not initRequest(request, True) Then Return response
 
         Dim billingKey As Long = u.OverrideBlank(parms("billingKey"),0,"")
         Dim billingID As String = u.OverrideBlank(parms("billingID"))
@@ -321,7 +321,7 @@ Partial Public Class Worksheet
 
     Public Function addWorksheets(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, requireAuthentication:=True, requireAccess:=False) Then Return response
+        If Not initRequest(request, True) Then Return response
 
         Dim selectedWorksheets As Object
         Dim worksheet As ASObject
@@ -367,7 +367,7 @@ Partial Public Class Worksheet
 
     Public Function partialWriteOff(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, requireAuthentication:=True, requireAccess:=False) Then Return response
+        If Not initRequest(request, True) Then Return response
 
         Dim transaction As ASObject = parms.item("transaction")
         Dim billingKey As Long = u.OverrideBlank(transaction.item("BillingDetailKey"), 0, "")
@@ -416,7 +416,7 @@ Partial Public Class Worksheet
 
     Public Function splitExpense(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request, requireAuthentication:=True, requireAccess:=False) Then Return response
+        If Not initRequest(request, True) Then Return response
 
         Dim transaction As Object = parms("transaction")
         If Not checkAccess("tBilling", u.OverrideBlank(transaction("BillingKey"), 0, "")) Then Return setResponseAccessDenied()

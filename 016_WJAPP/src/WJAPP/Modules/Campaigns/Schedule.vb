@@ -22,7 +22,7 @@ Namespace WJAPP.Modules.Campaigns
         End If
 
         Dim key As Long = OverrideNull(parms("campaignKey"))
-        Dim campaign As ASObject = getASObjectFromDataRow(Campaigns.GetCampaignRow(key))
+        Dim campaign As ASObject = getASObjectFromDataRow(f.GetCampaignRow(key))
         data.Add("campaign", campaign)
 
         oData.RemoveParameters()

@@ -168,7 +168,7 @@ Public Class APIDocsX
         data("myResponse") = FormatJson(outStr)
         Return setResponse()
     End Function
-    Private Shared Function IsApiUrl(url As String) As Boolean
+    Private Function IsApiUrl(url As String) As Boolean
         Dim baseUri As Uri = Nothing
         Dim target As Uri = Nothing
         If Not Uri.TryCreate(util.GetAppSetting("PublicSiteAddress") & "/api/beta1/", UriKind.Absolute, baseUri) Then Return False

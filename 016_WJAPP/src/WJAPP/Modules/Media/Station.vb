@@ -66,7 +66,7 @@ Namespace WJAPP.Modules.Media
                 Dim structures As String = ""
                 Dim queries As String = ""
                 Dim popTables As String = "tMediaMarket"
-                WebDAVUtils.initWebdav(Me.companyKey, Me.userKey, data, 0)
+                WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(Me.companyKey, Me.userKey, data, 0)
                 packageSetup(data, componentRequests, functionList, structures, queries, popTables)
             End If
             Dim station As New com.TheSilentGroup.Fluorine.ASObject

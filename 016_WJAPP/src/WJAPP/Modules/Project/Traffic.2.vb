@@ -40,32 +40,32 @@ Partial Public Class Traffic
         Dim selectGLCompanyName As String = ""
 
         If officeKey > 0 Then
-            officeName = GL.GetOfficeName(officeKey)
-            officeID = GL.GetOfficeID(officeKey)
+            officeName = f.GetOfficeName(officeKey)
+            officeID = f.GetOfficeID(officeKey)
         End If
-        If serviceKey > 0 Then serviceName = Service.GetServiceDescription(serviceKey)
+        If serviceKey > 0 Then serviceName = f.GetServiceDescription(serviceKey)
 
-        If selectedUserkey > 0 Then selectedUserName = Technical.GetUserName(selectedUserkey)
+        If selectedUserkey > 0 Then selectedUserName = f.GetUserName(selectedUserkey)
 
         If parentClientKey > 0 Then
-            ds = MS.GetCompanyRow(parentClientKey)
+            ds = f.GetCompanyRow(parentClientKey)
             parentClientName = ds("CompanyName")
         End If
 
         If companyClientkey > 0 Then
-            ds = MS.GetCompanyRow(companyClientkey)
+            ds = f.GetCompanyRow(companyClientkey)
             clientName = ds("CompanyName")
             clientID = ds("CustomerID")
         End If
 
         If selectedProjectKey > 0 Then
-            ds = MS.GetProjectRow(selectedProjectKey)
+            ds = f.GetProjectRow(selectedProjectKey)
             projectName = ds("ProjectName")
             projectNumber = ds("ProjectNumber")
         End If
 
         If selectedServiceKey > 0 Then
-            ds = GL.GetGLCompanyRow(selectedServiceKey)
+            ds = f.GetGLCompanyRow(selectedServiceKey)
             GLCompanyID = ds("GLCompanyID")
             selectGLCompanyName = ds("GLCompanyName")
         Else
@@ -292,7 +292,7 @@ Partial Public Class Traffic
 
             data("blockoutDays") = .blockoutCache
             data("cacheStatus") = .cacheStatus
-            If .cacheStatus = CacheBusinessObject.CACHE_STATUS.NotFound Then
+            If .cacheStatus = GALTEVIO.Framework.CommonFunctions.BlockoutDays.BlockoutCacheStatus.NotExists Then
                 getCacheQueueUsers()
             End If
 

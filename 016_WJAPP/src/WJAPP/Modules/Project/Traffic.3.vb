@@ -585,7 +585,7 @@ Namespace WJAPP.Modules.Project
                     data("cacheStatus") = blockOutList.cacheStatus
                     data("blockoutDays") = blockOutList.blockoutCache
 
-                    If blockOutList.cacheStatus = GALTEVIO.Framework.CommonFunctions.ListManager.CACHE_STATUS.CACHE_UPDATING Then
+                    If blockOutList.cacheStatus = GALTEVIO.Framework.CommonFunctions.BlockoutDays.BlockoutCacheStatus.OutOfDate Then
                         getCacheQueueUsers()
                     End If
                 End If

@@ -287,7 +287,7 @@ Partial Public Class Traffic
 
 		Return cols.ToArray
 	End Function
-	Private Function calcPeriodStartDate(ByVal startDate As Date, ByVal period As Integer, Optional ByVal getDayCols As Boolean = False) As Date
+	Private Function calcPeriodStartDate(ByVal startDate As Date, Optional ByVal period As Integer = 0, Optional ByVal getDayCols As Boolean = False) As Date
 		Dim offset As Integer
 
 		If getDayCols Then

@@ -642,7 +642,7 @@ Public Class Files : Inherits RemoteObjectHandler
     End Function
 
 
-    Public Function getFileCount(ByVal request As ASObject, ByVal projectKey As Int64, ByVal path As String) As Int64
+    Public Function getFileCount(ByVal request As ASObject, ByVal projectKey As Int64, Optional ByVal path As String = "") As Int64
 
         'Returned the number of files for a specific project key
         If Not initRequest(request) Then

@@ -34,7 +34,7 @@ Public Class Today
             ' Names are joined with "|". Rows named A and B give "A|B", and the first item gets no
             ' leading separator.
             projectTypeList = d.ExecuteArrayList(CommandType.Text, "Select ProjectTypeName from tProjectType where CompanyKey = " & companyKey & " And ProjectTypeKey In (" & projectType & ")")
-            For Each project In projectTypeList
+            For Each project As Object In projectTypeList
                 projectTypeCommaList = projectTypeCommaList + separator + project("ProjectTypeName")
                 separator = "|"
             Next
@@ -959,7 +959,7 @@ Public Class Today
             If u.OverrideNull(dr("TimeApprover"), 0&) = userKey Then data("canApprove") = True
 
             ' Setup WebDav access keys
-            WebDAVUtils.initWebdav(companyKey, userKey, data)
+            WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(companyKey, userKey, data)
         End If
 
         Dim meeting As ASObject = New ASObject

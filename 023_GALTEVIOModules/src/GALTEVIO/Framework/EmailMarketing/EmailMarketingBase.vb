@@ -359,8 +359,8 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
         End Sub
 
         Private Sub deleteDBMember(entity As String, entityKey As Long, activitykey As Long)
-            Dim fn As New GALTEVIO.Modules.sales.Functions
-            Dim origUser As New GALTEVIO.DBSession
+            Dim fn As New GALTEVIO.Framework.Functions
+            Dim origUser As New GALTEVIO.Framework.DBSession
 
             ' The acting user is loaded so the delete event logged below is attributed to them.
             origUser.Load("user", userKey)

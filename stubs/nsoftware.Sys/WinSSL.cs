@@ -1,0 +1,16 @@
+// Stands in for nsoftware.Sys.Internal.Public.WinSSL: the Windows certificate-store calls (crypt32). There are no
+// Windows system stores here, so enumeration lists none and reports failure.
+using System;
+
+namespace nsoftware.Sys.Internal.Public {
+  public static class WinSSL {
+    public delegate bool StoreEnumCallbackDelegate(IntPtr storeName, uint flags, IntPtr storeInfo, IntPtr reserved, IntPtr arg);
+
+    public static bool CertEnumSystemStore(uint flags, IntPtr location, IntPtr arg, StoreEnumCallbackDelegate callback) {
+      return false;
+    }
+
+    public static void CertFreeCertificateChain(IntPtr chain) {
+    }
+  }
+}
