@@ -3,7 +3,7 @@ Imports GALTEVIO.Framework
 Imports com.TheSilentGroup.Fluorine
 #End Region
 
-Class vouchers
+Public Class vouchers
     Inherits MobilePage
 
 #Region "Class Variables"

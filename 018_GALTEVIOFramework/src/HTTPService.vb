@@ -25,7 +25,6 @@ Public Class HTTPService
         HTTP_DELETE = 2 'Sends a HTTP DELETE request to the specified URL
         HTTP_PUT = 3 'Sends a HTTP PUT request to the specified URL
         HTTP_PROPFIND = 4
-        Post = HTTP_POST
     End Enum
 
 #End Region

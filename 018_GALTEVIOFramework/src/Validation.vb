@@ -24,6 +24,7 @@ Public Class Validation
         HeaderOnly = HeaderFieldsOnly
         DetailOnly = DetailFieldsOnly
         CustomFieldsHeader = 3
+        rowBuffer = HeaderFieldsOnly
     End Enum
 
     Public Enum ValidationMode

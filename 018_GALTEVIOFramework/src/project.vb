@@ -103,6 +103,7 @@ Public Enum GLAccountType
     ExpenseType = Expenses
     CostOfGoodsSold = COGS
     Expense = Expenses
+    both = All
 End Enum
 
 
@@ -225,6 +226,7 @@ Public Enum UserType
     Client = 4
     Admin = 5
     WebUser_CRM = 6
+    unspecified = All
 End Enum
 ''' <summary>
 ''' All is set to -1 explicitly, so Purchase through ExpenseReport keep the values 0 to 3.

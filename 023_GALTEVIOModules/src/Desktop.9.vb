@@ -26,7 +26,7 @@ Partial Public Class Desktop
     Dim currWeek As Integer = -4
     Dim iWeek As Integer
     Dim dBase As DBSession
-    Dim ci As Globalization.CultureInfo = Nothing
+    Dim ci As System.Globalization.CultureInfo = Nothing
     Dim currStatus As String = ""
     Dim actHash As New Hashtable
     Dim projHash As Hashtable = Nothing
@@ -47,7 +47,7 @@ Partial Public Class Desktop
         ' other groupings ci stays Nothing.
         dBase = New DBSession
         dBase.Load("style", companyKey, False)
-        ci = CultureHelper.ci(dBase.Culture)
+        ci = u.ci(dBase.Culture)
       Case 2  ' by status
         dvTasks.Sort = "ProjectStatus, ProjectNumber, ProjectOrder"
     End Select

@@ -7,6 +7,13 @@ Imports System.Net.Mail
 Partial Public Class Desktop
 	Inherits Framework.RemoteObjectHandler
 
+	''' <summary>The handler's data access object (d) under the name the dashboard queries use.</summary>
+	Private ReadOnly Property sqlClient As Framework.DAL
+		Get
+			Return d
+		End Get
+	End Property
+
 
     Private weatherKey As String = "YOUR_WEATHER_KEY"
     Private moMetricSession As DBSession

@@ -1,6 +1,6 @@
 Namespace WJAPP
 
-    Partial Class pullCalendar
+    Partial Public Class pullCalendar
         Inherits System.Web.UI.Page
 
         Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

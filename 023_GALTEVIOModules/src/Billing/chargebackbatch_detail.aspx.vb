@@ -4,7 +4,7 @@ Imports Google.Api.Ads.Dfa.Lib
 Imports System.IO
 
 Namespace Billing
-Partial Class chargebackbatch_detail
+Partial Public Class chargebackbatch_detail
   Inherits GALTEVIO.Framework.ReportPage
 
   Protected mlCBBatchKey As Long

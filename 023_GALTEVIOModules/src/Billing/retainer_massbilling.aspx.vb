@@ -7,7 +7,7 @@ Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Controls
 
 Namespace Billing
-	Partial Class retainer_massbilling
+	Partial Public Class retainer_massbilling
 		Inherits GALTEVIO.Framework.Page
 	
 		Protected mbHasList As Boolean

@@ -1,6 +1,6 @@
 Namespace Billing
 
-Partial Class worksheet_editexpense
+Partial Public Class worksheet_editexpense
 	Inherits GALTEVIO.Framework.Page
 
 	Protected mbShowServicesOnGrid As Boolean

@@ -1,6 +1,6 @@
 Namespace Billing
 
-	Partial Class worksheet_masschange_master_pu
+	Partial Public Class worksheet_masschange_master_pu
 		Inherits GALTEVIO.Framework.Page
 
 		''' <summary>

@@ -1,7 +1,7 @@
 Imports System.Web.UI
 
 Namespace Client
-Partial Class project_dashboard
+Partial Public Class project_dashboard
 	Inherits GALTEVIO.Framework.Page
   Protected mlDashboardType As Int16
   Protected mlCurrentDash As Int64

@@ -1,7 +1,7 @@
 Imports GALTEVIO.Framework
 
 Namespace Media
-Class bc_header
+Public Class bc_header
   Inherits GALTEVIO.Framework.ReportPage
 
   Protected mlPurchaseOrderKey As Long

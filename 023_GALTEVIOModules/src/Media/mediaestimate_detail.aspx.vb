@@ -3,7 +3,7 @@ Imports GALTEVIO.Framework
 Imports System.Diagnostics
 
 Namespace Media
-Partial Class mediaestimate_detail
+Partial Public Class mediaestimate_detail
   Inherits GALTEVIO.Framework.Page
 
   Protected mlMediaEstimateKey As Long

@@ -5,7 +5,7 @@ Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Controls
 
 Namespace Media
-Partial Class stations_detail
+Partial Public Class stations_detail
 	Inherits GALTEVIO.Framework.Page
 
     ''' <summary>

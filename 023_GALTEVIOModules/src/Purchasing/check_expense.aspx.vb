@@ -1,5 +1,5 @@
 Namespace Purchasing
-Partial Class check_expense
+Partial Public Class check_expense
 	Inherits GALTEVIO.Framework.Page
 
 	Protected mlPaymentDetailKey As Long

@@ -1,5 +1,5 @@
 Namespace Requests
-    Class request_chargecodes
+    Public Class request_chargecodes
         Inherits Framework.Page
 
         Protected mlCBCodePercentKey As Long

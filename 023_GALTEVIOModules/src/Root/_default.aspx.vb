@@ -12,7 +12,7 @@ Imports System.Xml.XPath
 Imports System.Text.RegularExpressions
 
 Namespace Root
-Partial Class _default
+Partial Public Class _default
     Inherits GALTEVIO.Framework.Page
 
 

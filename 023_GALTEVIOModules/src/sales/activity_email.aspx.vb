@@ -3,7 +3,7 @@ Imports GALTEVIO.Framework.Commands
 Imports GALTEVIO.Modules.sales.Activity
 
 Namespace sales
-    Partial Class activity_email
+    Partial Public Class activity_email
         Inherits GALTEVIO.Framework.Page
 
         Protected activityKey As Long

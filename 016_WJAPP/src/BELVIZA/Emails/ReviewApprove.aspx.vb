@@ -5,7 +5,7 @@ Imports GALTEVIO.Framework.Common
 Imports Newtonsoft.Json
 
 Namespace WJAPP.Emails
-Partial Class ReviewApprove
+Partial Public Class ReviewApprove
 	Inherits WJAPP.Framework.MobilePage
 
     Protected mlRequestKey, mlCompanyKey As Long

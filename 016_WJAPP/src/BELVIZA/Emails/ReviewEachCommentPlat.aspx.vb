@@ -2,7 +2,7 @@ Imports com.TheSilentGroup.Fluorine
 Imports GALTEVIO.Framework
 Imports GALTEVIO.Framework.Common
 Namespace WJAPP.Emails
-Partial Class ReviewEachCommentPlat
+Partial Public Class ReviewEachCommentPlat
 	Inherits WJAPP.Framework.MobilePage
 
     Protected mlRequestKey, mlCompanyKey As Long

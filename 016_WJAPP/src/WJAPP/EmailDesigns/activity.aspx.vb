@@ -1,7 +1,7 @@
 Imports com.TheSilentGroup.Fluorine
 
 Namespace WJAPP.EmailDesigns
-Partial Class activity
+Partial Public Class activity
 	Inherits EmailBase
 
 	Protected activityKey As Long

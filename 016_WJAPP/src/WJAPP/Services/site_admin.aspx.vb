@@ -4,7 +4,7 @@ Namespace WJAPP.Services
 ''' <summary>
 ''' Web Forms creates a new page per request, so these fields never carry values between requests.
 ''' </summary>
-Class site_admin
+Public Class site_admin
     Inherits System.Web.UI.Page
 
     Protected d As New DAL

@@ -290,7 +290,7 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
         Try
             serializer = New WJsonSerializer
             auth = Convert.ToBase64String(ASCIIEncoding.UTF8.GetBytes(TWITTER_CONSUMER_KEY & ":" & TWITTER_CONSUMER_SECRET))
-            jsonResponseString = HTTPService.Send(TWITTER_AUTH_URL, "grant_type=client_credentials", HTTPService.HTTPMethod.Post, "application/x-www-form-urlencoded", "Authorization: Basic " & auth)
+            jsonResponseString = HTTPService.Send(TWITTER_AUTH_URL, "grant_type=client_credentials", HTTPService.HTTPMethod.HTTP_POST, "application/x-www-form-urlencoded", "Authorization: Basic " & auth)
             jsonObj = serializer.DeserializeObject(jsonResponseString)
             token = jsonObj("access_token")
         Catch ex As Exception
@@ -316,7 +316,7 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
 
                 'Exchange the authorization code for a token and cache it
                 socialMediaAuth = Decrypt(socialMediaAuth, True, False).Split("|"c)(0)
-                tokenResponseString = HTTPService.Send(LINKEDIN_TOKEN_URL + socialMediaAuth, "", HTTPService.HTTPMethod.Post)
+                tokenResponseString = HTTPService.Send(LINKEDIN_TOKEN_URL + socialMediaAuth, "", HTTPService.HTTPMethod.HTTP_POST)
                 tokenObj = serializer.DeserializeObject(tokenResponseString)
                 token = tokenObj("access_token")
                 Dim expirationDate As DateTime = DateAdd(DateInterval.Second, tokenObj("expires_in"), Now)

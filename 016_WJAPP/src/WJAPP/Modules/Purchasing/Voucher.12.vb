@@ -23,7 +23,7 @@ Partial Public Class Voucher
         With validation
             Dim f As New GALTEVIO.Framework.Functions
             ' A blank RestrictToGLCompany preference means no restriction.
-            useRestrictByCompany = GALTEVIO.Framework.Functions.OverrideBlank(.rights.Pref("RestrictToGLCompany"), False, "")
+            useRestrictByCompany = u.OverrideBlank(.rights.Pref("RestrictToGLCompany"), False, "")
             '$************************* rowbuffer, Header **********************************
             If .fieldScope = GALTEVIO.Framework.Validation.ValidationFieldScope.rowBuffer Then
                 .setFieldValue("Import", True)
@@ -35,7 +35,7 @@ Partial Public Class Voucher
 
                     ' Only without company restriction: when UseGLCompany is 1 and no valid header
                     ' company was given, it is taken from the first detail row's project.
-                    If GALTEVIO.Framework.Functions.OverrideBlank(.rights.Pref("UseGLCompany"), 0, "") = 1 Then
+                    If u.OverrideBlank(.rights.Pref("UseGLCompany"), 0, "") = 1 Then
                         If glCompanyKey = -1 Then
                             glCompanyKey = f.getGLCompanyFromFirstRowProject(validation)
                         End If
@@ -62,7 +62,7 @@ Partial Public Class Voucher
                     .setEntityKey("OfficeKey", f.ValidOffice(.companyKey, .getFieldValue("OfficeKey"), -1), False, "")
                 End If
 
-                If GALTEVIO.Framework.Functions.OverrideBlank(.rights.Pref("MultiCurrency"), 0, "") = 1 Then
+                If u.OverrideBlank(.rights.Pref("MultiCurrency"), 0, "") = 1 Then
                     currencyID = UCase(.getFieldValue("CurrencyID"))
 
                     If currencyID.Length > 0 Then
@@ -109,7 +109,7 @@ Partial Public Class Voucher
                     ' rows use it as the fallback for task-only lines.
                     .setValueOnEveryDetailRow("ProjectKeyHeader", projectKey)
                     row = f.GetProjectRow(projectKey)
-                    PcurrencyID = GALTEVIO.Framework.Functions.OverrideBlank(row.Item("CurrencyID"), "")
+                    PcurrencyID = u.OverrideBlank(row.Item("CurrencyID"), "")
                     .setFieldValue("PCurrencyID", PcurrencyID)
                 End If
                 .setEntityKey("ApprovedByKey", f.validUser(validation.companyKey, validation.getFieldValue("ApprovedByKey"), GALTEVIO.Framework.UserType.unspecified, -1, 0), False, "")
@@ -206,7 +206,7 @@ Partial Public Class Voucher
                 .setEntityKey("ProjectKey", projectCheck, False, "")
                 If projectCheck > 0 Then
                     row = f.GetProjectRow(projectCheck)
-                    PcurrencyID = GALTEVIO.Framework.Functions.OverrideNull(row.Item("CurrencyID"), "")
+                    PcurrencyID = u.OverrideNull(row.Item("CurrencyID"), "")
                     .setFieldValue("PCurrencyID", PcurrencyID)
                 End If
 
@@ -289,62 +289,62 @@ Partial Public Class Voucher
                     If Not row Is Nothing Then
                         ' Vendor mismatch is tested before the closed flag, so only the first
                         ' failing reason is reported.
-                        If GALTEVIO.Framework.Functions.OverrideNull(row.Item("VendorKey"), 0) <> .getFieldValue("VendorKey", 0) Then
+                        If u.OverrideNull(row.Item("VendorKey"), 0) <> .getFieldValue("VendorKey", 0) Then
                             .addRowError("The vendor for PO " & .getFriendlyFieldName("PurchaseOrderKey") & " does not match the vendor on this invoice")
-                        ElseIf GALTEVIO.Framework.Functions.OverrideNull(row.Item("Closed"), 0) = 1 Then
+                        ElseIf u.OverrideNull(row.Item("Closed"), 0) = 1 Then
                             .addRowError("The Purchase Order " & .getFriendlyFieldName("PurchaseOrderKey") & " and line number has already been closed.")
                         Else
-                            .setFieldValue("PurchaseOrderDetailKey", GALTEVIO.Framework.Functions.OverrideNull(row.Item("PurchaseOrderDetailKey"), 0))
+                            .setFieldValue("PurchaseOrderDetailKey", u.OverrideNull(row.Item("PurchaseOrderDetailKey"), 0))
                             ' PO line values only fill gaps. Project and task are copied only when
                             ' the line has no valid project. Keys are copied when they are not
                             ' positive. Description and amounts are copied only when the import
                             ' has no such column at all, so an empty cell in an existing column
                             ' stays empty. UnitDescription is always taken from the PO line.
                             If Not projectCheck > 0 Then
-                                .setFieldValue("ProjectKey", GALTEVIO.Framework.Functions.OverrideNull(row.Item("ProjectKey"), 0))
-                                .setFieldValue("TaskKey", GALTEVIO.Framework.Functions.OverrideNull(row.Item("TaskKey"), 0))
+                                .setFieldValue("ProjectKey", u.OverrideNull(row.Item("ProjectKey"), 0))
+                                .setFieldValue("TaskKey", u.OverrideNull(row.Item("TaskKey"), 0))
                             End If
                             If Not .getFieldValue("ItemKey", 0) > 0 Then
-                                .setFieldValue("ItemKey", GALTEVIO.Framework.Functions.OverrideNull(row.Item("ItemKey"), 0))
+                                .setFieldValue("ItemKey", u.OverrideNull(row.Item("ItemKey"), 0))
                             End If
                             If Not .getFieldValue("ClassKey", 0) > 0 Then
-                                .setFieldValue("ClassKey", GALTEVIO.Framework.Functions.OverrideNull(row.Item("ClassKey"), 0))
+                                .setFieldValue("ClassKey", u.OverrideNull(row.Item("ClassKey"), 0))
                             End If
                             If Not .columnExists("ShortDescription") Then
-                                .setFieldValue("ShortDescription", GALTEVIO.Framework.Functions.OverrideNull(row.Item("ShortDescription")))
+                                .setFieldValue("ShortDescription", u.OverrideNull(row.Item("ShortDescription")))
                             End If
                             If Not .columnExists("Quantity") Then
-                                .setFieldValue("Quantity", GALTEVIO.Framework.Functions.OverrideNull(row.Item("Quantity"), 0.0, 2))
+                                .setFieldValue("Quantity", u.OverrideNull(row.Item("Quantity"), 0.0, 2))
                             End If
                             If Not .columnExists("UnitCost") Then
-                                .setFieldValue("UnitCost", GALTEVIO.Framework.Functions.OverrideNull(row.Item("UnitCost"), 0.0, 2))
+                                .setFieldValue("UnitCost", u.OverrideNull(row.Item("UnitCost"), 0.0, 2))
                             End If
-                            .setFieldValue("UnitDescription", GALTEVIO.Framework.Functions.OverrideNull(row.Item("UnitDescription")))
+                            .setFieldValue("UnitDescription", u.OverrideNull(row.Item("UnitDescription")))
                             If Not .columnExists("TotalCost") Then
-                                .setFieldValue("TotalCost", GALTEVIO.Framework.Functions.OverrideNull(row.Item("TotalCost"), 0.0, 2))
+                                .setFieldValue("TotalCost", u.OverrideNull(row.Item("TotalCost"), 0.0, 2))
                             End If
                             If Not .columnExists("UnitRate") Then
-                                .setFieldValue("UnitRate", GALTEVIO.Framework.Functions.OverrideNull(row.Item("UnitRate"), 0.0, 2))
+                                .setFieldValue("UnitRate", u.OverrideNull(row.Item("UnitRate"), 0.0, 2))
                             End If
                             Dim r As DataRow = f.GetPreferenceRow(.companyKey)
                             If Not .columnExists("Markup") Then
-                                .setFieldValue("Markup", GALTEVIO.Framework.Functions.OverrideNull(row.Item("Markup"), 0.0, 2))
+                                .setFieldValue("Markup", u.OverrideNull(row.Item("Markup"), 0.0, 2))
                             End If
                             ' The PO line's expense account is used only when the line has none
                             ' and the company preference DefaultExpenseAccountFromItem is 1.
-                            If f.OverrideNull(.getFieldValue("ExpenseAccountKey"), 0) <= 0 And f.OverrideNull(row.Item("ExpenseAccountKey"), 0) > 0 And
-                                f.OverrideNull(r("DefaultExpenseAccountFromItem"), 0) = 1 Then .setFieldValue("ExpenseAccountKey", f.OverrideNull(row.Item("ExpenseAccountKey"), 0))
+                            If u.OverrideNull(.getFieldValue("ExpenseAccountKey"), 0) <= 0 And u.OverrideNull(row.Item("ExpenseAccountKey"), 0) > 0 And
+                                u.OverrideNull(r("DefaultExpenseAccountFromItem"), 0) = 1 Then .setFieldValue("ExpenseAccountKey", u.OverrideNull(row.Item("ExpenseAccountKey"), 0))
                             If Not .columnExists("Taxable") Then
-                                .setFieldValue("Taxable", f.OverrideNull(row.Item("Taxable"), 0))
+                                .setFieldValue("Taxable", u.OverrideNull(row.Item("Taxable"), 0))
                             End If
                             If Not .columnExists("Taxable2") Then
-                                .setFieldValue("Taxable2", f.OverrideNull(row.Item("Taxable2"), 0))
+                                .setFieldValue("Taxable2", u.OverrideNull(row.Item("Taxable2"), 0))
                             End If
                             If Not .getFieldValue("OfficeKey", 0) > 0 Then
-                                .setFieldValue("OfficeKey", GALTEVIO.Framework.Functions.OverrideNull(row.Item("OfficeKey"), 0))
+                                .setFieldValue("OfficeKey", u.OverrideNull(row.Item("OfficeKey"), 0))
                             End If
                             If Not .getFieldValue("DepartmentKey", 0) > 0 Then
-                                .setFieldValue("DepartmentKey", GALTEVIO.Framework.Functions.OverrideNull(row.Item("DepartmentKey"), 0))
+                                .setFieldValue("DepartmentKey", u.OverrideNull(row.Item("DepartmentKey"), 0))
                             End If
                         End If
                     Else
@@ -380,15 +380,15 @@ Partial Public Class Voucher
                     ' With UseGLCompany on, the project's GL company must be either the header
                     ' company or the line target. When it matches, a blank office takes the
                     ' project's office.
-                    If CBool(f.convertBoolean(.rights.Pref("UseGLCompany"), False)) Then
+                    If CBool(u.convertBoolean(.rights.Pref("UseGLCompany"), False)) Then
                         row = f.GetProjectRow(.getFieldValue("ProjectKey", 0))
                         If Not row Is Nothing Then
-                            Dim jGLCompany As Long = GALTEVIO.Framework.Functions.OverrideNull(row.Item("GLCompanyKey"), 0)
+                            Dim jGLCompany As Long = u.OverrideNull(row.Item("GLCompanyKey"), 0)
                             If jGLCompany <> .getFieldValue("HeaderGLCompanyKey", 0) And jGLCompany <> .getFieldValue("TargetGLCompanyKey", 0) Then
                                 .addRowError("The Project is not created for the Company on the header or the target")
                             Else
-                                If f.OverrideNull(.getFieldValue("OfficeKey"), 0) = 0 Then
-                                    .setFieldValue("OfficeKey", GALTEVIO.Framework.Functions.OverrideNull(row.Item("OfficeKey"), 0))
+                                If u.OverrideNull(.getFieldValue("OfficeKey"), 0) = 0 Then
+                                    .setFieldValue("OfficeKey", u.OverrideNull(row.Item("OfficeKey"), 0))
                                 End If
                             End If
                         End If
@@ -435,43 +435,43 @@ Partial Public Class Voucher
                     validation.required("InvoiceNumber")
                     validation.required("InvoiceDate")
                     ' PostingDate is required only when the company posts to the GL.
-                    If GALTEVIO.Framework.Functions.OverrideNull(row.Item("PostToGL"), 0) = 1 Then
+                    If u.OverrideNull(row.Item("PostToGL"), 0) = 1 Then
                         validation.required("PostingDate")
                     End If
                     validation.required("DateReceived")
                     validation.required("DueDate")
-                    If GALTEVIO.Framework.Functions.OverrideNull(row.Item("RequireClasses"), 0) = 1 Then
+                    If u.OverrideNull(row.Item("RequireClasses"), 0) = 1 Then
                         validation.required("ClassKey")
                     End If
-                    If GALTEVIO.Framework.Functions.OverrideNull(row.Item("RequireGLAccounts"), 0) = 1 Then
+                    If u.OverrideNull(row.Item("RequireGLAccounts"), 0) = 1 Then
                         validation.required("APAccountKey")
                     End If
-                    If GALTEVIO.Framework.Functions.OverrideNull(row.Item("RequireGLCompany"), 0) = 1 Then
+                    If u.OverrideNull(row.Item("RequireGLCompany"), 0) = 1 Then
                         validation.required("GLCompanyKey")
                     End If
                 Else
                     '$************************* Detail buffer **********************************
-                    If GALTEVIO.Framework.Functions.OverrideNull(row.Item("RequireItems"), 0) = 1 Then
+                    If u.OverrideNull(row.Item("RequireItems"), 0) = 1 Then
                         ' Items are not required when VoucherType is 1.
                         If Not (validation.getFieldValue("VoucherType", 0) = 1) Then validation.required("ItemKey")
                     End If
 
-                    If GALTEVIO.Framework.Functions.OverrideNull(row.Item("RequireGLAccounts"), 0) = 1 Then
+                    If u.OverrideNull(row.Item("RequireGLAccounts"), 0) = 1 Then
                         validation.required("ExpenseAccountKey")
                     End If
-                    If GALTEVIO.Framework.Functions.OverrideNull(row.Item("RequireOffice"), 0) = 1 Then
+                    If u.OverrideNull(row.Item("RequireOffice"), 0) = 1 Then
                         validation.required("OfficeKey")
                     End If
-                    If GALTEVIO.Framework.Functions.OverrideNull(row.Item("RequireDepartment"), 0) = 1 Then
+                    If u.OverrideNull(row.Item("RequireDepartment"), 0) = 1 Then
                         validation.required("DepartmentKey")
                     End If
-                    If GALTEVIO.Framework.Functions.OverrideNull(row.Item("RequireClasses"), 0) = 1 Then
+                    If u.OverrideNull(row.Item("RequireClasses"), 0) = 1 Then
                         validation.required("ClassKey")
                     End If
                     ' Tasks are required only on lines with a project and only when RequireTasks
                     ' is set.
                     If validation.getFieldValue("ProjectKey", 0) > 0 Then
-                        If CBool(f.convertBoolean(validation.rights.Pref("RequireTasks"), False)) Then validation.required("TaskKey")
+                        If CBool(u.convertBoolean(validation.rights.Pref("RequireTasks"), False)) Then validation.required("TaskKey")
                     End If
                 End If
 

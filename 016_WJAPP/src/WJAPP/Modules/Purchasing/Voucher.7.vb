@@ -23,10 +23,10 @@ Namespace WJAPP.Modules.Purchasing
             Dim voucherTotal As Decimal
 
 
-            SuperApproverKey = OverrideBlank([function].GetPreference(companyKey, "VoucherSuperApproverKey"), 0, "")
+            SuperApproverKey = OverrideBlank(f.GetPreference(companyKey, "VoucherSuperApproverKey"), 0, "")
 
-            SuperApprovalAmount = OverrideBlank([function].GetPreference(companyKey, "VoucherSuperMinLevel"), 0.0, "", 2)
-            MaxVoucherAmount = OverrideBlank([function].GetPreference(companyKey, "VoucherMaxAmount"), 0.0, "", 2)
+            SuperApprovalAmount = OverrideBlank(f.GetPreference(companyKey, "VoucherSuperMinLevel"), 0.0, "", 2)
+            MaxVoucherAmount = OverrideBlank(f.GetPreference(companyKey, "VoucherMaxAmount"), 0.0, "", 2)
 
             If OverrideBlank(SuperApproverKey, 0, "") > 0 And OverrideBlank(SuperApproverKey, 0, "") <> Me.userKey Then
 
@@ -139,13 +139,13 @@ Namespace WJAPP.Modules.Purchasing
             End If
 
             senderEmail = ""
-            userInfo = [function].GetUserRow(createdByUserKey)
+            userInfo = f.GetUserRow(createdByUserKey)
             If Not IsNothing(userInfo) Then
                 senderEmail = OverrideNull(userInfo.Item("Email"), "")
             End If
 
             rejectedBy = ""
-            userInfo = [function].GetUserRow(Me.userKey)
+            userInfo = f.GetUserRow(Me.userKey)
             If Not IsNothing(userInfo) Then
                 rejectedBy = OverrideNull(userInfo.Item("Email"), "")
             End If
@@ -165,7 +165,7 @@ Namespace WJAPP.Modules.Purchasing
                 body = "Vendor invoice " & rejectNumber & " was rejected."
             End If
 
-            [function].LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_REJECTED, project, body, rejectNumber, vendorID, 0)
+            f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_REJECTED, project, body, rejectNumber, vendorID, 0)
 
             voucherUpdatedRTN(voucherKey)
 
@@ -187,7 +187,7 @@ Namespace WJAPP.Modules.Purchasing
                             ee.addTo(OverrideNull(senderEmail))
                         Else
                             Dim submittedByEmail As String = ""
-                            userInfo = [function].GetUserRow(submittedByUserKey)
+                            userInfo = f.GetUserRow(submittedByUserKey)
                             If Not IsNothing(userInfo) Then
                                 submittedByEmail = OverrideNull(userInfo.Item("Email"), "")
                             End If
@@ -281,7 +281,7 @@ Namespace WJAPP.Modules.Purchasing
                 End Select
             Else
                 'log the unapprove event
-                [function].LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UNAPPROVED, project, "Vendor invoice " & invoiceNumber & " was unapproved", invoiceNumber, vendorID, 0)
+                f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UNAPPROVED, project, "Vendor invoice " & invoiceNumber & " was unapproved", invoiceNumber, vendorID, 0)
 
                 'do a voucher updated
                 voucherUpdatedRTN(voucherKey)
@@ -334,13 +334,13 @@ Namespace WJAPP.Modules.Purchasing
             Dim closingDate As String
             Dim culture As Long
 
-            row = [function].GetPreferenceRow(companyKey)
+            row = f.GetPreferenceRow(companyKey)
             culture = OverrideNull(row("Culture"), 1033)
 
             If OverrideNull(row("MultiCompanyClosingDate"), 0) = 1 And glCompanyKey > 0 Then
 
                 'code to get the closing date per company
-                row = [function].GetGLCompanyRow(glCompanyKey)
+                row = f.GetGLCompanyRow(glCompanyKey)
                 closingDate = OverrideNull(row("GLCloseDate"), "")
 
             Else    'code to get the global closing date
@@ -356,9 +356,9 @@ Namespace WJAPP.Modules.Purchasing
                 dataAccess.AddParameter("@UserKey", userKey)
                 dataAccess.ExecNonQuery("spGLPostVoucher")
                 If dataAccess.ReturnValue < 0 Then
-                    appendError([function].GetPostingErrorMessage("VOUCHER", dataAccess.ReturnValue, ToLocalDate(closingDate, culture)), "row")
+                    appendError(f.GetPostingErrorMessage("VOUCHER", dataAccess.ReturnValue, ToLocalDate(closingDate, culture)), "row")
                 Else
-                    [function].LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_POSTED, 0, "Vendor Invoice " & invoiceNumber & " was posted", invoiceNumber, vendorID, 0)
+                    f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_POSTED, 0, "Vendor Invoice " & invoiceNumber & " was posted", invoiceNumber, vendorID, 0)
                     voucherUpdatedRTN(voucherKey)
                 End If
 

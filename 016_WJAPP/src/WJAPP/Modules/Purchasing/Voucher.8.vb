@@ -30,13 +30,13 @@ Namespace WJAPP.Modules.Purchasing
 					' Blank or non-positive keys are skipped without error.
 					Dim detailKey As Long = OverrideBlank(detail("PurchaseOrderDetailKey"))
 					If detailKey > 0 Then
-						data.RemoveParameters(False)
-						data.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, detailKey, 0, 0)
-						data.AddParameter("@Closed", CType(0, Integer), 0, 0)
-						data.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
-						data.AddParameter("@ProcessAllSpots", processAllSpots, 0, 0)
-						data.AddParameter("@VoucherKey", SqlDbType.Int, ParameterDirection.Output)
-						data.ExecNonQuery("sptPurchaseOrderDetailChangeClose")
+						d.RemoveParameters(False)
+						d.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, detailKey, 0, 0)
+						d.AddParameter("@Closed", CType(0, Integer), 0, 0)
+						d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
+						d.AddParameter("@ProcessAllSpots", processAllSpots, 0, 0)
+						d.AddParameter("@VoucherKey", SqlDbType.Int, ParameterDirection.Output)
+						d.ExecNonQuery("sptPurchaseOrderDetailChangeClose")
 
 						' The log text comes from the stored row, not from values sent by the
 						' client.
@@ -56,17 +56,17 @@ Namespace WJAPP.Modules.Purchasing
 					Dim detailKey As Long = OverrideBlank(detail("PurchaseOrderDetailKey"))
 					poKey = OverrideBlank(detail("PurchaseOrderKey"))
 					If detailKey > 0 Then
-						data.RemoveParameters(False)
-						data.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, detailKey, 0, 0)
-						data.AddParameter("@Closed", CType(1, Integer), 0, 0)
-						data.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
-						data.AddParameter("@PostingDate", SqlDbType.DateTime, postingDate)
+						d.RemoveParameters(False)
+						d.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, detailKey, 0, 0)
+						d.AddParameter("@Closed", CType(1, Integer), 0, 0)
+						d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
+						d.AddParameter("@PostingDate", SqlDbType.DateTime, postingDate)
 						' Each line close passes 0 here; completing the accrual happens once,
 						' after the loop, for the whole order.
-						data.AddParameter("@CompleteAccrual", SqlDbType.Int, 16, 0, 0, 0)
-						data.AddParameter("@ProcessAllSpots", processAllSpots, 0, 0)
-						data.AddParameter("@VoucherKey", SqlDbType.Int, ParameterDirection.Output)
-						data.ExecNonQuery("sptPurchaseOrderDetailChangeClose")
+						d.AddParameter("@CompleteAccrual", SqlDbType.Int, 16, 0, 0, 0)
+						d.AddParameter("@ProcessAllSpots", processAllSpots, 0, 0)
+						d.AddParameter("@VoucherKey", SqlDbType.Int, ParameterDirection.Output)
+						d.ExecNonQuery("sptPurchaseOrderDetailChangeClose")
 
 						Dim detailRow As DataRow = goc.GetPurchaseOrderDetailRow(detailKey)
 						goc.LogEvent(companyKey, userKey, _
@@ -83,30 +83,30 @@ Namespace WJAPP.Modules.Purchasing
 				' completed only for the order of the last selected item. A selection spanning
 				' several orders completes just that one.
 				If poKey > 0 Then 'complete accrual
-					data.RemoveParameters(False)
-					data.AddParameter("@PurchaseOrderKey", SqlDbType.Int, 16, poKey, 0, 0)
+					d.RemoveParameters(False)
+					d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, 16, poKey, 0, 0)
 					' A null detail key asks for the accrual on the whole order, not on one line.
-					data.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, DBNull.Value, 0, 0)
-					data.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
-					data.AddParameter("@PostingDate", SqlDbType.DateTime, postingDate)
-					data.AddParameter("@VoucherKey", SqlDbType.Int, ParameterDirection.Output)
-					data.ExecNonQuery("sptPurchaseOrderCompleteAccrual")
+					d.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, DBNull.Value, 0, 0)
+					d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
+					d.AddParameter("@PostingDate", SqlDbType.DateTime, postingDate)
+					d.AddParameter("@VoucherKey", SqlDbType.Int, ParameterDirection.Output)
+					d.ExecNonQuery("sptPurchaseOrderCompleteAccrual")
 					If autoPostReversal = 1 Then
 						' The output value must be read before RemoveParameters clears the
 						' parameter list below.
-						Dim voucherKey As Long = OverrideNull(data.GetParameterValue("@VoucherKey"), 0)
+						Dim voucherKey As Long = OverrideNull(d.GetParameterValue("@VoucherKey"), 0)
 						If voucherKey > 0 Then
 							' A failed post is swallowed. The caller still gets a normal response
 							' and the reversing voucher stays unposted.
 							Try
-								data.RemoveParameters(False)
-								data.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
-								data.AddParameter("@VoucherKey", SqlDbType.Int, voucherKey)
-								data.AddParameter("@UserKey", userKey, 0, 0)
-								data.AddParameter("@Prepost", SqlDbType.Int, 0)
-								data.AddParameter("@CreateTemp", SqlDbType.Int, 1)
-								data.AddParameter("@CheckClosedDate", SqlDbType.Int, 0)
-								data.ExecNonQuery("spGLPostVoucher")
+								d.RemoveParameters(False)
+								d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
+								d.AddParameter("@VoucherKey", SqlDbType.Int, voucherKey)
+								d.AddParameter("@UserKey", userKey, 0, 0)
+								d.AddParameter("@Prepost", SqlDbType.Int, 0)
+								d.AddParameter("@CreateTemp", SqlDbType.Int, 1)
+								d.AddParameter("@CheckClosedDate", SqlDbType.Int, 0)
+								d.ExecNonQuery("spGLPostVoucher")
 							Catch ex As Exception
 								'likely a period closed error
 								'nothing we can do about that so the voucher is left in temp
@@ -145,11 +145,11 @@ Namespace WJAPP.Modules.Purchasing
 					Dim poKind As Long = OverrideBlank(order("POKind"), 0, "")
 					Dim poNumber As String = OverrideBlank(order("PurchaseOrderNumber"))
 					If orderKey > 0 Then
-						data.RemoveParameters(False)
-						data.AddParameter("@PurchaseOrderKey", SqlDbType.Int, 16, orderKey, 0, 0)
-						data.AddParameter("@Closed", CType(0, Integer), 0, 0)
-						data.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
-						data.ExecNonQuery("sptPurchaseOrderChangeClose")
+						d.RemoveParameters(False)
+						d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, 16, orderKey, 0, 0)
+						d.AddParameter("@Closed", CType(0, Integer), 0, 0)
+						d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
+						d.ExecNonQuery("sptPurchaseOrderChangeClose")
 						goc.LogEvent(companyKey, userKey, _
 							goc.getOrderType(CType(poKind, Integer)), _
 							CType(orderKey, Long), _
@@ -164,30 +164,30 @@ Namespace WJAPP.Modules.Purchasing
 					Dim poKind As Long = OverrideBlank(order("POKind"), 0, "")
 					Dim poNumber As String = OverrideBlank(order("PurchaseOrderNumber"))
 					If orderKey > 0 Then
-						data.RemoveParameters(False)
-						data.AddParameter("@PurchaseOrderKey", SqlDbType.Int, 16, orderKey, 0, 0)
-						data.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
-						data.AddParameter("@PostingDate", SqlDbType.DateTime, postingDate)
-						data.AddParameter("@PrebilledOnly", SqlDbType.Int, 16, prebilledOnly, 0, 0)
-						data.AddParameter("@ProjectRollup", SqlDbType.Int, 16, 0, 0, 0)
+						d.RemoveParameters(False)
+						d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, 16, orderKey, 0, 0)
+						d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
+						d.AddParameter("@PostingDate", SqlDbType.DateTime, postingDate)
+						d.AddParameter("@PrebilledOnly", SqlDbType.Int, 16, prebilledOnly, 0, 0)
+						d.AddParameter("@ProjectRollup", SqlDbType.Int, 16, 0, 0, 0)
 
 
 						' The date window is sent only for kind 1 with an IO range or kind 2 with
 						' a BC range. Otherwise the procedure uses its own defaults for @BeginDate
 						' and @EndDate.
 						If io <> 0 And poKind = 1 Then
-							data.AddParameter("@BeginDate", DBValue(ioBeginDate), 0, 0)
-							data.AddParameter("@EndDate", DBValue(ioEndDate), 0, 0)
+							d.AddParameter("@BeginDate", DBValue(ioBeginDate), 0, 0)
+							d.AddParameter("@EndDate", DBValue(ioEndDate), 0, 0)
 						End If
 
 						If bc <> 0 And poKind = 2 Then
-							data.AddParameter("@BeginDate", DBValue(bcBeginDate), 0, 0)
-							data.AddParameter("@EndDate", DBValue(bcEndDate), 0, 0)
+							d.AddParameter("@BeginDate", DBValue(bcBeginDate), 0, 0)
+							d.AddParameter("@EndDate", DBValue(bcEndDate), 0, 0)
 						End If
 
 
-						data.AddParameter("@VoucherKey", SqlDbType.Int, ParameterDirection.Output)
-						data.ExecNonQuery("sptPurchaseOrderClose")
+						d.AddParameter("@VoucherKey", SqlDbType.Int, ParameterDirection.Output)
+						d.ExecNonQuery("sptPurchaseOrderClose")
 						goc.LogEvent(companyKey, userKey, _
 							goc.getOrderType(CType(poKind, Integer)), _
 							CType(orderKey, Long), _
@@ -196,19 +196,19 @@ Namespace WJAPP.Modules.Purchasing
 							CStr(poNumber), "", 0)
 
 						If autoPostReversal = 1 Then
-							Dim voucherKey As Long = OverrideNull(data.GetParameterValue("@VoucherKey"), 0)
+							Dim voucherKey As Long = OverrideNull(d.GetParameterValue("@VoucherKey"), 0)
 							If voucherKey > 0 Then
 								' Same as the detail path: a posting failure is swallowed per
 								' order, and the loop goes on with the next order.
 								Try
-									data.RemoveParameters(False)
-									data.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
-									data.AddParameter("@VoucherKey", SqlDbType.Int, voucherKey)
-									data.AddParameter("@UserKey", userKey, 0, 0)
-									data.AddParameter("@Prepost", SqlDbType.Int, 0)
-									data.AddParameter("@CreateTemp", SqlDbType.Int, 1)
-									data.AddParameter("@CheckClosedDate", SqlDbType.Int, 0)
-									data.ExecNonQuery("spGLPostVoucher")
+									d.RemoveParameters(False)
+									d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
+									d.AddParameter("@VoucherKey", SqlDbType.Int, voucherKey)
+									d.AddParameter("@UserKey", userKey, 0, 0)
+									d.AddParameter("@Prepost", SqlDbType.Int, 0)
+									d.AddParameter("@CreateTemp", SqlDbType.Int, 1)
+									d.AddParameter("@CheckClosedDate", SqlDbType.Int, 0)
+									d.ExecNonQuery("spGLPostVoucher")
 								Catch ex As Exception
 									'likely a period closed error
 									'nothing we can do about that so the voucher is left in temp
@@ -239,8 +239,8 @@ Namespace WJAPP.Modules.Purchasing
 
 			' #POKeys is a session temp table, so every command up to the select must share one
 			' open connection; it goes away when the connection closes.
-			data.AutoCloseConnection = False
-			data.RemoveParameters(False)
+			d.AutoCloseConnection = False
+			d.RemoveParameters(False)
 
 			Dim s As String = ""
 			Dim projectKey As Long
@@ -250,43 +250,43 @@ Namespace WJAPP.Modules.Purchasing
 			'create #POKeys table
 			Try
 				s = "CREATE TABLE #POKeys (PurchaseOrderKey int NULL)"
-				data.ExecNonQuery(CommandType.Text, s, True)
+				d.ExecNonQuery(CommandType.Text, s, True)
 
 				' Inserting one row per key keeps each value a parameter rather than text in the
 				' SQL.
 				For Each key As Object In poKeyArray
-					data.RemoveParameters(False)
-					data.AddParameter("@poKey", OverrideBlank(key, 0, ""), 0, 0)
+					d.RemoveParameters(False)
+					d.AddParameter("@poKey", OverrideBlank(key, 0, ""), 0, 0)
 					s = " INSERT #POKeys (PurchaseOrderKey) VALUES (@poKey)"
-					data.ExecNonQuery(CommandType.Text, s, True)
+					d.ExecNonQuery(CommandType.Text, s, True)
 				Next
 
 				s = "select distinct ProjectKey"
 				s &= " from tPurchaseOrderDetail pod (nolock)"
 				s &= " INNER JOIN #POKeys (nolock) ON pod.PurchaseOrderKey = #POKeys.PurchaseOrderKey"
 				s &= " where ProjectKey is not null"
-				data.RemoveParameters(False)
-				dt = data.ExecuteDataTable(CommandType.Text, s)
+				d.RemoveParameters(False)
+				dt = d.ExecuteDataTable(CommandType.Text, s)
 			Catch ex As Exception
 				MyBase.appendError(ex.Message, "row", "", "")
 			End Try
 
 			' This restores normal closing before the per-project rollup calls.
-			data.AutoCloseConnection = True
+			d.AutoCloseConnection = True
 
-			If data.Populated Then
+			If d.Populated Then
 				For Each row In dt.Rows
 					projectKey = OverrideBlank(row("ProjectKey"), 0, "")
-					data.RemoveParameters(False)
-					data.AddParameter("@ProjectKey", projectKey, 0, 0)
+					d.RemoveParameters(False)
+					d.AddParameter("@ProjectKey", projectKey, 0, 0)
 					' Each distinct project on the selected orders is rolled up once, whatever the
 					' number of orders that touch it.
-					data.AddParameter("@TranType", 5, 0, 0) 'voucher
-					data.AddParameter("@BaseRollup", 1, 0, 0) 'Voucher
-					data.AddParameter("@Approved", 1, 0, 0)
-					data.AddParameter("@Unbilled", 1, 0, 0)
-					data.AddParameter("@WriteOff", 1, 0, 0)
-					data.ExecNonQuery(CommandType.StoredProcedure, "sptProjectRollupUpdate", True)
+					d.AddParameter("@TranType", 5, 0, 0) 'voucher
+					d.AddParameter("@BaseRollup", 1, 0, 0) 'Voucher
+					d.AddParameter("@Approved", 1, 0, 0)
+					d.AddParameter("@Unbilled", 1, 0, 0)
+					d.AddParameter("@WriteOff", 1, 0, 0)
+					d.ExecNonQuery(CommandType.StoredProcedure, "sptProjectRollupUpdate", True)
 				Next
 			End If
 		End Sub
@@ -296,11 +296,11 @@ Namespace WJAPP.Modules.Purchasing
 
 			Dim purchaseOrderDetailKey As Long = OverrideBlank(parms("PurchaseOrderDetailKey"), 0, "")
 
-			data.RemoveParameters(False)
-			data.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, purchaseOrderDetailKey, 0, 0)
-			data.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
-			data.AddParameter("@CheckClosed", CType(1, Integer), 0, 0)
-			data.ExecNonQuery("sptTransactionOrderAccrualFix")
+			d.RemoveParameters(False)
+			d.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, purchaseOrderDetailKey, 0, 0)
+			d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
+			d.AddParameter("@CheckClosed", CType(1, Integer), 0, 0)
+			d.ExecNonQuery("sptTransactionOrderAccrualFix")
 
 			Return setResponse()
 
