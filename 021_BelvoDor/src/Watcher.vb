@@ -205,7 +205,7 @@ End Sub
 
 Private Function ProcRunning() As Boolean
     
-    Dim procs() As Process = Process.GetProcesses()
+    Dim procs() As Process = Process.GetProcessesByName("CMServiceConfig")
     Dim p As Process
     For Each p In procs
         If p.ProcessName = "CMServiceConfig" Then Return True
