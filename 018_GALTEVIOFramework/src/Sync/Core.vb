@@ -79,7 +79,7 @@ Namespace Sync
         Public Const MODE_ADDRESS_OTHER As Integer = 3
 
 
-        Public Sub init(ByVal userKey As Long, ByVal companyKey As Long, ByVal timeZoneIndex As Integer, ByVal application As String, ByVal con As Object, Optional ByVal add As Object = Nothing, Optional ByVal userTZIndx As Long = 0)
+        Public Sub init(ByVal userKey As Long, ByVal companyKey As Long, Optional ByVal timeZoneIndex As Integer = 0, Optional ByVal application As String = "", Optional ByVal con As Object = Nothing, Optional ByVal add As Object = Nothing, Optional ByVal userTZIndx As Long = 0)
             d = New DAL
             clearErrors()
 
@@ -1816,7 +1816,7 @@ Namespace Sync
         ''' <summary>
         ''' Deletes the device's contact from the application when contact deletes are synced.
         ''' </summary>
-        Private Sub dorlemexDeleteContact(ByVal contactItem As Contact)
+        Public Sub dorlemexDeleteContact(ByVal contactItem As Contact)
             Try
                 If syncDeleteContacts AndAlso contactItem.applicationItemKey > 0 Then
                     d.RemoveParameters()

@@ -261,6 +261,105 @@ Namespace DigitalAssets
 		End Function
 
 
+		''' <summary>
+		''' Adds a file to a folder from a path on the server (request attachments). MoveFile moves
+		''' the source instead of copying it. Returns the new FileKey, 0 on failure.
+		''' </summary>
+		Public Function AddFile(ByVal FolderKey As Long, ByVal SourcePath As String, ByVal FileName As String, ByVal MoveFile As Boolean, ByVal ClientFolderKey As Long, ByVal TrackRevisions As Boolean, ByVal RevisionsToKeep As Long, Optional ByVal VersionComments As String = "") As Long
+			If Not System.IO.File.Exists(SourcePath) Then
+				u.ErrorAdd("The file " & FileName & " could not be found")
+				Return 0
+			End If
+			Dim sTarget As String = InsertFile(FolderKey, FileName, ClientFolderKey, TrackRevisions, RevisionsToKeep, "", VersionComments, New System.IO.FileInfo(SourcePath).Length)
+			If sTarget.Length = 0 Then Return 0
+			If MoveFile Then
+				System.IO.File.Move(SourcePath, sTarget)
+			Else
+				System.IO.File.Copy(SourcePath, sTarget, True)
+			End If
+			Return mlFileKey
+		End Function
+
+		''' <summary>
+		''' Adds an uploaded file to a folder. Returns the new FileKey, 0 on failure.
+		''' </summary>
+		Public Function AddFile(ByVal FolderKey As Long, ByVal oFile As WebSupergoo.ABCUpload6.UploadedFile, ByVal ClientFolderKey As Long, ByVal TrackRevisions As Boolean, ByVal RevisionsToKeep As Long, ByVal Description As String, ByVal VersionComments As String) As Long
+			Dim sTarget As String = InsertFile(FolderKey, oFile.WinSafeFileName, ClientFolderKey, TrackRevisions, RevisionsToKeep, Description, VersionComments, oFile.ContentLength)
+			If sTarget.Length = 0 Then Return 0
+			oFile.SaveAs(sTarget)
+			Return mlFileKey
+		End Function
+
+		''' <summary>
+		''' Inserts the file row in the folder's path and loads it. Returns the physical path the file
+		''' goes to, "" on failure.
+		''' </summary>
+		Private Function InsertFile(ByVal FolderKey As Long, ByVal FileName As String, ByVal ClientFolderKey As Long, ByVal TrackRevisions As Boolean, ByVal RevisionsToKeep As Long, ByVal Description As String, ByVal VersionComments As String, ByVal FileSize As Long) As String
+			Dim oFolder As New Folder(s)
+			If oFolder.GetFolder(FolderKey, s.UserKey) Is Nothing Then
+				u.ErrorAdd("The folder could not be found or you do not have rights to access the folder")
+				Return ""
+			End If
+			Dim sRoot As String = u.EndsWith(u.GetAppSetting("FileRoot"), "\") & CStr(s.CompanyKey) & "\Files\"
+			Dim sTarget As String = oFolder.SystemPath(FolderKey) & FileName
+			d.RemoveParameters(False)
+			d.AddParameter("@FolderKey", FolderKey, 0, 0)
+			d.AddParameter("@ClientFolderKey", ClientFolderKey, 0, 0)
+			d.AddParameter("@FileName", FileName, 0, 0)
+			d.AddParameter("@SystemPath", sTarget.Substring(Math.Min(sRoot.Length, sTarget.Length)), 0, 0)
+			d.AddParameter("@Description", Description, 0, 0)
+			d.AddParameter("@VersionComments", VersionComments, 0, 0)
+			d.AddParameter("@TrackRevisions", IIf(TrackRevisions, 1, 0), 0, 0)
+			d.AddParameter("@RevisionsToKeep", RevisionsToKeep, 0, 0)
+			d.AddParameter("@FileSize", FileSize, 0, 0)
+			d.AddParameter("@UserKey", s.UserKey, 0, 0)
+			d.ExecNonQuery("sptDAFileInsert")
+			' -1 means a file of that name is already in the folder.
+			Select Case d.ReturnValue
+				Case Is > 0
+				Case -1
+					u.ErrorAdd("A file with this name already exists in this folder")
+					Return ""
+				Case Else
+					u.ErrorAdd("The file could not be added")
+					Return ""
+			End Select
+			GetFile(d.ReturnValue, s.UserKey)
+			Return sTarget
+		End Function
+
+		''' <summary>
+		''' Stores an uploaded file as the new version of the file loaded by GetFile. With revision
+		''' tracking on, the old content is kept beside it under RevisionName with its version key.
+		''' </summary>
+		Public Function UpdateVersion(ByVal oFile As WebSupergoo.ABCUpload6.UploadedFile, ByVal VersionComments As String, ByVal VersionIncrement As Long) As Boolean
+			Dim sTarget As String = SystemPath
+			Dim lOldVersionKey As Long = CurrentVersionKey
+			d.RemoveParameters(False)
+			d.AddParameter("@FileKey", mlFileKey, 0, 0)
+			d.AddParameter("@VersionComments", VersionComments, 0, 0)
+			d.AddParameter("@VersionIncrement", VersionIncrement, 0, 0)
+			d.AddParameter("@FileSize", oFile.ContentLength, 0, 0)
+			d.AddParameter("@UserKey", s.UserKey, 0, 0)
+			d.ExecNonQuery("sptDAFileVersionInsert")
+			' -1 means the file is checked out by another user.
+			Select Case d.ReturnValue
+				Case Is > 0
+				Case -1
+					u.ErrorAdd("This file is checked out by another user")
+					Return False
+				Case Else
+					u.ErrorAdd("The new version could not be added")
+					Return False
+			End Select
+			If TrackRevisions <> 0 And System.IO.File.Exists(sTarget) Then
+				System.IO.File.Copy(sTarget, System.IO.Path.Combine(System.IO.Path.GetDirectoryName(sTarget), RevisionName(sTarget, CStr(lOldVersionKey))), True)
+			End If
+			oFile.SaveAs(sTarget)
+			GetFile(mlFileKey, s.UserKey)
+			Return True
+		End Function
+
 		Public ReadOnly Property Populated() As Boolean
 			Get
 				Return d.Populated

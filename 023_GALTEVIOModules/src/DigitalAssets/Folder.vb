@@ -224,7 +224,7 @@ Public Class Folder
     Return False
   End Function
 
-  Public Function AddNew(ProjectKey As Long, ParentFolderKey As Long, FolderName As String, UserKey As Long, FolderDescription As String) As Boolean
+  Public Function AddNew(ProjectKey As Long, ParentFolderKey As Long, FolderName As String, UserKey As Long, Optional FolderDescription As String = "") As Boolean
     FolderName = FolderName.Trim()
     Dim bOK As Boolean
     Dim sPhysicalPath As String

@@ -48,6 +48,8 @@ Namespace Sync.vCard
                         v.Prefix = Field(fields, 3)
                         v.Suffix = Field(fields, 4)
                     Case "FN" : v.FormattedName = Unescape(value)
+                    Case "UID" : v.Uid = value.Trim()
+                    Case "PRODID" : v.ProdId = value.Trim()
                     Case "TITLE" : v.Title = Unescape(value)
                     Case "ROLE" : v.Role = Unescape(value)
                     Case "NOTE" : v.Note = Unescape(value)

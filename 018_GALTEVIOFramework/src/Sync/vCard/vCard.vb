@@ -25,5 +25,6 @@ Namespace Sync.vCard
         None
         HOME
         WORK
+        Unspecified = None
     End Enum
 End Namespace
