@@ -29,6 +29,19 @@ Namespace Global.GALTEVIO.Framework
             End Get
         End Property
 
+        ' The review portal pages (GALTEVIO/_default, deliverables) name the DAL moDB, the Functions goLogin.
+        Protected drCurrent As DataRow
+        Protected ReadOnly Property moDB As DAL
+            Get
+                Return d
+            End Get
+        End Property
+        Protected ReadOnly Property goLogin As Functions
+            Get
+                Return f
+            End Get
+        End Property
+
         Protected Function OverrideBlank(ByVal ParamArray args() As Object) As Object
             Return CallByName(u, "OverrideBlank", CallType.Method, args)
         End Function

@@ -15,6 +15,18 @@ Namespace Global.GALTEVIO.Framework
 		Protected xNode As XmlElement
 		Protected mbSendSchema As Boolean = False
 
+		''' <summary>The base page's data access object (d) under the names the service calls use (moDB here, moData in the crm service).</summary>
+		Protected ReadOnly Property moDB As DAL
+			Get
+				Return d
+			End Get
+		End Property
+		Protected ReadOnly Property moData As DAL
+			Get
+				Return d
+			End Get
+		End Property
+
 		Protected Sub LoadRequest()
 			Dim byteRequest(0 To Request.InputStream.Length) As Byte
 			Request.InputStream.Read(byteRequest, 0, Request.InputStream.Length)
@@ -30,7 +42,7 @@ Namespace Global.GALTEVIO.Framework
 				sRequest = sRequest.Replace("|27|", "&apos;")
 				
 			else
-				sRequest = ByteString(byteRequest, True)
+				sRequest = u.ByteString(byteRequest, True)
 				
 			End If
 			
@@ -190,7 +202,7 @@ Namespace Global.GALTEVIO.Framework
 
 			xSchemaDoc.LoadXml(Replace(ds.GetXmlSchema(), "xs:", ""))
 			xNode = xSchemaDoc.DocumentElement.FirstChild.FirstChild.FirstChild.FirstChild.FirstChild.FirstChild
-			XMLSetNodeXML(xResponseDoc, xResponse, "Schema" & tableName, xNode.OuterXml)
+			u.XMLSetNodeXML(xResponseDoc, xResponse, "Schema" & tableName, xNode.OuterXml)
 		End Sub
 
 	End Class
