@@ -16,7 +16,7 @@ Public Class ActivityBase
     'variables set via rights
     Public canEditOtherActivities As Boolean
 
-    Public Shared Sub diaryUpdatedRTN(ByVal companyKey As Long, ByVal loggedUserKey As Long, ByVal activityKey As Long, ByVal entity As String, ByVal entityKey As Long, ByVal threadDeleted As Boolean)
+    Public Shared Sub diaryUpdatedRTN(ByVal companyKey As Long, ByVal loggedUserKey As Long, ByVal activityKey As Long, ByVal entity As String, ByVal entityKey As Long, Optional ByVal threadDeleted As Boolean = False)
         Dim u As New Utilities
         Dim data As New ASObject
         data("activityKey") = activityKey

@@ -59,7 +59,7 @@ Public Class BoxWebDav
         Return accessToken.Length > 0
     End Function
 
-    Public Function getCurrentAccessCode(ByVal accessCodeIn As String) As String
+    Public Function getCurrentAccessCode(Optional ByVal accessCodeIn As String = "") As String
         If accessToken = accessCodeIn Then
             If getNewAccessCode() Then Return accessToken
         End If

@@ -117,6 +117,8 @@ Partial Public Class Functions
         PreAuth = 0
         VCard_GetAuthToken = 1
         VCard_CreateCard = 2
+        VirtualCard = VCard_CreateCard
+        vPayment = PreAuth
     End Enum
 
 End Class

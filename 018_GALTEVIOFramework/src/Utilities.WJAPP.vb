@@ -35,11 +35,51 @@ Partial Public Class Utilities
     End Function
 
     ''' <summary>
+    ''' httpPostXMLWithHeaders for the hook feed, which logs the answer: the reply's text, or the server's
+    ''' error status ("... (410) Gone." tells it the hook was removed) or the failure's message.
+    ''' </summary>
+    Public Function httpPostXMLReturnStatusCode(ByVal endPoint As String, Optional ByVal postData As String = "", Optional ByVal timeout As Long = 180000, Optional ByVal postType As String = "POST", Optional ByVal contentType As String = "application/x-www-form-urlencoded|application/xml", Optional ByVal headers As IDictionary = Nothing) As String
+        Try
+            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls Or SecurityProtocolType.Tls12
+            Dim request As HttpWebRequest = CType(WebRequest.Create(endPoint), HttpWebRequest)
+            request.ContentType = contentType
+            request.Method = postType
+            request.Timeout = CInt(timeout)
+            If headers IsNot Nothing Then
+                For Each key As Object In headers.Keys
+                    request.Headers(CStr(key)) = CStr(headers(key))
+                Next
+            End If
+            Dim bytes() As Byte = Text.Encoding.UTF8.GetBytes(postData)
+            request.ContentLength = bytes.Length
+            Using requestStream As Stream = request.GetRequestStream
+                requestStream.Write(bytes, 0, bytes.Length)
+            End Using
+            Using sr As New StreamReader(request.GetResponse.GetResponseStream(), Text.Encoding.UTF8)
+                Return sr.ReadToEnd()
+            End Using
+        Catch ex As WebException When TypeOf ex.Response Is HttpWebResponse
+            Dim answer As HttpWebResponse = CType(ex.Response, HttpWebResponse)
+            Return "The remote server returned an error:  (" & CInt(answer.StatusCode).ToString & ") " & answer.StatusDescription & "."
+        Catch ex As Exception
+            Return ex.Message
+        End Try
+    End Function
+
+    ''' <summary>
     ''' A project's billing method key (the values of WJAPP's Projects.Setup.BillingMethodName).
     ''' </summary>
     Public Enum BillingMethodKey
         TimeMaterial = 1
         FixedFee = 2
+    End Enum
+
+    ''' <summary>
+    ''' The approval status of a voucher or credit card charge (sptVoucherChangeStatus @Status: 2 submitted, 4 approved).
+    ''' </summary>
+    Public Enum ApprovalStatus
+        Submitted = 2
+        Approved = 4
     End Enum
 
     ''' <summary>The text with each fromDelimiter replaced by toDelimiter ("" for a blank value).</summary>

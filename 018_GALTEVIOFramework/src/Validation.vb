@@ -25,6 +25,13 @@ Public Class Validation
         DetailOnly = DetailFieldsOnly
         CustomFieldsHeader = 3
         rowBuffer = HeaderFieldsOnly
+        CheckHeader = HeaderFieldsOnly
+        All = HeaderFieldsOnly
+    End Enum
+
+    ''' <summary>The decimals a parsed field value is rounded to (OverrideBlank's RoundTo): currency takes 2.</summary>
+    Public Enum ValidationFields
+        isCurrency = 2
     End Enum
 
     Public Enum ValidationMode

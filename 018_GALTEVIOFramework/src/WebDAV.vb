@@ -600,6 +600,17 @@ Public Class WebDAV
         OnPremise = MAC
         Macserver = MAC
         Generic = DORLEMEX
+        ' The company's own document server, whose version the system-info page checks.
+        WorkamajigDocuBase = DORLEMEX
+        ' Storage read and written through the file browser (the company's own file storage); the review comment upload lists it there.
+        fileBrowser = DORLEMEX_AMAZON_BASE
+        ' Names the attachment download page uses: the product's own WebDAV server, a Rackspace store served the same
+        ' way (by its server URL), and the first of the AWS-hosted types (100 and above).
+        WJWebDAV = DORLEMEX
+        RACKSPACE = 12
+        FTP100 = DORLEMEX_AMAZON_BASE
+        ' The WebDAV attachment upload page's name for the plain WebDAV server (no other storage chosen).
+        [Nothing] = DORLEMEX
     End Enum
     ''' <summary>
     ''' Takes the length of the first run of two or more dots and replaces every occurrence of

@@ -104,6 +104,7 @@ Public Enum GLAccountType
     CostOfGoodsSold = COGS
     Expense = Expenses
     both = All
+    Credit_Card = CreditCard
 End Enum
 
 
@@ -139,6 +140,7 @@ Public Enum TaskRestriction
     Any = NoRestrictions
     AssignedTasksOnly = AssignedOnly
     WBS_And_LastLevelTasks = 18
+    taskList = NoRestrictions
 End Enum
 
 Public Enum RecurringTasks
@@ -209,6 +211,8 @@ Public Enum ProjectRollupTranType
     syncAll = All
     rollupFromTask = All
     FlatFees = 9
+    Line = Voucher
+    Approved = Labor
 End Enum
 ''' <summary>
 ''' Employee is 0, so it is also the default value of an unset field.
@@ -227,6 +231,7 @@ Public Enum UserType
     Admin = 5
     WebUser_CRM = 6
     unspecified = All
+    Staff = Employee
 End Enum
 ''' <summary>
 ''' All is set to -1 explicitly, so Purchase through ExpenseReport keep the values 0 to 3.
@@ -247,6 +252,9 @@ Public Enum ItemType
     ExpenseType = 10
     Undefined = All
     Expense = ExpenseReport
+    ' Item types WJAPP's import lookups (EDI.FindMatchingEntityRecord) pass.
+    Label = 11
+    JobPart = 12
 End Enum
 Friend Enum SignatureTypes
     HMACSHA1

@@ -1,4 +1,4 @@
-// Stands in for the Authorize.Net SDK's paymentType: the means of payment (here a bankAccountType).
+// Stands in for the Authorize.Net SDK's paymentType: the means of payment (a bankAccountType or creditCardType).
 namespace AuthorizeNet.Api.Contracts.V1
 {
     public class paymentType

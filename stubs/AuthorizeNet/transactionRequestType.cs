@@ -8,5 +8,6 @@ namespace AuthorizeNet.Api.Contracts.V1
         public decimal amount { get; set; }
         public customerAddressType billTo { get; set; }
         public string currencyCode { get; set; }
+        public lineItemType[] lineItems { get; set; }
     }
 }

@@ -5,6 +5,7 @@ namespace AuthorizeNet.Api.Contracts.V1
     {
         public string transId { get; set; }
         public string responseCode { get; set; }
+        public string authCode { get; set; }
         public transactionResponseMessage[] messages { get; set; }
         public transactionResponseError[] errors { get; set; }
     }

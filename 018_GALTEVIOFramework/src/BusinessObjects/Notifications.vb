@@ -176,7 +176,7 @@ Public Class Notifications
     ''' company.
     ''' </summary>
     Public Shared Sub sendEmailNotification(ByVal companyKey As Long, ByVal userKey As Long,
-        ByVal timeZoneIndex As Long, ByVal activityEntity As String, ByVal activityKey As Long, ByVal action As String,
+        ByVal timeZoneIndex As Long, ByVal activityEntity As String, ByVal activityKey As Long, Optional ByVal action As String = "added",
         Optional customSubject As String = "",
         Optional ByVal dtEmailTo As DataTable = Nothing,
         Optional ByVal sendAsEmail As Boolean = False, Optional ByVal overrideFromEmail As String = "",

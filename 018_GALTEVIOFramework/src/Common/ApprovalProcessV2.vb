@@ -16,6 +16,7 @@ Namespace Common
 			Approve = 1
 			Reject = 2
 			Skip = 3
+			Approval = Approve
 		End Enum
 
 		''' <summary>
@@ -34,6 +35,33 @@ Namespace Common
 			Cancel = Cancelled
 			Completed = Complete
 			FullyComplete = Complete
+			' Further statuses WJAPP's requests, review rounds, change orders and approval queue compare against.
+			SentForAprovalNotComplete = 8
+			NewStepPending = 9
+			NewStepNextSibling = 10
+			NextStepAll = 11
+			NextStep = 12
+			SkipNextStep = 13
+			NoNextStep = 14
+			NonApprover = 15
+			NewStepNotifyOnly = 16
+			SkipStep = 17
+			Open = 18
+			Moved = 19
+			AlreadyApproved = 20
+			NoAction = 21
+			Changed = 22
+			passThrough = 23
+			goFwdToLastStepNoApp = 24
+			Settings = 25
+			' Names WJAPP's approval queue (Modules.Common) compares Approve's result against: NOTSET is an unset status (0).
+			NOTSET = 0
+			Ok_Complete = Complete
+			Ok_Waiting = SameStep
+			New_Step = NewStep
+			Ok_Rejected = Reject
+			Ok_Ready = 26
+			New_Step_StatusChanged = 27
 		End Enum
 
 		''' <summary>

@@ -142,7 +142,7 @@ Public Class ICS
         End Get
     End Property
 
-    Public Sub BuildICS(ByVal CalendarKey As Long, ByVal Entity As String, ByVal EntityKey As Long, Optional ByVal beginTag As Boolean = True, Optional ByVal endTag As Boolean = True, Optional ByVal timeZoneIndex As Integer = -1, Optional ByVal forceICSTimeZone As Boolean = False, Optional ByVal noTimeZoneBlock As Boolean = False, Optional ByVal includeAttendees As Boolean = True, Optional ByVal calendarFeed As Boolean = False, Optional ByVal noTZID As Boolean = False, Optional ByVal includeDescription As Boolean = False, Optional ByVal trimDescription As Boolean = False)
+    Public Sub BuildICS(ByVal CalendarKey As Long, Optional ByVal Entity As String = "", Optional ByVal EntityKey As Long = 0, Optional ByVal beginTag As Boolean = True, Optional ByVal endTag As Boolean = True, Optional ByVal timeZoneIndex As Integer = -1, Optional ByVal forceICSTimeZone As Boolean = False, Optional ByVal noTimeZoneBlock As Boolean = False, Optional ByVal includeAttendees As Boolean = True, Optional ByVal calendarFeed As Boolean = False, Optional ByVal noTZID As Boolean = False, Optional ByVal includeDescription As Boolean = False, Optional ByVal trimDescription As Boolean = False)
 
         mbFileBuilt = False
         msICS = ""

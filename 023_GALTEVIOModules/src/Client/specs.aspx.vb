@@ -87,11 +87,11 @@ Partial Class specs
 					mbAddMode = True
 				Case "PrintAll"
 						AddParam("ProjectKey", glProjectKey)
-					RunDORLEMEXReport(New Reports.StandardReports.ProjectSpecSheet, True)
+					RunDORLEMEXReport(New GALTEVIO.Reports.StandardReports.ProjectSpecSheet, True)
 				Case "PrintOne"
 						AddParam("ProjectKey", glProjectKey)
 						AddParam("SpecSheetKey", mlSpecSheetKey)
-						RunDORLEMEXReport(New Reports.StandardReports.ProjectSpecSheet, True)
+						RunDORLEMEXReport(New GALTEVIO.Reports.StandardReports.ProjectSpecSheet, True)
 				Case "Refresh"
 			End Select
 		End If

@@ -37,9 +37,9 @@ Namespace CommonPages
                 mlAttachmentKey = QS("AttachmentKey", False)
 
                 If mlAttachmentKey > 0 Then
-                    If usingWebDAV(mlCompanyKey) Then
+                    If f.usingWebDAV(mlCompanyKey) Then
 
-                        Dim sOptions As GALTEVIO.Framework.WebDAVServerOptions = GetWebDAVServerOptions(mlCompanyKey, 0)
+                        Dim sOptions As GALTEVIO.Framework.WebDAVServerOptions = f.GetWebDAVServerOptions(mlCompanyKey, 0)
 
                         db.RemoveParameters(False)
                         db.AddParameter("@AttachmentKey", mlAttachmentKey, 0, 0)
@@ -122,11 +122,12 @@ Namespace CommonPages
                     db.AddParameter("@FileVersionKey", lFileVersionKey, 0, 0)
                     db.AddParameter("@UserKey", s.UserKey, 0, 0)
 
-                    If db.ExecuteDataRow("sptDAFileVersionGet") IsNot Nothing Then
+                    Dim rVersion As DataRow = db.ExecuteDataRow("sptDAFileVersionGet")
+                    If rVersion IsNot Nothing Then
                         Dim lFileKey As Long
                         Dim oFile As New DigitalAssets.File(s)
-                        lFileVersionKey = OverrideNull(db.DataRow("FileVersionKey"), 0)
-                        lFileKey = OverrideNull(db.DataRow("FileKey"), 0)
+                        lFileVersionKey = OverrideNull(rVersion("FileVersionKey"), 0)
+                        lFileKey = OverrideNull(rVersion("FileKey"), 0)
                         oFile.GetFileVersion(lFileVersionKey, s.UserKey)
                         If oFile.CurrentVersionKey <> lFileVersionKey Then
                             Response.Redirect(BuildLink("../da/file_download.aspx", "FileVersionKey=" & lFileVersionKey, False))

@@ -47,8 +47,8 @@ Namespace CommonPages
                 dr = db.ExecuteDataRow("sptAttachmentGet")
 
                 If db.Populated Then
-                    If usingWebDAV(lCompanyKey) Then
-                        Dim sOptions As GALTEVIO.Framework.WebDAVServerOptions = GetWebDAVServerOptions(lCompanyKey, 0)
+                    If f.usingWebDAV(lCompanyKey) Then
+                        Dim sOptions As GALTEVIO.Framework.WebDAVServerOptions = f.GetWebDAVServerOptions(lCompanyKey, 0)
                         Dim path As String
                         Dim fileName As String
                         Dim fileID As String
@@ -71,6 +71,17 @@ Namespace CommonPages
                     End If
                 End If
             End If
+        End Sub
+
+        ''' <summary>A thumbnail of the image file (msFullPath): scaled down to fit mlSize by mlSize, keeping its proportions.</summary>
+        Private Sub KnownImage()
+            Using oImage As Image = Image.FromFile(msFullPath)
+                Dim dScale As Double = Math.Min(1.0, Math.Min(mlSize / oImage.Width, mlSize / oImage.Height))
+                Using oThumb As New Bitmap(oImage, Math.Max(1, CInt(oImage.Width * dScale)), Math.Max(1, CInt(oImage.Height * dScale)))
+                    Response.ContentType = "image/jpeg"
+                    oThumb.Save(Response.OutputStream, Imaging.ImageFormat.Jpeg)
+                End Using
+            End Using
         End Sub
 
         Private Sub UnknownImage(ByVal sName As String)

@@ -53,7 +53,7 @@ Partial Public Class webDAV_attachment_add
 			Select Case opt.type
 				Case WebDAV.ServerType.Box
 					Dim box As New BoxWebDav(s.UserKey, s.CompanyKey, Server, opt)
-					aryBoxAttachments = box.getFolderItems(box.formatPath(folderID:=folderID))
+					aryBoxAttachments = box.getFolderItems(box.formatPath("", folderID))
 				Case WebDAV.ServerType.Mac
 					Dim mac As New MacWebDAV(s.UserKey, s.CompanyKey, Server, opt)
 					aryBoxAttachments = mac.getAttachmentList(folderPath)

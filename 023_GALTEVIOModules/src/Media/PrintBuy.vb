@@ -4,7 +4,7 @@ Imports WjUtility = GALTEVIO.Framework.Utility
 Namespace Media
 Public Class PrintBuy : Inherits BuyBase
 
-    Public Sub New(ByVal companyKey As Long, ByVal userKey As Long, ByVal ws As GALTEVIO.Framework.Worksheet)
+    Public Sub New(ByVal companyKey As Long, ByVal userKey As Long, ByVal ws As Worksheet)
         MyBase.New(companyKey, userKey, ws)
     End Sub
 

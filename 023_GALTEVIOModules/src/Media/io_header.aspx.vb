@@ -546,7 +546,7 @@ Public Class io_header
       'checked vendor id or station id
       If msVendorID.Length = 0 Then
         If msStationID.Length > 0 Then
-          mlCompanyMediaKey = f.ValidCompanyMedia(s.CompanyKey, miPOKind, , msStationID)
+          mlCompanyMediaKey = f.ValidCompanyMedia(s.CompanyKey, miPOKind, "", msStationID)
           If mlCompanyMediaKey = 0 Then
             u.ErrorAdd("The Publication ID could not be found")
           Else
@@ -1069,7 +1069,7 @@ Public Class io_header
 
     settings.Item("parameters") = params
     settings.Item("aspxCaller") = True
-    settings.Item("authentication") = u.getEncryptedAuthToken(s.UserKey, s.CompanyKey, GALTEVIO.Framework.Rights.enumModules.Media)
+    settings.Item("authentication") = u.getEncryptedAuthToken(s.UserKey, s.CompanyKey, 5, "")
 
     Dim rpt_result As Com.TheSilentGroup.Fluorine.ASObject = rpt.run(settings)
     Return rpt_result.Item("fileName")

@@ -114,7 +114,7 @@ Namespace Project
                             End If
                         End If
                         Me.AddParam("ProjectKey", glProjectKey)
-                        RunDORLEMEXReport(New Reports.StandardReports.ProjectSpecSheet, True, Nothing)
+                        RunDORLEMEXReport(New GALTEVIO.Reports.StandardReports.ProjectSpecSheet, True, Nothing)
 
                     Case "PrintOne"
                         If mlFieldSetKey > 0 Then
@@ -129,7 +129,7 @@ Namespace Project
                         ' After an Insert this holds the new identity, so the sheet just added is
                         ' the one printed.
                         Me.AddParam("SpecSheetKey", mlSpecSheetKey)
-                        RunDORLEMEXReport(New Reports.StandardReports.ProjectSpecSheet, True, Nothing)
+                        RunDORLEMEXReport(New GALTEVIO.Reports.StandardReports.ProjectSpecSheet, True, Nothing)
 
                     ' Refresh only redisplays the posted values with their custom fields reloaded.
                     Case "Refresh"

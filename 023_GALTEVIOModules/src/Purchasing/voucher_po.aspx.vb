@@ -271,7 +271,7 @@ Partial Public Class voucher_po
 
 		If msProjectNumber.Length > 0 Then
 			'verify the project number entered
-			mlProjectKey = ValidProjectGLCompany(mlCompanyKey, msProjectNumber, s.UserKey, ProjectActiveStatus.Active, mlGLCompanyKey)
+			mlProjectKey = f.ValidProjectGLCompany(mlCompanyKey, msProjectNumber, s.UserKey, ProjectActiveStatus.Active, mlGLCompanyKey)
 			If mlProjectKey = 0 Then
 				ErrorAdd("The project number is invalid. Verify that is active and you are assigned to the project.")
 			ElseIf mlProjectKey = -1 Then
@@ -299,14 +299,14 @@ Partial Public Class voucher_po
 		lTaskKey = OverrideBlank(row("TaskKey"), 0)
 
 		If lTaskKey > 0 Then
-			lIsValidTask = ValidTaskPercentComplete("tVoucherDetail", 0, "", lTaskKey, s.UserKey)
+			lIsValidTask = f.ValidTaskPercentComplete("tVoucherDetail", 0, "", lTaskKey, s.UserKey)
 			' Zero or negative means rejected. Exit Sub skips the insert, and the error count
 			' stops the caller's loop.
 			If lIsValidTask <= 0 Then
 				Select Case lIsValidTask
-					Case TaskStatus.Invalid : ErrorAdd("The task is invalid")
-					Case TaskStatus.Completed : ErrorAdd("The task is 100% complete and you do not have the rights to charge completed tasks.")
-					Case TaskStatus.PriorTaskCompleted : ErrorAdd("The previous task is 100% complete and you do not have the rights to modify completed tasks.")
+					Case GALTEVIO.Framework.ValidTaskPercentCompleteStatus.TaskInvalid : ErrorAdd("The task is invalid")
+					Case GALTEVIO.Framework.ValidTaskPercentCompleteStatus.TaskIsCompleteNotRights : ErrorAdd("The task is 100% complete and you do not have the rights to charge completed tasks.")
+					Case GALTEVIO.Framework.ValidTaskPercentCompleteStatus.PriorTaskIsCompleteNotRights : ErrorAdd("The previous task is 100% complete and you do not have the rights to modify completed tasks.")
 					Case Else : ErrorAdd("The task is invalid")
 				End Select
 				Exit Sub
@@ -553,7 +553,7 @@ Partial Public Class voucher_po
 
 		If d.ReturnValue < 0 Then  'Sprint 8 BT 279
 			'Sprint 9 BT-140 post message
-			AppendError(GetPostingErrorMessage("VOUCHER", d.ReturnValue, s.Session("GL_GLClosedDate")))
+			AppendError(f.GetPostingErrorMessage("VOUCHER", d.ReturnValue, s.Session("GL_GLClosedDate")))
 		Else	  'Sprint 8 BT 279
 			miPosted = 1
 		End If

@@ -38,7 +38,7 @@ Namespace Requests
                 PageList.DataSource = .ExecuteDataView("sptRequestDefGetListAccess")
             End With
 
-            PageList.Session = mcSession
+            PageList.s = mcSession
             PageList.Theme = mlTheme
             PageList.DataBind()
 

@@ -473,7 +473,7 @@ Partial Class add_request_detail
 
       lmBlackouts = New GALTEVIO.Framework.CommonFunctions.ListManager()
       DirectCast(lmBlackouts, GALTEVIO.Framework.RemoteObjectHandler).companyKey = s.CompanyKey
-      dv = lmBlackouts.getBlockOutOnScheduleAll(True).DefaultView()
+      dv = lmBlackouts.getBlockOutOnScheduleAll(True).blockoutCache.DefaultView()
       dv.RowFilter = "UserKey = -1"
       ht = New Hashtable
 

@@ -120,7 +120,7 @@ Namespace Requests
 
 					Case "Print"
 						AddParam("RequestKey", mlRequestKey)
-						RunDORLEMEXReport(New Reports.StandardReports.ProjectRequest(), True)
+						RunDORLEMEXReport(New GALTEVIO.Reports.StandardReports.ProjectRequest(), True)
 
 					Case "CopyRequest"
 						CopyRequest()

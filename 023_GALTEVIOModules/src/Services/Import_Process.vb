@@ -28,11 +28,11 @@ Public Class Import_Process
 
         If Not initRequest(request, True, False) Then Return response
 
-        Dim customFields As New CustomFields
+        Dim customFields As New Framework.CustomFields
         Dim entities As String = OverrideBlank(parms.Item("cfEntities"))
         Dim entityTokens As String() = entities.Split("|"c)
         For idx As Integer = 0 To entityTokens.Length - 1
-            s.RemoveParameters(False)
+            d.RemoveParameters(False)
             Dim tokens() = entityTokens(idx).Split(","c)
             dt = customFields.getFieldDefinitions(companyKey, tokens(0), -1)
             For Each dr In dt.Rows

@@ -29,9 +29,9 @@ Namespace Services
         Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
             LoadRequest()
 
-            If ValidateTicket(OverrideBlank(XMLGetAttrValue(xRequest, "Authentication"), XMLGetNodeValue(xRequest, "Authentication", Nothing))) Then
+            If ValidateTicket(u.OverrideBlank(u.XMLGetAttrValue(xRequest, "Authentication"), u.XMLGetNodeValue(xRequest, "Authentication", Nothing))) Then
                 Try
-                    Select Case OverrideBlank(XMLGetAttrValue(xRequest, "Action"), XMLGetNodeValue(xRequest, "Action", Nothing)).ToLower
+                    Select Case u.OverrideBlank(u.XMLGetAttrValue(xRequest, "Action"), u.XMLGetNodeValue(xRequest, "Action", Nothing)).ToLower
                         Case "updateclient"
                             UpdateClient()
 
@@ -50,14 +50,14 @@ Namespace Services
         End Sub
 
         Private Sub UpdateClient()
-            Dim sCompanyName As String = OverrideBlank(XMLGetNodeValue(xRequest, "CompanyName", Nothing))
-            Dim iActive As Int16 = GetActiveValue(OverrideBlank(XMLGetNodeValue(xRequest, "Active", Nothing)))
-            Dim sAddress1 As String = OverrideBlank(XMLGetNodeValue(xRequest, "Address1", Nothing))
-            Dim sAddress2 As String = OverrideBlank(XMLGetNodeValue(xRequest, "Address2", Nothing))
-            Dim sCity As String = OverrideBlank(XMLGetNodeValue(xRequest, "City", Nothing))
-            Dim sState As String = OverrideBlank(XMLGetNodeValue(xRequest, "State", Nothing))
-            Dim sPostalCode As String = OverrideBlank(XMLGetNodeValue(xRequest, "PostalCode", Nothing))
-            Dim sCustomerID As String = OverrideBlank(XMLGetNodeValue(xRequest, "ClientID", Nothing))
+            Dim sCompanyName As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "CompanyName", Nothing))
+            Dim iActive As Int16 = GetActiveValue(u.OverrideBlank(u.XMLGetNodeValue(xRequest, "Active", Nothing)))
+            Dim sAddress1 As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "Address1", Nothing))
+            Dim sAddress2 As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "Address2", Nothing))
+            Dim sCity As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "City", Nothing))
+            Dim sState As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "State", Nothing))
+            Dim sPostalCode As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "PostalCode", Nothing))
+            Dim sCustomerID As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "ClientID", Nothing))
 
             If sCompanyName.Length = 0 Then AppendError("Company Name is required", "", "", -1)
 
@@ -91,13 +91,13 @@ Namespace Services
         End Sub
 
         Private Sub UpdateProject()
-            Dim sProjectToCopy As String = OverrideBlank(XMLGetNodeValue(xRequest, "ProjectToCopy", Nothing))
-            Dim iCopyEstimate As Int16 = GetActiveValue(OverrideBlank(XMLGetNodeValue(xRequest, "CopyEstimate", Nothing)))
-            Dim sProjectName As String = OverrideBlank(XMLGetNodeValue(xRequest, "ProjectName", Nothing))
-            Dim sProjectNumber As String = OverrideBlank(XMLGetNodeValue(xRequest, "ProjectNumber", Nothing))
-            Dim sProjectStatus As String = OverrideBlank(XMLGetNodeValue(xRequest, "ProjectStatus", Nothing))
-            Dim sStartDate As String = OverrideBlank(XMLGetNodeValue(xRequest, "StartDate", Nothing))
-            Dim sClientID As String = OverrideBlank(XMLGetNodeValue(xRequest, "ClientID", Nothing))
+            Dim sProjectToCopy As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "ProjectToCopy", Nothing))
+            Dim iCopyEstimate As Int16 = GetActiveValue(u.OverrideBlank(u.XMLGetNodeValue(xRequest, "CopyEstimate", Nothing)))
+            Dim sProjectName As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "ProjectName", Nothing))
+            Dim sProjectNumber As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "ProjectNumber", Nothing))
+            Dim sProjectStatus As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "ProjectStatus", Nothing))
+            Dim sStartDate As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "StartDate", Nothing))
+            Dim sClientID As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "ClientID", Nothing))
 
             Dim lCopyProjectKey As Long
             Dim lClientKey As Long
@@ -117,12 +117,12 @@ Namespace Services
             Else
                 AppendError("Start Date required", "", "", -1)
             End If
-            If HasSpecialCharacters(sProjectNumber) Then AppendError("You can not use any special characters in a project number (&?,""'+)", "", "", -1)
+            If f.HasSpecialCharacters(sProjectNumber) Then AppendError("You can not use any special characters in a project number (&?,""'+)", "", "", -1)
 
             If Len(sProjectToCopy) > 0 Then
-                lCopyProjectKey = ValidProject(mlCompanyKey, sProjectToCopy, mlUserKey, GALTEVIO.Framework.ProjectActiveStatus.Active, 0, 0, 0)
+                lCopyProjectKey = f.ValidProject(mlCompanyKey, sProjectToCopy, mlUserKey, GALTEVIO.Framework.ProjectActiveStatus.Active, 0, 0, 0)
                 If lCopyProjectKey = 0 Then
-                    lCopyProjectKey = ValidProject(mlCompanyKey, sProjectToCopy, mlUserKey, GALTEVIO.Framework.ProjectActiveStatus.All, -1, 1, 0)
+                    lCopyProjectKey = f.ValidProject(mlCompanyKey, sProjectToCopy, mlUserKey, GALTEVIO.Framework.ProjectActiveStatus.All, -1, 1, 0)
                     If lCopyProjectKey = 0 Then
                         AppendError("The project number to copy is invalid", "", "", -1)
                     End If
@@ -134,12 +134,12 @@ Namespace Services
             End If
 
             If sClientID.Length > 0 Then
-                lClientKey = ValidClient(mlCompanyKey, sClientID, 1, -1)
+                lClientKey = f.ValidClient(mlCompanyKey, sClientID, 1, -1)
                 If lClientKey = 0 Then AppendError("Invalid Client ID", "", "", -1)
             End If
 
-            While Not IsValidColor(mlCompanyKey, sColor)
-                sColor = RandomWebColor()
+            While Not f.IsValidColor(mlCompanyKey, sColor)
+                sColor = u.RandomWebColor()
             End While
 
             If ErrorsExist() Then
@@ -187,10 +187,10 @@ Namespace Services
 
                 If moData.ReturnValue >= 0 Then
                     If moData.ReturnValue = 1 Then
-                        LogEvent(Me.moSession, "Project", lProjectKey, "Project Added", lProjectKey, "", sProjectNumber, "", 0)
+                        f.LogEvent(Me.moSession, "Project", lProjectKey, "Project Added", lProjectKey, "", sProjectNumber, "", 0)
                     End If
 
-                    RescheduleProject(lProjectKey, moSession, False, False)
+                    f.RescheduleProject(lProjectKey, moSession, False, False)
                 End If
             End If
         End Sub

@@ -442,7 +442,7 @@ Partial Class web_to_lead
 
   Try
 
-   Dim addressObj As New Address(s.CompanyKey, , "tUserLead", leadKey)
+   Dim addressObj As New Address(s.CompanyKey, 0, "tUserLead", leadKey)
    Dim addressTypes As String() = New String(2) {"Business", "Home", "Other"}
    Dim addressKeys As Int64() = New Int64(2) {}
    For index As Int32 = 0 To 2

@@ -1,8 +1,9 @@
 using System;
 
 namespace PaymentGateway {
-  internal class Asn1Integer : Asn1Object {
+  internal partial class Asn1Integer : Asn1Object {
     internal Int32 integerValue;
+    internal Int32 IntValue { get => integerValue; set => integerValue = value; }
 
     public Asn1Integer(): base() {
       tag = 2;

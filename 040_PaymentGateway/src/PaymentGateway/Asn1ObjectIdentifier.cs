@@ -3,6 +3,8 @@ using System;
 namespace PaymentGateway {
   internal class Asn1ObjectIdentifier : Asn1Object {
     internal String oidText;
+    internal String Id { get => oidText; set => oidText = value; }
+    internal String Value { get => oidText; set => oidText = value; }
 
     public Asn1ObjectIdentifier() {
       tag = 6;

@@ -6,6 +6,8 @@ namespace PaymentGateway {
   /// </summary>
   internal sealed class Asn1UtcTime : Asn1Object {
     internal String text = "";
+    internal String Text { get => text; set => text = value; }
+    internal String TimeText { get => text; set => text = value; }
 
     public Asn1UtcTime(): base() {
       tag = 23;

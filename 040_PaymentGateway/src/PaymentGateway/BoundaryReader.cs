@@ -39,7 +39,7 @@ namespace PaymentGateway {
 			refillAt = dataEnd - delimiter.Length + 1;
 			int index = position;
 			while(true) {
-				index = ByteArrayBuilder.G(buffer, delimiter, index, dataEnd);
+				index = ByteArrayBuilder.FindFirst(buffer, delimiter, index, dataEnd);
 				byte next;
 				// In strict mode a match counts only when followed by '-', CR, LF, space or tab,
 				// or when it lies at the buffer end; any other byte means the text merely contains
@@ -230,10 +230,10 @@ namespace PaymentGateway {
 				int read;
 				// Reads until the boundary (-2) or end of input (-1).
 				while ((read = ReadInto(chunk)) >= 0) {
-					builder.o(chunk, 0, read);
+					builder.AppendRange(chunk, 0, read);
 				} //while
 
-				return decoder.H(builder.D());
+				return decoder.H(builder.ToArray());
 			} catch (System.IO.IOException ex) {
 				throw new CodedException(ex);
 			} //try
@@ -245,8 +245,8 @@ namespace PaymentGateway {
 
 			try {
 				int read;
-				while ((read = ReadInto(chunk)) >= 0) builder.o(chunk, 0, read);
-				return builder.D();
+				while ((read = ReadInto(chunk)) >= 0) builder.AppendRange(chunk, 0, read);
+				return builder.ToArray();
 			} catch (System.IO.IOException ex) {
 				throw new CodedException(ex);
 			} //try

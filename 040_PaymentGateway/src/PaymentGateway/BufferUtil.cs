@@ -6,7 +6,7 @@ namespace PaymentGateway {
   /// Byte, string and encoding helpers shared by the engine. Text is turned into bytes and back
   /// with the engine's default encoding (E(), UTF-8) unless an encoding name is given.
   /// </summary>
-  internal static class BufferUtil {
+  internal static partial class BufferUtil {
     private static readonly Encoding DefaultEncoding = new UTF8Encoding(false);
 
     /// <summary>The engine's default text encoding.</summary>

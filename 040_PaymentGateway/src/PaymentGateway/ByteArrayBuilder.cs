@@ -5,7 +5,7 @@ namespace PaymentGateway {
     /// <summary>
     /// Growable byte buffer. Only the first length bytes of the backing array hold content.
     /// </summary>
-    internal sealed class ByteArrayBuilder {
+    internal sealed partial class ByteArrayBuilder {
         private byte[] buffer;
         private int length;
         private int resetCapacity;

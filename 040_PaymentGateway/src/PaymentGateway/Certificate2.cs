@@ -691,9 +691,9 @@ IDescriptiveProps, IDisposable {
                     var dsaKey = key as IBlockWriter; // cast to DSA
                     if (dsaKey != null) {
                         writer.WriteString("");
-                        writer.WriteBytes(dsaKey.CreateBlockSet().GetP().ToByteArray());
-                        writer.WriteBytes(dsaKey.CreateBlockSet().GetQ().ToByteArray());
-                        writer.WriteBytes(dsaKey.CreateBlockSet().GetG().ToByteArray());
+                        writer.WriteBytes(dsaKey.CreateBlockSet().GetNodeA().ToByteArray());
+                        writer.WriteBytes(dsaKey.CreateBlockSet().GetNodeB().ToByteArray());
+                        writer.WriteBytes(dsaKey.CreateBlockSet().GetNodeC().ToByteArray());
                         writer.WriteBytes(dsaKey.PublicValue().ToByteArray());
                     }
                 }
@@ -716,6 +716,11 @@ IDescriptiveProps, IDisposable {
         }
 
         return fingerprint;
+    }
+
+    /// <summary>The charset the component's text properties are read and written in.</summary>
+    public string GetCharset() {
+        return BufferUtil.E().WebName;
     }
 
     public bool HasAnyPrivateKey() {

@@ -235,7 +235,7 @@ namespace PaymentGateway
 				{
 					return requestSubjectAltNames;
 				}
-				requestSubjectAltNames = parameter.D();
+				requestSubjectAltNames = parameter.E();
 			}
 			else if (parameter.V("CertUsageFlags"))
 			{
@@ -510,18 +510,18 @@ namespace PaymentGateway
 						store.Write(0, BufferUtil.nw(storeNames[i]), String.Empty);
 						try
 						{
-							CertificateInfo prevCert = store.OpenText(rootCert.GetIdentifier(), ChannelState.O);
+							CertificateInfo prevCert = store.OpenBytes(rootCert.GetIdentifier(), ChannelState.O);
 							if (prevCert != null &&
-								!String.IsNullOrEmpty(prevCert.YB()) &&
-								ByteArrayBuilder.P(rootCert.GetNativeBytes(), prevCert.V()))
+								!String.IsNullOrEmpty(prevCert.GetSubject()) &&
+								BufferUtil.ArrayEquals(rootCert.GetNativeBytes(), prevCert.GetEncoded()))
 							{
 								errorStatus = 0;
 								break;
 							}
-							CertificateInfo nextCert = store.OpenText(rootCert.GetThumbprint(), ChannelState.O);
+							CertificateInfo nextCert = store.OpenBytes(rootCert.GetThumbprint(), ChannelState.O);
 							if (nextCert != null &&
-								!String.IsNullOrEmpty(nextCert.YB()) &&
-								KeyFormatUtil.VerifyCertificateBytes(rootCert.GetNativeBytes(), nextCert.V()))
+								!String.IsNullOrEmpty(nextCert.GetSubject()) &&
+								KeyFormatUtil.VerifyCertificateBytes(rootCert.GetNativeBytes(), nextCert.GetEncoded()))
 							{
 								errorStatus = 0;
 								break;

@@ -7,7 +7,7 @@ namespace PaymentGateway {
   /// ResolveField overrides. Subclasses name their override in several ways (BuildValue,
   /// GetSetting, GetOption, ...); ResolveField, the name most of them use, is the one declared.
   /// </summary>
-  internal class ChannelState : IDisposable {
+  internal partial class ChannelState : IDisposable {
     /// <summary>The empty byte array engine fields start from.</summary>
     public static readonly byte[] O = new byte[0];
 
@@ -36,12 +36,15 @@ namespace PaymentGateway {
 
     /// <summary>The charset the engine decodes text with; event args copy it.</summary>
     public string g() {
-      return BufferUtil.E().WebName;
+      return charsetName ?? BufferUtil.E().WebName;
     }
 
-    /// <summary>An error raised by a host event handler: it ends the current action.</summary>
+    /// <summary>
+    /// An error raised by a host event handler: it ends the current action. The parsers' resets
+    /// pass null (no pending error), which does nothing.
+    /// </summary>
     public void w(CodedException error) {
-      throw error;
+      if (error != null) throw error;
     }
 
     /// <summary>Reports an error through the error event instead of throwing it.</summary>
@@ -74,7 +77,7 @@ namespace PaymentGateway {
     public virtual void Dispose() {
     }
 
-    private sealed class ConfigParameter : IParameterSource {
+    internal sealed class ConfigParameter : IParameterSource {
       private readonly string name;
       private readonly string value;
 
@@ -94,6 +97,14 @@ namespace PaymentGateway {
       public bool t() {
         string text = (value ?? "").Trim();
         return text.Equals("True", StringComparison.OrdinalIgnoreCase) || text == "1";
+      }
+
+      public string E() {
+        return value ?? "";
+      }
+
+      public int W() {
+        return int.Parse((value ?? "").Trim(), System.Globalization.CultureInfo.InvariantCulture);
       }
     }
   }

@@ -13,21 +13,21 @@ namespace PaymentGateway {
             if (setting.V("AllowPartialAuths")) {
                 // Boolean settings are read back as the literal strings "True" and "False", and
                 // the write side takes setting.t() rather than the raw text.
-                if (setting.i()) return b() ? "True" : "False"; else { i(setting.t()); return ""; };
+                if (setting.i()) return GetAllowPartialAuth() ? "True" : "False"; else { SetAllowPartialAuth(setting.t()); return ""; };
             } else if (setting.V("ApplePayData")) {
                 if (setting.i()) return Z(); else { this.SetTerminalCode(setting.E()); return ""; };
             } else if (setting.V("ApplePayDescriptor")) {
-                if (setting.i()) return Nv(); else { G(setting.E()); return ""; };
+                if (setting.i()) return Nv(); else { SetSetting2(setting.E()); return ""; };
             } else if (setting.V("AuthenticationStatus")) {
-                if (setting.i()) return NN(); else { H(setting.E()); return ""; };
+                if (setting.i()) return NN(); else { SetAuthBuffer(setting.E()); return ""; };
             } else if (setting.V("CardholderPresentCode")) {
-                if (setting.i()) return NM(); else { M(setting.E()); return ""; };
+                if (setting.i()) return NM(); else { SetSetting1(setting.E()); return ""; };
             } else if (setting.V("CardIssueNumber")) {
                 if (setting.i()) return Ns(); else { SetMerchantId(setting.E()); return ""; };
             } else if (setting.V("CardStartMonth")) {
-                if (setting.i()) return Na(); else { this.r(setting.E()); return ""; };
+                if (setting.i()) return Na(); else { SetAmountBuffer(setting.E()); return ""; };
             } else if (setting.V("CardStartYear")) {
-                if (setting.i()) return NF(); else { Z(setting.E()); return ""; };
+                if (setting.i()) return NF(); else { SetSetting3(setting.E()); return ""; };
             } else if (setting.V("CAVV")) {
                 if (setting.i()) return NK(); else { Cb(setting.E()); return ""; };
             } else if (setting.V("CAVVResponse")) {
@@ -330,7 +330,7 @@ namespace PaymentGateway {
                 return "";
             } else if (setting.V("MyVirtualMerchantTransactionType")) {
                 if (setting.i()) return sG();
-                xU(setting.E());
+                SetSetting36(setting.E());
                 return "";
             } else if (setting.V("MyVirtualMerchantUserId")) {
                 if (setting.i()) return sP();

@@ -717,7 +717,7 @@ namespace PaymentGateway {
       int i = 0;
       while (i < M()) {
         FormDataPart part = b(i);
-        entry.w(part.F());
+        entry.w(part.GetDispositionName());
         entry.Y();
         t_Info.AddString(entry.N());
         t_Info.AppendToLast("=");
@@ -856,7 +856,7 @@ namespace PaymentGateway {
       TextBuffer savedMerchantId = new TextBuffer();
       // Clears the previous reply and all request collections so fields from an earlier
       // transaction cannot leak into this one.
-      response.Reset(); QueryKeys.Clear(); QueryValues.Clear(); FormKeys.Clear(); XmlParser.r(); JsonParser.d(); s(0);
+      response.Reset(); QueryKeys.Clear(); QueryValues.Clear(); FormKeys.Clear(); XmlParser.Restart(); JsonParser.Restart(); s(0);
       requestText.w(nz());
       d(2);
       RI(Nl());

@@ -472,7 +472,7 @@ namespace PaymentGateway
 			for (int i = 0; i < base.M(); i++)
 			{
 				FormDataPart part = b(i);
-				envelope.E(part.F());
+				envelope.E(part.GetDispositionName());
 				envelope.E("=");
 				if (Ne())
 					envelope.tw(part.GetContentId());

@@ -297,7 +297,7 @@ namespace PaymentGateway
 			for (int i = 0; i < base.M(); i++)
 			{
 				FormDataPart temp = b(i);
-				tParams.E(temp.F());
+				tParams.E(temp.GetDispositionName());
 				tParams.E("=");
 
 				TextBuffer tempStr = new TextBuffer();
@@ -321,14 +321,14 @@ namespace PaymentGateway
 
 			// A reply is checked only when it has a /json/response node; the HMAC is taken over
 			// that node's text starting at its first '{' and compared with /json/hash.
-			if (JsonParser.H("/json/response"))
+			if (JsonParser.HasPath("/json/response"))
 			{
 				try
 				{
 					tParams.s();
-					JsonParser.l("/json/response");
+					JsonParser.ValidatePath("/json/response");
 
-					tParams.w(JsonParser.Q());
+					tParams.w(JsonParser.GetSelectedText());
 
 					tParams.s(tParams.tE('{'));
 					ComputeHmac(tParams.N(), base.ScratchBuffer);

@@ -679,7 +679,7 @@ namespace PaymentGateway{
 			this.AddRequestFields(false);
 			this.AddLevel2Fields(false);
 			this.ExecuteOrSend();
-			HtmlFormScanner scanner = new HtmlFormScanner(((ChannelState)this).ResponseBuffer);
+			HtmlFormScanner scanner = new HtmlFormScanner(((ChannelState)this).v);
 			scanner.SetCheckBalance(false);
 			TextBuffer page = new TextBuffer();
 			page.Set(this.response.GetData());
@@ -927,7 +927,7 @@ namespace PaymentGateway{
 			body = new FieldBag();
 			for(index = 0; index < base.GetFormPartCount(); index++){
 				part = this.GetFormPart(index);
-				body.Append(part.GetFormName());
+				body.Append(part.GetDispositionName());
 				body.Append("=");
 				body.Append(part.GetContentId());
 				// Parts are joined with "&", with no separator after the last one.

@@ -89,7 +89,7 @@ namespace PaymentGateway
 			while (i < base.GetPartCount())
 			{
 				part = GetPart(i);
-				base.Encoder.WriteElement(body, part.GetFormName(), part.GetContentId());
+				base.Encoder.WriteElement(body, part.GetDispositionName(), part.GetContentId());
 				i++;
 			}
 			body.Append("");
@@ -132,13 +132,13 @@ namespace PaymentGateway
 			while (i < base.GetPartCount())
 			{
 				part = GetPart(i);
-				skip = !(GetTransactionType() == 2 || GetTransactionType() == 5) || CompareText(part.GetFormName(), this.GetFieldName(43)) != 0;
+				skip = !(GetTransactionType() == 2 || GetTransactionType() == 5) || CompareText(part.GetDispositionName(), this.GetFieldName(43)) != 0;
 				if (!skip)
 				{
 				}
 				else
 				{
-					body.AppendUrlEncoded(part.GetFormName());
+					body.AppendUrlEncoded(part.GetDispositionName());
 					body.AppendChar('=');
 					body.AppendUrlEncoded(part.GetContentId());
 					body.AppendChar('&');

@@ -758,7 +758,7 @@ namespace PaymentGateway
 				TextBuffer location = new TextBuffer();
 				for (int index = 0; index < mv(); index++)
 				{
-					HeaderField header = (HeaderField)mO().jj(index);
+					HeaderField header = (HeaderField)mO().ItemAt(index);
 					if (header.G("Location"))
 					{
 						location.w(header.i());

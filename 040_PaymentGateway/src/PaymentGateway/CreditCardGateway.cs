@@ -956,7 +956,7 @@ namespace PaymentGateway
 			return this.level2Data.w(value);
 		}
 
-		public int FindResponseValue(string value)
+		public int SetItemsBuffer(string value)
 		{
 			return this.itemsBuffer.w(value);
 		}

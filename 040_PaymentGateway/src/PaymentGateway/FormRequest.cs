@@ -68,17 +68,17 @@ namespace PaymentGateway {
 			PerformAction(action);
 		} //StartAction
 ///////////////////////////////////////////////////////////////////////////////
-		protected internal override string GetSetting(IParameterSource setting) {
+		protected internal override string ResolveField(IParameterSource setting) {
 			if (setting.V("usePlatformURLEncoder")) {
 				if (setting.i()) {
 					return "false";
 				} //if
 			} else {
-				return base.GetSetting(setting);
+				return base.ResolveField(setting);
 			} //if
 
 			return "";
-		} //GetSetting
+		} //ResolveField
 ///////////////////////////////////////////////////////////////////////////////
 		private void PerformAction(int action) {
 			ObjectList parts;
@@ -240,7 +240,7 @@ namespace PaymentGateway {
 		} //nm
 ///////////////////////////////////////////////////////////////////////////////
 		public override void a(int index, long offset, byte[] data) {
-			if (statusEvents != null)statusEvents.OnStatusBlock(index, offset, zl[index].M(offset), data);
+			if (statusEvents != null)statusEvents.OnStatusBlock(index, offset, Buffers[index].ComputePercent(offset), data);
 		} //a
 ///////////////////////////////////////////////////////////////////////////////
 		public override void nO(int limit) {

@@ -736,7 +736,7 @@ namespace PaymentGateway {
 			while (keyIndex < this.ResponseKeys.Count()) {
 				bool flag = !includeEmpty && !(LengthOf(this.GetResponseValue(keyIndex))> 0);
 				if (!flag) {
-				this.AddField(GetResponseKey(keyIndex), GetResponseValue(keyIndex));
+				this.AddField(((PaymentMessage)this).GetResponseKey(keyIndex), GetResponseValue(keyIndex));
 			
 				}
 			keyIndex++;
@@ -896,7 +896,7 @@ namespace PaymentGateway {
 			// A void clears the customer fields before parsing, except for gateways 61 and 88.
 			flag = !(transactionKind() == 3 && this.GetGatewayNumber() != 61) || this.GetGatewayNumber() == 88;
 			if (!flag) customer.ClearFields();
-			XmlParser.Reset();
+			XmlParser.Restart();
 			this.SetState(0);
 			savedOption.Set(this.GetContentType());
 			// The content type is saved around the reset of format, user and timeout, then

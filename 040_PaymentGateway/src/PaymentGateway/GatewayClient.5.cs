@@ -510,7 +510,7 @@ namespace PaymentGateway {
       wrapped.w("<root>");
       wrapped.E(temp.N());
       wrapped.E("</root>");
-      response.l(wrapped.N());
+      response.SetCommodity(wrapped.N());
       ParseXmlFields(ResponseFieldPaths, wrapped.N(), "/root/");
 
       UpdateOverrideFlag();

@@ -590,7 +590,7 @@ private int BuildNameValueRequest() {
 	FieldBag format = new FieldBag();
 	for (int i = 0; i < base.M(); i++) {
 	  FormDataPart cur = b(i);
-	  format.N(cur.F());
+	  format.N(cur.GetDispositionName());
 	  format.N("=");
 	  format.N(cur.GetContentId());
 	  // Pairs are joined with "&", with no separator after the last pair.
@@ -661,7 +661,7 @@ private int BuildPostRequest() {
 	TextBuffer format = new TextBuffer();
 	for (int i = 0; i < base.M(); i++) {
 	  FormDataPart cur = b(i);
-	  format.tH(cur.F());
+	  format.tH(cur.GetDispositionName());
 	  format.r('=');
 	  format.tH(cur.GetContentId());
 	  // Every pair ends with "&", and the body always ends with the marker "endofdata&".

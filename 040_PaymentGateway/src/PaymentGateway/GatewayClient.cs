@@ -254,7 +254,7 @@ internal sealed partial class GatewayClient : GatewayFieldMap {
 		try {ResetState();} 
 		catch(CodedException) {}
 	}
-	public override void WriteLog(string ab,  bool[]ae)
+	public override void ProcessOptions(string ab,  bool[]ae)
 	{
 		log.w(ab);
 	}
@@ -264,7 +264,7 @@ internal sealed partial class GatewayClient : GatewayFieldMap {
 	}
 
 
-	public override void Submit(string ab,  string ae,  string al,  string ar,  string @as,  bool av) {
+	public override void ProcessForm(string ab,  string ae,  string al,  string ar,  string @as,  bool av) {
 		// Only the first two arguments reach G; the rest are ignored. Any CodedException from G is
 		// swallowed, so the caller gets no failure signal from this call.
 		try { G(ab,ae); } catch(CodedException) {}

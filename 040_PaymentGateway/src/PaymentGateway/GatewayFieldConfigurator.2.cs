@@ -222,7 +222,7 @@ namespace PaymentGateway {
 			FieldFormats.Add("true/false");
 			FieldFormats.Add("MMYY");
 			FieldFormats.Add("USD");
-			return gateway == 1047 ? SetGatewayNumber(47) : SetGatewayNumber(58);
+			return gateway == 1047 ? base.SetGatewayNumber(47) : base.SetGatewayNumber(58);
 		case 28 :
 		case 54 :
 		case 74 :

@@ -9,17 +9,42 @@ namespace PaymentGateway
   /// </summary>
   internal partial class GatewayFieldConfigurator : PaymentMessage
   {
-    protected internal TextBuffer Primary;
-    protected internal ValueList Pending;
-    protected internal ValueList Errors;
-    protected internal ValueList History;
-    protected internal ValueList Queue;
-    protected internal ValueList Delayed;
-    protected internal ValueList Retries;
-    protected internal ValueList Modified;
-    protected internal ValueList Input;
-    protected internal ValueList Output;
-    protected internal ValueList Backlog;
+
+    // ConfigureGateway (.2) names the same lists after what they hold.
+    protected internal TextBuffer Endpoint { get { return Primary; } }
+    protected internal ValueList RequestFieldMap { get { return Pending; } }
+    protected internal ValueList Level2Fields { get { return Errors; } }
+    protected internal ValueList LineItemFieldMap { get { return History; } }
+    protected internal ValueList ResponseFieldMap { get { return Queue; } }
+    protected internal ValueList ExtraFieldNames { get { return ResponseKeys; } }
+    protected internal ValueList OperationNames { get { return Delayed; } }
+    protected internal ValueList ServiceNames { get { return Delayed; } }
+    protected internal ValueList SuccessCodeMap { get { return Retries; } }
+    protected internal ValueList ResponseCodeMap { get { return Modified; } }
+    protected internal ValueList CardTypeCodes { get { return Input; } }
+    protected internal ValueList FlagValues { get { return Output; } }
+    protected internal ValueList FieldFormats { get { return Backlog; } }
+
+    public GatewayFieldConfigurator(object owner, object context) : base(owner, context)
+    {
+    }
+
+    /// <summary>
+    /// Selects the gateway: empties the lists and fills them for it (card-present hosts where it
+    /// has them). The numbers from 1000 up are variants whose configuration selects the base
+    /// gateway number itself.
+    /// </summary>
+    protected internal int ExecuteStep(int gateway, bool cardPresent)
+    {
+      Teardown();
+      if (gateway < 1000) base.SetGatewayNumber(gateway);
+      return ConfigureGatewayFields(gateway, cardPresent);
+    }
+
+    protected internal int Execute(int gateway)
+    {
+      return ExecuteStep(gateway, false);
+    }
 
     protected internal int Teardown()
     {

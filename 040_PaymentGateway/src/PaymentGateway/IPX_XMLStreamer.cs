@@ -371,7 +371,7 @@ namespace PaymentGateway
             w(null);
         }
 
-        protected internal override string GetContent(IParameterSource props)
+        protected internal override string ResolveField(IParameterSource props)
         {
             if (props.V("CacheContent"))
             {
@@ -388,7 +388,7 @@ namespace PaymentGateway
             }
             else
             {
-                return base.GetContent(props);
+                return base.ResolveField(props);
             }
             return "";
         }

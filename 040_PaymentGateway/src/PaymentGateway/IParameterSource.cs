@@ -9,5 +9,11 @@ namespace PaymentGateway {
 
     /// <summary>The value as a boolean ("True" or "1").</summary>
     bool t();
+
+    /// <summary>The value as text ("" when the setting is read).</summary>
+    string E();
+
+    /// <summary>The value as an integer.</summary>
+    int W();
   }
 }

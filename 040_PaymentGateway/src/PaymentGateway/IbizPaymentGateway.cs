@@ -2900,14 +2900,14 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer agent = new TextBuffer();
 			
-			agent.w(ng());
+			agent.w(GetMerchantId());
 			agent.Q();
 			if (agent.z("version:") < 0)
 			{
-				agent.w(ng());
+				agent.w(GetMerchantId());
 				agent.E("/Version:");
 				agent.E(NetBillingVersion());
-				RR(agent.N());
+				((PaymentMessage)this).SetMerchantId(agent.N());
 			}
 			TextBuffer account = new TextBuffer();
 			
@@ -3166,7 +3166,7 @@ namespace PaymentGateway
 			u("MICR", micr.N());
 			SubmitRequest();
 			HtmlFormScanner scanner = new HtmlFormScanner(((ChannelState)this).v);
-			scanner.H(false);
+			scanner.SetCheckBalance(false);
 			TextBuffer page = new TextBuffer();
 			page.w(response.GetData());
 			int start = page.z("<!-- Fields from the user request -->");

@@ -695,7 +695,7 @@ namespace PaymentGateway
 				}
 				try
 				{
-					cipher = AlgorithmHelper.CreateCipher(cipherName);
+					cipher = AlgorithmHelper.d(cipherName);
 				}
 				catch (System.Exception ex)
 				{
@@ -703,10 +703,10 @@ namespace PaymentGateway
 				}
 				// Only a name ending in "CFB" selects CFB mode; every other accepted name uses
 				// CBC.
-				AlgorithmHelper.SetMode(cipher, (algorithm.EndsWith("CFB") ? CipherMode.CFB : CipherMode.CBC));
+				AlgorithmHelper.S(cipher, (algorithm.EndsWith("CFB") ? CipherMode.CFB : CipherMode.CBC));
 				// No padding is removed, so the output keeps the padding bytes of the last block,
 				// and the input length must be a whole number of blocks.
-				AlgorithmHelper.SetPadding(cipher, PaddingMode.None);
+				AlgorithmHelper.t(cipher, PaddingMode.None);
 				try
 				{
                     CipherParameters parameters = new CipherParameters();
@@ -725,7 +725,7 @@ namespace PaymentGateway
 					{
 						parameters.SetSalt(saltOrIv);
 					}
-					parameters.DeriveKey(iterationCount, key, null, deriveIv);
+					parameters.DeriveKey(iterationCount, key, derivedIv, deriveIv);
 					// The cipher IV is the derived IV, or else the full saltOrIv. A non-empty
 					// explicitIv overrides both.
 					byte[] iv = deriveIv ? derivedIv : saltOrIv;
@@ -760,13 +760,13 @@ namespace PaymentGateway
 				{
 					try
 					{
-						cipher = AlgorithmHelper.CreateCipher("aes");
+						cipher = AlgorithmHelper.d("aes");
 					}
 					catch (System.Exception ex)
 					{
 						throw new CodedException(271, CodedException.GetMessage(ex));
 					}
-					AlgorithmHelper.SetMode(cipher, CipherMode.CBC);
+					AlgorithmHelper.S(cipher, CipherMode.CBC);
 					try
 					{
                         // The 32-byte key is SHA-1(00 00 00 00 || passphrase) (20 bytes) followed
@@ -777,13 +777,13 @@ namespace PaymentGateway
                         byte[] counter = new byte[4];
 						sha1.TransformBlock(counter, 0, 4, key, 0);
 						sha1.TransformFinalBlock(passphraseBytes, 0, passphraseBytes.Length);
-						RuntimeHelper.CopyBytes(AlgorithmHelper.GetHashValue(sha1), 0, key, 0, 20);
+						RuntimeHelper.CopyBytes(sha1.Hash, 0, key, 0, 20);
 						sha1.Initialize();
 						counter = new byte[4];
 						counter[3] = 1;
 						sha1.TransformBlock(counter, 0, 4, key, 20);
 						sha1.TransformFinalBlock(passphraseBytes, 0, passphraseBytes.Length);
-						RuntimeHelper.CopyBytes(AlgorithmHelper.GetHashValue(sha1), 0, key, 20, 12);
+						RuntimeHelper.CopyBytes(sha1.Hash, 0, key, 20, 12);
                         // The IV is all zero bytes, and the input must be a whole number of
                         // 16-byte blocks.
                         ICryptoTransform decryptor = cipher.CreateDecryptor(key, new byte[16]);
@@ -901,8 +901,7 @@ namespace PaymentGateway
 			VersionedSafeInfo pbeParameters = new VersionedSafeInfo();
 			// An 8-byte random salt with 2000 iterations protects the key bag under OID
 			// 1.2.840.113549.1.12.1.3, which EncryptWithPassword turns into a 192-bit 3DES key.
-			byte[] salt = AlgorithmHelper.CreateBuffer(8);
-			AlgorithmHelper.FillRandom(salt);
+			byte[] salt = AlgorithmHelper.i(8);
 			pbeParameters.Version.content = salt;
 			pbeParameters.SafeInfoValue.IntValue = 2000;
 			Pkcs7DataContent keyBag = new Pkcs7DataContent();
@@ -968,7 +967,7 @@ namespace PaymentGateway
 			// The salt array is refilled only after the key bag has been encrypted, so the two
 			// bags get different salts. The certificate bag uses OID 1.2.840.113549.1.12.1.6,
 			// which gives a 40-bit RC2 key.
-			AlgorithmHelper.FillRandom(salt);
+			salt = AlgorithmHelper.i(8);
 			pbeParameters.Version.content = salt;
 			ContentEnvelope envelope = new ContentEnvelope();
 			envelope.ContentType.IntValue = 0;
@@ -988,8 +987,7 @@ namespace PaymentGateway
 			// The MAC uses its own 20-byte salt and is computed over the encoded authenticated
 			// safe. That must be the exact byte sequence placed in the PFX content below, or the
 			// MAC check fails.
-			salt = new byte[20];
-			AlgorithmHelper.FillRandom(salt);
+			salt = AlgorithmHelper.i(20);
 			macData.Version.content = salt;
 			macData.EncryptedContentInfo.Digest.content = KeyFormatUtil.ComputeMac(authenticatedSafe.GetBytes(), salt, password);
 			macData.OptionalAttributes.SetFlagged(false);

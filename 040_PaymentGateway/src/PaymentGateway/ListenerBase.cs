@@ -28,7 +28,7 @@ namespace PaymentGateway {
 		internal ListenerBase(object b, object c) : base(b, c) {}
 		internal ListenerBase(object b) : this(null, b) {}
 
-		protected internal override string GetConfigValue(IParameterSource a) {
+		protected internal override string ResolveField(IParameterSource a) {
 			if (a.V("BindExclusively")) {
 				if (a.i()) {
 					return "" + GetExclusiveBinding();
@@ -53,7 +53,7 @@ namespace PaymentGateway {
 				}
 			}
 			else {
-				return base.GetConfigValue(a);
+				return base.ResolveField(a);
 			}
 		}
 

@@ -6,7 +6,7 @@ namespace PaymentGateway {
   /// bytes as Base64 text bytes; with singleLine the text has no line breaks, otherwise it is
   /// broken every 76 characters as MIME requires.
   /// </summary>
-  internal class LockedState {
+  internal partial class LockedState {
     public static byte[] L(byte[] data, bool singleLine) {
       string text = Convert.ToBase64String(data ?? new byte[0],
         singleLine ? Base64FormattingOptions.None : Base64FormattingOptions.InsertLineBreaks);

@@ -1168,7 +1168,7 @@ namespace PaymentGateway
             if (reader > -1)
             {
                 string val = s.Substring(reader + 1);
-                MatchReplacer bp = AttributePattern.R(val);
+                MatchReplacer bp = AttributePattern.Match(val);
                 if (bp.HasMatch())
                 {
                     // peel off the pseudo attributes and detect the encoding

@@ -84,7 +84,7 @@ namespace PaymentGateway {
 			sanitizeFilename = value;
 		} //SetSanitizeFilename
 
-		internal protected override string GetSetting(IParameterSource setting) {
+		internal protected override string ResolveField(IParameterSource setting) {
 			// Each setting is read when the parameter source reports a get, and otherwise written;
 			// unknown names fall through to the base class.
 			if (setting.V("TempFilePath")) {
@@ -173,7 +173,7 @@ namespace PaymentGateway {
 																SetSanitizeFilename(setting.t());
 															} //if
 														} else {
-														return base.GetSetting(setting);
+														return base.ResolveField(setting);
 														} //if
 													} //if
 												} //if
@@ -188,7 +188,7 @@ namespace PaymentGateway {
 			} //if
 
 			return "";
-		} //GetSetting
+		} //ResolveField
 
  		//Set the maximum number of parts that can be stored in the PartCollection. Default = 100 set -1 for unlimited.
 		public void SetMaxParts(int value) {
@@ -421,9 +421,9 @@ namespace PaymentGateway {
 			// re-terminated with CRLF so the parser sees a complete block.
 			if(headerBytes.Length == 0) {
 				builder = new ByteArrayBuilder();
-				builder.d(reader.ReadAllBytes());
-				builder.K(ChannelState.M);
-				this.headerBytes = builder.D();
+				builder.Append(reader.ReadAllBytes());
+				builder.Append(ChannelState.M);
+				this.headerBytes = builder.ToArray();
 			} //if
 			
 			this.LoadPartHeaders(rootPart); //Assign headers
@@ -435,7 +435,7 @@ namespace PaymentGateway {
 					header = (HeaderField)headers.ItemAt(index);
 					if (header.G("MIME-Version")) {
 						//Strip parenthesized comments from the version string.
-						version = RegexUtil.h(header.i(), "(\\([^\\)]*\\))", "").Trim();
+						version = RegexUtil.Replace(header.i(), "(\\([^\\)]*\\))", "").Trim();
 						break;
 					} //if
 				} //for
@@ -471,29 +471,29 @@ namespace PaymentGateway {
 					// line is treated as the first header line.
 					if (line.Length == 0 && (this.AllowBlankLineBeforeHeaders())) {
 						line = reader.ReadAllBytes();
-						if ((line.Length > 0) && !ByteArrayBuilder.N(line, BufferUtil.nw("--"))) {
-							if (!ByteArrayBuilder.N(line, ChannelState.M)) {
+						if ((line.Length > 0) && !ByteArrayBuilder.StartsWith(line, BufferUtil.nw("--"))) {
+							if (!ByteArrayBuilder.StartsWith(line, ChannelState.M)) {
 								lineBuilder = new ByteArrayBuilder(ChannelState.M);
-								lineBuilder.K(line);
-								line = lineBuilder.D();
+								lineBuilder.Append(line);
+								line = lineBuilder.ToArray();
 							} //if
 						} //if
 					} //if
 
 					// A line starting with "--" right after a delimiter is the closing delimiter,
 					// which ends parsing.
-					if(ByteArrayBuilder.N(line, BufferUtil.nw("--"))) {
+					if(ByteArrayBuilder.StartsWith(line, BufferUtil.nw("--"))) {
 						break;
 					} else {
 						part = this.CreateChildPart();
 						// The line begins with the CRLF that ends the delimiter line; those two
 						// bytes are dropped and a blank line appended so the header block is
 						// terminated.
-						if (ByteArrayBuilder.N(line, ChannelState.M)) {
+						if (ByteArrayBuilder.StartsWith(line, ChannelState.M)) {
 							builder = new ByteArrayBuilder();
-							builder.m(line, 2, (line.Length - 2));
-							builder.K(ChannelState.M);
-							this.headerBytes = builder.D();
+							builder.Assign(line, 2, (line.Length - 2));
+							builder.Append(ChannelState.M);
+							this.headerBytes = builder.ToArray();
 						} else {
 							this.headerBytes = ChannelState.O;
 						} //if

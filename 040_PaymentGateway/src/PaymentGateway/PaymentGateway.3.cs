@@ -323,7 +323,7 @@ namespace PaymentGateway
         /// The other stores the parameter's value as the new limit and returns an empty string. Any
         /// other option gives an empty string.
         /// </summary>
-        protected internal override string GetOption(IParameterSource option)
+        protected internal override string ResolveField(IParameterSource option)
         {
             bool notHandled = !option.V("MaxLineItems");
             if (!notHandled)
@@ -338,7 +338,7 @@ namespace PaymentGateway
 
         /// <summary>
         /// A name of the form "index:field" ties the value to one line item. The part before the
-        /// first colon must fall inside the current size of lineItemStore, or code 593 is thrown. A
+        /// first colon must be the index of an existing line item, or code 593 is thrown. A
         /// name with no colon is a general field. When a pair with the same name is already
         /// present, its value is replaced in place rather than added again.
         /// </summary>
@@ -353,7 +353,7 @@ namespace PaymentGateway
             {
                 key.a(0, colon);
                 int index = key.W();
-                if (!(index >= 0 && index < lineItemStore.Size()))
+                if (!(index >= 0 && index < lineItems.Size()))
                 {
                     throw new CodedException(593, "Invalid LineItem Index specified.");
                 }

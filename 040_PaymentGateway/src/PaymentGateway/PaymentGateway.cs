@@ -296,6 +296,8 @@ namespace PaymentGateway {
     internal sealed class PairSequence : Asn1Object {
         internal Asn1UtcTime First= new Asn1UtcTime();
         internal Asn1UtcTime Second= new Asn1UtcTime();
+        internal Asn1UtcTime NotBefore => First;
+        internal Asn1UtcTime NotAfter => Second;
         /// <summary>
         /// PairSequence constructor.
         /// </summary>
@@ -328,6 +330,9 @@ namespace PaymentGateway {
         internal AlgorithmIdentifier Algorithm= new AlgorithmIdentifier();
         internal Asn1BitString PublicKeyBits= new Asn1BitString();
         internal Asn1Object PublicKey=null;
+        internal AlgorithmIdentifier KeyAlgorithm => Algorithm;
+        internal Asn1BitString KeyBits => PublicKeyBits;
+        internal Asn1Object KeyValue { get => PublicKey; set => PublicKey = value; }
         /// <summary>
         /// SubjectPublicKeyInfo constructor.
         /// </summary>
@@ -396,6 +401,16 @@ namespace PaymentGateway {
         internal Asn1EndOfContents OptionalCertificates= new Asn1EndOfContents();
         internal Asn1EndOfContents OptionalCrls= new Asn1EndOfContents();
         internal Asn1EndOfContents OptionalTail= new Asn1EndOfContents();
+        // The TBSCertificate names its callers use for the fields above.
+        internal Asn1ExplicitContainer VersionField => Version;
+        internal Asn1SetOfAlgorithms SerialNumber => DigestAlgorithms;
+        internal AlgorithmIdentifier SignatureAlgorithm => EncapsulatedContent;
+        internal Asn1SetOf Issuer => Certificates;
+        internal PairSequence Validity => Crls;
+        internal Asn1SetOf Subject => SignerInfos;
+        internal SubjectPublicKeyInfo SubjectPublicKey => KeyInfo;
+        internal SubjectPublicKeyInfo SubjectPublicKeyInfo => KeyInfo;
+        internal Asn1EndOfContents ExtensionsField => OptionalTail;
 
         // Private data
         private bool optionalCertificatesChecked=false;
@@ -516,6 +531,8 @@ namespace PaymentGateway {
         internal SignedData SignedDataValue= new SignedData();
         internal AlgorithmIdentifier DigestValue= new AlgorithmIdentifier();
         internal Asn1BitString ContentValue= new Asn1BitString();
+        internal SignedData TbsCertificate => SignedDataValue;
+        internal AlgorithmIdentifier SignatureAlgorithm => DigestValue;
     
         /// <summary>
         /// SignedDataWrapper constructor.
@@ -1027,6 +1044,8 @@ namespace PaymentGateway {
         // Fields
         internal DigestAlgorithmIdentifier Algorithm= new DigestAlgorithmIdentifier();
         internal EmptyOctets OctetContent= new EmptyOctets();
+        internal DigestAlgorithmIdentifier DigestAlgorithm => Algorithm;
+        internal EmptyOctets Digest => OctetContent;
         /// <summary>
         /// DigestAlgorithmAndOctets constructor.
         /// </summary>

@@ -9,6 +9,8 @@ namespace PaymentGateway {
         private TextBuffer terminalCode = new TextBuffer();
         protected internal ValueList ResponseKeys = new ValueList();
         protected internal ValueList ResponseValues = new ValueList();
+        protected internal ValueList app { get { return ResponseValues; } }
+        protected internal ValueList ExtraFieldValues { get { return ResponseValues; } }
         protected internal ObjectList ParameterList = new ObjectList();
         protected internal TextBuffer RawRequest = new TextBuffer();
         protected internal TextBuffer UnencryptedRequest = new TextBuffer();
@@ -24,6 +26,18 @@ namespace PaymentGateway {
         protected internal MarkupParser XmlParser = new MarkupParser(null, new Object());
         protected internal JsonXmlReader JsonParser = new JsonXmlReader(null, new Object());
         protected internal TextBuffer ScratchBuffer = new TextBuffer();
+        // The field lists a gateway's configuration fills (GatewayFieldConfigurator).
+        protected internal TextBuffer Primary = new TextBuffer();
+        protected internal ValueList Pending = new ValueList();
+        protected internal ValueList Errors = new ValueList();
+        protected internal ValueList History = new ValueList();
+        protected internal ValueList Queue = new ValueList();
+        protected internal ValueList Delayed = new ValueList();
+        protected internal ValueList Retries = new ValueList();
+        protected internal ValueList Modified = new ValueList();
+        protected internal ValueList Input = new ValueList();
+        protected internal ValueList Output = new ValueList();
+        protected internal ValueList Backlog = new ValueList();
         public PaymentMessage(Object owner, Object context) : base(owner, context) {
             xM(false);
             xB(true);
@@ -114,7 +128,7 @@ namespace PaymentGateway {
                 return "";
             } else if (field.V("XPath")) {
                 if (field.i())  return JsonParser.HasPath("/") ? JsonParser.ResultPath() : XmlParser.GetCurrentPath();
-                if (JsonParser.HasPath("/")) JsonParser.ValidatePath(field.D()); else XmlParser.ValidatePath(field.D());
+                if (JsonParser.HasPath("/")) JsonParser.ValidatePath(field.E()); else XmlParser.ValidatePath(field.E());
                 return "";
             } else if (field.V("XText")) {
                 if (field.i())  return JsonParser.HasPath("/") ? JsonParser.GetSelectedText() : XmlParser.GetCurrentValue();
@@ -124,12 +138,12 @@ namespace PaymentGateway {
                 if (field.i())  return JsonParser.HasPath("/") ? "" + JsonParser.SelectedChildCount() : "" + XmlParser.GetCurrentLength();
             } else if (field.V("XChildrenName")) {
                 if (field.i()) {
-                    int index = field.R();
+                    int index = field.W();
                     return JsonParser.HasPath("/") ? ((DomNode)JsonParser.SelectedChildren().ElementAt(index)).Name() : ((XPathNode)XmlParser.GetChildren().ElementAt(index)).GetLocalName();
                 }
             } else if (field.V("XChildrenXText")) {
                 if (field.i()) {
-                    int index = field.R();
+                    int index = field.W();
                     return JsonParser.HasPath("/") ? ((DomNode)JsonParser.SelectedChildren().ElementAt(index)).GetText() : ((XPathNode)XmlParser.GetChildren().ElementAt(index)).GetValue();
                 }
             }

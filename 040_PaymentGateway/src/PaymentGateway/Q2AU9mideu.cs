@@ -212,7 +212,7 @@ namespace PaymentGateway
 		{
 			Process(false);
 		}
-		protected internal override string ApplySetting(IParameterSource setting)
+		protected internal override string ResolveField(IParameterSource setting)
 		{
 			if(setting.V("CloseInputStreamAfterProcessing")) 
 			{
@@ -271,10 +271,10 @@ namespace PaymentGateway
 			else if(setting.V("UseFIPSCompliantAPI")) 
 			{
 				if(setting.i())
-					return base.ApplySetting(setting);
+					return base.ResolveField(setting);
 				if(ChannelState.js != setting.t())
 				{
-					base.ApplySetting(setting);
+					base.ResolveField(setting);
 
 					InitializeAlgorithm();
 				}
@@ -317,7 +317,7 @@ namespace PaymentGateway
 			}
 			else 
 			{
-				return base.ApplySetting(setting);
+				return base.ResolveField(setting);
 			}
 			return "";
 		}

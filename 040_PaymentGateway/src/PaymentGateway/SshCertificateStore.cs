@@ -483,7 +483,7 @@ namespace PaymentGateway
 								
 								cipher = parts[0];
 								
-								iv = BufferUtil.Take(8, BufferUtil.ToBytes(parts[1]));
+								iv = BufferUtil.Take(8, BufferUtil.FromHex(parts[1]));
 							}
 						}
 					}
@@ -874,7 +874,7 @@ namespace PaymentGateway
 				}
 				else
 				{
-					keyData = KeyFormatUtil.DecodeSshKeyBlob(this.KeyBlob);
+					keyData = KeyFormatUtil.ExtractPemData(this.KeyBlob);
 				}
 				info.SetThumbprintMD5(KeyFormatUtil.ComputeHashHex("MD5", keyData));
 				info.SetThumbprintSHA1(KeyFormatUtil.ComputeHashHex("SHA1", keyData));

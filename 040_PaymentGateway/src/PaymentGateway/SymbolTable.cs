@@ -30,8 +30,8 @@ namespace PaymentGateway
 		private bool flagOne;
 		private bool flagTwo;
 		private bool flagThree;
-		private TextBuffer blobs = new TextBuffer();
-		private TextBuffer binaries = new TextBuffer();
+		private ByteArrayBuilder blobs = new ByteArrayBuilder();
+		private ByteArrayBuilder binaries = new ByteArrayBuilder();
 		private TextBuffer key = new TextBuffer();
 		private TextBuffer label = new TextBuffer();
 		/// <summary>

@@ -7,7 +7,7 @@ namespace PaymentGateway {
   /// The engine's mutable string holder (a StringBuilder with the engine's call names). Indexes
   /// are zero-based; searches return -1 when nothing is found.
   /// </summary>
-  internal sealed class TextBuffer {
+  internal sealed partial class TextBuffer {
     private readonly StringBuilder builder = new StringBuilder();
 
     public TextBuffer() {

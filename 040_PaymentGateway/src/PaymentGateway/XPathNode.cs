@@ -13,6 +13,7 @@ namespace PaymentGateway {
 		internal int Index;
 		internal int Size;
 		internal int Offset;
+		internal int act;
 		private int childCount;
 		private bool isRoot;
 		private NameFilter nameFilter;

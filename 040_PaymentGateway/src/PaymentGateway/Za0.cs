@@ -19,12 +19,12 @@ namespace PaymentGateway {
 		
 		protected internal override void WriteHeader () {
 			// Writes the two-byte zlib header before any compressed data.
-			u.f(zlibHeader, 0, 2);
+			u.WriteRange(zlibHeader, 0, 2);
 		}
 		
 		protected internal override void WriteFooter () {
 			byte[] i = _adler.nX();
-			u.f(i, 0, i.Length);
+			u.WriteRange(i, 0, i.Length);
 		}
 		
 		private static byte[] zlibHeader = new byte[] { 120, 156};
@@ -34,7 +34,7 @@ namespace PaymentGateway {
 }
 
 namespace PaymentGateway {
-	internal sealed class ValueList {
+	internal sealed partial class ValueList {
 		/// <summary>
 		/// Out-of-range indexes and null items both give "", never an exception.
 		/// </summary>
@@ -246,9 +246,9 @@ namespace PaymentGateway {
 			_pos = Find(_pos);
 			if (!(_useSep)) {
 				_pos++;
-				return (StringHelper.V(_val, pos_, _pos - 1));
+				return (BufferUtil.V(_val, pos_, _pos - 1));
 			}
-			return (StringHelper.V(_val, pos_, _pos));
+			return (BufferUtil.V(_val, pos_, _pos));
 		}
 		
 		public override bool HasNext() {
@@ -352,7 +352,7 @@ namespace PaymentGateway {
 
         protected internal StreamBuffer backupSource = null;
 
-		public byte[] contentBytes = ByteUtil.g;
+		public byte[] contentBytes = ChannelState.O;
 
 		public int encodingIndex = -1;
 
@@ -395,8 +395,8 @@ namespace PaymentGateway {
 		public void ParseContentType(string s) {
 			int i = s.IndexOf(";");
 			if (i > 0) {
-				dispositionType = StringHelper.V(s, 0, i);
-				ParseDispositionParams(StringHelper.d(s, i + 1));
+				dispositionType = BufferUtil.V(s, 0, i);
+				ParseDispositionParams(BufferUtil.d(s, i + 1));
 			} else {
 				dispositionType = s;
 			}
@@ -480,8 +480,8 @@ namespace PaymentGateway {
 		public void SetContentType(string s) {
 			int i = s.IndexOf(";");
 			if (i > 0) {
-				contentType = StringHelper.V(s, 0, i);
-				ParseContentTypeParams(StringHelper.d(s, i + 1));
+				contentType = BufferUtil.V(s, 0, i);
+				ParseContentTypeParams(BufferUtil.d(s, i + 1));
 			} else {
 				contentType = s;
 			}
@@ -541,7 +541,7 @@ namespace PaymentGateway {
 			transferEncodingValue = s;
 			encodingIndex = -1;
 			for( int i = 0; i < encodingStrings.Length; i++) {
-				if (StringHelper.h(encodingStrings[i], s)) {
+				if (BufferUtil.h(encodingStrings[i], s)) {
 					encodingIndex = i;
 					return;
 				}
@@ -568,7 +568,7 @@ namespace PaymentGateway {
 				try {
 					// The extension is lower-cased because the table keys are lower case;
 					// "Photo.JPG" maps to image/jpeg with base64.
-					s2 = StringHelper.d(s, i + 1).ToLower();
+					s2 = BufferUtil.d(s, i + 1).ToLower();
 					string[] strs = (string[])RuntimeHelper.GetValue(m_hashExtensions, s2);
 					if (strs != null) {
 						SetContentType(strs[0]);
@@ -678,7 +678,7 @@ namespace PaymentGateway {
 			}
 			textContent = s;
 			if (contentBytes.Length != 0) {
-				contentBytes = ByteUtil.g;
+				contentBytes = ChannelState.O;
 				transferEncodingValue = "";
 				contentType = "";
 			}
@@ -703,7 +703,7 @@ namespace PaymentGateway {
 		/// this call.
 		/// </summary>
 		public void SetContent(byte[] abyte0) {
-			contentBytes = (abyte0 != null) ? abyte0 : ByteUtil.g;
+			contentBytes = (abyte0 != null) ? abyte0 : ChannelState.O;
 			// Switching from text to bytes clears the text-derived name, disposition, file name,
 			// encoding and type so they are chosen again below.
 			if (textContent.Length != 0) {
@@ -749,7 +749,7 @@ namespace PaymentGateway {
 				contentLoaded = true;
 				// Keeps a charset already parsed from the part's own header and falls back to the
 				// message charset only when none was set.
-				if (StringHelper.nJ(charset)) {
+				if (BufferUtil.nJ(charset)) {
 					charset = parent.g();
 				}
 				parent = null;
@@ -884,10 +884,10 @@ namespace PaymentGateway {
 		/// otherwise returns the charset string itself.
 		/// </summary>
 		public override string GetDataAsString() {
-			if (StringHelper.nJ(charset) && GetUseBoundary()) {
+			if (BufferUtil.nJ(charset) && GetUseBoundary()) {
 				byte[] abyte0 = GetContent();
 				if (abyte0 != null && abyte0.Length > 0) {
-					return StringHelper.E(abyte0);
+					return BufferUtil.E(abyte0);
 				}
 			}
 			return charset;

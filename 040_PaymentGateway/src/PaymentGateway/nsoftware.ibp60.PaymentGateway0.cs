@@ -258,6 +258,8 @@ namespace PaymentGateway
         internal Asn1RawInteger Prime = new Asn1RawInteger();
         internal Asn1RawInteger Subprime = new Asn1RawInteger();
         internal Asn1RawInteger Generator = new Asn1RawInteger();
+        internal Asn1RawInteger SubPrime => Subprime;
+        internal Asn1RawInteger Base => Generator;
 
         public KeyDerivationParams()
         {

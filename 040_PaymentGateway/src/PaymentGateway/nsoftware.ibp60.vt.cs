@@ -56,6 +56,8 @@ namespace PaymentGateway
 
     internal sealed class Pkcs7DataContent : CertificateExtension
     {
+        internal ExtensionOidSequence EncryptionAlgorithm => ExtensionOid;
+        internal Asn1OctetString EncryptedData => ExtensionValue;
         public Pkcs7DataContent()
         {
         }

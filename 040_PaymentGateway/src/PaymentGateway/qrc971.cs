@@ -329,7 +329,7 @@ namespace PaymentGateway {
 		}
 
 		internal void SendString(String text, int mode) {
-			SendWithMode(Encoder.r(text), mode);
+			SendWithMode(BufferUtil.nw(text), mode);
 		}
 
 		internal void SendString(String text) {
@@ -337,7 +337,7 @@ namespace PaymentGateway {
 		}
 
 		internal void SendTextTo(String text, StreamBuffer target) {
-			this.SendBytesTo(Encoder.r(text), 1, target);
+			this.SendBytesTo(BufferUtil.nw(text), 1, target);
 		}
 
 		internal void SendBytes(byte[] data) {
@@ -379,7 +379,7 @@ namespace PaymentGateway {
 				}
 
 				Lm(false);
-				ReadBuffer.o();
+				ReadBuffer.Reset();
 				this.J(true, true);
 			}
 		}
@@ -547,7 +547,7 @@ namespace PaymentGateway {
 			byte[] delimiter = Jl();
 			bool flag = delimiter.Length > 0;
 			if (flag) {
-				index = ReadBuffer.c(delimiter);
+				index = ReadBuffer.IndexOfInBuffer(delimiter);
 				length = delimiter.Length;
 			}
 
@@ -556,10 +556,10 @@ namespace PaymentGateway {
 			// delimiter.
 			flag = index != -1 && parse;
 			if (flag) {
-				byte[] bytes = ReadBuffer.J();
+				byte[] bytes = ReadBuffer.ToArray();
 				ResponseText = this.DecodeText(bytes, 0, index);
 
-				ReadBuffer.L(0, index + length);
+				ReadBuffer.RemoveRange(0, index + length);
 			}
 
 			return !(index == -1);
@@ -572,7 +572,7 @@ namespace PaymentGateway {
 
 			// Data already buffered may hold a complete response. In that case no network read
 			// happens.
-			bool flag = ReadBuffer.t() <= 0 || !this.ReceiveHeaders();
+			bool flag = ReadBuffer.GetLength() <= 0 || !this.ReceiveHeaders();
 			if (!flag) {
 				return;
 			}
@@ -597,7 +597,7 @@ namespace PaymentGateway {
 
 				ResponseText = null;
 
-				bool flag = ReadBuffer.t() <= 0;
+				bool flag = ReadBuffer.GetLength() <= 0;
 				if (!flag) {
 					flag = !this.ReceiveHeaders();
 					if (!flag) {
@@ -619,16 +619,16 @@ namespace PaymentGateway {
 			// A complete chunk that arrives while the buffer is empty is taken whole as the
 			// response. Otherwise the data is buffered, and on completion the delimiter is
 			// appended so that parsing always finds an end.
-			bool flag = ReadBuffer.t() != 0 || !complete;
+			bool flag = ReadBuffer.GetLength() != 0 || !complete;
 			if (!flag) {
 				ResponseText = this.DecodeText(data, 0, data.Length);
 			}
 			else {
-				ReadBuffer.y(data);
+				ReadBuffer.Append(data);
 
 				flag = !complete;
 				if (!flag) {
-					ReadBuffer.A(BufferUtil.nn(Jl()));
+					ReadBuffer.AppendText(BufferUtil.nn(Jl()));
 				}
 
 				flag = this.ReceiveHeaders();

@@ -26,7 +26,7 @@ Namespace WJAPP.API
             End If
 
 
-            Dim salesTax As New Admin.Billing.SalesTaxRates
+            Dim salesTax As New MELVOTRO.Modules.Admin.Billing.SalesTaxRates
             Dim req As RemoteObjectRequest = New RemoteObjectRequest(companyKey, userKey)
             Dim ret As New ASObject
 
@@ -76,7 +76,7 @@ Namespace WJAPP.API
             Dim req As RemoteObjectRequest = New RemoteObjectRequest(companyKey, userKey)
             Dim pathArr As Array = u.OverrideBlank(path).Split("/")
             Dim salesTaxKey As Long = 0
-            Dim salesTax As New Admin.Billing.SalesTaxRates
+            Dim salesTax As New MELVOTRO.Modules.Admin.Billing.SalesTaxRates
             Dim op As New Modules.CM.Opportunity
 
             Try

@@ -419,7 +419,7 @@ Public Class Vouchers
             ' The header custom fields are added only when voucherType is given, using the
             ' HeaderFieldSetKey of that purchase order type.
             headerCustomFieldSetKey = getHeaderFieldSetKey(src("voucherType"))
-            addCustomFields(tableName:="PO_Header", fieldNamePrefix:="CF_PO_Header_", dest:=dest, src:=src, sourceCustomFieldsKey:="CF", customFieldsKeyName:="CustomFieldKey", customFieldKeyValue:=headerCustomFieldSetKey)
+            addCustomFields(cfEntity:="PO_Header", cfPrefix:="CF_PO_Header_", dest:=dest, src:=src, cfKeyLabel:="CF", entityCFFieldName:="CustomFieldKey", fieldSetKey:=headerCustomFieldSetKey)
         End If
         'Added this so we can also update voucher detail custom fields
         If src.ContainsKey("details") Then
@@ -514,7 +514,7 @@ Public Class Vouchers
                 ' fields.
                 If Not IsNothing(p("fieldGroupID")) Then
                     detailCustomFieldSetKey = ag.validFieldSetID(companyKey, p("fieldGroupID"), -1)
-                    addCustomFieldsForDetailRows(tableName:="PO_Detail", fieldNamePrefix:="CF_PO_Detail_", dest:=detailData, src:=p, sourceCustomFieldsKey:="CF", customFieldsKeyName:="CustomFieldKey", customFieldKeyValue:=detailCustomFieldSetKey)
+                    addCustomFieldsForDetailRows(cfEntity:="PO_Detail", cfPrefix:="CF_PO_Detail_", dest:=detailData, src:=p, cfKeyLabel:="CF", entityCFFieldName:="CustomFieldKey", fieldSetKey:=detailCustomFieldSetKey)
                 End If
 
                 detailsList.Add(detailData)
@@ -579,7 +579,7 @@ Public Class Vouchers
 
         If Not IsNothing(src("voucherType")) Then
             headerCustomFieldSetKey = getHeaderFieldSetKey(src("voucherType"))
-            addCustomFields(tableName:="PO_Header", fieldNamePrefix:="CF_PO_Header_", dest:=dest, src:=src, sourceCustomFieldsKey:="CF", customFieldsKeyName:="CustomFieldKey", customFieldKeyValue:=headerCustomFieldSetKey)
+            addCustomFields(cfEntity:="PO_Header", cfPrefix:="CF_PO_Header_", dest:=dest, src:=src, cfKeyLabel:="CF", entityCFFieldName:="CustomFieldKey", fieldSetKey:=headerCustomFieldSetKey)
         End If
         'Added this so we can also update voucher detail custom fields
         If src.ContainsKey("details") Then
@@ -644,7 +644,7 @@ Public Class Vouchers
 
                 If Not IsNothing(p("fieldGroupID")) Then
                     detailCustomFieldSetKey = ag.validFieldSetID(companyKey, p("fieldGroupID"), -1)
-                    addCustomFieldsForDetailRows(tableName:="PO_Detail", fieldNamePrefix:="CF_PO_Detail_", dest:=detailData, src:=p, sourceCustomFieldsKey:="CF", customFieldsKeyName:="CustomFieldKey", customFieldKeyValue:=detailCustomFieldSetKey)
+                    addCustomFieldsForDetailRows(cfEntity:="PO_Detail", cfPrefix:="CF_PO_Detail_", dest:=detailData, src:=p, cfKeyLabel:="CF", entityCFFieldName:="CustomFieldKey", fieldSetKey:=detailCustomFieldSetKey)
                 End If
 
                 detailsList.Add(detailData)

@@ -58,7 +58,7 @@ Partial Public Class EDI
 
 				End If
 			Case EDI.ImportType.Item
-				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("ItemID")).Length Then entityKey = f.ValidItem(companyKey, ImportedRow.Item("ItemID"), ItemType.Label, -1)
+				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("ItemID")).Length Then entityKey = f.ValidItem(companyKey, ImportedRow.Item("ItemID"), GALTEVIO.Framework.ItemType.Label, -1)
 				If entityKey > 0 Then
 					req.clearParams()
 					' The record is loaded by ItemID, not by entityKey. The key only decides
@@ -239,7 +239,7 @@ Partial Public Class EDI
 					resp = u.getASObjectFromDataRow(dr, False)
 				End If
 			Case EDI.ImportType.WorkType
-				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("ItemID")).Length Then entityKey = f.ValidItem(companyKey, ImportedRow.Item("ItemID"), ItemType.Service, -1)
+				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("ItemID")).Length Then entityKey = f.ValidItem(companyKey, ImportedRow.Item("ItemID"), GALTEVIO.Framework.ItemType.Service, -1)
 				If entityKey > 0 Then
 					req.clearParams()
 					req.addParam("ItemID", ImportedRow.Item("ItemID"))
@@ -251,7 +251,7 @@ Partial Public Class EDI
 					End If
 				End If
 			Case EDI.ImportType.Product
-				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("ItemID")).Length Then entityKey = f.ValidItem(companyKey, ImportedRow.Item("ItemID"), ItemType.JobPart, -1)
+				If entityKey <= 0 And u.OverrideBlank(ImportedRow.Item("ItemID")).Length Then entityKey = f.ValidItem(companyKey, ImportedRow.Item("ItemID"), GALTEVIO.Framework.ItemType.JobPart, -1)
 				If entityKey > 0 Then
 					req.clearParams()
 					req.addParam("ItemID", ImportedRow.Item("ItemID"))

@@ -21,7 +21,8 @@ Namespace WJAPP.API
         ' The same DAL, utilities and functions under the other names the endpoints use.
         Protected ReadOnly db As GALTEVIO.Framework.DAL = d, p As GALTEVIO.Framework.DAL = d
         Protected ReadOnly app As GALTEVIO.Framework.Utilities = u, gu As GALTEVIO.Framework.Utilities = u
-        Protected ReadOnly companyData As GALTEVIO.Framework.Functions = ag
+        Protected ReadOnly companyData As GALTEVIO.Framework.Functions = ag, validator As GALTEVIO.Framework.Functions = ag
+        Protected ReadOnly Jevent As GALTEVIO.Framework.Functions = ag, ProjectFunctions As GALTEVIO.Framework.Functions = ag, bizActivity As GALTEVIO.Framework.Functions = ag
         Protected r As Rights
         Protected body As String = ""
         Protected jsonSer As New GALTEVIO.Framework.Converters.WJsonSerializer
@@ -681,7 +682,7 @@ Namespace WJAPP.API
         ''' orderDisplayModeName, printOptionName and flightIntervalName, taken from the purchaseOrder
         ''' object of the source.
         ''' </summary>
-        Protected Sub addOrderEditDetailFields(record As ASObject, source As ASObject, poKind As Integer)
+        Protected Sub addOrderEditDetailFields(record As ASObject, source As ASObject, Optional poKind As Integer = 0)
             If record Is Nothing OrElse source Is Nothing OrElse Not source.ContainsKey("purchaseOrder") Then Return
             Dim poObj = TryCast(source("purchaseOrder"), ASObject)
             If poObj Is Nothing Then Return

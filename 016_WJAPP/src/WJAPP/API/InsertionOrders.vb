@@ -159,7 +159,7 @@ Public Class InsertionOrders : Inherits APIBase
 
         ' Edit-detail fields and the conversation count are added only after the record has been
         ' built, so they appear in both shapes.
-        addOrderEditDetailFields(io_info, respData, APIEntityEditedNotificationDelivery.ModeSubscriberTicket)
+        addOrderEditDetailFields(io_info, respData, 1)
         addConversationCount(io_info, io, key)
 
         Dim io_res As APIEntityDetailResult = APIEntityDetailResult.AllowedResult("insertionorders", key, io_info)

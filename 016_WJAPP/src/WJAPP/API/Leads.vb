@@ -11,6 +11,8 @@ Namespace WJAPP.API
     Public Class Leads
         Inherits APIBase
 
+        ' The record readers below call OverrideBlank/OverrideNull through the name Utilities.
+        Private ReadOnly Utilities As GALTEVIO.Framework.Utilities = u
 
 #Region " Constructors "
         ''' <summary>

@@ -28,10 +28,10 @@ Namespace WJAPP.API
 					  And request.QueryString("invoiceNumber") IsNot Nothing Then
 						If request.QueryString("vendorID").Length > 0 Then
 							vendorID = request.QueryString("vendorID")
-							vendorKey = ValidVendor(companyKey, vendorID, 0, -1)
+							vendorKey = ag.ValidVendor(companyKey, vendorID, 0, -1)
 							invoiceNumber = request.QueryString("invoiceNumber")
 							invoiceLinkID = OverrideBlank(request.QueryString("invoiceLinkID"), "")
-							voucherKey = ValidMediaPlanVoucher(companyKey, vendorKey, invoiceNumber, invoiceLinkID, -1)
+							voucherKey = ag.ValidMediaPlanVoucher(companyKey, vendorKey, invoiceNumber, invoiceLinkID, -1)
 							' A key of zero or less means no voucher matched this vendor, invoice
 							' number and link ID.
 							If voucherKey > 0 Then
@@ -108,7 +108,7 @@ Namespace WJAPP.API
 					' A detail is matched to an existing row only through its linkID. Without a
 					' linkID it is always treated as new.
 					If tmpLinkID.Length > 0 Then
-						tmpVoucherDetailKey = ValidMediaPlanVoucherDetail(companyKey, tmpLinkID, -1)
+						tmpVoucherDetailKey = ag.ValidMediaPlanVoucherDetail(companyKey, tmpLinkID, -1)
 					End If
 					If tmpVoucherDetailKey > 0 Then
 						tmp("MediaPlanVoucherDetailKey") = tmpVoucherDetailKey
@@ -320,10 +320,10 @@ Namespace WJAPP.API
 						And request.QueryString("invoiceNumber") IsNot Nothing Then
 						If request.QueryString("vendorID").Length > 0 Then
 							vendorID = request.QueryString("vendorID")
-							vendorKey = ValidVendor(companyKey, vendorID, 0, -1)
+							vendorKey = ag.ValidVendor(companyKey, vendorID, 0, -1)
 							invoiceNumber = request.QueryString("invoiceNumber")
 							invoiceLinkID = OverrideBlank(request.QueryString("invoiceLinkID"), "")
-							voucherKey = ValidMediaPlanVoucher(companyKey, vendorKey, invoiceNumber, invoiceLinkID, -1)
+							voucherKey = ag.ValidMediaPlanVoucher(companyKey, vendorKey, invoiceNumber, invoiceLinkID, -1)
 							If voucherKey > 0 Then
 								remoteRequest.clearParams()
 								remoteRequest.addParam("MediaPlanVoucherKey", voucherKey)

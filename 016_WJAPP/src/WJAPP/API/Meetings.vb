@@ -57,14 +57,14 @@ Namespace WJAPP.API
 		''' callers map these to 404, 403 and 200.
 		''' </summary>
 		Friend Function LoadAPIDetail(ByVal calendarKey As Long) As APIEntityDetailResult
-			Dim request As New Framework.RemoteObjectRequest(companyKey, userKey)
+			Dim request As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
 			request.addParam("loaded", True)
 			request.addParam("CalendarKey", calendarKey)
 			request.addParam("CMFolderKey", 0)
 
 			Dim response As ASObject = (New Modules.User.Today).initMeeting(request)
 			' A missing response or one carrying errors becomes 404, never 500.
-			If response Is Nothing OrElse Framework.RemoteObjectRequest.responseErrorsExist(response) Then
+			If response Is Nothing OrElse GALTEVIO.Framework.RemoteObjectRequest.responseErrorsExist(response) Then
 				Return APIEntityDetailResult.NotFoundResult("meetings", calendarKey)
 			End If
 

@@ -217,7 +217,7 @@ Public Class MiscCosts
 
     Public Overrides Sub deleteHandler()
         ' A missing or unreadable setting counts as False, so deletes stay off.
-        Dim canDelete As Boolean = Framework.Utils.convertBoolean(Framework.Utils.GetAppSetting("AllowAPIDeletes"), False)
+        Dim canDelete As Boolean = u.convertBoolean(u.GetAppSetting("AllowAPIDeletes"), False)
 
         If Not canDelete Then
             responseInvalid()

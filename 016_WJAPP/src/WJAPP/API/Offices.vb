@@ -18,7 +18,7 @@ Public Class Offices
     End Sub
 
     Public Overrides Sub deleteHandler()
-        Dim canDelete As Boolean = Framework.Utils.convertBoolean(Framework.Utils.GetAppSetting("AllowAPIDeletes"), False)
+        Dim canDelete As Boolean = u.convertBoolean(u.GetAppSetting("AllowAPIDeletes"), False)
         If Not canDelete Then
             responseInvalid()
         Else

@@ -14,7 +14,7 @@ Public Class OpportunityStatus
 		' unreadable value falls back to False, so deletes are refused by default.
 		Dim allowDelete As Boolean = u.convertBoolean(u.GetAppSetting("AllowAPIDeletes"), False)
 		If Not allowDelete Then responseInvalid() : Exit Sub
-		Dim opportunityStatus As New Admin.CM.OppStatus()
+		Dim opportunityStatus As New MELVOTRO.Modules.Admin.CM.OppStatus()
 		Dim row As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
 		Dim rtn As New ASObject
 
@@ -62,7 +62,7 @@ Public Class OpportunityStatus
 		Dim row As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
 		Dim p As Array = u.OverrideBlank(path).Split("/")
 		Dim _opportunityStatusKey As Long = 0
-		Dim opportunityStatus As New Admin.CM.OppStatus
+		Dim opportunityStatus As New MELVOTRO.Modules.Admin.CM.OppStatus
 		Dim dt As New DataTable
 
 		Try
@@ -102,7 +102,7 @@ Public Class OpportunityStatus
 	End Sub
 
 	Public Overrides Sub postHandler()
-		Dim opportunityStatus As New MELVOTRO.Framework.CommonObjects.EDI(Framework.CommonObjects.EDI.ImportType.opportunityCSV, companyKey, userKey)
+		Dim opportunityStatus As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.opportunityCSV, companyKey, userKey)
 		Dim line As New ASObject
 		Dim result As New ASObject
 		Dim post As New ASObject
@@ -154,7 +154,7 @@ Public Class OpportunityStatus
 	''' Same steps as postHandler, using the same opportunityCSV import type.
 	''' </summary>
 	Public Overrides Sub putHandler()
-		Dim opportunityStatus As New MELVOTRO.Framework.CommonObjects.EDI(Framework.CommonObjects.EDI.ImportType.opportunityCSV, companyKey, userKey)
+		Dim opportunityStatus As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.opportunityCSV, companyKey, userKey)
 		Dim line As New ASObject
 		Dim result As New ASObject
 		Dim post As New ASObject

@@ -14,7 +14,7 @@ Public Class PaymentMethods
 		' unreadable value falls back to False, so deletes are refused by default.
 		Dim allowDelete As Boolean = u.convertBoolean(u.GetAppSetting("AllowAPIDeletes"), False)
 		If Not allowDelete Then responseInvalid() : Exit Sub
-		Dim paymentMethods As New Admin.Billing.PaymentMethods()
+		Dim paymentMethods As New MELVOTRO.Modules.Admin.Billing.PaymentMethods()
 		Dim row As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
 		Dim rtn As New ASObject
 
@@ -61,7 +61,7 @@ Public Class PaymentMethods
 		Dim row As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
 		Dim p As Array = u.OverrideBlank(path).Split("/")
 		Dim _paymentMethodKey As Long = 0
-		Dim paymentMethods As New Admin.Billing.PaymentMethods
+		Dim paymentMethods As New MELVOTRO.Modules.Admin.Billing.PaymentMethods
 		Dim dt As New DataTable
 
 		Try
@@ -101,7 +101,7 @@ Public Class PaymentMethods
 	End Sub
 
 	Public Overrides Sub postHandler()
-		Dim paymentMethods As New MELVOTRO.Framework.CommonObjects.EDI(Framework.CommonObjects.EDI.ImportType.paymentMethodCSV, companyKey, userKey)
+		Dim paymentMethods As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.paymentMethodCSV, companyKey, userKey)
 		Dim line As New ASObject
 		Dim result As New ASObject
 		Dim post As New ASObject
@@ -153,7 +153,7 @@ Public Class PaymentMethods
 	''' Same steps as postHandler, using the same EDI import type.
 	''' </summary>
 	Public Overrides Sub putHandler()
-		Dim paymentMethods As New MELVOTRO.Framework.CommonObjects.EDI(Framework.CommonObjects.EDI.ImportType.paymentMethodCSV, companyKey, userKey)
+		Dim paymentMethods As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.paymentMethodCSV, companyKey, userKey)
 		Dim line As New ASObject
 		Dim result As New ASObject
 		Dim post As New ASObject

@@ -39,7 +39,7 @@ Namespace WJAPP.API
                         If request.QueryString("projectNumber") IsNot Nothing Then
                             If request.QueryString("projectNumber").Length > 0 Then
                                 projectNumber = request.QueryString("projectNumber").ToString
-                                projectKey = WJAPP.Framework.ValidData.ValidProjectNumber(companyKey, projectNumber, 0)
+                                projectKey = ag.ValidProjectNumber(companyKey, projectNumber, 0)
                                 ro.clearParams()
                                 ro.addParam("projectKey", projectKey)
                                 Dim dictTmp As ASObject = ps.getTeamData(ro)
@@ -109,7 +109,7 @@ Namespace WJAPP.API
                     Dim userKey As Integer = 0
 
                     If u.OverrideBlank(projectStaffRateRequest("userName"), "") <> "" Then
-                        userKey = WJAPP.Framework.ValidData.validUser(companyKey, projectStaffRateRequest("userName"))
+                        userKey = ag.validUser(companyKey, projectStaffRateRequest("userName"))
                     Else
                         Dim error_response As New ASObject
                         error_response.Clear()
@@ -120,7 +120,7 @@ Namespace WJAPP.API
                     End If
 
                     If u.OverrideBlank(projectStaffRateRequest("projectNumber"), "") <> "" Then
-                        projectKey = WJAPP.Framework.ValidData.ValidProjectNumber(companyKey, projectStaffRateRequest("projectNumber"), -1)
+                        projectKey = ag.ValidProjectNumber(companyKey, projectStaffRateRequest("projectNumber"), -1)
                     Else
                         Dim error_response As New ASObject
                         error_response.Clear()
@@ -131,7 +131,7 @@ Namespace WJAPP.API
                     End If
                     ' AssignmentKey is read from the existing project and user assignment row and
                     ' written onto the request item.
-                    Dim dsAPU = WJAPP.Framework.ValidData.GetAssignedProjectUser(projectKey, userKey)
+                    Dim dsAPU = ag.GetAssignedProjectUser(projectKey, userKey)
                     Dim drAPU = u.getASObjectFromDataRow(dsAPU)
                     ' The resolved keys are written into the request item itself, so a successful
                     ' response echoes them alongside the caller's fields.

@@ -100,7 +100,7 @@ Public Class PurchaseItem
                     If request.QueryString("ItemID").Length > 0 Then
                         Dim itemID As String = request.QueryString("ItemID").ToString()
 
-                        Dim row As DataRow = GetItem(companyKey, itemID)
+                        Dim row As DataRow = ag.GetItem(companyKey, itemID)
                         ' The whole table the returned row belongs to is converted and sent.
                         data.Add("item", getArrayListFromDataTable(row.Table, Nothing, Nothing))
                     End If

@@ -40,7 +40,7 @@ Public Class ReportGroups : Inherits APIBase
             Exit Sub
         End If
 
-        Dim rg As MELVOTRO.Modules.Admin.Company.ReportGroup = New Admin.Company.ReportGroup()
+        Dim rg As MELVOTRO.Modules.Admin.Company.ReportGroup = New MELVOTRO.Modules.Admin.Company.ReportGroup()
         Dim ro As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
         Dim result As New ASObject
 
@@ -92,7 +92,7 @@ Public Class ReportGroups : Inherits APIBase
         Dim patharr() = u.OverrideBlank(path).Split("/")
         Dim reportGroupKey As Long = 0
         Dim result As ASObject
-        Dim reportGroup As MELVOTRO.Modules.Admin.Company.ReportGroup = New Admin.Company.ReportGroup()
+        Dim reportGroup As MELVOTRO.Modules.Admin.Company.ReportGroup = New MELVOTRO.Modules.Admin.Company.ReportGroup()
         Dim dt As New DataTable
 
         Try

@@ -157,7 +157,7 @@ Namespace WJAPP.API
           errString &= "The field project is required when using runMode 1 (Single Project)"
           invalidData = True
         End If
-        projectKey = ValidProjectNumber(companyKey, project)
+        projectKey = ag.ValidProjectNumber(companyKey, project)
         If projectKey = 0 Then
           If errString.Length > 0 Then errString &= delimiter
           errString &= "The value '" & project & "' in field project is not valid"
@@ -187,9 +187,9 @@ Namespace WJAPP.API
             For j As Integer = 0 To projectNumbers.Length - 1
               ' projectKey is reused inside the loop. When the loop ends it holds the key of the
               ' last listed project, and that key is also sent as ProjectKey.
-              projectKey = ValidProjectNumber(companyKey, projectNumbers(j))
+              projectKey = ag.ValidProjectNumber(companyKey, projectNumbers(j))
               If projectKey > 0 Then
-                Dim projectRecord As ASObject = getASObjectFromDataRow(GetProjectRow(projectKey))
+                Dim projectRecord As ASObject = getASObjectFromDataRow(ag.GetProjectRow(projectKey))
                 ' A project is accepted only when its campaign matches the requested one. A
                 ' project from another campaign is reported as an error rather than dropped.
                 If OverrideBlank(projectRecord("CampaignKey"), 0) = campaignKey Then
@@ -256,7 +256,7 @@ Namespace WJAPP.API
         Dim glCos As [String]() = glCompany.Split(CType("|", [Char]))
         Dim validatedGLCompanyList As List(Of Long) = New List(Of Long)()
         For j As Integer = 0 To glCos.Length - 1
-          glKey = ValidGLCompany(companyKey, glCos(j))
+          glKey = ag.ValidGLCompany(companyKey, glCos(j))
           If glKey > 0 Then
             validatedGLCompanyList.Add(glKey)
           Else
@@ -272,7 +272,7 @@ Namespace WJAPP.API
       End If
 
       If allocate.Length > 0 Then
-        allocateKey = GetAllocateOHKey(allocate)
+        allocateKey = ag.GetAllocateOHKey(allocate)
         If allocateKey <= 0 Then
           If errString.Length > 0 Then errString &= delimiter
           errString &= "The value '" & allocate & "' in field allocateBy is not valid"
@@ -470,7 +470,7 @@ Namespace WJAPP.API
 
       ' ------ allocateBy --------------
       If allocateByValue.Length > 0 Then
-        allocateBy = GetAllocateOHKey(allocateByValue)
+        allocateBy = ag.GetAllocateOHKey(allocateByValue)
         If allocateBy > 0 Then
           dynamicOptions("AllocateKey") = allocateBy
         Else
@@ -508,7 +508,7 @@ Namespace WJAPP.API
         Dim validTypeList As List(Of Long) = New List(Of Long)()
         For i As Integer = 0 To projectTypes.Length - 1
 
-          projectTypeKey = ValidProjectType(companyKey, projectTypes(i))
+          projectTypeKey = ag.ValidProjectType(companyKey, projectTypes(i))
           If projectTypeKey > 0 Then
             validTypeList.Add(projectTypeKey)
           Else
@@ -531,7 +531,7 @@ Namespace WJAPP.API
         Dim validprojectStstusList As List(Of Long) = New List(Of Long)()
         For j As Integer = 0 To projectStatusList.Length - 1
 
-          projectStatusKey = ValidProjectStatus(companyKey, projectStatusList(j))
+          projectStatusKey = ag.ValidProjectStatus(companyKey, projectStatusList(j))
           If projectStatusKey > 0 Then
             validprojectStstusList.Add(projectStatusKey)
           Else
@@ -551,7 +551,7 @@ Namespace WJAPP.API
         Dim glComapnys As [String]() = glCompany.Split(CType("|", [Char]))
         Dim validComList As List(Of Long) = New List(Of Long)()
         For k As Integer = 0 To glComapnys.Length - 1
-          glKey = ValidGLCompany(companyKey, glComapnys(k))
+          glKey = ag.ValidGLCompany(companyKey, glComapnys(k))
           If glKey > 0 Then
             validComList.Add(glKey)
           Else
@@ -567,7 +567,7 @@ Namespace WJAPP.API
 
       '---- companyType
       If companyType.Length > 0 Then
-        companyTypeKey = ValidCompanyType(companyKey, companyType)
+        companyTypeKey = ag.ValidCompanyType(companyKey, companyType)
         ' The literal "all company types" is accepted even though its key is 0, so CompanyTypeKey
         ' is then 0.
         If companyTypeKey > 0 Or companyType.ToLower = "all company types" Then
@@ -581,7 +581,7 @@ Namespace WJAPP.API
 
       '---- client ------------
       If client.Length > 0 Then
-        clientKey = ValidClient(companyKey, client)
+        clientKey = ag.ValidClient(companyKey, client)
         If clientKey > 0 Then
           dynamicOptions("ClientKey") = clientKey
         Else
@@ -595,7 +595,7 @@ Namespace WJAPP.API
       If campaignID.Length > 0 Then
         ' The campaign, division and product lookups are scoped by clientKey, and the product
         ' lookup also by clientDivisionKey, so the client block must stay above them.
-        campaignKey = ValidCampaign(companyKey, clientKey, campaignID)
+        campaignKey = ag.ValidCampaign(companyKey, clientKey, campaignID)
         ' This follows the same rule as company type: "all campaigns" is accepted and stores
         ' CampaignKey 0.
         If campaignKey > 0 Or campaignID.ToLower = "all campaigns" Then
@@ -608,7 +608,7 @@ Namespace WJAPP.API
       End If
       '----Client Division ------
       If clientDivion.Length > 0 Then
-        clientDivisionKey = validClientDivision(companyKey, clientKey, clientDivion)
+        clientDivisionKey = ag.validClientDivision(companyKey, clientKey, clientDivion)
         If clientDivisionKey > 0 Then
           dynamicOptions("ClientDivisionKey") = clientDivisionKey
         Else
@@ -620,7 +620,7 @@ Namespace WJAPP.API
 
       '----Client Products -----------
       If clientPrducts.Length > 0 Then
-        clientProductKey = validClientProduct(companyKey, clientKey, clientDivisionKey, clientPrducts)
+        clientProductKey = ag.validClientProduct(companyKey, clientKey, clientDivisionKey, clientPrducts)
         If clientProductKey > 0 Then
           dynamicOptions("ClientProductsKey") = clientProductKey
         Else
@@ -632,7 +632,7 @@ Namespace WJAPP.API
 
       '---salesPerson-----------
       If salesPerson.Length > 0 Then
-        salesPersonKey = validUser(companyKey, request.QueryString("salesPerson"),
+        salesPersonKey = ag.validUser(companyKey, request.QueryString("salesPerson"),
                                    GALTEVIO.Framework.UserType.Employee)
         If salesPersonKey > 0 Then
           dynamicOptions("SalesPersonKey") = salesPersonKey
@@ -646,7 +646,7 @@ Namespace WJAPP.API
       ' --- accountManager---------------
 
       If accountManager.Length > 0 Then
-        accountManagerKey = validUser(companyKey, accountManager, GALTEVIO.Framework.UserType.Employee)
+        accountManagerKey = ag.validUser(companyKey, accountManager, GALTEVIO.Framework.UserType.Employee)
         If accountManagerKey > 0 Then
           dynamicOptions("AccountManagerKey") = accountManagerKey
         Else
@@ -662,7 +662,7 @@ Namespace WJAPP.API
         Dim validofficeList As List(Of Long) = New List(Of Long)()
         For j As Integer = 0 To officeName.Length - 1
 
-          officeKey = ValidOffice(companyKey, officeName(j))
+          officeKey = ag.ValidOffice(companyKey, officeName(j))
           If officeKey > 0 Then
             validofficeList.Add(officeKey)
           Else
@@ -678,7 +678,7 @@ Namespace WJAPP.API
 
       ' -----parentCompaniesr
       If parentCompany.Length > 0 Then
-        parentCompanyKey = ValidCompanyName(companyKey, parentCompany)
+        parentCompanyKey = ag.ValidCompanyName(companyKey, parentCompany)
         If parentCompanyKey > 0 Then
           dynamicOptions("ParentCompanyKey") = parentCompanyKey
         Else

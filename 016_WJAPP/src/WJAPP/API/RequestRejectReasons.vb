@@ -18,7 +18,7 @@ Namespace WJAPP.API
 			If Not allowAPIDeletes Then
 				responseInvalid()
 			Else
-				Dim admin As New Modules.Admin.Project.RequestRejectReason
+				Dim admin As New MELVOTRO.Modules.Admin.Project.RequestRejectReason
 				Dim req As New RemoteObjectRequest(companyKey, userKey)
 				Dim cell As New com.TheSilentGroup.Fluorine.ASObject
 				Try
@@ -65,7 +65,7 @@ Namespace WJAPP.API
 			Dim parts As Array = OverrideBlank(path).Split("/")
 			Dim cell As New com.TheSilentGroup.Fluorine.ASObject
 			Dim dt As New DataTable
-			Dim admin As New Modules.Admin.Project.RequestRejectReason
+			Dim admin As New MELVOTRO.Modules.Admin.Project.RequestRejectReason
 			Dim obj As String = "requestRejectReason"
 
 			Try

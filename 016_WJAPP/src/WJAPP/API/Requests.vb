@@ -36,7 +36,7 @@ Namespace WJAPP.API
                 Exit Sub
             End If
 
-            Dim obj As New Projects.Request
+            Dim obj As New Modules.Projects.Request
             Dim remoteRequest As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
             Dim data As New ASObject
 
@@ -75,7 +75,7 @@ Namespace WJAPP.API
 
         Public Overrides Sub getHandler()
             Dim reqData As New ASObject
-            Dim obj As New Projects.Request
+            Dim obj As New Modules.Projects.Request
 
             Dim requestKey As Long = 0
             Dim remoteRequest As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
@@ -326,7 +326,7 @@ Namespace WJAPP.API
                 Exit Sub
             End If
 
-            Dim obj As New Projects.Specs
+            Dim obj As New Modules.Projects.Specs
             Dim remoteRequest As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
             Dim data As New ASObject
 
@@ -365,7 +365,7 @@ Namespace WJAPP.API
 
         Public Overrides Sub getHandler()
             Dim reqData As New ASObject
-            Dim obj As New Projects.RequestSpecSheet
+            Dim obj As New Modules.Projects.RequestSpecSheet
 
             Dim specSheetKey As Long = 0
             Dim remoteRequest As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)

@@ -169,7 +169,7 @@ Public Class TitleRateSheetsX
         End If
         ' Each item is imported on its own. A failing item records an error and the loop goes on,
         ' so one response can mix successes and errors.
-        For Each p In parms("array")
+        For Each p As Object In parms("array")
             child = New ASObject
             result = New ASObject
             cleanParams = New ASObject
@@ -226,7 +226,7 @@ Public Class TitleRateSheetsX
             Return
 
         End If
-        For Each p In parms("array")
+        For Each p As Object In parms("array")
             child = New ASObject
             result = New ASObject
             cleanParams = New ASObject

@@ -133,7 +133,7 @@ Namespace WJAPP.API
                     ' This lookup uses only companyKey and userKey, so every record in the batch
                     ' gets the same custom field set. On create, no custom field values are read
                     ' from the record.
-                    Dim cfManager As New Framework.Utility.CFManager
+                    Dim cfManager As New GALTEVIO.Framework.CFManager
                     Dim fieldSetKey As Long = cfManager.getFieldSetKey("Company", companyKey)
                     params("CF_Company") = cfManager.loadCF(fieldSetKey, 0, True, userKey)
                     params("skip_cf_validation") = True
@@ -256,7 +256,7 @@ Namespace WJAPP.API
                     ' set to 1, whatever the record holds.
                     params.Add("Vendor", 1)
 
-                    Dim cfManager As New Framework.Utility.CFManager
+                    Dim cfManager As New GALTEVIO.Framework.CFManager
                     Dim fieldSetKey As Long = cfManager.getFieldSetKey("Company", companyKey)
                     params("CF_Company") = cfManager.loadCF(fieldSetKey, 0, True, userKey)
                     ' Company custom values are read from record keys named "CF_Company_" plus

@@ -9,7 +9,7 @@ Public Class VendorPayments
 	Public Overrides Sub deleteHandler()
 		' Deletes stay off unless the AllowAPIDeletes setting converts to True; False is the value
 		' passed for a missing or unreadable setting.
-		Dim allowDeletes As Boolean = bll.u.convertBoolean(bll.u.GetAppSetting("AllowAPIDeletes"), False)
+		Dim allowDeletes As Boolean = u.convertBoolean(u.GetAppSetting("AllowAPIDeletes"), False)
 		If Not allowDeletes = True Then
 
 			responseInvalid()
@@ -27,7 +27,7 @@ Public Class VendorPayments
 				' error entry is added.
 				If request.QueryString.HasKeys Then
 					'set request key
-					If bll.u.OverrideBlank(request.QueryString("paymentKey")).Length > 0 Then
+					If u.OverrideBlank(request.QueryString("paymentKey")).Length > 0 Then
 						' The key arrives encrypted, in the same form that the post and put
 						' success entries return it.
 						paymentKey = Decrypt(request.QueryString("paymentKey"))
@@ -65,7 +65,7 @@ Public Class VendorPayments
 		Try
 			If request.QueryString.HasKeys Then
 				'set request key
-				If bll.u.OverrideBlank(request.QueryString("paymentKey")).Length > 0 Then
+				If u.OverrideBlank(request.QueryString("paymentKey")).Length > 0 Then
 					paymentKey = Decrypt(request.QueryString("paymentKey"))
 
 					parameter.clearParams()
@@ -135,7 +135,7 @@ Public Class VendorPayments
 			If useResponse.ContainsKey("errors") Then
 				Dim err As New com.TheSilentGroup.Fluorine.ASObject
 				'error
-				If bll.u.OverrideBlank(record("gridKey")).Length > 0 Then gridKey = record("gridKey")
+				If u.OverrideBlank(record("gridKey")).Length > 0 Then gridKey = record("gridKey")
 				err.Add("error", responseErrors(useResponse, "vendorPayment", StatusCodes.BAD_REQUEST))
 				appendError(err)
 			Else
@@ -191,7 +191,7 @@ Public Class VendorPayments
 			If useResponse.ContainsKey("errors") Then
 				Dim err As New com.TheSilentGroup.Fluorine.ASObject
 				'error
-				If bll.u.OverrideBlank(record("gridKey")).Length > 0 Then gridKey = record("gridKey")
+				If u.OverrideBlank(record("gridKey")).Length > 0 Then gridKey = record("gridKey")
 				' The first error's errorType names the error. A missing or empty type falls back
 				' to "vendorPayment", and the Nothing check must come before the comparison.
 				If IsNothing(useResponse("errors")(0)("errorType")) Then

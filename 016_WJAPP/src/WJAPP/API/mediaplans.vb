@@ -25,7 +25,7 @@ Namespace WJAPP.API
                             m = Me.request.QueryString("planID")
                             ' Only a positive key counts as a valid plan. A missing, empty or
                             ' unmatched planID all produce -504.
-                            mpk = ValidMediaPlan(companyKey, m, -1)
+                            mpk = ag.ValidMediaPlan(companyKey, m, -1)
                             If mpk > 0 Then
                                 request.clearParams()
                                 request.addParam("MediaPlanKey", mpk)
@@ -68,7 +68,7 @@ Namespace WJAPP.API
                     If Me.request.QueryString("planID") IsNot Nothing Then
                         If Me.request.QueryString("planID").Length > 0 Then
                             m = Me.request.QueryString("planID")
-                            mpk = ValidMediaPlan(companyKey, m, -1)
+                            mpk = ag.ValidMediaPlan(companyKey, m, -1)
                             If mpk > 0 Then
                                 request.clearParams()
                                 request.addParam("MediaPlanKey", mpk)

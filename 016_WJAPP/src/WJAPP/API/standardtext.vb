@@ -138,7 +138,7 @@ Namespace WJAPP.API
 
                 ' Each item is processed on its own and gets its own success or error entry, so
                 ' one failing item does not stop the rest of the batch.
-                For Each s In parms("array")
+                For Each s As Object In parms("array")
                     result = New ASObject
                     temp = New ASObject
                     data = New ASObject
@@ -190,7 +190,7 @@ Namespace WJAPP.API
                 setupResponse(context, StatusCodes.BAD_REQUEST)
             Else
 
-                For Each s In parms("array")
+                For Each s As Object In parms("array")
                     result = New ASObject
                     temp = New ASObject
                     data = New ASObject

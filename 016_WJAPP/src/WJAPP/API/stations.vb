@@ -85,7 +85,7 @@ Namespace WJAPP.API
 
                 ' Each item is processed on its own with fresh objects, so one failing item does
                 ' not stop the batch and no fields carry over between items.
-                For Each s In parms("array")
+                For Each s As Object In parms("array")
                     response = New ASObject
                     temp = New ASObject
                     result = New ASObject
@@ -143,7 +143,7 @@ Namespace WJAPP.API
                 setupResponse(context, StatusCodes.BAD_REQUEST)
             Else
 
-                For Each s In parms("array")
+                For Each s As Object In parms("array")
                     response = New ASObject
                     temp = New ASObject
                     result = New ASObject

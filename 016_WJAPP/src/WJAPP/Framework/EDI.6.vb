@@ -148,6 +148,10 @@ Namespace WJAPP.Framework
         MediaPlan = MediaPlans
         MediaPlanVoucher = MediaPlanVouchers
         WriteOffReason = WriteOffReasons
+        ' Item lookups FindMatchingEntityRecord (BELVIZA piece) names that no import here creates.
+        Item = 136
+        WorkType = 137
+        Product = 138
     End Enum
 
     Private Enum ValidateType

@@ -559,6 +559,15 @@ Public Class MobilePage
     Protected Function getResponseErrorMessage(ByVal response As Fluorine.ASObject) As String
         Return RemoteObjectRequest.getResponseErrorMessage(response)
     End Function
+    ''' <summary>The company's file-store settings (the WebDAV service reads them for each call).</summary>
+    Protected Function getWebDAVServerOptions(ByVal companyKey As Long) As WebDAVServerOptions
+        Return f.GetWebDAVServerOptions(companyKey)
+    End Function
+    ''' <summary>Ends the page with the message as its whole answer, as a finished authorization does.</summary>
+    Protected Sub printEndPage(ByVal message As String)
+        Response.Write(message)
+        Response.End()
+    End Sub
 #End Region
 End Class
 End Namespace

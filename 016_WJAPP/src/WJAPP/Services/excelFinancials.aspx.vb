@@ -38,54 +38,54 @@ Public Class excelFinancials
 
         ' A request whose Authentication does not pass ValidateTicket is treated as a login, not
         ' as a query.
-        If ValidateTicket(XMLGetAttrValue(xRequest, "Authentication")) Then
+        If ValidateTicket(u.XMLGetAttrValue(xRequest, "Authentication")) Then
 
             s.Load("user", mlUserKey, False)
 
             ' A caller with neither right still gets a reply, with the amount left at 0.
             If s.Right("acct_gl_balsheet") Or s.Right("acct_gl_pl_ytd") Then
 
-                Select Case XMLGetAttrValue(xRequest, "Action").ToLower
+                Select Case u.XMLGetAttrValue(xRequest, "Action").ToLower
 
                     Case "getamount"
-                        dAmount = GetAmount(XMLGetNodeValue(xRequest, "AccountString"), _
-                            XMLGetNodeValue(xRequest, "BalanceType"), _
-                            XMLGetNodeValue(xRequest, "StartDate"), _
-                            XMLGetNodeValue(xRequest, "EndDate"), _
-                            XMLGetNodeValue(xRequest, "ClassID"), _
-                            XMLGetNodeValue(xRequest, "Department"), _
-                            XMLGetNodeValue(xRequest, "Office"), _
-                            XMLGetNodeValue(xRequest, "ClientID"), _
-                            XMLGetNodeValue(xRequest, "ProjectNumber"), _
-                            XMLGetNodeValue(xRequest, "CashBasis"), XMLGetNodeValue(xRequest, "CompanyName"))
+                        dAmount = GetAmount(u.XMLGetNodeValue(xRequest, "AccountString"), _
+                            u.XMLGetNodeValue(xRequest, "BalanceType"), _
+                            u.XMLGetNodeValue(xRequest, "StartDate"), _
+                            u.XMLGetNodeValue(xRequest, "EndDate"), _
+                            u.XMLGetNodeValue(xRequest, "ClassID"), _
+                            u.XMLGetNodeValue(xRequest, "Department"), _
+                            u.XMLGetNodeValue(xRequest, "Office"), _
+                            u.XMLGetNodeValue(xRequest, "ClientID"), _
+                            u.XMLGetNodeValue(xRequest, "ProjectNumber"), _
+                            u.XMLGetNodeValue(xRequest, "CashBasis"), u.XMLGetNodeValue(xRequest, "CompanyName"))
 
                     Case "getbudget"
 
                         ' A blank StartingMonth defaults to 1 and a blank EndingMonth to 12. A
                         ' non-numeric value makes CInt throw.
-                        dAmount = GetBudget(XMLGetNodeValue(xRequest, "AccountString"), _
-                            XMLGetNodeValue(xRequest, "ClassID"), _
-                            XMLGetNodeValue(xRequest, "Department"), _
-                            XMLGetNodeValue(xRequest, "Office"), _
-                            XMLGetNodeValue(xRequest, "ClientID"), _
-                            XMLGetNodeValue(xRequest, "CompanyName"), _
-                            XMLGetNodeValue(xRequest, "BudgetName"), _
-                            CInt(OverrideBlank(XMLGetNodeValue(xRequest, "StartingMonth"), 1)), _
-                            CInt(OverrideBlank(XMLGetNodeValue(xRequest, "EndingMonth"), 12)))
+                        dAmount = GetBudget(u.XMLGetNodeValue(xRequest, "AccountString"), _
+                            u.XMLGetNodeValue(xRequest, "ClassID"), _
+                            u.XMLGetNodeValue(xRequest, "Department"), _
+                            u.XMLGetNodeValue(xRequest, "Office"), _
+                            u.XMLGetNodeValue(xRequest, "ClientID"), _
+                            u.XMLGetNodeValue(xRequest, "CompanyName"), _
+                            u.XMLGetNodeValue(xRequest, "BudgetName"), _
+                            CInt(u.OverrideBlank(u.XMLGetNodeValue(xRequest, "StartingMonth"), 1)), _
+                            CInt(u.OverrideBlank(u.XMLGetNodeValue(xRequest, "EndingMonth"), 12)))
 
 
                     Case "getnetincome"
 
-                        dAmount = GetNetIncome(XMLGetNodeValue(xRequest, "AsOfDate"), _
-                            XMLGetNodeValue(xRequest, "ClassID"), _
-                            XMLGetNodeValue(xRequest, "Department"), _
-                            XMLGetNodeValue(xRequest, "Office"), XMLGetNodeValue(xRequest, "CompanyName"), XMLGetNodeValue(xRequest, "ClientID"), XMLGetNodeValue(xRequest, "CashBasis"), XMLGetNodeValue(xRequest, "ProjectNumber"))
+                        dAmount = GetNetIncome(u.XMLGetNodeValue(xRequest, "AsOfDate"), _
+                            u.XMLGetNodeValue(xRequest, "ClassID"), _
+                            u.XMLGetNodeValue(xRequest, "Department"), _
+                            u.XMLGetNodeValue(xRequest, "Office"), u.XMLGetNodeValue(xRequest, "CompanyName"), u.XMLGetNodeValue(xRequest, "ClientID"), u.XMLGetNodeValue(xRequest, "CashBasis"), u.XMLGetNodeValue(xRequest, "ProjectNumber"))
 
                     Case "getretainedearnings"
-                        dAmount = GetRetainedEarnings(XMLGetNodeValue(xRequest, "AsOfDate"), _
-                            XMLGetNodeValue(xRequest, "ClassID"), _
-                            XMLGetNodeValue(xRequest, "Department"), _
-                            XMLGetNodeValue(xRequest, "Office"), XMLGetNodeValue(xRequest, "CompanyName"), XMLGetNodeValue(xRequest, "ClientID"), XMLGetNodeValue(xRequest, "CashBasis"), XMLGetNodeValue(xRequest, "ProjectNumber"))
+                        dAmount = GetRetainedEarnings(u.XMLGetNodeValue(xRequest, "AsOfDate"), _
+                            u.XMLGetNodeValue(xRequest, "ClassID"), _
+                            u.XMLGetNodeValue(xRequest, "Department"), _
+                            u.XMLGetNodeValue(xRequest, "Office"), u.XMLGetNodeValue(xRequest, "CompanyName"), u.XMLGetNodeValue(xRequest, "ClientID"), u.XMLGetNodeValue(xRequest, "CashBasis"), u.XMLGetNodeValue(xRequest, "ProjectNumber"))
 
                     Case Else
 
@@ -100,10 +100,10 @@ Public Class excelFinancials
 
         Else
             'Release user access token logins
-            If OverrideBlank(XMLGetNodeValue(xRequest, "UserID")).Length > 0 Then
+            If u.OverrideBlank(u.XMLGetNodeValue(xRequest, "UserID")).Length > 0 Then
                 ' A non-empty UserID selects the password login. Otherwise the user and company
                 ' tokens are used.
-                Login(XMLGetNodeValue(xRequest, "UserID"), XMLGetNodeValue(xRequest, "Password"))
+                Login(u.XMLGetNodeValue(xRequest, "UserID"), u.XMLGetNodeValue(xRequest, "Password"))
             Else
                 'user token
                 Login(xRequest)
@@ -145,7 +145,7 @@ Public Class excelFinancials
             Dim bCashBasis As Boolean
 
             ' A blank CashBasis means accrual.
-            bCashBasis = OverrideBlank(CashBasis, False)
+            bCashBasis = u.OverrideBlank(CashBasis, False)
             'If CashBasis is true either full ('F'), partial ('P') or none ('N') return false
             'The only value that comes in from sln excel really is true or false
             'True = cash basis, false = accrual            
@@ -160,10 +160,10 @@ Public Class excelFinancials
 
                 Return -4   'One or both date is blank.
 
-            ElseIf Not ValidateDate(StartDate) Then
+            ElseIf Not u.ValidateDate(StartDate) Then
                 Return -2   'Start Date in the wrong format.
 
-            ElseIf Not ValidateDate(EndDate) Then
+            ElseIf Not u.ValidateDate(EndDate) Then
                 Return -2   'End Date in the wrong format.
 
             ElseIf CDate(StartDate) > CDate(EndDate) Then
@@ -179,7 +179,7 @@ Public Class excelFinancials
 
             '''''''''''''''''''''''''''''''''''''''''''''''''
             'CASH BASIS
-            If BoolToDB(bCashBasis) = 1 Then
+            If u.BoolToDB(bCashBasis) = 1 Then
                 ' BoolToDB returns 1 for a true flag, so cash basis reads tCashTransaction. Blank
                 ' or false reads tTransaction.
                 TransTable = "tCashTransaction"
@@ -322,7 +322,7 @@ Public Class excelFinancials
             rs = .ExecuteDataRow(CommandType.Text, SQL)
 
             If .Populated Then
-                Return OverrideNull(rs("TotalAmount"), 0)
+                Return u.OverrideNull(rs("TotalAmount"), 0)
             Else
                 ' -2 is also the code for a bad date format, so the two cases return the same
                 ' value.
@@ -346,7 +346,7 @@ Public Class excelFinancials
         Dim part As String
         Dim dt As Double = 0
 
-        If Not ValidateDate(AsOfDate) Then
+        If Not u.ValidateDate(AsOfDate) Then
             Return -1
         ElseIf Len(AccountString) = 0 Then
             Return -2
@@ -360,13 +360,13 @@ Public Class excelFinancials
                 .RemoveParameters()
                 .AddParameter("@CompanyKey", SqlDbType.Int, mlCompanyKey)
                 .AddParameter("@AsOfDate", SqlDbType.SmallDateTime, AsOfDate)
-                .AddParameter("@AccountNumber", SqlDbType.VarChar, DBValue(part))
-                .AddParameter("@CompanyName", SqlDbType.VarChar, DBValue(CompanyName))
-                .AddParameter("@Office", SqlDbType.VarChar, DBValue(Office))
-                .AddParameter("@Department", SqlDbType.VarChar, DBValue(Department))
-                .AddParameter("@ClientID", SqlDbType.VarChar, DBValue(ClientID))
-                .AddParameter("@ClassID", SqlDbType.VarChar, DBValue(ClassID))
-                .AddParameter("@ProjectNumber", SqlDbType.VarChar, DBValue(ProjectNumber))
+                .AddParameter("@AccountNumber", SqlDbType.VarChar, u.DBValue(part))
+                .AddParameter("@CompanyName", SqlDbType.VarChar, u.DBValue(CompanyName))
+                .AddParameter("@Office", SqlDbType.VarChar, u.DBValue(Office))
+                .AddParameter("@Department", SqlDbType.VarChar, u.DBValue(Department))
+                .AddParameter("@ClientID", SqlDbType.VarChar, u.DBValue(ClientID))
+                .AddParameter("@ClassID", SqlDbType.VarChar, u.DBValue(ClassID))
+                .AddParameter("@ProjectNumber", SqlDbType.VarChar, u.DBValue(ProjectNumber))
                 dr = .ExecuteDataRow("sptExcelGetBalance")
 
                 If d.Populated Then
@@ -398,34 +398,34 @@ Public Class excelFinancials
             Dim dAmount As Double = 0
             Dim bCashBasis As Boolean
 
-            bCashBasis = OverrideBlank(CashBasis, False)
+            bCashBasis = u.OverrideBlank(CashBasis, False)
             'If CashBasis is true either full ('F'), partial ('P') or none ('N') return false
             'The only value that comes in from sln excel really is true or false
             'True = cash basis, false = accrual 
 
-            If Not ValidateDate(AsOfDate) Then
+            If Not u.ValidateDate(AsOfDate) Then
                 Return -1
             End If
 
             .RemoveParameters()
             .AddParameter("@CompanyKey", SqlDbType.Int, mlCompanyKey)
             .AddParameter("@AsOfDate", SqlDbType.SmallDateTime, AsOfDate)
-            .AddParameter("@CompanyName", SqlDbType.VarChar, DBValue(CompanyName))
-            .AddParameter("@Office", SqlDbType.VarChar, DBValue(Office))
-            .AddParameter("@Department", SqlDbType.VarChar, DBValue(Department))
-            .AddParameter("@ClientID", SqlDbType.VarChar, DBValue(ClientID))
-            .AddParameter("@ClassID", SqlDbType.VarChar, DBValue(ClassID))
-            .AddParameter("@ProjectNumber", SqlDbType.VarChar, DBValue(ProjectNumber))
+            .AddParameter("@CompanyName", SqlDbType.VarChar, u.DBValue(CompanyName))
+            .AddParameter("@Office", SqlDbType.VarChar, u.DBValue(Office))
+            .AddParameter("@Department", SqlDbType.VarChar, u.DBValue(Department))
+            .AddParameter("@ClientID", SqlDbType.VarChar, u.DBValue(ClientID))
+            .AddParameter("@ClassID", SqlDbType.VarChar, u.DBValue(ClassID))
+            .AddParameter("@ProjectNumber", SqlDbType.VarChar, u.DBValue(ProjectNumber))
 
             ' The cash flag goes in as the same 1 or 0 that picks tCashTransaction in GetAmount.
-            .AddParameter("@CashBasis", BoolToDB(bCashBasis), 0, 0)
+            .AddParameter("@CashBasis", u.BoolToDB(bCashBasis), 0, 0)
 
             dr = .ExecuteDataRow("sptExcelGetNI")
 
 
             If .Populated Then
 
-                dAmount = OverrideNull(dr("NetIncome"), 0)
+                dAmount = u.OverrideNull(dr("NetIncome"), 0)
 
                 Return dAmount
 
@@ -453,25 +453,25 @@ Public Class excelFinancials
             Dim dAmount As Double = 0
             Dim bCashBasis As Boolean
 
-            bCashBasis = OverrideBlank(CashBasis, False)
+            bCashBasis = u.OverrideBlank(CashBasis, False)
             'If CashBasis is true either full ('F'), partial ('P') or none ('N') return false
             'The only value that comes in from sln excel really is true or false
             'True = cash basis, false = accrual 
 
-            If Not ValidateDate(AsOfDate) Then
+            If Not u.ValidateDate(AsOfDate) Then
                 Return -1
             End If
 
             .RemoveParameters()
             .AddParameter("@CompanyKey", SqlDbType.Int, mlCompanyKey)
             .AddParameter("@AsOfDate", SqlDbType.SmallDateTime, AsOfDate)
-            .AddParameter("@CompanyName", SqlDbType.VarChar, DBValue(CompanyName))
-            .AddParameter("@Office", SqlDbType.VarChar, DBValue(Office))
-            .AddParameter("@Department", SqlDbType.VarChar, DBValue(Department))
-            .AddParameter("@ClientID", SqlDbType.VarChar, DBValue(ClientID))
-            .AddParameter("@ClassID", SqlDbType.VarChar, DBValue(ClassID))
-            .AddParameter("@ProjectNumber", SqlDbType.VarChar, DBValue(ProjectNumber))
-            .AddParameter("@CashBasis", BoolToDB(bCashBasis), 0, 0)
+            .AddParameter("@CompanyName", SqlDbType.VarChar, u.DBValue(CompanyName))
+            .AddParameter("@Office", SqlDbType.VarChar, u.DBValue(Office))
+            .AddParameter("@Department", SqlDbType.VarChar, u.DBValue(Department))
+            .AddParameter("@ClientID", SqlDbType.VarChar, u.DBValue(ClientID))
+            .AddParameter("@ClassID", SqlDbType.VarChar, u.DBValue(ClassID))
+            .AddParameter("@ProjectNumber", SqlDbType.VarChar, u.DBValue(ProjectNumber))
+            .AddParameter("@CashBasis", u.BoolToDB(bCashBasis), 0, 0)
             dr = .ExecuteDataRow("sptExcelGetRE")
 
             If .Populated Then
@@ -627,7 +627,7 @@ Public Class excelFinancials
             rs = .ExecuteDataRow(CommandType.Text, sSQL)
 
             If .Populated Then
-                Return OverrideNull(rs("TotalAmount"), 0)
+                Return u.OverrideNull(rs("TotalAmount"), 0)
             Else
                 Return 0
             End If
@@ -673,8 +673,8 @@ Public Class excelFinancials
         Dim sCompanyAPIToken As String
 
         Try
-            sUserAPIToken = XMLGetNodeValue(xRequest, "UserToken")
-            sCompanyAPIToken = XMLGetNodeValue(xRequest, "CompanyToken")
+            sUserAPIToken = u.XMLGetNodeValue(xRequest, "UserToken")
+            sCompanyAPIToken = u.XMLGetNodeValue(xRequest, "CompanyToken")
             With d
                 .RemoveParameters()
                 .AddParameter("APIAccessToken", sCompanyAPIToken)
@@ -683,7 +683,7 @@ Public Class excelFinancials
             End With
             If Not dr Is Nothing Then
                 'recalc the private token
-                sTokenLocal = ComputeHash(dr("PrivateUserToken"), sUserAPIToken)
+                sTokenLocal = u.ComputeHash(dr("PrivateUserToken"), sUserAPIToken)
                 ' More than one match is rejected before the hash is compared, even if the token
                 ' would match. A single row passes only when the hash recomputed from
                 ' PrivateUserToken equals the supplied user token.
@@ -692,7 +692,7 @@ Public Class excelFinancials
                 ElseIf sUserAPIToken <> sTokenLocal Then
                     AppendReturnNode("AuthTicket", "Failed - access denied - please verify your user access token")
                 Else
-                    AppendReturnNode("AuthTicket", getEncryptedAuthToken(dr("UserKey"), dr("CompanyKey"), 5, , "addin"))
+                    AppendReturnNode("AuthTicket", u.getEncryptedAuthToken(dr("UserKey"), dr("CompanyKey"), 5, , "addin"))
                 End If
             Else
                 AppendReturnNode("AuthTicket", "Failed - Not Found")
@@ -717,19 +717,19 @@ Public Class excelFinancials
         Dim dr As DataRow
         Dim z As Boolean = True
         Dim aso As ASObject 'As Hashtable
-        aso = validateLogin(UserID, Password, getVersion, , z)
+        aso = f.validateLogin(UserID, Password, getVersion, , z)
 
         If aso("ErrorCode") <> 0 Then
             AppendReturnNode("AuthTicket", "Failed")
-            AppendReturnNode("ErrorMessage", OverrideBlank(aso("ErrorString"), "No Message"))
+            AppendReturnNode("ErrorMessage", u.OverrideBlank(aso("ErrorString"), "No Message"))
         Else
-            dr = getUserRow(aso("UserKey"))
+            dr = f.getUserRow(aso("UserKey"))
             Try
                 If Not dr Is Nothing Then
                     ' OwnerCompanyKey is used when present and CompanyKey otherwise. The same key
                     ' is put into both the ticket and its encrypted "UserKey|CompanyKey" payload,
                     ' and the ticket lasts five days.
-                    AppendReturnNode("AuthTicket", getAuthTicket(dr("UserKey"), OverrideNull(dr("OwnerCompanyKey"), dr("CompanyKey")), "addin", TimeSpan.FromDays(5), , Encrypt(dr("UserKey") & "|" & OverrideNull(dr("OwnerCompanyKey"), dr("CompanyKey")))))
+                    AppendReturnNode("AuthTicket", u.getAuthTicket(dr("UserKey"), u.OverrideNull(dr("OwnerCompanyKey"), dr("CompanyKey")), "addin", TimeSpan.FromDays(5), , u.Encrypt(dr("UserKey") & "|" & u.OverrideNull(dr("OwnerCompanyKey"), dr("CompanyKey")))))
                 Else
                     AppendReturnNode("AuthTicket", "Failed - Not Found")
                 End If

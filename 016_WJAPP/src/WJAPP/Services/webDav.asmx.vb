@@ -508,7 +508,7 @@ Namespace WJAPP.Services
                     p += 1
                 End While
                 If Not isAttachment And Not isReview Then
-                    If Not serverOptions.clientFolder = GALTEVIO.Framework.WebDAV.ClientFolderAttribute.Ignore Then 'Start with client
+                    If Not serverOptions.clientFolder = WebDAVServerOptions.ClientOption.NOT_USED Then 'Start with client
                         If pathArray.Length >= p + 2 Then
                             projectPath.clientID = pathArray(p)
                             projectPath.projectFolderName = pathArray(p + 1)

@@ -135,7 +135,9 @@ namespace MELVOTRO.Framework.CommonObjects
             ItemRateSX = ItemRateSheets,
             ProjectBillCodes = ProjectBillingStatus,
             APICompanyTypes = CompanyTypes,
-            SalesTaxRate = SalesTax
+            SalesTaxRate = SalesTax,
+            opportunityCSV = OpportunityStatus,
+            paymentMethodCSV = PaymentMethods
         }
 
         private enum EntityUsage

@@ -618,14 +618,14 @@ Public Class CardDAV
     Private Function initContact(ByVal body As String) As Contact
         Dim c As New Contact
         Dim email As String = ""
-        Dim phone As vCard.PhoneNumber
+        Dim phone As Global.GALTEVIO.Framework.Sync.vCard.PhoneNumber
         Dim hasBusinessPhone As Boolean = False
         Dim hasBusinessFax As Boolean = False
         Dim hasMobilePhone As Boolean = False
         Dim hasOtherPhone As Boolean = False
         Dim hasPager As Boolean = False
 
-        Dim v As vCard.VCard = VCardReader.ParseText(body)
+        Dim v As Global.GALTEVIO.Framework.Sync.vCard.VCard = VCardReader.ParseText(body)
 
         For i As Int32 = 0 To v.Emails.Count - 1
             If v.Emails(i).Pref Then
@@ -657,37 +657,37 @@ Public Class CardDAV
 
         For Each phone In v.Phones
             Select Case phone.HomeWorkTypes
-                Case vCard.HomeWorkTypes.Home
+                Case Global.GALTEVIO.Framework.Sync.vCard.HomeWorkTypes.Home
                     Select Case phone.PhoneTypes
-                        Case vCard.PhoneTypes.Voice
+                        Case Global.GALTEVIO.Framework.Sync.vCard.PhoneTypes.Voice
                             If Not hasOtherPhone Then
                                 c.homePhone = phone.Number
                                 hasOtherPhone = True
                             End If
                     End Select
 
-                Case vCard.HomeWorkTypes.Work
+                Case Global.GALTEVIO.Framework.Sync.vCard.HomeWorkTypes.Work
                     Select Case phone.PhoneTypes
-                        Case vCard.PhoneTypes.Voice
+                        Case Global.GALTEVIO.Framework.Sync.vCard.PhoneTypes.Voice
                             If Not hasBusinessPhone Then
                                 c.businessPhone = phone.Number
                                 hasBusinessPhone = True
                             End If
-                        Case vCard.PhoneTypes.Fax
+                        Case Global.GALTEVIO.Framework.Sync.vCard.PhoneTypes.Fax
                             If Not hasBusinessFax Then
                                 c.businessFax = phone.Number
                                 hasBusinessFax = True
                             End If
                     End Select
 
-                Case vCard.HomeWorkTypes.Unspecified
+                Case Global.GALTEVIO.Framework.Sync.vCard.HomeWorkTypes.Unspecified
                     Select Case phone.PhoneTypes
-                        Case vCard.PhoneTypes.Cell
+                        Case Global.GALTEVIO.Framework.Sync.vCard.PhoneTypes.Cell
                             If Not hasMobilePhone Then
                                 c.mobilePhone = phone.Number
                                 hasMobilePhone = True
                             End If
-                        Case vCard.PhoneTypes.Pager
+                        Case Global.GALTEVIO.Framework.Sync.vCard.PhoneTypes.Pager
                             If Not hasPager Then
                                 c.pager = phone.Number
                                 hasPager = True
@@ -698,14 +698,14 @@ Public Class CardDAV
 
         For Each addr In v.Addresses
             Select Case addr.HomeWorkType
-                Case vCard.HomeWorkTypes.Home
+                Case Global.GALTEVIO.Framework.Sync.vCard.HomeWorkTypes.Home
                     c.homeAddressCity = addr.Locality
                     c.homeAddressStreet = addr.Street
                     c.homeAddressStreet2 = addr.POBox
                     c.homeAddressPostalCode = addr.Postcode
                     c.homeAddressState = addr.Region
                     c.homeAddressCountry = addr.Country
-                Case vCard.HomeWorkTypes.Work
+                Case Global.GALTEVIO.Framework.Sync.vCard.HomeWorkTypes.Work
                     c.businessAddressCity = addr.Locality
                     c.businessAddressStreet = addr.Street
                     c.businessAddressStreet2 = addr.POBox

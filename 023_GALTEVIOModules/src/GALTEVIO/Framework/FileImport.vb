@@ -633,6 +633,32 @@ Public Class FileImport
         Return bBlank
     End Function
 
+    ''' <summary>
+    ''' Reads the import file (ImportFileName) with the delimiter and text qualifier set: the first line
+    ''' names the columns, each later line is a row. The caller's response gets the rows ("table": columns
+    ''' named by position, "0" and "1" left for the import flag and status), the column names by position
+    ''' (columnMap) and their count (columnCount), which come back, mapped, to importFile. In parent/child
+    ''' mode the rows are also paired on the link field (linkFieldIndex, "header" and "detail").
+    ''' </summary>
+    Public Sub parseFile()
+        dtHeader = New DataTable
+        dtDetail = New DataTable
+        Using oText As New StreamReader(fileName)
+            setupTable(oText)
+            If u.ErrorCount > 0 Then Return
+            addData(oText)
+        End Using
+        If u.ErrorCount > 0 Then Return
+        remoteObjectHandler.addTable(data, "table")
+        remoteObjectHandler.response("columnMap") = columnMap
+        remoteObjectHandler.response("columnCount") = columnMapCnt
+        If parentChildMode Then
+            splitTable()
+            remoteObjectHandler.addTable(dtHeader, "header")
+            remoteObjectHandler.addTable(dtDetail, "detail")
+        End If
+    End Sub
+
     Private Sub splitTable()
         Dim dv As DataView
         dv = data.DefaultView

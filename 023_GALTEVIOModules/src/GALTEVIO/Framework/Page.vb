@@ -25,6 +25,33 @@ Public Class Page
 			Return d
 		End Get
 	End Property
+	''' <summary>The data access object and the session under the names the request wizard pages use.</summary>
+	Protected ReadOnly Property moDBLocal As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property mcSession As DBSession
+		Get
+			Return s
+		End Get
+	End Property
+	''' <summary>The utilities, data access and session objects under the names the lead e-mail page uses.</summary>
+	Protected ReadOnly Property oUtils As Utilities
+		Get
+			Return u
+		End Get
+	End Property
+	Protected ReadOnly Property oData As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property oSession As DBSession
+		Get
+			Return s
+		End Get
+	End Property
     Public s As New DBSession
 	Protected f As New Functions          ' function object - cache reduction
 	Protected u As New Utilities          ' utilities object

@@ -26,6 +26,12 @@ Namespace Global.GALTEVIO.Framework
 				Return d
 			End Get
 		End Property
+		''' <summary>The base page's session (s) under the name the calbedor service uses.</summary>
+		Protected ReadOnly Property moSession As DBSession
+			Get
+				Return s
+			End Get
+		End Property
 
 		Protected Sub LoadRequest()
 			Dim byteRequest(0 To Request.InputStream.Length) As Byte

@@ -23,5 +23,13 @@ Namespace Global.GALTEVIO.Framework
             Return Forward("DBValue", args)
         End Function
 
+        ''' <summary>
+        ''' The third argument of OverrideNull as the check printing page passes it (Utilities takes it
+        ''' as RoundTo): ShortInteger keeps two decimals, so a grid height of 3.4 stays 3.4.
+        ''' </summary>
+        Public Enum OverrideNullType As Short
+            ShortInteger = 2
+        End Enum
+
     End Class
 End Namespace

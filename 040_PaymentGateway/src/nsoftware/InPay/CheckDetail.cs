@@ -786,7 +786,7 @@ public class CheckDetail : ICloneable, IDisposable, IDescriptiveProps
   {
     if(obj != null && obj is IDisposable)
     {
-      ((IDisposable)(obj)).Dispose();
+      ((IDisposable)(object)obj).Dispose();
     }
     obj = null;
   }
@@ -803,7 +803,7 @@ public class CheckDetail : ICloneable, IDisposable, IDescriptiveProps
     // Designer helper that delegates to the table when it supports IDescriptiveProps, and
     // otherwise reports no properties.
     if(obj is IDescriptiveProps)
-      return ((IDescriptiveProps)(obj)).GetDescriptiveProps();
+      return ((IDescriptiveProps)(object)obj).GetDescriptiveProps();
     return new string[0];
   }
 
@@ -812,7 +812,7 @@ public class CheckDetail : ICloneable, IDisposable, IDescriptiveProps
   {
     // Returns false when the table cannot answer, so nothing is serialized.
     if(obj is IDescriptiveProps)
-      return ((IDescriptiveProps)(obj)).GetShouldSerialize();
+      return ((IDescriptiveProps)(object)obj).GetShouldSerialize();
     return false;
   }
 }

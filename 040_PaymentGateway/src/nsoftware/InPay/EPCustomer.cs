@@ -686,7 +686,7 @@ namespace nsoftware.InPay{
 			// Returns an empty array, never null, when the record does not provide descriptive
 			// properties.
 			if (obj is IDescriptiveProps) {
-				return ((IDescriptiveProps)obj).GetDescriptiveProps();
+				return ((IDescriptiveProps)(object)obj).GetDescriptiveProps();
 			}
 			return new string[0];
 		}
@@ -696,7 +696,7 @@ namespace nsoftware.InPay{
 			// Returns false when the record cannot say, so designers treat the object as having
 			// nothing to serialize.
 			if (obj is IDescriptiveProps) {
-				return ((IDescriptiveProps)obj).GetShouldSerialize();
+				return ((IDescriptiveProps)(object)obj).GetShouldSerialize();
 			}
 			return false;
 		}

@@ -287,7 +287,7 @@ namespace nsoftware.InPay {
 		/// </summary>
 		public void Dispose() {
 			if(obj != null && obj is IDisposable) {
-				((IDisposable)obj).Dispose();
+				((IDisposable)(object)obj).Dispose();
 			}
 			obj = null;
 		}
@@ -307,7 +307,7 @@ namespace nsoftware.InPay {
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public string[] GetDescriptiveProps() {
 			if(obj is IDescriptiveProps) {
-				return ((IDescriptiveProps)obj).GetDescriptiveProps();
+				return ((IDescriptiveProps)(object)obj).GetDescriptiveProps();
 			}
 			else return new string[] { };
 		}
@@ -315,7 +315,7 @@ namespace nsoftware.InPay {
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool GetShouldSerialize() {
 			if(obj is IDescriptiveProps) {
-				return ((IDescriptiveProps)obj).GetShouldSerialize();
+				return ((IDescriptiveProps)(object)obj).GetShouldSerialize();
 			}
 			else return false;
 		}

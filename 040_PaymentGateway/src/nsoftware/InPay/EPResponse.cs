@@ -254,7 +254,7 @@ namespace nsoftware.InPay {
         /// </summary>
         public void Dispose() {
             if (obj != null && obj is IDisposable) {
-                ((IDisposable)obj).Dispose();
+                ((IDisposable)(object)obj).Dispose();
             }
             obj = null;
         }
@@ -269,14 +269,14 @@ namespace nsoftware.InPay {
         public string[] GetDescriptiveProps() {
             // Objects that do not implement IDescriptiveProps report an empty list of names rather
             // than null, so callers can iterate without a null check.
-            if (obj is IDescriptiveProps) return ((IDescriptiveProps) obj).GetDescriptiveProps();
+            if (obj is IDescriptiveProps) return ((IDescriptiveProps)(object)obj).GetDescriptiveProps();
             else return new string[0];
         }
         [EditorBrowsable(EditorBrowsableState.Never)] 
         public bool GetShouldSerialize() {
             // Without IDescriptiveProps on the wrapped object, nothing is marked for
             // serialization.
-            if (obj is IDescriptiveProps) return ((IDescriptiveProps) obj).GetShouldSerialize();
+            if (obj is IDescriptiveProps) return ((IDescriptiveProps)(object)obj).GetShouldSerialize();
             else return false;
         }
     }

@@ -240,7 +240,7 @@ namespace nsoftware.InPay {
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public string[] GetDescriptiveProps() {
 			if(obj is IDescriptiveProps) {
-				return ((IDescriptiveProps)obj).GetDescriptiveProps();
+				return ((IDescriptiveProps)(object)obj).GetDescriptiveProps();
 			}
 			else return new string[] { };
 		}
@@ -248,7 +248,7 @@ namespace nsoftware.InPay {
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool GetShouldSerialize() {
 			if(obj is IDescriptiveProps) {
-				return ((IDescriptiveProps)obj).GetShouldSerialize();
+				return ((IDescriptiveProps)(object)obj).GetShouldSerialize();
 			}
 			else return false;
 		}

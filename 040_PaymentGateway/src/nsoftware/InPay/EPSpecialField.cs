@@ -90,7 +90,7 @@ namespace nsoftware.InPay {
         /// </summary>
         public void Dispose() {
             if (obj != null && obj is IDisposable) {
-                ((IDisposable)obj).Dispose();
+                ((IDisposable)(object)obj).Dispose();
             }
             obj = null;
         }
@@ -102,12 +102,12 @@ namespace nsoftware.InPay {
         }
         [EditorBrowsable(EditorBrowsableState.Never)] 
         public string[] GetDescriptiveProps() {
-            if (obj is IDescriptiveProps) return ((IDescriptiveProps) obj).GetDescriptiveProps();
+            if (obj is IDescriptiveProps) return ((IDescriptiveProps)(object)obj).GetDescriptiveProps();
             else return new string[0];
         }
         [EditorBrowsable(EditorBrowsableState.Never)] 
         public bool GetShouldSerialize() {
-            if (obj is IDescriptiveProps) return ((IDescriptiveProps) obj).GetShouldSerialize();
+            if (obj is IDescriptiveProps) return ((IDescriptiveProps)(object)obj).GetShouldSerialize();
             else return false;
         }
     }

@@ -26,7 +26,7 @@ namespace nsoftware.InPay {
     public EPCard Card {
       get {
         try {
-          PaymentGateway.CardData val = this.obj.l();
+          PaymentGateway.CardData val = this.obj.GetCardData();
           return val == null ? null : new EPCard(val);
         }
         catch (PaymentGateway.CodedException e) {
@@ -35,7 +35,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          this.obj.Q(value == null ? null : value.Unwrap());
+          this.obj.SetCardData(value == null ? null : value.Unwrap());
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -56,7 +56,7 @@ namespace nsoftware.InPay {
     public EPCustomer Customer {
       get {
         try {
-          PaymentGateway.CustomerAggregate val = this.obj.H();
+          PaymentGateway.CustomerAggregate val = this.obj.GetBillingAddressData();
           return val == null ? null : new EPCustomer(val);
         }
         catch (PaymentGateway.CodedException e) {
@@ -65,7 +65,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          this.obj.V(value == null ? null : value.Unwrap());
+          this.obj.SetBillingAddressData(value == null ? null : value.Unwrap());
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -117,7 +117,7 @@ namespace nsoftware.InPay {
     public EPResponse Response {
       get {
         try {
-          PaymentGateway.PaymentData val = this.obj.x();
+          PaymentGateway.PaymentData val = this.obj.GetResponse();
           return val == null ? null : new EPResponse(val);
         }
         catch (PaymentGateway.CodedException e) {
@@ -139,7 +139,7 @@ namespace nsoftware.InPay {
     public EPShipInfo ShippingInfo {
       get {
         try {
-          PaymentGateway.ShipToAddress val = this.obj.r();
+          PaymentGateway.ShipToAddress val = this.obj.GetConfig();
           return val == null ? null : new EPShipInfo(val);
         }
         catch (PaymentGateway.CodedException e) {
@@ -148,7 +148,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          this.obj.E(value == null ? null : value.Unwrap());
+          this.obj.SetConfig(value == null ? null : value.Unwrap());
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -270,7 +270,7 @@ namespace nsoftware.InPay {
     public string AuthCode {
       get {
         try {
-          return obj.N();
+          return obj.GetOrderStatus();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -278,7 +278,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.b(value);
+          obj.SetOrderStatus(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -319,7 +319,7 @@ namespace nsoftware.InPay {
     public string GatewayURL {
       get {
         try {
-          return obj.GetMerchantId();
+          return ((PaymentGateway.PaymentMessage)obj).GetMerchantId();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -344,7 +344,7 @@ namespace nsoftware.InPay {
     public string InvoiceNumber {
       get {
         try {
-          return obj.s();
+          return obj.GetItemFields();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -352,7 +352,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.x(value);
+          obj.SetItemFields(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -369,7 +369,7 @@ namespace nsoftware.InPay {
     public string Level2Aggregate {
       get {
         try {
-          return obj.F();
+          return obj.GetLevel2Data();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -377,7 +377,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.J(value);
+          obj.SetLevel2Data(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -395,7 +395,7 @@ namespace nsoftware.InPay {
     public string Level3Aggregate {
       get {
         try {
-          return obj.K();
+          return obj.GetItemsBuffer();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -403,7 +403,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.FindResponseValue(value);
+          obj.SetItemsBuffer(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -446,7 +446,7 @@ namespace nsoftware.InPay {
     public string MerchantPassword {
       get {
         try {
-          return obj.GetTerminalCode();
+          return ((PaymentGateway.PaymentMessage)obj).GetTerminalCode();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -480,7 +480,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.s(value);
+          obj.SetTestMode(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -522,7 +522,7 @@ namespace nsoftware.InPay {
     public string TransactionAmount {
       get {
         try {
-          return obj.Q();
+          return obj.GetTransactionAmount();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -548,7 +548,7 @@ namespace nsoftware.InPay {
     public string TransactionDesc {
       get {
         try {
-          return obj.W();
+          return obj.GetResponseLog();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -556,7 +556,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.F(value);
+          obj.SetResponseLog(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -573,7 +573,7 @@ namespace nsoftware.InPay {
     public string TransactionId {
       get {
         try {
-          return obj.G();
+          return obj.GetTransactionBuffer();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -879,18 +879,18 @@ namespace nsoftware.InPay {
       try {
         syncObj = new object();
         this.obj = new PaymentGateway.BrowserBridge(this,syncObj);
-      obj.b("");
+      obj.SetOrderStatus("");
       obj.SetGatewayNumber(0);
       ((PaymentGateway.PaymentMessage)obj).SetMerchantId("");
-      obj.x("");
-      obj.J("");
-      obj.FindResponseValue("");
+      obj.SetItemFields("");
+      obj.SetLevel2Data("");
+      obj.SetItemsBuffer("");
       obj.SetSecretKey("");
       ((PaymentGateway.PaymentMessage)obj).SetTerminalCode("");
-      obj.s(false);
+      obj.SetTestMode(false);
       obj.jS(30);
       obj.SetCurrencyCode("");
-      obj.F("");
+      obj.SetResponseLog("");
       obj.SetCurrencyExponent("");
       }
       catch (PaymentGateway.CodedException e) {} // designer in VS.NET will swallow these.

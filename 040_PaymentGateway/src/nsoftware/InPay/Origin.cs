@@ -150,7 +150,7 @@ public class Origin : ICloneable, IDisposable, IDescriptiveProps
   {
     if(obj != null && obj is IDisposable)
     {
-      ((IDisposable)(obj)).Dispose();
+      ((IDisposable)(object)obj).Dispose();
     }
     obj = null;
   }
@@ -165,7 +165,7 @@ public class Origin : ICloneable, IDisposable, IDescriptiveProps
   public string[] GetDescriptiveProps()
   {
     if(obj is IDescriptiveProps)
-      return ((IDescriptiveProps)(obj)).GetDescriptiveProps();
+      return ((IDescriptiveProps)(object)obj).GetDescriptiveProps();
     return new string[0];
   }
 
@@ -173,7 +173,7 @@ public class Origin : ICloneable, IDisposable, IDescriptiveProps
   public bool GetShouldSerialize()
   {
     if(obj is IDescriptiveProps)
-      return ((IDescriptiveProps)(obj)).GetShouldSerialize();
+      return ((IDescriptiveProps)(object)obj).GetShouldSerialize();
     return false;
   }
 }

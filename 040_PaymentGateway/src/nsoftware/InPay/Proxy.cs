@@ -533,7 +533,7 @@ namespace nsoftware.InPay{
 			// Dispose is called only when the record implements IDisposable. Otherwise the
 			// reference is simply dropped.
 			if (!(obj == null || !(obj is IDisposable))) {
-				((IDisposable)obj).Dispose();
+				((IDisposable)(object)obj).Dispose();
 			}
 			obj = null;
 		}
@@ -547,7 +547,7 @@ namespace nsoftware.InPay{
 		public string[] GetDescriptiveProps() {
 			// Returns an empty array, never null, when the record does not describe itself.
 			if (obj is IDescriptiveProps) {
-				return ((IDescriptiveProps)obj).GetDescriptiveProps();
+				return ((IDescriptiveProps)(object)obj).GetDescriptiveProps();
 			}
 			return new string[0];
 		}
@@ -556,7 +556,7 @@ namespace nsoftware.InPay{
 		public bool GetShouldSerialize() {
 			// Returns false when the record cannot say, so the designer does not serialize it.
 			if (obj is IDescriptiveProps) {
-				return ((IDescriptiveProps)obj).GetShouldSerialize();
+				return ((IDescriptiveProps)(object)obj).GetShouldSerialize();
 			}
 			return false;
 		}

@@ -79,18 +79,18 @@ namespace nsoftware.InPay {
 
                 obj = new CardPaymentGateway(this, syncObj);
                 // default values
-                obj.b("");
+                obj.SetOrderStatus("");
                 obj.SetGatewayNumber(0);
                 (obj as PaymentGateway.PaymentMessage).SetMerchantId("");
-                obj.x("");
-                obj.J("");
-                obj.FindResponseValue("");
+                obj.SetItemFields("");
+                obj.SetLevel2Data("");
+                obj.SetItemsBuffer("");
                 obj.SetSecretKey("");
                 (obj as PaymentGateway.PaymentMessage).SetTerminalCode("");
-                obj.s(false);
+                obj.SetTestMode(false);
                 obj.jS((int)30);
                 obj.SetCurrencyCode("");
-                obj.F("");
+                obj.SetResponseLog("");
                 obj.SetCurrencyExponent("");
             }
             catch (PaymentGateway.CodedException) {}
@@ -467,7 +467,7 @@ namespace nsoftware.InPay {
             // different wrapper instances. A null result stays null.
             get { 
                 try { 
-            PaymentGateway.CardCore r = obj.l(); return (r == null) ? null : new CCCard(r); }
+            PaymentGateway.CardCore r = obj.GetCardData(); return (r == null) ? null : new CCCard(r); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -497,12 +497,12 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            PaymentGateway.CustomerAggregate r = obj.H(); return (r == null) ? null : new EPCustomer(r); }
+            PaymentGateway.CustomerAggregate r = obj.GetBillingAddressData(); return (r == null) ? null : new EPCustomer(r); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
 }
-            set { try { obj.V((value == null) ? null : ((PaymentGateway.CustomerAggregate)value.Unwrap())); }
+            set { try { obj.SetBillingAddressData((value == null) ? null : ((PaymentGateway.CustomerAggregate)value.Unwrap())); }
                   catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -550,7 +550,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            PaymentGateway.PaymentData r = obj.x(); return (r == null) ? null : new EPResponse(r); }
+            PaymentGateway.PaymentData r = obj.GetResponse(); return (r == null) ? null : new EPResponse(r); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -571,12 +571,12 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            PaymentGateway.ShipToAddress r = obj.r(); return (r == null) ? null : new EPShipInfo(r); }
+            PaymentGateway.ShipToAddress r = obj.GetConfig(); return (r == null) ? null : new EPShipInfo(r); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
 }
-            set { try { obj.E((value == null) ? null : ((PaymentGateway.ShipToAddress)value.Unwrap())); }
+            set { try { obj.SetConfig((value == null) ? null : ((PaymentGateway.ShipToAddress)value.Unwrap())); }
                   catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -693,7 +693,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.N(); 
+            return obj.GetOrderStatus(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -701,7 +701,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.b(value); 
+            obj.SetOrderStatus(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -737,7 +737,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.GetMerchantId(); 
+            return (obj as PaymentGateway.PaymentMessage).GetMerchantId(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -761,7 +761,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.s(); 
+            return obj.GetItemFields(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -769,7 +769,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.x(value); 
+            obj.SetItemFields(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -785,7 +785,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.F(); 
+            return obj.GetLevel2Data(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -793,7 +793,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.J(value); 
+            obj.SetLevel2Data(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -809,7 +809,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.K(); 
+            return obj.GetItemsBuffer(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -817,7 +817,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.FindResponseValue(value); 
+            obj.SetItemsBuffer(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -857,7 +857,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.GetTerminalCode(); 
+            return (obj as PaymentGateway.PaymentMessage).GetTerminalCode(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -889,7 +889,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.s(value); 
+            obj.SetTestMode(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -929,7 +929,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.Q(); 
+            return obj.GetTransactionAmount(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -953,7 +953,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.W(); 
+            return obj.GetResponseLog(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -961,7 +961,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.F(value); 
+            obj.SetResponseLog(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -977,7 +977,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.G(); 
+            return obj.GetTransactionBuffer(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);

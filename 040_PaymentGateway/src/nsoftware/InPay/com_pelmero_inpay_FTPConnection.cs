@@ -231,7 +231,7 @@ public class FTPConnection : ICloneable, IDisposable, IDescriptiveProps
   {
     if(obj != null && obj is IDisposable)
     {
-      ((IDisposable)(obj)).Dispose();
+      ((IDisposable)(object)obj).Dispose();
     }
     obj = null;
   }
@@ -246,7 +246,7 @@ public class FTPConnection : ICloneable, IDisposable, IDescriptiveProps
   public string[] GetDescriptiveProps()
   {
     if(obj is IDescriptiveProps)
-      return ((IDescriptiveProps)(obj)).GetDescriptiveProps();
+      return ((IDescriptiveProps)(object)obj).GetDescriptiveProps();
     return new string[0];
   }
 
@@ -254,7 +254,7 @@ public class FTPConnection : ICloneable, IDisposable, IDescriptiveProps
   public bool GetShouldSerialize()
   {
     if(obj is IDescriptiveProps)
-      return ((IDescriptiveProps)(obj)).GetShouldSerialize();
+      return ((IDescriptiveProps)(object)obj).GetShouldSerialize();
     return false;
   }
 }

@@ -490,7 +490,7 @@ Namespace WJAPP.Modules.Common
             '  ( newPassword = "" ) is True when the value is empty as a string
             If (newPassword = "") Then Return response
 
-            If ValidatePasswordFormat(newPassword, user("UserID").ToString().Trim(), userKey, msg) < 0 Then
+            If f.ValidatePasswordFormat(newPassword, user("UserID").ToString().Trim(), userKey, msg) < 0 Then
                 appendError(msg, "row", "", "")
                 Return response
             End If

@@ -45,7 +45,7 @@ Public Class Change
 
         If Not loaded("loaded") Then
             packageSetup(data, "", modules, enabledList, "clientPortal")
-            WebDAVUtils.initWebdav(companyKey, userKey, data)
+            GALTEVIO.Framework.WebDAVUtils.initWebdav(companyKey, userKey, data)
         End If
         rights = New Rights(userKey, companyKey, True)
         rights.loadPreferences(companyKey)
@@ -55,9 +55,9 @@ Public Class Change
         Dim dset As DataSet = getData(changeKey)
         data("change") = u.getASObjectFromDataRow(dset.Tables(0))
         If data("change")("Entity") = "campaign" Then
-            data("change")("folderOptions") = WebDAVUtils.getFolder(request, companyKey, userKey, -data("change")("EntityKey"), "")
+            data("change")("folderOptions") = GALTEVIO.Framework.WebDAVUtils.getFolder(request, companyKey, userKey, -data("change")("EntityKey"), "")
         Else
-            data("change")("folderOptions") = WebDAVUtils.getFolder(request, companyKey, userKey, data("change")("EntityKey"), "")
+            data("change")("folderOptions") = GALTEVIO.Framework.WebDAVUtils.getFolder(request, companyKey, userKey, data("change")("EntityKey"), "")
         End If
 
         'get the custom fields
@@ -1057,7 +1057,7 @@ Public Class Change
                 data("changeData") = changeData
 
                 If u.OverrideBlank(dr("Entity"), "Project") <> "Project" Then
-                    f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change Request Sent", 0, dr("ChangeName") & " was (SENT) for  approval on campaign " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""), u.OverrideBlank(dr("EntityKey"), 0, ""))
+                    f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change Request Sent", 0, dr("ChangeName") & " was (SENT) for  approval on campaign " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""), "", u.OverrideBlank(dr("EntityKey"), 0, ""))
                 Else
                     f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change request Sent", u.OverrideBlank(dr("EntityKey"), 0, ""), dr("ChangeName") & " was (SENT) for approval on Project " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""))
                 End If
@@ -1145,7 +1145,7 @@ Public Class Change
             data("changeData") = changeData
 
             If u.OverrideBlank(dr("Entity"), "Project") <> "Project" Then
-                f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change Request Sent", 0, dr("ChangeName") & " was (SENT) for  approval on campaign " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""), u.OverrideBlank(dr("EntityKey"), 0, ""))
+                f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change Request Sent", 0, dr("ChangeName") & " was (SENT) for  approval on campaign " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""), "", u.OverrideBlank(dr("EntityKey"), 0, ""))
             Else
                 f.LogEvent(companyKey, userKey, "Change Request", changeKey, "Change request Sent", u.OverrideBlank(dr("EntityKey"), 0, ""), dr("ChangeName") & " was (SENT) for approval on Project " & dr("EntityFullName"), u.OverrideBlank(dr("VersionNumber").ToString, ""))
             End If

@@ -5,6 +5,10 @@ Namespace WJAPP.Modules.Projects
 	Partial Public Class Round
 		Inherits GALTEVIO.Framework.TransactionEntryBase
 
+		' Round status cancelRound writes; the other pieces write 1 not sent, 2 sent, 3 changes needed and 5 complete.
+		Public Enum Status
+			Canceled = 4
+		End Enum
 
 #Region " Methods "
 		Public Function addMoreApproversNotify(ByVal request As ASObject) As ASObject

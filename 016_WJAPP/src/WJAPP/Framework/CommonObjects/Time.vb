@@ -14,6 +14,8 @@ Namespace WJAPP.Framework.CommonObjects
 
         REM "GLOBALS"
         Private Const SETTINGS_GROUP As String = "timeEntry"
+        ' The task-completion steps reach the handler's Functions (f) under these names.
+        Private ReadOnly project As GALTEVIO.Framework.Functions = f, projects As GALTEVIO.Framework.Functions = f
 
 
         Public Sub New()

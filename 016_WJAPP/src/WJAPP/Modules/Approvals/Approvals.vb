@@ -978,7 +978,7 @@ Namespace WJAPP.Modules.Approvals
 
                         Dim approvalStepKey As Long = approvalProcess.GetCurrentApprovalStepKey
 
-                        req.NotifySendor(ApproveEmailSubject, request("NotifyEmail"), requestKey, 2, , comments, isBackupApprover, BackupApproverEmail)
+                        req.NotifySendor(ApproveEmailSubject, request("NotifyEmail"), requestKey, 2, approvalStepKey, comments, isBackupApprover, BackupApproverEmail)
 
                     End If
 
@@ -1628,7 +1628,7 @@ Namespace WJAPP.Modules.Approvals
             Dim projectKey As Long
             For Each proj As DataRowView In projects
                 projectKey = OverrideNull(proj("ProjectKey"), 0)
-                Provisioning.ProjectRollup(companyKey, projectKey.ToString, GALTEVIO.Framework.ProjectRollupTranType.Approved, 0, 1)
+                f.ProjectRollup(companyKey, projectKey.ToString, GALTEVIO.Framework.ProjectRollupTranType.Approved, 0, 1)
             Next
             Return response
         End Function

@@ -58,7 +58,7 @@ Namespace WJAPP.Modules.Billing
 				Dim sMsg As String = ""
 				Dim sql As String = ""
 				' A missing preference counts as 0, which turns off the tax steps.
-				Dim AvalaraEnabled As Long = OverrideBlank(dataprovider.GetPreference(companyKey, "AvalaraEnabled"), 0)
+				Dim AvalaraEnabled As Long = OverrideBlank(f.GetPreference(companyKey, "AvalaraEnabled"), 0)
 				Dim nTotalAmount As Double = 0.00
 				Dim sMsg1 As String
 				
@@ -119,7 +119,7 @@ Namespace WJAPP.Modules.Billing
 					End If
 					' One log event is written per transaction, before the transactions are
 					' attached to the line.
-					dataprovider.LogEvent(companyKey, userKey, "Client Invoice", nInvoiceKey, ACTION_INSERTED, 0, sMsg1, InvoiceNumber)
+					f.LogEvent(companyKey, userKey, "Client Invoice", nInvoiceKey, ACTION_INSERTED, 0, sMsg1, InvoiceNumber)
 				Next
 				
 				dataProxy.RemoveParameters(False)

@@ -324,7 +324,7 @@ Namespace WJAPP.Modules.Billing
             Dim oCCRates As New WJAPP.Framework.CommonObjects.CurrencyRates
             ' The rate is taken at the current time, not the receipt date. The same rate is stored
             ' as both the cash and the transaction exchange rate.
-            Dim dCCRate As Double = oCCRates.getRate(companyKey, lGLCompanyKey, currencyID, DateTime.Now)
+            Dim dCCRate As Double = oCCRates.getRate(companyKey, lGLCompanyKey, currencyID, DateTime.Now, 0)
             Try
                 DB.RemoveParameters()
                 DB.AddParameter("@CheckKey", SqlDbType.Int, 16, checkKey)

@@ -14,7 +14,7 @@ Namespace WJAPP.Modules.Billing
             ' A blank or missing key becomes 0, and that 0 is then passed to the access checks.
             Dim InvoiceKey As Long = OverrideBlank(parms("InvoiceKey"), 0, "")
 
-            Dim avalaraOn As Long = OverrideBlank(WJAPP.Framework.GetPreference(Me.companyKey, "AvalaraEnabled"), 0, "")
+            Dim avalaraOn As Long = OverrideBlank(f.GetPreference(Me.companyKey, "AvalaraEnabled"), 0, "")
 
             ' Rights are the same for editing and viewing from a UI standpoint
             If Not Me.checkAccess("tInvoice", InvoiceKey, "billingeditinvoice", True, False, False, "") And Not Me.checkAccess("tInvoice", InvoiceKey, "billingviewclientinvoice", True, False, False, "") Then
@@ -137,7 +137,7 @@ Namespace WJAPP.Modules.Billing
             If Not aso Is Nothing Then
                 ' A blank invoice number is logged as "Invoice".
                 invoiceNum = OverrideBlank(aso("InvoiceNumber"), "Invoice")
-                WJAPP.Framework.logAppHistory(Me.companyKey, Me.userKey, "Billing", "billing.invoices.edit", InvoiceKey, invoiceNum, "", "i-billing", False, "")
+                logAppHistory(Me.companyKey, Me.userKey, "Billing", "billing.invoices.edit", InvoiceKey, invoiceNum, "", "i-billing", False, "")
             End If
 
 
@@ -208,7 +208,7 @@ Namespace WJAPP.Modules.Billing
             'check for right to edit
             If Not Me.checkAccess("tInvoice", refreshInvoiceKey, "billingeditinvoice", True, False, False, "") Then Return Me.setResponseAccessDenied
 
-            Dim avalaraOn As Long = OverrideBlank(WJAPP.Framework.GetPreference(Me.companyKey, "AvalaraEnabled"), 0, "")
+            Dim avalaraOn As Long = OverrideBlank(f.GetPreference(Me.companyKey, "AvalaraEnabled"), 0, "")
 
             'get invoice detail
             cmd.RemoveParameters(False)
@@ -267,7 +267,7 @@ Namespace WJAPP.Modules.Billing
             'check for right to edit
             If Not Me.checkAccess("tInvoice", InvoiceKey, "billingeditinvoice", True, False, False, "") Then Return Me.setResponseAccessDenied
 
-            Dim avalaraOn As Long = OverrideBlank(WJAPP.Framework.GetPreference(Me.companyKey, "AvalaraEnabled"), 0, "")
+            Dim avalaraOn As Long = OverrideBlank(f.GetPreference(Me.companyKey, "AvalaraEnabled"), 0, "")
 
 
             cmd.RemoveParameters(False)
@@ -323,7 +323,7 @@ Namespace WJAPP.Modules.Billing
             tran = New com.TheSilentGroup.Fluorine.ASObject
             ' The invoice row is fetched again here so that this method can also be called on its
             ' own with just a key.
-            Dim aso As com.TheSilentGroup.Fluorine.ASObject = getASObjectFromDataRow(WJAPP.Framework.GetInvoiceRow(invoiceKey), False)
+            Dim aso As com.TheSilentGroup.Fluorine.ASObject = getASObjectFromDataRow(f.GetInvoiceRow(invoiceKey), False)
 
             ' With no invoice, an error object is returned instead of calling the tax service.
             If aso Is Nothing Then

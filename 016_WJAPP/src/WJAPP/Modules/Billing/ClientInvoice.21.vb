@@ -475,7 +475,7 @@ Partial Public Class ClientInvoice
         If onApprovedAction = 1 Then
             DM.RemoveParameters(False)
             DM.AddParameter("@InvoiceKey", SqlDbType.Int, , invoiceKey)
-            DM.AddParameter("@Status", SqlDbType.Int, , 4)
+            DM.AddParameter("@Status", SqlDbType.Int, 0, 4)
             DM.AddParameter("@ApprovalComments", SqlDbType.VarChar, 500, Left(OverrideBlank(invoice("ApprovalComment")), 500))
             DM.ExecNonQuery(CommandType.StoredProcedure, "sptInvoiceChangeStatus", True)
             ' A supplied approval date overwrites the stored one with its date part only. A value

@@ -50,7 +50,7 @@ Partial Public Class ClientInvoice
                             ' The fallback applies only when UseGLCompany is 1 and the imported
                             ' value did not resolve, so an explicit valid GL company is never
                             ' replaced.
-                            glCompanyKey = getGLCompanyFromFirstRowProject(validation)
+                            glCompanyKey = f.getGLCompanyFromFirstRowProject(validation)
                         End If
 
                     End If
@@ -60,7 +60,7 @@ Partial Public Class ClientInvoice
 
                 ' Validate Client Key, Validate restriction if active
                 If restrictToGLCompany And glCompanyKey > 0 Then
-                    clientKey = ValidClientRestrict(.companyKey, .getFieldValue("ClientKey"), ClientType.company, -1, glCompanyKey, .userKey, "transactions")
+                    clientKey = f.ValidClientRestrict(.companyKey, .getFieldValue("ClientKey"), ClientType.company, -1, glCompanyKey, .userKey, "transactions")
                 Else
                     clientKey = ValidClient(.companyKey, .getFieldValue("ClientKey"), ClientType.company, -1)
                 End If
@@ -135,19 +135,19 @@ Partial Public Class ClientInvoice
                     .setEntityKey("OfficeKey", ValidOffice(.companyKey, .getFieldValue("OfficeKey"), -1))
                 End If
 
-                .setEntityKey("InvoiceTemplateKey", ValidInvoiceTemplate(.companyKey, .getFieldValue("InvoiceTemplateKey")))
+                .setEntityKey("InvoiceTemplateKey", f.ValidInvoiceTemplate(.companyKey, .getFieldValue("InvoiceTemplateKey")))
                 .setEntityKey("LayoutKey", ValidLayout(.companyKey, .getFieldValue("LayoutKey"), "billing"))
 
                 campaignKey = ValidCampaign(.companyKey, clientKey, .getFieldValue("CampaignKey"), ClientType.company)
                 .setEntityKey("CampaignKey", campaignKey)
 
                 .setEntityKey("LayoutKey", ValidLayout(.companyKey, .getFieldValue("LayoutKey"), "billing"))
-                .setEntityKey("TermsKey", ValidPaymentTerms(.companyKey, .getFieldValue("TermsKey")))
+                .setEntityKey("TermsKey", f.ValidPaymentTerms(.companyKey, .getFieldValue("TermsKey")))
 
                 'billing alternate payer
                 .setEntityKey("AlternatePayerKey", ValidClient(.companyKey, .getFieldValue("AlternatePayerKey"), ClientType.company))
                 'billing Group
-                .setEntityKey("BillingGroupKey", ValidBillingGroup(.companyKey, .getFieldValue("BillingGroupKey"), ClientType.company))
+                .setEntityKey("BillingGroupKey", f.ValidBillingGroup(.companyKey, .getFieldValue("BillingGroupKey"), ClientType.company))
 
                 ' Detail rows read these three values back at the start of their own preparation,
                 ' defaulting to 0 if the header never set them.
@@ -204,11 +204,11 @@ Partial Public Class ClientInvoice
 
                 'validate workType
                 .setEntityKey("WorkTypeKey", ValidBillingItem(.getFieldValue("WorkTypeKey"), .companyKey))
-                .setEntityKey("RetainerKey", ValidRetainer(.companyKey, clientKey, .getFieldValue("RetainerKey")))
+                .setEntityKey("RetainerKey", f.ValidRetainer(.companyKey, clientKey, .getFieldValue("RetainerKey")))
 
                 'validate campaignSegment
                 If (campaignKey > 0) Then
-                    .setEntityKey("CampaignSegmentKey", ValidCampaignSegment(campaignKey, .getFieldValue("CampaignSegmentKey")))
+                    .setEntityKey("CampaignSegmentKey", f.ValidCampaignSegment(campaignKey, .getFieldValue("CampaignSegmentKey")))
                 End If
 
                 ' Item types are matched case-insensitively and renamed to their table names.
@@ -414,12 +414,12 @@ Partial Public Class ClientInvoice
         sql = sql & " Where i.InvoiceKey in (" & InvoiceKeys & ")"
         sql = sql & " Order By ContactKey, InvoiceNumber"
         ' Parameters are cleared before each query so none are left over on the shared executor.
-        GetSQLExecute.RemoveParameters()
-        dt = GetSQLExecute.ExecuteDataTable(CommandType.Text, sql)
+        d.RemoveParameters()
+        dt = d.ExecuteDataTable(CommandType.Text, sql)
         addTable(dt, "invoices")
 
         'GetGLCoSql
-        GetSQLExecute.RemoveParameters()
+        d.RemoveParameters()
         sql = ""
         ' Lists the distinct GL companies of the chosen invoices. Invoices without a GL company
         ' are excluded, so they do not count against a single company.
@@ -431,7 +431,7 @@ Partial Public Class ClientInvoice
         sql = sql & " Left outer join tGLCompany glc (nolock) on i.GLCompanyKey = glc.GLCompanyKey " & vbCrLf
         sql = sql & " Where i.InvoiceKey in (" & InvoiceKeys & ")" & vbCrLf
         sql = sql & " AND glc.GLCompanyKey is not null"
-        dtGroups = GetSQLExecute.ExecuteDataTable(CommandType.Text, sql)
+        dtGroups = d.ExecuteDataTable(CommandType.Text, sql)
 
         singleGLCo = False
         If Not IsNothing(dtGroups) Then

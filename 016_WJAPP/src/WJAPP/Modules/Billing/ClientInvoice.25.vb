@@ -32,7 +32,7 @@ Partial Public Class ClientInvoice
             Dim onePerContactMulti As Integer
             Dim multipleAddresses As Integer
             Dim includeInvoiceAttachments As Integer
-            emailMessage = convertFromXHtml(OverrideBlank(parms("emailMessage")))
+            emailMessage = FormatHTML(OverrideBlank(parms("emailMessage")))
             sendAsOne = OverrideBlank(parms("includeComment"), 0, "")
             onePerContact = OverrideBlank(parms("onePerContact"), 0, "")
             onePerContactMulti = OverrideBlank(parms("onePerContactMulti"), 0, "")

@@ -26,7 +26,7 @@ Partial Public Class ClientInvoice
         Dim newKey As Long
         ' Read per company on every call. When the preference is blank, tax automation counts as
         ' disabled.
-        Dim useAvalara As Long = Utilities.OverrideBlank(Common.GetPreference(companyKey, "AvalaraEnabled"), 0, "")
+        Dim useAvalara As Long = Utilities.OverrideBlank(f.GetPreference(companyKey, "AvalaraEnabled"), 0, "")
 
         Datacommand.RemoveParameters(False)
         Datacommand.addParameter("@InvoiceLineKey", SqlDbType.Int, 16, Utilities.OverrideBlank(i("InvoiceLineKey"), 0, ""), 0, 0)
@@ -129,7 +129,7 @@ Partial Public Class ClientInvoice
             ' The logged amount is the total the client sent, not a value read back after the
             ' procedure ran.
             Dim eventMessage As String = "An invoice line with a total amount of " & Utilities.OverrideBlank(i("TotalAmount"), 0, "", 2) & " was inserted"
-            Common.LogEvent(companyKey, userKey, "Client Invoice", Utilities.OverrideBlank(i("InvoiceKey"), 0, ""), ACTION_INSERTED, Utilities.OverrideBlank(i("ProjectKey"), 0, ""), eventMessage, Me.parms("InvoiceNumber"), "", 0)
+            f.LogEvent(companyKey, userKey, "Client Invoice", Utilities.OverrideBlank(i("InvoiceKey"), 0, ""), ACTION_INSERTED, Utilities.OverrideBlank(i("ProjectKey"), 0, ""), eventMessage, Me.parms("InvoiceNumber"), "", 0)
 
             ' This clears the insert's parameters before the same command is reused for the
             ' cleanup call.

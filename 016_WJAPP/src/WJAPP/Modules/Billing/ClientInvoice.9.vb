@@ -28,31 +28,31 @@ Partial Public Class ClientInvoice
         Dim searchOptions As ASObject = parms("searchOptions")
         Dim invObj As ASObject = parms("invoice")
         ' A blank company key falls back to 0.
-        Dim GLCompanyKey As Long = GALTEVIO.u.OverrideBlank(invObj("GLCompanyKey"), 0L, "")
-        Dim currencyID As String = GALTEVIO.u.OverrideBlank(invObj("CurrencyID"), "")
-        Dim transType As Integer = CInt(GALTEVIO.u.OverrideBlank(searchOptions("Type")))
+        Dim GLCompanyKey As Long = OverrideBlank(invObj("GLCompanyKey"), 0L, "")
+        Dim currencyID As String = OverrideBlank(invObj("CurrencyID"), "")
+        Dim transType As Integer = CInt(OverrideBlank(searchOptions("Type")))
 
         d.RemoveParameters(False)
         d.AddParameter("@CompanyKey", companyKey, 0, 0)
         d.AddParameter("@Type", CLng(transType), 0, 0)
         d.AddParameter("@GLCompanyKey", GLCompanyKey, 0, 0)
         d.AddParameter("@CurrencyID", CObj(currencyID), 0, 0)
-        d.AddParameter("@ClientKey", GALTEVIO.u.OverrideBlank(invObj("ClientKey"), 0L, ""), 0, 0)
-        d.AddParameter("@ProjectNumber", GALTEVIO.u.DBValue(GALTEVIO.u.OverrideBlank(searchOptions("ProjectNumber"), "")), 0, 0)
-        d.AddParameter("@TaskID", GALTEVIO.u.DBValue(GALTEVIO.u.OverrideBlank(searchOptions("TaskID"), "")), 0, 0)
-        d.AddParameter("@EstimateID", GALTEVIO.u.DBValue(GALTEVIO.u.OverrideBlank(searchOptions("EstimateID"), "")), 0, 0)
-        d.AddParameter("@ItemID", GALTEVIO.u.DBValue(GALTEVIO.u.OverrideBlank(searchOptions("ItemID"), "")), 0, 0)
-        d.AddParameter("@ServiceCode", GALTEVIO.u.DBValue(GALTEVIO.u.OverrideBlank(searchOptions("ServiceCode"), "")), 0, 0)
+        d.AddParameter("@ClientKey", OverrideBlank(invObj("ClientKey"), 0L, ""), 0, 0)
+        d.AddParameter("@ProjectNumber", DBValue(OverrideBlank(searchOptions("ProjectNumber"), "")), 0, 0)
+        d.AddParameter("@TaskID", DBValue(OverrideBlank(searchOptions("TaskID"), "")), 0, 0)
+        d.AddParameter("@EstimateID", DBValue(OverrideBlank(searchOptions("EstimateID"), "")), 0, 0)
+        d.AddParameter("@ItemID", DBValue(OverrideBlank(searchOptions("ItemID"), "")), 0, 0)
+        d.AddParameter("@ServiceCode", DBValue(OverrideBlank(searchOptions("ServiceCode"), "")), 0, 0)
         d.AddParameter("@UserKey", userKey, 0, 0)
 
         ' A blank date is sent as DBNull, so the procedure gets NULL rather than an empty string.
-        If GALTEVIO.u.OverrideBlank(searchOptions("StartDate")).Length = 0 Then
+        If OverrideBlank(searchOptions("StartDate")).Length = 0 Then
             d.AddParameter("@StartDate", CObj(DBNull.Value), 0, 0)
         Else
             d.AddParameter("@StartDate", searchOptions("StartDate"), 0, 0)
         End If
 
-        If GALTEVIO.u.OverrideBlank(searchOptions("ThruDate")).Length = 0 Then
+        If OverrideBlank(searchOptions("ThruDate")).Length = 0 Then
             d.AddParameter("@ThruDate", CObj(DBNull.Value), 0, 0)
         Else
             d.AddParameter("@ThruDate", searchOptions("ThruDate"), 0, 0)

@@ -156,10 +156,10 @@ Public Class CreditCardReceipt
     If (results.ContainsKey("errors")) Then
       MyBase.response = results
       Dim errors As String = String.Empty
-      For Each err In results.Item("errors")
+      For Each err As Object In results.Item("errors")
         errors = errors & err.ToString & ", "
       Next
-      fx.LogEvent(userKey, "Credit Card Receipt", referenceNumber, errors, 0, errors)
+      fx.LogEvent(userKey, "Credit Card Receipt", CLng(referenceNumber), errors, 0, errors)
       Return MyBase.setResponse()
     Else
       Try
@@ -237,7 +237,7 @@ Public Class CreditCardReceipt
               Dim currency As New Framework.CommonObjects.CurrencyRates
               Dim checkDate As Date = u.OverrideBlank(invoice("CheckDate"), DateTime.Now, "")
               Dim glCompanyKey As Long = u.OverrideBlank(invoice("GLCompanyKey"), 0, "")
-              newReceipt("ExchangeRate") = currency.getRate(companyKey, glCompanyKey, invoice("CurrencyID"), checkDate)
+              newReceipt("ExchangeRate") = currency.getRate(companyKey, glCompanyKey, invoice("CurrencyID"), checkDate, 0)
             End If
             newReceipt("ReferenceNumber") = depositID
             receiptAddRequest.addParam("receipt", newReceipt)

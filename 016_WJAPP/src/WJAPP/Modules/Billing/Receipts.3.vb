@@ -72,7 +72,7 @@ Partial Public Class Receipts
       dt = db.ExecuteDataTable("spInitLoad")
       If db.Populated Then
         If listAry(x) = "tCurrencyCompany" Then
-          itemLists.Add(listName, packageLookupList(dt, "Description", "CurrencyID", "", "", "", False, False, 0, "All", "", "", , , "Is Blank"))
+          itemLists.Add(listName, LookupUtils.packageLookupList(dt, "Description", "CurrencyID", "", "", "", False, False, 0, "All", "", "", , , "Is Blank"))
         Else
           itemLists.Add(listName, dt)
         End If

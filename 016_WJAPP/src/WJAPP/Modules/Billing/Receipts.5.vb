@@ -186,7 +186,7 @@ Namespace WJAPP.Modules.Billing
 
             If OverrideBlank(val("InvoiceNumber"), "").Length > 0 And OverrideBlank(val("InvoiceKey"), 0L, "") = 0 Then
                 ' this is an invoice debit memo if the passed invoice exists
-                val("InvoiceKey") = ValidInvoice(companyKey, OverrideBlank(val("InvoiceNumber")))
+                val("InvoiceKey") = f.ValidInvoice(companyKey, OverrideBlank(val("InvoiceNumber")))
             End If
             entryType = IIf(OverrideBlank(val("InvoiceKey"), 0L, "") > 0, "invoices", "sales")
             Try

@@ -577,7 +577,7 @@ Namespace WJAPP.Modules.Billing
                         db.AddParameter("@RetainerKey", CLng(key))
                         db.ExecNonQuery(CommandType.Text, sql, True)
                     Next
-                    For Each s In itemsservices
+                    For Each s As Object In itemsservices
                         entity = o.OverrideBlank(s("Entity"), "")
                         entityKey = o.OverrideBlank(s("EntityKey"), "")
                         sql = "insert #items (Entity, EntityKey) values (@Entity, @EntityKey)"
@@ -596,7 +596,7 @@ Namespace WJAPP.Modules.Billing
                         .ExecNonQuery(CommandType.StoredProcedure, "sptRetainerItemsMassUpdate", True)
                     End With
 
-                    For Each s In itemsservices
+                    For Each s As Object In itemsservices
                         entity = o.OverrideBlank(s("Entity"), "")
                         entityKey = o.OverrideBlank(s("EntityKey"), "")
 

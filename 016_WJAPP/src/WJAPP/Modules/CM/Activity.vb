@@ -40,13 +40,13 @@ Public Class Activity
         activity = New ASObject
         activity("ActivityDate") = CDate(Now.ToShortDateString)
         activity("AssignedUserKey") = userKey
-        activity("AssignedTo") = LookupUtils.GetUserName(userKey)
+        activity("AssignedTo") = f.GetUserName(userKey)
         activity("OriginatorUserKey") = userKey
-        activity("Originator") = LookupUtils.GetUserName(userKey)
+        activity("Originator") = f.GetUserName(userKey)
         activity("OriginatorEmail") = userEmail
         activity("ReminderLabel") = "No Reminder"
         data.Item("reminderList") = CommonObjects.Calendar.reminderDD
-        Dim dRow As DataRow = LookupUtils.GetUserRow(userKey)
+        Dim dRow As DataRow = f.GetUserRow(userKey)
         activity("GLCompanyKey") = dRow("GLCompanyKey")
         activity("GLCompanyID") = dRow("GLCompanyID")
         activity("GLCompanyName") = dRow("GLCompanyName")
@@ -101,29 +101,29 @@ Public Class Activity
         End If
 
         Dim dr As DataRow
-        dr = LookupUtils.GetProjectRequestRow(entityKey)
-        Dim drCompany As DataRow = LookupUtils.GetCompanyRow(CLng(dr("ClientKey")))
+        dr = f.GetProjectRequestRow(entityKey)
+        Dim drCompany As DataRow = f.GetCompanyRow(CLng(dr("ClientKey")))
 
         If entity = "tChange" Then
-            dr = LookupUtils.GetChangeRequestRow(entityKey)
-            drCompany = LookupUtils.GetCompanyRow(CLng(dr("ClientKey")))
+            dr = f.GetChangeRequestRow(entityKey)
+            drCompany = f.GetCompanyRow(CLng(dr("ClientKey")))
         End If
 
         activity = New ASObject
         activity("ActivityDate") = CDate(Now.ToShortDateString)
         If Utilities.OverrideBlank(drCompany("ProjectManagerKey"), 0, "") > 0 Then
             activity("AssignedUserKey") = drCompany("ProjectManagerKey")
-            activity("AssignedTo") = LookupUtils.GetUserName(drCompany("ProjectManagerKey"))
+            activity("AssignedTo") = f.GetUserName(drCompany("ProjectManagerKey"))
         Else
             If Utilities.OverrideBlank(drCompany("AccountManagerKey"), 0, "") > 0 Then
                 activity("AssignedUserKey") = drCompany("AccountManagerKey")
-                activity("AssignedTo") = LookupUtils.GetUserName(drCompany("AccountManagerKey"))
+                activity("AssignedTo") = f.GetUserName(drCompany("AccountManagerKey"))
             End If
         End If
 
 
         If Utilities.OverrideBlank(drCompany("AccountManagerKey"), 0, "") > 0 Then
-            Dim dr1 As DataRow = LookupUtils.GetUserRow(drCompany("AccountManagerKey"))
+            Dim dr1 As DataRow = f.GetUserRow(drCompany("AccountManagerKey"))
             activity("AccountManagerKey") = drCompany("AccountManagerKey")
             activity("AccountManagerName") = Utilities.OverrideBlank(dr1("FirstName"), "") & " " & Utilities.OverrideBlank(dr1("LastName"), "")
             activity("AccountManagerEmail") = Utilities.OverrideBlank(dr1("Email"), "")
@@ -134,7 +134,7 @@ Public Class Activity
         End If
 
         If Utilities.OverrideBlank(drCompany("ProjectManagerKey"), 0, "") > 0 Then
-            Dim dr1 As DataRow = LookupUtils.GetUserRow(drCompany("ProjectManagerKey"))
+            Dim dr1 As DataRow = f.GetUserRow(drCompany("ProjectManagerKey"))
             activity("ProjectManagerKey") = drCompany("ProjectManagerKey")
             activity("ProjectManagerName") = Utilities.OverrideBlank(dr1("FirstName"), "") & " " & Utilities.OverrideBlank(dr1("LastName"), "")
             activity("ProjectManagerEmail") = Utilities.OverrideBlank(dr1("Email"), "")
@@ -145,11 +145,11 @@ Public Class Activity
         End If
 
         activity("OriginatorUserKey") = userKey
-        activity("Originator") = LookupUtils.GetUserName(userKey)
+        activity("Originator") = f.GetUserName(userKey)
         activity("OriginatorEmail") = userEmail
         activity("ReminderLabel") = "No Reminder"
         data.Item("reminderList") = CommonObjects.Calendar.reminderDD
-        Dim dRow As DataRow = LookupUtils.GetUserRow(userKey)
+        Dim dRow As DataRow = f.GetUserRow(userKey)
         activity("GLCompanyKey") = dRow("GLCompanyKey")
         activity("GLCompanyID") = dRow("GLCompanyID")
         activity("GLCompanyName") = dRow("GLCompanyName")
@@ -958,7 +958,7 @@ Public Class Activity
                 taskKey = Utilities.OverrideBlank(dr("TaskKey"), 0, "")
                 projectKey = Utilities.OverrideBlank(dr("ProjectKey"), 0, "")
                 If projectKey > 0 Then
-                    projectNumber = LookupUtils.GetProjectNumber(Utilities.OverrideBlank(dr("ProjectKey"), 0, ""))
+                    projectNumber = f.GetProjectNumber(Utilities.OverrideBlank(dr("ProjectKey"), 0, ""))
                 End If
                 sSubject = Utilities.OverrideBlank(dr("Subject"))
                 sActivityEntity = Utilities.OverrideBlank(dr("ActivityEntity"), "Activity")
@@ -1119,7 +1119,7 @@ Public Class Activity
         Dim sProjectNumber As String = ""
 
         If Utilities.OverrideBlank(dr("ProjectKey"), 0, "") > 0 Then
-            sProjectNumber = LookupUtils.GetProjectNumber(Utilities.OverrideBlank(dr("ProjectKey"), 0, ""))
+            sProjectNumber = f.GetProjectNumber(Utilities.OverrideBlank(dr("ProjectKey"), 0, ""))
         End If
 
         Dim sRight As String = ""
@@ -1147,15 +1147,15 @@ Public Class Activity
                 'delete It
                 If dr("ActivityEntity") = "ToDo" Then
                     If Utilities.OverrideBlank(dr("TaskKey"), 0, "") > 0 Then
-                        LogEvent(userKey, "Activity", activityKey, "Deleted ToDo", Utilities.OverrideBlank(dr("ProjectKey"), 0, ""), "To Do deleted Subject """ & LookupUtils.GetActivitySubject(activityKey) & """", sProjectNumber)
+                        LogEvent(userKey, "Activity", activityKey, "Deleted ToDo", Utilities.OverrideBlank(dr("ProjectKey"), 0, ""), "To Do deleted Subject """ & f.GetActivitySubject(activityKey) & """", sProjectNumber)
                     Else
-                        LogEvent(userKey, "Activity", activityKey, "Deleted Project ToDo", Utilities.OverrideBlank(dr("ProjectKey"), 0, ""), "Project To Do deleted Subject """ & LookupUtils.GetActivitySubject(activityKey) & """", sProjectNumber)
+                        LogEvent(userKey, "Activity", activityKey, "Deleted Project ToDo", Utilities.OverrideBlank(dr("ProjectKey"), 0, ""), "Project To Do deleted Subject """ & f.GetActivitySubject(activityKey) & """", sProjectNumber)
                     End If
                 Else
                     If dr("ActivityEntity") = "Diary" Then
-                        LogEvent(userKey, "Activity", activityKey, "Deleted Conversation", Utilities.OverrideBlank(dr("ProjectKey"), 0, ""), "Conversation deleted Subject: " & LookupUtils.GetActivitySubject(activityKey), sProjectNumber)
+                        LogEvent(userKey, "Activity", activityKey, "Deleted Conversation", Utilities.OverrideBlank(dr("ProjectKey"), 0, ""), "Conversation deleted Subject: " & f.GetActivitySubject(activityKey), sProjectNumber)
                     Else
-                        LogEvent(userKey, "Activity", activityKey, "Deleted Activity", 0, "Activity deleted Subject: " & LookupUtils.GetActivitySubject(activityKey))
+                        LogEvent(userKey, "Activity", activityKey, "Deleted Activity", 0, "Activity deleted Subject: " & f.GetActivitySubject(activityKey))
                     End If
                 End If
 
@@ -1196,7 +1196,7 @@ Public Class Activity
 
         Dim isOnTeam As Boolean = False
         If taskKey > 0 Then
-            isOnTeam = LookupUtils.GetTaskUserHasAssigned(taskKey)
+            isOnTeam = f.GetTaskUserHasAssigned(taskKey)
             If isOnTeam = False Then
                 If sUserType = "task" Then
                     sUserType = "staff"
@@ -1584,7 +1584,7 @@ Public Class Activity
             dtEmailTo.Columns.Add("TimeZoneIndex", GetType(Integer))
             dtEmailTo.Columns.Add("Editable ", GetType(Integer))
             For Each item As Object In aEmails
-                Dim dr As DataRow = LookupUtils.GetUserRow(item("UserKey"))
+                Dim dr As DataRow = f.GetUserRow(item("UserKey"))
                 dtEmailTo.Rows.Add(item("UserKey"), dr("CompanyKey"), 0, item("UserName"), dr("Email"), dr("ClientVendorLogin"), dr("TimeZoneIndex"), 1)
             Next
         Else

@@ -207,7 +207,7 @@ Public Class Meeting
                 packageSetup(data, "", "calBlockOutDays, activityAllwaysCheckOpp, caladdmeetings", "", "calendar", "")
 
                 'This sets up the objects/functions to access conversionWebdav
-                WebDAVUtils.initWebdav(companyKey, userKey, data)
+                WJAPP.Framework.CommonObjects.WebDAVUtils.initWebdav(companyKey, userKey, data)
             End If
 
             If u.OverrideBlank(parms("CalendarKey"), 0, "") <= 0 Then
@@ -1444,7 +1444,7 @@ Public Class Meeting
         If initRequest(request) Then
             Dim settings As ASObject = parms("settings")
             Dim deleteOptions As ASObject = parms("deleteOptions")
-            If Not cal.deleteCalendar(u.OverrideBlank(settings("CMFolderKey")), u.OverrideBlank(settings("IsPublic"), False, ""), , u.OverrideBlank(parms("sendNotifications"), False, ""), u.OverrideBlank(deleteOptions("Opt"), 0, ""), u.OverrideBlank(deleteOptions("MoveFolderKey"), 0, "")) Then
+            If Not cal.deleteCalendar(u.OverrideBlank(settings("CMFolderKey")), u.OverrideBlank(settings("IsPublic"), False, ""), False, u.OverrideBlank(parms("sendNotifications"), False, ""), u.OverrideBlank(deleteOptions("Opt"), 0, ""), u.OverrideBlank(deleteOptions("MoveFolderKey"), 0, "")) Then
                 appendError("Error deleting calendar")
             End If
             Return setResponse()
@@ -1614,13 +1614,13 @@ Public Class Meeting
                 cal.addAppCalendar("tCMFolder", u.OverrideBlank(item("CMFolderKey"), 0, ""), u.OverrideBlank(item("UserKey"), 0, ""), , , , , calList)
             Next
             For Each item As ASObject In addPublic
-                cal.addAppCalendar("tCMFolder", u.OverrideBlank(item("CMFolderKey"), 0, ""), , , , , , calList)
+                cal.addAppCalendar("tCMFolder", u.OverrideBlank(item("CMFolderKey"), 0, ""), 0, , , , , calList)
             Next
             For Each item As ASObject In addResource
-                cal.addAppCalendar("tCalendarResource", u.OverrideBlank(item("CMFolderKey"), 0, "") * -1, , , , , , calList)
+                cal.addAppCalendar("tCalendarResource", u.OverrideBlank(item("CMFolderKey"), 0, "") * -1, 0, , , , , calList)
             Next
             For Each item As ASObject In addPublish
-                cal.addAppCalendar("tPublishCalendar", u.OverrideBlank(item("PublishCalendarKey"), 0, ""), , , , , , calList)
+                cal.addAppCalendar("tPublishCalendar", u.OverrideBlank(item("PublishCalendarKey"), 0, ""), 0, , , , , calList)
             Next
             Return setResponse()
         End If

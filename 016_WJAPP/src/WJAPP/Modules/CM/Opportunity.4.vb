@@ -77,7 +77,7 @@ Partial Public Class Opportunity
         Try
             Dim leadKey As Long = CLng(parms("LeadKey"))
             If Not checkAccess("tLead", leadKey) Then Return setResponseAccessDenied()
-            Dim oCFM As New Framework.CFManager
+            Dim oCFM As New GALTEVIO.Framework.CFManager
             ' Nothing is saved unless every custom field validates; the validation errors are
             ' returned instead.
             If oCFM.validate(parms("CF")) Then

@@ -43,7 +43,7 @@ Partial Public Class Opportunity
 
         'generate the location\timezone based on postal code
         If OverrideBlank(data("init")("session")("w_zipcode")).Length = 0 Then
-            Dim cRow As DataRow = common.GetCompanyRow(companyKey)
+            Dim cRow As DataRow = f.GetCompanyRow(companyKey)
             If OverrideNull(cRow("DPostalCode")).Length > 0 Then
                 data("init")("session")("w_zipcode") = OverrideNull(cRow("DPostalCode"))
                 data("init")("session")("w_location") = OverrideNull(cRow("DCity")) & ", " & OverrideNull(cRow("DState"))
@@ -312,7 +312,7 @@ Partial Public Class Opportunity
         'add cf info
         Dim WJCF As New CFManager
         Dim fieldSetKey As Long = WJCF.getFieldSetKey("Lead", companyKey)
-        Dim userTimezoneIndex As Long = common.GetTimeZoneIndex(userKey)
+        Dim userTimezoneIndex As Long = f.GetTimeZoneIndex(userKey)
 
         Dim oppRow As ASObject = New ASObject
         oppRow = getASObjectFromDataRow(me1.Tables(0))
@@ -331,7 +331,7 @@ Partial Public Class Opportunity
         db.AddParameter("@ActiveOnly", 1)
         Dim statuses As DataView = db.ExecuteDataView(CommandType.StoredProcedure, "sptProjectStatusGetList")
         Dim defaultProjectStatus As DataRowView = Nothing
-        For Each s In statuses
+        For Each s As DataRowView In statuses
             If (OverrideBlank(s("IsDefault"), 0, "") > 0) Then
                 defaultProjectStatus = s
                 Exit For

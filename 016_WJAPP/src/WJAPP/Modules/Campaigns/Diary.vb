@@ -113,7 +113,7 @@ Public Class Diary
 
     For Each row As DataRow In dt.Rows
       Dim dtAttachments As New DataTable
-      dtAttachments = ActivityCore.getAttachments(row("EntityKey"), Me.companyKey, Me.userKey, "tActivity", True)
+      dtAttachments = WJAPP.Framework.CommonObjects.ActivityCore.getAttachments(row("EntityKey"), Me.companyKey, Me.userKey, "tActivity", True)
 
       For Each item In dtAttachments.Rows
         If dtAttachmentsLatestOnly Is Nothing Then
@@ -344,7 +344,7 @@ Public Class Diary
       Dim nedActivityKey As Long = d.ReturnValue
       response("ActivityKey") = nedActivityKey
 
-      ActivityCore.diaryUpdatedRTN(companyKey, userKey, nedActivityKey, "tCampaign", campaignKey, False)
+      WJAPP.Framework.CommonObjects.ActivityCore.diaryUpdatedRTN(companyKey, userKey, nedActivityKey, "tCampaign", campaignKey, False)
       ' ================================== _ Add event Log entry _================================
       If u.OverrideBlank(thisActivity("ActivityKey"), 0, "") = 0 Then
         fn.LogEvent(userKey, ACTIVITY_ENTITY_ACTIVITY, nedActivityKey, "Activity Added", projectKey, "Conversation " & u.OverrideBlank(thisActivity("Subject")) & " was added", u.OverrideBlank(drCampaign("CampaignID"), ""), "", campaignKey)
@@ -588,7 +588,7 @@ Public Class Diary
 
     response("ActivityKey") = activityKey
     ' ================================== _ Add Diary event Log entry _================================
-    ActivityCore.diaryUpdatedRTN(companyKey, userKey, activityKey, "tCampaign", campaignKey, False)
+    WJAPP.Framework.CommonObjects.ActivityCore.diaryUpdatedRTN(companyKey, userKey, activityKey, "tCampaign", campaignKey, False)
     '================================== _ end Add Diary event Log entry _================================
 
     Return setResponse()

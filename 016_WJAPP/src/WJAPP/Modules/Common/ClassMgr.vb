@@ -607,6 +607,21 @@ Namespace WJAPP.Modules.Common
         End Sub
     End Class
 
+    ' Defaults TaskMgr's task fields start from: constraint 0 is "As Soon As Possible" (no date
+    ' constraint, Schedule's constraint codes), status 1 is the status a blank TaskStatus is saved as,
+    ' and budget tracking 0 is off.
+    Public Enum appointmentConstraints
+        none = 0
+    End Enum
+
+    Public Enum taskStatuses
+        placeholder = 1
+    End Enum
+
+    Public Enum trackBudgetTypes
+        none = 0
+    End Enum
+
     Public Class TaskMgr
 
         Public Class Predecessor

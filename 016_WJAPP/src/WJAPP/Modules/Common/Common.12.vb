@@ -38,7 +38,7 @@ Namespace WJAPP.Modules.Common
 			End If
 
 			' Verify user is an Administrator
-			Dim userRow As DataRow = GALTEVIO.Framework.VivaServices.Instance.GetUserRow(userKey)
+			Dim userRow As DataRow = f.GetUserRow(userKey)
 
 			' A user key with no user row is denied rather than treated as non-admin.
 			If userRow Is Nothing Then
@@ -51,7 +51,7 @@ Namespace WJAPP.Modules.Common
 			End If
 
 			Dim webDav As ASObject = New ASObject()
-			Dim webDAVOptions As GALTEVIO.Framework.WebDAVServerOptions = GALTEVIO.Framework.VivaServices.Instance.GetWebDAVServerOptions(companyKey)
+			Dim webDAVOptions As GALTEVIO.Framework.WebDAVServerOptions = f.GetWebDAVServerOptions(companyKey)
 			With webDAVOptions
 				Select Case .type
 					Case ServerType.WorkamajigDocuBase
@@ -109,9 +109,9 @@ Namespace WJAPP.Modules.Common
 
 			' OS/Server info
 			Dim windowsInfo As New ASObject
-			windowsInfo("OSFullName") = My.Computer.Info.OSFullName.ToString
-			windowsInfo("OSVersion") = My.Computer.Info.OSVersion.ToString
-			windowsInfo("OSPlatform") = My.Computer.Info.OSPlatform.ToString
+			windowsInfo("OSFullName") = My.MyWebExtension.Computer.Info.OSFullName.ToString
+			windowsInfo("OSVersion") = My.MyWebExtension.Computer.Info.OSVersion.ToString
+			windowsInfo("OSPlatform") = My.MyWebExtension.Computer.Info.OSPlatform.ToString
 			' GetVersionInfo throws if InetMgr.exe is not under the system directory.
 			windowsInfo("IISVersion") = FileVersionInfo.GetVersionInfo(Environment.SystemDirectory & "\inetsrv\InetMgr.exe").ProductVersion.ToString
 			data("windowsInfo") = windowsInfo

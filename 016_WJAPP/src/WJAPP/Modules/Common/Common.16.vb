@@ -80,13 +80,13 @@ Partial Public Class Common
                 approvalClassData("ActionDescription") = "Reviewing"
 
                 If IsDate(OverrideNull(approvalClassData("DueDate"))) Then
-                    approvalClassData("OriginalDueDate") = ToLocalTime(CDate(approvalClassData("DueDate")), CInt(timeZoneIndex), -1, #1/1/1900#, False)
-                    approvalClassData("DueDate") = ToLocalTime(CDate(approvalClassData("DueDate")), CInt(timeZoneIndex), -1, #1/1/1900#, False)
+                    approvalClassData("OriginalDueDate") = u.ToLocalTime(CDate(approvalClassData("DueDate")), CInt(timeZoneIndex), -1, #1/1/1900#, False)
+                    approvalClassData("DueDate") = u.ToLocalTime(CDate(approvalClassData("DueDate")), CInt(timeZoneIndex), -1, #1/1/1900#, False)
                 End If
 
                 If OverrideBlank(approvalClassData("NextReminder")).length > 0 Then
-                    approvalClassData("OriginalNextReminder") = ToLocalTime(CDate(approvalClassData("NextReminder")), CInt(timeZoneIndex), -1, #1/1/1900#, False)
-                    approvalClassData("NextReminder") = ToLocalTime(CDate(approvalClassData("NextReminder")), CInt(timeZoneIndex), -1, #1/1/1900#, False)
+                    approvalClassData("OriginalNextReminder") = u.ToLocalTime(CDate(approvalClassData("NextReminder")), CInt(timeZoneIndex), -1, #1/1/1900#, False)
+                    approvalClassData("NextReminder") = u.ToLocalTime(CDate(approvalClassData("NextReminder")), CInt(timeZoneIndex), -1, #1/1/1900#, False)
                 End If
 
                 returnApprovers.Add(approvalClassData)

@@ -349,7 +349,7 @@ Namespace WJAPP.Modules.Common
             db.RemoveParameters()
             db.ExecNonQuery(CommandType.Text, sSql)
 
-            For Each rate In revalueRates
+            For Each rate As Object In revalueRates
                 Dim previousRate As Double = OverrideBlank(rate("PreviousRate"), 1.0, "", 7)
                 Dim currentRate As Double = OverrideBlank(rate("CurrentRate"), 1.0, "", 7)
                 Dim currencyID As String = OverrideBlank(rate("CurrencyID"), "")
@@ -421,6 +421,19 @@ Namespace WJAPP.Modules.Common
 
             Return setResponse()
         End Function
+
+        ' Stores a "test" API notification for the user (the API shows it as "Test Notification"), through
+        ' the procedure Utilities.publishAPINotificationEvent stores notifications with; a test has no entity.
+        Private Sub apiNotificationTest(ByVal companyKey As Long, ByVal userKey As Long)
+            db.RemoveParameters(False)
+            db.AddParameter("@CompanyKey", companyKey, 0, 0)
+            db.AddParameter("@UserKey", userKey, 0, 0)
+            db.AddParameter("@LoggedUserKey", userKey, 0, 0)
+            db.AddParameter("@NotificationType", "test", 0, 0)
+            db.AddParameter("@NotificationTypeNumber", 0, 0, 0)
+            db.AddParameter("@EntityKey", 0, 0, 0)
+            db.ExecNonQuery("sptAPINotificationUpdate")
+        End Sub
 
         Public Function clearBlockout(ByVal request As ASObject) As ASObject
             If Not initRequest(request) Then Return response

@@ -103,7 +103,7 @@ Namespace WJAPP.Modules.Common
                         mergeToContactBasicObj = getASObjectFromFirstRow(CMObj1, "tContact", False)
 
                         ' Set the contacts username for history log
-                        FromEmail = util.GetUserName(newUserKey)
+                        FromEmail = f.GetUserName(newUserKey)
 
                         '*** Replace Custom fields on the MergeToContactBasic Object for history              
                         Dim tc As New ASObject
@@ -148,7 +148,7 @@ Namespace WJAPP.Modules.Common
                             ' If no Error Object was created add merge objects to arrayList
                             userKeys.Add(fromUserKey & "|" & dsMerge(rs)("RowOrder"))
                             'Set UserName of user being deleted for admin log table
-                            userNames(fromUserKey) = util.GetUserName(fromUserKey)
+                            userNames(fromUserKey) = f.GetUserName(fromUserKey)
 
                             ' Each merge-from contact is merged into the same target object. The
                             ' target is written once, after all rows of the group.

@@ -215,7 +215,7 @@ Partial Public Class Common
                 dba.RemoveParameters()
                 dba.AddParameter("@CampaignKey", entityKey)
                 Dim rs As DataSet = dba.ExecuteDataset("sptCampaignGetDetail")
-                data("projectList") = LookupUtils.packageLookupList(rs.Tables(3), "DisplayName", "ProjectKey", , , , , , 0, "All", , , True, , "Campaign: " + OverrideBlank(data("header")("CampaignFullName")))
+                data("projectList") = WJAPP.Framework.LookupUtils.packageLookupList(rs.Tables(3), "DisplayName", "ProjectKey", , , , , , 0, "All", , , True, , "Campaign: " + OverrideBlank(data("header")("CampaignFullName")))
                 pkname = "@CampaignKey"
         End Select
         Dim errorTryingToFixingIt As Boolean = False

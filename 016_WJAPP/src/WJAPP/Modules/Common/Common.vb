@@ -214,6 +214,16 @@ Namespace WJAPP.Modules.Common
             Return setResponse()
         End Function
 
+        ' The company's employees as "employeeList", loaded as loadHandOff loads them.
+        Private Sub addEmployeeList()
+            d.RemoveParameters(False)
+            d.AddParameter("@List", "tUser")
+            d.AddParameter("@CheckTime", DBNull.Value)
+            d.AddParameter("@CompanyKey", companyKey)
+            d.AddParameter("@UserKey", userKey)
+            addTable(d.ExecuteDataTable("spInitLoad"), "employeeList", "")
+        End Sub
+
         Public Function loadHandOff(ByVal request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
 
@@ -235,7 +245,7 @@ Namespace WJAPP.Modules.Common
                 End If
             End If
 
-            Dim periodStart As DateTime = u.DateAdd(DateInterval.Day, 0 - firstOfWeek, today)
+            Dim periodStart As DateTime = DateAdd(DateInterval.Day, 0 - firstOfWeek, today)
             d.RemoveParameters(False)
             d.AddParameter("@TaskUserKey", u.OverrideBlank(parms("taskUserKey"), 0, ""))
             Dim assignment As ASObject = getASObjectFromDataRow(d.ExecuteDataRow("sptTaskUserGetHandOff"))
@@ -252,7 +262,7 @@ Namespace WJAPP.Modules.Common
                         firstOfWeek = 6
                     End If
                 End If
-                periodStart = u.DateAdd(DateInterval.Day, 0 - firstOfWeek, planStart)
+                periodStart = DateAdd(DateInterval.Day, 0 - firstOfWeek, planStart)
             End If
 
             d.RemoveParameters(False)
@@ -280,7 +290,7 @@ Namespace WJAPP.Modules.Common
                     Throw New Exception("Application parameter not set")
                 End If
 
-                Dim thisTUH = New GALTEVIO.Framework.TaskUserHour(application, companyKey, userKey, "", u.IIf(parms("blockoutDays") Is Nothing, parms("tempBlockoutDays"), parms("blockoutDays")))
+                Dim thisTUH = New GALTEVIO.Framework.TaskUserHour(application, companyKey, userKey, "", IIf(parms("blockoutDays") Is Nothing, parms("tempBlockoutDays"), parms("blockoutDays")))
                 data("formattedBlockoutDays") = thisTUH.blockoutDays
                 Dim tomorrow As Date = GALTEVIO.Framework.TaskUserHour.getCompanyToday(companyKey)
                 For Each assignmentHash As ASObject In assignmentArray

@@ -304,7 +304,7 @@ Namespace WJAPP.Modules.Common
                 db.AddParameter("@SendNotification", 0L)
                 db.ExecNonQuery("sptActivityUpdateSendNotification")
             Else
-                Notifications.sendEmailNotification(companyKey, userKey, timeZoneIndex, activityEntity, activityKey)
+                BusinessObjects.Notifications.sendEmailNotification(companyKey, userKey, timeZoneIndex, activityEntity, activityKey)
             End If
 
             LogEvent(userKey, "Activity", activityKey, "Conversation Added", projectKey, "Conversation " & subject & " was added")
@@ -493,7 +493,7 @@ Namespace WJAPP.Modules.Common
             db.AddParameter("@ActivityKey", replyKey)
             db.AddParameter("@SendNotification", sendNotification)
             db.ExecNonQuery("sptActivityUpdateSendNotification")
-            If sendNotification > 0 Then Notifications.sendEmailNotification(companyKey, userKey, timeZoneIndex, activityEntity, replyKey)
+            If sendNotification > 0 Then BusinessObjects.Notifications.sendEmailNotification(companyKey, userKey, timeZoneIndex, activityEntity, replyKey)
 
             LogEvent(userKey, "Activity", replyKey, "Conversation Reply Added", projectKey, "Conversation Reply was added to conversation " & u.OverrideBlank(parentRow("Subject")), u.OverrideBlank(parentRow("ProjectNumber"), ""))
             If sendNotification > 0 Then sendReplyNotification(replyKey, parentActivityKey, activityEntity, projectKey)
@@ -525,7 +525,7 @@ Namespace WJAPP.Modules.Common
             db.AddParameter("@SendNotification", 1L)
             db.ExecNonQuery("sptActivityUpdateSendNotification")
 
-            Notifications.sendEmailNotification(companyKey, userKey, timeZoneIndex, entity, activityKey)
+            BusinessObjects.Notifications.sendEmailNotification(companyKey, userKey, timeZoneIndex, entity, activityKey)
             sendReplyNotification(activityKey, parentActivityKey, entity, projectKey)
 
             Return setResponse()

@@ -19,11 +19,11 @@ Public Class GLToday
         If initRequest(request, True) Then
             d.RemoveParameters()
             d.AddParameter("@List", "tGLCompany")
-            d.AddParameter("@CheckTime")
+            d.AddParameter("@CheckTime", DBNull.Value)
             d.AddParameter("@CompanyKey", companyKey)
             d.AddParameter("@UserKey", userKey)
             'Convert the action date to the users time zone.
-            data("glCompanies") = GALTEVIO.Framework.u.TableToLocalTime(d.ExecuteDataTable("spInitLoad"), "ActionDate", timeZoneIndex)
+            data("glCompanies") = TableToLocalTime(d.ExecuteDataTable("spInitLoad"), "ActionDate", timeZoneIndex)
 
             Dim pref As DataRow = f.GetPreferenceRow(companyKey)
             Dim msg As Object
@@ -32,7 +32,7 @@ Public Class GLToday
 
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", companyKey)
-            data("preference") = GALTEVIO.Framework.u.ASObjectToLocalTime(d.ExecuteASObject("sptPreferenceGetGLOptionsApp"), "ActionDate", timeZoneIndex)
+            data("preference") = ASObjectToLocalTime(d.ExecuteASObject("sptPreferenceGetGLOptionsApp"), "ActionDate", timeZoneIndex)
             Return response
         Else
             Return response
@@ -80,8 +80,8 @@ Public Class GLToday
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", companyKey)
             d.AddParameter("@GLCompanyKey", -1)
-            d.AddParameter("@CurrencyID")
-            d.AddParameter("@AsOfDate")
+            d.AddParameter("@CurrencyID", DBNull.Value)
+            d.AddParameter("@AsOfDate", DBNull.Value)
             data.Add("currencyRates", d.ExecuteDataTable("sptCurrencyGetLastRatesAllCurrencies"))
 
 
@@ -295,7 +295,7 @@ Public Class GLToday
                                   Optional ByVal currentUserOnly As Boolean = False) As DataTable
 
         ' Calculate UTC difference
-        Dim dr As DataRow = s.GetUserRow(userKey)
+        Dim dr As DataRow = f.GetUserRow(userKey)
         Dim ts As TimeSpan = getTimeZoneOffset(currentDate, dr("TimeZone"))
 
         Dim currentUser As Long
@@ -318,8 +318,8 @@ Public Class GLToday
         dt = d.ExecuteDataTable("sptActionLogGetList")
 
         ' Clean up data before returning table
-        GALTEVIO.Framework.u.TableToLocalTime(dt, "ActionDate", dr("TimeZone"))
-        GALTEVIO.Framework.u.ActivityToConversation(dt, "EntitySubject")
+        TableToLocalTime(dt, "ActionDate", dr("TimeZone"))
+        ActivityToConversation(dt, "EntitySubject")
         SpecifyClientVendorInvoice(dt, "EntitySubject")
 
         Return dt
@@ -329,9 +329,9 @@ Public Class GLToday
     Sub SpecifyClientVendorInvoice(ByRef dt As DataTable, ByVal commentField As String)
         Dim entType, comm, t As String
         For Each row As DataRow In dt.Rows
-            entType = GALTEVIO.Framework.u.OverrideNull(row("Entity"), "")
+            entType = OverrideNull(row("Entity"), "")
             If row.Table.Columns.Contains(commentField) Then
-                comm = GALTEVIO.Framework.u.OverrideNull(row(commentField), "")
+                comm = OverrideNull(row(commentField), "")
             Else
                 comm = ""
             End If
@@ -532,7 +532,7 @@ Public Class GLToday
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", companyKey)
             d.AddParameter("@GLCompanyKey", -1)
-            d.AddParameter("@CurrencyID")
+            d.AddParameter("@CurrencyID", DBNull.Value)
             d.AddParameter("@AsOfDate", balanceDate)
             data.Add("currencyRates", d.ExecuteDataTable("sptCurrencyGetLastRatesAllCurrencies"))
             Return setResponse()
@@ -584,7 +584,7 @@ Public Class GLToday
             d.AddParameter("@CompanyKey", companyKey)
             d.AddParameter("@UserKey", userKey)
             d.AddParameter("@AcctType", AccountType)
-            d.AddParameter("@GLAccountKey")
+            d.AddParameter("@GLAccountKey", DBNull.Value)
             d.AddParameter("@EndDate", CurrDate)
             d.AddParameter("@GLCompanyKey", -1)
             d.AddParameter("@TodayPage", 1)
@@ -618,7 +618,7 @@ Public Class GLToday
                 d.AddParameter("@CompanyKey", companyKey)
                 d.AddParameter("@UserKey", userKey)
                 d.AddParameter("@AcctType", AccountType)
-                d.AddParameter("@GLAccountKey")
+                d.AddParameter("@GLAccountKey", DBNull.Value)
                 d.AddParameter("@EndDate", CurrDate)
                 d.AddParameter("@GLCompanyKey", -1)
                 d.AddParameter("@TodayPage", 1)

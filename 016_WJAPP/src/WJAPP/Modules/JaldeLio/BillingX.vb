@@ -850,7 +850,7 @@ Namespace WJAPP.Modules.JaldeLio
       Dim date3 As Date
       Dim sHTTPPrefix As String
       Dim sPort As String
-      Dim oTools As Tools
+      Dim oTools As ToolsX
       Dim oRet As ASObject
 
       If Not initRequest(request) Then Return response
@@ -893,7 +893,7 @@ Namespace WJAPP.Modules.JaldeLio
       oParms.Item("Date2") = sDate2
 
       Try
-        oTools = New Tools
+        oTools = New ToolsX
         oRet = oTools.callServer(invoice, "GetActivations", oParms)
 
         If oRet Is Nothing Then

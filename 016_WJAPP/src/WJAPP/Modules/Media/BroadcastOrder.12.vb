@@ -18,7 +18,7 @@ Partial Public Class BroadcastOrder
     Public Function getContactList(ByVal request As ASObject) As ASObject
         If Not initRequest(request, True) Then Return response
         Dim VendorKey As Long = u.OverrideBlank(parms("vendorKey"), 0, "")
-        If Not checkAccess(tables.tCompany.TABLE_NAME, VendorKey) Then Return setResponseAccessDenied()
+        If Not checkAccess("tCompany", VendorKey) Then Return setResponseAccessDenied()
         Dim bc As ASObject
         Dim bcReq = New RemoteObjectRequest(companyKey, userKey)
         Dim lu = New Lookup
@@ -34,7 +34,7 @@ Partial Public Class BroadcastOrder
     Public Function deleteRecipient(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim POKey As Long = u.OverrideBlank(parms("purchaseOrderKey"), 0, "")
-        If Not checkAccess(tables.tPurchaseOrder.TABLE_NAME, POKey) Then Return setResponseAccessDenied()
+        If Not checkAccess("tPurchaseOrder", POKey) Then Return setResponseAccessDenied()
         Dim recipientUserKey As Long = u.OverrideBlank(parms("userKey"), 0, "")
         Dim sqlStr As String
         sqlStr = "delete tPurchaseOrderUser where PurchaseOrderKey = " & POKey & " and UserKey = " & recipientUserKey
@@ -58,7 +58,7 @@ Partial Public Class BroadcastOrder
     Public Function linkRecipients(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim POKey As Long = u.OverrideBlank(parms("purchaseOrderKey"), 0, "")
-        If Not checkAccess(tables.tPurchaseOrder.TABLE_NAME, POKey) Then Return setResponseAccessDenied()
+        If Not checkAccess("tPurchaseOrder", POKey) Then Return setResponseAccessDenied()
         Dim selectedKeys As String = u.OverrideBlank(parms("selectedKeys"), "")
         Dim arr() As String = Split(selectedKeys, "|")
         Dim recipientUserKey As Long

@@ -203,7 +203,7 @@ Partial Public Class BroadcastOrder
         adjNumber = u.OverrideNull(oldRow("AdjustmentNumber"), "")
         projKey = u.OverrideNull(oldRow("ProjectKey"), 0)
         orderDate = u.OverrideNull(oldRow("DetailOrderDate"), "")
-        orderDate = u.FormatDate(orderDate, , FormatDateType.ShortDate)
+        orderDate = u.FormatDate(orderDate, , FormatDateTypes.Date)
 
         oldUnitCost = u.OverrideNull(oldRow("UnitCost"), 0, 4)
         ' The Markup column is logged under the label "Commission".

@@ -158,7 +158,7 @@ Namespace WJAPP.Modules.Media
 
             d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, , u.OverrideBlank(parms("PurchaseOrderKey"), 0L))
             d.AddParameter("@POKind", SqlDbType.Int, , u.OverrideBlank(parms("POKind"), 0L))
-            d.AddParameter("@BilledOnVendorInvoices", SqlDbType.Int, , 1)
+            d.AddParameter("@BilledOnVendorInvoices", SqlDbType.Int, 0, 1)
 
             dt = d.ExecuteDataTable(CommandType.StoredProcedure, "sptPurchaseOrderGetInvoiceList")
 

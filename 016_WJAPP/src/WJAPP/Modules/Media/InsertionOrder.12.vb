@@ -352,7 +352,7 @@ Namespace WJAPP.Modules.Media
         ''' </summary>
         Public Function validateData(ByRef validation As Validation) As Boolean Implements IValidation.validateData
             With CType(validation, Validation)
-                Dim drTmp As DataRow = GALTEVIO.BusinessRules.GetPreferenceRow(.companyKey)
+                Dim drTmp As DataRow = f.GetPreferenceRow(.companyKey)
                 If validation.fieldScope = 1 Then ' header level
                     ' Every imported header is stamped as an insertion order.
                     validation.setFieldValue("POKind", OverrideBlank(WJAPP.Modules.Purchasing.PurchaseOrder.POKind.InsertionOrder, 0))

@@ -24,7 +24,7 @@ Namespace WJAPP.Modules.Media
                 logged = "Insertion Order " & vo("PurchaseOrderNumber") & " was updated"
             End If
             ' A missing project key is logged as 0 and a missing vendor as an empty string.
-            Dim ld1 As Long = f.LogEvent(userKey, "Insertion Order", PurchaseOrderKey, "Updated", u.OverrideBlank(vo("ProjectKey"), 0L, ""), logged, u.OverrideBlank(vo("PurchaseOrderNumber")), u.OverrideBlank(vo("VendorID"), ""), 0L)
+            f.LogEvent(userKey, "Insertion Order", PurchaseOrderKey, "Updated", u.OverrideBlank(vo("ProjectKey"), 0L, ""), logged, u.OverrideBlank(vo("PurchaseOrderNumber")), u.OverrideBlank(vo("VendorID"), ""), 0L)
             Return setResponse()
         End Function
 

@@ -423,6 +423,11 @@ Namespace WJAPP.Modules.Media
 
         End Function
 
+        ' The order line status that lets a line be prebilled (4, approved, as BroadcastOrder's prebill checks).
+        Private Enum PurchaseOrderDetailStatus
+            OKToInvoice = 4
+        End Enum
+
         ''' <summary>
         ''' prebillLine
         ''' </summary>

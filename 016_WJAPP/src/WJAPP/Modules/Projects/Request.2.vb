@@ -14,8 +14,8 @@ Partial Public Class Request
     Implements IValidation
 
     Public Function getSubjectV2(ByVal requestKey As Long, ByVal action As String, ByVal approval As GALTEVIO.Framework.Common.ApprovalProcessV2,
-                               ByVal hasCustomization As Boolean, ByVal requestedBy As String,
-                               ByVal actionType As Long) As String
+                               Optional ByVal hasCustomization As Boolean = False, Optional ByVal requestedBy As String = "",
+                               Optional ByVal actionType As Long = 1) As String
         Dim requestRow As DataRow
         Dim subject As String = ""
         Dim status As String = ""

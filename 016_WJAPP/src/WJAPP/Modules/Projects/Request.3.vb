@@ -28,7 +28,7 @@ Namespace WJAPP.Modules.Projects
             DAL.BeginTransaction()
             Try
 
-                rFromProjectRecord = GetRequestRec(iFromRequestKey)
+                rFromProjectRecord = GetProjectRequestRow(iFromRequestKey)
                 rRequestDef = GetRequestDefInfo(rFromProjectRecord("RequestDefKey")).Rows(0)
 
 

@@ -116,7 +116,7 @@ Partial Public Class Request
                 Dim itemKey As Long = arrKeys.GetValue(i)
 
 
-                For Each f In cfFields
+                For Each f As Object In cfFields
                     field = "change" & f("FieldDefKey").ToString
                     If options(field) = 1 Then
                         Dim myCFManager As New GALTEVIO.Framework.CFManager

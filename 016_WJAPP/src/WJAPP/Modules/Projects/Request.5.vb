@@ -140,7 +140,9 @@ Partial Public Class Request
         aprc.SubjectSuffix = " for your review and approval"
         aprc.SubjectNotifySuffix = "has been reviewed and approved"
         aprc.CustomEmailSubject = OverrideBlank(r.Item("SendForApprovalEmailSubject"), "").ToString.Replace("@@REQUESTNUMBER@@", s)
-        aprc.Approve(approval_key, assignedUserKey, action, remark, "Project Request", , rightsObj)
+        Dim userSession As New GALTEVIO.Framework.DBSession()
+        userSession.Load("user", userKey)
+        aprc.Approve(approval_key, assignedUserKey, action, remark, "Project Request", userSession, rightsObj)
         Dim logMessage As String = ""
         If action = 1 Then
             'approved..

@@ -90,7 +90,7 @@ Partial Public Class Request
         requestUpdatedRTN(requestKey)
 
         ''' Notification 
-        Common.notificationApprovalStatusUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.ProjectRequest, requestKey, "approved", False)
+        notificationApprovalStatusUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.ProjectRequest, requestKey, "approved", False)
         If moveStatus = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.Complete Then
             isLastApproval = True
             notificationSubject = getSubjectV2(requestKey, "complete", process)
@@ -265,7 +265,7 @@ Partial Public Class Request
         moveStatus = process.Approve(requestKey, GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Reject, comments, rejectSubject, approverUserKey, approverUserKey, f.GetUserName(approverUserKey), 0, "ProjectRequest")
 
         ''' Notification
-        Common.notificationApprovalStatusUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.ProjectRequest, requestKey, "rejected", False)
+        notificationApprovalStatusUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.ProjectRequest, requestKey, "rejected", False)
         process.NotifyNotifyUsers("ProjectRequest", requestKey, "reject", userSession, comments, rejectSubject)
 
         If process.CurrentStep.Item("EnableRouting") = 1 And u.OverrideNull(process.CurrentStep.Item("AllApprove"), 0) = 1 Then
@@ -444,7 +444,7 @@ Partial Public Class Request
             Else
                 f.LogEvent(companyKey, userKey, "Project Request", requestKey, "Project Request Deleted", 0, "This project request was deleted.", CStr(requestRow.Item("RequestID")))
                 requestUpdatedRTN(requestKey, True)
-                Common.notificationApprovalStatusUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.ProjectRequest, requestKey, "deleted", True)
+                notificationApprovalStatusUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.ProjectRequest, requestKey, "deleted", True)
             End If
 
         End If

@@ -30,28 +30,28 @@ Namespace WJAPP.Modules.Projects
 
             'Create Round
             d.RemoveParameters()
-            d.AddParameter("@CompanyKey", Data.SqlDbType.Int, 16, u.DBValue(companyKey))
-            d.AddParameter("@Entity", Data.SqlDbType.VarChar, 50, "tReviewRound")
+            d.AddParameter("@CompanyKey", System.Data.SqlDbType.Int, 16, u.DBValue(companyKey))
+            d.AddParameter("@Entity", System.Data.SqlDbType.VarChar, 50, "tReviewRound")
             ' The round is keyed to the entity whose key is already in the response. A blank key
             ' is sent as 0.
-            d.AddParameter("@EntityKey", Data.SqlDbType.Int, 16, u.OverrideBlank(response("key"), 0L, ""))
+            d.AddParameter("@EntityKey", System.Data.SqlDbType.Int, 16, u.OverrideBlank(response("key"), 0L, ""))
             d.AddParameter("@Subject", u.OverrideBlank(item("Subject")))
-            d.AddParameter("@Action", Data.SqlDbType.SmallInt, 16, 0)
+            d.AddParameter("@Action", System.Data.SqlDbType.SmallInt, 16, 0)
             d.AddParameter("@Instructions", u.OverrideBlank(item("Instructions")))
-            d.AddParameter("@EnableRouting", Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("EnableRouting"), 0L, ""))
-            d.AddParameter("@AllApprove", Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("AllApprove"), 0L, ""))
-            d.AddParameter("@DaysToApprove", Data.SqlDbType.Int, 16, u.OverrideBlank(item("DaysToApprove"), 0L, ""))
-            d.AddParameter("@Internal", Data.SqlDbType.Int, 16, u.OverrideBlank(item("Internal"), 0L, ""))
-            d.AddParameter("@Pause", Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("Pause"), 0L, ""))
-            d.AddParameter("@LoginRequired", Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("LoginRequired"), 0L, ""))
-            d.AddParameter("@SendReminder", Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("SendReminder"), 0L, ""))
-            d.AddParameter("@DueDate", Data.SqlDbType.DateTime, u.DBValue(item("DueDate")))
-            d.AddParameter("@ReminderType", Data.SqlDbType.TinyInt, u.OverrideBlank(item("ReminderType"), 0L, ""))
-            d.AddParameter("@ReminderInterval", Data.SqlDbType.Int, u.OverrideBlank(item("ReminderInterval"), 0L, ""))
-            d.AddParameter("@TimeZoneIndex", Data.SqlDbType.Int, u.OverrideBlank(item("TimeZoneIndex"), 0L, ""))
-            d.AddParameter("@AlwaysContinueToNext", Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("AlwaysContinueToNext"), 0L, ""))
+            d.AddParameter("@EnableRouting", System.Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("EnableRouting"), 0L, ""))
+            d.AddParameter("@AllApprove", System.Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("AllApprove"), 0L, ""))
+            d.AddParameter("@DaysToApprove", System.Data.SqlDbType.Int, 16, u.OverrideBlank(item("DaysToApprove"), 0L, ""))
+            d.AddParameter("@Internal", System.Data.SqlDbType.Int, 16, u.OverrideBlank(item("Internal"), 0L, ""))
+            d.AddParameter("@Pause", System.Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("Pause"), 0L, ""))
+            d.AddParameter("@LoginRequired", System.Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("LoginRequired"), 0L, ""))
+            d.AddParameter("@SendReminder", System.Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("SendReminder"), 0L, ""))
+            d.AddParameter("@DueDate", System.Data.SqlDbType.DateTime, u.DBValue(item("DueDate")))
+            d.AddParameter("@ReminderType", System.Data.SqlDbType.TinyInt, u.OverrideBlank(item("ReminderType"), 0L, ""))
+            d.AddParameter("@ReminderInterval", System.Data.SqlDbType.Int, u.OverrideBlank(item("ReminderInterval"), 0L, ""))
+            d.AddParameter("@TimeZoneIndex", System.Data.SqlDbType.Int, u.OverrideBlank(item("TimeZoneIndex"), 0L, ""))
+            d.AddParameter("@AlwaysContinueToNext", System.Data.SqlDbType.TinyInt, 16, u.OverrideBlank(item("AlwaysContinueToNext"), 0L, ""))
             ' Receives the new round key. It is read only after the insert succeeds.
-            d.AddParameter("@oIdentity", Data.SqlDbType.Int, Data.ParameterDirection.Output)
+            d.AddParameter("@oIdentity", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Output)
 
             d.ExecNonQuery("sptApprovalStepInsert")
 
@@ -78,9 +78,9 @@ Namespace WJAPP.Modules.Projects
                     ' Default reviewers are used only when both lists are missing. An empty array
                     ' counts as given, so then nobody is assigned.
                     d.RemoveParameters()
-                    d.AddParameter("@ApprovalStepKey", Data.SqlDbType.Int, 16, oReturn)
-                    d.AddParameter("@Internal", Data.SqlDbType.TinyInt, u.OverrideBlank(item("Internal"), 0L, ""))
-                    d.AddParameter("@EnableRouting", Data.SqlDbType.Int, 16, getActiveUserFlag(CInt(u.OverrideBlank(item("EnableRouting")))))
+                    d.AddParameter("@ApprovalStepKey", System.Data.SqlDbType.Int, 16, oReturn)
+                    d.AddParameter("@Internal", System.Data.SqlDbType.TinyInt, u.OverrideBlank(item("Internal"), 0L, ""))
+                    d.AddParameter("@EnableRouting", System.Data.SqlDbType.Int, 16, getActiveUserFlag(CInt(u.OverrideBlank(item("EnableRouting")))))
                     d.AddParameter("@ActiveOnly", 1L)
 
                     d.ExecNonQuery("sptApprovalStepUserDefaultsInsert")
@@ -95,12 +95,12 @@ Namespace WJAPP.Modules.Projects
                         For Each oUser As ASObject In oApprovalUsers
 
                             d.RemoveParameters()
-                            d.AddParameter("@ApprovalStepKey", Data.SqlDbType.Int, 16, oReturn)
-                            d.AddParameter("@AssignedUserKey", Data.SqlDbType.Int, 16, u.DBValue(oUser.Item("AssignedUserKey")))
-                            d.AddParameter("@DisplayOrder", Data.SqlDbType.Int, 16, u.DBValue(oUser.Item("DisplayOrder")))
+                            d.AddParameter("@ApprovalStepKey", System.Data.SqlDbType.Int, 16, oReturn)
+                            d.AddParameter("@AssignedUserKey", System.Data.SqlDbType.Int, 16, u.DBValue(oUser.Item("AssignedUserKey")))
+                            d.AddParameter("@DisplayOrder", System.Data.SqlDbType.Int, 16, u.DBValue(oUser.Item("DisplayOrder")))
                             ' Each chosen approver starts with ActiveUser 0, whatever the routing
                             ' setting.
-                            d.AddParameter("@ActiveUser", Data.SqlDbType.Int, 16, 0)
+                            d.AddParameter("@ActiveUser", System.Data.SqlDbType.Int, 16, 0)
 
                             d.ExecNonQuery("sptApprovalStepUserInsert")
 
@@ -119,8 +119,8 @@ Namespace WJAPP.Modules.Projects
                         For Each oUser As ASObject In oNotifyUsers
 
                             d.RemoveParameters()
-                            d.AddParameter("@ApprovalStepKey", Data.SqlDbType.Int, 16, oReturn)
-                            d.AddParameter("@AssignedUserKey", Data.SqlDbType.Int, 16, u.DBValue(oUser.Item("AssignedUserKey")))
+                            d.AddParameter("@ApprovalStepKey", System.Data.SqlDbType.Int, 16, oReturn)
+                            d.AddParameter("@AssignedUserKey", System.Data.SqlDbType.Int, 16, u.DBValue(oUser.Item("AssignedUserKey")))
 
                             d.ExecNonQuery("sptApprovalStepNotifyInsert")
 

@@ -131,10 +131,10 @@ Partial Public Class Round
         Dim isURL As Boolean
 
         'Get WebDAV settings
-        Dim projectRow As DataRow = api.GetProjectRow(parms("projectKey"))
+        Dim projectRow As DataRow = f.GetProjectRow(parms("projectKey"))
         Dim officeKey As Long
         If projectRow IsNot Nothing Then officeKey = OverrideNull(projectRow("OfficeKey"), 0)
-        Dim options As WebDAVServerOptions = api.GetWebDAVServerOptions(companyKey, officeKey)
+        Dim options As WebDAVServerOptions = f.GetWebDAVServerOptions(companyKey, officeKey)
         ' officeKey stays 0 when the project row is missing. The WebDAV options are then requested
         ' with office 0.
         Dim webdav As New WebDAV(userKey, companyKey, HttpContext.Current.Server, Nothing, parms("projectKey"), options.optionsString)
@@ -159,7 +159,7 @@ Partial Public Class Round
                 ' An existing file keeps its name so the stored path still matches it. New files
                 ' get a safe name first, and the thumbnail and FilePath below use that name.
                 If OverrideBlank(parms("existingFile"), 0, "") = 0 Then 'prevent a rename
-                    fileName = WebDAV.safeFileName(fileName, api.GetWebDAVServerOptions(companyKey))
+                    fileName = WebDAV.safeFileName(fileName, f.GetWebDAVServerOptions(companyKey))
                 End If
                 Dim appSession As New AppSession(userKey)
 
@@ -316,9 +316,9 @@ Partial Public Class Round
             webdav.clearReviewFolder(drReview("ReviewDeliverableKey"), OverrideBlank(parms("ReviewRoundKey"), 0, ""))
             'Log the event
             If OverrideBlank(drReview("ProjectKey"), 0, "") < 0 Then
-                api.LogEvent(companyKey, userKey, "Deliverable", OverrideBlank(drReview("ReviewDeliverableKey"), 0, ""), "Deliverable Round Deleted", 0, drReview("RoundName") & " was Deleted on Deliverable " & drReview("DeliverableName"), OverrideBlank(drReview("ProjectNumber"), ""), "", OverrideBlank(drReview("ProjectKey"), 0, "") * -1)
+                f.LogEvent(companyKey, userKey, "Deliverable", OverrideBlank(drReview("ReviewDeliverableKey"), 0, ""), "Deliverable Round Deleted", 0, drReview("RoundName") & " was Deleted on Deliverable " & drReview("DeliverableName"), OverrideBlank(drReview("ProjectNumber"), ""), "", OverrideBlank(drReview("ProjectKey"), 0, "") * -1)
             Else
-                api.LogEvent(companyKey, userKey, "Deliverable", OverrideBlank(drReview("ReviewDeliverableKey"), 0, ""), "Deliverable Round Deleted", OverrideBlank(drReview("ProjectKey"), 0, ""), drReview("RoundName") & " was Deleted on Deliverable " & drReview("DeliverableName"), OverrideBlank(drReview("ProjectNumber"), ""), "", 0)
+                f.LogEvent(companyKey, userKey, "Deliverable", OverrideBlank(drReview("ReviewDeliverableKey"), 0, ""), "Deliverable Round Deleted", OverrideBlank(drReview("ProjectKey"), 0, ""), drReview("RoundName") & " was Deleted on Deliverable " & drReview("DeliverableName"), OverrideBlank(drReview("ProjectNumber"), ""), "", 0)
             End If
             If drReview IsNot Nothing Then
                 deliverableUpdatedRTN(OverrideBlank(drReview("ReviewDeliverableKey"), 0, ""), True)

@@ -51,7 +51,7 @@ Namespace WJAPP.Modules.Projects
         If session.UserKey = 0 And userKey > 0 Then
           session.Load("user", userKey)
         End If
-        Dim roundRow As DataRow = GetRound(comment("ReviewRoundKey"))
+        Dim roundRow As DataRow = f.GetRound(comment("ReviewRoundKey"))
         LogEvent(companyKey, userKey, "Deliverable", OverrideBlank(roundRow("ReviewDeliverableKey"), 0, ""), "Round Comment Added", OverrideBlank(roundRow("ProjectKey"), 0, ""), "Round " & comment("RoundName") & " had this comment added " & comment("Comment"), OverrideBlank(roundRow("ProjectNumber"), ""))
         deliverableUpdatedRTN(OverrideBlank(roundRow("ReviewDeliverableKey"), 0, ""), False)
         Dim realTimeData As New ASObject
@@ -168,7 +168,7 @@ Namespace WJAPP.Modules.Projects
       Dim ReviewCommentFileKey As Long = OverrideBlank(parms("attachmentKey"), 0, "")
       Dim wasDeleted As Boolean = False
       If ReviewCommentFileKey > 0 Then
-        DeleteAttachment(ReviewCommentFileKey, companyKey, userKey)
+        f.DeleteAttachment(ReviewCommentFileKey, companyKey, userKey)
         wasDeleted = True
       End If
       data("attachmentKey") = ReviewCommentFileKey

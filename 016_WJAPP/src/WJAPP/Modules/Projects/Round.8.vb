@@ -208,7 +208,7 @@ Partial Public Class Round
                 emaillist.Columns.Add("TimeZoneIndex", GetType(Long))
                 emaillist.Columns.Add("Editable ", GetType(Integer))
 
-                For Each user In emailTo
+                For Each user As Object In emailTo
 
                     Dim userRow As DataRow
                     userRow = f.GetUserRow(user("UserKey"))

@@ -111,7 +111,7 @@ Namespace WJAPP.Modules.Purchasing
                     dt = d.ExecuteDataTable("spInitLoad")
                     If d.Populated Then
                         If ss(i) = "tCurrencyCompany" Then
-                            data("lists").Add(ss(i), packageLookupList(dt, "Description", "CurrencyID", "", "", "", False, False, 0, "All", "", "", False, 0, "Is Blank"))
+                            data("lists").Add(ss(i), LookupUtils.packageLookupList(dt, "Description", "CurrencyID", "", "", "", False, False, 0, "All", "", "", False, 0, "Is Blank"))
                         Else
                             data("lists").Add(ss(i), dt)
                         End If

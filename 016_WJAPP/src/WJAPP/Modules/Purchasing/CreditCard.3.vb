@@ -18,7 +18,7 @@ Partial Public Class CreditCard
         Dim voucher As ASObject
         voucher = parms("header")
 
-        Dim v_ProjectKey As Long = Math.OverrideBlank(voucher("ProjectKey"), 0L, "")
+        Dim v_ProjectKey As Long = u.OverrideBlank(voucher("ProjectKey"), 0L, "")
 
         Dim vKey As Long = 0
         Dim InvoiceNumber As String = ""
@@ -111,7 +111,7 @@ Partial Public Class CreditCard
             Else
                 vKey = Me.db.ReturnValue
 
-                EventAssistant.LogEvent(uSess, "Credit Card Charge", vKey,
+                f.LogEvent(uSess, "Credit Card Charge", vKey,
                     ACTION_INSERTED, 0, "Credit Card Charge " & OverrideBlank(voucher("InvoiceNumber")) & " was inserted",
                     OverrideBlank(voucher("InvoiceNumber")),
                     OverrideBlank(voucher("VendorID")), 0)
@@ -126,12 +126,12 @@ Partial Public Class CreditCard
                 Dim row, appRow As DataRow
                 Me.db.RemoveParameters(False)
                 Me.db.AddParameter("@VoucherKey", vKey, 0, 0)
-                row = Me.db.ExecuteDataRow(Data.CommandType.StoredProcedure, "sptVoucherGet")
-                invoice = Math.OverrideNull(row("InvoiceNumber"))
-                appKey = Math.OverrideNull(row("ApprovedByKey"), 0)
+                row = Me.db.ExecuteDataRow(System.Data.CommandType.StoredProcedure, "sptVoucherGet")
+                invoice = u.OverrideNull(row("InvoiceNumber"))
+                appKey = u.OverrideNull(row("ApprovedByKey"), 0)
 
-                Dim preferences As ASObject = Math.getASObjectFromDataRow(EventAssistant.GetPreferenceRow(companyKey), False)
-                optApprovalReq = Math.OverrideBlank(preferences("SendCCApproverEmail"), 0, "")
+                Dim preferences As ASObject = u.getASObjectFromDataRow(f.GetPreferenceRow(companyKey), False)
+                optApprovalReq = u.OverrideBlank(preferences("SendCCApproverEmail"), 0, "")
                 Me.db.RemoveParameters(False)
                 Me.db.AddParameter("@VoucherKey", vKey, 0, 0)
                 vRow = Me.db.ExecuteDataRow("sptVoucherGet")
@@ -139,9 +139,9 @@ Partial Public Class CreditCard
                     With emailer
                         If optApprovalReq = 1 Then
                             response("aid") = "purchasing.creditcards.edit"
-                            appRow = EventAssistant.GetUserRow(appKey)
-                            s = Math.OverrideNull(appRow("Email"))
-                            response("approverKey") = Math.OverrideNull(appKey, 0)
+                            appRow = f.GetUserRow(appKey)
+                            s = u.OverrideNull(appRow("Email"))
+                            response("approverKey") = u.OverrideNull(appKey, 0)
                             mails("vendorName") = vRow("BoughtFrom")
                             mails("invoiceNumber") = vRow("InvoiceNumber")
                             If .processEmailPage(EmailV2.EmailType.eAuthRequired, vKey,

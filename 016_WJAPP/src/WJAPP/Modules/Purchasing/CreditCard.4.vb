@@ -69,7 +69,7 @@ Partial Public Class CreditCard
             d.RemoveParameters()
             Dim oldVoucher As DataRow
             oldVoucher = _
-                d.ExecuteDataRow(CommandType.Text, _
+                d.ExecuteDataRow(System.Data.CommandType.Text, _
                                          sql)
             If d.Populated Then
 

@@ -37,7 +37,7 @@ Partial Public Class CreditCard
 		Dim sInvoiceNumber As String = Util.OverrideBlank(aoVoucher("InvoiceNumber"), "")
 		Dim sVendorID As String = Util.OverrideBlank(aoVoucher("VendorID"), "")
 		Dim sMsg As String = "Credit Card Charge " & sInvoiceNumber & " was updated"
-		Functions.LogEvent(userKey, "Credit Card Charge", VoucherKey, ACTION_UPDATED, 0, sMsg, sInvoiceNumber, sVendorID, 0)
+		f.LogEvent(userKey, "Credit Card Charge", VoucherKey, ACTION_UPDATED, 0, sMsg, sInvoiceNumber, sVendorID, 0)
 
 		Return setResponse()
 	End Function
@@ -160,7 +160,7 @@ Partial Public Class CreditCard
 		db.AddParameter("@VoucherKey", VoucherKey)
 		Dim aoVoucher As ASObject = db.ExecuteASObject("sptVoucherGet")
 
-		Functions.LogEvent(userKey, "Credit Card Charge", VoucherKey, "Unlinked", 0, "Credit Card Charge " & aoVoucher("InvoiceNumber") & " was unlinked to credit card transaction", CStr(aoVoucher("InvoiceNumber")), CStr(aoVoucher("VendorID")), 0)
+		f.LogEvent(userKey, "Credit Card Charge", VoucherKey, "Unlinked", 0, "Credit Card Charge " & aoVoucher("InvoiceNumber") & " was unlinked to credit card transaction", CStr(aoVoucher("InvoiceNumber")), CStr(aoVoucher("VendorID")), 0)
 
 		db.RemoveParameters()
 		db.AddParameter("@VoucherKey", VoucherKey)

@@ -215,7 +215,7 @@ Partial Public Class CreditCard : Inherits RemoteObjectHandler : Implements IVal
 			If (DB.ReturnValue < 0) Then
 				' The close date is used only to word the error; Culture defaults to 1033 when
 				' null.
-				appendError(getPostingErrorMessage("VOUCHER", CInt(DB.ReturnValue), ToLocalDate(glCloseDate, CInt(lCulture))), "row")
+				appendError(f.GetPostingErrorMessage("VOUCHER", CInt(DB.ReturnValue), ToLocalDate(glCloseDate, CInt(lCulture))), "row")
 			Else
 				LogEvent(userKey, "Credit Card Charge", voucherKey, ACTION_POSTED, 0, "Credit Card Charge " & sInvoiceNumber & " was posted.", sInvoiceNumber, sVendorID)
 			End If

@@ -16,6 +16,7 @@ Namespace WJAPP.Modules.Purchasing
             CC_MANUAL = 1
             CC_V_PAYMENT = 2
             CC_V_CARD = 3
+            CC_NONE = 4
         End Enum
 
 #End Region

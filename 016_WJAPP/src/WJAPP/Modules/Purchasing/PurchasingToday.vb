@@ -60,7 +60,7 @@ Namespace WJAPP.Modules.Purchasing
                     restrictAccess = parms.Item("aid") & "_options"
                     If OverrideBlank(parms.Item("reportName")).Length > 0 Then
                         ' Log open report
-                        App.logAppHistory(companyKey, userKey, "Reports", parms.Item("aid"), 0, parms.Item("reportName"), "", "i-reports", False, "")
+                        f.logAppHistory(companyKey, userKey, "Reports", parms.Item("aid"), 0, parms.Item("reportName"), "", "i-reports", False, "")
                     End If
                 End If
 
@@ -459,7 +459,7 @@ Namespace WJAPP.Modules.Purchasing
         End Function
 
         Private Function getDailyFeed(ByVal ActionDate As String, ByVal projectOption As Long, ByVal currentDate As Date, Optional currentUserOnly As Boolean = False) As DataTable
-            Dim row As DataRow = App.GetUserRow(userKey)
+            Dim row As DataRow = f.GetUserRow(userKey)
             Dim offset As TimeSpan = getTimeZoneOffset(currentDate, row("TimeZone"))
             Dim filterUserKey As Long
             If currentUserOnly = True Then
@@ -711,10 +711,10 @@ Namespace WJAPP.Modules.Purchasing
                         approvedOrders.Add(order)
                         'Send Email
                         If CreatedByKey > 0 And Not CreatedByKey = userKey And CreatedByEmail.Length > 0 And SendEmail Then
-                            App.LogEvent(companyKey, userKey, "Purchase Order", orderKey, "Approved", projectKey, "Purchase Order " & poNumber & " was approved (mass approval, emails sent)", poNumber, "", 0)
+                            f.LogEvent(companyKey, userKey, "Purchase Order", orderKey, "Approved", projectKey, "Purchase Order " & poNumber & " was approved (mass approval, emails sent)", poNumber, "", 0)
                             sendApprovalEmail(request, companyKey, userKey, orderKey, CreatedByEmail, poNumber)
                         Else
-                            App.LogEvent(companyKey, userKey, "Purchase Order", orderKey, "Approved", projectKey, "Purchase Order " & poNumber & " was approved (mass approval)", poNumber, "", 0)
+                            f.LogEvent(companyKey, userKey, "Purchase Order", orderKey, "Approved", projectKey, "Purchase Order " & poNumber & " was approved (mass approval)", poNumber, "", 0)
                         End If
                     End If
                     PurchaseOrder.POUpdatedRTN(companyKey, userKey, orderKey, PurchaseOrder.POKind.PurchaseOrder, False)
@@ -751,7 +751,7 @@ Namespace WJAPP.Modules.Purchasing
                 If Not checkAccess("tPurchaseOrder", orderKey, "", True, False, False, "") Then
                     Return setResponseAccessDenied()
                 End If
-                porow = App.GetOrderRow(orderKey)
+                porow = f.GetOrderRow(orderKey)
                 poNumber = OverrideBlank(porow("PurchaseOrderNumber"))
                 poType = OverrideBlank(porow("POKind"), 0, "")
                 purchaseTypeStr = purchaseOrder.getOrderType(poType)
@@ -768,8 +768,8 @@ Namespace WJAPP.Modules.Purchasing
                 Else
                     submittedOrders.Add(order)
                     projectKey = purchaseOrder.getOrderProject(orderKey)
-                    vendorID = OverrideBlank(App.GetCompanyRow(porow("VendorKey"))("VendorID"))
-                    App.LogEvent(companyKey, userKey, purchaseTypeStr, orderKey, "Submitted", projectKey, purchaseTypeStr & " " & poNumber & " was submitted for approval", poNumber, vendorID, 0)
+                    vendorID = OverrideBlank(f.GetCompanyRow(porow("VendorKey"))("VendorID"))
+                    f.LogEvent(companyKey, userKey, purchaseTypeStr, orderKey, "Submitted", projectKey, purchaseTypeStr & " " & poNumber & " was submitted for approval", poNumber, vendorID, 0)
                     PurchaseOrder.POUpdatedRTN(companyKey, userKey, orderKey, PurchaseOrder.POKind.PurchaseOrder, False)
 
                     ' Email approval notifications

@@ -108,7 +108,7 @@ Partial Public Class Voucher
 
         'temp fix when updating transactions from API (add row and update row)
         If logging = 1 Then
-            fn.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UPDATED, projectKey, log, invoiceNumber, vendorID, 0)
+            f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UPDATED, projectKey, log, invoiceNumber, vendorID, 0)
         End If
 
         Return setResponse()

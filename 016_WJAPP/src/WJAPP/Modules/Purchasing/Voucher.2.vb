@@ -152,7 +152,7 @@ Partial Public Class Voucher
         db.AddParameter("@CompanyKey", companyKey)
         db.AddParameter("@RightID", "purch_approvevoucher")
         Dim appList As DataTable = db.ExecuteDataTable("sptUserGetListByRightID")
-        Dim aroArray() = LookupUtils.packageLookupList(appList, "UserName", "UserKey", , "UserKey|UserName|Active|CompanyKey", , , , , "All", , , , , "Is Blank")
+        Dim aroArray As Array = LookupUtils.packageLookupList(appList, "UserName", "UserKey", , "UserKey|UserName|Active|CompanyKey", , , , , "All", , , , , "Is Blank")
 
         data("approvers") = aroArray
         data.Add("addressList", getAddressList(vendorKey))

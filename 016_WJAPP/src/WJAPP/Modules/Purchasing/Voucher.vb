@@ -28,6 +28,11 @@ Partial Public Class Voucher
 
     Public Const LABOR_LINE_DESC As String = "**Labor Line**"
 
+    ' A new voucher's InvoiceStatus: 1 (in progress; 2 submitted, 3 rejected, 4 approved).
+    Private Enum eInvoiceStatus
+        Pending = 1
+    End Enum
+
     Private Const ACTION_INSERTED As String = "Inserted"
     Private Const ACTION_UPDATED As String = "Updated"
     Private Const ACTION_DELETED As String = "Deleted"
@@ -74,7 +79,7 @@ Partial Public Class Voucher
             header("TermsPercent") = 0
             header("ApprovedByKey") = userKey
             header("InvoiceStatus") = eInvoiceStatus.Pending
-            header("VoucherType") = eVoucherType.Normal
+            header("VoucherType") = VoucherType.Normal
             header("SalesTaxKey") = 0
             header("SalesTax1Name") = ""
             header("SalesTax2Key") = 0

@@ -164,7 +164,7 @@ Namespace WJAPP.Modules.User
         dt = d.ExecuteDataTable("spInitLoad")
         If d.Populated Then
           If arrLists(index) = "tCurrencyCompany" Then
-            CType(data("lists"), ASObject).Add(arrLists(index), WJAPP.Framework.LookupUtils.packageLookupList(dt, , "CurrencyID", "", "", "", False, False, , , , , , , "Is Blank"))
+            CType(data("lists"), ASObject).Add(arrLists(index), WJAPP.Framework.LookupUtils.packageLookupList(dt, "Description", "CurrencyID", "", "", "", False, False, , , , , , , "Is Blank"))
           Else
             CType(data("lists"), ASObject).Add(arrLists(index), dt)
           End If

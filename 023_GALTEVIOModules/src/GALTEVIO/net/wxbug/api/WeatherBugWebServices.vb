@@ -68,7 +68,7 @@ Namespace Global.GALTEVIO.net.wxbug.api
             ' The assignment passes through the shadowed Url setter. At this point MyBase.Url has
             ' not been set by this class, so the setter makes no credential change. The If below
             ' then decides the starting value.
-            Me.Url = My.MySettings.Default.WJ_net_wxbug_api_WeatherBugWebServices
+            Me.Url = Global.GALTEVIO.Modules.My.MySettings.Default.WJ_net_wxbug_api_WeatherBugWebServices
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
                 Me.UseDefaultCredentials = true
                 Me.useDefaultCredentialsSetExplicitly = false

@@ -1,0 +1,6 @@
+''' <summary>
+''' Precision passed to DAL.AddParameter for a value of that SQL type (bigint holds 19 digits).
+''' </summary>
+Public Enum DBType
+    BIGINT = 19
+End Enum

@@ -1,0 +1,67 @@
+using System.Security.Cryptography;
+
+namespace PaymentGateway {
+  /// <summary>
+  /// Creates and configures the symmetric ciphers the engine uses, and hands out random bytes.
+  /// Ciphers the platform does not provide are refused with a CryptographicException.
+  /// </summary>
+  internal static class AlgorithmHelper {
+    private static readonly RandomNumberGenerator random = RandomNumberGenerator.Create();
+
+    /// <summary>count cryptographically random bytes.</summary>
+    public static byte[] i(int count) {
+      byte[] data = new byte[count];
+      random.GetBytes(data);
+      return data;
+    }
+
+    /// <summary>The cipher of this name ("aes", "des", "3des", "rc2", "blowfish").</summary>
+    public static SymmetricAlgorithm d(string name) {
+      switch (name) {
+        case "aes":
+          return Aes.Create();
+        case "des":
+          NotFips(name);
+          return DES.Create();
+        case "3des":
+          return TripleDES.Create();
+        case "rc2":
+          NotFips(name);
+          return new hE();
+        case "blowfish":
+          NotFips(name);
+          return new BlowfishAlgorithm();
+        default:
+          throw new CryptographicException("Symmetric algorithm \"" + name + "\" is not supported.");
+      }
+    }
+
+    private static void NotFips(string name) {
+      if (ChannelState.js) {
+        throw new CryptographicException("Symmetric algorithm \"" + name + "\" is not supported in FIPS compliance mode.");
+      }
+    }
+
+    /// <summary>The block size in bits.</summary>
+    public static int x(SymmetricAlgorithm algorithm) {
+      return algorithm.BlockSize;
+    }
+
+    /// <summary>The key size in bits.</summary>
+    public static int O(SymmetricAlgorithm algorithm) {
+      return algorithm.KeySize;
+    }
+
+    public static void o(SymmetricAlgorithm algorithm, int size) {
+      algorithm.KeySize = size;
+    }
+
+    public static void S(SymmetricAlgorithm algorithm, CipherMode mode) {
+      algorithm.Mode = mode;
+    }
+
+    public static void t(SymmetricAlgorithm algorithm, PaddingMode padding) {
+      algorithm.Padding = padding;
+    }
+  }
+}

@@ -1,0 +1,228 @@
+using System;
+using System.Text;
+
+namespace PaymentGateway {
+  /// <summary>Byte and text helpers the certificate and key code calls.</summary>
+  internal static partial class BufferUtil {
+    /// <summary>A copy of data; null gives an empty array.</summary>
+    public static byte[] Copy(byte[] data) {
+      return data == null ? new byte[0] : (byte[])data.Clone();
+    }
+
+    public static byte[] CopyRange(byte[] data, int offset, int length) {
+      return E(data, offset, length);
+    }
+
+    /// <summary>The first count bytes of data (all of it when shorter).</summary>
+    public static byte[] Take(int count, byte[] data) {
+      return E(data, 0, Math.Min(count, data.Length));
+    }
+
+    public static byte[] ToBytes(string text) {
+      return nw(text);
+    }
+
+    public static byte[] ToUtf8Bytes(string text) {
+      return Encoding.UTF8.GetBytes(text ?? "");
+    }
+
+    public static byte[] GetEncodedBytes(string text, string encodingName) {
+      return nE(text, encodingName);
+    }
+
+    /// <summary>Password bytes for key derivation: the text in the default encoding.</summary>
+    public static byte[] ToPasswordBytes(string text) {
+      return nw(text);
+    }
+
+    public static string ToText(byte[] data) {
+      return nn(data);
+    }
+
+    public static string GetString(byte[] data) {
+      return nn(data);
+    }
+
+    public static string Decode(byte[] data, string encodingName) {
+      return z(data, encodingName);
+    }
+
+    public static string ToAsciiString(byte[] data) {
+      return data == null ? "" : Encoding.ASCII.GetString(data);
+    }
+
+    public static bool IsEmpty(string text) {
+      return string.IsNullOrEmpty(text);
+    }
+
+    public static bool EqualsIgnoreCase(string first, string second) {
+      return h(first, second);
+    }
+
+    public static int ParseInt(string text) {
+      return int.Parse(text.Trim(), System.Globalization.CultureInfo.InvariantCulture);
+    }
+
+    /// <summary>The text from start up to (not including) end.</summary>
+    public static string Substring(string text, int start, int end) {
+      return V(text, start, end);
+    }
+
+    public static string SubstringFrom(string text, int start) {
+      return d(text, start);
+    }
+
+    /// <summary>The text cut at each separator; with trim, each part loses surrounding spaces.</summary>
+    public static string[] Split(string text, string separator, bool trim = false) {
+      string[] parts = (text ?? "").Split(new string[] { separator }, StringSplitOptions.None);
+      if (trim) {
+        for (int index = 0; index < parts.Length; index++) parts[index] = parts[index].Trim();
+      }
+      return parts;
+    }
+
+    /// <summary>The text cut at each separator (as Split).</summary>
+    public static string[] G(string text, string separator) {
+      return Split(text, separator);
+    }
+
+    /// <summary>The text cut at each separator; with trim, each part loses surrounding spaces.</summary>
+    public static string[] r(string text, string separator, bool trim) {
+      return Split(text, separator, trim);
+    }
+
+    /// <summary>The parts joined with the separator between them.</summary>
+    public static string nU(string[] parts, string separator) {
+      return string.Join(separator, parts);
+    }
+
+    /// <summary>The text, or "" for null.</summary>
+    public static string z(string text) {
+      return T(text);
+    }
+
+    /// <summary>The four bytes of value, most significant first.</summary>
+    public static byte[] IntToBytes(int value) {
+      return G(value);
+    }
+
+    /// <summary>The low length bytes of value, most significant first.</summary>
+    public static byte[] FromInt32(int value, int length) {
+      byte[] result = new byte[length];
+      for (int index = length - 1; index >= 0; index--) {
+        result[index] = (byte)value;
+        value >>= 8;
+      }
+      return result;
+    }
+
+    /// <summary>length bytes from offset read as a big-endian number.</summary>
+    public static int ToInt32(byte[] data, int offset, int length) {
+      int result = 0;
+      for (int index = 0; index < length; index++) result = result << 8 | data[offset + index];
+      return result;
+    }
+
+    /// <summary>value in hexadecimal, upper case, padded with zeros to digits.</summary>
+    public static string ToHex(long value, int digits) {
+      return value.ToString("X" + digits, System.Globalization.CultureInfo.InvariantCulture);
+    }
+
+    public static bool ArrayEquals(byte[] first, byte[] second) {
+      if (first == null || second == null) return first == second;
+      if (first.Length != second.Length) return false;
+      for (int index = 0; index < first.Length; index++) {
+        if (first[index] != second[index]) return false;
+      }
+      return true;
+    }
+
+    /// <summary>
+    /// Whether data is already binary (not text in Base64): key and certificate data may come as
+    /// DER or as its Base64 text, and only the text form is decoded (AddSignPrefix).
+    /// </summary>
+    public static bool HasSignPrefix(byte[] data) {
+      if (data.Length == 0) return true;
+      foreach (byte b in data) {
+        bool text = (b >= 'A' && b <= 'Z') || (b >= 'a' && b <= 'z') || (b >= '0' && b <= '9') || b == '+' || b == '/' || b == '=' || b == '\r' || b == '\n' || b == ' ' || b == '\t';
+        if (!text) return true;
+      }
+      return false;
+    }
+
+    /// <summary>data decoded from the given scheme: 1 is Base64 (as w encodes it).</summary>
+    public static byte[] AddSignPrefix(int scheme, byte[] data) {
+      if (scheme == 1) return Convert.FromBase64String(Encoding.ASCII.GetString(data));
+      throw new CodedException(101, "Unsupported encoding: " + scheme);
+    }
+
+    public static byte[] FromBase64(string text) {
+      return Convert.FromBase64String((text ?? "").Trim());
+    }
+
+    /// <summary>Bytes written as hexadecimal text (two digits each).</summary>
+    public static byte[] FromHex(string text) {
+      text = (text ?? "").Trim();
+      byte[] result = new byte[text.Length / 2];
+      for (int index = 0; index < result.Length; index++) result[index] = Convert.ToByte(text.Substring(index * 2, 2), 16);
+      return result;
+    }
+
+    /// <summary>Text of bytes (the form GetPfxData hands out) back to the bytes.</summary>
+    public static byte[] ParseBytes(string text) {
+      return nw(text);
+    }
+
+    public static byte[] Base64Encode(byte[] data, bool wrap) {
+      return Base64Encode(data, 0, data.Length, wrap, 64);
+    }
+
+    /// <summary>Base64 of length bytes from offset; with wrap, lines of lineLength characters.</summary>
+    public static byte[] Base64Encode(byte[] data, int offset, int length, bool wrap, int lineLength) {
+      string text = Convert.ToBase64String(data, offset, length);
+      if (wrap && lineLength > 0) {
+        StringBuilder lines = new StringBuilder();
+        for (int index = 0; index < text.Length; index += lineLength) {
+          if (index > 0) lines.Append("\r\n");
+          lines.Append(text, index, Math.Min(lineLength, text.Length - index));
+        }
+        text = lines.ToString();
+      }
+      return Encoding.ASCII.GetBytes(text);
+    }
+
+    /// <summary>DER bytes as a PEM block with the given label.</summary>
+    public static byte[] ToPem(byte[] der, string label) {
+      return nw("-----BEGIN " + label + "-----\r\n" + ToText(Base64Encode(der, 0, der.Length, true, 64)) + "\r\n-----END " + label + "-----\r\n");
+    }
+
+    /// <summary>Transform 6 is the MD5 digest, 7 the SHA-1 digest, 8 lower-case hex text.</summary>
+    public static byte[] Transform(int kind, byte[] data) {
+      return Encode(kind, data, 0, data.Length);
+    }
+
+    public static byte[] Encode(int kind, byte[] data, int offset, int length) {
+      switch (kind) {
+        case 6:
+          using (System.Security.Cryptography.MD5 md5 = System.Security.Cryptography.MD5.Create()) return md5.ComputeHash(data, offset, length);
+        case 7:
+          using (System.Security.Cryptography.SHA1 sha1 = System.Security.Cryptography.SHA1.Create()) return sha1.ComputeHash(data, offset, length);
+        case 8:
+          return Encoding.ASCII.GetBytes(BitConverter.ToString(data, offset, length).Replace("-", "").ToLowerInvariant());
+        default:
+          throw new CodedException(101, "Unsupported encoding: " + kind);
+      }
+    }
+
+    public static string ToHexText(byte[] data) {
+      return Encoding.ASCII.GetString(data);
+    }
+
+    private static int lastId = Environment.TickCount;
+
+    /// <summary>A new number for generated names and serial numbers.</summary>
+    public static int NewId() {
+      return System.Threading.Interlocked.Increment(ref lastId) & int.MaxValue;
+    }
+  }
+}

@@ -1,0 +1,17 @@
+namespace PaymentGateway {
+  internal partial class ChannelState {
+    /// <summary>The header codec (charset, encoded words, folding) the engine reads and writes
+    /// header text with.</summary>
+    internal IDecoder ju = new IDecoder();
+
+    /// <summary>CRLF, the line end of the text protocols.</summary>
+    internal static readonly byte[] M = new byte[] { 13, 10 };
+
+    /// <summary>CRLF CRLF, the blank line that ends a header block.</summary>
+    internal static readonly byte[] t = new byte[] { 13, 10, 13, 10 };
+
+    /// <summary>Whether only FIPS-approved algorithms may be used (UseFIPSCompliantAPI).</summary>
+    internal static bool js = false;
+
+  }
+}

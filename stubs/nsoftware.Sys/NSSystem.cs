@@ -1,0 +1,12 @@
+// Stands in for nsoftware.Sys.Internal.Public.NSSystem: text for Windows API error codes.
+using System.ComponentModel;
+using System.Runtime.InteropServices;
+
+namespace nsoftware.Sys.Internal.Public {
+  public static class NSSystem {
+    /// <summary>The text of the last Windows API error of this thread.</summary>
+    public static string FormatLastError() {
+      return new Win32Exception(Marshal.GetLastWin32Error()).Message;
+    }
+  }
+}

@@ -1,0 +1,149 @@
+using System;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Security.Cryptography;
+using System.Text;
+using System.Threading;
+using PaymentGateway;
+using Xunit;
+
+namespace PaymentGateway.Tests {
+  // The gateways post their requests through FormRequest -> HttpRequestBase; a listener on
+  // 127.0.0.1 plays the gateway.
+  public class TransportTests {
+    static int FreePort() {
+      var probe = new TcpListener(IPAddress.Loopback, 0);
+      probe.Start();
+      int port = ((IPEndPoint)probe.LocalEndpoint).Port;
+      probe.Stop();
+      return port;
+    }
+
+    static string Serve(string prefix, int status, string reply, Action<FormRequest> send) {
+      var listener = new HttpListener();
+      listener.Prefixes.Add(prefix);
+      listener.Start();
+      string seen = null;
+      var server = new Thread(() => {
+        var context = listener.GetContext();
+        seen = context.Request.HttpMethod + " " + context.Request.ContentType + "\n" + new StreamReader(context.Request.InputStream).ReadToEnd();
+        context.Response.StatusCode = status;
+        byte[] body = Encoding.UTF8.GetBytes(reply);
+        context.Response.OutputStream.Write(body, 0, body.Length);
+        context.Response.Close();
+      });
+      server.Start();
+      try {
+        send(new FormRequest(null, new object()));
+      } finally {
+        server.Join(5000);
+        listener.Stop();
+      }
+      return seen;
+    }
+
+    [Fact]
+    public void FormIsPostedUrlEncodedAndReplyKept() {
+      string prefix = "http://127.0.0.1:" + FreePort() + "/";
+      FormRequest request = null;
+      string seen = Serve(prefix, 200, "RESULT=0&RESPMSG=Approved", form => {
+        request = form;
+        form.AddFormVariable("AMT", "1.00 & up");
+        form.AddFormVariable("TENDER", "C");
+        form.xS(prefix + "pay");
+        form.SetEncodingMode(0);
+        form.SendMultipart();
+      });
+      Assert.Equal("POST application/x-www-form-urlencoded\nAMT=1.00+%26+up&TENDER=C", seen);
+      Assert.Equal("RESULT=0&RESPMSG=Approved", Encoding.UTF8.GetString(request.mB()));
+      Assert.StartsWith("HTTP/1.1 200", request.mj());
+    }
+
+    [Fact]
+    public void MultipartFormCarriesEachVariableAsAPart() {
+      string prefix = "http://127.0.0.1:" + FreePort() + "/";
+      string seen = Serve(prefix, 200, "", form => {
+        form.AddFormVariable("name", "value");
+        form.xS(prefix);
+        form.SetEncodingMode(1);
+        form.SendMultipart();
+      });
+      Assert.Contains("multipart/form-data; boundary=", seen);
+      Assert.Contains("Content-Disposition: form-data; name=\"name\"\r\n\r\nvalue\r\n--", seen);
+    }
+
+    [Fact]
+    public void ErrorStatusEndsTheRequest() {
+      string prefix = "http://127.0.0.1:" + FreePort() + "/";
+      var error = Assert.Throws<CodedException>(() => Serve(prefix, 500, "down", form => {
+        form.xS(prefix);
+        form.xU("x=1");
+        form.xc(2);
+      }));
+      Assert.Contains("500", error.Message);
+    }
+
+    // Gateways with their own socket protocol connect, send the request body and read until the
+    // server closes; what arrives is the reply body.
+    [Fact]
+    public void RawExchangeReplyBecomesTheBody() {
+      var listener = new TcpListener(IPAddress.Loopback, 0);
+      listener.Start();
+      int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+      var server = new Thread(() => {
+        using (var client = listener.AcceptTcpClient()) {
+          var stream = client.GetStream();
+          byte[] buffer = new byte[100];
+          int count = stream.Read(buffer, 0, buffer.Length);
+          byte[] reply = Encoding.ASCII.GetBytes("ACK " + Encoding.ASCII.GetString(buffer, 0, count));
+          stream.Write(reply, 0, reply.Length);
+        }
+      });
+      server.Start();
+      var form = new FormRequest(null, new object());
+      form.xU("REQ");
+      form.Lh(ChannelState.O);
+      form.C("127.0.0.1", port);
+      form.F(form.nL());
+      form.ReceiveAll();
+      server.Join(5000);
+      listener.Stop();
+      Assert.Equal("ACK REQ", Encoding.ASCII.GetString(form.mB()));
+      Assert.False(form.Je());
+    }
+
+    // Blowfish known answers (Schneier's test vectors) and a CBC/PKCS7 round trip.
+    [Fact]
+    public void BlowfishMatchesKnownAnswersAndRoundTrips() {
+      var cipher = new BlowfishAlgorithm();
+      cipher.Mode = CipherMode.ECB;
+      byte[] key = { 0xFE, 0xDC, 0xBA, 0x98, 0x76, 0x54, 0x32, 0x10 };
+      byte[] plain = { 0x01, 0x23, 0x45, 0x67, 0x89, 0xAB, 0xCD, 0xEF };
+      byte[] encrypted = cipher.CreateEncryptor(key, new byte[8]).TransformFinalBlock(plain, 0, 8);
+      Assert.Equal("0ACEAB0FC6A0A28D", BitConverter.ToString(encrypted).Replace("-", ""));
+      cipher.Mode = CipherMode.CBC;
+      cipher.Padding = PaddingMode.PKCS7;
+      byte[] iv = { 1, 2, 3, 4, 5, 6, 7, 8 };
+      byte[] message = Encoding.ASCII.GetBytes("odd length message");
+      byte[] sealedText = cipher.CreateEncryptor(key, iv).TransformFinalBlock(message, 0, message.Length);
+      Assert.Equal(24, sealedText.Length);
+      Assert.Equal(message, cipher.CreateDecryptor(key, iv).TransformFinalBlock(sealedText, 0, sealedText.Length));
+    }
+  
+    // AES-GCM: NIST test case 2 (zero key, zero 96-bit IV, one zero block); a changed byte
+    // fails the tag check.
+    [Fact]
+    public void GcmMatchesNistVectorAndRejectsTampering() {
+      var cipher = new GcmCipher();
+      var encryptor = cipher.CreateEncryptor(new byte[16], new byte[12], new byte[0]);
+      byte[] encrypted = encryptor.TransformFinalBlock(new byte[16], 0, 16);
+      byte[] tag = encryptor.GetOutput();
+      Assert.Equal("0388DACE60B6A392F328C2B971B2FE78", BitConverter.ToString(encrypted).Replace("-", ""));
+      Assert.Equal("AB6E47D42CEC13BDF53A67B2", BitConverter.ToString(tag).Replace("-", ""));
+      encrypted[0] ^= 1;
+      var decryptor = cipher.CreateDecryptor(new byte[16], new byte[12], new byte[0], tag);
+      Assert.Throws<CodedException>(() => decryptor.TransformFinalBlock(encrypted, 0, 16));
+    }
+  }
+}
