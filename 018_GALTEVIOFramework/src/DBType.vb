@@ -3,4 +3,6 @@
 ''' </summary>
 Public Enum DBType
     BIGINT = 19
+    ' Decimal places a double keeps (the scale the DAL sends a decimal with), as OverrideBlank's RoundTo.
+    DBDouble = 4
 End Enum

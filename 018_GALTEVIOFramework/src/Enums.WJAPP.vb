@@ -16,9 +16,12 @@ End Namespace
 ''' <summary>
 ''' The kind of client an import row names (ClientInvoice import). ValidClient and ValidClientRestrict take it
 ''' as their ActiveOnly value, so company (0) lets inactive clients pass, as the other import checks pass 0.
+''' Vendor is what the credit card charge import passes for a line's client: 0 too, as that import's other copy
+''' passes ClientStatus.Regular.
 ''' </summary>
 Public Enum ClientType
     company = 0
+    Vendor = 0
 End Enum
 
 ''' <summary>The ActiveOnly value the credit card charge import passes to ValidClient: Regular (0) lets inactive clients pass.</summary>

@@ -119,6 +119,7 @@ Partial Public Class Functions
         VCard_CreateCard = 2
         VirtualCard = VCard_CreateCard
         vPayment = PreAuth
+        VCard = VCard_CreateCard
     End Enum
 
 End Class

@@ -743,4 +743,11 @@ Partial Public Class RemoteObjectHandler
         Return manager.update(tableName, primaryKeyField, insertFunction, updateFunction, deleteFunction, sortInserted)
     End Function
 
+    ''' <summary>The user's culture (LCID), as response.setError takes it.</summary>
+    Protected ReadOnly Property locale() As Int32
+        Get
+            Return culture
+        End Get
+    End Property
+
 End Class

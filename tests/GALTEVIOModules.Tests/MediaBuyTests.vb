@@ -39,4 +39,20 @@ Public Class MediaBuyTests
         Assert.Equal("order", last("LineType"))
     End Sub
 
+    ' A DFA placement priced by CPM within one month becomes one order line: units at the rate per
+    ' thousand, linked to the DFA order.
+    <Fact>
+    Public Sub DFA_SplitPlacement_OneMonthCpmGivesOneLine()
+        Dim period As New Google.Api.Ads.Dfa.v1_19.PricingPeriod With {
+            .startDate = #4/6/2026#, .endDate = #4/20/2026#, .units = 250000, .rateOrCost = 4.2}
+
+        Dim lines As ArrayList = New DFA().SplitPlacement(period, "77", 1)
+
+        Assert.Equal(1, lines.Count)
+        Dim line As Hashtable = lines(0)
+        Assert.Equal("DFA-77-0-0", line("PODLinkID"))
+        Assert.Equal(1050D, CDec(line("TotalGross")))
+        Assert.Equal(250000L, CLng(line("Quantity")))
+    End Sub
+
 End Class

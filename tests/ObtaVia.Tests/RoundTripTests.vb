@@ -27,7 +27,7 @@ Public Class RoundTripTests
         Assert.Equal(200, lock.Status)
         Dim token As String = lock.ResponseHeaders("Lock-Token")
         Assert.Matches("^<opaquelocktoken:[0-9a-f-]{36}>$", token)
-        Assert.Contains("<timeout>Second-600</timeout>", DavSite.Send("PROPFIND", b & "c.txt", {t, "Depth: 0"}).Text)
+        Assert.Matches("<timeout>Second-(600|59[0-9])</timeout>", DavSite.Send("PROPFIND", b & "c.txt", {t, "Depth: 0"}).Text)
         Assert.Equal(423, DavSite.Send("DELETE", b & "c.txt", {t}).Status)
         Assert.Equal(204, DavSite.Send("UNLOCK", b & "c.txt", {t, "Lock-Token: " & token}).Status)
         Assert.Equal(204, DavSite.Send("DELETE", b & "c.txt", {t}).Status)

@@ -20,6 +20,10 @@ namespace PaymentGateway.Tests {
       Assert.Equal("CN=Round Trip, O=Test", certificate.Issuer);
       Assert.Equal("07", certificate.SerialNumber);
       Assert.Equal(1024, certificate.PublicKeyLength);
+      // Mono's PKCS#8 import drops a key one of whose private numbers starts with a zero byte (a few
+      // random keys in a hundred; OpenSSL reads those stores), so a fresh key is tried then.
+      for (int i = 0; i < 3 && !certificate.PrivateKeyAvailable; i++)
+        certificate = new Certificate(CertStoreTypes.cstPFXBlob, CreateStore("CN=Round Trip, O=Test", 7, "pw"), "pw", "*");
       Assert.True(certificate.PrivateKeyAvailable);
     }
 

@@ -43,8 +43,10 @@ namespace PaymentGateway.Tests {
       return seen;
     }
 
+    // A new form posts URL-encoded (mode 0) and keeps the reply; mode 1 sends each variable as
+    // a multipart part.
     [Fact]
-    public void FormIsPostedUrlEncodedAndReplyKept() {
+    public void FormIsPostedUrlEncodedOrMultipartAndReplyKept() {
       string prefix = "http://127.0.0.1:" + FreePort() + "/";
       FormRequest request = null;
       string seen = Serve(prefix, 200, "RESULT=0&RESPMSG=Approved", form => {
@@ -52,18 +54,13 @@ namespace PaymentGateway.Tests {
         form.AddFormVariable("AMT", "1.00 & up");
         form.AddFormVariable("TENDER", "C");
         form.xS(prefix + "pay");
-        form.SetEncodingMode(0);
         form.SendMultipart();
       });
       Assert.Equal("POST application/x-www-form-urlencoded\nAMT=1.00+%26+up&TENDER=C", seen);
       Assert.Equal("RESULT=0&RESPMSG=Approved", Encoding.UTF8.GetString(request.mB()));
       Assert.StartsWith("HTTP/1.1 200", request.mj());
-    }
-
-    [Fact]
-    public void MultipartFormCarriesEachVariableAsAPart() {
-      string prefix = "http://127.0.0.1:" + FreePort() + "/";
-      string seen = Serve(prefix, 200, "", form => {
+      prefix = "http://127.0.0.1:" + FreePort() + "/";
+      seen = Serve(prefix, 200, "", form => {
         form.AddFormVariable("name", "value");
         form.xS(prefix);
         form.SetEncodingMode(1);

@@ -835,7 +835,7 @@ Namespace Purchasing
 			Next
 
 			' Add or update records for the vouchers sent in
-			For Each val In vouchers
+			For Each val As ASObject In vouchers
 				voucherKey = u.OverrideBlank(val("VoucherKey"), 0, "")
 				fAmount = u.OverrideBlank(val("Amount"), 0.0, "", 2)
 				dblExclude1099 = u.OverrideBlank(val("Exclude1099"), 0.0, "", 2)
@@ -886,7 +886,7 @@ Namespace Purchasing
 				Next
 			End If
 
-			For Each val In vouchers
+			For Each val As ASObject In vouchers
 				voucherKey = u.OverrideBlank(val("VoucherKey"), 0, "")
 
 				d.RemoveParameters()

@@ -10,13 +10,26 @@ namespace PaymentGateway {
 
     /// <summary>count cryptographically random bytes.</summary>
     public static byte[] i(int count) {
-      byte[] data = new byte[count];
-      random.GetBytes(data);
+      byte[] data = CreateBuffer(count);
+      FillRandom(data);
       return data;
     }
 
+    public static byte[] CreateBuffer(int count) {
+      return new byte[count];
+    }
+
+    public static void FillRandom(byte[] data) {
+      random.GetBytes(data);
+    }
+
+    /// <summary>The digest of a finished hash.</summary>
+    public static byte[] GetHashValue(HashAlgorithm hash) {
+      return hash.Hash;
+    }
+
     /// <summary>The cipher of this name ("aes", "des", "3des", "rc2", "blowfish").</summary>
-    public static SymmetricAlgorithm d(string name) {
+    public static SymmetricAlgorithm CreateCipher(string name) {
       switch (name) {
         case "aes":
           return Aes.Create();
@@ -34,6 +47,10 @@ namespace PaymentGateway {
         default:
           throw new CryptographicException("Symmetric algorithm \"" + name + "\" is not supported.");
       }
+    }
+
+    public static SymmetricAlgorithm d(string name) {
+      return CreateCipher(name);
     }
 
     private static void NotFips(string name) {
@@ -56,12 +73,20 @@ namespace PaymentGateway {
       algorithm.KeySize = size;
     }
 
-    public static void S(SymmetricAlgorithm algorithm, CipherMode mode) {
+    public static void SetMode(SymmetricAlgorithm algorithm, CipherMode mode) {
       algorithm.Mode = mode;
     }
 
-    public static void t(SymmetricAlgorithm algorithm, PaddingMode padding) {
+    public static void S(SymmetricAlgorithm algorithm, CipherMode mode) {
+      SetMode(algorithm, mode);
+    }
+
+    public static void SetPadding(SymmetricAlgorithm algorithm, PaddingMode padding) {
       algorithm.Padding = padding;
+    }
+
+    public static void t(SymmetricAlgorithm algorithm, PaddingMode padding) {
+      SetPadding(algorithm, padding);
     }
   }
 }

@@ -36,7 +36,7 @@ namespace PaymentGateway {
     }
 
     public static string ToText(byte[] data) {
-      return nn(data);
+      return GetString(data);
     }
 
     public static string GetString(byte[] data) {
@@ -152,19 +152,19 @@ namespace PaymentGateway {
 
     /// <summary>data decoded from the given scheme: 1 is Base64 (as w encodes it).</summary>
     public static byte[] AddSignPrefix(int scheme, byte[] data) {
-      if (scheme == 1) return Convert.FromBase64String(Encoding.ASCII.GetString(data));
+      if (scheme == 1) return System.Convert.FromBase64String(Encoding.ASCII.GetString(data));
       throw new CodedException(101, "Unsupported encoding: " + scheme);
     }
 
     public static byte[] FromBase64(string text) {
-      return Convert.FromBase64String((text ?? "").Trim());
+      return System.Convert.FromBase64String((text ?? "").Trim());
     }
 
     /// <summary>Bytes written as hexadecimal text (two digits each).</summary>
     public static byte[] FromHex(string text) {
       text = (text ?? "").Trim();
       byte[] result = new byte[text.Length / 2];
-      for (int index = 0; index < result.Length; index++) result[index] = Convert.ToByte(text.Substring(index * 2, 2), 16);
+      for (int index = 0; index < result.Length; index++) result[index] = System.Convert.ToByte(text.Substring(index * 2, 2), 16);
       return result;
     }
 
@@ -179,7 +179,7 @@ namespace PaymentGateway {
 
     /// <summary>Base64 of length bytes from offset; with wrap, lines of lineLength characters.</summary>
     public static byte[] Base64Encode(byte[] data, int offset, int length, bool wrap, int lineLength) {
-      string text = Convert.ToBase64String(data, offset, length);
+      string text = System.Convert.ToBase64String(data, offset, length);
       if (wrap && lineLength > 0) {
         StringBuilder lines = new StringBuilder();
         for (int index = 0; index < text.Length; index += lineLength) {
@@ -193,7 +193,7 @@ namespace PaymentGateway {
 
     /// <summary>DER bytes as a PEM block with the given label.</summary>
     public static byte[] ToPem(byte[] der, string label) {
-      return nw("-----BEGIN " + label + "-----\r\n" + ToText(Base64Encode(der, 0, der.Length, true, 64)) + "\r\n-----END " + label + "-----\r\n");
+      return nw("-----BEGIN " + label + "-----\r\n" + GetString(Base64Encode(der, 0, der.Length, true, 64)) + "\r\n-----END " + label + "-----\r\n");
     }
 
     /// <summary>Transform 6 is the MD5 digest, 7 the SHA-1 digest, 8 lower-case hex text.</summary>
@@ -214,8 +214,9 @@ namespace PaymentGateway {
       }
     }
 
+    /// <summary>Hexadecimal text bytes (as Encode 8 gives them) as a string.</summary>
     public static string ToHexText(byte[] data) {
-      return Encoding.ASCII.GetString(data);
+      return ToAsciiString(data);
     }
 
     private static int lastId = Environment.TickCount;

@@ -28,8 +28,12 @@ namespace PaymentGateway {
     /// &amp;#NN;): gateway replies wrap escaped XML in a string element, and element text is
     /// read back through it.
     /// </summary>
-    public static string U(int mode, string text) {
+    public static string Convert(int mode, string text) {
       return System.Net.WebUtility.HtmlDecode(text);
+    }
+
+    public static string U(int mode, string text) {
+      return Convert(mode, text);
     }
   }
 }

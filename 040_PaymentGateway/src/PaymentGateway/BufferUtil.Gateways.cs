@@ -4,7 +4,7 @@ namespace PaymentGateway {
   internal static partial class BufferUtil {
     /// <summary>The data Base64-encoded, as ASCII bytes.</summary>
     public static byte[] V(byte[] data) {
-      return System.Text.Encoding.ASCII.GetBytes(Convert.ToBase64String(data ?? new byte[0]));
+      return System.Text.Encoding.ASCII.GetBytes(System.Convert.ToBase64String(data ?? new byte[0]));
     }
   }
 }

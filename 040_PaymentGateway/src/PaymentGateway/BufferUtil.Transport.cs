@@ -29,7 +29,7 @@ namespace PaymentGateway {
 
     /// <summary>Bytes encoded in the given scheme, as text bytes: 1 is Base64.</summary>
     public static byte[] r(int scheme, byte[] data) {
-      if (scheme == 1) return System.Text.Encoding.ASCII.GetBytes(Convert.ToBase64String(data));
+      if (scheme == 1) return System.Text.Encoding.ASCII.GetBytes(System.Convert.ToBase64String(data));
       return Transform(scheme, data);
     }
 

@@ -88,7 +88,7 @@ namespace PaymentGateway {
 
     /// <summary>Encodes text in the given scheme: 1 is Base64 of its default-encoded bytes.</summary>
     public static string w(int scheme, string text) {
-      if (scheme == 1) return Convert.ToBase64String(nw(text));
+      if (scheme == 1) return System.Convert.ToBase64String(nw(text));
       throw new CodedException(101, "Unsupported encoding: " + scheme);
     }
   }

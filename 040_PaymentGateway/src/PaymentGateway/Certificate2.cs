@@ -691,9 +691,9 @@ IDescriptiveProps, IDisposable {
                     var dsaKey = key as IBlockWriter; // cast to DSA
                     if (dsaKey != null) {
                         writer.WriteString("");
-                        writer.WriteBytes(dsaKey.CreateBlockSet().GetNodeA().ToByteArray());
-                        writer.WriteBytes(dsaKey.CreateBlockSet().GetNodeB().ToByteArray());
-                        writer.WriteBytes(dsaKey.CreateBlockSet().GetNodeC().ToByteArray());
+                        writer.WriteBytes(dsaKey.CreateBlockSet().GetP().ToByteArray());
+                        writer.WriteBytes(dsaKey.CreateBlockSet().GetQ().ToByteArray());
+                        writer.WriteBytes(dsaKey.CreateBlockSet().GetG().ToByteArray());
                         writer.WriteBytes(dsaKey.PublicValue().ToByteArray());
                     }
                 }

@@ -3,12 +3,14 @@ using System;
 namespace PaymentGateway {
   /// <summary>
   /// The fields a store reads from one certificate (or a bare key): the store fills them through the
-  /// setters, Certificate2 reads them back under the names the Certificate component maps them
-  /// from: GetThumbprint is the issuer, GetKeyId/GetContainerName/GetProviderName the MD5/SHA-1/
-  /// SHA-256 thumbprints, GetSignatureAlgorithm the serial number, GetSignatureAlgorithmName the
-  /// signature algorithm, GetVersion the key length, GetSubjectKeyId the version and GetIssuer the
-  /// friendly name (set only by native stores). The validity dates are set as effective/expiration
-  /// date and read as valid from/to; the entry name is the id the store looks the key up by.
+  /// setters, Certificate2 reads them back under the names all its callers (the Certificate
+  /// component, the selector's "Issued By" column, CertFriendlyName, CertThumbprintSHA256, the
+  /// chain output) map them from: GetThumbprint is the issuer, GetKeyId/GetContainerName/
+  /// GetProviderName the MD5/SHA-1/SHA-256 thumbprints, GetSignatureAlgorithm the serial number,
+  /// GetSignatureAlgorithmName the signature algorithm, GetVersion the key length, GetSubjectKeyId
+  /// the version and GetIssuer the friendly name (set only by native stores). The validity dates
+  /// are set as effective/expiration date and read as valid from/to; the entry name is the id the
+  /// store looks the key up by.
   /// </summary>
   internal class CertificateInfo {
     private byte[] encoded = new byte[0];
@@ -32,6 +34,7 @@ namespace PaymentGateway {
 
     public void SetEncoded(byte[] value) { encoded = value; }
     public byte[] GetEncoded() { return encoded; }
+    public byte[] V() { return encoded; }
     public void SetPublicKeyAlgorithm(string value) { publicKeyAlgorithm = value; }
     public string GetPublicKeyAlgorithm() { return publicKeyAlgorithm; }
     public string GetKeyAlgorithm() { return publicKeyAlgorithm; }
@@ -56,6 +59,7 @@ namespace PaymentGateway {
     public string GetSignatureAlgorithmName() { return signatureAlgorithm; }
     public void SetSubject(string value) { subject = value; }
     public string GetSubject() { return subject; }
+    public string YB() { return subject; }
     public void SetVersion(string value) { version = value; }
 
     public int GetVersion() { return keyLength; }

@@ -1087,13 +1087,13 @@ namespace PaymentGateway {
 			while(! opened) {
 				try {
 					if(DialogResult.OK == passwordForm.ShowDialog(this)) {
-						OpenStore(2, PfxLocationTextBox.Text, passwordForm.GetPassword());
+						OpenStore(2, PfxLocationTextBox.Text, passwordForm.u());
 						ListCertificates(PfxCertificatesList);
 						opened = true;
 					} else {break;}
 				} catch { opened=false; }
 			}
-			if(opened) PfxPasswordTextBox.Text = passwordForm.GetPassword();
+			if(opened) PfxPasswordTextBox.Text = passwordForm.u();
 			passwordForm.Dispose();
 		}
 		private bool BrowseForFile(TextBox target, string filter) {
@@ -1215,15 +1215,15 @@ namespace PaymentGateway {
 		private void ChangeUserButton_Click(object sender, System.EventArgs args) {
 			try {
 				UserChangeForm changeForm = new UserChangeForm();
-				changeForm.ApplyResources(GetResources());
+				changeForm.i(GetResources());
 				if(changeForm.ShowDialog(this) == DialogResult.OK) {
-					userAccounts.Impersonate(changeForm.GetUsername(), changeForm.GetPassword());
+					userAccounts.i(changeForm.N(), changeForm.K());
 					ShowUserStore();
 				}
 			}
 			catch(Exception ex) {
 				// Called when the user switch fails, before the error is reported.
-				userAccounts.Revert();
+				userAccounts.x();
 				MessageBox.Show(this, ex.Message, "Failed User Change", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 			}
 		}

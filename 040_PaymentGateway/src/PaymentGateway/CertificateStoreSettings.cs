@@ -235,7 +235,7 @@ namespace PaymentGateway
 				{
 					return requestSubjectAltNames;
 				}
-				requestSubjectAltNames = parameter.E();
+				requestSubjectAltNames = parameter.D();
 			}
 			else if (parameter.V("CertUsageFlags"))
 			{
@@ -510,18 +510,18 @@ namespace PaymentGateway
 						store.Write(0, BufferUtil.nw(storeNames[i]), String.Empty);
 						try
 						{
-							CertificateInfo prevCert = store.OpenBytes(rootCert.GetIdentifier(), ChannelState.O);
+							CertificateInfo prevCert = store.OpenText(rootCert.GetIdentifier(), ChannelState.O);
 							if (prevCert != null &&
-								!String.IsNullOrEmpty(prevCert.GetSubject()) &&
-								BufferUtil.ArrayEquals(rootCert.GetNativeBytes(), prevCert.GetEncoded()))
+								!String.IsNullOrEmpty(prevCert.YB()) &&
+								ByteArrayBuilder.P(rootCert.GetNativeBytes(), prevCert.V()))
 							{
 								errorStatus = 0;
 								break;
 							}
-							CertificateInfo nextCert = store.OpenBytes(rootCert.GetThumbprint(), ChannelState.O);
+							CertificateInfo nextCert = store.OpenText(rootCert.GetThumbprint(), ChannelState.O);
 							if (nextCert != null &&
-								!String.IsNullOrEmpty(nextCert.GetSubject()) &&
-								KeyFormatUtil.VerifyCertificateBytes(rootCert.GetNativeBytes(), nextCert.GetEncoded()))
+								!String.IsNullOrEmpty(nextCert.YB()) &&
+								KeyFormatUtil.VerifyCertificateBytes(rootCert.GetNativeBytes(), nextCert.V()))
 							{
 								errorStatus = 0;
 								break;

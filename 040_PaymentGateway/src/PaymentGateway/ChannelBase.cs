@@ -131,7 +131,17 @@ namespace PaymentGateway {
         client.SendTimeout = GetTimeout() * 1000;
         client.Connect(host, port);
         stream = client.GetStream();
-        if (qt && qj == 1) StartTls();
+        if (qt && qj == 1) {
+          SslStream tls = new SslStream(stream, false, delegate (object sender, System.Security.Cryptography.X509Certificates.X509Certificate certificate, System.Security.Cryptography.X509Certificates.X509Chain chain, SslPolicyErrors errors) {
+            return AcceptServerCertificate(certificate, errors);
+          });
+          try {
+            tls.AuthenticateAsClient(remoteHost, ClientCertificates(), System.Security.Authentication.SslProtocols.Tls12 | System.Security.Authentication.SslProtocols.Tls11 | System.Security.Authentication.SslProtocols.Tls, false);
+          } catch (System.Security.Authentication.AuthenticationException ex) {
+            throw new CodedException(270, "SSL negotiation failed: " + ex.Message);
+          }
+          stream = tls;
+        }
       } catch (SocketException ex) {
         CloseSocket();
         throw new CodedException(ex.ErrorCode, ex.Message);
@@ -140,19 +150,6 @@ namespace PaymentGateway {
         throw new CodedException(301, ex.Message);
       }
       m(0, "Connected to " + host + ":" + port + ".");
-    }
-
-    /// <summary>Starts TLS on the open connection (explicit start mode).</summary>
-    public virtual void StartTls() {
-      SslStream tls = new SslStream(stream, false, delegate (object sender, System.Security.Cryptography.X509Certificates.X509Certificate certificate, System.Security.Cryptography.X509Certificates.X509Chain chain, SslPolicyErrors errors) {
-        return AcceptServerCertificate(certificate, errors);
-      });
-      try {
-        tls.AuthenticateAsClient(remoteHost, ClientCertificates(), System.Security.Authentication.SslProtocols.Tls12 | System.Security.Authentication.SslProtocols.Tls11 | System.Security.Authentication.SslProtocols.Tls, false);
-      } catch (System.Security.Authentication.AuthenticationException ex) {
-        throw new CodedException(270, "SSL negotiation failed: " + ex.Message);
-      }
-      stream = tls;
     }
 
     /// <summary>Records the server certificate and may accept one the platform rejects
@@ -192,17 +189,6 @@ namespace PaymentGateway {
         CloseSocket();
         throw new CodedException(301, ex.Message);
       }
-    }
-
-    /// <summary>Throws the error that ended the connection, if one is kept.</summary>
-    public void h() {
-      Exception error = GetChannelError();
-      if (error != null) throw error is CodedException ? (CodedException)error : new CodedException(error);
-    }
-
-    /// <summary>The error kept for the connection (none here; subclasses may keep one).</summary>
-    protected virtual Exception GetChannelError() {
-      return null;
     }
 
     /// <summary>Restarts the idle timer of the connection.</summary>

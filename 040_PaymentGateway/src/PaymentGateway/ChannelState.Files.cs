@@ -10,6 +10,10 @@ namespace PaymentGateway {
       get { return l(); }
     }
 
+    protected internal object ResponseBuffer {
+      get { return l(); }
+    }
+
     /// <summary>Sets the charset text is decoded with (an XML encoding declaration sets it).</summary>
     public void b(string charset) {
       charsetName = charset;

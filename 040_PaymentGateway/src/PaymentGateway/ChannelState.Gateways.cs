@@ -7,6 +7,10 @@ namespace PaymentGateway {
       return text == null ? 0 : text.Length;
     }
 
+    // One thing under the names the first-commit callers use: LengthOf (GatewayClient.3/.8),
+    // StringLength (CreditCardGateway.7), TextLength (CreditCardGateway.8); ParseNumber
+    // (GatewayClient.3), CompareText (GatewayClient.3/.8, CreditCardGateway.7/.8),
+    // CompareIgnoreCase (GatewayClient.8).
     public int LengthOf(string text) { return x(text); }
     public int StringLength(string text) { return x(text); }
     public int TextLength(string text) { return x(text); }

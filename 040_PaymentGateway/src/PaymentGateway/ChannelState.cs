@@ -103,6 +103,10 @@ namespace PaymentGateway {
         return value ?? "";
       }
 
+      public string D() {
+        return E();
+      }
+
       public int W() {
         return int.Parse((value ?? "").Trim(), System.Globalization.CultureInfo.InvariantCulture);
       }

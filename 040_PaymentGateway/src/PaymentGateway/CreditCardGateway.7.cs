@@ -679,7 +679,7 @@ namespace PaymentGateway{
 			this.AddRequestFields(false);
 			this.AddLevel2Fields(false);
 			this.ExecuteOrSend();
-			HtmlFormScanner scanner = new HtmlFormScanner(((ChannelState)this).v);
+			HtmlFormScanner scanner = new HtmlFormScanner(((ChannelState)this).ResponseBuffer);
 			scanner.SetCheckBalance(false);
 			TextBuffer page = new TextBuffer();
 			page.Set(this.response.GetData());

@@ -49,6 +49,19 @@ namespace PaymentGateway {
       public Asn1Integer GetNodeC() {
         return nodeC;
       }
+
+      // The DSA names of the three: p, q and g.
+      public Asn1Integer GetP() {
+        return nodeA;
+      }
+
+      public Asn1Integer GetQ() {
+        return nodeB;
+      }
+
+      public Asn1Integer GetG() {
+        return nodeC;
+      }
     }
 
     private sealed class DsaPublicKeyEncoding : IBlockWriter, IBlockFactory, DsaKeyParameters, IBytesProvider {

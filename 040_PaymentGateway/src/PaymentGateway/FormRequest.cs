@@ -24,6 +24,8 @@ namespace PaymentGateway {
 			mimeMessage = new MimeMessage(null, owner);
 			// Form submissions put no limit on the number of parts.
 			mimeMessage.SetMaxParts(-1);
+			// The form starts in encoding mode 0 (URL-encoded), with that mode's content type.
+			this.SetEncodingMode(0);
 		} //FormRequest
 ///////////////////////////////////////////////////////////////////////////////
 		public override void U(bool disposing) {

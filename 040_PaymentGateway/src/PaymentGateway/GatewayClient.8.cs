@@ -859,7 +859,7 @@ namespace PaymentGateway
       RunFallbackCall();
 
       sbResponse.Set(this.response.GetQuantity());
-      sbResponse.Set(PaymentGateway.BufferUtil.U(9, sbResponse.Text()));
+      sbResponse.Set(PaymentGateway.BufferUtil.Convert(9, sbResponse.Text()));
       this.SetSlashDelimitedField(sbResponse.Text());
 
       MarkupParser legacyDom = new MarkupParser(null, new object());

@@ -241,6 +241,9 @@ namespace PaymentGateway {
         if (name.Equals("Content-Type", StringComparison.OrdinalIgnoreCase)) request.ContentType = value;
         else if (name.Equals("User-Agent", StringComparison.OrdinalIgnoreCase)) request.UserAgent = value;
         else if (name.Equals("Accept", StringComparison.OrdinalIgnoreCase)) request.Accept = value;
+        else if (name.Equals("Referer", StringComparison.OrdinalIgnoreCase)) request.Referer = value;
+        else if (name.Equals("Host", StringComparison.OrdinalIgnoreCase)) request.Host = value;
+        else if (WebHeaderCollection.IsRestricted(name)) continue; // set by the transfer itself (Content-Length, Connection, ...)
         else request.Headers[name] = value;
       }
       if (contentType.Length > 0) request.ContentType = contentType;

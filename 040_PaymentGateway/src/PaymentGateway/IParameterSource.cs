@@ -13,6 +13,9 @@ namespace PaymentGateway {
     /// <summary>The value as text ("" when the setting is read).</summary>
     string E();
 
+    /// <summary>The value as text (as E).</summary>
+    string D();
+
     /// <summary>The value as an integer.</summary>
     int W();
   }

@@ -17,10 +17,10 @@ namespace PaymentGateway {
           throw new CodedException(271, "Cannot open certificate store: " + ex.Message);
         }
       }
-      string text = BufferUtil.ToText(PkcsStoreProvider.ToPem(certificates, password));
+      string text = BufferUtil.GetString(PkcsStoreProvider.ToPem(certificates, password));
       foreach (X509Certificate2 certificate in certificates) {
         RSA rsa = certificate.HasPrivateKey ? certificate.PrivateKey as RSA : null;
-        if (rsa != null) text += BufferUtil.ToText(BufferUtil.ToPem(EncodeRsaKey(rsa.ExportParameters(true)), "RSA PRIVATE KEY"));
+        if (rsa != null) text += BufferUtil.GetString(BufferUtil.ToPem(EncodeRsaKey(rsa.ExportParameters(true)), "RSA PRIVATE KEY"));
       }
       base.Write(7, BufferUtil.ToBytes(text), "");
     }

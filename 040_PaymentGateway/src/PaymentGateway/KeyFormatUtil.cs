@@ -621,6 +621,11 @@ namespace PaymentGateway
 		/// When the text holds no PEM block, the input is returned as it is, on the assumption that
 		/// it is already raw data. When a block matches, only its base64 body (group 9) is taken.
 		/// </summary>
+		protected internal static byte[] DecodeSshKeyBlob(byte[] data)
+		{
+			return ExtractPemData(data);
+		}
+		
 		protected internal static byte[] ExtractPemData(byte[] data)
 		{
 			MatchReplacer match = KeyFormatUtil.PemBlockRegex.Match(BufferUtil.ToText(data));
@@ -695,7 +700,7 @@ namespace PaymentGateway
 				}
 				try
 				{
-					cipher = AlgorithmHelper.d(cipherName);
+					cipher = AlgorithmHelper.CreateCipher(cipherName);
 				}
 				catch (System.Exception ex)
 				{
@@ -703,10 +708,10 @@ namespace PaymentGateway
 				}
 				// Only a name ending in "CFB" selects CFB mode; every other accepted name uses
 				// CBC.
-				AlgorithmHelper.S(cipher, (algorithm.EndsWith("CFB") ? CipherMode.CFB : CipherMode.CBC));
+				AlgorithmHelper.SetMode(cipher, (algorithm.EndsWith("CFB") ? CipherMode.CFB : CipherMode.CBC));
 				// No padding is removed, so the output keeps the padding bytes of the last block,
 				// and the input length must be a whole number of blocks.
-				AlgorithmHelper.t(cipher, PaddingMode.None);
+				AlgorithmHelper.SetPadding(cipher, PaddingMode.None);
 				try
 				{
                     CipherParameters parameters = new CipherParameters();
@@ -760,13 +765,13 @@ namespace PaymentGateway
 				{
 					try
 					{
-						cipher = AlgorithmHelper.d("aes");
+						cipher = AlgorithmHelper.CreateCipher("aes");
 					}
 					catch (System.Exception ex)
 					{
 						throw new CodedException(271, CodedException.GetMessage(ex));
 					}
-					AlgorithmHelper.S(cipher, CipherMode.CBC);
+					AlgorithmHelper.SetMode(cipher, CipherMode.CBC);
 					try
 					{
                         // The 32-byte key is SHA-1(00 00 00 00 || passphrase) (20 bytes) followed
@@ -777,13 +782,13 @@ namespace PaymentGateway
                         byte[] counter = new byte[4];
 						sha1.TransformBlock(counter, 0, 4, key, 0);
 						sha1.TransformFinalBlock(passphraseBytes, 0, passphraseBytes.Length);
-						RuntimeHelper.CopyBytes(sha1.Hash, 0, key, 0, 20);
+						RuntimeHelper.CopyBytes(AlgorithmHelper.GetHashValue(sha1), 0, key, 0, 20);
 						sha1.Initialize();
 						counter = new byte[4];
 						counter[3] = 1;
 						sha1.TransformBlock(counter, 0, 4, key, 20);
 						sha1.TransformFinalBlock(passphraseBytes, 0, passphraseBytes.Length);
-						RuntimeHelper.CopyBytes(sha1.Hash, 0, key, 20, 12);
+						RuntimeHelper.CopyBytes(AlgorithmHelper.GetHashValue(sha1), 0, key, 20, 12);
                         // The IV is all zero bytes, and the input must be a whole number of
                         // 16-byte blocks.
                         ICryptoTransform decryptor = cipher.CreateDecryptor(key, new byte[16]);
@@ -901,7 +906,8 @@ namespace PaymentGateway
 			VersionedSafeInfo pbeParameters = new VersionedSafeInfo();
 			// An 8-byte random salt with 2000 iterations protects the key bag under OID
 			// 1.2.840.113549.1.12.1.3, which EncryptWithPassword turns into a 192-bit 3DES key.
-			byte[] salt = AlgorithmHelper.i(8);
+			byte[] salt = AlgorithmHelper.CreateBuffer(8);
+			AlgorithmHelper.FillRandom(salt);
 			pbeParameters.Version.content = salt;
 			pbeParameters.SafeInfoValue.IntValue = 2000;
 			Pkcs7DataContent keyBag = new Pkcs7DataContent();
@@ -967,7 +973,7 @@ namespace PaymentGateway
 			// The salt array is refilled only after the key bag has been encrypted, so the two
 			// bags get different salts. The certificate bag uses OID 1.2.840.113549.1.12.1.6,
 			// which gives a 40-bit RC2 key.
-			salt = AlgorithmHelper.i(8);
+			AlgorithmHelper.FillRandom(salt);
 			pbeParameters.Version.content = salt;
 			ContentEnvelope envelope = new ContentEnvelope();
 			envelope.ContentType.IntValue = 0;
@@ -987,7 +993,8 @@ namespace PaymentGateway
 			// The MAC uses its own 20-byte salt and is computed over the encoded authenticated
 			// safe. That must be the exact byte sequence placed in the PFX content below, or the
 			// MAC check fails.
-			salt = AlgorithmHelper.i(20);
+			salt = new byte[20];
+			AlgorithmHelper.FillRandom(salt);
 			macData.Version.content = salt;
 			macData.EncryptedContentInfo.Digest.content = KeyFormatUtil.ComputeMac(authenticatedSafe.GetBytes(), salt, password);
 			macData.OptionalAttributes.SetFlagged(false);

@@ -17,7 +17,7 @@ namespace PaymentGateway {
     internal static byte[] ToPem(X509Certificate2Collection certificates, string password) {
       StringBuilder text = new StringBuilder();
       foreach (X509Certificate2 certificate in certificates) {
-        text.Append(BufferUtil.ToText(BufferUtil.ToPem(certificate.RawData, "CERTIFICATE")));
+        text.Append(BufferUtil.GetString(BufferUtil.ToPem(certificate.RawData, "CERTIFICATE")));
       }
       return BufferUtil.ToBytes(text.ToString());
     }

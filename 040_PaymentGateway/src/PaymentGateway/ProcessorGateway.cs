@@ -2798,7 +2798,7 @@ namespace PaymentGateway
                     throw new CodedException(503, "Invalid Gateway (Please see help file for valid values).");
             }
             RebuildParameters();
-            return SetGatewayNumber(gateway);
+            return base.SetGatewayNumber(gateway);
         }
 
 

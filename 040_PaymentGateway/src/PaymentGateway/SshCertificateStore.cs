@@ -774,6 +774,12 @@ namespace PaymentGateway
 		}
 		
 		
+		public virtual CertificateInfo OpenText(string subject, byte[] encoded)
+		{
+			return OpenBytes(subject, encoded);
+		}
+		
+		
 		public virtual CertificateInfo OpenBytes(string subject, byte[] encoded)
 		{
 			
@@ -874,7 +880,7 @@ namespace PaymentGateway
 				}
 				else
 				{
-					keyData = KeyFormatUtil.ExtractPemData(this.KeyBlob);
+					keyData = KeyFormatUtil.DecodeSshKeyBlob(this.KeyBlob);
 				}
 				info.SetThumbprintMD5(KeyFormatUtil.ComputeHashHex("MD5", keyData));
 				info.SetThumbprintSHA1(KeyFormatUtil.ComputeHashHex("SHA1", keyData));

@@ -21,9 +21,10 @@ namespace PaymentGateway {
     public void G() {
       J();
     }
-  
 
-    // The readable names GatewayClient uses.
+    // The readable names GatewayClient uses. Text/GetContent and SubstringFrom/Middle are one thing
+    // each under the two names first-commit callers use (GatewayClient.8 Text, GetContent, Middle;
+    // GatewayClient.3 SubstringFrom).
     public string Text() { return N(); }
     public string GetContent() { return N(); }
     public char CharAt(int index) { return ti(index); }

@@ -1,5 +1,3 @@
-Imports GALTEVIO.Framework
-Imports GALTEVIO.Reports.Framework
 
 Namespace Reports.StandardReports
 ''' <summary>
@@ -10,7 +8,7 @@ Namespace Reports.StandardReports
 Public Class APAccruedOrderDetail
 
     Public Function getData(ByVal options As com.TheSilentGroup.Fluorine.ASObject, ByVal companyKey As Long, ByVal userKey As Long) As DataView
-        Dim d As New DAL
+        Dim d As New GALTEVIO.Framework.DAL
         d.RemoveParameters(False)
         d.AddParameter("@CompanyKey", companyKey)
         d.AddParameter("@AsOfDate", Helper.OverrideBlank(options("AsOfDate")))
@@ -23,7 +21,7 @@ Public Class APAccruedOrderDetail
         d.AddParameter("@ShowOnlyPaidInFull", Helper.OverrideBlank(options("ShowOnlyPaidInFull"), 0, ""))
         d.AddParameter("@UserKey", userKey)
         For Each prefix As String In New String() {"IO", "BC"}
-            If Helper.OverrideBlank(options(prefix & "DateRange"), 0, "") <> DateRangeValues.Blank Then
+            If Helper.OverrideBlank(options(prefix & "DateRange"), 0, "") <> GALTEVIO.Reports.Framework.DateRangeValues.Blank Then
                 For Each part As String In New String() {"BeginDate", "EndDate"}
                     Dim value As String = Helper.OverrideBlank(options(prefix & part))
                     If value.Length > 0 Then d.AddParameter("@" & prefix & part, value)

@@ -1,5 +1,3 @@
-Imports GALTEVIO.Reports.Framework
-Imports GALTEVIO.Framework
 
 Namespace Reports.StandardReports
 ''' <summary>
@@ -8,7 +6,7 @@ Namespace Reports.StandardReports
 ''' sends them; HideDetails rolls the lines up and ShowWorksheet adds the billing worksheet column.
 ''' </summary>
 Public Class MediaBilling
-    Inherits StandardReportBase
+    Inherits GALTEVIO.Reports.Framework.StandardReportBase
     Public Overrides Function run(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
         If (Not initReport(request, False)) Then Return response
         reportName = "MediaBilling"

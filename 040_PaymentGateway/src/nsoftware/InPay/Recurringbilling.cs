@@ -11,38 +11,127 @@ using System.Security.Permissions;
 
 namespace nsoftware.InPay {
 #region Event Handler Argument Types 
-/// <summary>The exception thrown when the component reports a user defined error condition.</summary>
-[Serializable()]
-public class InPayRecurringbillingException : InPayException {
-	
-	/// <summary>Initializes the exception with no message and a value of zero for ErrorCode.</summary>
-	public InPayRecurringbillingException() : base() {}
-	
-	/// <summary>Initializes the exception with the provided message and a value of zero for ErrorCode.</summary>
-	/// <param name="msg">The message.</param>
-	public InPayRecurringbillingException(string msg) : base(msg) {}
-	
-	/// <summary>Initializes the exception with the provided message and inner exception.</summary>
-	/// <param name="msg">The message.</param>
-	/// <param name="e">The inner exception.</param>
-	public InPayRecurringbillingException(string msg, Exception e) : base(msg, e) {}
 
-	protected InPayRecurringbillingException(System.Runtime.Serialization.SerializationInfo info,
-			System.Runtime.Serialization.StreamingContext context) : base (info, context){}
-
+/// <summary>Information about the server during an SSL connection.</summary>
+public class RecurringbillingSSLServerAuthenticationEventArgs : EventArgs {
 	/// <summary>
-	/// Serialisation requires the formatter permission; the call only forwards to the base type.
+	/// Charset is set internally and used only to decode CertEncoded.
 	/// </summary>
-	[System.Security.Permissions.SecurityPermission(System.Security.Permissions.SecurityAction.Demand, SerializationFormatter = true)]
-	public override void GetObjectData(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context){
-		base.GetObjectData(info, context);
+	internal string Charset = null;
+
+    /// <summary>
+    /// The encoded bytes of the received certificate.
+    /// </summary>
+	public byte[] CertEncodedB {
+		get { 
+		return _CertEncodedB;
+		}
+	}
+	internal byte[]	_CertEncodedB = null;
+
+    /// <summary>
+    /// The encoded bytes of the received certificate.
+    /// </summary>
+	public string CertEncoded {
+		get { 
+			// Decoded on each read from the raw bytes with the charset set by the sender; the two
+			// properties always describe the same certificate.
+			return PaymentGateway.EncodingHelper.GetString(CertEncodedB, Charset);
+		}
 	}
 
-	/// <summary>
-	/// Wraps a coded gateway error so callers see it as this control's exception type.
-	/// </summary>
-	internal InPayRecurringbillingException(PaymentGateway.CodedException e):base(e){}
+    /// <summary>
+    /// The subject of the received certificate.
+    /// </summary>
+	public string CertSubject {
+		get { 
+		return _CertSubject;
+		}
+	}
+	internal string	_CertSubject = null;
+
+    /// <summary>
+    /// The issuer of the received certificate.
+    /// </summary>
+	public string CertIssuer {
+		get { 
+		return _CertIssuer;
+		}
+	}
+	internal string	_CertIssuer = null;
+
+    /// <summary>
+    /// The status of the certificate being presented by the server. Verification status of the server certificate in plain text.
+    /// </summary>
+	public string Status {
+		get { 
+		return _Status;
+		}
+	}
+	internal string	_Status = null;
+
+    /// <summary>
+    /// Specifies if the certificate should be accepted or not.
+    /// </summary>
+	public bool Accept {
+		get {
+			return _Accept;
+		}
+		// The only writable member: a handler sets this to decide whether the server certificate
+		// is accepted, and it starts false so a certificate is refused unless a handler agrees.
+		set {
+			_Accept = value; 
+		}
+	}
+	internal bool _Accept = false;
+
 }
+
+/// <summary>Shows the progress of the secure connection.</summary>
+public class RecurringbillingSSLStatusEventArgs : EventArgs {
+	internal string Charset = null;
+
+    /// <summary>
+    /// Complete status message.
+    /// </summary>
+	public string Message {
+		get { 
+		return _Message;
+		}
+	}
+	internal string	_Message = null;
+
+}
+
+/// <summary>Information about errors during data delivery.</summary>
+public class RecurringbillingErrorEventArgs : EventArgs {
+	/// <summary>
+	/// ErrorCode defaults to 0 and Description to null until filled in by the sender.
+	/// </summary>
+	internal string Charset = null;
+
+    /// <summary>
+    /// The error code received from the component.
+    /// </summary>
+    public int ErrorCode {
+		get { 
+			return _ErrorCode;
+		}
+	}
+	internal int _ErrorCode = 0;
+
+    /// <summary>
+    /// A description of the error received from the component.
+    /// </summary>
+    public string Description {
+		get { 
+			return _Description;
+		}
+	}
+	internal string _Description = null;
+}
+
+
 #endregion
 
 }

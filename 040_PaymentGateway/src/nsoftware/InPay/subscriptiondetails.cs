@@ -942,6 +942,9 @@ internal interface INodeSet {
   Asn1Integer GetNodeA();
   Asn1Integer GetNodeB();
   Asn1Integer GetNodeC();
+  Asn1Integer GetP();
+  Asn1Integer GetQ();
+  Asn1Integer GetG();
 }
 
 internal interface IBlockWriter : IBlockFactory, DsaKeyParameters, IBytesProvider {

@@ -978,7 +978,7 @@ Namespace WJAPP.Modules.Approvals
 
                         Dim approvalStepKey As Long = approvalProcess.GetCurrentApprovalStepKey
 
-                        req.NotifySendor(ApproveEmailSubject, request("NotifyEmail"), requestKey, 2, approvalStepKey, comments, isBackupApprover, BackupApproverEmail)
+                        req.NotifySendor(ApproveEmailSubject, request("NotifyEmail"), requestKey, 2, , comments, isBackupApprover, BackupApproverEmail)
 
                     End If
 

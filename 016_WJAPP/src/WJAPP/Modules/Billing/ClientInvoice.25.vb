@@ -32,7 +32,7 @@ Partial Public Class ClientInvoice
             Dim onePerContactMulti As Integer
             Dim multipleAddresses As Integer
             Dim includeInvoiceAttachments As Integer
-            emailMessage = FormatHTML(OverrideBlank(parms("emailMessage")))
+            emailMessage = convertFromXHtml(OverrideBlank(parms("emailMessage")))
             sendAsOne = OverrideBlank(parms("includeComment"), 0, "")
             onePerContact = OverrideBlank(parms("onePerContact"), 0, "")
             onePerContactMulti = OverrideBlank(parms("onePerContactMulti"), 0, "")
@@ -539,6 +539,12 @@ Partial Public Class ClientInvoice
         End If
 
         Return response
+    End Function
+
+    ' The email message comes as XHTML; the invoice text it is joined to and mailed with is HTML, so
+    ' self-closed tags lose their slash and &apos; (unknown to HTML 4) becomes a quote.
+    Private Function convertFromXHtml(ByVal xhtml As String) As String
+        Return Regex.Replace(xhtml, "\s*/>", ">").Replace("&apos;", "'")
     End Function
 End Class
 End Namespace

@@ -15,6 +15,7 @@ Namespace WJAPP.Modules.Campaigns
 
     Public Class Dashboard
         Inherits GALTEVIO.Framework.RemoteObjectHandler
+        Private functions As Functions = f
 
         Public Function initDashboard(ByVal request As ASObject) As ASObject
             If Not MyBase.initRequest(request, True, False) Then Return response
@@ -44,7 +45,7 @@ Namespace WJAPP.Modules.Campaigns
             campaign("CF") = cf.loadCF(cfs, OverrideNull(campaign("CustomFieldKey"), 0), False, userKey)
             data.Add("campaign", campaign)
 
-            Call f.logAppHistory(companyKey, userKey, "Campaigns", "campaigns.dashboard.dash", parms("campaignKey"), campaignTitle, "", "i-campaigns", False, "")
+            Call functions.logAppHistory(companyKey, userKey, "Campaigns", "campaigns.dashboard.dash", parms("campaignKey"), campaignTitle, "", "i-campaigns", False, "")
 
             Return setResponse()
         End Function
@@ -84,7 +85,7 @@ Namespace WJAPP.Modules.Campaigns
 
             Dim campaignKey = OverrideBlank(parms("campaignKey"), 0, "")
 
-            Dim userRow = f.GetUserRow(userKey)
+            Dim userRow = functions.GetUserRow(userKey)
 
             Dim sql As String = ""
 
@@ -139,8 +140,8 @@ Namespace WJAPP.Modules.Campaigns
 
             Dim cf As New CFManager
             Dim GLCompanyKey As Long = OverrideBlank(args.Item("GLCompanyKey"), -1)
-            Dim UseGLCompany As Long = OverrideBlank(f.GetPreference(companyKey, "UseGLCompany"), 0)
-            Dim restrict As Long = OverrideBlank(f.GetPreference(companyKey, "RestrictToGLCompany"), 0)
+            Dim UseGLCompany As Long = OverrideBlank(functions.GetPreference(companyKey, "UseGLCompany"), 0)
+            Dim restrict As Long = OverrideBlank(functions.GetPreference(companyKey, "RestrictToGLCompany"), 0)
             Dim GLCCriteria As String = ""
             Dim GLCompanyID As String = OverrideBlank(args.Item("GLCompanyID"), "ALL")
             GLCCriteria = "CompanyKey = " & companyKey
@@ -149,7 +150,7 @@ Namespace WJAPP.Modules.Campaigns
                     GLCCriteria &= " AND GLCompanyKey in (select GLCompanyKey from tUserGLCompanyAccess where UserKey = " & userKey & ")"
                 Else
                     If GLCompanyKey < 1 And GLCompanyID.ToUpper <> "ALL" Then
-                        Dim defGLC As Long = OverrideBlank(f.GetPreference(companyKey, "DefaultGLCompanyKey"), 0)
+                        Dim defGLC As Long = OverrideBlank(functions.GetPreference(companyKey, "DefaultGLCompanyKey"), 0)
                         If defGLC > 0 Then
                             GLCompanyKey = defGLC
                         End If
@@ -163,7 +164,7 @@ Namespace WJAPP.Modules.Campaigns
                 GLCCriteria &= " AND Active = 1"
             End If
 
-            Dim clientRow = f.GetCompanyRow(clientKey)
+            Dim clientRow = functions.GetCompanyRow(clientKey)
 
             If OverrideBlank(args.Item("AEKey"), 0) > 0 Then
                 GLCCriteria &= " AND AEKey = " & OverrideBlank(args.Item("AEKey"), 0)
@@ -247,8 +248,8 @@ Namespace WJAPP.Modules.Campaigns
                 Return response
             Else
                 newCampaignKey = db.ReturnValue
-                Dim campaignrow As DataRow = f.GetCampaignRow(newCampaignKey)
-                f.LogEvent(companyKey, userKey, "Campaign", campaignrow("CampaignKey"), "Campaign Updated", 0, "Campaign " & campaignrow("CampaignID") & " - " & campaignrow("CampaignName") & " was created", OverrideBlank(campaignrow("CampaignID")), "", newCampaignKey)
+                Dim campaignrow As DataRow = functions.GetCampaignRow(newCampaignKey)
+                functions.LogEvent(companyKey, userKey, "Campaign", campaignrow("CampaignKey"), "Campaign Updated", 0, "Campaign " & campaignrow("CampaignID") & " - " & campaignrow("CampaignName") & " was created", OverrideBlank(campaignrow("CampaignID")), "", newCampaignKey)
 
                 If MyBase.errorsExist Then
                     Return setResponse()
@@ -401,7 +402,7 @@ Namespace WJAPP.Modules.Campaigns
             result = projectSvc.addNewProject(request)
             Dim newProjectKey As Long = OverrideBlank(result("projectKey"), 0)
 
-            If OverrideBlank(f.GetPreference(companyKey, "MultiCurrency"), 0) = 1 And currencyID.Length > 0 Then
+            If OverrideBlank(functions.GetPreference(companyKey, "MultiCurrency"), 0) = 1 And currencyID.Length > 0 Then
                 db.RemoveParameters()
                 db.AddParameter("@currencyID", currencyID)
                 db.AddParameter("@newProjectKey", newProjectKey)
@@ -437,9 +438,9 @@ Namespace WJAPP.Modules.Campaigns
             End If
 
             If newProjectKey > 0 And newCampaignKey > 0 Then
-                Dim projrow As DataRow = f.GetProjectRow(newProjectKey)
-                Dim campaignrow As DataRow = f.GetCampaignRow(newCampaignKey)
-                f.LogEvent(companyKey, userKey, "Campaign", newCampaignKey, "Campaign Updated", 0, "Project " & projrow("ProjectNumber") & " - " & projrow("ProjectName") & " was added to the campaign", OverrideBlank(campaignrow("CampaignID")), "", newCampaignKey)
+                Dim projrow As DataRow = functions.GetProjectRow(newProjectKey)
+                Dim campaignrow As DataRow = functions.GetCampaignRow(newCampaignKey)
+                functions.LogEvent(companyKey, userKey, "Campaign", newCampaignKey, "Campaign Updated", 0, "Project " & projrow("ProjectNumber") & " - " & projrow("ProjectName") & " was added to the campaign", OverrideBlank(campaignrow("CampaignID")), "", newCampaignKey)
             End If
             Return newProjectKey
         End Function
@@ -491,7 +492,7 @@ Namespace WJAPP.Modules.Campaigns
 
             Dim campaignKey = OverrideBlank(parms("campaignKey"), 0)
 
-            Dim campaignrow As DataRow = f.GetCampaignRow(campaignKey)
+            Dim campaignrow As DataRow = functions.GetCampaignRow(campaignKey)
 
             db.RemoveParameters()
             db.AddParameter("@CampaignKey", campaignKey)
@@ -508,7 +509,7 @@ Namespace WJAPP.Modules.Campaigns
                         MyBase.appendError("-4", "row")
                 End Select
             Else
-                If Not campaignrow Is Nothing Then f.LogEvent(companyKey, userKey, "Campaign", campaignKey, "Campaign Updated", 0, "Campaign " & OverrideBlank(campaignrow("CampaignID")) & "-" & OverrideBlank(campaignrow("CampaignName")) & " was deleted", OverrideBlank(campaignrow("CampaignID")), "", campaignKey)
+                If Not campaignrow Is Nothing Then functions.LogEvent(companyKey, userKey, "Campaign", campaignKey, "Campaign Updated", 0, "Campaign " & OverrideBlank(campaignrow("CampaignID")) & "-" & OverrideBlank(campaignrow("CampaignName")) & " was deleted", OverrideBlank(campaignrow("CampaignID")), "", campaignKey)
 
             End If
 

@@ -1,5 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-
 Namespace WJAPP.Modules.Campaigns
 Partial Public Class Setup
     Inherits GALTEVIO.Framework.RemoteObjectHandler

@@ -682,7 +682,7 @@ Namespace WJAPP.Modules.Client
 							.RemoveParameters(False)
 							.AddParameter("@RequestKey", requestKey)
 							.AddParameter("@ClientKey", item("ClientKey"))
-							.AddParameter("@Split", OverrideBlank(item("Split"), 0.0, "", DAL.DbType.DBNumber))
+							.AddParameter("@Split", OverrideBlank(item("Split"), 0.0, "", DBType.DBDouble))
 							.ExecNonQuery("sptRequestSplitInsert")
 						End With
 					Next

@@ -176,7 +176,7 @@ Partial Public Class Request
     End Function
 
     Public Sub NotifySendor(ByVal subject As String, ByVal sendorEmail As String, ByVal requestKey As Long,
-                            ByVal action As Integer, ByVal approvalStepKey As Long, Optional ByVal message As String = "",
+                            ByVal action As Integer, Optional ByVal approvalStepKey As Long = 0, Optional ByVal message As String = "",
                             Optional ByVal isBackupApprover As Boolean = False, Optional ByVal backupEmail As String = "")
         Dim functions As New Functions
 

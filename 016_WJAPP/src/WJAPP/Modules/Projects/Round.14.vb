@@ -14,6 +14,12 @@ Namespace WJAPP.Modules.Projects
   Partial Public Class Round
     Inherits TransactionEntryBase
 
+    ' Round's lines name the approval engine Common.ApprovalProcessV2; in this namespace Common alone is
+    ' WJAPP.Modules.Common, so the name is given here (its MoveStatus and ActionType are the engine's).
+    Private Class Common
+      Public Class ApprovalProcessV2 : Inherits GALTEVIO.Framework.Common.ApprovalProcessV2 : End Class
+    End Class
+
 #Region "Approval Process"
 
     ''' <summary>
@@ -38,7 +44,7 @@ Namespace WJAPP.Modules.Projects
       ' notifications
       Dim apApp As New WJAPP.Framework.CommonObjects.ApprovalProcessV2App
 
-      Dim lbAppLevelOverride As GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus
+      Dim lbAppLevelOverride As Common.ApprovalProcessV2.MoveStatus
       Dim lcSubj As String = ""
       Dim dr As DataRow
 
@@ -148,7 +154,7 @@ Namespace WJAPP.Modules.Projects
       ' run every time.
       If apApp.CurrentStep("EnableRouting") = 1 Or apApp.CurrentStep("AllApprove") = 1 Or OverrideBlank(apApp.CurrentStep("AlwaysContinueToNext"), 0, "") = 1 Then
         ' The three status checks below test the same value, so at most one of them runs.
-        If lbAppLevelOverride = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.Changed Then
+        If lbAppLevelOverride = Common.ApprovalProcessV2.MoveStatus.Changed Then
           lcSubj = getSubject(parms("ReviewRoundKey"), "newStep", apApp)
           apApp.NotifyNotifyUsers("tReviewRound", parms("ReviewRoundKey"), "newStep", session, "", lcSubj)
 
@@ -164,7 +170,7 @@ Namespace WJAPP.Modules.Projects
 
         ' With passThrough, step watchers get no "newStep" email; only the current step's
         ' approvers are notified.
-        If lbAppLevelOverride = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.passThrough Then
+        If lbAppLevelOverride = Common.ApprovalProcessV2.MoveStatus.passThrough Then
           lcSubj = getSubject(parms("ReviewRoundKey"), "send", apApp)
 
           apApp.GetCurrentStep(parms("ReviewRoundKey"), "tReviewRound")
@@ -174,7 +180,7 @@ Namespace WJAPP.Modules.Projects
 
         ' Moving forward to the last step with no approver only notifies watchers. The label is
         ' not updated and no approver is emailed.
-        If lbAppLevelOverride = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.goFwdToLastStepNoApp Then
+        If lbAppLevelOverride = Common.ApprovalProcessV2.MoveStatus.goFwdToLastStepNoApp Then
           lcSubj = getSubject(parms("ReviewRoundKey"), "newStep", apApp)
           apApp.NotifyNotifyUsers("tReviewRound", parms("ReviewRoundKey"), "newStep", session, "", lcSubj)
         End If
@@ -205,7 +211,7 @@ Namespace WJAPP.Modules.Projects
             ' rejection. Without it, the Else branch finalizes whatever Approve returned. A blank
             ' value counts as 0.
             If OverrideBlank(apApp.CurrentStep("AlwaysContinueToNext"), 0, "") = 1 Then
-              If lbAppLevelOverride = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.Settings Then
+              If lbAppLevelOverride = Common.ApprovalProcessV2.MoveStatus.Settings Then
 
                 If (DalvoLiaCustomization) Then
                   lcSubj = getSubject(parms("ReviewRoundKey"), "startSettingRejection", apApp)
@@ -272,7 +278,7 @@ Namespace WJAPP.Modules.Projects
               Else
                 ' Reached only when AlwaysContinueToNext is set and the status is not Settings.
                 ' Here only complete finalizes the rejection.
-                If lbAppLevelOverride = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.complete Then
+                If lbAppLevelOverride = Common.ApprovalProcessV2.MoveStatus.complete Then
                   If (DalvoLiaCustomization) Then
                     lcSubj = getSubject(parms("ReviewRoundKey"), "startSettingRejection", apApp)
 
@@ -396,7 +402,7 @@ Namespace WJAPP.Modules.Projects
           ' every user has completed: with AlwaysContinueToNext set, only Settings or complete
           ' finalizes the rejection; otherwise it is finalized without checking the status.
           If OverrideBlank(apApp.CurrentStep("AlwaysContinueToNext"), 0, "") = 1 Then
-            If lbAppLevelOverride = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.Settings Then
+            If lbAppLevelOverride = Common.ApprovalProcessV2.MoveStatus.Settings Then
               If (DalvoLiaCustomization) Then
                 lcSubj = getSubject(parms("ReviewRoundKey"), "startSettingRejection", apApp)
 
@@ -454,7 +460,7 @@ Namespace WJAPP.Modules.Projects
 
             Else
               ' Settings was handled by the branch above, so only complete finalizes here.
-              If lbAppLevelOverride = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.complete Then
+              If lbAppLevelOverride = Common.ApprovalProcessV2.MoveStatus.complete Then
 
                 If (DalvoLiaCustomization) Then
                   lcSubj = getSubject(parms("ReviewRoundKey"), "startSettingRejection", apApp)
@@ -578,7 +584,7 @@ Namespace WJAPP.Modules.Projects
         ' When the step does not require every approver, the rejection is finalized only when
         ' Approve returned Settings or complete. Any other status, such as Changed or passThrough,
         ' leaves rejectExec uncalled.
-        If lbAppLevelOverride = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.Settings Then
+        If lbAppLevelOverride = Common.ApprovalProcessV2.MoveStatus.Settings Then
 
           If (DalvoLiaCustomization) Then
             lcSubj = getSubject(parms("ReviewRoundKey"), "startSettingRejection", apApp)
@@ -636,7 +642,7 @@ Namespace WJAPP.Modules.Projects
 
         Else
           ' Settings was handled by the branch above, so only complete finalizes here.
-          If lbAppLevelOverride = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.complete Then
+          If lbAppLevelOverride = Common.ApprovalProcessV2.MoveStatus.complete Then
 
             If (DalvoLiaCustomization) Then
               lcSubj = getSubject(parms("ReviewRoundKey"), "startSettingRejection", apApp)

@@ -19,7 +19,7 @@ Partial Public Class Round
             Dim MessageText As String = ""
             For Each user As Object In skipUsers
                 p_approval1.Approve(reviewRound.Item("EntityKey"), GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Skip, "", "", userKey, user("AssignedUserKey"))
-                If p_approval1.ApprovalMoveStatus <> GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.NoAction Then
+                If p_approval1.ApprovalMoveStatus <> Common.ApprovalProcessV2.MoveStatus.NoAction Then
                     Dim assignedUserKey = func.GetUserName(user("AssignedUserKey"))
                     Dim additionalInfo As DataRow = getReviewRound(reviewRound.Item("EntityKey"))
                     MessageText = "YOU HAVE BEEN SKIPPED: " & additionalInfo("ProjectNumber") & " - " & additionalInfo("ProjectName") & " - " & additionalInfo("DeliverableName") & " - " & additionalInfo("RoundName")
@@ -40,7 +40,7 @@ Partial Public Class Round
                     If db.Populated Then
                         response.Item("completed") = OverrideBlank(approvalStep("Completed"), 0)
                     End If
-                    If p_approval1.ApprovalMoveStatus = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.Completed Then 'completed
+                    If p_approval1.ApprovalMoveStatus = Common.ApprovalProcessV2.MoveStatus.Completed Then 'completed
                         MessageText = getSubject(additionalInfo.Item("ReviewRoundKey"), "complete", p_approval1)
                         p_approval1.NotifyNotifyUsers("tReviewRound", additionalInfo.Item("ReviewRoundKey"), "complete", s, ,MessageText)
                         '7/20/2016 - adding feed info
@@ -58,7 +58,7 @@ Partial Public Class Round
                     appendError("-9", "row")
                 End If
             Next
-            If p_approval1.ApprovalMoveStatus = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.Rejected Then
+            If p_approval1.ApprovalMoveStatus = Common.ApprovalProcessV2.MoveStatus.Rejected Then
                 '09/27/2013
                 'Add notifications when approval is complete (rejected)
                 If p_approval1.CurrentStep.Item("AllApprove") = 1 Then 'when all approve, have to make sure there are no more users to approve

@@ -54,11 +54,15 @@ namespace PaymentGateway {
     public string G() { return GetTransactionBuffer(); }
     public int MM() { return GetAttemptCount(); }
 
-    // The names CreditCardGateway.7/.8 give the same values.
+    // The names CreditCardGateway.7/.8 give the same values. Each reads the field of the Config
+    // setting of that meaning (CreditCardGateway.2.cs; the field names in CreditCardGateway.cs do not
+    // tell it): GetIssueNumber = CardIssueNumber (merchantId), GetStartMonth = CardStartMonth
+    // (amountBuffer), GetCustomHeaders = OtherHeaders (level2Names), UseXmlRpc = PayPointFreedomAPI
+    // (the gateway it renumbers posts to secpay's XML-RPC URL), GetCustomerCode = MerchantCode.
     public string GetLevel2Xml() { return GetLevel2Data(); }
     public int SetLevel2Xml(string value) { return SetLevel2Data(value); }
     public string GetLevel3Xml() { return GetItemsBuffer(); }
-    public bool IsLevel2() { return StringLength(GetLevel2Data()) > 0; }
+    public bool IsLevel2() { return x(GetLevel2Data()) > 0; }
     public string GetOrigId() { return ResetState2(); }
     public int SetDescription(string value) { return SetResponseLog(value); }
     public string GetRequestId() { return GetItemFields(); }

@@ -1,0 +1,8 @@
+namespace PaymentGateway {
+  internal sealed partial class ByteArrayBuilder {
+    /// <summary>Whether the two arrays hold the same bytes.</summary>
+    internal static bool P(byte[] first, byte[] second) {
+      return BufferUtil.ArrayEquals(first, second);
+    }
+  }
+}
