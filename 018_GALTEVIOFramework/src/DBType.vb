@@ -3,6 +3,6 @@
 ''' </summary>
 Public Enum DBType
     BIGINT = 19
-    ' Decimal places a double keeps (the scale the DAL sends a decimal with), as OverrideBlank's RoundTo.
+    ' Decimal places a double keeps, as OverrideBlank's RoundTo (a chosen value: no schema in the repo gives it).
     DBDouble = 4
 End Enum

@@ -8,5 +8,10 @@ namespace nsoftware.Sys.Internal.Public {
     public static string FormatLastError() {
       return new Win32Exception(Marshal.GetLastWin32Error()).Message;
     }
+
+    /// <summary>The text of a Windows API / SSPI error code.</summary>
+    public static string FormatMessage(int code) {
+      return new Win32Exception(code).Message;
+    }
   }
 }

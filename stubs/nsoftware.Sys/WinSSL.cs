@@ -12,5 +12,12 @@ namespace nsoftware.Sys.Internal.Public {
 
     public static void CertFreeCertificateChain(IntPtr chain) {
     }
+
+    public static void CertFreeCertificateContext(IntPtr certContext) {
+    }
+
+    /// <summary>Deletes an SChannel context (none is ever made here).</summary>
+    public static void DeleteSecurityContext(SecHandle context) {
+    }
   }
 }

@@ -5,7 +5,7 @@ namespace PaymentGateway {
   /// Creates and configures the symmetric ciphers the engine uses, and hands out random bytes.
   /// Ciphers the platform does not provide are refused with a CryptographicException.
   /// </summary>
-  internal static class AlgorithmHelper {
+  internal static partial class AlgorithmHelper {
     private static readonly RandomNumberGenerator random = RandomNumberGenerator.Create();
 
     /// <summary>count cryptographically random bytes.</summary>

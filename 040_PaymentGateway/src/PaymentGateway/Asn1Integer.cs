@@ -1,6 +1,6 @@
 using System;
+using PaymentGateway;
 
-namespace PaymentGateway {
   internal partial class Asn1Integer : Asn1Object {
     internal Int32 integerValue;
     internal Int32 IntValue { get => integerValue; set => integerValue = value; }
@@ -32,4 +32,3 @@ namespace PaymentGateway {
       }
     }
   }
-}

@@ -39,5 +39,10 @@ namespace PaymentGateway {
       if (scheme == 3) return System.Web.HttpUtility.UrlEncode(text ?? "", E());
       throw new CodedException(101, "Unsupported encoding: " + scheme);
     }
+
+    /// <summary>DER bytes as PEM text bytes with the given label (SecureChannel's server certificate).</summary>
+    public static byte[] V(byte[] der, string label) {
+      return ToPem(der, label);
+    }
   }
 }

@@ -192,13 +192,16 @@ namespace PaymentGateway {
     }
 
     /// <summary>Restarts the idle timer of the connection.</summary>
-    public void jm(int seconds) {
+    public override void jm(int seconds) {
       if (client != null) client.ReceiveTimeout = (seconds > 0 ? seconds : GetTimeout()) * 1000;
     }
 
     /// <summary>Reads what arrives next (waiting up to the timeout) and hands it on.</summary>
-    public virtual void iU() {
-      if (!Je()) return;
+    public override void iU() {
+      if (!Je()) {
+        base.iU();
+        return;
+      }
       byte[] chunk = new byte[16384];
       int count;
       try {
@@ -282,6 +285,51 @@ namespace PaymentGateway {
     }
 
     public virtual void OnReceived(int count, byte[] data) {
+    }
+
+    // What a TcpConnection (EventRelayConnection) reports to the channel that owns it.
+
+    /// <summary>A chunk of received data (complete: a whole line / the end).</summary>
+    public void E(byte[] data, bool complete) {
+      HandleData(data, complete);
+    }
+
+    /// <summary>Data arrived on the socket.</summary>
+    public void v(int count, byte[] data) {
+      OnReceived(count, data);
+    }
+
+    /// <summary>The connection failed: the error is kept and thrown by the next wait step.</summary>
+    public void Nj(CodedException error) {
+      if (error != null) S = error;
+    }
+
+    /// <summary>A socket error while connected: kept like a failure.</summary>
+    public void NK(CodedException error) {
+      Nj(error);
+    }
+
+    /// <summary>The connection was closed (error: why, or null).</summary>
+    public void Ng(CodedException error) {
+      if (error != null) B(error.ErrorCode(), error.Message);
+      else B(0, "Disconnected.");
+    }
+
+    /// <summary>The remote host ended the connection.</summary>
+    public void Ny() {
+      B(0, "Disconnected.");
+    }
+
+    // What a SecureChannel (TLS layer) reports to the channel it runs on.
+
+    /// <summary>The secure channel failed: the error is kept like a connection failure.</summary>
+    public void Ni(CodedException error) {
+      Nj(error);
+    }
+
+    /// <summary>The secure channel was closed: the connection ends.</summary>
+    public void JR() {
+      LO(true);
     }
 
     /// <summary>Connected / status notice.</summary>

@@ -13,5 +13,10 @@ namespace PaymentGateway {
     /// <summary>Whether only FIPS-approved algorithms may be used (UseFIPSCompliantAPI).</summary>
     internal static bool js = false;
 
+
+    /// <summary>Raises any exception as the engine's CodedException (see w(CodedException)).</summary>
+    public void w(System.Exception error) {
+      w(error as CodedException ?? (error == null ? null : new CodedException(error)));
+    }
   }
 }

@@ -1,20 +1,24 @@
 using System.IO;
-using System.IO.Compression;
 
 namespace PaymentGateway {
   /// <summary>
-  /// A write-only stream that deflates what is written into the output u. Subclasses frame the
-  /// deflate data: WriteHeader runs before the first compressed byte, WriteFooter after the last.
+  /// A write-only stream that deflates what is written into the output u, with the engine's own
+  /// deflater (LzCompressor). Subclasses frame the deflate data: WriteHeader runs before the
+  /// first compressed byte, WriteFooter after the last (J(false) leaves the frame out).
+  /// F(level) sets the level, R() ends a block and byte-aligns it (sync flush) so everything
+  /// written so far can be inflated at the other end, g() ends the data.
   /// </summary>
   internal abstract class CompressionStreamBase : Stream {
     protected internal StreamBuffer u;
-    private DeflateStream deflate;
+    private LzCompressor deflater = new LzCompressor();
+    private byte[] chunk = new byte[16384];
     private bool started = false;
     private bool finished = false;
+    private bool framed = true;
 
     protected CompressionStreamBase(StreamBuffer output) {
       u = output;
-      deflate = new DeflateStream((Stream)output, CompressionMode.Compress, true);
+      deflater.SetLevel(6);
     }
 
     protected internal virtual void WriteHeader() {
@@ -23,24 +27,73 @@ namespace PaymentGateway {
     protected internal virtual void WriteFooter() {
     }
 
-    public override void Write(byte[] buffer, int offset, int count) {
+    /// <summary>Whether the header and footer frame the deflate data.</summary>
+    public void J(bool value) {
+      framed = value;
+    }
+
+    /// <summary>The compression level (1 to 6; lower and higher values are clamped).</summary>
+    public void F(int level) {
+      deflater.SetLevel(level);
+    }
+
+    /// <summary>Writes out all data compressed so far, ending on a byte boundary.</summary>
+    public void R() {
+      Start();
+      deflater.I = 3;
+      Drain();
+      // An empty stored block aligns the output to a byte (the zlib sync flush marker).
+      deflater.E.P(0, 3);
+      deflater.E.b();
+      deflater.E.P(0, 16);
+      deflater.E.P(0xFFFF, 16);
+      Drain();
+    }
+
+    /// <summary>Ends the deflate data (writes the footer).</summary>
+    public void g() {
+      Close();
+    }
+
+    private void Start() {
       if (!started) {
         started = true;
-        WriteHeader();
+        if (framed) WriteHeader();
       }
-      deflate.Write(buffer, offset, count);
+    }
+
+    private void Drain() {
+      int count;
+      while ((count = deflater.Deflate(chunk, 0, chunk.Length)) > 0) {
+        u.WriteRange(chunk, 0, count);
+      }
+    }
+
+    /// <summary>Compresses the data in pieces of at most 16K (the window keeps 32K of history
+    /// when it slides, so a piece must not overrun it).</summary>
+    public override void Write(byte[] buffer, int offset, int count) {
+      Start();
+      for (int done = 0; done < count; done += chunk.Length) {
+        int piece = System.Math.Min(chunk.Length, count - done);
+        deflater.d = BufferUtil.E(buffer, offset + done, piece);
+        deflater.L = piece;
+        deflater.aeb = 0;
+        do {
+          Drain();
+        } while (deflater.aeb < deflater.L);
+      }
     }
 
     /// <summary>Ends the deflate data and writes the footer; the output stays open.</summary>
     protected override void Dispose(bool disposing) {
       if (disposing && !finished) {
         finished = true;
-        if (!started) {
-          started = true;
-          WriteHeader();
+        Start();
+        deflater.I = 1;
+        while (deflater.I != 2 || !deflater.E.V()) {
+          Drain();
         }
-        deflate.Dispose();
-        WriteFooter();
+        if (framed) WriteFooter();
       }
       base.Dispose(disposing);
     }
@@ -50,7 +103,7 @@ namespace PaymentGateway {
     public override bool CanWrite { get { return !finished; } }
     public override long Length { get { throw new System.NotSupportedException(); } }
     public override long Position { get { throw new System.NotSupportedException(); } set { throw new System.NotSupportedException(); } }
-    public override void Flush() { deflate.Flush(); }
+    public override void Flush() { }
     public override int Read(byte[] buffer, int offset, int count) { throw new System.NotSupportedException(); }
     public override long Seek(long offset, SeekOrigin origin) { throw new System.NotSupportedException(); }
     public override void SetLength(long value) { throw new System.NotSupportedException(); }

@@ -28,25 +28,25 @@ namespace PaymentGateway {
     /// Three integers written, in A, B, C order, as the algorithm parameter sequence.
     /// </summary>
     private sealed class DsaParameters : INodeSet {
-      private Asn1Integer nodeA = null;
-      private Asn1Integer nodeB = null;
-      private Asn1Integer nodeC = null;
+      private global::Asn1Integer nodeA = null;
+      private global::Asn1Integer nodeB = null;
+      private global::Asn1Integer nodeC = null;
 
-      internal DsaParameters(Asn1Integer nodeA, Asn1Integer nodeB, Asn1Integer nodeC) {
+      internal DsaParameters(global::Asn1Integer nodeA, global::Asn1Integer nodeB, global::Asn1Integer nodeC) {
         this.nodeA = nodeA;
         this.nodeB = nodeB;
         this.nodeC = nodeC;
       }
 
-      public Asn1Integer GetNodeA() {
+      public global::Asn1Integer GetNodeA() {
         return nodeA;
       }
 
-      public Asn1Integer GetNodeB() {
+      public global::Asn1Integer GetNodeB() {
         return nodeB;
       }
 
-      public Asn1Integer GetNodeC() {
+      public global::Asn1Integer GetNodeC() {
         return nodeC;
       }
 
@@ -65,7 +65,7 @@ namespace PaymentGateway {
     }
 
     private sealed class DsaPublicKeyEncoding : IBlockWriter, IBlockFactory, DsaKeyParameters, IBytesProvider {
-      private Asn1Integer publicValue = null;
+      private global::Asn1Integer publicValue = null;
       private INodeSet parameters = null;
 
       /// <summary>
@@ -77,7 +77,7 @@ namespace PaymentGateway {
         parameters = new DsaKeyEncoder.DsaParameters(spec.SubPrime(), spec.Generator(), spec.PublicValue());
       }
 
-      public Asn1Integer PublicValue() {
+      public global::Asn1Integer PublicValue() {
         return publicValue;
       }
 
@@ -133,7 +133,7 @@ namespace PaymentGateway {
     }
 
     private sealed class DsaPrivateKeyEncoding : IBlockReader, IBlockFactory, IPrivateKeyData, IBytesProvider {
-      private Asn1Integer privateValue = null;
+      private global::Asn1Integer privateValue = null;
       private INodeSet parameters = null;
 
       /// <summary>
@@ -145,7 +145,7 @@ namespace PaymentGateway {
         parameters = new DsaKeyEncoder.DsaParameters(spec.SubPrime(), spec.Generator(), spec.PrivateValue());
       }
 
-      public Asn1Integer PrivateValue() {
+      public global::Asn1Integer PrivateValue() {
         return privateValue;
       }
 

@@ -3,31 +3,31 @@ namespace PaymentGateway {
   /// Holds the DSA prime, subprime, generator and public value as passed, in constructor order.
   /// </summary>
   internal sealed class DsaPublicKeySpec : DsaKeySpec {
-    private Asn1Integer prime = null;
-    private Asn1Integer subPrime = null;
-    private Asn1Integer generator = null;
-    private Asn1Integer publicValue = null;
+    private global::Asn1Integer prime = null;
+    private global::Asn1Integer subPrime = null;
+    private global::Asn1Integer generator = null;
+    private global::Asn1Integer publicValue = null;
 
-    public DsaPublicKeySpec(Asn1Integer prime, Asn1Integer subPrime, Asn1Integer generator, Asn1Integer publicValue) {
+    public DsaPublicKeySpec(global::Asn1Integer prime, global::Asn1Integer subPrime, global::Asn1Integer generator, global::Asn1Integer publicValue) {
       this.prime = prime;
       this.subPrime = subPrime;
       this.generator = generator;
       this.publicValue = publicValue;
     }
 
-    public Asn1Integer Prime() {
+    public global::Asn1Integer Prime() {
       return prime;
     }
 
-    public Asn1Integer SubPrime() {
+    public global::Asn1Integer SubPrime() {
       return subPrime;
     }
 
-    public Asn1Integer Generator() {
+    public global::Asn1Integer Generator() {
       return generator;
     }
 
-    public Asn1Integer PublicValue() {
+    public global::Asn1Integer PublicValue() {
       return publicValue;
     }
   }

@@ -4,14 +4,14 @@ namespace PaymentGateway {
   /// static type at the call site.
   /// </summary>
   internal sealed class ExtendedKeySpec : PairKeySpec {
-    private Asn1Integer subPrime = null;
-    private Asn1Integer generator = null;
-    private Asn1Integer publicValue = null;
-    private Asn1Integer privateValue = null;
-    private Asn1Integer cofactor = null;
-    private Asn1Integer extendedLeft = null;
+    private global::Asn1Integer subPrime = null;
+    private global::Asn1Integer generator = null;
+    private global::Asn1Integer publicValue = null;
+    private global::Asn1Integer privateValue = null;
+    private global::Asn1Integer cofactor = null;
+    private global::Asn1Integer extendedLeft = null;
 
-    public ExtendedKeySpec(Asn1Integer left, Asn1Integer subPrime, Asn1Integer right, Asn1Integer generator, Asn1Integer publicValue, Asn1Integer privateValue, Asn1Integer cofactor, Asn1Integer extendedLeft): base(left, right) {
+    public ExtendedKeySpec(global::Asn1Integer left, global::Asn1Integer subPrime, global::Asn1Integer right, global::Asn1Integer generator, global::Asn1Integer publicValue, global::Asn1Integer privateValue, global::Asn1Integer cofactor, global::Asn1Integer extendedLeft): base(left, right) {
       this.subPrime = subPrime;
       this.generator = generator;
       this.publicValue = publicValue;
@@ -20,23 +20,23 @@ namespace PaymentGateway {
       this.extendedLeft = extendedLeft;
     }
 
-    public Asn1Integer SubPrime() {
+    public global::Asn1Integer SubPrime() {
       return subPrime;
     }
 
-    public Asn1Integer Generator() {
+    public global::Asn1Integer Generator() {
       return generator;
     }
 
-    public Asn1Integer PublicValue() {
+    public global::Asn1Integer PublicValue() {
       return publicValue;
     }
 
-    public Asn1Integer PrivateValue() {
+    public global::Asn1Integer PrivateValue() {
       return privateValue;
     }
 
-    public Asn1Integer Cofactor() {
+    public global::Asn1Integer Cofactor() {
       return cofactor;
     }
 
@@ -44,7 +44,7 @@ namespace PaymentGateway {
     /// Returns extendedLeft, not the base left. Casting to PairKeySpec calls the base Left and gets
     /// the constructor's first argument instead.
     /// </summary>
-    public new Asn1Integer Left() {
+    public new global::Asn1Integer Left() {
       return extendedLeft;
     }
   }

@@ -16,5 +16,48 @@ namespace PaymentGateway {
       if (seconds < 0) throw new CodedException(101, "Invalid timeout value.");
       timeoutSeconds = seconds;
     }
+
+    /// <summary>The thread that delivers the owner's events (null: any thread may);
+    /// BufferedSocketBase hands data on only from it.</summary>
+    protected internal System.Threading.Thread kn = null;
+
+    private readonly string uiCultureName = System.Threading.Thread.CurrentThread.CurrentUICulture.Name;
+    private readonly string cultureName = System.Threading.Thread.CurrentThread.CurrentCulture.Name;
+
+    /// <summary>One wait step of a blocking call: throws the error kept in S, else waits a
+    /// short while for the socket threads to pulse the sync object.</summary>
+    public virtual void iU() {
+      h();
+      lock (v) {
+        RuntimeHelper.WaitOn(v, 10);
+      }
+    }
+
+    /// <summary>Forgets the error kept in S (before a host lookup).</summary>
+    public void F() {
+      S = null;
+    }
+
+    /// <summary>Restarts the idle timer (seconds; 0 = the timeout).</summary>
+    public virtual void jm(int seconds) {
+    }
+
+    /// <summary>Data sent (direction 0) or received (1) on the socket.</summary>
+    public virtual void V(int direction, byte[] data, int offset, int count) {
+    }
+
+    /// <summary>count bytes of received data were handed on (0 when the connection failed).</summary>
+    public virtual void jn(int count) {
+    }
+
+    /// <summary>The UI culture name of the thread that made the owner (socket threads take it).</summary>
+    public string x() {
+      return uiCultureName;
+    }
+
+    /// <summary>The formatting culture name of the thread that made the owner.</summary>
+    public new string M() {
+      return cultureName;
+    }
   }
 }

@@ -48,19 +48,19 @@ namespace PaymentGateway {
   /// Holds the modulus and public exponent that the RSA public encoding writes, in that order.
   /// </summary>
   internal sealed class RsaPublicKeySpec : DsaKeySpec {
-    private Asn1Integer modulus = null;
-    private Asn1Integer publicExponent = null;
+    private global::Asn1Integer modulus = null;
+    private global::Asn1Integer publicExponent = null;
 
-    public RsaPublicKeySpec(Asn1Integer modulus, Asn1Integer publicExponent) {
+    public RsaPublicKeySpec(global::Asn1Integer modulus, global::Asn1Integer publicExponent) {
       this.modulus = modulus;
       this.publicExponent = publicExponent;
     }
 
-    public Asn1Integer Modulus() {
+    public global::Asn1Integer Modulus() {
       return modulus;
     }
 
-    public Asn1Integer PublicExponent() {
+    public global::Asn1Integer PublicExponent() {
       return publicExponent;
     }
   }

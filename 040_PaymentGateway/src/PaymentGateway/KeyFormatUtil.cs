@@ -617,15 +617,16 @@ namespace PaymentGateway
 			return BufferUtil.ToHexText(BufferUtil.Encode(8, hash, 0, hash.Length));
 		}
 		
-		/// <summary>
-		/// When the text holds no PEM block, the input is returned as it is, on the assumption that
-		/// it is already raw data. When a block matches, only its base64 body (group 9) is taken.
-		/// </summary>
+		// SshCertificateStore's name for ExtractPemData.
 		protected internal static byte[] DecodeSshKeyBlob(byte[] data)
 		{
 			return ExtractPemData(data);
 		}
 		
+		/// <summary>
+		/// When the text holds no PEM block, the input is returned as it is, on the assumption that
+		/// it is already raw data. When a block matches, only its base64 body (group 9) is taken.
+		/// </summary>
 		protected internal static byte[] ExtractPemData(byte[] data)
 		{
 			MatchReplacer match = KeyFormatUtil.PemBlockRegex.Match(BufferUtil.ToText(data));

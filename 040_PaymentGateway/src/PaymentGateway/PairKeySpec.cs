@@ -4,19 +4,19 @@ namespace PaymentGateway {
   /// value and Right as the second.
   /// </summary>
   internal class PairKeySpec : DsaKeySpec {
-    private Asn1Integer left = null;
-    private Asn1Integer right = null;
+    private global::Asn1Integer left = null;
+    private global::Asn1Integer right = null;
 
-    public PairKeySpec(Asn1Integer left, Asn1Integer right) {
+    public PairKeySpec(global::Asn1Integer left, global::Asn1Integer right) {
       this.left = left;
       this.right = right;
     }
 
-    public Asn1Integer Left() {
+    public global::Asn1Integer Left() {
       return left;
     }
 
-    public Asn1Integer Right() {
+    public global::Asn1Integer Right() {
       return right;
     }
   }

@@ -40,19 +40,19 @@ namespace PaymentGateway {
     /// wraps a sequence of modulus and exponent.
     /// </summary>
     private sealed class RsaPublicKeyEncoding : IBlockCursor, DsaKeyParameters, IBytesProvider, INodeProvider {
-      private Asn1Integer modulus = null;
-      private Asn1Integer publicExponent = null;
+      private global::Asn1Integer modulus = null;
+      private global::Asn1Integer publicExponent = null;
 
       internal RsaPublicKeyEncoding(RsaPublicKeySpec spec): base() {
         modulus = spec.Modulus();
         publicExponent = spec.PublicExponent();
       }
 
-      public Asn1Integer PublicExponent() {
+      public global::Asn1Integer PublicExponent() {
         return publicExponent;
       }
 
-      public Asn1Integer GetNode() {
+      public global::Asn1Integer GetNode() {
         return modulus;
       }
 
@@ -102,19 +102,19 @@ namespace PaymentGateway {
     }
 
     private sealed class RsaBasicKeyEncoding : IBlockSource, IPrivateKeyData, IBytesProvider, INodeProvider {
-      private Asn1Integer node = null;
-      private Asn1Integer secondValue = null;
+      private global::Asn1Integer node = null;
+      private global::Asn1Integer secondValue = null;
 
       internal RsaBasicKeyEncoding(PairKeySpec spec): base() {
         node = spec.Left();
         secondValue = spec.Right();
       }
 
-      public Asn1Integer SecondValue() {
+      public global::Asn1Integer SecondValue() {
         return secondValue;
       }
 
-      public Asn1Integer GetNode() {
+      public global::Asn1Integer GetNode() {
         return node;
       }
 
@@ -142,14 +142,14 @@ namespace PaymentGateway {
     /// octet string that wraps the inner key sequence.
     /// </summary>
     private sealed class RsaPrivateKeyEncoding : IBlockStore, IBlockSource, IPrivateKeyData, IBytesProvider, INodeProvider {
-      private Asn1Integer node = null;
-      private Asn1Integer secondValue = null;
-      private Asn1Integer nodeD = null;
-      private Asn1Integer nodeE = null;
-      private Asn1Integer nodeF = null;
-      private Asn1Integer nodeG = null;
-      private Asn1Integer nodeH = null;
-      private Asn1Integer nodeI = null;
+      private global::Asn1Integer node = null;
+      private global::Asn1Integer secondValue = null;
+      private global::Asn1Integer nodeD = null;
+      private global::Asn1Integer nodeE = null;
+      private global::Asn1Integer nodeF = null;
+      private global::Asn1Integer nodeG = null;
+      private global::Asn1Integer nodeH = null;
+      private global::Asn1Integer nodeI = null;
 
       internal RsaPrivateKeyEncoding(ExtendedKeySpec spec): base() {
         // The cast selects the base Left, the spec's first constructor argument. The plain call at
@@ -164,35 +164,35 @@ namespace PaymentGateway {
         nodeI = spec.Left();
       }
 
-      public Asn1Integer GetNodeD() {
+      public global::Asn1Integer GetNodeD() {
         return nodeD;
       }
 
-      public Asn1Integer GetNodeE() {
+      public global::Asn1Integer GetNodeE() {
         return nodeE;
       }
 
-      public Asn1Integer GetNodeF() {
+      public global::Asn1Integer GetNodeF() {
         return nodeF;
       }
 
-      public Asn1Integer GetNodeG() {
+      public global::Asn1Integer GetNodeG() {
         return nodeG;
       }
 
-      public Asn1Integer GetNodeH() {
+      public global::Asn1Integer GetNodeH() {
         return nodeH;
       }
 
-      public Asn1Integer GetNodeI() {
+      public global::Asn1Integer GetNodeI() {
         return nodeI;
       }
 
-      public Asn1Integer SecondValue() {
+      public global::Asn1Integer SecondValue() {
         return secondValue;
       }
 
-      public Asn1Integer GetNode() {
+      public global::Asn1Integer GetNode() {
         return node;
       }
 

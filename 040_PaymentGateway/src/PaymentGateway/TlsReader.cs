@@ -4,10 +4,12 @@ using System.IO;
 namespace PaymentGateway {
   /// <summary>
   /// Reads and writes the length-prefixed fields of SSH key blobs (RFC 4251): a uint32 length,
-  /// most significant byte first, followed by that many bytes.
+  /// most significant byte first, followed by that many bytes. Also reads TLS records (g: the
+  /// record, r/K/V: 8/16/24-bit numbers, Li: skip) and writes TLS handshake fields (K: a 16-bit
+  /// length, t: raw bytes).
   /// </summary>
   internal sealed class TlsReader {
-    private readonly byte[] data;
+    private byte[] data;
     private int position = 0;
     private readonly MemoryStream output;
 
@@ -66,6 +68,51 @@ namespace PaymentGateway {
 
     public void WriteString(string text) {
       WriteBytes(BufferUtil.nF(text));
+    }
+
+    /// <summary>Starts reading a TLS record from its first byte.</summary>
+    public void g(byte[] record) {
+      data = record ?? ChannelState.O;
+      position = 0;
+    }
+
+    /// <summary>Reads one byte.</summary>
+    public int r() {
+      return (int)ReadNumber(1);
+    }
+
+    /// <summary>Reads a 16-bit number, most significant byte first.</summary>
+    public int K() {
+      return (int)ReadNumber(2);
+    }
+
+    /// <summary>Reads a 24-bit number (a handshake message length).</summary>
+    public int V() {
+      return (int)ReadNumber(3);
+    }
+
+    /// <summary>Skips count bytes.</summary>
+    public void Li(int count) {
+      if (count < 0 || position + count > data.Length) throw new CodedException(113, "Unexpected end of record.");
+      position += count;
+    }
+
+    private long ReadNumber(int size) {
+      if (position + size > data.Length) throw new CodedException(113, "Unexpected end of record.");
+      long value = 0;
+      for (int i = 0; i < size; i++) value = (value << 8) | data[position++];
+      return value;
+    }
+
+    /// <summary>Writes a 16-bit length or number, most significant byte first (TLS).</summary>
+    public void K(int value) {
+      output.WriteByte((byte)(value >> 8));
+      output.WriteByte((byte)value);
+    }
+
+    /// <summary>Writes count bytes of data from offset, with no length prefix.</summary>
+    public void t(byte[] data, int offset, int count) {
+      output.Write(data, offset, count);
     }
 
     /// <summary>The number of bytes written.</summary>

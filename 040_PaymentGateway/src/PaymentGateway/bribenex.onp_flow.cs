@@ -356,7 +356,7 @@ namespace PaymentGateway {
 			return r_value;
 		}
 	}
-	sealed internal class SessionState {
+	sealed internal partial class SessionState {
 		public ObjectList Parameters = new ObjectList();
 		public FieldBag Errors = new FieldBag();
 		public FieldBag Warnings = new FieldBag();

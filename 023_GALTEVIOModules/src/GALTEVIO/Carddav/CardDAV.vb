@@ -69,11 +69,11 @@ Public Class CardDAV
         Try
             guid = System.Guid.NewGuid().ToString()
             ip = HttpContext.Current.Request.ServerVariables("REMOTE_ADDR")
+            log("Init Process Request")
+
             Me.context = context
             request = context.Request
             response = context.Response
-            log("Init Process Request")
-
             If request Is Nothing Then
                 log("request is nothing")
                 Return
