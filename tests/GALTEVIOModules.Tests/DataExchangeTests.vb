@@ -1,0 +1,92 @@
+Imports System.IO
+Imports System.Reflection
+Imports com.TheSilentGroup.Fluorine
+Imports GALTEVIO.Modules.Services
+
+Public Class DataExchangeTests
+
+    ''' <summary>Import_Process.parseFile on a comma file with qualifier ", header names mapped to "Name".</summary>
+    Private Shared Function Parse(ByVal text As String) As ASObject
+        Dim path As String = System.IO.Path.GetTempFileName()
+        File.WriteAllText(path, text)
+        Try
+            Dim map As New ASObject
+            map("label") = "Name" : map("value") = "CompanyName" : map("section") = "header"
+            Dim parms As New ASObject
+            parms("importMap") = New Object() {map}
+            parms("importParms") = "1|1|comma|true|-1|" & path
+            Dim request As New ASObject
+            request("parameters") = parms
+            Dim import As New Import_Process()
+            import.isSynchronous = True
+            Return import.parseFile(request)
+        Finally
+            File.Delete(path)
+        End Try
+    End Function
+
+    ' Quoted fields keep delimiters, doubled qualifiers and line breaks; reading stops at a line of
+    ' delimiters only; the header names its mapped column by position.
+    <Fact>
+    Public Sub ParseFile_ReadsQuotedFieldsAndStopsAtBlankLine()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        Dim response As ASObject = Parse("Name,""Notes, free"",Amount" & vbCrLf &
+            "Acme,""says """"hi"""""",10" & vbCrLf & "Beta,""two" & vbCrLf & "lines"",20" & vbCrLf & ",," & vbCrLf & "Gamma,x,30" & vbCrLf)
+
+        Assert.Null(response("errors"))
+        Dim table As DataTable = CType(response("data"), ASObject)("table")
+        Assert.Equal(2, table.Rows.Count)
+        Assert.Equal({"1", "not imported", "Acme", "says ""hi""", "10"}, table.Rows(0).ItemArray)
+        Assert.Equal("two" & vbCrLf & "lines", table.Rows(1)("3"))
+        Assert.Equal("Name", CType(response("columnMap"), Hashtable)("2"))
+        Assert.Equal(5, response("columnCount"))
+    End Sub
+
+    ' A quoted field left open to the end of the file, and a mapped column named twice, are refused.
+    <Fact>
+    Public Sub ParseFile_RefusesOpenFieldAndRepeatedColumn()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        Dim response As ASObject = Parse("Name,Notes" & vbCrLf & "Acme,x" & vbCrLf & "Beta,""open" & vbCrLf & "Gamma,y" & vbCrLf)
+        Dim errors As ArrayList = response("errors")
+        Assert.Equal("The file has an open field and can not be imported. The first open line was found at line 3.", errors(0)("message"))
+        Assert.Null(CType(response("data"), ASObject)("table"))
+
+        errors = Parse("Name,Amount,name" & vbCrLf & "Acme,1,Acme" & vbCrLf)("errors")
+        Assert.StartsWith("This file contains two columns with the same name (Name)", errors(0)("message"))
+    End Sub
+
+    ''' <summary>An Export's text after one of its formatters ran over the given rows.</summary>
+    Private Shared Function Formatted(ByVal rows As DataTable, ByVal formatter As String) As String
+        ' Made without its constructor, which only picks the output folder from the request.
+        Dim t As Type = GetType(GALTEVIO.Modules.DataExchange.Export)
+        Dim export As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(t)
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        t.GetField("u", flags).SetValue(export, New GALTEVIO.Framework.Utilities())
+        t.GetField("sb", flags).SetValue(export, New System.Text.StringBuilder())
+        t.GetField("dvHeader", flags).SetValue(export, rows.DefaultView)
+        t.GetField("mbHasRecords", flags).SetValue(export, True)
+        t.GetMethod(formatter, flags).Invoke(export, Nothing)
+        Return t.GetField("sb", flags).GetValue(export).ToString()
+    End Function
+
+    ' One customer row as spvExport_Customers gives it, formatted as a QuickBooks IIF list (city
+    ' line moving up when there is no second address line) and as a Peachtree CSV (quoted only
+    ' where a comma needs it).
+    <Fact>
+    Public Sub Export_Customers_FormatsQuickbooksIifAndPeachtreeCsv()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        Dim customers As New DataTable()
+        For Each c In {"CustomerID", "CompanyName", "PrimaryContactFirstName", "PrimaryContactLastName", "BAddress1", "BAddress2", "BCity", "BState", "BPostalCode", "BCountry", "Phone", "Fax", "DefaultSalesAccount"}
+            customers.Columns.Add(c, GetType(String))
+        Next
+        customers.Rows.Add("ACME", "Acme, Inc.", "Ann", "Lee", "1 Main St", DBNull.Value, "Leeds", "WY", "LS1", "UK", "555", DBNull.Value, "4000")
+
+        Assert.Equal("!CUST" & vbTab & "NAME" & vbTab & "BADDR1" & vbTab & "BADDR2" & vbTab & "BADDR3" & vbTab & "PHONE1" & vbTab & "FAXNUM" & vbTab & "CONT1" & vbTab & "TAXABLE" & vbTab & "COMPANYNAME" & vbTab & "FIRSTNAME" & vbTab & "LASTNAME" & vbCrLf &
+                     "CUST" & vbTab & "ACME" & vbTab & "1 Main St" & vbTab & "Leeds, WY LS1" & vbTab & vbTab & "555" & vbTab & vbTab & "Ann Lee" & vbTab & "N" & vbTab & "Acme, Inc." & vbTab & "Ann" & vbTab & "Lee" & vbCrLf,
+                     Formatted(customers, "FormatCustomersQuickbooks"))
+        Dim lines As String() = Formatted(customers, "FormatCustomersPeachTree").Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Equal(49, lines(0).Split(","c).Length)
+        Assert.Equal("ACME,""Acme, Inc."",FALSE,FALSE,Ann Lee,1 Main St,,Leeds,WY,LS1,UK,,,,,,,,,,,555,,,,,4000," & New String(","c, 21), lines(1))
+    End Sub
+
+End Class

@@ -1,0 +1,48 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Web
+Imports System.Web.UI
+Imports GALTEVIO.Framework
+Imports GALTEVIO.Framework.Controls
+
+Public Class GridTests
+
+    ' The grid sorts its view, marks the sorted column, alternates the row classes, encodes text,
+    ' formats numbers and writes the total row.
+    <Fact>
+    Public Sub DataGrid_RendersSortedRowsWithTotals()
+        Assert.True(KeyRing.IsConfigured)
+        Dim rows As New DataTable()
+        rows.Columns.Add("Name", GetType(String))
+        rows.Columns.Add("Amount", GetType(Double))
+        rows.Rows.Add("A&B", 1.5)
+        rows.Rows.Add("C", 2.25)
+        ' A user session with no language strings loaded.
+        Dim session As New DBSession()
+        GetType(DBSession).GetField("strings", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(session, New DBSession())
+
+        Dim grid As New DataGrid With {.s = session, .DataSource = rows.DefaultView, .Sort = "Amount DESC", .ShowTotals = True}
+        grid.AddDataItem(New DataItem With {.DataField = "Name", .HeaderText = "Name"})
+        grid.AddDataItem(New DataItem With {.DataField = "Amount", .HeaderText = "Amount", .FormatString = "Number", .DecimalPlaces = 2, .ShowSubTotal = True, .Align = "right"})
+
+        ' Mono's System.Web swaps in its web configuration when first touched; App.config's is put back after.
+        Dim configSystem As FieldInfo = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim appConfig As Object = configSystem.GetValue(Nothing)
+        HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New StringWriter()))
+        Dim sw As New StringWriter()
+        Try
+            grid.DataBind()
+            grid.RenderControl(New HtmlTextWriter(sw))
+        Finally
+            HttpContext.Current = Nothing
+            configSystem.SetValue(Nothing, appConfig)
+        End Try
+        Dim html As String = sw.ToString()
+
+        Assert.Contains("Amount&nbsp;<img align=absmiddle src=""../images/0/sort_dn.gif""></td>", html)
+        Assert.EndsWith("</tr><tr><td height=""20"" class=""list1"">C</td>" & vbCrLf & "<td height=""20"" align=""right"" class=""list1"">2.25</td>" & vbCrLf &
+                        "</tr><tr><td height=""20"" class=""list2"">A&amp;B</td>" & vbCrLf & "<td height=""20"" align=""right"" class=""list2"">1.50</td>" & vbCrLf &
+                        "</tr><tr><td class=""listfooter"">&nbsp;</td>" & vbCrLf & "<td class=""listfooter"" align=""right"">3.75</td>" & vbCrLf & "</tr></table>", html)
+    End Sub
+
+End Class
