@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' The value and lookup helpers the report classes call by plain name (or as Helper.X): each hands
 ''' on to the same member of the framework's Utilities or Functions, one instance per thread.

@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Data.SqlClient
-Imports System.Reflection
-Imports System.Xml
-Imports DORLEMEXSupport
-
 ' The Setup dialog's handlers. Each site of TaskManagerConfig.xml is shown in turn; a control
 ' edits the Config property named after it without its prefix (txtSMTPServer: SMTPServer),
 ' apart from those in mhProperty and the SSL radio buttons.

@@ -1,5 +1,3 @@
-Imports ITHit.WebDAV.Server
-
 ''' <summary>
 ''' A folder needs deleteFolder on the current project path; a file needs deleteFile on its folder.
 ''' A missing item is passed on so the engine answers Not Found.

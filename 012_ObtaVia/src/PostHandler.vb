@@ -1,5 +1,3 @@
-Imports ITHit.WebDAV.Server
-
 ''' <summary>
 ''' Uploads (PUT and POST). A new file needs addFile on the folder it goes into; overwriting an
 ''' existing file is checked by Resource.SaveFromStream (updateFile). A restricted file type, which

@@ -1,5 +1,3 @@
-Imports ITHit.WebDAV.Server
-
 ''' <summary>
 ''' Listing and properties need the viewFolder right: on the current project path for a folder, on
 ''' the file's folder for a file. A missing item is passed on so the engine answers Not Found.

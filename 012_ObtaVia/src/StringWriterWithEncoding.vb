@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Text
-
 ''' <summary>
 ''' A StringWriter that reports the encoding it is given, so an XmlWriter over it declares that
 ''' encoding (a plain StringWriter always reports UTF-16).

@@ -1,6 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-Imports ITHit.WebDAV.Client
-
 ''' <summary>
 ''' Project files on the company's own WebDAV server (server type DORLEMEX), reached through the
 ''' WebDAV client with the user name and password of the server options. Absolute paths are full

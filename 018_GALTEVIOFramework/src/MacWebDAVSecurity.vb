@@ -1,5 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-
 ''' <summary>
 ''' Resolves a user's rights on a path the Mac WebDAV server asks about, through the web service
 ''' that serves it (IWebDavService.getSecurity).

@@ -1,6 +1,3 @@
-Imports System.Security.Cryptography
-Imports System.Text
-
 ''' <summary>
 ''' OAuth 1.0 request signing (RFC 5849): timestamp, nonce, the normalized request and its
 ''' signature, and the percent-encoding OAuth uses.

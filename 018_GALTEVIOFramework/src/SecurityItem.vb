@@ -1,5 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-
 ''' <summary>
 ''' Folder rights handed to the Mac WebDAV server. Its row is built from the fields when read, in
 ''' the column names the rights rows have, so rights set after construction go along.

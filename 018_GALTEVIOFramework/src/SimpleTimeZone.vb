@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' A time zone given by its standard offset and, where it keeps daylight time, the yearly rule of
 ''' its two changes (the Windows registry form). Win32TimeZone adds the Windows index and display

@@ -1,6 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Framework.Converters
-
 ''' <summary>
 ''' TaskUserHour members the WJAPP schedule, traffic and resource screens (016) call: blockout days,
 ''' the Monday cutoff, buckets taken from lists the caller already read, and saving the buckets of

@@ -1,5 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-
 ''' <summary>
 ''' Planned hours of task assignments spread over days ("buckets"). The spreading itself is done
 ''' by the database procedures, as for the rest of the schedule.

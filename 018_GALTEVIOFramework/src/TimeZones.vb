@@ -1,5 +1,3 @@
-Imports Microsoft.Win32
-
 ''' <summary>
 ''' The machine's time zones as Win32TimeZone objects. The index is the zone's Windows registry
 ''' Index where the registry has one; elsewhere (Mono) the zones are numbered in the order the

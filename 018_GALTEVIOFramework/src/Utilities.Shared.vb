@@ -1,11 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Text
-Imports System.Text.RegularExpressions
-Imports System.Web
-Imports System.Xml
-Imports com.TheSilentGroup.Fluorine
-
 ''' <summary>
 ''' Members the other parts call on this Utilities that stood only in 012's and 021's copies
 ''' (XML, HTML, HTTP and drop-down helpers and their enums), and the ones that stood nowhere and

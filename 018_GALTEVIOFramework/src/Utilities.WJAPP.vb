@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Net
-
 ' Utilities members the WJAPP (016) pages call.
 Partial Public Class Utilities
 

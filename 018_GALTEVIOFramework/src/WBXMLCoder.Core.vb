@@ -1,5 +1,3 @@
-Imports System.Text
-
 Partial Public Class WBXMLCoder
 
 #Region "Construction and entry points"

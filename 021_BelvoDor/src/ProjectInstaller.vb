@@ -1,6 +1,3 @@
-Imports System.ComponentModel
-Imports System.Configuration.Install
-
 ''' <summary>
 ''' RunInstaller(True) lets the install tool find this class and apply its service settings.
 ''' </summary>

@@ -1,6 +1,3 @@
-Imports System.ServiceProcess
-Imports System.Configuration
-
 ''' <summary>
 ''' The BelvoDor monitor service: it starts a Watcher over the services listed in services.xml
 ''' beside the exe, checking every Interval minutes (app.config, 5 when blank).

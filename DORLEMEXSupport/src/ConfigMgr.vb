@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-
 ''' <summary>
 ''' The Task Manager's multi-site settings in TaskManagerConfig.xml: a DataSet "Data"
 ''' (namespace http://tempuri.org/Data.xsd) with one SiteSetting row per site, one column per

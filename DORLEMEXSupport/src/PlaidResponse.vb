@@ -1,5 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-
 ''' <summary>The Task Manager's name for 018's PlaidResponse.</summary>
 Public Class PlaidResponse
     Inherits GALTEVIO.Framework.PlaidResponse

@@ -59,7 +59,7 @@ namespace nsoftware.Sys.Internal.Public {
       return buffer.pvBuffer;
     }
 
-    /// <summary>The bytes of a buffer (none: no native buffer is ever filled here).</summary>
+    /// <summary>The bytes of a buffer.</summary>
     public static byte[] GetBuffer(SecBuffer buffer) {
       if (buffer.pvBuffer == IntPtr.Zero || buffer.cbBuffer == 0) return new byte[0];
       byte[] data = new byte[buffer.cbBuffer];

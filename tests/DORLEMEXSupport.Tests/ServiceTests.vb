@@ -1,5 +1,3 @@
-Imports DORLEMEXSupport.Support
-
 ' The job runner and the monitor, through the files they read beside the program.
 Public Class ServiceTests
 
@@ -19,20 +17,20 @@ Public Class ServiceTests
                 "<SiteSetting><SiteID>On</SiteID><ProcessAtStart>true</ProcessAtStart><DBServer>127.0.0.1</DBServer></SiteSetting>" &
                 "<SiteSetting><SiteID>Off</SiteID><ProcessAtStart>false</ProcessAtStart></SiteSetting></Data>")
             File.Delete(sLog)
-            Dim o As New ServiceHelper
+            Dim o As New DORLEMEXSupport.Support.ServiceHelper
             Assert.True(o.LoadConfig())
             Assert.Equal({"On", "Off"}, o.Sites.SiteNames)
             Assert.Equal("127.0.0.1", o.Sites.GetSiteConfig("On").DBServer)
 
-            o.JobInit(Process.enService.DailyTasks, 0, True)
-            o.JobInit(Process.enService.ScheduleUpdate, 0, False)
+            o.JobInit(DORLEMEXSupport.Support.Process.enService.DailyTasks, 0, True)
+            o.JobInit(DORLEMEXSupport.Support.Process.enService.ScheduleUpdate, 0, False)
             Dim log As String = ReadLog(sLog)
             Assert.Contains("DailyTasks [On]: .NET Framework version", log)
             Assert.Contains("ScheduleUpdate [On]:", log)
             Assert.DoesNotContain("[Off]", log)
 
             File.Delete(sConfig)
-            Assert.False(New ServiceHelper().LoadConfig())
+            Assert.False(New DORLEMEXSupport.Support.ServiceHelper().LoadConfig())
         Finally
             File.WriteAllText(sConfig, sShipped)
         End Try

@@ -1,8 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Reflection
-Imports System.Threading
-
 ' The Setup dialog (009) and the conversion utility (008), driven through their controls.
 Public Class UiTests
 

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports GALTEVIO.Reports.Framework
-
 ''' <summary>The byte and text formats the reports write: the TLV invoice QR code, fixed-width bank files, Excel sums.</summary>
 Public Class FileFormatTests
 

@@ -1,5 +1,3 @@
-Imports GALTEVIO.Reports.StandardReports
-
 ''' <summary>A report layout run through the ActiveReports stand-in over a table the test builds.</summary>
 Public Class LayoutTests
 

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Web
-Imports GALTEVIO.Reports.Framework.Platinum
-
 ''' <summary>The Platinum listing's SQL that limits a view to the user's GL companies.</summary>
 Public Class ListingTests
 

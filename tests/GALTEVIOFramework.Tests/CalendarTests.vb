@@ -1,6 +1,3 @@
-Imports GALTEVIO.Framework
-Imports GALTEVIO.Framework.Sync
-
 <Collection("web context")>
 Public Class CalendarTests
 

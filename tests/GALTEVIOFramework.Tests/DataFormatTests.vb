@@ -1,9 +1,3 @@
-Imports System.Xml
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Framework
-Imports GALTEVIO.Framework.Converters
-Imports GALTEVIO.Framework.Sync
-
 <Collection("web context")>
 Public Class DataFormatTests
 

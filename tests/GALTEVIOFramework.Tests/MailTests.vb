@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Threading.Tasks
-Imports GALTEVIO.Framework
-
 <Collection("web context")>
 Public Class MailTests
 

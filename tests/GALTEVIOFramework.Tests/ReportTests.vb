@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports System.Xml
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Framework.Reports
-
 <Collection("web context")>
 Public Class ReportTests
 

@@ -1,7 +1,3 @@
-Imports System.Text
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Framework
-
 <Collection("web context")>
 Public Class SecurityTests
 

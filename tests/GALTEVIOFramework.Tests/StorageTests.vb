@@ -1,8 +1,3 @@
-Imports System.Reflection
-Imports System.Security.Cryptography
-Imports System.Text
-Imports GALTEVIO.Framework
-
 <Collection("web context")>
 Public Class StorageTests
 

@@ -1,5 +1,3 @@
-Imports GALTEVIO.Framework
-
 <Collection("web context")>
 Public Class WbxmlTests
 

@@ -1,9 +1,3 @@
-Imports System.Configuration
-Imports System.IO
-Imports System.Reflection
-Imports System.Web
-Imports Xunit
-
 ''' <summary>
 ''' A request context on 127.0.0.1 for code that reads HttpContext.Current; Application-state values
 ''' override appSettings there, as GetAppSetting reads them.

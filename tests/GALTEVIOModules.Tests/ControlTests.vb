@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Web.UI
-Imports GALTEVIO.Framework.Controls
-
 Public Class ControlTests
 
     <Fact>

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Modules.Services
-
 Public Class DataExchangeTests
 
     ''' <summary>Import_Process.parseFile on a comma file with qualifier ", header names mapped to "Name".</summary>
@@ -57,7 +52,8 @@ Public Class DataExchangeTests
 
     ''' <summary>An Export's text after one of its formatters ran over the given rows.</summary>
     Private Shared Function Formatted(ByVal rows As DataTable, ByVal formatter As String) As String
-        ' Made without its constructor, which only picks the output folder from the request.
+        ' Made without running its field set-up (its DAL, Utilities and StringBuilder); the fields the
+        ' formatters read are set here, as GetData sets them from the database.
         Dim t As Type = GetType(GALTEVIO.Modules.DataExchange.Export)
         Dim export As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(t)
         Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic

@@ -1,5 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-
 Public Class ExportTests
 
     ' No SQL Server runs here: the BACS export stops at its first database call (numbering the

@@ -1,25 +1,18 @@
-Imports System.IO
-Imports System.Reflection
-Imports System.Web
-Imports System.Web.UI
-Imports GALTEVIO.Framework
-Imports GALTEVIO.Framework.Controls
-
 Public Class GridTests
 
     ' The grid sorts its view, marks the sorted column, alternates the row classes, encodes text,
     ' formats numbers and writes the total row.
     <Fact>
     Public Sub DataGrid_RendersSortedRowsWithTotals()
-        Assert.True(KeyRing.IsConfigured)
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
         Dim rows As New DataTable()
         rows.Columns.Add("Name", GetType(String))
         rows.Columns.Add("Amount", GetType(Double))
         rows.Rows.Add("A&B", 1.5)
         rows.Rows.Add("C", 2.25)
         ' A user session with no language strings loaded.
-        Dim session As New DBSession()
-        GetType(DBSession).GetField("strings", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(session, New DBSession())
+        Dim session As New GALTEVIO.Framework.DBSession()
+        GetType(GALTEVIO.Framework.DBSession).GetField("strings", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(session, New GALTEVIO.Framework.DBSession())
 
         Dim grid As New DataGrid With {.s = session, .DataSource = rows.DefaultView, .Sort = "Amount DESC", .ShowTotals = True}
         grid.AddDataItem(New DataItem With {.DataField = "Name", .HeaderText = "Name"})

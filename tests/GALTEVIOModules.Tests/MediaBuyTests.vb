@@ -1,6 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Modules.Media
-
 Public Class MediaBuyTests
 
     ' Reaches the internet buy's own line update (a Protected step of its save).

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Web
-Imports GALTEVIO.Framework
-
 Public Class PageTests
 
     Private Class RegisteredPage
@@ -15,7 +11,7 @@ Public Class PageTests
 
     <Fact>
     Public Sub ValidateRegistration_RefusesWithoutKey()
-        Assert.True(KeyRing.IsConfigured)
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
         Dim page As New RegisteredPage()
         HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New StringWriter()))
         ' Mono's Page keeps the application state it is handed when it serves a request.

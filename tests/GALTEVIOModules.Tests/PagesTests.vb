@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports GALTEVIO.Framework.Controls
-
 Public Class PagesTests
 
     ''' <summary>An object's field values as spCF_GetFieldData returns them, loaded into the control.</summary>

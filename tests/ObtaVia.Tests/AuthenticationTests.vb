@@ -1,5 +1,3 @@
-Imports System.Text
-
 Public Class AuthenticationTests
 
     Private Shared Function Propfind(ByVal ticket As String) As Integer

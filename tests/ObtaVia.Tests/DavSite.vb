@@ -1,11 +1,3 @@
-Imports System.Collections.Specialized
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
-Imports System.Web
-
 ' The requests share the application state and the back end's answers.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

@@ -1,5 +1,3 @@
-Imports System.IO
-
 Public Class SecurityRuleTests
 
     Private Shared ReadOnly Session As String = "DORLEMEXAuthentication: " & DavSite.Ticket("session")

@@ -1,10 +1,3 @@
-Imports System.IO.Compression
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Reflection
-Imports System.Text
-Imports SolraLix
-
 Public Class UpdateManagerTests
 
     Private Shared ReadOnly Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Web
-Imports System.Web.Hosting
-
 ''' <summary>The REST handler's way in (/api/{version}/{endpoint}): what it does before it picks the endpoint class.</summary>
 Public Class ApiRoutingTests
 

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Web
-
 ''' <summary>The JSON gateway Data.ashx: how it reads c/m and the parameters, and the dispatch gate in front of the handlers.</summary>
 Public Class ApiTests
 

@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Web
-Imports com.TheSilentGroup.Fluorine
-Imports WJAPP.Modules.Admin
-
 ''' <summary>The currency-rate feed: the admin currency list's (CurrencyRateX) and the rate lookups' (CurrencyRates).</summary>
 Public Class CommonTests
 

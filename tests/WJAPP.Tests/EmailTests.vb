@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Web.UI
-
 ''' <summary>EmailBase, the base of every e-mail design page: its HTML building blocks and the |nnnnn|text| translation tokens its Render replaces.</summary>
 Public Class EmailTests
 

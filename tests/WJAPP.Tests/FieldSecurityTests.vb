@@ -1,6 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-Imports WJAPP.API
-
 ''' <summary>The REST API's field-security rules: fields a user's rights or preferences do not allow are stripped from approval details.</summary>
 Public Class FieldSecurityTests
 

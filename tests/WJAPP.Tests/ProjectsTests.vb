@@ -1,7 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Framework
-Imports WJAPP.Modules.Projects
-
 ''' <summary>Project billing worksheet actions and the schedule's blockout days.</summary>
 Public Class ProjectsTests
 

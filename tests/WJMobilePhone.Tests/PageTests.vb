@@ -1,8 +1,3 @@
-Imports System.Drawing
-Imports System.IO
-Imports System.Reflection
-Imports System.Web
-
 Public Class PageTests
 
     Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public

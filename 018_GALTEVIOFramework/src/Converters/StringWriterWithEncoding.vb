@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Text
-
 Namespace Converters
     ''' <summary>
     ''' A StringWriter that reports the given encoding instead of UTF-16, so writers that declare

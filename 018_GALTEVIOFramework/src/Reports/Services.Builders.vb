@@ -1,7 +1,3 @@
-Imports System.Text
-Imports System.Web
-Imports System.Xml
-
 Namespace Reports
     Partial Public Class Services
         Inherits RemoteObjectHandler

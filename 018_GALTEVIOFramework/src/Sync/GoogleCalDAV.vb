@@ -1,7 +1,3 @@
-Imports System.Net
-Imports System.Text
-Imports com.TheSilentGroup.Fluorine
-
 Namespace Sync
 
     ''' <summary>

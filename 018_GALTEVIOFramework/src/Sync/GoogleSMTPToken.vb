@@ -1,6 +1,3 @@
-Imports System.IO
-Imports com.TheSilentGroup.Fluorine
-
 Namespace Sync
 
     ''' <summary>

@@ -1,6 +1,3 @@
-Imports System.Net
-Imports com.TheSilentGroup.Fluorine
-
 Namespace Sync
 
     ''' <summary>

@@ -1,5 +1,3 @@
-Imports System.Web.Services
-
 Namespace Global.GALTEVIO
 
     ''' <summary>The workflow service contract that ZalteVioWebService answers (GetProjects).</summary>

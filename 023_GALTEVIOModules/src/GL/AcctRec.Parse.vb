@@ -1,5 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-
 Namespace GL
   Partial Public Class AcctRec
 

@@ -1,6 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Framework
-
 Namespace Media
     ''' <summary>
     ''' Base of the media worksheet's buys (PrintBuy, IntBuy, RadioBuy, TVBuy). A buy is a purchase order of

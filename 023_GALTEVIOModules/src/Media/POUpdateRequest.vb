@@ -1,5 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-
 Namespace Media
     ''' <summary>
     ''' One save of a media buy from the worksheet: the order header, the lines to write (each tagged with its

@@ -67,11 +67,11 @@ namespace PaymentGateway {
       return names.TryGetValue(code, out name) ? name : "Unknown (0x" + code.ToString("X4") + ")";
     }
 
-    /// <summary>The bulk cipher of a suite (AES, 3DES or DES; others are not supported).</summary>
+    /// <summary>The bulk cipher of a suite (AES, 3DES or DES in CBC mode; others, GCM among them, are not supported).</summary>
     public static CipherSuiteNames A(int code) {
       string name = E(code);
       SymmetricAlgorithm algorithm;
-      if (name.Contains("_AES_128_") || name.Contains("_AES_256_")) {
+      if (name.Contains("_AES_128_CBC_") || name.Contains("_AES_256_CBC_")) {
         algorithm = AlgorithmHelper.CreateCipher("aes");
         algorithm.KeySize = name.Contains("_AES_128_") ? 128 : 256;
       } else if (name.Contains("_3DES_EDE_")) {

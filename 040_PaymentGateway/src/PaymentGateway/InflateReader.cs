@@ -6,8 +6,8 @@ namespace PaymentGateway {
   /// <summary>
   /// Reads the inflated form of the deflate data held in a StreamBuffer (Compressor's receive
   /// side). M(true): the data starts with a two-byte zlib header, skipped before inflating.
-  /// x(true): running out of input ends a read (returns what was inflated so far) instead of
-  /// being an error, so more input may follow.
+  /// x(true): running out of input within the header ends a read instead of being an error, so
+  /// more input may follow; a cut-off body always just ends the read with what was inflated.
   /// </summary>
   internal sealed class InflateReader {
     private readonly StreamBuffer input;

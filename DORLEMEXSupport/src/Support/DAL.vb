@@ -1,5 +1,3 @@
-Imports System.Data.SqlClient
-
 Namespace Support
     ''' <summary>The Task Manager's name for 018's DAL.</summary>
     Public Class DAL

@@ -1,5 +1,3 @@
-Imports GALTEVIO.Framework
-
 Namespace Support
     ''' <summary>
     ''' Checks every charge code of the Task Manager list against the PRIVEBEX project-validation

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Threading
-
 Namespace Support
     ''' <summary>
     ''' Runs one Task Manager job for every site of TaskManagerConfig.xml (beside the program)

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Net
-
 Namespace Support
     ''' <summary>The Task Manager's name for 018's Utilities.</summary>
     Public Class Utilities

@@ -1,8 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Framework
-Imports WJAPP.Framework
-Imports WJAPP.Modules.Media
-
 Namespace WJAPP.API
 ''' <summary>
 ''' API endpoint for broadcast orders (the "broadcastorders" route). It handles lookup by encrypted
@@ -86,11 +81,11 @@ Public Class BroadcastOrders : Inherits APIBase
     End Function
 
     Public Overrides Sub postHandler()
-        importEntries(EDI.ImportType.BroadcastOrder, "purchaseOrder", "PurchaseOrderKey", True)
+        importEntries(WJAPP.Framework.EDI.ImportType.BroadcastOrder, "purchaseOrder", "PurchaseOrderKey", True)
     End Sub
 
     Public Overrides Sub putHandler()
-        importEntries(EDI.ImportType.BroadcastOrder, "purchaseOrder", "PurchaseOrderKey", True)
+        importEntries(WJAPP.Framework.EDI.ImportType.BroadcastOrder, "purchaseOrder", "PurchaseOrderKey", True)
     End Sub
 
 End Class

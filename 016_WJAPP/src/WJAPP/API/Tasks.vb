@@ -1,8 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Framework
-Imports WJAPP.Framework
-Imports WJAPP.Modules.Projects
-
 Namespace WJAPP.API
 ''' <summary>
 ''' API endpoint for project schedule tasks (the "tasks" route). It loads a task by encrypted key,
@@ -81,11 +76,11 @@ Public Class Tasks : Inherits APIBase
     End Function
 
     Public Overrides Sub postHandler()
-        importEntries(EDI.ImportType.ProjectTasks, "task", "TaskKey")
+        importEntries(WJAPP.Framework.EDI.ImportType.ProjectTasks, "task", "TaskKey")
     End Sub
 
     Public Overrides Sub putHandler()
-        importEntries(EDI.ImportType.ProjectTasks, "task", "TaskKey")
+        importEntries(WJAPP.Framework.EDI.ImportType.ProjectTasks, "task", "TaskKey")
     End Sub
 End Class
 End Namespace

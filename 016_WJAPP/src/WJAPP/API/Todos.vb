@@ -1,8 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-Imports GALTEVIO.Framework
-Imports WJAPP.Framework
-Imports WJAPP.Modules.Project
-
 Namespace WJAPP.API
 ''' <summary>
 ''' API endpoint for to-dos (the "todos" route). It loads a to-do by encrypted activity key, creates
@@ -21,7 +16,7 @@ Public Class Todos : Inherits APIBase
             Return
         End If
 
-        Dim todo As New ToDo(True)
+        Dim todo As New WJAPP.Modules.Project.ToDo(True)
         Dim req As New RemoteObjectRequest(companyKey, userKey)
         Dim hTodo As New ASObject
         Try
@@ -39,7 +34,7 @@ Public Class Todos : Inherits APIBase
     End Sub
 
     Public Overrides Sub getHandler()
-        Dim todo As New ToDo(True)
+        Dim todo As New WJAPP.Modules.Project.ToDo(True)
         Dim req As New RemoteObjectRequest(companyKey, userKey)
         Try
             If u.OverrideBlank(request.QueryString("activityKey")).Length > 0 Then
@@ -62,11 +57,11 @@ Public Class Todos : Inherits APIBase
     End Sub
 
     Public Overrides Sub postHandler()
-        importEntries(EDI.ImportType.Todos, "todo", "ActivityKey")
+        importEntries(WJAPP.Framework.EDI.ImportType.Todos, "todo", "ActivityKey")
     End Sub
 
     Public Overrides Sub putHandler()
-        importEntries(EDI.ImportType.Todos, "todo", "ActivityKey")
+        importEntries(WJAPP.Framework.EDI.ImportType.Todos, "todo", "ActivityKey")
     End Sub
 End Class
 End Namespace

@@ -1,5 +1,3 @@
-Imports GALTEVIO.Framework
-
 Namespace WJAPP.Framework
     ''' <summary>
     ''' Session checks the host page (Default.aspx) and the site-admin auto login run before the

@@ -1,5 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
-
 Namespace WJAPP.Framework
 ''' <summary>
 ''' Finds the existing task assignment that an imported project-task line updates (EDI.ProcessData):

@@ -1,6 +1,3 @@
-Imports System.Globalization
-Imports System.Text.RegularExpressions
-
 Namespace Sync.vCard
 
     ''' <summary>

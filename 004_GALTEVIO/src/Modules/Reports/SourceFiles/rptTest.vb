@@ -1,5 +1,3 @@
-Imports GrapeCity.ActiveReports
-
 Namespace Modules.Reports.SourceFiles
 
     ''' <summary>

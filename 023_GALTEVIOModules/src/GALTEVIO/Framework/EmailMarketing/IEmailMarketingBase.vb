@@ -1,4 +1,3 @@
-Imports com.TheSilentGroup.Fluorine
 Namespace Global.GALTEVIO.Framework.EmailMarketing
 ''' <summary>
 ''' What an e-mail marketing vendor link offers: the member and delete lists to sync, the vendor's
