@@ -6,26 +6,7 @@ Partial Public Class Utilities
     ''' </summary>
     Public Function httpPostXMLWithHeaders(ByVal endPoint As String, ByVal postData As String, ByVal timeout As Long, ByVal postType As String, ByVal contentType As String, ByVal headers As IDictionary) As String
         Try
-            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls Or SecurityProtocolType.Tls12
-            Dim request As HttpWebRequest = CType(WebRequest.Create(endPoint), HttpWebRequest)
-            request.ContentType = contentType
-            request.Method = postType
-            request.Timeout = CInt(timeout)
-            If headers IsNot Nothing Then
-                For Each key As Object In headers.Keys
-                    request.Headers(CStr(key)) = CStr(headers(key))
-                Next
-            End If
-            If Not String.Equals(postType, "GET", StringComparison.OrdinalIgnoreCase) Then
-                Dim bytes() As Byte = Text.Encoding.UTF8.GetBytes(postData)
-                request.ContentLength = bytes.Length
-                Using requestStream As Stream = request.GetRequestStream
-                    requestStream.Write(bytes, 0, bytes.Length)
-                End Using
-            End If
-            Using sr As New StreamReader(request.GetResponse.GetResponseStream(), Text.Encoding.UTF8)
-                Return sr.ReadToEnd()
-            End Using
+            Return sendWithHeaders(endPoint, postData, timeout, postType, contentType, headers)
         Catch ex As Exception
             Return ""
         End Try
@@ -37,30 +18,37 @@ Partial Public Class Utilities
     ''' </summary>
     Public Function httpPostXMLReturnStatusCode(ByVal endPoint As String, Optional ByVal postData As String = "", Optional ByVal timeout As Long = 180000, Optional ByVal postType As String = "POST", Optional ByVal contentType As String = "application/x-www-form-urlencoded|application/xml", Optional ByVal headers As IDictionary = Nothing) As String
         Try
-            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls Or SecurityProtocolType.Tls12
-            Dim request As HttpWebRequest = CType(WebRequest.Create(endPoint), HttpWebRequest)
-            request.ContentType = contentType
-            request.Method = postType
-            request.Timeout = CInt(timeout)
-            If headers IsNot Nothing Then
-                For Each key As Object In headers.Keys
-                    request.Headers(CStr(key)) = CStr(headers(key))
-                Next
-            End If
-            Dim bytes() As Byte = Text.Encoding.UTF8.GetBytes(postData)
-            request.ContentLength = bytes.Length
-            Using requestStream As Stream = request.GetRequestStream
-                requestStream.Write(bytes, 0, bytes.Length)
-            End Using
-            Using sr As New StreamReader(request.GetResponse.GetResponseStream(), Text.Encoding.UTF8)
-                Return sr.ReadToEnd()
-            End Using
+            Return sendWithHeaders(endPoint, postData, timeout, postType, contentType, headers)
         Catch ex As WebException When TypeOf ex.Response Is HttpWebResponse
             Dim answer As HttpWebResponse = CType(ex.Response, HttpWebResponse)
             Return "The remote server returned an error:  (" & CInt(answer.StatusCode).ToString & ") " & answer.StatusDescription & "."
         Catch ex As Exception
             Return ex.Message
         End Try
+    End Function
+
+    ''' <summary>The request both of the above send (headers set, the body written unless the verb is GET); the reply's text.</summary>
+    Private Function sendWithHeaders(ByVal endPoint As String, ByVal postData As String, ByVal timeout As Long, ByVal postType As String, ByVal contentType As String, ByVal headers As IDictionary) As String
+        ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls Or SecurityProtocolType.Tls12
+        Dim request As HttpWebRequest = CType(WebRequest.Create(endPoint), HttpWebRequest)
+        request.ContentType = contentType
+        request.Method = postType
+        request.Timeout = CInt(timeout)
+        If headers IsNot Nothing Then
+            For Each key As Object In headers.Keys
+                request.Headers(CStr(key)) = CStr(headers(key))
+            Next
+        End If
+        If Not String.Equals(postType, "GET", StringComparison.OrdinalIgnoreCase) Then
+            Dim bytes() As Byte = Text.Encoding.UTF8.GetBytes(postData)
+            request.ContentLength = bytes.Length
+            Using requestStream As Stream = request.GetRequestStream
+                requestStream.Write(bytes, 0, bytes.Length)
+            End Using
+        End If
+        Using sr As New StreamReader(request.GetResponse.GetResponseStream(), Text.Encoding.UTF8)
+            Return sr.ReadToEnd()
+        End Using
     End Function
 
     ''' <summary>
