@@ -36,11 +36,12 @@ Namespace Common
 			Completed = Complete
 			FullyComplete = Complete
 			' Further statuses WJAPP's requests, review rounds, change orders and approval queue compare against.
+			' NewStepPending and NextStep are the request handlers' names for NewStep ("send" to the new step's approvers).
 			SentForAprovalNotComplete = 8
-			NewStepPending = 9
+			NewStepPending = NewStep
 			NewStepNextSibling = 10
 			NextStepAll = 11
-			NextStep = 12
+			NextStep = NewStep
 			SkipNextStep = 13
 			NoNextStep = 14
 			NonApprover = 15
