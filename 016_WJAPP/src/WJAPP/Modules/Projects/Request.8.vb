@@ -16,9 +16,6 @@ Namespace WJAPP.Modules.Projects
             SentForApproval = 2
             Rejected = 3
             Approved = 4
-            ' Statuses copy/update read for a request still with the client or the agency.
-            WithClient = 5
-            WithAgency = 6
         End Enum
 
 #End Region
