@@ -33,6 +33,26 @@ Partial Public Class RemoteObjectHandler
             Return f
         End Get
     End Property
+    Protected ReadOnly Property oDBFramework As DAL
+        Get
+            Return d
+        End Get
+    End Property
+    Protected ReadOnly Property oUtil As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property oUtils As Utilities
+        Get
+            Return u
+        End Get
+    End Property
+    Protected ReadOnly Property oFunctions As Functions
+        Get
+            Return f
+        End Get
+    End Property
     Protected Function ValidTaskID(ParamArray args() As Object) As Object
         Return CallByName(f, "ValidTaskID", CallType.Method, args)
     End Function

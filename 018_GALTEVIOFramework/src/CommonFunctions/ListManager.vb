@@ -49,18 +49,18 @@ Public Class ListManager
             Else
                 ' Any name not handled above goes to spInitLoad as @List. An optional
                 ' CheckTime_<name> parameter is passed with it.
-                d.RemoveParameters()
+                db.RemoveParameters()
                 Dim listname As String = lists(ix)
-                d.AddParameter("@List", listname)
-                d.AddParameter("@CheckTime", DBValue(OverrideBlank(CType(parms, Hashtable)("CheckTime_" + lists(ix)))))
-                d.AddParameter("@CompanyKey", companyKey)
-                d.AddParameter("@UserKey", userKey)
-                dt = d.ExecuteDataTable("spInitLoad")
+                db.AddParameter("@List", listname)
+                db.AddParameter("@CheckTime", DBValue(OverrideBlank(CType(parms, Hashtable)("CheckTime_" + lists(ix)))))
+                db.AddParameter("@CompanyKey", companyKey)
+                db.AddParameter("@UserKey", userKey)
+                dt = db.ExecuteDataTable("spInitLoad")
 
                 ' Only the first preferences row gets its WebDAVServerOptions replaced with the
                 ' company's current options.
                 If lists(ix) = "preferences" Then
-                    If d.Populated Then
+                    If db.Populated Then
                         If dt.Rows.Count > 0 Then
                             Dim dr As DataRow = dt.Rows(0)
 
@@ -90,7 +90,7 @@ Public Class ListManager
     ''' A list whose query returned no data is left out of data altogether.
     ''' </summary>
     Private Sub addData(ByVal listName As String, ByRef dt As DataTable)
-        If d.Populated Then
+        If db.Populated Then
             CType(data, Hashtable).Add(listName, dt)
         End If
     End Sub
@@ -181,12 +181,12 @@ Public Class ListManager
     ''' value.
     ''' </summary>
     Private Function getCFFieldSets() As DataTable
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
+        db.RemoveParameters()
+        db.AddParameter("@CompanyKey", companyKey)
 
-        dt = d.ExecuteDataTable("spCF_InitLoadFieldSets")
+        dt = db.ExecuteDataTable("spCF_InitLoadFieldSets")
 
-        If d.Populated() Then
+        If db.Populated() Then
             Return dt
         Else
             Return Nothing
@@ -230,7 +230,7 @@ Public Class ListManager
         Try
             ' If the database name cannot be read it stays empty, and an empty name always leads
             ' to the cache branch.
-            database = d.Connection.Database
+            database = db.Connection.Database
         Catch ex As Exception
         End Try
 
@@ -239,10 +239,10 @@ Public Class ListManager
 
         Dim officeUsers As DataView
 
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
+        db.RemoveParameters()
+        db.AddParameter("@CompanyKey", companyKey)
         ' Office users are loaded before the branch but are only used when rebuilding.
-        officeUsers = d.ExecuteDataView("sptCMFolderOfficeGetOfficeUsers")
+        officeUsers = db.ExecuteDataView("sptCMFolderOfficeGetOfficeUsers")
 
         ' Blockout days are rebuilt from the calendars only when InstallLocation is development or
         ' qa and the connected database is one of the four names listed. Every other combination
@@ -251,14 +251,14 @@ Public Class ListManager
             Or (database <> "DORLEMEX105" And database <> "WJQA" And database <> "DORLEMEX1053" And database <> "LastRelease") Then
             ' get cached blockout days
             Try
-                d.RemoveParameters()
-                d.AddParameter("@CompanyKey", companyKey)
-                d.AddParameter("@CompanyOnly", DBBoolValue(companyOnly))
-                d.AddParameter("@Application", application)
-                dr = d.ExecuteDataRow("sptBlockoutCacheGet")
+                db.RemoveParameters()
+                db.AddParameter("@CompanyKey", companyKey)
+                db.AddParameter("@CompanyOnly", DBBoolValue(companyOnly))
+                db.AddParameter("@Application", application)
+                dr = db.ExecuteDataRow("sptBlockoutCacheGet")
                 ' The stored procedure's return value becomes the cache status. Rows are read only
                 ' for a status of -1 or higher and when a row came back.
-                blockoutCacheData.cacheStatus = CType(d.ReturnValue, BlockoutDays.BlockoutCacheStatus)
+                blockoutCacheData.cacheStatus = CType(db.ReturnValue, BlockoutDays.BlockoutCacheStatus)
 
                 If blockoutCacheData.cacheStatus >= -1 And Not dr Is Nothing Then
                     Dim od As String = OverrideNull(dr("BlockoutData"))
@@ -369,11 +369,11 @@ Public Class ListManager
             If eventData Is Nothing Then
                 cm = New MobileCalendarManager(companyKey, userKey, HttpContext.Current.Application, "ListManagerGetBlockoutDays", blockoutUser.TimeZoneIndex)
 
-                d.RemoveParameters()
-                d.AddParameter("@CompanyKey", companyKey)
-                d.AddParameter("@CompanyOnly", DBBoolValue(companyOnly))
+                db.RemoveParameters()
+                db.AddParameter("@CompanyKey", companyKey)
+                db.AddParameter("@CompanyOnly", DBBoolValue(companyOnly))
 
-                Dim calendars As Array = getArrayFromDataTable(d.ExecuteDataTable("spCalendarManagerGetAllCompanyCalendars"))
+                Dim calendars As Array = getArrayFromDataTable(db.ExecuteDataTable("spCalendarManagerGetAllCompanyCalendars"))
 
                 Dim folders As ArrayList = New ArrayList
 
@@ -538,36 +538,36 @@ Public Class ListManager
                     Dim jsonString As String = s.SerializeArray(blockoutData)
 
                     If jsonString.Length > 0 Then
-                        d.RemoveParameters()
-                        d.AddParameter("@CompanyKey", companyKey)
-                        d.AddParameter("@CompanyOnly", DBBoolValue(companyOnly))
-                        d.AddParameter("@BlockoutData", jsonString)
-                        d.AddParameter("@MinDate", startDate)
-                        d.AddParameter("@MaxDate", endDate)
-                        d.AddParameter("@TimeZoneIndex", blockoutUser.TimeZoneIndex)
-                        d.ExecNonQuery("sptBlockoutCacheUpdate")
+                        db.RemoveParameters()
+                        db.AddParameter("@CompanyKey", companyKey)
+                        db.AddParameter("@CompanyOnly", DBBoolValue(companyOnly))
+                        db.AddParameter("@BlockoutData", jsonString)
+                        db.AddParameter("@MinDate", startDate)
+                        db.AddParameter("@MaxDate", endDate)
+                        db.AddParameter("@TimeZoneIndex", blockoutUser.TimeZoneIndex)
+                        db.ExecNonQuery("sptBlockoutCacheUpdate")
                     End If
 
                     ' The log entry is written whenever serialization produced an array, even if
                     ' the JSON string was empty.
-                    d.RemoveParameters()
-                    d.AddParameter("@CompanyKey", companyKey)
-                    d.AddParameter("@StartTime", startTime)
-                    d.AddParameter("@EndTime", Now.ToUniversalTime)
-                    d.AddParameter("@CompanyOnly", DBBoolValue(companyOnly))
-                    d.AddParameter("@BlockoutStartDate", startDate)
-                    d.AddParameter("@BlockoutEndDate", endDate)
-                    d.AddParameter("@NumEvents", blockoutData.Length)
-                    d.AddParameter("@MinorUpdateLog", "Blockout Days generated by Web (not TM) for Development or QA")
-                    d.ExecNonQuery("sptBlockoutCacheLogUpdate")
+                    db.RemoveParameters()
+                    db.AddParameter("@CompanyKey", companyKey)
+                    db.AddParameter("@StartTime", startTime)
+                    db.AddParameter("@EndTime", Now.ToUniversalTime)
+                    db.AddParameter("@CompanyOnly", DBBoolValue(companyOnly))
+                    db.AddParameter("@BlockoutStartDate", startDate)
+                    db.AddParameter("@BlockoutEndDate", endDate)
+                    db.AddParameter("@NumEvents", blockoutData.Length)
+                    db.AddParameter("@MinorUpdateLog", "Blockout Days generated by Web (not TM) for Development or QA")
+                    db.ExecNonQuery("sptBlockoutCacheLogUpdate")
                 End If
             Catch ex As Exception
             End Try
 
-            d.RemoveParameters()
+            db.RemoveParameters()
             ' The company's queue is cleared and the status set to Current even if saving the
             ' cache failed above.
-            d.ExecNonQuery(CommandType.Text, "DELETE tBlockoutCacheQueue WHERE CompanyKey = " & companyKey.ToString, True)
+            db.ExecNonQuery(CommandType.Text, "DELETE tBlockoutCacheQueue WHERE CompanyKey = " & companyKey.ToString, True)
 
             blockoutCacheData.cacheStatus = BlockoutDays.BlockoutCacheStatus.Current
             blockoutCacheData.blockoutCache = blockoutCache
@@ -609,11 +609,11 @@ Public Class ListManager
         Dim sql As String
 
         sql = "if exists (select * from sysobjects where name = '#TimePeriods') drop table #TimePeriods"
-        d.RemoveParameters()
+        db.RemoveParameters()
         ' The temporary table #TimePeriods belongs to this connection's session, so the connection
         ' is kept open until spLoadTimePeriods has run against it. The flag is not set back here,
         ' so later calls on db also keep the connection open.
-        d.AutoCloseConnection = False
+        db.AutoCloseConnection = False
         d.ExecNonQuery(CommandType.Text, sql, True)
 
         sql = "create table #TimePeriods"
@@ -622,12 +622,12 @@ Public Class ListManager
         sql = sql & " AlreadyCreated char(50) null)"
         d.ExecNonQuery(CommandType.Text, sql, True)
 
-        d.AddParameter("@CompanyKey", companyKey)
-        d.AddParameter("@UserKey", userKey)
-        Dim dt As DataTable = d.ExecuteDataTable("spLoadTimePeriods")
+        db.AddParameter("@CompanyKey", companyKey)
+        db.AddParameter("@UserKey", userKey)
+        Dim dt As DataTable = db.ExecuteDataTable("spLoadTimePeriods")
 
 
-        If d.Populated Then
+        If db.Populated Then
             Return dt
         End If
 

@@ -423,8 +423,8 @@ Public MustInherit Class StandardReportBase
         strSQL = "SELECT CompanyKey FROM tCompany (NOLOCK) WHERE ParentCompanyKey = " & lParentCompanyKey
 
         ' This clears any parameters left on the shared db object by an earlier call.
-        d.RemoveParameters() ' Make sure we start with no parms.
-        drvChildren = d.ExecuteDataView(CommandType.Text, strSQL)
+        db.RemoveParameters() ' Make sure we start with no parms.
+        drvChildren = db.ExecuteDataView(CommandType.Text, strSQL)
         For Each drv In drvChildren
             If strChildCompanyKeys.Length = 0 Then
                 strChildCompanyKeys = drv("CompanyKey")
@@ -455,8 +455,8 @@ Public MustInherit Class StandardReportBase
         strSQL &= " from tUser u (nolock) "
         strSQL &= " inner join tPreference p (nolock) on p.CompanyKey = ISNULL(u.OwnerCompanyKey, u.CompanyKey)"
         strSQL &= " Where u.UserKey = " & userKey
-        d.RemoveParameters() ' Make sure we start with no parms.
-        Dim RestrictToGLCompanyValue As Integer = d.ExecScalar(CommandType.Text, strSQL)
+        db.RemoveParameters() ' Make sure we start with no parms.
+        Dim RestrictToGLCompanyValue As Integer = db.ExecScalar(CommandType.Text, strSQL)
         If RestrictToGLCompanyValue = 1 Then
             Return True
         Else

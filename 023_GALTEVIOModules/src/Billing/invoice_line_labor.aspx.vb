@@ -34,13 +34,13 @@ Public Class invoice_line_labor
 
 		InitPage("billingeditinvoice", "")
 
-		mlInvoiceKey = u.OverrideBlank(QS("InvoiceKey"), 0)
-		mlInvoiceLineKey = u.OverrideBlank(QS("InvoiceLineKey"), 0)
+		mlInvoiceKey = Util.OverrideBlank(QS("InvoiceKey"), 0)
+		mlInvoiceLineKey = Util.OverrideBlank(QS("InvoiceLineKey"), 0)
 		If mlInvoiceKey = 0 Then
 			Response.Redirect("invoice.aspx")
 		End If
 		If mlInvoiceLineKey = 0 Then
-			Response.Redirect(u.BuildLink("Invoice_header.aspx", "InvoiceKey=" & mlInvoiceKey))
+			Response.Redirect(Util.BuildLink("Invoice_header.aspx", "InvoiceKey=" & mlInvoiceKey))
 		End If
 
 		' This is loaded before postback handling, because the breadcrumb needs msInvoiceNumber.
@@ -49,46 +49,46 @@ Public Class invoice_line_labor
 		If IsPostBack Then
 			GetButton("Save", "CommandButton")
 
-			msSort = u.OverrideBlank(Request.Form("_sort"))
+			msSort = Util.OverrideBlank(Request.Form("_sort"))
 
 			If msCommandButton = "Save" Then
 
 				'validate
-				d.RemoveParameters()
-				d.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
+				db.RemoveParameters()
+				db.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
 				' The entries are read again from the database, so only time already on this line
 				' is taken from the form. Posted fields for any other key are ignored.
-				dv = d.ExecuteDataView("sptInvoiceLineGetLabor")
+				dv = db.ExecuteDataView("sptInvoiceLineGetLabor")
 
 				For Each r In dv
-					sBilledHours = u.OverrideBlank(Request.Form("BilledHours_" & FixKey(r("TimeKey"))))
-					sBilledRate = u.OverrideBlank(Request.Form("BilledRate_" & FixKey(r("TimeKey"))))
+					sBilledHours = Util.OverrideBlank(Request.Form("BilledHours_" & FixKey(r("TimeKey"))))
+					sBilledRate = Util.OverrideBlank(Request.Form("BilledRate_" & FixKey(r("TimeKey"))))
 
 					If IsNumeric(sBilledHours) And IsNumeric(sBilledRate) Then
 						If sBilledHours < 0 And sBilledRate < 0 Then
-							u.ErrorAdd("All Hours and Rates must be greater than 0")
+							Util.ErrorAdd("All Hours and Rates must be greater than 0")
 							Exit For
 						End If
 					Else
-						u.ErrorAdd("One of the applied amounts was not numeric")
+						Util.ErrorAdd("One of the applied amounts was not numeric")
 						Exit For
 					End If
 				Next
 
 				'save
-				If u.ErrorCount = 0 Then
+				If Util.ErrorCount = 0 Then
 
 					CreateTempTable()
 
 					' Only rows whose hours and rate are both zero or more are staged. Staging
 					' stops at the first error.
 					For Each r In dv
-						sBilledHours = u.OverrideBlank(Request.Form("BilledHours_" & FixKey(r("TimeKey"))))
-						sBilledRate = u.OverrideBlank(Request.Form("BilledRate_" & FixKey(r("TimeKey"))))
+						sBilledHours = Util.OverrideBlank(Request.Form("BilledHours_" & FixKey(r("TimeKey"))))
+						sBilledRate = Util.OverrideBlank(Request.Form("BilledRate_" & FixKey(r("TimeKey"))))
 
 						If sBilledHours >= 0 And sBilledRate >= 0 Then
-							InsertTempTable("Update", r("TimeKey"), sBilledHours, sBilledRate, u.OverrideNull(r("ProjectKey"), 0))
-							If u.ErrorCount > 0 Then
+							InsertTempTable("Update", r("TimeKey"), sBilledHours, sBilledRate, Util.OverrideNull(r("ProjectKey"), 0))
+							If Util.ErrorCount > 0 Then
 								Exit For
 							End If
 						End If
@@ -96,7 +96,7 @@ Public Class invoice_line_labor
 
 					UpdateTimeMultiple()
 
-					If u.ErrorCount = 0 Then
+					If Util.ErrorCount = 0 Then
 						ctlFormButtons.Updated()
 					End If
 				End If
@@ -104,17 +104,17 @@ Public Class invoice_line_labor
 
 			If msCommandButton = "Remove Selected" Then
 
-				d.RemoveParameters()
-				d.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
-				dv = d.ExecuteDataView("sptInvoiceLineGetLabor")
+				db.RemoveParameters()
+				db.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
+				dv = db.ExecuteDataView("sptInvoiceLineGetLabor")
 
 				CreateTempTable()
 
 				For Each r In dv
 					' A checked box posts a value above 0. Deleted rows carry 0 hours and 0 rate.
-					If u.OverrideBlank(Request.Form("CHK_" & FixKey(r("TimeKey"))), 0) > 0 Then
-						InsertTempTable("Delete", r("TimeKey"), 0, 0, u.OverrideNull(r("ProjectKey"), 0))
-						If u.ErrorCount > 0 Then
+					If Util.OverrideBlank(Request.Form("CHK_" & FixKey(r("TimeKey"))), 0) > 0 Then
+						InsertTempTable("Delete", r("TimeKey"), 0, 0, Util.OverrideNull(r("ProjectKey"), 0))
+						If Util.ErrorCount > 0 Then
 							Exit For
 						End If
 					End If
@@ -128,9 +128,9 @@ Public Class invoice_line_labor
 		' stored state.
 		Dim sKeys As String = ""
 
-		d.RemoveParameters()
-		d.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
-		dv = d.ExecuteDataView("sptInvoiceLineGetLabor")
+		db.RemoveParameters()
+		db.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
+		dv = db.ExecuteDataView("sptInvoiceLineGetLabor")
 
 		For Each r In dv
 			sKeys &= FixKey(r("TimeKey")) & "|"
@@ -148,7 +148,7 @@ Public Class invoice_line_labor
 		PageList.Sort = msSort
 		PageList.DataBind()
 
-		If d.Populated Then
+		If db.Populated Then
 
 			ctlFormButtons.AddStandardButtons(True)
 			ctlFormButtons.AddButton("Remove Selected")
@@ -162,11 +162,11 @@ Public Class invoice_line_labor
 			.CCSection = Framework.Controls.CCSection.Billing
 
 			.AddCrumb("Invoices", msListingPage)
-			.AddCrumb("Edit Invoice (" & msInvoiceNumber & ")", u.BuildLink("invoice_line.aspx", "InvoiceKey=" & mlInvoiceKey & "&InvoiceLineKey=" & mlInvoiceLineKey))
+			.AddCrumb("Edit Invoice (" & msInvoiceNumber & ")", Util.BuildLink("invoice_line.aspx", "InvoiceKey=" & mlInvoiceKey & "&InvoiceLineKey=" & mlInvoiceLineKey))
 			.AddCrumb("Edit Line Details", "")
 
 			.AddSelectedTab("Labor")
-			.AddTab("Expenses", u.BuildLink("invoice_line_expense.aspx", "InvoiceKey=" & mlInvoiceKey & "&InvoiceLineKey=" & mlInvoiceLineKey))
+			.AddTab("Expenses", Util.BuildLink("invoice_line_expense.aspx", "InvoiceKey=" & mlInvoiceKey & "&InvoiceLineKey=" & mlInvoiceLineKey))
 		End With
 
 		AddField("InvoiceKey", mlInvoiceKey)
@@ -182,16 +182,16 @@ Public Class invoice_line_labor
 	Private Function GetLineInfo()
 		Dim r As DataRow
 
-		d.RemoveParameters()
-		d.AddParameter("@InvoiceLineKey", mlInvoiceLineKey)
-		r = d.ExecuteDataRow("sptInvoiceLineGet")
+		db.RemoveParameters()
+		db.AddParameter("@InvoiceLineKey", mlInvoiceLineKey)
+		r = db.ExecuteDataRow("sptInvoiceLineGet")
 
-		If d.Populated Then
+		If db.Populated Then
 			msSubject = r("LineSubject")
 			mdLaborAmount = r("LaborAmount")
 			mdExpenseAmount = r("ExpenseAmount")
-			msInvoiceNumber = u.OverrideNull(r("InvoiceNumber"))
-			mlProjectKey = u.OverrideNull(r("ProjectKey"), 0)
+			msInvoiceNumber = Util.OverrideNull(r("InvoiceNumber"))
+			mlProjectKey = Util.OverrideNull(r("ProjectKey"), 0)
 
 		End If
 
@@ -214,11 +214,11 @@ Public Class invoice_line_labor
 		sSQL &= ",ProjectKey int NULL "
 		sSQL &= " )"
 
-		d.AutoCloseConnection = False
-		d.RemoveParameters()
+		db.AutoCloseConnection = False
+		db.RemoveParameters()
 
 		Try
-			d.ExecNonQuery(CommandType.Text, sSQL, True)
+			db.ExecNonQuery(CommandType.Text, sSQL, True)
 		Catch ex As Exception
 
 		End Try
@@ -245,10 +245,10 @@ Public Class invoice_line_labor
 		sSQL &= " , " & ProjectKey
 		sSQL &= " ) "
 
-		d.RemoveParameters()
+		db.RemoveParameters()
 
 		Try
-			d.ExecNonQuery(CommandType.Text, sSQL, True)
+			db.ExecNonQuery(CommandType.Text, sSQL, True)
 		Catch ex As Exception
 
 		End Try
@@ -262,28 +262,28 @@ Public Class invoice_line_labor
 	''' </summary>
 	Private Sub UpdateTimeMultiple()
 
-		d.RemoveParameters()
-		d.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
-		d.ExecNonQuery("sptInvoiceLineUpdateTimeMultiple")
+		db.RemoveParameters()
+		db.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
+		db.ExecNonQuery("sptInvoiceLineUpdateTimeMultiple")
 
-		If d.ReturnValue < 0 Then
-			Select Case d.ReturnValue
+		If db.ReturnValue < 0 Then
+			Select Case db.ReturnValue
 				Case -301
-					u.ErrorAdd("Modifying the lines in this manner will cause the invoice to be overpaid")
+					Util.ErrorAdd("Modifying the lines in this manner will cause the invoice to be overpaid")
 				Case -201
-					u.ErrorAdd("Modifying the lines in this manner will cause an overapplied Advance Billing")
+					Util.ErrorAdd("Modifying the lines in this manner will cause an overapplied Advance Billing")
 				Case -101
-					u.ErrorAdd("You can not make this a positive invoice when the invoices is applied as a credit")
+					Util.ErrorAdd("You can not make this a positive invoice when the invoices is applied as a credit")
 				Case -100
-					u.ErrorAdd("Modifying the lines in this manner will cause an overapplied credit")
+					Util.ErrorAdd("Modifying the lines in this manner will cause an overapplied credit")
 				Case -1
-					u.ErrorAdd("There was an error updating time entries, try again")
+					Util.ErrorAdd("There was an error updating time entries, try again")
 				Case Else
-					u.ErrorAdd("An unexpected error occurred, try again.")
+					Util.ErrorAdd("An unexpected error occurred, try again.")
 			End Select
 		End If
 
-		d.AutoCloseConnection = True
+		db.AutoCloseConnection = True
 
 	End Sub
 
@@ -293,7 +293,7 @@ Public Class invoice_line_labor
 	''' BilledHours_, BilledRate_ and CHK_ can be matched to each row.
 	''' </summary>
 	Protected Function FixKey(ByVal gKey As Guid) As String
-		Return u.Replace(u.Replace(Replace(gKey.ToString, "{", ""), "}", ""), "-", "")
+		Return Util.Replace(Util.Replace(Replace(gKey.ToString, "{", ""), "}", ""), "-", "")
 	End Function
 
 	''' <summary>
@@ -303,16 +303,16 @@ Public Class invoice_line_labor
 	Protected Function FormatComments(ByVal row As System.Data.DataRowView) As String
 		Dim sComments As String = ""
 
-		If u.OverrideNull(row("Comments")).Length > 0 Then
-			If u.OverrideNull(row("BillingComments")).Length > 0 Then
-				sComments = "<b>Comments:</b> " & System.Web.HttpUtility.HtmlEncode(u.OverrideNull(row("Comments")))
-				sComments &= "<br><b>Billing Comments:</b> " & System.Web.HttpUtility.HtmlEncode(u.OverrideNull(row("BillingComments")))
+		If Util.OverrideNull(row("Comments")).Length > 0 Then
+			If Util.OverrideNull(row("BillingComments")).Length > 0 Then
+				sComments = "<b>Comments:</b> " & System.Web.HttpUtility.HtmlEncode(Util.OverrideNull(row("Comments")))
+				sComments &= "<br><b>Billing Comments:</b> " & System.Web.HttpUtility.HtmlEncode(Util.OverrideNull(row("BillingComments")))
 			Else
-				sComments = System.Web.HttpUtility.HtmlEncode(u.OverrideNull(row("Comments")))
+				sComments = System.Web.HttpUtility.HtmlEncode(Util.OverrideNull(row("Comments")))
 			End If
 		Else
-			If u.OverrideNull(row("BillingComments")).Length > 0 Then
-				sComments = System.Web.HttpUtility.HtmlEncode(u.OverrideNull(row("BillingComments")))
+			If Util.OverrideNull(row("BillingComments")).Length > 0 Then
+				sComments = System.Web.HttpUtility.HtmlEncode(Util.OverrideNull(row("BillingComments")))
 			End If
 		End If
 

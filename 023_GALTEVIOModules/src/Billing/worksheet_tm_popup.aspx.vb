@@ -194,9 +194,9 @@ Partial Class worksheet_tm_popup
     Dim sSQL As String = BuildSQL()
     Dim dv As DataView
 
-    d.RemoveParameters(False)
-    dv = d.ExecuteDataView(CommandType.Text, sSQL)
-    If d.Populated Then
+    moDBO.RemoveParameters(False)
+    dv = moDBO.ExecuteDataView(CommandType.Text, sSQL)
+    If moDBO.Populated Then
       msKeys = PackKeys(dv)
     End If
 
@@ -219,11 +219,11 @@ Partial Class worksheet_tm_popup
 
     Select Case msEntity
       Case "Task"
-        d.RemoveParameters(False)
-        d.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
-        d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-        mdvSum = d.ExecuteDataView("sptBillingGetTaskSummary")
-        If d.Populated Then
+        moDBO.RemoveParameters(False)
+        moDBO.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
+        moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+        mdvSum = moDBO.ExecuteDataView("sptBillingGetTaskSummary")
+        If moDBO.Populated Then
           mdvSum.Table.Columns.Add("AmountBilled", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountToBeBilled", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountVariance", Type.GetType("System.Double"))
@@ -291,11 +291,11 @@ Partial Class worksheet_tm_popup
         End If
 
       Case "Service"
-        d.RemoveParameters(False)
-        d.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
-        d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-        mdvSum = d.ExecuteDataView("sptBillingGetServiceSummary")
-        If d.Populated Then
+        moDBO.RemoveParameters(False)
+        moDBO.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
+        moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+        mdvSum = moDBO.ExecuteDataView("sptBillingGetServiceSummary")
+        If moDBO.Populated Then
           mdvSum.Table.Columns.Add("EstimatedHours", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("EstimatedLabor", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountVariance", Type.GetType("System.Double"))
@@ -334,11 +334,11 @@ Partial Class worksheet_tm_popup
         End If
 
       Case "Title"
-        d.RemoveParameters(False)
-        d.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
-        d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-        mdvSum = d.ExecuteDataView("sptBillingGetTitleSummary")
-        If d.Populated Then
+        moDBO.RemoveParameters(False)
+        moDBO.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
+        moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+        mdvSum = moDBO.ExecuteDataView("sptBillingGetTitleSummary")
+        If moDBO.Populated Then
           mdvSum.Table.Columns.Add("EstimatedHours", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("EstimatedLabor", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountVariance", Type.GetType("System.Double"))
@@ -377,11 +377,11 @@ Partial Class worksheet_tm_popup
         End If
 
       Case "Expense"
-        d.RemoveParameters(False)
-        d.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
-        d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-        mdvSum = d.ExecuteDataView("sptBillingGetExpenseSummary")
-        If d.Populated Then
+        moDBO.RemoveParameters(False)
+        moDBO.AddParameter("@ProjectKey", SqlDbType.Int, mlProjectKey)
+        moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+        mdvSum = moDBO.ExecuteDataView("sptBillingGetExpenseSummary")
+        If moDBO.Populated Then
           mdvSum.Table.Columns.Add("EstimatedExpenses", Type.GetType("System.Double"))
           mdvSum.Table.Columns.Add("AmountVariance", Type.GetType("System.Double"))
           For Each mrowSum In mdvSum
@@ -530,9 +530,9 @@ Partial Class worksheet_tm_popup
   End Function
 
   Private Sub GetWorksheet()
-    d.RemoveParameters(False)
-    d.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
-    moBillingRow = d.ExecuteDataRow("sptBillingGet")
+    moDBO.RemoveParameters(False)
+    moDBO.AddParameter("@BillingKey", SqlDbType.Int, mlBillingKey)
+    moBillingRow = moDBO.ExecuteDataRow("sptBillingGet")
 
     mlBillingID = OverrideNull(moBillingRow("BillingID"), 0)
     msClientID = OverrideNull(moBillingRow("ClientID"), "")
@@ -703,11 +703,11 @@ Partial Class worksheet_tm_popup
     End If
 
     Try
-      d.AutoCloseConnection = False
-      d.RemoveParameters(False)
+      moDBO.AutoCloseConnection = False
+      moDBO.RemoveParameters(False)
 
-      d.ExecNonQuery(CommandType.Text, "create table #tProcBillingKeys (Entity varchar(50), EntityKey varchar(50), Action int, BillingDetailKey int null, ErrorNumber int null, ActualRate money null) ", True)
-      d.ExecNonQuery(CommandType.Text, "truncate table #tProcBillingKeys", True)
+      moDBO.ExecNonQuery(CommandType.Text, "create table #tProcBillingKeys (Entity varchar(50), EntityKey varchar(50), Action int, BillingDetailKey int null, ErrorNumber int null, ActualRate money null) ", True)
+      moDBO.ExecNonQuery(CommandType.Text, "truncate table #tProcBillingKeys", True)
 
       For lRow = 0 To sKeys.Length - 1
         sKey = sKeys(lRow)
@@ -730,21 +730,21 @@ Partial Class worksheet_tm_popup
               sDetailType = "tPurchaseOrderDetail"
               sTranID = Mid(sKey, 6)
           End Select
-          d.ExecNonQuery(CommandType.Text, "insert #tProcBillingKeys values ('" & sDetailType & "','" & Replace(sTranID, "'", "''") & "'," & CDbl(sAction) & ", 0, 1, 0)", True)
+          moDBO.ExecNonQuery(CommandType.Text, "insert #tProcBillingKeys values ('" & sDetailType & "','" & Replace(sTranID, "'", "''") & "'," & CDbl(sAction) & ", 0, 1, 0)", True)
         End If
       Next
 
       If CDbl(sAction) = 5 And s.Right("billingedittran") Then
-        d.AddParameter("@BillingKey", DBValue(Me.mlBillingKey), 0, 0)
+        moDBO.AddParameter("@BillingKey", DBValue(Me.mlBillingKey), 0, 0)
         d.AddParameter("@UserKey", s.Session("LoggedUserKey", 0), 0, 0)
-        d.AddParameter("@ToProjectKey", DBValue(mlToProjectKey), 0, 0)
-        d.AddParameter("@ToTaskKey", DBValue(mlToTaskKey, 0), 0, 0)
-        d.AddParameter("@TransferDate", SqlDbType.SmallDateTime, 16, DBValue(mdtePostingDate), 0, 0)
-        d.AddParameter("@EditComments", Left(msEditComments, 2000), 0, 0)
+        moDBO.AddParameter("@ToProjectKey", DBValue(mlToProjectKey), 0, 0)
+        moDBO.AddParameter("@ToTaskKey", DBValue(mlToTaskKey, 0), 0, 0)
+        moDBO.AddParameter("@TransferDate", SqlDbType.SmallDateTime, 16, DBValue(mdtePostingDate), 0, 0)
+        moDBO.AddParameter("@EditComments", Left(msEditComments, 2000), 0, 0)
 
-        d.ExecNonQuery("spBillingProcessWorksheetTransfer")
-        If d.ReturnValue < 0 Then
-          Select Case d.ReturnValue
+        moDBO.ExecNonQuery("spBillingProcessWorksheetTransfer")
+        If moDBO.ReturnValue < 0 Then
+          Select Case moDBO.ReturnValue
             Case -1
               ErrorAdd("This project no longer accept any time entries.")
             Case -2
@@ -762,18 +762,18 @@ Partial Class worksheet_tm_popup
           End Select
         End If
       Else
-        d.AddParameter("@BillingKey", DBValue(Me.mlBillingKey), 0, 0)
+        moDBO.AddParameter("@BillingKey", DBValue(Me.mlBillingKey), 0, 0)
         d.AddParameter("@UserKey", s.Session("LoggedUserKey", 0), 0, 0)
-        d.AddParameter("@WriteOffReasonKey", DBValue(Me.mlWriteOffReasonKey), 0, 0)
-        d.AddParameter("@BillPercentage", SqlDbType.Decimal, ParameterDirection.Input, 16, (Me.mdBillPercent / 100), 15, 8)
-        d.AddParameter("@PostingDate", SqlDbType.SmallDateTime, 16, DBValue(mdtePostingDate), 0, 0)
-        d.AddParameter("@ToProjectKey", DBValue(mlToProjectKey), 0, 0)
-        d.AddParameter("@ToTaskKey", DBValue(mlToTaskKey, 0), 0, 0)
-        d.AddParameter("@EditComments", Left(msEditComments, 2000), 0, 0)
+        moDBO.AddParameter("@WriteOffReasonKey", DBValue(Me.mlWriteOffReasonKey), 0, 0)
+        moDBO.AddParameter("@BillPercentage", SqlDbType.Decimal, ParameterDirection.Input, 16, (Me.mdBillPercent / 100), 15, 8)
+        moDBO.AddParameter("@PostingDate", SqlDbType.SmallDateTime, 16, DBValue(mdtePostingDate), 0, 0)
+        moDBO.AddParameter("@ToProjectKey", DBValue(mlToProjectKey), 0, 0)
+        moDBO.AddParameter("@ToTaskKey", DBValue(mlToTaskKey, 0), 0, 0)
+        moDBO.AddParameter("@EditComments", Left(msEditComments, 2000), 0, 0)
 
-        d.ExecNonQuery("spBillingProcessWorksheet")
-        If d.ReturnValue < 0 Then
-          Select Case d.ReturnValue
+        moDBO.ExecNonQuery("spBillingProcessWorksheet")
+        If moDBO.ReturnValue < 0 Then
+          Select Case moDBO.ReturnValue
             Case -1
               ErrorAdd("This project no longer accept any time entries.")
             Case -2
@@ -789,7 +789,7 @@ Partial Class worksheet_tm_popup
             Case -7
               ErrorAdd("There are time entries selected that have been transferred and cannot be processed.")
             Case Else
-              ErrorAdd("This action could not be performed " & d.ReturnValue)
+              ErrorAdd("This action could not be performed " & moDBO.ReturnValue)
           End Select
         End If
       End If
@@ -810,9 +810,9 @@ Partial Class worksheet_tm_popup
       Dim sEntity As String
 
       sSQL = "SELECT * FROM #tProcBillingKeys WHERE ErrorNumber < 0 "
-      d.RemoveParameters(False)
-      dv = d.ExecuteDataView(CommandType.Text, sSQL)
-      If d.Populated Then
+      moDBO.RemoveParameters(False)
+      dv = moDBO.ExecuteDataView(CommandType.Text, sSQL)
+      If moDBO.Populated Then
         For Each drv In dv
           lError = OverrideNull(drv("ErrorNumber"), 0)
           sEntity = OverrideNull(drv("Entity"), "")
@@ -1046,31 +1046,31 @@ Partial Class worksheet_tm_popup
 
 #Region "DropDown Lists"
   Protected Function TaskDD() As String
-    d.RemoveParameters(False)
-    d.AddParameter("@BillingKey", mlBillingKey, 0, 0)
-    If mlEntityKey > 0 Then d.AddParameter("@TaskKey", mlEntityKey, 0, 0)
-    Return DDSetSelected(DDBuildDropDown(d.ExecuteDataView("sptBillingGetTaskList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
+    moDBO.RemoveParameters(False)
+    moDBO.AddParameter("@BillingKey", mlBillingKey, 0, 0)
+    If mlEntityKey > 0 Then moDBO.AddParameter("@TaskKey", mlEntityKey, 0, 0)
+    Return DDSetSelected(DDBuildDropDown(moDBO.ExecuteDataView("sptBillingGetTaskList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
   End Function
 
   Protected Function ServiceDD() As String
-    d.RemoveParameters(False)
-    d.AddParameter("@BillingKey", mlBillingKey, 0, 0)
-    If mlEntityKey > 0 Then d.AddParameter("@ServiceKey", mlEntityKey, 0, 0)
-    Return DDSetSelected(DDBuildDropDown(d.ExecuteDataView("sptBillingGetServiceList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
+    moDBO.RemoveParameters(False)
+    moDBO.AddParameter("@BillingKey", mlBillingKey, 0, 0)
+    If mlEntityKey > 0 Then moDBO.AddParameter("@ServiceKey", mlEntityKey, 0, 0)
+    Return DDSetSelected(DDBuildDropDown(moDBO.ExecuteDataView("sptBillingGetServiceList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
   End Function
 
   Protected Function TitleDD() As String
-    d.RemoveParameters(False)
-    d.AddParameter("@BillingKey", mlBillingKey, 0, 0)
-    If mlEntityKey > 0 Then d.AddParameter("@TitleKey", mlEntityKey, 0, 0)
-    Return DDSetSelected(DDBuildDropDown(d.ExecuteDataView("sptBillingGetTitleList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
+    moDBO.RemoveParameters(False)
+    moDBO.AddParameter("@BillingKey", mlBillingKey, 0, 0)
+    If mlEntityKey > 0 Then moDBO.AddParameter("@TitleKey", mlEntityKey, 0, 0)
+    Return DDSetSelected(DDBuildDropDown(moDBO.ExecuteDataView("sptBillingGetTitleList"), "EntityID", "EntityKey", "All", "0"), mlEntityKey)
   End Function
 
   Protected Function ExpenseDD() As String
-    d.RemoveParameters(False)
-    d.AddParameter("@BillingKey", mlBillingKey, 0, 0)
-    If mlEntityKey > 0 Then d.AddParameter("@ItemKey", mlEntityKey, 0, 0)
-    Dim dv As DataView = d.ExecuteDataView("sptBillingGetExpenseList")
+    moDBO.RemoveParameters(False)
+    moDBO.AddParameter("@BillingKey", mlBillingKey, 0, 0)
+    If mlEntityKey > 0 Then moDBO.AddParameter("@ItemKey", mlEntityKey, 0, 0)
+    Dim dv As DataView = moDBO.ExecuteDataView("sptBillingGetExpenseList")
     Return DDSetSelected(DDBuildDropDown(dv, "EntityID", "EntityKey", "All", "0"), mlEntityKey)
   End Function
 
@@ -1089,10 +1089,10 @@ Partial Class worksheet_tm_popup
   End Function
 
   Protected Function WriteOffReasonDD() As String
-    d.RemoveParameters(False)
+    moDBO.RemoveParameters(False)
     d.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
-    d.AddParameter("@WriteOffReasonKey", mlWriteOffReasonKey, 0, 0)
-    Return DDSetSelected(DDBuildDropDown(d.ExecuteDataView("sptWriteOffReasonGetActiveList"), "ReasonName", "WriteOffReasonKey", "", ""), mlWriteOffReasonKey)
+    moDBO.AddParameter("@WriteOffReasonKey", mlWriteOffReasonKey, 0, 0)
+    Return DDSetSelected(DDBuildDropDown(moDBO.ExecuteDataView("sptWriteOffReasonGetActiveList"), "ReasonName", "WriteOffReasonKey", "", ""), mlWriteOffReasonKey)
   End Function
 
   Public Function GroupByDD() As String

@@ -179,28 +179,28 @@ Partial Class load_standard
 		Try
 			If Not report Is Nothing Then
 				With report
-					d.removeParameters(False)
-					d.addParameter("@CompanyKey", mlCompanyKey)
-					d.addParameter("@LayoutName", OverrideNull(.Item("LayoutName"), ""))
-					d.addParameter("@Entity", OverrideNull(.Item("Entity"), ""))
-					d.addParameter("@PaperType", OverrideNull(.Item("PaperType"), ""))
-					d.addParameter("@PaperWidth", OverrideNull(.Item("PaperWidth"), 0))
-					d.addParameter("@PaperHeight", OverrideNull(.Item("PaperHeight"), 0))
-					d.addParameter("@PaperOrientation",
+					acsSystemList.removeParameters(False)
+					acsSystemList.addParameter("@CompanyKey", mlCompanyKey)
+					acsSystemList.addParameter("@LayoutName", OverrideNull(.Item("LayoutName"), ""))
+					acsSystemList.addParameter("@Entity", OverrideNull(.Item("Entity"), ""))
+					acsSystemList.addParameter("@PaperType", OverrideNull(.Item("PaperType"), ""))
+					acsSystemList.addParameter("@PaperWidth", OverrideNull(.Item("PaperWidth"), 0))
+					acsSystemList.addParameter("@PaperHeight", OverrideNull(.Item("PaperHeight"), 0))
+					acsSystemList.addParameter("@PaperOrientation",
 																		 OverrideNull(.Item("PaperOrientation"), ""))
-					d.addParameter("@MarginTop", OverrideNull(.Item("MarginTop"), 0))
-					d.addParameter("@MarginBottom",
+					acsSystemList.addParameter("@MarginTop", OverrideNull(.Item("MarginTop"), 0))
+					acsSystemList.addParameter("@MarginBottom",
 																		 OverrideNull(.Item("MarginBottom"), 0))
-					d.addParameter("@MarginLeft", OverrideNull(.Item("MarginLeft"), 0))
-					d.addParameter("@MarginRight", OverrideNull(.Item("MarginRight"), 0))
-					d.addParameter("@Watermark", SqlDbType.Image, dbValue(.Item("Watermark")))
-					d.addParameter("@WatermarkSizeMode",
+					acsSystemList.addParameter("@MarginLeft", OverrideNull(.Item("MarginLeft"), 0))
+					acsSystemList.addParameter("@MarginRight", OverrideNull(.Item("MarginRight"), 0))
+					acsSystemList.addParameter("@Watermark", SqlDbType.Image, dbValue(.Item("Watermark")))
+					acsSystemList.addParameter("@WatermarkSizeMode",
 																		 OverrideNull(.Item("WatermarkSizeMode"), ""))
-					d.addParameter("@WatermarkAlignment",
+					acsSystemList.addParameter("@WatermarkAlignment",
 																		 OverrideNull(.Item("WatermarkAlignment"), ""))
-					d.execNonQuery("spLoadLayoutReport")
+					acsSystemList.execNonQuery("spLoadLayoutReport")
 					' The procedure's return value is taken as the new report key.
-					iReturn = d.ReturnValue
+					iReturn = acsSystemList.ReturnValue
 				End With
 			End If
 		Catch ex As Exception
@@ -240,35 +240,35 @@ Partial Class load_standard
 	Protected Sub UpdateLayoutSection(reportKey As Long, section As DataRowView)
 		Try
 			With section
-				d.removeParameters(False)
-				d.addParameter("@LayoutReportKey", reportKey)
-				d.addParameter("@ElementID", OverrideNull(.Item("ElementID"), 0))
-				d.addParameter("@ParentID", OverrideNull(.Item("ParentID"), 0))
-				d.addParameter("@ReportTag", OverrideNull(.Item("ReportTag"), ""))
-				d.addParameter("@Type", OverrideNull(.Item("Type"), ""))
-				d.addParameter("@Name", OverrideNull(.Item("Name"), ""))
+				acsSystemList.removeParameters(False)
+				acsSystemList.addParameter("@LayoutReportKey", reportKey)
+				acsSystemList.addParameter("@ElementID", OverrideNull(.Item("ElementID"), 0))
+				acsSystemList.addParameter("@ParentID", OverrideNull(.Item("ParentID"), 0))
+				acsSystemList.addParameter("@ReportTag", OverrideNull(.Item("ReportTag"), ""))
+				acsSystemList.addParameter("@Type", OverrideNull(.Item("Type"), ""))
+				acsSystemList.addParameter("@Name", OverrideNull(.Item("Name"), ""))
 				' Color, size and position values go through dbValue with a default of 0. The
 				' other fields use OverrideNull.
-				d.addParameter("@BackColor", dbValue(.Item("BackColor"), 0))
-				d.addParameter("@BorderColor", dbValue(.Item("BorderColor"), 0))
-				d.addParameter("@BorderStyle", dbValue(.Item("BorderStyle")))
-				d.addParameter("@BorderLeft", OverrideNull(.Item("BorderLeft"), 0))
-				d.addParameter("@BorderRight", OverrideNull(.Item("BorderRight"), 0))
-				d.addParameter("@BorderTop", OverrideNull(.Item("BorderTop"), 0))
-				d.addParameter("@BorderBottom", OverrideNull(.Item("BorderBottom"), 0))
-				d.addParameter("@BorderThickness",
+				acsSystemList.addParameter("@BackColor", dbValue(.Item("BackColor"), 0))
+				acsSystemList.addParameter("@BorderColor", dbValue(.Item("BorderColor"), 0))
+				acsSystemList.addParameter("@BorderStyle", dbValue(.Item("BorderStyle")))
+				acsSystemList.addParameter("@BorderLeft", OverrideNull(.Item("BorderLeft"), 0))
+				acsSystemList.addParameter("@BorderRight", OverrideNull(.Item("BorderRight"), 0))
+				acsSystemList.addParameter("@BorderTop", OverrideNull(.Item("BorderTop"), 0))
+				acsSystemList.addParameter("@BorderBottom", OverrideNull(.Item("BorderBottom"), 0))
+				acsSystemList.addParameter("@BorderThickness",
 																	 dbValue(.Item("BorderThickness"), 0))
-				d.addParameter("@Shadow", OverrideNull(.Item("Shadow"), 0))
+				acsSystemList.addParameter("@Shadow", OverrideNull(.Item("Shadow"), 0))
 
-				d.addParameter("@X", dbValue(.Item("X"), 0))
-				d.addParameter("@Y", dbValue(.Item("Y"), 0))
-				d.addParameter("@Height", dbValue(.Item("Height"), 0))
-				d.addParameter("@Width", dbValue(.Item("Width"), 0))
+				acsSystemList.addParameter("@X", dbValue(.Item("X"), 0))
+				acsSystemList.addParameter("@Y", dbValue(.Item("Y"), 0))
+				acsSystemList.addParameter("@Height", dbValue(.Item("Height"), 0))
+				acsSystemList.addParameter("@Width", dbValue(.Item("Width"), 0))
 
-				d.addParameter("@CanGrow", OverrideNull(.Item("CanGrow"), 0))
-				d.addParameter("@CanShrink", OverrideNull(.Item("CanShrink"), 0))
-				d.addParameter("@PrintAtBottom", OverrideNull(.Item("PrintAtBottom"), 0))
-				d.execNonQuery("sptLayoutSectionUpdate")
+				acsSystemList.addParameter("@CanGrow", OverrideNull(.Item("CanGrow"), 0))
+				acsSystemList.addParameter("@CanShrink", OverrideNull(.Item("CanShrink"), 0))
+				acsSystemList.addParameter("@PrintAtBottom", OverrideNull(.Item("PrintAtBottom"), 0))
+				acsSystemList.execNonQuery("sptLayoutSectionUpdate")
 			End With
 		Catch ex As Exception
 			AppendError(ex.Message)

@@ -196,8 +196,8 @@ Public Class googlesync
                     sendEmail()
                 Else
 
-                    d.RemoveParameters(False)
-                    d.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = ISNULL(GoogleLoginAttempts,0) + 1 WHERE CMFolderKey = " & applicationCMFolderKey & " AND UserKey = " & userKey, True)
+                    moDBHelper.RemoveParameters(False)
+                    moDBHelper.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = ISNULL(GoogleLoginAttempts,0) + 1 WHERE CMFolderKey = " & applicationCMFolderKey & " AND UserKey = " & userKey, True)
                 End If
             End If
         End If
@@ -211,12 +211,12 @@ Public Class googlesync
         Dim server As String = u.OverrideBlank(u.XMLGetNodeValue(requestXML.SelectSingleNode("request"), "server", Nothing))
         Dim htmlBody As String
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CMFolderKey", applicationCMFolderKey, 0, 0)
-        d.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
+        moDBHelper.RemoveParameters(False)
+        moDBHelper.AddParameter("@CMFolderKey", applicationCMFolderKey, 0, 0)
+        moDBHelper.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
 
         'need to get sync folder name
-        Dim objrow As DataRow = d.ExecuteDataRow("sptCMFolderGet")
+        Dim objrow As DataRow = moDBHelper.ExecuteDataRow("sptCMFolderGet")
         htmlBody = "<p>Hello, unfortunately we were unable to authenticate with google. Please update your google credentials in evrebex if you wish to continue using this feature.</p>"
         htmlBody &= "<br/><p>Folder Name: " & objrow("FolderName") & " </p>"
         htmlBody &= "<br/><p>Server: " & server.Replace("http://", "").Replace("https://", "") & "</p>"
@@ -235,8 +235,8 @@ Public Class googlesync
                 .SendMail("", "", 0)
             End With
 
-            d.RemoveParameters(False)
-            d.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = ISNULL(GoogleLoginAttempts,0) + 1, GoogleLastEmailSent = GetDate() WHERE CMFolderKey = " & applicationCMFolderKey & " AND UserKey = " & userKey, True)
+            moDBHelper.RemoveParameters(False)
+            moDBHelper.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = ISNULL(GoogleLoginAttempts,0) + 1, GoogleLastEmailSent = GetDate() WHERE CMFolderKey = " & applicationCMFolderKey & " AND UserKey = " & userKey, True)
 
         End If
 
@@ -248,10 +248,10 @@ Public Class googlesync
         Dim lastUser As Integer = 0
         Dim currentFolder As XmlElement
         Dim currentUser As XmlElement
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", 0, 0, 0)
-        d.AddParameter("@Application", "Google".ToLower, 0, 0)
-        dv = d.ExecuteDataView("sptSyncFolderGet")
+        moDBHelper.RemoveParameters(False)
+        moDBHelper.AddParameter("@CompanyKey", 0, 0, 0)
+        moDBHelper.AddParameter("@Application", "Google".ToLower, 0, 0)
+        dv = moDBHelper.ExecuteDataView("sptSyncFolderGet")
         If mode = "getsingleuser" Then
             dv.RowFilter = "SyncFolderKey=" & Convert.ToInt64(requestXML.SelectSingleNode("request/singleFolderKey").InnerText).ToString(System.Globalization.CultureInfo.InvariantCulture)
         End If
@@ -350,19 +350,19 @@ Public Class googlesync
             For Each folderDetail As Object In requestXML.SelectNodes("request/folder")
 
                 If dvFolders Is Nothing Then
-                    dvFolders = d.ExecuteDataView(System.Data.CommandType.Text, "SELECT * FROM tSyncFolder (NOLOCK) WHERE CompanyKey = " & mlCompanyKey.ToString & " AND UserKey = " & mlUserKey.ToString & " AND SyncApp = 1")
+                    dvFolders = moDBHelper.ExecuteDataView(System.Data.CommandType.Text, "SELECT * FROM tSyncFolder (NOLOCK) WHERE CompanyKey = " & mlCompanyKey.ToString & " AND UserKey = " & mlUserKey.ToString & " AND SyncApp = 1")
                 End If
 
-                d.RemoveParameters(False)
-                d.AddParameter("userKey", mlUserKey, 0, 0)
-                d.AddParameter("companyKey", mlCompanyKey, 0, 0)
-                d.AddParameter("folderID", folderDetail.SelectSingleNode("permanentURL").InnerText, 0, 0)
-                d.AddParameter("name", folderDetail.SelectSingleNode("name").InnerText, 0, 0)
-                d.AddParameter("entity", folderDetail.SelectSingleNode("type").InnerText, 0, 0)
-                d.AddParameter("syncApp", 1, 0, 0)
-                d.ExecNonQuery("sptSyncFolderUpdate")
+                moDBHelper.RemoveParameters(False)
+                moDBHelper.AddParameter("userKey", mlUserKey, 0, 0)
+                moDBHelper.AddParameter("companyKey", mlCompanyKey, 0, 0)
+                moDBHelper.AddParameter("folderID", folderDetail.SelectSingleNode("permanentURL").InnerText, 0, 0)
+                moDBHelper.AddParameter("name", folderDetail.SelectSingleNode("name").InnerText, 0, 0)
+                moDBHelper.AddParameter("entity", folderDetail.SelectSingleNode("type").InnerText, 0, 0)
+                moDBHelper.AddParameter("syncApp", 1, 0, 0)
+                moDBHelper.ExecNonQuery("sptSyncFolderUpdate")
 
-                If d.ErrorCount = 0 Then
+                If moDBHelper.ErrorCount = 0 Then
 
                     dvFolders.RowFilter = "FolderID='" & CStr(folderDetail.SelectSingleNode("permanentURL").InnerText).Replace("'", "''") & "'"
                     If dvFolders.Count > 0 Then dvFolders.Delete(0)
@@ -374,7 +374,7 @@ Public Class googlesync
             Next
             If dvFolders.Count > 0 Then
                 For iLoop As Integer = 0 To dvFolders.Count - 1
-                    d.ExecNonQuery(CommandType.Text, "DELETE tSyncFolder WHERE UserKey = " & dvFolders(iLoop).Item("UserKey").ToString & " AND CompanyKey = " & mlCompanyKey.ToString & " AND SyncFolderKey = " & dvFolders(iLoop).Item("SyncFolderKey").ToString, True)
+                    moDBHelper.ExecNonQuery(CommandType.Text, "DELETE tSyncFolder WHERE UserKey = " & dvFolders(iLoop).Item("UserKey").ToString & " AND CompanyKey = " & mlCompanyKey.ToString & " AND SyncFolderKey = " & dvFolders(iLoop).Item("SyncFolderKey").ToString, True)
                 Next
             End If
         End If
@@ -404,10 +404,10 @@ Public Class googlesync
             If Not requestXML.SelectSingleNode("request/folders/folder/details/applicationUserKey") Is Nothing Then
                 If u.OverrideBlank(requestXML.SelectSingleNode("request/folders/folder/details/applicationUserKey").InnerText, 0, "") > 0 Then
                     mlUserKey = u.OverrideBlank(requestXML.SelectSingleNode("request/folders/folder/details/applicationUserKey").InnerText, 0, "")
-                    d.RemoveParameters(False)
-                    d.AddParameter("@UserKey", mlUserKey, 0, 0)
-                    drUser = d.ExecuteDataRow("sptUserGet")
-                    If d.Populated Then
+                    moDBHelper.RemoveParameters(False)
+                    moDBHelper.AddParameter("@UserKey", mlUserKey, 0, 0)
+                    drUser = moDBHelper.ExecuteDataRow("sptUserGet")
+                    If moDBHelper.Populated Then
                         mlUserTimeZoneIndex = CType(drUser.Item("TimeZoneIndex"), Int64)
                     End If
 
@@ -702,12 +702,12 @@ Public Class googlesync
 
                 For Each exceptions As XmlElement In folderDetail.SelectNodes("exception")
                     eventItem = New Framework.Sync.icsParserEventProperties
-                    d.RemoveParameters(False)
-                    d.AddParameter("@CMFolderKey", folderCore.applicationCMFolderKey, 0, 0)
-                    d.AddParameter("@DataStoreItemID", exceptions.SelectSingleNode("dataStoreItemID").InnerText, 0, 0)
-                    d.AddParameter("@Entity", "tCalendar", 0, 0)
-                    Dim drParent As DataRow = d.ExecuteDataRow("sptSyncItemGet")
-                    If d.Populated Then
+                    moDBHelper.RemoveParameters(False)
+                    moDBHelper.AddParameter("@CMFolderKey", folderCore.applicationCMFolderKey, 0, 0)
+                    moDBHelper.AddParameter("@DataStoreItemID", exceptions.SelectSingleNode("dataStoreItemID").InnerText, 0, 0)
+                    moDBHelper.AddParameter("@Entity", "tCalendar", 0, 0)
+                    Dim drParent As DataRow = moDBHelper.ExecuteDataRow("sptSyncItemGet")
+                    If moDBHelper.Populated Then
 
                         eventItem.applicationItemKey = CType(drParent.Item("applicationItemKey"), Int64)
                         eventItem.exDate = exceptions.SelectSingleNode("exceptionDates").InnerText
@@ -824,10 +824,10 @@ Public Class googlesync
             syncCore.init(mlUserKey, mlCompanyKey, mlTimeZoneIndex, folderType, New sales.Contact, New sales.Address(mlCompanyKey, 0, LIST_tUser), 0)
             syncCore.syncFolderClientCommit(truthHV)
             Dim syncFolderKey As Int64 = CLng(Val(folderDetail.SelectSingleNode("details/syncFolderKey").InnerText))
-            d.RemoveParameters(False)
-            d.ExecNonQuery(CommandType.Text, "UPDATE tSyncFolder SET GoogleLastSync = GetUTCDate() WHERE SyncFolderKey = " & syncFolderKey.ToString, True)
-            d.RemoveParameters(False)
-            d.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = 0, GoogleLastEmailSent = NULL WHERE GoogleSyncFolderKey = " & syncFolderKey.ToString, True)
+            moDBHelper.RemoveParameters(False)
+            moDBHelper.ExecNonQuery(CommandType.Text, "UPDATE tSyncFolder SET GoogleLastSync = GetUTCDate() WHERE SyncFolderKey = " & syncFolderKey.ToString, True)
+            moDBHelper.RemoveParameters(False)
+            moDBHelper.ExecNonQuery(CommandType.Text, "UPDATE tCMFolder SET GoogleLoginAttempts = 0, GoogleLastEmailSent = NULL WHERE GoogleSyncFolderKey = " & syncFolderKey.ToString, True)
         Next
 
     End Sub
@@ -988,17 +988,17 @@ Public Class googlesync
         currentItem.AppendChild(generateChildNode("deleted", eventItem.deleted))
         currentItem.AppendChild(generateChildNode("sequence", eventItem.sequence))
         If eventItem.exchangeInstanceType = 3 Then
-            drParent = d.ExecuteDataRow(System.Data.CommandType.Text, "SELECT GoogleUID, EventStart, EventEnd FROM tCalendar (NOLOCK) WHERE CalendarKey = " & eventItem.parentApplicationItemKey.ToString)
-            If d.Populated Then
+            drParent = moDBHelper.ExecuteDataRow(System.Data.CommandType.Text, "SELECT GoogleUID, EventStart, EventEnd FROM tCalendar (NOLOCK) WHERE CalendarKey = " & eventItem.parentApplicationItemKey.ToString)
+            If moDBHelper.Populated Then
                 currentItem.AppendChild(generateChildNode("parentGoogleUID", u.OverrideNull(drParent.Item("GoogleUID"))))
                 currentItem.AppendChild(generateChildNode("parentStartTime", u.OverrideNull(drParent.Item("EventStart"))))
                 currentItem.AppendChild(generateChildNode("parentEndTime", u.OverrideNull(drParent.Item("EventEnd"))))
             End If
         End If
         If eventItem.applicationItemKey > 0 Then
-            d.RemoveParameters(False)
-            drParent = d.ExecuteDataRow(CommandType.Text, "SELECT" & vbTab & "a.Status FROM (SELECT" & vbTab & "ca.EntityKey, ca.Status FROM" & vbTab & "tCalendar c (NOLOCK) LEFT JOIN tCalendarAttendee ca (NOLOCK) ON c.CalendarKey = ca.CalendarKey WHERE c.CalendarKey = " & eventItem.applicationItemKey.ToString & ") a WHERE a.EntityKey = " & mlUserKey.ToString)
-            If d.Populated Then
+            moDBHelper.RemoveParameters(False)
+            drParent = moDBHelper.ExecuteDataRow(CommandType.Text, "SELECT" & vbTab & "a.Status FROM (SELECT" & vbTab & "ca.EntityKey, ca.Status FROM" & vbTab & "tCalendar c (NOLOCK) LEFT JOIN tCalendarAttendee ca (NOLOCK) ON c.CalendarKey = ca.CalendarKey WHERE c.CalendarKey = " & eventItem.applicationItemKey.ToString & ") a WHERE a.EntityKey = " & mlUserKey.ToString)
+            If moDBHelper.Populated Then
                 currentItem.AppendChild(generateChildNode("attendeeStatus", u.OverrideNull(drParent.Item("Status"))))
             Else
                 currentItem.AppendChild(generateChildNode("attendeeStatus", ""))
@@ -1008,9 +1008,9 @@ Public Class googlesync
             currentItem.AppendChild(generateChildNode("attendeeStatus", ""))
         End If
         If eventItem.parentApplicationItemKey > 0 Then
-            d.RemoveParameters(False)
-            drParent = d.ExecuteDataRow(CommandType.Text, "SELECT" & vbTab & "Entity FROM (SELECT" & vbTab & "EntityKey, CASE ca.Entity WHEN 'Attendee' THEN 1 ELSE 0 END as Entity FROM" & vbTab & "tCalendar c (NOLOCK) LEFT JOIN tCalendarAttendee ca (NOLOCK) ON c.CalendarKey = ca.CalendarKey WHERE(c.CalendarKey = " & eventItem.parentApplicationItemKey.ToString & ") ) a WHERE" & vbTab & "a.EntityKey = " & mlUserKey.ToString)
-            If d.Populated Then
+            moDBHelper.RemoveParameters(False)
+            drParent = moDBHelper.ExecuteDataRow(CommandType.Text, "SELECT" & vbTab & "Entity FROM (SELECT" & vbTab & "EntityKey, CASE ca.Entity WHEN 'Attendee' THEN 1 ELSE 0 END as Entity FROM" & vbTab & "tCalendar c (NOLOCK) LEFT JOIN tCalendarAttendee ca (NOLOCK) ON c.CalendarKey = ca.CalendarKey WHERE(c.CalendarKey = " & eventItem.parentApplicationItemKey.ToString & ") ) a WHERE" & vbTab & "a.EntityKey = " & mlUserKey.ToString)
+            If moDBHelper.Populated Then
                 currentItem.AppendChild(generateChildNode("isAttendeeOnOriginal", u.OverrideNull(drParent.Item("Entity"))))
             Else
                 currentItem.AppendChild(generateChildNode("isAttendeeOnOriginal", 0))
@@ -1134,10 +1134,10 @@ Public Class googlesync
         Dim dr As DataRow
         Dim sError As String
 
-        d.RemoveParameters(False)
+        moDBHelper.RemoveParameters(False)
         d.AddParameter("@UserID", u.Decrypt(requestXML.SelectSingleNode("request/dorlemexUserID").InnerText, True, False), 0, 0)
 
-        dr = d.ExecuteDataRow("sptUserGetByID")
+        dr = moDBHelper.ExecuteDataRow("sptUserGetByID")
         If dr Is Nothing Then
 
         Else

@@ -445,10 +445,10 @@ Namespace DataExchange
 			' The delete runs before and outside the Try, so existing terms are gone before any
 			' row is read. A delete failure goes to the caller, and an error mid-loop leaves only
 			' the terms inserted so far.
-			d.RemoveParameters(False)
+			moDBUtility.RemoveParameters(False)
             d.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
 
-			d.ExecNonQuery("sptStringCompanyDeleteAll")
+			moDBUtility.ExecNonQuery("sptStringCompanyDeleteAll")
 
 
 			Try
@@ -473,56 +473,56 @@ Namespace DataExchange
 		Private Function InsertSecurityGroup(ByVal sGroupName As String, ByVal sStandardDesktop As String, ByVal iChangeLayout As Integer, ByVal iChangeDesktop As Integer, ByVal iChangeWindow As Integer) As Long
 
 
-			d.RemoveParameters(False)
-            d.AddParameter("@GroupName", SqlDbType.VarChar, 100, sGroupName, 0, 0)
-            d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-            d.AddParameter("@StandardDesktop", SqlDbType.Text, Len(sStandardDesktop), sStandardDesktop, 0, 0)
-            d.AddParameter("@ChangeLayout", SqlDbType.Int, 16, iChangeLayout, 0, 0)
-            d.AddParameter("@ChangeDesktop", SqlDbType.Int, 16, iChangeDesktop, 0, 0)
-            d.AddParameter("@ChangeWindow", SqlDbType.Int, 16, iChangeWindow, 0, 0)
+			moDBUtility.RemoveParameters(False)
+            moDBUtility.AddParameter("@GroupName", SqlDbType.VarChar, 100, sGroupName, 0, 0)
+            moDBUtility.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+            moDBUtility.AddParameter("@StandardDesktop", SqlDbType.Text, Len(sStandardDesktop), sStandardDesktop, 0, 0)
+            moDBUtility.AddParameter("@ChangeLayout", SqlDbType.Int, 16, iChangeLayout, 0, 0)
+            moDBUtility.AddParameter("@ChangeDesktop", SqlDbType.Int, 16, iChangeDesktop, 0, 0)
+            moDBUtility.AddParameter("@ChangeWindow", SqlDbType.Int, 16, iChangeWindow, 0, 0)
 
-            d.AddIdentity("@oIdentity")
-            d.ExecNonQuery("spLoadStandardSecurityGroup")
-            Return d.GetIdentity("@oIdentity")
+            moDBUtility.AddIdentity("@oIdentity")
+            moDBUtility.ExecNonQuery("spLoadStandardSecurityGroup")
+            Return moDBUtility.GetIdentity("@oIdentity")
 
         End Function
 		Protected Sub InsertRights(ByVal mlSecurityGroupKey As Long, ByVal mlRightKey As Long)
 
 
-			d.RemoveParameters(False)
-            d.AddParameter("@EntityType", SqlDbType.VarChar, 100, "Security Group", 0, 0)
-            d.AddParameter("@EntityKey", SqlDbType.Int, 16, mlSecurityGroupKey, 0, 0)
-            d.AddParameter("@RightKey", SqlDbType.VarChar, 100, mlRightKey, 0, 0)
+			moDBUtility.RemoveParameters(False)
+            moDBUtility.AddParameter("@EntityType", SqlDbType.VarChar, 100, "Security Group", 0, 0)
+            moDBUtility.AddParameter("@EntityKey", SqlDbType.Int, 16, mlSecurityGroupKey, 0, 0)
+            moDBUtility.AddParameter("@RightKey", SqlDbType.VarChar, 100, mlRightKey, 0, 0)
 
-            d.AddIdentity("@oIdentity")
-            d.ExecNonQuery("sptRightAssignedInsert")
+            moDBUtility.AddIdentity("@oIdentity")
+            moDBUtility.ExecNonQuery("sptRightAssignedInsert")
         End Sub
 		Protected Function InsertFormField(ByVal sEntity As String, ByVal sFieldName As String, ByVal lType As Int32, ByVal sCaption As String, ByVal lSize As Integer, ByVal lMinSize As Long, ByVal lMaxSize As Long, ByVal lTextRows As Long, ByVal sValues As String, ByVal lRequired As Long, ByVal lOnlyAuthorEdit As Long) As Long
-			d.RemoveParameters(False)
-            d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-            d.AddParameter("@AssociatedEntity", SqlDbType.VarChar, 50, sEntity, 0, 0)
-            d.AddParameter("@FieldName", SqlDbType.VarChar, 75, sFieldName, 0, 0)
-            d.AddParameter("@Description", SqlDbType.VarChar, 300, System.DBNull.Value, 0, 0)
-            d.AddParameter("@Description", SqlDbType.VarChar, 300, System.DBNull.Value, 0, 0)
-            d.AddParameter("@DisplayType", SqlDbType.Int, 16, lType, 0, 0)
-            d.AddParameter("@Description", SqlDbType.VarChar, 75, sCaption, 0, 0)
-            d.AddParameter("@Hint", SqlDbType.VarChar, 300, System.DBNull.Value, 0, 0)
-            d.AddParameter("@Size", SqlDbType.Int, 16, lSize, 0, 0)
-            d.AddParameter("@MinSize", SqlDbType.Int, 16, lMinSize, 0, 0)
-            d.AddParameter("@MaxSize", SqlDbType.Int, 16, lMaxSize, 0, 0)
-            d.AddParameter("@TextRows", SqlDbType.Int, 16, lTextRows, 0, 0)
-            d.AddParameter("@ValueList", SqlDbType.VarChar, 3000, sValues, 0, 0)
-            d.AddParameter("@Required", SqlDbType.Int, 16, lRequired, 0, 0)
-            d.AddParameter("@Active", SqlDbType.Int, 16, 1, 0, 0)
-            d.AddParameter("@OnlyAuthorEdit", SqlDbType.Int, 16, lOnlyAuthorEdit, 0, 0)
-            d.AddParameter("@MapTo", SqlDbType.Int, 16, System.DBNull.Value, 0, 0)
-            d.AddParameter("@DisplayViewMode", SqlDbType.TinyInt, 16, 1, 0, 0)
-            d.AddParameter("@DisplayWhen", SqlDbType.TinyInt, 16, System.DBNull.Value, 0, 0)
-            d.AddParameter("@DisplayWhenFieldDefKey", SqlDbType.TinyInt, 16, System.DBNull.Value, 0, 0)
-            d.AddParameter("@DisplayWhenValue", SqlDbType.VarChar, 1000, System.DBNull.Value, 0, 0)
-            d.AddIdentity("@oIdentity")
-            d.ExecNonQuery("spCF_tFieldDefInsert")
-            Return d.GetIdentity("@oIdentity")
+			moDBUtility.RemoveParameters(False)
+            moDBUtility.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+            moDBUtility.AddParameter("@AssociatedEntity", SqlDbType.VarChar, 50, sEntity, 0, 0)
+            moDBUtility.AddParameter("@FieldName", SqlDbType.VarChar, 75, sFieldName, 0, 0)
+            moDBUtility.AddParameter("@Description", SqlDbType.VarChar, 300, System.DBNull.Value, 0, 0)
+            moDBUtility.AddParameter("@Description", SqlDbType.VarChar, 300, System.DBNull.Value, 0, 0)
+            moDBUtility.AddParameter("@DisplayType", SqlDbType.Int, 16, lType, 0, 0)
+            moDBUtility.AddParameter("@Description", SqlDbType.VarChar, 75, sCaption, 0, 0)
+            moDBUtility.AddParameter("@Hint", SqlDbType.VarChar, 300, System.DBNull.Value, 0, 0)
+            moDBUtility.AddParameter("@Size", SqlDbType.Int, 16, lSize, 0, 0)
+            moDBUtility.AddParameter("@MinSize", SqlDbType.Int, 16, lMinSize, 0, 0)
+            moDBUtility.AddParameter("@MaxSize", SqlDbType.Int, 16, lMaxSize, 0, 0)
+            moDBUtility.AddParameter("@TextRows", SqlDbType.Int, 16, lTextRows, 0, 0)
+            moDBUtility.AddParameter("@ValueList", SqlDbType.VarChar, 3000, sValues, 0, 0)
+            moDBUtility.AddParameter("@Required", SqlDbType.Int, 16, lRequired, 0, 0)
+            moDBUtility.AddParameter("@Active", SqlDbType.Int, 16, 1, 0, 0)
+            moDBUtility.AddParameter("@OnlyAuthorEdit", SqlDbType.Int, 16, lOnlyAuthorEdit, 0, 0)
+            moDBUtility.AddParameter("@MapTo", SqlDbType.Int, 16, System.DBNull.Value, 0, 0)
+            moDBUtility.AddParameter("@DisplayViewMode", SqlDbType.TinyInt, 16, 1, 0, 0)
+            moDBUtility.AddParameter("@DisplayWhen", SqlDbType.TinyInt, 16, System.DBNull.Value, 0, 0)
+            moDBUtility.AddParameter("@DisplayWhenFieldDefKey", SqlDbType.TinyInt, 16, System.DBNull.Value, 0, 0)
+            moDBUtility.AddParameter("@DisplayWhenValue", SqlDbType.VarChar, 1000, System.DBNull.Value, 0, 0)
+            moDBUtility.AddIdentity("@oIdentity")
+            moDBUtility.ExecNonQuery("spCF_tFieldDefInsert")
+            Return moDBUtility.GetIdentity("@oIdentity")
 
         End Function
 
@@ -532,13 +532,13 @@ Namespace DataExchange
         Protected Sub InsertFormLayoutDetail(ByVal lFormLayoutKey As Long, ByVal sFieldName As String, ByVal lDisplayOrder As Long)
 
 
-            d.RemoveParameters(False)
-            d.AddParameter("@FormLayoutKey", SqlDbType.Int, 16, lFormLayoutKey, 0, 0)
-            d.AddParameter("@FieldName", SqlDbType.VarChar, 75, sFieldName, 0, 0)
-            d.AddParameter("@DisplayOrder", SqlDbType.Int, 16, lDisplayOrder, 0, 0)
+            moDBUtility.RemoveParameters(False)
+            moDBUtility.AddParameter("@FormLayoutKey", SqlDbType.Int, 16, lFormLayoutKey, 0, 0)
+            moDBUtility.AddParameter("@FieldName", SqlDbType.VarChar, 75, sFieldName, 0, 0)
+            moDBUtility.AddParameter("@DisplayOrder", SqlDbType.Int, 16, lDisplayOrder, 0, 0)
 
-            d.AddIdentity("@oIdentity")
-            d.ExecNonQuery("sptFormLayoutDetailInsert")
+            moDBUtility.AddIdentity("@oIdentity")
+            moDBUtility.ExecNonQuery("sptFormLayoutDetailInsert")
         End Sub
 
     End Class

@@ -353,7 +353,7 @@ Namespace DataExchange
 		''' that passes mlCompanyKey directly.
 		''' </summary>
 		Protected Sub LoadCalendarDefault()
-			With d
+			With moDBHelper
 				.RemoveParameters(False)
 				.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
 				.ExecNonQuery("spLoadStandardCalendar")

@@ -50,7 +50,7 @@ Partial Public Class load_standard
                 ' Every row of the Preferences table updates the same company's preference row, so
                 ' when there is more than one row the last one's values win.
                 sSQL = sSQL & " where CompanyKey = " & mlCompanyKey
-                d.ExecNonQuery(CommandType.Text, sSQL, True)
+                DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
 
                 'Accounts
                 sValue = OverrideNull(drPrefAccount.Item("DefaultARAccountNumber"), "")
@@ -71,7 +71,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("DefaultSalesAccountNumber"), "")
@@ -82,7 +82,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("DefaultAPAccountNumber"), "")
@@ -93,7 +93,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("DefaultExpenseAccountNumber"), "")
@@ -104,7 +104,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("DefaultCashAccountNumber"), "")
@@ -115,7 +115,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WriteOffAccountNumber"), "")
@@ -126,7 +126,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("AdvBillAccountNumber"), "")
@@ -137,7 +137,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("UnappliedCashAccountNumber"), "")
@@ -148,7 +148,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("UnappliedPaymentAccountNumber"), "")
@@ -159,7 +159,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("DiscountAccountNumber"), "")
@@ -170,7 +170,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPLaborAssetAccountNumber"), "")
@@ -181,7 +181,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPLaborIncomeAccountNumber"), "")
@@ -192,7 +192,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPLaborWOAccountNumber"), "")
@@ -203,7 +203,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPExpenseAssetAccountNumber"), "")
@@ -214,7 +214,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPExpenseIncomeAccountNumber"), "")
@@ -225,7 +225,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPExpenseWOAccountNumber"), "")
@@ -236,7 +236,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPMediaAssetAccountNumber"), "")
@@ -247,7 +247,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPMediaWOAccountNumber"), "")
@@ -258,7 +258,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPVoucherAssetAccountNumber"), "")
@@ -269,7 +269,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("WIPVoucherWOAccountNumber"), "")
@@ -280,7 +280,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("LaborOverUnderAccountNumber"), "")
@@ -291,7 +291,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("ExpenseOverUnderAccountNumber"), "")
@@ -302,7 +302,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("POAccruedExpenseAccountNumber"), "")
@@ -313,7 +313,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
                 sValue = OverrideNull(drPrefAccount.Item("POPrebillAccrualAccountNumber"), "")
@@ -324,7 +324,7 @@ Partial Public Class load_standard
                     sSQL = sSQL & " where tPreference.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.CompanyKey = " & mlCompanyKey
                     sSQL = sSQL & " and b.AccountNumber = '" & sValue.Replace("'", "''") & "' "
-                    d.ExecNonQuery(CommandType.Text, sSQL, True)
+                    DataAccess.ExecNonQuery(CommandType.Text, sSQL, True)
                 End If
 
             Next
@@ -358,26 +358,26 @@ Partial Public Class load_standard
 
         ' Clears the parameters left on DataAccess by the previous call before this call's
         ' parameters are added. Every insert below starts the same way.
-        d.RemoveParameters(False)
-        d.AddParameter("@TermsDescription", SqlDbType.VarChar, 100, sDescription, 0, 0)
+        DataAccess.RemoveParameters(False)
+        DataAccess.AddParameter("@TermsDescription", SqlDbType.VarChar, 100, sDescription, 0, 0)
         ' The size given for an Int parameter has no effect, because SqlClient ignores Size for
         ' fixed-length types.
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddParameter("@DueDays", SqlDbType.Int, 16, iDueDays, 0, 0)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptPaymentTermsInsert")
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddParameter("@DueDays", SqlDbType.Int, 16, iDueDays, 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptPaymentTermsInsert")
 
     End Sub
 
     Protected Sub InsertCheckMethod(ByVal sCheckMethod As String)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddParameter("@CheckMethod", SqlDbType.VarChar, 100, sCheckMethod, 0, 0)
+        DataAccess.RemoveParameters(False)
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddParameter("@CheckMethod", SqlDbType.VarChar, 100, sCheckMethod, 0, 0)
         ' Check methods are always added as active.
-        d.AddParameter("@Active", SqlDbType.Int, 16, 1, 0, 0)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptCheckMethodInsert")
+        DataAccess.AddParameter("@Active", SqlDbType.Int, 16, 1, 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptCheckMethodInsert")
 
     End Sub
 
@@ -386,11 +386,11 @@ Partial Public Class load_standard
 #Region " Account Data "
     Protected Sub InsertCompanyType(ByVal sCompanyTypeName As String)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddParameter("@CompanyTypeName", SqlDbType.VarChar, 50, sCompanyTypeName, 0, 0)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptCompanyTypeInsert")
+        DataAccess.RemoveParameters(False)
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddParameter("@CompanyTypeName", SqlDbType.VarChar, 50, sCompanyTypeName, 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptCompanyTypeInsert")
 
     End Sub
     ''' <summary>
@@ -399,15 +399,15 @@ Partial Public Class load_standard
     ''' </summary>
     Protected Function InsertSkill(ByVal sSkillName As String) As Long
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddParameter("@SkillName", SqlDbType.VarChar, 300, sSkillName, 0, 0)
-        d.AddParameter("@Keywords", SqlDbType.VarChar, 300, DBNull.Value, 0, 0)
-        d.AddParameter("@Description", SqlDbType.VarChar, 1000, DBNull.Value, 0, 0)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptSkillInsert")
+        DataAccess.RemoveParameters(False)
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddParameter("@SkillName", SqlDbType.VarChar, 300, sSkillName, 0, 0)
+        DataAccess.AddParameter("@Keywords", SqlDbType.VarChar, 300, DBNull.Value, 0, 0)
+        DataAccess.AddParameter("@Description", SqlDbType.VarChar, 1000, DBNull.Value, 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptSkillInsert")
 
-        Return d.GetIdentity("@oIdentity")
+        Return DataAccess.GetIdentity("@oIdentity")
 
     End Function
     ''' <summary>
@@ -415,79 +415,79 @@ Partial Public Class load_standard
     ''' </summary>
     Protected Sub InsertSpecialty(ByVal lSkillKey As Long, ByVal sSpecialityName As String)
 
-        d.RemoveParameters(False)
+        DataAccess.RemoveParameters(False)
         ' lSkillKey is a Long sent as Int, so a key beyond the 32-bit range cannot be passed.
-        d.AddParameter("@SkillKey", SqlDbType.Int, 16, lSkillKey, 0, 0)
-        d.AddParameter("@SpecialtyName", SqlDbType.VarChar, 300, sSpecialityName, 0, 0)
-        d.AddParameter("@Keywords", SqlDbType.VarChar, 300, DBNull.Value, 0, 0)
-        d.AddParameter("@Description", SqlDbType.VarChar, 1000, DBNull.Value, 0, 0)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptSkillSpecialtyInsert")
+        DataAccess.AddParameter("@SkillKey", SqlDbType.Int, 16, lSkillKey, 0, 0)
+        DataAccess.AddParameter("@SpecialtyName", SqlDbType.VarChar, 300, sSpecialityName, 0, 0)
+        DataAccess.AddParameter("@Keywords", SqlDbType.VarChar, 300, DBNull.Value, 0, 0)
+        DataAccess.AddParameter("@Description", SqlDbType.VarChar, 1000, DBNull.Value, 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptSkillSpecialtyInsert")
 
     End Sub
 
     Protected Sub InsertCalendarType(ByVal sTypeName As String, ByVal sTypeColor As String, ByVal iDisplayOrder As Integer)
 
         'add the calendar type row
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddParameter("@TypeName", SqlDbType.VarChar, 200, DBValue(sTypeName), 0, 0)
-        d.AddParameter("@TypeColor", SqlDbType.VarChar, 50, DBValue(sTypeColor), 0, 0)
-        d.AddParameter("@DisplayOrder", SqlDbType.Int, 16, DBValue(iDisplayOrder), 0, 0)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptCalendarTypeInsert")
+        DataAccess.RemoveParameters(False)
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddParameter("@TypeName", SqlDbType.VarChar, 200, DBValue(sTypeName), 0, 0)
+        DataAccess.AddParameter("@TypeColor", SqlDbType.VarChar, 50, DBValue(sTypeColor), 0, 0)
+        DataAccess.AddParameter("@DisplayOrder", SqlDbType.Int, 16, DBValue(iDisplayOrder), 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptCalendarTypeInsert")
 
     End Sub
 
     Protected Sub InsertCalendarResource(ByVal sResourceName As String)
 
         ' add the calendar resource row
-        d.RemoveParameters(False)
+        DataAccess.RemoveParameters(False)
 
-        d.AddParameter("@ResourceName", SqlDbType.VarChar, 200, DBValue(sResourceName), 0, 0)
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddIdentity("@oIdentity")
+        DataAccess.AddParameter("@ResourceName", SqlDbType.VarChar, 200, DBValue(sResourceName), 0, 0)
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
 
-        d.ExecNonQuery("sptCalendarResourceInsert")
+        DataAccess.ExecNonQuery("sptCalendarResourceInsert")
 
     End Sub
 #End Region
 #Region " Lead Data "
     Protected Sub InsertLeadStage(ByVal sLeadStageName As String, ByVal lDisplayOrder As Long)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddParameter("@LeadStageName", SqlDbType.VarChar, 200, sLeadStageName, 0, 0)
-        d.AddParameter("@DisplayOrder", SqlDbType.Int, 16, lDisplayOrder, 0, 0)
+        DataAccess.RemoveParameters(False)
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddParameter("@LeadStageName", SqlDbType.VarChar, 200, sLeadStageName, 0, 0)
+        DataAccess.AddParameter("@DisplayOrder", SqlDbType.Int, 16, lDisplayOrder, 0, 0)
         ' New stages always start with a default probability of 0.
-        d.AddParameter("@DefaultProbability", SqlDbType.Int, 16, 0, 0, 0)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptLeadStageInsert")
+        DataAccess.AddParameter("@DefaultProbability", SqlDbType.Int, 16, 0, 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptLeadStageInsert")
 
     End Sub
 
     Protected Sub InsertLeadStatus(ByVal sLeadStatusName As String, ByVal lDisplayOrder As Long, ByVal lActive As Long)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddParameter("@LeadStatusName", SqlDbType.VarChar, 200, sLeadStatusName, 0, 0)
-        d.AddParameter("@DisplayOrder", SqlDbType.Int, 16, lDisplayOrder, 0, 0)
+        DataAccess.RemoveParameters(False)
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddParameter("@LeadStatusName", SqlDbType.VarChar, 200, sLeadStatusName, 0, 0)
+        DataAccess.AddParameter("@DisplayOrder", SqlDbType.Int, 16, lDisplayOrder, 0, 0)
         ' TinyInt holds 0 to 255, so lActive must stay in that range.
-        d.AddParameter("@Active", SqlDbType.TinyInt, 16, lActive, 0, 0)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptLeadStatusInsert")
+        DataAccess.AddParameter("@Active", SqlDbType.TinyInt, 16, lActive, 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptLeadStatusInsert")
 
     End Sub
 
     Protected Sub InsertLeadOutcome(ByVal sOutcome As String, ByVal positiveOutcome As Integer)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddParameter("@Outcome", SqlDbType.VarChar, 200, sOutcome, 0, 0)
+        DataAccess.RemoveParameters(False)
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddParameter("@Outcome", SqlDbType.VarChar, 200, sOutcome, 0, 0)
         ' positiveOutcome is sent as TinyInt, so it must stay between 0 and 255.
-        d.AddParameter("@PositiveOutcome", SqlDbType.TinyInt, positiveOutcome)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptLeadOutcomeInsert")
+        DataAccess.AddParameter("@PositiveOutcome", SqlDbType.TinyInt, positiveOutcome)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptLeadOutcomeInsert")
 
     End Sub
 #End Region
@@ -496,14 +496,14 @@ Partial Public Class load_standard
 
     Protected Sub InsertReportGroups(ByVal sGroupName As String, ByVal lDisplayOrder As Long)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-        d.AddParameter("@GroupName", SqlDbType.VarChar, 300, sGroupName, 0, 0)
+        DataAccess.RemoveParameters(False)
+        DataAccess.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+        DataAccess.AddParameter("@GroupName", SqlDbType.VarChar, 300, sGroupName, 0, 0)
         ' Every report group is created with GroupType 0.
-        d.AddParameter("@GroupType", SqlDbType.Int, 16, 0, 0, 0)
-        d.AddParameter("@DisplayOrder", SqlDbType.Int, 16, lDisplayOrder, 0, 0)
-        d.AddIdentity("@oIdentity")
-        d.ExecNonQuery("sptReportGroupInsert")
+        DataAccess.AddParameter("@GroupType", SqlDbType.Int, 16, 0, 0, 0)
+        DataAccess.AddParameter("@DisplayOrder", SqlDbType.Int, 16, lDisplayOrder, 0, 0)
+        DataAccess.AddIdentity("@oIdentity")
+        DataAccess.ExecNonQuery("sptReportGroupInsert")
 
     End Sub
 

@@ -127,34 +127,34 @@ Public Class quickbooks
         mlUserKey = CLng(xRequest.GetAttribute("UserKey"))
         oChild = xRequest.ChildNodes(0)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-        d.AddParameter("@AccountNumber", DBValue(dbNode(oChild, "AccountNumber", False)), 0, 0)
-        d.AddParameter("@AccountName", DBValue(dbNode(oChild, "AccountName", False)), 0, 0)
-        d.AddParameter("@ParentAccountKey", DBValue(""), 0, 0)
-        d.AddParameter("@AccountType", DBValue(dbNode(oChild, "AccountType", False)), 0, 0)
-        d.AddParameter("@Rollup", 0, 0, 0)
-        d.AddParameter("@Description", DBValue(dbNode(oChild, "Description", False)), 0, 0)
-        d.AddParameter("@BankAccountNumber", DBValue(dbNode(oChild, "BankAccountNumber", False)), 0, 0)
+        moDBHelper.RemoveParameters(False)
+        moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+        moDBHelper.AddParameter("@AccountNumber", DBValue(dbNode(oChild, "AccountNumber", False)), 0, 0)
+        moDBHelper.AddParameter("@AccountName", DBValue(dbNode(oChild, "AccountName", False)), 0, 0)
+        moDBHelper.AddParameter("@ParentAccountKey", DBValue(""), 0, 0)
+        moDBHelper.AddParameter("@AccountType", DBValue(dbNode(oChild, "AccountType", False)), 0, 0)
+        moDBHelper.AddParameter("@Rollup", 0, 0, 0)
+        moDBHelper.AddParameter("@Description", DBValue(dbNode(oChild, "Description", False)), 0, 0)
+        moDBHelper.AddParameter("@BankAccountNumber", DBValue(dbNode(oChild, "BankAccountNumber", False)), 0, 0)
         dValue = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild, "CurrentBalance", False), 0, "", 2)), String), 2)
-        d.AddParameterDec("@CurrentBalance", dValue)
-        d.AddParameter("@NextCheckNumber", DBValue(dbNode(oChild, "NextCheckNumber", False)), 0, 0)
-        d.AddParameter("@StatementDate", DBValue(dbNode(oChild, "StatementDate", False)), 0, 0)
+        moDBHelper.AddParameterDec("@CurrentBalance", dValue)
+        moDBHelper.AddParameter("@NextCheckNumber", DBValue(dbNode(oChild, "NextCheckNumber", False)), 0, 0)
+        moDBHelper.AddParameter("@StatementDate", DBValue(dbNode(oChild, "StatementDate", False)), 0, 0)
         dValue = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild, "StatementBalance", False), 0, "", 2)), String), 2)
-        d.AddParameterDec("@StatementBalance", dValue)
-        d.AddParameter("@Active", DBValue(dbNode(oChild, "Active", False)), 0, 0)
-        d.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
+        moDBHelper.AddParameterDec("@StatementBalance", dValue)
+        moDBHelper.AddParameter("@Active", DBValue(dbNode(oChild, "Active", False)), 0, 0)
+        moDBHelper.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
 
         Try
-            d.ExecNonQuery("sptQBGLAcctInsert")
+            moDBHelper.ExecNonQuery("sptQBGLAcctInsert")
         Catch ex As Exception
             Dim dummy As String = ex.Message
             XMLAppendChild(xResponseDoc, xResponse, "Error", "The GL Account " + xmlGetNodeValue(oChild, "AccountNumber", Nothing) + " - " + xmlGetNodeValue(oChild, "AccountName", Nothing) + " could not be added.  Details= " + dummy, False)
         End Try
 
-        Select Case d.ReturnValue
+        Select Case moDBHelper.ReturnValue
             Case Is < 0
-                Select Case d.ReturnValue
+                Select Case moDBHelper.ReturnValue
                     Case -1
                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The GL Account " + xmlGetNodeValue(oChild, "AccountNumber", Nothing) + " - " + xmlGetNodeValue(oChild, "AccountName", Nothing) + " could not be added, an account with this number already exists", False)
                 End Select
@@ -174,21 +174,21 @@ Public Class quickbooks
         For x = 0 To xRequest.ChildNodes.Count - 1
             oChild = xRequest.ChildNodes(x)
 
-            d.RemoveParameters(False)
-            d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-            d.AddParameter("@ChildLinkID", DBValue(dbNode(oChild, "ChildLinkID", False)), 0, 0)
-            d.AddParameter("@ParentLinkID", DBValue(dbNode(oChild, "ParentLinkID", False)), 0, 0)
+            moDBHelper.RemoveParameters(False)
+            moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+            moDBHelper.AddParameter("@ChildLinkID", DBValue(dbNode(oChild, "ChildLinkID", False)), 0, 0)
+            moDBHelper.AddParameter("@ParentLinkID", DBValue(dbNode(oChild, "ParentLinkID", False)), 0, 0)
 
             Try
-                d.ExecNonQuery("sptQBGLAcctParentUpdate")
+                moDBHelper.ExecNonQuery("sptQBGLAcctParentUpdate")
             Catch ex As Exception
                 Dim dummy As String = ex.Message
                 XMLAppendChild(xResponseDoc, xResponse, "Error", "The child account with LinkID '" & DBValue(dbNode(oChild, "ChildLinkID", False)) & "' could not be added.  Details= " & dummy, False)
             End Try
 
-            Select Case d.ReturnValue
+            Select Case moDBHelper.ReturnValue
                 Case Is < 0
-                    Select Case d.ReturnValue
+                    Select Case moDBHelper.ReturnValue
                         Case -2
                             XMLAppendChild(xResponseDoc, xResponse, "Error", "The parent account with LinkID '" & DBValue(dbNode(oChild, "ParentLinkID", False)) & "' could not be found", False)
                         Case -1
@@ -211,28 +211,28 @@ Public Class quickbooks
         mlUserKey = CLng(xRequest.GetAttribute("UserKey"))
         oChild = xRequest.ChildNodes(0)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@OwnerCompanyKey", DBValue(mlCompanyKey), 0, 0)
-        d.AddParameter("@CompanyName", DBValue(dbNode(oChild, "CompanyName", False)), 0, 0)
-        d.AddParameter("@VendorID", DBValue(dbNode(oChild, "VendorID", False)), 0, 0)
-        d.AddParameter("@Address1", DBValue(dbNode(oChild, "Address1", False)), 0, 0)
-        d.AddParameter("@Address2", DBValue(dbNode(oChild, "Address2", False)), 0, 0)
-        d.AddParameter("@Address3", DBValue(dbNode(oChild, "Address3", False)), 0, 0)
-        d.AddParameter("@City", DBValue(dbNode(oChild, "City", False)), 0, 0)
-        d.AddParameter("@State", DBValue(dbNode(oChild, "State", False)), 0, 0)
-        d.AddParameter("@PostalCode", DBValue(dbNode(oChild, "PostalCode", False)), 0, 0)
-        d.AddParameter("@Country", DBValue(dbNode(oChild, "Country", False)), 0, 0)
+        moDBHelper.RemoveParameters(False)
+        moDBHelper.AddParameter("@OwnerCompanyKey", DBValue(mlCompanyKey), 0, 0)
+        moDBHelper.AddParameter("@CompanyName", DBValue(dbNode(oChild, "CompanyName", False)), 0, 0)
+        moDBHelper.AddParameter("@VendorID", DBValue(dbNode(oChild, "VendorID", False)), 0, 0)
+        moDBHelper.AddParameter("@Address1", DBValue(dbNode(oChild, "Address1", False)), 0, 0)
+        moDBHelper.AddParameter("@Address2", DBValue(dbNode(oChild, "Address2", False)), 0, 0)
+        moDBHelper.AddParameter("@Address3", DBValue(dbNode(oChild, "Address3", False)), 0, 0)
+        moDBHelper.AddParameter("@City", DBValue(dbNode(oChild, "City", False)), 0, 0)
+        moDBHelper.AddParameter("@State", DBValue(dbNode(oChild, "State", False)), 0, 0)
+        moDBHelper.AddParameter("@PostalCode", DBValue(dbNode(oChild, "PostalCode", False)), 0, 0)
+        moDBHelper.AddParameter("@Country", DBValue(dbNode(oChild, "Country", False)), 0, 0)
         ProcessName(dbNode(oChild, "PrimaryContact", False), sFirstName, sLastName)
-        d.AddParameter("@PrimaryContactFirstName", DBValue(sFirstName), 0, 0)
-        d.AddParameter("@PrimaryContactLastName", DBValue(sLastName), 0, 0)
-        d.AddParameter("@Phone", DBValue(dbNode(oChild, "Phone", False)), 0, 0)
-        d.AddParameter("@Fax", DBValue(dbNode(oChild, "Fax", False)), 0, 0)
-        d.AddParameter("@EINNumber", DBValue(dbNode(oChild, "EINNumber", False)), 0, 0)
+        moDBHelper.AddParameter("@PrimaryContactFirstName", DBValue(sFirstName), 0, 0)
+        moDBHelper.AddParameter("@PrimaryContactLastName", DBValue(sLastName), 0, 0)
+        moDBHelper.AddParameter("@Phone", DBValue(dbNode(oChild, "Phone", False)), 0, 0)
+        moDBHelper.AddParameter("@Fax", DBValue(dbNode(oChild, "Fax", False)), 0, 0)
+        moDBHelper.AddParameter("@EINNumber", DBValue(dbNode(oChild, "EINNumber", False)), 0, 0)
         ProcessName(dbNode(oChild, "AltContactName", False), sFirstName, sLastName)
-        d.AddParameter("@AltContactFirstName", DBValue(sFirstName), 0, 0)
-        d.AddParameter("@AltContactLastName", DBValue(sLastName), 0, 0)
-        d.AddParameter("@Ind1099", DBValue(dbNode(oChild, "Ind1099", False)), 0, 0)
-        d.AddParameter("@FATCAFilingRequirement", DBValue(dbNode(oChild, "FATCAFilingRequirement", False)), 0, 0)
+        moDBHelper.AddParameter("@AltContactFirstName", DBValue(sFirstName), 0, 0)
+        moDBHelper.AddParameter("@AltContactLastName", DBValue(sLastName), 0, 0)
+        moDBHelper.AddParameter("@Ind1099", DBValue(dbNode(oChild, "Ind1099", False)), 0, 0)
+        moDBHelper.AddParameter("@FATCAFilingRequirement", DBValue(dbNode(oChild, "FATCAFilingRequirement", False)), 0, 0)
         Dim sComments As New StringBuilder
         If Len(Trim(dbNode(oChild, "VendorType", False))) > 0 Then
             sComments.Append("Vendor Type: " + Trim(dbNode(oChild, "VendorType", False)) + Environment.NewLine)
@@ -249,21 +249,21 @@ Public Class quickbooks
         If Len(Trim(dbNode(oChild, "AltPhone", False))) > 0 Then
             sComments.Append("Alt Phone: " + Trim(dbNode(oChild, "AltPhone", False)) + Environment.NewLine)
         End If
-        d.AddParameter("@Comments", sComments.ToString, 0, 0)
-        d.AddParameter("@AltPhone", DBValue(dbNode(oChild, "AltPhone", False)), 0, 0)
-        d.AddParameter("@Email", DBValue(dbNode(oChild, "Email", False)), 0, 0)
-        d.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
+        moDBHelper.AddParameter("@Comments", sComments.ToString, 0, 0)
+        moDBHelper.AddParameter("@AltPhone", DBValue(dbNode(oChild, "AltPhone", False)), 0, 0)
+        moDBHelper.AddParameter("@Email", DBValue(dbNode(oChild, "Email", False)), 0, 0)
+        moDBHelper.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
 
         Try
-            d.ExecNonQuery("sptQBVendorInsert")
+            moDBHelper.ExecNonQuery("sptQBVendorInsert")
         Catch ex As Exception
             Dim dummy As String = ex.Message
             XMLAppendChild(xResponseDoc, xResponse, "Error", "The Vendor " + xmlGetNodeValue(oChild, "VendorID", Nothing) + " could not be added.  Details= " + dummy, False)
         End Try
 
-        Select Case d.ReturnValue
+        Select Case moDBHelper.ReturnValue
             Case Is < 0
-                Select Case d.ReturnValue
+                Select Case moDBHelper.ReturnValue
                     Case -1
                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The Vendor " + xmlGetNodeValue(oChild, "VendorID", Nothing) + " could not be added, a vendor with this ID already exists", False)
                 End Select
@@ -284,50 +284,50 @@ Public Class quickbooks
         mlUserKey = CLng(xRequest.GetAttribute("UserKey"))
         oChild = xRequest.ChildNodes(0)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@OwnerCompanyKey", DBValue(mlCompanyKey), 0, 0)
-        d.AddParameter("@CompanyName", DBValue(dbNode(oChild, "CompanyName", False)), 0, 0)
-        d.AddParameter("@CustomerID", DBValue(dbNode(oChild, "CustomerID", False)), 0, 0)
-        d.AddParameter("@Address1", DBValue(dbNode(oChild, "Address1", False)), 0, 0)
-        d.AddParameter("@Address2", DBValue(dbNode(oChild, "Address2", False)), 0, 0)
-        d.AddParameter("@Address3", DBValue(dbNode(oChild, "Address3", False)), 0, 0)
-        d.AddParameter("@City", DBValue(dbNode(oChild, "City", False)), 0, 0)
-        d.AddParameter("@State", DBValue(dbNode(oChild, "State", False)), 0, 0)
-        d.AddParameter("@PostalCode", DBValue(dbNode(oChild, "PostalCode", False)), 0, 0)
-        d.AddParameter("@Country", DBValue(dbNode(oChild, "Country", False)), 0, 0)
-        d.AddParameter("@BAddress1", DBValue(dbNode(oChild, "BAddress1", False)), 0, 0)
-        d.AddParameter("@BAddress2", DBValue(dbNode(oChild, "BAddress2", False)), 0, 0)
-        d.AddParameter("@BAddress3", DBValue(dbNode(oChild, "BAddress3", False)), 0, 0)
-        d.AddParameter("@BCity", DBValue(dbNode(oChild, "BCity", False)), 0, 0)
-        d.AddParameter("@BState", DBValue(dbNode(oChild, "BState", False)), 0, 0)
-        d.AddParameter("@BPostalCode", DBValue(dbNode(oChild, "BPostalCode", False)), 0, 0)
-        d.AddParameter("@BCountry", DBValue(dbNode(oChild, "BCountry", False)), 0, 0)
+        moDBHelper.RemoveParameters(False)
+        moDBHelper.AddParameter("@OwnerCompanyKey", DBValue(mlCompanyKey), 0, 0)
+        moDBHelper.AddParameter("@CompanyName", DBValue(dbNode(oChild, "CompanyName", False)), 0, 0)
+        moDBHelper.AddParameter("@CustomerID", DBValue(dbNode(oChild, "CustomerID", False)), 0, 0)
+        moDBHelper.AddParameter("@Address1", DBValue(dbNode(oChild, "Address1", False)), 0, 0)
+        moDBHelper.AddParameter("@Address2", DBValue(dbNode(oChild, "Address2", False)), 0, 0)
+        moDBHelper.AddParameter("@Address3", DBValue(dbNode(oChild, "Address3", False)), 0, 0)
+        moDBHelper.AddParameter("@City", DBValue(dbNode(oChild, "City", False)), 0, 0)
+        moDBHelper.AddParameter("@State", DBValue(dbNode(oChild, "State", False)), 0, 0)
+        moDBHelper.AddParameter("@PostalCode", DBValue(dbNode(oChild, "PostalCode", False)), 0, 0)
+        moDBHelper.AddParameter("@Country", DBValue(dbNode(oChild, "Country", False)), 0, 0)
+        moDBHelper.AddParameter("@BAddress1", DBValue(dbNode(oChild, "BAddress1", False)), 0, 0)
+        moDBHelper.AddParameter("@BAddress2", DBValue(dbNode(oChild, "BAddress2", False)), 0, 0)
+        moDBHelper.AddParameter("@BAddress3", DBValue(dbNode(oChild, "BAddress3", False)), 0, 0)
+        moDBHelper.AddParameter("@BCity", DBValue(dbNode(oChild, "BCity", False)), 0, 0)
+        moDBHelper.AddParameter("@BState", DBValue(dbNode(oChild, "BState", False)), 0, 0)
+        moDBHelper.AddParameter("@BPostalCode", DBValue(dbNode(oChild, "BPostalCode", False)), 0, 0)
+        moDBHelper.AddParameter("@BCountry", DBValue(dbNode(oChild, "BCountry", False)), 0, 0)
         ProcessName(dbNode(oChild, "PrimaryContact", False), sFirstName, sLastName)
-        d.AddParameter("@PrimaryContactFirstName", DBValue(sFirstName), 0, 0)
-        d.AddParameter("@PrimaryContactLastName", DBValue(sLastName), 0, 0)
-        d.AddParameter("@Phone", DBValue(dbNode(oChild, "Phone", False)), 0, 0)
-        d.AddParameter("@Fax", DBValue(dbNode(oChild, "Fax", False)), 0, 0)
-        d.AddParameter("@Email", DBValue(dbNode(oChild, "Email", False)), 0, 0)
+        moDBHelper.AddParameter("@PrimaryContactFirstName", DBValue(sFirstName), 0, 0)
+        moDBHelper.AddParameter("@PrimaryContactLastName", DBValue(sLastName), 0, 0)
+        moDBHelper.AddParameter("@Phone", DBValue(dbNode(oChild, "Phone", False)), 0, 0)
+        moDBHelper.AddParameter("@Fax", DBValue(dbNode(oChild, "Fax", False)), 0, 0)
+        moDBHelper.AddParameter("@Email", DBValue(dbNode(oChild, "Email", False)), 0, 0)
         ProcessName(dbNode(oChild, "AltContact", False), sFirstName, sLastName)
-        d.AddParameter("@AltContactFirstName", DBValue(sFirstName), 0, 0)
-        d.AddParameter("@AltContactLastName", DBValue(sLastName), 0, 0)
-        d.AddParameter("@AltPhone", DBValue(dbNode(oChild, "AltPhone", False)), 0, 0)
-        d.AddParameter("@AccountManagerFirstName", DBValue(""), 0, 0)
-        d.AddParameter("@AccountManagerLastName", DBValue(""), 0, 0)
+        moDBHelper.AddParameter("@AltContactFirstName", DBValue(sFirstName), 0, 0)
+        moDBHelper.AddParameter("@AltContactLastName", DBValue(sLastName), 0, 0)
+        moDBHelper.AddParameter("@AltPhone", DBValue(dbNode(oChild, "AltPhone", False)), 0, 0)
+        moDBHelper.AddParameter("@AccountManagerFirstName", DBValue(""), 0, 0)
+        moDBHelper.AddParameter("@AccountManagerLastName", DBValue(""), 0, 0)
         sComments.Append("Account Manager Initials: " + Trim(dbNode(oChild, "AccountManager", False)) + Environment.NewLine)
-        d.AddParameter("@Comments", sComments.ToString, 0, 0)
-        d.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
+        moDBHelper.AddParameter("@Comments", sComments.ToString, 0, 0)
+        moDBHelper.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
 
         Try
-            d.ExecNonQuery("sptQBCustomerInsert")
+            moDBHelper.ExecNonQuery("sptQBCustomerInsert")
         Catch ex As Exception
             Dim dummy As String = ex.Message
             XMLAppendChild(xResponseDoc, xResponse, "Error", "The Customer " + xmlGetNodeValue(oChild, "CustomerID", Nothing) + " could not be added.  Details= " + dummy, False)
         End Try
 
-        Select Case d.ReturnValue
+        Select Case moDBHelper.ReturnValue
             Case Is < 0
-                Select Case d.ReturnValue
+                Select Case moDBHelper.ReturnValue
                     Case -1
                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The Customer " + xmlGetNodeValue(oChild, "CustomerID", Nothing) + " could not be added, a customer with this ID already exists", False)
                 End Select
@@ -346,27 +346,27 @@ Public Class quickbooks
         mlUserKey = CLng(xRequest.GetAttribute("UserKey"))
         oChild = xRequest.ChildNodes(0)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@OwnerCompanyKey", DBValue(mlCompanyKey), 0, 0)
-        d.AddParameter("@SystemID", DBValue(dbNode(oChild, "SystemID", False)), 0, 0)
-        d.AddParameter("@Phone1", DBValue(dbNode(oChild, "Phone1", False)), 0, 0)
-        d.AddParameter("@Phone2", DBValue(dbNode(oChild, "Phone2", False)), 0, 0)
-        d.AddParameter("@Email", DBValue(dbNode(oChild, "Email", False)), 0, 0)
+        moDBHelper.RemoveParameters(False)
+        moDBHelper.AddParameter("@OwnerCompanyKey", DBValue(mlCompanyKey), 0, 0)
+        moDBHelper.AddParameter("@SystemID", DBValue(dbNode(oChild, "SystemID", False)), 0, 0)
+        moDBHelper.AddParameter("@Phone1", DBValue(dbNode(oChild, "Phone1", False)), 0, 0)
+        moDBHelper.AddParameter("@Phone2", DBValue(dbNode(oChild, "Phone2", False)), 0, 0)
+        moDBHelper.AddParameter("@Email", DBValue(dbNode(oChild, "Email", False)), 0, 0)
         ProcessName(dbNode(oChild, "EmployeeName", False), sFirstName, sLastName)
-        d.AddParameter("@FirstName", DBValue(sFirstName), 0, 0)
-        d.AddParameter("@LastName", DBValue(sLastName), 0, 0)
-        d.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
+        moDBHelper.AddParameter("@FirstName", DBValue(sFirstName), 0, 0)
+        moDBHelper.AddParameter("@LastName", DBValue(sLastName), 0, 0)
+        moDBHelper.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
 
         Try
-            d.ExecNonQuery("sptQBEmployeeInsert")
+            moDBHelper.ExecNonQuery("sptQBEmployeeInsert")
         Catch ex As Exception
             Dim dummy As String = ex.Message
             XMLAppendChild(xResponseDoc, xResponse, "Error", "The Customer " + xmlGetNodeValue(oChild, "CustomerID", Nothing) + " could not be added.  Details= " + dummy, False)
         End Try
 
-        Select Case d.ReturnValue
+        Select Case moDBHelper.ReturnValue
             Case Is < 0
-                Select Case d.ReturnValue
+                Select Case moDBHelper.ReturnValue
                     Case -1
                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The Customer " + xmlGetNodeValue(oChild, "CustomerID", Nothing) + " could not be added, a customer with this ID already exists", False)
                 End Select
@@ -383,30 +383,30 @@ Public Class quickbooks
         mlUserKey = CLng(xRequest.GetAttribute("UserKey"))
         oChild = xRequest.ChildNodes(0)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-        d.AddParameter("@ItemID", DBValue(dbNode(oChild, "ItemID", False)), 0, 0)
-        d.AddParameter("@ItemName", DBValue(dbNode(oChild, "ItemName", False)), 0, 0)
-        d.AddParameter("@StandardDescription", DBValue(dbNode(oChild, "Description", False)), 0, 0)
+        moDBHelper.RemoveParameters(False)
+        moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+        moDBHelper.AddParameter("@ItemID", DBValue(dbNode(oChild, "ItemID", False)), 0, 0)
+        moDBHelper.AddParameter("@ItemName", DBValue(dbNode(oChild, "ItemName", False)), 0, 0)
+        moDBHelper.AddParameter("@StandardDescription", DBValue(dbNode(oChild, "Description", False)), 0, 0)
         dValue = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild, "UnitCost", False), 0, "", 2)), String), 2)
-        d.AddParameterDec("@UnitCost", dValue)
+        moDBHelper.AddParameterDec("@UnitCost", dValue)
         dValue = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild, "UnitRate", False), 0, "", 2)), String), 2)
-        d.AddParameterDec("@UnitRate", dValue)
-        d.AddParameter("@ExpenseAccountLinkID", DBValue(dbNode(oChild, "ExpenseAccountLinkID", False)), 0, 0)
-        d.AddParameter("@SalesAccountLinkID", DBValue(dbNode(oChild, "SalesAccountLinkID", False)), 0, 0)
-        d.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
+        moDBHelper.AddParameterDec("@UnitRate", dValue)
+        moDBHelper.AddParameter("@ExpenseAccountLinkID", DBValue(dbNode(oChild, "ExpenseAccountLinkID", False)), 0, 0)
+        moDBHelper.AddParameter("@SalesAccountLinkID", DBValue(dbNode(oChild, "SalesAccountLinkID", False)), 0, 0)
+        moDBHelper.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
 
 
         Try
-            d.ExecNonQuery("sptQBItemInsert")
+            moDBHelper.ExecNonQuery("sptQBItemInsert")
         Catch ex As Exception
             Dim dummy As String = ex.Message
             XMLAppendChild(xResponseDoc, xResponse, "Error", "The Item " + xmlGetNodeValue(oChild, "ItemID", Nothing) + " could not be added.  Details= " + dummy, False)
         End Try
 
-        Select Case d.ReturnValue
+        Select Case moDBHelper.ReturnValue
             Case Is < 0
-                Select Case d.ReturnValue
+                Select Case moDBHelper.ReturnValue
                     Case -1
                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The Item " + xmlGetNodeValue(oChild, "ItemID", Nothing) + " could not be added, an item with this ID already exists", False)
                 End Select
@@ -424,26 +424,26 @@ Public Class quickbooks
         mlUserKey = CLng(xRequest.GetAttribute("UserKey"))
         oChild = xRequest.ChildNodes(0)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-        d.AddParameter("@ServiceCode", DBValue(dbNode(oChild, "ServiceCode", False)), 0, 0)
-        d.AddParameter("@Description", DBValue(dbNode(oChild, "Description", False)), 0, 0)
+        moDBHelper.RemoveParameters(False)
+        moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+        moDBHelper.AddParameter("@ServiceCode", DBValue(dbNode(oChild, "ServiceCode", False)), 0, 0)
+        moDBHelper.AddParameter("@Description", DBValue(dbNode(oChild, "Description", False)), 0, 0)
         dValue = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild, "HourlyRate1", False), 0, "", 2)), String), 2)
-        d.AddParameterDec("@HourlyRate1", dValue)
-        d.AddParameter("@GLAccountLinkID", DBValue(dbNode(oChild, "GLAccountLinkID", False)), 0, 0)
-        d.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
+        moDBHelper.AddParameterDec("@HourlyRate1", dValue)
+        moDBHelper.AddParameter("@GLAccountLinkID", DBValue(dbNode(oChild, "GLAccountLinkID", False)), 0, 0)
+        moDBHelper.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
 
 
         Try
-            d.ExecNonQuery("sptQBServiceInsert")
+            moDBHelper.ExecNonQuery("sptQBServiceInsert")
         Catch ex As Exception
             Dim dummy As String = ex.Message
             XMLAppendChild(xResponseDoc, xResponse, "Error", "The Service " + xmlGetNodeValue(oChild, "ServiceCode", Nothing) + " could not be added.  Details= " + dummy, False)
         End Try
 
-        Select Case d.ReturnValue
+        Select Case moDBHelper.ReturnValue
             Case Is < 0
-                Select Case d.ReturnValue
+                Select Case moDBHelper.ReturnValue
                     Case -1
                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The Service " + xmlGetNodeValue(oChild, "ServiceCode", Nothing) + " could not be added, a service with this code already exists", False)
                 End Select
@@ -461,24 +461,24 @@ Public Class quickbooks
         mlUserKey = CLng(xRequest.GetAttribute("UserKey"))
         oChild = xRequest.ChildNodes(0)
 
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-        d.AddParameter("@SalesTaxID", DBValue(dbNode(oChild, "SalesTaxID", False)), 0, 0)
-        d.AddParameter("@Description", DBValue(dbNode(oChild, "Description", False)), 0, 0)
+        moDBHelper.RemoveParameters(False)
+        moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+        moDBHelper.AddParameter("@SalesTaxID", DBValue(dbNode(oChild, "SalesTaxID", False)), 0, 0)
+        moDBHelper.AddParameter("@Description", DBValue(dbNode(oChild, "Description", False)), 0, 0)
         dValue = ConvertPercDbl(dbNode(oChild, "TaxRate", False))
-        d.AddParameter("@TaxRate", dValue, 0, 0)
-        d.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
+        moDBHelper.AddParameter("@TaxRate", dValue, 0, 0)
+        moDBHelper.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
 
         Try
-            d.ExecNonQuery("sptQBSalesTaxInsert")
+            moDBHelper.ExecNonQuery("sptQBSalesTaxInsert")
         Catch ex As Exception
             Dim dummy As String = ex.Message
             XMLAppendChild(xResponseDoc, xResponse, "Error", "The Sales Tax " + xmlGetNodeValue(oChild, "SalesTaxID", Nothing) + " could not be added.  Details= " + dummy, False)
         End Try
 
-        Select Case d.ReturnValue
+        Select Case moDBHelper.ReturnValue
             Case Is < 0
-                Select Case d.ReturnValue
+                Select Case moDBHelper.ReturnValue
                     Case -1
                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The Sales Tax " + xmlGetNodeValue(oChild, "SalesTaxID", Nothing) + " could not be added, a sales tax with this id already exists", False)
                 End Select
@@ -504,30 +504,30 @@ Public Class quickbooks
 
         'will always be only one header
         oChild = xRequest.ChildNodes(0)
-        d.BeginTransaction()
+        moDBHelper.BeginTransaction()
 
-        d.RemoveParameters(False)
+        moDBHelper.RemoveParameters(False)
         sTranType = dbNode(oChild, "TranType", False)
 
-        d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-        d.AddParameter("@UserKey", DBValue(mlUserKey), 0, 0)
-        d.AddParameter("@InvoiceNumber", DBValue(dbNode(oChild, "InvoiceNumber", False)), 0, 0)
-        d.AddParameter("@TransactionDate", DBValue(dbNode(oChild, "TransactionDate", False)), 0, 0)
-        d.AddParameter("@DueDate", DBValue(dbNode(oChild, "DueDate", False)), 0, 0)
-        d.AddParameter("@VendorID", DBValue(dbNode(oChild, "VendorID", False)), 0, 0)
+        moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+        moDBHelper.AddParameter("@UserKey", DBValue(mlUserKey), 0, 0)
+        moDBHelper.AddParameter("@InvoiceNumber", DBValue(dbNode(oChild, "InvoiceNumber", False)), 0, 0)
+        moDBHelper.AddParameter("@TransactionDate", DBValue(dbNode(oChild, "TransactionDate", False)), 0, 0)
+        moDBHelper.AddParameter("@DueDate", DBValue(dbNode(oChild, "DueDate", False)), 0, 0)
+        moDBHelper.AddParameter("@VendorID", DBValue(dbNode(oChild, "VendorID", False)), 0, 0)
         sTerms = dbNode(oChild, "TermsName", False)
         If sTerms.Length > 0 Then sDescription = "Terms: " + sTerms + Environment.NewLine
         sDescription = sDescription + dbNode(oChild, "Description", False)
-        d.AddParameter("@Description", sDescription, 0, 0)
-        d.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
-        d.AddParameter("@APAccountID", DBValue(dbNode(oChild, "APAccountID", False)), 0, 0)
+        moDBHelper.AddParameter("@Description", sDescription, 0, 0)
+        moDBHelper.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
+        moDBHelper.AddParameter("@APAccountID", DBValue(dbNode(oChild, "APAccountID", False)), 0, 0)
 
         Try
 
-            d.ExecNonQuery("sptQBVoucherInsert")
-            Select Case d.ReturnValue
+            moDBHelper.ExecNonQuery("sptQBVoucherInsert")
+            Select Case moDBHelper.ReturnValue
                 Case Is < 0
-                    Select Case d.ReturnValue
+                    Select Case moDBHelper.ReturnValue
                         Case -10
                             XMLAppendChild(xResponseDoc, xResponse, "Error", "The vendor for " + sTranType + " " + xmlGetNodeValue(oChild, "InvoiceNumber", Nothing) + " could not be found.  The " + sTranType + " could not be added", False)
                         Case -1
@@ -535,7 +535,7 @@ Public Class quickbooks
                     End Select
 
                 Case Else
-                    lVoucherKey = d.ReturnValue()
+                    lVoucherKey = moDBHelper.ReturnValue()
 
             End Select
 
@@ -552,21 +552,21 @@ Public Class quickbooks
                 For x = 0 To oLines.ChildNodes.Count - 1
                     oChild2 = oLines.ChildNodes(x)
 
-                    d.RemoveParameters(False)
-                    d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-                    d.AddParameter("@VoucherKey", lVoucherKey, 0, 0)
-                    d.AddParameter("@ClientID", DBValue(dbNode(oChild2, "ClientID", False)), 0, 0)
-                    d.AddParameter("@ExpenseAccountID", DBValue(dbNode(oChild2, "ExpenseAccountID", False)), 0, 0)
+                    moDBHelper.RemoveParameters(False)
+                    moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+                    moDBHelper.AddParameter("@VoucherKey", lVoucherKey, 0, 0)
+                    moDBHelper.AddParameter("@ClientID", DBValue(dbNode(oChild2, "ClientID", False)), 0, 0)
+                    moDBHelper.AddParameter("@ExpenseAccountID", DBValue(dbNode(oChild2, "ExpenseAccountID", False)), 0, 0)
                     dCost = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild2, "TotalCost", False), 0, "", 2)), String), 2)
                     If sTranType = "Credit" Then dCost = dCost * -1
-                    d.AddParameterDec("@TotalCost", dCost)
-                    d.AddParameter("@ShortDescription", DBValue(dbNode(oChild2, "ShortDescription", False)), 0, 0)
+                    moDBHelper.AddParameterDec("@TotalCost", dCost)
+                    moDBHelper.AddParameter("@ShortDescription", DBValue(dbNode(oChild2, "ShortDescription", False)), 0, 0)
 
                     Try
-                        d.ExecNonQuery("sptQBVoucherExpenseInsert")
-                        Select Case d.ReturnValue
+                        moDBHelper.ExecNonQuery("sptQBVoucherExpenseInsert")
+                        Select Case moDBHelper.ReturnValue
                             Case Is < 0
-                                Select Case d.ReturnValue
+                                Select Case moDBHelper.ReturnValue
                                     Case -11
                                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The expense line could not be added for " + sTranType + " '" + xmlGetNodeValue(oChild, "InvoiceNumber", Nothing) + "', the expense account could not be found", False)
                                     Case -10
@@ -597,26 +597,26 @@ Public Class quickbooks
                 For x = 0 To oLines.ChildNodes.Count - 1
                     oChild2 = oLines.ChildNodes(x)
 
-                    d.RemoveParameters(False)
-                    d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-                    d.AddParameter("@VoucherKey", lVoucherKey, 0, 0)
-                    d.AddParameter("@ClientID", DBValue(dbNode(oChild2, "ClientID", False)), 0, 0)
-                    d.AddParameter("@ItemID", DBValue(dbNode(oChild2, "ItemID", False)), 0, 0)
+                    moDBHelper.RemoveParameters(False)
+                    moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+                    moDBHelper.AddParameter("@VoucherKey", lVoucherKey, 0, 0)
+                    moDBHelper.AddParameter("@ClientID", DBValue(dbNode(oChild2, "ClientID", False)), 0, 0)
+                    moDBHelper.AddParameter("@ItemID", DBValue(dbNode(oChild2, "ItemID", False)), 0, 0)
                     dCost = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild2, "UnitCost", False), 0, "", 2)), String), 2)
                     If sTranType = "Credit" Then dCost = dCost * -1
-                    d.AddParameterDec("@UnitCost", dCost)
+                    moDBHelper.AddParameterDec("@UnitCost", dCost)
                     dCost = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild2, "Quantity", False), 0, "", 2)), String), 3)
-                    d.AddParameterDec("@Quantity", dCost)
+                    moDBHelper.AddParameterDec("@Quantity", dCost)
                     dCost = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild2, "TotalCost", False), 0, "", 2)), String), 2)
                     If sTranType = "Credit" Then dCost = dCost * -1
-                    d.AddParameterDec("@TotalCost", dCost)
-                    d.AddParameter("@ShortDescription", DBValue(dbNode(oChild2, "ShortDescription", False)), 0, 0)
+                    moDBHelper.AddParameterDec("@TotalCost", dCost)
+                    moDBHelper.AddParameter("@ShortDescription", DBValue(dbNode(oChild2, "ShortDescription", False)), 0, 0)
 
                     Try
-                        d.ExecNonQuery("sptQBVoucherItemInsert")
-                        Select Case d.ReturnValue
+                        moDBHelper.ExecNonQuery("sptQBVoucherItemInsert")
+                        Select Case moDBHelper.ReturnValue
                             Case Is < 0
-                                Select Case d.ReturnValue
+                                Select Case moDBHelper.ReturnValue
                                     Case -11
                                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The item line could not be added for " + sTranType + " '" + xmlGetNodeValue(oChild, "InvoiceNumber", Nothing) + "', the item could not be found", False)
                                     Case -10
@@ -640,9 +640,9 @@ Public Class quickbooks
 
         'if nothing failed commit the transaction
         If xResponse.ChildNodes.Count = 0 Then
-            d.CommitTransaction()
+            moDBHelper.CommitTransaction()
         Else
-            d.RollbackTransaction()
+            moDBHelper.RollbackTransaction()
         End If
 
         xResponseDoc.Save(Response.OutputStream)
@@ -663,27 +663,27 @@ Public Class quickbooks
 
         'will always be only one header
         oChild = xRequest.ChildNodes(0)
-        d.BeginTransaction()
+        moDBHelper.BeginTransaction()
 
-        d.RemoveParameters(False)
+        moDBHelper.RemoveParameters(False)
         sTranType = dbNode(oChild, "TranType", False)
 
-        d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-        d.AddParameter("@UserKey", DBValue(mlUserKey), 0, 0)
-        d.AddParameter("@InvoiceNumber", DBValue(dbNode(oChild, "InvoiceNumber", False)), 0, 0)
-        d.AddParameter("@TransactionDate", DBValue(dbNode(oChild, "TransactionDate", False)), 0, 0)
-        d.AddParameter("@DueDate", DBValue(dbNode(oChild, "DueDate", False)), 0, 0)
-        d.AddParameter("@ClientID", DBValue(dbNode(oChild, "ClientID", False)), 0, 0)
-        d.AddParameter("@HeaderComment", DBValue(dbNode(oChild, "HeaderComment", False)), 0, 0)
-        d.AddParameter("@ARAccountID", DBValue(dbNode(oChild, "ARAccountID", False)), 0, 0)
-        d.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
+        moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+        moDBHelper.AddParameter("@UserKey", DBValue(mlUserKey), 0, 0)
+        moDBHelper.AddParameter("@InvoiceNumber", DBValue(dbNode(oChild, "InvoiceNumber", False)), 0, 0)
+        moDBHelper.AddParameter("@TransactionDate", DBValue(dbNode(oChild, "TransactionDate", False)), 0, 0)
+        moDBHelper.AddParameter("@DueDate", DBValue(dbNode(oChild, "DueDate", False)), 0, 0)
+        moDBHelper.AddParameter("@ClientID", DBValue(dbNode(oChild, "ClientID", False)), 0, 0)
+        moDBHelper.AddParameter("@HeaderComment", DBValue(dbNode(oChild, "HeaderComment", False)), 0, 0)
+        moDBHelper.AddParameter("@ARAccountID", DBValue(dbNode(oChild, "ARAccountID", False)), 0, 0)
+        moDBHelper.AddParameter("@LinkID", DBValue(dbNode(oChild, "LinkID", False)), 0, 0)
 
         Try
 
-            d.ExecNonQuery("sptQBInvoiceInsert")
-            Select Case d.ReturnValue
+            moDBHelper.ExecNonQuery("sptQBInvoiceInsert")
+            Select Case moDBHelper.ReturnValue
                 Case Is < 0
-                    Select Case d.ReturnValue
+                    Select Case moDBHelper.ReturnValue
                         Case -1
                             XMLAppendChild(xResponseDoc, xResponse, "Error", "An invoice with the number " + xmlGetNodeValue(oChild, "InvoiceNumber", Nothing) + " already exists.  The " + sTranType + " could not be added", False)
                         Case -10
@@ -692,7 +692,7 @@ Public Class quickbooks
                             XMLAppendChild(xResponseDoc, xResponse, "Error", "The Accounts Receivable account for " + sTranType + " " + xmlGetNodeValue(oChild, "InvoiceNumber", Nothing) + " could not be found.  The " + sTranType + " could not be added", False)
                     End Select
                 Case Else
-                    lInvoiceKey = d.ReturnValue()
+                    lInvoiceKey = moDBHelper.ReturnValue()
             End Select
 
         Catch ex As Exception
@@ -708,23 +708,23 @@ Public Class quickbooks
                 For x = 0 To oLines.ChildNodes.Count - 1
                     oChild2 = oLines.ChildNodes(x)
 
-                    d.RemoveParameters(False)
-                    d.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
-                    d.AddParameter("@InvoiceKey", lInvoiceKey, 0, 0)
-                    d.AddParameter("@LineSubject", DBValue(dbNode(oChild2, "LineSubject", False)), 0, 0)
-                    d.AddParameter("@LineDescription", DBValue(dbNode(oChild2, "LineDescription", False)), 0, 0)
+                    moDBHelper.RemoveParameters(False)
+                    moDBHelper.AddParameter("@CompanyKey", DBValue(mlCompanyKey), 0, 0)
+                    moDBHelper.AddParameter("@InvoiceKey", lInvoiceKey, 0, 0)
+                    moDBHelper.AddParameter("@LineSubject", DBValue(dbNode(oChild2, "LineSubject", False)), 0, 0)
+                    moDBHelper.AddParameter("@LineDescription", DBValue(dbNode(oChild2, "LineDescription", False)), 0, 0)
                     dAmount = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild2, "UnitAmount", False), 0, "", 2)), String), 2)
                     If sTranType = "Credit" Then dAmount = dAmount * -1
-                    d.AddParameterDec("@UnitAmount", dAmount)
+                    moDBHelper.AddParameterDec("@UnitAmount", dAmount)
                     dAmount = ConvertToDec(CType(DBValue(OverrideBlank(dbNode(oChild2, "Quantity", False), 0, "", 2)), String), 3)
-                    d.AddParameterDec("@Quantity", DBValue(OverrideBlank(dbNode(oChild2, "Quantity", False), 0, "", 2)))
-                    d.AddParameter("@ItemID", DBValue(dbNode(oChild2, "ItemID", False)), 0, 0)
+                    moDBHelper.AddParameterDec("@Quantity", DBValue(OverrideBlank(dbNode(oChild2, "Quantity", False), 0, "", 2)))
+                    moDBHelper.AddParameter("@ItemID", DBValue(dbNode(oChild2, "ItemID", False)), 0, 0)
 
                     Try
-                        d.ExecNonQuery("sptQBInvoiceLineInsert")
-                        Select Case d.ReturnValue
+                        moDBHelper.ExecNonQuery("sptQBInvoiceLineInsert")
+                        Select Case moDBHelper.ReturnValue
                             Case Is < 0
-                                Select Case d.ReturnValue
+                                Select Case moDBHelper.ReturnValue
                                     Case -10
                                         XMLAppendChild(xResponseDoc, xResponse, "Error", "The line could not be added for " + sTranType + " " + xmlGetNodeValue(oChild, "InvoiceNumber", Nothing) + ", the item does not exist", False)
                                     Case -100
@@ -746,10 +746,10 @@ Public Class quickbooks
 
                 Next x
                 Try
-                    d.RemoveParameters(False)
-                    d.AddParameter("@InvoiceKey", lInvoiceKey, 0, 0)
+                    moDBHelper.RemoveParameters(False)
+                    moDBHelper.AddParameter("@InvoiceKey", lInvoiceKey, 0, 0)
 
-                    d.ExecNonQuery("sptInvoiceRecalcAmounts")
+                    moDBHelper.ExecNonQuery("sptInvoiceRecalcAmounts")
                 Catch ex As Exception
                     XMLAppendChild(xResponseDoc, xResponse, "Error", "Error on " + sTranType + " " + xmlGetNodeValue(oChild, "InvoiceNumber", Nothing) + " " + ex.Message.ToString, False)
                 End Try
@@ -760,9 +760,9 @@ Public Class quickbooks
 
         'if nothing failed commit the transaction
         If xResponse.ChildNodes.Count = 0 Then
-            d.CommitTransaction()
+            moDBHelper.CommitTransaction()
         Else
-            d.RollbackTransaction()
+            moDBHelper.RollbackTransaction()
         End If
 
         xResponseDoc.Save(Response.OutputStream)

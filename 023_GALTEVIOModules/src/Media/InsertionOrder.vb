@@ -16,8 +16,8 @@ Namespace Media
 
         Public Overrides Function deleteData(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
             If initRequest(request, True) = False Then Return response
-            Dim lPurchaseOrderKey As Long = u.overrideBlank(parms("PurchaseOrderKey"), 0)
-            Dim MultiselectPurchaseOrders As String = u.overrideBlank(parms("PurchaseOrderKeys"), "")
+            Dim lPurchaseOrderKey As Long = oUtils.overrideBlank(parms("PurchaseOrderKey"), 0)
+            Dim MultiselectPurchaseOrders As String = oUtils.overrideBlank(parms("PurchaseOrderKeys"), "")
             If lPurchaseOrderKey > 0 Then
                 deleteOrder(lPurchaseOrderKey)
             Else
@@ -43,7 +43,7 @@ Namespace Media
 
             Dim iRowAmt As Integer = 0
 
-            iRowAmt = f.ValidTaskPercentCompleteDeleteHeader("tPurchaseOrder", purchaseOrderKey, oSession.UserKey, -1)
+            iRowAmt = oFunctions.ValidTaskPercentCompleteDeleteHeader("tPurchaseOrder", purchaseOrderKey, oSession.UserKey, -1)
 
             If iRowAmt = -1 Then
                 appendError("A task is 100% complete and you do not have the rights to change completed tasks.")
@@ -51,14 +51,14 @@ Namespace Media
             End If
 
 
-            d.RemoveParameters()
-            d.AddParameter("@PurchaseOrderKey", purchaseOrderKey)
-            dt = d.ExecuteDataTable("sptPurchaseOrderGet")
-            If d.Populated Then
-                poKind = getOrderType(u.overrideBlank(dt.Rows(0).Item("POKind"), ""))
-                poNumber = u.overrideBlank(dt.Rows(0).Item("PurchaseOrderNumber"), "")
-                VendorID = u.overrideBlank(dt.Rows(0).Item("VendorID"), "")
-                iStatus = CInt(u.overrideBlank(dt.Rows(0).Item("Status"), 0))
+            oData.RemoveParameters()
+            oData.AddParameter("@PurchaseOrderKey", purchaseOrderKey)
+            dt = oData.ExecuteDataTable("sptPurchaseOrderGet")
+            If oData.Populated Then
+                poKind = getOrderType(oUtils.overrideBlank(dt.Rows(0).Item("POKind"), ""))
+                poNumber = oUtils.overrideBlank(dt.Rows(0).Item("PurchaseOrderNumber"), "")
+                VendorID = oUtils.overrideBlank(dt.Rows(0).Item("VendorID"), "")
+                iStatus = CInt(oUtils.overrideBlank(dt.Rows(0).Item("Status"), 0))
             Else
                 Return False
             End If
@@ -68,17 +68,17 @@ Namespace Media
                 Return False
             End If
 
-            d.RemoveParameters()
-            d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, 16, purchaseOrderKey)
-            d.ExecNonQuery("sptPurchaseOrderDelete")
+            oData.RemoveParameters()
+            oData.AddParameter("@PurchaseOrderKey", SqlDbType.Int, 16, purchaseOrderKey)
+            oData.ExecNonQuery("sptPurchaseOrderDelete")
 
-            If d.ErrorCount = 0 Then
-                If d.ReturnValue < 0 Then
-                    If d.ReturnValue = -1 Then
+            If oData.ErrorCount = 0 Then
+                If oData.ReturnValue < 0 Then
+                    If oData.ReturnValue = -1 Then
                         appendError("This value could not be deleted")
                     End If
                 Else
-                    f.LogEvent(oSession, "Insertion Order", purchaseOrderKey, "Deleted", 0, "Insertion Order " & poNumber & " was deleted", poNumber, VendorID, 0)
+                    oFunctions.LogEvent(oSession, "Insertion Order", purchaseOrderKey, "Deleted", 0, "Insertion Order " & poNumber & " was deleted", poNumber, VendorID, 0)
                 End If
             End If
 
@@ -95,35 +95,35 @@ Namespace Media
                 restrictGLCompanies = .s.RestrictToGLCompany
                 If validation.fieldScope = Framework.Validation.ValidationFieldScope.headerFields Then
                     .required("PurchaseOrderNumber")
-                    n = f.validPurchaseOrder(.companyKey, .getFieldValue("PurchaseOrderKey"), 1)
+                    n = oFunctions.validPurchaseOrder(.companyKey, .getFieldValue("PurchaseOrderKey"), 1)
                     If n > 0 Then .addRowError("This Order Number has already been used")
 
                     If restrictGLCompanies = True Then
-                        glCompanyKey = f.ValidGLCompanyRestrict(.companyKey, .getFieldValue("GLCompanyKey"), .userKey)
+                        glCompanyKey = oFunctions.ValidGLCompanyRestrict(.companyKey, .getFieldValue("GLCompanyKey"), .userKey)
                     Else
-                        glCompanyKey = f.ValidGLCompany(.companyKey, .getFieldValue("GLCompanyKey"))
+                        glCompanyKey = oFunctions.ValidGLCompany(.companyKey, .getFieldValue("GLCompanyKey"))
                     End If
                     .setEntityKey("GLCompanyKey", glCompanyKey)
 
-                    .setEntityKey("CompanyMediaKey", f.ValidCompanyMedia(.companyKey, 1, .getFieldValue("VendorKey"), .getFieldValue("CompanyMediaKey")))
+                    .setEntityKey("CompanyMediaKey", oFunctions.ValidCompanyMedia(.companyKey, 1, .getFieldValue("VendorKey"), .getFieldValue("CompanyMediaKey")))
 
                     If restrictGLCompanies = True And glCompanyKey > 0 Then
-                        vendorKey = f.ValidVendorRestrict(.companyKey, .getFieldValue("VendorKey"), 0, -1, glCompanyKey, .userKey, "transactions")
+                        vendorKey = oFunctions.ValidVendorRestrict(.companyKey, .getFieldValue("VendorKey"), 0, -1, glCompanyKey, .userKey, "transactions")
                     Else
-                        vendorKey = f.ValidVendor(.companyKey, .getFieldValue("VendorKey"))
+                        vendorKey = oFunctions.ValidVendor(.companyKey, .getFieldValue("VendorKey"))
                     End If
                     .setEntityKey("VendorKey", vendorKey)
-                    .setEntityKey("PurchaseOrderTypeKey", f.validPurchaseOrderType(.companyKey, .getFieldValue("PurchaseOrderTypeKey")))
-                    n = f.ValidProject(.companyKey, .getFieldValue("ProjectKey"), .userKey)
+                    .setEntityKey("PurchaseOrderTypeKey", oFunctions.validPurchaseOrderType(.companyKey, .getFieldValue("PurchaseOrderTypeKey")))
+                    n = oFunctions.ValidProject(.companyKey, .getFieldValue("ProjectKey"), .userKey)
                     .setValueOnEveryDetailRow("DefaultProjectKey", n)
                     .setEntityKey("ProjectKey", n)
-                    .setEntityKey("ClassKey", f.ValidClassID(.companyKey, .getFieldValue("ClassKey")))
+                    .setEntityKey("ClassKey", oFunctions.ValidClassID(.companyKey, .getFieldValue("ClassKey")))
                     .validLength("Contact", 200)
                     .validDate("PODate")
                     .validBoolean("PrintClientOnOrder")
                     .validLength("OrderedBy", 200)
-                    .setEntityKey("HeaderTextKey", f.validStandardText(.companyKey, .getFieldValue("HeaderTextKey")))
-                    .setEntityKey("FooterTextKey", f.validStandardText(.companyKey, .getFieldValue("FooterTextKey")))
+                    .setEntityKey("HeaderTextKey", oFunctions.validStandardText(.companyKey, .getFieldValue("HeaderTextKey")))
+                    .setEntityKey("FooterTextKey", oFunctions.validStandardText(.companyKey, .getFieldValue("FooterTextKey")))
                     n = -1
                     Select Case .getFieldValue("OrderDisplayMode")
                         Case "Net Only"
@@ -144,7 +144,7 @@ Namespace Media
                             n = 2
                     End Select
                     .setEntityKey("PrebillAt", n, True)
-                    n = f.validUser(.companyKey, .getFieldValue("ApprovedByKey"))
+                    n = oFunctions.validUser(.companyKey, .getFieldValue("ApprovedByKey"))
                     .setEntityKey("ApprovedByKey", n)
 
                     'get the limit for the user to approve insertion orders 
@@ -152,9 +152,9 @@ Namespace Media
                     Dim oAmt As Decimal = 0
                     Dim oRow As DataRow
                     If n > 0 Then
-                        oRow = f.GetUserRow(n)
+                        oRow = oFunctions.GetUserRow(n)
                         oAmt = .getSumOfAllDetailRows("TotalCost")
-                        oLimit = CDec(u.overrideBlank(oRow("IOLimit"), 0))
+                        oLimit = CDec(oUtils.overrideBlank(oRow("IOLimit"), 0))
                     End If
                     If .validBoolean("Approved") Then
                         'Do not auto approve orders
@@ -170,11 +170,11 @@ Namespace Media
                         Else
                             'lets see if the default approver (the system level approver) is able to approve the order amount
                             If n > 0 And oLimit < oAmt Then
-                                oRow = f.GetPreferenceRow(.companyKey)
-                                If CLng(u.overrideBlank(oRow("IOApprover"), 0)) > 0 Then
+                                oRow = oFunctions.GetPreferenceRow(.companyKey)
+                                If CLng(oUtils.overrideBlank(oRow("IOApprover"), 0)) > 0 Then
                                     n = CLng(oRow("IOApprover"))
-                                    oRow = f.GetUserRow(n)
-                                    oLimit = CDec(u.overrideBlank(oRow("IOLimit"), 0))
+                                    oRow = oFunctions.GetUserRow(n)
+                                    oLimit = CDec(oUtils.overrideBlank(oRow("IOLimit"), 0))
                                 End If
                                 If oLimit < oAmt Then
                                     .setFieldValue("ApprovedByKey", 0)
@@ -188,7 +188,7 @@ Namespace Media
                     Dim notifyAry As New ArrayList
                     For Each s As String In .getFieldValue("NotificationContact").Split(";"c)
                         Dim a As New com.TheSilentGroup.Fluorine.ASObject
-                        n = f.validUser(.companyKey, s)
+                        n = oFunctions.validUser(.companyKey, s)
                         If n > 0 Then
                             a("UserKey") = n
                             notifyAry.Add(a)
@@ -198,47 +198,47 @@ Namespace Media
                     Next
                     .setFieldValue("recipients", notifyAry.ToArray())
 
-                    n = f.ValidMediaEstimate(.companyKey, .getFieldValue("MediaEstimateKey"))
+                    n = oFunctions.ValidMediaEstimate(.companyKey, .getFieldValue("MediaEstimateKey"))
                     .setEntityKey("MediaEstimateKey", n)
-                    If n > 0 And u.overrideBlank(.getFieldValue("ProjectKey"), 0) > 0 Then
-                        Dim oEstimateRow As DataRow = f.GetMediaEstimateRow(n)
-                        Dim oProjectRow As DataRow = f.GetProjectRow(CLng(.getFieldValue("ProjectKey")))
-                        .setEntityKey("ClassKey", u.overrideBlank(.getFieldValue("ClassKey"), u.overrideBlank(oEstimateRow("ClassKey"), -1), ""))
-                        If u.overrideBlank(oEstimateRow("OfficeKey"), 0) <> u.overrideBlank(oProjectRow("OfficeKey"), 0) Then .addRowError("The Office on the selected Project does not match the Office on the selected Media Estimate")
-                        If u.overrideBlank(oEstimateRow("GLCompanyKey"), 0) <> u.overrideBlank(oProjectRow("GLCompanyKey"), 0) Then .addRowError("The GL Company of the selected Project does not match the GL Company of the selected Media Estimate")
+                    If n > 0 And oUtils.overrideBlank(.getFieldValue("ProjectKey"), 0) > 0 Then
+                        Dim oEstimateRow As DataRow = oFunctions.GetMediaEstimateRow(n)
+                        Dim oProjectRow As DataRow = oFunctions.GetProjectRow(CLng(.getFieldValue("ProjectKey")))
+                        .setEntityKey("ClassKey", oUtils.overrideBlank(.getFieldValue("ClassKey"), oUtils.overrideBlank(oEstimateRow("ClassKey"), -1), ""))
+                        If oUtils.overrideBlank(oEstimateRow("OfficeKey"), 0) <> oUtils.overrideBlank(oProjectRow("OfficeKey"), 0) Then .addRowError("The Office on the selected Project does not match the Office on the selected Media Estimate")
+                        If oUtils.overrideBlank(oEstimateRow("GLCompanyKey"), 0) <> oUtils.overrideBlank(oProjectRow("GLCompanyKey"), 0) Then .addRowError("The GL Company of the selected Project does not match the GL Company of the selected Media Estimate")
                     End If
                     .setValueOnEveryDetailRow("HeaderGLCompanyKey", .getFieldValue("GLCompanyKey", 0))
                 Else
                     glCompanyKey = .getFieldValue("HeaderGLCompanyKey", 0)
                     If restrictGLCompanies = True And glCompanyKey > 0 Then
-                        .setEntityKey("ItemKey", f.ValidItemRestrict(.companyKey, .getFieldValue("ItemKey"), Framework.ItemType.Component, -1, glCompanyKey, 0, "transactions"))
+                        .setEntityKey("ItemKey", oFunctions.ValidItemRestrict(.companyKey, .getFieldValue("ItemKey"), Framework.ItemType.Component, -1, glCompanyKey, 0, "transactions"))
                     Else
-                        .setEntityKey("ItemKey", f.ValidItem(.companyKey, .getFieldValue("ItemKey"), Framework.ItemType.Component))
+                        .setEntityKey("ItemKey", oFunctions.ValidItem(.companyKey, .getFieldValue("ItemKey"), Framework.ItemType.Component))
                     End If
 
                     If Not .columnExists("ProjectKey") Then
                         n = .getFieldValue("DefaultProjectKey", -1)
                     Else
-                        n = f.ValidProject(.companyKey, .getFieldValue("ProjectKey"), .userKey)
+                        n = oFunctions.ValidProject(.companyKey, .getFieldValue("ProjectKey"), .userKey)
                     End If
                     .setEntityKey("ProjectKey", n)
                     If .columnExists("TaskKey") Then
                         If n < 0 Then
                             .addRowError("You may not specify a Task ID without providing a valid Project Number")
                         ElseIf n > 0 Then
-                            .setEntityKey("TaskKey", f.ValidTask(n, .getFieldValue("TaskKey")))
+                            .setEntityKey("TaskKey", oFunctions.ValidTask(n, .getFieldValue("TaskKey")))
                         End If
                     End If
 
                     .validDate("DetailOrderDate")
                     If restrictGLCompanies = True And glCompanyKey > 0 Then
-                        .setEntityKey("OfficeKey", f.ValidOfficeRestrict(.companyKey, .getFieldValue("OfficeKey"), -1, glCompanyKey, 0, "transactions"))
+                        .setEntityKey("OfficeKey", oFunctions.ValidOfficeRestrict(.companyKey, .getFieldValue("OfficeKey"), -1, glCompanyKey, 0, "transactions"))
                     Else
-                        .setEntityKey("OfficeKey", f.ValidOffice(.companyKey, .getFieldValue("OfficeKey")))
+                        .setEntityKey("OfficeKey", oFunctions.ValidOffice(.companyKey, .getFieldValue("OfficeKey")))
                     End If
-                    .setEntityKey("ClassKey", f.ValidClassID(.companyKey, .getFieldValue("ClassKey")))
-                    .setEntityKey("DepartmentKey", f.ValidDepartment(.companyKey, .getFieldValue("DepartmentKey"), -1))
-                    .setEntityKey("FieldSetKey", f.validPurchaseOrderLineType(.companyKey, .getFieldValue("FieldSetKey"), -2))
+                    .setEntityKey("ClassKey", oFunctions.ValidClassID(.companyKey, .getFieldValue("ClassKey")))
+                    .setEntityKey("DepartmentKey", oFunctions.ValidDepartment(.companyKey, .getFieldValue("DepartmentKey"), -1))
+                    .setEntityKey("FieldSetKey", oFunctions.validPurchaseOrderLineType(.companyKey, .getFieldValue("FieldSetKey"), -2))
                     .validNumber("BillableCost")
                     .validNumber("TotalCost")
                     .validNumber("Markup")
@@ -253,19 +253,19 @@ Namespace Media
         Public Function validateData(ByRef validation As Framework.Validation) As Boolean Implements Framework.IValidation.validateData
 
             With validation
-                Dim row As DataRow = f.GetPreferenceRow(.companyKey)
+                Dim row As DataRow = oFunctions.GetPreferenceRow(.companyKey)
                 If .fieldScope = Framework.Validation.ValidationFieldScope.headerFields Then
                     'first off set PO kind in the header
-                    .setFieldValue("POKind", u.overrideBlank(Modules.Purchasing.POKind.InsertionOrder, 0))
+                    .setFieldValue("POKind", oUtils.overrideBlank(Modules.Purchasing.POKind.InsertionOrder, 0))
                     .required("VendorKey")
-                    If u.overrideBlank(row("IOClientLink"), 0) = 1 Then .required("ProjectKey")
+                    If oUtils.overrideBlank(row("IOClientLink"), 0) = 1 Then .required("ProjectKey")
                     If .s.RequireClasses Then .required("ClassKey")
                     .required("PODate")
 
                     .required("OrderedBy")
                     If .s.RequireGLCompanies Then .required("GLCompanyKey")
                 Else
-                    If u.overrideBlank(row("IOClientLink"), 0) = 1 Then .required("ProjectKey")
+                    If oUtils.overrideBlank(row("IOClientLink"), 0) = 1 Then .required("ProjectKey")
                     If .s.RequireOffices Then .required("OfficeKey")
                     If .s.RequireItems Then .required("ItemKey")
                     .required("DetailOrderDate")

@@ -16,45 +16,45 @@ Partial Public Class Voucher
       projectList = projectList & "," & OverrideBlank(dr("PurchaseOrderKey"), 0, "")
     Next dr
     sql = "select distinct ProjectKey from tPurchaseOrderDetail (nolock) where ProjectKey is not null and PurchaseOrderKey in (" & projectList & ")"
-    d.RemoveParameters()
-    Dim ov As DataView = d.ExecuteDataView(CommandType.Text, sql)
-    If d.Populated Then
+    db.RemoveParameters()
+    Dim ov As DataView = db.ExecuteDataView(CommandType.Text, sql)
+    If db.Populated Then
       For Each av As Object In ov
         projectKey = OverrideBlank(av("ProjectKey"), 0, "")
-        d.RemoveParameters()
-        d.AddParameter("@ProjectKey", projectKey)
-        d.AddParameter("@TranType", 5)
-        d.AddParameter("@BaseRollup", 1)
-        d.AddParameter("@Approved", 1)
-        d.AddParameter("@Unbilled", 1)
-        d.AddParameter("@WriteOff", 1)
-        d.ExecNonQuery(CommandType.StoredProcedure, "sptProjectRollupUpdate")
+        db.RemoveParameters()
+        db.AddParameter("@ProjectKey", projectKey)
+        db.AddParameter("@TranType", 5)
+        db.AddParameter("@BaseRollup", 1)
+        db.AddParameter("@Approved", 1)
+        db.AddParameter("@Unbilled", 1)
+        db.AddParameter("@WriteOff", 1)
+        db.ExecNonQuery(CommandType.StoredProcedure, "sptProjectRollupUpdate")
       Next av
     End If
   End Sub
   Public Function getCompanyMedia(ByVal request As ASObject) As ASObject
     If InitRequest(request) = False Then Return response
     Dim companyMediaKey As Int64 = OverrideBlank(parms("CompanyMediaKey"), 0, "")
-    d.RemoveParameters()
-    d.AddParameter("@CompanyMediaKey", companyMediaKey)
-    dt = d.ExecuteDataTable("sptCompanyMediaGet")
-    If d.Populated Then
+    db.RemoveParameters()
+    db.AddParameter("@CompanyMediaKey", companyMediaKey)
+    dt = db.ExecuteDataTable("sptCompanyMediaGet")
+    If db.Populated Then
       addTable(dt, "companyMedia")
     End If
     Return (setResponse())
   End Function
   Private Function mediaGetOpenOrders(ByVal vendorKey As Int64, ByVal companyMediaKey As Int64, ByVal mediaKind As Integer, ByVal GLCompanyKey As Int64, ByVal currencyID As String, Optional ByVal purchaseOrderNumber As String = "") As DataTable
-    d.RemoveParameters()
-    d.AddParameter("@VendorKey", vendorKey)
-    d.AddParameter("@CompanyMediaKey", companyMediaKey)
-    d.AddParameter("@PurchaseOrderNumber", DBValue(purchaseOrderNumber))
-    d.AddParameter("@ProjectNumber", DBNull.Value)
-    d.AddParameter("@GLCompanyKey", GLCompanyKey)
-    d.AddParameter("@UserKey", userKey)
-    d.AddParameter("@CheckGLCompanyMap", 1)
-    d.AddParameter("@CurrencyID", currencyID)
+    db.RemoveParameters()
+    db.AddParameter("@VendorKey", vendorKey)
+    db.AddParameter("@CompanyMediaKey", companyMediaKey)
+    db.AddParameter("@PurchaseOrderNumber", DBValue(purchaseOrderNumber))
+    db.AddParameter("@ProjectNumber", DBNull.Value)
+    db.AddParameter("@GLCompanyKey", GLCompanyKey)
+    db.AddParameter("@UserKey", userKey)
+    db.AddParameter("@CheckGLCompanyMap", 1)
+    db.AddParameter("@CurrencyID", currencyID)
     If mediaKind = 1 Then
-      dt = d.ExecuteDataTable("sptVoucherDetailGetIOList")
+      dt = db.ExecuteDataTable("sptVoucherDetailGetIOList")
     End If
     Return dt
   End Function
@@ -86,10 +86,10 @@ Partial Public Class Voucher
   Private Function mediaGetVendor(ByVal vendorKey As Int64, ByVal GLCompanyKey As Int64, ByVal currencyID As String,
                                   ByVal purchaseOrderNumber As String, ByVal defaultCurrencyFromVendor As Boolean, ByVal companyMediaKey As Int64, _
                                   ByVal mediaKind As Integer) As ASObject
-    d.RemoveParameters()
-    d.AddParameter("@CompanyKey", vendorKey)
-    dt = d.ExecuteDataTable("sptCompanyGet")
-    If d.Populated Then
+    db.RemoveParameters()
+    db.AddParameter("@CompanyKey", vendorKey)
+    dt = db.ExecuteDataTable("sptCompanyGet")
+    If db.Populated Then
       If (defaultCurrencyFromVendor = True) Then
         currencyID = OverrideBlank(dt.Rows(0).Item("CurrencyID"), "")
       End If
@@ -159,10 +159,10 @@ Public Class po_detailtax_pu
 
 	protected function AvailableDD() as string
 		
-		d.RemoveParameters()
-		d.AddParameter("@CompanyKey",s.CompanyKey)
-		d.AddParameter("@Active",system.DBNull.Value)
-		dv = d.ExecuteDataView("sptSalesTaxGetList")
+		db.RemoveParameters()
+		db.AddParameter("@CompanyKey",s.CompanyKey)
+		db.AddParameter("@Active",system.DBNull.Value)
+		dv = db.ExecuteDataView("sptSalesTaxGetList")
 		dv.RowFilter = "Active = 1 AND SalesTaxKey <> " & mlSalesTaxKey & " AND SalesTaxKey <> " & mlSalesTax2Key
 		
     return DDBuildDropDown(dv, "SalesTaxName", "SalesTaxKey", false)

@@ -85,11 +85,11 @@ Namespace Purchasing
 
 				sProcess = " - error setting header fields"
 
-				oVoucherKey = u.OverrideBlank(aoHeader.Item("VoucherKey"), 0, "")
-				lClassKey = u.OverrideBlank(aoHeader.Item("ClassKey"), 0, "")
-				iPosted = u.OverrideBlank(aoHeader.Item("Posted"), 0, "")
-				bIsImport = u.OverrideBlank(aoHeader.Item("Import"), False, "")
-				iApproved = u.OverrideBlank(aoHeader.Item("Approved"), 0, "")
+				oVoucherKey = oUtil.OverrideBlank(aoHeader.Item("VoucherKey"), 0, "")
+				lClassKey = oUtil.OverrideBlank(aoHeader.Item("ClassKey"), 0, "")
+				iPosted = oUtil.OverrideBlank(aoHeader.Item("Posted"), 0, "")
+				bIsImport = oUtil.OverrideBlank(aoHeader.Item("Import"), False, "")
+				iApproved = oUtil.OverrideBlank(aoHeader.Item("Approved"), 0, "")
 
 				If oVoucherKey > 0 Then
 					bIsNew = True
@@ -104,10 +104,10 @@ Namespace Purchasing
 			' Keep the connection open from here on. The #tax and #labor temp tables are tied to
 			' the SQL Server session, so a closed connection would drop them before the
 			' transaction and stored procedures below run.
-			d.AutoCloseConnection = False
+			oDBFramework.AutoCloseConnection = False
 
 			If updateDataCreateTables() = False Then
-				d.AutoCloseConnection = True
+				oDBFramework.AutoCloseConnection = True
 				setEndTime()
 				Return response
 			End If
@@ -122,7 +122,7 @@ Namespace Purchasing
 			If aTaxesER Is Nothing Then aTaxesER = aDefaultArray
 			If aLabor Is Nothing Then aLabor = aDefaultArray
 
-			d.RemoveParameters(False)
+			oDBFramework.RemoveParameters(False)
 
 			' The Entity value keeps line, order and receipt tax rows apart in the single #tax
 			' table.
@@ -138,7 +138,7 @@ Namespace Purchasing
 					' Parameters are cleared and rebuilt for every row, so a value from the
 					' previous row never carries over.
 					addTaxRowParameters(oRow)
-					d.ExecNonQuery(CommandType.Text, sSQL, True)
+					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting line taxes into #tax table failed", "row", "", "")
 					setEndTime()
@@ -156,7 +156,7 @@ Namespace Purchasing
 				sSQL = sSQL & " , 'update', 0)"
 				Try
 					addTaxRowParameters(oRow)
-					d.ExecNonQuery(CommandType.Text, sSQL, True)
+					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting order taxes into #tax table failed", "row", "", "")
 					setEndTime()
@@ -174,7 +174,7 @@ Namespace Purchasing
 				sSQL = sSQL & " , 'update', 0)"
 				Try
 					addTaxRowParameters(oRow)
-					d.ExecNonQuery(CommandType.Text, sSQL, True)
+					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting order taxes into #tax table failed", "row", "", "")
 					setEndTime()
@@ -192,7 +192,7 @@ Namespace Purchasing
 				sSQL = sSQL & " , 'update', 0)"
 				Try
 					addTaxRowParameters(oRow)
-					d.ExecNonQuery(CommandType.Text, sSQL, True)
+					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting order taxes into #tax table failed", "row", "", "")
 					setEndTime()
@@ -210,7 +210,7 @@ Namespace Purchasing
 				sSQL = sSQL & " , 'update', 0)"
 				Try
 					addTaxRowParameters(oRow)
-					d.ExecNonQuery(CommandType.Text, sSQL, True)
+					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting order taxes into #tax table failed", "row", "", "")
 					setEndTime()
@@ -225,10 +225,10 @@ Namespace Purchasing
 				sSQL = sSQL & " ) "
 				Try
 					' Cleared per row for the same reason as the tax rows.
-					d.RemoveParameters(False)
+					oDBFramework.RemoveParameters(False)
 					d.AddParameter("@TimeKey", u.OverrideBlank(oRow("TimeKey"), ""), Nothing, Nothing)
 					d.AddParameter("@CostRate", u.OverrideBlank(oRow("CostRate"), 0.0, "", 4), Nothing, Nothing)
-					d.ExecNonQuery(CommandType.Text, sSQL, True)
+					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting time entry into #labor table failed", "row", "", "")
 					setEndTime()
@@ -241,12 +241,12 @@ Namespace Purchasing
 				sSQL = "select distinct vd.ProjectKey from tVoucherDetail vd (nolock) "
 				sSQL &= " inner join tVoucher v (nolock) on vd.VoucherKey = v.VoucherKey "
 				sSQL &= " where v.VoucherKey = " & oVoucherKey
-				d.RemoveParameters(False)
-				Dim dv As DataView = d.ExecuteDataView(CommandType.Text, sSQL)
+				oDBFramework.RemoveParameters(False)
+				Dim dv As DataView = oDBFramework.ExecuteDataView(CommandType.Text, sSQL)
 				Dim lProjectKey As Int64
-				If d.Populated Then
+				If oDBFramework.Populated Then
 					For i As Integer = 0 To dv.Count - 1
-						lProjectKey = u.OverrideNull(dv.Item(i).Item("ProjectKey"), 0)
+						lProjectKey = oUtil.OverrideNull(dv.Item(i).Item("ProjectKey"), 0)
 						' Add into hashtable 
 						If Not htProjectKeys.ContainsKey(lProjectKey) Then
 							htProjectKeys.Add(lProjectKey, lProjectKey)
@@ -256,7 +256,7 @@ Namespace Purchasing
 			End If
 
 
-			d.BeginTransaction()
+			oDBFramework.BeginTransaction()
 
 			Try
 				' This credit check runs only for an existing invoice and before the header is
@@ -264,13 +264,13 @@ Namespace Purchasing
 				If oVoucherKey > 0 Then
 					sProcess = " - error checking credits"
 
-					d.RemoveParameters(False)
-					d.AddParameter("@CompanyKey", companyKey, Nothing, Nothing)
-					d.AddParameter("@Entity", "VOUCHER", Nothing, Nothing)
-					d.AddParameter("@EntityKey", oVoucherKey, Nothing, Nothing)
-					d.AddParameter("@UserKey", userKey, Nothing, Nothing)
+					oDBFramework.RemoveParameters(False)
+					oDBFramework.AddParameter("@CompanyKey", companyKey, Nothing, Nothing)
+					oDBFramework.AddParameter("@Entity", "VOUCHER", Nothing, Nothing)
+					oDBFramework.AddParameter("@EntityKey", oVoucherKey, Nothing, Nothing)
+					oDBFramework.AddParameter("@UserKey", userKey, Nothing, Nothing)
 					d.AddParameter("@NewExchangeRate", SqlDbType.Decimal, 16, u.OverrideBlank(aoHeader.Item("ExchangeRate"), 1.0, "", 6), 24, 7)
-					d.ExecNonQuery("spGLPostCreditLogWarning")
+					oDBFramework.ExecNonQuery("spGLPostCreditLogWarning")
 
 				End If
 
@@ -282,8 +282,8 @@ Namespace Purchasing
 				If oVoucherKey > 0 Then
 
 					mlVoucherKey = oVoucherKey
-					mcVoucherTotal = u.OverrideBlank(aoHeader.Item("VoucherTotal"), 0.0, "", 2)
-					msCurrencyID = u.OverrideBlank(aoHeader.Item("CurrencyID"), "")
+					mcVoucherTotal = oUtil.OverrideBlank(aoHeader.Item("VoucherTotal"), 0.0, "", 2)
+					msCurrencyID = oUtil.OverrideBlank(aoHeader.Item("CurrencyID"), "")
 
 					If errorsExist = False Then
 						sProcess = " - error saving lines"
@@ -359,8 +359,8 @@ Namespace Purchasing
 						If errorsExist = False Then
 							sProcess = " - error saving labor"
 
-							d.RemoveParameters(False)
-							d.AddParameter("@VoucherKey", oVoucherKey, Nothing, Nothing)
+							oDBFramework.RemoveParameters(False)
+							oDBFramework.AddParameter("@VoucherKey", oVoucherKey, Nothing, Nothing)
 							' aoLaborLine must be present. Each blank labour field is sent as 0.
 							d.AddParameter("@TotalCost", SqlDbType.Money, 16, u.DBValue(u.OverrideBlank(aoLaborLine.Item("TotalCost"), 0.0, "", 2)), Nothing, Nothing)
 							d.AddParameter("@ExpenseAccountKey", SqlDbType.Int, 16, u.DBValue(u.OverrideBlank(aoLaborLine.Item("ExpenseAccountKey"), 0, "")), Nothing, Nothing)
@@ -373,7 +373,7 @@ Namespace Purchasing
 							d.AddParameter("@SalesTaxAmount", SqlDbType.Money, 16, u.DBValue(u.OverrideBlank(aoLaborLine.Item("SalesTaxAmount"), 0.0, "", 2)), Nothing, Nothing)
 							d.AddParameter("@SalesTax1Amount", SqlDbType.Money, 16, u.DBValue(u.OverrideBlank(aoLaborLine.Item("SalesTax1Amount"), 0.0, "", 2)), Nothing, Nothing)
 							d.AddParameter("@SalesTax2Amount", SqlDbType.Money, 16, u.DBValue(u.OverrideBlank(aoLaborLine.Item("SalesTax2Amount"), 0.0, "", 2)), Nothing, Nothing)
-							d.ExecNonQuery("sptVoucherUpdateTimes")
+							oDBFramework.ExecNonQuery("sptVoucherUpdateTimes")
 
 						End If
 
@@ -382,9 +382,9 @@ Namespace Purchasing
 						If errorsExist = False Then
 							sProcess = " - error saving taxes"
 
-							d.RemoveParameters(False)
-							d.AddParameter("@VoucherKey", oVoucherKey, Nothing, Nothing)
-							d.ExecNonQuery("sptVoucherDetailTaxInsertMultiple")
+							oDBFramework.RemoveParameters(False)
+							oDBFramework.AddParameter("@VoucherKey", oVoucherKey, Nothing, Nothing)
+							oDBFramework.ExecNonQuery("sptVoucherDetailTaxInsertMultiple")
 						End If
 
 					Else
@@ -392,16 +392,16 @@ Namespace Purchasing
 						If Me.errorsExist = False Then
 							sProcess = " - error saving taxes."
 
-							d.RemoveParameters(False)
-							d.AddParameter("@VoucherKey", oVoucherKey, Nothing, Nothing)
-							d.ExecNonQuery("sptVoucherDetailTaxInsertMultiple")
+							oDBFramework.RemoveParameters(False)
+							oDBFramework.AddParameter("@VoucherKey", oVoucherKey, Nothing, Nothing)
+							oDBFramework.ExecNonQuery("sptVoucherDetailTaxInsertMultiple")
 
 							' A non-zero Posted flag approves and then posts. Approved = 1 is
 							' checked only when the invoice is not being posted.
 							If iPosted <> 0 Then
 								approve(oVoucherKey)
 								Dim sVendorID As String = CStr(f.GetCompanyRow(u.OverrideBlank(aoHeader.Item("VendorKey"), 0, ""))("VendorID"))
-								post(oVoucherKey, u.OverrideBlank(aoHeader.Item("InvoiceNumber")), u.OverrideBlank(aoHeader.Item("GLCompanyKey"), 0, ""), "")
+								post(oVoucherKey, oUtil.OverrideBlank(aoHeader.Item("InvoiceNumber")), oUtil.OverrideBlank(aoHeader.Item("GLCompanyKey"), 0, ""), "")
 							ElseIf iApproved = 1 Then
 								approve(oVoucherKey)
 							End If
@@ -416,14 +416,14 @@ Namespace Purchasing
 				' credits, labour, taxes and any approve or post. Any error recorded along the way
 				' discards all of it and returns key 0.
 				If errorsExist = False Then
-					d.CommitTransaction()
+					oDBFramework.CommitTransaction()
 				Else
-					d.RollbackTransaction()
+					oDBFramework.RollbackTransaction()
 					oVoucherKey = 0
 				End If
 
 			Catch ex As Exception
-				d.RollbackTransaction()
+				oDBFramework.RollbackTransaction()
 				' bIsNew is True only when the request carried a key above zero. Otherwise the key
 				' is reset to 0, so no key from the rolled-back save reaches the client.
 				If bIsNew = False Then
@@ -433,7 +433,7 @@ Namespace Purchasing
 			End Try
 
 			' Restored on both the commit and rollback paths once the transaction is finished.
-			d.AutoCloseConnection = True
+			oDBFramework.AutoCloseConnection = True
 
 			' The project rollup runs after commit, outside the transaction, and only when the
 			' save had no errors.
@@ -448,7 +448,7 @@ Namespace Purchasing
 		End Function
 
 		Private Sub addTaxRowParameters(ByVal oRow As Object)
-			d.RemoveParameters(False)
+			oDBFramework.RemoveParameters(False)
 			d.AddParameter("@OldKey", u.OverrideBlank(oRow("VoucherDetailKey"), 0, ""), Nothing, Nothing)
 			d.AddParameter("@NewKey", u.OverrideBlank(oRow("VoucherDetailKey"), 0, ""), Nothing, Nothing)
 			d.AddParameter("@SalesTaxKey", u.OverrideBlank(oRow("SalesTaxKey"), 0, ""), Nothing, Nothing)

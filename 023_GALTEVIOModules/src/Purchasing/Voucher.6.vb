@@ -56,17 +56,17 @@ Namespace Purchasing
 			Dim copyVoucherKey As Long = OverrideBlank(Me.parms("voucher")("VoucherKey"), 0L, "")
 			' dba is shared across calls, so parameters left from an earlier call are cleared
 			' first.
-			d.RemoveParameters(False)
-			d.AddParameter("@CopyVoucherKey", SqlDbType.Int, 16, copyVoucherKey, 0, 0)
+			dba.RemoveParameters(False)
+			dba.AddParameter("@CopyVoucherKey", SqlDbType.Int, 16, copyVoucherKey, 0, 0)
 			d.AddParameter("@InvoiceNumber", SqlDbType.VarChar, 100, u.DBValue(OverrideBlank(Me.parms("voucher")("NewInvoiceNumber"))), 0, 0)
-			d.AddParameter("@CreatedByKey", Me.userKey, 0, 0)
-			d.AddIdentity("@oIdentity")
-			d.ExecNonQuery("sptVoucherCopy")
-			If d.ErrorCount = 0 Then
+			dba.AddParameter("@CreatedByKey", Me.userKey, 0, 0)
+			dba.AddIdentity("@oIdentity")
+			dba.ExecNonQuery("sptVoucherCopy")
+			If dba.ErrorCount = 0 Then
 				' A negative return value is a refusal code from sptVoucherCopy. Unlisted codes
 				' are shown with their number.
-				If d.ReturnValue < 0 Then
-					Select Case d.ReturnValue
+				If dba.ReturnValue < 0 Then
+					Select Case dba.ReturnValue
 						Case -29
 							Me.appendError("Can not copy a vendor invoice because at least one of the lines are a labor line", "row", "", "")
 						Case -28
@@ -84,11 +84,11 @@ Namespace Purchasing
 						Case -10
 							Me.appendError("The Project Status on the project does not allow expenses to be added", "row", "", "")
 						Case Else
-							Me.appendError("There was a problem copying the vendor invoice (" & d.ReturnValue & ")", "row", "", "")
+							Me.appendError("There was a problem copying the vendor invoice (" & dba.ReturnValue & ")", "row", "", "")
 					End Select
 				Else
 					' The new key is read only when the copy succeeded.
-					Me.data("NewVoucherKey") = d.GetIdentity("@oIdentity")
+					Me.data("NewVoucherKey") = dba.GetIdentity("@oIdentity")
 				End If
 			End If
 
@@ -133,11 +133,11 @@ Namespace Purchasing
 			Dim voucherTotal As Double = 0
 			Dim objectName As String = ""
 
-			d.RemoveParameters(False)
-			d.AddParameter("@VoucherKey", voucherKey, 0, 0)
+			dba.RemoveParameters(False)
+			dba.AddParameter("@VoucherKey", voucherKey, 0, 0)
 			' Number, total and vendor are read before deleting because the log entry needs them
 			' afterwards.
-			dr = d.ExecuteDataRow("sptVoucherGet")
+			dr = dba.ExecuteDataRow("sptVoucherGet")
 
 			' A missing invoice deletes nothing and appends no error.
 			If dr Is Nothing Then
@@ -147,12 +147,12 @@ Namespace Purchasing
 				voucherTotal = OverrideNull(dr("VoucherTotal"), 0, 2)
 				vendorID = OverrideNull(dr("VendorID"))
 
-				d.RemoveParameters(False)
-				d.AddParameter("@VoucherKey", voucherKey, 0, 0)
-				d.ExecNonQuery("sptVoucherDelete")
+				dba.RemoveParameters(False)
+				dba.AddParameter("@VoucherKey", voucherKey, 0, 0)
+				dba.ExecNonQuery("sptVoucherDelete")
 				' Negative codes other than -1, -2 and -3 append no error and write no log entry.
-				If d.ReturnValue < 0 Then
-					Select Case d.ReturnValue
+				If dba.ReturnValue < 0 Then
+					Select Case dba.ReturnValue
 						Case -1
 							Me.appendError("This Vendor Invoice can not be deleted because it has been posted", "row", "", "")
 						Case -2
@@ -180,12 +180,12 @@ Namespace Purchasing
 			Dim attachmentKey As Long
 
 			Dim functions As GALTEVIO.Framework.Functions = New GALTEVIO.Framework.Functions()
-			d.RemoveParameters(False)
-			d.AddParameter("@VoucherKey", voucherKey, 0, 0)
-			attachmentDV = d.ExecuteDataView("sptVoucherGetAttachments")
+			dba.RemoveParameters(False)
+			dba.AddParameter("@VoucherKey", voucherKey, 0, 0)
+			attachmentDV = dba.ExecuteDataView("sptVoucherGetAttachments")
 
 			' No rows returned means no attachments are deleted.
-			If d.Populated Then
+			If dba.Populated Then
 				For Each dataRowView As Object In attachmentDV
 					attachmentKey = OverrideNull(dataRowView("AttachmentKey"), 0L)
 					functions.DeleteAttachment(attachmentKey, Me.companyKey, Me.userKey)
@@ -201,20 +201,20 @@ Namespace Purchasing
 
 			Dim voucherDetailKey As Long = OverrideBlank(item("VoucherDetailKey"), 0L, "")
 			Try
-				d.RemoveParameters(False)
-				d.AddParameter("@VoucherDetailKey", voucherDetailKey, 0, 0)
-				d.ExecNonQuery("sptVoucherDetailDelete")
+				dba.RemoveParameters(False)
+				dba.AddParameter("@VoucherDetailKey", voucherDetailKey, 0, 0)
+				dba.ExecNonQuery("sptVoucherDetailDelete")
 				' The attachment lookup below still runs when the line delete is refused.
-				If d.ReturnValue < 0 Then
-					Dim retValue As Long = d.ReturnValue
+				If dba.ReturnValue < 0 Then
+					Dim retValue As Long = dba.ReturnValue
 					Me.appendError("This detail line could not be deleted", "row", "", "")
 				End If
 				Dim attachmentSQL As String = "SELECT AttachmentKey FROM tAttachment (NOLOCK) WHERE AssociatedEntity = 'tVoucherDetail' AND EntityKey = " & voucherDetailKey
 				Dim attachmentDV As DataView
-				d.RemoveParameters(False)
+				dba.RemoveParameters(False)
 
-				attachmentDV = d.ExecuteDataView(CommandType.Text, attachmentSQL)
-				If d.Populated Then
+				attachmentDV = dba.ExecuteDataView(CommandType.Text, attachmentSQL)
+				If dba.Populated Then
 					Dim functions As GALTEVIO.Framework.Functions = New GALTEVIO.Framework.Functions()
 					Dim attachmentKey As Long
 					For Each dataRowView As Object In attachmentDV

@@ -159,9 +159,9 @@ Public Class WebDAV
   Private Sub getUser()
     Dim dr As DataRow
 
-    d.RemoveParameters(False)
-    d.AddParameter("@UserID", OverrideBlank(parms("userID")), 0, 0)
-    dr = d.ExecuteDataRow("sptUserGetByID")
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@UserID", OverrideBlank(parms("userID")), 0, 0)
+    dr = oCN.ExecuteDataRow("sptUserGetByID")
     If Not dr Is Nothing Then
       oResponse("auth") = OverrideNull(dr("Password"))
       oResponse("authcode") = OverrideNull(dr("UserKey"), 0)
@@ -171,31 +171,31 @@ Public Class WebDAV
   End Sub
 
   Private Sub logRequest()
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", companyKey, 0, 0)
-    d.AddParameter("@UserKey", userKey, 0, 0)
-    d.AddParameter("@Method", OverrideBlank(parms("method")), 0, 0)
-    d.AddParameter("@URL", OverrideBlank(parms("url")), 0, 0)
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@CompanyKey", companyKey, 0, 0)
+    oCN.AddParameter("@UserKey", userKey, 0, 0)
+    oCN.AddParameter("@Method", OverrideBlank(parms("method")), 0, 0)
+    oCN.AddParameter("@URL", OverrideBlank(parms("url")), 0, 0)
 
-    d.AddParameter("@WebDavLogKey", SqlDbType.UniqueIdentifier, ParameterDirection.Output)
+    oCN.AddParameter("@WebDavLogKey", SqlDbType.UniqueIdentifier, ParameterDirection.Output)
 
-    d.ExecNonQuery("sptWebDavLogInsert")
-    oResponse("logKey") = OverrideBlank(d.GetParameterValue("@WebDavLogKey"))
+    oCN.ExecNonQuery("sptWebDavLogInsert")
+    oResponse("logKey") = OverrideBlank(oCN.GetParameterValue("@WebDavLogKey"))
   End Sub
 
   Private Sub logUser()
-    d.RemoveParameters(False)
+    oCN.RemoveParameters(False)
     d.AddParameter("@WebDavLogKey", SqlDbType.UniqueIdentifier, u.cGUID(OverrideBlank(parms("logKey"))))
-    d.AddParameter("@CompanyKey", companyKey, 0, 0)
-    d.AddParameter("@UserKey", userKey, 0, 0)
-    d.ExecNonQuery("sptWebDavLogUpdateUser")
+    oCN.AddParameter("@CompanyKey", companyKey, 0, 0)
+    oCN.AddParameter("@UserKey", userKey, 0, 0)
+    oCN.ExecNonQuery("sptWebDavLogUpdateUser")
   End Sub
 
   Private Sub logResponse()
-    d.RemoveParameters(False)
+    oCN.RemoveParameters(False)
     d.AddParameter("@WebDavLogKey", SqlDbType.UniqueIdentifier, u.cGUID(OverrideBlank(parms("logKey"))))
-    d.AddParameter("@ResponseCode", DBValue(OverrideBlank(parms("responseCode"), 0, ""), 0), 0, 0)
-    d.ExecNonQuery("sptWebDavLogUpdateResponse")
+    oCN.AddParameter("@ResponseCode", DBValue(OverrideBlank(parms("responseCode"), 0, ""), 0), 0, 0)
+    oCN.ExecNonQuery("sptWebDavLogUpdateResponse")
   End Sub
 
   Public Function getSecurity( _
@@ -205,12 +205,12 @@ Public Class WebDAV
     Optional ByVal nullPath As Boolean = False _
   ) As DataTable Implements GALTEVIO.Framework.IWebDavService.getSecurity
 
-    d.RemoveParameters(False)
-    d.AddParameter("@UserKey", userKey, 0, 0)
-    d.AddParameter("@ProjectNumber", projectNumber, 0, 0)
-    d.AddParameter("@Path", IIf(nullPath, DBNull.Value, path), 0, 0)
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@UserKey", userKey, 0, 0)
+    oCN.AddParameter("@ProjectNumber", projectNumber, 0, 0)
+    oCN.AddParameter("@Path", IIf(nullPath, DBNull.Value, path), 0, 0)
 
-    Return d.ExecuteDataTable("sptWebDavSecurityGet")
+    Return oCN.ExecuteDataTable("sptWebDavSecurityGet")
 
   End Function
 
@@ -220,24 +220,24 @@ Public Class WebDAV
 
   Public Sub updateSecurityPath() Implements GALTEVIO.Framework.IWebDavService.updateSecurityPath
 
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", companyKey, 0, 0)
-    d.AddParameter("@ProjectNumber", OverrideBlank(parms("projectNumber")), 0, 0)
-    d.AddParameter("@OriginalPath", OverrideBlank(parms("originalPath")), 0, 0)
-    d.AddParameter("@NewPath", OverrideBlank(parms("newPath")), 0, 0)
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@CompanyKey", companyKey, 0, 0)
+    oCN.AddParameter("@ProjectNumber", OverrideBlank(parms("projectNumber")), 0, 0)
+    oCN.AddParameter("@OriginalPath", OverrideBlank(parms("originalPath")), 0, 0)
+    oCN.AddParameter("@NewPath", OverrideBlank(parms("newPath")), 0, 0)
     d.AddParameter("@IsCopy", u.DBBoolValue(OverrideBlank(parms("isCopy"), False, "")), 0, 0)
-    d.ExecNonQuery("sptWebDavSecurityUpdatePath")
+    oCN.ExecNonQuery("sptWebDavSecurityUpdatePath")
   End Sub
 
   Public Sub deleteSecurityPath() Implements GALTEVIO.Framework.IWebDavService.deleteSecurityPath
 
     u.logDebug("deleteSecurityLine: companyKey=" & companyKey.ToString & ", projectNumber = " & OverrideBlank(parms("projectNumber")) & ", path = " & OverrideBlank(parms("path")))
 
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", companyKey, 0, 0)
-    d.AddParameter("@ProjectNumber", OverrideBlank(parms("projectNumber")), 0, 0)
-    d.AddParameter("@Path", OverrideBlank(parms("path")), 0, 0)
-    d.ExecNonQuery("sptWebDavSecurityDeletePath")
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@CompanyKey", companyKey, 0, 0)
+    oCN.AddParameter("@ProjectNumber", OverrideBlank(parms("projectNumber")), 0, 0)
+    oCN.AddParameter("@Path", OverrideBlank(parms("path")), 0, 0)
+    oCN.ExecNonQuery("sptWebDavSecurityDeletePath")
 
   End Sub
 
@@ -246,17 +246,17 @@ Public Class WebDAV
 
     serverOptions = f.GetWebDAVServerOptions(companyKey, 0)
 
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", companyKey, 0, 0)
-    d.AddParameter("@AssociatedEntity", OverrideBlank(parms("entity")), 0, 0)
-    d.AddParameter("@EntityKey", OverrideBlank(parms("entityKey")), 0, 0)
-    d.AddParameter("@AddedBy", userKey, 0, 0)
-    d.AddParameter("@FileName", OverrideBlank(parms("fileName")), 0, 0)
-    d.AddParameter("@Comments", DBNull.Value, 0, 0)
-    d.AddParameter("@Path", OverrideBlank(parms("path")), 0, 0)
-    d.AddParameter("@Size", OverrideBlank(parms("size"), 0, ""), 0, 0)
-    d.AddParameter("@SafeFileName", serverOptions.useSafeFileName, 0, 0)
-    d.ExecNonQuery("sptAttachmentInsertWebDav")
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@CompanyKey", companyKey, 0, 0)
+    oCN.AddParameter("@AssociatedEntity", OverrideBlank(parms("entity")), 0, 0)
+    oCN.AddParameter("@EntityKey", OverrideBlank(parms("entityKey")), 0, 0)
+    oCN.AddParameter("@AddedBy", userKey, 0, 0)
+    oCN.AddParameter("@FileName", OverrideBlank(parms("fileName")), 0, 0)
+    oCN.AddParameter("@Comments", DBNull.Value, 0, 0)
+    oCN.AddParameter("@Path", OverrideBlank(parms("path")), 0, 0)
+    oCN.AddParameter("@Size", OverrideBlank(parms("size"), 0, ""), 0, 0)
+    oCN.AddParameter("@SafeFileName", serverOptions.useSafeFileName, 0, 0)
+    oCN.ExecNonQuery("sptAttachmentInsertWebDav")
 
   End Sub
 
@@ -270,8 +270,8 @@ Public Class WebDAV
 
   Private Sub getConversionCompanies()
 
-    d.RemoveParameters(False)
-    addTable(d.ExecuteDataTable(CommandType.Text, "SELECT c.CompanyKey FROM tCompany c (nolock) LEFT JOIN tPreference p (nolock) ON c.CompanyKey = p.CompanyKey WHERE c.Active = 1 AND ISNULL(c.Locked, 0) = 0 AND c.OwnerCompanyKey IS NULL AND ISNULL(p.UsingWebDav, 0) = " & OverrideBlank(parms("usingWebDav"), 0, "").ToString), "table", "", True)
+    oCN.RemoveParameters(False)
+    addTable(oCN.ExecuteDataTable(CommandType.Text, "SELECT c.CompanyKey FROM tCompany c (nolock) LEFT JOIN tPreference p (nolock) ON c.CompanyKey = p.CompanyKey WHERE c.Active = 1 AND ISNULL(c.Locked, 0) = 0 AND c.OwnerCompanyKey IS NULL AND ISNULL(p.UsingWebDav, 0) = " & OverrideBlank(parms("usingWebDav"), 0, "").ToString), "table", "", True)
 
   End Sub
 
@@ -289,8 +289,8 @@ Public Class WebDAV
       SQL &= " = " & activateCompanyKey
     End If
 
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, SQL, True)
+    oCN.RemoveParameters(False)
+    oCN.ExecNonQuery(CommandType.Text, SQL, True)
 
   End Sub
 
@@ -298,9 +298,9 @@ Public Class WebDAV
 
     Dim ds As DataSet
 
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", companyKey, 0, 0)
-    ds = d.ExecuteDataset("sptWebDavGetConversionData")
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@CompanyKey", companyKey, 0, 0)
+    ds = oCN.ExecuteDataset("sptWebDavGetConversionData")
     If Not ds Is Nothing Then
       addTable(ds.Tables(0), "folders", "", True)
       addTable(ds.Tables(1), "security", "", True)
@@ -311,23 +311,23 @@ Public Class WebDAV
 
   Private Sub updateLinks()
 
-    d.RemoveParameters(False)
-    d.ExecNonQuery("sptLinkUpdateWebDavLinks")
+    oCN.RemoveParameters(False)
+    oCN.ExecNonQuery("sptLinkUpdateWebDavLinks")
 
   End Sub
 
   Private Sub finalizeConversion()
 
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", OverrideBlank(parms("companyKey"), 0, ""), 0, 0)
-    d.ExecNonQuery("sptWebDavFinalizeConversion")
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@CompanyKey", OverrideBlank(parms("companyKey"), 0, ""), 0, 0)
+    oCN.ExecNonQuery("sptWebDavFinalizeConversion")
 
   End Sub
 
   Private Sub updateFolderPath()
 
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, "UPDATE tDAFolder SET WebDavPath = " & SQLValue(OverrideBlank(parms("webDAVPath")), False) & ", WebDavRelativePath = " & SQLValue(OverrideBlank(parms("webDAVRelativePath")), False) & " WHERE FolderKey = " & OverrideBlank(parms("folderKey"), 0, ""), True)
+    oCN.RemoveParameters(False)
+    oCN.ExecNonQuery(CommandType.Text, "UPDATE tDAFolder SET WebDavPath = " & SQLValue(OverrideBlank(parms("webDAVPath")), False) & ", WebDavRelativePath = " & SQLValue(OverrideBlank(parms("webDAVRelativePath")), False) & " WHERE FolderKey = " & OverrideBlank(parms("folderKey"), 0, ""), True)
 
   End Sub
 
@@ -342,7 +342,7 @@ Public Class WebDAV
     If dt.Rows.Count = 0 Then attExists = False
 
     SQL = "UPDATE tAttachment SET Size = " & OverrideBlank(parms("size"), 0, "") & ", DateAdded = '" & u.getSQLDate(CDate(parms("dateAdded")), False) & "' WHERE CompanyKey = " & companyKey & " AND UPPER(Path) = '" & OverrideBlank(parms("path")).ToUpper.Replace("'", "''") & "'"
-    d.RemoveParameters(False)
+    oCN.RemoveParameters(False)
     d.ExecNonQuery(CommandType.Text, SQL, True)
 
     oResponse("attExists") = attExists
@@ -350,55 +350,55 @@ Public Class WebDAV
   End Sub
 
   Private Sub getAttList()
-    d.RemoveParameters(False)
-    addTable(d.ExecuteDataTable(CommandType.Text, "SELECT AttachmentKey, FileName, Path FROM tAttachment (nolock) WHERE CompanyKey = " & companyKey.ToString), "table", "", True)
+    oCN.RemoveParameters(False)
+    addTable(oCN.ExecuteDataTable(CommandType.Text, "SELECT AttachmentKey, FileName, Path FROM tAttachment (nolock) WHERE CompanyKey = " & companyKey.ToString), "table", "", True)
 
   End Sub
 
   Private Sub updateAttachmentFileName()
 
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, "UPDATE tAttachment SET FileName = '" & SQLValue(OverrideBlank(parms("fileName")), False) & "' WHERE AttachmentKey = " & OverrideBlank(parms("attachmentKey"), 0, ""), True)
+    oCN.RemoveParameters(False)
+    oCN.ExecNonQuery(CommandType.Text, "UPDATE tAttachment SET FileName = '" & SQLValue(OverrideBlank(parms("fileName")), False) & "' WHERE AttachmentKey = " & OverrideBlank(parms("attachmentKey"), 0, ""), True)
 
   End Sub
 
   Private Sub getProjects()
-    d.RemoveParameters(False)
-    addTable(d.ExecuteDataTable(CommandType.Text, "SELECT ProjectNumber, ProjectName FROM tProject (nolock) WHERE CompanyKey = " & companyKey.ToString), "table", "", True)
+    oCN.RemoveParameters(False)
+    addTable(oCN.ExecuteDataTable(CommandType.Text, "SELECT ProjectNumber, ProjectName FROM tProject (nolock) WHERE CompanyKey = " & companyKey.ToString), "table", "", True)
   End Sub
 
   Private Sub updateSecurityFromConversion()
     Dim wes As Long
 
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", companyKey, 0, 0)
-    d.AddParameter("@ProjectKey", OverrideBlank(parms("projectKey")), 0, 0)
-    d.AddParameter("@Entity", OverrideBlank(parms("entity")), 0, 0)
-    d.AddParameter("@EntityKey", OverrideBlank(parms("entityKey"), 0, ""), 0, 0)
-    d.AddParameter("@Path", OverrideBlank(parms("path")), 0, 0)
-    d.AddParameter("@AddFolder", OverrideBlank(parms("addFolder"), 0, ""), 0, 0)
-    d.AddParameter("@DeleteFolder", OverrideBlank(parms("deleteFolder"), 0, ""), 0, 0)
-    d.AddParameter("@RenameMoveFolder", OverrideBlank(parms("renameMoveFolder"), 0, ""), 0, 0)
-    d.AddParameter("@ViewFolder", OverrideBlank(parms("viewFolder"), 0, ""), 0, 0)
-    d.AddParameter("@ModifyFolderSecurity", 0, 0, 0)
-    d.AddParameter("@AddFile", OverrideBlank(parms("addFile"), 0, ""), 0, 0)
-    d.AddParameter("@UpdateFile", OverrideBlank(parms("updateFile"), 0, ""), 0, 0)
-    d.AddParameter("@DeleteFile", OverrideBlank(parms("deleteFile"), 0, ""), 0, 0)
-    d.AddParameter("@RenameMoveFile", OverrideBlank(parms("renameMoveFile"), 0, ""), 0, 0)
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@CompanyKey", companyKey, 0, 0)
+    oCN.AddParameter("@ProjectKey", OverrideBlank(parms("projectKey")), 0, 0)
+    oCN.AddParameter("@Entity", OverrideBlank(parms("entity")), 0, 0)
+    oCN.AddParameter("@EntityKey", OverrideBlank(parms("entityKey"), 0, ""), 0, 0)
+    oCN.AddParameter("@Path", OverrideBlank(parms("path")), 0, 0)
+    oCN.AddParameter("@AddFolder", OverrideBlank(parms("addFolder"), 0, ""), 0, 0)
+    oCN.AddParameter("@DeleteFolder", OverrideBlank(parms("deleteFolder"), 0, ""), 0, 0)
+    oCN.AddParameter("@RenameMoveFolder", OverrideBlank(parms("renameMoveFolder"), 0, ""), 0, 0)
+    oCN.AddParameter("@ViewFolder", OverrideBlank(parms("viewFolder"), 0, ""), 0, 0)
+    oCN.AddParameter("@ModifyFolderSecurity", 0, 0, 0)
+    oCN.AddParameter("@AddFile", OverrideBlank(parms("addFile"), 0, ""), 0, 0)
+    oCN.AddParameter("@UpdateFile", OverrideBlank(parms("updateFile"), 0, ""), 0, 0)
+    oCN.AddParameter("@DeleteFile", OverrideBlank(parms("deleteFile"), 0, ""), 0, 0)
+    oCN.AddParameter("@RenameMoveFile", OverrideBlank(parms("renameMoveFile"), 0, ""), 0, 0)
 
-    d.ExecNonQuery("sptWebDavSecurityUpdate")
-    wes = d.ReturnValue
+    oCN.ExecNonQuery("sptWebDavSecurityUpdate")
+    wes = oCN.ReturnValue
 
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, "UPDATE tDAFolderRight SET WebDavSecurityKey = " & wes.ToString & " WHERE FolderKey = " & OverrideBlank(parms("folderKey"), 0, "").ToString & " AND Entity = '" & OverrideBlank(parms("oldEntity")).Replace("'", "''") & "' AND EntityKey = " & OverrideBlank(parms("entityKey"), 0, "").ToString, True)
+    oCN.RemoveParameters(False)
+    oCN.ExecNonQuery(CommandType.Text, "UPDATE tDAFolderRight SET WebDavSecurityKey = " & wes.ToString & " WHERE FolderKey = " & OverrideBlank(parms("folderKey"), 0, "").ToString & " AND Entity = '" & OverrideBlank(parms("oldEntity")).Replace("'", "''") & "' AND EntityKey = " & OverrideBlank(parms("entityKey"), 0, "").ToString, True)
 
   End Sub
 
   Private Sub initSecurityFromConversion()
 
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", IIf(OverrideBlank(parms("allCompanies"), False, ""), -1, companyKey), 0, 0)
-    d.ExecNonQuery("sptWebDavSecurityInitDefault")
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@CompanyKey", IIf(OverrideBlank(parms("allCompanies"), False, ""), -1, companyKey), 0, 0)
+    oCN.ExecNonQuery("sptWebDavSecurityInitDefault")
 
   End Sub
 
@@ -417,8 +417,8 @@ Public Class WebDAV
       SQL &= " WebDavConversionLog = " & SQLValue(conversionLog, False)
     End If
 
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, SQL & " WHERE FileKey = " & OverrideBlank(parms("fileKey"), 0, "").ToString, True)
+    oCN.RemoveParameters(False)
+    oCN.ExecNonQuery(CommandType.Text, SQL & " WHERE FileKey = " & OverrideBlank(parms("fileKey"), 0, "").ToString, True)
 
   End Sub
 
@@ -437,30 +437,30 @@ Public Class WebDAV
       SQL &= " WebDavConversionLog = " & SQLValue(conversionLog, False)
     End If
 
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, SQL & " WHERE AttachmentKey = " & OverrideBlank(parms("attachmentKey"), 0, "").ToString, True)
+    oCN.RemoveParameters(False)
+    oCN.ExecNonQuery(CommandType.Text, SQL & " WHERE AttachmentKey = " & OverrideBlank(parms("attachmentKey"), 0, "").ToString, True)
 
   End Sub
 
   Private Sub setProjectArchive()
 
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, "UPDATE tProject SET FilesArchived = 1 WHERE ProjectKey = " & OverrideBlank(parms("projectKey"), 0, "").ToString, True)
+    oCN.RemoveParameters(False)
+    oCN.ExecNonQuery(CommandType.Text, "UPDATE tProject SET FilesArchived = 1 WHERE ProjectKey = " & OverrideBlank(parms("projectKey"), 0, "").ToString, True)
 
   End Sub
 
   Private Sub getSafeClientNames()
-    d.RemoveParameters(False)
-    d.AddParameter("@OwnerCompanyKey", OverrideBlank(parms("ownerCompanyKey"), 0, ""), 0, 0)
-    d.AddParameter("@ClientID", OverrideBlank(parms("clientID")), 0, 0)
-    oResponse("clientRow") = getASObjectFromDataRow(d.ExecuteDataRow("sptCompanyGetForWebDav"))
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@OwnerCompanyKey", OverrideBlank(parms("ownerCompanyKey"), 0, ""), 0, 0)
+    oCN.AddParameter("@ClientID", OverrideBlank(parms("clientID")), 0, 0)
+    oResponse("clientRow") = getASObjectFromDataRow(oCN.ExecuteDataRow("sptCompanyGetForWebDav"))
   End Sub
 
   Private Sub getSafeProjectNames()
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", OverrideBlank(parms("companyKey"), 0, ""), 0, 0)
-    d.AddParameter("@ProjectNumber", OverrideBlank(parms("projectNumber")), 0, 0)
-    oResponse("projectRow") = getASObjectFromDataRow(d.ExecuteDataRow("sptProjectGetForWebDav"))
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@CompanyKey", OverrideBlank(parms("companyKey"), 0, ""), 0, 0)
+    oCN.AddParameter("@ProjectNumber", OverrideBlank(parms("projectNumber")), 0, 0)
+    oResponse("projectRow") = getASObjectFromDataRow(oCN.ExecuteDataRow("sptProjectGetForWebDav"))
   End Sub
 
   Private Sub syncWebDAVFilesPerProject()
@@ -517,9 +517,9 @@ Public Class WebDAV
     Dim options As WebDAVServerOptions
     Dim dr As DataRow
 
-    d.RemoveParameters(False)
-    d.AddParameter("@Name", OverrideBlank(parms("serverName")), 0, 0)
-    dr = d.ExecuteDataRow("sptWebDavServerGetByName")
+    oCN.RemoveParameters(False)
+    oCN.AddParameter("@Name", OverrideBlank(parms("serverName")), 0, 0)
+    dr = oCN.ExecuteDataRow("sptWebDavServerGetByName")
     If Not dr Is Nothing Then
       options = New WebDAVServerOptions("", OverrideNull(dr("ClientFolder")), OverrideNull(dr("ClientSep")), OverrideNull(dr("ProjectFolder")), OverrideNull(dr("ProjectSep")), GALTEVIO.Framework.WebDAV.ServerType.Generic, "", "", "", "", "", OverrideNull(dr("WebDavServerKey"), 0))
       oResponse("serverOptions") = options.optionsString
@@ -747,7 +747,7 @@ Public Class WebDAV
         Me.companyKey = OverrideBlank(splitDecrypt(2), 0, "")
 
         'Make sure company key passed back in state and the company key in the webDavServer record match
-        Dim dr As DataRow = d.ExecuteDataRow(CommandType.Text, "SELECT CompanyKey FROM tWebDavServer (nolock) WHERE WebDavServerKey = " & webDavServerKey)
+        Dim dr As DataRow = oCN.ExecuteDataRow(CommandType.Text, "SELECT CompanyKey FROM tWebDavServer (nolock) WHERE WebDavServerKey = " & webDavServerKey)
         If Not dr Is Nothing Then
           companyKey2 = OverrideNull(dr("CompanyKey"), 0)
           If companyKey <> companyKey2 Then

@@ -48,10 +48,10 @@ Partial Public Class attachments
                     Exit Sub
                 End If
 
-                d.RemoveParameters(False)
-                d.AddParameter("@AttachmentKey", iAttachmentKey, 0, 0)
-                Dim oRow As DataRow = d.ExecuteDataRow("sptAttachmentGet")
-                If d.Populated Then
+                moData.RemoveParameters(False)
+                moData.AddParameter("@AttachmentKey", iAttachmentKey, 0, 0)
+                Dim oRow As DataRow = moData.ExecuteDataRow("sptAttachmentGet")
+                If moData.Populated Then
                     sFileRoot = sFileRoot & iAttachmentKey & "." & FileExtension(oRow("FileName"))
                     oFileInfo = New FileInfo(sFileRoot)
 
@@ -83,16 +83,16 @@ Partial Public Class attachments
                 sComments = DBSafe(sComments)
 
                 If sAssociatedEntity.Length > 0 And lEntityKey > 0 Then
-                    d.RemoveParameters(False)
+                    moData.RemoveParameters(False)
                     d.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
-                    d.AddParameter("@AssociatedEntity", sAssociatedEntity, 0, 0)
-                    d.AddParameter("@EntityKey", lEntityKey, 0, 0)
-                    d.AddParameter("@AddedBy", lAddedBy, 0, 0)
-                    d.AddParameter("@FileName", sFileName, 0, 0)
-                    d.AddParameter("@Comments", sComments, 0, 0)
-                    d.AddIdentity("@oIdentity")
-                    d.ExecNonQuery("sptAttachmentInsert")
-                    iAttachmentKey = d.GetIdentity("@oIdentity")
+                    moData.AddParameter("@AssociatedEntity", sAssociatedEntity, 0, 0)
+                    moData.AddParameter("@EntityKey", lEntityKey, 0, 0)
+                    moData.AddParameter("@AddedBy", lAddedBy, 0, 0)
+                    moData.AddParameter("@FileName", sFileName, 0, 0)
+                    moData.AddParameter("@Comments", sComments, 0, 0)
+                    moData.AddIdentity("@oIdentity")
+                    moData.ExecNonQuery("sptAttachmentInsert")
+                    iAttachmentKey = moData.GetIdentity("@oIdentity")
 
                     If FolderExists(sFileRoot, True) Then
                         sFileRoot = sFileRoot & iAttachmentKey & "." & FileExtension(oFile.WinSafeFileName)

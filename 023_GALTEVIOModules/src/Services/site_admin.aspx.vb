@@ -138,8 +138,8 @@ Public Class site_admin
            "Where Active = 1 " & _
            "and OwnerCompanyKey is null "
           
-    d.RemoveParameters(False)
-    ds = d.ExecuteDataset(CommandType.Text, sSQL)
+    SQL.RemoveParameters(False)
+    ds = SQL.ExecuteDataset(CommandType.Text, sSQL)
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)
@@ -163,8 +163,8 @@ Public Class site_admin
         "and ClientVendorLogin = 0 " & _
         "and Len(UserID) > 0"
           
-    d.RemoveParameters(False)
-    ds = d.ExecuteDataset(CommandType.Text, sSQL)
+    SQL.RemoveParameters(False)
+    ds = SQL.ExecuteDataset(CommandType.Text, sSQL)
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)
@@ -189,8 +189,8 @@ Public Class site_admin
         "and ClientVendorLogin = 1 " & _
         "and Len(UserID) > 0"
           
-    d.RemoveParameters(False)
-    ds = d.ExecuteDataset(CommandType.Text, sSQL)
+    SQL.RemoveParameters(False)
+    ds = SQL.ExecuteDataset(CommandType.Text, sSQL)
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)
@@ -212,8 +212,8 @@ Public Class site_admin
                      "And tCompany.Locked = 0 " & _
                      "and tCompany.OwnerCompanyKey is null"
           
-    d.RemoveParameters(False)
-    ds = d.ExecuteDataset(CommandType.Text, sSQL)
+    SQL.RemoveParameters(False)
+    ds = SQL.ExecuteDataset(CommandType.Text, sSQL)
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)
@@ -237,8 +237,8 @@ Public Class site_admin
            "inner join tPreference on tCompany.CompanyKey = tPreference.CompanyKey " & _
            "Where tCompany.CompanyKey = " & mlCompanyKey
           
-    d.RemoveParameters(False)
-    ds = d.ExecuteDataset(CommandType.Text, sSQL)
+    SQL.RemoveParameters(False)
+    ds = SQL.ExecuteDataset(CommandType.Text, sSQL)
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)
@@ -262,8 +262,8 @@ Public Class site_admin
            "set Locked = 1 " & _
            "where CompanyKey = " & mlCompanyKey
            
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, sSQL, True)
+    SQL.RemoveParameters(False)
+    SQL.ExecNonQuery(CommandType.Text, sSQL, True)
     
   End Sub
    
@@ -283,8 +283,8 @@ Public Class site_admin
            "set Locked = 0 " & _
            "where CompanyKey = " & mlCompanyKey
           
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, sSQL, True)
+    SQL.RemoveParameters(False)
+    SQL.ExecNonQuery(CommandType.Text, sSQL, True)
     
   End Sub
   
@@ -305,8 +305,8 @@ Public Class site_admin
     sSQL = "Update tPreference Set ProductVersion = '" & Replace(sProductVersion, "'", "''") & "' " & _
            "Where CompanyKey = " & mlCompanyKey
           
-    d.RemoveParameters(False)
-    d.ExecNonQuery(CommandType.Text, sSQL, True)
+    SQL.RemoveParameters(False)
+    SQL.ExecNonQuery(CommandType.Text, sSQL, True)
 
   End Sub
 
@@ -320,9 +320,9 @@ Public Class site_admin
       mlCompanyKey = 0
     End Try
     
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
-    ds = d.ExecuteDataset("spCompanyPerformance")
+    SQL.RemoveParameters(False)
+    SQL.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
+    ds = sql.ExecuteDataset("spCompanyPerformance")
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)
@@ -344,10 +344,10 @@ Public Class site_admin
       year = 1900
     End Try
     
-    d.RemoveParameters(False)
-    d.AddParameter("@Month", month, 0, 0)
-    d.AddParameter("@Year", year, 0, 0)
-    ds = d.ExecuteDataset("spCompanyPerformance2")
+    SQL.RemoveParameters(False)
+    SQL.AddParameter("@Month", month, 0, 0)
+    SQL.AddParameter("@Year", year, 0, 0)
+    ds = sql.ExecuteDataset("spCompanyPerformance2")
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)
@@ -377,10 +377,10 @@ Public Class site_admin
 		
 		
     While CDate(usageDate) < stopDate
-			d.RemoveParameters(False)
-			d.AddParameter("@UsageDate", usageDate, 0, 0)
+			SQL.RemoveParameters(False)
+			SQL.AddParameter("@UsageDate", usageDate, 0, 0)
       
-			dt = d.ExecuteDataTable("spCompanyPerformanceDaily")
+			dt = sql.ExecuteDataTable("spCompanyPerformanceDaily")
 			dt.TableName = "Data_" & usageDate
 
 			ds.Tables.Add(dt.Copy())
@@ -402,7 +402,7 @@ Public Class site_admin
     Dim xUserList As Xml.XmlElement
     Dim xUser As Xml.XmlElement
     
-    dv = d.ExecuteDataView("sptUserGetTransfer")
+    dv = SQL.ExecuteDataView("sptUserGetTransfer")
     
     ' Create the user list DOM.
     xUserList = xUserDoc.CreateElement("users")
@@ -410,23 +410,23 @@ Public Class site_admin
 
 	  xUser = xUserDoc.CreateElement("user")
 
-	  u.XMLAppendChild(xUserDoc, xUser, "firstName", u.OverrideNull(drv.Item("FirstName")), False)
-      u.XMLAppendChild(xUserDoc, xUser, "lastName", u.OverrideNull(drv.Item("LastName")), False)
-      u.XMLAppendChild(xUserDoc, xUser, "email", u.OverrideNull(drv.Item("Email")), False)
-      u.XMLAppendChild(xUserDoc, xUser, "userID", u.OverrideNull(drv.Item("UserID")), False)
-      u.XMLAppendChild(xUserDoc, xUser, "password", u.OverrideNull(drv.Item("Password")), False)
+	  util.XMLAppendChild(xUserDoc, xUser, "firstName", util.OverrideNull(drv.Item("FirstName")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "lastName", util.OverrideNull(drv.Item("LastName")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "email", util.OverrideNull(drv.Item("Email")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "userID", util.OverrideNull(drv.Item("UserID")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "password", util.OverrideNull(drv.Item("Password")), False)
       u.XMLAppendChild(xUserDoc, xUser, "administrator", CStr(u.OverrideNull(drv.Item("Administrator"), 0)), False)
-      u.XMLAppendChild(xUserDoc, xUser, "phone", u.OverrideNull(drv.Item("Phone")), False)
-      u.XMLAppendChild(xUserDoc, xUser, "title", u.OverrideNull(drv.Item("Title")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "phone", util.OverrideNull(drv.Item("Phone")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "title", util.OverrideNull(drv.Item("Title")), False)
       u.XMLAppendChild(xUserDoc, xUser, "active", CStr(u.OverrideNull(drv.Item("Active"), 0)), False)
-      u.XMLAppendChild(xUserDoc, xUser, "userKey", drv.Item("UserKey"), False)
-      u.XMLAppendChild(xUserDoc, xUser, "companyKey", drv.Item("CompanyKey"), False)
-      u.XMLAppendChild(xUserDoc, xUser, "companyName", drv.Item("CompanyName"), True)
-      u.XMLAppendChild(xUserDoc, xUser, "version", u.OverrideNull(drv.Item("ProductVersion")), False)
-      u.XMLAppendChild(xUserDoc, xUser, "securityGroupHeader", u.OverrideNull(drv.Item("SecurityGroupHeader")), False)
-      u.XMLAppendChild(xUserDoc, xUser, "updatedDate", u.OverrideNull(drv.Item("DateUpdated")), False)
-      u.XMLAppendChild(xUserDoc, xUser, "dateAdded", u.OverrideNull(drv.Item("DateAdded")), False)
-      u.XMLAppendChild(xUserDoc, xUser, "marketingRight", u.OverrideNull(drv.Item("MarketingRight")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "userKey", drv.Item("UserKey"), False)
+      util.XMLAppendChild(xUserDoc, xUser, "companyKey", drv.Item("CompanyKey"), False)
+      util.XMLAppendChild(xUserDoc, xUser, "companyName", drv.Item("CompanyName"), True)
+      util.XMLAppendChild(xUserDoc, xUser, "version", util.OverrideNull(drv.Item("ProductVersion")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "securityGroupHeader", util.OverrideNull(drv.Item("SecurityGroupHeader")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "updatedDate", util.OverrideNull(drv.Item("DateUpdated")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "dateAdded", util.OverrideNull(drv.Item("DateAdded")), False)
+      util.XMLAppendChild(xUserDoc, xUser, "marketingRight", util.OverrideNull(drv.Item("MarketingRight")), False)
       
       xUserList.AppendChild(xUser)
 
@@ -464,8 +464,8 @@ Public Class site_admin
            " ((DateDeactivated IS NULL and DateActivated <= '" + Replace(sDate1, "'", "''") + "') " & _
            " OR DateDeactivated >= '" + Replace(sDate2, "'", "''") + "')"
     
-    d.RemoveParameters(False)
-    ds = d.ExecuteDataset(CommandType.Text, sSQL)
+    SQL.RemoveParameters(False)
+    ds = SQL.ExecuteDataset(CommandType.Text, sSQL)
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)
@@ -482,8 +482,8 @@ Public Class site_admin
     sSQL &= " from tCompany c (nolock)"
     sSQL &= " Where c.OwnerCompanyKey is null"
           
-    d.RemoveParameters(False)
-    ds = d.ExecuteDataset(System.Data.CommandType.Text, sSQL)
+    SQL.RemoveParameters(False)
+    ds = sql.ExecuteDataset(System.Data.CommandType.Text, sSQL)
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)
@@ -496,7 +496,7 @@ Public Class site_admin
     
     Dim foundCachedSize As Boolean = False
     Dim openFileStorageIssue As Boolean = False 'Used to determine if there is a problem if a company with a lot of data doesn't have a cached filesize
-    Dim fileRoot As String = u.GetAppSetting("FileRoot")
+    Dim fileRoot As String = util.GetAppSetting("FileRoot")
     Dim size As Double = -2
 						
     Try
@@ -507,18 +507,18 @@ Public Class site_admin
     
     'Try to get company's cached file size
     Try
-      d.RemoveParameters(False)
-      d.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
-      Dim dr As DataRow = d.ExecuteDataRow("sptWebDAVFileGetSizeInfo")
+      SQL.RemoveParameters(False)
+      SQL.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
+      Dim dr As DataRow = SQL.ExecuteDataRow("sptWebDAVFileGetSizeInfo")
       If Not dr Is Nothing Then
         Dim fileSizeDate As Date
-        If u.OverrideNull(dr("FileSizeDate"), "") > "" Then
+        If util.OverrideNull(dr("FileSizeDate"), "") > "" Then
           fileSizeDate = CDate(dr("FileSizeDate"))
         End If
         
         'Check for cached file size that is not outdated
         If fileSizeDate > Now.AddDays(-10) Then
-          size = u.OverrideNull(dr("TotalWebDAVFileSize"), 0)
+          size = util.OverrideNull(dr("TotalWebDAVFileSize"), 0)
           foundCachedSize = True
         Else
           foundCachedSize = False
@@ -538,19 +538,19 @@ Public Class site_admin
       If f.usingWebDAV(mlCompanyKey) Then
         'Check for a mapped drive.  Note that webdav does not support file size here, so we check
         'if a web daf file path has been created and get it's size
-        d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
+        SQL.RemoveParameters(False)
+        SQL.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
         Dim dt As DataTable
-        dt = d.ExecuteDataTable("sptWebDavServerGetList")
+        dt = SQL.ExecuteDataTable("sptWebDavServerGetList")
         
-        If d.Populated Then
+        If SQL.Populated Then
           'No file path set, so set it to zero
           size = 0
         Else
           'Need to create web file path, so calculate size
         
           Try
-            Dim webConfig As String = u.EndsWith(System.Web.HttpContext.Current.Server.MapPath(System.Web.HttpContext.Current.Request.ApplicationPath), "\") & "files\Web.config"
+            Dim webConfig As String = util.EndsWith(System.Web.HttpContext.Current.Server.MapPath(System.Web.HttpContext.Current.Request.ApplicationPath), "\") & "files\Web.config"
             
             If System.IO.File.Exists(webConfig) Then
               Dim xmlDoc As Xml.XmlDocument = New Xml.XmlDocument
@@ -563,11 +563,11 @@ Public Class site_admin
                   If Not node Is Nothing Then
                     Dim path As String = u.XMLGetAttrValue(node, "value")
                     If path.Length > 0 Then
-                      If u.FolderExists(u.EndsWith(path, "\") & mlCompanyKey, False) Then
+                      If util.FolderExists(util.EndsWith(path, "\") & mlCompanyKey, False) Then
                         Dim fso As Object
                         fso = Server.CreateObject("Scripting.FileSystemObject")
                         Dim folder As Object
-                        folder = fso.getfolder(u.EndsWith(path, "\") & mlCompanyKey)
+                        folder = fso.getfolder(util.EndsWith(path, "\") & mlCompanyKey)
                         size = folder.size
                       Else
                         size = -1
@@ -584,11 +584,11 @@ Public Class site_admin
         End If
       Else
         'Company doesn't use mapped drive
-        If u.FolderExists(u.EndsWith(u.GetAppSetting("FileRoot"), "\") & mlCompanyKey, False) Then
+        If util.FolderExists(util.EndsWith(util.GetAppSetting("FileRoot"), "\") & mlCompanyKey, False) Then
           Dim fso As Object
           fso = Server.CreateObject("Scripting.FileSystemObject")
           Dim folder As Object
-          folder = fso.getfolder(u.EndsWith(u.GetAppSetting("FileRoot"), "\") & mlCompanyKey)
+          folder = fso.getfolder(util.EndsWith(util.GetAppSetting("FileRoot"), "\") & mlCompanyKey)
           size = folder.size
         Else
           size = -1 'Folder does not exist, so make size -1
@@ -597,7 +597,7 @@ Public Class site_admin
     End If
     
     u.XMLAppendChild(xResponseDoc, xResponse, "FileStorage", CStr(size), False)
-    u.XMLAppendChild(xResponseDoc, xResponse, "OpenFileStorageIssue", openFileStorageIssue.ToString, False)
+    util.XMLAppendChild(xResponseDoc, xResponse, "OpenFileStorageIssue", openFileStorageIssue.ToString, False)
     xResponseDoc.Save(Response.OutputStream)
     
   End Sub
@@ -611,14 +611,14 @@ Public Class site_admin
     Dim withPassword As Integer = 0
     
     mlCompanyKey = xRequest.GetAttribute("CompanyKey")
-    notifyEmail = u.OverrideNull(xRequest.GetAttribute("NotifyEmail"), "")
-    withPassword = u.OverrideNull(xRequest.GetAttribute("WithPassword"), "0")
+    notifyEmail = util.OverrideNull(xRequest.GetAttribute("NotifyEmail"), "")
+    withPassword = util.OverrideNull(xRequest.GetAttribute("WithPassword"), "0")
     
-    d.RemoveParameters(False)
-    d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
-    d.AddParameter("@NotifyEmail", SqlDbType.VarChar, 200, notifyEmail, 0, 0)
-    d.AddParameter("@WithPassword", SqlDbType.TinyInt, 16, withPassword, 0, 0)
-    d.ExecNonQuery("sptBackupLogInsert")
+    SQL.RemoveParameters(False)
+    SQL.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey, 0, 0)
+    SQL.AddParameter("@NotifyEmail", SqlDbType.VarChar, 200, notifyEmail, 0, 0)
+    SQL.AddParameter("@WithPassword", SqlDbType.TinyInt, 16, withPassword, 0, 0)
+    SQL.ExecNonQuery("sptBackupLogInsert")
     
   End Sub
   
@@ -632,8 +632,8 @@ Public Class site_admin
     End Try
     
     sSQL = "select * from tBackupLog (nolock) where CompanyKey = " & mlCompanyKey & " order by DateCreated desc"
-    d.RemoveParameters(False)
-    ds = d.ExecuteDataset(CommandType.Text, sSQL)
+    SQL.RemoveParameters(False)
+    ds = SQL.ExecuteDataset(CommandType.Text, sSQL)
     
     ' Write back the DATA.
     ds.WriteXml(Response.OutputStream, System.Data.XmlWriteMode.WriteSchema)

@@ -52,6 +52,52 @@ Public Class Page
 			Return s
 		End Get
 	End Property
+	''' <summary>The data access object and the utilities under the names the data exchange, worksheet, WebDAV, site admin and attachment pages use.</summary>
+	Protected ReadOnly Property moDBHelper As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property moDBO As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property moDBUtility As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property DataAccess As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property oCN As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property acsSystemList As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property SQL As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property moData As DAL
+		Get
+			Return d
+		End Get
+	End Property
+	Protected ReadOnly Property Util As Utilities
+		Get
+			Return u
+		End Get
+	End Property
     Public s As New DBSession
 	Protected f As New Functions          ' function object - cache reduction
 	Protected u As New Utilities          ' utilities object

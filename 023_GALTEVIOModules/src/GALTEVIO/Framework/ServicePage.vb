@@ -15,13 +15,8 @@ Namespace Global.GALTEVIO.Framework
 		Protected xNode As XmlElement
 		Protected mbSendSchema As Boolean = False
 
-		''' <summary>The base page's data access object (d) under the names the service calls use (moDB here, moData in the crm service).</summary>
+		''' <summary>The base page's data access object (d) under the name the service calls use (moData is Page's).</summary>
 		Protected ReadOnly Property moDB As DAL
-			Get
-				Return d
-			End Get
-		End Property
-		Protected ReadOnly Property moData As DAL
 			Get
 				Return d
 			End Get
