@@ -795,7 +795,7 @@ namespace WJAPI.API
         }
 
         // Look up the predecessor TaskID
-        System.Data.DataRow taskRow = dw.GetTaskRow(u.OverrideBlank(predRow["PredecessorKey"], (long)0));
+        System.Data.DataRow taskRow = ag.GetTaskRow(u.OverrideBlank(predRow["PredecessorKey"], (long)0));
         string predecessorTaskID = taskRow != null ? u.OverrideBlank(taskRow["TaskID"]) : "Unknown";
 
         ASObject warning = new ASObject();
@@ -810,9 +810,9 @@ namespace WJAPI.API
     }
 
     // Schedule recalculation
-    dw.addProjectToScheduleQueue(projectKey, false, false);
-    dw.LogEvent(companyKey, userKey, "Project", projectKey, "Schedule Updated", projectKey, "Project " + projectNumber + " schedule was updated (MCP)", projectNumber, "", 0);
-    dw.scheduleUpdatedRTN(companyKey, userKey, projectKey, "");
+    ag.addProjectToScheduleQueue(projectKey, false, false);
+    ag.LogEvent(companyKey, userKey, "Project", projectKey, "Schedule Updated", projectKey, "Project " + projectNumber + " schedule was updated (MCP)", projectNumber, "", 0);
+    ag.scheduleUpdatedRTN(companyKey, userKey, projectKey, "");
 
     // Assignment notifications
     ArrayList taskAssignments = null;
@@ -1025,12 +1025,12 @@ namespace WJAPI.API
     GALTEVIO.Framework.ActivityBase.diaryUpdatedRTN(companyKey, userKey, activityKey, "tProject", projectKey.Value, false);
 
     string subj = projectNumber + " - " + projName + " - " + subject;
-    dw.LogEvent(companyKey, userKey, "Activity", activityKey, "Conversation Added", (long)projectKey, "Conversation '" + subject + "' was added", projectNumber, "", (long)0);
-    dw.logAppHistory(companyKey, userKey, "Activities", "projects.diary.thread", activityKey, subj, "", "i-activities", false, "");
+    ag.LogEvent(companyKey, userKey, "Activity", activityKey, "Conversation Added", (long)projectKey, "Conversation '" + subject + "' was added", projectNumber, "", (long)0);
+    ag.logAppHistory(companyKey, userKey, "Activities", "projects.diary.thread", activityKey, subj, "", "i-activities", false, "");
    }
 
    // Send email notifications
-   DataRow userRow = dw.GetUserRow(userKey);
+   DataRow userRow = ag.GetUserRow(userKey);
    // When the user row is missing or has no TimeZoneIndex, 35 is used.
    long timeZoneIndex = userRow != null ? u.OverrideBlank(userRow["TimeZoneIndex"], (long)35) : (long)35;
    GALTEVIO.Framework.BusinessObjects.Notifications.sendEmailNotification(companyKey, userKey, timeZoneIndex, "Activity", activityKey, "added", "", null, false, "", null);
@@ -1283,7 +1283,7 @@ namespace WJAPI.API
        DataRow row = ds.Tables[0].Rows[0];
        long projectKey = u.OverrideBlank(row["projectKey"], (long)0);
        long taskKey = u.OverrideBlank(row["taskKey"], (long)0);
-       dw.LogEvent(companyKey, userKey, "Project", projectKey, "Task Reassigned", projectKey, u.OverrideBlank(dw.GetTaskName(taskKey)) + " was reassigned To " + u.OverrideBlank(row["newUserName"]) + " from " + u.OverrideBlank(row["oldUserName"]), projectNumber, "", 0);
+       ag.LogEvent(companyKey, userKey, "Project", projectKey, "Task Reassigned", projectKey, u.OverrideBlank(ag.GetTaskName(taskKey)) + " was reassigned To " + u.OverrideBlank(row["newUserName"]) + " from " + u.OverrideBlank(row["oldUserName"]), projectNumber, "", 0);
 
        // Send assignment notification email
        ArrayList taskKeys = new ArrayList(){ taskKey };
@@ -1293,7 +1293,7 @@ namespace WJAPI.API
        GALTEVIO.Framework.BusinessObjects.Notifications.sendAssignmentNotification(projectKey, u.OverrideBlank(row["newUserKey"], (long)0), userKey, u.OverrideBlank(row["userEmail"]), (int)u.OverrideBlank(row["culture"], (long)1033), companyKey, taskAssignArray, true, false);
 
        // Update the schedule for the project
-       dw.scheduleUpdatedRTN(companyKey, userKey, projectKey, "");
+       ag.scheduleUpdatedRTN(companyKey, userKey, projectKey, "");
        // The response object is built last, after the keys have been read from the raw row,
        // because key columns are stripped from it.
        reassignment = (ASObject)getArrayListFromDataTable(errorTable, getKeyIgnoreList(errorTable), null)[0];

@@ -84,7 +84,7 @@ namespace WJAPI.API
                 writeToLog($"getCalendarEvents: Building parameters for UserKey={userKey}, StartDate={startDate:yyyy-MM-dd}, EndDate={endDate:yyyy-MM-dd}");
 
                 // Get timezone offset
-                int idx = Convert.ToInt32(dw.GetTimeZoneIndex(userKey));
+                int idx = Convert.ToInt32(glib.GetTimeZoneIndex(userKey));
                 DateTime atDate = startDate;
                 TimeSpan ts = u.getTimeZoneOffset(atDate, idx);
                 // The offset is computed at startDate only. A range that crosses a daylight saving
@@ -93,14 +93,14 @@ namespace WJAPI.API
 
                 // Parameters left over from earlier calls on the shared db object are cleared
                 // before adding new ones. Each query in these methods starts with this step.
-                d.RemoveParameters(false);
-                d.AddParameter("@UserKey", userKey);
-                d.AddParameter("@StartDate", startDate);
-                d.AddParameter("@EndDate", endDate);
-                d.AddParameter("@UTCOffsetHours", (long)offset);
+                db.RemoveParameters(false);
+                db.AddParameter("@UserKey", userKey);
+                db.AddParameter("@StartDate", startDate);
+                db.AddParameter("@EndDate", endDate);
+                db.AddParameter("@UTCOffsetHours", (long)offset);
 
                 writeToLog("getCalendarEvents: Executing spApiAIGetCalendarEvents");
-                DataTable dt = d.ExecuteDataTable("spApiAIGetCalendarEvents");
+                DataTable dt = db.ExecuteDataTable("spApiAIGetCalendarEvents");
                 int rowCount = dt?.Rows.Count ?? 0;
                 writeToLog($"getCalendarEvents: ExecuteDataTable returned {rowCount} rows");
 
@@ -158,11 +158,11 @@ namespace WJAPI.API
 
                 // Get timezone offset
                 writeToLog($"getActionLog: Retrieving user timezone for UserKey={userKey}");
-                d.RemoveParameters(false);
-                d.AddParameter("@UserKey", userKey);
+                db.RemoveParameters(false);
+                db.AddParameter("@UserKey", userKey);
                 // This result is never read. The offset comes from GetTimeZoneIndex below.
                 DataTable tableTimeOffset = d.ExecuteDataTable(CommandType.Text, "SELECT TimeZone FROM tUser WHERE UserKey = @UserKey");
-                int idx = Convert.ToInt32(dw.GetTimeZoneIndex(userKey));
+                int idx = Convert.ToInt32(glib.GetTimeZoneIndex(userKey));
                 // The offset is taken at the start date, or at today when no start date is given.
                 // Under daylight saving this can differ from the offset at the end of the range.
                 TimeSpan ts = u.getTimeZoneOffset(startDate ?? DateTime.Today, idx);
@@ -172,17 +172,17 @@ namespace WJAPI.API
                 writeToLog($"getActionLog: UTC offset hours = {offset}");
 
                 // Execute stored procedure
-                d.RemoveParameters(false);
-                d.AddParameter("@CompanyKey", companyKey);
-                d.AddParameter("@UserKey", userKey);
-                d.AddParameter("@ProjectNumber", u.DBValue(pProjectNumber));
-                d.AddParameter("@Username", u.DBValue(pUsername));
-                d.AddParameter("@StartDate", u.DBValue(startDate));
-                d.AddParameter("@EndDate", u.DBValue(endDate));
-                d.AddParameter("@UTCOffsetHours", (long)offset);
+                db.RemoveParameters(false);
+                db.AddParameter("@CompanyKey", companyKey);
+                db.AddParameter("@UserKey", userKey);
+                db.AddParameter("@ProjectNumber", u.DBValue(pProjectNumber));
+                db.AddParameter("@Username", u.DBValue(pUsername));
+                db.AddParameter("@StartDate", u.DBValue(startDate));
+                db.AddParameter("@EndDate", u.DBValue(endDate));
+                db.AddParameter("@UTCOffsetHours", (long)offset);
 
                 writeToLog("getActionLog: Executing spApiAIGetActionLog");
-                DataSet ds = d.ExecuteDataset("spApiAIGetActionLog");
+                DataSet ds = db.ExecuteDataset("spApiAIGetActionLog");
 
                 if (ds == null || ds.Tables.Count == 0)
                 {
@@ -247,13 +247,13 @@ namespace WJAPI.API
                 }
 
                 // Get user's search settings
-                d.RemoveParameters(false);
-                d.AddParameter("@UserKey", userKey);
-                d.AddParameter("@GroupID", "globalSearch");
+                db.RemoveParameters(false);
+                db.AddParameter("@UserKey", userKey);
+                db.AddParameter("@GroupID", "globalSearch");
                 writeToLog("getGlobalSearch: Executing sptAppSessionGetUserSettings");
                 // Settings are read once per request. Each section then looks up its own row and
                 // falls back to its default when the row is missing.
-                DataTable settings = d.ExecuteDataTable("sptAppSessionGetUserSettings");
+                DataTable settings = db.ExecuteDataTable("sptAppSessionGetUserSettings");
                 int settingsCount = settings?.Rows.Count ?? 0;
                 writeToLog($"getGlobalSearch: Retrieved {settingsCount} user settings");
 
@@ -317,10 +317,10 @@ namespace WJAPI.API
                 writeToLog($"getGlobalSearch: Building parameters for CompanyKey={companyKey}, UserKey={userKey}");
 
                 // Build parameters for spGlobalSearch
-                d.RemoveParameters(false);
-                d.AddParameter("@CompanyKey", companyKey);
-                d.AddParameter("@UserKey", userKey);
-                d.AddParameter("@SearchText", pSearchText);
+                db.RemoveParameters(false);
+                db.AddParameter("@CompanyKey", companyKey);
+                db.AddParameter("@UserKey", userKey);
+                db.AddParameter("@SearchText", pSearchText);
 
                 // columnNames, settingNames and defaultValues are parallel arrays of 33 entries
                 // each. Adding or reordering a section means changing all three together, along
@@ -330,7 +330,7 @@ namespace WJAPI.API
                     int value = getSetting(settingNames[i], defaultValues[i]);
                     // The parameter name is "@" plus the setting ID, so each setting ID must match
                     // a spGlobalSearch parameter name exactly.
-                    d.AddParameter($"@{settingNames[i]}", (long)value);
+                    db.AddParameter($"@{settingNames[i]}", (long)value);
                     
                     // Track which sections are enabled for response mapping
                     if (value == 1)
@@ -340,12 +340,12 @@ namespace WJAPI.API
                 }
 
                 // @AsOfDateAdded remains hard-coded
-                d.AddParameter("@AsOfDateAdded", SqlDbType.DateTime, DBNull.Value);
+                db.AddParameter("@AsOfDateAdded", SqlDbType.DateTime, DBNull.Value);
 
                 writeToLog($"getGlobalSearch: {enabledColumnNames.Count} sections enabled out of {columnNames.Length}");
 
                 writeToLog("getGlobalSearch: Executing spGlobalSearch");
-                DataSet ds = d.ExecuteDataset("spGlobalSearch");
+                DataSet ds = db.ExecuteDataset("spGlobalSearch");
                 
                 if (ds == null)
                 {
@@ -447,18 +447,18 @@ namespace WJAPI.API
                 writeToLog($"getItemsToApprove: entity = '{entityFilter}', UserKey={userKey}");
 
                 // Keep connection open for multiple DataSet operations
-                d.AutoCloseConnection = false;
+                db.AutoCloseConnection = false;
 
-                d.RemoveParameters(false);
+                db.RemoveParameters(false);
                 // The temp table must exist before the procedure runs. The procedure is called on
                 // the same connection and may reference #tCustomFields1.
-                d.ExecNonQuery(CommandType.Text, "CREATE TABLE #tCustomFields1 (CustomFieldKey int null)", true);
+                db.ExecNonQuery(CommandType.Text, "CREATE TABLE #tCustomFields1 (CustomFieldKey int null)", true);
 
-                d.RemoveParameters(false);
-                d.AddParameter("@UserKey", userKey);
+                db.RemoveParameters(false);
+                db.AddParameter("@UserKey", userKey);
                 // An empty entity is sent as whatever DBValue produces for an empty string, and
                 // the branch below depends on the same emptiness.
-                d.AddParameter("@Entity", u.DBValue(entityFilter));
+                db.AddParameter("@Entity", u.DBValue(entityFilter));
 
                 // If no entity filter, use ExecuteDataset to get multiple tables
                 if (entityFilter.Length == 0)
@@ -466,10 +466,10 @@ namespace WJAPI.API
                     writeToLog("getItemsToApprove: No entity filter specified, retrieving all approval types");
                     writeToLog("getItemsToApprove: Executing spAppApprovalGetList (DataSet mode)");
                     
-                    DataSet dsList = d.ExecuteDataset("spAppApprovalGetList");
+                    DataSet dsList = db.ExecuteDataset("spAppApprovalGetList");
                     // Auto-close is restored right after the call on this path. If ExecuteDataset
                     // throws, the flag stays false and the catch block does not reset it.
-                    d.AutoCloseConnection = true;
+                    db.AutoCloseConnection = true;
                     
                     if (dsList == null)
                     {
@@ -535,8 +535,8 @@ namespace WJAPI.API
                     writeToLog($"getItemsToApprove: Entity filter specified: '{entityFilter}', retrieving single result set");
                     writeToLog("getItemsToApprove: Executing spAppApprovalGetList (DataTable mode)");
                     
-                    DataTable dtItems = d.ExecuteDataTable("spAppApprovalGetList");
-                    d.AutoCloseConnection = true;
+                    DataTable dtItems = db.ExecuteDataTable("spAppApprovalGetList");
+                    db.AutoCloseConnection = true;
                     int rowCount = dtItems?.Rows.Count ?? 0;
                     writeToLog($"getItemsToApprove: ExecuteDataTable returned {rowCount} rows");
                     

@@ -38,16 +38,16 @@ namespace WJAPI.API
 
             // The shared database helper may still hold parameters from an earlier call, so they
             // are cleared before this query's set is added.
-            d.RemoveParameters();
-            d.AddParameter("@ListType", u.OverrideBlank(parameters["ListType"], ""));
+            dbUtilObj.RemoveParameters();
+            dbUtilObj.AddParameter("@ListType", u.OverrideBlank(parameters["ListType"], ""));
             // A blank as-of date becomes 1970-01-01, so the procedure is always given a date.
-            d.AddParameter("@AsOfDate", u.OverrideBlank(parameters["AsOfDate"], "1970-01-01"));
-            d.AddParameter("@ProjectNumber", u.OverrideBlank(parameters["ProjectNumber"], ""));
-            d.AddParameter("@VendorID", u.OverrideBlank(parameters["VendorID"], ""));
-            d.AddParameter("@InvoiceNumber", u.OverrideBlank(parameters["InvoiceNumber"], ""));
-            d.AddParameter("@CompanyKey", companyKey);
+            dbUtilObj.AddParameter("@AsOfDate", u.OverrideBlank(parameters["AsOfDate"], "1970-01-01"));
+            dbUtilObj.AddParameter("@ProjectNumber", u.OverrideBlank(parameters["ProjectNumber"], ""));
+            dbUtilObj.AddParameter("@VendorID", u.OverrideBlank(parameters["VendorID"], ""));
+            dbUtilObj.AddParameter("@InvoiceNumber", u.OverrideBlank(parameters["InvoiceNumber"], ""));
+            dbUtilObj.AddParameter("@CompanyKey", companyKey);
 
-            output = d.ExecuteDataTable("spApiGetLists");
+            output = dbUtilObj.ExecuteDataTable("spApiGetLists");
 
             return output;
         }

@@ -23,41 +23,41 @@ namespace WJAPI.API {
         writeToLog($"ToolGetDashboard: asOfDate='{sAsOfDate}', glCompanyID='{sGLCompanyID}'");
 
         // Keep the connection open so the approval probe below can use a temp table.
-        d.AutoCloseConnection = false;
-        d.RemoveParameters(false);
-        d.AddParameter("@CompanyKey", companyKey, 0, 0);
-        d.AddParameter("@UserKey", userKey, 0, 0);
-        d.AddParameter("@AsOfDate", u.DBValue(sAsOfDate), 0, 0);
-        d.AddParameter("@GLCompanyID", u.DBValue(sGLCompanyID), 0, 0);
-        d.AddParameter("@PipelineWindowDays", (long)nPipelineWindowDays, 0, 0);
-        d.AddParameter("@CashCompareDaysBack", (long)nCashCompareDaysBack, 0, 0);
+        dbAccess.AutoCloseConnection = false;
+        dbAccess.RemoveParameters(false);
+        dbAccess.AddParameter("@CompanyKey", companyKey, 0, 0);
+        dbAccess.AddParameter("@UserKey", userKey, 0, 0);
+        dbAccess.AddParameter("@AsOfDate", u.DBValue(sAsOfDate), 0, 0);
+        dbAccess.AddParameter("@GLCompanyID", u.DBValue(sGLCompanyID), 0, 0);
+        dbAccess.AddParameter("@PipelineWindowDays", (long)nPipelineWindowDays, 0, 0);
+        dbAccess.AddParameter("@CashCompareDaysBack", (long)nCashCompareDaysBack, 0, 0);
         // The threshold is sent only when it parses as a decimal. Unparseable text is dropped
         // without a warning, so the procedure's own default applies.
         if (sLowCashThreshold.Length > 0) {
           decimal tempDec;
           if (decimal.TryParse(sLowCashThreshold, out tempDec))
-            d.AddParameter("@LowCashThreshold", tempDec, 0, 0);
+            dbAccess.AddParameter("@LowCashThreshold", tempDec, 0, 0);
         }
 
-        DataSet ds = d.ExecuteDataset("spApiAIGetDashboard");
+        DataSet ds = dbAccess.ExecuteDataset("spApiAIGetDashboard");
         if (ds == null || ds.Tables.Count == 0) {
           // This restores auto-close before the early return, because the probe's finally block is
           // not reached on this path.
-          d.AutoCloseConnection = true;
+          dbAccess.AutoCloseConnection = true;
           return ToolErrorResult(id, "No response from database.");
         }
 
         int nApprovalCount = 0;
         // Approval count probe (non-fatal): count rows across every table spAppApprovalGetList returns.
         try {
-          d.RemoveParameters(false);
+          dbAccess.RemoveParameters(false);
           // The temp table lives only in this connection's session, so it must be created before
           // spAppApprovalGetList runs and the connection must still be open from the dashboard
           // call.
-          d.ExecNonQuery(CommandType.Text, "CREATE TABLE #tCustomFields1 (CustomFieldKey int null)", true);
-          d.RemoveParameters(false);
-          d.AddParameter("@UserKey", userKey, 0, 0);
-          DataSet dsApprovals = d.ExecuteDataset("spAppApprovalGetList");
+          dbAccess.ExecNonQuery(CommandType.Text, "CREATE TABLE #tCustomFields1 (CustomFieldKey int null)", true);
+          dbAccess.RemoveParameters(false);
+          dbAccess.AddParameter("@UserKey", userKey, 0, 0);
+          DataSet dsApprovals = dbAccess.ExecuteDataset("spAppApprovalGetList");
           if (dsApprovals != null) {
             // This sums rows over every result set the procedure returns, not just the first, so
             // the count depends on how many tables it emits.
@@ -69,7 +69,7 @@ namespace WJAPI.API {
         } finally {
           // This runs whether the probe succeeds or throws, so the shared connection goes back to
           // auto-close before any result shaping.
-          d.AutoCloseConnection = true;
+          dbAccess.AutoCloseConnection = true;
         }
 
         // Result sets are mapped by position and must follow the procedure's output order. Any
@@ -165,31 +165,31 @@ namespace WJAPI.API {
 
         writeToLog($"ToolGetRevenueByItem: window={sStartDate}..{sEndDate}, trailing={nTrailingMonths}, type='{sItemType}'");
 
-        d.RemoveParameters(false);
-        d.AddParameter("@CompanyKey", companyKey, 0, 0);
-        d.AddParameter("@UserKey", userKey, 0, 0);
-        d.AddParameter("@StartDate", u.DBValue(sStartDate), 0, 0);
-        d.AddParameter("@EndDate", u.DBValue(sEndDate), 0, 0);
-        d.AddParameter("@PriorStartDate", u.DBValue(sPriorStartDate), 0, 0);
-        d.AddParameter("@PriorEndDate", u.DBValue(sPriorEndDate), 0, 0);
-        d.AddParameter("@AsOfDate", u.DBValue(sAsOfDate), 0, 0);
-        d.AddParameter("@TrailingMonths", (long)nTrailingMonths, 0, 0);
-        d.AddParameter("@IncludeComparison", (long)nIncludeComparison, 0, 0);
-        d.AddParameter("@ClientID", u.DBValue(sClientID), 0, 0);
-        d.AddParameter("@ProjectID", u.DBValue(sProjectID), 0, 0);
-        d.AddParameter("@GLCompanyID", u.DBValue(sGLCompanyID), 0, 0);
-        d.AddParameter("@ItemType", u.DBValue(sItemType), 0, 0);
-        d.AddParameter("@TopN", (long)nTopN, 0, 0);
-        d.AddParameter("@CurrencyID", u.DBValue(sCurrencyID), 0, 0);
+        dbAccess.RemoveParameters(false);
+        dbAccess.AddParameter("@CompanyKey", companyKey, 0, 0);
+        dbAccess.AddParameter("@UserKey", userKey, 0, 0);
+        dbAccess.AddParameter("@StartDate", u.DBValue(sStartDate), 0, 0);
+        dbAccess.AddParameter("@EndDate", u.DBValue(sEndDate), 0, 0);
+        dbAccess.AddParameter("@PriorStartDate", u.DBValue(sPriorStartDate), 0, 0);
+        dbAccess.AddParameter("@PriorEndDate", u.DBValue(sPriorEndDate), 0, 0);
+        dbAccess.AddParameter("@AsOfDate", u.DBValue(sAsOfDate), 0, 0);
+        dbAccess.AddParameter("@TrailingMonths", (long)nTrailingMonths, 0, 0);
+        dbAccess.AddParameter("@IncludeComparison", (long)nIncludeComparison, 0, 0);
+        dbAccess.AddParameter("@ClientID", u.DBValue(sClientID), 0, 0);
+        dbAccess.AddParameter("@ProjectID", u.DBValue(sProjectID), 0, 0);
+        dbAccess.AddParameter("@GLCompanyID", u.DBValue(sGLCompanyID), 0, 0);
+        dbAccess.AddParameter("@ItemType", u.DBValue(sItemType), 0, 0);
+        dbAccess.AddParameter("@TopN", (long)nTopN, 0, 0);
+        dbAccess.AddParameter("@CurrencyID", u.DBValue(sCurrencyID), 0, 0);
         // minRevenue is sent only when it parses as a decimal; otherwise the procedure applies no
         // value from the caller.
         if (sMinRevenue.Length > 0) {
           decimal tempDec;
           if (decimal.TryParse(sMinRevenue, out tempDec))
-            d.AddParameter("@MinRevenue", tempDec, 0, 0);
+            dbAccess.AddParameter("@MinRevenue", tempDec, 0, 0);
         }
 
-        DataSet ds = d.ExecuteDataset("spApiAIGetRevenueByItem");
+        DataSet ds = dbAccess.ExecuteDataset("spApiAIGetRevenueByItem");
         if (ds == null || ds.Tables.Count == 0) {
           writeToLog("ToolGetRevenueByItem: No response from database");
           return ToolErrorResult(id, "No response from database.");
@@ -262,35 +262,35 @@ namespace WJAPI.API {
 
         writeToLog($"ToolGetCashForecast: asOfDate='{sAsOfDate}', horizon={nHorizonDays}, windows='{sWindows}'");
 
-        d.RemoveParameters(false);
-        d.AddParameter("@CompanyKey", companyKey, 0, 0);
-        d.AddParameter("@UserKey", userKey, 0, 0);
-        d.AddParameter("@AsOfDate", u.DBValue(sAsOfDate), 0, 0);
-        d.AddParameter("@GLCompanyID", u.DBValue(sGLCompanyID), 0, 0);
-        d.AddParameter("@HorizonDays", (long)nHorizonDays, 0, 0);
+        dbAccess.RemoveParameters(false);
+        dbAccess.AddParameter("@CompanyKey", companyKey, 0, 0);
+        dbAccess.AddParameter("@UserKey", userKey, 0, 0);
+        dbAccess.AddParameter("@AsOfDate", u.DBValue(sAsOfDate), 0, 0);
+        dbAccess.AddParameter("@GLCompanyID", u.DBValue(sGLCompanyID), 0, 0);
+        dbAccess.AddParameter("@HorizonDays", (long)nHorizonDays, 0, 0);
         // Optional parameters are added only when supplied, so the procedure's own defaults apply
         // otherwise.
         if (sWindows.Length > 0)
-          d.AddParameter("@WindowDays", sWindows, 0, 0);
+          dbAccess.AddParameter("@WindowDays", sWindows, 0, 0);
         if (sDelayReceiptsBy.Length > 0) {
           int tempInt;
           // A non-integer delay is silently ignored rather than rejected.
           if (int.TryParse(sDelayReceiptsBy, out tempInt))
-            d.AddParameter("@DelayReceiptsBy", (long)tempInt, 0, 0);
+            dbAccess.AddParameter("@DelayReceiptsBy", (long)tempInt, 0, 0);
         }
-        d.AddParameter("@LagHistoryMonths", (long)nLagHistoryMonths, 0, 0);
+        dbAccess.AddParameter("@LagHistoryMonths", (long)nLagHistoryMonths, 0, 0);
         if (sObligations.Length > 0)
-          d.AddParameter("@KnownObligations", sObligations, 0, 0);
+          dbAccess.AddParameter("@KnownObligations", sObligations, 0, 0);
         // The confidence band is sent only when it parses as a decimal.
         if (sBandPct.Length > 0) {
           decimal tempDec;
           if (decimal.TryParse(sBandPct, out tempDec))
-            d.AddParameter("@ConfidenceBandPct", tempDec, 0, 0);
+            dbAccess.AddParameter("@ConfidenceBandPct", tempDec, 0, 0);
         }
-        d.AddParameter("@PostStatus", (long)nPostStatus, 0, 0);
-        d.AddParameter("@CurrencyID", u.DBValue(sCurrencyID), 0, 0);
+        dbAccess.AddParameter("@PostStatus", (long)nPostStatus, 0, 0);
+        dbAccess.AddParameter("@CurrencyID", u.DBValue(sCurrencyID), 0, 0);
 
-        DataSet ds = d.ExecuteDataset("spApiAIGetCashForecast");
+        DataSet ds = dbAccess.ExecuteDataset("spApiAIGetCashForecast");
         if (ds == null || ds.Tables.Count == 0) {
           writeToLog("ToolGetCashForecast: No response from database");
           return ToolErrorResult(id, "No response from database.");
@@ -354,16 +354,16 @@ namespace WJAPI.API {
 
         writeToLog($"ToolGetBillingStatus: Parameters - client='{sClient}', invoiceNumber='{sInvoiceNumber}', asOfDate='{sAsOfDate}', openOnly={nOpenOnly}");
 
-        d.RemoveParameters(false);
-        d.AddParameter("@CompanyKey", companyKey, 0, 0);
-        d.AddParameter("@UserKey", userKey, 0, 0);
-        d.AddParameter("@Client", u.DBValue(sClient), 0, 0);
-        d.AddParameter("@InvoiceNumber", u.DBValue(sInvoiceNumber), 0, 0);
-        d.AddParameter("@AsOfDate", u.DBValue(sAsOfDate), 0, 0);
-        d.AddParameter("@OpenOnly", (long)nOpenOnly, 0, 0);
+        dbAccess.RemoveParameters(false);
+        dbAccess.AddParameter("@CompanyKey", companyKey, 0, 0);
+        dbAccess.AddParameter("@UserKey", userKey, 0, 0);
+        dbAccess.AddParameter("@Client", u.DBValue(sClient), 0, 0);
+        dbAccess.AddParameter("@InvoiceNumber", u.DBValue(sInvoiceNumber), 0, 0);
+        dbAccess.AddParameter("@AsOfDate", u.DBValue(sAsOfDate), 0, 0);
+        dbAccess.AddParameter("@OpenOnly", (long)nOpenOnly, 0, 0);
 
         writeToLog($"ToolGetBillingStatus: Executing spApiAIBillingStatus");
-        DataSet ds = d.ExecuteDataset("spApiAIBillingStatus");
+        DataSet ds = dbAccess.ExecuteDataset("spApiAIBillingStatus");
         writeToLog($"ToolGetBillingStatus: ExecuteDataset returned {ds?.Tables.Count ?? 0} tables");
 
         if (ds == null || ds.Tables.Count == 0) {

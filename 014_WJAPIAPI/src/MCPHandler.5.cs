@@ -28,7 +28,7 @@ namespace WJAPI.API
 			{
 				writeToLog("ToolGetLookupList: Method started");
 
-				string list = u.OverrideBlank(args["list"]);
+				string list = utl.OverrideBlank(args["list"]);
 				
 				writeToLog($"ToolGetLookupList: Parameters - list='{list}'");
 				
@@ -45,8 +45,8 @@ namespace WJAPI.API
 			{
 				// This branch builds Rights on its own because it returns before the shared
 				// initialisation below it.
-				if (r == null) r = new Rights(userKey, true);
-				if (!r.Admin && !r.hasRight("viewCompanyCustomFields", true))
+				if (rights == null) rights = new Rights(userKey, true);
+				if (!rights.Admin && !rights.hasRight("viewCompanyCustomFields", true))
 				{
 					writeToLog("ToolGetLookupList: ACCESS_DENIED - CompanyCustomFields requires viewCompanyCustomFields right");
 					return ToolErrorResult(id,
@@ -55,13 +55,13 @@ namespace WJAPI.API
 
 				// RemoveParameters clears parameters left on the shared dal by earlier calls, so
 				// stale ones are not sent to this procedure.
-				d.RemoveParameters(false);
-				d.AddParameter("@OwnerEntityKey", companyKey);
-				d.AddParameter("@AssociatedEntity", "General");
-				d.AddParameter("@Active", DBNull.Value);
+				dal.RemoveParameters(false);
+				dal.AddParameter("@OwnerEntityKey", companyKey);
+				dal.AddParameter("@AssociatedEntity", "General");
+				dal.AddParameter("@Active", DBNull.Value);
 
 				writeToLog("ToolGetLookupList: Executing spCF_tFieldDefGetList for CompanyCustomFields");
-				DataTable fieldDefTable = d.ExecuteDataTable("spCF_tFieldDefGetList");
+				DataTable fieldDefTable = dal.ExecuteDataTable("spCF_tFieldDefGetList");
 				int fieldDefCount = fieldDefTable?.Rows.Count ?? 0;
 				writeToLog($"ToolGetLookupList: spCF_tFieldDefGetList returned {fieldDefCount} fields");
 
@@ -84,13 +84,13 @@ namespace WJAPI.API
 			// resolution, so "client" and "tclient" both hit the gate. Any later gate must compare
 			// spListName instead, because the caller may send either the bare or the prefixed
 			// form.
-			if (r == null) r = new Rights(userKey, true);
+			if (rights == null) rights = new Rights(userKey, true);
 
 			// The "User" virtual list is served by the dedicated user lookup and requires the
 			// 'adminemployee' right or administrator access.
 			if (list.Equals("User", StringComparison.OrdinalIgnoreCase) || list.Equals("tUser", StringComparison.OrdinalIgnoreCase))
 			{
-				if (!r.Admin && !r.hasRight("adminemployee", true))
+				if (!rights.Admin && !rights.hasRight("adminemployee", true))
 				{
 					writeToLog("ToolGetLookupList: ACCESS_DENIED - User list requires adminemployee right or admin access");
 					return ToolErrorResult(id,
@@ -104,7 +104,7 @@ namespace WJAPI.API
 			// The "Client" list requires a client-list, view-other-companies or use-companies right.
 			if (list.Equals("Client", StringComparison.OrdinalIgnoreCase) || list.Equals("tClient", StringComparison.OrdinalIgnoreCase))
 			{
-				if (!r.Admin && !r.hasRight("cm_viewclientlist,viewOtherCompanies,useCompanies", true))
+				if (!rights.Admin && !rights.hasRight("cm_viewclientlist,viewOtherCompanies,useCompanies", true))
 				{
 					writeToLog("ToolGetLookupList: ACCESS_DENIED - Client list requires cm_viewclientlist, viewOtherCompanies, or useCompanies right");
 					return ToolErrorResult(id,
@@ -115,7 +115,7 @@ namespace WJAPI.API
 			// The "Vendor" list requires the 'cm_viewvendorlist' right.
 			if (list.Equals("Vendor", StringComparison.OrdinalIgnoreCase) || list.Equals("tVendor", StringComparison.OrdinalIgnoreCase))
 			{
-				if (!r.Admin && !r.hasRight("cm_viewvendorlist", true))
+				if (!rights.Admin && !rights.hasRight("cm_viewvendorlist", true))
 				{
 					writeToLog("ToolGetLookupList: ACCESS_DENIED - Vendor list requires cm_viewvendorlist right");
 					return ToolErrorResult(id,
@@ -164,11 +164,11 @@ namespace WJAPI.API
 				spListName.Equals("tClass", StringComparison.OrdinalIgnoreCase) ||
 				spListName.Equals("tCheckFormat", StringComparison.OrdinalIgnoreCase))
 			{
-				if (r == null) r = new Rights(userKey, true);
+				if (rights == null) rights = new Rights(userKey, true);
 				// loadRights is called before hasRight for each settings group so that this right
 				// is available to check. The Client and Vendor gates above do not call it.
-				r.loadRights("adminsetup_GLSettings", "");
-				if (!r.Admin && !r.hasRight("adminsetup_GLSettings", true))
+				rights.loadRights("adminsetup_GLSettings", "");
+				if (!rights.Admin && !rights.hasRight("adminsetup_GLSettings", true))
 				{
 					writeToLog($"ToolGetLookupList: Access denied - user lacks adminsetup_GLSettings for '{spListName}' list");
 					return ToolErrorResult(id, $"Access denied: the GL Settings permission (adminsetup_GLSettings) is required to view {list}.");
@@ -185,9 +185,9 @@ namespace WJAPI.API
 				spListName.Equals("tProjectBillingStatus", StringComparison.OrdinalIgnoreCase) ||
 				spListName.Equals("tRequestRejectReason", StringComparison.OrdinalIgnoreCase))
 			{
-				if (r == null) r = new Rights(userKey, true);
-				r.loadRights("adminsetup_globaloptionslists", "");
-				if (!r.Admin && !r.hasRight("adminsetup_globaloptionslists", true))
+				if (rights == null) rights = new Rights(userKey, true);
+				rights.loadRights("adminsetup_globaloptionslists", "");
+				if (!rights.Admin && !rights.hasRight("adminsetup_globaloptionslists", true))
 				{
 					writeToLog($"ToolGetLookupList: Access denied - user lacks adminsetup_globaloptionslists for '{spListName}' list");
 					return ToolErrorResult(id, $"Access denied: the Global Options Lists permission (adminsetup_globaloptionslists) is required to view {list}.");
@@ -197,9 +197,9 @@ namespace WJAPI.API
 			// Currency Rates list [gl_currencyrates]: tCurrency.
 			if (spListName.Equals("tCurrency", StringComparison.OrdinalIgnoreCase))
 			{
-				if (r == null) r = new Rights(userKey, true);
-				r.loadRights("gl_currencyrates", "");
-				if (!r.Admin && !r.hasRight("gl_currencyrates", true))
+				if (rights == null) rights = new Rights(userKey, true);
+				rights.loadRights("gl_currencyrates", "");
+				if (!rights.Admin && !rights.hasRight("gl_currencyrates", true))
 				{
 					writeToLog("ToolGetLookupList: Access denied - user lacks gl_currencyrates for tCurrency list");
 					return ToolErrorResult(id, $"Access denied: the Currency Rates permission (gl_currencyrates) is required to view {list}.");
@@ -217,9 +217,9 @@ namespace WJAPI.API
 				spListName.Equals("tAvalaraTaxCode", StringComparison.OrdinalIgnoreCase) ||
 				spListName.Equals("tWriteOffReason", StringComparison.OrdinalIgnoreCase))
 			{
-				if (r == null) r = new Rights(userKey, true);
-				r.loadRights("adminsetup_billing", "");
-				if (!r.Admin && !r.hasRight("adminsetup_billing", true))
+				if (rights == null) rights = new Rights(userKey, true);
+				rights.loadRights("adminsetup_billing", "");
+				if (!rights.Admin && !rights.hasRight("adminsetup_billing", true))
 				{
 					writeToLog($"ToolGetLookupList: Access denied - user lacks adminsetup_billing for '{spListName}' list");
 					return ToolErrorResult(id, $"Access denied: the Billing Settings permission (adminsetup_billing) is required to view {list}.");
@@ -230,9 +230,9 @@ namespace WJAPI.API
 			if (spListName.Equals("tItemRateSheet", StringComparison.OrdinalIgnoreCase) ||
 				spListName.Equals("tPurchaseOrderType", StringComparison.OrdinalIgnoreCase))
 			{
-				if (r == null) r = new Rights(userKey, true);
-				r.loadRights("adminsetup_purchasing", "");
-				if (!r.Admin && !r.hasRight("adminsetup_purchasing", true))
+				if (rights == null) rights = new Rights(userKey, true);
+				rights.loadRights("adminsetup_purchasing", "");
+				if (!rights.Admin && !rights.hasRight("adminsetup_purchasing", true))
 				{
 					writeToLog($"ToolGetLookupList: Access denied - user lacks adminsetup_purchasing for '{spListName}' list");
 					return ToolErrorResult(id, $"Access denied: the Purchasing Settings permission (adminsetup_purchasing) is required to view {list}.");
@@ -242,9 +242,9 @@ namespace WJAPI.API
 			// Templates Settings lists [adminsetup_templates]: ProjectTemplates.
 			if (spListName.Equals("ProjectTemplates", StringComparison.OrdinalIgnoreCase))
 			{
-				if (r == null) r = new Rights(userKey, true);
-				r.loadRights("adminsetup_templates", "");
-				if (!r.Admin && !r.hasRight("adminsetup_templates", true))
+				if (rights == null) rights = new Rights(userKey, true);
+				rights.loadRights("adminsetup_templates", "");
+				if (!rights.Admin && !rights.hasRight("adminsetup_templates", true))
 				{
 					writeToLog("ToolGetLookupList: Access denied - user lacks adminsetup_templates for ProjectTemplates list");
 					return ToolErrorResult(id, $"Access denied: the Templates Settings permission (adminsetup_templates) is required to view {list}.");
@@ -257,9 +257,9 @@ namespace WJAPI.API
 				spListName.Equals("tTitle", StringComparison.OrdinalIgnoreCase) ||
 				spListName.Equals("tTitleRateSheet", StringComparison.OrdinalIgnoreCase))
 			{
-				if (r == null) r = new Rights(userKey, true);
-				r.loadRights("adminsetup_timeoptions", "");
-				if (!r.Admin && !r.hasRight("adminsetup_timeoptions", true))
+				if (rights == null) rights = new Rights(userKey, true);
+				rights.loadRights("adminsetup_timeoptions", "");
+				if (!rights.Admin && !rights.hasRight("adminsetup_timeoptions", true))
 				{
 					writeToLog($"ToolGetLookupList: Access denied - user lacks adminsetup_timeoptions for '{spListName}' list");
 					return ToolErrorResult(id, $"Access denied: the Time Options permission (adminsetup_timeoptions) is required to view {list}.");
@@ -274,9 +274,9 @@ namespace WJAPI.API
 				spListName.Equals("tSource", StringComparison.OrdinalIgnoreCase) ||
 				spListName.Equals("tCompanyType", StringComparison.OrdinalIgnoreCase))
 			{
-				if (r == null) r = new Rights(userKey, true);
-				r.loadRights("adminsetup_CM", "");
-				if (!r.Admin && !r.hasRight("adminsetup_CM", true))
+				if (rights == null) rights = new Rights(userKey, true);
+				rights.loadRights("adminsetup_CM", "");
+				if (!rights.Admin && !rights.hasRight("adminsetup_CM", true))
 				{
 					writeToLog($"ToolGetLookupList: Access denied - user lacks adminsetup_CM for '{spListName}' list");
 					return ToolErrorResult(id, $"Access denied: the CRM Settings permission (adminsetup_CM) is required to view {list}.");
@@ -284,15 +284,15 @@ namespace WJAPI.API
 			}
 
 			// Prepare parameters for spInitLoad
-			d.RemoveParameters(false);
-			d.AddParameter("@List", spListName);
-			d.AddParameter("@CheckTime", DBNull.Value);
-			d.AddParameter("@CompanyKey", companyKey);
-			d.AddParameter("@UserKey", userKey);
+			dal.RemoveParameters(false);
+			dal.AddParameter("@List", spListName);
+			dal.AddParameter("@CheckTime", DBNull.Value);
+			dal.AddParameter("@CompanyKey", companyKey);
+			dal.AddParameter("@UserKey", userKey);
 
 			writeToLog($"ToolGetLookupList: Executing spInitLoad");
 			
-			DataTable dataTable = d.ExecuteDataTable("spInitLoad");
+			DataTable dataTable = dal.ExecuteDataTable("spInitLoad");
 			int rowCount = dataTable?.Rows.Count ?? 0;
 			
 			writeToLog($"ToolGetLookupList: ExecuteDataTable returned {rowCount} items");
@@ -333,11 +333,11 @@ namespace WJAPI.API
 		{
 			writeToLog("ToolGetUserLookupList: Method started");
 
-			d.RemoveParameters(false);
-			d.AddParameter("@CompanyKey", companyKey);
-			d.AddParameter("@UserKey", userKey);
+			dal.RemoveParameters(false);
+			dal.AddParameter("@CompanyKey", companyKey);
+			dal.AddParameter("@UserKey", userKey);
 
-			DataSet dataSet = d.ExecuteDataset("spApiAIUserLookupGet");
+			DataSet dataSet = dal.ExecuteDataset("spApiAIUserLookupGet");
 			if (dataSet == null || dataSet.Tables.Count == 0)
 			{
 				writeToLog("ToolGetUserLookupList: spApiAIUserLookupGet returned no result sets");
@@ -352,7 +352,7 @@ namespace WJAPI.API
 			{
 				StringBuilder sb = new StringBuilder();
 				foreach (DataRow err in statusTable.Rows)
-					sb.Append((sb.Length > 0 ? " " : "") + u.OverrideBlank(err["errorCode"]) + ": " + u.OverrideBlank(err["errorMessage"]));
+					sb.Append((sb.Length > 0 ? " " : "") + utl.OverrideBlank(err["errorCode"]) + ": " + utl.OverrideBlank(err["errorMessage"]));
 				writeToLog("ToolGetUserLookupList: SP returned errors - " + sb.ToString());
 				return ToolErrorResult(id, sb.Length > 0 ? sb.ToString() : "Access denied retrieving the User list.");
 			}
@@ -446,12 +446,12 @@ namespace WJAPI.API
 			{
 				writeToLog("ToolApproveItem: Method started");
 
-				string entityType       = u.OverrideBlank(args["entityType"]);
-				string entityKey        = u.OverrideBlank(args["entityKey"]);
-				string approvalComments = u.OverrideBlank(args["approvalComments"]);
+				string entityType       = utl.OverrideBlank(args["entityType"]);
+				string entityKey        = utl.OverrideBlank(args["entityKey"]);
+				string approvalComments = utl.OverrideBlank(args["approvalComments"]);
 				// A missing withChanges defaults to 0. The long is narrowed to int here and
 				// widened back to long for the parameter, so values outside the int range wrap.
-				int    withChanges      = (int)u.OverrideBlank(args["withChanges"], 0L, "");
+				int    withChanges      = (int)utl.OverrideBlank(args["withChanges"], 0L, "");
 
 				writeToLog($"ToolApproveItem: entityType='{entityType}', entityKey='{entityKey}'");
 
@@ -472,17 +472,17 @@ namespace WJAPI.API
 
 				writeToLog($"ToolApproveItem: Decrypted entityKey={decryptedKey}");
 
-				d.RemoveParameters(false);
-				d.AddParameter("@CompanyKey",       companyKey);
-				d.AddParameter("@UserKey",          userKey);
-				d.AddParameter("@EntityType",       entityType);
-				d.AddParameter("@EntityKey",        decryptedKey);
+				dal.RemoveParameters(false);
+				dal.AddParameter("@CompanyKey",       companyKey);
+				dal.AddParameter("@UserKey",          userKey);
+				dal.AddParameter("@EntityType",       entityType);
+				dal.AddParameter("@EntityKey",        decryptedKey);
 				d.AddParameter("@ApprovalComments", u.DBValue(approvalComments));
-				d.AddParameter("@WithChanges",      (long)withChanges);
+				dal.AddParameter("@WithChanges",      (long)withChanges);
 
 				writeToLog("ToolApproveItem: Executing spApiAIApproveItem");
 
-				DataSet resultSet = d.ExecuteDataset("spApiAIApproveItem");
+				DataSet resultSet = dal.ExecuteDataset("spApiAIApproveItem");
 
 				if (resultSet == null || resultSet.Tables.Count == 0)
 					return ToolErrorResult(id, "No response from database.");
@@ -496,12 +496,12 @@ namespace WJAPI.API
 				// reaches the catch.
 				foreach (DataRow row in errTable.Rows)
 				{
-					string errorType = u.OverrideBlank(row["errorType"]);
+					string errorType = utl.OverrideBlank(row["errorType"]);
 
 					if (string.Equals(errorType, "error", StringComparison.OrdinalIgnoreCase))
 					{
-						string errorMessage = u.OverrideBlank(row["errorMessage"]);
-						string errorCode    = u.OverrideBlank(row["errorCode"]);
+						string errorMessage = utl.OverrideBlank(row["errorMessage"]);
+						string errorCode    = utl.OverrideBlank(row["errorCode"]);
 						writeToLog($"ToolApproveItem: Error returned - [{errorCode}] {errorMessage}");
 						return ToolErrorResult(id, errorMessage);
 					}
@@ -515,8 +515,8 @@ namespace WJAPI.API
 				// Result table 2: success — single confirmation row
 				DataRow successRow = resultSet.Tables[1].Rows[0];
 
-				string reference   = u.OverrideBlank(successRow["reference"]);
-				string statusLabel = u.OverrideBlank(successRow["statusLabel"]);
+				string reference   = utl.OverrideBlank(successRow["reference"]);
+				string statusLabel = utl.OverrideBlank(successRow["statusLabel"]);
 
 				writeToLog($"ToolApproveItem: Successfully approved {entityType} '{reference}' - status: {statusLabel}");
 
@@ -564,11 +564,11 @@ namespace WJAPI.API
 			{
 				writeToLog("ToolPrepareAttachment: Method started");
 
-				string entityName = u.OverrideBlank(args["entity"]);
-				string entityKeyStr = u.OverrideBlank(args["entityKey"]);
-				string fileName = u.OverrideBlank(args["fileName"]);
-				string contentType = u.OverrideBlank(args["contentType"]);
-				long size = u.OverrideBlank(args["size"], 0L, "");
+				string entityName = utl.OverrideBlank(args["entity"]);
+				string entityKeyStr = utl.OverrideBlank(args["entityKey"]);
+				string fileName = utl.OverrideBlank(args["fileName"]);
+				string contentType = utl.OverrideBlank(args["contentType"]);
+				long size = utl.OverrideBlank(args["size"], 0L, "");
 
 				long entityKeyNumeric = 0;
 				if (entityKeyStr.Length > 0)
@@ -613,14 +613,14 @@ namespace WJAPI.API
 				if (validateErr != null)
 					return ToolErrorResult(id, validateErr);
 
-				var buildInfo = AttachmentManager.BuildAttachmentPath(dw, companyKey, entityName, entityKeyNumeric, fileName, contentType);
+				var buildInfo = AttachmentManager.BuildAttachmentPath(dwu, companyKey, entityName, entityKeyNumeric, fileName, contentType);
 				// The file name comes from BuildAttachmentPath and may differ from the input, so
 				// that version is the one returned as fileName.
-				string s3Key = u.OverrideBlank(buildInfo["s3Key"]);
-				string folderName = u.OverrideBlank(buildInfo["folderName"]);
-				string safeFileName = u.OverrideBlank(buildInfo["fileName"]);
+				string s3Key = utl.OverrideBlank(buildInfo["s3Key"]);
+				string folderName = utl.OverrideBlank(buildInfo["folderName"]);
+				string safeFileName = utl.OverrideBlank(buildInfo["fileName"]);
 
-				GALTEVIO.Framework.WebDAVServerOptions local_webDAVServerOpts = dw.GetWebDAVServerOptions(companyKey, 0L);
+				GALTEVIO.Framework.WebDAVServerOptions local_webDAVServerOpts = dwu.GetWebDAVServerOptions(companyKey, 0L);
 				HttpServerUtility local_server = HttpContext.Current.Server;
 				ASObject local_comps = null;
 				GALTEVIO.Framework.AmazonWebDAV local_AmazonWD = GALTEVIO.Framework.AmazonWebDAV.getAmazonWD(userKey, companyKey, ref local_server, local_webDAVServerOpts, ref local_comps);
@@ -687,12 +687,12 @@ namespace WJAPI.API
 			// The forwarded headers are checked first so that behind a proxy the URL points at the
 			// public host and scheme. The fallbacks are the Host header and then the request
 			// authority.
-			string host = u.OverrideBlank(req.Headers["X-Forwarded-Host"]);
+			string host = utl.OverrideBlank(req.Headers["X-Forwarded-Host"]);
 			if (host.Length == 0)
-				host = u.OverrideBlank(req.ServerVariables["HTTP_HOST"]);
+				host = utl.OverrideBlank(req.ServerVariables["HTTP_HOST"]);
 			if (host.Length == 0)
 				host = req.Url.Authority;
-			string scheme = u.OverrideBlank(req.Headers["X-Forwarded-Proto"]);
+			string scheme = utl.OverrideBlank(req.Headers["X-Forwarded-Proto"]);
 			if (scheme.Length == 0)
 				scheme = req.IsSecureConnection ? "https" : "http";
 			return scheme + "://" + host + "/api/beta1/aiattachment/finalize";

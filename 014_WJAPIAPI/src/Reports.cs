@@ -51,17 +51,17 @@ namespace WJAPI.API
                         {
 
                             //Check the api limits Report Limits
-                            d.RemoveParameters(false);
-                            d.AddParameter("CompanyKey", companyKey, 0, 0);
+                            system.RemoveParameters(false);
+                            system.AddParameter("CompanyKey", companyKey, 0, 0);
                             // The window is passed as a negative minute count (default 15, so
                             // -15), presumably so the stored procedure can count calls within the
                             // last N minutes. A positive per-account limit overrides the app
                             // setting.
-                            d.AddParameter("ThrottleInterval", -1 * (apiReportMinuteRateLimit > 0 ? apiReportMinuteRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportMinuteTrottle"), 15))), 0, 0);
-                            d.AddParameter("ActiveReports", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Output);
-                            d.ExecuteDataRow("sptApiLogReportGet");
+                            system.AddParameter("ThrottleInterval", -1 * (apiReportMinuteRateLimit > 0 ? apiReportMinuteRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportMinuteTrottle"), 15))), 0, 0);
+                            system.AddParameter("ActiveReports", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Output);
+                            system.ExecuteDataRow("sptApiLogReportGet");
                             //Check that active api reports are less than 5, only check every 15 minutes 
-                            if (Convert.ToInt32(u.OverrideNull(d.GetParameterValue("ActiveReports"), 0)) > (apiReportActiveRateLimit > 0 ? apiReportActiveRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportActiveThrottle"), 5))))
+                            if (Convert.ToInt32(u.OverrideNull(system.GetParameterValue("ActiveReports"), 0)) > (apiReportActiveRateLimit > 0 ? apiReportActiveRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportActiveThrottle"), 5))))
                             {
                                 ASObject Err = new ASObject();
                                 Err.Add("error", "You've exceeded the allowed number of active report API calls. Currently, you are allowed " + (apiReportActiveRateLimit > 0 ? apiReportActiveRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportActiveThrottle"), 5))).ToString() + " report calls every " + (apiReportMinuteRateLimit > 0 ? apiReportMinuteRateLimit : Convert.ToInt32(u.OverrideBlank(u.GetAppSetting("APIReportMinuteTrottle"), 15))).ToString() + " minutes.");
@@ -371,9 +371,9 @@ namespace WJAPI.API
 
                                 byte[] encodedDataAsBytes = System.Web.HttpServerUtility.UrlTokenDecode(linkKey);
                                 long ukey = long.Parse(u.Decrypt(System.Text.Encoding.UTF8.GetString(encodedDataAsBytes), true, true));
-                                d.RemoveParameters(false);
-                                d.AddParameter("@UrlKey", ukey, 0, 0);
-                                DataRow r1 = d.ExecuteDataRow("sptUrlGet");
+                                system.RemoveParameters(false);
+                                system.AddParameter("@UrlKey", ukey, 0, 0);
+                                DataRow r1 = system.ExecuteDataRow("sptUrlGet");
 
                                 if (r1 != null)
                                 {
@@ -1291,12 +1291,12 @@ namespace WJAPI.API
                 // One lookup per pipe-separated name. Names that are not found are skipped, but
                 // the comma is still keyed on the loop index, so the first found key may get a
                 // leading comma.
-                d.RemoveParameters(false);
-                d.AddParameter("CompanyKey", companyKey, 0, 0);
-                d.AddParameter("ClassName", classes[i], 0, 0);
-                System.Data.DataRow r = d.ExecuteDataRow("sptClassGetByName");
+                system.RemoveParameters(false);
+                system.AddParameter("CompanyKey", companyKey, 0, 0);
+                system.AddParameter("ClassName", classes[i], 0, 0);
+                System.Data.DataRow r = system.ExecuteDataRow("sptClassGetByName");
 
-                if (d.Populated)
+                if (system.Populated)
                 {
                     if (i > 0)
                     {
@@ -1315,12 +1315,12 @@ namespace WJAPI.API
             for (int i = 0; i <= companies.Length - 1; i++)
             {
                 // Same scheme as getClassKeys, using GL company names.
-                d.RemoveParameters(false);
-                d.AddParameter("CompanyKey", companyKey, 0, 0);
-                d.AddParameter("GLCompanyName", companies[i], 0, 0);
-                System.Data.DataRow r = d.ExecuteDataRow("sptGLCompanyGetByGLCompanyName");
+                system.RemoveParameters(false);
+                system.AddParameter("CompanyKey", companyKey, 0, 0);
+                system.AddParameter("GLCompanyName", companies[i], 0, 0);
+                System.Data.DataRow r = system.ExecuteDataRow("sptGLCompanyGetByGLCompanyName");
 
-                if (d.Populated)
+                if (system.Populated)
                 {
                     if (i > 0)
                     {
@@ -2795,10 +2795,10 @@ namespace WJAPI.API
                     {
                         List<long> projectKeys = new List<long>();
                         var strProjects = parmCampaignProjects.Split('|');
-                        d.RemoveParameters(false);
-                        d.AddParameter("@CompanyKey", companyKey, 0, 0);
-                        d.AddParameter("@CampaignID", parmCampaign, 0, 0);
-                        var campRow = u.getASObjectFromDataRow(d.ExecuteDataRow("sptCampaignGetByID"));
+                        system.RemoveParameters(false);
+                        system.AddParameter("@CompanyKey", companyKey, 0, 0);
+                        system.AddParameter("@CampaignID", parmCampaign, 0, 0);
+                        var campRow = u.getASObjectFromDataRow(system.ExecuteDataRow("sptCampaignGetByID"));
 
                         if (campRow != null)
                         {
@@ -2862,10 +2862,10 @@ namespace WJAPI.API
                     {
                         ASObject entity;
                         Int64 valid = 0;
-                        d.RemoveParameters(false);
-                        d.AddParameter("@CompanyKey", companyKey, 0, 0);
-                        d.AddParameter("@CampaignID", strCampaigns[i], 0, 0);
-                        entity = u.getASObjectFromDataRow(d.ExecuteDataRow("sptCampaignGetByID"));
+                        system.RemoveParameters(false);
+                        system.AddParameter("@CompanyKey", companyKey, 0, 0);
+                        system.AddParameter("@CampaignID", strCampaigns[i], 0, 0);
+                        entity = u.getASObjectFromDataRow(system.ExecuteDataRow("sptCampaignGetByID"));
                         if (entity != null)
                         {
                             valid = Convert.ToInt64(entity["CampaignKey"]);
@@ -4500,9 +4500,9 @@ namespace WJAPI.API
 
             }
 
-            d.RemoveParameters(false);
-            d.AddParameter("@CompanyKey", companyKey, 0, 0);
-            dtEntityList = d.ExecuteDataTable(sptEntityList);
+            system.RemoveParameters(false);
+            system.AddParameter("@CompanyKey", companyKey, 0, 0);
+            dtEntityList = system.ExecuteDataTable(sptEntityList);
             foreach (System.Data.DataRow r in dtEntityList.Rows)
             {
                 entity = new ASObject();
@@ -4524,20 +4524,20 @@ namespace WJAPI.API
         private String GetBudgetName(Int64 GLBudgetKey)
         {
             String BudgetName = "";
-            d.RemoveParameters(false);
-            d.AddParameter("@GLBudgetKey", GLBudgetKey, 0, 0);
-            System.Data.DataRow r = d.ExecuteDataRow("sptGLBudgetGet");
-            if (d.Populated) BudgetName = Convert.ToString(r["BudgetName"]);
+            system.RemoveParameters(false);
+            system.AddParameter("@GLBudgetKey", GLBudgetKey, 0, 0);
+            System.Data.DataRow r = system.ExecuteDataRow("sptGLBudgetGet");
+            if (system.Populated) BudgetName = Convert.ToString(r["BudgetName"]);
             return BudgetName;
         }
         private long getReportKeyByName(string name)
         {
             var result = 0L;
-            d.RemoveParameters(false);
-            d.AddParameter("@CompanyKey", companyKey, 0, 0);
-            d.AddParameter("ReportName", name, 0, 0);
-            DataRow r = d.ExecuteDataRow("sptReportGetByName");
-            if (d.Populated)
+            system.RemoveParameters(false);
+            system.AddParameter("@CompanyKey", companyKey, 0, 0);
+            system.AddParameter("ReportName", name, 0, 0);
+            DataRow r = system.ExecuteDataRow("sptReportGetByName");
+            if (system.Populated)
             {
                 result = Convert.ToInt64(r["ReportKey"]);
                 // A report the user cannot open is treated the same as one that does not exist.

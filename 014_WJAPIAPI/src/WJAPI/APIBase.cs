@@ -47,6 +47,17 @@ namespace WJAPI
             protected DAL d = new DAL();
             protected Utilities u = new Utilities();
             protected Functions dw = new Functions();
+            // d, u, dw and r under the names the endpoint classes use for them.
+            protected DAL db => d;
+            protected DAL dal => d;
+            protected DAL dbAccess => d;
+            protected DAL dbUtilObj => d;
+            protected DAL system => d;
+            protected Utilities utl => u;
+            protected Functions ag => dw;
+            protected Functions glib => dw;
+            protected Functions dwu => dw;
+            protected Rights rights { get => r; set => r = value; }
             protected WJsonSerializer jsonSer = new WJsonSerializer();
             protected bool isPolling = false;
             protected string pollingData;

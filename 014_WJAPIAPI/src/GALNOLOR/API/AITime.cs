@@ -45,7 +45,7 @@ namespace WJAPI.API
 
                 // The history entry is written before the query runs, so it is recorded even when
                 // the query later fails.
-                dw.logAppHistory(
+                ag.logAppHistory(
                     companyKey, userKey,
                     "AITime", "getaitime",
                     0, "getaitime", "startdate: " + startDate + ", enddate: " + endDate,

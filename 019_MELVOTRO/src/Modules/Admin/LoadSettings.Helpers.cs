@@ -5,8 +5,7 @@ namespace MELVOTRO.Modules.Admin
 {
     public partial class LoadSettings : RemoteObjectHandler
     {
-        // The preference and layout loaders reach the data helper and utilities under these names.
-        private DAL db { get { return d; } }
+        // The preference and layout loaders reach the utilities under this name (the data helper is the handler's db).
         private GALTEVIO.Framework.Utilities Utils { get { return u; } }
 
         /// <summary>

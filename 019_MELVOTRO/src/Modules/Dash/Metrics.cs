@@ -8,7 +8,6 @@ namespace MELVOTRO.Modules.Dash
 {
     public class Metrics : GALTEVIO.Framework.RemoteObjectHandler
     {
-        private DAL db { get { return d; } }
 
         public override bool initRequest(ASObject request, bool validateTicket = true, bool validateClientLogin = false)
         {
