@@ -34,15 +34,27 @@ Public Class FileFormatTests
         Next
         layout.Rows.Add(1, 5, "Name", False, True, "Name", 1, " ", FixedWidthReport.FieldAlignment.LEFT, FixedWidthReport.DataFormat.ALL_CAPS, 0, DBNull.Value)
         layout.Rows.Add(6, 10, "Amount", False, True, "Amount", 1, "0", FixedWidthReport.FieldAlignment.RIGHT, FixedWidthReport.DataFormat.NONE, 0, DBNull.Value)
+        ' The amount and date forms the ACH and ABA layouts use: cents without the point, YYMMDD.
+        layout.Rows.Add(11, 16, "Cents", False, True, "Paid", 1, "0", FixedWidthReport.FieldAlignment.RIGHT, FixedWidthReport.DataFormat.NUMERIC_ONLY, 0, DBNull.Value)
+        layout.Rows.Add(17, 22, "Date", False, True, "PaymentDate", 1, " ", FixedWidthReport.FieldAlignment.LEFT, FixedWidthReport.DataFormat.DATE_YYMMDD, 0, DBNull.Value)
         Dim records As New DataTable
         records.Columns.Add("Name", GetType(String))
         records.Columns.Add("Amount", GetType(String))
+        records.Columns.Add("Paid", GetType(String))
+        records.Columns.Add("PaymentDate", GetType(String))
         records.Columns.Add("VoidedPayment", GetType(Boolean))
-        records.Rows.Add("ab", "42", False)
+        records.Rows.Add("ab", "42", "12.5", "2024-03-05", False)
+        records.Rows.Add("cd", "7", "1,234.567", "2024-12-31", False)
         Dim response As New com.TheSilentGroup.Fluorine.ASObject
         Dim file As New BankFile(layout, records, response)
         Assert.False(response.ContainsKey("errors"), If(response.ContainsKey("errors"), String.Join(";", CType(response("errors"), ArrayList).Cast(Of Object).Select(Function(e) CStr(e("message")))), ""))
-        Assert.StartsWith("AB   00042", file.Text)
+        Assert.Equal({"AB   00042001250240305", "CD   00007123456241231"}, file.Text.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
+
+        ' A layout with a gap writes nothing and says so.
+        layout.Rows.RemoveAt(1)
+        Dim gap As New com.TheSilentGroup.Fluorine.ASObject
+        Assert.Equal("", New BankFile(layout, records, gap).Text)
+        Assert.Contains("FIELD(S) MISSING", CStr(CType(gap("errors"), ArrayList)(0)("message")))
     End Sub
 
     <Fact>
