@@ -32,6 +32,49 @@ Public Class ReportTests
         End Try
     End Sub
 
+    Private Shared Function Layout(ParamArray fields As Object()()) As DataTable
+        Dim t As New DataTable()
+        For Each name As String In {"StartIndex", "EndIndex", "FieldCaption", "Required", "ValueIsFieldName", "FieldValue", "Placeholder", "RecordType", "Alignment", "Format", "GroupingFunction", "VoidOverrideValue"}
+            t.Columns.Add(name)
+        Next
+        For Each f As Object() In fields
+            t.Rows.Add(f(0), f(1), "F" & f(0), False, f(2), f(3), f(4), f(5), f(6), f(7), f(8), DBNull.Value)
+        Next
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub FixedWidthReport_PadsFormatsAndTotals_RefusesGaps()
+        Dim records As New DataTable()
+        records.Columns.Add("Payee") : records.Columns.Add("Amount") : records.Columns.Add("Paid")
+        records.Rows.Add("acme", "1,234.567", "2024-03-05")
+        records.Rows.Add("bolt", "7.5000", "2024-12-31")
+        ' Header: literal "H" and the count of rows; details: payee upper-cased, amount as cents
+        ' right-aligned with zeros, date as YYYYMMDD; footer: the sum of the amounts.
+        Dim fields As DataTable = Layout(
+            {1, 1, False, "H", " ", 2, 1, 0, 0}, {2, 4, True, "Payee", "0", 2, 2, 0, 2},
+            {1, 6, True, "Payee", " ", 1, 1, 1, 0}, {7, 14, True, "Amount", "0", 1, 2, 3, 0}, {15, 22, True, "Paid", " ", 1, 1, 6, 0},
+            {1, 10, True, "Amount", " ", 3, 2, 0, 1})
+        Dim runMgr As New ReportRunManager()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        GetType(ReportRunManager).GetField("_reportPath", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runMgr, dir)
+        GetType(ReportRunManager).GetField("_folderName", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runMgr, "run")
+        Dim response As New ASObject()
+        Dim report As New FixedWidthReport(fields, records, runMgr, "payments", response)
+        Assert.Equal("", If(response.ContainsKey("errors"), String.Join("|", CType(response("errors"), ArrayList).Cast(Of ASObject)().Select(Function(e) CStr(e("message")))), ""))
+        Dim file As String = dir & "\" & report.createTextFile()
+        Try
+            Assert.Equal({"H002", "ACME  0012345620240305", "BOLT  0000075020241231", "   1242.07"}, IO.File.ReadAllLines(file))
+        Finally
+            IO.File.Delete(file)
+            IO.Directory.Delete(dir & "\run", True)
+        End Try
+
+        Dim gap As New ASObject()
+        Dim bad As New FixedWidthReport(Layout({1, 5, False, "A", " ", 1, 1, 0, 0}, {7, 9, False, "B", " ", 1, 1, 0, 0}), records, runMgr, "bad", gap)
+        Assert.Contains("FIELD(S) MISSING", CStr(CType(CType(gap("errors"), ArrayList)(0), ASObject)("message")))
+    End Sub
+
     Private Shared Function ListingWhere(conditions As String) As Services
         Dim svc As New Services()
         svc.isSynchronous = True

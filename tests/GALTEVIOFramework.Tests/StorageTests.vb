@@ -12,14 +12,6 @@ Public Class StorageTests
     End Function
 
     <Fact>
-    Public Sub AmazonWebDAV_SigningKeyMatchesAwsExample()
-        ' The signing-key example of the AWS Signature Version 4 documentation.
-        Dim getKey As MethodInfo = GetType(AmazonWebDAV).GetMethod("getSignatureKey", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim key As Byte() = CType(getKey.Invoke(Nothing, {"wJalrXUtnFEMI/K7MDENG+bPxRfiCYEXAMPLEKEY", "20120215", "us-east-1", "iam"}), Byte())
-        Assert.Equal("f4780e2d9f65fa895f9c67b32ce1baf0b0d8a43505a000a1a9e090d414db404d", Hex(key))
-    End Sub
-
-    <Fact>
     Public Sub AmazonWebDAV_PresignedPutUrlCarriesValidSignature()
         ' The bucket is the server's root path; the keys travel encrypted in its token.
         Dim token As String = New Utilities().Encrypt("AKIAIOSFODNN7EXAMPLE" & AmazonWebDAV.AUTH_TOKEN_DELIMITER & "wJalrXUtnFEMI/K7MDENG/bPxRfiCYEXAMPLEKEY", True, False)

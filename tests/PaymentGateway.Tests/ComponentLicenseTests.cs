@@ -8,6 +8,13 @@ namespace PaymentGateway.Tests {
   public class ComponentLicenseTests {
     [Fact]
     public void ComponentsRefuseWithoutLicence() {
+      var charge = new Icharge();
+      charge.TransactionAmount = "1.00";
+      Assert.ThrowsAny<InPayException>(() => charge.Sale());
+      Assert.ThrowsAny<InPayException>(() => charge.AuthOnly());
+      Assert.ThrowsAny<InPayException>(() => new Retail().Sale());
+      Assert.ThrowsAny<InPayException>(() => new Echeck().Authorize());
+      Assert.ThrowsAny<InPayException>(() => new Recurringbilling().CreateSubscription());
       var card = new Cardvalidator();
       card.CardNumber = "4111111111111111";
       Assert.ThrowsAny<InPayException>(() => card.ValidateCard());

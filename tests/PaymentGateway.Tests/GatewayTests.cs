@@ -3,20 +3,8 @@ using nsoftware.InPay;
 using Xunit;
 
 namespace PaymentGateway.Tests {
-  // The gateway components: every transaction runs the licence check first, while choosing a
-  // gateway (no check) loads that gateway's settings, here seen through its URL.
+  // Choosing a gateway (no licence check) loads that gateway's settings, here seen through its URL.
   public class GatewayTests {
-    [Fact]
-    public void GatewayComponentsRefuseWithoutLicence() {
-      var charge = new Icharge();
-      charge.TransactionAmount = "1.00";
-      Assert.ThrowsAny<InPayException>(() => charge.Sale());
-      Assert.ThrowsAny<InPayException>(() => charge.AuthOnly());
-      Assert.ThrowsAny<InPayException>(() => new Retail().Sale());
-      Assert.ThrowsAny<InPayException>(() => new Echeck().Authorize());
-      Assert.ThrowsAny<InPayException>(() => new Recurringbilling().CreateSubscription());
-    }
-
     [Fact]
     public void ChoosingAGatewayLoadsItsUrl() {
       var charge = new Icharge();

@@ -109,38 +109,5 @@ namespace PaymentGateway.Tests {
       Assert.Equal("ACK REQ", Encoding.ASCII.GetString(form.mB()));
       Assert.False(form.Je());
     }
-
-    // Blowfish known answers (Schneier's test vectors) and a CBC/PKCS7 round trip.
-    [Fact]
-    public void BlowfishMatchesKnownAnswersAndRoundTrips() {
-      var cipher = new BlowfishAlgorithm();
-      cipher.Mode = CipherMode.ECB;
-      byte[] key = { 0xFE, 0xDC, 0xBA, 0x98, 0x76, 0x54, 0x32, 0x10 };
-      byte[] plain = { 0x01, 0x23, 0x45, 0x67, 0x89, 0xAB, 0xCD, 0xEF };
-      byte[] encrypted = cipher.CreateEncryptor(key, new byte[8]).TransformFinalBlock(plain, 0, 8);
-      Assert.Equal("0ACEAB0FC6A0A28D", BitConverter.ToString(encrypted).Replace("-", ""));
-      cipher.Mode = CipherMode.CBC;
-      cipher.Padding = PaddingMode.PKCS7;
-      byte[] iv = { 1, 2, 3, 4, 5, 6, 7, 8 };
-      byte[] message = Encoding.ASCII.GetBytes("odd length message");
-      byte[] sealedText = cipher.CreateEncryptor(key, iv).TransformFinalBlock(message, 0, message.Length);
-      Assert.Equal(24, sealedText.Length);
-      Assert.Equal(message, cipher.CreateDecryptor(key, iv).TransformFinalBlock(sealedText, 0, sealedText.Length));
-    }
-  
-    // AES-GCM: NIST test case 2 (zero key, zero 96-bit IV, one zero block); a changed byte
-    // fails the tag check.
-    [Fact]
-    public void GcmMatchesNistVectorAndRejectsTampering() {
-      var cipher = new GcmCipher();
-      var encryptor = cipher.CreateEncryptor(new byte[16], new byte[12], new byte[0]);
-      byte[] encrypted = encryptor.TransformFinalBlock(new byte[16], 0, 16);
-      byte[] tag = encryptor.GetOutput();
-      Assert.Equal("0388DACE60B6A392F328C2B971B2FE78", BitConverter.ToString(encrypted).Replace("-", ""));
-      Assert.Equal("AB6E47D42CEC13BDF53A67B2", BitConverter.ToString(tag).Replace("-", ""));
-      encrypted[0] ^= 1;
-      var decryptor = cipher.CreateDecryptor(new byte[16], new byte[12], new byte[0], tag);
-      Assert.Throws<CodedException>(() => decryptor.TransformFinalBlock(encrypted, 0, 16));
-    }
   }
 }

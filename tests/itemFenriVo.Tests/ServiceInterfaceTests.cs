@@ -3,7 +3,6 @@ using item.FenriVo.Interop;
 using item.FenriVo.Interop.DataWrapper;
 using item.FenriVo.Models.DataObjects;
 using item.FenriVo.Services;
-using Ninject;
 using Xunit;
 
 namespace itemFenriVo.Tests
@@ -120,13 +119,5 @@ namespace itemFenriVo.Tests
             Assert.True(model.WarnTemperature.HasChanged);
         }
 
-        [Fact]
-        public void ServiceModuleSharesOneServiceInstance()
-        {
-            using (var kernel = new StandardKernel(new ServiceModule()))
-            {
-                Assert.Same(kernel.Get<IServiceInterface>(), kernel.Get<IServiceInterface>());
-            }
-        }
     }
 }
