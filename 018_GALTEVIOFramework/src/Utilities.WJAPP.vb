@@ -77,4 +77,27 @@ Partial Public Class Utilities
         Return System.IO.File.ReadAllText(path)
     End Function
 
+    ''' <summary>The e-mail designs' names (their markup) for DBBool and for a number from a data value (0 when blank).</summary>
+    Public Function OverrideDBBool(ByVal Val As Object) As Boolean
+        Return DBBool(Val)
+    End Function
+
+    Public Function DBNumber(ByVal Val As Object) As Double
+        Return OverrideNull(Val, 0.0)
+    End Function
+
 End Class
+
+Namespace EmailMarkup
+    ''' <summary>
+    ''' u.DateFormat in the e-mail designs' markup: FormatDate in the session culture. It extends Utilities rather than
+    ''' being a member, as a member of that name would hide Visual Basic's DateFormat enum from the classes built on
+    ''' Utilities. The WJAPP site's web.config imports this namespace into its pages.
+    ''' </summary>
+    Public Module UtilitiesMarkup
+        <System.Runtime.CompilerServices.Extension>
+        Public Function DateFormat(ByVal u As Utilities, ByVal Val As Object, Optional ByVal iDateFormat As Integer = 0) As String
+            Return u.FormatDate(Val, -1, iDateFormat)
+        End Function
+    End Module
+End Namespace

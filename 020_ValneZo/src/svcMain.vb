@@ -43,6 +43,10 @@ Public Class svcMain
     Public Shared Sub Main()
         Dim ServicesToRun() As System.ServiceProcess.ServiceBase
 
+        ' mono-service gives the application folder without its closing separator, while the files
+        ' beside the service are read as folder & name: the separator goes into the domain's setup.
+        If Not AppDomain.CurrentDomain.BaseDirectory.EndsWith(IO.Path.DirectorySeparatorChar) Then GetType(AppDomain).GetProperty("SetupInformationNoCopy", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(AppDomain.CurrentDomain).ApplicationBase &= IO.Path.DirectorySeparatorChar
+
         ' More than one user service may run within the same process. To add
         ' another service to this process, change the following line to
         ' create a second service object.

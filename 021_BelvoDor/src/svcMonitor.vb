@@ -14,6 +14,9 @@ Public Class svcMonitor
 
     <MTAThread()> _
     Public Shared Sub Main()
+        ' mono-service gives the application folder without its closing separator, while the files
+        ' beside the service are read as folder & name: the separator goes into the domain's setup.
+        If Not AppDomain.CurrentDomain.BaseDirectory.EndsWith(IO.Path.DirectorySeparatorChar) Then GetType(AppDomain).GetProperty("SetupInformationNoCopy", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(AppDomain.CurrentDomain).ApplicationBase &= IO.Path.DirectorySeparatorChar
         System.ServiceProcess.ServiceBase.Run(New System.ServiceProcess.ServiceBase() {New svcMonitor})
     End Sub
 

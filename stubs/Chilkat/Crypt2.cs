@@ -116,7 +116,9 @@ namespace Chilkat
                     }
                 }
             }
-            catch (CryptographicException ex)
+            // A block that does not decrypt is a failed decrypt, whatever the runtime throws for it (Mono: ArgumentException
+            // on a partial block).
+            catch (Exception ex) when (ex is CryptographicException || !encrypt)
             {
                 LastErrorText = ex.Message;
                 return new byte[0];

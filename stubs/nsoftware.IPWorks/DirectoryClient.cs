@@ -1,78 +1,77 @@
-// Part of the nsoftware IP*Works stand-in: the LDAP bind and search behind Ldap and Ldaps, done by System.DirectoryServices (Mono runs it over its Novell LDAP client).
+// Part of the nsoftware IP*Works stand-in: the LDAP connection, bind and search behind Ldap and Ldaps, done by Mono's Novell LDAP client (Novell.Directory.Ldap, on which Mono builds System.DirectoryServices).
 using System;
 using System.Collections.Generic;
-using System.DirectoryServices;
-using System.Runtime.InteropServices;
+using Novell.Directory.Ldap;
 
 namespace nsoftware
 {
     internal class DirectoryClient
     {
-        private string _boundDN = "";
-        private string _boundPassword = "";
+        private LdapConnection _connection;
 
         internal int ResultCode { get; private set; }
         internal string ResultDescription { get; private set; } = "";
         internal List<KeyValuePair<string, string>> LastAttributes { get; } = new List<KeyValuePair<string, string>>();
 
-        private static string Root(string server, int port) { return "LDAP://" + server + ":" + port; }
-
-        private static AuthenticationTypes Auth(bool ssl, string dn)
+        /// <summary>The open connection, made on first use: SSL from the start when ssl is set, upgraded by StartTLS when startTls is set. A server that cannot be reached throws.</summary>
+        private LdapConnection Connection(string server, int port, bool ssl, bool startTls)
         {
-            var auth = dn.Length == 0 ? AuthenticationTypes.Anonymous : AuthenticationTypes.None;
-            return ssl ? auth | AuthenticationTypes.SecureSocketsLayer : auth;
+            if (_connection == null)
+            {
+                var connection = new LdapConnection { SecureSocketLayer = ssl };
+                connection.Connect(server, port);
+                if (startTls) connection.startTLS();
+                _connection = connection;
+            }
+            return _connection;
         }
 
-        /// <summary>Binds with the DN and password; ResultCode is 0 on success, 49 when the server refuses them, 1 on any other failure.</summary>
-        internal bool Bind(string server, int port, string dn, string password, bool ssl)
+        /// <summary>Connects and binds with the DN and password (anonymously when both are empty); ResultCode is 0 on success, else the server's LDAP result code (49 when it refuses them).</summary>
+        internal bool Bind(string server, int port, string dn, string password, int version, bool ssl, bool startTls)
         {
+            Unbind();
+            LdapConnection connection = Connection(server, port, ssl, startTls);
             try
             {
-                using (var entry = new DirectoryEntry(Root(server, port), dn, password, Auth(ssl, dn)))
-                {
-                    object bound = entry.NativeObject;
-                }
-                _boundDN = dn;
-                _boundPassword = password;
-                ResultCode = 0;
-                ResultDescription = "";
-                return true;
+                connection.Bind(version, dn, password);
             }
-            catch (Exception ex) when (ex is COMException || ex is DirectoryServicesCOMException || ex is InvalidOperationException || ex is NotSupportedException || (ex.GetType().Namespace ?? "").StartsWith("Novell", StringComparison.Ordinal))
+            catch (LdapException ex)
             {
-                ResultCode = ex.Message.IndexOf("credential", StringComparison.OrdinalIgnoreCase) >= 0 ? 49 : 1;
-                ResultDescription = ex.Message;
+                ResultCode = ex.ResultCode;
+                ResultDescription = string.IsNullOrEmpty(ex.LdapErrorMessage) ? ex.Message : ex.Message + ": " + ex.LdapErrorMessage;
+                Unbind();
                 return false;
             }
+            ResultCode = 0;
+            ResultDescription = "";
+            return true;
         }
 
         internal void Unbind()
         {
-            _boundDN = "";
-            _boundPassword = "";
+            if (_connection == null) return;
+            // Leaving an authenticated bind, the Novell client closes an SSL stream under its own reader thread, which now and then ends the program; leaving an anonymous bind it does not.
+            if (_connection.SecureSocketLayer && _connection.Bound)
+            {
+                try { _connection.Bind(null, null); } catch (LdapException) { }
+            }
+            if (_connection.Connected) _connection.Disconnect();
+            _connection = null;
         }
 
-        /// <summary>Searches below baseDN; onResult gets the DN of each entry found, and the last entry's attributes are kept.</summary>
-        internal void Search(string server, int port, string baseDN, string filter, int scope, bool ssl, int timeoutSeconds, Action<string> onResult)
+        /// <summary>Searches below baseDN (0 = base object, 1 = one level, 2 = whole subtree); onResult gets the DN of each entry found, and the last entry's attributes are kept.</summary>
+        internal void Search(string server, int port, string baseDN, string filter, int scope, bool ssl, bool startTls, int timeoutSeconds, Action<string> onResult)
         {
-            string root = Root(server, port);
-            using (var entry = new DirectoryEntry(root + "/" + baseDN, _boundDN, _boundPassword, Auth(ssl, _boundDN)))
-            using (var searcher = new DirectorySearcher(entry))
+            var constraints = new LdapSearchConstraints { TimeLimit = timeoutSeconds * 1000, ServerTimeLimit = timeoutSeconds };
+            LdapSearchResults results = Connection(server, port, ssl, startTls).Search(baseDN, scope, filter.StartsWith("(", StringComparison.Ordinal) ? filter : "(" + filter + ")", null, false, constraints);
+            while (results.hasMore())
             {
-                searcher.Filter = filter.StartsWith("(", StringComparison.Ordinal) ? filter : "(" + filter + ")";
-                searcher.SearchScope = scope == 0 ? SearchScope.Base : scope == 1 ? SearchScope.OneLevel : SearchScope.Subtree;
-                if (timeoutSeconds > 0) searcher.ClientTimeout = TimeSpan.FromSeconds(timeoutSeconds);
-                using (SearchResultCollection results = searcher.FindAll())
-                {
-                    foreach (SearchResult r in results)
-                    {
-                        LastAttributes.Clear();
-                        foreach (string name in r.Properties.PropertyNames)
-                            foreach (object v in r.Properties[name])
-                                LastAttributes.Add(new KeyValuePair<string, string>(name, Convert.ToString(v)));
-                        onResult(DistinguishedName(r.Path));
-                    }
-                }
+                LdapEntry entry = results.next();
+                LastAttributes.Clear();
+                foreach (LdapAttribute attribute in entry.getAttributeSet())
+                    foreach (string value in attribute.StringValueArray)
+                        LastAttributes.Add(new KeyValuePair<string, string>(attribute.Name, value));
+                onResult(entry.DN);
             }
             ResultCode = 0;
         }
@@ -82,14 +81,6 @@ namespace nsoftware
             foreach (var a in LastAttributes)
                 if (string.Equals(a.Key, name, StringComparison.OrdinalIgnoreCase)) return a.Value;
             return "";
-        }
-
-        /// <summary>"LDAP://host:389/cn=a,dc=b" gives "cn=a,dc=b".</summary>
-        private static string DistinguishedName(string path)
-        {
-            if (!path.StartsWith("LDAP://", StringComparison.OrdinalIgnoreCase)) return path;
-            int slash = path.IndexOf('/', 7);
-            return slash < 0 ? "" : path.Substring(slash + 1);
         }
     }
 }

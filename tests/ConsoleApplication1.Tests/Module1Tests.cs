@@ -1,4 +1,6 @@
 using System;
+using System.Collections.Concurrent;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Net;
@@ -32,30 +34,41 @@ namespace ConsoleApplication1.Tests
         }
 
         [Fact]
-        public void PageIsSavedAsMhtmlOverExistingFileWithSessionCookie()
+        public void PageIsSavedAsMhtmlWithItsLinkedFilesOverExistingFileWithSessionCookie()
         {
             TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
             probe.Start();
             int port = ((IPEndPoint)probe.LocalEndpoint).Port;
             probe.Stop();
+            string site = "http://127.0.0.1:" + port;
             HttpListener listener = new HttpListener();
-            listener.Prefixes.Add("http://127.0.0.1:" + port + "/");
+            listener.Prefixes.Add(site + "/");
             listener.Start();
-            byte[] page = Encoding.UTF8.GetBytes("<html><body>Survey report</body></html>");
-            string cookie = null;
+            Dictionary<string, byte[]> files = new Dictionary<string, byte[]>
+            {
+                { "/report", Encoding.UTF8.GetBytes("<html><head><link rel=\"stylesheet\" href=\"css/site.css\"></head><body>Survey report<img src='logo.png'></body></html>") },
+                { "/css/site.css", Encoding.UTF8.GetBytes("h1 { background: url(../img/head.png); }") },
+                { "/logo.png", new byte[] { 0x89, 0x50, 0x4e, 0x47, 0, 0xff } },
+                { "/img/head.png", new byte[] { 0x89, 0x50, 0x4e, 0x47, 1, 0xfe } }
+            };
+            ConcurrentDictionary<string, string> cookies = new ConcurrentDictionary<string, string>();
             Task.Run(() =>
             {
-                HttpListenerContext context = listener.GetContext();
-                cookie = context.Request.Headers["Cookie"];
-                context.Response.ContentType = "text/html";
-                context.Response.OutputStream.Write(page, 0, page.Length);
-                context.Response.Close();
+                while (true)
+                {
+                    HttpListenerContext context;
+                    try { context = listener.GetContext(); } catch (Exception) { return; }
+                    cookies[context.Request.Url.AbsolutePath] = context.Request.Headers["Cookie"];
+                    byte[] body = files[context.Request.Url.AbsolutePath];
+                    context.Response.OutputStream.Write(body, 0, body.Length);
+                    context.Response.Close();
+                }
             });
             string file = Path.GetTempFileName();
             int result;
             try
             {
-                result = RunProgram(out _, "s3cret", "http://127.0.0.1:" + port + "/report", file);
+                result = RunProgram(out _, "s3cret", site + "/report", file);
             }
             finally
             {
@@ -63,10 +76,13 @@ namespace ConsoleApplication1.Tests
             }
 
             Assert.Equal(0, result);
-            Assert.Equal("JSESSIONID=s3cret", cookie);
             string mhtml = File.ReadAllText(file);
             Assert.Contains("multipart/related", mhtml);
-            Assert.Contains(Convert.ToBase64String(page), mhtml);
+            foreach (KeyValuePair<string, byte[]> served in files)
+            {
+                Assert.Equal("JSESSIONID=s3cret", cookies[served.Key]);
+                Assert.Contains("Content-Location: " + site + served.Key + "\r\n\r\n" + Convert.ToBase64String(served.Value, Base64FormattingOptions.InsertLineBreaks) + "\r\n", mhtml);
+            }
         }
 
         [Fact]

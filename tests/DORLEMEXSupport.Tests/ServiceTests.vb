@@ -63,4 +63,26 @@ Public Class ServiceTests
         Assert.Empty(Directory.GetFiles(Path.Combine(dir, "Update")))
     End Sub
 
+    <Fact>
+    Public Sub MonitorUnderMonoService_LogsInsideItsFolder()
+        ' mono-service makes the folder it runs in (-d) the application folder, without a closing separator.
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "bd-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(dir)
+        File.WriteAllText(Path.Combine(dir, "services.xml"), "<services />")
+        Dim p As Diagnostics.Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono-service",
+            "-d:" & dir & " -l:" & Path.Combine(dir, "lock") & " --debug " & Path.Combine(Base, "BelvoDor.exe")) With {.UseShellExecute = False})
+        Dim sLog As String = Path.Combine(dir, "MonitorMessages.txt")
+        Try
+            For i As Integer = 1 To 300
+                If File.Exists(sLog) Then Exit For
+                Thread.Sleep(100)
+            Next
+            Assert.Contains("Service Config File Loaded", ReadLog(sLog))
+        Finally
+            p.Kill() : p.WaitForExit()
+            File.Delete(dir & "MonitorMessages.txt")
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
 End Class

@@ -119,5 +119,26 @@ namespace itemFenriVo.Tests
             Assert.True(model.WarnTemperature.HasChanged);
         }
 
+        [Fact]
+        public void ParameterPageEditsOfEachKindReachTheControllerOnSave()
+        {
+            var service = new ServiceInterface(_controller);
+            service.Connect(ComDeviceType.USB, true);
+            var analogInput = service.GetAnalogInput();
+            service.GetProfibus();
+            var canOpen = service.GetCANOpen();
+            var errors = service.GetErrorManagement();
+
+            analogInput.TorqueScaleIn0.Value = 2.5;
+            canOpen.InputGear.Value = 3;
+            errors.ImportantErrors.Values[1] = 7;
+            service.SaveToController().Wait();
+
+            Assert.Equal(2.5, _controller.GetComObjectValue<double>(ComObjectType.TorqueScaleIn0));
+            Assert.False(analogInput.TorqueScaleIn0.HasChanged);
+            Assert.Equal(3u, _controller.GetComObjectValue<uint>(ComObjectType.InputGear));
+            Assert.Equal(7, _controller.GetComObjectValue(ComObjectType.ArrayIndex, 1, ComObjectType.ImportantErrors).GetValue<int>());
+        }
+
     }
 }

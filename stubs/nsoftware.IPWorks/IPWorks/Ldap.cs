@@ -1,4 +1,4 @@
-// Stands in for nsoftware IP*Works' Ldap component: LDAP bind and search through System.DirectoryServices. RuntimeLicense is only kept; it unlocks nothing.
+// Stands in for nsoftware IP*Works' Ldap component: LDAP bind and search through Mono's Novell LDAP client. RuntimeLicense is only kept; it unlocks nothing.
 using System;
 
 namespace nsoftware.IPWorks
@@ -35,17 +35,18 @@ namespace nsoftware.IPWorks
         }
 
         private bool Ssl { get { return false; } }
+        private bool StartTls { get { return false; } }
 
         public void Bind()
         {
-            if (!_client.Bind(ServerName, ServerPort, DN, Password, Ssl))
+            if (!_client.Bind(ServerName, ServerPort, DN, Password, LDAPVersion, Ssl, StartTls))
                 OnError?.Invoke(this, new LdapErrorEventArgs(_client.ResultCode, _client.ResultDescription));
         }
 
         /// <summary>Searches below DN with the filter; OnSearchResult fires once per entry found.</summary>
         public void Search(string filter)
         {
-            _client.Search(ServerName, ServerPort, DN, filter, SearchScope, Ssl, Timeout, dn => OnSearchResult?.Invoke(this, new LdapSearchResultEventArgs(dn)));
+            _client.Search(ServerName, ServerPort, DN, filter, SearchScope, Ssl, StartTls, Timeout, dn => OnSearchResult?.Invoke(this, new LdapSearchResultEventArgs(dn)));
         }
 
         public void Unbind() { _client.Unbind(); }

@@ -1,4 +1,4 @@
-// Stands in for nsoftware IP*Works' Ldaps component: LDAP bind and search through System.DirectoryServices. RuntimeLicense is only kept; it unlocks nothing.
+// Stands in for nsoftware IP*Works' Ldaps component: LDAP bind and search through Mono's Novell LDAP client. RuntimeLicense is only kept; it unlocks nothing.
 using System;
 
 namespace nsoftware.IPWorksSSL
@@ -35,18 +35,20 @@ namespace nsoftware.IPWorksSSL
             }
         }
 
-        private bool Ssl { get { return SSLStartMode == LdapsSSLStartModes.sslImplicit; } }
+        /// <summary>Implicit, and Automatic on the LDAPS port 636, talk SSL from the start; Explicit starts TLS on the plain connection.</summary>
+        private bool Ssl { get { return SSLStartMode == LdapsSSLStartModes.sslImplicit || (SSLStartMode == LdapsSSLStartModes.sslAutomatic && ServerPort == 636); } }
+        private bool StartTls { get { return SSLStartMode == LdapsSSLStartModes.sslExplicit; } }
 
         public void Bind()
         {
-            if (!_client.Bind(ServerName, ServerPort, DN, Password, Ssl))
+            if (!_client.Bind(ServerName, ServerPort, DN, Password, LDAPVersion, Ssl, StartTls))
                 OnError?.Invoke(this, new LdapsErrorEventArgs(_client.ResultCode, _client.ResultDescription));
         }
 
         /// <summary>Searches below DN with the filter; OnSearchResult fires once per entry found.</summary>
         public void Search(string filter)
         {
-            _client.Search(ServerName, ServerPort, DN, filter, SearchScope, Ssl, Timeout, dn => OnSearchResult?.Invoke(this, new LdapsSearchResultEventArgs(dn)));
+            _client.Search(ServerName, ServerPort, DN, filter, SearchScope, Ssl, StartTls, Timeout, dn => OnSearchResult?.Invoke(this, new LdapsSearchResultEventArgs(dn)));
         }
 
         public void Unbind() { _client.Unbind(); }

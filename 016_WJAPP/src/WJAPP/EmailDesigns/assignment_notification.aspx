@@ -4,7 +4,7 @@
 <%@ import namespace="System.Data" %>
 <%@ import namespace="com.TheSilentGroup.Fluorine" %>
 <%
-  Dim td_left As String = "<td valign=""top"" width=25%>"
+  Dim td_left As String = "<td valign=""top"" width=25%" & ">"
 %>
 <!-- #include file="../web2/inc/inc_stylessl.aspx"-->
 </head>

@@ -110,6 +110,20 @@ Public Class assignment_notification
         getTaskAssignments = d.ExecuteDataView("sptTaskUserGetListForTask")
     End Function
 
+    ''' <summary>The width of the markup's task table and the field of one of its rows (dv's), as the data holds it.</summary>
+    Protected Report_Width As String = "100%"
+    Protected Function dvw(ByVal rowView As DataRowView, ByVal fieldName As String) As Object
+        Return rowView(fieldName)
+    End Function
+
+    ''' <summary>The row and cell colours the markup's task table alternates between.</summary>
+    Protected Class htmlColors
+        Public ReadOnly Normal_Row_Color As String = "#FFFFFF"
+        Public ReadOnly Alternating_Row_Color As String = "#F2F2F2"
+        Public ReadOnly Cell_Highlight_Normal As String = "#FFFFFF"
+        Public ReadOnly Cell_Highlight_Alternative As String = "#E8E8E8"
+    End Class
+
     Protected Function getServicesOnlyLink(ByVal dataRow As ASObject) As String
         Dim hoursAllocated As Double = u.OverrideBlank(dataRow("Hours"), 0.0, "", 2S)
         Dim value As String = u.OverrideBlank(dataRow("ServiceDescription")) & " - Hours Allocated: " & hoursAllocated

@@ -12,6 +12,7 @@ Public Class calendar_attendance
     Protected endTime As String = ""
     Protected contactCompanyName As String = ""
     Protected rowContact As ASObject
+    Protected timeOnly As Boolean = True 'the markup shows the event's times
 
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
         If Not initRequest(True) Then Call setResponseAccessDenied()
@@ -65,5 +66,13 @@ Public Class calendar_attendance
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' The markup's link to the event, appLink(, key, , , , , , False): with the aid left out it opens the meeting, as
+    ''' calendar_notification links it. The eighth argument (False) has no counterpart in EmailBase's appLink.
+    ''' </summary>
+    Protected Overloads Function appLink(Optional aid As String = "user.meeting", Optional key As Long = 0, Optional io As String = "", Optional loginUserKey As Long = -1, Optional loginCompanyKey As Long = 0, Optional loginLinkExpires As String = "", Optional loginLastPositionText As String = "", Optional unusedFlag As Boolean = False) As String
+        Return MyBase.appLink(aid, key, io, loginUserKey, loginCompanyKey, loginLinkExpires, loginLastPositionText)
+    End Function
 End Class
 End Namespace

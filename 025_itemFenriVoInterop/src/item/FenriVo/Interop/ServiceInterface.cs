@@ -31,7 +31,7 @@ namespace item.FenriVo.Interop
     public class ServiceInterface : IServiceInterface
     {
         private readonly IControllerCore _objectService;
-        private readonly Dictionary<ComObjectType, IDataWrapper> _wrappers = new Dictionary<ComObjectType, IDataWrapper>();
+        private readonly Dictionary<(ComObjectType, Type), IDataWrapper> _wrappers = new Dictionary<(ComObjectType, Type), IDataWrapper>();
         private readonly ObjectDescriber _objectDescriber;
         private MotorConfiguration _motorConfiguration;
 
@@ -640,8 +640,9 @@ namespace item.FenriVo.Interop
         private T GetData<T>(string name) where T : DataObject => (T)GetData(typeof(T), name);
 
         /// <summary>
-        /// The data object of a name, shared by every model that names it; a name that is a
-        /// controller object is bound to it. Returns null for a type that is no data object.
+        /// The data object of a name, shared by every model that names it with the same type; a
+        /// name that is a controller object is bound to it (a 64-bit value through the objects of
+        /// its High and Low words). Returns null for a type that is no data object.
         /// </summary>
         private object GetData(Type type, string name)
         {
@@ -665,6 +666,14 @@ namespace item.FenriVo.Interop
                     data = GetWrapper(id, () => new DoubleWrapper(id));
                 else if (isObject && type == typeof(StringData))
                     data = GetWrapper(id, () => new StringWrapper(id));
+                else if (isObject && type == typeof(EnumData))
+                    data = GetWrapper(id, () => new EnumWrapper(id, new Dictionary<int, string>()));
+                else if (isObject && type == typeof(DoubleArrayData))
+                    data = GetWrapper(id, () => new DoubleArrayWrapper(new UIntWrapper(ComObjectType.ArrayIndex), new DoubleWrapper(id)));
+                else if (isObject && type == typeof(IntArrayData))
+                    data = GetWrapper(id, () => new IntArrayWrapper(new UIntWrapper(ComObjectType.ArrayIndex), new IntWrapper(id)));
+                else if (isObject && type == typeof(UIntArrayData))
+                    data = GetWrapper(id, () => new UIntArrayWrapper(new UIntWrapper(ComObjectType.ArrayIndex), new UIntWrapper(id)));
                 else if (type == typeof(DoubleArrayData))
                     data = new DoubleArrayData(new DoubleData());
                 else if (type == typeof(IntArrayData))
@@ -674,7 +683,7 @@ namespace item.FenriVo.Interop
                 else if (type == typeof(EnumData))
                     data = new EnumData(new Dictionary<int, string>());
                 else if (type == typeof(LongData))
-                    data = new LongData(new IntData(), new IntData());
+                    data = new LongWrapper(GetData<IntData>(name + "High"), GetData<IntData>(name + "Low"));
                 else
                     data = (DataObject)Activator.CreateInstance(type);
 
@@ -780,10 +789,10 @@ namespace item.FenriVo.Interop
 
         private T GetWrapper<T>(ComObjectType objectId, Func<T> create) where T : class, IDataWrapper
         {
-            if (!_wrappers.TryGetValue(objectId, out var wrapper))
+            if (!_wrappers.TryGetValue((objectId, typeof(T)), out var wrapper))
             {
                 wrapper = create();
-                _wrappers.Add(objectId, wrapper);
+                _wrappers.Add((objectId, typeof(T)), wrapper);
             }
             return wrapper as T;
         }

@@ -1,1 +1,0 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="WJAPP.API.CompanyTypes" %>

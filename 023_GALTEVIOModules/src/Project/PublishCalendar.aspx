@@ -1,1 +1,0 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="GALTEVIO.Modules.Project.PublishCalendar" %>
