@@ -112,14 +112,14 @@ Public Module Common
         Dim u As New Utilities
         ' DAVFilePath depends on the request's attachment, review and archive flags and creates
         ' its folder when missing, so this check can create a directory.
-        Dim activeFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ACTIVE_FOLDER).ToLower
-        Dim archiveFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ARCHIVE_FOLDER).ToLower
-        Dim tempFilePath As String = u.GetAppSetting("DAVTempPath").ToLower
+        Dim activeFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ACTIVE_FOLDER).ToLower.Replace("\", "/")
+        Dim archiveFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ARCHIVE_FOLDER).ToLower.Replace("\", "/")
+        Dim tempFilePath As String = u.GetAppSetting("DAVTempPath").ToLower.Replace("\", "/")
         '??00010301 -- missing to lower for file comparison... always false
-        fullPath = fullPath.ToLower
+        fullPath = fullPath.ToLower.Replace("\", "/")
 
-        If fullPath.StartsWith(activeFilePath) Or fullPath.StartsWith(archiveFilePath) Or fullPath.StartsWith(attachmentFilePath(DORLEMEX.companyKey).ToLower) Or
-            fullPath.StartsWith(reviewFilePath(DORLEMEX.companyKey).ToLower) Or fullPath.StartsWith(tempFilePath) Then
+        If fullPath.StartsWith(activeFilePath) Or fullPath.StartsWith(archiveFilePath) Or fullPath.StartsWith(attachmentFilePath(DORLEMEX.companyKey).ToLower.Replace("\", "/")) Or
+            fullPath.StartsWith(reviewFilePath(DORLEMEX.companyKey).ToLower.Replace("\", "/")) Or fullPath.StartsWith(tempFilePath) Then
 
             Return True
         Else
@@ -129,14 +129,14 @@ Public Module Common
 
     Function deleteIsAllowed(ByVal fullPath As String, ByRef DORLEMEX As DORLEMEXInterface) As Boolean
         Dim u As New Utilities
-        Dim activeFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ACTIVE_FOLDER).ToLower
-        Dim archiveFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ARCHIVE_FOLDER).ToLower
+        Dim activeFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ACTIVE_FOLDER).ToLower.Replace("\", "/")
+        Dim archiveFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ARCHIVE_FOLDER).ToLower.Replace("\", "/")
         ' The attachment and review checks below call their path functions without a company key,
         ' so they match the shared roots rather than one company's folder.
-        fullPath = fullPath.ToLower
+        fullPath = fullPath.ToLower.Replace("\", "/")
         'can choose to delete any attachments ever
-        If fullPath.StartsWith(attachmentFilePath.ToLower) Or
-            fullPath.StartsWith(reviewFilePath.ToLower) Then
+        If fullPath.StartsWith(attachmentFilePath.ToLower.Replace("\", "/")) Or
+            fullPath.StartsWith(reviewFilePath.ToLower.Replace("\", "/")) Then
 
             Return True
             ' can delete if not at project root in active or archive

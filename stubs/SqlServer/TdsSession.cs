@@ -9,7 +9,8 @@ using System.Threading;
 namespace SqlServer
 {
     /// <summary>Answers PRELOGIN (no encryption), LOGIN7 (any user and password), SQL batches and RPCs (one empty result
-    /// set, return status 0), transaction manager requests and attentions, and writes one line per call.</summary>
+    /// set, or a listed procedure's empty result sets; return status 0), transaction manager requests and attentions,
+    /// and writes one line per call.</summary>
     public class TdsSession
     {
         private const byte SqlBatch = 1, Rpc = 3, TabularResult = 4, Attention = 6, TransactionManager = 14, Login7 = 16, PreLogin = 18;
@@ -24,15 +25,17 @@ namespace SqlServer
         private static long _lastTransaction;
         private readonly TcpClient _client;
         private readonly int _id;
+        private readonly ResultSets _resultSets;
         private TdsChannel _channel;
         private ulong _transaction;
         private string _transactionName = "";
         private string _note = "";
 
-        public TdsSession(TcpClient client, int id)
+        public TdsSession(TcpClient client, int id, ResultSets resultSets)
         {
             _client = client;
             _id = id;
+            _resultSets = resultSets;
         }
 
         public void Run()
@@ -81,9 +84,13 @@ namespace SqlServer
                     break;
                 case Rpc:
                     ulong rpcTransaction = request.ReadAllHeaders();
-                    Log("proc " + ProcedureName(request) + InTransaction(rpcTransaction));
-                    reply.ColumnMetadata();
-                    reply.DoneToken(TdsTokenWriter.DoneInProc, 0, TdsTokenWriter.CmdSelect);
+                    string procedure = ProcedureName(request);
+                    Log("proc " + procedure + InTransaction(rpcTransaction));
+                    foreach (TdsColumn[] columns in _resultSets.For(procedure))
+                    {
+                        reply.ColumnMetadata(columns);
+                        reply.DoneToken(TdsTokenWriter.DoneInProc, 0, TdsTokenWriter.CmdSelect);
+                    }
                     reply.ReturnStatus(0);
                     reply.DoneToken(TdsTokenWriter.DoneProc, 0, 0);
                     break;

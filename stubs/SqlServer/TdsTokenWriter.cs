@@ -66,6 +66,21 @@ namespace SqlServer
             Byte(0);
         }
 
+        /// <summary>Column metadata of the given nullable columns: an empty result set of a listed procedure.</summary>
+        public void ColumnMetadata(TdsColumn[] columns)
+        {
+            Byte(0x81);
+            UInt16(columns.Length);
+            foreach (TdsColumn column in columns)
+            {
+                UInt32(0);
+                UInt16(0x0001);
+                Bytes(column.TypeInfo);
+                Byte((byte)column.Name.Length);
+                Bytes(Encoding.Unicode.GetBytes(column.Name));
+            }
+        }
+
         public void ReturnStatus(int value)
         {
             Byte(0x79);

@@ -27,13 +27,19 @@ namespace item.ControllerCore
 
         public T GetComObjectValue<T>(ComObjectType objectId) => GetComObjectValue(objectId).GetValue<T>();
 
+        /// <summary>
+        /// Selects the index and reports the element it holds, as a change of the object.
+        /// </summary>
         public ComObjectValue GetComObjectValue(ComObjectType indexId, int index, ComObjectType objectId)
         {
+            ComObjectValue value;
             lock (_objects)
             {
                 _objects[indexId] = new ComObjectValue(indexId, (uint)index);
-                return _indexed.TryGetValue((objectId, index), out var value) ? value : new ComObjectValue(objectId, 0);
+                value = _indexed.TryGetValue((objectId, index), out var element) ? element : new ComObjectValue(objectId, 0);
             }
+            ComObjectChanged?.Invoke(this, value);
+            return value;
         }
 
         public void WriteComObject(ComObjectType objectId, object value)

@@ -50,8 +50,8 @@ namespace nsoftware
         internal void Unbind()
         {
             if (_connection == null) return;
-            // Leaving an authenticated bind, the Novell client closes an SSL stream under its own reader thread, which now and then ends the program; leaving an anonymous bind it does not.
-            if (_connection.SecureSocketLayer && _connection.Bound)
+            // Leaving an authenticated bind, the Novell client closes the stream (plain or SSL) under its own reader thread, which now and then ends the program or fails Disconnect; leaving an anonymous bind it does not.
+            if (_connection.Bound)
             {
                 try { _connection.Bind(null, null); } catch (LdapException) { }
             }

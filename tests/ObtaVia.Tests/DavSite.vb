@@ -22,7 +22,8 @@ Public NotInheritable Class DavSite
         If Not ObtaVia.KeyRing.IsConfigured Then Throw New InvalidOperationException("App.config holds no WJKeyRing")
         ' The server builds its paths with "\"; on Mono they work with MONO_IOMAP=all (set by .ci/run).
         If Environment.GetEnvironmentVariable("MONO_IOMAP") <> "all" Then Throw New InvalidOperationException("run with MONO_IOMAP=all")
-        Directory.CreateDirectory(Path.Combine(Root, "dav"))
+        ' The active folder is made beforehand, as hosting/start makes it for the site.
+        Directory.CreateDirectory(Path.Combine(Root, "dav", "active"))
         ' The site's Web.config turns request validation to 2.0 mode (WebDAV headers carry "<...>");
         ' outside a host Mono reads no Web.config, so the same setting is made here.
         GetType(HttpRequest).GetField("validateRequestNewMode", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
@@ -39,9 +40,12 @@ Public NotInheritable Class DavSite
         Dim t As New Thread(Sub() Serve(listener)) With {.IsBackground = True}
         t.Start()
         Dim app As HttpApplicationState = New HttpContext(New DavRequest("GET", "/webdav/", Nothing, Nothing)).Application
-        For Each key As String In {"DAVFilePath", "AttachmentFilePath", "ReviewFilePath", "ArchiveFilePath"}
+        ' As in the site's Web.config, the attachments and reviews roots are folders of their own in the DAV root.
+        For Each key As String In {"DAVFilePath", "ArchiveFilePath"}
             app(key) = Path.Combine(Root, "dav")
         Next
+        app("AttachmentFilePath") = Path.Combine(Root, "dav", "attachments")
+        app("ReviewFilePath") = Path.Combine(Root, "dav", "reviews")
         app("DAVTempPath") = Path.Combine(Root, "temp")
         app("LogFile") = Path.Combine(Root, "webdav.log")
         app("ConnectionString") = ""

@@ -108,26 +108,35 @@ namespace itemFenriVo.Tests
             var file = System.IO.Path.GetTempFileName();
             var service = new ServiceInterface(_controller);
             var model = service.GetSafetyMonitoring();
+            var errors = service.GetErrorManagement();
             model.WarnTemperature.Value = 65.5;
+            errors.ImportantErrors.Values[3] = 5;
             service.SaveToFile(file).Wait();
 
             model.WarnTemperature.Value = 1;
+            errors.ImportantErrors.Values[3] = 1;
             service.OpenFromFile(file).Wait();
             System.IO.File.Delete(file);
 
             Assert.Equal(65.5, model.WarnTemperature.Value);
             Assert.True(model.WarnTemperature.HasChanged);
+            Assert.Equal(5, errors.ImportantErrors.Changes[3]);
         }
 
         [Fact]
         public void ParameterPageEditsOfEachKindReachTheControllerOnSave()
         {
+            _controller.WriteComObject(ComObjectType.ArrayIndex, 2, ComObjectType.ImportantErrors, 11);
             var service = new ServiceInterface(_controller);
             service.Connect(ComDeviceType.USB, true);
             var analogInput = service.GetAnalogInput();
             service.GetProfibus();
             var canOpen = service.GetCANOpen();
             var errors = service.GetErrorManagement();
+            Assert.Equal(11, errors.ImportantErrors.Values[2]);
+            _controller.WriteComObject(ComObjectType.ArrayIndex, 2, ComObjectType.ImportantErrors, 12);
+            service.RefreshValues();
+            Assert.Equal(12, errors.ImportantErrors.Values[2]);
 
             analogInput.TorqueScaleIn0.Value = 2.5;
             canOpen.InputGear.Value = 3;

@@ -30,6 +30,11 @@ namespace item.FenriVo.Interop
     /// </summary>
     public class ServiceInterface : IServiceInterface
     {
+        /// <summary>
+        /// The array elements the pages show.
+        /// </summary>
+        private static readonly int[] ArrayIndices = { 0, 1, 2, 3, 4, 5, 6, 7 };
+
         private readonly IControllerCore _objectService;
         private readonly Dictionary<(ComObjectType, Type), IDataWrapper> _wrappers = new Dictionary<(ComObjectType, Type), IDataWrapper>();
         private readonly ObjectDescriber _objectDescriber;
@@ -75,6 +80,7 @@ namespace item.FenriVo.Interop
         {
             _objectService = objectService;
             _objectDescriber = new ObjectDescriber(this, objectService);
+            _objectService.ComObjectChanged += ObjectChanged;
         }
 
         public bool IsConnected { get; private set; }
@@ -261,7 +267,7 @@ namespace item.FenriVo.Interop
         {
             foreach (var wrapper in _wrappers.Values)
             {
-                wrapper.ReadValues(_objectService.GetComObjectValue(wrapper.ObjectId));
+                Read(wrapper);
             }
             if (_motorConfiguration != null)
             {
@@ -281,7 +287,7 @@ namespace item.FenriVo.Interop
                 if (((DataObject)wrapper).HasChanged)
                 {
                     wrapper.WriteChanges(_objectService);
-                    wrapper.ReadValues(_objectService.GetComObjectValue(wrapper.ObjectId));
+                    Read(wrapper);
                 }
             }
         }
@@ -445,6 +451,11 @@ namespace item.FenriVo.Interop
                         if (value != null)
                         {
                             document.Add(new XElement("Value", new XAttribute("Name", entry.Key), Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture)));
+                        }
+                        var element = GetElements(entry.Value, out var values);
+                        foreach (var index in element == null ? new int[0] : ArrayIndices)
+                        {
+                            document.Add(new XElement("Value", new XAttribute("Name", entry.Key), new XAttribute("Index", index), Convert.ToString(element.GetValue(values, new object[] { index }), System.Globalization.CultureInfo.InvariantCulture)));
                         }
                     }
                 }
@@ -669,11 +680,11 @@ namespace item.FenriVo.Interop
                 else if (isObject && type == typeof(EnumData))
                     data = GetWrapper(id, () => new EnumWrapper(id, new Dictionary<int, string>()));
                 else if (isObject && type == typeof(DoubleArrayData))
-                    data = GetWrapper(id, () => new DoubleArrayWrapper(new UIntWrapper(ComObjectType.ArrayIndex), new DoubleWrapper(id)));
+                    data = GetWrapper(id, () => new DoubleArrayWrapper(new UIntWrapper(ComObjectType.ArrayIndex), new DoubleWrapper(id), ArrayIndices));
                 else if (isObject && type == typeof(IntArrayData))
-                    data = GetWrapper(id, () => new IntArrayWrapper(new UIntWrapper(ComObjectType.ArrayIndex), new IntWrapper(id)));
+                    data = GetWrapper(id, () => new IntArrayWrapper(new UIntWrapper(ComObjectType.ArrayIndex), new IntWrapper(id), ArrayIndices));
                 else if (isObject && type == typeof(UIntArrayData))
-                    data = GetWrapper(id, () => new UIntArrayWrapper(new UIntWrapper(ComObjectType.ArrayIndex), new UIntWrapper(id)));
+                    data = GetWrapper(id, () => new UIntArrayWrapper(new UIntWrapper(ComObjectType.ArrayIndex), new UIntWrapper(id), ArrayIndices));
                 else if (type == typeof(DoubleArrayData))
                     data = new DoubleArrayData(new DoubleData());
                 else if (type == typeof(IntArrayData))
@@ -688,7 +699,7 @@ namespace item.FenriVo.Interop
                     data = (DataObject)Activator.CreateInstance(type);
 
                 if (isObject && data is IDataWrapper wrapper && IsConnected)
-                    wrapper.ReadValues(_objectService.GetComObjectValue(id));
+                    Read(wrapper);
                 _data[name] = data;
                 return data;
             }
@@ -717,13 +728,45 @@ namespace item.FenriVo.Interop
 
         private static object GetValue(DataObject data) => data.GetType().GetProperty("Value")?.GetValue(data);
 
+        /// <summary>
+        /// The element indexer of a controller array's Values (null for any other value).
+        /// </summary>
+        private static PropertyInfo GetElements(DataObject data, out object values)
+        {
+            values = data is IArrayWrapper ? data.GetType().GetProperty("Values").GetValue(data) : null;
+            return values?.GetType().GetProperty("Item");
+        }
+
         private object ReadValue(DataObject data)
         {
             if (data is IDataWrapper wrapper)
             {
-                wrapper.ReadValues(_objectService.GetComObjectValue(wrapper.ObjectId));
+                Read(wrapper);
             }
             return GetValue(data) ?? 0;
+        }
+
+        /// <summary>
+        /// Reads a wrapper's object from the controller; an array's elements come back through
+        /// ObjectChanged.
+        /// </summary>
+        private void Read(IDataWrapper wrapper)
+        {
+            wrapper.ReadValues(_objectService.GetComObjectValue(wrapper.ObjectId));
+            (wrapper as IArrayWrapper)?.RefreshAllValues(_objectService);
+        }
+
+        /// <summary>
+        /// An element the controller reports goes to the arrays of its object, at the index the
+        /// index object selects.
+        /// </summary>
+        private void ObjectChanged(IControllerCore sender, ComObjectValue comObject)
+        {
+            foreach (var array in _wrappers.Where(x => x.Key.Item1 == comObject.ID).Select(x => x.Value).OfType<IArrayWrapper>())
+            {
+                var type = GetElements((DataObject)array, out _).PropertyType;
+                array.SetValue(_objectService.GetComObjectValue<int>(ComObjectType.ArrayIndex), Convert.ChangeType(comObject.Value, type, System.Globalization.CultureInfo.InvariantCulture));
+            }
         }
 
         /// <summary>
@@ -739,10 +782,12 @@ namespace item.FenriVo.Interop
                 {
                     _data.TryGetValue((string)element.Attribute("Name"), out data);
                 }
-                var property = data?.GetType().GetProperty("Value");
+                object target = data;
+                var index = (int?)element.Attribute("Index");
+                var property = index == null ? data?.GetType().GetProperty("Value") : GetElements(data, out target);
                 if (property != null && property.CanWrite)
                 {
-                    property.SetValue(data, Convert.ChangeType(element.Value, property.PropertyType, System.Globalization.CultureInfo.InvariantCulture));
+                    property.SetValue(target, Convert.ChangeType(element.Value, property.PropertyType, System.Globalization.CultureInfo.InvariantCulture), index == null ? null : new object[] { index });
                 }
             }
         }
