@@ -10,7 +10,9 @@ namespace SqlServer
     /// returns them. Blank lines and lines starting with # are skipped.</summary>
     public class ResultSets
     {
-        private static readonly List<TdsColumn[]> Unlisted = new List<TdsColumn[]> { new[] { new TdsColumn("", "int") } };
+        /// <summary>The empty result set's shape for every call not listed: one nullable int column without a name.</summary>
+        public static readonly TdsColumn[] OneIntColumn = { new TdsColumn("", "int") };
+        private static readonly List<TdsColumn[]> Unlisted = new List<TdsColumn[]> { OneIntColumn };
         private readonly Dictionary<string, List<TdsColumn[]>> _procedures = new Dictionary<string, List<TdsColumn[]>>(StringComparer.OrdinalIgnoreCase);
 
         public ResultSets(string path)

@@ -79,7 +79,7 @@ namespace SqlServer
                 case SqlBatch:
                     ulong batchTransaction = request.ReadAllHeaders();
                     Log("batch " + FirstWords(request.ReadUnicode(request.Remaining / 2)) + InTransaction(batchTransaction));
-                    reply.ColumnMetadata();
+                    reply.ColumnMetadata(ResultSets.OneIntColumn);
                     reply.DoneToken(TdsTokenWriter.Done, 0, TdsTokenWriter.CmdSelect);
                     break;
                 case Rpc:

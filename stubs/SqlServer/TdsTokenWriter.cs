@@ -54,19 +54,7 @@ namespace SqlServer
             Bytes(new byte[] { 14, 0, 0x03, 0xE8 });
         }
 
-        /// <summary>Column metadata of one nullable int column without a name: the empty result set's shape.</summary>
-        public void ColumnMetadata()
-        {
-            Byte(0x81);
-            UInt16(1);
-            UInt32(0);
-            UInt16(0x0001);
-            Byte(0x26);
-            Byte(4);
-            Byte(0);
-        }
-
-        /// <summary>Column metadata of the given nullable columns: an empty result set of a listed procedure.</summary>
+        /// <summary>Column metadata of the given nullable columns: the shape of an empty result set.</summary>
         public void ColumnMetadata(TdsColumn[] columns)
         {
             Byte(0x81);
