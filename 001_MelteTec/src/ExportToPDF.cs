@@ -128,7 +128,7 @@ namespace MelteTec
             PdfConverter htmlToPdfConverter = new PdfConverter();
 
             // set converter options
-            htmlToPdfConverter.JavaScriptEnabled = false;
+            htmlToPdfConverter.JavaScriptEnabled = "true".Equals(arguments[JSENABLED], StringComparison.OrdinalIgnoreCase);
             htmlToPdfConverter.MediaType = "print";
             htmlToPdfConverter.LicenseKey = LicenseKey;
             // The login session is passed as the JSESSIONID cookie so that the report page is
