@@ -241,7 +241,7 @@ namespace GALTEVIO.ServerSentEvents
             {
                 moTransaction.Rollback();
                 mbTransactionStarted = false;
-                mbAutoCloseConnection = false;
+                mbAutoCloseConnection = true;
                 FinishCommand();
             }
         }
@@ -252,7 +252,7 @@ namespace GALTEVIO.ServerSentEvents
             {
                 moTransaction.Commit();
                 mbTransactionStarted = false;
-                mbAutoCloseConnection = false;
+                mbAutoCloseConnection = true;
                 FinishCommand();
             }
         }
@@ -790,6 +790,17 @@ namespace GALTEVIO.ServerSentEvents
 
             this.PrepareCommand(oCommandType, sCommandText);
             X = moCommand.ExecuteXmlReader();
+            System.Text.StringBuilder sbXml = new System.Text.StringBuilder();
+            using (XmlWriter w = XmlWriter.Create(sbXml, new XmlWriterSettings { ConformanceLevel = ConformanceLevel.Fragment, OmitXmlDeclaration = true }))
+            {
+                X.Read();
+                while (!X.EOF)
+                {
+                    w.WriteNode(X, true);
+                }
+            }
+            X.Close();
+            X = XmlReader.Create(new System.IO.StringReader(sbXml.ToString()), new XmlReaderSettings { ConformanceLevel = ConformanceLevel.Fragment });
             this.FinishCommand();
             return X;
         }
