@@ -121,18 +121,28 @@ namespace GALTEVIO.ServerSentEvents
                         // companyKey.ToString() as used in RegisterClient.
                         string companyID = Convert.ToString(dr["CompanyKey"]);
                         u.writeToLog(DateTime.Now.ToString() + " companyID = " + companyID, "SSE", false, companyID);
-                        string data = (string)dr["Message"];
-                        // The stored message must be a JSON object with a "data" object property.
-                        // Otherwise line 99 throws and the rest of this batch is abandoned.
-                        dynamic dynamicData = Newtonsoft.Json.JsonConvert.DeserializeObject<ExpandoObject>(data);
-                        dynamicData.data.RTNQueueKey = dr["RTNQueueKey"].ToString();
-                        data = Newtonsoft.Json.JsonConvert.SerializeObject(dynamicData);
+                        string data;
+                        try
+                        {
+                            data = (string)dr["Message"];
+                            // The stored message must be a JSON object with a "data" object property.
+                            // Otherwise the row is logged and skipped.
+                            dynamic dynamicData = Newtonsoft.Json.JsonConvert.DeserializeObject<ExpandoObject>(data);
+                            dynamicData.data.RTNQueueKey = dr["RTNQueueKey"].ToString();
+                            data = Newtonsoft.Json.JsonConvert.SerializeObject(dynamicData);
+                        }
+                        catch (Exception ex)
+                        {
+                            u.writeToLog(DateTime.Now.ToString() + " Skipping unreadable message: " + ex.Message, "SSE", false, companyID);
+                            _rtnQueueKey = Convert.ToInt64(dr["RTNQueueKey"]);
+                            continue;
+                        }
                         u.writeToLog(DateTime.Now.ToString() + " data = " + data, "SSE", false, companyID);
                         u.writeToLog(DateTime.Now.ToString() + " Sending Async Event", "SSE", false, companyID);
                         // The awaited task covers only clients that did not complete at once.
                         // Clients that throw are dropped, not retried.
                         await SendEventAsync(companyID, new ServerSentEvent(data, "", ""));
-                        // The key advances only after a row is sent. If a row throws, its key is
+                        // The key advances only after a row is sent. If sending throws, its key is
                         // not saved and the row is re-read on the next poll, 5 seconds later,
                         // together with every row after it.
                         _rtnQueueKey = Convert.ToInt64(dr["RTNQueueKey"]);
