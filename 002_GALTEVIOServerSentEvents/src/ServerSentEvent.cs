@@ -21,7 +21,7 @@ namespace GALTEVIO.ServerSentEvents
             Id = string.IsNullOrEmpty(id) ? Convert.ToString(DateTime.Now.ToFileTime()) : id;
             Type = type;
             Data = data;
-            Message = $"id:{Id}\nevent:{Type}\ndata:{Data}\n\n";
+            Message = $"id:{Id}\nevent:{Type}\ndata:{Data?.Replace("\r\n", "\n").Replace("\r", "\n").Replace("\n", "\ndata:")}\n\n";
         }
 
         public ServerSentEvent(object data, string type = "", string id = "")
