@@ -226,6 +226,8 @@ namespace WJAPI.API
                         g.PixelOffsetMode      = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality;
                         g.DrawImage(img, 0, 0, img.Width, img.Height);
                     }
+                    if (Array.IndexOf(img.PropertyIdList, 0x0112) >= 0)
+                        bmp.RotateFlip(RotateFlipForOrientation(BitConverter.ToUInt16(img.GetPropertyItem(0x0112).Value, 0)));
 
                     using (var msOut = new MemoryStream())
                     {
@@ -254,6 +256,21 @@ namespace WJAPI.API
                 // Any decode or encode failure returns null, so the caller keeps the original
                 // bytes.
                 return null;
+            }
+        }
+
+        private static RotateFlipType RotateFlipForOrientation(int orientation)
+        {
+            switch (orientation)
+            {
+                case 2:  return RotateFlipType.RotateNoneFlipX;
+                case 3:  return RotateFlipType.Rotate180FlipNone;
+                case 4:  return RotateFlipType.Rotate180FlipX;
+                case 5:  return RotateFlipType.Rotate90FlipX;
+                case 6:  return RotateFlipType.Rotate90FlipNone;
+                case 7:  return RotateFlipType.Rotate270FlipX;
+                case 8:  return RotateFlipType.Rotate270FlipNone;
+                default: return RotateFlipType.RotateNoneFlipNone;
             }
         }
 
@@ -380,6 +397,11 @@ namespace WJAPI.API
             // The stored name is taken from the key and re-sanitized with the company's WebDAV
             // options.
             string actualFileName   = WebDAV.safeFileName(rel.Substring(slashIdx + 1), webDAVOptions);
+            if (Path.GetExtension(actualFileName).Length > 0 && GuessContentTypeFromFilename(actualFileName) == null)
+            {
+                TryDeleteOrphan(amazonWD, s3Key, log, "file extension not allowed");
+                throw new ArgumentException("File extension is not of a supported type.");
+            }
 
             // ---- Strip EXIF / GPS / thumbnails / color profiles by re-encoding in place ----
             // Original bytes are kept on any failure. See ReencodeImageStrippingMetadata.
