@@ -80,7 +80,7 @@ namespace WJAPI.API
             DataTable dt = new DataTable();
             try
             {
-                if (this.request.QueryString.HasKeys())
+                if (this.request.QueryString["broadcastItemKey"] != null)
                 {
                     if (this.request.QueryString["broadcastItemKey"] != null)
                     {
