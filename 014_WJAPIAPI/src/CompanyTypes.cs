@@ -99,12 +99,10 @@ namespace WJAPI.API
 
             try
             {
-                // With no query string at all, the full list is returned; with a companyTypeKey,
+                // Without a companyTypeKey, the full list is returned; with a companyTypeKey,
                 // only that record is fetched.
-                if (request.QueryString.HasKeys())
+                if (request.QueryString.HasKeys() && request.QueryString["companyTypeKey"] != null)
                 {
-                    // A query string without companyTypeKey leaves the table empty, so an empty
-                    // list is returned rather than an error.
                     if (request.QueryString["companyTypeKey"] != null)
                     {
                         if (request.QueryString["companyTypeKey"].Length > 0)
@@ -308,8 +306,9 @@ namespace WJAPI.API
             // the record arrived.
             dest["isImport"] = isImport;
 
-            // Only the company type name is mapped from the client's field name to the import
-            // field name.
+            // The key and the company type name are mapped from the client's field names to the
+            // import field names.
+            addField(dest, (ASObject)src, "CompanyTypeKey", "companyTypeKey", true);
             addField(dest, (ASObject)src, "CompanyTypeName", "companyTypeName", false);
         }
     }
