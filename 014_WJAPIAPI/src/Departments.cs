@@ -33,7 +33,7 @@ namespace WJAPI.API {
 			DataTable dt = new DataTable();
 			
 			try {
-				if (this.request.QueryString.HasKeys()) {
+				if (this.request.QueryString.HasKeys() && this.request.QueryString["departmentKey"] != null) {
 
           if (this.request.QueryString["departmentKey"] != null) {
             if (this.request.QueryString["departmentKey"].Length > 0) {
