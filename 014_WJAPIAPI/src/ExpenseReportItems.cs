@@ -70,7 +70,7 @@ namespace WJAPI.API
             DataTable items = new DataTable();
             try
             {
-                if (request.QueryString.HasKeys())
+                if (request.QueryString.HasKeys() && request.QueryString["expenseReportItemKey"] != null)
                 {
                     if ((request.QueryString["expenseReportItemKey"] != null))
                     {
