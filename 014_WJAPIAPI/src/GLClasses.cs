@@ -100,7 +100,7 @@ namespace WJAPI.API
 
             try
             {
-                if (request.QueryString.HasKeys())
+                if (request.QueryString.HasKeys() && request.QueryString[par2] != null)
                 {
                     //Check for the classKey
                     if ((request.QueryString[par2] != null))
