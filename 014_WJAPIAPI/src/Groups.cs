@@ -339,6 +339,13 @@ namespace WJAPI.API
 						d.AddParameter("ListName", a["groupName"]);
 	
 						dr = d.ExecuteDataRow("sptMarketingListGetByName");
+						if (!d.Populated)
+						{
+							ASObject errObj = new ASObject();
+							errObj.Add("error", "The marketing group could not be found.");
+							appendError(errObj);
+							continue;
+						}
 						a["groupKey"] = Encrypt(Convert.ToString(dr["MarketingListKey"]));
 					}
 					
@@ -355,8 +362,27 @@ namespace WJAPI.API
 						// Is the email associated with a user?
 						userKey2 = Convert.ToInt64(dr["UserKey"]);
 					}
+					else
+					{
+						ASObject errObj = new ASObject();
+						errObj.Add("error", "No user was found for the email address.");
+						appendError(errObj);
+						continue;
+					}
 					
 
+
+					if (r == null) {
+						r = new Rights(this.userKey, this.companyKey, true);
+					}
+					
+					if (!r.checkAccess(companyKey, "tMarketingList", Convert.ToInt64(Decrypt(Convert.ToString(a["groupKey"]))), "useMarketingLists", true, false, r.ClientLogin))
+					{
+						ASObject errObj = new ASObject();
+						errObj.Add("error", "Access to the marketing group was denied.");
+						appendError(errObj);
+						continue;
+					}
 
 					// Add the member to the group
 
