@@ -63,7 +63,7 @@ namespace WJAPI.API
             // Any non-empty decrypted request key is deleted, and the path is then ignored.
             if (hookKey.Length > 0)
             {
-                deleteHook(hookKey);
+                deleteHook(u.OverrideBlank(request["apiHookKey"]));
                 res.Add("apiHookKey", Encrypt(hookKey));
                 appendSuccess(res);
             }
@@ -88,8 +88,7 @@ namespace WJAPI.API
                     // encrypted value it sent.
                     if (IsNumeric(Decrypt(pathVars[pathVars.Length - 1])))
                     {
-                        // The argument is passed through Decrypt here and again inside deleteHook.
-                        deleteHook(Decrypt(pathVars[pathVars.Length - 1]));
+                        deleteHook(pathVars[pathVars.Length - 1]);
                         res.Add("apiHookKey", pathVars[pathVars.Length - 1]);
                         appendSuccess(res);
                     }
