@@ -444,8 +444,8 @@ namespace WJAPI.API
 				// Parse optional numeric/date fields
 				int probVal = 100;
 				// Unparsed or blank numbers keep these defaults: probability 100 and sale amount
-				// 0. These defaults are always sent, so an update that omits them passes 100 and
-				// 0, not "leave unchanged".
+				// 0. These defaults are sent only when adding; an update that omits them leaves
+				// the parameters out, so the procedure's own defaults apply.
 				decimal saleAmountVal    = 0;
 				DateTime? startDateVal   = null;
 				DateTime? estCloseDateVal = null;
@@ -479,8 +479,10 @@ namespace WJAPI.API
 				d.AddParameter("@Status",        u.DBValue(status));
 				d.AddParameter("@Stage",         u.DBValue(stage));
 				d.AddParameter("@CurrentStatus", u.DBValue(currentStatus));
-				d.AddParameter("@Probability",   (long)probVal);
-				d.AddParameter("@SaleAmount",    saleAmountVal);
+				if (opportunityID.Length == 0 || int.TryParse(probability, out parsedProb))
+					d.AddParameter("@Probability",   (long)probVal);
+				if (opportunityID.Length == 0 || decimal.TryParse(saleAmount, out parsedAmtVal))
+					d.AddParameter("@SaleAmount",    saleAmountVal);
 				// The date parameters are left out entirely when absent or unparseable, so the
 				// procedure's own defaults decide their value.
 				if (startDateVal.HasValue)
