@@ -87,7 +87,7 @@ namespace WJAPI.API
 				d.AddParameter("@IOBillAt", ToShort(u.OverrideBlank(args["ioBillAt"])), 0, 0);
 				d.AddParameter("@BCBillAt", ToShort(u.OverrideBlank(args["bcBillAt"])), 0, 0);
 				d.AddParameter("@DefaultBillingMethod", ToShort(u.OverrideBlank(args["defaultBillingMethod"])), 0, 0);
-				d.AddParameter("@DefaultARLineFormat", ToIntKey(u.OverrideBlank(args["defaultARLineFormat"])), 0, 0);
+				d.AddParameter("@DefaultARLineFormat", ToShort(u.OverrideBlank(args["defaultARLineFormat"])), 0, 0);
 				d.AddParameter("@DefaultFFLineFormat", ToShort(u.OverrideBlank(args["defaultFFLineFormat"])), 0, 0);
 				d.AddParameter("@DefaultRetainerKey", ToIntKey(u.OverrideBlank(args["defaultRetainerKey"])), 0, 0);
 				d.AddParameter("@OneInvoicePer", ToShort(u.OverrideBlank(args["oneInvoicePer"])), 0, 0);
