@@ -264,12 +264,12 @@ namespace WJAPI.API
                     offSet = ts.Hours;
                     // The stored value is overwritten in place, so the rows serialised below
                     // already carry the adjusted times.
-                    events.Rows[i]["EventStart"] = ((DateTime)events.Rows[i]["EventStart"]).AddHours(offSet);
+                    events.Rows[i]["EventStart"] = ((DateTime)events.Rows[i]["EventStart"]).Add(ts);
 
                     DateTime eventEnd = (DateTime)events.Rows[i]["EventEnd"];
                     ts = u.getTimeZoneOffset(eventEnd, timeZone);
                     offSet = ts.Hours;
-                    events.Rows[i]["EventEnd"] = ((DateTime)events.Rows[i]["EventEnd"]).AddHours(offSet);
+                    events.Rows[i]["EventEnd"] = ((DateTime)events.Rows[i]["EventEnd"]).Add(ts);
                 }
 
                 ASObject data = new ASObject();
