@@ -66,6 +66,7 @@ namespace WJAPI.API
 						pollingData = HandleInitialize(id, prms);
 						break;
 					case "initialized":
+					case "notifications/initialized":
 						writeToLog("MCPHandler.postHandler: Notification 'initialized' received");
 						// Notification (no id) — emit nothing per JSON-RPC 2.0
 						pollingData = "";
