@@ -103,7 +103,7 @@ namespace WJAPI.API
 
             try
             {
-                if (request.QueryString.HasKeys())
+                if (request.QueryString.HasKeys() && request.QueryString["mediaMarketKey"] != null)
                 {
                     if (request.QueryString["mediaMarketKey"] != null)
                     {
