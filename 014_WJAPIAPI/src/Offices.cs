@@ -78,9 +78,9 @@ namespace WJAPI.API
 			System.Data.DataTable dt = new System.Data.DataTable();
 			try
 			{
-				// If the query string has keys but no officeKey, neither branch fills dt. The
-				// response then carries an empty office list instead of all offices.
-				if ((this.request.QueryString.HasKeys()))
+				// If the query string has no officeKey, all offices are loaded, even when other
+				// keys such as isZap are present.
+				if ((this.request.QueryString.HasKeys()) && (this.request.QueryString["officeKey"] != null))
 				{
 					if ((this.request.QueryString["officeKey"] != null))
 					{
