@@ -33,10 +33,10 @@ namespace WJAPI.API
             try
             {
                 // singular/plural based on URL
-                if(request.QueryString.HasKeys())
+                if(request.QueryString["opportunityOutcomeKey"] != null)
                 {
-                    // Query strings with keys other than opportunityOutcomeKey leave the table
-                    // empty, so the response holds no records rather than the full list.
+                    // Query strings with keys other than opportunityOutcomeKey fall through to
+                    // the full list below.
                     if (!(request.QueryString["opportunityOutcomeKey"] == null))
                     {
                         if (request.QueryString["opportunityOutcomeKey"].Length > 0)
@@ -59,7 +59,7 @@ namespace WJAPI.API
                 }
                 else
                 {
-                    // With no query string at all, every opportunity outcome is listed.
+                    // Without an opportunityOutcomeKey, every opportunity outcome is listed.
                     roRequest.clearParams();
                     ASObject returnObj = oOppOutcome.loadOppOutcomes(roRequest);
 					tbOppOutcomes = (System.Data.DataTable)((System.Collections.Hashtable)((System.Collections.Hashtable)returnObj)["data"])["list"];
