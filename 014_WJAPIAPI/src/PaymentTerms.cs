@@ -72,7 +72,7 @@ namespace WJAPI.API
             DataTable dt = new DataTable();
             try {
                 //get specific payment terms
-                if (request.QueryString.HasKeys()) {
+                if (request.QueryString.HasKeys() && request.QueryString["paymentTermsKey"] != null) {
                     if (request.QueryString["paymentTermsKey"] != null) {
                         if (request.QueryString["paymentTermsKey"].Length > 0) {
                             // The decrypted key must parse as a long. If it does not, the
