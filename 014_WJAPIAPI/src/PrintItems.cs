@@ -69,7 +69,7 @@ namespace WJAPI.API
 			DataTable dataTable = new DataTable();
 			try
 			{
-				if (this.request.QueryString.HasKeys())
+				if (this.request.QueryString.HasKeys() && this.request.QueryString["printItemKey"] != null)
 				{
 					if (this.request.QueryString["printItemKey"] != null)
 					{
