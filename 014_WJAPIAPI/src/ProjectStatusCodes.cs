@@ -86,7 +86,7 @@ namespace WJAPI.API
 
             try
             {
-                if (this.request.QueryString.HasKeys())
+                if (this.request.QueryString["projectStatusKey"] != null)
                 {
                     if (this.request.QueryString["projectStatusKey"] != null)
                     {
