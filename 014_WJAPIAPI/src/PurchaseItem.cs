@@ -109,8 +109,8 @@ namespace WJAPI.API
                         if (request.QueryString["purchaseItemKey"].Length > 0)
                         {
                             // The encrypted key must decrypt to a numeric string; otherwise
-                            // Convert.ToInt64 throws and the exception is swallowed below, leaving
-                            // no item in the response.
+                            // Convert.ToInt64 throws and the error is reported below, with no
+                            // item in the response.
                             long itemKey = Convert.ToInt64(APIBase.Decrypt(request.QueryString["purchaseItemKey"]));
                             itemData.clearParams();
                             itemData.addParam("ItemKey", itemKey);
@@ -129,9 +129,9 @@ namespace WJAPI.API
                     this.data.Add("items", getArrayListFromDataTable((DataTable)((ASObject)((ASObject)((ASObject)items)["items"])["data"])["list"]));
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-
+                appendError("Unknown error: " + ex.Message, "", 500, APIBase.StatusCodes.OK);
             }
         }
         public override void postHandler()
