@@ -80,7 +80,7 @@ namespace WJAPI.API
 
             try
             {
-                if (this.request.QueryString.HasKeys())
+                if (this.request.QueryString.HasKeys() && this.request.QueryString["reportGroupKey"] != null)
                 {
                     if (this.request.QueryString["reportGroupKey"] != null)
                     {
