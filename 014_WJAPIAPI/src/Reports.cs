@@ -894,8 +894,8 @@ namespace WJAPI.API
                             break;
 
                         case BalanceSheet:
-                            ASObject bsCriteria = (ASObject)rp["searchCriteria"];
-                            ASObject options = (ASObject)rp["displayOptions"];
+                            ASObject bsCriteria = rp["searchCriteria"] != null ? (ASObject)rp["searchCriteria"] : rp;
+                            ASObject options = rp["displayOptions"] != null ? (ASObject)rp["displayOptions"] : new ASObject();
                             String BalanceDate = Convert.ToString(bsCriteria["balanceDate"]);
                             String GLCompanyString = u.OverrideBlank(bsCriteria["glCompaniesString"]);
                             String GLCompanyKeys = u.OverrideBlank(bsCriteria["glCompanies"]);
@@ -920,8 +920,8 @@ namespace WJAPI.API
 
                         case ProfitAndLoss:
 
-                            ASObject plCriteria = (ASObject)rp["searchCriteria"];
-                            ASObject displayOptions = (ASObject)rp["displayOptions"];
+                            ASObject plCriteria = rp["searchCriteria"] != null ? (ASObject)rp["searchCriteria"] : rp;
+                            ASObject displayOptions = rp["displayOptions"] != null ? (ASObject)rp["displayOptions"] : new ASObject();
                             String startDate = u.OverrideBlank(plCriteria["startDate"]);
                             String endDate = u.OverrideBlank(plCriteria["endDate"]);
                             String gLCompanyString = u.OverrideBlank(plCriteria["gLCompanyString"]);
@@ -1555,7 +1555,7 @@ namespace WJAPI.API
             r.addParam("GLCompanyKeys", GLCompanyKeys);
             r.addParam("OfficeKeys", OfficeKeys);
             r.addParam("ClassKeys", ClassKeys);
-            r.addParam("OfficeKeys", OfficeKeys);
+            r.addParam("DepartmentKeys", DepartmentKeys);
             r.addParam("UseCashBasisAccountType", cashBasis);
             // AccrualBasis is the inverse of cash basis: 1 gives 0 and 0 gives 1.
             r.addParam("AccrualBasis", Math.Abs(cashBasis - 1));
@@ -3539,7 +3539,7 @@ namespace WJAPI.API
             var boolProjectHasBW = 0;
             var parmActive = u.OverrideBlank(this.request.QueryString["active"], "-1");
             var Active = -1;
-            var parmClosed = u.OverrideBlank(this.request.QueryString["active"], "0");
+            var parmClosed = u.OverrideBlank(this.request.QueryString["closed"], "0");
             var parmNotClosedBefore = u.OverrideBlank(this.request.QueryString["notClosedBefore"], string.Empty);
             var parmCurrencyID = u.OverrideBlank(this.request.QueryString["CurrencyID"], string.Empty);
             var currencyKey = 0L;
