@@ -103,10 +103,9 @@ namespace WJAPI.API
 
 			try
 			{
-				// If the query string has any key at all, it is read as a single-rate lookup.
-				// Without salesTaxKey the request then returns no data and no error, and it does
-				// not fall back to the full list.
-				if(this.request.QueryString.HasKeys())
+				// If the query string has salesTaxKey, it is read as a single-rate lookup.
+				// Without salesTaxKey the request falls back to the full list.
+				if(this.request.QueryString["salesTaxKey"] != null)
 				{
 					if(this.request.QueryString["salesTaxKey"] != null)
 					{
