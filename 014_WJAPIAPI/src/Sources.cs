@@ -100,12 +100,12 @@ namespace WJAPI.API
 
             try
             {
-                //If there is any parameter
-                if (request.QueryString.HasKeys())
+                //If there is a sourceKey parameter
+                if (request.QueryString["sourceKey"] != null)
                 {
 
-                    // If the query string has keys but no sourceKey, such as only isZap, nothing
-                    // loads and the table stays empty.
+                    // If the query string has no sourceKey, such as only isZap, all sources load
+                    // in the else branch below.
                     if (request.QueryString["sourceKey"] != null)
                     {
                         if (request.QueryString["sourceKey"].Length > 0)
