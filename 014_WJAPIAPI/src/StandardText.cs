@@ -268,6 +268,7 @@ namespace WJAPI.API
         private void addStandardTextFields(ASObject dest, object src)
         {
             dest["isImport"] = isImport;
+            addField(dest, (ASObject)src, "StandardTextKey", "standardTextKey", true);
             addField(dest, (ASObject)src, "Type", "type");
             addField(dest, (ASObject)src, "TextName", "textName");
             addField(dest, (ASObject)src, "StandardText", "standardText");
