@@ -89,6 +89,7 @@ namespace WJAPI.API
 			}
 			else
 			{
+				var startReportKey = reportKey;
 				// Each element is cast to ASObject. An element of any other type throws here, and
 				// this handler does not catch the exception.
 				foreach(ASObject asReport in (IEnumerable)parms["array"])
@@ -99,6 +100,7 @@ namespace WJAPI.API
 					err = new ASObject();
 					reqObj = new ASObject();
 
+					reportKey = startReportKey;
 					long viewKey = saveListing(asReport);
 					if(Convert.ToBoolean(err.ContainsKey("errors")))
 					{
