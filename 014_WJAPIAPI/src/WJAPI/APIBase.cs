@@ -713,7 +713,7 @@ namespace WJAPI
                         }
                         else
                         {
-                            isAllowed = Convert.ToInt32(f["Required"]) == 1 && Convert.ToInt32(f["DisplayWhen"]) == 1 && src[cfPrefix + f["DisplayWhenFieldDefName"].ToString()].ToString() == u.OverrideBlank(f["DisplayWhenValue"].ToString());
+                            isAllowed = Convert.ToInt32(f["Required"]) == 1 && Convert.ToInt32(f["DisplayWhen"]) == 1 && src[cfPrefix + f["DisplayWhenFieldDefName"].ToString()]?.ToString() == u.OverrideBlank(f["DisplayWhenValue"].ToString());
                         }
 
                         if (Convert.ToBoolean(isAllowed))
