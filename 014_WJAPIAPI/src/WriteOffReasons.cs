@@ -89,10 +89,8 @@ namespace WJAPI.API {
 
             try {
 
-                // The full list is loaded only when the query string has no keys at all. If keys
-                // are present but writeOffReasonKey is absent, nothing is fetched and dt stays an
-                // empty table, so the reply carries an empty list with no error.
-                if (request.QueryString.HasKeys()) {
+                // Without a writeOffReasonKey, the full list is loaded.
+                if (request.QueryString.HasKeys() && request.QueryString[requestKey] != null) {
 
                     if (request.QueryString[requestKey] != null) {
 
@@ -125,9 +123,8 @@ namespace WJAPI.API {
                 // Runs after both lookup paths, so isZap applies to the single-key fetch and to
                 // the full list alike. With isZap=1 the table's row list is wrapped in a
                 // one-element list, so the reply holds [[rows]] rather than [rows]. A missing or
-                // blank isZap is passed through OverrideBlank before Convert.ToInt64, and any
-                // other value sends back the flat list.
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"])) == 1) {
+                // blank isZap counts as 0, and any other value sends back the flat list.
+                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0, "")) == 1) {
 
                     ArrayList a = new ArrayList();
                     a.Add(getArrayListFromDataTable(dt));
