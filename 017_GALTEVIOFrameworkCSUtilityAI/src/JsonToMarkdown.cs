@@ -356,9 +356,9 @@ namespace GALTEVIO.FrameworkCS.Utility.AI
                 // 簡單情況，僅字串或只有 {"content": "value"}
                 if (IsSimpleListItem(item))
                 {
-                    // A single-key object is printed through ToString, i.e. as raw JSON of the
-                    // object, not as its value.
-                    sb.AppendLine(bullet + Safe(item));
+                    // A content-only object is printed as its value.
+                    JObject simpleObj = item as JObject;
+                    sb.AppendLine(bullet + Safe(simpleObj != null ? simpleObj.Properties().First().Value : item));
                 }
                 else
                 {
@@ -394,8 +394,8 @@ namespace GALTEVIO.FrameworkCS.Utility.AI
         }
 
         /// <summary>
-        /// True for any JValue or for an object with exactly one property whose value is a JValue,
-        /// whatever the key is called.
+        /// True for any JValue or for an object whose only property is "content" with a JValue
+        /// value; other single-key objects are rendered through their converter.
         /// </summary>
         private static bool IsSimpleListItem(JToken t)
         {
@@ -406,8 +406,9 @@ namespace GALTEVIO.FrameworkCS.Utility.AI
             JObject obj = t as JObject;
             if (obj != null && obj.Properties().Count() == 1)
             {
-                JValue only = obj.Properties().First().Value as JValue;
-                return only != null;
+                JProperty onlyProp = obj.Properties().First();
+                JValue only = onlyProp.Value as JValue;
+                return only != null && string.Equals(onlyProp.Name, "content", StringComparison.OrdinalIgnoreCase);
             }
 
             return false;
