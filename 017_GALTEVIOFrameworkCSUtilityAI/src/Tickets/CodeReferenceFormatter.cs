@@ -26,7 +26,7 @@ namespace GALTEVIO.FrameworkCS.Utility.AI.Tickets
                 string trimmed = line.Trim();
                 
                 // skip table rows
-                if (trimmed.Contains("|") && !inCodeBlock) { continue; }
+                if (trimmed.StartsWith("|") && !inCodeBlock) { continue; }
                 
                 // skip markdown node
                 if (trimmed.StartsWith("---") || trimmed.StartsWith("===")) { continue; }
