@@ -227,7 +227,7 @@ namespace GALTEVIO.FrameworkCS.Utility.AI.Tickets
                 // Query Qdrant with richer diagnostics
                 var qdrantResults = await QueryQdrantAsync(collectionName, embedding, request.Limit, filters);
                 
-                // QueryQdrantAsync returns an empty list rather than null on its own failures, so
+                // QueryQdrantAsync throws rather than returning null on its own failures, so
                 // Results and TotalHits are normally set.
                 if (qdrantResults != null)
                 {
@@ -329,9 +329,9 @@ namespace GALTEVIO.FrameworkCS.Utility.AI.Tickets
         }
 
         /// <summary>
-        /// Returns an empty list rather than throwing when the request fails, the status is not a
+        /// Throws rather than returning an empty list when the request fails, the status is not a
         /// success, or the body cannot be read. In those cases the collection is reported under
-        /// ResultsByCollection with zero hits, not under FailedCollections.
+        /// FailedCollections, not under ResultsByCollection.
         /// </summary>
         private async Task<List<RetrievalResult>> QueryQdrantAsync(string collectionName, float[] embedding, int limit, Dictionary<string, object> filters)
         {
@@ -354,7 +354,10 @@ namespace GALTEVIO.FrameworkCS.Utility.AI.Tickets
                     var response = await client.PostAsync(url, content);
                     
                     if (!response.IsSuccessStatusCode)
-                        return new List<RetrievalResult>();
+                    {
+                        var errorBody = await response.Content.ReadAsStringAsync();
+                        throw new HttpRequestException($"HTTP {(int)response.StatusCode}: {errorBody}");
+                    }
 
                     var responseText = await response.Content.ReadAsStringAsync();
                     var searchResponse = JsonConvert.DeserializeObject<dynamic>(responseText);
@@ -415,7 +418,7 @@ namespace GALTEVIO.FrameworkCS.Utility.AI.Tickets
             catch (Exception ex)
             {
                 Debug.WriteLine($"[QDRANT] Error querying {collectionName}: {ex.Message}");
-                return new List<RetrievalResult>();
+                throw;
             }
         }
 
