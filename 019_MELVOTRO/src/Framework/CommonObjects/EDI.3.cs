@@ -101,8 +101,8 @@ namespace MELVOTRO.Framework.CommonObjects
                             myhashtable2["fields"] = myhashtable3["fields"];
                             if (!myhashtable2["values"].Equals(myhashtable3["values"]))
                             {
-                                ASObject[] myASObjectArray = (ASObject[])myhashtable3["values"];
-                                foreach (DictionaryEntry deTheseValues in (IEnumerable)myhashtable3["values"]) myASObjectArray[Convert.ToInt32(deTheseValues.Key)] = (ASObject)deTheseValues.Value;
+                                Hashtable myValuesTable = (Hashtable)myhashtable2["values"];
+                                foreach (DictionaryEntry deTheseValues in (IEnumerable)myhashtable3["values"]) myValuesTable[deTheseValues.Key] = deTheseValues.Value;
                             }
                             myhashtable2["hier"] = myhashtable3["hier"];
                         }
