@@ -1578,7 +1578,7 @@ namespace MELVOTRO.Framework.CommonObjects
                             }
                         }
                     }
-                    else if (IsNumeric(item[sub.ColumnName].ToString()))
+                    else if (item[sub.ColumnName].ToString().Length > 0 && IsNumeric(item[sub.ColumnName].ToString()))
                     {
                         if (ignoreFieldList != null)
                         {
