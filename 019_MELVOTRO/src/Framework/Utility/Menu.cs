@@ -107,6 +107,9 @@ namespace MELVOTRO.Framework.Utility {
           data["CopyAppMenuKey"] = 0;
         }
         else {
+          if(!checkAccess("tAppMenu", Convert.ToInt64(data["AppMenuKey"]),"",true,false,false)) {
+            return setResponse();
+          }
           data["CopyAppMenuKey"] = data["AppMenuKey"];
         }
         data["AppMenuKey"] = 0;
