@@ -176,6 +176,7 @@ public class BillingItem : GALTEVIO.Framework.RemoteObjectHandler, GALTEVIO.Fram
 		ASObject r = (ASObject)response["data"];
 		//
 		var map = (object[])response["keyMap"];
+		if (map == null) { return response; }
 		// A non-empty keyMap means a new row was inserted, and its first entry carries the
 		// assigned key. An existing row produces no mapping, so the key comes from the submitted
 		// table instead.
