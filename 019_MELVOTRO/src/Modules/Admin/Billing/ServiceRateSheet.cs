@@ -382,14 +382,19 @@ namespace MELVOTRO.Modules.Admin.Billing
                 }
             }
 
-            //remove unwanted excluded fields
+            //remove unwanted excluded fields from the select list only
+            System.Text.RegularExpressions.Match fromMatch = System.Text.RegularExpressions.Regex.Match(SQL, @"\bFROM\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            int selectEnd = fromMatch.Success ? fromMatch.Index : 0;
+            string selectList = SQL.Substring(0, selectEnd);
+            string sqlRest = SQL.Substring(selectEnd);
             foreach (string field in excludeExportFields.Split('|'))
             {
                 if (field.Length > 0)
                 {
-                    SQL = SQL.Replace(field, "");
+                    selectList = selectList.Replace(field, "");
                 }
             }
+            SQL = selectList + sqlRest;
 
 
 
