@@ -149,6 +149,8 @@ namespace MELVOTRO.Modules.Admin.Billing {
     public ASObject serviceReplaceUpdate(ASObject request) {
       if (!initRequest(request, true, false)) {
         return response;
+      } else if (!hasRight("adminsetup_timeoptions", true)) {
+        return setResponseAccessDenied();
       } else {
         long serviceKey = u.OverrideBlank(parms["SelectedServiceKey"], 0);
         long newServiceKey = u.OverrideBlank(parms["NewServiceKey"], 0);
@@ -165,6 +167,8 @@ namespace MELVOTRO.Modules.Admin.Billing {
     public ASObject updateEDI(ASObject request) {
       if (!initRequest(request, true, false)) {
         return response;
+      } else if (!hasRight("adminsetup_timeoptions", true)) {
+        return setResponseAccessDenied();
       } else {
         ASObject service = (ASObject)parms["services"];
 
