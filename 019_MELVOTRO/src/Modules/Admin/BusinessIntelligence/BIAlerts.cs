@@ -60,7 +60,8 @@ namespace MELVOTRO.Modules.Admin.BusinessIntelligence
 				d.RemoveParameters(false);
 				d.AddParameter("@RuleKey", who_ruleKey);
 				DataSet ds = d.ExecuteDataset("sptBIAlertRuleGet");
-				if (ds.Tables.Count > 0 && ds.Tables[0].Rows.Count > 0)
+				if (ds.Tables.Count > 0 && ds.Tables[0].Rows.Count > 0
+					&& u.OverrideBlank(ds.Tables[0].Rows[0]["CompanyKey"], 0L, "") == companyKey)
 				{
 					((Hashtable)data)["rule"] = getASObjectFromDataRow(ds.Tables[0].Rows[0], false);
 					((Hashtable)data)["targets"] = ds.Tables[1];
@@ -141,6 +142,17 @@ namespace MELVOTRO.Modules.Admin.BusinessIntelligence
 				// Insert each incoming target
 				foreach (ASObject o in targetsIn)
 				{
+					string newEntity = u.OverrideBlank(((Hashtable)o)["Entity"]).ToString();
+					long newKey = u.OverrideBlank(((Hashtable)o)["EntityKey"], 0L, "");
+					bool alreadyPresent = false;
+					if (currTargets != null)
+					{
+						foreach (DataRow drCurr in currTargets.Rows)
+						{
+							if (drCurr["Entity"].ToString() == newEntity && u.OverrideBlank(drCurr["EntityKey"], 0L, "") == newKey) { alreadyPresent = true; break; }
+						}
+					}
+					if (alreadyPresent) { continue; }
 					d.RemoveParameters(false);
 					d.AddParameter("@RuleKey",   who_ruleKey);
 					d.AddParameter("@Entity",    u.OverrideBlank(((Hashtable)o)["Entity"]));
