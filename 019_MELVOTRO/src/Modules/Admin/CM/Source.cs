@@ -71,9 +71,13 @@ public class Source : RemoteObjectHandler, IValidation
 		this.d.AddParameter("@SourceName", this.u.DBValue(item["SourceName"]), 0, 0);
 		this.d.AddParameter("@Active", this.u.OverrideBlank(item["Active"], 0L, ""), 0, 0);
 		this.d.ExecNonQuery("sptSourceUpdate");
-		// The return value is stored as the key even when it is negative, and no error is appended
-		// on update.
+		// A negative return value is reported as a row error and is not stored as the key.
 		long returnValue = this.d.ReturnValue;
+		if (returnValue < 0L)
+		{
+			base.appendError(returnValue.ToString(), "row", this.u.OverrideBlank(item["SourceKey"], 0L, "").ToString(), "adminSource");
+			return returnValue;
+		}
 		this.data["SourceKey"] = returnValue;
 		this.response["SourceKey"] = returnValue;
 		return returnValue;
