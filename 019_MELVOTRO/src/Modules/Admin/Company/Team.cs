@@ -239,8 +239,10 @@ namespace MELVOTRO.Modules.Admin.Company
 			response = insertTeamUser(req);
 
 			// return the team key of the team inserted into
-			DataTable data = (DataTable)((ASObject)response["data"])["users"];
-			response.Add("TeamKey", data.Rows[0]["TeamKey"]);
+			ASObject resData = response.ContainsKey("data") ? response["data"] as ASObject : null;
+			DataTable data = (resData != null && resData.ContainsKey("users")) ? resData["users"] as DataTable : null;
+			if(data != null && data.Rows.Count > 0)
+				response.Add("TeamKey", data.Rows[0]["TeamKey"]);
 
 			return response;
 		}
