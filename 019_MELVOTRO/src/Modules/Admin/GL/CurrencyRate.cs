@@ -229,11 +229,13 @@ namespace MELVOTRO.Modules.Admin.GL
                 d.RemoveParameters(false);
                 d.AddParameter("@CompanyKey", companyKey, 0, 0);
                 d.AddParameter("@RateDate", commonEffDate, 0, 0);
+                d.AddParameter("@CurrencyID", fromCurr, 0, 0);
                 string sql = "Select ExchangeRate";
                 sql += " from tCurrencyRate (nolock)";
                 sql += " where CompanyKey =  @CompanyKey";
                 sql += " and CONVERT(smalldatetime, CONVERT(varchar(10), EffectiveDate, 101), 101) = @RateDate";
                 sql += " and GLCompanyKey is null";
+                sql += " and CurrencyID = @CurrencyID";
                 rate = Convert.ToDecimal(d.ExecScalar(CommandType.Text, sql));
                 if (u.OverrideBlank(rate, 0, "") > 0)
                 {
@@ -284,9 +286,16 @@ namespace MELVOTRO.Modules.Admin.GL
                     dvRates = d.ExecuteDataView("sptCurrencyGetRates");
                     if (d.Populated)
                     {
-                        msg = "An exchange rate already exists for GL Company " + u.DBValue(dt.Rows[x]["GLCompanyName"]) + " and Currency " + toCurr;
-                        rate = Convert.ToDecimal(u.DBValue(dvRates[0]["ExchangeRate"]));
-                        appendWarning(msg);
+                        if (toCurr.Length > 0)
+                        {
+                            dvRates.RowFilter = "ToCurrencyID = '" + toCurr.Replace("'", "''") + "' AND GLCompanyKey = " + u.DBValue(dt.Rows[x]["GLCompanyKey"], 0);
+                        }
+                        if (dvRates.Count > 0)
+                        {
+                            msg = "An exchange rate already exists for GL Company " + u.DBValue(dt.Rows[x]["GLCompanyName"]) + " and Currency " + toCurr;
+                            rate = Convert.ToDecimal(u.DBValue(dvRates[0]["ExchangeRate"]));
+                            appendWarning(msg);
+                        }
                     }
                     if (string.IsNullOrEmpty(msg))
                     {
@@ -475,6 +484,7 @@ namespace MELVOTRO.Modules.Admin.GL
         public com.TheSilentGroup.Fluorine.ASObject changeCurrencyDailyRates(com.TheSilentGroup.Fluorine.ASObject request)
         {
             if (initRequest(request, true, false) == false) return response;
+            if (!checkAccess("", 0, "gl_currencyrates", true, true, false, "")) return setResponseAccessDenied();
 
             
             //update var
