@@ -74,6 +74,10 @@ namespace MELVOTRO.Modules.Admin.GL
 
             //get data
             long GLCompanyKey = Convert.ToInt64(u.OverrideBlank(parms["GLCompanyKey"], 0, ""));
+            if (GLCompanyKey != 0 && !isOwnGLCompany(GLCompanyKey))
+            {
+                return setResponseAccessDenied();
+            }
 
             d.RemoveParameters(false);
             d.AddParameter("@GLCompanyKey", GLCompanyKey, 0, 0);
@@ -207,6 +211,10 @@ namespace MELVOTRO.Modules.Admin.GL
             }
 
             object glCompanyKey = ((Hashtable)parms)["glCompanyKey"];
+            if (!isOwnGLCompany(glCompanyKey))
+            {
+                return setResponseAccessDenied();
+            }
             d.RemoveParameters(false);
             d.AddParameter("@GLCompanyKey", glCompanyKey, 0, 0);
             d.ExecNonQuery("sptGLCompanyDelete");
@@ -255,6 +263,12 @@ namespace MELVOTRO.Modules.Admin.GL
         public ASObject updateEntityList(ASObject request)
         {
             if (!initRequest(request)) return response;
+
+            //check rights
+            if (!checkAccess("", 0, "adminsetup_glcompanyaccess"))
+            {
+                return setResponseAccessDenied();
+            }
 
             DataManager dm = new DataManager((ASObject)parms["entityList"]);
             DataManager.UpdateMethodCall method = null;
@@ -380,6 +394,15 @@ namespace MELVOTRO.Modules.Admin.GL
                 appendError("-5");
             }
             return setResponse();
+        }
+
+        private bool isOwnGLCompany(object glCompanyKey)
+        {
+            d.RemoveParameters(false);
+            d.AddParameter("@CompanyKey", companyKey, 0, 0);
+            d.AddParameter("@GLCompanyKey", glCompanyKey, 0, 0);
+            ASObject row = d.ExecuteASObject(CommandType.Text, "select GLCompanyKey from tGLCompany where CompanyKey = @CompanyKey and GLCompanyKey = @GLCompanyKey");
+            return row != null && row["GLCompanyKey"] != null;
         }
 
         private static bool isInFolder(string folder, string path)
