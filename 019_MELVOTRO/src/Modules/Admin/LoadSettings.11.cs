@@ -241,7 +241,7 @@ namespace MELVOTRO.Modules.Admin
                     aso = layout;
                     InsertLayout(u.OverrideNull(aso["LayoutName"], ""),
                                  u.OverrideNull(aso["Entity"], ""),
-                                 Convert.ToInt32(u.OverrideNull(aso["TaskDetailOption"], "")));
+                                 Convert.ToInt32(u.OverrideNull(aso["TaskDetailOption"], 0L)));
                 }
                 msbStatus.Append("<br>Loaded Layout");
             }
