@@ -31,11 +31,11 @@ namespace MELVOTRO.Modules.Admin
             try
             {
                 // When custom fields are excluded, items whose Text starts with "CF_" or "@CF_"
-                // are skipped without a log entry. A null Text throws here, inside the try, so
-                // appendError records it.
+                // are skipped without a log entry. A null Text is treated as empty, so the item
+                // is kept.
                 if (!includeCustomFields &&
-                    (item["Text"].ToString().StartsWith("CF_")
-                        || item["Text"].ToString().StartsWith("@CF_")))
+                    (Convert.ToString(item["Text"]).StartsWith("CF_")
+                        || Convert.ToString(item["Text"]).StartsWith("@CF_")))
                 {
                     return;
                 }
