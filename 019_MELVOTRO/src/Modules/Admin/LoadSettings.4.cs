@@ -178,9 +178,8 @@ namespace MELVOTRO.Modules.Admin
             this.d.AddParameter("@AssociatedEntity", SqlDbType.VarChar, 50, sEntity);
             this.d.AddParameter("@FieldName", SqlDbType.VarChar, 75, sFieldName);
             this.d.AddParameter("@Description", SqlDbType.VarChar, 300, DBNull.Value);
-            this.d.AddParameter("@Description", SqlDbType.VarChar, 300, DBNull.Value);
             this.d.AddParameter("@DisplayType", SqlDbType.Int, 16, lType);
-            this.d.AddParameter("@Description", SqlDbType.VarChar, 75, sCaption);
+            this.d.AddParameter("@Caption", SqlDbType.VarChar, 75, sCaption);
             this.d.AddParameter("@Hint", SqlDbType.VarChar, 300, DBNull.Value);
             this.d.AddParameter("@Size", SqlDbType.Int, 16, lSize);
             this.d.AddParameter("@MinSize", SqlDbType.Int, 16, lMinSize);
@@ -454,7 +453,7 @@ namespace MELVOTRO.Modules.Admin
             this.d.AddParameter("@CompanyKey", SqlDbType.Int, 16, this.companyKey);
             this.d.AddParameter("@MarketID", SqlDbType.VarChar, 50, sMarketID);
             this.d.AddParameter("@MarketName", SqlDbType.VarChar, 200, sMarketName);
-            this.d.AddParameter("@POKind", 1);
+            this.d.AddParameter("@POKind", POKind);
             this.d.AddParameter("@Active", 1);
             // DBValue gets iRank together with a 0 marker.
             this.d.AddParameter("@Rank", SqlDbType.Int, 16, u.DBValue(iRank, 0L));
