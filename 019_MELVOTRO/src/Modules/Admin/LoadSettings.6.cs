@@ -82,7 +82,7 @@ namespace MELVOTRO.Modules.Admin
                     // The approver key columns and the other key parameters below are always sent
                     // as null. None of them are taken from the row.
                     d.AddParameter("@DefaultARApproverKey", SqlDbType.Int, 16, DBNull.Value, 0, 0);
-                    d.AddParameter("@DefaultAPApprover", SqlDbType.Int, 16, u.DBValue(u.OverrideNull(oItem["DefaultARApprover"], 1)), 0, 0);
+                    d.AddParameter("@DefaultAPApprover", SqlDbType.Int, 16, u.DBValue(u.OverrideNull(oItem["DefaultAPApprover"], 1)), 0, 0);
                     d.AddParameter("@DefaultAPApproverKey", SqlDbType.Int, 16, DBNull.Value, 0, 0);
 
                     d.AddParameter("@ExpenseNumPrefix", SqlDbType.VarChar, 10, u.DBValue(u.OverrideNull(oItem["ExpenseNumPrefix"], "EXP")), 0, 0);
@@ -95,7 +95,7 @@ namespace MELVOTRO.Modules.Admin
                     // sent as null.
                     d.AddParameter("@GetRateFrom", SqlDbType.Int, 16, u.DBValue(u.OverrideNull(oItem["GetRateFrom"], 4)), 0, 0);
                     d.AddParameter("@TimeRateSheetKey", SqlDbType.Int, 16, DBNull.Value, 0, 0);
-                    d.AddParameter("@HourlyRate", SqlDbType.Money, 16, u.OverrideNull(oItem["GetRateFrom"], 0), 0, 0);
+                    d.AddParameter("@HourlyRate", SqlDbType.Money, 16, u.OverrideNull(oItem["HourlyRate"], 0d), 0, 0);
                     d.AddParameter("@GetMarkupFrom", SqlDbType.Int, 16, u.DBValue(u.OverrideNull(oItem["GetMarkupFrom"], 3)), 0, 0);
                     d.AddParameter("@ItemRateSheetKey", SqlDbType.Int, 16, DBNull.Value, 0, 0);
                     // The markup and both commission rates default to 0. They go through
