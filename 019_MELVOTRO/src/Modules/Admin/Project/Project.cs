@@ -240,7 +240,7 @@ namespace MELVOTRO.Modules.Admin.Project
 			if (!initRequest(request, true, false))
 				return response;
 			d.RemoveParameters();
-			d.AddParameter("@Entity", "Deliverable");
+			d.AddParameter("@Entity", "DeliverableType");
 			d.AddParameter("@EntityKey", parms["DeliverableTypeKey"]);
 			DataTable dt = d.ExecuteDataTable("sptApprovalGetGenericList");
 			data.Add("approvalSteps", dt);
@@ -730,7 +730,7 @@ namespace MELVOTRO.Modules.Admin.Project
 					break;
 			}
 
-			if (((u.OverrideBlank(findParams["ProjectType"], 0L, "")) & (u.OverrideBlank(findParams["ProjectTypeKey"], 0L, ""))) != 0)
+			if ((u.OverrideBlank(findParams["ProjectType"], 0L, "") != 0) && (u.OverrideBlank(findParams["ProjectTypeKey"], 0L, "") != 0))
 			{
 				d.AddParameter("@projectTypeKey", findParams["ProjectTypeKey"]);
 				sql += " AND ProjectTypeKey = @projectTypeKey";
