@@ -416,10 +416,11 @@ namespace MELVOTRO.Modules.Admin.Tracking
             catch (Exception z)
             {
                 appendError(z.Message, "row");
+                return setResponse();
             }
 
-            // The return value is read even if the insert threw and was caught above, so it may
-            // come from an earlier call on the same data object.
+            // The return value is read only when the insert did not throw, so it comes from the
+            // insert call above.
             if (d.ReturnValue < 0)
             {
                 if (d.ReturnValue == (-1))
