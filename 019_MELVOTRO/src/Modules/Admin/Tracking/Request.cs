@@ -1000,6 +1000,7 @@ namespace MELVOTRO.Modules.Admin.Tracking
             catch (Exception ex)
             {
                 appendError(ex.Message, "row");
+                return setResponse();
             }
 
             // If the copy's header insert is rejected, the method returns before any children are
