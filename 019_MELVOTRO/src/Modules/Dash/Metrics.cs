@@ -217,8 +217,8 @@ namespace MELVOTRO.Modules.Dash
 
                 db.RemoveParameters(false);
                 db.AddParameter("@CompanyKey", companyKey);
-                db.AddParameter("@FullTimeHours", "2080");
-                db.AddParameter("@LaborBudgetKey", (long)0);
+                db.AddParameter("@FullTimeHours", laborFTHours);
+                db.AddParameter("@LaborBudgetKey", aprTranModsKey);
                 db.AddParameter("@NbrPeriods", (long)1);
                 db.AddParameter("@GLCompanyKey", glCompKey);
                 db.AddParameter("@UserKey", userKey);
@@ -508,6 +508,9 @@ namespace MELVOTRO.Modules.Dash
             if (!initRequest(request))
                 return response;
 
+            if (!hasRight("acct_metrics"))
+                return setResponseAccessDenied();
+
             if (!loaded("loaded"))
             {
                 string nextProcess = "";
@@ -785,6 +788,9 @@ namespace MELVOTRO.Modules.Dash
             if (!initRequest(request))
                 return response;
 
+            if (!hasRight("acct_metrics"))
+                return setResponseAccessDenied();
+
             ASObject settings = (ASObject)parms["settings"];
 
             db.RemoveParameters(false);
@@ -802,6 +808,9 @@ namespace MELVOTRO.Modules.Dash
         {
             if (!initRequest(request))
                 return response;
+
+            if (!hasRight("acct_metrics"))
+                return setResponseAccessDenied();
 
             ASObject settings = (ASObject)parms["settings"];
 
