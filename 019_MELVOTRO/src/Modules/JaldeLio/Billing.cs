@@ -68,6 +68,7 @@ namespace MELVOTRO.Modules.JaldeLio
       ASObject o;
 
       if (!initRequest(request, true, false)) return response;
+      if (!hasRight("bill_invoicingedit", true)) return setResponseAccessDenied();
 
       o = (ASObject)parms["batch"];
 
@@ -95,6 +96,7 @@ namespace MELVOTRO.Modules.JaldeLio
       ASObject o;
 
       if (!initRequest(request, true, false)) return response;
+      if (!hasRight("bill_invoicingedit", true)) return setResponseAccessDenied();
 
       o = (ASObject)parms["batch"];
 
