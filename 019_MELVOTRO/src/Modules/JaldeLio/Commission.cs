@@ -69,6 +69,7 @@ namespace MELVOTRO.Modules.JaldeLio
         public ASObject loadBatch(ASObject request)
         {
             if (!initRequest(request, true)) { return response; }
+            if (!hasRight("bill_commissions")) { return setResponseAccessDenied(); }
 
             getBatch(u.OverrideBlank(parms["batchKey"], (long)System.DateTime.Now.Year));
 
@@ -127,6 +128,7 @@ namespace MELVOTRO.Modules.JaldeLio
         public ASObject updateBatch(ASObject request)
         {
             if (!initRequest(request, true)) { return response; }
+            if (!hasRight("bill_commissions")) { return setResponseAccessDenied(); }
 
             d.RemoveParameters();
 
@@ -148,6 +150,7 @@ namespace MELVOTRO.Modules.JaldeLio
         public ASObject addUnpaid(ASObject request)
         {
             if (!initRequest(request, true)) { return response; }
+            if (!hasRight("bill_commissions")) { return setResponseAccessDenied(); }
 
             // Add all unpaid commissions to this batch ------------------------
             d.RemoveParameters();
@@ -161,6 +164,7 @@ namespace MELVOTRO.Modules.JaldeLio
         public ASObject removeDetail(ASObject request)
         {
             if (!initRequest(request, true)) { return response; }
+            if (!hasRight("bill_commissionsedit") && !hasRight("bill_commissionsdelete")) { return setResponseAccessDenied(); }
 
             d.RemoveParameters();
             d.AddParameter("@AffiliatePaymentKey", u.OverrideBlank(parms["AffiliatePaymentKey"], 0L));
@@ -190,7 +194,7 @@ namespace MELVOTRO.Modules.JaldeLio
 
             AvalaraAvaTax AvaTax = new AvalaraAvaTax();
             AvaTaxResponse aResposne = new AvaTaxResponse(null);
-            if (u.OverrideNull(((invoice["SalesTaxTransactionID"]).ToString().Length)) != "")
+            if (Convert.ToString(invoice["SalesTaxTransactionID"]) != "")
             {
                 aResposne = AvaTax.createSalesTaxTransaction(response, true);
                 if (aResposne.hasError)
@@ -200,7 +204,7 @@ namespace MELVOTRO.Modules.JaldeLio
                 else
                 {
                     d.RemoveParameters();
-                    d.AddParameter("@InvoiceKey", invoice["InvoiceKey"]); 
+                    d.AddParameter("@InvoiceKey", u.OverrideNull(invoice["InvoiceKey"], u.OverrideNull(invoice["invoiceKey"],""))); 
                     d.AddParameter("@CommissionBatchDate", invoice["CommissionBatchDate"]);
                     d.AddParameter("@UserKey", userKey);
                     d.AddParameter("@UpdatedByComponent", "jaldelio.commission.edit - commitInvoice - sptInvoiceUpdateDocDateOnCommit");
