@@ -115,6 +115,16 @@ namespace MELVOTRO.Modules.JaldeLio
         public ASObject saveCompanyRiskRules(ASObject request)
         {
             if (!initRequest(request, true)) { return response; }
+            if (!hasRight("metrics"))
+            {
+                d.RemoveParameters();
+                d.AddParameter("@UserKey", userKey);
+                DataRow adminRow = d.ExecuteDataRow("sptUserGetAdmin");
+                if (!d.Populated || adminRow["IsAdmin"] == System.DBNull.Value || !System.Convert.ToBoolean(adminRow["IsAdmin"]))
+                {
+                    return setResponseAccessDenied();
+                }
+            }
 
             if (parms["rules"] != null)
             {
