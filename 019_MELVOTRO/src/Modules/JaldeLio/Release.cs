@@ -234,6 +234,8 @@ namespace MELVOTRO.Modules.JaldeLio {
 		public ASObject updateReleaseNote( ASObject request ) {
 			if( !initRequest( request, true, false ) ) return response;
 
+			if( !hasRight( "sys_update", true ) ) return setResponseAccessDenied();
+
 			ASObject releaseNote = (ASObject)parms["releaseNote"];
 
 			d.RemoveParameters( false );
@@ -259,6 +261,8 @@ namespace MELVOTRO.Modules.JaldeLio {
 		public ASObject updateReleaseFile( ASObject request ) {
 			if( !initRequest( request, true, false ) ) return response;
 
+			if( !hasRight( "sys_update", true ) ) return setResponseAccessDenied();
+
 			d.RemoveParameters( false );
 			d.AddParameter( "@ReleaseFileKey",  SqlDbType.Int, 16, u.DBValue(parms["releaseFileKey"]) );
 			d.AddParameter( "@ReleaseKey", SqlDbType.Int, 16, u.DBValue(parms["releaseKey"]) );
@@ -278,6 +282,8 @@ namespace MELVOTRO.Modules.JaldeLio {
 		
 		public ASObject updateReleaseSchedule( ASObject request ) {
 			if( !initRequest( request,true,false ) ) return response;
+
+			if( !hasRight( "sys_update",true ) ) return setResponseAccessDenied();
 
 			ASObject releaseSchedule = (ASObject)parms["releaseSchedule"];
 
@@ -318,6 +324,8 @@ namespace MELVOTRO.Modules.JaldeLio {
 
 		public ASObject deleteReleaseFile( ASObject request ) {
 			if( !initRequest( request, true, false ) ) return response;
+
+			if( !hasRight( "sys_update", true ) ) return setResponseAccessDenied();
 			
 			long ReleaseFileKey = Convert.ToInt64(u.OverrideBlank(parms["releaseFileKey"]));
 			string ReleaseID    = Convert.ToString(parms["releaseID"]);
@@ -370,12 +378,19 @@ namespace MELVOTRO.Modules.JaldeLio {
 		public ASObject releaseCreateDownload ( ASObject request ) {
 			if( !initRequest( request, true, false ) ) return response;
 
+			if( !hasRight( "sys_update", true ) ) return setResponseAccessDenied();
+
 			ASObject release = (ASObject)parms["release"];
 			long ReleaseKey = Convert.ToInt64(u.OverrideBlank(release["ReleaseKey"]));
 			string ReleaseID = Convert.ToString(release["ReleaseID"]);
 
 			string DownLoadPath     = u.GetAppSetting("DownloadReleaseFilePath");
 			string DownLoadPathTemp = u.GetAppSetting("DownloadStagingFilePath") + ReleaseID;
+			if (!IsPathInside(u.GetAppSetting("DownloadStagingFilePath"), DownLoadPathTemp))
+			{
+				appendError("-707","row","","FenveTor");
+				return setResponse();
+			}
 
 			u.FolderExists(DownLoadPathTemp, true);
 			string[] ThisDirectory = System.IO.Directory.GetFiles(DownLoadPathTemp);
@@ -440,6 +455,11 @@ namespace MELVOTRO.Modules.JaldeLio {
 			if (!zip.WriteZipAndClose())
             {
 				strLastError = zip.LastErrorText;
+			}
+			if (strLastError != null)
+			{
+				appendError(strLastError, "row");
+				return setResponse();
 			}
             System.IO.File.Copy(ZipFile, u.EndsWith(DownLoadPath, @"\") + InstallOrder + @"_Rel_" + ReleaseID + ".zip", true);
 
