@@ -43,6 +43,8 @@ namespace MELVOTRO.Modules.JaldeLio
         {
             if (!initRequest(request))
                 return response;
+            if (!hasRight("sys_admin"))
+                return setResponseAccessDenied();
 
             long newGroupKey = -1;
             d.RemoveParameters();
@@ -58,9 +60,11 @@ namespace MELVOTRO.Modules.JaldeLio
         {
             if (!initRequest(request))
                 return response;
-            long rightKey =Convert.ToInt64(u.OverrideBlank((long)parms["RightKey"]));
-            long selected = Convert.ToInt64(u.OverrideBlank((long)parms["Selected"]));
-            long securityGroup = Convert.ToInt64(u.OverrideBlank((long)parms["SecurityGroupKey"]));
+            if (!hasRight("sys_admin"))
+                return setResponseAccessDenied();
+            long rightKey =u.OverrideBlank(parms["RightKey"], 0, "");
+            long selected = u.OverrideBlank(parms["Selected"], 0, "");
+            long securityGroup = u.OverrideBlank(parms["SecurityGroupKey"], 0, "");
             string strsql = "";
             if (selected == 1)
             {
@@ -94,6 +98,8 @@ namespace MELVOTRO.Modules.JaldeLio
         {
             if (!initRequest(request))
                 return response;
+            if (!hasRight("sys_admin"))
+                return setResponseAccessDenied();
             ASObject group = (ASObject)parms["group"];
             long securityGroupKey = u.OverrideBlank(group["SecurityGroupKey"], 0, "");
             d.RemoveParameters();
