@@ -20,7 +20,7 @@ namespace MELVOTRO.Modules.JaldeLio
             {
                 packageSetup(data, "UserDashSection,UserDashSectionText", "sys_admin");
                 var init = (ASObject)data["init"];
-                searchOptions["Section"] = (u.OverrideBlank(init["session"]), u.OverrideBlank(searchOptions["UserDashSection"], 1));
+                searchOptions["Section"] = u.OverrideBlank(((ASObject)init["session"])["UserDashSection"], 1);
             }
 
             d.RemoveParameters();
@@ -76,6 +76,13 @@ namespace MELVOTRO.Modules.JaldeLio
             if (!initRequest(request))
                 return response;
 
+            var isAdmin = hasRight("sys_admin");
+            if (!isAdmin && userKey != u.OverrideBlank(parms["UserKey"], 0))
+            {
+                appendError("-900");
+                return setResponseAccessDenied();
+            }
+
             try
             {
                 var newPassword = u.OverrideBlank(parms["Password"]);
@@ -92,14 +99,14 @@ namespace MELVOTRO.Modules.JaldeLio
                 d.AddParameter("@LastName", u.DBValue(u.OverrideBlank(parms["LastName"])));
                 d.AddParameter("@UserID", SqlDbType.VarChar, 50, u.DBValue(u.OverrideBlank(parms["UserID"])));
                 d.AddParameter("@Password", SqlDbType.VarChar, 500, u.DBValue(newPassword));
-                d.AddParameter("@Active", SqlDbType.TinyInt, 16, u.OverrideBlank(parms["Active"], 0));
-                d.AddParameter("@SecurityGroupKey", SqlDbType.Int, 16, u.OverrideBlank(parms["SecurityGroupKey"], 0));
+                d.AddParameter("@Active", SqlDbType.TinyInt, 16, isAdmin ? u.OverrideBlank(parms["Active"], 0) : u.OverrideBlank(userData["Active"], 0));
+                d.AddParameter("@SecurityGroupKey", SqlDbType.Int, 16, isAdmin ? u.OverrideBlank(parms["SecurityGroupKey"], 0) : u.OverrideBlank(userData["SecurityGroupKey"], 0));
                 d.AddParameter("@Email", SqlDbType.VarChar, 300, u.DBValue(u.OverrideBlank(parms["Email"])));
                 d.AddParameter("@Signature", SqlDbType.Text, Convert.ToString(u.OverrideNull(parms["Signature"])).Length, u.DBValue(u.OverrideBlank(parms["Signature"])));
                 d.AddParameter("@VMToAddress", SqlDbType.VarChar, 300, u.DBValue(u.OverrideBlank(parms["VMToAddress"])));
                 d.AddParameter("@OverrideFromAddress", SqlDbType.VarChar, 300, u.DBValue(u.OverrideBlank(parms["OverrideFromAddress"])));
                 d.AddParameter("@SkypeID", SqlDbType.VarChar, 300, u.DBValue(u.OverrideBlank(parms["SkypeID"])));
-                d.AddParameter("@Locked", SqlDbType.TinyInt, 16, u.OverrideBlank(parms["Locked"], 0));
+                d.AddParameter("@Locked", SqlDbType.TinyInt, 16, isAdmin ? u.OverrideBlank(parms["Locked"], 0) : u.OverrideBlank(userData["Locked"], 0));
                 d.AddParameter("@UserGroupKey", SqlDbType.Int, 16, u.DBValue(parms["UserGroupKey"], 0));
 
                 d.ExecNonQuery("sptUserUpdate");
@@ -144,6 +151,12 @@ namespace MELVOTRO.Modules.JaldeLio
             if (!initRequest(request))
                 return response;
 
+            if (!hasRight("sys_admin"))
+            {
+                appendError("-900");
+                return setResponseAccessDenied();
+            }
+
             d.RemoveParameters();
             d.AddParameter("@FirstName", u.DBValue(u.OverrideBlank(parms["FirstName"])));
             d.AddParameter("@LastName", u.DBValue(u.OverrideBlank(parms["LastName"])));
@@ -172,6 +185,12 @@ namespace MELVOTRO.Modules.JaldeLio
         {
             if (!initRequest(request))
                 return response;
+
+            if (!hasRight("sys_admin"))
+            {
+                appendError("-900");
+                return setResponseAccessDenied();
+            }
 
             var userKey = u.OverrideBlank(parms["userKey"], 0);
 
