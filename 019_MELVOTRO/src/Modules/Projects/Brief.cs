@@ -67,7 +67,7 @@ namespace MELVOTRO.Modules.Projects
 
             d.RemoveParameters();
             d.AddParameter("@ProjectKey", parms["ProjectKey"]);
-            d.ExecNonQuery("sptProjectCreativeBriefUpdate");
+            data["brief"] = d.ExecuteASObject("sptProjectCreativeBriefGet");
 
             return setResponse();
         }
