@@ -290,9 +290,9 @@ namespace GS_DVHAP_Ext
                 g.DrawImage(bmp, 0, 0);
                 if (isVertical)
                 {
-                    // Math.Abs means a legend taller than the plot is drawn at a positive offset
-                    // and gets clipped at the bottom, not centered.
-                    g.DrawImage(legend, bmp.Width, Math.Abs(bmp.Height - legend.Height) / 2);
+                    // A legend taller than the plot is drawn from the top, so none of it is
+                    // clipped.
+                    g.DrawImage(legend, bmp.Width, Math.Max(0, bmp.Height - legend.Height) / 2);
                 }
                 else
                 {
