@@ -80,7 +80,18 @@ namespace item.FenriVo.Wpf.Controls
             // this panel after unloading.
             Unloaded += (sender, e) =>
             {
+                if (Trees is INotifyCollectionChanged collection)
+                    collection.CollectionChanged -= OnTreeCollectionChanged;
                 ClearChildren();
+            };
+            Loaded += (sender, e) =>
+            {
+                if (Trees is INotifyCollectionChanged collection)
+                {
+                    collection.CollectionChanged -= OnTreeCollectionChanged;
+                    collection.CollectionChanged += OnTreeCollectionChanged;
+                }
+                InvalidateMeasure();
             };
         }
 
@@ -235,10 +246,10 @@ namespace item.FenriVo.Wpf.Controls
 
         private Size GetTreeSize(Size element, Size leftTree, Size rightTree)
         {
-            // Example: element 50×20, left 60×40, right 30×70 gives max(90, 50) = 90 wide and 70 +
-            // 20 = 90 high.
+            // Example: element 50×20, left 60×40, right 30×70 gives max(50 + 30, 60) = 80 wide and
+            // 70 + 20 = 90 high.
             return new Size(
-                Math.Max(leftTree.Width + rightTree.Width, element.Width),
+                Math.Max(element.Width + rightTree.Width, leftTree.Width),
                 Math.Max(leftTree.Height, rightTree.Height) + element.Height);
         }
 
@@ -268,6 +279,8 @@ namespace item.FenriVo.Wpf.Controls
 
             if (e.NewValue is INotifyCollectionChanged newCollection)
                 newCollection.CollectionChanged += layout.OnTreeCollectionChanged;
+
+            layout.InvalidateMeasure();
         }
 
         #endregion Event handlers
