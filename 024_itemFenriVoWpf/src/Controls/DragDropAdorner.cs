@@ -41,6 +41,7 @@ namespace item.FenriVo.Wpf.Controls
                 ContentTemplate = template,
                 Content = content,
             };
+            AddVisualChild(_contentPresenter);
             // The adorner joins the layer on construction and stays there until RemoveContent.
             _adornerLayer.Add(this);
         }
