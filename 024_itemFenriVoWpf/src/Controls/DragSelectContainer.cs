@@ -20,6 +20,7 @@ namespace item.FenriVo.Wpf.Controls
 
             public SelectionAdorner(DragSelectContainer container) : base(container)
             {
+                this.AddVisualChild(this._rectangle);
             }
 
             #region Public Properties
