@@ -63,7 +63,7 @@ namespace item.FenriVo.Wpf.Controls
                 last.Duration = this.AnimationOverlap;
                 this._storyboard.Children.Add(last);
             }
-            else if (index == this.Items.Count - 1)
+            if (index == this.Items.Count - 1)
             {
                 // The storyboard starts only once the last container is prepared, so every item's
                 // animation is already in it.
