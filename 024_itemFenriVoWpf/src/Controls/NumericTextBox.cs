@@ -141,6 +141,7 @@ namespace item.FenriVo.Wpf.Controls
             // Runs for every change, including ones pushed by a binding.
             numericTextBox.AdjustOutput();
             numericTextBox.Validate();
+            numericTextBox.OnValueChanged(numericTextBox.Value.GetValueOrDefault());
         }
         private static void limitsChangedCallback(DependencyObject sender, DependencyPropertyChangedEventArgs e)
         {
