@@ -11,11 +11,11 @@ namespace item.FenriVo.Wpf.Converters
         public object Convert(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
             // Only exact types match: an int, or a List<int>. Anything else yields 0.
-            if (value.GetType() == typeof(int))
+            if (value?.GetType() == typeof(int))
             {
                 return (int)value;
             }
-            if (value.GetType() == typeof(List<int>))
+            if (value?.GetType() == typeof(List<int>))
             {
                 // An empty list yields 0.
                 return ((List<int>)value).FirstOrDefault();
