@@ -852,7 +852,7 @@ namespace item.FenriVo.Wpf
 		{
 			// An unsupported controller is disconnected before any further checks, so the
 			// clearance prompt below never appears for it.
-			if (Model.ProductData.Controller.IsNotSupported)
+			if (Model.ProductData.Controller != null && Model.ProductData.Controller.IsNotSupported)
 			{
 				_service.Disconnect();
 				Message.Show("Error_ControllerNotSupported", "Title_Information", MessageButton.OK);
@@ -1320,10 +1320,20 @@ namespace item.FenriVo.Wpf
 		private async void ShowErrors()
 		{
 			Mouse.OverrideCursor = Cursors.AppStarting;
-			var errorDump = await _service.GetErrors();
-			Mouse.OverrideCursor = null;
+			try
+			{
+				var errorDump = await _service.GetErrors();
+				Mouse.OverrideCursor = null;
 
-			WindowManager.ShowWindow(new ErrorBufferDialog(errorDump), new Size(800, 600));
+				WindowManager.ShowWindow(new ErrorBufferDialog(errorDump), new Size(800, 600));
+			}
+			catch (Exception)
+			{
+			}
+			finally
+			{
+				Mouse.OverrideCursor = null;
+			}
 		}
 	}
 }
