@@ -143,13 +143,14 @@ namespace item.FenriVo.Wpf.ViewModels
         }
       }
 
+      ImageSource image = null;
       if (!string.IsNullOrWhiteSpace(controller))
       {
-        ControllerImage = (ImageSource)Application.Current.TryFindResource("Controller" + controller + stoSuffix + techModuleSuffix);
-        ControllerImage = ControllerImage ?? (ImageSource)Application.Current.TryFindResource("Controller" + controller);
+        image = (ImageSource)Application.Current.TryFindResource("Controller" + controller + stoSuffix + techModuleSuffix);
+        image = image ?? (ImageSource)Application.Current.TryFindResource("Controller" + controller);
       }
 
-      ControllerImage = ControllerImage ?? (ImageSource)Application.Current.TryFindResource("Controller-Unknown");
+      ControllerImage = image ?? (ImageSource)Application.Current.TryFindResource("Controller-Unknown");
     }
 
     private void CurrentProductDataChanged(object sender, PropertyChangedEventArgs e)
@@ -192,6 +193,7 @@ namespace item.FenriVo.Wpf.ViewModels
 
     protected override void OnPropertyChanged(PropertyName property)
     {
+      base.OnPropertyChanged(property);
       switch (property.Name)
       {
         case nameof(IsCantileverAxis):
