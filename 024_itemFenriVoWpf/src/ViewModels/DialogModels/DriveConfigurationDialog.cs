@@ -309,6 +309,7 @@ namespace item.FenriVo.Wpf.ViewModels.DialogModels
 
         protected override void OnPropertyChanged(PropertyName property)
         {
+            base.OnPropertyChanged(property);
             // Changing the safety distance recomputes the usable travel, taking the distance off
             // both ends. Example: TotalDistance 100, SecurityDistance 10 gives UsableDistance 80.
             if (property.Name == "SecurityDistance")
