@@ -114,9 +114,13 @@ namespace item.FenriVo.Wpf.ViewModels.DialogModels
 
             try
             {
-                // The timer is stopped in finally even if the service throws; OnDialogConfirmed is
-                // then not reached.
+                // The timer is stopped in finally even if the service throws; UpdateResult then
+                // stays -1 and the dialog is still confirmed.
                 UpdateResult = await _service.StartFirmwareUpdate(FileName);
+            }
+            catch (System.Exception)
+            {
+                UpdateResult = -1;
             }
             finally
             {
