@@ -23,6 +23,8 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.InitialOperationNew
 
         private MotorSpot _selectedMotorSpot;
         private bool _isDirectionInverted;
+        private MotorSpot _previousMotorSpot;
+        private bool _isApplyingModelSpot;
         private readonly IServiceInterface _service;
 
         #endregion
@@ -95,7 +97,15 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.InitialOperationNew
 
             if (sender == Model.TransmissionPosition)
             {
-                SelectedMotorSpot = (MotorSpot)Model.TransmissionPosition.Value;
+                _isApplyingModelSpot = true;
+                try
+                {
+                    SelectedMotorSpot = (MotorSpot)Model.TransmissionPosition.Value;
+                }
+                finally
+                {
+                    _isApplyingModelSpot = false;
+                }
             }
 
             if (sender == Model.IsDirectionInverted)
@@ -105,9 +115,9 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.InitialOperationNew
         }
 
         /// <summary>
-        /// Each real change of the spot XORs the direction with the service's inversion for the new
-        /// spot. Example: false ^ true = true. If the model sends the spot after the direction, the
-        /// loaded direction is flipped again.
+        /// Each real change of the spot by the user XORs the direction with the service's inversion for
+        /// the previous spot and for the new spot. Example: false ^ false ^ true = true. A spot sent by
+        /// the model keeps the loaded direction as it is.
         /// </summary>
         protected override void OnPropertyChanged(PropertyName property)
         {
@@ -115,7 +125,14 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.InitialOperationNew
 
             if (property.Equals(() => SelectedMotorSpot))
             {
-                IsDirectionInverted = IsDirectionInverted ^ _service.GetIsDirectionInverted(Model.AxisApplicationType.Value, (int)SelectedMotorSpot);
+                if (!_isApplyingModelSpot)
+                {
+                    IsDirectionInverted = IsDirectionInverted
+                        ^ _service.GetIsDirectionInverted(Model.AxisApplicationType.Value, (int)_previousMotorSpot)
+                        ^ _service.GetIsDirectionInverted(Model.AxisApplicationType.Value, (int)SelectedMotorSpot);
+                }
+
+                _previousMotorSpot = SelectedMotorSpot;
             }
         }
 
