@@ -83,11 +83,13 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.InitialOperationNew
             HelpSearchKey = "Help_ReferenceDriveSetup";
 
             CreateDropdownLists();
+            SwitchDropdownList();
 
             CommandHandler.Register(SaveCommand, SaveSettings);
 
             Model.ProductData.PropertyChanged += ProductDataChanged;
             Model.ReferenceTrigger.PropertyChanged += ReferenceTriggerChanged;
+            Model.ConfigWord224.PropertyChanged += ReferenceTriggerChanged;
             Model.ReferenceMethod.PropertyChanged += ReferenceMethodChanged;
         }
 
@@ -186,14 +188,19 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.InitialOperationNew
         }
 
         /// <summary>
-        /// A model value that is not in the current list resets the selection to the first entry,
-        /// which is 0 in both lists.
+        /// Trigger 0 with ConfigWord224 bit 8 set is the auto entry, so a change of either value
+        /// maps them again. A model value that is not in the current list resets the selection to
+        /// the first entry, which is 0 in both lists.
         /// </summary>
         private void ReferenceTriggerChanged(object sender, PropertyChangedEventArgs e)
         {
             if (e.PropertyEquals(() => Model.ReferenceTrigger.Value))
             {
-                if (Triggers.Any(x => x.Value == Model.ReferenceTrigger.Value))
+                if (Model.ReferenceTrigger.Value == 0 && Model.ConfigWord224.Values[8])
+                {
+                    Trigger = -1;
+                }
+                else if (Triggers.Any(x => x.Value == Model.ReferenceTrigger.Value))
                 {
                     Trigger = Model.ReferenceTrigger.Value;
                 }
