@@ -1214,7 +1214,7 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.ParameterPages.Interop
 			{
 				// Each item receives the raw bit, and the IsActive getter applies any inversion.
 				ControlWord = Model.ProfibusControlWord.Values.GetBitmask();
-				foreach (var item in ControlWordItems)
+				foreach (var item in ControlWordItems ?? Enumerable.Empty<ControlWordItem>())
 					item.IsActive = Model.ProfibusControlWord.Values[item.Index];
 			}
 		}
@@ -1224,7 +1224,7 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.ParameterPages.Interop
 			if (e.PropertyEquals(() => Model.ProfibusStatusWord.Values))
 			{
 				StatusWord = Model.ProfibusStatusWord.Values.GetBitmask();
-				foreach (var item in StatusWordItems)
+				foreach (var item in StatusWordItems ?? Enumerable.Empty<ControlWordItem>())
 					item.IsActive = Model.ProfibusStatusWord.Values[item.Index];
 			}
 		}
