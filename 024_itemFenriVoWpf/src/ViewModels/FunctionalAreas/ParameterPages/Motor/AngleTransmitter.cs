@@ -148,9 +148,12 @@ namespace item.FenriVo.Wpf.ViewModels.FunctionalAreas.ParameterPages.Motor
             HelpSearchKey = "Help_AngleTransmitter";
             HelpResource = "MotorAngleTransmitterHelp";
 
-            // The reverse flags start from the sign of the model values. The numerator properties
-            // stay 0 until a model Value changes. Handlers are attached afterwards, so any write
-            // this causes does not come back through ResolverNumeratorChanged.
+            // The numerator fields and reverse flags start from the model values. Handlers are
+            // attached afterwards, so any write this causes does not come back through
+            // ResolverNumeratorChanged.
+            _numerator_x2a = Model.ResolverNumerator_X2A.Value;
+            _numerator_x2b = Model.ResolverNumerator_X2B.Value;
+            _numerator_x10 = Model.ResolverNumerator_X10.Value;
             Reverse_X2A = (Model.ResolverNumerator_X2A.Value < 0);
             Reverse_X2B = (Model.ResolverNumerator_X2B.Value < 0);
             Reverse_X10 = (Model.ResolverNumerator_X10.Value < 0);
