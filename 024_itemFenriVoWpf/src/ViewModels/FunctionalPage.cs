@@ -113,6 +113,10 @@ namespace item.FenriVo.Wpf.ViewModels
         // Raising IsAvailable also runs RefreshVisibility through OnPropertyChanged.
         OnPropertyChanged(() => IsAvailable);
       }
+      else if (property.Equals(() => Options.IsExpertModeActive))
+      {
+        RefreshVisibility();
+      }
     }
 
     private void RefreshVisibility()
