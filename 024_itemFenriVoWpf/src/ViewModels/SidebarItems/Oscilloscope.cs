@@ -244,7 +244,7 @@ namespace item.FenriVo.Wpf.ViewModels.SidebarItems
 			{
 				var currentTime = DateTime.Now;
 				
-				if ((currentTime - startTime).Milliseconds >= SamplingRate)
+				if ((currentTime - startTime).TotalMilliseconds >= SamplingRate)
 				{
 					startTime = currentTime;
 
