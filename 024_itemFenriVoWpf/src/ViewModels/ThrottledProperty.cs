@@ -65,7 +65,7 @@ namespace  item.FenriVo.Wpf.ViewModels
       else
       {
         SetValue(value);
-        // The timer is never stopped, so every later write waits for a tick.
+        // The timer runs until a tick finds no pending change, so writes until then wait for a tick.
         _timer.Start();
       }
     }
@@ -75,6 +75,10 @@ namespace  item.FenriVo.Wpf.ViewModels
       if (!EqualityComparer<T>.Default.Equals(_throttledValue, _currentValue))
       {
         SetValue(_throttledValue);
+      }
+      else
+      {
+        _timer.Stop();
       }
     }
   }
