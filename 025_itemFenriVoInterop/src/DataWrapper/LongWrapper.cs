@@ -19,10 +19,10 @@ namespace item.FenriVo.Interop.DataWrapper
         {
             if (e.PropertyName == nameof(Value))
             {
-                // The low word is sign-extended before adding, so high 1 with low -1 gives
-                // 4294967295, not 8589934591.
+                // The low word is zero-extended before adding, so high 1 with low -1 gives
+                // 8589934591, not 4294967295.
                 var highValue = (long)High.Value << 32;
-                long lowValue = Low.Value;
+                long lowValue = (uint)Low.Value;
                 Value = highValue + lowValue;
             }
         }
