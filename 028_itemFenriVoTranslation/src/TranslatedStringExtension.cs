@@ -38,8 +38,13 @@ namespace item.FenriVo.Translation {
     }
 
     private TranslatedString CreateRessource(FrameworkElement target) {
+      // Resources.Add throws if the same key is used twice on one element, so a key already
+      // used there shares its string.
+      var existing = target.Resources[Key + "TranslatedString"] as TranslatedString;
+      if(existing != null) {
+        return existing;
+      }
       var translatedString = new TranslatedString(Key);
-      // Resources.Add throws if the same key is used twice on one element.
       target.Resources.Add(Key + "TranslatedString", translatedString);
       return translatedString;
     }
