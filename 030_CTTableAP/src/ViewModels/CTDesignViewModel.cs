@@ -275,8 +275,8 @@ namespace CTTableAP.ViewModels
                         CTVM.SetDefaults();
                         return;
                     }
-                    // The setter leaves CTVMKeep untouched, so a discard before any save returns
-                    // every flag to false.
+                    // The setter also refreshes m_Data and CTVMKeep, so View and a discard before
+                    // any save keep the loaded flags.
                     CTVM.bShowId = cTDetails.bShowId;
                     CTVM.bShowName = cTDetails.bShowName;
                     CTVM.bShowDescription = cTDetails.bShowDescription;
@@ -286,6 +286,8 @@ namespace CTTableAP.ViewModels
                     CTVM.bShowNumberOfSlices = cTDetails.bShowNumberOfSlices;
                     CTVM.bShowSliceResolution = cTDetails.bShowSliceResolution;
                     CTVM.bShowSliceSize = cTDetails.bShowSliceSize;
+                    m_Data = (CTDetails)Data;
+                    SaveChanges();
 
                 }
             }
