@@ -163,7 +163,7 @@ namespace CTTableAP.ViewModels
             CtImageType = img.Series.Modality.ToString();
             // The time comes from the first single-slice image in the same series, not from this
             // image.
-            CtAcquisitionDateTime = img.Series.Images.FirstOrDefault(I => I.ZSize == 1).CreationDateTime.ToString();
+            CtAcquisitionDateTime = img.Series.Images.FirstOrDefault(I => I.ZSize == 1)?.CreationDateTime.ToString() ?? "-";
             // Heights follow the flags captured when the report runs. A false flag gives 0 and
             // hides the row.
             CtIdHeight = ctDetails.bShowId ? rowHeight : 0;
