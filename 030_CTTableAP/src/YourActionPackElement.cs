@@ -74,9 +74,8 @@ namespace CTTableAP
             CTDetails ctd = (CTDetails)(this.m_designTimeDetails as CTDesignDetails).Data;
 
             // ViewModels.CTViewModel is spelled out because the static using also brings the
-            // nested CTDesignViewModel.CTViewModel into scope. The table shows the first image of
-            // the series that holds the structure set's image, which need not be that image.
-            blockuil.Add(new BlockUIContainer(new CTView() { DataContext = new ViewModels.CTViewModel(ps.StructureSet.Image.Series.Images.First(),ctd) }) { Margin = new Thickness(0, 20, 0, 0) });
+            // nested CTDesignViewModel.CTViewModel into scope. The table shows the structure set's image.
+            blockuil.Add(new BlockUIContainer(new CTView() { DataContext = new ViewModels.CTViewModel(ps.StructureSet.Image,ctd) }) { Margin = new Thickness(0, 20, 0, 0) });
             
 
             return blockuil;
