@@ -288,7 +288,7 @@ namespace FieldDetailAP.ViewModels
 
                 for (int i = 0; i < height; i++)
                     for (int j = 0; j < width; j++)
-                        pixelArray[i + (width * j)] = pixels2D[i, j];
+                        pixelArray[j + (width * i)] = pixels2D[i, j];
 
                 int max = pixelArray.Max();
                 int min = pixelArray.Min();
