@@ -86,13 +86,14 @@ namespace ImageTesting.Services
                         {
                             int i = 0;
                             // Rows are walked from the upper point to the lower one, always moving
-                            // right from the smaller x. The left-to-right direction is fixed
-                            // whichever way the segment actually slopes.
+                            // right from the smaller x. When the upper point is the right one, the
+                            // rows are mirrored so the line follows the segment's actual slope.
+                            bool mirror = (prevY > yProc ? xProc : prevX) > xPosHigh;
                             for (int dy = yPosHigh; dy <= yPosLow; dy++)
                             {
                                 for (int dx = xPosLow; dx <= xPosLow + slope; dx++)
                                 {
-                                    int x = dy * stride + dx * 3;
+                                    int x = (mirror ? yPosHigh + yPosLow - dy : dy) * stride + dx * 3;
 
                                     // Correction to ensure pixel start at correct iteration
                                     if (x % 3 == 1) { x -= 1; }
