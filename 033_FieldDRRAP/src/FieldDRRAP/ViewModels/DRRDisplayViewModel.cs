@@ -87,8 +87,8 @@ namespace FieldDRRAP.ViewModels
                 {
                     for (int x = 0; x < xSize; x++)
                     {
-                        // Stored column by column, so the index walks down x before y.
-                        values[y + xSize * x] = tmpImageVoxelData[y, x]; //hounsfield unit cast to rgb value
+                        // Stored row by row, so the index walks along x within each y.
+                        values[x + xSize * y] = tmpImageVoxelData[y, x]; //hounsfield unit cast to rgb value
                     }
                 }
 
