@@ -71,11 +71,13 @@ namespace ImageTesting.Services
                         else
                         {
                             int slopeCounter = 0;
+                            bool mirrored = (currentX - previousX) * (currentY - previousY) < 0;
                             for (int j = startY; j <= endY; j++)
                             {
                                 for (int k = tmpStartX; k <= tmpStartX + slope; k++)
                                 {
-                                    int byte_index = j * stride + k * 3;
+                                    int col = mirrored ? startx + endx - k : k;
+                                    int byte_index = j * stride + col * 3;
                                     if (byte_index % 3 == 1) { byte_index--; } else if (byte_index % 3 == 2) { byte_index++; }
 
                                     image_bytes[byte_index] = Color.FromArgb(tColor.A, tColor.R, tColor.G, tColor.B).R;
@@ -83,8 +85,8 @@ namespace ImageTesting.Services
                                     image_bytes[byte_index + 2] = Color.FromArgb(tColor.A, tColor.R, tColor.G, tColor.B).B;
                                 }
                                 // The starting column moves by slope per row from the leftmost x,
-                                // so lines run to the right as y grows whatever their true
-                                // direction.
+                                // and is mirrored across the segment's x range when x falls as y
+                                // grows.
                                 tmpStartX = Convert.ToInt32(Math.Round(startx + slope * slopeCounter));
                                 slopeCounter++;
                             }
