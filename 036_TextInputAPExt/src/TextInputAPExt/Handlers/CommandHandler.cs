@@ -38,13 +38,12 @@ namespace TextInputAPExt.Handlers
         {
 
    
-            // A null parameter calls the parameterless action and a non-null one calls the object
-            // action. Each instance sets only one of them, so the parameter must match the
-            // constructor used.
-            if (parameter == null)
-                _action();
-            else
+            // The object action, when set, receives the parameter as given; otherwise the
+            // parameterless action is called. Each instance sets only one of them.
+            if (_actionObject != null)
                 _actionObject(parameter);
+            else
+                _action();
         }
     }
 }
