@@ -288,11 +288,10 @@ namespace TextInputAPExt.ViewModel
                 get
                 {
 
-                    // Defaults apply when no alignment flag is set, or when size, colour or margin
-                    // is zero or empty. All four values are then overwritten, so a margin of 0
-                    // becomes 20.
+                    // Defaults apply when no alignment flag is set, or when size or colour
+                    // is zero or empty. All four values are then overwritten.
                     if( (TextInputVM.bLeft || TextInputVM.bCenter || TextInputVM.bRight) && 
-                        (TextInputVM.FontSize != 0 && !string.IsNullOrEmpty(TextInputVM.FontColor) && TextInputVM.Margin != 0) )
+                        (TextInputVM.FontSize != 0 && !string.IsNullOrEmpty(TextInputVM.FontColor)) )
                     {
 
                     }
@@ -368,21 +367,21 @@ namespace TextInputAPExt.ViewModel
                         TextInputVMKeep.bItalic = val.bItalic;
                         TextInputVMKeep.bUnderline = val.bUnderline;
 
-                        // Only the matching flag is set; the other two keep their earlier values.
+                        // The matching flag is set and the other two are cleared.
                         if (val.Alignment.Equals("Right"))
                         {
-                            TextInputVM.bRight = true;
-                            TextInputVMKeep.bRight = true;
+                            TextInputVM.SetRight();
+                            TextInputVMKeep.SetRight();
                         }
                         else if (val.Alignment.Equals("Center"))
                         {
-                            TextInputVM.bCenter = true;
-                            TextInputVMKeep.bCenter = true;
+                            TextInputVM.SetCenter();
+                            TextInputVMKeep.SetCenter();
                         }
                         else
                         {
-                            TextInputVM.bLeft = true;
-                            TextInputVMKeep.bLeft = true;
+                            TextInputVM.SetLeft();
+                            TextInputVMKeep.SetLeft();
                         }
                     }
                 }
