@@ -81,7 +81,11 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             folderBrowserDialog.SelectedPath = sm_previousFolder;
             folderBrowserDialog.Description =
                 "Select the destination folder for your report.";
-            folderBrowserDialog.ShowDialog();
+            if (folderBrowserDialog.ShowDialog() != DialogResult.OK)
+            {
+                folderBrowserDialog.Dispose();
+                throw new ApplicationException("No destination folder was selected; the report was cancelled.");
+            }
             sm_previousFolder = folderBrowserDialog.SelectedPath;
             var destination = folderBrowserDialog.SelectedPath;
             folderBrowserDialog.Dispose();
