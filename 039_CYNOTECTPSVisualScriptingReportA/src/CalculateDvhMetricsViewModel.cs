@@ -134,7 +134,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
 
             /// <summary>
             /// The getter rebuilds the list from TempDataRows on every read, so it reflects unsaved
-            /// edits. After SaveChanges clears TempDataRows, it returns an empty list.
+            /// edits. After SaveChanges, it returns the committed rows.
             /// </summary>
             public object Data
             {
@@ -225,10 +225,8 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             }
             public void SaveChanges()
             {
-                // After this TempDataRows is empty, so the list view shows nothing until
-                // DiscardChanges refills it from DataRows.
+                // TempDataRows keeps the committed rows, so the list view keeps showing them.
                 DataRows = TempDataRows.ToList();
-                TempDataRows.Clear();
             }
 
             /// <summary>
