@@ -44,7 +44,10 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             Image image;
             using (var memoryStream = new MemoryStream(((AddImageDetailsData)m_designTimeDetails.Data).ImageInBytes))
             {
-                image = Image.FromStream(memoryStream);
+                using (var sourceImage = Image.FromStream(memoryStream))
+                {
+                    image = new Bitmap(sourceImage);
+                }
             }
 
             // With report path C:\Reports and counter 2 this gives C:\Reports\image_2.jpg.
@@ -256,17 +259,18 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
         {
             get
             {
-                // An empty or whitespace path yields null, so no image data is produced.
+                // An empty or whitespace path falls back to the stored image bytes, or yields null
+                // when there are none.
                 if (string.IsNullOrWhiteSpace(m_pathTextBox.Text))
                 {
-                    return null;
+                    return StoredDataOrNull();
                 }
 
                 // GetImage returns null when the file is missing or cannot be read as an image.
                 var image = GetImage();
                 if (image == null)
                 {
-                    return null;
+                    return StoredDataOrNull();
                 }
 
                 using (var outputStream = new MemoryStream())
@@ -317,6 +321,18 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
                     throw new InvalidCastException("value cannot be casted to AddImageDetailsData.");
                 }
             }
+        }
+
+        private object StoredDataOrNull()
+        {
+            if (m_data.ImageInBytes == null)
+            {
+                return null;
+            }
+
+            m_data.InsertImageToHeader = m_checkBox.IsChecked.Value;
+            m_data.Caption = m_imageCaptionTextBox.Text;
+            return m_data;
         }
 
         private Image GetImage()
