@@ -130,9 +130,9 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
         /// </summary>
         private static string AddCsvSeparator(ReportTable table, int i, string csvText)
         {
-            // The i != 0 test keeps index 0 from ending a row; with ColumnCount 1 the first cell
-            // is therefore followed by a separator instead of a line break.
-            if (i != 0 && ((i + 1) % table.ColumnCount) == 0)
+            // A cell ends its row when the next index is a multiple of ColumnCount; with
+            // ColumnCount 1 every cell is therefore followed by a line break.
+            if (((i + 1) % table.ColumnCount) == 0)
             {
                 csvText += Environment.NewLine;
             }
