@@ -136,7 +136,7 @@ i++;
 }
 value = ((PeekByte() & 128) != 0) ? -1 : 0;
 i = 0;
-while (i < this.length) {
+while (i < Math.Min(this.length, 4)) {
 value = (value << 8) | ReadByte();
 i++;
 }
@@ -299,6 +299,7 @@ this.length = (this.length << 8) | ReadByte();
 i++;
 }
 } else {
+isIndefinite = false;
 this.length = lengthByte;
 }
     }
