@@ -44,7 +44,7 @@ namespace PaymentGateway {
 				// In strict mode a match counts only when followed by '-', CR, LF, space or tab,
 				// or when it lies at the buffer end; any other byte means the text merely contains
 				// the boundary, so the search goes on.
-				if (!(strictBoundary && index != -1) || !((buffer.Length > index + delimiter.Length) && !(((next = buffer[index + delimiter.Length]) == 45) || (next == 13) || (next == 10) || (next == 32) || (next == 9)))) {
+				if (!(strictBoundary && index != -1) || !((dataEnd > index + delimiter.Length) && !(((next = buffer[index + delimiter.Length]) == 45) || (next == 13) || (next == 10) || (next == 32) || (next == 9)))) {
 					break;
 				} else {
 					index = index + delimiter.Length;
@@ -195,7 +195,7 @@ namespace PaymentGateway {
 							position = boundaryIndex;
 							return length;
 						} else {
-							check = ((position + count) + delimiter.Length) <= dataEnd;
+							check = (count + delimiter.Length) <= bufferSize;
 
 							if (!check) {
 								// The request plus one delimiter does not fit, so the buffer is
