@@ -477,7 +477,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
         if (j > 0)
             n1 = Math.Min(j, n1);
 
-        if (WrapIndex(writePos, -readPos) >= n1) {
+        if (n1 > 0 && WrapIndex(writePos, -readPos) >= n1) {
             byte[] b = new byte[n1];
             CopyFromBuffer(b, n1);
             scanPos = WrapIndex(readPos, n1);
