@@ -67,7 +67,7 @@ namespace PaymentGateway {
         }
 
         internal ByteArrayBuilder SetOrAppendRange(byte[] data, int start, int end) {
-            return length == 0 ? Assign(data, start, end) : AppendRange(data, start, end);
+            return length == 0 ? Assign(data, start, end - start) : AppendRange(data, start, end);
         }
 
         internal ByteArrayBuilder AppendText(string text) {
