@@ -119,11 +119,12 @@ namespace PaymentGateway {
             zipResult.w("Pass");
             break;
           case 'X' :
+          case 'Y' :
             streetResult.w("Pass");
             zipResult.w("Pass");
             break;
           case 'Z' :
-            streetResult.w("Pass");
+            streetResult.w("Fail");
             zipResult.w("Pass");
             break;
           default :
