@@ -747,6 +747,7 @@ namespace PaymentGateway
             tURI.w(GetMerchantId());
             t = tURI.z("://");
             t = t < 0 ? 0 : t + 3 ;
+            tURI.s(t);
 
             tSec = tURI.tt(":");
 
@@ -764,7 +765,7 @@ namespace PaymentGateway
             }
 
             // The port has to be read before this cut, since cutting the string removes it.
-            tURI.a(t, tSec == -1 ? tURI.F() : tSec);
+            tURI.a(0, tSec == -1 ? tURI.F() : tSec);
 
             ((HttpRequestBase)this).i = 2;
             zn = 1;
