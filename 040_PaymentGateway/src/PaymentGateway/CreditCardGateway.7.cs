@@ -785,7 +785,7 @@ namespace PaymentGateway{
 			fieldsStart += 37;
 			page.RemoveStart(fieldsStart);
 			commentStart = page.IndexOf("<!--");
-			condition = !(commentStart == -1);
+			condition = commentStart == -1;
 			// The field list ends at the next HTML comment. Anything after it is cut off so the
 			// scanner reads only the echoed request fields. If there is no later comment, the rest
 			// of the page is kept.
