@@ -130,7 +130,7 @@ namespace PaymentGateway {
     private int KW() { return MissingRequestFormat(); }
 
     // Config settings.
-    // CyberSourceAuthToken: setting10 has no readable setter (ApplySetting57, in its place, writes setting57).
+    // CyberSourceAuthToken: setting10.
     public string Nb() { return GetSetting10(); }
     public int CE(string value) { return setting10.w(value); }
     public string Z() { return GetTerminalCode(); }

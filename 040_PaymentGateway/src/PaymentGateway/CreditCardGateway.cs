@@ -1148,11 +1148,11 @@ namespace PaymentGateway
 		}
 
 		/// <summary>
-		/// Writes setting57, exactly like SetSetting57. There is no setter here for setting10.
+		/// Writes setting10, which GetSetting10 reads back.
 		/// </summary>
 		public int ApplySetting57(string value)
 		{
-			return this.setting57.w(value);
+			return this.setting10.w(value);
 		}
 
 		public int SetSetting11(string value)
