@@ -89,7 +89,7 @@ internal sealed class Digest160Algorithm : System.Security.Cryptography.HashAlgo
 			// by 3 multiplies the byte count by 8. The bits shifted out of lengthLow (>> 29) move
 			// into the high word together with lengthHigh * 8.
 			block[14] = (uint)((int)this.lengthLow << 3);
-			block[15] = (uint)((int)this.lengthLow >> 29 | this.lengthHigh << 3);
+			block[15] = (uint)this.lengthLow >> 29 | (uint)this.lengthHigh << 3;
 			this.ProcessBlock(block);
 			// The digest is 20 bytes, with each state word written in little-endian order.
 			this.HashValue = new byte[this.HashSizeValue / 8];
