@@ -62,6 +62,7 @@ namespace PaymentGateway {
 		//
 		public void ParseEntry(string entry) {
 			StringTokenizer2 st = new StringTokenizer2(entry, " ;");
+			fileTime = "";
 			for (int k = 0; k < columns.Length && st.PrepareNext(); k++) {
 				string item = st.NextToken();
 				string p = columns[k];
