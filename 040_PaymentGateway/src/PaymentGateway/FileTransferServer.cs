@@ -150,7 +150,7 @@ namespace PaymentGateway {
 					// With compression on, a decompressed chunk may end mid-line; the trailing
 					// piece is held and prefixed to the first line of the next chunk.
 					if (n == lines.Length - 1 && !text.EndsWith("\r\n")) {
-						pendingLine = lines[n];
+						pendingLine = (n == 0 && pendingLine != null ? pendingLine : "") + lines[n];
 					}
 					else {
 						if (n == 0 && pendingLine != null) {
