@@ -69,10 +69,10 @@ namespace PaymentGateway
                 if (this.x(bankAccount.GetCode()) > 0)
                 {
                     request.E("<bankAccount>\n");
-                    // A type 0 account of class 1 is sent with the fixed value "business
-                    // checking"; otherwise the stored type value is used.
+                    // A type 0 account of class 1 is sent with the fixed value
+                    // "businessChecking"; otherwise the stored type value is used.
                     if (bankAccount.GetType() == 0 && bankAccount.GetClass() == 1)
-                        this.Encoder.s(request, GetFieldName(16), "business checking");
+                        this.Encoder.s(request, GetFieldName(16), "businessChecking");
                     else
                         this.Encoder.s(request, GetFieldName(16), GetFieldValue(16));
                         
