@@ -417,9 +417,9 @@ private int BuildInterfaceDriverRequest() {
 	  try {
 	    TextBuffer cmd = new TextBuffer();
 	    cmd.w(GetProperty("/interface_driver/trans_catalog/transaction/outputs/expdate_decrypt"));
-						// Field 30 gets the text from index 3 onward. For a decrypted expiry like
-						// "05/27" that is "27", the part after the separator.
-						this.OnFieldParsed(30, cmd.tX(3));
+						// Field 30 gets the text from index 2 onward. For a decrypted expiry like
+						// "0527" that is "27", the year part.
+						this.OnFieldParsed(30, cmd.tX(2));
 						cmd.a(0, 2);
 			// Only the first two characters are kept here; the last two were already taken as
 			// field 30. For "0527", field 30 gets "27" and field 29 gets "05".
