@@ -1140,6 +1140,7 @@ internal sealed partial class GatewayClient : GatewayFieldMap {
 		card.J();
 		customer.ClearFields();
 		addressFields.Reset();
+		bankAccount.Reset();
 		// This also runs the currency-code step in SetGatewayNumber. Changing gateway 0's item 4
 		// changes the currency code left after a reset.
 		SetGatewayNumber(0);
