@@ -204,6 +204,11 @@ namespace PaymentGateway
                 {
                     throw new CodedException("Tag must be specified.");
                 }
+                // Tags shorter than the smallest size kept in u (96 bits) are refused.
+                if (this.tag.Length < 12)
+                {
+                    throw new CodedException("Tag is too short.");
+                }
                 byte[] block = new byte[count];
                 Buffer.BlockCopy(input, offset, block, 0, count);
                 byte[] result = this.DecryptBuffer(block);
