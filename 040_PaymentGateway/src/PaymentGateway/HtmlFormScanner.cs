@@ -18,8 +18,7 @@ using System;
 			
 			internal HtmlFormScanner(Object obj) : base(null, obj)
 			{
-				// Text capture starts on here, but ResetParser turns it off, so after a reset no
-				// text is kept until a script element closes.
+				// Text capture starts on here, and ResetParser turns it back on.
 				capturingText = true;
 			}
 			
@@ -29,7 +28,7 @@ using System;
 				values.Clear();
 				textBuffer.s();
 				
-				capturingText = false;
+				capturingText = true;
 				
 				
 				// A failure while restarting the base parser is swallowed, so a reset always
