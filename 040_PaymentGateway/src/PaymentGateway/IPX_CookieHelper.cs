@@ -121,9 +121,15 @@ namespace PaymentGateway
 
         public override int GetHashCode()
         {
-            // The hash comes from the base type while Equals compares fields, so two cookies that
-            // are equal can still hash differently in hashed collections.
-            return base.GetHashCode();
+            // The hash comes from the name, domain and path, the same fields that Equals compares
+            // for two cookies.
+            unchecked
+            {
+                int hash = (mName == null) ? 0 : mName.GetHashCode();
+                hash = hash * 31 + ((mDomain == null) ? 0 : mDomain.GetHashCode());
+                hash = hash * 31 + ((mPath == null) ? 0 : mPath.GetHashCode());
+                return hash;
+            }
         }
 
         public override string ToString()
