@@ -282,13 +282,13 @@ namespace PaymentGateway {
             // last 32768 bytes before y are kept as match history.
             if (aea + base.L - aeb >= 65535)
             {
-                int shift = y - 32768;
+                int shift = System.Math.Max(0, y - 32768);
                 TimeHelper.SafeCopy(N, shift, N, 0, aea - shift);
                 SlideHashes(shift);
                 y -= shift;
                 aea -= shift;
             }
-            int count = System.Math.Min(65535 - y, base.L - aeb);
+            int count = System.Math.Min(65535 - aea, base.L - aeb);
             TimeHelper.SafeCopy(base.d, aeb, N, aea, count);
             aea += count;
             aeb += count;
