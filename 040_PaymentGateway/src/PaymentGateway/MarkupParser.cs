@@ -981,6 +981,10 @@ namespace PaymentGateway
                 }
                 catch (CodedException)
                 {
+                    if (!IgnoresBadAttributePrefixes())
+                    {
+                        throw;
+                    }
                     nsDef = new NameFilter(attr_name);
                 }
 
@@ -1056,8 +1060,9 @@ namespace PaymentGateway
             if (build_tree)
             {
                 // The new node takes the attributes and declarations gathered for this tag, so the
-                // list is replaced next instead of cleared.
+                // lists are replaced next instead of cleared.
                 DomCurrent = new XPathNode(DomCurrent, nsDef, attributes, NamespaceDecls, startOffset, docOffset);
+                NamespaceDecls = new ObjectList();
             }
             attributes = new ObjectList();
             st_element_name = "";
@@ -1346,7 +1351,7 @@ namespace PaymentGateway
                 key = key + ":" + uri;
             }
             NameFilter result = (NameFilter)RuntimeHelper.GetValue(elementNames, key);
-            if (result == null)
+            if (result == null || !string.Equals(result.R, uri))
             {
                 result = new NameFilter(namespace__, localName, uri, rawString);
                 RuntimeHelper.SetValue(elementNames, key, result);
@@ -1969,7 +1974,7 @@ namespace PaymentGateway
                             _endStartTag();
                             break;
                         }
-                        state = c == '=' ? BEFORE_VALUE : AFTER_ATTR_NAME;
+                        state = c == '=' ? BEFORE_VALUE : IN_TAG;
                     }
                     else
                     {
@@ -1991,6 +1996,11 @@ namespace PaymentGateway
 
                         case '=':
                             state = BEFORE_VALUE;
+                            break;
+
+                        case '/':
+                            _attributeValue();
+                            state = IN_TAG;
                             break;
 
                         default:
