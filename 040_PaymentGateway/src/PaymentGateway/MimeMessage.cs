@@ -593,9 +593,9 @@ namespace PaymentGateway {
 				header.H(ju.i(header.i()));
 			} //for
 			
-			// Headers are reported with the index of the last stored part; the root part is
+			// Headers are reported with the index the part takes once stored; the root part is
 			// reported as -1.
-			int partIndex = parts.Size() - 1;
+			int partIndex = parts.Size();
 			
 			if(part == rootPart) {
 				partIndex = -1;
