@@ -9,7 +9,26 @@ namespace PaymentGateway
 	{
 		public  System.Object Clone()
 		{
-			return MemberwiseClone();
+			OrderContext copy = (OrderContext) MemberwiseClone();
+			copy.currency = CopyBuffer(currency);
+			copy.language = CopyBuffer(language);
+			copy.locale = CopyBuffer(this.locale);
+			copy.region = CopyBuffer(region);
+			copy.host = CopyBuffer(this.host);
+			copy.path = CopyBuffer(path);
+			copy.token = CopyBuffer(token);
+			copy.session = CopyBuffer(session);
+			copy.Header = CopyBuffer(Header);
+			copy.Footer = CopyBuffer(Footer);
+			copy.Body = CopyBuffer(Body);
+			return copy;
+		}
+		
+		private static TextBuffer CopyBuffer(TextBuffer source)
+		{
+			TextBuffer copy = new TextBuffer();
+			copy.w(source.N());
+			return copy;
 		}
 		private int mode;
 		private int status;
