@@ -486,7 +486,7 @@ namespace PaymentGateway {
                 md5.TransformBlock(secret, 0, secret.Length, secret, 0);
                 md5.TransformFinalBlock(innerHash, 0, innerHash.Length);
                 byte[] block = AlgorithmHelper.t(md5);
-                TimeHelper.SafeCopy(block, 0, output, offset, block.Length);
+                TimeHelper.SafeCopy(block, 0, output, offset, Math.Min(block.Length, remaining));
                 remaining -= block.Length;
                 offset += block.Length;
                 ++prefixLength;
