@@ -334,11 +334,12 @@ namespace PaymentGateway
 
         private void UpdateAuthorization()
         {
-            // An empty credential clears the header, but in state 0 the switch below still
-            // rebuilds it, so the result is "Basic " over "user:" or ":pass".
+            // An empty credential clears the header, and the switch below is skipped so it stays
+            // empty.
             if (username.Length == 0 || password.Length == 0)
             {
                 AuthorizationHeader = "";
+                return;
             }
             // Only state 0 builds the header automatically; every other state keeps whatever
             // header was last set.
