@@ -121,15 +121,15 @@ namespace PaymentGateway
 
 		public override void WriteRange(byte[] data, int offset, int length)
 		{
-			if(length + Position > this.Data.Length)
+			if(length > 0)
 			{
 				byte[] old = new byte[this.Data.Length];
 				TimeHelper.SafeCopy(this.Data, 0, old, 0, this.Data.Length);
-				this.Data = new byte[length + Position];
+				this.Data = new byte[old.Length + length];
 				TimeHelper.SafeCopy(old, 0, this.Data, 0, old.Length);
 			}
 			
-			TimeHelper.SafeCopy(data, offset, this.Data, Position, length);
+			TimeHelper.SafeCopy(data, offset, this.Data, this.Data.Length - length, length);
 		}
 		
 		public override int ReadByte()
