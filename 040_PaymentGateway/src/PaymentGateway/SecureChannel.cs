@@ -144,6 +144,8 @@ namespace PaymentGateway {
 		public void SetReader(IStreamReader reader) {
             owner = reader;
             recvBuf = new byte[65536];
+            bufPos = 0;
+            recvBufLen = 0;
             remoteClosed = false;
             secured = encrypting = false;
             negotiating = true;
@@ -220,35 +222,37 @@ namespace PaymentGateway {
             // example, a 100-byte buffer at offset 90 allows at most 10 bytes.
             count = System.Math.Min(buffer.Length - offset, count);
 
-            if (secured) {
-                count = System.Math.Min(recvBufLen, count);
+            lock (rlock) {
+                if (secured) {
+                    count = System.Math.Min(recvBufLen, count);
+                }
+                else {
+                    count = System.Math.Min(bufPos, count);
+                }
+
+                // packet[offset..offset+count-1] = recv[0..count-1]
+                Array.Copy(recvBuf, 0, buffer, offset, count);
+
+                // recv[0..bufPos-count-1] = recv[count..bufPos-1]
+                Array.Copy(recvBuf, count, recvBuf, 0, bufPos - count);
+                // bufPos and recvBufLen both fall by the same count. This keeps the undecrypted
+                // bytes after the decrypted prefix. For example, with bufPos 500 and recvBufLen
+                // 300, reading 100 leaves 400 and 200.
+                bufPos -= count;
+
+                if (secured) {
+                    recvBufLen -= count;
+                }
+
+                // if the remote end is closed and our buffer is now empty, we're done
+                if (remoteClosed && bufPos == 0) {
+                    handleClose();
+
+                    owner.SetEof(true);
+                }
+
+                return count;
             }
-            else {
-                count = System.Math.Min(bufPos, count);
-            }
-
-            // packet[offset..offset+count-1] = recv[0..count-1]
-            Array.Copy(recvBuf, 0, buffer, offset, count);
-
-            // recv[0..bufPos-count-1] = recv[count..bufPos-1]
-            Array.Copy(recvBuf, count, recvBuf, 0, bufPos - count);
-            // bufPos and recvBufLen both fall by the same count. This keeps the undecrypted bytes
-            // after the decrypted prefix. For example, with bufPos 500 and recvBufLen 300, reading
-            // 100 leaves 400 and 200.
-            bufPos -= count;
-
-            if (secured) {
-                recvBufLen -= count;
-            }
-
-            // if the remote end is closed and our buffer is now empty, we're done
-            if (remoteClosed && bufPos == 0) {
-                handleClose();
-
-                owner.SetEof(true);
-            }
-
-            return count;
         }
 		public void WriteStream(
             byte[] data,
