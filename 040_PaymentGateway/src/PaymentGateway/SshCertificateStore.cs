@@ -351,6 +351,10 @@ namespace PaymentGateway
 						rsaParameters.Q = BufferUtil.FromBase64(child.GetValue());
 					else if (child.MatchesName("InverseQ"))
 						rsaParameters.InverseQ = BufferUtil.FromBase64(child.GetValue());
+					else if (child.MatchesName("DP"))
+						rsaParameters.DP = BufferUtil.FromBase64(child.GetValue());
+					else if (child.MatchesName("DQ"))
+						rsaParameters.DQ = BufferUtil.FromBase64(child.GetValue());
 				}
 				keys.Add(new RsaParametersKey(rsaParameters, comment));
 			}
