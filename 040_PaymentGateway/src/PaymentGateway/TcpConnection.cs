@@ -535,9 +535,9 @@ namespace PaymentGateway
             {
                 if (this.IsConnectedState())
                 {
-                    // Reads at Tcp level although SetOutOfBandInline writes at Socket level, so
-                    // the two may not report the same option.
-                    return !((int)socket.GetSocketOption(SocketOptionLevel.Tcp, SocketOptionName.OutOfBandInline) == 0);
+                    // Reads at Socket level, the same level SetOutOfBandInline writes at, so
+                    // the two report the same option.
+                    return !((int)socket.GetSocketOption(SocketOptionLevel.Socket, SocketOptionName.OutOfBandInline) == 0);
                 }
 
                 return false;
