@@ -712,6 +712,7 @@ namespace PaymentGateway {
 				SetFileName("");
 				transferEncodingValue = "";
 				contentType = "";
+				textContent = "";
 			}
 			if (transferEncodingValue.Length == 0 && contentType.Length == 0) {
 				bool flag = false;
