@@ -82,6 +82,8 @@ namespace PaymentGateway
             if (OptionalTag.IsFlagged())
             {
                 offset = OptionalTag.Decode(data, offset);
+                if (!OptionalTag.complete)
+                    return offset;
             }
 
             offset = DecodeEndOfContents(data, offset);
