@@ -42,9 +42,8 @@ namespace PaymentGateway
             // The list is written only when flagged, so unflagged objects end after Coefficient.
             if (this.Items.IsFlagged())
             {
-                // The list is written under context tag 0xa0, while decoding flags it only when
-                // the next byte is 0x30.
-                this.Items.SetTag(0xa0);
+                // The list is written under tag 0x30, which is the byte decoding checks for.
+                this.Items.SetTag(0x30);
                 this.Items.WriteContents(inner);
             }
 
@@ -58,6 +57,7 @@ namespace PaymentGateway
         /// </summary>
         protected internal override int DecodeContent(byte[] data, int offset)
         {
+            int end = offset + this.contentLength;
             offset = this.Version.Decode(data, offset);
             if (!this.Version.complete)
                 return offset;
@@ -94,12 +94,16 @@ namespace PaymentGateway
             if (!Coefficient.complete)
                 return offset;
 
+            // When Coefficient exactly fills the content, no list follows.
+            if (offset == end)
+                return DecodeEndOfContents(data, offset);
+
             if (!this.itemsChecked)
             {
-                // Unlike the other optional checks, running out of input here finishes the object
-                // straight away and leaves the tag unchecked.
+                // Hitting the end of input before the optional check returns without closing the
+                // object, so the check can run later.
                 if (offset >= data.Length)
-                    return DecodeEndOfContents(data, offset);
+                    return offset;
 
                 CheckItemsTag(data, offset);
             }
