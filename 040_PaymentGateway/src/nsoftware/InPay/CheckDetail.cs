@@ -1070,7 +1070,7 @@ public sealed class CheckDetailList : ICloneable, System.Collections.Generic.ILi
     ObjectList l = new ObjectList();
     for(int i=0;i<Count;i++)
     {
-      l.Add(this[i].Clone());
+      l.Add(UnwrapHelper(this[i].Clone()));
     }
     return new CheckDetailList(l, readOnly);
   }
