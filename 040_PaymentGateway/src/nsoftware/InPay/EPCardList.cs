@@ -187,7 +187,7 @@ namespace nsoftware.InPay {
             // Deep copy of every card; the result keeps this list's read-only setting.
             ObjectList copy = new ObjectList();
             for (int i = 0; i < this.Count; i++) {
-                copy.Add(this[i].Clone());   
+                copy.Add(UnwrapHelper(this[i].Clone()));   
             }
             return new EPCardList(copy, readOnly);
         }
