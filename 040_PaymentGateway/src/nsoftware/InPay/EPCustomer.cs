@@ -323,7 +323,7 @@ namespace nsoftware.InPay{
             // and has no tie to m_List.
             ObjectList col = new ObjectList();
             for (int i=0; i<Count; i++){
-            	col.Add(this[i].Clone());
+            	col.Add(UnwrapHelper(this[i].Clone()));
             }
             return new EPCustomerList(col, readOnly);
         }
