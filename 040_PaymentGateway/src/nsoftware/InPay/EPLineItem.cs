@@ -511,7 +511,7 @@ namespace nsoftware.InPay {
 		public object Clone() {
 			ObjectList newlist = new ObjectList();
 			for(int i = 0; i < Count; i++) {
-				newlist.Add(this[i].Clone());
+				newlist.Add(UnwrapHelper(this[i].Clone()));
 			}
 			return new EPLineItemList(newlist, readOnly);
 		}
