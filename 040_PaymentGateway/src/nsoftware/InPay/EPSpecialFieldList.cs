@@ -207,7 +207,7 @@ namespace nsoftware.InPay {
             // Clones each field into a new list that keeps this list's read-only flag.
             ObjectList copy = new ObjectList();
             for (int i = 0; i < this.Count; i++) {
-                copy.Add(this[i].Clone());   
+                copy.Add(UnwrapHelper(this[i].Clone()));   
             }
             return new EPSpecialFieldList(copy, readOnly);
         }
