@@ -164,6 +164,7 @@ public class BillingGroup : GALTEVIO.Framework.RemoteObjectHandler, GALTEVIO.Fra
 		int newBillingGroupKey = System.Convert.ToInt32(r["BillingGroupKey"]);
 		//
 		var map = (object[])response["keyMap"];
+		if (map == null) { return response; }
 		// New rows come back through the key map. For existing rows the submitted key is echoed
 		// back.
 		if (map.Length != 0)

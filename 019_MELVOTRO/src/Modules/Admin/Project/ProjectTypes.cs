@@ -181,6 +181,9 @@ namespace MELVOTRO.Modules.Admin.Project
 			ediRequest.addParam("lines", dataManager.toASObject());
 			response = this.updateProjectType(ediRequest);
 			object[] keyMapArr = (object[])response["keyMap"];
+			if (keyMapArr == null) {
+				return response;
+			}
 			if (keyMapArr.Length > 0) {
 				object[] keyMap = (object[])response["keyMap"];
 				response.Add("projectTypeKey", ((GALTEVIO.Framework.KeyMap.TableItem)keyMap[0]).NewKey);
