@@ -70,6 +70,9 @@ namespace BELVIZA.Modules.JaldeLio
             if (!initRequest(request))
                 return response;
 
+            if (!hasRight("bill_invoicingedit"))
+                return setResponseAccessDenied();
+
             ASObject batchObj = (ASObject)parms["batch"];
             try
             {
@@ -96,6 +99,9 @@ namespace BELVIZA.Modules.JaldeLio
 
             if (!initRequest(request))
                 return response;
+
+            if (!hasRight("bill_invoicingedit"))
+                return setResponseAccessDenied();
 
             ASObject batchObj = (ASObject)parms["batch"];
             try
