@@ -85,6 +85,18 @@ namespace MELVOTRO.Tests
             Assert.Null(module.saved);
         }
 
+        [Fact]
+        public void CustomFieldValuesOfTheRowMergeIntoTheRecord()
+        {
+            ASObject rec = new ASObject { ["ProjectCF"] = new ASObject { ["values"] = new ASObject { ["12"] = "old", ["13"] = "kept" } } };
+            ASObject row = new ASObject { ["CF1Key"] = "ProjectCF", ["ProjectCF"] = new ASObject { ["values"] = new ASObject { ["12"] = "new" } } };
+            object[] args = { rec, row, Validation.ValidationFieldScope.AllFields };
+            typeof(EDI).GetMethod("updateFields", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(NewEdi(new OfficeModule()), args);
+            Hashtable values = (Hashtable)((Hashtable)rec["ProjectCF"])["values"];
+            Assert.Equal("new", values["12"]);
+            Assert.Equal("kept", values["13"]);
+        }
+
         static Validation Check(ASObject row, Validation.ValidationFieldScope scope)
         {
             RemoteObjectHandler handler = null;
