@@ -131,7 +131,7 @@ namespace nsoftware.InPay {
     public object Clone() {
       PaymentGateway.ObjectList list = new PaymentGateway.ObjectList();
 	  for (int i = 0; i < Count; ++i) {
-        list.Add(this[i].Clone());
+        list.Add(UnwrapHelper(this[i].Clone()));
       }
       return new CertificateList(list, readOnly);
     }

@@ -339,7 +339,7 @@ namespace nsoftware.InPay{
             // with m_List. The read-only flag carries over.
             ObjectList col = new ObjectList();
             for (int i=0; i<Count; i++){
-            	col.Add(this[i].Clone());
+            	col.Add(UnwrapHelper(this[i].Clone()));
             }
             return new EPBankList(col, readOnly);
         }

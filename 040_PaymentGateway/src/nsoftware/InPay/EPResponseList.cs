@@ -216,7 +216,7 @@ namespace nsoftware.InPay {
             // the copy keeps this list's read-only flag.
             ObjectList copy = new ObjectList();
             for (int i = 0; i < this.Count; i++) {
-                copy.Add(this[i].Clone());   
+                copy.Add(UnwrapHelper(this[i].Clone()));   
             }
             return new EPResponseList(copy, readOnly);
         }

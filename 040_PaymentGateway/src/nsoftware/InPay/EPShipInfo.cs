@@ -448,7 +448,7 @@ namespace nsoftware.InPay {
 		public object Clone() {
 			ObjectList newlist = new ObjectList();
 			for(int i = 0; i < Count; i++) {
-				newlist.Add(this[i].Clone());
+				newlist.Add(UnwrapHelper(this[i].Clone()));
 			}
 			return new EPShipInfoList(newlist, readOnly);
 		}

@@ -208,7 +208,7 @@ public sealed class CCCardList:ICloneable, System.Collections.Generic.IList<CCCa
 		// read-only too.
 		for (int i = 0; i < Count; i++)
 		{
-			list.Add(this[i].Clone());
+			list.Add(UnwrapHelper(this[i].Clone()));
 		}
 		return new CCCardList(list, readOnly);
 	}
@@ -695,7 +695,7 @@ public sealed class EPPaymentScheduleList:ICloneable, System.Collections.Generic
 		PaymentGateway.ObjectList list = new PaymentGateway.ObjectList();
 		for (int i = 0; i < Count; i++)
 		{
-			list.Add(this[i].Clone());
+			list.Add(UnwrapHelper(this[i].Clone()));
 		}
 		return new EPPaymentScheduleList(list, readOnly);
 	}
@@ -1148,7 +1148,7 @@ public sealed class EPRecurringResponseList:ICloneable, System.Collections.Gener
 		PaymentGateway.ObjectList list = new PaymentGateway.ObjectList();
 		for (int i = 0; i < Count; i++)
 		{
-			list.Add(this[i].Clone());
+			list.Add(UnwrapHelper(this[i].Clone()));
 		}
 		return new EPRecurringResponseList(list, readOnly);
 	}

@@ -317,7 +317,7 @@ namespace nsoftware.InPay{
             // kept.
             ObjectList col = new ObjectList();
             for (int i=0; i<Count; i++){
-            	col.Add(this[i].Clone());
+            	col.Add(UnwrapHelper(this[i].Clone()));
             }
             return new ProxyList(col, readOnly);
         }

@@ -499,7 +499,7 @@ public sealed class FTPConnectionList : ICloneable, System.Collections.Generic.I
     ObjectList l = new ObjectList();
     for(int i=0;i<Count;i++)
     {
-      l.Add(this[i].Clone());
+      l.Add(UnwrapHelper(this[i].Clone()));
     }
     return new FTPConnectionList(l, readOnly);
   }

@@ -597,7 +597,7 @@ public sealed class EPSubscriptionDetailsList : ICloneable, System.Collections.G
   public object Clone() {
     ObjectList c = new ObjectList();
     for (int i = 0; i < Count; i++) {
-      c.Add(this[i].Clone());
+      c.Add(UnwrapHelper(this[i].Clone()));
     }
     return new EPSubscriptionDetailsList(c, readOnly);
   }
