@@ -106,11 +106,8 @@ namespace WJAPI.API
      
             try
             {
-                // With any query string at all, only the single-record branch can run. If
-                // activityTypeKey is absent there, dt stays an empty table and the response holds
-                // an empty list with no error. The full list is only loaded when the query string
-                // is empty.
-                if (request.QueryString.HasKeys() == true)
+                // Without an activityTypeKey, the full list is loaded.
+                if (request.QueryString.HasKeys() && request.QueryString["activityTypeKey"] != null)
                 {
                     if (request.QueryString["activityTypeKey"] != null)
                     {

@@ -80,10 +80,8 @@ namespace WJAPI.API
             DataTable dt = new DataTable();
             try
             {
-                // With no query keys at all, every resource is listed. With keys present but no
-                // calendarResourceKey, dt stays an empty table and an empty result is returned
-                // instead of the full list.
-                if (request.QueryString.HasKeys())
+                // Without a calendarResourceKey, every resource is listed.
+                if (request.QueryString.HasKeys() && request.QueryString["calendarResourceKey"] != null)
                 {
                     if (request.QueryString["calendarResourceKey"] != null)
                     {

@@ -102,9 +102,9 @@ namespace WJAPI.API
             string respKeyName = "calendarType";
             try
             {
-                // With no query keys the full list of calendar types is returned. With a
+                // Without a calendarTypeKey the full list of calendar types is returned. With a
                 // calendarTypeKey, only that one record is returned.
-                if (request.QueryString.HasKeys())
+                if (request.QueryString.HasKeys() && request.QueryString[reqKeyName] != null)
                 {
                     if (request.QueryString[reqKeyName] != null)
                     {

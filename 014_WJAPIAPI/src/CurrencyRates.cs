@@ -40,9 +40,8 @@ namespace WJAPI.API
             try
             {
                 ASObject response;
-                // Any query key at all, even isZap alone, routes here and calls getRates with
-                // blank filters instead of getAllRates.
-                if (this.request.QueryString.HasKeys())
+                // Any filter routes here and calls getRates; without one, getAllRates is called.
+                if (currencyID.Length > 0 || startDate.Length > 0 || endDate.Length > 0)
                 {
                     request.clearParams();
                     request.addParam("CurrencyID", currencyID);

@@ -109,12 +109,9 @@ namespace WJAPI.API
             try
             {
 
-                // With no query string at all, every stage is listed; any query string switches to
-                // single-stage lookup.
-                if (request.QueryString.HasKeys())
+                // Without an opportunityStageKey, every stage is listed.
+                if (request.QueryString.HasKeys() && request.QueryString["opportunityStageKey"] != null)
                 {
-                    // If other parameters are present but opportunityStageKey is absent, dt stays
-                    // an empty table and an empty list is returned without an error.
                     if (request.QueryString["opportunityStageKey"] != null)
                     {
                         if (request.QueryString["opportunityStageKey"].Length > 0)

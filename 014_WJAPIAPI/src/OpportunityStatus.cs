@@ -88,9 +88,8 @@ namespace WJAPI.API
 
             try
             {
-                // With no query string at all every stage is listed; a query string that lacks
-                // opportunityStatusKey adds no error and leaves the table empty.
-                if (request.QueryString.HasKeys())
+                // Without an opportunityStatusKey every status is listed.
+                if (request.QueryString.HasKeys() && request.QueryString["opportunityStatusKey"] != null)
                 {
                     // &opportunityStatusKey=
                     if (request.QueryString["opportunityStatusKey"] != null)

@@ -109,7 +109,7 @@ namespace WJAPI.API
             DataTable rsPaymentMethods = new DataTable();
             try
             {
-                if (this.request.QueryString.HasKeys())
+                if (this.request.QueryString.HasKeys() && this.request.QueryString["paymentMethodKey"] != null)
                 {
                     if (this.request.QueryString["paymentMethodKey"] != null)
                     {

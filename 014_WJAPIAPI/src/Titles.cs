@@ -77,10 +77,9 @@ namespace WJAPI.API
 
             try
             {
-                // With any query string present, only a non-empty titleKey runs a lookup; if
-                // titleKey is absent, queryResults stays an empty table and an empty title list is
+                // Only a non-empty titleKey runs a lookup; without titleKey the full title list is
                 // returned. An empty titleKey adds -504.
-                if (request.QueryString.HasKeys())
+                if (request.QueryString.HasKeys() && request.QueryString["titleKey"] != null)
                 {
                     if (request.QueryString["titleKey"] != null)
                     {

@@ -100,7 +100,7 @@ namespace WJAPI.API
 
             try
             {
-                if (this.request.QueryString.HasKeys())
+                if (this.request.QueryString.HasKeys() && this.request.QueryString["projectBillingKey"] != null)
                 {
                     if (this.request.QueryString["projectBillingKey"] != null)
                     {
