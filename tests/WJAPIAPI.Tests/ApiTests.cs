@@ -28,6 +28,16 @@ namespace WJAPIAPI.Tests
         }
 
         [Fact]
+        public void Get_WithoutIsZapAnswersThePlainList()
+        {
+            var reasons = Endpoint.Ready(new WriteOffReasons("api/beta1/writeoffreasons"), ApiRequest.Plain("api/beta1/writeoffreasons"));
+            reasons.getHandler();
+            // A missing isZap counts as 0, so the list comes back without an error.
+            Assert.Equal("", Endpoint.Errors(reasons));
+            Assert.True(reasons.data.ContainsKey("writeOffReason"));
+        }
+
+        [Fact]
         public void RateLimit_OverTheLimitAnswers429_ReportsAreCountedApart()
         {
             // A limit of -1 calls a minute is passed by any count, the database's included.

@@ -30,6 +30,8 @@ namespace WJAPIAPI.Tests
             Assert.Contains("\"serverInfo\":{", reply);
             Assert.Contains("\"tools\":{}", reply);
             Assert.Contains("\"code\":-32600", Post("initialize", new ASObject(), "1.0"));
+            // The client's notification after initialize gets no reply.
+            Assert.Equal("", Post("notifications/initialized"));
         }
 
         [Fact]
