@@ -77,6 +77,26 @@ namespace GALTEVIOFrameworkCSUtilityAI.Tests
         }
 
         [Fact]
+        public async Task RefusedSearchIsReportedAsFailedCollection()
+        {
+            using (var fake = new FakeAIServices())
+            {
+                fake.Answer = (path, body) =>
+                {
+                    if (path == "/embed") return "[0.1, 0.2]";
+                    if (path == "/collections/wj_support_knowledge/points/search") return "{\"result\":[]}";
+                    return null;
+                };
+
+                SearchResponse found = await new RetrievalService(FakeAIServices.Url, FakeAIServices.Url + "/embed")
+                    .SearchAllCollectionsAsync(new SearchRequest { Query = "Reset?", Mode = "Support Answer Suggest" });
+
+                Assert.Equal(new[] { "wj_support_knowledge" }, found.ResultsByCollection.Keys);
+                Assert.Contains("HTTP 404", found.FailedCollections["wj_ticket_intelligence"]);
+            }
+        }
+
+        [Fact]
         public async Task TicketIsAnsweredFromRankedHelpArticle()
         {
             using (var fake = new FakeAIServices())

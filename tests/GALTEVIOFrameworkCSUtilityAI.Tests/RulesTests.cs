@@ -81,6 +81,16 @@ namespace GALTEVIOFrameworkCSUtilityAI.Tests
 
             Assert.Equal("## Budget\n\n- a\n- b\n  \n  c\n\n| A | B |\n| --- | --- |\n| 1 | 2 |\n", markdown.Replace("\r\n", "\n"));
             Assert.Throws<InvalidOperationException>(() => JsonToMarkdown.Convert("{\"marquee\":\"x\"}"));
+
+            // A list item {"content": ...} prints its value; any other one-key item runs its converter.
+            Assert.Equal("- d\n- ### e", JsonToMarkdown.Convert("{\"ul\":[{\"content\":\"d\"},{\"h3\":\"e\"}]}").Replace("\r\n", "\n").TrimEnd());
+        }
+
+        [Fact]
+        public void CodeExcerptDropsTableRowsButKeepsCodeWithPipes()
+        {
+            Assert.Equal("```sql\nSELECT a || b\nFROM t\n```",
+                CodeReferenceFormatter.ExtractCodeExcerpt("| Column | Type |\nSELECT a || b\nFROM t", "sql"));
         }
     }
 }

@@ -112,6 +112,10 @@ namespace GALTEVIOServerSentEvents.Tests
 
             Assert.Contains("event:\ndata:{\"data\":{\"RTNQueueKey\":\"41\"}}\n\n", own.Output.ToString());
             Assert.DoesNotContain("RTNQueueKey", other.Output.ToString());
+
+            // Data of several lines goes out as one "data:" field per line.
+            await service.SendEventAsync("7", new ServerSentEvent("line 1\r\nline 2", "", ""));
+            Assert.Contains("event:\ndata:line 1\ndata:line 2\n\n", own.Output.ToString());
         }
     }
 }

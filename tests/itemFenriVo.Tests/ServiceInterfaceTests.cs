@@ -59,14 +59,14 @@ namespace itemFenriVo.Tests
         }
 
         [Fact]
-        public void LongWrapperSignExtendsTheLowWord()
+        public void LongWrapperTakesTheLowWordUnsigned()
         {
             var high = new IntData();
             var low = new IntData();
             var value = new LongWrapper(high, low);
             high.Value = 1;
             low.Value = -1;
-            Assert.Equal(4294967295L, value.Value);
+            Assert.Equal(8589934591L, value.Value);
         }
 
         [Fact]
