@@ -168,7 +168,7 @@ namespace GS_DVHAP
                 {
                     // Vertically centres the legend against the plot; e.g. plot height 1800 and
                     // legend height 600 gives a top offset of 600.
-                    g.DrawImage(legendBM, dvhBM.Width, Math.Abs(dvhBM.Height - legendBM.Height) / 2);
+                    g.DrawImage(legendBM, dvhBM.Width, Math.Max(0, dvhBM.Height - legendBM.Height) / 2);
                 }
                 else
                 {
