@@ -480,6 +480,7 @@ namespace PaymentGateway {
       host.w(GetMerchantId());
       start = host.z("://");
       start = start < 0 ? 0 : start + 3;
+      host.s(start);
       colon = host.tt(":");
       int port = 0;
 
@@ -491,7 +492,7 @@ namespace PaymentGateway {
         temp.s(colon + 1);
         port = temp.W();
       }
-      host.a(start, colon == -1 ? host.F() : colon);
+      host.a(0, colon == -1 ? host.F() : colon);
       ((HttpRequestBase)this).i = 2; zn = 1;
       ((ChannelBase)this).T(1);
       this.Lh(ChannelState.O);

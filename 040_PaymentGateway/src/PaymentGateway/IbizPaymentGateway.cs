@@ -2227,6 +2227,7 @@ namespace PaymentGateway
 			host.w(GetMerchantId());
 			hostStart = host.z("://");
 			hostStart = hostStart < 0 ? 0 : hostStart + 3;
+			host.s(hostStart);
 			portSeparator = host.tt(":");
 			int port = 0;
 			if (portSeparator == -1)
@@ -2240,7 +2241,7 @@ namespace PaymentGateway
 				work.s(portSeparator + 1);
 				port = work.W();
 			}
-			host.a(hostStart, portSeparator == -1 ? host.F() : portSeparator);
+			host.a(0, portSeparator == -1 ? host.F() : portSeparator);
 			((HttpRequestBase)this).i = 2;
 			zn = 1;
 			((ChannelBase)this).T(1);
