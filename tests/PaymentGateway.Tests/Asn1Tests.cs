@@ -24,5 +24,14 @@ namespace PaymentGateway.Tests {
       sequence.ReadNull();
       sequence.CloseConstructed();
     }
+
+    // BER: an indefinite-length octet string (two chunks joined), then a definite one.
+    [Fact]
+    public void IndefiniteThenDefiniteLengthReadBack() {
+      var reader = new Asn1Reader(new byte[] { 0x24, 0x80, 0x04, 0x01, 0xAA, 0x04, 0x01, 0xBB, 0x00, 0x00,
+        0x04, 0x01, 0xCC });
+      Assert.Equal(new byte[] { 0xAA, 0xBB }, reader.ReadValueBytes());
+      Assert.Equal(new byte[] { 0xCC }, reader.ReadValueBytes());
+    }
   }
 }

@@ -17,5 +17,17 @@ namespace PaymentGateway.Tests {
       Assert.Equal("https://secure.netbilling.com:1402/gw/sas/direct3.2", charge.GatewayURL);
       Assert.ThrowsAny<InPayException>(() => charge.Gateway = (IchargeGateways)100);
     }
+
+    // Config("QBXMLAggregate") reports the reply's one-letter AVS code as street and zip results.
+    [Theory]
+    [InlineData("Y", "Pass", "Pass")]
+    [InlineData("Z", "Fail", "Pass")]
+    public void AvsCodeGivesStreetAndZipResults(string code, string street, string zip) {
+      var engine = new PaymentGateway.BrowserBridge(null, new object());
+      engine.OnFieldParsed(5, code);
+      string xml = engine.BuildCreditCardXml();
+      Assert.Contains("<AVSStreet>" + street + "</AVSStreet>", xml);
+      Assert.Contains("<AVSZip>" + zip + "</AVSZip>", xml);
+    }
   }
 }
