@@ -4,14 +4,18 @@ using System;
    {
 
 		/// <summary>
-		/// Holds bank account details; Clone is shallow, so a copy shares the same TextBuffer
-		/// instances as the original.
+		/// Holds bank account details.
 		/// </summary>
 		internal sealed class AccountInfo : ChannelState, System.ICloneable
 		{
 			public  System.Object Clone()
 			{
-				return MemberwiseClone();
+				AccountInfo copy = (AccountInfo) MemberwiseClone();
+				copy.nameText = new TextBuffer(nameText.N());
+				copy.codeText = new TextBuffer(codeText.N());
+				copy.referenceText = new TextBuffer(referenceText.N());
+				copy.labelText = new TextBuffer(labelText.N());
+				return copy;
 			}
 			private int accountClass;
 			private int accountType;

@@ -4,14 +4,26 @@ using System;
    {
 		
 		/// <summary>
-		/// Billing address with an index and an active flag; Clone is shallow and shares the
-		/// buffers.
+		/// Billing address with an index and an active flag.
 		/// </summary>
 		internal sealed class BillToAddress : System.ICloneable
 		{
 			public  System.Object Clone()
 			{
-				return MemberwiseClone();
+				BillToAddress copy = (BillToAddress) MemberwiseClone();
+				copy.company = new TextBuffer(company.N());
+				copy.street = new TextBuffer(street.N());
+				copy.street2 = new TextBuffer(street2.N());
+				copy.city = new TextBuffer(city.N());
+				copy.state = new TextBuffer(state.N());
+				copy.zip = new TextBuffer(zip.N());
+				copy.country = new TextBuffer(country.N());
+				copy.phone = new TextBuffer(phone.N());
+				copy.email = new TextBuffer(email.N());
+				copy.fax = new TextBuffer(fax.N());
+				copy.website = new TextBuffer(website.N());
+				copy.notes = new TextBuffer(notes.N());
+				return copy;
 			}
 			private int index;
 			private bool isActive;

@@ -2,14 +2,27 @@ using System;
 namespace PaymentGateway
 {	
 	/// <summary>
-	/// Customer record that can be written to and read from an EPCustomer XML element; Clone is
-	/// shallow and shares the buffers.
+	/// Customer record that can be written to and read from an EPCustomer XML element.
 	/// </summary>
 	internal sealed class CustomerAggregate : ChannelState, System.ICloneable
 	{
 		public  System.Object Clone()
 		{
-			return MemberwiseClone();
+			CustomerAggregate copy = (CustomerAggregate) MemberwiseClone();
+			copy.fullName = new TextBuffer(fullName.N());
+			copy.firstName = new TextBuffer(firstName.N());
+			copy.lastName = new TextBuffer(lastName.N());
+			copy.address = new TextBuffer(address.N());
+			copy.address2 = new TextBuffer(address2.N());
+			copy.city = new TextBuffer(city.N());
+			copy.state = new TextBuffer(state.N());
+			copy.country = new TextBuffer(country.N());
+			copy.zip = new TextBuffer(zip.N());
+			copy.email = new TextBuffer(email.N());
+			copy.fax = new TextBuffer(fax.N());
+			copy.phone = new TextBuffer(phone.N());
+			copy.id = new TextBuffer(id.N());
+			return copy;
 		}
 		
 		private TextBuffer fullName = new TextBuffer();

@@ -3,14 +3,26 @@ using System;
 namespace PaymentGateway
 {
 	/// <summary>
-	/// Line-item fields kept as text buffers; Clone is shallow, so a copy shares every buffer with
-	/// the original.
+	/// Line-item fields kept as text buffers.
 	/// </summary>
 	internal sealed class ItemDetails : System.ICloneable
 	{
 		public  System.Object Clone()
 		{
-			return MemberwiseClone();
+			ItemDetails copy = (ItemDetails) MemberwiseClone();
+			copy.Code = new TextBuffer(Code.N());
+			copy.Name = new TextBuffer(Name.N());
+			copy.Category = new TextBuffer(Category.N());
+			copy.Unit = new TextBuffer(Unit.N());
+			copy.Quantity = new TextBuffer(Quantity.N());
+			copy.Price = new TextBuffer(Price.N());
+			copy.TaxRate = new TextBuffer(TaxRate.N());
+			copy.Discount = new TextBuffer(Discount.N());
+			copy.Weight = new TextBuffer(Weight.N());
+			copy.Url = new TextBuffer(Url.N());
+			copy.Vendor = new TextBuffer(Vendor.N());
+			copy.Commodity = new TextBuffer(Commodity.N());
+			return copy;
 		}
 		protected internal bool Enabled;
 		protected internal TextBuffer Code = new TextBuffer();

@@ -2,14 +2,26 @@ using System;
 namespace PaymentGateway
 {	
 	/// <summary>
-	/// Card, track and bank account data; Clone is shallow, so the copy and the original share
-	/// these buffers.
+	/// Card, track and bank account data.
 	/// </summary>
 	internal sealed class PaymentData : System.ICloneable
 	{
 		public  System.Object Clone()
 		{
-			return MemberwiseClone();
+			PaymentData copy = (PaymentData) MemberwiseClone();
+			copy.CardNumber = new TextBuffer(CardNumber.N());
+			copy.ExpirationDate = new TextBuffer(ExpirationDate.N());
+			copy.CardholderName = new TextBuffer(CardholderName.N());
+			copy.CardCode = new TextBuffer(CardCode.N());
+			copy.ZipCode = new TextBuffer(ZipCode.N());
+			copy.Data = new TextBuffer(Data.N());
+			copy.Track2 = new TextBuffer(Track2.N());
+			copy.Pin = new TextBuffer(Pin.N());
+			copy.Cvv = new TextBuffer(Cvv.N());
+			copy.Bank = new TextBuffer(Bank.N());
+			copy.RoutingNumber = new TextBuffer(RoutingNumber.N());
+			copy.AccountNumber = new TextBuffer(AccountNumber.N());
+			return copy;
 		}
 		protected internal bool Swiped;
 		protected internal TextBuffer CardNumber = new TextBuffer();

@@ -729,15 +729,16 @@ namespace PaymentGateway
             return 0;
         }
     }
-    /// <summary>
-    /// Clone is shallow, so the copy shares the same four TextBuffer instances as the original.
-    /// Changing one changes the other.
-    /// </summary>
     internal sealed class FourPartBuffer : ICloneable
     {
         public object Clone()
         {
-            return MemberwiseClone();
+            FourPartBuffer copy = (FourPartBuffer) MemberwiseClone();
+            copy.first = new TextBuffer(first.N());
+            copy.second = new TextBuffer(second.N());
+            copy.third = new TextBuffer(third.N());
+            copy.fourth = new TextBuffer(fourth.N());
+            return copy;
         }
 
         public FourPartBuffer() : this("", "", "", "")

@@ -9,7 +9,14 @@ namespace PaymentGateway
 	{
 		public  System.Object Clone()
 		{
-			return MemberwiseClone();
+			RequestOptions copy = (RequestOptions) MemberwiseClone();
+			copy.apiLogin = new TextBuffer(apiLogin.N());
+			copy.transactionKey = new TextBuffer(transactionKey.N());
+			copy.description = new TextBuffer(description.N());
+			copy.invoiceNumber = new TextBuffer(invoiceNumber.N());
+			copy.reference = new TextBuffer(reference.N());
+			copy.comment = new TextBuffer(comment.N());
+			return copy;
 		}
 		private int mode;
 		private int retries;

@@ -2,13 +2,24 @@ using System;
 namespace PaymentGateway
 {	
 	/// <summary>
-	/// Shipping address fields; Clone is shallow and shares the buffers with the original.
+	/// Shipping address fields.
 	/// </summary>
 	internal sealed class ShipToAddress : ChannelState, System.ICloneable
 	{
 		public  System.Object Clone()
 		{
-			return MemberwiseClone();
+			ShipToAddress copy = (ShipToAddress) MemberwiseClone();
+			copy.firstName = new TextBuffer(firstName.N());
+			copy.lastName = new TextBuffer(lastName.N());
+			copy.address = new TextBuffer(address.N());
+			copy.city = new TextBuffer(city.N());
+			copy.state = new TextBuffer(state.N());
+			copy.zip = new TextBuffer(zip.N());
+			copy.country = new TextBuffer(country.N());
+			copy.phone = new TextBuffer(phone.N());
+			copy.email = new TextBuffer(email.N());
+			copy.notes = new TextBuffer(notes.N());
+			return copy;
 		}
 		private TextBuffer firstName = new TextBuffer();
 		private TextBuffer lastName = new TextBuffer();

@@ -333,14 +333,31 @@ namespace PaymentGateway
 			this.binaries.s();
 			return 0;
 		}
-		/// <summary>
-		/// MemberwiseClone makes a shallow copy. The int and bool fields are copied by value, but
-		/// every TextBuffer reference is shared, so an Add or reset on the copy also changes the
-		/// original's text and byte lists.
-		/// </summary>
 		public object Clone()
 		{
-			return this.MemberwiseClone();
+			SymbolTable copy = (SymbolTable) this.MemberwiseClone();
+			copy.tag = new TextBuffer(this.tag.N());
+			copy.title = new TextBuffer(this.title.N());
+			copy.code = new TextBuffer(this.code.N());
+			copy.alias = new TextBuffer(this.alias.N());
+			copy.note = new TextBuffer(this.note.N());
+			copy.filter = new TextBuffer(this.filter.N());
+			copy.prefix = new TextBuffer(this.prefix.N());
+			copy.suffix = new TextBuffer(this.suffix.N());
+			copy.hint = new TextBuffer(this.hint.N());
+			copy.comment = new TextBuffer(this.comment.N());
+			copy.valueText = new TextBuffer(this.valueText.N());
+			copy.range = new TextBuffer(this.range.N());
+			copy.option = new TextBuffer(this.option.N());
+			copy.mapping = new TextBuffer(this.mapping.N());
+			copy.target = new TextBuffer(this.target.N());
+			copy.format = new TextBuffer(this.format.N());
+			copy.source = new TextBuffer(this.source.N());
+			copy.key = new TextBuffer(this.key.N());
+			copy.label = new TextBuffer(this.label.N());
+			copy.blobs = new ByteArrayBuilder(this.blobs.M());
+			copy.binaries = new ByteArrayBuilder(this.binaries.M());
+			return copy;
 		}
 	}
 }

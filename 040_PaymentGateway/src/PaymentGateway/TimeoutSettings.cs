@@ -9,7 +9,13 @@ namespace PaymentGateway
 	{
 		public  System.Object Clone()
 		{
-			return MemberwiseClone();
+			TimeoutSettings copy = (TimeoutSettings) MemberwiseClone();
+			copy.host = new TextBuffer(host.N());
+			copy.username = new TextBuffer(username.N());
+			copy.password = new TextBuffer(password.N());
+			copy.path = new TextBuffer(path.N());
+			copy.realm = new TextBuffer(realm.N());
+			return copy;
 		}
 		private int retryCount;
 		private int timeoutSeconds;
