@@ -47,7 +47,7 @@ Public Class Hooks
             Return
         End Try
         If apiHookKey.Length > 0 Then
-            deleteHook(apiHookKey)
+            deleteHook(u.OverrideBlank(request("apiHookKey")))
             ' The key is echoed re-encrypted, in the same form getHookList lists it.
             success.Add("apiHookKey", Encrypt(apiHookKey))
             appendSuccess(success)
@@ -68,7 +68,7 @@ Public Class Hooks
                         ' The segment must decrypt to a number, otherwise -600 is returned. If
                         ' Decrypt throws, the catch below reports it as a legacy key error.
                         If IsNumeric(Decrypt(v(v.Length - 1))) Then
-                            deleteHook(Decrypt(v(v.Length - 1)))
+                            deleteHook(v(v.Length - 1))
                             ' The segment is echoed exactly as received, so it is still encrypted.
                             success.Add("apiHookKey", v(v.Length - 1))
                             appendSuccess(success)

@@ -78,11 +78,13 @@ Public Class View
         Else
             ' Each item gets its own success or error entry, so one item's outcome does not stop
             ' the rest.
+            Dim startReportKey = Me.reportKey
             For Each asReportInput As ASObject In parms.Item("array")
                 asListing = New ASObject
                 asResponse = New ASObject
                 asReport = New ASObject
 
+                Me.reportKey = startReportKey
                 Dim reportKey As Long = saveListing(asReportInput)
 
                 If asResponse.ContainsKey("errors") Then
