@@ -57,7 +57,7 @@ Namespace WJAPP.Modules.Admin
                     ' never read from the client row. They are always sent as null, and
                     ' PaymentTermsKey is filled in afterwards by the update below.
                     db.AddParameter("@DefaultARApproverKey", SqlDbType.Int, 16, DBNull.Value, 0, 0)
-                    db.AddParameter("@DefaultAPApprover", SqlDbType.Int, 16, util.DBValue(util.OverrideNull(o("DefaultARApprover"), 1)), 0, 0)
+                    db.AddParameter("@DefaultAPApprover", SqlDbType.Int, 16, util.DBValue(util.OverrideNull(o("DefaultAPApprover"), 1)), 0, 0)
                     db.AddParameter("@DefaultAPApproverKey", SqlDbType.Int, 16, DBNull.Value, 0, 0)
 
 
@@ -69,7 +69,7 @@ Namespace WJAPP.Modules.Admin
                     db.AddParameter("@NotifyExpenseReport", SqlDbType.Int, 16, util.DBValue(util.OverrideNull(o("NotifyExpenseReport"), 0)), 0, 0)
                     db.AddParameter("@GetRateFrom", SqlDbType.Int, 16, util.DBValue(util.OverrideNull(o("GetRateFrom"), 4)), 0, 0)
                     db.AddParameter("@TimeRateSheetKey", SqlDbType.Int, 16, DBNull.Value, 0, 0)
-                    db.AddParameter("@HourlyRate", SqlDbType.Money, 16, util.OverrideNull(o("GetRateFrom"), 0), 0, 0)
+                    db.AddParameter("@HourlyRate", SqlDbType.Money, 16, util.OverrideNull(o("HourlyRate"), 0R), 0, 0)
                     db.AddParameter("@GetMarkupFrom", SqlDbType.Int, 16, util.DBValue(util.OverrideNull(o("GetMarkupFrom"), 3)), 0, 0)
                     db.AddParameter("@ItemRateSheetKey", SqlDbType.Int, 16, DBNull.Value, 0, 0)
                     ' Markup and commission values go through AddParameterDec rather than

@@ -206,7 +206,7 @@ Partial Public Class LoadSettingsX
 			For Each moASO In CType(tables("Layout"), Array)
 				' A missing TaskDetailOption becomes "" and CInt("") throws. That stops the
 				' remaining layouts and is logged as a Default Layout Error.
-				InsertLayout(u.OverrideNull(moASO("LayoutName"), ""), u.OverrideNull(moASO("Entity"), ""), CInt(u.OverrideNull(moASO("TaskDetailOption"), "")))
+				InsertLayout(u.OverrideNull(moASO("LayoutName"), ""), u.OverrideNull(moASO("Entity"), ""), CInt(u.OverrideNull(moASO("TaskDetailOption"), 0L)))
 			Next
 			msbStatus.Append("<br>Loaded Layout")            
 		Catch ex As Exception
