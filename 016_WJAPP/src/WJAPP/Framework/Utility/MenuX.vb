@@ -118,6 +118,9 @@ Inherits GALTEVIO.Framework.RemoteObjectHandler
         If data.Item("FolderKey") = 0 And data.Item("ActionID") Is Nothing Then
             data.Item("CopyAppMenuKey") = 0
         Else
+            If Not MyBase.checkAccess("tAppMenu", data.Item("AppMenuKey"), "", True, False, False, "") Then
+                Return Me.setResponse()
+            End If
             data.Item("CopyAppMenuKey") = data.Item("AppMenuKey")
         End If
         data.Item("AppMenuKey") = 0

@@ -461,6 +461,7 @@ Public Class BillingGroupX
         req("parameters")("lines") = manager.toASObject()
 
         response = updateData(req) 'run the update so we can get the billingGroupKey
+        If response("keyMap") Is Nothing Then Return response
         If response("keyMap").Length > 0 Then
             response.Add("billingGroupKey", response("keyMap")("0").NewKey)
         Else

@@ -208,6 +208,7 @@ Public Class BillingX
 
             ' Uses the first key map entry's new key when there is one, and otherwise the key that
             ' was sent in.
+            If Me.response("keyMap") Is Nothing Then Return Me.response
             If Me.response("keyMap").Length > 0 Then
                 Me.response.Add("workTypeKey", Me.response("keyMap")("0").NewKey)
             Else

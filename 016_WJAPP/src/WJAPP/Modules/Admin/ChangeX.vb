@@ -288,6 +288,7 @@ Public Class ChangeX
             d.ExecNonQuery("sptChangeDefInsert")
         Catch ex As Exception
             appendError(ex.Message, "row")
+            Return setResponse()
         End Try
 
         ' On failure this returns before anything else is copied, because there is no new key to

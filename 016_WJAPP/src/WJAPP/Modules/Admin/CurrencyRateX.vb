@@ -206,11 +206,13 @@ Namespace WJAPP.Modules.Admin
 				db.RemoveParameters(False)
 				db.AddParameter("@CompanyKey", companyKey, 0, 0)
 				db.AddParameter("@RateDate", effectiveDate, 0, 0)
+				db.AddParameter("@CurrencyID", FromCurrencyID, 0, 0)
 				Dim sql As String = "Select ExchangeRate"
 				sql += " from tCurrencyRate (nolock)"
 				sql += " where CompanyKey =  @CompanyKey"
 				sql += " and CONVERT(smalldatetime, CONVERT(varchar(10), EffectiveDate, 101), 101) = @RateDate"
 				sql += " and GLCompanyKey is null"
+				sql += " and CurrencyID = @CurrencyID"
 				oldRate = db.ExecScalar(CommandType.Text, sql)
 				If OverrideBlank(oldRate, 0, "") > 0 Then
 					message = "An exchange rate already exists for GL Company Is Blank and Currency " + ToCurrencyID
@@ -263,9 +265,14 @@ Namespace WJAPP.Modules.Admin
 
 					' Check if rate for selected effective date exists
 					If db.Populated Then
-						message = "An exchange rate already exists for GL Company " & DBValue(glDT.Rows(i).Item("GLCompanyName")) & " and Currency " & ToCurrencyID
-						oldRate = DBValue(dv2(0)("ExchangeRate"))
-						appendWarning(message, "", 0, "")
+						If ToCurrencyID.Length > 0 Then
+							dv2.RowFilter = "ToCurrencyID = '" & ToCurrencyID.Replace("'", "''") & "' AND GLCompanyKey = " & DBValue(glDT.Rows(i).Item("GLCompanyKey"), 0)
+						End If
+						If dv2.Count > 0 Then
+							message = "An exchange rate already exists for GL Company " & DBValue(glDT.Rows(i).Item("GLCompanyName")) & " and Currency " & ToCurrencyID
+							oldRate = DBValue(dv2(0)("ExchangeRate"))
+							appendWarning(message, "", 0, "")
+						End If
 					End If
 
 					If message = "" Then
@@ -449,6 +456,7 @@ Namespace WJAPP.Modules.Admin
 
 		Public Function changeCurrencyDailyRates(ByVal request As ASObject) As ASObject
 			If Not initRequest(request, True, False) Then Return response
+			If Not checkAccess("", 0, "gl_currencyrates", True, False, False, "") Then Return setResponseAccessDenied()
 			Dim blockCurrencyDailyRates As Integer = OverrideBlank(parms("BlockCurrencyDailyRates"))
 
 			db.RemoveParameters(False)

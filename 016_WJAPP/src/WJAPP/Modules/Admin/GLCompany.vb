@@ -55,6 +55,7 @@ Namespace WJAPP.Modules.Admin
       If Not initRequest(request) Then Return response
 
       Dim glCompanyKey As Int64 = u.OverrideBlank(parms!GLCompanyKey, 0)
+      If glCompanyKey <> 0 AndAlso Not isOwnGLCompany(glCompanyKey) Then Return setResponseAccessDenied()
       With d
         .RemoveParameters()
         .AddParameter("@GLCompanyKey", glCompanyKey)
@@ -164,6 +165,7 @@ Namespace WJAPP.Modules.Admin
 
       Dim glCompany As fluorine.ASObject = parms!glCompany
       Dim glCompanyKey As Object = parms!glCompanyKey
+      If Not isOwnGLCompany(glCompanyKey) Then Return setResponseAccessDenied()
 
       With d
         .RemoveParameters()
@@ -193,6 +195,7 @@ Namespace WJAPP.Modules.Admin
     Public Function updateEntityList(ByVal request As fluorine.ASObject) As fluorine.ASObject
 
       If Not initRequest(request) Then Return response
+      If Not checkAccess(, , "adminsetup_glcompanyaccess") Then Return setResponseAccessDenied()
 
       Dim dm As New GALTEVIO.Framework.DataManager(parms!entityList)
 
@@ -294,6 +297,14 @@ Namespace WJAPP.Modules.Admin
       Return setResponse()
     End Function
 
+
+    Private Function isOwnGLCompany(ByVal glCompanyKey As Object) As Boolean
+      d.RemoveParameters()
+      d.AddParameter("@companyKey", companyKey)
+      d.AddParameter("@glCompanyKey", glCompanyKey)
+      Dim o As fluorine.ASObject = d.ExecuteASObject(CommandType.Text, "select GLCompanyKey from tGLCompany where CompanyKey = @companyKey and GLCompanyKey = @glCompanyKey")
+      Return o IsNot Nothing AndAlso o("GLCompanyKey") IsNot Nothing
+    End Function
 
     Private Sub updateCompanyAccess(ByVal GLCompanyKey As Int64, ByVal entity As String, ByVal entityKeys As List(Of Int32))
 

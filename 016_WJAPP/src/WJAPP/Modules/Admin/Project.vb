@@ -259,7 +259,7 @@ Public Class Project
 	Public Function getApprovalSteps(ByVal request As ASObject) As ASObject
 		If Not initRequest(request) Then Return response
 		d.RemoveParameters()
-		d.AddParameter("@Entity", "Deliverable")
+		d.AddParameter("@Entity", "DeliverableType")
 		d.AddParameter("@EntityKey", parms("DeliverableTypeKey"))
 		
 		Dim approvalSteps As DataTable = d.ExecuteDataTable("sptApprovalGetGenericList")

@@ -190,6 +190,7 @@ Namespace WJAPP.Modules.Admin
 
 			response = updateProjectType(params)
 
+			If response("keyMap") Is Nothing Then Return response
 			If response("keyMap").Length > 0 Then
 				response.Add("projectTypeKey", response("keyMap")("0").NewKey)
 			Else

@@ -749,6 +749,7 @@ Public Class RequestX
             dbCommand.ExecNonQuery("sptRequestDefInsert")
         Catch ex As Exception
             appendError(ex.Message, "row")
+            Return setResponse()
         End Try
 
         If dbCommand.ReturnValue < 0 Then

@@ -157,6 +157,7 @@ Public Class ServicesX
 
     Public Function serviceReplaceUpdate(ByVal request As ASObject) As ASObject
         If Not Me.initRequest(request) Then Return response
+        If Not Me.hasRight("adminsetup_timeoptions") Then Return Me.setResponseAccessDenied()
 
         Dim selectedServiceKey As Long = util.OverrideBlank(parms("SelectedServiceKey"), CLng(0), "")
         Dim newServiceKey As Long = util.OverrideBlank(parms("NewServiceKey"), CLng(0), "")
@@ -171,6 +172,7 @@ Public Class ServicesX
 
     Public Function updateEDI(ByVal request As ASObject) As ASObject
         If Not Me.initRequest(request) Then Return Response
+        If Not Me.hasRight("adminsetup_timeoptions") Then Return Me.setResponseAccessDenied()
 
         Dim item As ASObject = CType(parms("services"), ASObject)
 

@@ -50,6 +50,10 @@ Namespace WJAPP.Modules.Admin
 
 			d.ExecNonQuery("sptSourceUpdate")
 			Dim sourceKey As Long = d.ReturnValue
+			If sourceKey < 0 Then
+				appendError(sourceKey.ToString, "row", item("SourceKey"), "adminSource")
+				Return sourceKey
+			End If
 			data("SourceKey") = sourceKey
 			response("SourceKey") = sourceKey
 

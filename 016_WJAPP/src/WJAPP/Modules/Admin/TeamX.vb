@@ -189,8 +189,9 @@ Public Class TeamX : Inherits RemoteObjectHandler : Implements IValidation
     so.addParam("teamKey", result)
 
     response = insertTeamUser(so)
-    Dim dt As DataTable = response("data")("users")
-    response.Add("TeamKey", dt.Rows(0)("TeamKey"))
+    Dim resData As ASObject = TryCast(response("data"), ASObject)
+    Dim dt As DataTable = If(resData Is Nothing, Nothing, TryCast(resData("users"), DataTable))
+    If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then response.Add("TeamKey", dt.Rows(0)("TeamKey"))
     Return response
 
   End Function

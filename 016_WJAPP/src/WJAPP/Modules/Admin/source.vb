@@ -75,6 +75,10 @@ Public Class Source
     d.ExecNonQuery("sptSourceUpdate")
 
     Dim key As Long = d.ReturnValue
+    If key < 0 Then
+      appendError(key.ToString, "row", CType(item("SourceKey"), String), "adminSource")
+      Return key
+    End If
 
     ' With several lines, each call overwrites these, so only the last row's key remains here.
     data("SourceKey") = key

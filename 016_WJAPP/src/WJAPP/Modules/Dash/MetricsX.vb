@@ -267,8 +267,8 @@ Public Class MetricsX
 
             dbCommand.RemoveParameters(False)
             dbCommand.AddParameter("@CompanyKey", companyKey)
-            dbCommand.AddParameter("@FullTimeHours", "2080")
-            dbCommand.AddParameter("@LaborBudgetKey", 0)
+            dbCommand.AddParameter("@FullTimeHours", FullTimeHours)
+            dbCommand.AddParameter("@LaborBudgetKey", LaborBudgetKey)
             dbCommand.AddParameter("@NbrPeriods", 1)
             dbCommand.AddParameter("@GLCompanyKey", GLCompanyKey)
             dbCommand.AddParameter("@UserKey", userKey)
@@ -513,6 +513,9 @@ Public Class MetricsX
         If Not initRequest(request, True, False) Then
             Return response
         End If
+        If Not hasRight("acct_metrics") Then
+            Return setResponseAccessDenied()
+        End If
 
         Dim dbSession As GALTEVIO.Framework.DBSession
 
@@ -729,6 +732,9 @@ Public Class MetricsX
         If Not initRequest(request, True, False) Then
             Return response
         End If
+        If Not hasRight("acct_metrics") Then
+            Return setResponseAccessDenied()
+        End If
 
         Dim settings As com.TheSilentGroup.Fluorine.ASObject = parms("settings")
         dbCommand.RemoveParameters(False)
@@ -744,6 +750,9 @@ Public Class MetricsX
         'get request info
         If Not initRequest(request, True, False) Then
             Return response
+        End If
+        If Not hasRight("acct_metrics") Then
+            Return setResponseAccessDenied()
         End If
 
         Dim settings As com.TheSilentGroup.Fluorine.ASObject = parms("settings")

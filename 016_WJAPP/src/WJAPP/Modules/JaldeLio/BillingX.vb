@@ -63,6 +63,7 @@ Namespace WJAPP.Modules.JaldeLio
       Dim batchObj As ASObject
 
       If Not initRequest(request) Then Return response
+      If Not hasRight("bill_invoicingedit", True) Then Return setResponseAccessDenied()
 
       batchObj = parms("batch")
 
@@ -89,6 +90,7 @@ Namespace WJAPP.Modules.JaldeLio
       Dim newBatchKey As Int64 = 0
 
       If Not initRequest(request) Then Return response
+      If Not hasRight("bill_invoicingedit", True) Then Return setResponseAccessDenied()
 
       batchObj = parms("batch")
 

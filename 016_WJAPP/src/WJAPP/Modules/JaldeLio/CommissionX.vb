@@ -16,6 +16,7 @@ Namespace WJAPP.Modules.JaldeLio
 
         Public Function loadBatch(ByVal request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
+            If Not hasRight("bill_commissions", True) Then Return setResponseAccessDenied()
             getBatch(u.OverrideBlank(parms.Item("batchKey"), CLng(Now.Year), ""))
             Return setResponse()
         End Function
@@ -55,6 +56,7 @@ Namespace WJAPP.Modules.JaldeLio
 
         Public Function updateBatch(ByVal request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
+            If Not hasRight("bill_commissions", True) Then Return setResponseAccessDenied()
             d.removeParameters(False)
             d.addParameter("@AffiliatePaymentKey", SqlDbType.Int, 16, parms.Item("AffiliatePaymentKey"), 0, 0)
             d.addParameter("@AffiliateKey", SqlDbType.Int, 16, DBNull.Value, 0, 0)
@@ -66,6 +68,7 @@ Namespace WJAPP.Modules.JaldeLio
 
         Public Function addUnpaid(ByVal request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
+            If Not hasRight("bill_commissions", True) Then Return setResponseAccessDenied()
             d.removeParameters(False)
             d.addParameter("@AffiliatePaymentKey", parms.Item("AffiliatePaymentKey"), 0, 0)
             d.execNonQuery("sptAffiliatePaymentAddUnselected")
@@ -74,6 +77,7 @@ Namespace WJAPP.Modules.JaldeLio
 
         Public Function removeDetail(ByVal request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
+            If Not hasRight("bill_commissionsedit,bill_commissionsdelete", True) Then Return setResponseAccessDenied()
             d.removeParameters(False)
             d.addParameter("@AffiliatePaymentKey", u.OverrideBlank(parms.Item("AffiliatePaymentKey"), 0L, ""), 0, 0)
             d.addParameter("@InvoiceKey", u.OverrideBlank(parms.Item("InvoiceKey"), 0L, ""), 0, 0)
@@ -101,7 +105,7 @@ Namespace WJAPP.Modules.JaldeLio
                     appendError(taxResponse.errorMessage, "row", "", "")
                 Else
                     d.removeParameters(False)
-                    d.addParameter("@InvoiceKey", invoice.Item("InvoiceKey"), 0, 0)
+                    d.addParameter("@InvoiceKey", u.OverrideNull(invoice.Item("InvoiceKey"), u.OverrideNull(invoice.Item("invoiceKey"), "")), 0, 0)
                     d.addParameter("@CommissionBatchDate", invoice.Item("CommissionBatchDate"), 0, 0)
                     d.addParameter("@UserKey", userKey, 0, 0)
                     d.addParameter("@UpdatedByComponent", "jaldelio.commission.edit - commitInvoice - sptInvoiceUpdateDocDateOnCommit", 0, 0)

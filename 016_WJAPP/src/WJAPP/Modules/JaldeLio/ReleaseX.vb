@@ -191,6 +191,7 @@ Public Class ReleaseX
     
     Public Function updateReleaseNote(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
         If Not initRequest(request, True, False) Then Return response
+        If Not hasRight("sys_update", True) Then Return setResponseAccessDenied()
 
         Dim e As Fluorine.ASObject = parms("releaseNote")
 
@@ -212,6 +213,7 @@ Public Class ReleaseX
     
     Public Function updateReleaseFile(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
         If Not initRequest(request, True, False) Then Return response
+        If Not hasRight("sys_update", True) Then Return setResponseAccessDenied()
 
         d.RemoveParameters(False)
         d.AddParameter("@ReleaseFileKey", SqlDbType.Int, 16, u.DBValue(parms("releaseFileKey")), 0, 0)
@@ -228,6 +230,7 @@ Public Class ReleaseX
     
     Public Function updateReleaseSchedule(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
         If Not initRequest(request, True, False) Then Return response
+        If Not hasRight("sys_update", True) Then Return setResponseAccessDenied()
 
         Dim e As Fluorine.ASObject = parms("releaseSchedule")
 
@@ -262,6 +265,7 @@ Public Class ReleaseX
     
     Public Function deleteReleaseFile(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
         If Not initRequest(request, True, False) Then Return response
+        If Not hasRight("sys_update", True) Then Return setResponseAccessDenied()
 
         Dim ReleaseFileKey As Long = parms("releaseFileKey")
         Dim ReleaseID As String = parms("releaseID")
@@ -310,6 +314,7 @@ Public Class ReleaseX
     
     Public Function releaseCreateDownload(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
         If Not initRequest(request, True, False) Then Return response
+        If Not hasRight("sys_update", True) Then Return setResponseAccessDenied()
 
         Dim release As Fluorine.ASObject = parms("release")
         Dim ReleaseKey As Long = release("ReleaseKey")
@@ -389,6 +394,10 @@ Public Class ReleaseX
                 lastError = .LastErrorText
             End If
         End With
+        If lastError IsNot Nothing Then
+            appendError(lastError, "row")
+            Return setResponse()
+        End If
 
         ' copy the zip file to the release download folder
         Dim downloadFile As String = u.EndsWith(relDownload, "\") & strInstallOrder & "_Rel_" & ReleaseID & ".zip"

@@ -27,6 +27,7 @@ Namespace WJAPP.Modules.JaldeLio
         End Sub
         Public Function copySecurityGroup(request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
+            If Not hasRight("sys_admin") Then Return setResponseAccessDenied()
             Dim newSecurityGroupKey As Long = -1
             d.RemoveParameters()
             d.AddParameter("@SecurityGroupKey", SqlDbType.Int, 16, parms("SecurityGroupKey"))
@@ -37,6 +38,7 @@ Namespace WJAPP.Modules.JaldeLio
         End Function
         Public Function updateRights(request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
+            If Not hasRight("sys_admin") Then Return setResponseAccessDenied()
             Dim RightKey As Long = parms("RightKey")
             Dim Selected As Long = parms("Selected")
             Dim SecurityGroupKey As Long = parms("SecurityGroupKey")
@@ -63,6 +65,7 @@ Namespace WJAPP.Modules.JaldeLio
         End Function
         Public Function updateSecurity(request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
+            If Not hasRight("sys_admin") Then Return setResponseAccessDenied()
             Dim line As ASObject = parms("group")
             Dim SecurityGroupKey As Long = OverrideBlank(line("SecurityGroupKey"), 0)
             d.RemoveParameters()

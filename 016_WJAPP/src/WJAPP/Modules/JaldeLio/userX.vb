@@ -55,21 +55,32 @@ Namespace WJAPP.Modules.JaldeLio
         End Function
         Public Function updateData(request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
+            Dim isAdmin As Boolean = hasRight("sys_admin")
+            If Not isAdmin And Not userKey = OverrideBlank(parms("UserKey"), 0) Then
+                appendError("-900", "row", , "NJAdmin")
+                Return setResponseAccessDenied()
+            End If
             Try
+                Dim userData As DataRow = Nothing
+                If Not isAdmin Then
+                    d.RemoveParameters()
+                    d.AddParameter("@UserKey", OverrideBlank(parms("UserKey"), 0))
+                    userData = d.ExecuteDataRow("sptUserGet")
+                End If
                 d.RemoveParameters()
                 d.AddParameter("@UserKey", SqlDbType.Int, 16, DBValue(OverrideBlank(parms("UserKey"))))
                 d.AddParameter("@FirstName", DBValue(OverrideBlank(parms("FirstName"))))
                 d.AddParameter("@LastName", DBValue(OverrideBlank(parms("LastName"))))
                 d.AddParameter("@UserID", SqlDbType.VarChar, 50, DBValue(OverrideBlank(parms("UserID"))))
                 d.AddParameter("@Password", SqlDbType.VarChar, 50, DBValue(OverrideBlank(parms("Password"))))
-                d.AddParameter("@Active", SqlDbType.TinyInt, 16, OverrideBlank(parms("Active"), 0))
-                d.AddParameter("@SecurityGroupKey", SqlDbType.Int, 16, OverrideBlank(parms("SecurityGroupKey"), 0))
+                d.AddParameter("@Active", SqlDbType.TinyInt, 16, OverrideBlank(If(isAdmin, parms("Active"), userData("Active")), 0))
+                d.AddParameter("@SecurityGroupKey", SqlDbType.Int, 16, OverrideBlank(If(isAdmin, parms("SecurityGroupKey"), userData("SecurityGroupKey")), 0))
                 d.AddParameter("@Email", SqlDbType.VarChar, 300, DBValue(OverrideBlank(parms("Email"))))
                 d.AddParameter("@Signature", SqlDbType.Text, Len(OverrideNull(parms("Signature"))), DBValue(OverrideBlank(parms("Signature"))))
                 d.AddParameter("@VMToAddress", SqlDbType.VarChar, 300, DBValue(OverrideBlank(parms("VMToAddress"))))
                 d.AddParameter("@OverrideFromAddress", SqlDbType.VarChar, 300, DBValue(OverrideBlank(parms("OverrideFromAddress"))))
                 d.AddParameter("@SkypeID", SqlDbType.VarChar, 300, DBValue(OverrideBlank(parms("SkypeID"))))
-                d.AddParameter("@Locked", SqlDbType.TinyInt, 16, OverrideBlank(parms("Locked"), 0))
+                d.AddParameter("@Locked", SqlDbType.TinyInt, 16, OverrideBlank(If(isAdmin, parms("Locked"), userData("Locked")), 0))
                 d.AddParameter("@UserGroupKey", SqlDbType.Int, 16, DBValue(parms("UserGroupKey"), 0))
                 d.ExecNonQuery("sptUserUpdate")
                 If d.ReturnValue <= 0 Then
@@ -100,6 +111,10 @@ Namespace WJAPP.Modules.JaldeLio
         Public Function saveNewUser(request As ASObject) As ASObject
             Dim newUserKey As Long = 0
             If Not initRequest(request) Then Return response
+            If Not hasRight("sys_admin") Then
+                appendError("-900", "row", , "NJAdmin")
+                Return setResponseAccessDenied()
+            End If
             d.RemoveParameters()
             d.AddParameter("@FirstName", DBValue(OverrideBlank(parms("FirstName"))))
             d.AddParameter("@LastName", DBValue(OverrideBlank(parms("LastName"))))
@@ -125,6 +140,10 @@ Namespace WJAPP.Modules.JaldeLio
         End Function
         Public Function deleteUser(request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
+            If Not hasRight("sys_admin") Then
+                appendError("-900", "row", , "NJAdmin")
+                Return setResponseAccessDenied()
+            End If
             Dim userKey As Long = parms("userKey")
             Try
                 d.RemoveParameters()

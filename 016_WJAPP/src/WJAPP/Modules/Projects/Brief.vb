@@ -81,7 +81,7 @@ Namespace WJAPP.Modules.Projects
 
             d.RemoveParameters()
             d.AddParameter("@ProjectKey", parms("ProjectKey"))
-            d.ExecNonQuery("sptProjectCreativeBriefUpdate")
+            data("brief") = d.ExecuteASObject("sptProjectCreativeBriefGet")
 
             Return setResponse()
         End Function
