@@ -372,7 +372,10 @@ public class Downloads : FunctionalPage
             ZeroPulse = Translate(((ReferenceMethod)info.ReferenceMethod.Value).IsZeroPulse() ? "Text_Yes" : "Text_No"),
             ZeroOffset = GetValueString(info.OffsetPosition, 1),
             GoToZeroPosition = Translate(info.ConfigWord224.Values[9] ? "Text_Yes" : "Text_No"),
-            ReferenceTrigger = GetReferenceTriggerText(info.ReferenceTrigger.Value),
+            // Trigger 0 with ConfigWord224 bit 8 is the automatic start.
+            ReferenceTrigger = info.ReferenceTrigger.Value == 0 && info.ConfigWord224.Values[8]
+                ? Translate("ComboBox_ReferenceStart_Auto")
+                : GetReferenceTriggerText(info.ReferenceTrigger.Value),
             PositionsHtml = await GetPositionsHtml()
         };
 
