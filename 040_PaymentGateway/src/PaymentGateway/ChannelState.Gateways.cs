@@ -8,8 +8,8 @@ namespace PaymentGateway {
     }
 
     // One thing under the names the first-commit callers use: LengthOf (GatewayClient.3/.8),
-    // StringLength (CreditCardGateway.7), TextLength (CreditCardGateway.8); ParseNumber
-    // (GatewayClient.3), CompareText (GatewayClient.3/.8, CreditCardGateway.7/.8),
+    // StringLength (CreditCardGateway.NetbanxOrbital), TextLength (CreditCardGateway.RequestSenders); ParseNumber
+    // (GatewayClient.3), CompareText (GatewayClient.3/.8, CreditCardGateway.NetbanxOrbital/.RequestSenders),
     // CompareIgnoreCase (GatewayClient.8).
     public int LengthOf(string text) { return x(text); }
     public int StringLength(string text) { return x(text); }

@@ -1,7 +1,7 @@
 namespace PaymentGateway {
   /// <summary>
   /// The names the gateway pieces call CreditCardGateway's members by. The configuration pairs
-  /// (getter/setter of each Config setting in CreditCardGateway.2.cs) read and write the field of
+  /// (getter/setter of each Config setting in CreditCardGateway.Settings.cs) read and write the field of
   /// that setting; the fields follow the settings' order.
   /// </summary>
   internal partial class CreditCardGateway {
@@ -54,8 +54,8 @@ namespace PaymentGateway {
     public string G() { return GetTransactionBuffer(); }
     public int MM() { return GetAttemptCount(); }
 
-    // The names CreditCardGateway.7/.8 give the same values. Each reads the field of the Config
-    // setting of that meaning (CreditCardGateway.2.cs; the field names in CreditCardGateway.cs do not
+    // The names CreditCardGateway.NetbanxOrbital/.RequestSenders give the same values. Each reads the field of the Config
+    // setting of that meaning (CreditCardGateway.Settings.cs; the field names in CreditCardGateway.cs do not
     // tell it): GetIssueNumber = CardIssueNumber (merchantId), GetStartMonth = CardStartMonth
     // (amountBuffer), GetCustomHeaders = OtherHeaders (level2Names), UseXmlRpc = PayPointFreedomAPI
     // (the gateway it renumbers posts to secpay's XML-RPC URL), GetCustomerCode = MerchantCode.

@@ -65,7 +65,7 @@ namespace PaymentGateway {
     public void SetPartCount(int count) { SetFormVariableCount(count); }
 
     /// <summary>How the form variables are sent: 0 URL-encoded, 1 multipart, 2 query string. The
-    /// HTML-page gateways (CreditCardGateway.7 ParseHtmlResponse, Ibiz's RO) choose mode 1 before
+    /// HTML-page gateways (CreditCardGateway.NetbanxOrbital ParseHtmlResponse, Ibiz's RO) choose mode 1 before
     /// adding the fields they post; the HTML scan itself takes no mode.</summary>
     public void SetPostMode(int mode) { SetEncodingMode(mode); }
     public void SetParseMode(int mode) { SetEncodingMode(mode); }
@@ -83,7 +83,7 @@ namespace PaymentGateway {
     public new void i() { Interrupt(); }
 
     /// <summary>Extra request headers. GatewayClient.3 hands SetUser its firstName(), which holds the
-    /// OtherHeaders setting (GatewayClient.2), where CreditCardGateway.3 calls RI(Nl()).</summary>
+    /// OtherHeaders setting (GatewayClient.2), where CreditCardGateway.Transactions calls RI(Nl()).</summary>
     public void SetOtherHeaders(string headers) { RI(headers); }
     public void SetRequestHeaders(string headers) { RI(headers); }
     public void SetHeaders(string headers) { RI(headers); }
