@@ -7,10 +7,10 @@ namespace PaymentGateway {
       return text == null ? 0 : text.Length;
     }
 
-    // One thing under the names the first-commit callers use: LengthOf (GatewayClient.3/.8),
+    // One thing under the names the first-commit callers use: LengthOf (GatewayClient.Transactions/.SoapCalls),
     // StringLength (CreditCardGateway.NetbanxOrbital), TextLength (CreditCardGateway.RequestSenders); ParseNumber
-    // (GatewayClient.3), CompareText (GatewayClient.3/.8, CreditCardGateway.NetbanxOrbital/.RequestSenders),
-    // CompareIgnoreCase (GatewayClient.8).
+    // (GatewayClient.Transactions), CompareText (GatewayClient.Transactions/.SoapCalls, CreditCardGateway.NetbanxOrbital/.RequestSenders),
+    // CompareIgnoreCase (GatewayClient.SoapCalls).
     public int LengthOf(string text) { return x(text); }
     public int StringLength(string text) { return x(text); }
     public int TextLength(string text) { return x(text); }

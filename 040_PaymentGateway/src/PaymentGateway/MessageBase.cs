@@ -82,8 +82,8 @@ namespace PaymentGateway {
     /// <summary>Interrupts the running request (the components' Interrupt).</summary>
     public new void i() { Interrupt(); }
 
-    /// <summary>Extra request headers. GatewayClient.3 hands SetUser its firstName(), which holds the
-    /// OtherHeaders setting (GatewayClient.2), where CreditCardGateway.Transactions calls RI(Nl()).</summary>
+    /// <summary>Extra request headers. GatewayClient.Transactions hands SetUser its firstName(), which holds the
+    /// OtherHeaders setting (GatewayClient.Settings), where CreditCardGateway.Transactions calls RI(Nl()).</summary>
     public void SetOtherHeaders(string headers) { RI(headers); }
     public void SetRequestHeaders(string headers) { RI(headers); }
     public void SetHeaders(string headers) { RI(headers); }

@@ -23,8 +23,8 @@ namespace PaymentGateway {
     }
 
     // The readable names GatewayClient uses. Text/GetContent and SubstringFrom/Middle are one thing
-    // each under the two names first-commit callers use (GatewayClient.8 Text, GetContent, Middle;
-    // GatewayClient.3 SubstringFrom).
+    // each under the two names first-commit callers use (GatewayClient.SoapCalls Text, GetContent, Middle;
+    // GatewayClient.Transactions SubstringFrom).
     public string Text() { return N(); }
     public string GetContent() { return N(); }
     public char CharAt(int index) { return ti(index); }
