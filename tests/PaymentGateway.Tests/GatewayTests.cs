@@ -12,7 +12,7 @@ namespace PaymentGateway.Tests {
       Assert.Equal("https://payflowpro.paypal.com", charge.GatewayURL);
       charge.Gateway = IchargeGateways.chgwAuthorizeNet;
       Assert.Equal("https://secure.authorize.net/gateway/transact.dll", charge.GatewayURL);
-      // Gateway 5 is configured by the other half of the configurator (GatewayFieldConfigurator.2).
+      // Gateway 5 is configured by the other half of the configurator (GatewayFieldConfigurator.OtherGateways).
       charge.Gateway = (IchargeGateways)5;
       Assert.Equal("https://secure.netbilling.com:1402/gw/sas/direct3.2", charge.GatewayURL);
       Assert.ThrowsAny<InPayException>(() => charge.Gateway = (IchargeGateways)100);

@@ -10,7 +10,7 @@ namespace PaymentGateway
   internal partial class GatewayFieldConfigurator : PaymentMessage
   {
 
-    // ConfigureGateway (.2) names the same lists after what they hold.
+    // ConfigureGateway (GatewayFieldConfigurator.OtherGateways.cs) names the same lists after what they hold.
     protected internal TextBuffer Endpoint { get { return Primary; } }
     protected internal ValueList RequestFieldMap { get { return Pending; } }
     protected internal ValueList Level2Fields { get { return Errors; } }
