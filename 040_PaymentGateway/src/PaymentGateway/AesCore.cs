@@ -6,7 +6,7 @@ namespace PaymentGateway {
   /// into the round-key words and gives the number of rounds; x encrypts one 16-byte block in
   /// place with them.
   /// </summary>
-  internal static class Ib {
+  internal static class AesCore {
     private static readonly byte[] sbox = BuildSbox();
 
     private static byte Multiply(byte a, byte b) {

@@ -40,7 +40,7 @@ namespace PaymentGateway {
           return TripleDES.Create();
         case "rc2":
           NotFips(name);
-          return new hE();
+          return new Rc2Algorithm();
         case "blowfish":
           NotFips(name);
           return new BlowfishAlgorithm();

@@ -1,10 +1,10 @@
 namespace PaymentGateway {
   /// <summary>Attribute: SEQUENCE { type OBJECT IDENTIFIER, values SET OF ANY } (PKCS#9/#12 bag attributes).</summary>
-  internal class AF : Asn1Object {
+  internal class Asn1Attribute : Asn1Object {
     internal Asn1ObjectIdentifier AttributeType = new Asn1ObjectIdentifier();
     internal Asn1AnySet Values = new Asn1AnySet();
 
-    public AF() {
+    public Asn1Attribute() {
       tag = 48;
     }
 

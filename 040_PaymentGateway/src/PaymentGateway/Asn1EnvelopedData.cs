@@ -3,10 +3,10 @@ namespace PaymentGateway {
   /// PKCS#7 EnvelopedData content (SEQUENCE). Its fields are not read here: the content is kept
   /// as read, and passed on to the writer when one is given.
   /// </summary>
-  internal sealed class EN : Asn1Object {
+  internal sealed class Asn1EnvelopedData : Asn1Object {
     private IBufferWriter bufferWriter;
 
-    public EN(IBufferWriter writer) {
+    public Asn1EnvelopedData(IBufferWriter writer) {
       tag = 48;
       bufferWriter = writer;
     }

@@ -3,11 +3,11 @@ using System.Security.Cryptography;
 
 namespace PaymentGateway {
   /// <summary>
-  /// Decrypting transform of the engine's block ciphers (see It): ProcessBlock decrypts ei in
+  /// Decrypting transform of the engine's block ciphers (see BlockCipherEncryptor): ProcessBlock decrypts ei in
   /// place, except in CFB and OFB, where the block cipher makes key stream and so runs forward.
   /// With padding, the last block is held back until TransformFinalBlock removes the padding.
   /// </summary>
-  internal abstract class IF : ICryptoTransform {
+  internal abstract class BlockCipherDecryptor : ICryptoTransform {
     protected byte[] ei;
     protected CipherMode ek;
     protected PaddingMode padding;
@@ -19,7 +19,7 @@ namespace PaymentGateway {
     private readonly byte[] initialVector;
     private byte[] heldBack = null;
 
-    protected IF(byte[] iv, int inputBlockSize, int outputBlockSize, CipherMode mode, PaddingMode paddingMode) {
+    protected BlockCipherDecryptor(byte[] iv, int inputBlockSize, int outputBlockSize, CipherMode mode, PaddingMode paddingMode) {
       blockSize = inputBlockSize;
       ek = mode;
       padding = paddingMode;

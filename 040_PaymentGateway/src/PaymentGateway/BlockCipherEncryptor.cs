@@ -8,7 +8,7 @@ namespace PaymentGateway {
   /// and the padding around it. With Y set the cipher is a stream mode of its own (GCM) and
   /// ProcessBlock takes the data as it comes.
   /// </summary>
-  internal abstract class It : ICryptoTransform {
+  internal abstract class BlockCipherEncryptor : ICryptoTransform {
     protected byte[] ei;
     protected CipherMode ek;
     protected PaddingMode padding;
@@ -19,7 +19,7 @@ namespace PaymentGateway {
     protected byte[] register;
     private readonly byte[] initialVector;
 
-    protected It(byte[] iv, int inputBlockSize, int outputBlockSize, CipherMode mode, PaddingMode paddingMode) {
+    protected BlockCipherEncryptor(byte[] iv, int inputBlockSize, int outputBlockSize, CipherMode mode, PaddingMode paddingMode) {
       blockSize = inputBlockSize;
       ek = mode;
       padding = paddingMode;

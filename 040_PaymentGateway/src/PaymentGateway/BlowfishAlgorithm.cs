@@ -4,7 +4,7 @@ using System.Security.Cryptography;
 
 namespace PaymentGateway
 {
-    internal class BlowfishAlgorithm : Ih
+    internal class BlowfishAlgorithm : CipherAlgorithmBase
     {
         public BlowfishAlgorithm()
         {
@@ -51,7 +51,7 @@ namespace PaymentGateway
     /// The key schedule fills the 18 P-array words and four 256-word S-boxes once per transform,
     /// then every block reuses them.
     /// </summary>
-    internal sealed class BlowfishEncryptor : It
+    internal sealed class BlowfishEncryptor : BlockCipherEncryptor
     {
         private UInt32[] pArray = new UInt32[18];
         private UInt32[] sBox0 = new UInt32[256];
@@ -64,7 +64,7 @@ namespace PaymentGateway
         {
             // The schedule must be filled before any block is processed, because ProcessBlock
             // reads these arrays directly.
-            IY.H(key, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+            BlowfishCore.H(key, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
             B = true;
             ef = true;
         }
@@ -73,11 +73,11 @@ namespace PaymentGateway
 
         protected override void ProcessBlock()
         {
-            IY.F(this.ei, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+            BlowfishCore.F(this.ei, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
         }
     }
 
-    internal sealed class BlowfishDecryptor : IF
+    internal sealed class BlowfishDecryptor : BlockCipherDecryptor
     {
         private UInt32[] pArray = new UInt32[18];
         private UInt32[] sBox0 = new UInt32[256];
@@ -88,7 +88,7 @@ namespace PaymentGateway
         internal BlowfishDecryptor(byte[] key, byte[] iv, CipherMode mode, PaddingMode padding)
             : base(iv, 8, 8, mode, padding)
         {
-            IY.H(key, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+            BlowfishCore.H(key, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
             B = true;
             ef = true;
         }
@@ -98,14 +98,14 @@ namespace PaymentGateway
         protected override void ProcessBlock()
         {
             // In CFB and OFB the block cipher only creates keystream, so decryption also runs the
-            // forward function IY.F. Only the other modes use the inverse IY.e.
+            // forward function BlowfishCore.F. Only the other modes use the inverse BlowfishCore.e.
             if (!(ek != CipherMode.CFB && ek != CipherMode.OFB))
             {
-                IY.F(this.ei, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+                BlowfishCore.F(this.ei, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
             }
             else
             {
-                IY.e(this.ei, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+                BlowfishCore.e(this.ei, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
             }
         }
     }

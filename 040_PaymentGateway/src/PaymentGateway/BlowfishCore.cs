@@ -7,7 +7,7 @@ namespace PaymentGateway {
   /// F encrypts and e decrypts one 8-byte block in place. The initial P-array and S-boxes are
   /// the hexadecimal digits of pi's fraction, computed here once (Machin's formula).
   /// </summary>
-  internal static class IY {
+  internal static class BlowfishCore {
     private static UInt32[] piWords;
     private static readonly object piLock = new object();
 

@@ -5,7 +5,7 @@ namespace PaymentGateway {
   /// Base of the engine's own symmetric ciphers: keys are checked against the legal sizes when
   /// set (SetKey), and j sets the IV.
   /// </summary>
-  internal abstract class Ih : SymmetricAlgorithm {
+  internal abstract class CipherAlgorithmBase : SymmetricAlgorithm {
     public virtual void SetKey(byte[] key) {
       if (!ValidKeySize(key.Length * 8)) throw new CryptographicException("Specified key is not a valid size for this algorithm.");
       KeyValue = (byte[])key.Clone();

@@ -54,13 +54,13 @@ namespace PaymentGateway
 
         // Private Class GcmEncryptor - for Encryption
 
-        private sealed class GcmEncryptor : It, ISecureTransform
+        private sealed class GcmEncryptor : BlockCipherEncryptor, ISecureTransform
         {
             /// <summary>
             /// Each transform has its own state, so one key schedule and one running hash are never
             /// shared between messages.
             /// </summary>
-            private rV state = new rV();
+            private GcmState state = new GcmState();
             private byte[] iv = null;
             private byte[] associatedData = null;
             /// <summary>
@@ -79,8 +79,8 @@ namespace PaymentGateway
                 this.associatedData = associatedData;
                 this.tagSizeBits = tagSizeBits;
                 // Expands the key once into state.gb. The round count or schedule result is kept
-                // in state.p, and both are passed to every Ib.x block encryption.
-                this.state.p = Ib.h(key, this.state.gb, new UInt32[64]);
+                // in state.p, and both are passed to every AesCore.x block encryption.
+                this.state.p = AesCore.h(key, this.state.gb, new UInt32[64]);
             }
 
             protected override void ProcessBlock()
@@ -148,9 +148,9 @@ namespace PaymentGateway
 
         // Private Class GcmDecryptor - for Decryption
 
-        private sealed class GcmDecryptor : IF, ISecureTransform
+        private sealed class GcmDecryptor : BlockCipherDecryptor, ISecureTransform
         {
-            private rV state = new rV();
+            private GcmState state = new GcmState();
             private byte[] iv = null;
             private byte[] associatedData = null;
             /// <summary>
@@ -169,7 +169,7 @@ namespace PaymentGateway
                 this.iv = iv;
                 this.associatedData = associatedData;
                 this.tag = tag;
-                this.state.p = Ib.h(key, this.state.gb, new UInt32[64]);
+                this.state.p = AesCore.h(key, this.state.gb, new UInt32[64]);
             }
 
             protected override void ProcessBlock()

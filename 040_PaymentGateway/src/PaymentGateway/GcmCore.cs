@@ -17,7 +17,7 @@ namespace PaymentGateway
         //       initial state before each new message.
         //
 
-        internal static void Initialize(rV state)
+        internal static void Initialize(GcmState state)
         {
             state.S = new byte[16];
             state.i = new byte[16];
@@ -45,11 +45,11 @@ namespace PaymentGateway
         //       key) generated from the key.
         //
 
-        private static void ComputeHashTable(rV state)
+        private static void ComputeHashTable(GcmState state)
         {
             byte[] hashKey = new byte[16];
             // H is the encryption of the all-zero block under the key.
-            Ib.x(hashKey, state.gb, state.p);
+            AesCore.x(hashKey, state.gb, state.p);
             ulong upper = ReadUInt32(hashKey, 0);
             ulong lower = ReadUInt32(hashKey, 4);
             ulong reduction;
@@ -91,7 +91,7 @@ namespace PaymentGateway
         /// This absorbs the IV in phase 0. Whole 16-byte blocks are hashed directly when nothing is
         /// pending; leftover bytes wait in U for the next call or for AbsorbCiphertext.
         /// </summary>
-        public static void AbsorbAad(rV state, byte[] data)
+        public static void AbsorbAad(GcmState state, byte[] data)
         {
             if (!(state.V == 0))
             {
@@ -158,7 +158,7 @@ namespace PaymentGateway
         /// that, data is hashed as header bytes in phase 1, and partial blocks build up in S
         /// itself.
         /// </summary>
-        public static void AbsorbCiphertext(rV state, byte[] data)
+        public static void AbsorbCiphertext(GcmState state, byte[] data)
         {
             if (state.q > 16 || state.q < 0)
             {
@@ -267,7 +267,7 @@ namespace PaymentGateway
         //       stream and folds the ciphertext into the authentication.
         //
 
-        public static void ProcessData(rV state, byte[] plainText, byte[] cipherText, bool encrypt)
+        public static void ProcessData(GcmState state, byte[] plainText, byte[] cipherText, bool encrypt)
         {
             if (state.q > 16 || state.q < 0)
             {
@@ -284,7 +284,7 @@ namespace PaymentGateway
                 }
                 IncrementCounter(state.i);
                 Buffer.BlockCopy(state.i, 0, state.U, 0, 16);
-                Ib.x(state.U, state.gb, state.p);
+                AesCore.x(state.U, state.gb, state.p);
                 state.q = 0;
                 state.V = 2;
             }
@@ -318,7 +318,7 @@ namespace PaymentGateway
                         GaloisMultiply(state, state.S);
                         IncrementCounter(state.i);
                         Buffer.BlockCopy(state.i, 0, state.U, 0, 16);
-                        Ib.x(state.U, state.gb, state.p);
+                        AesCore.x(state.U, state.gb, state.p);
                         position += 16;
                     }
                 }
@@ -338,7 +338,7 @@ namespace PaymentGateway
                         GaloisMultiply(state, state.S);
                         IncrementCounter(state.i);
                         Buffer.BlockCopy(state.i, 0, state.U, 0, 16);
-                        Ib.x(state.U, state.gb, state.p);
+                        AesCore.x(state.U, state.gb, state.p);
                         position += 16;
                     }
                 }
@@ -354,7 +354,7 @@ namespace PaymentGateway
                     GaloisMultiply(state, state.S);
                     IncrementCounter(state.i);
                     Buffer.BlockCopy(state.i, 0, state.U, 0, 16);
-                    Ib.x(state.U, state.gb, state.p);
+                    AesCore.x(state.U, state.gb, state.p);
                     state.q = 0;
                 }
                 if (encrypt)
@@ -377,7 +377,7 @@ namespace PaymentGateway
         //       message and generates the tag.
         //
 
-        public static void ComputeTag(rV state, byte[] tag)
+        public static void ComputeTag(GcmState state, byte[] tag)
         {
             if (state.q > 16 || state.q < 0)
             {
@@ -404,7 +404,7 @@ namespace PaymentGateway
             }
             GaloisMultiply(state, state.S);
             Buffer.BlockCopy(state.R, 0, state.U, 0, 16);
-            Ib.x(state.U, state.gb, state.p);
+            AesCore.x(state.U, state.gb, state.p);
             int k = 0;
             while (k < 16 && k < tag.Length)
             {
@@ -438,7 +438,7 @@ namespace PaymentGateway
         /// first, using the table of multiples of H. Each 4-bit shift folds the bits that drop off
         /// back in through ReductionTable.
         /// </summary>
-        private static void GaloisMultiply(rV state, byte[] block)
+        private static void GaloisMultiply(GcmState state, byte[] block)
         {
             byte lowNibble = (byte)(block[15] & 15);
             byte highNibble;

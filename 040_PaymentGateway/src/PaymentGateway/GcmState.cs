@@ -8,7 +8,7 @@ namespace PaymentGateway {
   /// 2 data), whether the IV is short enough for the 12-byte shortcut (v), the bit lengths of
   /// header (m) and data (s), and the tag E.
   /// </summary>
-  internal sealed class rV {
+  internal sealed class GcmState {
     internal UInt32[] gb;
     internal int p;
     internal byte[] S;

@@ -7,7 +7,7 @@ namespace PaymentGateway {
   /// Seen as an IAuthenticatedCipher, CreateEncryptor/CreateDecryptor give the authenticated
   /// transforms; seen as a SymmetricAlgorithm, the key and IV give plain AES in Mode/Padding.
   /// </summary>
-  internal abstract class IAuthenticatedCipher : Ih {
+  internal abstract class IAuthenticatedCipher : CipherAlgorithmBase {
     /// <summary>The default authenticated cipher (AES-GCM).</summary>
     public static IAuthenticatedCipher s() {
       return new GcmCipher();

@@ -2,7 +2,7 @@ using System.Security.Cryptography;
 
 namespace PaymentGateway {
   /// <summary>The RC2 block cipher; the transforms come from the platform's implementation.</summary>
-  internal sealed class hE : RC2 {
+  internal sealed class Rc2Algorithm : RC2 {
     private ICryptoTransform Create(byte[] key, byte[] iv, bool encrypt) {
       using (RC2CryptoServiceProvider rc2 = new RC2CryptoServiceProvider()) {
         rc2.Mode = ModeValue;

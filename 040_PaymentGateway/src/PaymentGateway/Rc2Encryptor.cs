@@ -8,8 +8,8 @@ namespace PaymentGateway {
         throw new System.Security.Cryptography.CryptographicException("Symmetric algorithm \"" + "RC2" + "\" is not supported in FIPS compliance mode.");
       }
       System.Security.Cryptography.ICryptoTransform encryptor = null;
-      System.Security.Cryptography.SymmetricAlgorithm algorithm = new hE();
-      ((hE)algorithm).KeySize = keySize;
+      System.Security.Cryptography.SymmetricAlgorithm algorithm = new Rc2Algorithm();
+      ((Rc2Algorithm)algorithm).KeySize = keySize;
       // PKCS7 padding makes output a whole number of blocks, always adding at least one byte.
       algorithm.Padding = System.Security.Cryptography.PaddingMode.PKCS7;
       encryptor = algorithm.CreateEncryptor(key, iv);

@@ -12,7 +12,7 @@ namespace PaymentGateway
         }
     }
 
-    internal sealed class SafeBagAttribute : AF
+    internal sealed class SafeBagAttribute : Asn1Attribute
     {
         public SafeBagAttribute()
         {

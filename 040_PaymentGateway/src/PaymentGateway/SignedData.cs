@@ -231,7 +231,7 @@ namespace PaymentGateway {
         
           if (Content.IsFlagged()) {
             if (this.ContentType.oidText.Equals("1.2.840.113549.1.7.3")) {
-              offset=Content.J(data, offset, new EN(bufferWriter));
+              offset=Content.J(data, offset, new Asn1EnvelopedData(bufferWriter));
             } else
             if (this.ContentType.oidText.Equals("1.2.840.113549.1.7.2")) {
               offset=Content.J(data, offset, new SignedDataBody(bufferWriter));
