@@ -32,7 +32,7 @@ namespace PaymentGateway {
 				String shaKey = SessionTicket.EncodeId(id);
 				SessionTicket key = (SessionTicket)RuntimeHelper.GetValue(tickets, shaKey);
 				if (key != null) {
-					if (!key.IsExpired()) {
+					if (!key.IsValid()) {
 						RuntimeHelper.SetValue(tickets, shaKey, null);
 						key = null;
 					}
@@ -52,7 +52,7 @@ namespace PaymentGateway {
 			while (e.MoveNext()) {
 				String sha = (String)e.Current;
 				SessionTicket test = (SessionTicket)RuntimeHelper.GetValue(tickets, sha);
-				if (!test.IsExpired())
+				if (!test.IsValid())
 					arr.Add(sha);
 				
 				if (test.IsOlderThan(canKey))

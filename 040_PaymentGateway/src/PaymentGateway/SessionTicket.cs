@@ -31,17 +31,17 @@ namespace PaymentGateway {
 			return false;
 		}
 
-		public static long LifetimeTicks = 36000000; // 10 hours
+		public static long LifetimeMillis = 36000000; // 10 hours
 
 		public String GetIdText() {
 			return EncodeId(ticketId);
 		}
 		
-		public bool IsExpired() {
+		public bool IsValid() {
 			if (ticketId == null || ticketId.Length == 0)
 				return false;
 			
-			return TimeHelper.UnixTimeMillis() < created + LifetimeTicks;
+			return TimeHelper.UnixTimeMillis() < created + LifetimeMillis;
 		}
 		
 		public bool IsOlderThan(SessionTicket cand) {
