@@ -559,13 +559,13 @@ namespace PaymentGateway {
                 if (x(setting.E()) == 0)
                     throw new CodedException(593, "SagePayRepeat requires a previous TransactionID value to be specified.");
 
-                // Slot 3 is set to "REPEAT" only for this authorize call and is then always set to
+                // Slot 3 is set to "REPEAT" only for this refund call and is then always set to
                 // "REFUND", whatever it held before. A slot 3 value set earlier, such as "RFD"
                 // from BarclayPartialRefund, is not restored.
                 Delayed.h(3, "REPEAT");
 
                 try {
-                    SubmitAuthorize(setting.E(), Q());
+                    SubmitRefund(setting.E(), Q());
                 } finally {
                     Delayed.h(3, "REFUND");
                 }
@@ -613,7 +613,7 @@ namespace PaymentGateway {
         /// Selects operation 1 through tV and sends a request. The returned value is always 0; a
         /// failure surfaces only as an exception from RunTransaction.
         /// </summary>
-        public int ReinitializeState() {
+        public int SubmitAuthOnly() {
             int result = 0;
 
             tV(1);

@@ -8,24 +8,24 @@ namespace PaymentGateway {
 
   internal partial class CreditCardGateway : GatewayFieldConfigurator {
     /// <summary>
-    /// Transaction type codes used here: 0 sale, 2 credit, 3 authorize, 4 capture, 5 post-auth, 6
-    /// force, 7 void.
+    /// Transaction type codes used here: 0 sale, 1 auth only, 2 capture, 3 refund, 4 credit, 5 void,
+    /// 6 force, 7 AVS only.
     /// </summary>
-    public int SubmitVoid() {
+    public int SubmitAvsOnly() {
       int ret = 0;
       tV(7);
       RunTransaction();
       return ret;
     }
-    public int SubmitCredit(string cardNumber, string cVVCode) {
+    public int SubmitPriorAuthCapture(string transactionId, string amount) {
       int ret = 0;
       tV(2);
-      l(cardNumber);
-      SetCurrencyCode(cVVCode);
+      l(transactionId);
+      SetCurrencyCode(amount);
       RunTransaction();
       return ret;
     }
-    public int SubmitCapture2() {
+    public int SubmitCredit() {
       int ret = 0;
       tV(4);
       RunTransaction();
@@ -40,11 +40,11 @@ namespace PaymentGateway {
       RunTransaction();
       return ret;
     }
-    public int SubmitAuthorize(string cardNumber, string cVVCode) {
+    public int SubmitRefund(string transactionId, string amount) {
       int ret = 0;
       tV(3);
-      l(cardNumber);
-      SetCurrencyCode(cVVCode);
+      l(transactionId);
+      SetCurrencyCode(amount);
       RunTransaction();
       return ret;
     }
@@ -54,10 +54,10 @@ namespace PaymentGateway {
       RunTransaction();
       return ret;
     }
-    public int SubmitPostAuth(string transactionID) {
+    public int SubmitVoid(string transactionId) {
       int ret = 0;
       tV(5);
-      l(transactionID);
+      l(transactionId);
       RunTransaction();
       return ret;
     }

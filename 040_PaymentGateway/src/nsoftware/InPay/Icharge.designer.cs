@@ -617,7 +617,7 @@ namespace nsoftware.InPay {
         rtk_pass = true;
       }
       try {
-        obj.ReinitializeState();
+        obj.SubmitAuthOnly();
       }
       catch (PaymentGateway.CodedException e) {
         throw new InPayIchargeException(e);
@@ -633,7 +633,7 @@ namespace nsoftware.InPay {
         rtk_pass = true;
       }
       try {
-        obj.SubmitVoid();
+        obj.SubmitAvsOnly();
       }
       catch (PaymentGateway.CodedException e) {
         throw new InPayIchargeException(e);
@@ -651,7 +651,7 @@ namespace nsoftware.InPay {
         rtk_pass = true;
       }
       try {
-        obj.SubmitCredit(transactionId, captureAmount);
+        obj.SubmitPriorAuthCapture(transactionId, captureAmount);
       }
       catch (PaymentGateway.CodedException e) {
         throw new InPayIchargeException(e);
@@ -688,7 +688,7 @@ namespace nsoftware.InPay {
         rtk_pass = true;
       }
       try {
-        obj.SubmitCapture2();
+        obj.SubmitCredit();
       }
       catch (PaymentGateway.CodedException e) {
         throw new InPayIchargeException(e);
@@ -756,7 +756,7 @@ namespace nsoftware.InPay {
         rtk_pass = true;
       }
       try {
-        obj.SubmitAuthorize(transactionId, refundAmount);
+        obj.SubmitRefund(transactionId, refundAmount);
       }
       catch (PaymentGateway.CodedException e) {
         throw new InPayIchargeException(e);
@@ -821,7 +821,7 @@ namespace nsoftware.InPay {
         rtk_pass = true;
       }
       try {
-        obj.SubmitPostAuth(transactionId);
+        obj.SubmitVoid(transactionId);
       }
       catch (PaymentGateway.CodedException e) {
         throw new InPayIchargeException(e);

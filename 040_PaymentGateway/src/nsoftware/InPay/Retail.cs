@@ -1020,7 +1020,7 @@ namespace nsoftware.InPay {
                 LicenseHelper.O(25, typeof(Retail), rtk);
                 rtk_pass = true;
             }
-                try {  obj.ReinitializeState(); }
+                try {  obj.SubmitAuthOnly(); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -1033,7 +1033,7 @@ namespace nsoftware.InPay {
                 LicenseHelper.O(25, typeof(Retail), rtk);
                 rtk_pass = true;
             }
-                try {  obj.SubmitVoid(); }
+                try {  obj.SubmitAvsOnly(); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -1046,7 +1046,7 @@ namespace nsoftware.InPay {
                 LicenseHelper.O(25, typeof(Retail), rtk);
                 rtk_pass = true;
             }
-                try {  obj.SubmitCredit(transactionId, captureAmount); }
+                try {  obj.SubmitPriorAuthCapture(transactionId, captureAmount); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -1077,7 +1077,7 @@ namespace nsoftware.InPay {
                 LicenseHelper.O(25, typeof(Retail), rtk);
                 rtk_pass = true;
             }
-                try {  obj.SubmitCapture2(); }
+                try {  obj.SubmitCredit(); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -1129,7 +1129,7 @@ namespace nsoftware.InPay {
                 LicenseHelper.O(25, typeof(Retail), rtk);
                 rtk_pass = true;
             }
-                try {  obj.SubmitAuthorize(transactionId, refundAmount); }
+                try {  obj.SubmitRefund(transactionId, refundAmount); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -1168,7 +1168,7 @@ namespace nsoftware.InPay {
                 LicenseHelper.O(25, typeof(Retail), rtk);
                 rtk_pass = true;
             }
-                try {  obj.SubmitPostAuth(transactionId); }
+                try {  obj.SubmitVoid(transactionId); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
