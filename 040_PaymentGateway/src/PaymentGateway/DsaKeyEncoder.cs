@@ -69,12 +69,12 @@ namespace PaymentGateway {
       private INodeSet parameters = null;
 
       /// <summary>
-      /// Prime is stored as the encoded key value, and the other three spec values become the
-      /// parameter set A, B, C.
+      /// The public value is stored as the encoded key value, and prime, subprime and generator
+      /// become the parameter set A, B, C.
       /// </summary>
       internal DsaPublicKeyEncoding(DsaPublicKeySpec spec) {
-        publicValue = spec.Prime();
-        parameters = new DsaKeyEncoder.DsaParameters(spec.SubPrime(), spec.Generator(), spec.PublicValue());
+        publicValue = spec.PublicValue();
+        parameters = new DsaKeyEncoder.DsaParameters(spec.Prime(), spec.SubPrime(), spec.Generator());
       }
 
       public global::Asn1Integer PublicValue() {
@@ -137,12 +137,12 @@ namespace PaymentGateway {
       private INodeSet parameters = null;
 
       /// <summary>
-      /// The value mapping matches the public encoding: prime is the key value, and the other three
-      /// spec values become the parameters.
+      /// The value mapping matches the public encoding: the private value is the key value, and
+      /// prime, subprime and generator become the parameters.
       /// </summary>
       internal DsaPrivateKeyEncoding(DsaPrivateKeySpec spec): base() {
-        privateValue = spec.Prime();
-        parameters = new DsaKeyEncoder.DsaParameters(spec.SubPrime(), spec.Generator(), spec.PrivateValue());
+        privateValue = spec.PrivateValue();
+        parameters = new DsaKeyEncoder.DsaParameters(spec.Prime(), spec.SubPrime(), spec.Generator());
       }
 
       public global::Asn1Integer PrivateValue() {

@@ -1,18 +1,22 @@
 namespace PaymentGateway {
   /// <summary>
-  /// Holds the DSA prime, subprime, generator and private value as passed, in constructor order.
+  /// Holds the DSA private value, prime, subprime and generator as passed, in constructor order.
   /// </summary>
   internal sealed class DsaPrivateKeySpec : DsaKeySpec {
+    private global::Asn1Integer privateValue = null;
     private global::Asn1Integer prime = null;
     private global::Asn1Integer subPrime = null;
     private global::Asn1Integer generator = null;
-    private global::Asn1Integer privateValue = null;
 
-    public DsaPrivateKeySpec(global::Asn1Integer prime, global::Asn1Integer subPrime, global::Asn1Integer generator, global::Asn1Integer privateValue) {
+    public DsaPrivateKeySpec(global::Asn1Integer privateValue, global::Asn1Integer prime, global::Asn1Integer subPrime, global::Asn1Integer generator) {
+      this.privateValue = privateValue;
       this.prime = prime;
       this.subPrime = subPrime;
       this.generator = generator;
-      this.privateValue = privateValue;
+    }
+
+    public global::Asn1Integer PrivateValue() {
+      return privateValue;
     }
 
     public global::Asn1Integer Prime() {
@@ -25,10 +29,6 @@ namespace PaymentGateway {
 
     public global::Asn1Integer Generator() {
       return generator;
-    }
-
-    public global::Asn1Integer PrivateValue() {
-      return privateValue;
     }
   }
 }

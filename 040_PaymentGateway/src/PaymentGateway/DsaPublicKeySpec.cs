@@ -1,18 +1,22 @@
 namespace PaymentGateway {
   /// <summary>
-  /// Holds the DSA prime, subprime, generator and public value as passed, in constructor order.
+  /// Holds the DSA public value, prime, subprime and generator as passed, in constructor order.
   /// </summary>
   internal sealed class DsaPublicKeySpec : DsaKeySpec {
+    private global::Asn1Integer publicValue = null;
     private global::Asn1Integer prime = null;
     private global::Asn1Integer subPrime = null;
     private global::Asn1Integer generator = null;
-    private global::Asn1Integer publicValue = null;
 
-    public DsaPublicKeySpec(global::Asn1Integer prime, global::Asn1Integer subPrime, global::Asn1Integer generator, global::Asn1Integer publicValue) {
+    public DsaPublicKeySpec(global::Asn1Integer publicValue, global::Asn1Integer prime, global::Asn1Integer subPrime, global::Asn1Integer generator) {
+      this.publicValue = publicValue;
       this.prime = prime;
       this.subPrime = subPrime;
       this.generator = generator;
-      this.publicValue = publicValue;
+    }
+
+    public global::Asn1Integer PublicValue() {
+      return publicValue;
     }
 
     public global::Asn1Integer Prime() {
@@ -25,10 +29,6 @@ namespace PaymentGateway {
 
     public global::Asn1Integer Generator() {
       return generator;
-    }
-
-    public global::Asn1Integer PublicValue() {
-      return publicValue;
     }
   }
 }
