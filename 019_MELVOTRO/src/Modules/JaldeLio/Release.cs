@@ -498,10 +498,10 @@ namespace MELVOTRO.Modules.JaldeLio {
 		{
 			try
 			{
-				string baseFull = System.IO.Path.GetFullPath(basePath).TrimEnd('\\', '/') + @"\";
+				string baseFull = System.IO.Path.GetFullPath(basePath).TrimEnd('\\', '/') + System.IO.Path.DirectorySeparatorChar;
 				string full = System.IO.Path.GetFullPath(path);
 				return full.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
-					|| (full.TrimEnd('\\', '/') + @"\").Equals(baseFull, StringComparison.OrdinalIgnoreCase);
+					|| (full.TrimEnd('\\', '/') + System.IO.Path.DirectorySeparatorChar).Equals(baseFull, StringComparison.OrdinalIgnoreCase);
 			}
 			catch (Exception)
 			{
