@@ -88,9 +88,10 @@ namespace WJAPI.API
 
             try
             {
-                if (request.QueryString.HasKeys())
+                if (request.QueryString.HasKeys() && (request.QueryString["teamKey"] != null || request.QueryString["email"] != null
+                    || request.QueryString["userKey"] != null || request.QueryString["userId"] != null))
                 {
-                    // With any query string present, the default projection is the wider field
+                    // With a lookup key present, the default projection is the wider field
                     // set. Only a non-empty teamKey narrows it back to TeamKey and UserID, and
                     // email, userKey and userId lookups keep the wide set.
                     myFields = new string[] { "TeamKey", "TeamName", "UserName", "Active", "Email" };
