@@ -258,8 +258,7 @@ Partial Public Class DAL
         If mbTransactionStarted Then
             moTransaction.Rollback()
             mbTransactionStarted = False
-            ' As with commit, the connection is left open here.
-            mbAutoCloseConnection = False
+            mbAutoCloseConnection = True
             FinishCommand()
         End If
 
@@ -270,9 +269,7 @@ Partial Public Class DAL
         If mbTransactionStarted Then
             moTransaction.Commit()
             mbTransactionStarted = False
-            ' Auto-close stays off, so the FinishCommand below leaves the connection open. Set
-            ' AutoCloseConnection to True to close it.
-            mbAutoCloseConnection = False
+            mbAutoCloseConnection = True
             FinishCommand()
         End If
 
