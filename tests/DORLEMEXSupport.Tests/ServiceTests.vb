@@ -74,7 +74,7 @@ Public Class ServiceTests
         Dim sLog As String = Path.Combine(dir, "MonitorMessages.txt")
         Try
             For i As Integer = 1 To 300
-                If File.Exists(sLog) Then Exit For
+                If ReadLog(sLog).Contains("Service Config File Loaded") Then Exit For
                 Thread.Sleep(100)
             Next
             Assert.Contains("Service Config File Loaded", ReadLog(sLog))
