@@ -96,9 +96,7 @@ namespace WJAPI.API
         }
 
         /// <summary>
-        /// With paymentMethodKey present this returns that one record; with no query string at all
-        /// it returns the full list. A query string without paymentMethodKey leaves the table
-        /// empty, so an empty paymentMethod array is returned.
+        /// With paymentMethodKey present this returns that one record; without it, the full list.
         /// </summary>
         public override void getHandler()
         {

@@ -81,9 +81,8 @@ namespace WJAPI.API
 
             try
             {
-                // With no query parameters at all the full list is returned; with parameters but
-                // no standardTextKey, pData stays an empty table.
-                if (request.QueryString.HasKeys())
+                // Without standardTextKey the full list is returned.
+                if (request.QueryString.HasKeys() && request.QueryString["standardTextKey"] != null)
                 {
                     // return a text
                     if (request.QueryString["standardTextKey"] != null)

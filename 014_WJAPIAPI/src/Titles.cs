@@ -105,7 +105,7 @@ namespace WJAPI.API
                 }
                 else
                 {
-                    // No query string at all lists every title for the company.
+                    // Without titleKey every title of the company is listed.
                     rom.clearParams();
                     rom.addParam("CompanyKey", companyKey);
                     ASObject res = title.loadTitles(rom);
