@@ -10,24 +10,17 @@ namespace PaymentGateway
 		public  System.Object Clone()
 		{
 			OrderContext copy = (OrderContext) MemberwiseClone();
-			copy.currency = CopyBuffer(currency);
-			copy.language = CopyBuffer(language);
-			copy.locale = CopyBuffer(this.locale);
-			copy.region = CopyBuffer(region);
-			copy.host = CopyBuffer(this.host);
-			copy.path = CopyBuffer(path);
-			copy.token = CopyBuffer(token);
-			copy.session = CopyBuffer(session);
-			copy.Header = CopyBuffer(Header);
-			copy.Footer = CopyBuffer(Footer);
-			copy.Body = CopyBuffer(Body);
-			return copy;
-		}
-		
-		private static TextBuffer CopyBuffer(TextBuffer source)
-		{
-			TextBuffer copy = new TextBuffer();
-			copy.w(source.N());
+			copy.currency = new TextBuffer(currency.N());
+			copy.language = new TextBuffer(language.N());
+			copy.locale = new TextBuffer(this.locale.N());
+			copy.region = new TextBuffer(region.N());
+			copy.host = new TextBuffer(this.host.N());
+			copy.path = new TextBuffer(path.N());
+			copy.token = new TextBuffer(token.N());
+			copy.session = new TextBuffer(session.N());
+			copy.Header = new TextBuffer(Header.N());
+			copy.Footer = new TextBuffer(Footer.N());
+			copy.Body = new TextBuffer(Body.N());
 			return copy;
 		}
 		private int mode;
