@@ -261,14 +261,12 @@ namespace WJAPI.API
                 {
                     DateTime eventStart = (DateTime)events.Rows[i]["EventStart"];
                     ts = u.getTimeZoneOffset(eventStart, timeZone);
-                    offSet = ts.Hours;
                     // The stored value is overwritten in place, so the rows serialised below
                     // already carry the adjusted times.
                     events.Rows[i]["EventStart"] = ((DateTime)events.Rows[i]["EventStart"]).Add(ts);
 
                     DateTime eventEnd = (DateTime)events.Rows[i]["EventEnd"];
                     ts = u.getTimeZoneOffset(eventEnd, timeZone);
-                    offSet = ts.Hours;
                     events.Rows[i]["EventEnd"] = ((DateTime)events.Rows[i]["EventEnd"]).Add(ts);
                 }
 
