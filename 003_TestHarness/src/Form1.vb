@@ -1,5 +1,7 @@
 Public Class Form1
 
+    Private m_sUsageOnlyCaption As String
+
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The combo is filled with the enum names so btnRun can turn the selected text back into
         ' the value with Enum.Parse.
@@ -7,6 +9,7 @@ Public Class Form1
         For i As Integer = 0 To al.Length - 1
             Me.cboService.Items.Add(al(i))
         Next
+        m_sUsageOnlyCaption = chkUsageOnly.Text
 
     End Sub
 
@@ -41,8 +44,11 @@ Public Class Form1
         ' hidden and unchecked, so a leftover tick is never passed to JobInit.
         If cboService.Text = "ScheduleUpdate" Then
             chkUsageOnly.Visible = True
+            chkUsageOnly.Text = m_sUsageOnlyCaption
+            chkUsageOnly.Checked = False
         ElseIf cboService.Text = "DailyTasks" Then
             chkUsageOnly.Visible = True
+            chkUsageOnly.Checked = False
             chkUsageOnly.Text = "Run Dot Net Framework Version Only"
         Else
             chkUsageOnly.Visible = False
@@ -217,6 +223,7 @@ Public Class Form1
         ' The button stays disabled while DoEvents pumps messages, so a second click cannot start
         ' an overlapping run.
         Me.btnRemoveFiles.Enabled = False
+        Try
 
         Dim dal As New DORLEMEXSupport.Support.DAL(Me.txtConnection.Text)
         Dim dt As DataTable = dal.ExecuteDataTable(CommandType.Text, "Select CompanyKey from tCompany Where OwnerCompanyKey is null and Locked = 1")
@@ -285,7 +292,11 @@ Public Class Form1
         Else
             Me.lblStatus.Text = "Folders Not found"
         End If
-        Me.btnRemoveFiles.Enabled = True
+        Catch ex As Exception
+            Me.lblStatus.Text = ex.Message
+        Finally
+            Me.btnRemoveFiles.Enabled = True
+        End Try
     End Sub
 
     Private Sub Button3_Click(sender As System.Object, e As System.EventArgs) Handles Button3.Click
