@@ -346,7 +346,7 @@ Public MustInherit Class DesignerReportBase
                         '
                         '   If the datafield matches replace the prefix with the specified value
                         '
-                        If datafield.Substring(0, prefix.Length) = prefix Then field.DataField = datafield.Replace(prefix, newPrefix)
+                        If datafield.Substring(0, prefix.Length) = prefix Then field.DataField = newPrefix & datafield.Substring(prefix.Length)
                     End If
                 End If
             Next
@@ -495,6 +495,7 @@ Public MustInherit Class DesignerReportBase
                 Next
 
             Catch
+                appendError("Error populating temp tables for custom fields", "row", "", "")
             End Try
 
         End If
@@ -682,6 +683,7 @@ Public MustInherit Class DesignerReportBase
                     .Padding = ctl.Padding
                     .Tag = "subtotal"
                     If ctl.Top + ctl.Height > maxTextboxHeight Then maxTextboxHeight = ctl.Top + ctl.Height
+                    If .Left < minRightBound Then minRightBound = .Left
 
                 End With
 
@@ -732,6 +734,7 @@ Public MustInherit Class DesignerReportBase
                     .Padding = ctl.Padding
                     .Tag = "subtotal"
                     If ctl.Top + ctl.Height > maxTextboxHeight Then maxTextboxHeight = ctl.Top + ctl.Height
+                    If .Left < minRightBound Then minRightBound = .Left
 
                 End With
 
@@ -925,7 +928,7 @@ Public MustInherit Class DesignerReportBase
         Dim C2Bottom As Single = Control2.Top + Control2.Height
 
         If (Control1.Top >= Control2.Top And Control1.Top <= C2Bottom) Or _
-           (C1Bottom <= C2Bottom And C1Bottom >= Control2.Top) Then Return True Else Return False
+           (Control1.Top <= Control2.Top And C1Bottom >= Control2.Top) Then Return True Else Return False
 
     End Function
 
