@@ -1131,7 +1131,7 @@ Namespace Modules.Reports.SourceFiles
 				oReport.MTDActualSales = u.TotalField("AccountType = 40", rptView, "MonthAmount")
 				oReport.YTDActualSales = u.TotalField("AccountType = 40", rptView, "YearAmount")
 
-				oReport.MTDBudgetSales = u.TotalField("AccountType = 40", rptView, "Month" & iCurrentMonth)
+				oReport.MTDBudgetSales = u.TotalField("AccountType = 40", rptView, "Month" & moParams.Item("BudgetMonth"))
 				' Month0 is the column fed to the year-to-date budget sales total.
 				oReport.YTDBudgetSales = u.TotalField("AccountType = 40", rptView, "Month0")
 
