@@ -575,9 +575,9 @@ Namespace Reports.StandardReports
                 Field6.Top = lTop2 'Field6
                 Label7.Top = lTop2 'Label7 
                 txtPriority.Top = lTop2 'txtPriority
-                ' The custom fields start 0.1375 below the date row, for example 1.2525 + 0.1375 =
-                ' 1.39.
-                CFSubReport.Top = lTop2 + 0.1375
+                ' The custom fields start just below the 0.1875-high date row, for example 1.2525 +
+                ' 0.1875 = 1.44.
+                CFSubReport.Top = lTop2 + 0.1875
             End If
 
             ' A null key becomes 0, which hides the custom field sub-report.

@@ -13,6 +13,7 @@ Public Class rptFormDetail
 #Region " Windows Form Designer generated code "
 
 	Private u As New Utilities
+	Private mDesignTops As New Dictionary(Of String, Single)
 	Private WithEvents PageHeader As GrapeCity.ActiveReports.SectionReportModel.PageHeader = Nothing
 	Private WithEvents Detail As GrapeCity.ActiveReports.SectionReportModel.Detail = Nothing
 	Private WithEvents PageFooter As GrapeCity.ActiveReports.SectionReportModel.PageFooter = Nothing
@@ -518,9 +519,10 @@ Public Class rptFormDetail
 #End Region
 
 
-	Private Sub rptFormDetail_ReportStart(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ReportStart
+	Private Sub rptFormDetail_ReportStart(ByVal sender As Object, ByVal e As System.EventArgs) Handles Detail.Format
 
-		' ReportStart runs once, so the rows are set from these values for every page.
+		' Runs for each record, so the rows are set from that record's values.
+		ResetDetailLayout()
 		Dim lWorkingLevel As Integer = CInt(Me.Fields("WorkingLevel").Value)
 		Dim lFormType As Integer = CInt(Me.Fields("FormType").Value)
 
@@ -532,6 +534,8 @@ Public Class rptFormDetail
 				txtPriority.Text = "Medium"
 			Case 3
 				txtPriority.Text = "Low"
+			Case Else
+				txtPriority.Text = Nothing
 		End Select
 
 		If lWorkingLevel = 2 Then	'* PROJECT-LEVEL FORM
@@ -591,13 +595,24 @@ Public Class rptFormDetail
 			Label7.Top = lRow4Top
 			txtPriority.Top = lRow4Top
 
-			' The subreport sits just below the moved date row, e.g. 1.2525 + 0.1375 = 1.39.
-			CFSubReport.Top = lRow4Top + 0.1375
+			' The subreport sits just below the moved date row, e.g. 1.2525 + 0.1875 = 1.44.
+			CFSubReport.Top = lRow4Top + 0.1875
 		End If
 
 		'*** EXECUTE CUSTOM FIELDS SUBREPORT TO SET SUBREPORT
 		GetCF(u.OverrideNull(Me.Fields("CustomFieldKey").Value, 0L))
 
+	End Sub
+
+	Private Sub ResetDetailLayout()
+		For Each c As GrapeCity.ActiveReports.SectionReportModel.ARControl In Me.Detail.Controls
+			If mDesignTops.ContainsKey(c.Name) Then
+				c.Top = mDesignTops(c.Name)
+			Else
+				mDesignTops(c.Name) = c.Top
+			End If
+			c.Visible = True
+		Next
 	End Sub
 
 	Private Sub GetCF(ByVal lCustomFieldKey As Long)
