@@ -294,7 +294,7 @@ Public Class rptMiscExpenseDetail
         Me.Field6.OutputFormat = resources.GetString("Field6.OutputFormat")
         Me.Field6.Style = "text-align: right; font-size: 8pt; "
         Me.Field6.SummaryGroup = "GroupHeader1"
-        Me.Field6.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.All
+        Me.Field6.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.None
         Me.Field6.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.Field6.Text = Nothing
         Me.Field6.Top = 0.0625!
