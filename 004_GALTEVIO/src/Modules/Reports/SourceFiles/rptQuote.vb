@@ -59,6 +59,8 @@ Namespace Modules.Reports.SourceFiles
                    Me.Fields("vState").Value, Me.Fields("vPostalCode").Value, "")
 
             Catch
+                Me.txtAddress.Text = ""
+                Me.txtPOAddress.Text = ""
             End Try
 
         End Sub
@@ -142,6 +144,7 @@ Namespace Modules.Reports.SourceFiles
                 End If
 
             Catch ex As Exception
+                Me.srSpec.Visible = False
             End Try
 
         End Sub
