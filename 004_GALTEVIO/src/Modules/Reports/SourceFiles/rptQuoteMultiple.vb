@@ -1354,8 +1354,8 @@ Public Class rptQuoteMultiple
 #End Region
 
   ''' <summary>
-  ''' The quote columns are read and laid out once per run. The same labels and positions apply to
-  ''' every request in the report.
+  ''' The quote columns are read and laid out here, and again in POHeader_Format for each request,
+  ''' since each request may have its own labels.
   ''' </summary>
   Private Sub rptQuoteMultiple_ReportStart(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.ReportStart
     GetQuoteOptions()
@@ -1672,6 +1672,9 @@ Public Class rptQuoteMultiple
     Dim rsCF As DataView
 
     oCF = New rptDetailCF
+    GetQuoteOptions()
+    SetVisibility()
+    CalcWidths()
     Try
       ' Header custom fields follow the same rule: a null or non-positive CustomFieldKey hides the
       ' subreport.
