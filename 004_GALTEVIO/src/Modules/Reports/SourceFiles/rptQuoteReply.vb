@@ -44,8 +44,8 @@ Public Class rptQuoteReply
             'do nothing
         End Try
 
-        If Fields("CustomFieldKey").Value > 0 Then
-            dv = GetCF(Fields("CustomFieldKey").Value)
+        If u.OverrideNull(Fields("CustomFieldKey").Value, 0L) > 0 Then
+            dv = GetCF(u.OverrideNull(Fields("CustomFieldKey").Value, 0L))
             rpt.DataSource = dv
             CFHeaderReport.Report = rpt
             CFHeaderReport.Visible = True
