@@ -311,12 +311,13 @@ Namespace Modules.Reports.SourceFiles
             Me.Comments1.Border.TopStyle = GrapeCity.ActiveReports.BorderLineStyle.None
             Me.Comments1.DataField = "Comments"
             Me.Comments1.Height = 0.15625!
-            Me.Comments1.Left = 10.5625!
+            Me.Comments1.Left = 0.0625!
             Me.Comments1.Name = "Comments1"
             Me.Comments1.OutputFormat = resources.GetString("Comments1.OutputFormat")
             Me.Comments1.Style = "ddo-char-set: 1; text-align: left; font-size: 7pt; "
             Me.Comments1.Text = Nothing
-            Me.Comments1.Top = 3.25!
+            Me.Comments1.Top = 0.1875!
+            Me.Comments1.Visible = False
             Me.Comments1.Width = 2.5625!
             '
             'Comments2
