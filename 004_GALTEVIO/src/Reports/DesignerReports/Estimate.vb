@@ -33,6 +33,11 @@ Public Class Estimate
   ''' </summary>
   Private maxLineLevel As Integer = 0
 
+  ''' <summary>
+  ''' Left and Width of each subtotal subject box as first laid out, by control name.
+  ''' </summary>
+  Private subtotalSubjectBounds As New Hashtable
+
 #Region "Enums"
   ''' <summary>
   ''' Values of taskDetailOption.
@@ -745,6 +750,17 @@ Public Class Estimate
       If showZeroRows = True Then Exit For
     Next
 
+    Dim subtotalIndentWidth As Single = 0
+    For Each ctl As GrapeCity.ActiveReports.SectionReportModel.ARControl In getFieldsByDataField("Subject")
+      lc = getControlLayoutProperties(ctl.Name)
+      If InStr(0.25, ",") > 0 Then
+        subtotalIndentWidth = OverrideBlank(lc.configData("IndentWidth"), 0.0#, "", 2).ToString.Replace(".", ",")
+      Else
+        subtotalIndentWidth = OverrideBlank(lc.configData("IndentWidth"), 0.0#, "", 2)
+      End If
+      Exit For
+    Next
+
     Dim totalDetailsRemoved As New Hashtable
 
     estimateData.Columns.Add("EstDetailKeyArray", Type.GetType("System.String"))
@@ -754,6 +770,7 @@ Public Class Estimate
 
     For k As Long = 0 To estimateData.Rows.Count - 1
       Dim er As DataRow = estimateData.Rows(CInt(k))
+      er("SubtotalIndentWidth") = subtotalIndentWidth
 
       ' When an expense breakout subreport exists, expense lines are printed there rather than as
       ' estimate rows. In the report footer, every expense row except work-type headings is
@@ -1173,8 +1190,10 @@ Public Class Estimate
 
             ' The label moves right by the indent and narrows by the same amount, so its right
             ' edge stays put.
-            textBoxCtl.Left += indentLevel * indentSize
-            textBoxCtl.Width -= indentLevel * indentSize
+            If Not subtotalSubjectBounds.ContainsKey(textBoxCtl.Name) Then subtotalSubjectBounds(textBoxCtl.Name) = New Single() {textBoxCtl.Left, textBoxCtl.Width}
+            Dim baseBounds As Single() = subtotalSubjectBounds(textBoxCtl.Name)
+            textBoxCtl.Left = baseBounds(0) + indentLevel * indentSize
+            textBoxCtl.Width = baseBounds(1) - indentLevel * indentSize
 
         End Select
       End If
@@ -1210,7 +1229,7 @@ Public Class Estimate
 
 
       ' When stored tax data exists, it is reused instead of calling the tax service again.
-      If avaTaxData Is Nothing Or avaTaxData.Count = 0 Then
+      If avaTaxData Is Nothing OrElse avaTaxData.Count = 0 Then
 
         'Getting sales tax information from Avalara
         d.RemoveParameters()
@@ -1229,19 +1248,21 @@ Public Class Estimate
 
         Dim changedAddresses As ASObject = getAvalaraAddresses(OverrideBlank(updateData("CampaignKey"), 0L, ""), OverrideBlank(updateData("ProjectKey"), 0L, ""), OverrideBlank(updateData("AddressKey"), 0L, ""))
 
-        fromAddress = changedAddresses("FromAddress")
-        toAddress = changedAddresses("ToAddress")
+        If changedAddresses IsNot Nothing Then
+          fromAddress = changedAddresses("FromAddress")
+          toAddress = changedAddresses("ToAddress")
+        End If
 
         HasWarning = False
         ' A missing origin or destination address records warning -703 and skips the service call.
         ' The report then prints without service taxes.
-        If fromAddress Is Nothing Or fromAddress.Count = 0 Then
+        If fromAddress Is Nothing OrElse fromAddress.Count = 0 Then
           appendWarning("-703")
           HasWarning = True
         End If
 
 
-        If toAddress Is Nothing Or toAddress.Count = 0 Then
+        If toAddress Is Nothing OrElse toAddress.Count = 0 Then
           appendWarning("-703")
           HasWarning = True
         End If
@@ -1269,9 +1290,9 @@ Public Class Estimate
                     rw("Taxable2") = ""
                     rw("BillableCostWithTax") = rw("BillableCost") + OverrideBlank(item("tax"), 0.0, "", 2)
                     If OverrideBlank(item("isItemTaxable"), False, "") Then
-                      rw("Taxable") = ""
-                    Else
                       rw("Taxable") = "*"
+                    Else
+                      rw("Taxable") = ""
                     End If
                   End If
                 Else
@@ -1280,9 +1301,9 @@ Public Class Estimate
                   If TK.ToString = rw("ServiceKey").ToString And OverrideBlank(item("lineAmount"), 0.0, "", 2) = OverrideBlank(rw("Gross"), 0.0, "", 2) And OverrideBlank(item("quantity"), 0.0, "", 2) = OverrideBlank(rw("Hours"), 0.0, "", 2) Then
                     rw("Taxable2") = ""
                     If OverrideBlank(item("isItemTaxable"), False, "") Then
-                      rw("Taxable1") = ""
-                    Else
                       rw("Taxable1") = "*"
+                    Else
+                      rw("Taxable1") = ""
                     End If
 
                   End If
