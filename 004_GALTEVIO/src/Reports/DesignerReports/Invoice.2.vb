@@ -35,9 +35,9 @@ Partial Public Class Invoice
 		perfLog("Invoice GET INVOICE COMPLETE", invoiceKey, "run", 1, 2, 0L, 0L)
 
 		' A layoutKey in the request overrides the invoice's own layout. Both blank gives 0.
-		layoutKey = u.OverrideBlank(CType(parms, Hashtable)("layoutKey"), u.OverrideBlank(invoiceRow("LayoutKey"), 0L, ""), "")
+		layoutKey = u.OverrideBlank(CType(parms, Hashtable)("layoutKey"), If(invoiceRow Is Nothing, 0L, u.OverrideBlank(invoiceRow("LayoutKey"), 0L, "")), "")
 		' A blank split counts as 100 percent.
-		percentageSplit = u.OverrideBlank(invoiceRow("PercentageSplit"), 100.0, "", 2)
+		percentageSplit = If(invoiceRow Is Nothing, 100.0, u.OverrideBlank(invoiceRow("PercentageSplit"), 100.0, "", 2))
 		Dim runReportOnly = u.OverrideBlank(CType(parms, Hashtable)("runReportOnly"), False, "")
 		Dim invoiceNumber As String = ""
 
@@ -188,7 +188,7 @@ Partial Public Class Invoice
 				Dim subtotalFields As Array = getFieldsByConfigData("ShowSubtotal", True, Nothing)
 				Dim config As ReportDesigner.LayoutItem = Nothing
 				Dim level As Integer = 0
-				invoiceNumber = u.OverrideBlank(dt.Rows(0)("InvoiceNumber"))
+				If dt.Rows.Count > 0 Then invoiceNumber = u.OverrideBlank(dt.Rows(0)("InvoiceNumber"))
 
 				perfLog("Invoice SET SUBTOTAL FIELDS START", invoiceKey, "run", 1, 7, 0L, 0L)
 				Dim t As GrapeCity.ActiveReports.SectionReportModel.TextBox
