@@ -114,7 +114,7 @@ Partial Public Class Invoice
 				.Controls.Add(hiddenLabel)
 				hiddenLabel = New GrapeCity.ActiveReports.SectionReportModel.Label
 				With hiddenLabel
-					.DataField = "SubtotalLineType" & LineLevel.ToString
+					.DataField = "SubtotalLineType" & i.ToString
 					.Visible = False
 				End With
 				.Controls.Add(hiddenLabel)
