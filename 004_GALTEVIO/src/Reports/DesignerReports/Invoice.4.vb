@@ -24,6 +24,9 @@ Partial Public Class Invoice
 
   'perf logging
 
+  'design-time position and size of footer controls that are moved while formatting
+  Private originalControlBounds As New Dictionary(Of ARControl, RectangleF)
+
 #End Region
 
 #Region "group footer format handler"
@@ -133,14 +136,14 @@ Partial Public Class Invoice
               suppressLine = True  'un-suppress this group footer
               'Default the positioning to directly above the detail line that preceded it, or be pushed to the left depending on the group level.  
               'If LineType = Estimate, then just leave suppressed.  subtotalLineLevel  is the level that this subtotal should appear under (supports floating).
-              ctrl.Left += addIndent * subtotalAmountIndentWidth
+              ctrl.Left = originalBounds(ctrl).Left + addIndent * subtotalAmountIndentWidth
             End If
           Case "subtotalSubject"
             With subtotalValue
               ' For group 3 with an indent width of 0.25, the subject moves right by 0.5 and
               ' narrows by 0.5, so its right edge stays put.
-              .Left += (subtotalLineGroup - 1) * subtotalSubjectIndentWidth
-              .Width -= (subtotalLineGroup - 1) * subtotalSubjectIndentWidth
+              .Left = originalBounds(subtotalValue).Left + (subtotalLineGroup - 1) * subtotalSubjectIndentWidth
+              .Width = originalBounds(subtotalValue).Width - (subtotalLineGroup - 1) * subtotalSubjectIndentWidth
               Select Case defaultLabel
                 Case "Subject plus ""Subtotal"""
                   .Value &= " Subtotal"
@@ -166,6 +169,13 @@ Partial Public Class Invoice
     If suppressLine Then groupFooter.Visible = True
 
   End Sub
+
+  Private Function originalBounds(ByVal ctrl As ARControl) As RectangleF
+    If Not originalControlBounds.ContainsKey(ctrl) Then
+      originalControlBounds(ctrl) = New RectangleF(ctrl.Left, ctrl.Top, ctrl.Width, ctrl.Height)
+    End If
+    Return originalControlBounds(ctrl)
+  End Function
 
 #End Region
 
@@ -352,7 +362,7 @@ Partial Public Class Invoice
       ' is hidden.
       If CType(otherTaxes, ARControl).Parent.Type = GrapeCity.ActiveReports.Document.Section.SectionType.Detail Then
         ' Only tax rows with Type above 2 are shown here.
-        dvOtherTaxes.RowFilter = "Type > 2 AND InvoiceLineKey IN ('" & invoiceLineKeys & "')"
+        dvOtherTaxes.RowFilter = "Type > 2 AND InvoiceLineKey IN ('" & invoiceLineKeys.Replace(",", "','") & "')"
         If dvOtherTaxes.Count > 0 Then
           CType(otherTaxes, ARControl).Visible = True
           otherTaxes.Report.DataSource = dvOtherTaxes
@@ -368,7 +378,7 @@ Partial Public Class Invoice
   Private Sub allTaxesBreakout_Detail(ByVal lineDisplayOption As DisplayOption, ByVal invoiceLineKeys As String)
     If Not allTaxes Is Nothing Then
       If CType(allTaxes, ARControl).Parent.Type = GrapeCity.ActiveReports.Document.Section.SectionType.Detail Then
-        dvAllTaxes.RowFilter = "InvoiceLineKey IN ('" & invoiceLineKeys & "')"
+        dvAllTaxes.RowFilter = "InvoiceLineKey IN ('" & invoiceLineKeys.Replace(",", "','") & "')"
         If dvAllTaxes.Count > 0 And lineDisplayOption <> DisplayOption.NO_DETAIL Then
           CType(allTaxes, ARControl).Visible = True
           Dim employeeSS As Section = getSection("AllTaxSubDetail")
