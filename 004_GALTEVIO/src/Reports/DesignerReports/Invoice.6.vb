@@ -337,7 +337,7 @@ Namespace Reports.DesignerReports
         boSubtotalFooter4.Format, boSubtotalFooter5.Format
 
             For Each ctrl As ARControl In sender.Controls
-                If ctrl.Name.Substring(0, 14) = "SubtotalLabel_" Then
+                If ctrl.Name.StartsWith("SubtotalLabel_", StringComparison.Ordinal) Then
 
                     ' Every control whose name starts with "SubtotalLabel_" is treated as a Label.
                     ' Any other control type with that prefix fails this conversion.
