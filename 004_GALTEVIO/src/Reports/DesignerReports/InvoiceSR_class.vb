@@ -74,6 +74,8 @@ Partial Public Class Invoice
         Dim taskBudget As Decimal = 0
         Dim taskBudgetTotal As Decimal = 0
         Dim hashCachedProjectTaskBudgetTotals As Collections.Hashtable = Nothing
+        Dim countedTaskKeys As New Collections.Generic.HashSet(Of String)
+        Dim subtotalTaskKeys As New Collections.Generic.HashSet(Of String)
 
 
         perfLog("Invoice DATAROLLUP START", invoiceKey, "rollupData", 2, 0, 0, 0)
@@ -182,8 +184,7 @@ Partial Public Class Invoice
                         taskBudget = u.OverrideNull(dv(0).Item("CurrentTotalBudget"), 0.0#, 2)
 
                         ' Only LineType 2 rows show TaskBudget. taskBudget still feeds this row's
-                        ' percentages, the parent's budget and taskBudgetTotal for any matched
-                        ' row.
+                        ' percentages, the parent's budget and taskBudgetTotal once per task.
                         If taskBudgetFields.Length > 0 And invoiceData.Rows.Item(CInt(i)).Item("LineType") = 2 Then
                             invoiceData.Rows.Item(CInt(i)).Item("TaskBudget") = taskBudget
                         Else
@@ -216,7 +217,9 @@ Partial Public Class Invoice
                 invoiceData.Rows(i)("PreviousBilledPctTotal") = 0.0
                 invoiceData.Rows(i)("TotalBilledPctTotal") = 0.0
 
-                taskBudgetTotal = taskBudgetTotal + taskBudget
+                If taskBudget > CDec(0) AndAlso countedTaskKeys.Add(u.OverrideNull(iRow("TaskKey"), 0).ToString) Then
+                    taskBudgetTotal = taskBudgetTotal + taskBudget
+                End If
 
                 ' calcs for subtotals - Task Budget and percentages.  Others below
 
@@ -308,6 +311,10 @@ Partial Public Class Invoice
                 ' rolled child, e.g. "101,102,103". Only the children go into pInvoiceLineKeys, so
                 ' the subtotal row itself stays visible.
                 If pSubtotalToRow >= 0 Then
+                    If i = pSubtotalToRow Then
+                        subtotalTaskKeys.Clear()
+                        If Not IsDBNull(iRow("TaskBudget")) Then subtotalTaskKeys.Add(u.OverrideNull(iRow("TaskKey"), 0).ToString)
+                    End If
 
                     ' The column starts as DBNull, whose ToString is empty, so the first key gets
                     ' no leading comma.
@@ -388,13 +395,13 @@ Partial Public Class Invoice
                             invoiceData.Rows(pSubtotalToRow)("TotalAmount") +
                             invoiceData.Rows(pSubtotalToRow)("LineSalesTaxAmount")
 
-                        ' Adds the child's budget to the parent's own budget, then recomputes the
+                        ' Adds the child's budget to the parent's own budget once per task, then recomputes the
                         ' parent's percentages from its rolled totals. Children with budgets 6000
                         ' and 4000 under a parent with none give 10000, and a rolled TotalAmount
                         ' of 2500 then gives 25.
                         If taskBudget > CDec(0) Or u.OverrideNull(invoiceData.Rows(CInt(pSubtotalToRow)).Item("TaskBudget"), 0.0#, 2) > 0 Then
 
-                            invoiceData.Rows(pSubtotalToRow)("TaskBudget") = u.OverrideNull(invoiceData.Rows(pSubtotalToRow)("TaskBudget"), 0.0#, 2) + CDbl(taskBudget)
+                            invoiceData.Rows(pSubtotalToRow)("TaskBudget") = u.OverrideNull(invoiceData.Rows(pSubtotalToRow)("TaskBudget"), 0.0#, 2) + If(subtotalTaskKeys.Add(u.OverrideNull(iRow("TaskKey"), 0).ToString), CDbl(taskBudget), 0.0#)
 
                             invoiceData.Rows(pSubtotalToRow)("EstimatePct") = u.OverrideNull(invoiceData.Rows(pSubtotalToRow)("TotalAmount"), 0.0#, 2) / invoiceData.Rows(pSubtotalToRow)("TaskBudget") * 100
                             invoiceData.Rows(pSubtotalToRow)("PreviousBilledPct") = u.OverrideNull(invoiceData.Rows(pSubtotalToRow)("PrevAmountBilled"), 0.0#, 2) / invoiceData.Rows(pSubtotalToRow)("TaskBudget") * 100
