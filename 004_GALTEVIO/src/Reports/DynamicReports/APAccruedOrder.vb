@@ -338,9 +338,9 @@ Public Class APAccruedOrder
                 If StartDate.Length > 0 And EndDate.Length > 0 Then _
                         getDateRangeConditions = "Between " & u.FormatDate(StartDate, Culture, 0) & " and " & u.FormatDate(EndDate, Culture, 0)
                 If StartDate.Length > 0 And EndDate.Length = 0 Then _
-                        getDateRangeConditions = "Before/On " & u.FormatDate(StartDate, Culture, 0)
+                        getDateRangeConditions = "After/On " & u.FormatDate(StartDate, Culture, 0)
                 If StartDate.Length = 0 And EndDate.Length > 0 Then _
-                        getDateRangeConditions = "After/On " & u.FormatDate(EndDate, Culture, 0)
+                        getDateRangeConditions = "Before/On " & u.FormatDate(EndDate, Culture, 0)
             Case DateRangeValues.All
                 getDateRangeConditions = "All"
             Case DateRangeValues.Today
