@@ -181,6 +181,9 @@ Public Class FinancialProfitByClientMulti
                 sqlWhere.Append(" and t.GLCompanyKey is null")
             Case Is > 0
                 sqlWhere.Append(" and isnull(t.GLCompanyKey, 0) = " & val)
+                If restrictGLCompany Then
+                    sqlWhere.Append(" AND ISNULL(t.GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & parentUserKey & ")")
+                End If
 
                 Dim row As DataRow = f.GetGLCompanyRow(GLCompanyKey)
                 selectedGLCompany = u.OverrideNull(row("GLCompanyName"), "")
@@ -353,11 +356,11 @@ Public Class FinancialProfitByClientMulti
                 sql = New System.Text.StringBuilder
                 With sql
                     .Append("DELETE #tRpt")
-                    .Append(" FROM tCompany c (nolock)")
-                    .Append(" WHERE #tRpt.ClientKey = c.CompanyKey")
+                    .Append(" FROM #tRpt")
+                    .Append(" LEFT OUTER JOIN tCompany c (nolock) ON #tRpt.ClientKey = c.CompanyKey")
                     ' Clients whose salesperson differs from the selection are removed. A client
                     ' with no salesperson counts as 0 and is removed too.
-                    .Append(" AND ISNULL(c.SalesPersonKey, 0) <> " & val)
+                    .Append(" WHERE ISNULL(c.SalesPersonKey, 0) <> " & val)
                     d.RemoveParameters(False)
                     d.ExecNonQuery(CommandType.Text, .ToString, True)
                 End With
@@ -385,7 +388,7 @@ Public Class FinancialProfitByClientMulti
 
             ' remove non-selected company types
             val = companyTypeKey
-            If val <> 0 Then
+            If val > -1 Then
                 sql = New System.Text.StringBuilder
                 With sql
                     .Append("DELETE #tRpt")
