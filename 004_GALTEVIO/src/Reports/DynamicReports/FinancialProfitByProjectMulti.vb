@@ -198,6 +198,9 @@ Namespace Reports.DynamicReports
 					sqlWhere.Append(" and t.GLCompanyKey is null")
 				Case Is > 0
 					sqlWhere.Append(" and isnull(t.GLCompanyKey, 0) = " & val)
+					If userIsRestrictedToGLCompany Then
+						sqlWhere.Append(" AND ISNULL(t.GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ")")
+					End If
 					' The name is kept for the conditions text built further down, so this lookup
 					' must stay ahead of it.
 					Dim drGLCompany As DataRow = bizCustomReport.GetGLCompanyRow(GLCompanyKey)
@@ -570,9 +573,9 @@ Namespace Reports.DynamicReports
 			If val > -1 Then
 
 				sql = New StringBuilder("DELETE #tRpt")
-				sql.Append(" FROM tCompany c (nolock)")
-				sql.Append(" WHERE #tRpt.ClientKey = c.CompanyKey")
-				sql.Append(" AND ISNULL(c.SalesPersonKey, 0) <> " & val)
+				sql.Append(" FROM #tRpt")
+				sql.Append(" LEFT OUTER JOIN tCompany c (nolock) ON #tRpt.ClientKey = c.CompanyKey")
+				sql.Append(" WHERE ISNULL(c.SalesPersonKey, 0) <> " & val)
 				d.RemoveParameters(False)
 				d.ExecNonQuery(CommandType.Text, sql.ToString, True)
 
