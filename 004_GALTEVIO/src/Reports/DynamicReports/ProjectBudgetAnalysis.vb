@@ -324,12 +324,15 @@ Namespace Reports.DynamicReports
         ' The company name and logo are looked up only for a real key. For 0, companyName stays
         ' empty and the summary says "Company is blank" instead.
         If val > 0 Then
+          If restrictToGLCompanyVal = True Then
+            sqlWhere.Append(" AND ISNULL(p.GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ")")
+          End If
           Dim dr As DataRow = f.GetGLCompanyRow(GLCompanyKey)
           companyName = u.OverrideNull(dr("GLCompanyName"), "")
           rptSvc.glCompanyLogo = u.OverrideNull(dr("ReportLogo"), "")
         End If
       Else
-        ' Company access is checked only when no company was chosen. Because of isnull, projects
+        ' With no company chosen, company access is checked here. Because of isnull, projects
         ' with no company pass only if the user has an access row for key 0.
         If restrictToGLCompanyVal = True Then
           sqlWhere.Append(" AND ISNULL(p.GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ")")
@@ -367,9 +370,9 @@ Namespace Reports.DynamicReports
       'please note: parent may be done differently elsewhere by using Like '|' + parent + '|%' syntax in a Field.Values statement.
       val = parentClientKey
       If val > -1 Then
-        ' Filtering by parent client adds an inner join, which drops clients with no parent
-        ' company. The client filter still applies on top of it.
-        sqlFrom.Append(" inner join tCompany pc (nolock) on c.ParentCompanyKey = pc.CompanyKey")
+        ' Filtering by parent client adds an outer join, so clients with no parent company match
+        ' the blank filter. The client filter still applies on top of it.
+        sqlFrom.Append(" left outer join tCompany pc (nolock) on c.ParentCompanyKey = pc.CompanyKey")
         sqlWhere.Append(" and isnull(pc.CompanyKey, 0) = " & val)
 
         val = clientKey
@@ -631,16 +634,16 @@ Namespace Reports.DynamicReports
       If rptSvc.dbFields.ContainsValue("LaborGrossAfterWriteOffRemaining") Then laborWriteOff = 1
       If rptSvc.dbFields.ContainsValue("LaborGrossAfterWriteOffRemainingP") Then laborWriteOff = 1
 
-      If rptSvc.dbFields.ContainsValue("TotalCostsNetRemaining") Then totalCostsNet = 1
-      If rptSvc.dbFields.ContainsValue("TotalCostsNetRemainingP") Then totalCostsNet = 1
+      If rptSvc.dbFields.ContainsValue("CostsNetRemaining") Then totalCostsNet = 1
+      If rptSvc.dbFields.ContainsValue("CostsNetRemainingP") Then totalCostsNet = 1
 
-      If rptSvc.dbFields.ContainsValue("TotalCostsGrossRemaining") Then totalCostsGross = 1
-      If rptSvc.dbFields.ContainsValue("TotalCostsGrossRemainingP") Then totalCostsGross = 1
+      If rptSvc.dbFields.ContainsValue("CostsGrossRemaining") Then totalCostsGross = 1
+      If rptSvc.dbFields.ContainsValue("CostsGrossRemainingP") Then totalCostsGross = 1
       If rptSvc.dbFields.ContainsValue("TotalCostsGrossUnbilledRemaining") Then totalCostsGrossUnbilled = 1
       If rptSvc.dbFields.ContainsValue("TotalCostsGrossUnbilledRemainingP") Then totalCostsGrossUnbilled = 1
 
-      If rptSvc.dbFields.ContainsValue("TotalGrossRemaining") Then totalGross = 1
-      If rptSvc.dbFields.ContainsValue("TotalGrossRemainingP") Then totalGross = 1
+      If rptSvc.dbFields.ContainsValue("GrossRemaining") Then totalGross = 1
+      If rptSvc.dbFields.ContainsValue("GrossRemainingP") Then totalGross = 1
 
       If rptSvc.dbFields.ContainsValue("CostsGrossAfterWriteOffRemaining") Then totalCostsGrossAfterWriteOff = 1
       If rptSvc.dbFields.ContainsValue("CostsGrossAfterWriteOffRemainingP") Then totalCostsGrossAfterWriteOff = 1
