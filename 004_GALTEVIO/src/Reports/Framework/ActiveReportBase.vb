@@ -361,7 +361,7 @@ Public Class ActiveReportBase
                     .LeftStyle = BorderLineStyle.None
                     .RightStyle = BorderLineStyle.None
                 End With
-                addControlStyle(ctl, "font-size", topLabelsFontSize)
+                addControlStyle(ctl, "font-size", topLabelsFontSize.ToString + "pt")
             Next
 
             hdrLine = New SectionReportModel.Line
@@ -386,7 +386,7 @@ Public Class ActiveReportBase
                     .LeftStyle = BorderLineStyle.None
                     .RightStyle = BorderLineStyle.None
                 End With
-                addControlStyle(ctl, "font-size", detailFontSize)
+                addControlStyle(ctl, "font-size", detailFontSize.ToString + "pt")
             Next
         End If
 
