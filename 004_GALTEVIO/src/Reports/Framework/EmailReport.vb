@@ -24,6 +24,7 @@ Namespace Reports.Framework
                 Dim save_local As Long = u.OverrideBlank(u.GetAppSetting("SaveReportsLocal"), 0)
                 If save_local = 0 Then
                     SaveReportsLocal = True
+                    CommonFilePath = u.GetAppSetting("CommonFilePath")
                 Else
                     CommonFilePath = u.MapPath("")
                 End If
@@ -60,10 +61,12 @@ Namespace Reports.Framework
 
             If Not SaveReportsLocal Then
                 FileName = u.EndsWith(CommonFilePath, "\") + FileName
-                If Not IsWithinFolder(u.EndsWith(CommonFilePath, "\"), FileName) Then
-                    appendError("Invalid File Name")
-                    Return response
-                End If
+            Else
+                FileName = Path.Combine(CommonFilePath, FileName)
+            End If
+            If Not IsWithinFolder(u.EndsWith(CommonFilePath, "\"), FileName) Then
+                appendError("Invalid File Name")
+                Return response
             End If
             Try
 
