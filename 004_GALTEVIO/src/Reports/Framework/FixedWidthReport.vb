@@ -131,7 +131,7 @@ Namespace Reports.Framework
 
             _reportName = reportName
             ' Same leading-dot rule as FileExtension.
-            If fileExtension.Substring(0, 1) = "." Then fileExtension = fileExtension.Substring(1)
+            If fileExtension.Length > 0 AndAlso fileExtension.Substring(0, 1) = "." Then fileExtension = fileExtension.Substring(1)
             _fileExtension = fileExtension
             Me.response = response
             runMgr = New ReportRunManager
@@ -613,16 +613,16 @@ Namespace Reports.Framework
                         Dim theDate As Date = data, t As String
                         t = theDate.Day.ToString
                         If t.Length < 2 Then
-                            data = "0" & t
+                            data = "0" & t & "/"
                         Else
-                            data = t
+                            data = t & "/"
                         End If
 
                         t = theDate.Month.ToString
                         If t.Length < 2 Then
-                            data &= "0" & t
+                            data &= "0" & t & "/"
                         Else
-                            data &= t
+                            data &= t & "/"
                         End If
 
                         data &= theDate.Year.ToString.Substring(2)
@@ -782,6 +782,7 @@ Namespace Reports.Framework
 
             ' The returned name is relative to reportPath and uses a backslash separator.
             fileName = runMgr.folderName & "\" & fileName
+            If response Is Nothing Then response = New ASObject
             response("fileDownload") = "reports/fileDownload.aspx?ReportFileName=../report_files/" & fileName
 
             Return fileName
@@ -1206,42 +1207,41 @@ Namespace Reports.Framework
             If Not boxTotals.ContainsKey("12") Then boxTotals.Add("12", 0.0)
 
             recordFields.Add(getFieldData(C1, "C"))
-            ' Counts all rows of dv. The company filter applied to dvClone above does not change
-            ' this number.
-            recordFields.Add(getFieldData(C2, dv.Count.ToString, "Number of Payees", "0", False))
+            ' Counts only the rows of dv for this GLCompanyKey, using the filtered dvClone above.
+            recordFields.Add(getFieldData(C2, dvClone.Count.ToString, "Number of Payees", "0", False))
             recordFields.Add(getFieldData(C3))
             Dim t As String
-            t = numbersOnly(boxTotals.Item("01").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("01"), 1033, 2))
             recordFields.Add(getFieldData(C4, t, "Control Total 1", "0", False))
-            t = numbersOnly(boxTotals("02").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals("02"), 1033, 2))
             recordFields.Add(getFieldData(C5, t, "Control Total 2", "0", False))
-            t = numbersOnly(boxTotals.Item("03").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("03"), 1033, 2))
             recordFields.Add(getFieldData(C6, t, "Control Total 3", "0", False))
-            t = numbersOnly(boxTotals.Item("04").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("04"), 1033, 2))
             recordFields.Add(getFieldData(C7, t, "Control Total 4", "0", False))
-            t = numbersOnly(boxTotals.Item("05").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("05"), 1033, 2))
             recordFields.Add(getFieldData(C8, t, "Control Total 5", "0", False))
-            t = numbersOnly(boxTotals.Item("06").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("06"), 1033, 2))
             recordFields.Add(getFieldData(C9, t, "Control Total 6", "0", False))
-            t = numbersOnly(boxTotals.Item("07").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("07"), 1033, 2))
             recordFields.Add(getFieldData(C10, t, "Control Total 7", "0", False))
-            t = numbersOnly(boxTotals.Item("08").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("08"), 1033, 2))
             recordFields.Add(getFieldData(C11, t, "Control Total 8", "0", False))
-            t = numbersOnly(boxTotals.Item("09").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("09"), 1033, 2))
             recordFields.Add(getFieldData(C12, t, "Control Total 9", "0", False))
-            t = numbersOnly(boxTotals.Item("10").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("10"), 1033, 2))
             recordFields.Add(getFieldData(C13, t, "Control Total A", "0", False))
-            t = numbersOnly(boxTotals.Item("13").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("13"), 1033, 2))
             recordFields.Add(getFieldData(C14, t, "Control Total B", "0", False))
-            t = numbersOnly(boxTotals.Item("14").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("14"), 1033, 2))
             recordFields.Add(getFieldData(C15, t, "Control Total C", "0", False))
-            t = numbersOnly(boxTotals.Item("15a").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("15a"), 1033, 2))
             recordFields.Add(getFieldData(C16, t, "Control Total D", "0", False))
-            t = numbersOnly(boxTotals.Item("15b").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("15b"), 1033, 2))
             recordFields.Add(getFieldData(C17, t, "Control Total E", "0", False))
-            t = numbersOnly(boxTotals.Item("11").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("11"), 1033, 2))
             recordFields.Add(getFieldData(C18, t, "Control Total F", "0", False))
-            t = numbersOnly(boxTotals.Item("12").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("12"), 1033, 2))
             recordFields.Add(getFieldData(C19, t, "Control Total G", "0", False))
             recordFields.Add(getFieldData(C33))
             recordFields.Add(getFieldData(C34, recordSequenceNumberOverall.ToString, "Record Sequence Number", "0", False))
@@ -1329,37 +1329,37 @@ Namespace Reports.Framework
             recordFields.Add(getFieldData(K2, dvClone.Count.ToString))  '###OCCURANCE NUMBER (TWICE)
             recordFields.Add(getFieldData(K3))
             Dim t As String
-            t = numbersOnly(boxTotals.Item("01").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("01"), 1033, 2))
             recordFields.Add(getFieldData(K4, t, "Control Total 1", "0", False))
-            t = numbersOnly(boxTotals.Item("02").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("02"), 1033, 2))
             recordFields.Add(getFieldData(K5, t, "Control Total 2", "0", False))
-            t = numbersOnly(boxTotals.Item("03").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("03"), 1033, 2))
             recordFields.Add(getFieldData(K6, t, "Control Total 3", "0", False))
-            t = numbersOnly(boxTotals.Item("04").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("04"), 1033, 2))
             recordFields.Add(getFieldData(K7, t, "Control Total 4", "0", False))
-            t = numbersOnly(boxTotals.Item("05").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("05"), 1033, 2))
             recordFields.Add(getFieldData(K8, t, "Control Total 5", "0", False))
-            t = numbersOnly(boxTotals.Item("06").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("06"), 1033, 2))
             recordFields.Add(getFieldData(K9, t, "Control Total 6", "0", False))
-            t = numbersOnly(boxTotals.Item("07").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("07"), 1033, 2))
             recordFields.Add(getFieldData(K10, t, "Control Total 7", "0", False))
-            t = numbersOnly(boxTotals.Item("08").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("08"), 1033, 2))
             recordFields.Add(getFieldData(K11, t, "Control Total 8", "0", False))
-            t = numbersOnly(boxTotals.Item("09").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("09"), 1033, 2))
             recordFields.Add(getFieldData(K12, t, "Control Total 9", "0", False))
-            t = numbersOnly(boxTotals.Item("10").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("10"), 1033, 2))
             recordFields.Add(getFieldData(K13, t, "Control Total A", "0", False))
-            t = numbersOnly(boxTotals.Item("13").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("13"), 1033, 2))
             recordFields.Add(getFieldData(K14, t, "Control Total B", "0", False))
-            t = numbersOnly(boxTotals.Item("14").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("14"), 1033, 2))
             recordFields.Add(getFieldData(K15, t, "Control Total C", "0", False))
-            t = numbersOnly(boxTotals.Item("15a").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("15a"), 1033, 2))
             recordFields.Add(getFieldData(K16, t, "Control Total D", "0", False))
-            t = numbersOnly(boxTotals.Item("15b").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("15b"), 1033, 2))
             recordFields.Add(getFieldData(K17, t, "Control Total E", "0", False))
-            t = numbersOnly(boxTotals.Item("11").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("11"), 1033, 2))
             recordFields.Add(getFieldData(K18, t, "Control Total F", "0", False))
-            t = numbersOnly(boxTotals.Item("12").ToString)
+            t = numbersOnly(u.FormatNumber(boxTotals.Item("12"), 1033, 2))
             recordFields.Add(getFieldData(K19, t, "Control Total G", "0", False))
             recordFields.Add(getFieldData(K33))
             recordFields.Add(getFieldData(K34, recordSequenceNumberOverall.ToString, "Record Sequence Number", "0", False))
@@ -1402,7 +1402,7 @@ Namespace Reports.Framework
 
             recordFields.Add(getFieldData(F1, "F"))
 
-            recordFields.Add(getFieldData(F2, New String(F2), "", "0", False))  '###COUN OF THE TOTAL NUMBER RECORDS (ALL RECORD TYPES ON THE FILE???
+            recordFields.Add(getFieldData(F2, numberOfARecords.ToString, "", "0", False))  '###COUNT OF THE A RECORDS BUILT FOR THE FILE
             ' No data and no required name, so this is 21 zeros with no error.
             recordFields.Add(getFieldData(F3, "", "", "0"))
             recordFields.Add(getFieldData(F4))
