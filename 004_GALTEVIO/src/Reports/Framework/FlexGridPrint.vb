@@ -110,7 +110,7 @@ Public Class FlexGridPrint
             d.RemoveParameters(False)
             Dim dr As System.Data.DataRow = d.ExecuteDataRow(CommandType.Text, sql)
             ' The logo is set only when a row came back and its ReportLogo is not null.
-            If d.Populated And Not dr.IsNull("ReportLogo") Then
+            If d.Populated AndAlso Not dr.IsNull("ReportLogo") Then
                 t.glCompanyLogo = u.OverrideNull(dr("ReportLogo"), "")
             End If
         End If
@@ -360,7 +360,7 @@ Public Class FlexGridPrint
                                                 dr(dataField) = "No"
                                             End If
                                         Else
-                                            If xtraFields.IndexOf(col("dataType")) > -1 Then ' currency, etc
+                                            If xtraFields.IndexOf(u.OverrideBlank(col("dataType"), "string")) > -1 Then ' currency, etc
                                                 dr(dataField) = u.OverrideBlank(item(dataField), 0, "", 2)
                                             ElseIf u.OverrideBlank(col("dataType")) = "date" Then
                                                 '  take out localization
@@ -467,7 +467,7 @@ Public Class FlexGridPrint
         Dim totCols As Long = columns.Length, currCol As Long
         For Each col In columns
             currCol += 1
-            s.Append(col("headerText"))
+            s.Append(u.OverrideNull(col("headerText")).Replace("""", """"""))
             If currCol < totCols Then
                 s.Append(""",""")
             Else
