@@ -36,10 +36,11 @@ Public Class GLProfitAndLoss
 
     Public ReadOnly Property GLAccounts As GLAccountNode()
         Get
-            ' Only the parameterised constructor sets the loaded flag. Until it is set, each read
-            ' builds and stores a new corporate tree from the current field values.
+            ' The parameterised constructor sets the loaded flag. Otherwise the first read builds
+            ' and stores a corporate tree from the current field values and sets the flag.
             If _glAccountsLoaded = False Then
                 _glAccounts = getCorporatePandL()
+                _glAccountsLoaded = True
             End If
             Return _glAccounts
         End Get
@@ -303,10 +304,10 @@ Public Class GLProfitAndLoss
         End With
         child = GLAccountGroup.AddChild
         With child
-            .Label = "TotalOtherAssets"
-            .ID = "Total Other Assets"
+            .Label = "Total Other Assets"
+            .ID = "TotalOtherAssets"
             .Bold = True
-            .Category = True
+            .Total = True
         End With
 
         GLAccountGroup = GLAccount.AddChild
@@ -314,7 +315,7 @@ Public Class GLProfitAndLoss
             .Label = "Total Assets"
             .ID = "TotalAssets"
             .Bold = True
-            .Category = True
+            .Total = True
         End With
         Return_.Add(GLAccount)
 
@@ -837,7 +838,11 @@ Public Class GLProfitAndLoss
             ' MinorGroup picks the section: 1 Revenues, 2 Cost of Sales, 3 Expenses, 4 Other
             ' Income, 5 Other Expenses, 6 EBITDA Details. A number that matches no Group leaves
             ' the account out of the sections.
-            glAccountGroup = getGLAccountNode(Return_.ToArray(), "group", groupNumber)
+            If groupNumber <> 0 Then
+                glAccountGroup = getGLAccountNode(Return_.ToArray(), "group", groupNumber)
+            Else
+                glAccountGroup = Nothing
+            End If
             Dim ebitda As Integer = u.OverrideNull(row("EBITDAAccount"), 0L)
             If glAccountGroup Is Nothing = False Then
                 child = New GLAccountNode
@@ -1453,7 +1458,7 @@ Public Class GLProfitAndLoss
                 If GLAccount.Parent Then
                     GLAccount("parentPct" & column.ToString) = u.SafeDiv(u.OverrideBlank(GLAccount("parentTotal" & column.ToString), 0.0, "", 2), revenue) * 100
                     If sumSubtotals Then
-                        GLAccount("pct" & column.ToString) = u.SafeDiv(u.OverrideBlank(GLAccount("parentPct" & column.ToString), 0.0, "", 2), revenue) * 100
+                        GLAccount("pct" & column.ToString) = GLAccount("parentPct" & column.ToString)
                     End If
                 Else
                     ' Total rows are neither Category nor Parent, so they also get their
