@@ -184,6 +184,8 @@ Namespace Reports.Framework.Platinum
                                     End If
 
                                     sqlSelect.Append(fldValue & startFun & "isnull(" & fldDisplay & ", 0)" & endFun & " As [" & safeAsName(fldName) & "]")
+                                Case Else
+                                    sqlSelect.Append(fldValue & startFun & fldDisplay & endFun & " As [" & safeAsName(fldName) & "]")
                             End Select
 
                         Else
@@ -238,7 +240,7 @@ Namespace Reports.Framework.Platinum
                         timeFields &= "," & SafeName
                     End If
                     If columnDefinitionNode("columnType") = "dateUTC" Then
-                        If Not Regex.IsMatch(dateFields, "," & SafeName & "\b[^a-zA-Z]\b") Then ' only add to the dateFields if it is not previously added - 4674
+                        If Not Regex.IsMatch(dateFields, "," & Regex.Escape(SafeName) & "(,|$)") Then ' only add to the dateFields if it is not previously added - 4674
                             dateFields &= "," & SafeName
                         End If
 
@@ -324,6 +326,8 @@ Namespace Reports.Framework.Platinum
                                 End If
 
                                 sqlSelect.Append(fldValue & "isnull(" & fldDisplay & ", 0) as [" & safeAsName(fldName) & "]")
+                            Case Else
+                                sqlSelect.Append(fldValue & fldDisplay & " as [" & safeAsName(fldName) & "]")
                         End Select
                     Else
 
