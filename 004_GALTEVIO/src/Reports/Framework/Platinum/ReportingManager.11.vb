@@ -545,17 +545,17 @@ Partial Public Class ReportingManager
                         For i = 0 To splitArr.Length - 1
 
                             If criteria.Length = 0 Then
-                                cond1Str += "'" + u.DBSafe(splitArr(i).Trim()) + "'"
+                                cond1Str += "'" + splitArr(i).Trim() + "'"
 
-                                criteria += " " & fieldNameWithBrackets(fieldName, True, False, False, False) & " LIKE '%," & u.DBSafe(splitArr(i).Trim()) & ",%'"
+                                criteria += " " & fieldNameWithBrackets(fieldName, True, False, False, False) & " LIKE '%," & splitArr(i).Trim() & ",%'"
 
                             Else
 
-                                cond1Str += ", '" + u.DBSafe(splitArr(i).Trim()) + "'"
+                                cond1Str += ", '" + splitArr(i).Trim() + "'"
                                 If customCalraRio Then
-                                    criteria += " AND " & fieldNameWithBrackets(fieldName, True, False, False, False) & " LIKE '%," & u.DBSafe(splitArr(i).Trim()) & ",%'"
+                                    criteria += " AND " & fieldNameWithBrackets(fieldName, True, False, False, False) & " LIKE '%," & splitArr(i).Trim() & ",%'"
                                 Else
-                                    criteria += " OR " & fieldNameWithBrackets(fieldName, True, False, False, False) & " LIKE '%," & u.DBSafe(splitArr(i).Trim()) & ",%'"
+                                    criteria += " OR " & fieldNameWithBrackets(fieldName, True, False, False, False) & " LIKE '%," & splitArr(i).Trim() & ",%'"
                                 End If
                             End If
 
