@@ -413,7 +413,7 @@ Partial Public Class ReportingManager
 
 		' DayOfWeek counts Sunday as 0. On a Wednesday (3) this goes back 9 days to the Monday of
 		' the previous week, and the range ends 6 days later.
-		dteTime1 = DateAdd(DateInterval.Day, (-1 * (6 + Users_Today.DayOfWeek)), Users_Today)
+		dteTime1 = DateAdd(DateInterval.Day, -1 * (7 + (Users_Today.DayOfWeek + 6) Mod 7), Users_Today)
 		dteTime2 = DateAdd(DateInterval.Day, 6, dteTime1)
 
 		If chkDteEligible(dataType, dteTime1, dteTime2) Then
@@ -434,7 +434,7 @@ Partial Public Class ReportingManager
 
 		' On a Wednesday (3) this goes back 2 days to Monday. The range is then Monday through
 		' Sunday.
-		dteTime1 = DateAdd(DateInterval.Day, (-1 * Users_Today.DayOfWeek) + 1, Users_Today)
+		dteTime1 = DateAdd(DateInterval.Day, -1 * ((Users_Today.DayOfWeek + 6) Mod 7), Users_Today)
 		dteTime2 = DateAdd(DateInterval.Day, 6, dteTime1)
 
 		If chkDteEligible(dataType, dteTime1, dteTime2) Then
@@ -454,7 +454,7 @@ Partial Public Class ReportingManager
 		Dim results As String
 
 		' On a Wednesday (3) this adds 5 days, which reaches the Monday after.
-		dteTime1 = DateAdd(DateInterval.Day, (7 - Users_Today.DayOfWeek) + 1, Users_Today)
+		dteTime1 = DateAdd(DateInterval.Day, 7 - (Users_Today.DayOfWeek + 6) Mod 7, Users_Today)
 		dteTime2 = DateAdd(DateInterval.Day, 6, dteTime1)
 
 		If chkDteEligible(dataType, dteTime1, dteTime2) Then
