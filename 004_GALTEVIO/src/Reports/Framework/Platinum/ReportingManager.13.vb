@@ -445,7 +445,7 @@ Partial Public Class ReportingManager
                     If cf("multiCheckBox") = 1 Then
                         joinStr &= ",'|' + REPLACE(cast (FieldValue as decimal(24,6)),',','|') + '|' as FieldValue"
                     Else
-                        joinStr &= ",'|' + cast (FieldValue as decimal(24,6)) + '|' as FieldValue"
+                        joinStr &= ",'|' + cast (cast (FieldValue as decimal(24,6)) as varchar(40)) + '|' as FieldValue"
                     End If
 
                 Else
@@ -459,7 +459,7 @@ Partial Public Class ReportingManager
                     If cf("multiCheckBox") = 1 Then
                         joinStr &= ",'|' + REPLACE(case LEN(FieldValue) when 0 then null else cast (FieldValue as datetime) end" & ",',','|') + '|' as FieldValue"
                     Else
-                        joinStr &= ",'|' + case LEN(FieldValue) when 0 then null else cast (FieldValue as datetime) end" & " + '|' as FieldValue"
+                        joinStr &= ",'|' + cast (case LEN(FieldValue) when 0 then null else cast (FieldValue as datetime) end as varchar(30))" & " + '|' as FieldValue"
                     End If
                 Else
                     joinStr &= ", Case ISNULL(Len(FieldValue), 0) " _
