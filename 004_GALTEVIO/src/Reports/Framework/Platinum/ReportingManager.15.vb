@@ -506,12 +506,12 @@ Partial Public Class ReportingManager
 			If val > -1 Then
 				sqlWhere.Append(" and p.Closed = " & val)
 			End If
-			' With a parent client chosen, the inner join drops clients that have no parent
-			' company and the ClientKeys list is ignored. Only the single ClientKey can narrow
-			' further.
+			' With a parent client chosen, the outer join lets clients that have no parent
+			' company match the blank filter, and the ClientKeys list is ignored. Only the single
+			' ClientKey can narrow further.
 			val = ParentClientKey
 			If val > -1 Then
-				sqlFrom.Append(" inner join tCompany pc (nolock) on c.ParentCompanyKey = pc.CompanyKey")
+				sqlFrom.Append(" left outer join tCompany pc (nolock) on c.ParentCompanyKey = pc.CompanyKey")
 				sqlWhere.Append(" and isnull(pc.CompanyKey, 0) = " & val)
 				val = ClientKey
 				If val > -1 Then
@@ -850,16 +850,16 @@ Partial Public Class ReportingManager
 				If dbFields.ContainsValue("LaborGrossAfterWriteOffRemaining") Then LaborWriteOff = 1
 				If dbFields.ContainsValue("LaborGrossAfterWriteOffRemainingP") Then LaborWriteOff = 1
 
-				If dbFields.ContainsValue("TotalCostsNetRemaining") Then TotalCostsNet = 1
-				If dbFields.ContainsValue("TotalCostsNetRemainingP") Then TotalCostsNet = 1
-				If dbFields.ContainsValue("TotalCostsGrossRemaining") Then TotalCostsGross = 1
-				If dbFields.ContainsValue("TotalCostsGrossRemainingP") Then TotalCostsGross = 1
+				If dbFields.ContainsValue("CostsNetRemaining") Then TotalCostsNet = 1
+				If dbFields.ContainsValue("CostsNetRemainingP") Then TotalCostsNet = 1
+				If dbFields.ContainsValue("CostsGrossRemaining") Then TotalCostsGross = 1
+				If dbFields.ContainsValue("CostsGrossRemainingP") Then TotalCostsGross = 1
 
 				If dbFields.ContainsValue("TotalCostsGrossUnbilledRemaining") Then TotalCostsGrossUnbilled = 1
 				If dbFields.ContainsValue("TotalCostsGrossUnbilledRemainingP") Then TotalCostsGrossUnbilled = 1
 
-				If dbFields.ContainsValue("TotalGrossRemaining") Then TotalGross = 1
-				If dbFields.ContainsValue("TotalGrossRemainingP") Then TotalGross = 1
+				If dbFields.ContainsValue("GrossRemaining") Then TotalGross = 1
+				If dbFields.ContainsValue("GrossRemainingP") Then TotalGross = 1
 
 				If dbFields.ContainsValue("CostsGrossAfterWriteOffRemaining") Then TotalCostsGrossAfterWriteOff = 1
 				If dbFields.ContainsValue("CostsGrossAfterWriteOffRemainingP") Then TotalCostsGrossAfterWriteOff = 1
