@@ -68,6 +68,7 @@ Namespace Reports.Framework.Platinum
 
          ' build a temp table of gl companies to filter on
          cn.RemoveParameters(False)
+         cn.AutoCloseConnection = False
          ' The key tables are created whether or not a list was passed, so they always exist for
          ' the rest of the session.
          cn.ExecNonQuery(CommandType.Text, "CREATE TABLE #GLCompanyKeys (GLCompanyKey int NULL)", True)
@@ -495,9 +496,9 @@ Namespace Reports.Framework.Platinum
             sql = New StringBuilder
             With sql
                .Append("DELETE #tRpt")
-               .Append(" FROM tCompany c (nolock)")
-               .Append(" WHERE #tRpt.ClientKey = c.CompanyKey")
-               .Append(" AND ISNULL(c.SalesPersonKey, 0) <> " & val)
+               .Append(" FROM #tRpt")
+               .Append(" LEFT OUTER JOIN tCompany c (nolock) ON #tRpt.ClientKey = c.CompanyKey")
+               .Append(" WHERE ISNULL(c.SalesPersonKey, 0) <> " & val)
                cn.RemoveParameters(False)
                cn.ExecNonQuery(CommandType.Text, .ToString, True)
             End With
