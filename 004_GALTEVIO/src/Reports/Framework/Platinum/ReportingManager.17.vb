@@ -265,7 +265,7 @@ Namespace Reports.Framework.Platinum
 			sqlFrom.Append(" from tTransaction t (nolock) inner join tGLAccount gl (nolock) on t.GLAccountKey = gl.GLAccountKey")
 			sqlFrom.Append(" inner join tProject p (nolock) on t.ProjectKey = p.ProjectKey")
 			sqlFrom.Append(" left outer join  tProjectStatus ps (nolock) on p.ProjectStatusKey = ps.ProjectStatusKey " & "")
-			sqlFrom.Append(" left outer join  tCompany c (nolock) on t.ClientKey = c.CompanyKey")
+			sqlFrom.Append(" left outer join  tCompany c (nolock) on ISNULL(t.ClientKey, p.ClientKey) = c.CompanyKey")
 			sqlWhere.Append(" where " & restrictWhereClause)
 			sqlWhere.Append(" And t.TransactionDate >= '" & startDate & "' and t.TransactionDate <= '" & endDate & "'")
 			' Only transactions on these GL account types seed the table.
@@ -399,9 +399,9 @@ Namespace Reports.Framework.Platinum
 			End Select
 
 			Select Case projectTypeKey
-				Case 0
+				Case "0"
 					addCondDisplay("Project Type is blank")
-				Case Is > 0
+				Case Is <> ""
 					Dim typeKeys() As String = projectTypeKey.Split(",")
 					Dim typeNames As String = String.Empty
 					For Each typeKey As String In typeKeys
@@ -413,9 +413,9 @@ Namespace Reports.Framework.Platinum
 			End Select
 
 			Select Case projectStatusKey
-				Case 0
+				Case "0"
 					addCondDisplay("Project Status is blank")
-				Case Is > 0
+				Case Is <> ""
 					Dim statusKeys() As String = projectStatusKey.Split(",")
 					Dim statusNames As String = String.Empty
 					For Each statusKey As String In statusKeys
@@ -676,16 +676,16 @@ Namespace Reports.Framework.Platinum
 
 			'Sales Person
 			val = salesPersonKey
-			' The filter is on the client's sales person. Rows whose ClientKey matches no tCompany
-			' row are kept. A key of 0 keeps only clients with no sales person, although the
+			' The filter is on the client's sales person; rows without a client count as having
+			' none. A key of 0 keeps only clients with no sales person, although the
 			' header lists the sales person only for keys above 0.
 			If val > -1 Then
 				sql = New StringBuilder()
 				With sql
 					.Append("DELETE #tRpt")
-					.Append(" FROM tCompany c (nolock)")
-					.Append(" WHERE #tRpt.ClientKey = c.CompanyKey")
-					.Append(" And ISNULL(c.SalesPersonKey, 0) <> " & val)
+					.Append(" FROM #tRpt")
+					.Append(" LEFT OUTER JOIN tCompany c (nolock) ON #tRpt.ClientKey = c.CompanyKey")
+					.Append(" WHERE ISNULL(c.SalesPersonKey, 0) <> " & val)
 				End With
 				db.RemoveParameters(False)
 				db.ExecNonQuery(CommandType.Text, sql.ToString, True)
