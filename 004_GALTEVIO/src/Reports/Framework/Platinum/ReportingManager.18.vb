@@ -412,8 +412,6 @@ Namespace Reports.Framework.Platinum
 			End If
 
 			Select Case officeKey.Length
-				Case 0
-					addCondDisplay("Office is blank")
 				Case Is > 0
 					Dim aOfficeKey() As String = officeKey.Split(COMMA)
 					Dim strOffice As String = String.Empty
@@ -428,9 +426,9 @@ Namespace Reports.Framework.Platinum
 			End Select
 
 			Select Case projectTypeKey
-				Case NO_VALUES
+				Case "0"
 					addCondDisplay("Project Type is blank")
-				Case Is > NO_VALUES
+				Case Is <> blankString
 					Dim aProjectTypeKey() As String = projectTypeKey.Split(COMMA)
 					Dim strProjectType As String = String.Empty
 					For Each s As String In aProjectTypeKey
@@ -441,9 +439,9 @@ Namespace Reports.Framework.Platinum
 			End Select
 
 			Select Case projectStatusKey
-				Case NO_VALUES
+				Case "0"
 					addCondDisplay("Project Status is blank")
-				Case Is > NO_VALUES
+				Case Is <> blankString
 					Dim aProjectStatusKey() As String = projectStatusKey.Split(COMMA)
 					Dim strProjectStatus As String = String.Empty
 					For Each s As String In aProjectStatusKey
@@ -815,15 +813,15 @@ Namespace Reports.Framework.Platinum
 
 			'1/5/07
 			val = salesPersonKey
-			' Rows without a client do not join tCompany, so the sales person and owner filters
-			' leave them in place.
+			' Rows without a client count as having no sales person. They do not join tCompany in the
+			' owner filter, which leaves them in place.
 			If val > ALL_VALUES Then
 				sql = New StringBuilder
 				With sql
 					.Append("DELETE #tRpt")
-					.Append(" FROM tCompany c (nolock)")
-					.Append(" WHERE #tRpt.ClientKey = c.CompanyKey")
-					.Append(" And ISNULL(c.SalesPersonKey, 0) <> " & val)
+					.Append(" FROM #tRpt")
+					.Append(" LEFT OUTER JOIN tCompany c (nolock) ON #tRpt.ClientKey = c.CompanyKey")
+					.Append(" WHERE ISNULL(c.SalesPersonKey, 0) <> " & val)
 
 					d.RemoveParameters(False)
 					d.ExecNonQuery(CommandType.Text, .ToString, True)
