@@ -234,7 +234,7 @@ Partial Public Class ReportingManager
 
 			For Each i In rptFields("children")
 				s = reportSQL(i("name"))
-				If OverrideBlank(i("dataType"), "") <> "number" And OverrideBlank(i("display"), "0") = "1" Then
+				If OverrideBlank(i("dataType"), "") <> "number" And OverrideBlank(i("dataType"), "") <> "money" And OverrideBlank(i("dataType"), "") <> "numeric" And OverrideBlank(i("display"), "0") = "1" Then
 					If Not sqlGroupBy.ToString.Contains("[" & s & "]") Then
 						If sqlGroupBy.Length > 0 Then
 							sqlGroupBy.Append(",[" & s & "]")
@@ -389,7 +389,7 @@ Partial Public Class ReportingManager
 			Catch ex As Exception
 			End Try
 
-			If spSize > 0 Then
+			If spSize > 0 AndAlso dt IsNot Nothing Then
 				pages = Math.Floor(dt.Rows.Count / spSize)
 			End If
 
