@@ -97,6 +97,10 @@ Partial Public Class ReportingManager
 
         ' A missing or empty cached table makes the stored SQL run again.
         If (dt.Rows.Count = 0) Then
+            If res.Length = 0 Then
+                Me.appendError("This report has expired. Please run it again.", "row", "", "")
+                Return Me.setResponse
+            End If
             d.RemoveParameters(False)
             dt = d.ExecuteDataTable(CommandType.Text, res)
 
