@@ -16,7 +16,7 @@ Partial Public Class ReportingManager
 
         Dim report As ASObject = parms.Item("report")
 
-        ' A blank ReportType counts as 1. Type 1 needs admineditlisting, and types 2 and 3 need
+        ' A blank ReportType counts as 1. Type 1 needs admineditlisting, and every other type needs
         ' reportsdesign. Type 2 builds fields from the view nodes, and type 3 adds graph types.
         Dim tt As Integer = u.OverrideBlank(report.Item("ReportType"), 1, "")
 
@@ -30,7 +30,7 @@ Partial Public Class ReportingManager
         If tt = 2 Then configureReport = True
 
         If Not hasRight("admineditlisting", True) And tt = 1 Then Return setResponseAccessDenied()
-        If Not hasRight("reportsdesign", True) And ((tt = 2) Or (tt = 3)) Then Return setResponseAccessDenied()
+        If Not hasRight("reportsdesign", True) And tt <> 1 Then Return setResponseAccessDenied()
 
 
         ' Besides the role right, the caller must have access to this report record.
