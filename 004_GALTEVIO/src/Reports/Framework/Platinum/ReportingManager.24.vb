@@ -35,6 +35,7 @@ Partial Public Class ReportingManager
 			If u.OverrideBlank(fld.item("display"), 1L, "") = 1L Then
 				If isDynamicReport Then
 					sFmtString = fld.item("formatString")
+					fld("formatstring") = sFmtString
 				Else
 					fieldName = fld("name")
 					sFieldName = fieldName.Replace("-", "_").Replace(" ", "_").Replace("(", "_").Replace(")", "_").Replace("&", "_").Replace(".", "_")
