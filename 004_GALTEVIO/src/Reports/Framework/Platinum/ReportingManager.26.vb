@@ -133,7 +133,7 @@ Partial Public Class ReportingManager
                 ' Only the configured page-break value adds a break. Any other value leaves
                 ' NewPage unchanged.
                 If pageBreak = Enumerations.PageBreak.Breok Then
-                    .NewPage = SectionReportModel.NewPage.After
+                    .NewPage = SectionReportModel.NewPage.Before
 
                 End If
 
