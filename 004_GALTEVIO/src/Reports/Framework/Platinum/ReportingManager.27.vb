@@ -165,7 +165,7 @@ Namespace Reports.Framework.Platinum
                         ' OutputFormat and print the raw value.
                         Select Case rptField("dataType")
                             Case "html"
-                                applyAsTextBox = False
+                                applyAsTextBox = True
                             Case "integer", "numeric", "money", "number"
 
                                 'setting up text string
