@@ -70,7 +70,7 @@ Partial Public Class ReportingManager
 
         If Not initRequest(request) Then Return response
 
-        If OverrideBlank(parms("asUserKey"), 0L, "") > 0 Then userKey = parms("asUserKey")
+        If OverrideBlank(parms("asUserKey"), 0L, "") > 0 AndAlso permissions.Admin Then userKey = parms("asUserKey")
 
         Dim reportID As String = parms("reportID")
         Dim hideStandard As Boolean = OverrideBlank(parms("hideStandard"), False, "")
@@ -191,7 +191,7 @@ Partial Public Class ReportingManager
         dv.RowFilter = ""
 
         For Each drv As DataRowView In dv
-            If OverrideNull(drv("Private") = 1 And drv("UserKey") <> userKey) Then
+            If OverrideNull(drv("Private"), 0L) = 1 And OverrideNull(drv("UserKey"), userKey) <> userKey Then
                 Continue For
             Else
                 Dim viewObj As New ASObject
