@@ -136,16 +136,16 @@ Namespace Reports.Framework.Platinum
                Else
                   'Remove custom field nodes from xml
                   If c.ColumnName = "FieldDefinition" Then
-                     row.Append(removeCustomFields(dr(c.ColumnName), "field", "fields"))
+                     row.Append(removeCustomFields(u.OverrideNull(dr(c.ColumnName), "<fields />"), "field", "fields"))
                   ElseIf c.ColumnName = "ConditionDefinition" Then
-                     row.Append(removeCustomFields(dr(c.ColumnName), "condition", "conditions"))
+                     row.Append(removeCustomFields(u.OverrideNull(dr(c.ColumnName), "<conditions />"), "condition", "conditions"))
                   ElseIf c.ColumnName = "GroupByDefinition" Then
                      ' For report type 3 nothing is appended, so this cell stays empty apart from
                      ' its separator.
                      If reportType = 3 Then
                         'No need to remove anything
                      Else
-                        row.Append(removeCustomFields(dr(c.ColumnName), "group", "groups"))
+                        row.Append(removeCustomFields(u.OverrideNull(dr(c.ColumnName), "<groups />"), "group", "groups"))
                      End If
                   ElseIf c.ColumnName = "PivotSettings" Then
                      ' A null PivotSettings value adds nothing, which leaves an empty cell.
@@ -153,7 +153,7 @@ Namespace Reports.Framework.Platinum
                         row.Append(formatJSONForImport(dr(c.ColumnName)))
                      End If
                   Else
-                     row.Append(dr(c.ColumnName))
+                     row.Append(sQuote & dr(c.ColumnName).ToString.Replace(sQuote, sQuote & sQuote) & sQuote)
                   End If
                End If
                header.Append(sComma)
