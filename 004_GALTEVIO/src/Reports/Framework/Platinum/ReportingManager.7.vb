@@ -72,9 +72,9 @@ Partial Public Class ReportingManager
                                 Else
                                     condition("parameter1") = DateTime.Parse(condition("parameter1")).ToShortDateString
                                 End If
-                                ' parameter2 is optional only when absent. An empty string is not
-                                ' Nothing, fails IsDate and throws.
-                                If Not IsNothing(condition("parameter2")) Then
+                                ' parameter2 is optional and is checked only when it is not
+                                ' absent or blank.
+                                If OverrideBlank(condition("parameter2")) <> "" Then
                                     If Not IsDate(OverrideBlank(condition("parameter2"))) Then
                                         Throw New Exception("Parameter2 is not a valid date")
                                     Else
