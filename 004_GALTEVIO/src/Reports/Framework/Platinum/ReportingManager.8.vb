@@ -343,6 +343,7 @@ Namespace Reports.Framework.Platinum
                 End If
 
                 dtWorkRow("SortColumn") = u.OverrideNull(tempDate, 0)
+                tempDate = String.Empty
                 dtWork.Rows.Add(dtWorkRow)
             Next
 
