@@ -156,7 +156,7 @@ Partial Public Class ReportingManager : Inherits GALTEVIO.Framework.RemoteObject
     ''' </summary>
     Private DATE_OUTPUT_FORMAT As String = "d"
     Private TIME_OUTPUT_FORMAT As String = "t"
-    Private DATETIME_OUTPUT_FORMAT As String = " M/d/yyyy h: mm tt"
+    Private DATETIME_OUTPUT_FORMAT As String = " M/d/yyyy h:mm tt"
     Private IsAPI As Boolean = False
     Private UseCalcCaption As Boolean = False
     Private fullNameCond As New Dictionary(Of String, String)
