@@ -100,7 +100,7 @@ Public Class DesignerEngine
     Private _controlLayoutProperties As New Hashtable
 
     ''' <summary>
-    ''' Leaves ro unset. The load and generate methods report their errors through ro.
+    ''' Leaves ro unset, so the load and generate methods return False without recording errors.
     ''' </summary>
     Public Sub New(ByRef d As GALTEVIO.Framework.DAL)
         Me.d = d
@@ -177,13 +177,14 @@ Public Class DesignerEngine
     '============================================================================================
 
     Public Function newReport(ByVal entity As String, ByVal layoutKey As Int64) As Boolean
-        ' Only the report, the sub-report table and the layout are replaced here. The sections and
-        ' controlLayoutProperties tables keep entries from earlier calls on this instance.
+        ' The report, the sub-report and sections tables and the layout are replaced here. The
+        ' controlLayoutProperties table keeps entries from earlier calls on this instance.
         Me.entity = entity
         Me.layoutKey = layoutKey
 
         _report = New DesignerActiveReportBase()
         _subReports = New Hashtable()
+        _sections = New Hashtable()
         _layout = New LayoutReport()
 
         ' The layout must be fully loaded (report row, sections and items) before generateReport
@@ -251,7 +252,7 @@ Public Class DesignerEngine
                 Return createTextBox(props)
 
             Case CONTROL_TYPE_RICH_TEXT
-                Return createTextBox(props)
+                Return createRichTextBox(props)
 
             Case CONTROL_TYPE_LINE
                 Return createLine(props)
@@ -290,7 +291,7 @@ Public Class DesignerEngine
             d.AddParameter("@Entity", entity)
             row = d.ExecuteDataRow("sptLayoutReportGet")
             If d.Populated = False Then
-                ro.appendError("Layout could not be loaded", "row")
+                If Not ro Is Nothing Then ro.appendError("Layout could not be loaded", "row")
                 Return False
             End If
 
@@ -317,7 +318,7 @@ Public Class DesignerEngine
             If Not loadLayoutSection() Then Return False
 
         Catch ex As Exception
-            ro.appendError(ex.Message, "row")
+            If Not ro Is Nothing Then ro.appendError(ex.Message, "row")
             Return False
         End Try
 
@@ -339,7 +340,7 @@ Public Class DesignerEngine
             d.AddParameter("@LayoutReportKey", _layout.layoutReportKey)
             dv = d.ExecuteDataView("sptLayoutSectionGet")
             If d.Populated = False Then
-                ro.appendError("Layout section could not be loaded", "row")
+                If Not ro Is Nothing Then ro.appendError("Layout section could not be loaded", "row")
                 Return False
             End If
 
@@ -394,6 +395,7 @@ Public Class DesignerEngine
 
             If Not loadLayoutItems() Then Return False
         Catch ex As Exception
+            If Not ro Is Nothing Then ro.appendError(ex.Message, "row")
             Return False
         End Try
 
@@ -410,7 +412,7 @@ Public Class DesignerEngine
         Dim row As DataRowView
         Dim sections As Array
         Dim section As LayoutSection
-        Dim key As Single
+        Dim key As Int64
         Dim items As ArrayList
         Dim item As LayoutItem
 
@@ -419,7 +421,7 @@ Public Class DesignerEngine
             d.AddParameter("@LayoutReportKey", _layout.layoutReportKey)
             dv = d.ExecuteDataView("sptLayoutItemsGet")
             If d.Populated = False Then
-                ro.appendError("Layout items could not be loaded", "row")
+                If Not ro Is Nothing Then ro.appendError("Layout items could not be loaded", "row")
                 Return False
             End If
 
@@ -494,8 +496,8 @@ Public Class DesignerEngine
                             ' DataType defaults to "text", so setOutputFormat returns "d" only
                             ' when the column says date.
                             .dataType = u.OverrideNull(row.Item("DataType"), "text")
-                            ' -1 is used when the column is null. setOutputFormat appends this
-                            ' value to the format string unchanged.
+                            ' -1 is used when the column is null. setOutputFormat then appends
+                            ' no digit count.
                             .decimalPlaces = u.OverrideNull(row.Item("DecimalPlaces"), -1)
                             .showCurrencySymbol = u.DBBool(u.OverrideNull(row.Item("ShowCurrencySymbol"), 0))
 
@@ -514,7 +516,7 @@ Public Class DesignerEngine
             Next
 
         Catch ex As Exception
-            ro.appendError(ex.Message, "row")
+            If Not ro Is Nothing Then ro.appendError(ex.Message, "row")
             Return False
         End Try
 
@@ -624,7 +626,7 @@ Public Class DesignerEngine
             Next
 
         Catch ex As Exception
-            ro.appendError(ex.Message, "row")
+            If Not ro Is Nothing Then ro.appendError(ex.Message, "row")
             Return False
         End Try
 
@@ -694,7 +696,7 @@ Public Class DesignerEngine
 
     ''' <summary>
     ''' Builds a data-bound text box. It is also used for number, summary, page-number, total-pages
-    ''' and date-printed fields, and for fields whose data field starts with "CF_".
+    ''' and date-printed fields.
     ''' </summary>
     Private Function createTextBox(ByVal props As LayoutItem) As GrapeCity.ActiveReports.SectionReportModel.TextBox
         Dim ctl As New GrapeCity.ActiveReports.SectionReportModel.TextBox
@@ -716,8 +718,7 @@ Public Class DesignerEngine
             .CanShrink = props.canShrink
             .OutputFormat = setOutputFormat(props)
 
-            ' Switches on props.type, not on the type chosen in createControl. A "CF_" field is
-            ' still "field" here, so it matches none of these cases.
+            ' Switches on props.type, not on the type chosen in createControl.
             Select Case props.type.ToLower()
                 Case CONTROL_TYPE_SUMMARY_FIELD
                     .SummaryFunc = GrapeCity.ActiveReports.SectionReportModel.SummaryFunc.Sum
@@ -993,7 +994,7 @@ Public Class DesignerEngine
                 subtotalLabel.Width = lp.widthInches
                 ' taskHeader_Format and the other handlers read this same object back by control
                 ' name.
-                _controlLayoutProperties.Add(lp.name, lp)
+                _controlLayoutProperties(lp.name) = lp
 
                 .Controls.Add(subtotalLabel)
 
@@ -1063,7 +1064,7 @@ Public Class DesignerEngine
                 lp.fontBold = False
                 subtotalLabel.Font = getFont(fontFamily, lp.fontSize, lp.fontBold, lp.fontItalic, lp.fontUnderline)
                 subtotalLabel.Width = lp.widthInches
-                _controlLayoutProperties.Add(lp.name, lp)
+                _controlLayoutProperties(lp.name) = lp
                 .Controls.Add(subtotalLabel)
 
                 ' hidden label for SummaryTaskKey
@@ -1164,7 +1165,8 @@ Public Class DesignerEngine
             ' this task is "in" a summary task, indent
             indentControl(label, 0.25F, lp)
         Else
-            ' this task is "not in" a summary task, do nothing
+            ' this task is "not in" a summary task, restore the designed position
+            indentControl(label, 0.0F, lp)
         End If
 
     End Sub
@@ -1203,7 +1205,7 @@ Public Class DesignerEngine
             Return New Drawing.Font(u.OverrideBlank(fontFamily, DEFAULT_FONT), u.OverrideBlank(fontSize, DEFAULT_FONT_SIZE, ""), style, Drawing.GraphicsUnit.Point)
 
         Catch ex As Exception
-            ro.appendError(ex.Message, "row")
+            If Not ro Is Nothing Then ro.appendError(ex.Message, "row")
             Return New Drawing.Font(DEFAULT_FONT, DEFAULT_FONT_SIZE)
         End Try
 
@@ -1422,7 +1424,7 @@ Public Class DesignerEngine
                     symbol = "n"
                 End If
 
-                symbol &= .decimalPlaces.ToString
+                If .decimalPlaces >= 0 Then symbol &= .decimalPlaces.ToString
 
                 Return symbol
             End If
