@@ -244,8 +244,8 @@ Namespace Reports.Framework.ReportDesigner
     End Function
 
     Public Shared Function intToColor(value As Integer, Optional ByVal transparentColor As Integer = -1, Optional ByVal alpha As Integer = 255) As Color
-      ' -1 marks a transparent colour, the same value as TRANSPARENT_VALUE.
-      If value = -1 Then
+      ' transparentColor marks a transparent colour; its default of -1 is the same value as TRANSPARENT_VALUE.
+      If value = transparentColor Then
         Return Color.Transparent
       Else
         ' The alpha byte of the stored number is replaced by the alpha argument. A stored 0xFF0000
