@@ -272,11 +272,14 @@ Public Class ReportRunManager
 		' thread is set to 1033, not back to the culture it had before.
 		System.Threading.Thread.CurrentThread.CurrentCulture = Me.ci
 		System.Threading.Thread.CurrentThread.CurrentUICulture = Me.ci
-		rpt.Run(False)
-		'Reset the culture to default for processing other reports
-		Dim ciNew As New System.Globalization.CultureInfo(1033)
-		System.Threading.Thread.CurrentThread.CurrentCulture = ciNew
-		System.Threading.Thread.CurrentThread.CurrentUICulture = ciNew
+		Try
+			rpt.Run(False)
+		Finally
+			'Reset the culture to default for processing other reports
+			Dim ciNew As New System.Globalization.CultureInfo(1033)
+			System.Threading.Thread.CurrentThread.CurrentCulture = ciNew
+			System.Threading.Thread.CurrentThread.CurrentUICulture = ciNew
+		End Try
 
 	End Sub
 
@@ -301,6 +304,7 @@ Public Class ReportRunManager
 				ExportExcel97(rpt)
 			Case ReportRunManager.exportType.RTF
 				fileName += ".rtf"
+				ExportRTF(rpt)
 			Case ReportRunManager.exportType.HTML
 				fileName += ".html"
 				ExportHTML(rpt)
