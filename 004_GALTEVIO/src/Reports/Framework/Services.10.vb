@@ -402,6 +402,7 @@ Partial Public Class Services
         Dim formatStr As String
         For Each node In rptFields.SelectNodes("field[@display='1']")
             If isDynamicReport Then
+                fNameFromXML = XMLGetAttrValue(node, "name")
                 formatStr = XMLGetAttrValue(node, "formatString")
             Else
                 fNameFromXML = XMLGetAttrValue(node, "name")
@@ -450,9 +451,7 @@ Partial Public Class Services
                     For Each dr In dvdt
                         If Not IsDBNull(dr.Item(fNameFromXML)) Then
                             Dim tempStr As String = CType(dr.Item(fNameFromXML), String)
-                            If s IsNot Nothing Then
-                                tempStr = tempStr.Trim()
-                            End If
+                            tempStr = tempStr.Trim()
                             dr.Item(fNameFromXML) = tempStr
                         End If
                     Next
