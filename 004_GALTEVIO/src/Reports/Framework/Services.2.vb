@@ -149,7 +149,7 @@ Partial Public Class Services
 
                     If sIntro.Length > 0 Then
                         ' Aggregate so use calculation in full
-                        sqlSelect.Append(sSep & DBSafe(sIntro & sFieldName & sExtra + " as [" & DBSafe(XMLGetAttrValue(fld, "name")) & "]"))
+                        sqlSelect.Append(sSep & DBSafe(sIntro & sFieldName & sExtra) + " as [" & DBSafe(XMLGetAttrValue(fld, "name")) & "]")
                     Else
                         ' This is a grouping field.  Dont add the ending
                         sqlSelect.Append(sSep & DBSafe(sFieldName) + " as [" & DBSafe(XMLGetAttrValue(fld, "name")) & "]")
