@@ -112,6 +112,13 @@ Partial Public Class Services
 								paramValue2 = "'" & paramValue2 & "'"
 							End If
 						End If
+					Else
+						If paramValue1.Length > 0 AndAlso Not IsNumeric(paramValue1) Then
+							paramValue1 = "'" & paramValue1 & "'"
+						End If
+						If paramValue2.Length > 0 AndAlso Not IsNumeric(paramValue2) Then
+							paramValue2 = "'" & paramValue2 & "'"
+						End If
 					End If
 				End If
 			End If
@@ -152,7 +159,6 @@ Partial Public Class Services
 						sqlCondition = " BETWEEN " & paramValue1 & " AND " & paramValue2
 						displayText &= "between " & firstParameter & " and " & secondParameter
 					End If
-					condDisplay.Append("<> ")
 				Case QueryTokens.IsNotBetween
 					If paramValue1.Length > 0 And paramValue2.Length > 0 Then
 						sqlCondition = " NOT BETWEEN " & paramValue1 & " AND " & paramValue2
@@ -237,11 +243,11 @@ Partial Public Class Services
 
 				Case QueryTokens.BeginnigOfCalendarMonthToToday
 					sqlCondition = MONTH_TO_DATE_CONDITION
-					displayText &= MONTH_TO_DATE_CONDITION
+					displayText &= "is month to date"
 
 				Case QueryTokens.BeginningOfCalendarYearToToday
 					sqlCondition = YEAR_TO_DATE_CONDITION
-					displayText &= YEAR_TO_DATE_CONDITION
+					displayText &= "is year to date"
 				Case QueryTokens.IsToday
 					sqlCondition = TODAY_CONDITION
 					displayText &= TODAY_CONDITION
@@ -269,15 +275,15 @@ Partial Public Class Services
 							Dim x As Integer
 							For x = 0 To val.Length - 1
 								If newVal.Length = 0 Then
-									displayVal &= "'" & u.DBSafe(val(x).Trim) & "'"
+									displayVal &= "'" & val(x).Trim & "'"
 
-									newVal = newVal & " " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & u.DBSafe(val(x).Trim) & ",%'"
+									newVal = newVal & " " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & val(x).Trim & ",%'"
 								Else
-									displayVal &= "," & " '" & u.DBSafe(val(x).Trim) & "'"
+									displayVal &= "," & " '" & val(x).Trim & "'"
 									If customDMAUnited Then
-										newVal = newVal & " AND " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & u.DBSafe(val(x).Trim) & ",%'"
+										newVal = newVal & " AND " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & val(x).Trim & ",%'"
 									Else
-										newVal = newVal & " OR " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & u.DBSafe(val(x).Trim) & ",%'"
+										newVal = newVal & " OR " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & val(x).Trim & ",%'"
 									End If
 								End If
 							Next
@@ -511,7 +517,7 @@ Partial Public Class Services
 		Dim lastDayOfLastWeek As Date
 		Dim firstDayOfLastWeek As Date
 		Dim retString As String
-		lastDayOfLastWeek = Today.AddDays(-1 * (6 + Today.DayOfWeek))
+		lastDayOfLastWeek = Today.AddDays(-1 * (7 + (Today.DayOfWeek + 6) Mod 7))
 		firstDayOfLastWeek = lastDayOfLastWeek.AddDays(6)
 		retString = " BETWEEN '" & Format(lastDayOfLastWeek, "yyyy-MM-dd") & "' AND '" & Format(firstDayOfLastWeek, "yyyy-MM-dd") & "'"
 		Return retString
