@@ -361,7 +361,7 @@ Partial Public Class Services
                     searchString = "[" & Mid(arr(x), 1, i - 1) & "]"
                     cfDefName = Mid(arr(x), 1, i - 1)
                     cfDefName = getCFFieldDefName(cfDefName, 3)
-                    calcFieldName = "cf3" & cfDefName & ".FieldValue"
+                    calcFieldName = bracketName("cf3" & cfDefName) & ".FieldValue"
                     fixedFormula = fixedFormula.Replace(searchString, calcFieldName)
                 End If
             ElseIf InStr(n, cfPrefix2) > 0 Then
@@ -370,7 +370,7 @@ Partial Public Class Services
                     searchString = "[" & Mid(arr(x), 1, i - 1) & "]"
                     cfDefName = Mid(arr(x), 1, i - 1)
                     cfDefName = getCFFieldDefName(cfDefName, 2)
-                    calcFieldName = "cf2" & cfDefName & ".FieldValue"
+                    calcFieldName = bracketName("cf2" & cfDefName) & ".FieldValue"
                     fixedFormula = fixedFormula.Replace(searchString, calcFieldName)
                 End If
             ElseIf InStr(n, cfPrefix1) > 0 Then
@@ -379,7 +379,7 @@ Partial Public Class Services
                     searchString = "[" & Mid(arr(x), 1, i - 1) & "]"
                     cfDefName = Mid(arr(x), 1, i - 1)
                     cfDefName = getCFFieldDefName(cfDefName, 1)
-                    calcFieldName = "cf1" & cfDefName & ".FieldValue"
+                    calcFieldName = bracketName("cf1" & cfDefName) & ".FieldValue"
                     fixedFormula = fixedFormula.Replace(searchString, calcFieldName)
                 End If
             End If
@@ -491,6 +491,7 @@ Partial Public Class Services
                 Try
                     d.ExecNonQuery(CommandType.Text, iFieldName, True)
                 Catch ex As Exception
+                    Me.appendWarning(HttpUtility.HtmlEncode(ex.Message))
                 End Try
                 If d.ErrorCount > 0 Then Exit Sub
             Loop
@@ -597,6 +598,7 @@ Partial Public Class Services
                 Try
                     d.ExecNonQuery(CommandType.Text, iFieldName, True)
                 Catch ex As Exception
+                    Me.appendWarning(HttpUtility.HtmlEncode(ex.Message))
                 End Try
                 If d.ErrorCount > 0 Then Exit Sub
             Loop
