@@ -124,6 +124,7 @@ Namespace Reports.Framework
 							db.ExecNonQuery(System.Data.CommandType.Text, sqlUpdate, True)
 						Catch ex As Exception
 							'Keep going
+							appendWarning(HttpUtility.HtmlEncode(ex.Message))
 						End Try
 						If db.ErrorCount > 0 Then Exit Sub
 					End While
@@ -220,6 +221,7 @@ Namespace Reports.Framework
 		Private Function validateParenthesis(ByVal sql As String) As Boolean
 			Dim parenthesisCount As Integer
 			Dim curChar As String
+			Dim inQuote As Boolean = False
 
 			sql = OverrideBlank(sql)
 			If sql.Length = 0 Then
@@ -228,7 +230,10 @@ Namespace Reports.Framework
 
 			For i As Integer = 0 To sql.Length - 1
 				curChar = sql.Substring(i, 1)
-				If curChar = "(" Then
+				If curChar = "'" Then
+					inQuote = Not inQuote
+				ElseIf inQuote Then
+				ElseIf curChar = "(" Then
 					parenthesisCount += 1
 				ElseIf curChar = ")" Then
 					parenthesisCount -= 1
