@@ -148,6 +148,8 @@ Namespace Reports.Framework
                         Return response
                     End If
                     reportKey = d.GetIdentity("@oIdentity")
+                Else
+                    Return response
                 End If
             Else
                 d.RemoveParameters(False)
@@ -269,7 +271,7 @@ Namespace Reports.Framework
                 ElseIf u.XMLGetAttrValue(fld, "calculated") = "1" Then
                     formula = replaceCalcFields(u.XMLGetNodeValue(fld, "description", Nothing))
                     u.XMLSetNodeValue(xmlReport, fld, "description", formula, False)
-                    rptCalcTrans.Add(u.XMLGetAttrValue(fld, "columnHeading"), u.XMLGetAttrValue(fld, "name"))
+                    rptCalcTrans(u.XMLGetAttrValue(fld, "columnHeading")) = u.XMLGetAttrValue(fld, "name")
                 End If
             Next
             rptGroups = xmlReport.SelectSingleNode("report/groups")
