@@ -38,6 +38,7 @@ Partial Public Class Services
 
 		For Each aKeys In CF_Entities
 			Try
+				sql.Length = 0
 				sql.Append("update #tRpt set #tRpt.[" & aKeys.Key & "] = (")
 				sql.Append("SELECT tFieldValue.FieldValue FROM tFieldValue RIGHT OUTER JOIN tFieldDef" & vbCrLf)
 				sql.Append(" INNER JOIN tFieldSetField  ON tFieldDef.FieldDefKey = tFieldSetField.FieldDefKey" & vbCrLf)
@@ -174,7 +175,7 @@ Partial Public Class Services
 
 		If userFields.Length > 0 Then
 			For order = 0 To userFields.Length - 1
-				If InStr(sql.ToString, userFields(order)) = 0 Then
+				If Not Regex.IsMatch(sql.ToString, "(?<!\w)" & Regex.Escape(userFields(order)) & "(?!\w)") Then
 					If sql.Length > 0 Then
 						sql.Append("," & userFields(order))
 					Else
@@ -208,7 +209,7 @@ Partial Public Class Services
 		For Each required In rptFields.SelectNodes("field")
 			dataField = DBSafe(XMLGetAttrValue(required, "name"))
 			If Not requiredGroups.ContainsKey(dataField) Then
-				If OverrideBlank(XMLGetAttrValue(required, "dataType"), "") <> "number" And OverrideBlank(XMLGetAttrValue(required, "display"), "0") = "1" Or Left(dataField, 3) = "CF_" Then
+				If OverrideBlank(XMLGetAttrValue(required, "dataType"), "") <> "number" And OverrideBlank(XMLGetAttrValue(required, "dataType"), "") <> "money" And OverrideBlank(XMLGetAttrValue(required, "dataType"), "") <> "numeric" And OverrideBlank(XMLGetAttrValue(required, "display"), "0") = "1" Or Left(dataField, 3) = "CF_" Then
 					If Not sqlGroupBy.ToString.Contains("[" & dataField & "]") Then
 						If sqlGroupBy.Length > 0 Then
 							sqlGroupBy.Append(",[" & dataField & "]")
