@@ -12,9 +12,8 @@ Partial Public Class Services
     Private Function CSVRunReport(ByVal dv As DataView, ByVal culture As Integer) As Text.StringBuilder
         Dim sb As New Text.StringBuilder
         convertUTCTimes()
-        ' This counts all fields and conditions, not the header columns, so it only decides
-        ' whether the header opens a quote.
-        Dim fieldCount As Integer = rptFields.ChildNodes.Count + rptConditions.ChildNodes.Count
+        ' This counts the header columns, and only decides whether the header opens a quote.
+        Dim fieldCount As Integer = rptFields.SelectNodes("field[@display='1']").Count + rptGroups.SelectNodes("group").Count
         If fieldCount > 0 Then sb.Append("""")
         Dim counter As Integer = 1
         Dim tlength As Integer = rptFields.SelectNodes("field[@display='1']").Count + rptGroups.SelectNodes("group").Count
@@ -62,8 +61,8 @@ Partial Public Class Services
                 Next i
             End If
             For Each f As Xml.XmlNode In rptGroups.SelectNodes("group")
-                ' Group values go out as they are, without quote doubling.
-                sb.Append(r.Item(XMLGetAttrValue(f, "name")))
+                ' Group values have any quote doubled, like the other cells.
+                sb.Append(Convert.ToString(r.Item(XMLGetAttrValue(f, "name"))).Replace("""", """"""))
                 If counter < tlength Then
                     sb.Append(""",""")
                 Else
