@@ -102,6 +102,11 @@ Public MustInherit Class StandardReportBase
             Catch ex As GrapeCity.SpreadBuilder.ColumnCountOutOfRangeException
                 ' 16,384 is the Excel worksheet column limit. Only this exception is caught here.
                 appendError("Excel can only export 16,384 columns.  Please limit the number of selected columns.", "row", "", "")
+            Catch ex As Exception
+                Dim cENErr As New CultureInfo(1033)
+                Thread.CurrentThread.CurrentCulture = cENErr
+                Thread.CurrentThread.CurrentUICulture = cENErr
+                Throw
             End Try
             ' Scheduled runs (calendarReportKey > 0) download through scheduleReportDownload.aspx
             ' with "companyKey/scheduled_reports/path|reportName". For example, companyKey 12 and
@@ -172,6 +177,9 @@ Public MustInherit Class StandardReportBase
 
 
         Catch ex As Exception
+            Dim cENErr As New CultureInfo(1033)
+            Thread.CurrentThread.CurrentCulture = cENErr
+            Thread.CurrentThread.CurrentUICulture = cENErr
             appendError("Error Running Report " & ex.Message & " " & ex.StackTrace, "row", "", "")
         End Try
     End Sub
@@ -186,7 +194,14 @@ Public MustInherit Class StandardReportBase
             Thread.CurrentThread.CurrentUICulture = cUserCulture
 
             reportExportType = OverrideBlank(parms("exportType"), ReportRunManager.exportType.PDF, "")
-            response("fileName") = runMgr.exportReport(rpt, reportName, reportExportType)
+            Try
+                response("fileName") = runMgr.exportReport(rpt, reportName, reportExportType)
+            Catch ex As Exception
+                Dim cENErr As New CultureInfo(1033)
+                Thread.CurrentThread.CurrentCulture = cENErr
+                Thread.CurrentThread.CurrentUICulture = cENErr
+                Throw
+            End Try
             If reportExportType = ReportRunManager.exportType.PDF Then
                 response("fileQS") = BuildLink("reports/report_exec.aspx", "ReportFileName=../report_files/" & Replace(response("fileName"), "\", "/"), False)
             Else
