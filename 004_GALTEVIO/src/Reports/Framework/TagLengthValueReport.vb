@@ -19,6 +19,8 @@ Public Class TagLengthValueReport
 
     Dim bytes As Byte() = {}
 
+    fields.Clear()
+
     ' The call order sets the byte order, so tags 1 to 5 appear in sequence.
     addField(1, u.OverrideBlank(invoice("CompanyName")))
     addField(2, u.OverrideBlank(invoice("EINNumber")))
