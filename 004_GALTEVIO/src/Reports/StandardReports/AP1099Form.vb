@@ -374,7 +374,7 @@ Public Class AP1099Form : Inherits GALTEVIO.Reports.Framework.StandardReportBase
 
                     End Select
 
-                    fileContent.Append("""" & p & """")
+                    fileContent.Append("""" & p.Replace("""", """""") & """")
 
                 End If
 
@@ -733,6 +733,8 @@ Public Class AP1099Form : Inherits GALTEVIO.Reports.Framework.StandardReportBase
                         Select Case sdAmount
                             Case "01"
                                 sd &= "1"
+                            Case "04"
+                                sd &= "4"
                         End Select
                 End Select
                 paymentType = sdAmount
@@ -877,12 +879,12 @@ Public Class AP1099Form : Inherits GALTEVIO.Reports.Framework.StandardReportBase
 
             Case 1
 
-                al.Add(getFieldData(paymentAmount09, getPayentAmountByBox(payeeRow, "15"), , "0", False))
+                al.Add(getFieldData(paymentAmount09, getPayentAmountByBox(payeeRow, "13"), , "0", False))
                 al.Add(getFieldData(paymentAmount10, getPayentAmountByBox(payeeRow, "09"), , "0", False))
-                al.Add(getFieldData(paymentAmount11, getPayentAmountByBox(payeeRow, "13"), , "0", False))
+                al.Add(getFieldData(paymentAmount11, getPayentAmountByBox(payeeRow, "14"), , "0", False))
                 al.Add(getFieldData(paymentAmount12, getPayentAmountByBox(payeeRow, "10"), , "0", False))
                 al.Add(getFieldData(paymentAmount13, getPayentAmountByBox(payeeRow, "12"), , "0", False))
-                al.Add(getFieldData(paymentAmount14, getPayentAmountByBox(payeeRow, "14"), , "0", False))
+                al.Add(getFieldData(paymentAmount14, getPayentAmountByBox(payeeRow, "15"), , "0", False))
                 al.Add(getFieldData(paymentAmount15, getPayentAmountByBox(payeeRow, "11"), , "0", False))
                 al.Add(getFieldData(paymentAmount16, getPayentAmountByBox(payeeRow, "16"), , "0", False))
                 al.Add(getFieldData(paymentAmount17, getPayentAmountByBox(payeeRow, "17"), , "0", False))
@@ -1082,12 +1084,12 @@ Public Class AP1099Form : Inherits GALTEVIO.Reports.Framework.StandardReportBase
 
             Case 1
 
-                al.Add(getFieldData(controlTotal09, numbersOnly(CDbl(boxTotals("15")).ToString("F2", ci)), "Control Total 9", "0", False))
+                al.Add(getFieldData(controlTotal09, numbersOnly(CDbl(boxTotals("13")).ToString("F2", ci)), "Control Total 9", "0", False))
                 al.Add(getFieldData(controlTotal10, numbersOnly(CDbl(boxTotals("09")).ToString("F2", ci)), "Control Total A", "0", False))
-                al.Add(getFieldData(controlTotal11, numbersOnly(CDbl(boxTotals("13")).ToString("F2", ci)), "Control Total B", "0", False))
+                al.Add(getFieldData(controlTotal11, numbersOnly(CDbl(boxTotals("14")).ToString("F2", ci)), "Control Total B", "0", False))
                 al.Add(getFieldData(controlTotal12, numbersOnly(CDbl(boxTotals("10")).ToString("F2", ci)), "Control Total C", "0", False))
                 al.Add(getFieldData(controlTotal13, numbersOnly(CDbl(boxTotals("12")).ToString("F2", ci)), "Control Total D", "0", False))
-                al.Add(getFieldData(controlTotal14, numbersOnly(CDbl(boxTotals("14")).ToString("F2", ci)), "Control Total E", "0", False))
+                al.Add(getFieldData(controlTotal14, numbersOnly(CDbl(boxTotals("15")).ToString("F2", ci)), "Control Total E", "0", False))
                 al.Add(getFieldData(controlTotal15, numbersOnly(CDbl(boxTotals("11")).ToString("F2", ci)), "Control Total F", "0", False))
                 al.Add(getFieldData(controlTotal16, numbersOnly(CDbl(boxTotals("16")).ToString("F2", ci)), "Control Total G", "0", False))
                 al.Add(getFieldData(controlTotal17, numbersOnly(CDbl(boxTotals("17")).ToString("F2", ci)), "Control Total H", "0", False))
@@ -1220,15 +1222,15 @@ Public Class AP1099Form : Inherits GALTEVIO.Reports.Framework.StandardReportBase
 
             Case 1
 
-                ' For form 1 this order differs from the one in getCRecord, so compare both when
+                ' For form 1 this order must match the one in getCRecord, so compare both when
                 ' changing either.
+                al.Add(getFieldData(controlTotal09, numbersOnly(CDbl(boxTotals("13")).ToString("F2", ci)), "Control Total 9", "0", False))
                 al.Add(getFieldData(controlTotal10, numbersOnly(CDbl(boxTotals("09")).ToString("F2", ci)), "Control Total A", "0", False))
+                al.Add(getFieldData(controlTotal11, numbersOnly(CDbl(boxTotals("14")).ToString("F2", ci)), "Control Total B", "0", False))
                 al.Add(getFieldData(controlTotal12, numbersOnly(CDbl(boxTotals("10")).ToString("F2", ci)), "Control Total C", "0", False))
-                al.Add(getFieldData(controlTotal15, numbersOnly(CDbl(boxTotals("11")).ToString("F2", ci)), "Control Total F", "0", False))
                 al.Add(getFieldData(controlTotal13, numbersOnly(CDbl(boxTotals("12")).ToString("F2", ci)), "Control Total D", "0", False))
-                al.Add(getFieldData(controlTotal13, numbersOnly(CDbl(boxTotals("13")).ToString("F2", ci)), "Control Total 9", "0", False))
-                al.Add(getFieldData(controlTotal14, numbersOnly(CDbl(boxTotals("14")).ToString("F2", ci)), "Control Total B", "0", False))
-                al.Add(getFieldData(controlTotal09, numbersOnly(CDbl(boxTotals("15")).ToString("F2", ci)), "Control Total E", "0", False))
+                al.Add(getFieldData(controlTotal14, numbersOnly(CDbl(boxTotals("15")).ToString("F2", ci)), "Control Total E", "0", False))
+                al.Add(getFieldData(controlTotal15, numbersOnly(CDbl(boxTotals("11")).ToString("F2", ci)), "Control Total F", "0", False))
                 al.Add(getFieldData(controlTotal16, numbersOnly(CDbl(boxTotals("16")).ToString("F2", ci)), "Control Total G", "0", False))
                 al.Add(getFieldData(controlTotal17, numbersOnly(CDbl(boxTotals("17")).ToString("F2", ci)), "Control Total H", "0", False))
                 al.Add(getFieldData(controlTotal18, numbersOnly(CDbl(boxTotals("18")).ToString("F2", ci)), "Control Total J", "0", False))
@@ -1238,9 +1240,9 @@ Public Class AP1099Form : Inherits GALTEVIO.Reports.Framework.StandardReportBase
                 al.Add(getFieldData(controlTotal09, numbersOnly(CDbl(boxTotals("09")).ToString("F2", ci)), "Control Total 9", "0", False))
                 al.Add(getFieldData(controlTotal10, numbersOnly(CDbl(boxTotals("10")).ToString("F2", ci)), "Control Total A", "0", False))
                 al.Add(getFieldData(controlTotal11, numbersOnly(CDbl(boxTotals("11")).ToString("F2", ci)), "Control Total B", "0", False))
-                al.Add(getFieldData(controlTotal14, numbersOnly(CDbl(boxTotals("12")).ToString("F2", ci)), "Control Total E", "0", False))
-                al.Add(getFieldData(controlTotal13, numbersOnly(CDbl(boxTotals("13")).ToString("F2", ci)), "Control Total D", "0", False))
                 al.Add(getFieldData(controlTotal12, numbersOnly(CDbl(boxTotals("14")).ToString("F2", ci)), "Control Total C", "0", False))
+                al.Add(getFieldData(controlTotal13, numbersOnly(CDbl(boxTotals("13")).ToString("F2", ci)), "Control Total D", "0", False))
+                al.Add(getFieldData(controlTotal14, numbersOnly(CDbl(boxTotals("12")).ToString("F2", ci)), "Control Total E", "0", False))
                 al.Add(getFieldData(controlTotal15, numbersOnly(CDbl(boxTotals("15")).ToString("F2", ci)), "Control Total F", "0", False))
                 al.Add(getFieldData(controlTotal16, numbersOnly(CDbl(boxTotals("16")).ToString("F2", ci)), "Control Total G", "0", False))
                 al.Add(getFieldData(controlTotal17, numbersOnly(CDbl(boxTotals("17")).ToString("F2", ci)), "Control Total H", "0", False))
