@@ -44,7 +44,7 @@ Namespace Reports.StandardReports
 
             If sPaymentTypeNames.Length > 0 Then
                 'remove final comma
-                If sPaymentTypeNames(sPaymentTypeNames.Length - 1) = "," Then
+                If sPaymentTypeNames.EndsWith(", ") Then
                     sPaymentTypeNames = sPaymentTypeNames.Substring(0, sPaymentTypeNames.Length - 2)
                     addCondition(String.Concat("|0|Include PaymentTypes: |", sPaymentTypeNames))
                 Else
