@@ -93,8 +93,6 @@ loadLanguage("{'S_34930':{'text':'No Company Specified','DE':'Kein Unternehmen a
                 rpt.conditions = conditions
                 rpt.DataSource = dv
             End If
-        Else
-            appendError("No Data Found", "row", "", "")
         End If
 
         ' Any error added above stops the report from rendering, including the scheduled row
