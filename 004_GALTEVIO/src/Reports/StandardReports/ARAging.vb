@@ -768,8 +768,8 @@ Public Class ARAging
 			If initComplete = False Then
 				firstTranDate = u.OverrideNull(row.Item("FirstTran"), Date.MinValue)
 				If u.OverrideNull(row.Item("NetOpenAmount"), -1.0, 2) = u.OverrideNull(row.Item("TrialBalance"), -1.0, 2) Then
-					lastBalanceDay = u.OverrideNull(row.Item("LastTran"), 0)
-					lastBalanceDate = u.OverrideNull(row.Item("TranDays"), Date.MinValue)
+					lastBalanceDay = u.OverrideNull(row.Item("TranDays"), 0)
+					lastBalanceDate = u.OverrideNull(row.Item("LastTran"), Date.MinValue)
                     setBalanceDate(True, False)
                 ElseIf (u.OverrideNull(row.Item("TrialBalance"), -1) = -1) And (u.OverrideNull(row.Item("TranDays"), -1) = -1) Then
                     setBalanceDate(False, True)
@@ -890,6 +890,8 @@ Public Class ARAging
     ''' stored procedure returned.
     ''' </summary>
     Public Function rptARAgingSummary(ByVal request As ASObject) As ASObject
+        If Not (initReport(request)) Then Return response
+        summaryView = True
         reportName = "ARAging"
 		rpt = New rptARAgingSummary
 		Dim session As New GALTEVIO.Framework.DBSession
