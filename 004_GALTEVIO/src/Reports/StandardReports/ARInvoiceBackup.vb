@@ -172,9 +172,9 @@ Namespace Reports.StandardReports
 				rpt.txtHeader4.DataField = GroupBy1Field
 				rpt.txtFooter4.DataField = GroupBy1Field
 				Sort &= ", " & GroupBy1Field
-				' Same rule one level down: indent the detail line when level two is off.
+				' Same rule one level down: indent the detail line when levels one and two are off.
 				If u.OverrideBlank(parms.Item("exportType"), 2, "") = 2 Then
-					If GroupBy2 = 0 Then
+					If GroupBy1 = 0 And GroupBy2 = 0 Then
 						rpt.txtDetail.Left = 0.2
 						rpt.txtDetail.Width = rpt.txtDetail.Width - 0.2
 					End If
