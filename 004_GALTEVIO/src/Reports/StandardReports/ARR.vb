@@ -322,6 +322,7 @@ Public Class ARSalesTaxAnalysis
 			appendError("No Data Found", "row", "", "")
 		End If
 		If Not errorsExist Then runReport()
+		setEndTime()
 		Return response
 	End Function
 End Class
