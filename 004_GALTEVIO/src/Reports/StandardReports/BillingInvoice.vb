@@ -84,7 +84,7 @@ Public Class BillingInvoice
         strKeys = String.Join(",", keyParts)
         ' The leading 0 precedes the parsed keys, so "12,7" gives "in (0,12,7)"; rows come back
         ' ordered by invoice number.
-        query = "Select * from vInvoicePrint Where InvoiceKey in (0," & strKeys & ") Order By InvoiceNumber"
+        query = "Select * from vInvoicePrint Where InvoiceKey in (0" & If(strKeys = "", "", "," & strKeys) & ") Order By InvoiceNumber"
 
         d.RemoveParameters()
         ' Execute stored procedure or query
@@ -94,7 +94,7 @@ Public Class BillingInvoice
         query = "Select isnull(ShowCurrencySymbols, 1) as ShowCurrencySymbols from tPreference (nolock) where CompanyKey = " & companyKey
         d.RemoveParameters()
         ' A null preference counts as 1, which means symbols are shown.
-        currencySymbols = d.ExecScalar(CommandType.Text, query)
+        currencySymbols = If(d.ExecScalar(CommandType.Text, query), 1)
 
         Dim fn As New GALTEVIO.Framework.Functions
         Dim DontShowCurrency As Boolean = False
