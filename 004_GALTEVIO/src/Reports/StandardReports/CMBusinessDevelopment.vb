@@ -157,7 +157,7 @@ Namespace Reports.StandardReports
     End Function
     ''' <summary>
     ''' Returns "" when marketingListKey is 0 or less. The added-contacts window runs from AsOfDate
-    ''' minus 7 days to AsOfDate, both ends as short date strings. From run this is the week-start
+    ''' minus 7 days through the whole of AsOfDate. From run this is the week-start
     ''' Sunday, so the window is the previous Sunday through this one.
     ''' </summary>
     Private Function GetMarketingListInfo(ByVal marketingListKey As Long, ByVal AsOfDate As Date) As String
@@ -190,7 +190,7 @@ Namespace Reports.StandardReports
         'now contacts added within a week of as of date
         strSQL = "select count(mll.EntityKey) as Contacts from tMarketingListList mll (nolock) "
         strSQL &= " where mll.MarketingListKey = " & marketingListKey
-        strSQL &= " and  mll.DateAdded >= '" & adddedDateStart & "' and mll.DateAdded <= '" & adddedDateEnd & "' "
+        strSQL &= " and  mll.DateAdded >= '" & AsOfDate.Date.AddDays(-7).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' and mll.DateAdded < '" & AsOfDate.Date.AddDays(1).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' "
         dv = localDAL.ExecuteDataView(CommandType.Text, strSQL)
         If localDAL.Populated Then
           iAddedContacts = UTIL.OverrideNull(dv(0)("Contacts"), 0)
