@@ -118,7 +118,7 @@ Namespace Reports.StandardReports
           appendError("Your scheduled report was not sent because it exceeded the 5000 line limit.")
         Else
 
-        addCondition("|35047|As of Date: |" & UTIL.FormatDate(parms("AsOfDate"), runMgr.culture), 100)
+        addCondition("|35047|As of Date: |" & UTIL.FormatDate(asOfDate, runMgr.culture), 100)
 
         If Len(LeadStageKeys) > 0 Then
           addCondition("|35048|Stages: |" & LeadStages, 100)
