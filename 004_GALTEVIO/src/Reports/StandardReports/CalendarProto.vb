@@ -74,7 +74,7 @@ Namespace Reports.StandardReports
           Dim dte As Date = data(i)("date")
           dr("dte") = dte
           ' Builds a weekday name, month name and day label with no year.
-          dr("formattedDate") = Microsoft.VisualBasic.WeekdayName(Weekday(dte, FirstDayOfWeek.Sunday), False, FirstDayOfWeek.System) & ", " & MonthName(dte.Month, False) & " " & dte.Day
+          dr("formattedDate") = Microsoft.VisualBasic.WeekdayName(Weekday(dte, FirstDayOfWeek.Sunday), False, FirstDayOfWeek.Sunday) & ", " & MonthName(dte.Month, False) & " " & dte.Day
           dr("start") = data(i)("start")
           dr("end") = data(i)("end")
           dr("color") = data(i)("color")
@@ -98,6 +98,7 @@ Namespace Reports.StandardReports
 
       runReport()
 
+      setEndTime()
       Return response
     End Function
 
