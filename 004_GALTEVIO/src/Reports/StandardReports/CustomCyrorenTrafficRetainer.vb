@@ -53,6 +53,7 @@ Public Class CustomCyrorenTrafficRetainer
 
         If Not Me.errorsExist Then Me.runReport()
 
+        Me.setEndTime()
         Return Me.response
     End Function
 End Class
