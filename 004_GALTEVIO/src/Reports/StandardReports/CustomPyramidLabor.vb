@@ -139,6 +139,7 @@ Namespace Reports.StandardReports
 							xl.addCell(lRow, lCol, "")
 							lCol += 1
 						Else
+							bTotalLine = False
 							sTemp = OverrideNull(drv("CampaignName"), "")
 							xl.addCell(lRow, lCol, sTemp)
 							lCol += 1
