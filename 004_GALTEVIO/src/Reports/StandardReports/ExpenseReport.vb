@@ -39,7 +39,8 @@ Namespace Reports.StandardReports
 
 			sSql = "Select isnull(ShowCurrencySymbols, 1) as ShowCurrencySymbols from tPreference (nolock) where CompanyKey = " & companyKey
 			db.RemoveParameters(False)
-			iValue = db.ExecScalar(CommandType.Text, sSql)
+			Dim oValue As Object = db.ExecScalar(CommandType.Text, sSql)
+			If IsNothing(oValue) Then iValue = 1 Else iValue = oValue
 			' Either condition alone removes currency formats. A null ShowCurrencySymbols counts
 			' as 1 through isnull and keeps the symbols.
 			If iValue = 0 Or OverrideBlank(permissions.Culture, 1033, "") = 14337 Then bWriteNoCurrency = True
