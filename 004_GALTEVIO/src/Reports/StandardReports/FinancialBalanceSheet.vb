@@ -447,8 +447,8 @@ Namespace Reports.StandardReports
                 ' Apostrophes in the currency ID are doubled so the value stays inside a single
                 ' T-SQL string literal.
                 sql &= "'" & CurrencyID.Replace("'", "''") & "'"
-                sql &= ", " & PreviousRate
-                sql &= ", " & CurrentRate
+                sql &= ", " & PreviousRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sql &= ", " & CurrentRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sql &= ")"
                 d.RemoveParameters(False)
                 d.ExecNonQuery(CommandType.Text, sql, True)
@@ -476,8 +476,8 @@ Namespace Reports.StandardReports
                 CurrencyID = OverrideBlank(rate("CurrencyID"), "")
                 sql = "insert #revaluerate (CurrencyID , PreviousRate, CurrentRate) values ( "
                 sql &= "'" & CurrencyID.Replace("'", "''") & "'"
-                sql &= ", " & PreviousRate
-                sql &= ", " & CurrentRate
+                sql &= ", " & PreviousRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sql &= ", " & CurrentRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sql &= ")"
                 d.RemoveParameters(False)
                 d.ExecNonQuery(CommandType.Text, sql, True)
@@ -652,7 +652,7 @@ Namespace Reports.StandardReports
                 firstYear = firstYear - 1
             End If
 
-            result = CDate(CStr(firstMonth) & "/1/" & CStr(firstYear))
+            result = New Date(firstYear, firstMonth, 1)
             Return result
         End Function
         ''' <summary>
@@ -1354,7 +1354,7 @@ Namespace Reports.StandardReports
                                     If tempNode("hasAmounts") Then
                                         shouldRemove = False
                                     End If
-                                    If tempNode("parentTotal") <> 0 Or tempNode("parentTotalCompareAmount") <> 0 Then
+                                    If tempNode("parentTotalamount") <> 0 Or tempNode("parentTotalCompareAmount") <> 0 Then
                                         shouldRemove = False
                                     End If
 
@@ -1367,7 +1367,7 @@ Namespace Reports.StandardReports
                                     ' its totals are zero. Active parents always stay.
                                     If tempNode.Active = False Then
                                         shouldRemove = True
-                                        If tempNode("parentTotal") <> 0 Or tempNode("parentTotalCompareAmount") <> 0 Then
+                                        If tempNode("parentTotalamount") <> 0 Or tempNode("parentTotalCompareAmount") <> 0 Then
                                             shouldRemove = False
                                         End If
                                         If shouldRemove Then
