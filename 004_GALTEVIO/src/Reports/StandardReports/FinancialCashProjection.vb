@@ -96,15 +96,19 @@ Namespace Reports.StandardReports
             Dim dv As DataView = getData()
             ' ToTable keeps only rows that pass the view's RowFilter, in its Sort order. The
             ' client therefore gets Type 2 rows sorted by StartDate.
-            ds.Tables.Add(dv.ToTable.Copy)
-            ds.Tables(0).TableName = "report"
+            If dv IsNot Nothing Then
+                ds.Tables.Add(dv.ToTable.Copy)
+                ds.Tables(0).TableName = "report"
+            End If
             If ds.Tables.Count > 0 Then addTable(ds.Tables(0), "report")
 
             Dim dsSummary As New DataSet
             ' The summary table holds the Type 1 and 4 begin/end rows that run puts in the report
             ' header.
-            dsSummary.Tables.Add(dvBeginEndPeriod.ToTable.Copy)
-            dsSummary.Tables(0).TableName = "summary"
+            If dvBeginEndPeriod IsNot Nothing Then
+                dsSummary.Tables.Add(dvBeginEndPeriod.ToTable.Copy)
+                dsSummary.Tables(0).TableName = "summary"
+            End If
             If dsSummary.Tables.Count > 0 Then addTable(dsSummary.Tables(0), "summary")
 
             Return setResponse()
@@ -198,9 +202,10 @@ Namespace Reports.StandardReports
                     dvBeginEndPeriod.RowFilter = " Type IN (1, 4) "
                     dvBeginEndPeriod.Sort = "StartDate"
                 End If
-                d.AutoCloseConnection = True
             Catch ex As Exception
                 appendError(ex.Message)
+            Finally
+                d.AutoCloseConnection = True
             End Try
 
             Return dv
@@ -280,6 +285,8 @@ Namespace Reports.StandardReports
 
             Catch ex As Exception
                 appendError(ex.Message)
+            Finally
+                d.AutoCloseConnection = True
             End Try
             Return setResponse()
         End Function
