@@ -412,13 +412,12 @@ Namespace Reports.StandardReports
                     For i As Integer = 1 To spreadColumnCount
                         For Each m As ASObject In months
                             If m("k") = fiscalMonth Then
-                                ' CDate parses this month/day/year text with the current culture.
-                                ' The date is read as month first only where the culture puts the
-                                ' month first.
-                                reportStartDate = CDate(fiscalMonth.ToString & "/1/" & fiscalYear.ToString)
+                                ' The date is built from its year, month and day, so the current
+                                ' culture does not change how it is read.
+                                reportStartDate = New Date(fiscalYear, fiscalMonth, 1)
                                 If i = 1 Then
                                     firstDate = reportStartDate
-                                    reportEndDate = CDate(fiscalMonth.ToString & "/" & LastDayOfMonth(fiscalMonth, fiscalYear) & "/" & fiscalYear.ToString)
+                                    reportEndDate = reportStartDate.AddMonths(1).AddDays(-1)
                                 End If
                                 ' On the last pass reportEndDate is not recomputed, so it still
                                 ' holds the end of the final month column. The Total range
@@ -426,7 +425,7 @@ Namespace Reports.StandardReports
                                 If i = spreadColumnCount Then
                                     dateRanges.Add(New Date() {firstDate, reportEndDate})
                                 Else
-                                    reportEndDate = CDate(fiscalMonth.ToString & "/" & LastDayOfMonth(fiscalMonth, fiscalYear) & "/" & fiscalYear.ToString)
+                                    reportEndDate = reportStartDate.AddMonths(1).AddDays(-1)
                                     dateRanges.Add(New Date() {reportStartDate, reportEndDate})
                                 End If
                                 If i < spreadColumnCount Then
@@ -491,10 +490,10 @@ Namespace Reports.StandardReports
                     ' A BudgetMonth that matches no label leaves fiscalMonth at 0, which also
                     ' takes the full-year dates below.
                     If fiscalMonth > 0 Then
-                        reportStartDate = CDate(fiscalMonth.ToString & "/1/" & fiscalYear.ToString)
-                        reportEndDate = CDate(fiscalMonth.ToString & "/" & LastDayOfMonth(fiscalMonth, fiscalYear).ToString & "/" & fiscalYear.ToString)
+                        reportStartDate = New Date(fiscalYear, fiscalMonth, 1)
+                        reportEndDate = reportStartDate.AddMonths(1).AddDays(-1)
                     Else
-                        reportStartDate = CDate(fyMonth.ToString & "/1/" & fiscalYear.ToString)
+                        reportStartDate = New Date(fiscalYear, fyMonth, 1)
                         ' A full fiscal year runs to one day short of a year from the first fiscal
                         ' month. Example: fyMonth 7 and BudgetYear 2024 give 7/1/2024 to
                         ' 6/30/2025.
@@ -591,7 +590,7 @@ Namespace Reports.StandardReports
 
                         ' A fiscal-year start that falls after the report month is moved back one
                         ' year.
-                        fyStartDate = CDate(fyMonth.ToString & "/1/" & fiscalYear.ToString)
+                        fyStartDate = New Date(fiscalYear, fyMonth, 1)
                         If fyStartDate > reportStartDate Then
                             fyStartDate = DateAdd(DateInterval.Year, -1, fyStartDate)
                         End If
@@ -694,10 +693,10 @@ Namespace Reports.StandardReports
                         fiscalMonth = -1
                     End If
                     If fiscalMonth > 0 Then
-                        reportStartDate = CDate(fiscalMonth.ToString & "/1/" & fiscalYear.ToString)
-                        reportEndDate = CDate(fiscalMonth.ToString & "/" & LastDayOfMonth(fiscalMonth, fiscalYear).ToString & "/" & fiscalYear.ToString)
+                        reportStartDate = New Date(fiscalYear, fiscalMonth, 1)
+                        reportEndDate = reportStartDate.AddMonths(1).AddDays(-1)
                     Else
-                        reportStartDate = CDate(fyMonth.ToString & "/1/" & fiscalYear.ToString)
+                        reportStartDate = New Date(fiscalYear, fyMonth, 1)
                         reportEndDate = reportStartDate.AddYears(1).AddDays(-1)
                     End If
                     budgetReport = True
@@ -779,7 +778,7 @@ Namespace Reports.StandardReports
 
                         ' fyStartDate here uses fiscalYear as given, without the step back applied
                         ' in range 4.
-                        fyStartDate = CDate(fyMonth.ToString & "/1/" & fiscalYear.ToString)
+                        fyStartDate = New Date(fiscalYear, fyMonth, 1)
                         dateRanges.Add(New Date() {reportStartDate, reportEndDate})
                         dateRanges.Add(New Date() {reportStartDate, reportEndDate})
                         dateRanges.Add(New Date() {fyStartDate, reportEndDate})
@@ -962,7 +961,8 @@ Namespace Reports.StandardReports
                                 Dim tempDepartmentKeys As String = DepartmentKeys
                                 ' Finds the definition whose Field is amountN for this column
                                 ' number, and Exit For leaves column pointing at it. Its key then
-                                ' replaces the filter for that dimension. This lookup relies on
+                                ' replaces the filter for that dimension, though a Total column
+                                ' keeps the given list when one was sent. This lookup relies on
                                 ' Field names and spreadColumnCount having been numbered together
                                 ' above.
                                 If (range = 1) And (oneColumnPer > 0) Then
@@ -973,13 +973,29 @@ Namespace Reports.StandardReports
                                     Next
                                     Select Case oneColumnPer
                                         Case 1
-                                            tempGLCompanyKeys = column.GLCompanyKey.ToString
+                                            If column.GLCompanyKey = -1 And GLCompanyKeys.Length > 0 Then
+                                                tempGLCompanyKeys = GLCompanyKeys
+                                            Else
+                                                tempGLCompanyKeys = column.GLCompanyKey.ToString
+                                            End If
                                         Case 2
-                                            tempOfficeKeys = column.OfficeKey.ToString
+                                            If column.OfficeKey = -1 And OfficeKeys.Length > 0 Then
+                                                tempOfficeKeys = OfficeKeys
+                                            Else
+                                                tempOfficeKeys = column.OfficeKey.ToString
+                                            End If
                                         Case 3
-                                            tempClassKeys = column.ClassKey.ToString
+                                            If column.ClassKey = -1 And ClassKeys.Length > 0 Then
+                                                tempClassKeys = ClassKeys
+                                            Else
+                                                tempClassKeys = column.ClassKey.ToString
+                                            End If
                                         Case 4
-                                            tempDepartmentKeys = column.DepartmentKey.ToString
+                                            If column.DepartmentKey = -1 And DepartmentKeys.Length > 0 Then
+                                                tempDepartmentKeys = DepartmentKeys
+                                            Else
+                                                tempDepartmentKeys = column.DepartmentKey.ToString
+                                            End If
                                     End Select
                                 End If
                                 ' Applied last, so a per-report key takes precedence over a
@@ -1088,13 +1104,29 @@ Namespace Reports.StandardReports
                                     Next
                                     Select Case oneColumnPer
                                         Case 1
-                                            tempGLCompanyKeys = column.GLCompanyKey.ToString
+                                            If column.GLCompanyKey = -1 And GLCompanyKeys.Length > 0 Then
+                                                tempGLCompanyKeys = GLCompanyKeys
+                                            Else
+                                                tempGLCompanyKeys = column.GLCompanyKey.ToString
+                                            End If
                                         Case 2
-                                            tempOfficeKeys = column.OfficeKey.ToString
+                                            If column.OfficeKey = -1 And OfficeKeys.Length > 0 Then
+                                                tempOfficeKeys = OfficeKeys
+                                            Else
+                                                tempOfficeKeys = column.OfficeKey.ToString
+                                            End If
                                         Case 3
-                                            tempClassKeys = column.ClassKey.ToString
+                                            If column.ClassKey = -1 And ClassKeys.Length > 0 Then
+                                                tempClassKeys = ClassKeys
+                                            Else
+                                                tempClassKeys = column.ClassKey.ToString
+                                            End If
                                         Case 4
-                                            tempDepartmentKeys = column.DepartmentKey.ToString
+                                            If column.DepartmentKey = -1 And DepartmentKeys.Length > 0 Then
+                                                tempDepartmentKeys = DepartmentKeys
+                                            Else
+                                                tempDepartmentKeys = column.DepartmentKey.ToString
+                                            End If
                                     End Select
                                 End If
                                 Select Case oneReportPer
