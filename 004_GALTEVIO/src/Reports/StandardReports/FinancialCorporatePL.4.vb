@@ -125,8 +125,8 @@ Partial Public Class FinancialCorporatePL
         sql = "INSERT #revaluerate (CurrencyID , PreviousRate, CurrentRate) VALUES ( "
         ' A single quote is doubled to stay inside the SQL literal, so O'X is sent as 'O''X'.
         sql &= "'" & Replace(CurrencyID, "'", "''") & "'"
-        sql &= ", " & previousRate
-        sql &= ", " & currentRate
+        sql &= ", " & previousRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sql &= ", " & currentRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
         sql = sql & ")"
         db.RemoveParameters(False)
         db.ExecNonQuery(CommandType.Text, sql, True)
@@ -516,6 +516,7 @@ Partial Public Class FinancialCorporatePL
       End If
     Next
 
+    db.AutoCloseConnection = True
     setEndTime()
     Return response
   End Function
