@@ -140,6 +140,7 @@ Partial Public Class FinancialCorporatePL
         Next
 
         d.AutoCloseConnection = False
+        Try
         d.RemoveParameters(False)
         d.ExecNonQuery(CommandType.Text, sCreate & sColumns & ")", True)
 
@@ -234,7 +235,9 @@ Partial Public Class FinancialCorporatePL
         sUpdate = "SELECT * FROM #Rpt ORDER BY MinorGroup, DisplayOrder"
         dt = d.ExecuteDataTable(CommandType.Text, sUpdate)
 
-        d.AutoCloseConnection = True
+        Finally
+            d.AutoCloseConnection = True
+        End Try
 
         Return dt
 
