@@ -241,7 +241,7 @@ Namespace Reports.StandardReports
                         Dim done As Boolean = False
                         startMonth = firstFiscalMonth
                         Do
-                            budgetYTDMonths.Add(startMonth)
+                            budgetYTDMonths.Add(startMonth - firstFiscalMonth + 1)
                             startMonth = startMonth + 1
                             If startMonth > baseMonth Then
                                 done = True
@@ -270,8 +270,8 @@ Namespace Reports.StandardReports
             Dim totalMonths As Integer = endMonth - startMonth + 1
             Dim curMonth As Integer = startMonth
             For y As Integer = 1 To totalMonths
-                If curMonth < 0 Then
-                    budgetMonths.Add(13 + curMonth)
+                If curMonth <= 0 Then
+                    budgetMonths.Add(12 + curMonth)
                 ElseIf curMonth > 12 Then
                     budgetMonths.Add(curMonth - 12)
                 Else
@@ -444,8 +444,8 @@ Namespace Reports.StandardReports
                     CurrencyID = u.OverrideBlank(row("CurrencyID"), "")
                     sql = "insert #revaluerate (CurrencyID , PreviousRate, CurrentRate) values ( "
                     sql += "@CurrencyID"
-                    sql += ", " & previousRate
-                    sql += ", " & currentRate
+                    sql += ", " & previousRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                    sql += ", " & currentRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sql += ")"
                     d.RemoveParameters()
                     d.AddParameter("@CurrencyID", CurrencyID)
