@@ -1286,12 +1286,12 @@ Namespace Reports.StandardReports
             setGLAccountNodeValue(gridData, "id", "VALLELOR", "amount" & column.ToString, vallelor, False)
 
             ' value was sent in as 1, which will return revenue, but if overridden to gross profit, it could be 2
+            Dim pctBase As Double
             If revOrVALLELOR = 2 Then
-                ' revOrVALLELOR is an Integer. The Double assigned here is rounded to a whole number,
-                ' and a value beyond the Integer range raises an overflow.
-                revOrVALLELOR = vallelor
+                ' The base is held as a Double, so cents and large values are kept.
+                pctBase = vallelor
             Else
-                revOrVALLELOR = totalAmt
+                pctBase = totalAmt
             End If
 
             Dim actualExpense As Double = setGLAccountNodeTotals(gridData(3), column, sumSubtotals)
@@ -1356,8 +1356,8 @@ Namespace Reports.StandardReports
 
             ' set hours and percentages
             setGLAccountNodeValue(gridData, "id", "TotalHours", "amount" & column.ToString, labCost, False)
-            '  revOrVALLELOR holds revenue, or gross profit when 2 was passed in
-            setGLAccountPercentages(gridData, revOrVALLELOR, column)
+            '  pctBase holds revenue, or gross profit when 2 was passed in
+            setGLAccountPercentages(gridData, pctBase, column)
 
 
             ' A column beyond numColumns stops here and adds no overhead summary.
@@ -1796,7 +1796,7 @@ Namespace Reports.StandardReports
 
                     If node.Parent Then
                         node("parentPct" & Column.ToString) = u.SafeDiv(u.OverrideBlank(node("parentTotal" & Column.ToString), 0, "", 2), RevOrVALLELOR, 0.0) * 100
-                        node("pct" & Column.ToString) = u.SafeDiv(u.OverrideBlank(node("parentPct" & Column.ToString), 0, "", 2), RevOrVALLELOR, 0.0) * 100
+                        node("pct" & Column.ToString) = u.SafeDiv(u.OverrideBlank(node("parentTotal" & Column.ToString), 0, "", 2), RevOrVALLELOR, 0.0) * 100
                     Else
                         node("pct" & Column.ToString) = u.SafeDiv(u.OverrideBlank(node("amount" & Column.ToString), 0, "", 2), RevOrVALLELOR, 0.0) * 100
                     End If
