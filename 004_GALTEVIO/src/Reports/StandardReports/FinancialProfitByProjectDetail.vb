@@ -1416,7 +1416,7 @@ Public Class FinancialProfitByProjectDetail
                 Node("categoryPct" + Column.ToString) = SafeDiv(OverrideBlank(Node("categoryTotal" + Column.ToString), 0, "", 2), Revenue) * 100
             ElseIf Node.Parent Then
                 Node("parentPct" + Column.ToString) = SafeDiv(OverrideBlank(Node("parentTotal" + Column.ToString), 0, "", 2), Revenue) * 100
-                Node("pct" + Column.ToString) = SafeDiv(OverrideBlank(Node("parentPct" + Column.ToString), 0, "", 2), Revenue) * 100
+                Node("pct" + Column.ToString) = SafeDiv(OverrideBlank(Node("parentTotal" + Column.ToString), 0, "", 2), Revenue) * 100
 
             Else
                 Node("pct" + Column.ToString) = SafeDiv(OverrideBlank(Node("amount" + Column.ToString), 0, "", 2), Revenue) * 100
