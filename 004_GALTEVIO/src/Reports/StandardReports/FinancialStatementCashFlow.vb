@@ -74,8 +74,8 @@ Public Class FinancialStatementCashFlow : Inherits StandardReportBase
                 ' Single quotes are doubled so the currency ID stays inside the SQL string
                 ' literal.
                 sql &= "'" & CurrID.Replace("'", "''") & "'"
-                sql &= ", " & PrevRate
-                sql &= ", " & CurrRate
+                sql &= ", " & PrevRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sql &= ", " & CurrRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sql &= ")"
                 d.RemoveParameters(False)
                 d.ExecNonQuery(CommandType.Text, sql, True)
@@ -177,7 +177,7 @@ Public Class FinancialStatementCashFlow : Inherits StandardReportBase
                         drAdd("PeriodAmount") = 0
                         drAdd("PeriodAmountRollup") = 0
                         dv.Table.Rows.Add(drAdd)
-                        FilterString = IIf(FilterString.Length > 0, "(" & FilterString & ") or ", "") & "(GLAccountKey = 0 and AccountNumber = 'dummy')"
+                        FilterString = IIf(FilterString.Length > 0, "(" & FilterString & ") or (GLAccountKey = 0 and AccountNumber = 'dummy')", "")
                         ' This flag tells the report that the MajorGroup 1 rows are only the
                         ' placeholder.
                         rpt.hasMajorGroup1 = False
