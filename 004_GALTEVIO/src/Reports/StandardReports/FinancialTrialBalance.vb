@@ -150,8 +150,8 @@ Public Class FinancialTrialBalance
                 ' Single quotes are doubled so a currency ID containing one stays inside the SQL
                 ' string literal.
                 sqlStmt &= "'" & currencyID.Replace("'", "''") & "'"
-                sqlStmt &= ", " & PreviousRate
-                sqlStmt &= ", " & CurrentRate
+                sqlStmt &= ", " & PreviousRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sqlStmt &= ", " & CurrentRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sqlStmt &= ")"
                 d.RemoveParameters()
                 d.ExecNonQuery(CommandType.Text, sqlStmt, True)
@@ -212,8 +212,8 @@ Public Class FinancialTrialBalance
         If Not initRequest(request) Then Return response
 
         Dim asOfDate As String = u.OverrideBlank(parms("Criteria")("AsOfDate"))
-        Dim companies As String = u.OverrideBlank(parms("Criteria")("GLCompanyKeys")).Replace("|", ",")
-        Dim classes As String = u.OverrideBlank(parms("Criteria")("ClassKeys")).Replace("|", ",")
+        Dim companies As String = ""
+        Dim classes As String = ""
         Dim hideZero As String = u.OverrideBlank(parms("HideZeroAccounts"), u.OverrideBlank(parms("Criteria")("HideZero")))
         Dim cashBasis As String = u.OverrideBlank(parms("UseCashBasisAccountType"), u.OverrideBlank(parms("Criteria")("CashBasis")))
 
@@ -237,6 +237,17 @@ Public Class FinancialTrialBalance
         Dim f As New GALTEVIO.Framework.Functions
         Dim userRow As DataRow = f.GetUserRow(userKey)
 
+        ' The API looks GL companies and classes up by name, with "|" between names.
+        For Each key As String In u.OverrideBlank(parms("Criteria")("GLCompanyKeys")).Split(New Char() {"|"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+            companies &= If(companies.Length > 0, "|", "") & f.GetGLCompanyName(CLng(key))
+        Next
+        For Each key As String In u.OverrideBlank(parms("Criteria")("ClassKeys")).Split(New Char() {"|"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+            d.RemoveParameters()
+            d.AddParameter("@ClassKey", SqlDbType.Int, CLng(key))
+            Dim classRow As DataRow = d.ExecuteDataRow("sptClassGet")
+            If d.Populated Then classes &= If(classes.Length > 0, "|", "") & u.OverrideNull(classRow("ClassName"))
+        Next
+
         If u.OverrideBlank(userRow("PublicUserToken"), "") = "" Or u.OverrideBlank(userRow("APIAccessToken"), "") = "" Then
             Me.appendError("|0|The API user and company tokens must both be created|")
         End If
@@ -247,7 +258,7 @@ Public Class FinancialTrialBalance
         Dim JSONString As String = ""
         JSONString = "Content = Json.FromValue([" & nl
         JSONString = JSONString & "reportId = " & dblQ & "TB" & dblQ & ", " & nl
-        JSONString = JSONString & "searchCriteria = [asOfDate=" & dblQ & asOfDate & dblQ & ", glCompanies=" & dblQ & " + glCompanyKeys +" & dblQ & ", class=" & dblQ & " + classKeys +" & dblQ & "], " & nl
+        JSONString = JSONString & "searchCriteria = [asOfDate=" & dblQ & asOfDate & dblQ & ", glCompanies=" & dblQ & companies & dblQ & ", class=" & dblQ & classes & dblQ & "], " & nl
 
         JSONString = JSONString & "displayOptions = [hideZero=" & dblQ & hideZero & dblQ & ", cashBasis=" & dblQ & cashBasis & dblQ & "] " & nl
         JSONString = JSONString & "    ])" & nl
