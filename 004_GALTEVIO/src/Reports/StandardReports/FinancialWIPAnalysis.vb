@@ -66,6 +66,8 @@ Namespace Reports.StandardReports
 
                 ' An empty field name means no grouping at this level, so its header and footer
                 ' are hidden.
+                Dim projectSort As String = orderBy
+                orderBy = ""
                 If Len(GroupByField(group1)) > 0 Then
                     rpt.GroupHeader1.DataField = GroupByField(group1)
                     rpt.txtHeader1.DataField = GroupByField(group1)
@@ -92,7 +94,7 @@ Namespace Reports.StandardReports
                 If useGLCompany Then
                     glCompanyKeys = u.OverrideBlank(parms("GLCompanyKeys"), "")
                     If glCompanyKeys <> "" Then
-                        addCondition("|0|Company: |" & glCompanyNames, 100)
+                        addCondition("|35168|Company: |" & glCompanyNames, 100)
                         Dim keys As String() = glCompanyKeys.Split(",")
                         ' The company logo is set only when exactly one company key was given and
                         ' it is not 0.
@@ -134,6 +136,10 @@ Namespace Reports.StandardReports
                         addCondition("|35174|Account Manager: |" & f.GetUserName(accountManager), 100)
                 End Select
 
+                If Len(orderBy) > 0 Then
+                    orderBy = orderBy & ", "
+                End If
+                orderBy = orderBy & projectSort
                 data.Sort = orderBy
 
                 ' The 5000-row limit applies only to scheduled runs (calendarReportKey > 0).
@@ -164,6 +170,7 @@ Namespace Reports.StandardReports
             If Not initReport(request) Then Return (response)
             Dim ds As New DataSet
             Dim dv As DataView = GetData()
+            If dv Is Nothing Then Return (setResponse())
             ' ToTable builds a new table from the view. The result is attached to a fresh DataSet
             ' because a DataTable can belong to only one DataSet.
             ds.Tables.Add(dv.ToTable.Copy)
