@@ -58,7 +58,7 @@ Namespace Reports.StandardReports
                intRecordsIteration = 29
                ' Integer totals divide as Double and round up, so a partial last page still
                ' counts: 40 days / 29 = 1.38, giving 2 pages. If start and end fall in the same
-               ' interval, the total is 0 and no pages are built.
+               ' interval, the total is 0 and a single page is built.
                intNumberOfPages = Math.Ceiling(intRecordsTotal / intRecordsIteration)
                strIntervalType = DateInterval.Day
 
@@ -81,6 +81,7 @@ Namespace Reports.StandardReports
                strIntervalType = DateInterval.Quarter
 
          End Select
+         If intRecordsTotal = 0 AndAlso intRecordsIteration > 0 Then intNumberOfPages = 1
 
          GANTTCore.createDataTable(dt)
 
@@ -115,9 +116,9 @@ Namespace Reports.StandardReports
             Select Case strZoom
                Case "DAY"
                   ' DayOfWeek counts Sunday as 0, so this moves to the Monday of the week:
-                  ' Wednesday (3) steps back 2 days, while Sunday steps forward 1. The end becomes
+                  ' Wednesday (3) steps back 2 days, while Sunday steps back 6. The end becomes
                   ' the Monday after the end date's week.
-                  datMajorStart = datCurrentPageStart.AddDays((datCurrentPageStart.DayOfWeek - 1) * -1)
+                  datMajorStart = datCurrentPageStart.AddDays(((datCurrentPageStart.DayOfWeek + 6) Mod 7) * -1)
                   datMajorEnd = datCurrentPageEnd.AddDays((datCurrentPageEnd.DayOfWeek - 1) * (-1))
                   datMajorEnd = datMajorEnd.AddDays(6 + 1)
 
@@ -172,7 +173,7 @@ Namespace Reports.StandardReports
                   datMinorStart = datCurrentPageStart
                   datMinorEnd = datCurrentPageEnd
                Case "WEEK"
-                  datMinorStart = datCurrentPageStart.AddDays((datCurrentPageStart.DayOfWeek - 1) * -1)
+                  datMinorStart = datCurrentPageStart.AddDays(((datCurrentPageStart.DayOfWeek + 6) Mod 7) * -1)
                   datMinorEnd = datCurrentPageEnd
                Case "MONTH"
                   datMinorStart = datCurrentPageStart.AddDays(-(datCurrentPageStart.Day - 1))
