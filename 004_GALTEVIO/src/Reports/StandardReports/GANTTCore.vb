@@ -374,7 +374,7 @@ Public Class GANTTCore
                         With tb
                             .Left = getCtlLeft(u.OverrideBlank(ht("startPosn"), 0R) - modEndPosn2 * counter2)
                             .Top = 0.17
-                            .Width = scaleToInches(u.OverrideBlank(ht("endPosn"), 0R) - (u.OverrideBlank(ht("startPosn"), 0R) - modEndPosn2 * counter2))
+                            .Width = scaleToInches(u.OverrideBlank(ht("endPosn"), 0R) - u.OverrideBlank(ht("startPosn"), 0R))
                             .Height = 0.17
                             .Text = u.OverrideBlank(ht("text"))
                             .Tag = "heading"
@@ -743,7 +743,7 @@ Public Class GANTTCore
                         ' The inner bar fills the lower half of the main bar.
                         .Top = l.Top + (l.Height / 2)
                         .Left = IIf(labelS >= 0, reportSafe(s + 0.05), s)
-                        .Width = IIf(labelE >= 0, l.Width - 0.1, IIf(labelS >= 0, l.Width - 0.5, l.Width))
+                        .Width = IIf(labelE >= 0, l.Width - 0.1, IIf(labelS >= 0, l.Width - 0.05, l.Width))
                         .Height = l.Height / 2
                         .LineColor = intToColor(secondaryColor)
                         .BackColor = intToColor(secondaryColor)
