@@ -115,11 +115,14 @@ Public Class GANTTExcel
                 End Select
             Next
         End With
-        ' Closes the group still open after the loop. Bucket still holds the last bucket here, so
-        ' this needs at least one bucket.
-        Me.mergeHeader(row, Bucket.actualColumn)
+        ' Closes the group still open after the loop. Bucket still holds the last bucket here; with
+        ' no buckets there is nothing to close.
+        If Bucket IsNot Nothing Then
+            Me.mergeHeader(row, Bucket.actualColumn + 1)
+        End If
         ' The second row must open its own groups rather than continue the first row's.
         Me.clearMergeStart()
+        lastMonth = -1
         row += 1
         With buckets
             For Each Bucket In buckets
@@ -168,8 +171,8 @@ Public Class GANTTExcel
             Next
         End With
         ' DAY labels every column in this row without merging, so there is no group to close.
-        If Me.zoomLevel <> "DAY" Then
-            Me.mergeHeader(row, Bucket.actualColumn)
+        If Me.zoomLevel <> "DAY" AndAlso Bucket IsNot Nothing Then
+            Me.mergeHeader(row, Bucket.actualColumn + 1)
         End If
         Dim colWidth As Integer
         Select Case Me.zoomLevel
@@ -364,10 +367,10 @@ Public Class GANTTExcel
         ' Dates before the range clamp to the first column.
         If posDate < mBucket.bucketDate Then Return mBucket.actualColumn
         For Each mBucket In buckets
-            ' Dates round up to the first bucket starting on or after them. At MONTH zoom a task
-            ' from the 10th to the 20th fills the day-15 and day-22 columns. A weekend date with
+            ' Dates map to the first bucket ending on or after them. At MONTH zoom a task
+            ' from the 10th to the 20th fills the day-8 and day-15 columns. A weekend date with
             ' weekends hidden lands on the next Monday.
-            If mBucket.bucketDate >= posDate Then
+            If mBucket.throughDate >= posDate Then
                 Return mBucket.actualColumn
             End If
         Next
