@@ -164,9 +164,9 @@ Public Class GANTTExcelReport : Inherits GALTEVIO.Reports.Framework.ExcelBuilder
                   Next
                End If
             End If
-            ' Each projectKey must be unique in data, because Hashtable.Add throws on a repeated
-            ' key. This includes several projects that default to key 0.
-            timelineData.Add(projKey.ToString, selectArray.ToArray)
+            ' A repeated projectKey replaces the earlier entry. This includes several projects
+            ' that default to key 0.
+            timelineData(projKey.ToString) = selectArray.ToArray
          Next
       End If
 
