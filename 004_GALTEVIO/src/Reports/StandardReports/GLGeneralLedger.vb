@@ -275,9 +275,9 @@ Public Class GLGeneralLedger
         sSql = "create table #account_types (AccountType int null)"
         d.ExecNonQuery(CommandType.Text, sSql, True)
         If Len(iAcctTypeKeys) > 0 Then
-            ' This splits on pipes only, so entries must be pipe-separated here. A comma inside an
-            ' entry makes CLng raise an error.
-            iAcctTypekArray = iAcctTypeKeys.Split("|")
+            ' Keys may be separated by pipes, commas or both, as in the detailed report.
+            iAcctTypeKeys = iAcctTypeKeys.Replace("|", ",")
+            iAcctTypekArray = iAcctTypeKeys.Split(",")
             For i = 0 To iAcctTypekArray.Length - 1
                 sSql = "insert #account_types (AccountType) "
                 sSql &= " values (" & CStr(CLng(iAcctTypekArray(i))) & ") "
@@ -316,10 +316,12 @@ Public Class GLGeneralLedger
                 addCondition("|35209|Office: |" & f.GetOfficeName(parms("OfficeKey")))
             End If
             If iCompany.UseGLCompanies = True Then
-                ' Only keys above zero name a company. Both -1 and 0 are reported as "No Company
-                ' Specified".
+                ' Only keys above zero name a company. A key of -1 means all companies, and 0 is
+                ' reported as "No Company Specified".
                 If u.OverrideBlank(parms("GLCompanyKey"), 0, "") > 0 Then
                     addCondition("|35196|Company: |" & f.GetGLCompanyName(parms("GLCompanyKey")))
+                ElseIf u.OverrideBlank(parms("GLCompanyKey"), 0, "") = -1 Then
+                    addCondition("|35194|All Companies|")
                 Else
                     addCondition("|35195|No Company Specified|")
                 End If
