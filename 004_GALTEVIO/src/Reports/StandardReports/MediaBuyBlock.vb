@@ -84,7 +84,7 @@ Namespace Reports.StandardReports
 			If initReport(request, False) = False Then Return response
 			setParms()
 			dv = getData()
-			addTable(dv.ToTable, "table", "")
+			If dv IsNot Nothing Then addTable(dv.ToTable, "table", "")
 			' Keys are block indexes 1 and up. Monthly values are "M/1/YYYY" strings. Weekly
 			' values are block start dates.
 			data("blocks") = blocks
@@ -271,7 +271,7 @@ Namespace Reports.StandardReports
 				d.AddParameter("@MediaWorksheetKey", worksheetKey, 0, 0)
 				addTable(d.ExecuteDataTable("sptMediaWorksheetGet"), "table", "")
 			Catch ex As Exception
-
+				appendError(ex.Message, "row", "", "")
 			End Try
 			Return setResponse()
 		End Function
