@@ -129,6 +129,7 @@ Public Class MediaBuyCalendar
             d.AddParameter("@MediaWorksheetKey", MediaWorksheetKey)
             addTable(d.ExecuteDataTable("sptMediaWorksheetGet"))
         Catch ex As Exception
+            appendError(ex.Message)
 
         End Try
         Return setResponse()
@@ -142,7 +143,7 @@ Public Class MediaBuyCalendar
     ''' label. Any exception is recorded through appendError and the view is still returned.
     ''' </summary>
     Private Function SetGroup() As DataView
-        Dim GroupKey As Integer
+        Dim GroupKey As Integer = 1
         Dim Groups As New Hashtable
         Dim CostTotals As New Hashtable
         Dim row As DataRow
