@@ -276,7 +276,7 @@ Namespace Reports.StandardReports
 						groupStr = myGroupBy(groupBy1) & ", "
 						rpt.ghGroup1.DataField = myGroupBy(groupBy1)
 						rpt.txtHeader1.DataField = myGroupBy(groupBy1)
-						rpt.txtFooter1.DataField = "=""Subtotal for: ""+" & myGroupBy(groupBy1) & """"
+						rpt.txtFooter1.DataField = "=""Subtotal for: ""+" & myGroupBy(groupBy1)
 						addCondition(myGroupBy(groupBy1))
 					Else
 						rpt.ghGroup1.Visible = False
@@ -288,7 +288,7 @@ Namespace Reports.StandardReports
 						groupStr &= myGroupBy(groupBy2) & ", "
 						rpt.ghGroup2.DataField = myGroupBy(groupBy2)
 						rpt.txtHeader2.DataField = myGroupBy(groupBy2)
-						rpt.txtFooter2.DataField = "=""Subtotal for: ""+" & myGroupBy(groupBy2) & """"
+						rpt.txtFooter2.DataField = "=""Subtotal for: ""+" & myGroupBy(groupBy2)
 						addCondition(myGroupBy(groupBy2))
 					Else
 						rpt.ghGroup2.Visible = False
@@ -299,7 +299,7 @@ Namespace Reports.StandardReports
 						groupStr &= myGroupBy(groupBy3) & ", "
 						rpt.ghGroup3.DataField = myGroupBy(groupBy3)
 						rpt.txtHeader3.DataField = myGroupBy(groupBy3)
-						rpt.txtFooter3.DataField = "=""Subtotal for: ""+" & myGroupBy(groupBy3) & """"
+						rpt.txtFooter3.DataField = "=""Subtotal for: ""+" & myGroupBy(groupBy3)
 						addCondition(myGroupBy(groupBy3))
 					Else
 						rpt.ghGroup3.Visible = False
