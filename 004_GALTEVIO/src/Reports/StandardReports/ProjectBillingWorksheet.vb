@@ -848,9 +848,9 @@ Public Class ProjectBillingWorksheet
 		db.AutoCloseConnection = True
 
 		If OverrideBlank(parms("HideProjectNoTrans"), 0, "") = 1 Then
-			' At this point db.Populated reflects the #ProjectCosts read, not the project list
-			' held in bFound.
-			If db.Populated Then
+			' Projects without matching transactions were deleted above, so the project list held
+			' in bFound decides whether there is data.
+			If bFound Then
 				' Scheduled runs (calendarReportKey > 0) are refused above 5000 project rows.
 				' Interactive runs have no cap.
 				If OverrideNull(calendarReportKey, 0) > 0 And dv.Count > 5000 Then
