@@ -227,16 +227,16 @@ Namespace Reports.StandardReports
 			End If
 
 			' A negative office or department key skips filtering on that column. A blank key
-			' counts as 0 and so does filter.
-			If u.OverrideBlank(parms("OfficeKey"), 0L, "") >= 0 Then
-				If u.OverrideBlank(parms("DepartmentKey"), 0L, "") >= 0 Then
+			' counts as -1 and so does not filter.
+			If u.OverrideBlank(parms("OfficeKey"), -1L, "") >= 0 Then
+				If u.OverrideBlank(parms("DepartmentKey"), -1L, "") >= 0 Then
 					dv.RowFilter = "OfficeKey = " & parms("OfficeKey") & " and DepartmentKey = " & parms("DepartmentKey")
 					addCondition("|35362|Office: |" & f.GetOfficeName(parms("OfficeKey")) & "Department: " & f.GetDepartmentName(parms("DepartmentKey")), 100)
 				Else
 					dv.RowFilter = "OfficeKey = " & parms("OfficeKey")
 					addCondition("|35362|Office: |" & f.GetOfficeName(parms("OfficeKey")), 100)
 				End If
-			ElseIf u.OverrideBlank(parms("DepartmentKey"), 0L, "") >= 0 Then
+			ElseIf u.OverrideBlank(parms("DepartmentKey"), -1L, "") >= 0 Then
 				dv.RowFilter = "DepartmentKey = " & parms("DepartmentKey")
 				addCondition("|35363|Department: |" & f.GetDepartmentName(parms("DepartmentKey")), 100)
 			End If
