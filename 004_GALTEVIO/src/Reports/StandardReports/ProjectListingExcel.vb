@@ -97,7 +97,10 @@ Namespace Reports.StandardReports
                         ' value stays in its cell. The outer quotes are removed next.
                         Dim thisRow() As String = u.OverrideBlank(csvRows(ix)).Trim.Split(New String() {"""" & "," & """"}, StringSplitOptions.None)
                         For cx As Integer = 0 To thisRow.Length - 1
-                            thisRow(cx) = u.OverrideBlank(thisRow(cx)).Trim.Replace(Chr(34), "")
+                            Dim cell As String = u.OverrideBlank(thisRow(cx)).Trim
+                            If cx = 0 AndAlso cell.StartsWith(Chr(34)) Then cell = cell.Substring(1)
+                            If cx = thisRow.Length - 1 AndAlso cell.EndsWith(Chr(34)) Then cell = cell.Substring(0, cell.Length - 1)
+                            thisRow(cx) = cell.Replace(Chr(34) & Chr(34), Chr(34))
                         Next
                         dataRows.Add(thisRow)
                     Next
@@ -201,8 +204,8 @@ Namespace Reports.StandardReports
                     End If
 
                     ' ToArray stores a copy, so clearing timeline for the next record leaves this
-                    ' entry intact. Hashtable.Add throws if a project key repeats.
-                    timelineData.Add(projectKey.ToString, timeline.ToArray)
+                    ' entry intact. A repeated project key replaces the earlier entry.
+                    timelineData(projectKey.ToString) = timeline.ToArray
                 Next
                 runExcelReport()
             End If
