@@ -67,8 +67,10 @@ Public Class ProjectHourlyRealization
 			order = order & GroupByField(group2) & ", "
 			rpt.GroupHeader2.DataField = GroupByField(group2)
 			rpt.txtHeader2.DataField = GroupByField(group2)
-			rpt.txtDetail.Left = 0.2
-			rpt.txtDetail.Width = rpt.txtDetail.Width - 0.2
+			If Len(GroupByField(group1)) = 0 Then
+				rpt.txtDetail.Left = 0.2
+				rpt.txtDetail.Width = rpt.txtDetail.Width - 0.2
+			End If
 		Else
 			rpt.GroupHeader2.Visible = False
 			rpt.GroupFooter2.Visible = False
@@ -141,7 +143,7 @@ Public Class ProjectHourlyRealization
 			End If
 		Else
 			where = where & " and Active = 1"
-			addCondition("|35384|Status = All Active|", 100)
+			addCondition("|35385|Status = All Projects|", 100)
 		End If
 
 		If u.ValueExists(parms("StartDate")) Then addCondition("|35386|Dates later than |" & u.FormatDate(parms("StartDate"), culture, 0), 100)
