@@ -75,7 +75,7 @@ Namespace Reports.StandardReports
                             addCondition("|0|" & "Status = All Active|")
                         End If
                     End If
-                    If u.OverrideBlank(parms("AccountManager"), 0) > 0 Then addCondition("|0|" & "Account Manager = |" & f.GetUserName(parms("AccountManager")))
+                    If u.OverrideBlank(parms("AccountManagerKey"), 0) > 0 Then addCondition("|0|" & "Account Manager = |" & f.GetUserName(parms("AccountManagerKey")))
                     If u.OverrideBlank(parms("ProjectTypeKey"), 0) > 0 Then addCondition("|0|" & "Project Type = |" & f.GetProjectTypeName(parms("ProjectTypeKey")))
                     ' The segment label comes from the request's SegmentName rather than a lookup,
                     ' and is blank if none was supplied.
