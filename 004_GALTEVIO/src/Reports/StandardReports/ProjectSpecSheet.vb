@@ -166,11 +166,11 @@ Public Class ProjectSpecSheet : Inherits StandardReportBase
                 dv = dbCommand.ExecuteDataView("sptSpecSheetGetList")
 
                 rpt = New rptSpecSheet_Project
-                ' The header here is filled from the project columns of the row fetched above.
-                rpt.txtClientName.Text = OverrideNull(row("ClientName"))
-                rpt.txtProjectName.Text = OverrideNull(row("ProjectNumber")) & " - " & OverrideNull(row("ProjectName"))
-                rpt.txtStartDate.Value = FormatDate(row("StartDate"), culture, 0)
-                rpt.txtEndDate.Value = FormatDate(row("CompleteDate"), culture, 0)
+                ' The header here is filled from the values read from the row fetched above.
+                rpt.txtClientName.Text = clientName
+                rpt.txtProjectName.Text = title1
+                rpt.txtStartDate.Value = startDate
+                rpt.txtEndDate.Value = endDate
                 rpt.printFormat = OverrideBlank(parms("PrintFormat"), False)
                 rpt.specPageBreak = OverrideBlank(parms("SpecSheetPageBreak"), True)
                 rpt.DataSource = dv
