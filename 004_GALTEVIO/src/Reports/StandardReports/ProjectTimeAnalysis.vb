@@ -178,7 +178,7 @@ Namespace Reports.StandardReports
                 rpt.txtHeader2.Width = rpt.txtHeader2.Width - 0.25
 
                 rpt.txtDetail.Left = iGroup2Width
-                rpt.txtDetail.Width = rpt.txtDetail.Width - iGroup2Width
+                If Len(GroupByField(iGroup3)) = 0 Then rpt.txtDetail.Width = rpt.txtDetail.Width - iGroup2Width
             Else
                 rpt.GroupHeader2.Visible = False
                 rpt.GroupFooter2.Visible = False
@@ -481,7 +481,7 @@ Namespace Reports.StandardReports
                 ' December becomes 9, January becomes 10 and March becomes 12. This only runs when
                 ' the result has a WorkMonthNumber column, which is when a WorkMonth grouping was
                 ' chosen.
-                If iFirstMonth <> 1 And dv.Table.Columns("WorkMonthNumber") IsNot Nothing Then
+                If dv.Table.Columns("WorkMonthNumber") IsNot Nothing Then
                     For Each drv As System.Data.DataRowView In dv
                         Dim dr As System.Data.DataRow = drv.Row
                         If dr("WorkMonthNumber") >= iFirstMonth Then
