@@ -436,7 +436,7 @@ Namespace Reports.StandardReports
                     currCol = currCol + 2
                     If includeDetail Then
                         currCol = currCol + 1
-                        If Not RollupToProject Then currCol += 1
+                        If Not RollupToProject Then currCol += 2
                         If GroupByStatus Then currCol += 1
                         If GroupByPriority Then currCol += 1
                         If Sort = 1 And Not RollupToProject Then currCol += 1
