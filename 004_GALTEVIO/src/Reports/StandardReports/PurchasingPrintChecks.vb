@@ -107,6 +107,8 @@ Namespace Reports.StandardReports
 						End If
 						Me.cdo.AutoCloseConnection = True
 						Me.runReport()
+				Else
+						Me.cdo.AutoCloseConnection = True
 				End If
 			data.Add("KeyMap", arr.ToArray())
 				Me.setEndTime()
