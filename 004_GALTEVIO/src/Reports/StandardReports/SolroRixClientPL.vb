@@ -33,6 +33,7 @@ Namespace Reports.StandardReports
         Public Function getData(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
             If initReport(request) Then
                 Dim dv As DataView = getData()
+                If errorsExist Then Return response
                 addTable(dv.ToTable().Copy(), "table")
                 data.Add("conditions", conditions)
 
@@ -168,7 +169,8 @@ Namespace Reports.StandardReports
                 appendError(ex.Message, "row")
             End Try
 
-            dtUsers = ds.Tables(1)
+            If ds.Tables.Count > 1 Then dtUsers = ds.Tables(1) Else dtUsers = New DataTable()
+            If ds.Tables.Count = 0 Then Return New DataTable()
             Return ds.Tables(0)
 
         End Function
