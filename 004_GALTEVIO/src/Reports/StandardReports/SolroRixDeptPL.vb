@@ -56,6 +56,7 @@ Namespace Reports.StandardReports
 
       'Get the data.
       Dim dv As DataView = getData()
+      If errorsExist Then Return response
 
       ' A copy of the view's table is added rather than the view itself.
       Me.addTable(dv.ToTable.Copy, "table")
@@ -211,6 +212,7 @@ Namespace Reports.StandardReports
         appendError(ex.Message)
       End Try
 
+      If ds.Tables.Count = 0 Then Return New DataTable
       Return ds.Tables(0)
 
     End Function
