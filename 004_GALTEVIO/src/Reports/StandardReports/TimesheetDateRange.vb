@@ -21,8 +21,8 @@ Namespace Reports.StandardReports
             reportName = "Timesheet"
             rpt = New rptTimeSheetDateRange
 			rpt.showSummary = OverrideBlank(parms("showSummary"), True, "")
-            rpt.startDate = DateTime.Parse(CStr(parms("startDate")))
-            rpt.endDate = DateTime.Parse(CStr(parms("endDate")))
+            If Not String.IsNullOrEmpty(CStr(parms("startDate"))) Then rpt.startDate = DateTime.Parse(CStr(parms("startDate")))
+            If Not String.IsNullOrEmpty(CStr(parms("endDate"))) Then rpt.endDate = DateTime.Parse(CStr(parms("endDate")))
 			rpt.userKey = userKey
 			' Get the data
 			db.AddParameter("@UserKey", userKey, 0, 0)
