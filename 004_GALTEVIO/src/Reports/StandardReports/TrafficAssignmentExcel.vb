@@ -91,7 +91,10 @@ Namespace Reports.StandardReports
 						' quoted values within their field.
 						Dim row() As String = OverrideBlank(csvRows(i)).Trim.Split(New String() {""","""}, StringSplitOptions.None)
 						For j As Integer = 0 To row.Length - 1
-							row(j) = OverrideBlank(row(j)).Trim.Replace("""", "")
+							Dim cell As String = OverrideBlank(row(j)).Trim
+							If j = 0 AndAlso cell.StartsWith(Chr(34)) Then cell = cell.Substring(1)
+							If j = row.Length - 1 AndAlso cell.EndsWith(Chr(34)) Then cell = cell.Substring(0, cell.Length - 1)
+							row(j) = cell.Replace(Chr(34) & Chr(34), Chr(34))
 						Next j
 						dataRows.Add(row)
 					Next
