@@ -105,7 +105,6 @@ Public Class TrafficProjectTimeline : Inherits StandardReportBase
     If OverrideBlank(parms.Item("OfficeKey"), 0) > 0 Then addCondition("|35496|Office = |" & f.GetOfficeName(parms.Item("OfficeKey")), 100)
     If OverrideBlank(parms.Item("CampaignKey"), 0) > 0 Then addCondition("|35497|Campaign = |" & f.GetCampaignName(parms.Item("CampaignKey")), 100)
     If OverrideBlank(parms.Item("ProjectTypeKey"), 0) > 0 Then addCondition("|35498|Project Type = |" & f.GetProjectTypeName(parms.Item("ProjectTypeKey")), 100)
-    If Len(sGroupDisplay) > 0 Then addCondition(sGroupDisplay, 100)
 
     ' When Break1 or Break2 is 1, a new page starts after each footer of that group.
     If parms.Item("Break1") = 1 Then rpt.GroupFooter1.NewPage = GrapeCity.ActiveReports.SectionReportModel.NewPage.After
