@@ -195,7 +195,11 @@ Namespace Reports.StandardReports
             ' No Data Found.
             Try
                 dv = d.ExecuteDataView(CommandType.Text, sSQLtable)
-                dv.Sort = sGroupBy & ", ProjectNumber "
+                If sGroupBy.Length > 0 Then
+                    dv.Sort = sGroupBy & ", ProjectNumber "
+                Else
+                    dv.Sort = "ProjectNumber "
+                End If
                 bPopulated = d.Populated
             Catch
 
