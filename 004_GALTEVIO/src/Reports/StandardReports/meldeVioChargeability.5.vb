@@ -64,7 +64,7 @@ Namespace Reports.StandardReports
             txtNCHPercPlan_D.Value = m.SafeDiv(D_NCPlan.Value, D_NCHActual.Value, 0.0)
             txtNCHPercTotal_D.Value = m.SafeDiv(D_NCPlan.Value, D_TotPlan.Value, 0.0)
             txtPercTot_D.Value = m.SafeDiv((D_TotPlan.Value), D_TotActual.Value, 0.0)
-            txtPercTotAlloc_D.Value = m.SafeDiv(D_CHPlan.Value, D_TotPlan.Value, 0.0)
+            txtPercTotAlloc_D.Value = m.SafeDiv(D_CHActual.Value, D_TotPlan.Value, 0.0)
 
 
             ' The previous-period department boxes follow the same order. D_NCPlan2 and
@@ -76,7 +76,7 @@ Namespace Reports.StandardReports
             txtNCHPercPlan_D2.Value = m.SafeDiv(D_NCPlan2.Value, D_NCHActual2.Value, 0.0)
             txtNCHPercTotal_D2.Value = m.SafeDiv(D_NCPlan2.Value, D_TotPlan2.Value, 0.0)
             txtPercTot_D2.Value = m.SafeDiv((D_TotPlan2.Value), D_TotActual2.Value, 0.0)
-            txtPercTotAlloc_D2.Value = m.SafeDiv(D_CHPlan2.Value, D_TotPlan2.Value, 0.0)
+            txtPercTotAlloc_D2.Value = m.SafeDiv(D_CHActual2.Value, D_TotPlan2.Value, 0.0)
         End Sub
 
         ''' <summary>
@@ -91,7 +91,7 @@ Namespace Reports.StandardReports
             txtNCHPercPlan_O.Value = m.SafeDiv(O_NCPlan.Value, O_NCHActual.Value, 0.0)
             txtNCHPercTotal_O.Value = m.SafeDiv(O_NCPlan.Value, O_TotPlan.Value, 0.0)
             txtPercTot_O.Value = m.SafeDiv((O_TotPlan.Value), O_TotActual.Value, 0.0)
-            txtPercTotAlloc_O.Value = m.SafeDiv(O_CHPlan.Value, O_TotPlan.Value, 0.0)
+            txtPercTotAlloc_O.Value = m.SafeDiv(O_CHActual.Value, O_TotPlan.Value, 0.0)
 
         End Sub
 
@@ -107,7 +107,7 @@ Namespace Reports.StandardReports
             txtNCHPercPlan_GT.Value = m.SafeDiv(GT_NCPlan.Value, GT_NCHActual.Value, 0.0)
             txtNCHPercTotal_GT.Value = m.SafeDiv(GT_NCPlan.Value, GT_TotPlan.Value, 0.0)
             txtPercTot_GT.Value = m.SafeDiv((GT_TotPlan.Value), GT_TotActual.Value, 0.0)
-            txtPercTotAlloc_GT.Value = m.SafeDiv(GT_CHPlan.Value, GT_TotPlan.Value, 0.0)
+            txtPercTotAlloc_GT.Value = m.SafeDiv(GT_CHActual.Value, GT_TotPlan.Value, 0.0)
 
 
             ' The previous-period grand totals follow the same order as the current period above.
@@ -118,7 +118,7 @@ Namespace Reports.StandardReports
             txtNCHPercPlan_GT2.Value = m.SafeDiv(GT_NCPlan2.Value, GT_NCHActual2.Value, 0.0)
             txtNCHPercTotal_GT2.Value = m.SafeDiv(GT_NCPlan2.Value, GT_TotPlan2.Value, 0.0)
             txtPercTot_GT2.Value = m.SafeDiv((GT_TotPlan2.Value), GT_TotActual2.Value, 0.0)
-            txtPercTotAlloc_GT2.Value = m.SafeDiv(GT_CHPlan2.Value, GT_TotPlan2.Value, 0.0)
+            txtPercTotAlloc_GT2.Value = m.SafeDiv(GT_CHActual2.Value, GT_TotPlan2.Value, 0.0)
         End Sub
 
         ''' <summary>
