@@ -75,6 +75,9 @@ Public Class rpt1096
         msRecipientTotal = m.OverrideNull(Me.Fields("FormTotal").Value, 0, 2)
         msFormType = m.OverrideNull(Me.Fields("FormType").Value)
         ' Only codes "1", "2" and "3" tick a box; any other value leaves all three hidden.
+        Me.txt1099MiscCheck.Visible = False
+        Me.txt1099IntCheck.Visible = False
+        Me.txt1099NECCheck.Visible = False
         Select Case msFormType
             Case "1"    'Mis Income
                 Me.txt1099MiscCheck.Visible = True
