@@ -92,8 +92,10 @@ Public Class rpt1096Misc
         ' Both boxes print "X" by design, so hiding one leaves exactly one ticked. Any value other
         ' than "1", including empty, ticks TextBox4.
         If msFormType = "1" Then
+            TextBox3.Visible = True
             TextBox4.Visible = False
         Else
+            TextBox4.Visible = True
             TextBox3.Visible = False
         End If
         TextBox12.Text = msRecipientCount
