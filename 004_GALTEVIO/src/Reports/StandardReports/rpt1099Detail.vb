@@ -114,7 +114,7 @@ Public Class rpt1099Detail
     Me.Field19.Style = "color: Black; font-size: 8pt; text-align: right; ddo-char-set: 1"
     Me.Field19.SummaryGroup = "VendorHeader"
     Me.Field19.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.Group
-    Me.Field19.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.PageTotal
+    Me.Field19.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
     Me.Field19.Text = Nothing
     Me.Field19.Top = 0.0!
     Me.Field19.Width = 0.96875!
@@ -709,7 +709,7 @@ Public Class rpt1099Detail
       TextBox3.Text = prevFields("DBA").ToString
       ' Type1099 values 1, 2 and 3 map to Misc, Int and NEC. Any other value, including an empty
       ' one, leaves the type blank.
-      Select Case prevFields("Type1099")
+      Select Case If(IsDBNull(prevFields("Type1099")), 0, prevFields("Type1099"))
         Case 1
           txt1099Type.Text = localize("|36788|Misc|")
         Case 2
