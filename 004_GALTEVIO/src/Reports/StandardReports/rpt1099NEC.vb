@@ -295,7 +295,7 @@ Partial Public Class rpt1099NEC
     End Sub
 
     Private Sub Detail_Format(ByVal sender As Object, ByVal e As System.EventArgs) Handles Detail.Format
-        lblFATCA.Visible = False
+        lblFATCA.Visible = mbFATCA
 
         txtAmount1.Alignment = GrapeCity.ActiveReports.Document.Section.TextAlignment.Left
 
