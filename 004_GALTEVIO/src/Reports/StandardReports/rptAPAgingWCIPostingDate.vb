@@ -1323,10 +1323,12 @@ Namespace Reports.StandardReports
                 GroupHeader1.DataField = ""
             End If
 
-            ' The account manager view turns on manager grouping with a page break after each
-            ' manager, and hides the office footer and the grand total.
+            ' The account manager view turns on manager grouping, with a page break after each
+            ' manager when AEViewPageBreak is set, and hides the office footer and the grand total.
             If AEView Then
-                GroupFooter2.NewPage = GrapeCity.ActiveReports.SectionReportModel.NewPage.After
+                If AEViewPageBreak Then
+                    GroupFooter2.NewPage = GrapeCity.ActiveReports.SectionReportModel.NewPage.After
+                End If
                 GroupFooter1.Visible = False
                 ReportFooter.Visible = False
             Else
