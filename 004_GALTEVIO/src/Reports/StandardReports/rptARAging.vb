@@ -1172,10 +1172,10 @@ Namespace Reports.StandardReports
             Me.setLayout(Me, Me.localize("|35814|AR Aging|"), 1, "", 1, , msGLCompanyLogo)
             ' With Days1 = 30, Days2 = 60 and Days3 = 90 the headings read in order: below 30, 30
             ' to 60, 60 to 90, over 90.
-            txtFirstPeriod.Text = "< " & CStr(Days1) & localize("|35815|Days|")
-            txtSecondPeriod.Text = CStr(Days1) & localize("|35816|to|") & CStr(Days2) & localize("|35815|Days|")
-            txtThirdPeriod.Text = CStr(Days2) & localize("|35816|to|") & CStr(Days3) & localize("|35815|Days|")
-            txtFourthPeriod.Text = localize("|35817|Over|") & CStr(Days3) & localize("|35815|Days|")
+            txtFirstPeriod.Text = "< " & CStr(Days1) & " " & localize("|35815|Days|")
+            txtSecondPeriod.Text = CStr(Days1) & " " & localize("|35816|to|") & " " & CStr(Days2) & " " & localize("|35815|Days|")
+            txtThirdPeriod.Text = CStr(Days2) & " " & localize("|35816|to|") & " " & CStr(Days3) & " " & localize("|35815|Days|")
+            txtFourthPeriod.Text = localize("|35817|Over|") & " " & CStr(Days3) & " " & localize("|35815|Days|")
             ' Hiding the project column removes its 1.72 inch width. Every control to its right in
             ' the page header, detail, all three group footers and the report footer moves left by
             ' that width. The amount column goes from 5.695 to 3.975, the project column's own
