@@ -916,8 +916,8 @@ Namespace Reports.StandardReports
             Me.TextBox11.OutputFormat = shortDatePattern
             Me.TextBox16.OutputFormat = shortDatePattern
 
+            If mlInvoiceTemplateKey > 0 Then Me.GetTemplateSettings()
             If mlInvoiceTemplateKey > 0 Then
-                Me.GetTemplateSettings()
                 Me.CustomizeInvoice()
             Else
                 Dim sTempAddress As String
@@ -928,7 +928,7 @@ Namespace Reports.StandardReports
                 Else
                     Me.txtAddress.Value = " "
                 End If
-                lblInvoiceHeading.Style = lblInvoiceHeading.Style & "font-size:24pt"
+                lblInvoiceHeading.Style = lblInvoiceHeading.Style & "; font-size:24pt"
             End If
             ' Both branches choose the same project fields. The only differences are the grouping
             ' key and whether the project header line shows.
@@ -1017,7 +1017,8 @@ Namespace Reports.StandardReports
         End Sub
         ''' <summary>
         ''' Keeps the fetched row in a member because SetStyles later reads more columns from it.
-        ''' When no row is found, every setting keeps its initial value.
+        ''' When no row is found, the template key drops to zero and every other setting keeps its
+        ''' initial value.
         ''' </summary>
         Private Sub GetTemplateSettings()
             Dim d As New GALTEVIO.Framework.DAL
@@ -1061,6 +1062,8 @@ Namespace Reports.StandardReports
                 msFax = m.OverrideNull(row("Fax"), "")
 
 
+            Else
+                mlInvoiceTemplateKey = 0
             End If
         End Sub
 
