@@ -30,7 +30,7 @@ Partial Public Class rptARStatementRunningBalance
     Private mdLabelTop As Double
     Private mdLabelLeft As Double
     Private mdLabelWidth As Double
-    Private msInvoiceLabel As String
+    Private msInvoiceLabel As String = ""
     Private mlInvoiceLabelSize As Single
     Private msFontName As String
     Private mlHeaderFontSize As Single
