@@ -139,7 +139,7 @@ Inherits GALTEVIO.Reports.Framework.ActiveReportBase
         TextBox1.Width = 7
       Else
         TextBox1.BackColor = Drawing.Color.White
-        TextBox1.Width = 1.5
+        TextBox1.Width = 1
         If OverrideNull(Me.Fields.Item("FieldValue").Value).Length > 0 Then
           TextBox2.Text = formatCF(Me.Fields.Item("DisplayType").Value, Me.Fields.Item("FieldValue").Value, Me.Fields.Item("DecimalPlaces").Value)
         Else
