@@ -12,6 +12,9 @@ Public Class rptBillableDollarSummary
     Inherits ActiveReportBase
     Public UseOffice As Boolean = False
     Public UseDepartment As Boolean = False
+    ' Sums of plan hours per level: 0 = report, 1 = group 1, 2 = group 2, 3 = group 3.
+    Private hoursPlanBillable(3) As Double
+    Private hoursPlanAvailable(3) As Double
     Public Sub New()
         MyBase.New()
         'This call is required by the Windows Form Designer.
@@ -1643,9 +1646,13 @@ Public Class rptBillableDollarSummary
         ' Write-off is a share of billed plus unbilled plus write-off, not of plan. Example: 1,000
         ' / (8,000 + 1,000 + 1,000) = 10.0%.
         WriteOffPerc.Value = m.SafeDiv(WriteOff.Value, Billed.Value + Unbilled.Value + WriteOff.Value, 0.0)
-        ' This is an hours ratio read from the current record's Fields, not a dollar box. The same
-        ' expression appears in every footer, so no footer shows a sum of these hours.
+        ' This is an hours ratio read from the current record's Fields, not a dollar box. The
+        ' footers divide the sums of these hours over their rows.
         txtPlanPerc.Value = m.SafeDiv(Fields("HoursPlanBillable").Value, Fields("HoursPlanAvailable").Value, 0.0)
+        For i As Integer = 0 To 3
+            hoursPlanBillable(i) += HoursOf(Fields("HoursPlanBillable").Value)
+            hoursPlanAvailable(i) += HoursOf(Fields("HoursPlanAvailable").Value)
+        Next
     End Sub
     ''' <summary>
     ''' Only Plan, Billed, Unbilled and WriteOff are SubTotal boxes in this footer. Percentages,
@@ -1665,7 +1672,9 @@ Public Class rptBillableDollarSummary
         ' This matches the detail expression on TextBox89, so a group's Total equals its Billed
         ' plus Unbilled subtotals.
         g3Total.Value = g3Billed.Value + g3Unbilled.Value
-        g3PlanPerc.Value = m.SafeDiv(Fields("HoursPlanBillable").Value, Fields("HoursPlanAvailable").Value, 0.0)
+        g3PlanPerc.Value = m.SafeDiv(hoursPlanBillable(3), hoursPlanAvailable(3), 0.0)
+        hoursPlanBillable(3) = 0
+        hoursPlanAvailable(3) = 0
     End Sub
     ''' <summary>
     ''' Same rules as the group 3 footer, using the g2 subtotal boxes.
@@ -1678,7 +1687,9 @@ Public Class rptBillableDollarSummary
         g2UnbilledVariance.Value = g2Plan.Value - g2Billed.Value - g2Unbilled.Value
         g2Total.Value = g2Billed.Value + g2Unbilled.Value
         ' The plan share of this footer goes into OPlanPerc, not a g2-named box.
-        OPlanPerc.Value = m.SafeDiv(Fields("HoursPlanBillable").Value, Fields("HoursPlanAvailable").Value, 0.0)
+        OPlanPerc.Value = m.SafeDiv(hoursPlanBillable(2), hoursPlanAvailable(2), 0.0)
+        hoursPlanBillable(2) = 0
+        hoursPlanAvailable(2) = 0
     End Sub
     ''' <summary>
     ''' Same rules as the group 3 footer, using the g1 subtotal boxes.
@@ -1690,7 +1701,9 @@ Public Class rptBillableDollarSummary
         g1BilledVariance.Value = g1Plan.Value - g1Billed.Value
         g1UnbilledVariance.Value = g1Plan.Value - g1Billed.Value - g1Unbilled.Value
         g1Total.Value = g1Billed.Value + g1Unbilled.Value
-        g1PlanPerc.Value = m.SafeDiv(Fields("HoursPlanBillable").Value, Fields("HoursPlanAvailable").Value, 0.0)
+        g1PlanPerc.Value = m.SafeDiv(hoursPlanBillable(1), hoursPlanAvailable(1), 0.0)
+        hoursPlanBillable(1) = 0
+        hoursPlanAvailable(1) = 0
     End Sub
 
     ''' <summary>
@@ -1704,12 +1717,19 @@ Public Class rptBillableDollarSummary
         TBilledVariance.Value = TPlan.Value - TBilled.Value
         TUnbilledVariance.Value = TPlan.Value - TBilled.Value - TUnbilled.Value
         TTotal.Value = TBilled.Value + TUnbilled.Value
-        TPlanPerc.Value = m.SafeDiv(Fields("HoursPlanBillable").Value, Fields("HoursPlanAvailable").Value, 0.0)
+        TPlanPerc.Value = m.SafeDiv(hoursPlanBillable(0), hoursPlanAvailable(0), 0.0)
+        hoursPlanBillable(0) = 0
+        hoursPlanAvailable(0) = 0
     End Sub
     Private Sub rptBillableDollarSummary_ReportStart(sender As Object, e As EventArgs) Handles Me.ReportStart
         ' Key 37308 is the same stringKey that the title entries in the language string use.
         setLayout(Me, localize("|37308|Billable Summary - Dollars|"), 1, "", 1, Nothing, "")
     End Sub
+
+    Private Shared Function HoursOf(ByVal v As Object) As Double
+        If v Is Nothing OrElse IsDBNull(v) Then Return 0.0
+        Return Convert.ToDouble(v)
+    End Function
 
 End Class
 
