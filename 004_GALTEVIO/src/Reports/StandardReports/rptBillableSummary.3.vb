@@ -1470,7 +1470,18 @@ Partial Public Class rptBillableSummary
         '
         'gfGroup1
         '
-        Me.gfGroup1.Controls.AddRange(New GrapeCity.ActiveReports.SectionReportModel.ARControl() {Me.Line1, Me.g1_CHPlan, Me.txtFooter1, Me.g1_CHActual, Me.g1_CHPercOfPlan, Me.g1_CHPercTot, Me.g1_CHVariance, Me.g1_NCPlan, Me.g1_NCActual, Me.g1_NCPercPlan, Me.g1_NCPercTot, Me.g1_TotPlan, Me.g1_TotActual, Me.g1_PercTot, Me.g1_PlanPerc})
+        Dim Line3 As New GrapeCity.ActiveReports.SectionReportModel.Line()
+        Line3.Height = 0.0004305597!
+        Line3.Left = 2.072!
+        Line3.LineWeight = 1.0!
+        Line3.Name = "Line3"
+        Line3.Top = 0.02256944!
+        Line3.Width = 7.890001!
+        Line3.X1 = 2.072!
+        Line3.X2 = 9.962001!
+        Line3.Y1 = 0.02256944!
+        Line3.Y2 = 0.023!
+        Me.gfGroup1.Controls.AddRange(New GrapeCity.ActiveReports.SectionReportModel.ARControl() {Line3, Me.g1_CHPlan, Me.txtFooter1, Me.g1_CHActual, Me.g1_CHPercOfPlan, Me.g1_CHPercTot, Me.g1_CHVariance, Me.g1_NCPlan, Me.g1_NCActual, Me.g1_NCPercPlan, Me.g1_NCPercTot, Me.g1_TotPlan, Me.g1_TotActual, Me.g1_PercTot, Me.g1_PlanPerc})
         Me.gfGroup1.Height = 0.25025!
         Me.gfGroup1.Name = "gfGroup1"
         '
