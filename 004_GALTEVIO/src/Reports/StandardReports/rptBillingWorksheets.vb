@@ -619,7 +619,7 @@ Public Class rptBillingWorksheets
             srFF.Visible = True
             srFF.Report = srDetailFF
         Else
-            srFF.Visible = True
+            srFF.Visible = False
         End If
 
         If iDisplayMode = 1 Then
@@ -691,38 +691,40 @@ Public Class rptBillingWorksheets
                 Call RollupValues(dvTaskSummary, "TaskKey", "SummaryTaskKey", "AmountVariance")
                 Call RollupValues(dvTaskSummary, "TaskKey", "SummaryTaskKey", "AmountNotSelected")
                 Call RollupValues(dvTaskSummary, "TaskKey", "SummaryTaskKey", "AmountOnBW")
-            End If
-            dvTaskSummary.Sort = "ProjectOrder"
+                dvTaskSummary.Sort = "ProjectOrder"
 
-            ' Rows with TaskKey = -1 are kept only when some budget, actual or billed amount is
-            ' present. Every row with TaskKey > -1 is kept. isnull turns DBNull into 0.0 so that
-            ' the comparisons stay valid.
-            dvTaskSummary.RowFilter = " ( TaskKey = -1 And (" & _
-                                "isnull(AmountBilled, 0.0) <> 0.0 " & _
-                                "Or isnull(EstLabor, 0.0) > 0.0 " & _
-                                "OR isnull(EstExpenses, 0.0) > 0.0 " & _
-                                "Or isnull(ApprovedCOLabor, 0.0) > 0.0 " & _
-                                "Or isnull(ApprovedCOExpense, 0.0) > 0.0 " & _
-                                "Or isnull(ActualLabor, 0.0) <> 0.0 " & _
-                                "OR isnull(ExpReceiptAmt, 0.0) <> 0.0 " & _
-                                "Or isnull(MiscCostAmt, 0.0) <> 0.0 " & _
-                                "Or isnull(OpenPOAmt, 0.0) <> 0.0 " & _
-                                "Or isnull(VoucherAmt, 0.0) <> 0.0 " & _
-                                "))  Or (TaskKey > -1) "
+                ' Rows with TaskKey = -1 are kept only when some budget, actual or billed amount is
+                ' present. Every row with TaskKey > -1 is kept. isnull turns DBNull into 0.0 so that
+                ' the comparisons stay valid.
+                dvTaskSummary.RowFilter = " ( TaskKey = -1 And (" & _
+                                    "isnull(AmountBilled, 0.0) <> 0.0 " & _
+                                    "Or isnull(EstLabor, 0.0) > 0.0 " & _
+                                    "OR isnull(EstExpenses, 0.0) > 0.0 " & _
+                                    "Or isnull(ApprovedCOLabor, 0.0) > 0.0 " & _
+                                    "Or isnull(ApprovedCOExpense, 0.0) > 0.0 " & _
+                                    "Or isnull(ActualLabor, 0.0) <> 0.0 " & _
+                                    "OR isnull(ExpReceiptAmt, 0.0) <> 0.0 " & _
+                                    "Or isnull(MiscCostAmt, 0.0) <> 0.0 " & _
+                                    "Or isnull(OpenPOAmt, 0.0) <> 0.0 " & _
+                                    "Or isnull(VoucherAmt, 0.0) <> 0.0 " & _
+                                    "))  Or (TaskKey > -1) "
 
 
-            ' The task subreport is hidden when no row passes the filter, so an empty grid is
-            ' never printed.
-            If dvTaskSummary.Count > 0 Then
-                srDetailTask = New rptBillingWorksheetTask
-                srDetailTask.culture = culture
-                srDetailTask.mlBillingKey = mlBillingKey
-                srDetailTask.iChangesOnly = iChangesOnly
-                srDetailTask.iBill = iBill
+                ' The task subreport is hidden when no row passes the filter, so an empty grid is
+                ' never printed.
+                If dvTaskSummary.Count > 0 Then
+                    srDetailTask = New rptBillingWorksheetTask
+                    srDetailTask.culture = culture
+                    srDetailTask.mlBillingKey = mlBillingKey
+                    srDetailTask.iChangesOnly = iChangesOnly
+                    srDetailTask.iBill = iBill
 
-                srDetailTask.DataSource = dvTaskSummary
-                srToBillTaskService.Visible = True
-                srToBillTaskService.Report = srDetailTask
+                    srDetailTask.DataSource = dvTaskSummary
+                    srToBillTaskService.Visible = True
+                    srToBillTaskService.Report = srDetailTask
+                Else
+                    srToBillTaskService.Visible = False
+                End If
             Else
                 srToBillTaskService.Visible = False
             End If
@@ -1001,6 +1003,7 @@ Public Class rptBillingWorksheets
                 If mlEstimateKey > 0 Then
                     d.RemoveParameters(False)
                     d.AddParameter("@EstimateKey", mlEstimateKey, 0, 0)
+                    msEstimate = ""
                     row = d.ExecuteDataRow("sptEstimateGet")
                     If Not row Is Nothing Then
                         msEstimate = OverrideNull(row.Item("EstimateName"), "")
