@@ -87,6 +87,18 @@ Public Class rptChargeabilityDollarSummary
     Private WithEvents txtPlanPerc_Header As GrapeCity.ActiveReports.SectionReportModel.TextBox
     Private WithEvents OPlanPerc As GrapeCity.ActiveReports.SectionReportModel.TextBox
     Private WithEvents DPlanPerc As GrapeCity.ActiveReports.SectionReportModel.TextBox
+    ' Running hours sums for the plan percentage in each footer level.
+    Private deptHoursBillable As Decimal = 0
+    Private deptHoursAvailable As Decimal = 0
+    Private officeHoursBillable As Decimal = 0
+    Private officeHoursAvailable As Decimal = 0
+    Private totalHoursBillable As Decimal = 0
+    Private totalHoursAvailable As Decimal = 0
+
+    Private Shared Function HoursValue(ByVal v As Object) As Decimal
+        If v Is Nothing OrElse IsDBNull(v) Then Return 0
+        Return CDec(v)
+    End Function
 
     Public Sub New()
         MyBase.New()
@@ -1361,6 +1373,14 @@ Public Class rptChargeabilityDollarSummary
         ' The plan percentage comes from hours, not dollars. It is read straight from Fields
         ' because no text box on the row is bound to either hours column.
         txtPlanPerc.Value = k.SafeDiv(Fields("HoursPlanBillable").Value, Fields("HoursPlanAvailable").Value, 0)
+        Dim hb As Decimal = HoursValue(Fields("HoursPlanBillable").Value)
+        Dim ha As Decimal = HoursValue(Fields("HoursPlanAvailable").Value)
+        deptHoursBillable += hb
+        deptHoursAvailable += ha
+        officeHoursBillable += hb
+        officeHoursAvailable += ha
+        totalHoursBillable += hb
+        totalHoursAvailable += ha
     End Sub
 
     ''' <summary>
@@ -1379,7 +1399,9 @@ Public Class rptChargeabilityDollarSummary
         ' 1,500, it is 500.
         DUnbilledVariance.Value = DPlan.Value - DBilled.Value - DUnbilled.Value
         DTotal.Value = DBilled.Value + DUnbilled.Value
-        DPlanPerc.Value = k.SafeDiv(Fields("HoursPlanBillable").Value, Fields("HoursPlanAvailable").Value, 0)
+        DPlanPerc.Value = k.SafeDiv(deptHoursBillable, deptHoursAvailable, 0)
+        deptHoursBillable = 0
+        deptHoursAvailable = 0
     End Sub
 
     ''' <summary>
@@ -1392,7 +1414,11 @@ Public Class rptChargeabilityDollarSummary
         OBilledVariance.Value = OPlan.Value - OBilled.Value
         OUnbilledVariance.Value = OPlan.Value - OBilled.Value - OUnbilled.Value
         OTotal.Value = OBilled.Value + OUnbilled.Value
-        OPlanPerc.Value = k.SafeDiv(Fields("HoursPlanBillable").Value, Fields("HoursPlanAvailable").Value, 0)
+        OPlanPerc.Value = k.SafeDiv(officeHoursBillable, officeHoursAvailable, 0)
+        officeHoursBillable = 0
+        officeHoursAvailable = 0
+        deptHoursBillable = 0
+        deptHoursAvailable = 0
     End Sub
 
     ''' <summary>
@@ -1407,7 +1433,7 @@ Public Class rptChargeabilityDollarSummary
         TBilledVariance.Value = TPlan.Value - TBilled.Value
         TUnbilledVariance.Value = TPlan.Value - TBilled.Value - TUnbilled.Value
         TTotal.Value = TBilled.Value + TUnbilled.Value
-        TPlanPerc.Value = k.SafeDiv(Fields("HoursPlanBillable").Value, Fields("HoursPlanAvailable").Value, 0)
+        TPlanPerc.Value = k.SafeDiv(totalHoursBillable, totalHoursAvailable, 0)
     End Sub
 
     ''' <summary>
@@ -1417,6 +1443,13 @@ Public Class rptChargeabilityDollarSummary
     Private Sub rptChargeabilityDollarSummary_ReportStart(sender As Object, e As EventArgs) Handles MyBase.ReportStart
 
         setLayout(Me, localize("|35848|Chargeability Summary - Dollars|"), 1, "", 1, Nothing, "")
+
+        deptHoursBillable = 0
+        deptHoursAvailable = 0
+        officeHoursBillable = 0
+        officeHoursAvailable = 0
+        totalHoursBillable = 0
+        totalHoursAvailable = 0
 
         ' A group that is turned off has both its visibility and its DataField cleared, so it
         ' neither prints nor splits rows on its key.
