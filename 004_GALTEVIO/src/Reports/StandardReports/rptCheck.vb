@@ -661,7 +661,9 @@ Public Class rptCheck
       .Visible = m.DBBool(miAddressShow)
       .Left = mdAddressX
       .Top = txtPayToAddress2.Top + txtPayToAddress2.Height
-      .Width = mdAddressWidth
+      If mdAddressWidth > 0 Then
+        .Width = mdAddressWidth
+      End If
     End With
 
     With txtPayToAddress4
@@ -694,7 +696,7 @@ Public Class rptCheck
     sImagePath = m.LogoPath(rootPath, "", Nothing)
     ' A signature is drawn only when a file name is configured and that file exists under the logo
     ' path. Otherwise no picture control is added.
-    If msSignatureFile.Length > 0 Then
+    If Not String.IsNullOrEmpty(msSignatureFile) Then
       If m.FileExists(sImagePath & msSignatureFile) Then
         Dim picSig As New GrapeCity.ActiveReports.SectionReportModel.Picture
         With picSig
@@ -766,7 +768,7 @@ Public Class rptCheck
       End With
 
       With subVoucher1
-        .Visible = True
+        .Visible = .Report IsNot Nothing
         .Left = mdDetail1X
         .Top = mdDetail1Y + mdStub1Y
         .Height = mdGridHeight
@@ -813,7 +815,7 @@ Public Class rptCheck
       End With
 
       With subVoucher2
-        .Visible = True
+        .Visible = .Report IsNot Nothing
         ' Both stub grids take their offsets from Detail1X and Detail1Y. Only the stub base
         ' (Stub1Y or Stub2Y) differs between them.
         .Left = mdDetail1X
@@ -983,6 +985,8 @@ Public Class rptCheck
         End With
       End If
     Else
+      subVoucher1.Report = Nothing
+      subVoucher2.Report = Nothing
       subVoucher1.Visible = False
       subVoucher2.Visible = False
     End If
