@@ -196,7 +196,7 @@ Namespace Reports.StandardReports
 			Me.Field41.Border.RightStyle = GrapeCity.ActiveReports.BorderLineStyle.None
 			Me.Field41.Border.TopColor = System.Drawing.Color.Black
 			Me.Field41.Border.TopStyle = GrapeCity.ActiveReports.BorderLineStyle.None
-			Me.Field41.DataField = "ContactName"
+			Me.Field41.DataField = "AssignedTo"
 			Me.Field41.Height = 0.15625!
 			Me.Field41.Left = 5.375!
 			Me.Field41.Name = "Field41"
