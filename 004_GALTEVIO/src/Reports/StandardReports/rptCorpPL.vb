@@ -813,10 +813,10 @@ Public Class rptCorpPL
                 txtColGroup1.Text = localize("|35860|Actual|")
                 txtColGroup2.Text = localize("|35859|Budget|")
                 If (budgetYTD) Then
-                    Me.PrintWidth = 12.3
+                    Me.PrintWidth = 12.507
                     Me.PageSettings.Orientation = GrapeCity.ActiveReports.Document.Section.PageOrientation.Landscape
-                    ' Three YTD groups are added at 7.428, 8.99 and 10.552, a step of 1.562. The
-                    ' last ends at 10.552 + 1.693 = 12.245, inside the 12.3 print width.
+                    ' Three YTD groups are added at 7.428, 9.121 and 10.814, a step of 1.693. The
+                    ' last ends at 10.814 + 1.693 = 12.507, the print width.
                     Dim nLeft As Double = 7.428
                     Dim nRight As Double
                     colGroup = CopyControl(txtColGroup1)
@@ -868,7 +868,7 @@ Public Class rptCorpPL
                         .Alignment = TextAlignment.Right
                     End With
                     Me.Detail.Controls.Add(txt)
-                    nLeft = nLeft + 1.562
+                    nLeft = nLeft + 1.693
 
                     colGroup = CopyControl(txtColGroup1)
                     With colGroup
@@ -915,7 +915,7 @@ Public Class rptCorpPL
                         .Alignment = TextAlignment.Right
                     End With
                     Me.Detail.Controls.Add(txt)
-                    nLeft = nLeft + 1.562
+                    nLeft = nLeft + 1.693
 
                     colGroup = CopyControl(txtColGroup1)
                     With colGroup
