@@ -753,18 +753,18 @@ Inherits GALTEVIO.Reports.Framework.ActiveReportBase
     ''' </summary>
     Private Sub Detail_Format(ByVal sender As Object, ByVal e As System.EventArgs) Handles Detail.Format
         ' A DBNull field converts to an empty string here, so it never matches.
-        If Fields("Subject1").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject1.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject2").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject2.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject3").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject3.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject4").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject4.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject5").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject5.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject6").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject6.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject7").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject7.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject8").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject8.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject9").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject9.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject10").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject10.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject11").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject11.BackColor = Color.FromArgb(189, 84, 39)
-        If Fields("Subject12").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject12.BackColor = Color.FromArgb(189, 84, 39)
+        If Fields("Subject1").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject1.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject1.BackColor = Color.Black
+        If Fields("Subject2").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject2.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject2.BackColor = Color.Black
+        If Fields("Subject3").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject3.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject3.BackColor = Color.Black
+        If Fields("Subject4").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject4.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject4.BackColor = Color.Black
+        If Fields("Subject5").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject5.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject5.BackColor = Color.Black
+        If Fields("Subject6").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject6.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject6.BackColor = Color.Black
+        If Fields("Subject7").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject7.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject7.BackColor = Color.Black
+        If Fields("Subject8").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject8.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject8.BackColor = Color.Black
+        If Fields("Subject9").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject9.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject9.BackColor = Color.Black
+        If Fields("Subject10").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject10.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject10.BackColor = Color.Black
+        If Fields("Subject11").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject11.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject11.BackColor = Color.Black
+        If Fields("Subject12").Value.ToString.ToLower.Contains("crystallizer") Then txtSubject12.BackColor = Color.FromArgb(189, 84, 39) Else txtSubject12.BackColor = Color.Black
     End Sub
 End Class
 End Namespace
