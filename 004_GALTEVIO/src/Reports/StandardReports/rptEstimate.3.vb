@@ -317,7 +317,7 @@ Namespace Reports.StandardReports
                         ' When the internal status is 4, InternalApproval must hold a date, since
                         ' CDate has no null default here. The " ET" suffix is literal text and no
                         ' time zone conversion is done.
-                        txtApproverDate.Value = localize("|35871|Approved on |") & CDate(Fields("InternalApproval").Value).ToString("MMMM d, yyyy HH:mm tt") & " ET"
+                        txtApproverDate.Value = localize("|35871|Approved on |") & CDate(Fields("InternalApproval").Value).ToString("MMMM d, yyyy hh:mm tt") & " ET"
                     Else
                         txtApproverDate.Value = localize("|35871|Approved on |") & m.FormatDate(Fields("InternalApproval").Value, culture, m.FormatDateTypes.Date)
                     End If
@@ -332,7 +332,7 @@ Namespace Reports.StandardReports
                         txtApprover2Sign.Font = New Drawing.Font(sExternalSignatureFont, iFontSize)
                     End If
                     If mbCustomizationSelnorex Then
-                        txtApprover2Date.Value = localize("|35871|Approved on |") & CDate(Fields("ExternalApproval").Value).ToString("MMMM d, yyyy HH:mm tt") & " ET"
+                        txtApprover2Date.Value = localize("|35871|Approved on |") & CDate(Fields("ExternalApproval").Value).ToString("MMMM d, yyyy hh:mm tt") & " ET"
                     Else
                         txtApprover2Date.Value = localize("|35871|Approved on |") & m.FormatDate(Fields("ExternalApproval").Value, culture, m.FormatDateTypes.Date)
                     End If
