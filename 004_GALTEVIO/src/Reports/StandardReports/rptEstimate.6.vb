@@ -543,7 +543,7 @@ Partial Public Class rptEstimate
 				' ProjectEstimateKey, pass the filter set next.
 				ar1 = GetProjects()
 				'DAE-171 do not include instances where the project is attached to a matter or another estimate and belongs to a different project template
-				ar1.RowFilter = "(Entity='tProject' OR Entity='tEstimate') AND ISNULL(ProjectEstimateKey, 0) <> 0"
+				If ar1 IsNot Nothing Then ar1.RowFilter = "(Entity='tProject' OR Entity='tEstimate') AND ISNULL(ProjectEstimateKey, 0) <> 0"
 				oSubrptProjects = New rptEstimateProjects
 				oSubExp = New rptEstimateExpenses
 				oSubrptProjects.mbRemoveCurrencyFormats = mbRemoveCurrencyFormats
@@ -600,7 +600,7 @@ Partial Public Class rptEstimate
 				' Without breakout, segment rows are not filtered for zero amounts.
 				If miEstShowZeroAmounts = 0 Then
 					If miEstBreakoutExpenses = 1 Then
-						ar1.RowFilter = " LaborGross <> 0 "
+						If ar1 IsNot Nothing Then ar1.RowFilter = " LaborGross <> 0 "
 					End If
 				End If
 
