@@ -343,7 +343,7 @@ Partial Public Class rptEstimateActualized
             If sInternalApprovalStatus = 4 And Not sInternalSignatureFont = "" Then
                 txtApproverSign.Text = sInternalName
                 txtApproverSign.Font = New Drawing.Font(sInternalSignatureFont, fontSize)
-                txtApproverDate.Value = CDate(Fields("InternalApproval").Value).ToString("MMMM d, yyyy HH:mm tt") & " ET"
+                txtApproverDate.Value = CDate(Fields("InternalApproval").Value).ToString("MMMM d, yyyy h:mm tt") & " ET"
             End If
         Else
             ' The external signature is drawn only inside this branch. If the internal status is
@@ -360,12 +360,12 @@ Partial Public Class rptEstimateActualized
                 If sInternalApprovalStatus = 4 And Not sInternalSignatureFont = "" Then
                     txtApproverSign.Text = sInternalName
                     txtApproverSign.Font = New Drawing.Font(sInternalSignatureFont, fontSize)
-                    txtApproverDate.Value = CDate(Fields("InternalApproval").Value).ToString("MMMM d, yyyy HH:mm tt") & " ET"
+                    txtApproverDate.Value = CDate(Fields("InternalApproval").Value).ToString("MMMM d, yyyy h:mm tt") & " ET"
                 End If
                 If sExternalApprovalStatus = 4 And Not sExternalSignatureFont = "" Then
                     txtApprover2Sign.Text = sExternalName
                     txtApprover2Sign.Font = New Drawing.Font(sExternalSignatureFont, fontSize)
-                    txtApprover2Date.Value = CDate(Fields("ExternalApproval").Value).ToString("MMMM d, yyyy HH:mm tt") & " ET"
+                    txtApprover2Date.Value = CDate(Fields("ExternalApproval").Value).ToString("MMMM d, yyyy h:mm tt") & " ET"
                 End If
             End If
         End If
@@ -427,7 +427,8 @@ Partial Public Class rptEstimateActualized
             End If
 
         Catch ex As Exception
-
+            Me.srSpec.Visible = False
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
 
     End Sub
