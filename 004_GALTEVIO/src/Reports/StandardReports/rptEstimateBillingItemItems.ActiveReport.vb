@@ -973,6 +973,14 @@ Public Class rptEstimateBillingItemItems
             txtFooterHours.Visible = False
             txtFooterOrigHours.Visible = False
             txtFooterRevHours.Visible = False
+        Else
+            txtRate.Visible = lblRate.Visible
+            txtHours.Visible = lblHours.Visible
+            txtRevHours.Visible = lblRevHours.Visible
+            txtOrigHours.Visible = lblOrigHours.Visible
+            txtFooterHours.Visible = lblHours.Visible
+            txtFooterOrigHours.Visible = lblOrigHours.Visible
+            txtFooterRevHours.Visible = lblRevHours.Visible
         End If
 
     End Sub
