@@ -345,10 +345,10 @@ Partial Public Class rptEstimate
         Me.txtCustom9.Top = llocs(15)
         lblCustom10.Top = llocs(16)
         Me.txtCustom10.Top = llocs(16)
-        lblClientProjectNumber.Top = llocs(17)
-        Me.txtClientProjectNumber.Top = llocs(17)
-        lblEstimateDesc.Top = llocs(18)
-        Me.txtHeaderDescription.Top = llocs(18)
+        lblClientProjectNumber.Top = llocs(18)
+        Me.txtClientProjectNumber.Top = llocs(18)
+        lblEstimateDesc.Top = llocs(17)
+        Me.txtHeaderDescription.Top = llocs(17)
 
 
         'keep footer together
