@@ -41,6 +41,7 @@ Public Class rptFinancialBalanceSheet
     ''' here.
     ''' </summary>
     Private Sub rptFinancialBalanceSheet_ReportStart(sender As Object, e As EventArgs) Handles Me.ReportStart
+        rptDisplayName = localize("|35885|Balance Sheet|")
         'this calls for a comparative FS for the columns with the given column headers
         If isComparative Then
             rptDisplayName = localize("|35886|Comparative Balance Sheet|")
