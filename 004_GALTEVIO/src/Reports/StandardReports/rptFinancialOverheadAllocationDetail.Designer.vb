@@ -95,7 +95,7 @@ Partial Class rptFinancialOverheadAllocationDetail
     Me.TextBox3.Border.BottomStyle = GrapeCity.ActiveReports.BorderLineStyle.Solid
     Me.TextBox3.Border.TopStyle = GrapeCity.ActiveReports.BorderLineStyle.Solid
     Me.TextBox3.Height = 0.16!
-    Me.TextBox3.HyperLink = "Heading"
+    Me.TextBox3.Tag = "Heading"
     Me.TextBox3.Left = 2.7!
     Me.TextBox3.Name = "TextBox3"
     Me.TextBox3.Style = "font-weight: normal; text-align: left"
