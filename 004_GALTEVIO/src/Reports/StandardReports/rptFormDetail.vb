@@ -514,10 +514,12 @@ Namespace Reports.StandardReports
         End Sub
 
         ''' <summary>
-        ''' ReportStart fires once per run, so the priority text and row positions set here apply to
-        ''' every page, not to each form separately.
+        ''' Detail Format fires once per form, so the priority text and row positions are reset and
+        ''' set here for each form separately.
         ''' </summary>
-        Private Sub rptFormDetail_ReportStart(sender As Object, e As System.EventArgs) Handles Me.ReportStart
+        Private Sub rptFormDetail_ReportStart(sender As Object, e As System.EventArgs) Handles Detail.Format
+
+            ResetLayout()
 
             Dim lWorkingForms As Integer = CInt(Fields.Item("WorkingLevel").Value)
             Dim lFormType As Integer = CInt(Fields.Item("FormType").Value)
@@ -529,6 +531,8 @@ Namespace Reports.StandardReports
                     txtPriority.Text = localize("|35896|Medium|")
                 Case 3
                     txtPriority.Text = localize("|35897|Low|")
+                Case Else
+                    txtPriority.Text = Nothing
             End Select
 
             ' Only WorkingLevel 2 keeps the Project and Task rows; every other level hides them
@@ -585,6 +589,34 @@ Namespace Reports.StandardReports
 
         End Sub
 
+
+        Private Sub ResetLayout()
+            ' Restores the designer rows and visibility before each form is laid out.
+            Label1.Top = 0.1354167!
+            Field1.Top = 0.1354167!
+            Label2.Visible = True
+            Field2.Visible = True
+            Label2.Top = 0.3229167!
+            Field2.Top = 0.3229167!
+            Label8.Visible = True
+            TextBox1.Visible = True
+            Label4.Visible = True
+            txtAssignedTo.Visible = True
+            Label4.Top = 0.875!
+            txtAssignedTo.Top = 0.875!
+            Label.Top = 1.0625!
+            txtContactCompanyName.Top = 1.0625!
+            Label5.Top = 1.5!
+            Field5.Top = 1.5!
+            Label20.Top = 1.5!
+            DueDate.Top = 1.5!
+            Label6.Top = 1.5!
+            Field6.Top = 1.5!
+            Label7.Top = 1.5!
+            txtPriority.Top = 1.5!
+            CFSubReport.Top = 1.687!
+            CFSubReport.Visible = True
+        End Sub
 
         Private Sub GetCF(ByVal lCustomFieldKey As Long)
             ' Keys of zero or less skip the query and hide the sub-report.
