@@ -26,7 +26,7 @@ Partial Public Class rptFormDetailCF
             ' would persist.
             Detail.BackColor = Color.White
             txtCaption.Width = 1.5
-            txtCaption.Padding = New GrapeCity.ActiveReports.PaddingEx(0, 4, 0, 4)
+            txtCaption.Padding = New GrapeCity.ActiveReports.PaddingEx(0, 2, 0, 2)
             ' Empty values print blank instead of going through formatCF.
             If m.OverrideNull(Fields.Item("FieldValue").Value).Length > 0 Then
                 txtFieldValue.Text = formatCF(Fields.Item("DisplayType").Value, Fields.Item("FieldValue").Value, Fields.Item("DecimalPlaces").Value)
