@@ -215,8 +215,8 @@ Public Class rptGLGeneralLedger
         Me.txtBalance.OutputFormat = resources.GetString("txtBalance.OutputFormat")
         Me.txtBalance.Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
         Me.txtBalance.SummaryGroup = "GroupHeader1"
-        Me.txtBalance.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.Group
-        Me.txtBalance.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
+        Me.txtBalance.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.None
+        Me.txtBalance.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.None
         Me.txtBalance.Tag = "detail"
         Me.txtBalance.Text = Nothing
         Me.txtBalance.Top = 0.0!
@@ -677,7 +677,7 @@ Public Class rptGLGeneralLedger
     ''' the new account's balance. A null StartingBal counts as 0.
     ''' </summary>
     Private Sub rptGLGeneralLedger_FetchData(ByVal sender As Object, ByVal eArgs As GrapeCity.ActiveReports.SectionReport.FetchEventArgs) Handles Me.FetchData
-        If lCurAcctKey <> OverrideNull(Fields.Item("GLAccountKey").Value, -2L) Then
+        If lCurAcctKey <> OverrideNull(Fields.Item("GLAccountKey").Value, -1L) Then
             lCurAcctKey = OverrideNull(Fields.Item("GLAccountKey").Value, -1L)
             mcBalance = OverrideNull(Fields.Item("StartingBal").Value, 0.0#, 2)
         End If
