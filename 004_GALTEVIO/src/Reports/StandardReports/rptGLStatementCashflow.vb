@@ -18,6 +18,8 @@ Public Class rptGLStatementCashflow
     Public companyName As String = ""
     Public msGLCompanyLogo As String = String.Empty
     Public hasMajorGroup1 As Boolean
+    Private mBoldFont As Drawing.Font
+    Private mRegularFont As Drawing.Font
 
     Public Sub New()
         InitializeComponent()
@@ -42,7 +44,7 @@ Public Class rptGLStatementCashflow
                 End If
             End If
             txtAccountName.Text = CStr(Fields("AccountName").Value)
-            ' The group footer reads this value, so it reflects the last non-dummy row printed. A
+            ' The group footer reads this value, which the group header also sets. A
             ' MajorGroup above 3 overruns mcTotal.
             lCurMajor = CInt(Fields("MajorGroup").Value)
             Detail.Visible = True
@@ -51,10 +53,11 @@ Public Class rptGLStatementCashflow
             ' always add their own amount.
             If Fields("Rollup").Value = 1 Then
                 If Not HideSubaccounts Then
-                    txtAccountName.Font = New Drawing.Font(txtAccountName.Font, FontStyle.Bold)
+                    If mBoldFont Is Nothing Then mBoldFont = New Drawing.Font(txtAccountName.Font, FontStyle.Bold)
+                    txtAccountName.Font = mBoldFont
                     ' The amount font is built from the account name's font, so it takes that face
                     ' and size.
-                    txtPeriodAmount.Font = New Drawing.Font(txtAccountName.Font, FontStyle.Bold)
+                    txtPeriodAmount.Font = mBoldFont
                 End If
                 If SummarySubTotal Then
                     txtPeriodAmount.Value = Fields("PeriodAmountRollup").Value
@@ -66,8 +69,9 @@ Public Class rptGLStatementCashflow
                     mcTotal(lCurMajor) += Fields("PeriodAmountRollup").Value
                 End If
             Else
-                txtAccountName.Font = New Drawing.Font(txtAccountName.Font, FontStyle.Regular)
-                txtPeriodAmount.Font = New Drawing.Font(txtAccountName.Font, FontStyle.Regular)
+                If mRegularFont Is Nothing Then mRegularFont = New Drawing.Font(txtAccountName.Font, FontStyle.Regular)
+                txtAccountName.Font = mRegularFont
+                txtPeriodAmount.Font = mRegularFont
 
                 txtPeriodAmount.Visible = True
                 mcTotal(lCurMajor) += Fields("PeriodAmount").Value
@@ -78,6 +82,7 @@ Public Class rptGLStatementCashflow
     End Sub
 
     Private Sub MajorGroupHeader_Format(ByVal sender As Object, ByVal e As System.EventArgs) Handles MajorGroupHeader.Format
+        lCurMajor = CInt(Fields("MajorGroup").Value)
         Select Case (Fields("MajorGroup").Value)
             Case 1
                 txtMajorHeaderLabel.Text = localize("|34203|Operating Activities|")
