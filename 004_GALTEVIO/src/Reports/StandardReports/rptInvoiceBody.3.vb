@@ -163,6 +163,8 @@ Namespace Reports.StandardReports
                     txtProject.Visible = False
                     txtAELabel.Visible = False
                     txtAE.Visible = False
+                    txtPMLabel.Visible = False
+                    txtPM.Visible = False
                     txtClientProjectLabel.Visible = False
                     txtClientProject.Visible = False
 
