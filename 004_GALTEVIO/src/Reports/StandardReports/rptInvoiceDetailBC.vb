@@ -943,13 +943,13 @@ Public Class rptInvoiceDetailBC
         Detail.Visible = True
       End If
 
-      ' miGroupMax is the highest slot number chosen, not the count of groups. FormatGroup packs
+      ' miGroupMax is the count of groups chosen. FormatGroup packs
       ' the chosen groups into GroupHeader1 upward, skipping empty slots.
-      If CType(OverrideNull(moFlds.Item("BCGroup1"), 0), Long) > 0 Then miGroupMax = 1
-      If CType(OverrideNull(moFlds.Item("BCGroup2"), 0), Long) > 0 Then miGroupMax = 2
-      If CType(OverrideNull(moFlds.Item("BCGroup3"), 0), Long) > 0 Then miGroupMax = 3
-      If CType(OverrideNull(moFlds.Item("BCGroup4"), 0), Long) > 0 Then miGroupMax = 4
-      If CType(OverrideNull(moFlds.Item("BCGroup5"), 0), Long) > 0 Then miGroupMax = 5
+      If CType(OverrideNull(moFlds.Item("BCGroup1"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
+      If CType(OverrideNull(moFlds.Item("BCGroup2"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
+      If CType(OverrideNull(moFlds.Item("BCGroup3"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
+      If CType(OverrideNull(moFlds.Item("BCGroup4"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
+      If CType(OverrideNull(moFlds.Item("BCGroup5"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
       ' The month columns must exist in the table before FormatGroup adds them to msSort and
       ' before moDV.Sort is set below. Setting a DataView sort on a column the table lacks throws.
       If UsesMonthGrouping() Then EnsureDetailOrderMonthGroupingFields()
@@ -992,7 +992,7 @@ Public Class rptInvoiceDetailBC
         FormatColumn("ShortDescription", 1.9)
         FormatColumn("PurchaseOrderNumber", 0.8)
         FormatColumn("pQuantity", 0.7)
-        FormatColumn("AmountBilled", 1.0)
+        FormatColumn("pAmountBilled", 1.0)
         ' Defaults
       End If
       ' Else = no complex grids - just the default fields
