@@ -546,6 +546,7 @@ Namespace Reports.StandardReports
             txtLineDesc.Left = lLeft + (lBump * 0.2)
             txtLineDesc.Width = lWidth - (lBump * 0.2)
             CFSubReport.Visible = False
+            txtProjectDescription.Visible = False
             lblProject.Visible = False
             txtProject.Visible = False
             subrptDetail.Visible = False
@@ -599,7 +600,7 @@ Namespace Reports.StandardReports
                         sQty += m.FormatCurrency(mdLabor, culture, 2) & "  "
                     End If
                     If mdExpense > 0 Then
-                        sQty += "Expenses: " & m.FormatCurrency(mdExpense, culture, 2)
+                        sQty += localize("|35965|Expenses: |") & m.FormatCurrency(mdExpense, culture, 2)
 
                     End If
                     QtyDescription.Visible = True
@@ -705,7 +706,6 @@ Namespace Reports.StandardReports
 
                     If lCustomFieldKey > 0 And miShowProjectCustomFlds = 1 Then
                         Me.GetCF(lCustomFieldKey)
-                        CFSubReport.Visible = True
                         CFSubReport.Left = txtLineSubject.Left
                     Else
                         CFSubReport.Visible = False
