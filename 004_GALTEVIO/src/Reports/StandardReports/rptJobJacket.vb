@@ -222,7 +222,7 @@ Public Class rptJobJacket
             If Not (bHasKeyPeople) Then
                 bHasKeyPeople = True
             End If
-            KeyPeopleLabel6.Text = s.LangS("KeyUser5")
+            KeyPeopleLabel6.Text = s.LangS("KeyUser6")
             KeyPeopleLabel6.Visible = True
             KeyPeople6Name.Visible = True
         End If
@@ -302,18 +302,18 @@ Public Class rptJobJacket
                 SpecSheetSubRpt.printFormat = Me.printFormat
                 SpecSheetSubRpt.specPageBreak = Me.specPageBreak
                 srSpec.Report = SpecSheetSubRpt
-                srSpec.Visible = True
+                srSpec.Visible = miShowSpecSheet
             Else
                 ' When the spec sheet query returns nothing, the spec sub-report is hidden.
                 srSpec.Visible = False
             End If
-            ' These lines sit inside the Try, so the description visibility is left as designed if
-            ' the spec sheet query throws.
-            TextBox45.Visible = miShowDescription
-            txtDescription.Visible = miShowDescription
         Catch ex As Exception
 
         End Try
+        ' Set outside the Try, so the description visibility applies even if the spec sheet query
+        ' throws.
+        TextBox45.Visible = miShowDescription
+        txtDescription.Visible = miShowDescription
 
     End Sub
 
