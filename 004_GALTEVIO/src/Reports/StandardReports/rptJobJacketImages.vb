@@ -192,7 +192,9 @@ Namespace Reports.StandardReports
                             ' Restores the height a previous record may have set to 0, since
                             ' controls are reused across rows.
                             ctlImage.Height = 8.989583!
-                            ctlImage.Image = System.Drawing.Image.FromFile(sPath & sImageName)
+                            If img IsNot Nothing Then img.Dispose()
+                            img = System.Drawing.Image.FromFile(sPath & sImageName)
+                            ctlImage.Image = img
                             ' Pixels / DPI gives inches, e.g. 2400 px at 300 dpi = 8 in, over 7,
                             ' so Zoom shrinks it; smaller images print unscaled with Clip.
                             If ctlImage.Image.Width / ctlImage.Image.HorizontalResolution > 7 Then
@@ -218,8 +220,16 @@ Namespace Reports.StandardReports
                         ctlImage.Height = 0
                 End Select
             Else
+                Detail.Visible = True
                 ctlImage.Height = 0
                 ctlImage.Visible = False
+            End If
+        End Sub
+
+        Private Sub rptJobJacketImages_ReportEnd(sender As Object, e As EventArgs) Handles MyBase.ReportEnd
+            If img IsNot Nothing Then
+                img.Dispose()
+                img = Nothing
             End If
         End Sub
 
