@@ -133,6 +133,7 @@ Public Class rptLGFormDetailCF
         Else
             ' Restore white so a heading's grey does not carry into the next row.
             Detail.BackColor = System.Drawing.Color.White
+            txtCaption.Width = 1.5
             ' Empty values print blank and skip formatCF.
             If m.OverrideNull(Fields("FieldValue").Value).Length > 0 Then
                 txtFieldValue.Text = formatCF(CInt(Fields("DisplayType").Value), Fields("FieldValue").Value, Fields("DecimalPlaces").Value)
