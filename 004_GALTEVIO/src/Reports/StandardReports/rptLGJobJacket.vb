@@ -1638,7 +1638,7 @@ Public Class rptLGJobJacket
 
         If m.OverrideBlank(Fields("KeyPeople6Name").Value, "").Length > 0 Then
             If Not bKeyPeople Then bKeyPeople = True
-            txtKeyPeopleLabel6.Text = s.LangS("KeyUser5")
+            txtKeyPeopleLabel6.Text = s.LangS("KeyUser6")
             txtKeyPeopleLabel6.Visible = True
             txtKeyPeopleName6.Visible = True
         End If
@@ -1699,17 +1699,19 @@ Public Class rptLGJobJacket
                 rptSpec.printFormat = printFormat
                 rptSpec.specPageBreak = specPageBreak
                 Me.srSpec.Report = rptSpec
-                Me.srSpec.Visible = True
+                Me.srSpec.Visible = miShowSpecSheet
             Else
                 Me.srSpec.Visible = False
             End If
 
-            ' These lines are inside the Try. If the spec query throws, they are not reached and
-            ' the description keeps its designer visibility.
-            Me.txtDescription.Visible = miShowDescription
-            Me.TextBox45.Visible = miShowDescription
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
+
+        ' These lines are outside the Try, so the description visibility is applied even if the
+        ' spec query throws.
+        Me.txtDescription.Visible = miShowDescription
+        Me.TextBox45.Visible = miShowDescription
 
 
     End Sub
