@@ -521,14 +521,14 @@ Public Class rptLeadList
         Me.Field25.Border.RightStyle = GrapeCity.ActiveReports.BorderLineStyle.None
         Me.Field25.Border.TopColor = System.Drawing.Color.Black
         Me.Field25.Border.TopStyle = GrapeCity.ActiveReports.BorderLineStyle.None
-        Me.Field25.DataField = "SubAmount"
+        Me.Field25.DataField = ""
         Me.Field25.Height = 0.125!
         Me.Field25.Left = 1.3125!
         Me.Field25.Name = "Field25"
         Me.Field25.OutputFormat = resources.GetString("Field25.OutputFormat")
         Me.Field25.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
         Me.Field25.SummaryGroup = "GroupHeader3"
-        Me.Field25.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
+        Me.Field25.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.None
         Me.Field25.Text = "Grand Total:"
         Me.Field25.Top = 0!
         Me.Field25.Width = 3.90625!
