@@ -1106,25 +1106,28 @@ Public Class rptLeadSnapshot
             d.RemoveParameters(False)
             d.AddParameter("@UserLeadKey", UserLeadKey, 0, 0)
             dv = d.ExecuteDataView("sptActivityGetHistoryByUserLead")
+            subActivities.Report = Nothing
 
             If d.Populated Then
                 ' FolderKeys must be set, not Nothing, before the report runs, because Length is
                 ' read here.
-                If FolderKeys.Length > 0 Then
-                    FolderKeys &= ","
+                Dim Folders As String = FolderKeys
+                If Folders.Length > 0 Then
+                    Folders &= ","
                 End If
                 ' Folder key 0 is always allowed, even when FolderKeys is empty.
-                FolderKeys &= "0"
+                Folders &= "0"
 
                 ' The period filter is joined to the folder and privacy terms. For example, Scope
                 ' 3, FolderKeys "5" and UserKey 42 give "Completed = 0 AND CMFolderKey IN (5,0)
                 ' AND (Private = 0 OR (Private = 1 AND AssignedUserKey = 42))".
-                If ActivityFilter.Length > 0 Then
-                    ActivityFilter &= " AND "
+                Dim PeriodFilter As String = ActivityFilter
+                If PeriodFilter.Length > 0 Then
+                    PeriodFilter &= " AND "
                 End If
                 ' Private activities appear only when they are assigned to UserKey. Public ones
                 ' appear for any folder in the list.
-                dv.RowFilter = ActivityFilter & "CMFolderKey IN (" & FolderKeys & ") AND (Private = 0 OR (Private = 1 AND AssignedUserKey = " & UserKey & "))"
+                dv.RowFilter = PeriodFilter & "CMFolderKey IN (" & Folders & ") AND (Private = 0 OR (Private = 1 AND AssignedUserKey = " & UserKey & "))"
 
                 ' The subreport is attached only when rows survive the filter, so an empty history
                 ' prints nothing.
@@ -1142,6 +1145,9 @@ Public Class rptLeadSnapshot
         Dim cf As New GALTEVIO.Framework.CustomFields
         Dim CustomFieldsExists As Boolean = False
         Dim cfView As DataView
+        SubContactCustomFields.Report = Nothing
+        SubCompanyCustomFields.Report = Nothing
+        SubOpportunityCustomFields.Report = Nothing
 
         ' A missing or blank key becomes 0 before it is looked up.
         cfView = cf.getFieldValues(OverrideBlank(Fields("UserCustomFieldKey").Value, 0L, "")).DefaultView
