@@ -57,7 +57,7 @@ Partial Public Class rptMediaDiscrpency
                     sGroupVal = OverrideNull(Me.Fields("VendorName").Value, "")
                     sGroupVal = sGroupVal.Replace("'", "")
                     sGroup3RowFilter &= " AND VendorName = '" & sGroupVal & "'"
-                    mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter
+                    mdvInvoices.RowFilter = sGroupRowFilter & sGroup2RowFilter & sGroup3RowFilter
                 Case "MarketName"
                     sGroupVal = OverrideNull(Me.Fields("MarketName").Value, "")
                     sGroup3RowFilter &= " AND MarketName = '" & sGroupVal.Replace("'", "''") & "'"
