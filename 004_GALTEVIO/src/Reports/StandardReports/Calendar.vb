@@ -102,6 +102,7 @@ Namespace Reports.StandardReports
 
       runReport()
 
+      setEndTime()
       Return response
 
     End Function

@@ -155,6 +155,7 @@ Namespace Reports.StandardReports
 				MyBase.runReport()
 			End If
 
+			Me.setEndTime()
 			Return Me.response
 
 		End Function
