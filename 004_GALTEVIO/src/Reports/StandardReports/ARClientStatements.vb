@@ -42,7 +42,7 @@ Public Class ARClientStatements
         ' A NULL preference counts as showing symbols (1).
         lsSQL = ("Select isnull(ShowCurrencySymbols, 1) as ShowCurrencySymbols from tPreference (nolock)" & " where CompanyKey = " & companyKey)
         DB.RemoveParameters()
-        liShowCurrencySymbols = DB.ExecScalar(CommandType.Text, lsSQL)
+        liShowCurrencySymbols = If(DB.ExecScalar(CommandType.Text, lsSQL), 1)
 
         ' Currency formatting is dropped in three cases: a foreign currency was chosen, the
         ' company preference turns symbols off, or the user's culture is 14337. All three

@@ -79,7 +79,7 @@ Namespace Reports.StandardReports
                 End If
                 sSQL = "Select isnull(ShowCurrencySymbols, 1) as ShowCurrencySymbols from tPreference (nolock) where CompanyKey = " & companyKey
                 d.RemoveParameters(False)
-                Dim ShowCurrencySymbols As Short = d.ExecScalar(CommandType.Text, sSQL)
+                Dim ShowCurrencySymbols As Short = If(d.ExecScalar(CommandType.Text, sSQL), 1)
                 ' Currency formatting is dropped when the preference turns symbols off or the
                 ' culture is 14337.
                 If ShowCurrencySymbols = 0 Or MyBase.culture = 14337 Then

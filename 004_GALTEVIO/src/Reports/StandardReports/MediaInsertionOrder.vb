@@ -71,7 +71,7 @@ Public Class MediaInsertionOrder
         Dim eShowCurrencySymbols As Short
 
         dal.RemoveParameters()
-        eShowCurrencySymbols = dal.ExecScalar(CommandType.Text, sql)
+        eShowCurrencySymbols = If(dal.ExecScalar(CommandType.Text, sql), 1)
         If eShowCurrencySymbols = 0 Or culture = 14337 Then
             sShowCurrencySymbols = True
         End If

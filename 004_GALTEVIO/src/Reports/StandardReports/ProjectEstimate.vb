@@ -34,7 +34,7 @@ Namespace Reports.StandardReports
 			Dim sCurrencySymbolSQL As String = "Select isnull(ShowCurrencySymbols, 1) as ShowCurrencySymbols from tPreference (nolock) where CompanyKey = " & CLng(companyKey)
 			Dim bRemoveCurrencyFormats As Boolean
 			d.RemoveParameters()
-			nUsesCurrencySymbol = d.ExecScalar(CommandType.Text, sCurrencySymbolSQL)
+			nUsesCurrencySymbol = If(d.ExecScalar(CommandType.Text, sCurrencySymbolSQL), 1)
 			' Symbols are dropped when the company preference is 0 (a null preference counts as 1)
 			' or the print culture is 14337.
 			If nUsesCurrencySymbol = 0 Or nPrintCulture = 14337 Then bRemoveCurrencyFormats = True

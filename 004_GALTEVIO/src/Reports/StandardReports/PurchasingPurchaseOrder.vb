@@ -42,7 +42,7 @@ Namespace Reports.StandardReports
 
             sSQL = "Select isnull(ShowCurrencySymbols, 1) as ShowCurrencySymbols from tPreference (nolock) where CompanyKey = " & companyKey
             cdo.RemoveParameters(False)
-            Dim iShowCurrencySymbols = CType(cdo.ExecScalar(CommandType.Text, sSQL), Short)
+            Dim iShowCurrencySymbols = CType(If(cdo.ExecScalar(CommandType.Text, sSQL), 1), Short)
             If iShowCurrencySymbols = 0 Or Me.culture = 14337 Then
                 bIsUK = True
             End If
