@@ -194,8 +194,8 @@ Namespace GL
 				sql = "insert #revaluerate (CurrencyID , PreviousRate, CurrentRate) values ( "
 				' Single quotes are doubled to keep the currency ID inside the string literal.
 				sql += "'" & currencyID.Replace("'", "''") & "'"
-				sql += ", " & previousRate
-				sql += ", " & currentRate
+				sql += ", " & previousRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sql += ", " & currentRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sql += ")"
 				d.RemoveParameters(False)
 				d.ExecNonQuery(CommandType.Text, sql, True)

@@ -356,8 +356,8 @@ Namespace WJAPP.Modules.Common
 
                 sSql = "insert #revaluerate (CurrencyID2 , PreviousRate, CurrentRate) values ( "
                 sSql &= "@CurrencyID"
-                sSql &= ", " & previousRate
-                sSql &= ", " & currentRate
+                sSql &= ", " & previousRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSql &= ", " & currentRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSql &= ")"
                 db.RemoveParameters()
                 db.AddParameter("@CurrencyID", currencyID)

@@ -555,8 +555,8 @@ Public Class GLToday
             pCurrency = OverrideBlank(rate("CurrencyID"), "")
             s = "insert #revaluerate (CurrencyID , PreviousRate, CurrentRate) values ( "
             s = s + "'" + pCurrency.Replace("'", "''") + "'"
-            s = s + ", " + CStr(previous)
-            s = s + ", " + CStr(current)
+            s = s + ", " + previous.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            s = s + ", " + current.ToString(System.Globalization.CultureInfo.InvariantCulture)
             s = s + ")"
             d.RemoveParameters()
             d.ExecNonQuery(CommandType.Text, s)
