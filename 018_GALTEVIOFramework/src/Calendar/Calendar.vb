@@ -884,7 +884,7 @@ Public Class Calendar
             If mbAllowAddNew Then
                 sHTML = sHTML & "<a href=""" & u.BuildLink("calendar_detail.aspx", "Date=" & dCurDate.ToShortDateString, False) & """><img src=""../images/" & mlTheme & "/plus.gif"" border=""0"" align=""absmiddle""></a>&nbsp;&nbsp;&nbsp;&nbsp;"
             End If
-            sHTML = sHTML & "<a href=""" & u.BuildLink("day.aspx", "Date=" & dCurDate, False) & """>" & dCurDate.Day.ToString & " " & WeekdayName(Weekday(dCurDate), True, FirstDayOfWeek.System) & "</a>"
+            sHTML = sHTML & "<a href=""" & u.BuildLink("day.aspx", "Date=" & dCurDate, False) & """>" & dCurDate.Day.ToString & " " & WeekdayName(Weekday(dCurDate), True, FirstDayOfWeek.Sunday) & "</a>"
             sHTML = sHTML & "</td>"
             sHTML = sHTML & "<td class=""" & sCellClass & """ width=542>" & sCellEvents & "&nbsp;</td></tr>"
 
@@ -1206,7 +1206,7 @@ Public Class Calendar
         Dim sCellUrl As String
         For i = 1 To 5
             dteDayHolder = mdteStartDate.AddDays(i - 1)
-            sDayOfWeek = UCase(WeekdayName(dteDayHolder.DayOfWeek + 1, True, FirstDayOfWeek.System))
+            sDayOfWeek = UCase(WeekdayName(dteDayHolder.DayOfWeek + 1, True, FirstDayOfWeek.Sunday))
             sCellUrl = u.BuildLink("day.aspx", "Date=" & dteDayHolder.ToShortDateString, False)
             sHTML = sHTML & "<td align=center colspan=""" & TickCount(i) & """ class=""" & sCellClass & """  > "
             sHTML = sHTML & "<a href=""" & sCellUrl & """ >"
