@@ -23,7 +23,10 @@ Namespace Reports
 			Get
 				' After the parameterless constructor, first access builds the corporate tree
 				' using the fields' default settings.
-				If _glAccountsLoaded = False Then _glAccounts = getCorporatePandL()
+				If _glAccountsLoaded = False Then
+					_glAccounts = getCorporatePandL()
+					_glAccountsLoaded = True
+				End If
 				Return _glAccounts
 			End Get
 		End Property
@@ -468,8 +471,8 @@ Namespace Reports
 				Dim group As Integer = u.OverrideNull(ROW.Item("MinorGroup"), 0L)
 				Dim parentAccountKey As Long = u.OverrideNull(ROW.Item("ParentAccountKey"), 0L)
 				' Each account hangs under the layout node whose Group matches its MinorGroup.
-				' Rows with no matching group are skipped.
-				Child = getGLAccountNode(GLAccounts, "group", group)
+				' Rows with no matching group, or with none (0), are skipped.
+				Child = If(group <> 0, getGLAccountNode(GLAccounts, "group", group), Nothing)
 				If Not Child Is Nothing Then
 					newNode = New GLAccountNode
 					newNode.GLAccountKey = u.OverrideNull(ROW.Item("GLAccountKey"), 0L)
@@ -980,7 +983,7 @@ Namespace Reports
 					If glAccount.Parent Then
 						glAccount("parentPct" & column.ToString) = u.SafeDiv(u.OverrideBlank(glAccount("parentTotal" & column.ToString), 0.0, "", 2), revenue, 0.0) * 100
 						If sumSubtotals Then
-							glAccount("pct" & column.ToString) = u.SafeDiv(u.OverrideBlank(glAccount("parentPct" & column.ToString), 0.0, "", 2), revenue, 0.0) * 100
+							glAccount("pct" & column.ToString) = u.SafeDiv(u.OverrideBlank(glAccount("parentTotal" & column.ToString), 0.0, "", 2), revenue, 0.0) * 100
 						End If
 					Else
 						glAccount("pct" & column.ToString) = u.SafeDiv(u.OverrideBlank(glAccount("amount" & column.ToString), 0.0, "", 2), revenue, 0.0) * 100
