@@ -643,9 +643,9 @@ Partial Public Class ReportingManager
                 sql = New System.Text.StringBuilder
                 With sql
                     .Append("DELETE #tRpt")
-                    .Append(" FROM tCompany c (nolock)")
-                    .Append(" WHERE #tRpt.ClientKey = c.CompanyKey")
-                    .Append(" AND ISNULL(c.SalesPersonKey, 0) <> " & val)
+                    .Append(" FROM #tRpt")
+                    .Append(" LEFT OUTER JOIN tCompany c (nolock) ON #tRpt.ClientKey = c.CompanyKey")
+                    .Append(" WHERE ISNULL(c.SalesPersonKey, 0) <> " & val)
 
                 End With
                 db.RemoveParameters(False)

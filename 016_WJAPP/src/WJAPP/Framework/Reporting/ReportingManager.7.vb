@@ -361,11 +361,11 @@ Partial Public Class ReportingManager
 		val = closed
 		If val > -1 Then sqlWhere.Append(" and p.Closed = " & val)
 
-		' Choosing a parent client adds an inner join on the client's parent company, so clients
-		' with no parent drop out. The client filter is applied the same way in both branches.
+		' Choosing a parent client adds an outer join on the client's parent company, so clients
+		' with no parent match the blank filter. The client filter is applied the same way in both branches.
 		val = parentClientKey
 		If val > -1 Then
-			sqlFrom.Append(" inner join tCompany pc (nolock) on c.ParentCompanyKey = pc.CompanyKey")
+			sqlFrom.Append(" left outer join tCompany pc (nolock) on c.ParentCompanyKey = pc.CompanyKey")
 			sqlWhere.Append(" and isnull(pc.CompanyKey, 0) = " & val)
 
 			val = clientKey
@@ -610,15 +610,15 @@ Partial Public Class ReportingManager
 		If dbFields.ContainsValue("LaborGrossAfterWriteOffRemaining") = True Then bLaborWriteOff = 1
 		If dbFields.ContainsValue("LaborGrossAfterWriteOffRemainingP") = True Then bLaborWriteOff = 1
 
-		If dbFields.ContainsValue("TotalCostsNetRemaining") = True Then bTotalCostsNet = 1
-		If dbFields.ContainsValue("TotalCostsNetRemainingP") = True Then bTotalCostsNet = 1
-		If dbFields.ContainsValue("TotalCostsGrossRemaining") = True Then bTotalCostsGross = 1
-		If dbFields.ContainsValue("TotalCostsGrossRemainingP") = True Then bTotalCostsGross = 1
+		If dbFields.ContainsValue("CostsNetRemaining") = True Then bTotalCostsNet = 1
+		If dbFields.ContainsValue("CostsNetRemainingP") = True Then bTotalCostsNet = 1
+		If dbFields.ContainsValue("CostsGrossRemaining") = True Then bTotalCostsGross = 1
+		If dbFields.ContainsValue("CostsGrossRemainingP") = True Then bTotalCostsGross = 1
 		If dbFields.ContainsValue("TotalCostsGrossUnbilledRemaining") = True Then bTotalCostsGrossUnbilled = 1
 		If dbFields.ContainsValue("TotalCostsGrossUnbilledRemainingP") = True Then bTotalCostsGrossUnbilled = 1
 
-		If dbFields.ContainsValue("TotalGrossRemaining") = True Then bTotalGross = 1
-		If dbFields.ContainsValue("TotalGrossRemainingP") = True Then bTotalGross = 1
+		If dbFields.ContainsValue("GrossRemaining") = True Then bTotalGross = 1
+		If dbFields.ContainsValue("GrossRemainingP") = True Then bTotalGross = 1
 
 		If dbFields.ContainsValue("CostsGrossAfterWriteOffRemaining") = True Then bTotalCostsGrossAfterWriteOff = 1
 		If dbFields.ContainsValue("CostsGrossAfterWriteOffRemainingP") = True Then bTotalCostsGrossAfterWriteOff = 1

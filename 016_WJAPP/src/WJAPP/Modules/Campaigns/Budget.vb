@@ -213,7 +213,7 @@ Public Class Budget
             ' With a parent client, the ClientKeys list is ignored and only the single ClientKey
             ' can narrow further.
             If parentClientKey > -1 Then
-                joins.Append(" inner join tCompany pc (nolock) on cl.ParentCompanyKey = pc.CompanyKey")
+                joins.Append(" left outer join tCompany pc (nolock) on cl.ParentCompanyKey = pc.CompanyKey")
                 where.Append(" and isnull(pc.CompanyKey, 0) = " & parentClientKey)
 
                 If clientKey > -1 Then where.Append(" and isnull(cl.CompanyKey, 0) = " & clientKey)

@@ -444,7 +444,7 @@ Public Class ProjectBudgetAnalysis
             ' therefore keep clients that have no parent company. It goes into sqlFrom after the
             ' campaign join, and SQL Server accepts that because the joins come before the WHERE.
             If parentClientKey > -1 Then
-                sqlFrom.Append(" inner join tCompany pc (nolock) on c.ParentCompanyKey = pc.CompanyKey")
+                sqlFrom.Append(" left outer join tCompany pc (nolock) on c.ParentCompanyKey = pc.CompanyKey")
                 sqlWhere.Append(" and isnull(pc.CompanyKey, 0) = " & parentClientKey)
                 If clientKey > -1 Then
                     sqlWhere.Append(" and isnull(c.CompanyKey, 0) = " & clientKey)
@@ -654,14 +654,14 @@ Public Class ProjectBudgetAnalysis
                 If rptSvc.dbFields.ContainsValue("LaborGrossAfterWriteOffRemaining") Then iLaborWriteOff = 1
                 If rptSvc.dbFields.ContainsValue("LaborGrossAfterWriteOffRemainingP") Then iLaborWriteOff = 1
 
-                If rptSvc.dbFields.ContainsValue("TotalCostsNetRemaining") Then iTotalCostsNet = 1
-                If rptSvc.dbFields.ContainsValue("TotalCostsNetRemainingP") Then iTotalCostsNet = 1
-                If rptSvc.dbFields.ContainsValue("TotalCostsGrossRemaining") Then iTotalCostsGross = 1
-                If rptSvc.dbFields.ContainsValue("TotalCostsGrossRemainingP") Then iTotalCostsGross = 1
+                If rptSvc.dbFields.ContainsValue("CostsNetRemaining") Then iTotalCostsNet = 1
+                If rptSvc.dbFields.ContainsValue("CostsNetRemainingP") Then iTotalCostsNet = 1
+                If rptSvc.dbFields.ContainsValue("CostsGrossRemaining") Then iTotalCostsGross = 1
+                If rptSvc.dbFields.ContainsValue("CostsGrossRemainingP") Then iTotalCostsGross = 1
                 If rptSvc.dbFields.ContainsValue("TotalCostsGrossUnbilledRemaining") Then iTotalCostsGrossUnbilled = 1
                 If rptSvc.dbFields.ContainsValue("TotalCostsGrossUnbilledRemainingP") Then iTotalCostsGrossUnbilled = 1
-                If rptSvc.dbFields.ContainsValue("TotalGrossRemaining") Then iTotalGross = 1
-                If rptSvc.dbFields.ContainsValue("TotalGrossRemainingP") Then iTotalGross = 1
+                If rptSvc.dbFields.ContainsValue("GrossRemaining") Then iTotalGross = 1
+                If rptSvc.dbFields.ContainsValue("GrossRemainingP") Then iTotalGross = 1
 
                 If rptSvc.dbFields.ContainsValue("CostsGrossAfterWriteOffRemaining") Then iTotalCostsGrossAfterWriteOff = 1
                 If rptSvc.dbFields.ContainsValue("CostsGrossAfterWriteOffRemainingP") Then iTotalCostsGrossAfterWriteOff = 1
