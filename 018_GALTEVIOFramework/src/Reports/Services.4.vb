@@ -227,7 +227,7 @@ Namespace Reports
             For Each node In rptFields.SelectNodes("field")
                 fieldName = DBSafe(XMLGetAttrValue(node, "name"))
                 If Not groupByHash.ContainsKey(fieldName) Then
-                    If OverrideBlank(XMLGetAttrValue(node, "dataType"), "") <> "number" And _
+                    If OverrideBlank(XMLGetAttrValue(node, "dataType"), "") <> "number" And OverrideBlank(XMLGetAttrValue(node, "dataType"), "") <> "money" And OverrideBlank(XMLGetAttrValue(node, "dataType"), "") <> "numeric" And _
                     OverrideBlank(XMLGetAttrValue(node, "display"), "0") = "1" Or _
                     Left(fieldName, 3) = "CF_" Then
 

@@ -132,7 +132,7 @@ Partial Public Class ReportingManager
             End If
         Next
         For Each temp In rptFields("children")
-            If OverrideBlank(temp("dataType"), "") <> "number" And OverrideBlank(temp("display"), "0") = "1" Then
+            If OverrideBlank(temp("dataType"), "") <> "number" And OverrideBlank(temp("dataType"), "") <> "money" And OverrideBlank(temp("dataType"), "") <> "numeric" And OverrideBlank(temp("display"), "0") = "1" Then
                 If sqlGroupBy.ToString.Contains("[" & temp("name") & "]") = False Then
                     If sqlGroupBy.Length > 0 Then
                         sqlGroupBy.Append(",[" & temp("name") & "]")
@@ -276,9 +276,13 @@ Partial Public Class ReportingManager
         If sql.Length = 0 Then Return True
         Dim count As Integer = 0
         Dim t As String
+        Dim inQuote As Boolean = False
         For i = 0 To sql.Length - 1
             t = sql.Substring(i, 1)
-            If t = "(" Then
+            If t = "'" Then
+                inQuote = Not inQuote
+            ElseIf inQuote Then
+            ElseIf t = "(" Then
                 count += 1
             ElseIf t = ")" Then
                 count += -1
