@@ -127,6 +127,13 @@ Namespace Reports
                                     paramValue2 = "'" & paramValue2 & "'"
                                 End If
                             End If
+                        Else
+                            If paramValue1.Length > 0 AndAlso Not IsNumeric(paramValue1) Then
+                                paramValue1 = "'" & paramValue1 & "'"
+                            End If
+                            If paramValue2.Length > 0 AndAlso Not IsNumeric(paramValue2) Then
+                                paramValue2 = "'" & paramValue2 & "'"
+                            End If
                         End If
                     End If
                 End If
@@ -167,7 +174,6 @@ Namespace Reports
                             sqlCondition = " BETWEEN " & paramValue1 & " AND " & paramValue2
                             displayText &= "between " & firstParameter & " and " & secondParameter
                         End If
-                        condDisplay.Append("<> ")
                     Case CONDITION_TYPE.NotBetween
                         If paramValue1.Length > 0 And paramValue2.Length > 0 Then
                             sqlCondition = " NOT BETWEEN " & paramValue1 & " AND " & paramValue2
@@ -252,11 +258,11 @@ Namespace Reports
 
                     Case CONDITION_TYPE.MonthToDate
                         sqlCondition = MONTH_TO_DATE_CONDITION
-                        displayText &= MONTH_TO_DATE_CONDITION
+                        displayText &= "is month to date"
 
                     Case CONDITION_TYPE.YearToDate
                         sqlCondition = YEAR_TO_DATE_CONDITION
-                        displayText &= YEAR_TO_DATE_CONDITION
+                        displayText &= "is year to date"
                     Case CONDITION_TYPE.Today
                         sqlCondition = TODAY_CONDITION
                         displayText &= TODAY_CONDITION
@@ -284,15 +290,15 @@ Namespace Reports
                                 Dim x As Integer
                                 For x = 0 To val.Length - 1
                                     If newVal.Length = 0 Then
-                                        displayVal &= "'" & u.DBSafe(val(x).Trim) & "'"
+                                        displayVal &= "'" & val(x).Trim & "'"
 
-                                        newVal = newVal & " " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & u.DBSafe(val(x).Trim) & ",%'"
+                                        newVal = newVal & " " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & val(x).Trim & ",%'"
                                     Else
-                                        displayVal &= "," & " '" & u.DBSafe(val(x).Trim) & "'"
+                                        displayVal &= "," & " '" & val(x).Trim & "'"
                                         If customCalraRio Then
-                                            newVal = newVal & " AND " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & u.DBSafe(val(x).Trim) & ",%'"
+                                            newVal = newVal & " AND " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & val(x).Trim & ",%'"
                                         Else
-                                            newVal = newVal & " OR " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & u.DBSafe(val(x).Trim) & ",%'"
+                                            newVal = newVal & " OR " & fieldNameWithBrackets(columnName, True, False) & " LIKE '%," & val(x).Trim & ",%'"
                                         End If
                                     End If
                                 Next
@@ -515,7 +521,7 @@ Namespace Reports
             Dim lastDayOfLastWeek As Date
             Dim firstDayOfLastWeek As Date
             Dim retString As String
-            lastDayOfLastWeek = Today.AddDays(-1 * (6 + Today.DayOfWeek))
+            lastDayOfLastWeek = Today.AddDays(-1 * (7 + (Today.DayOfWeek + 6) Mod 7))
             firstDayOfLastWeek = lastDayOfLastWeek.AddDays(6)
             retString = " BETWEEN '" & Format(lastDayOfLastWeek, "yyyy-MM-dd") & "' AND '" & Format(firstDayOfLastWeek, "yyyy-MM-dd") & "'"
             Return retString
@@ -1004,6 +1010,7 @@ Namespace Reports
                     Try
                         d.ExecNonQuery(CommandType.Text, iFieldName, True)
                     Catch ex As Exception
+                        Me.appendWarning(HttpUtility.HtmlEncode(ex.Message))
                     End Try
                     If d.ErrorCount > 0 Then Exit Sub
                 Loop
@@ -1110,6 +1117,7 @@ Namespace Reports
                     Try
                         d.ExecNonQuery(CommandType.Text, iFieldName, True)
                     Catch ex As Exception
+                        Me.appendWarning(HttpUtility.HtmlEncode(ex.Message))
                     End Try
                     If d.ErrorCount > 0 Then Exit Sub
                 Loop
@@ -1216,6 +1224,7 @@ Namespace Reports
                             d.ExecNonQuery(System.Data.CommandType.Text, sqlUpdate, True)
                         Catch ex As Exception
                             'Keep going
+                            appendWarning(HttpUtility.HtmlEncode(ex.Message))
                         End Try
                         If d.ErrorCount > 0 Then Exit Sub
                     End While
@@ -1308,6 +1317,7 @@ Namespace Reports
         Private Function validateParenthesis(ByVal sql As String) As Boolean
             Dim parenthesisCount As Integer
             Dim curChar As String
+            Dim inQuote As Boolean = False
 
             sql = OverrideBlank(sql)
             If sql.Length = 0 Then
@@ -1316,7 +1326,10 @@ Namespace Reports
 
             For i As Integer = 0 To sql.Length - 1
                 curChar = sql.Substring(i, 1)
-                If curChar = "(" Then
+                If curChar = "'" Then
+                    inQuote = Not inQuote
+                ElseIf inQuote Then
+                ElseIf curChar = "(" Then
                     parenthesisCount += 1
                 ElseIf curChar = ")" Then
                     parenthesisCount -= 1

@@ -35,7 +35,7 @@ Namespace Reports
             convertUTCTimes()
 
             'get column headings
-            If rptFields.ChildNodes.Count + rptConditions.ChildNodes.Count > 0 Then
+            If rptFields.SelectNodes("field[@display='1']").Count + rptGroups.SelectNodes("group").Count > 0 Then
                 ' Only the first cell of the row gets its opening quote here. Every later cell is
                 ' opened by the trailing quote of the separator before it.
                 resultString.Append(Chr(34))
@@ -102,7 +102,7 @@ Namespace Reports
                     Next
                 End If
                 For Each groupNode In rptGroups.SelectNodes("group")
-                    resultString.Append(row(XMLGetAttrValue(groupNode, "name")))
+                    resultString.Append(Convert.ToString(row(XMLGetAttrValue(groupNode, "name"))).Replace("""", """"""))
                     If cnt < fieldCnt Then
                         resultString.Append(Chr(34) + Chr(44) + Chr(34))
                     Else

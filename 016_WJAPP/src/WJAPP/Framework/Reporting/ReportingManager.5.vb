@@ -237,11 +237,11 @@ Namespace WJAPP.Framework.Reporting
 
                     Case CONDITION_TYPE.MonthToDate
                         condition = MONTH_TO_DATE_CONDITION
-                        condText &= MONTH_TO_DATE_CONDITION
+                        condText &= "is month to date"
 
                     Case CONDITION_TYPE.YearToDate
                         condition = YEAR_TO_DATE_CONDITION
-                        condText &= YEAR_TO_DATE_CONDITION
+                        condText &= "is year to date"
 
                     Case CONDITION_TYPE.Today
                         condition = TODAY_CONDITION
