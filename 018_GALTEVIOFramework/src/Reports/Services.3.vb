@@ -325,7 +325,7 @@ Partial Public Class Services
 					Dim tmp As String = replaceCalcFields(l.XMLGetNodeValue(n, "description", Nothing))
 					l.XMLSetNodeValue(xmlDoc, n, "description", tmp, False)
 
-					rptCalcTrans.Add(l.XMLGetAttrValue(n, "columnHeading"), l.XMLGetAttrValue(n, "name"))
+					rptCalcTrans(l.XMLGetAttrValue(n, "columnHeading")) = l.XMLGetAttrValue(n, "name")
 
 				End If
 

@@ -92,9 +92,7 @@ Namespace Reports.Framework.Platinum
 
                             fld("name") = Replace(fld("name"), "-", "_").Replace("+", "_").Replace(".", "_")
                             fld("innerText") = extra_innerText
-                            ' Hashtable.Add throws on a duplicate key, so a group column heading
-                            ' that repeats any field or group heading already added fails here.
-                            rptCalcTrans.Add(fld("columnHeading"), fld("name"))
+                            rptCalcTrans(fld("columnHeading")) = fld("name")
                         End If
                     End If
                 Next

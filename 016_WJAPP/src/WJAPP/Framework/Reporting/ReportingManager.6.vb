@@ -399,7 +399,7 @@ Namespace WJAPP.Framework.Reporting
 
                             myGroup("name") = Replace(myGroup("name"), "-", "_")
                             myGroup("innerText") = newString
-                            rptCalcTrans.Add(myGroup("columnHeading"), myGroup("name"))
+                            rptCalcTrans(myGroup("columnHeading")) = myGroup("name")
                         End If
 
                     End If
