@@ -177,7 +177,7 @@ Public MustInherit Class DesignerReportBase
 					' the prefix. Only fields that start with the prefix are changed.
 					If s.Length >= prefix.Length Then
 						If s.Substring(0, prefix.Length) = prefix Then
-							cntrl.DataField = s.Replace(prefix, newPrefix)
+							cntrl.DataField = newPrefix & s.Substring(prefix.Length)
 						End If
 					End If
 				End If
@@ -499,7 +499,7 @@ Public MustInherit Class DesignerReportBase
 		Dim Control1Bottom As Single = Control1.Top + Control1.Height
 		Dim Control2Bottom As Single = Control2.Top + Control2.Height
 		' Edges that only touch count as overlapping because the comparisons are inclusive.
-		If (Control1.Top >= Control2.Top And Control1.Top <= Control2Bottom) Or (Control1Bottom <= Control2Bottom And Control1Bottom >= Control2.Top) Then
+		If (Control1.Top >= Control2.Top And Control1.Top <= Control2Bottom) Or (Control1.Top <= Control2.Top And Control1Bottom >= Control2.Top) Then
 			Return True
 		Else
 			Return False

@@ -123,7 +123,7 @@ Public Class DesignerEngine
 
 
     ''' <summary>
-    ''' Leaves ro as Nothing, while most error paths in this class report through ro.appendError.
+    ''' Leaves ro as Nothing, so the error paths in this class record no errors.
     ''' </summary>
     Public Sub New(ByRef d As DAL)
         Me.d = d
@@ -134,9 +134,9 @@ Public Class DesignerEngine
     End Sub
 
     ''' <summary>
-    ''' Resets _report, _subReports and _layout, but not _sections or _controlLayoutProperties.
-    ''' Entries from an earlier call stay and, because additions skip existing names, win over
-    ''' same-named ones from the new layout.
+    ''' Resets _report, _subReports, _sections and _layout, but not _controlLayoutProperties.
+    ''' Entries from an earlier call stay there and, because additions skip existing names, win
+    ''' over same-named ones from the new layout.
     ''' </summary>
     Public Function newReport(entity As String, layoutKey As Long) As Boolean
         'Create new report object
@@ -147,6 +147,7 @@ Public Class DesignerEngine
         Me.layoutKey = layoutKey
         _report = New DesignerActiveReportBase
         _subReports = New Hashtable
+        _sections = New Hashtable
         _layout = New LayoutReport
 
         ' Loading must finish first, because generateReport reads _layout.sections and the header,
@@ -208,7 +209,7 @@ Public Class DesignerEngine
             d.AddParameter("@Entity", entity)
             Dim dr As DataRow = d.ExecuteDataRow("sptLayoutReportGet")
             If Not d.Populated Then
-                ro.appendError("Layout could not be loaded", "row")
+                If ro IsNot Nothing Then ro.appendError("Layout could not be loaded", "row")
                 Return False
             Else
                 'Assign layout dr properties to layout object
@@ -239,7 +240,7 @@ Public Class DesignerEngine
             End If
 
         Catch ex As Exception
-            ro.appendError(ex.Message, "row")
+            If ro IsNot Nothing Then ro.appendError(ex.Message, "row")
             Return False
         End Try
 
@@ -255,7 +256,7 @@ Public Class DesignerEngine
             Dim dv As DataView = d.ExecuteDataView("sptLayoutSectionGet")
 
             If Not d.Populated Then
-                ro.appendError("Layout section could not be loaded", "row")
+                If ro IsNot Nothing Then ro.appendError("Layout section could not be loaded", "row")
                 Return False
             Else
 
@@ -318,6 +319,7 @@ Public Class DesignerEngine
             End If
 
         Catch ex As Exception
+            If ro IsNot Nothing Then ro.appendError(ex.Message, "row")
             Return False
         End Try
 
@@ -332,7 +334,7 @@ Public Class DesignerEngine
             d.AddParameter("@LayoutReportKey", _layout.layoutReportKey)
             Dim dv As DataView = d.ExecuteDataView("sptLayoutItemsGet")
             If Not d.Populated Then
-                ro.appendError("Layout items could not be loaded", "row")
+                If ro IsNot Nothing Then ro.appendError("Layout items could not be loaded", "row")
                 Return False
             End If
 
@@ -414,7 +416,7 @@ Public Class DesignerEngine
             Next
 
         Catch ex As Exception
-            ro.appendError(ex.Message, "row")
+            If ro IsNot Nothing Then ro.appendError(ex.Message, "row")
             Return False
         End Try
 
@@ -508,7 +510,7 @@ Public Class DesignerEngine
             Next
 
         Catch ex As Exception
-            ro.appendError(ex.Message, "row")
+            If ro IsNot Nothing Then ro.appendError(ex.Message, "row")
             Return False
         End Try
 
@@ -785,11 +787,7 @@ Public Class DesignerEngine
                 ctp.fontBold = True
                 ctl1.Font = getFont(fontName, ctp.fontSize, ctp.fontBold, ctp.fontItalic, ctp.fontUnderline)
                 ctl1.Width = ctp.widthInches
-                ' Hashtable.Add throws on an existing key, unlike the Contains check in
-                ' addControl. A second grouped sub-report on the same engine, or a layout item
-                ' already named txtSummaryTask, makes this throw. When called from generateReport,
-                ' the error is reported and False is returned.
-                _controlLayoutProperties.Add(ctp.name, ctp)
+                _controlLayoutProperties(ctp.name) = ctp
                 .Controls.Add(ctl1)
             End With
 
@@ -854,7 +852,7 @@ Public Class DesignerEngine
                 ctp.fontBold = False
                 ctl1.Font = getFont(fontName, ctp.fontSize, ctp.fontBold, ctp.fontItalic, ctp.fontUnderline)
                 ctl1.Width = ctp.widthInches
-                _controlLayoutProperties.Add(ctp.name, ctp)
+                _controlLayoutProperties(ctp.name) = ctp
                 .Controls.Add(ctl1)
                 'SummaryTaskKey
                 ctl1 = New Label
@@ -939,8 +937,10 @@ Public Class DesignerEngine
         If val.Length > 0 Then
             ' indentControl works from the stored props, not the label's current Left, so the 0.25
             ' inch indent does not add up over repeated Format calls. Rows without a summary task
-            ' key are not moved by this handler.
+            ' key go back to the designed position.
             indentControl(lbl, 0.25, props)
+        Else
+            indentControl(lbl, 0, props)
         End If
 
     End Sub
@@ -969,7 +969,7 @@ Public Class DesignerEngine
 
             Return fnt
         Catch ex As Exception
-            ro.appendError(ex.Message, "row")
+            If ro IsNot Nothing Then ro.appendError(ex.Message, "row")
             Dim fnt As New Font(DEFAULT_FONT, DEFAULT_FONT_SIZE)
             Return fnt
         End Try
@@ -1174,8 +1174,8 @@ Public Class DesignerEngine
                     outputFormat = "n"
                 End If
                 ' Example: currency with 2 decimal places gives "c2"; a plain number with 0 gives
-                ' "n0". A null DecimalPlaces loads as -1 and yields "c-1" or "n-1".
-                outputFormat = outputFormat & .decimalPlaces.ToString
+                ' "n0". A null DecimalPlaces loads as -1 and adds no digit count.
+                If .decimalPlaces >= 0 Then outputFormat = outputFormat & .decimalPlaces.ToString
                 Return outputFormat
             ElseIf .type.ToLower = CONTROL_TYPE_DATE_PRINTED Then
                 Return "dp"

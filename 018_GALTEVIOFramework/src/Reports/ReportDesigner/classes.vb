@@ -246,11 +246,12 @@ Public Class ReportDesignerUtils
     End Function
 
     ''' <summary>
-    ''' Only -1 maps to Transparent. Any other value keeps its red, green and blue bytes, but its
-    ''' own alpha byte is replaced by the alpha argument, so 0xFF0000 becomes opaque red by default.
+    ''' Only transparentColor (-1 by default) maps to Transparent. Any other value keeps its red,
+    ''' green and blue bytes, but its own alpha byte is replaced by the alpha argument, so 0xFF0000
+    ''' becomes opaque red by default.
     ''' </summary>
     Public Shared Function intToColor(ByVal value As Int32, Optional ByVal transparentColor As Int32 = TRANSPARENT_VALUE, Optional ByVal alpha As Int32 = 255) As System.Drawing.Color
-        If value = TRANSPARENT_VALUE Then
+        If value = transparentColor Then
             Return System.Drawing.Color.Transparent
         End If
         Return System.Drawing.Color.FromArgb(alpha, System.Drawing.Color.FromArgb(value))
