@@ -408,7 +408,7 @@ Namespace Reports
                         .LeftStyle = BorderLineStyle.None
                         .RightStyle = BorderLineStyle.None
                     End With
-                    addControlStyle(ctl, "font-size", topLabelsFontSize)
+                    addControlStyle(ctl, "font-size", topLabelsFontSize.ToString + "pt")
                 Next
 
 
@@ -435,7 +435,7 @@ Namespace Reports
                         .LeftStyle = BorderLineStyle.None
                         .RightStyle = BorderLineStyle.None
                     End With
-                    addControlStyle(ctl, "font-size", detailFontSize)
+                    addControlStyle(ctl, "font-size", detailFontSize.ToString + "pt")
                 Next
             End If
 

@@ -82,7 +82,7 @@ Partial Public Class rptProjectClientSchedule
             addControlStyle(Me.txtTaskName, "font-weight", "")
         End If
 
-        addControlStyle(Me.txtTaskName, "font-size", Me.detailFontSize)
+        addControlStyle(Me.txtTaskName, "font-size", Me.detailFontSize.ToString + "pt")
     End Sub
 End Class
 End Namespace
