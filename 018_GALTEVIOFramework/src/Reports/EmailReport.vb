@@ -11,12 +11,12 @@ Public Class EmailReport
     Public Function send(request As ASObject) As ASObject
         If Not MyBase.initRequest(request, True, False) Then Return response
         Dim pathToReports As String = ""
-        Dim saveLocal As Boolean = False
         If u.GetAppSetting("CommonFilePath").Length > 0 Then
             ' Saving locally only applies when CommonFilePath is set and SaveReportsLocal is blank
-            ' or 0. Otherwise the file is looked up under the mapped report folder.
+            ' or 0, and the file is then looked up under CommonFilePath. Otherwise it is looked up
+            ' under the mapped report folder.
             If u.OverrideBlank(u.GetAppSetting("SaveReportsLocal"), 0L) = 0 Then
-                saveLocal = True
+                pathToReports = u.GetAppSetting("CommonFilePath")
             Else
                 pathToReports = u.MapPath("")
             End If
@@ -47,14 +47,11 @@ Public Class EmailReport
             filespec = u.Replace(filespec, "/", "\")
             filespec = filespec.Substring(18)
         End If
-        ' A local file name is used as decoded. Every other name must resolve inside the report
-        ' folder.
-        If Not saveLocal Then
-            filespec = ResolveInFolder(u.EndsWith(pathToReports, "\"), filespec)
-            If filespec.Length = 0 Then
-                appendError("Invalid File Name")
-                Return response
-            End If
+        ' Every name must resolve inside the report folder.
+        filespec = ResolveInFolder(u.EndsWith(pathToReports, "\"), filespec)
+        If filespec.Length = 0 Then
+            appendError("Invalid File Name")
+            Return response
         End If
         Try
 

@@ -192,12 +192,14 @@ Public Class ReportRunManager
         System.Threading.Thread.CurrentThread.CurrentCulture = ci
         System.Threading.Thread.CurrentThread.CurrentUICulture = ci
 
-        rpt.Run(False)
+        Try
+            rpt.Run(False)
+        Finally
+            Dim ci2 As CultureInfo = New CultureInfo(1033)
 
-        Dim ci2 As CultureInfo = New CultureInfo(1033)
-
-        System.Threading.Thread.CurrentThread.CurrentCulture = ci2
-        System.Threading.Thread.CurrentThread.CurrentUICulture = ci2
+            System.Threading.Thread.CurrentThread.CurrentCulture = ci2
+            System.Threading.Thread.CurrentThread.CurrentUICulture = ci2
+        End Try
     End Sub
 
     ''' <summary>
