@@ -1326,11 +1326,13 @@ Public Class rptAPAging
             GroupHeader1.DataField = ""
         End If
 
-        ' AEView keeps the account manager group and starts a new page after each manager's
-        ' totals. It also hides the office totals and the grand total. Without AEView the manager
-        ' group is removed in the same way as the office group.
+        ' AEView keeps the account manager group and, when AEViewPageBreak is set, starts a new
+        ' page after each manager's totals. It also hides the office totals and the grand total.
+        ' Without AEView the manager group is removed in the same way as the office group.
         If AEView Then
-            GroupFooter2.NewPage = GrapeCity.ActiveReports.SectionReportModel.NewPage.After
+            If AEViewPageBreak Then
+                GroupFooter2.NewPage = GrapeCity.ActiveReports.SectionReportModel.NewPage.After
+            End If
             GroupFooter1.Visible = False
             ReportFooter.Visible = False
         Else

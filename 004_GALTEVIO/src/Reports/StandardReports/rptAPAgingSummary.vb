@@ -458,10 +458,10 @@ Public Class rptAPAgingSummary
         ' Headings are built from Days1 to Days3 as they stand at report start, so the caller must
         ' set them before running. For example, 30, 60 and 90 give "< 30", "30 to 60", "60 to 90"
         ' and "Over 90", each followed by the localized word for days.
-        txtFirstPeriod.Text = "< " & Days1 & localize("|35807|Days|")
-        txtSecondPeriod.Text = Days1 & " to " & Days2 & localize("|35807|Days|")
-        txtThirdPeriod.Text = Days2 & " to " & Days3 & localize("|35807|Days|")
-        txtFourthPeriod.Text = "Over " & Days3 & localize("|35807|Days|")
+        txtFirstPeriod.Text = "< " & Days1 & " " & localize("|35807|Days|")
+        txtSecondPeriod.Text = Days1 & " to " & Days2 & " " & localize("|35807|Days|")
+        txtThirdPeriod.Text = Days2 & " to " & Days3 & " " & localize("|35807|Days|")
+        txtFourthPeriod.Text = "Over " & Days3 & " " & localize("|35807|Days|")
     End Sub
     ''' <summary>
     ''' Runs for every detail row. With notToWrap the five amount cells stay on one line and show

@@ -482,12 +482,12 @@ Namespace Reports.StandardReports
         Private Sub rptARAgingSummary_ReportStart(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.ReportStart
             ' The title and the company logo are passed on to the shared page layout.
             setLayout(Me, localize("|35822|AR Aging|"), 1, "", 1, Nothing, msGLCompanyLogo)
-            ' With Days1=30, Days2=60 and Days3=90, the untranslated headings read "< 30Days",
-            ' "30to60Days", "60to90Days" and "Over 90Days".
-            Me.txtFirstPeriod.Text = "< " & Days1 & localize("|35823|Days|")
-            Me.txtSecondPeriod.Text = Days1 & localize("|35824|to|") & Days2 & localize("|35823|Days|")
-            Me.txtThirdPeriod.Text = Days2 & localize("|35824|to|") & Days3 & localize("|35823|Days|")
-            Me.txtFourthPeriod.Text = localize("|35825|Over |") & Days3 & localize("|35823|Days|")
+            ' With Days1=30, Days2=60 and Days3=90, the untranslated headings read "< 30 Days",
+            ' "30 to 60 Days", "60 to 90 Days" and "Over 90 Days".
+            Me.txtFirstPeriod.Text = "< " & Days1 & " " & localize("|35823|Days|")
+            Me.txtSecondPeriod.Text = Days1 & " " & localize("|35824|to|") & " " & Days2 & " " & localize("|35823|Days|")
+            Me.txtThirdPeriod.Text = Days2 & " " & localize("|35824|to|") & " " & Days3 & " " & localize("|35823|Days|")
+            Me.txtFourthPeriod.Text = localize("|35825|Over |") & Days3 & " " & localize("|35823|Days|")
         End Sub
 
         Private Sub Detail_Format(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Detail.Format

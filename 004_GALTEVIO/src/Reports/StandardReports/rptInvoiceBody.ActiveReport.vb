@@ -63,7 +63,7 @@ Namespace Reports.StandardReports
 						End If
 
 						' Invoices without a template always get a 24pt heading.
-						lblInvoiceHeading.Style = lblInvoiceHeading.Style & "font-size:24pt"
+						lblInvoiceHeading.Style = lblInvoiceHeading.Style & "; font-size:24pt"
 					Else
 						If mlTemplateAddressKey > 0 Then
 							sCoName = sCoName & formatAddress(moFlds("TAddress1"), moFlds("TAddress2"), moFlds("TAddress3"), moFlds("TCity"), moFlds("TState"), moFlds("TPostalCode"), moFlds("TCountry"))
