@@ -49,6 +49,7 @@ Namespace Reports.StandardReports
         Public Function getData(ByVal request As ASObject) As ASObject
             If Not initReport(request) Then Return response
             Dim dv As DataView = getData()
+            If errorsExist Then Return response
             addTable(dv.ToTable.Copy, "table")
             data.Add("conditions", conditions)
             Return setResponse()

@@ -254,7 +254,7 @@ Public Class ProjectBillableHourSummary
                     strGroupBy = myGroupBy(GroupBy1) & ", "
                     rpt.ghGroup1.DataField = myGroupBy(GroupBy1)
                     rpt.txtHeader1.DataField = myGroupBy(GroupBy1)
-                    rpt.txtFooter1.DataField = "=""Subtotal for: ""+" & myGroupBy(GroupBy1) & """"
+                    rpt.txtFooter1.DataField = "=""Subtotal for: ""+" & myGroupBy(GroupBy1)
                     addCondition(myGroupBy(GroupBy1), 100)
                 Else
                     rpt.ghGroup1.Visible = False
@@ -265,7 +265,7 @@ Public Class ProjectBillableHourSummary
                     strGroupBy &= myGroupBy(GroupBy2) & ", "
                     rpt.ghGroup2.DataField = myGroupBy(GroupBy2)
                     rpt.txtHeader2.DataField = myGroupBy(GroupBy2)
-                    rpt.txtFooter2.DataField = "=""Subtotal for: ""+" & myGroupBy(GroupBy2) & """"
+                    rpt.txtFooter2.DataField = "=""Subtotal for: ""+" & myGroupBy(GroupBy2)
                     addCondition(myGroupBy(GroupBy2), 100)
                 Else
                     rpt.ghGroup2.Visible = False
@@ -276,7 +276,7 @@ Public Class ProjectBillableHourSummary
                     strGroupBy &= myGroupBy(GroupBy3) & ", "
                     rpt.ghGroup3.DataField = myGroupBy(GroupBy3)
                     rpt.txtHeader3.DataField = myGroupBy(GroupBy3)
-                    rpt.txtFooter3.DataField = "=""Subtotal for: ""+" & myGroupBy(GroupBy3) & """"
+                    rpt.txtFooter3.DataField = "=""Subtotal for: ""+" & myGroupBy(GroupBy3)
                     addCondition(myGroupBy(GroupBy3), 100)
                 Else
                     rpt.ghGroup3.Visible = False

@@ -50,15 +50,15 @@ Namespace Reports.StandardReports
       End If
       ' A value above zero is one status key, -2 means all inactive and -1 all active. Any other
       ' value leaves status unfiltered.
-      If parms("ProjectStatusKey") > 0 Then
+      If u.OverrideBlank(parms("ProjectStatusKey"), 0L, "") > 0 Then
         sql += " and ProjectStatusKey = " & CLng(parms("ProjectStatusKey"))
         ' The number between the pipes matches a key in the loadLanguage text above, so a new
         ' condition needs an entry there.
         addCondition("|35476|Status = |" & f.GetStatusName(parms("ProjectStatusKey")), 100)
-      ElseIf parms("ProjectStatusKey") = -2 Then
+      ElseIf u.OverrideBlank(parms("ProjectStatusKey"), 0L, "") = -2 Then
         sql += " and Active = 0"
         addCondition("|35477|Status = All Inactive|", 100)
-      ElseIf parms("ProjectStatusKey") = -1 Then
+      ElseIf u.OverrideBlank(parms("ProjectStatusKey"), 0L, "") = -1 Then
         sql += " and Active = 1"
         addCondition("|35478|Status = All Active|", 100)
       End If

@@ -1330,6 +1330,9 @@ Namespace Reports.StandardReports
         Private Sub POHeader_Format(ByVal sender As Object, ByVal e As EventArgs) Handles POHeader.Format
 
             Dim rptHeaderCF As New rptDetailCF
+            GetQuoteOptions()
+            SetVisibility()
+            CalcWidths()
 
             Try
                 ' Uses the same rule for header custom fields: a null or non-positive key hides

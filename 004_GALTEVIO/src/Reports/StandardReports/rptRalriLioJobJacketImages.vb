@@ -26,7 +26,9 @@ Public Class rptRalriLioJobJacketImages
                 Case "JPG", "JPEG", "BMP", "EMF", "EXIF", "GIF", "ICO", "PNG", "TIFF", "WMF"
                     If u.FileExists(sPath & sImageName) Then
 
-                        ctlImage.Image = Image.FromFile(sPath & sImageName)
+                        If img IsNot Nothing Then img.Dispose()
+                        img = Image.FromFile(sPath & sImageName)
+                        ctlImage.Image = img
                         ' Pixels divided by dpi gives inches, e.g. 2400 px at 300 dpi is 8 in,
                         ' over the 7 in limit, so Zoom shrinks it to fit. Smaller pictures Clip at
                         ' natural size.
@@ -59,11 +61,19 @@ Public Class rptRalriLioJobJacketImages
         Else
             ' Detail stays visible here, so the name and description still print without picture
             ' space.
+            Detail.Visible = True
             ctlImage.Height = 0
             ctlImage.Visible = False
         End If
 
 
+    End Sub
+
+    Private Sub rptJobJacketImages_ReportEnd(sender As Object, e As EventArgs) Handles MyBase.ReportEnd
+        If img IsNot Nothing Then
+            img.Dispose()
+            img = Nothing
+        End If
     End Sub
 
     Private Sub rptJobJacketImages_FetchData(ByVal sender As Object, ByVal eArgs As GrapeCity.ActiveReports.SectionReport.FetchEventArgs) Handles MyBase.FetchData
