@@ -1,4 +1,4 @@
-''' <summary>The byte and text formats the reports write: the TLV invoice QR code, fixed-width bank files, Excel sums.</summary>
+''' <summary>The byte and text formats the reports write: the TLV invoice QR code, fixed-width bank and 1099 files, grid CSV, Excel sums and Gantt sheets.</summary>
 Public Class FileFormatTests
 
     <Fact>
@@ -69,6 +69,72 @@ Public Class FileFormatTests
         xl.save(path)
         Assert.Contains(">3.5<", File.ReadAllText(path))
         File.Delete(path)
+    End Sub
+
+    Private Class Form1099
+        Inherits AP1099Form
+        Public Sub New(stateBoxes As Hashtable)
+            dv = New DataView(New DataTable)
+            dv.Table.Columns.Add("State", GetType(String))
+            dv.Table.Columns.Add("GLCompanyKey", GetType(Integer))
+            dv.Table.Rows.Add("AL", 0)
+            Dim crit As New com.TheSilentGroup.Fluorine.ASObject
+            crit("CombinedFederalStateFiler") = True
+            For Each kv In New Dictionary(Of String, Object) From {{"form", 1}, {"criteria", crit}, {"boxTotals", New Hashtable}, {"stateTotals", New Hashtable From {{"AL", stateBoxes}}}}
+                GetType(AP1099Form).GetField(kv.Key, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Me, kv.Value)
+            Next
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub Form1099MiscControlTotalsSitInTheSlotsOfTheirAmountCodes()
+        ' Box 12 is code D (slot 13), box 14 code B (slot 11), box 15 code E (slot 14).
+        Dim file As New Form1099(New Hashtable From {{"12", 12.0}, {"14", 14.0}, {"15", 15.0}})
+        For Each record As String In {New String(file.getKRecord("AL", 0)), New String(file.getCRecord(0))}
+            Assert.Equal({"1200", "1400", "1500"}, {13, 11, 14}.Select(Function(slot) record.Substring(15 + (slot - 1) * 18, 18).TrimStart("0"c)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TwoDigitYearSlashDateIsWrittenWithSlashes()
+        Dim layout As New DataTable
+        For Each c In {"StartIndex", "EndIndex", "FieldCaption", "Required", "ValueIsFieldName", "FieldValue", "RecordType", "Placeholder", "Alignment", "Format", "GroupingFunction", "VoidOverrideValue"}
+            layout.Columns.Add(c, GetType(Object))
+        Next
+        layout.Rows.Add(1, 8, "Date", False, True, "PaymentDate", 1, " ", FixedWidthReport.FieldAlignment.LEFT, FixedWidthReport.DataFormat.DATE_DDMMYY_w_SLASH, 0, DBNull.Value)
+        Dim records As New DataTable
+        records.Columns.Add("PaymentDate", GetType(String))
+        records.Columns.Add("VoidedPayment", GetType(Boolean))
+        records.Rows.Add("2024-03-05", False)
+        Assert.Equal("05/03/24", New BankFile(layout, records, New com.TheSilentGroup.Fluorine.ASObject).Text.TrimEnd())
+    End Sub
+
+    <Fact>
+    Public Sub QuoteInAHeadingIsDoubled()
+        HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/", ""), New HttpResponse(TextWriter.Null))
+        Dim grid As New FlexGridPrint
+        HttpContext.Current = Nothing
+        grid.parms = New com.TheSilentGroup.Fluorine.ASObject From {{"columns", New Object() {
+            New com.TheSilentGroup.Fluorine.ASObject From {{"headerText", "Size 5"""}},
+            New com.TheSilentGroup.Fluorine.ASObject From {{"headerText", "Qty"}}}}}
+        Dim s As New Text.StringBuilder
+        grid.addHeaders(s)
+        Assert.Equal("""Size 5"""""",""Qty""", s.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub MonthZoomBarFillsTheWeeksHoldingItsDatesAndHeadingsSpanEveryColumn()
+        Dim xl As New ExcelBuilder
+        xl.init()
+        ' Weeks start on the 1st, 8th, 15th and 22nd: columns 0 to 3 in January, 4 to 7 in February.
+        Dim gantt As New GANTTExcel(xl, 0, 0, #1/1/2024#, #2/28/2024#, "MONTH")
+        gantt.createHeaders()
+        gantt.createDetailLine(2, New com.TheSilentGroup.Fluorine.ASObject From {{"PlanStart", #1/10/2024#}, {"PlanComplete", #1/20/2024#}, {"Color", 255}})
+        Dim filled = Enumerable.Range(0, 8).Where(Function(c) Not xl.getCell(2, c).FillColor.IsEmpty)
+        Assert.Equal({1, 2}, filled)
+        ' Q1 spans all eight columns; February spans its own four.
+        Assert.Equal(7, xl.getCell(0, 0).MergeColumns)
+        Assert.Equal(3, xl.getCell(1, 4).MergeColumns)
     End Sub
 
 End Class

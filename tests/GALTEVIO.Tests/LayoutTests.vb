@@ -57,4 +57,22 @@ Public Class LayoutTests
         Assert.Contains("PO7||||||pd. N1|||| G1||||||", Printed(rpt))
     End Sub
 
+    <Fact>
+    Public Sub FormDetailLaysOutEachFormByItsOwnLevel()
+        Dim t As New DataTable
+        For Each c In {"WorkingLevel", "FormType", "Priority"}
+            t.Columns.Add(c, GetType(Integer))
+        Next
+        For Each c In {"Subject", "ClientProject", "TaskName", "FormName"}
+            t.Columns.Add(c, GetType(String))
+        Next
+        t.Rows.Add(2, 1, 1, "S1", "P1", "T1", "F")
+        t.Rows.Add(1, 1, 3, "S2", "P2", "T2", "F")
+        Dim rpt As New GALTEVIO.Modules.Reports.SourceFiles.rptFormDetail With {.DataSource = t}
+        rpt.Run()
+        Dim lines = Printed(rpt)
+        Assert.Contains(lines, Function(l) l.Contains("P1") AndAlso l.Contains("T1") AndAlso l.Contains("High"))
+        Assert.Contains(lines, Function(l) l.Contains("S2") AndAlso Not l.Contains("P2") AndAlso Not l.Contains("T2") AndAlso l.Contains("Low"))
+    End Sub
+
 End Class
