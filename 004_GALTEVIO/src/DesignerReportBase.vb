@@ -38,6 +38,8 @@ Public MustInherit Class DesignerReportBase
     '
     Protected de As Reports.Framework.ReportDesigner.DesignerEngine
     Protected addressFieldList As New ArrayList
+    ''' <summary>Design-time position and size of controls that are moved while formatting.</summary>
+    Private originalControlBounds As New Dictionary(Of GrapeCity.ActiveReports.SectionReportModel.ARControl, RectangleF)
 
     '
     '   Component collection from original AR1 report designer
@@ -288,6 +290,17 @@ Public MustInherit Class DesignerReportBase
         '
         Return Nothing
 
+    End Function
+
+    ''' <summary>
+    ''' The control's position and size as first seen, so a control moved while formatting one
+    ''' record is placed from its design-time bounds for the next, not from where it was left.
+    ''' </summary>
+    Protected Function originalBounds(ByVal ctrl As GrapeCity.ActiveReports.SectionReportModel.ARControl) As RectangleF
+        If Not originalControlBounds.ContainsKey(ctrl) Then
+            originalControlBounds(ctrl) = New RectangleF(ctrl.Left, ctrl.Top, ctrl.Width, ctrl.Height)
+        End If
+        Return originalControlBounds(ctrl)
     End Function
 
     Protected Sub addAddressField(ByVal addressBlockDataField As String, _

@@ -33,11 +33,6 @@ Public Class Estimate
   ''' </summary>
   Private maxLineLevel As Integer = 0
 
-  ''' <summary>
-  ''' Left and Width of each subtotal subject box as first laid out, by control name.
-  ''' </summary>
-  Private subtotalSubjectBounds As New Hashtable
-
 #Region "Enums"
   ''' <summary>
   ''' Values of taskDetailOption.
@@ -1190,10 +1185,8 @@ Public Class Estimate
 
             ' The label moves right by the indent and narrows by the same amount, so its right
             ' edge stays put.
-            If Not subtotalSubjectBounds.ContainsKey(textBoxCtl.Name) Then subtotalSubjectBounds(textBoxCtl.Name) = New Single() {textBoxCtl.Left, textBoxCtl.Width}
-            Dim baseBounds As Single() = subtotalSubjectBounds(textBoxCtl.Name)
-            textBoxCtl.Left = baseBounds(0) + indentLevel * indentSize
-            textBoxCtl.Width = baseBounds(1) - indentLevel * indentSize
+            textBoxCtl.Left = originalBounds(textBoxCtl).Left + indentLevel * indentSize
+            textBoxCtl.Width = originalBounds(textBoxCtl).Width - indentLevel * indentSize
 
         End Select
       End If

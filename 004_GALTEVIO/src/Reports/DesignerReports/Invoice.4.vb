@@ -24,9 +24,6 @@ Partial Public Class Invoice
 
   'perf logging
 
-  'design-time position and size of footer controls that are moved while formatting
-  Private originalControlBounds As New Dictionary(Of ARControl, RectangleF)
-
 #End Region
 
 #Region "group footer format handler"
@@ -169,13 +166,6 @@ Partial Public Class Invoice
     If suppressLine Then groupFooter.Visible = True
 
   End Sub
-
-  Private Function originalBounds(ByVal ctrl As ARControl) As RectangleF
-    If Not originalControlBounds.ContainsKey(ctrl) Then
-      originalControlBounds(ctrl) = New RectangleF(ctrl.Left, ctrl.Top, ctrl.Width, ctrl.Height)
-    End If
-    Return originalControlBounds(ctrl)
-  End Function
 
 #End Region
 
