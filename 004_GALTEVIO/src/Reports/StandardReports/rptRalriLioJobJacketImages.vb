@@ -69,7 +69,7 @@ Public Class rptRalriLioJobJacketImages
 
     End Sub
 
-    Private Sub rptJobJacketImages_ReportEnd(sender As Object, e As EventArgs) Handles MyBase.ReportEnd
+    Private Sub rptRalriLioJobJacketImages_ReportEnd(sender As Object, e As EventArgs) Handles MyBase.ReportEnd
         If img IsNot Nothing Then
             img.Dispose()
             img = Nothing
