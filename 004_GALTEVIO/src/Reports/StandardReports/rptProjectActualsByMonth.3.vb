@@ -52,7 +52,7 @@ Partial Public Class rptProjectActualsByMonth
             txtBudgetTotal.WrapMode = WrapMode.NoWrap
             txtBudgetTotal_2.WrapMode = WrapMode.NoWrap
             txtBudgetTotal_3.WrapMode = WrapMode.NoWrap
-            txtBilledGdTotal.WrapMode = WrapMode.NoWrap
+            txtBudgetGdTotal.WrapMode = WrapMode.NoWrap
             txtBudgetGdTotal_2.WrapMode = WrapMode.NoWrap
             txtBudgetGdTotal_3.WrapMode = WrapMode.NoWrap
             txtMonth1.WrapMode = WrapMode.NoWrap
@@ -177,7 +177,7 @@ Partial Public Class rptProjectActualsByMonth
             txtBudgetTotal.WrapMode = WrapMode.WordWrap
             txtBudgetTotal_2.WrapMode = WrapMode.WordWrap
             txtBudgetTotal_3.WrapMode = WrapMode.WordWrap
-            txtBilledGdTotal.WrapMode = WrapMode.WordWrap
+            txtBudgetGdTotal.WrapMode = WrapMode.WordWrap
             txtBudgetGdTotal_2.WrapMode = WrapMode.WordWrap
             txtBudgetGdTotal_3.WrapMode = WrapMode.WordWrap
             txtMonth1.WrapMode = WrapMode.WordWrap
