@@ -92,8 +92,8 @@ Public Class rptProjectListing
                         ' The indent is 0.1 per outline level, so level 3 puts the first column at
                         ' Left 0.3.
                         indentation = u.OverrideNull(Me.Fields(levelField).Value, 0, 2) * 0.1
+                        ctl.Width = ctl.Left + ctl.Width - indentation
                         ctl.Left = indentation
-                        ctl.Width = ctl.Width - indentation
                     End If
                 End If
             Next
