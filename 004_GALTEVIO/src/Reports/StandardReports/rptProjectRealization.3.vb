@@ -84,7 +84,7 @@ Partial Public Class rptProjectRealization
 
 	Private Sub GroupFooter2_Format(sender As Object, e As EventArgs) Handles GroupFooter2.Format
 
-		If Len(OverrideBlank(txtHeader1.Value, "")) > 0 Then
+		If Len(OverrideBlank(txtHeader2.Value, "")) > 0 Then
 			TextBox4.Visible = True
 			TextBox4.Text = localize("|0|Subtotals for |") & OverrideBlank(txtHeader2.Value, "")
 		Else
