@@ -326,7 +326,7 @@ Namespace Reports.StandardReports
                     .OutputFormat = "n"
                     .Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
                     .Text = Nothing
-                    .Top = 0.042!
+                    .Top = 0.01!
                     .Width = 0.86!
                 End With
                 Detail.Controls.Add(dHourlyRate)
