@@ -1171,7 +1171,11 @@ Public Class rptProjectRecapAnalysis
             Else
                 ' A base date, when present, takes precedence over the plan date, and the label
                 ' says which one was used.
-                If baseCompleteStr.Length = 0 Then
+                If baseCompleteStr.Length = 0 And planCompleteStr.Length = 0 Then
+                    TextBox15.Value = "NO DATA"
+                    TextBox15.Style = "font-size: 7pt; text-align: right; vertical-alig" &
+    "n: middle; ddo-char-set: 1"
+                ElseIf baseCompleteStr.Length = 0 Then
                     ' DateDiff counts actual minus plan in days. Finishing on the plan day gives
                     ' 0.
                     If DateDiff(DateInterval.Day, planComplete, actComplete) = 0 Then
