@@ -2278,7 +2278,7 @@ Partial Public Class rptProjectSnapshot
         Me.PageSettings.PaperKind = System.Drawing.Printing.PaperKind.Custom
         Me.PageSettings.PaperName = "Custom paper"
         Me.PageSettings.PaperWidth = 8.5!
-        Me.PrintWidth = 8.015!
+        Me.PrintWidth = 7.5!
         Me.Sections.Add(Me.PageHeader)
         Me.Sections.Add(Me.GroupHeader1)
         Me.Sections.Add(Me.Detail)
