@@ -20,9 +20,9 @@ Namespace Reports.StandardReports
 
             '08/17/2016 - Adding ability to omit profit from the snapshot
 
-            If bShowProfit Then
+            If bShowProfit AndAlso rptType <> SnapshotType.Campaign Then
                 ' GroupHeader1 holds the work in progress, write-off and profit figures. It is
-                ' shown by bShowProfit alone, also for campaigns, where GroupHeader1_Format fills
+                ' shown by bShowProfit, but never for campaigns, where GroupHeader1_Format fills
                 ' nothing.
                 Me.GroupHeader1.Visible = True
             Else
