@@ -1397,7 +1397,7 @@ Partial Public Class rptProjectWip
         Me.txtUnbilledExpensesGF1.Name = "txtUnbilledExpensesGF1"
         Me.txtUnbilledExpensesGF1.OutputFormat = resources.GetString("txtUnbilledExpensesGF1.OutputFormat")
         Me.txtUnbilledExpensesGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtUnbilledExpensesGF1.SummaryGroup = "GroupHeader2"
+        Me.txtUnbilledExpensesGF1.SummaryGroup = "GroupHeader1"
         Me.txtUnbilledExpensesGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtUnbilledExpensesGF1.Text = Nothing
         Me.txtUnbilledExpensesGF1.Top = 0.03125!
@@ -1413,13 +1413,13 @@ Partial Public Class rptProjectWip
         Me.txtDirUnbilledExpensesCostGF1.Border.RightStyle = GrapeCity.ActiveReports.BorderLineStyle.None
         Me.txtDirUnbilledExpensesCostGF1.Border.TopColor = System.Drawing.Color.FromArgb(CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer))
         Me.txtDirUnbilledExpensesCostGF1.Border.TopStyle = GrapeCity.ActiveReports.BorderLineStyle.Solid
-        Me.txtDirUnbilledExpensesCostGF1.DataField = "=ERUnBilledCost+MCUnBilledCost"
+        Me.txtDirUnbilledExpensesCostGF1.DataField = "VOUnBilledCost"
         Me.txtDirUnbilledExpensesCostGF1.Height = 0.125!
         Me.txtDirUnbilledExpensesCostGF1.Left = 3.25736!
         Me.txtDirUnbilledExpensesCostGF1.Name = "txtDirUnbilledExpensesCostGF1"
         Me.txtDirUnbilledExpensesCostGF1.OutputFormat = resources.GetString("txtDirUnbilledExpensesCostGF1.OutputFormat")
         Me.txtDirUnbilledExpensesCostGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtDirUnbilledExpensesCostGF1.SummaryGroup = "GroupHeader2"
+        Me.txtDirUnbilledExpensesCostGF1.SummaryGroup = "GroupHeader1"
         Me.txtDirUnbilledExpensesCostGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtDirUnbilledExpensesCostGF1.Text = Nothing
         Me.txtDirUnbilledExpensesCostGF1.Top = 0.03125!
@@ -1435,14 +1435,14 @@ Partial Public Class rptProjectWip
         Me.txtUnbilledExpensesCostGF1.Border.RightStyle = GrapeCity.ActiveReports.BorderLineStyle.None
         Me.txtUnbilledExpensesCostGF1.Border.TopColor = System.Drawing.Color.FromArgb(CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer))
         Me.txtUnbilledExpensesCostGF1.Border.TopStyle = GrapeCity.ActiveReports.BorderLineStyle.Solid
-        Me.txtUnbilledExpensesCostGF1.DataField = "=ERUnBilledCost+MCUnBilledCost+VOUnBilledCost"
+        Me.txtUnbilledExpensesCostGF1.DataField = "=ERUnBilledCost+MCUnBilledCost"
         Me.txtUnbilledExpensesCostGF1.Height = 0.125!
         Me.txtUnbilledExpensesCostGF1.Left = 3.817082!
         Me.txtUnbilledExpensesCostGF1.Name = "txtUnbilledExpensesCostGF1"
         Me.txtUnbilledExpensesCostGF1.OutputFormat = resources.GetString("txtUnbilledExpensesCostGF1.OutputFormat")
         Me.txtUnbilledExpensesCostGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtUnbilledExpensesCostGF1.SummaryGroup = "GroupHeader2"
-        Me.txtUnbilledExpensesCostGF1.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.Group
+        Me.txtUnbilledExpensesCostGF1.SummaryGroup = "GroupHeader1"
+        Me.txtUnbilledExpensesCostGF1.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.None
         Me.txtUnbilledExpensesCostGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtUnbilledExpensesCostGF1.Text = Nothing
         Me.txtUnbilledExpensesCostGF1.Top = 0.03125!
@@ -1464,7 +1464,7 @@ Partial Public Class rptProjectWip
         Me.txtTotalCostGF1.Name = "txtTotalCostGF1"
         Me.txtTotalCostGF1.OutputFormat = resources.GetString("txtTotalCostGF1.OutputFormat")
         Me.txtTotalCostGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtTotalCostGF1.SummaryGroup = "GroupHeader2"
+        Me.txtTotalCostGF1.SummaryGroup = "GroupHeader1"
         Me.txtTotalCostGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtTotalCostGF1.Text = Nothing
         Me.txtTotalCostGF1.Top = 0.03125!
@@ -1486,7 +1486,7 @@ Partial Public Class rptProjectWip
         Me.txtTotalGrossGF1.Name = "txtTotalGrossGF1"
         Me.txtTotalGrossGF1.OutputFormat = resources.GetString("txtTotalGrossGF1.OutputFormat")
         Me.txtTotalGrossGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtTotalGrossGF1.SummaryGroup = "GroupHeader2"
+        Me.txtTotalGrossGF1.SummaryGroup = "GroupHeader1"
         Me.txtTotalGrossGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtTotalGrossGF1.Text = Nothing
         Me.txtTotalGrossGF1.Top = 0.03125!
@@ -1530,7 +1530,7 @@ Partial Public Class rptProjectWip
         Me.txtTotalAmountGF1.Name = "txtTotalAmountGF1"
         Me.txtTotalAmountGF1.OutputFormat = resources.GetString("txtTotalAmountGF1.OutputFormat")
         Me.txtTotalAmountGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtTotalAmountGF1.SummaryGroup = "GroupHeader2"
+        Me.txtTotalAmountGF1.SummaryGroup = "GroupHeader1"
         Me.txtTotalAmountGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtTotalAmountGF1.Text = Nothing
         Me.txtTotalAmountGF1.Top = 0.03125!
@@ -1552,7 +1552,7 @@ Partial Public Class rptProjectWip
         Me.txtEstimateGF1.Name = "txtEstimateGF1"
         Me.txtEstimateGF1.OutputFormat = resources.GetString("txtEstimateGF1.OutputFormat")
         Me.txtEstimateGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtEstimateGF1.SummaryGroup = "GroupHeader2"
+        Me.txtEstimateGF1.SummaryGroup = "GroupHeader1"
         Me.txtEstimateGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtEstimateGF1.Text = Nothing
         Me.txtEstimateGF1.Top = 0.03125!
@@ -1575,7 +1575,7 @@ Partial Public Class rptProjectWip
         Me.txtDifferenceGF1.Name = "txtDifferenceGF1"
         Me.txtDifferenceGF1.OutputFormat = resources.GetString("txtDifferenceGF1.OutputFormat")
         Me.txtDifferenceGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtDifferenceGF1.SummaryGroup = "GroupHeader2"
+        Me.txtDifferenceGF1.SummaryGroup = "GroupHeader1"
         Me.txtDifferenceGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtDifferenceGF1.Text = Nothing
         Me.txtDifferenceGF1.Top = 0.03125!
@@ -1596,7 +1596,7 @@ Partial Public Class rptProjectWip
         Me.txtWriteOffGF1.Name = "txtWriteOffGF1"
         Me.txtWriteOffGF1.OutputFormat = resources.GetString("txtWriteOffGF1.OutputFormat")
         Me.txtWriteOffGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtWriteOffGF1.SummaryGroup = "GroupHeader2"
+        Me.txtWriteOffGF1.SummaryGroup = "GroupHeader1"
         Me.txtWriteOffGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtWriteOffGF1.Text = Nothing
         Me.txtWriteOffGF1.Top = 0.03125!
@@ -1618,7 +1618,7 @@ Partial Public Class rptProjectWip
         Me.txtEstimateEGF1.Name = "txtEstimateEGF1"
         Me.txtEstimateEGF1.OutputFormat = resources.GetString("txtEstimateEGF1.OutputFormat")
         Me.txtEstimateEGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtEstimateEGF1.SummaryGroup = "GroupHeader2"
+        Me.txtEstimateEGF1.SummaryGroup = "GroupHeader1"
         Me.txtEstimateEGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtEstimateEGF1.Text = Nothing
         Me.txtEstimateEGF1.Top = 0.03125!
@@ -1640,7 +1640,7 @@ Partial Public Class rptProjectWip
         Me.txtEstimateLGF1.Name = "txtEstimateLGF1"
         Me.txtEstimateLGF1.OutputFormat = resources.GetString("txtEstimateLGF1.OutputFormat")
         Me.txtEstimateLGF1.Style = "ddo-char-set: 1; text-align: right; font-size: 7pt; "
-        Me.txtEstimateLGF1.SummaryGroup = "GroupHeader2"
+        Me.txtEstimateLGF1.SummaryGroup = "GroupHeader1"
         Me.txtEstimateLGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtEstimateLGF1.Text = Nothing
         Me.txtEstimateLGF1.Top = 0.03125!
@@ -1755,7 +1755,7 @@ Partial Public Class rptProjectWip
         Me.txtDirUnbilledExpensesCostGF2.Border.RightStyle = GrapeCity.ActiveReports.BorderLineStyle.None
         Me.txtDirUnbilledExpensesCostGF2.Border.TopColor = System.Drawing.Color.FromArgb(CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer))
         Me.txtDirUnbilledExpensesCostGF2.Border.TopStyle = GrapeCity.ActiveReports.BorderLineStyle.Solid
-        Me.txtDirUnbilledExpensesCostGF2.DataField = "=ERUnBilledCost+MCUnBilledCost"
+        Me.txtDirUnbilledExpensesCostGF2.DataField = "VOUnBilledCost"
         Me.txtDirUnbilledExpensesCostGF2.Height = 0.125!
         Me.txtDirUnbilledExpensesCostGF2.Left = 3.25736!
         Me.txtDirUnbilledExpensesCostGF2.Name = "txtDirUnbilledExpensesCostGF2"
