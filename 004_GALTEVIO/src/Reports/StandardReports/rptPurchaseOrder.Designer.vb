@@ -929,8 +929,8 @@ Namespace Reports.StandardReports
             Me.txtSalesTaxSubtotal.Name = "txtSalesTaxSubtotal"
             Me.txtSalesTaxSubtotal.OutputFormat = resources.GetString("txtSalesTaxSubtotal.OutputFormat")
             Me.txtSalesTaxSubtotal.Style = "font-size: 9pt; text-align: right"
-            Me.txtSalesTaxSubtotal.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.Group
-            Me.txtSalesTaxSubtotal.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.PageTotal
+            Me.txtSalesTaxSubtotal.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.None
+            Me.txtSalesTaxSubtotal.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.None
             Me.txtSalesTaxSubtotal.Text = Nothing
             Me.txtSalesTaxSubtotal.Top = 0.6354167!
             Me.txtSalesTaxSubtotal.Width = 1.166667!
