@@ -34,6 +34,8 @@ Public Class rptQuote
         MyBase.New()
         InitializeComponent()
         mlCompanyKey = CompanyKey
+        ' Localization
+        loadLanguage("{'lblPage2':{'FR':'#','stringKey':34676,'text':'#','ES':'#','DE':'#'},'txtPOAddress':{},'Field19':{},'Field18':{},'lblPage4':{'FR':'M','stringKey':34675,'text':'m','ES':'M','DE':'M'},'txtAddress':{},'Field3':{},'Field17':{},'Field16':{},'S_37330':{'text':'Project:','DE':'Projekt:','stringKey':37330,'ES':'Proyecto:','FR':'Projet:'},'txtSpecialInstructions':{},'Field2':{},'Field29':{},'lblTopLabel':{'FR':'Demande de citation','stringKey':34677,'text':'Request for Quote','ES':'Solicitud de cotización','DE':'Angebotsanfrage'},'Field4':{},'Field28':{},'txtComments':{},'Field5':{},'Field27':{},'txtCompanyName':{}}")
 
     End Sub
 
@@ -978,6 +980,7 @@ End Sub
                 srSpec.Visible = False
             End If
         Catch ex As Exception
+            srSpec.Visible = False
         End Try
     End Sub
 
