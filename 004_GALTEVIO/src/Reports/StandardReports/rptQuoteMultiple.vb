@@ -1325,6 +1325,7 @@ Namespace Reports.StandardReports
                  Fields("vPostalCode").Value, "")
 
             Catch
+                Throw
             End Try
         End Sub
         Private Sub POHeader_Format(ByVal sender As Object, ByVal e As EventArgs) Handles POHeader.Format
@@ -1347,6 +1348,7 @@ Namespace Reports.StandardReports
                     CFHeaderReport.Visible = False
                 End If
             Catch
+                CFHeaderReport.Visible = False
             End Try
 
         End Sub
@@ -1401,6 +1403,7 @@ Namespace Reports.StandardReports
                     srSpec.Visible = False
                 End If
             Catch ex As Exception
+                srSpec.Visible = False
             End Try
         End Sub
 
