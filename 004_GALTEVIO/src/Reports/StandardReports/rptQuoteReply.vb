@@ -829,7 +829,7 @@ Namespace Reports.StandardReports
 
         ''' <summary>
         ''' Lists the spec sheets linked to this quote under entity "Est". The footer forces a new
-        ''' page after each quote, and any error leaves srSpec as it was.
+        ''' page after each quote, and any error hides srSpec.
         ''' </summary>
         Private Sub POFooter_Format(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles POFooter.Format
             Dim f As New rptSpecSheetSub
@@ -858,6 +858,8 @@ Namespace Reports.StandardReports
                     srSpec.Visible = False
                 End If
             Catch ex As Exception
+                srSpec.Report = Nothing
+                srSpec.Visible = False
             End Try
         End Sub
     End Class
