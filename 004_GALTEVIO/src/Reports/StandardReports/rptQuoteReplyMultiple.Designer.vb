@@ -438,7 +438,7 @@ Partial Public Class rptQuoteReplyMultiple
         Me.Field4.OutputFormat = resources.GetString("Field4.OutputFormat")
         Me.Field4.Style = "font-size: 8pt; ddo-char-set: 1"
         Me.Field4.Text = Nothing
-        Me.Field4.Top = 1.695!
+        Me.Field4.Top = 1.508!
         Me.Field4.Width = 1.427!
         '
         'Field5
