@@ -23,6 +23,7 @@ Public Class rptRalriLioJobJacketCF
 		If Me.Fields("DisplayType").Value = 8 Then
 			Detail.BackColor = System.Drawing.Color.LightGray
 			Field1.Width = 7.0
+			Field2.Visible = False
 		Else
 			Detail.BackColor = System.Drawing.Color.White
 			Field1.Width = 1.5
