@@ -376,7 +376,8 @@ Public Class rptSpecSheet_Project
 
     Private Sub rptSpecSheet_Project_FetchData(ByVal sender As Object, ByVal eArgs As GrapeCity.ActiveReports.SectionReport.FetchEventArgs) Handles MyBase.FetchData
 
-        If Not Me.Fields("CustomFieldKey").Value Is Nothing Then
+        iCustomFieldKey = 0
+        If Not Me.Fields("CustomFieldKey").Value Is Nothing AndAlso Not IsDBNull(Me.Fields("CustomFieldKey").Value) Then
             iCustomFieldKey = CInt(Me.Fields("CustomFieldKey").Value)
         End If
 
@@ -400,6 +401,7 @@ Public Class rptSpecSheet_Project
 
         ' Without page breaks, the title is set only where a new SpecSheetKey group starts.
         If Not specPageBreak Then
+            msSubjectTitle = OverrideBlank(Me.Fields("Subject").Value)
             ctlTitleLabel.Value = msSubjectTitle
         End If
     End Sub
