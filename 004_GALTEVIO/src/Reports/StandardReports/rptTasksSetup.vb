@@ -52,7 +52,7 @@ Public Class rptTasksSetup
 			If bHideHours Then
 				lblEstHours.Visible = False
 				lblDuration.Left = lblEstHours.Left
-				lblPlanStart.Left = lblDuration.Left
+				lblPlanStart.Left = lblDuration.Left + lblDuration.Width
 				' Half of the hidden hours column width is added to each plan date column: 0.87 +
 				' 0.339 = 1.209.
 				lblPlanStart.Width = lblPlanStart.Width + lblEstHours.Width / 2
@@ -152,10 +152,10 @@ Public Class rptTasksSetup
 				txtActStart.Text = FormatDayDate(Fields("ActStart").Value)
 				txtActComplete.Text = FormatDayDate(Fields("ActComplete").Value)
 
-				' Comments indent with the task and end at 9.875. For example, level 2 gives Left
-				' 0.5 and Width 9.375.
+				' Comments indent with the task and end 0.2 inside the print width. For example,
+				' level 2 gives Left 0.5 and Width 6.0.
 				txtComments.Left = Fields("TaskLevel").Value * 0.25
-				txtComments.Width = 9.875 - Fields("TaskLevel").Value * 0.25
+				txtComments.Width = PrintWidth - 0.2 - Fields("TaskLevel").Value * 0.25
 
 				If Fields("ScheduleTask").Value = 0 Then
 					txtPlanStart.Visible = False
