@@ -227,6 +227,7 @@ Public Class rptTasks_ByDate
         Me.Comments1.Style = "font-size: 7pt; text-align: left; ddo-char-set: 1"
         Me.Comments1.Text = Nothing
         Me.Comments1.Top = 3.25!
+        Me.Comments1.Visible = False
         Me.Comments1.Width = 2.5625!
         '
         'Comments2
@@ -555,9 +556,9 @@ Public Class rptTasks_ByDate
             ' The filter stays on the shared view after this row, so it is reset for every row.
             dvUsers.RowFilter = "TaskKey = " & lTaskKey
             For Each dr In dvUsers
-                If sInitials.Length > 0 Then sInitials &= ","
                 ' Users with no first name add no initials.
                 If OverrideNull(dr("FirstName")).Length > 0 Then
+                    If sInitials.Length > 0 Then sInitials &= ","
                     sInitials &= Left(dr("FirstName"), 1).ToUpper()
                     If OverrideNull(dr("MiddleName")).Length > 0 Then
                         sInitials &= Left(dr("MiddleName"), 1).ToUpper()
