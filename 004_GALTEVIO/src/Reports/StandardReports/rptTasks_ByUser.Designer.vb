@@ -174,6 +174,7 @@ Partial Public Class rptTasks_ByUser
         Me.Comments1.Style = "font-size: 7pt; text-align: left; ddo-char-set: 1"
         Me.Comments1.Text = Nothing
         Me.Comments1.Top = 3.25!
+        Me.Comments1.Visible = false
         Me.Comments1.Width = 2.5625!
         '
         'Comments2
