@@ -219,6 +219,7 @@ Public Class rptTasks_ByUserDate
         Me.Comments1.Style = "font-size: 7pt; text-align: left; ddo-char-set: 1"
         Me.Comments1.Text = Nothing
         Me.Comments1.Top = 3.25!
+        Me.Comments1.Visible = False
         Me.Comments1.Width = 2.5625!
         '
         'Comments2
@@ -522,6 +523,7 @@ Public Class rptTasks_ByUserDate
     End Sub
 
     Private Sub GroupHeader2_Format(sender As Object, e As EventArgs) Handles GroupHeader2.Format
+        txtPlanComplete.Text = ""
         ' CDate cannot convert DBNull, so rows without a planned finish skip the assignment.
         If Not IsDBNull(Fields("PlanComplete").Value) Then
             ' txtPlanComplete has no DataField, so this is its only source of text.
