@@ -581,7 +581,8 @@ Public Class rptTasks_Gantt
         If mlZoom = 1 Then
             mdteBegin = mdteCurDate
             ' mdteEnd is the last day slot itself: 14 slots give the anchor plus 13 days. The
-            ' visibility tests compare start and end dates against it with a strict less-than.
+            ' visibility tests compare start and end dates with a strict less-than against the
+            ' day after it.
             mdteEnd = DateAdd("d", miNumSlots - 1, mdteCurDate)
             ' A day column is about 0.174 in wide, so 14 day slots take about 2.43 in.
             mlDayInc = 0.1736111111111111
@@ -655,6 +656,7 @@ Public Class rptTasks_Gantt
         Dim lngDateDiff As Double
         Dim lngEndLeft As Double
         Dim bHasBase As Boolean
+        Dim dteViewEnd As DateTime = If(mlZoom = 1, DateAdd("d", 1, mdteEnd), mdteEnd)
 
         ' has a valide task name and task id
         If m.OverrideNull(Fields("TaskID").Value).Length > 0 Then
@@ -741,8 +743,8 @@ Public Class rptTasks_Gantt
 
             ' if task start date and end date should show on current planner view
             ' FYI *=inclusive, <,>=non-inclusive
-            If (dteTaskStart >= mdteBegin And dteTaskStart < mdteEnd) Or _
-               (dteTaskEnd >= mdteBegin And dteTaskEnd < mdteEnd) Or _
+            If (dteTaskStart >= mdteBegin And dteTaskStart < dteViewEnd) Or _
+               (dteTaskEnd >= mdteBegin And dteTaskEnd < dteViewEnd) Or _
                (dteTaskStart <= mdteBegin And dteTaskEnd >= mdteEnd) Then
 
                 ' calculate initial offset (zero or negative if the task starts at or before the view start date)
@@ -944,8 +946,8 @@ Public Class rptTasks_Gantt
             End If
 
             ' if task start date and end date should show on current planner view
-            If (dteTaskStart >= mdteBegin And dteTaskStart < mdteEnd) Or _
-               (dteTaskEnd >= mdteBegin And dteTaskEnd < mdteEnd) Or _
+            If (dteTaskStart >= mdteBegin And dteTaskStart < dteViewEnd) Or _
+               (dteTaskEnd >= mdteBegin And dteTaskEnd < dteViewEnd) Or _
                (dteTaskStart <= mdteBegin And dteTaskEnd >= mdteEnd) Then
 
                 ' get initial offset
@@ -1112,6 +1114,10 @@ Public Class rptTasks_Gantt
                 ' get day of month text to display
                 txtHdr.Text = Microsoft.VisualBasic.Day(DateAdd("d", intSlots - 1, mdteCurDate))
 
+                ' set slot object locations
+                txtHdr.Left = lngInc
+                txtHdr.Style = sHdrStyleSat
+
                 ' setup weekend days to render in gray
                 If Weekday(DateAdd("d", intSlots - 1, mdteCurDate), FirstDayOfWeek.Sunday) = 1 Or _
                     Weekday(DateAdd("d", intSlots - 1, mdteCurDate), FirstDayOfWeek.Sunday) = 7 Then
@@ -1119,10 +1125,6 @@ Public Class rptTasks_Gantt
                 Else
                     txtHdr.Style = sHdrStyle
                 End If
-
-                ' set slot object locations
-                txtHdr.Left = lngInc
-                txtHdr.Style = sHdrStyleSat
 
                 txtHdr.Top = lblDue.Top
                 txtHdr.Height = lblDue.Height
