@@ -1198,6 +1198,12 @@ Namespace Reports.StandardReports
             ' 36096 is the string key that loadLanguage registers as S_36096.
             setLayout(Me, localize("|36096|Time Productivity Analysis|"), 1, "", 1, Nothing, "")
             txtCurrencyType.Text = currencyType
+            If Not bViewCostsAndRates Then
+                Field12.Visible = False
+                Field13.Visible = False
+                Field24.Visible = False
+                txtCurrencyType.Alignment = GrapeCity.ActiveReports.Document.Section.TextAlignment.Left
+            End If
         End Sub
 
         ''' <summary>
