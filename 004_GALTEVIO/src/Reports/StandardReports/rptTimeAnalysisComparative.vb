@@ -1346,10 +1346,10 @@ Public Class rptTimeAnalysisComparative
 		End If
 
 		' Guards the division when a row has no hours in the first range. Both percentages are
-		' then set to 1 rather than being computed.
+		' then set to 0 rather than being computed.
 		If txtActualHours.Value = 0 Then
-			txtPercBillable.Value = 1
-			txtPercNonBillable.Value = 1
+			txtPercBillable.Value = 0
+			txtPercNonBillable.Value = 0
 		Else
 			' The ratio goes into Value so the box's OutputFormat renders it. For example, 6
 			' billable of 8 actual hours stores 0.75.
@@ -1360,8 +1360,8 @@ Public Class rptTimeAnalysisComparative
 		' Same guard for the comparative range, tested independently, so one range can be zero
 		' while the other divides normally.
 		If txtActualHours2.Value = 0 Then
-			txtPercBillable2.Value = 1
-			txtPercNonBillable2.Value = 1
+			txtPercBillable2.Value = 0
+			txtPercNonBillable2.Value = 0
 		Else
 			txtPercBillable2.Value = txtBillableHours2.Value / txtActualHours2.Value
 			txtPercNonBillable2.Value = txtNonBillableHours2.Value / txtActualHours2.Value
