@@ -123,11 +123,11 @@ Partial Public Class rptTimeAnalysisExtended
             txtCostAmount.OutputFormat = "#,##0.00;(#,##0.00)"
         End If
 
-        ' A row with zero actual hours sets both shares to 1 instead of dividing. So neither share
+        ' A row with zero actual hours sets both shares to 0 instead of dividing. So neither share
         ' is left blank and the division by zero is never reached.
         If txtActualHours.Value = 0 Then
-            txtPercBillable.Value = 1
-            txtPercNonBillable.Value = 1
+            txtPercBillable.Value = 0
+            txtPercNonBillable.Value = 0
         Else
             ' Each share is taken against actual hours on its own. For example, 6 billable and 2
             ' non-billable of 8 actual give 0.75 and 0.25. The two need not add to 1 if billable
@@ -138,8 +138,8 @@ Partial Public Class rptTimeAnalysisExtended
 
         ' Same rule for the second period's columns.
         If txtActualHours2.Value = 0 Then
-            txtPercBillable2.Value = 1
-            txtPercNonBillable2.Value = 1
+            txtPercBillable2.Value = 0
+            txtPercNonBillable2.Value = 0
         Else
             txtPercBillable2.Value = txtBillableHours2.Value / txtActualHours2.Value
             txtPercNonBillable2.Value = txtNonBillableHours2.Value / txtActualHours2.Value
@@ -147,8 +147,8 @@ Partial Public Class rptTimeAnalysisExtended
 
         ' Same rule for the third period's columns.
         If txtActualHours3.Value = 0 Then
-            txtPercBillable3.Value = 1
-            txtPercNonBillable3.Value = 1
+            txtPercBillable3.Value = 0
+            txtPercNonBillable3.Value = 0
         Else
             txtPercBillable3.Value = txtBillableHours3.Value / txtActualHours3.Value
             txtPercNonBillable3.Value = txtNonBillableHours3.Value / txtActualHours3.Value
