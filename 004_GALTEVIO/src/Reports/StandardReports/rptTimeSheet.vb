@@ -575,7 +575,7 @@ Partial Public Class rptTimeSheet
         Me.Field20.OutputFormat = resources.GetString("Field20.OutputFormat")
         Me.Field20.Style = "font-size: 8pt; font-weight: bold; text-align: right; ddo-char-set: 1"
         Me.Field20.SummaryGroup = "TimeSheetKeyHeader"
-        Me.Field20.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.PageTotal
+        Me.Field20.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.Field20.Text = "ActualQty"
         Me.Field20.Top = 0.09375!
         Me.Field20.Width = 0.75!
@@ -589,7 +589,7 @@ Partial Public Class rptTimeSheet
         Me.Field21.OutputFormat = resources.GetString("Field21.OutputFormat")
         Me.Field21.Style = "font-size: 8pt; font-weight: bold; text-align: right; ddo-char-set: 1"
         Me.Field21.SummaryGroup = "TimeSheetKeyHeader"
-        Me.Field21.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.PageTotal
+        Me.Field21.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.Field21.Text = "ActualCost"
         Me.Field21.Top = 0.094!
         Me.Field21.Width = 1.1875!
