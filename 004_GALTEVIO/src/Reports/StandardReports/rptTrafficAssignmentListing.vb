@@ -52,10 +52,10 @@ Partial Public Class rptTrafficAssignmentListing
                     If c.Name = "txt" & firstColumnDataField Then
                         ' The indent is the level times 0.1 inches, so level 3 gives 0.3.
                         Dim left As Single = m.OverrideNull(Me.Fields(levelField).Value, 0.0, 2) * 0.1
+                        ' The width changes by the same amount as the left edge, so the right edge
+                        ' stays where it was.
+                        c.Width = c.Left + c.Width - left
                         c.Left = left
-                        ' The width shrinks by the same amount, so the right edge stays where it
-                        ' was.
-                        c.Width = c.Width - left
                     End If
                 End If
             Next
