@@ -625,7 +625,7 @@ Public Class rptWIPPost
         Me.TextBox21.Style = "font-size: 8.25pt; font-weight: bold; text-align: right"
         Me.TextBox21.SummaryGroup = "GroupHeader1"
         Me.TextBox21.SummaryRunning = GrapeCity.ActiveReports.SectionReportModel.SummaryRunning.Group
-        Me.TextBox21.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.PageTotal
+        Me.TextBox21.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.TextBox21.Text = Nothing
         Me.TextBox21.Top = 0!
         Me.TextBox21.Width = 1.0!
