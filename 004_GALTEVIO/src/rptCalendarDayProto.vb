@@ -78,7 +78,7 @@ Public Class rptCalendarDayProto
                     .Top = eventTop
                     .Left = eventLeft
 
-                    .BackColor = ColorTranslator.FromHtml(tEvent("color"))
+                    .BackColor = If(includeColors, ColorTranslator.FromHtml(tEvent("color")), System.Drawing.Color.Transparent)
                     .Style = ShapeType.RoundRect
                     .LineWeight = 0.5
                     .LineColor = System.Drawing.Color.DarkGray
@@ -108,13 +108,13 @@ Public Class rptCalendarDayProto
                 Dim eventMarker As New Shape
 
                 ' Exactly "#000000" means no status marker. The comparison is case-sensitive.
-                If tEvent("color2") <> "#000000" Then
+                If includeColors AndAlso tEvent("color2") <> "#000000" Then
                     With eventMarker
                         .Visible = True
                         .Height = label.Height - (Me.markerPadding * 2)
                         .Width = .Height
                         .Top = label.Top + Me.markerPadding
-                        .Left = ((dayWidth * 1) - (.Width + Me.markerPadding + Me.padding))
+                        .Left = ((eventLeft + slotWidth) - (.Width + Me.markerPadding))
                         .BackColor = ColorTranslator.FromHtml(tEvent("color2"))
                         .Style = ShapeType.Rectangle
                         .LineWeight = 1
@@ -125,13 +125,13 @@ Public Class rptCalendarDayProto
                     Me.ReportFooter1.Controls.Add(eventMarker)
                 End If
 
-                If eventDetailHeight > eventHeight Then
+                If eventDetailHeight > 0 Then
                     Dim bottomText As New RichTextBox
                     With bottomText
                         .Visible = True
                         .Html = "<font style='font-family:Arial; font-size:7pt;'>" + tEvent("detail") + "</font>"
                         .Left = eventLeft
-                        .Top = eventHeight + eventTop
+                        .Top = eventTop + labelHeight
                         .Height = eventDetailHeight
                         .Width = slotWidth
                         .ForeColor = ColorTranslator.FromHtml(tEvent("textColor"))
