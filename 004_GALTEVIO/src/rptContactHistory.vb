@@ -39,11 +39,14 @@ Partial Public Class rptContactHistory
         Try
             txtDetail.Html = htmlbody
         Catch ex As Exception
-            ' A body over 10000 characters is retried cut to 9999 characters. If that also throws,
-            ' the tags are stripped.
+            ' A body over 10000 characters is retried cut to 9999 characters; a shorter body has its
+            ' tags stripped. If the cut body also throws, the tags are stripped.
             Try
                 If htmlbody.Length > 10000 Then
                     txtDetail.Html = Left(htmlbody, 9999)
+                Else
+                    htmlbody = StripHTML(htmlbody, False, True)
+                    txtDetail.Html = htmlbody
                 End If
             Catch ex2 As Exception
                 htmlbody = StripHTML(htmlbody, False, True)
