@@ -13,6 +13,7 @@ Public Class rptMediaInsertionOrderByPub
     Dim detailTop As Double = 0.0
     Dim infoTop As Double = 0.0
     Dim fontDefault As System.Drawing.Font
+    Dim fontMinor As System.Drawing.Font
     Private dTotalNonTaxAmount As Double
     Private dSalesTaxAmount As Double
 
@@ -25,6 +26,7 @@ Public Class rptMediaInsertionOrderByPub
         prevFields = New GALTEVIO.Reports.Framework.PrevReportFields
         ' This captures the designer font before any draft order replaces it with the 7pt one.
         fontDefault = New Drawing.Font(txtOrderNumber.Font.FontFamily.Name, txtOrderNumber.Font.Size)
+        fontMinor = New System.Drawing.Font(txtOrderNumber.Font.FontFamily.Name, 7)
     End Sub
 
 
@@ -35,8 +37,7 @@ Public Class rptMediaInsertionOrderByPub
         Dim sPosition As String = ""
         Dim dblTop As Double = 2.3
 
-        ' Watermark_Format reads Status from the row saved here, so this must run before that
-        ' section is formatted.
+        ' The fields below are read from the row saved here.
         prevFields.SaveRow(Me.Fields)
         sContact = m.OverrideBlank(prevFields("MediaContactName"), m.OverrideBlank(prevFields("Contact")))
         sMediaAddress = formatAddress(m.OverrideNull(prevFields("CMAddress1")), m.OverrideNull(prevFields("CMAddress2")), m.OverrideNull(prevFields("CMAddress3")), m.OverrideNull(prevFields("CMCity")), m.OverrideNull(prevFields("CMState")), m.OverrideNull(prevFields("CMPostalCode")), m.OverrideNull(prevFields("CMCountry")))
@@ -63,14 +64,13 @@ Public Class rptMediaInsertionOrderByPub
     Private Sub Watermark_Format(sender As Object, e As EventArgs) Handles Watermark.Format
         ' Only a status of 4 prints without the draft mark. Any other value, including a blank
         ' read as 0, shows DRAFT and swaps the order number for the localized text.
-        If m.OverrideBlank(prevFields("Status"), 0L, "") = 4L Then
+        If m.OverrideBlank(Me.Fields("Status").Value, 0L, "") = 4L Then
             lblDraft.Visible = False
             ' The same control is reused for every order, so the designer font is restored here in
             ' case a draft order before it shrank the font.
             txtOrderNumber.Font = fontDefault
         Else
             lblDraft.Visible = True
-            Dim fontMinor As New System.Drawing.Font(txtOrderNumber.Font.FontFamily.Name, 7)
             txtOrderNumber.Font = fontMinor
             txtOrderNumber.Value = Me.localize("|35976|NOT APPROVED|")
         End If
@@ -85,7 +85,7 @@ Public Class rptMediaInsertionOrderByPub
 
 
     Private Sub POHeader_Format(sender As Object, e As EventArgs) Handles POHeader.Format
-        If (m.OverrideNull(Me.Fields("PremiumsLabel"), "").Length > 0) Then
+        If (m.OverrideNull(Me.Fields("PremiumsLabel").Value, "").Length > 0) Then
             Dim rptPremium As New GALTEVIO.Reports.StandardReports.rptMediaInsertionOrderPremium
             ' The view is shared by all orders, so the filter is reset for each purchase order,
             ' and the count is taken after filtering. A blank key filters on 0.
