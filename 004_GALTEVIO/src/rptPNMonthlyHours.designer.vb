@@ -1470,7 +1470,7 @@ Partial Public Class rptPNMonthlyHours
         '
         'txtGF3Label
         '
-        Me.txtGF3Label.DataField = "ClientName"
+        Me.txtGF3Label.DataField = "ProductName"
         Me.txtGF3Label.Height = 0.125!
         Me.txtGF3Label.Left = 0.14!
         Me.txtGF3Label.Name = "txtGF3Label"
