@@ -458,8 +458,8 @@ Public Class rptPaymentNotification : Inherits ActiveReportBase
 
     Private Sub rptPaymentNotification_ReportStart(ByVal sender As Object, ByVal e As EventArgs) Handles Me.ReportStart
 
-        ' CStr throws on a DBNull value, so every row must carry a CreditCardNumber value.
-        Dim sCreditCardNumber As String = m.Decrypt(CStr(Fields("CreditCardNumber").Value), True, False)
+        ' CStr throws on a DBNull value, so a row without a CreditCardNumber value prints an empty number.
+        Dim sCreditCardNumber As String = If(IsDBNull(Fields("CreditCardNumber").Value), "", m.Decrypt(CStr(Fields("CreditCardNumber").Value), True, False))
 
         setLayout(Me, printName, 2, "", 1, ReportHeader, "")
         ' Setting Html replaces the RTF the designer loaded into txtCCInfo, and the font style
