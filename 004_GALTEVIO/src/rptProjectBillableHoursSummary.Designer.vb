@@ -743,7 +743,7 @@ Partial Class rptProjectBillableHoursSummary
         '
         'GroupFooter2
         '
-        Me.GroupFooter2.Controls.AddRange(New GrapeCity.ActiveReports.SectionReportModel.ARControl() {Me.gfTotalHours, Me.txtFtBenchmarkg2, Me.Label5g2, Me.txtDeptTotg2, Me.Label8g2, Me.Label11g2, Me.gfHoursBillableg2, Me.gfPctHrsBillableg2, Me.gfHoursNonBillableg2, Me.gfPctNoNBillableg2, Me.gfTotalHoursg2})
+        Me.GroupFooter2.Controls.AddRange(New GrapeCity.ActiveReports.SectionReportModel.ARControl() {Me.txtFtBenchmarkg2, Me.Label5g2, Me.txtDeptTotg2, Me.Label8g2, Me.Label11g2, Me.gfHoursBillableg2, Me.gfPctHrsBillableg2, Me.gfHoursNonBillableg2, Me.gfPctNoNBillableg2, Me.gfTotalHoursg2})
         Me.GroupFooter2.Height = 0.408!
         Me.GroupFooter2.Name = "GroupFooter2"
         '
@@ -892,7 +892,7 @@ Partial Class rptProjectBillableHoursSummary
         '
         'GroupFooter3
         '
-        Me.GroupFooter3.Controls.AddRange(New GrapeCity.ActiveReports.SectionReportModel.ARControl() {Me.gfTotalHours, Me.txtFtBenchmarkg3, Me.Label5g3, Me.txtDeptTotg3, Me.Label8g3, Me.Label11g3, Me.gfHoursBillableg3, Me.gfPctHrsBillableg3, Me.gfHoursNonBillableg3, Me.gfPctNoNBillableg3, Me.gfTotalHoursg3})
+        Me.GroupFooter3.Controls.AddRange(New GrapeCity.ActiveReports.SectionReportModel.ARControl() {Me.txtFtBenchmarkg3, Me.Label5g3, Me.txtDeptTotg3, Me.Label8g3, Me.Label11g3, Me.gfHoursBillableg3, Me.gfPctHrsBillableg3, Me.gfHoursNonBillableg3, Me.gfPctNoNBillableg3, Me.gfTotalHoursg3})
         Me.GroupFooter3.Height = 0.408!
         Me.GroupFooter3.Name = "GroupFooter3"
         '
