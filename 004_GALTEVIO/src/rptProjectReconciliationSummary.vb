@@ -33,7 +33,7 @@ Public Class rptProjectReconciliationSummary
     balance = txtActTotal.Value
   End Sub
   Private Sub Detail_Format(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Detail.Format
-    balance -= txtBilledAmount.Value
+    balance -= OverrideBlank(txtBilledAmount.Value, 0, "", 2)
     ' This box has no DataField, so its text is built here from a localized prefix and the invoice
     ' number.
     txtInvoiceNumber.Value = localize("|36043|Invoice #: |") & Fields("InvoiceNumber").Value
