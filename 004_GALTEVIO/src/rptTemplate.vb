@@ -86,6 +86,9 @@ Partial Public Class rptTemplate
                             End If
                         Case " M/d/yyyy h:mm tt"
                             v = ToLocalDateTime(v, culture)
+                            If IsDate(v) Then
+                                control.Value = CDate(v)
+                            End If
                         ' Number formats are left untouched so Excel keeps the values numeric.
                         Case "n", "n0", "n1", "n2", "n3", "n4", "n5", "n6"
                         Case Else
