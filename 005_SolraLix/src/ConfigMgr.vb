@@ -109,7 +109,7 @@ Public Class ConfigMgr
     End Sub
     
     ''' <summary>
-    ''' Returns False on any exception and True otherwise. Sites are added to the current table,
+    ''' Returns False when the file cannot be loaded or on any exception, and True otherwise. Sites are added to the current table,
     ''' which is not cleared first. A SiteID already present, or repeated in the file, makes Add
     ''' throw, and the method then returns False.
     ''' </summary>
@@ -124,7 +124,7 @@ Public Class ConfigMgr
         Try
             msFileName = FileName
             If u.FileExists(u.EndsWith(msApplicationRoot, "\") & msFileName) Then
-                XMLConfig.LoadXmlFile(u.EndsWith(msApplicationRoot, "\") & msFileName)
+                If Not XMLConfig.LoadXmlFile(u.EndsWith(msApplicationRoot, "\") & msFileName) Then Return False
                 If Not IsNothing(XMLConfig) Then
                     ' add a general level of items
                     Me.AutoCheck = u.OverrideBlank(GetNodeContent(XMLConfig, "autocheck"), False, "")
@@ -294,7 +294,7 @@ Public Class ConfigMgr
                 
                 ' The file is saved before the tables are rebuilt, so a failed save leaves them
                 ' unchanged.
-                .SaveXml(u.EndsWith(msApplicationRoot, "\") & msFileName)
+                If Not .SaveXml(u.EndsWith(msApplicationRoot, "\") & msFileName) Then Return False
                 
                 ' add the values back to the hash
                 mhSites.Clear()
