@@ -242,13 +242,14 @@ Public Class Conversion
         handlerNode.AppendChild(addCalDavCmd(configDoc, handlerNode, "CalDAVDelete", "*", "DELETE"))
       End If
       Try
-        ' A failed save here is logged and swallowed, so the step still gets its EndDate; the
-        ' other branch rethrows.
+        ' A failed save here is logged and rethrown, as in the other branch, so the step gets no
+        ' EndDate.
         configDoc.Save(u.EndsWith(moSettings.Path, "\") & "web.config")
       Catch ex As Exception
         errorHandler(ex)
         writeToLog(msConversionID, ex.StackTrace)
         lastError = ex.StackTrace
+        Throw New Exception(ex.StackTrace)
       End Try
 
     Else
@@ -651,6 +652,7 @@ Public Class Conversion
     Catch ex As Exception
       ' The first error stops the loop; c tells how many rows were reached.
       writeToLog(msConversionID, "Error On " & c & " " & ex.Message)
+      Throw
     End Try
 
   End Sub
@@ -792,7 +794,7 @@ Public Class Conversion
                     Else
                       ' Leaving here skips writing the map row, the StringID deletion and
                       ' convertFields.
-                      Exit Sub
+                      Throw New Exception("spCF_tFieldSetInsert - ERROR")
                     End If
                   End If
                   ' Next order is MAX + 1, or 1 for an empty set; with a highest order of 4 the
@@ -818,7 +820,7 @@ Public Class Conversion
                     If Not companyField Is Nothing Then
                       For Each customdata In companyField.Table.Rows
                         If Len(u.OverrideBlank(customdata(getUserDefinedField(partner("StringID"))))) > 0 Then
-                          If u.OverrideNull(companyField("CustomFieldKey"), 0) = 0 Then
+                          If u.OverrideNull(customdata("CustomFieldKey"), 0) = 0 Then
                             d.RemoveParameters()
                             d.AddParameter("@FieldSetKey", fieldSetKey, 0, 0)
                             d.AddIdentity("@oIdentity")
