@@ -242,6 +242,9 @@ Partial Public Class Release
                   dr.BeginEdit()
                   dr("EncryptedSize") = Size
                   dr.EndEdit()
+                  For Each drFile As DataRow In msRelease.ReleaseFile.Select("ReleaseFileKey = " & dr("ReleaseFileKey"))
+                    drFile("EncryptedSize") = Size
+                  Next
                   Dim sText As String = "Release: " & GetReleaseID(dr("ReleaseKey")) & vbCrLf & "File: " & sFileName & vbCrLf & "Size: " & FormatNumber(Size, 0) & " bytes" & vbCrLf & vbCrLf
                   AppendLogText(sText)
 
@@ -294,6 +297,8 @@ Partial Public Class Release
 
     Catch ex As Exception
       LogMessage(ex.Message & ex.StackTrace)
+      ' a file that was fetched but could not be handled or written fails the download
+      If Not IsNothing(barrFile) Then Return -1
     Finally
       dv = Nothing
       dr = Nothing
@@ -638,9 +643,10 @@ Partial Public Class Release
                 'try one more time
                 If GetFilesForRelease(ReleaseKey) > 0 Then
                   mlLookForFilesReleaseKey = ReleaseKey
-                  If Not InstallNow(ReleaseKey, Unattended, IncludeDB, IncludeWeb, IncludeTM, True) Then
+                  If Not InstallNow(ReleaseKey, Unattended, IncludeDB, IncludeWeb, IncludeTM, IncludeConversion) Then
                     'possible infinite loop
                     WriteLogText(ReleaseKey, "Infinite Loop For Missing File")
+                    Return False
                   End If
                 Else
                   WriteLogText(ReleaseKey, Now.ToString & "-Could not find 1 or more files for release " & sReleaseID)
@@ -657,7 +663,7 @@ Partial Public Class Release
               'try one more time
               If GetFilesForRelease(ReleaseKey) > 0 Then
                 mlLookForFilesReleaseKey = ReleaseKey
-                If Not InstallNow(ReleaseKey, Unattended, IncludeDB, IncludeWeb, IncludeTM, True) Then
+                If Not InstallNow(ReleaseKey, Unattended, IncludeDB, IncludeWeb, IncludeTM, IncludeConversion) Then
 
                   Return False
                 End If
@@ -673,7 +679,7 @@ Partial Public Class Release
           End If
         Else
           If Not Unattended Then
-            MsgBox("Release " & sReleaseID & " has already been installed.")
+            MsgBox("Release " & GetReleaseID(ReleaseKey) & " has already been installed.")
           End If
         End If  'ReleaseInstalled
       Else
@@ -824,7 +830,7 @@ Partial Public Class Release
     Do While i < sIn.Length - 1
 
       i2 = i + 1
-      ipos = InStr(i2, sIn.ToUpper, "GO" & vbCrLf)
+      ipos = InStr(i2, sIn.ToUpper, vbCrLf & "GO" & vbCrLf)
       If ipos > 0 Then
         i = ipos - 1
       Else
@@ -833,7 +839,7 @@ Partial Public Class Release
 
       If i > 0 Then
         colSql.Add(sIn.Substring(iStart, i - iStart))
-        i += 2 ' skip the go and vbCrLf
+        i += 4 ' skip the vbCrLf and go
         iStart = i
       Else
         If sIn.Substring(sIn.Length - 3, 2).ToUpper = "GO" Then
@@ -923,13 +929,14 @@ Partial Public Class Release
             If u.FileExists(u.EndsWith(sPath, "\") & "delete.txt") Then
               WriteLogText(mlReleaseKey, "delete.txt file found")
               Try
-                DeleteFiles()
+                DeleteFiles(sPath)
               Catch ex As Exception
                 WriteLogText(mlReleaseKey, "An error occured while trying to delete files: " & ex.Message)
               End Try
             End If
           Else
             WriteLogText(mlReleaseKey, "Error during extract: " & zip.LastErrorText)
+            Return False
           End If
         Catch ex As Exception
           WriteLogText(mlReleaseKey, "An error occurred during the file copy")
@@ -1003,12 +1010,12 @@ Partial Public Class Release
 
   End Sub
 
-  Private Sub DeleteFiles()
+  Private Sub DeleteFiles(ByVal BasePath As String)
 
     Dim s As IO.StreamReader
     Dim sLine As String
 
-    s = New IO.StreamReader(u.EndsWith(moSettings.Path, "\") & "delete.txt")
+    s = New IO.StreamReader(u.EndsWith(BasePath, "\") & "delete.txt")
 
     'Verify that a file has been loaded.
     If Not IsNothing(s) Then
@@ -1022,9 +1029,9 @@ Partial Public Class Release
           'delete file 
           Try
             sLine = u.Replace(sLine, "/", "\")
-            IO.File.Delete(u.EndsWith(moSettings.Path, "\") & sLine)
+            IO.File.Delete(u.EndsWith(BasePath, "\") & sLine)
           Catch ex As Exception
-            WriteLogText(mlReleaseKey, "Unable to delete " & u.EndsWith(moSettings.Path, "\") & sLine & ": " & ex.Message)
+            WriteLogText(mlReleaseKey, "Unable to delete " & u.EndsWith(BasePath, "\") & sLine & ": " & ex.Message)
           End Try
         End If
       Loop
@@ -1034,7 +1041,7 @@ Partial Public Class Release
     End If
 
     Try
-      IO.File.Delete(u.EndsWith(moSettings.Path, "\") & "delete.txt")
+      IO.File.Delete(u.EndsWith(BasePath, "\") & "delete.txt")
     Catch ex As Exception
     End Try
 
@@ -1061,9 +1068,13 @@ Partial Public Class Release
 
       'Overwrite files
       If u.FolderExists(sPath, True) Then
-        zip.Extract(sPath)
+        If Not zip.Extract(sPath) Then
+          u.ErrorAdd("Unable to extract task manager files")
+          Return False
+        End If
       Else
         u.ErrorAdd("Unable to extract task manager files")
+        Return False
       End If
     Else
       Return False
