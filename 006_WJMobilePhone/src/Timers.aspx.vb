@@ -133,7 +133,7 @@ Public Class Timers
     Protected Function loadTimer(Optional ByVal sendJSON As Boolean = False) As String
         Dim mlTimerKey As Long = u.OverrideBlank(parms("TimerKey"), 0)
 
-        If mlTimerKey = 0 Then
+        If mlTimerKey = 0 OrElse Not timerBelongsToUser(mlTimerKey) Then
             Return newTimer(sendJSON)
         Else
             d.removeParameters()
@@ -206,10 +206,21 @@ Public Class Timers
         End If
     End Sub
     Public Sub deleteTimer()
+        If Not timerBelongsToUser(u.OverrideBlank(parms("TimerKey"), 0)) Then Exit Sub
         d.removeParameters()
         d.addParameter("@TimerKey", u.OverrideBlank(parms("TimerKey"), 0))
         d.ExecNonQuery("sptTimerDelete")
     End Sub
+    Private Function timerBelongsToUser(ByVal timerKey As Long) As Boolean
+        d.removeParameters()
+        d.addParameter("@UserKey", userKey)
+        Dim timerList As DataView = d.executeDataView("sptTimerGetList")
+        If timerList Is Nothing Then Return False
+        For Each r As DataRowView In timerList
+            If CLng(u.OverrideBlank(r("TimerKey"), 0)) = timerKey Then Return True
+        Next
+        Return False
+    End Function
 #End Region
 
 #Region " Get Options "
