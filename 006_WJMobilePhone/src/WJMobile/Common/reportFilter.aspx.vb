@@ -401,8 +401,8 @@ Public Class reportFilter
                 If listID.Length > 0 Then
                     data("fields") = buildSource(listID)
                 End If
-                sendResponse()
             End If
+            sendResponse()
         Else
             If listID.Length > 0 Then
                 data("fields") = buildSource(listID)
@@ -470,7 +470,7 @@ Public Class reportFilter
                         fieldName = Utils.OverrideBlank(cond("FieldName"), "")
                         value1 = Utils.OverrideBlank(cond("Value1"), "")
                         value2 = Utils.OverrideBlank(cond("Value2"), "")
-                        If validValues(fieldName, value1, value2) Then
+                        If validValues(fieldName, value1, value2, Utils.OverrideBlank(cond("Condition"), "")) Then
                             Try
                                 DB.RemoveParameters(False)
                                 If isDefaultSearch Then
@@ -568,6 +568,12 @@ Public Class reportFilter
         Dim listID As String = Utils.OverrideBlank(parms("listID"), "")
         Dim searchText As String = Utils.OverrideBlank(parms("searchText"), "")
         Dim page As Long = Utils.OverrideBlank(parms("page"), 0, "")
+        If savedSearch > 0 Then
+            DB.RemoveParameters(False)
+            DB.AddParameter("@MobileSearchKey", savedSearch, 0, 0)
+            Dim dsSaved As DataSet = DB.ExecuteDataset("sptMobileSearchGetDetails")
+            If DB.Populated Then listID = Utils.OverrideNull(dsSaved.Tables(0).Rows(0)("ListID"), "")
+        End If
         Dim restrictWhereClause As String = getRestrictWhereClause(listID, companyKey, userKey)
         Dim searchInFields As String = Utils.OverrideBlank(parms("searchInFields"), "")
         Dim queryFields As String = Utils.OverrideBlank(parms("queryFields"), "")
@@ -856,17 +862,23 @@ Public Class reportFilter
         DB.ExecNonQuery(CommandType.StoredProcedure, "sptMobileSearchUpdateDefaultSearch", False)
     End Sub
 
-    Function validValues(ByVal fieldName As String, ByVal value1 As String, ByVal value2 As String) As Boolean
+    Function validValues(ByVal fieldName As String, ByVal value1 As String, ByVal value2 As String, Optional ByVal condition As String = "") As Boolean
         ' the purpose of this function is to catch conditions that would throw an error later. 
         ' For example, a number field searched with text
         ' or a date field searched with text
         If dataTypes(fieldName) Is Nothing Then Return False
         Dim dbType As Integer = Utils.OverrideBlank(dataTypes(fieldName), 4, "")
         Dim iFieldType As String = gsGetFieldType(dbType)
+        If condition = "Any Of" Then
+            For Each v As String In Split(value1, "|")
+                If Not validValues(fieldName, v, "") Then Return False
+            Next
+            Return True
+        End If
 
         Select Case iFieldType
             Case "Numeric"
-                If Not IsNumeric(value1) Then Return False
+                If Not IsNumeric(value1) AndAlso Not (value1.Length = 0 AndAlso LCase(condition) Like "is*blank") Then Return False
                 If value2.Length > 0 Then
                     If Not IsNumeric(value2) Then Return False
                 End If
@@ -901,7 +913,7 @@ Public Class reportFilter
         value2 = Utils.OverrideNull(row("Value2"), "")
 
         If dataTypes(fieldName) Is Nothing Then Return ""
-        If Not validValues(fieldName, value1, value2) Then Return ""
+        If Not validValues(fieldName, value1, value2, condition) Then Return ""
         dbType = Utils.OverrideBlank(dataTypes(fieldName), 4, "")
 
         Dim iDataType As Integer
@@ -1107,8 +1119,13 @@ Public Class reportFilter
             sAnswer = sAnswer.Substring(0, sAnswer.Length - 1)
         Else
             For Each sTempIndividualParameter In strArray
-                sAnswer = sAnswer & sTempIndividualParameter
+                If sFieldType = "Date" Then
+                    sAnswer = sAnswer & sAddSingleQuotes(sTempIndividualParameter, "any of") & ","
+                Else
+                    sAnswer = sAnswer & sTempIndividualParameter & ","
+                End If
             Next
+            sAnswer = sAnswer.Substring(0, sAnswer.Length - 1)
 
         End If
 
