@@ -225,7 +225,7 @@ Public Class approvals
 		Select Case parms("section")
 			Case "MyMeeting", "OtherMeeting"
 				'User Time
-				Dim drU As DataRow = f.GetUserRow(16)
+				Dim drU As DataRow = f.GetUserRow(userKey)
 				Dim tzOffset As Long = u.OverrideBlank(drU("TimeZoneIndex"), -1, "")
 				For Each dr As DataRow In dt.Rows
 					dr("EventStart") = u.ToLocalTime(dr("EventStart"), tzOffset, -1, #1/1/1900#)
