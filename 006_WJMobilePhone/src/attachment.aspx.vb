@@ -26,9 +26,9 @@ Public Class attachment
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If initRequest(True) Then
+            If u.OverrideBlank(QS("Action", False)).Length > 0 Then action = QS("Action", False)
             If u.OverrideBlank(QS("AttachmentKey", False)).Length > 0 And u.OverrideBlank(QS("AttachmentKey", False), 0, "") > 0 Then
                 attachmentKey = QS("AttachmentKey", False)
-                If u.OverrideBlank(QS("Action", False)).Length > 0 Then action = QS("Action", False)
                 If u.OverrideBlank(QS("TargetSize", False)).Length > 0 Then targetSize = QS("TargetSize", False)
 
                 fullPath = u.GetAppSetting("FileRoot")
@@ -54,7 +54,7 @@ Public Class attachment
 
                 d.AddParameter("@FileVersionKey", attachmentKey, 0, 0)
                 d.AddParameter("@UserKey", userKey, 0, 0)
-                row = d.ExecuteDataRow("sptDAFileVersionGet")
+                Dim row As DataRow = d.ExecuteDataRow("sptDAFileVersionGet")
                 If d.Populated <> 0 Then
                 End If
             End If
@@ -140,9 +140,12 @@ Public Class attachment
                 graphic.Clear(Color.White)
                 graphic.SmoothingMode = SmoothingMode.AntiAlias
                 sf.Alignment = StringAlignment.Center
-                graphic.DrawString(u.FileExtension(attachmentFile.Name).ToUpper, New Font("arial black", 24, FontStyle.Italic), Brushes.Black, targetSize / 2, 30, sf)
+                Dim drawFont As Font = New Font("arial black", 24, FontStyle.Italic)
+                graphic.DrawString(u.FileExtension(attachmentFile.Name).ToUpper, drawFont, Brushes.Black, targetSize / 2, 30, sf)
                 Response.ContentType = "image/gif"
                 bitmap.Save(Response.OutputStream, ImageFormat.Gif)
+                drawFont.Dispose()
+                graphic.Dispose()
                 bitmap.Dispose()
         End Select
 
@@ -150,6 +153,7 @@ Public Class attachment
 
     Private Sub downloadFile()
         Dim fs As New FileStream(attachmentFile.FullName, FileMode.Open, FileAccess.Read)
+        Try
         Dim chunkSize As Long = u.OverrideBlank(u.GetAppSetting("DownloadChunkSize"), 1024000, "")
         Dim dataToRead As Long
         Dim fileSize As Long
@@ -176,7 +180,9 @@ Public Class attachment
             dataToRead += chunkSize
         End While
 
-        fs.Close()
+        Finally
+            fs.Close()
+        End Try
         fs = Nothing
         Response.Close()
         Response.End()
