@@ -308,7 +308,7 @@ Public Class calendar
             Case COMPANY
                 d.RemoveParameters(False)
                 d.AddParameter("CompanyKey", companyKey)
-                d.AddParameter("CompanyKey", userKey)
+                d.AddParameter("UserKey", userKey)
                 d.AddParameter("SearchTerm", searchText)
                 d.AddParameter("ContactCompanyKey", searchCompanyKey)
                 initDataArr = Me.packageLookup(RemoteObjectRequest.getArrayFromDataTable(d.ExecuteDataTable("sptUserContactSearch")), "UserName", "UserKey", combo, "", "")
@@ -833,11 +833,11 @@ Public Class calendar
         Dim eventStart As Date = dataItem("EventStart")
         Dim eventEnd As Date = dataItem("EventEnd")
 
-        ' A multi-day event is added to every day it touches. The loop steps one day at a time but
-        ' keeps the start's time of day, so it stops once that time passes EventEnd. Starting at
-        ' 10:00 and ending two days later at 09:00 covers only the first two days.
+        ' A multi-day event is added to every day it touches. The loop steps one day at a time and
+        ' compares calendar dates only, so starting at 10:00 and ending two days later at 09:00
+        ' covers all three days.
         Dim cal As Date = eventStart
-        While cal <= eventEnd
+        While cal.Date <= eventEnd.Date
             Dim monthKey As String = getMonthKey(cal.Month, cal.Year)
             Dim dayKey As String = IIf(cal.Day < 10, "0" & cal.Day.ToString, cal.Day.ToString)
 
@@ -1027,7 +1027,7 @@ Public Class calendar
 
                 ' The meeting being edited never conflicts with itself.
                 If calendarKey <> iKey Then
-                    If parentKey = 0 Or parentKey <> calendarKey Then
+                    If parentKey = 0 Or parentKey <> iKey Then
 
                         If allDay = 1 Or u.OverrideBlank(eventData("AllDayEvent"), 0, "") = 1 Then
                             ' Events with ShowTimeAs = 1 never count as a conflict, whether
