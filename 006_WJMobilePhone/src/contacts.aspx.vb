@@ -723,6 +723,8 @@ Public Class contacts
             sDate = u.ToSystemDate(sDate, "", -1)
             If Not IsDate(sDate) Then
                 data.Item("ActivityDate") = Today.ToShortDateString
+            Else
+                data.Item("ActivityDate") = sDate
             End If
         Else
             data.Item("ActivityDate") = Today.ToShortDateString
