@@ -137,10 +137,10 @@ Public Class expenseReports
 
         For Each row As DataRow In dt.Rows
             html = html & "<li class=""item white gradient""><h4 class='bold'>" & u.ToLocalDate(row("ExpenseDate"), s.Culture) & "</h4>" & _
-                          "<h4>" & row("ProjectNumber") & "-" & row("ProjectName") & "</h4>" & _
-                          "<h4>" & row("TaskID") & "-" & row("TaskName") & "</h4>" & _
-                          "<h4>" & row("ItemID") & "-" & row("ItemName") & "</h4>" & _
-                          "<h4>" & row("Description") & "</h4><hr />" & _
+                          "<h4>" & Server.HtmlEncode(row("ProjectNumber").ToString()) & "-" & Server.HtmlEncode(row("ProjectName").ToString()) & "</h4>" & _
+                          "<h4>" & Server.HtmlEncode(row("TaskID").ToString()) & "-" & Server.HtmlEncode(row("TaskName").ToString()) & "</h4>" & _
+                          "<h4>" & Server.HtmlEncode(row("ItemID").ToString()) & "-" & Server.HtmlEncode(row("ItemName").ToString()) & "</h4>" & _
+                          "<h4>" & Server.HtmlEncode(row("Description").ToString()) & "</h4><hr />" & _
                           "<div class='sidelabel'>Quantity<span>" & u.FormatNumber(row("ActualQty"), s.Culture, 2) & "</span></div>" & _
                           "<div class='sidelabel'>Unit Cost<span>" & u.FormatCurrency(row("ActualUnitCost"), s.Culture, 2) & "</span></div>" & _
                           "<div class='sidelabel'>Net<span>" & u.FormatCurrency(row("BillableCost"), s.Culture, 2) & "</span></div>" & _
@@ -175,6 +175,7 @@ Public Class expenseReports
 
         If u.OverrideBlank(parms("EndTime"), 0, "") < u.OverrideBlank(parms("StartTime"), 0, "") Then
             appendError("Start time cannot be less than end time", "", 0, "")
+            sendResponse()
         Else
             lines.Add(parms("lines"))
 
