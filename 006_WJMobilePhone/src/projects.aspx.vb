@@ -153,7 +153,7 @@ Public Class projects
         ' A negative value means actual hours exceed the budget. For example, 40 budget and 52.5
         ' actual gives -12.5.
         snap("BudgetHoursRemaining") = OverrideNull(snap("BudgetHours"), 0.0, 2) - OverrideNull(snap("ActualHours"), 0.0, 2)
-        snap("AvgRate") = OverrideNull(snap("BudgetHours"), 0.0, 2)
+        snap("AvgRate") = SafeDiv(OverrideNull(snap("BudgetLaborGross"), 0.0, 2), OverrideNull(snap("BudgetHours"), 0.0, 2), 0.0)
 
         data("snap") = snap
 
