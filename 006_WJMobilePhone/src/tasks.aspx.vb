@@ -243,6 +243,7 @@ Public Class TimeEntry
 
         If OverrideBlank(parms("EndTime"), 0, "") < OverrideBlank(parms("StartTime"), 0, "") Then
             appendError("End time cannot be less than start time", "", 0, "")
+            sendResponse()
         Else
             ro.addParam("timesheetKey", parms("TimeSheetKey"))
             ro.addParam("getKey", True)
@@ -253,8 +254,7 @@ Public Class TimeEntry
             If parms("TaskDone") = 1 Then
                 'mark task complete
                 Dim x2 As New GALTEVIO.Modules.Project.Schedule
-                oResponse = x2.updateTaskAssignment(oRequest)
-                sendResponse()
+                x2.updateTaskAssignment(oRequest)
             End If
             sendResponse()
         End If
