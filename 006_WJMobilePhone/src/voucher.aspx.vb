@@ -38,12 +38,16 @@ Public Class vouchers
         ro.addParam("VoucherKey", key)
         Dim rs As ASObject = vch.getData(ro)
         Dim dt As DataTable = rs("data")("header")
-        dt.TableName = "header"
         ' Copy is added because a DataTable can belong to only one DataSet.
-        If Not dt Is Nothing Then ds.Tables.Add(dt.Copy())
+        If Not dt Is Nothing Then
+            dt.TableName = "header"
+            ds.Tables.Add(dt.Copy())
+        End If
         dt = rs("data")("details")
-        dt.TableName = "details"
-        If Not dt Is Nothing Then ds.Tables.Add(dt.Copy())
+        If Not dt Is Nothing Then
+            dt.TableName = "details"
+            ds.Tables.Add(dt.Copy())
+        End If
         ' Expects the header to hold at least one row; an empty header throws here.
         row = ds.Tables(0).Rows(0)
     End Sub
