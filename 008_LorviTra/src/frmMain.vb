@@ -130,9 +130,10 @@ Public Class frmMain
 
         Try
             Cursor.Current = Cursors.WaitCursor
-            ' Up to 10 passes. Shell returns without waiting for Installutil to finish, so a
-            ' service can still be listed on the next pass. The service list is re-read at the
+            ' Up to 10 passes. Shell waits for each Installutil to finish, but a service can
+            ' still be listed on the next pass if its uninstall did not succeed. The service list is re-read at the
             ' start of every pass, and the loop ends early once no listed service is found.
+            Dim allRemoved As Boolean = False
             For l As Short = 1 To 10
                 Dim Services() As ServiceController
                 Services = ServiceController.GetServices()
@@ -168,7 +169,7 @@ Public Class frmMain
                         Try
                             ' Runs hidden. The Catch only sees failures to start the process, not
                             ' the outcome of the uninstall.
-                            rtnVal = Shell("Installutil.exe /u """ & FilePath & """", AppWinStyle.Hide)
+                            rtnVal = Shell("Installutil.exe /u """ & FilePath & """", AppWinStyle.Hide, True)
                         Catch ex As Exception
                             addLogEntry("Uninstall Service Error. Service: " & dt.Key & " Error: " & ex.Message)
                         End Try
@@ -177,12 +178,17 @@ Public Class frmMain
 
                 If rv_Flag = False Then
                     ' No listed service is present any more, so further passes are skipped.
+                    allRemoved = True
                     Exit For
                 End If
 
             Next
 
-            addLogEntry("Services uninstalled successfully.")
+            If allRemoved Then
+                addLogEntry("Services uninstalled successfully.")
+            Else
+                addLogEntry("Error uninstalling services. Some services are still installed.")
+            End If
         Catch ex As Exception
             addLogEntry("Error uninstalling services.")
         Finally
