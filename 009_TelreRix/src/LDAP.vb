@@ -95,12 +95,13 @@ Public Class LDAP
           .Password = msAdminPassword
         End With
 
+        Dim ds As System.DirectoryServices.DirectorySearcher = Nothing
         Try
           deRoot = de.NativeObject
           de.Path = sPathName
 
           ' look the user up in the directory
-          Dim ds As System.DirectoryServices.DirectorySearcher = New System.DirectoryServices.DirectorySearcher(de)
+          ds = New System.DirectoryServices.DirectorySearcher(de)
           Dim sr As System.DirectoryServices.SearchResult
           If msSearchAttr.Length > 0 Then
             With ds
@@ -122,6 +123,11 @@ Public Class LDAP
             ' user does not exist
             Return AuthenticateResult.LDAPUserNotFound
           End If
+          ' an empty password would be accepted as an unauthenticated bind
+          If String.IsNullOrEmpty(Password) Then
+            msErrorString &= "Invalid login information."
+            Return AuthenticateResult.InvalidPassword
+          End If
           Dim deUser As DirectoryEntry = New DirectoryEntry(sr.Path)
           With deUser
             .Username = UserID
@@ -133,10 +139,17 @@ Public Class LDAP
           Catch eu As Exception
             msErrorString &= "Invalid login information."
             Return AuthenticateResult.InvalidPassword
+          Finally
+            deUser.Dispose()
           End Try
         Catch ex As Exception
           msErrorString &= "Administrator Login not valid for LDAP server."
           Return AuthenticateResult.InvalidAdminCredentials
+        Finally
+          If ds IsNot Nothing Then
+            ds.Dispose()
+          End If
+          de.Dispose()
         End Try
 
       End If
@@ -160,6 +173,7 @@ Public Class LDAP
           Else
 
             .DN = msRootDN
+            msUserDN = ""
             If msSearchAttr.Length > 0 Then
               .Search(msSearchAttr & "=" & EscapeFilterValue(UserID))
             End If
@@ -204,7 +218,9 @@ Public Class LDAP
 
         msErrorString &= "Invalid LDAP Server information<br>" & ex.Message
 
-        moLDAP.Unbind()
+        If moLDAP IsNot Nothing Then
+          moLDAP.Unbind()
+        End If
         Return AuthenticateResult.ServerError
       End Try
 
