@@ -82,6 +82,7 @@ Public Class LDAPS
             ' with no port.
             If miServerPort <> 389 Then
                 sServerWithRootOU &= ":" & miServerPort
+                sUserDomainOU &= ":" & miServerPort
             End If
             Dim sAdminName As String
             Dim sRootOU As String
@@ -101,7 +102,7 @@ Public Class LDAPS
             sUserDomainOU &= "/" & msRootDN
 
             'Set the entry for the admin
-            Dim oDirAdmin As New System.DirectoryServices.DirectoryEntry(sServerWithRootOU)
+            Using oDirAdmin As New System.DirectoryServices.DirectoryEntry(sServerWithRootOU)
             With oDirAdmin
                 .Username = sAdminName
                 .Password = msAdminPassword
@@ -115,8 +116,8 @@ Public Class LDAPS
 
                 'Set the path to the Organizational Unit we are going to search for the user
                 oDirAdmin.Path = sUserDomainOU
-                Dim oSearcher As New System.DirectoryServices.DirectorySearcher(oDirAdmin)
                 Dim oResults As System.DirectoryServices.SearchResult
+                Using oSearcher As New System.DirectoryServices.DirectorySearcher(oDirAdmin)
                 'Set the filter used to find the user
                 If msSearchAttr.Length > 0 Then 'Use the UserID to find the user if a search attribute has been defined
                     With oSearcher
@@ -136,6 +137,7 @@ Public Class LDAPS
                         End If
                     End With
                 End If
+                End Using
                 If IsNothing(oResults) = True Then
                     Return AuthenticateResult.LDAPUserNotFound
                 Else
@@ -144,7 +146,7 @@ Public Class LDAPS
                         Return AuthenticateResult.InvalidPassword
                     End If
                     'Now attempt to verify the user credentials provided against the AD server
-                    Dim oDirUser As New System.DirectoryServices.DirectoryEntry(oResults.Path)
+                    Using oDirUser As New System.DirectoryServices.DirectoryEntry(oResults.Path)
                     With oDirUser
                         ' Binds as the raw UserID against the found entry's path, not as its DN.
                         .Username = UserID
@@ -159,11 +161,13 @@ Public Class LDAPS
                         msErrorString &= "Invalid login information."
                         Return AuthenticateResult.InvalidPassword
                     End Try
+                    End Using
                 End If
             Catch ex As Exception
                 msErrorString &= "Administrator Login not valid for LDAP server."
                 Return AuthenticateResult.InvalidAdminCredentials
             End Try
+            End Using
         Else 'Use the NON-AD version
             Try
 
@@ -180,6 +184,7 @@ Public Class LDAPS
                     If .ResultCode = 0 Then 'If we are bound proceed with search for user DN
                         'Search for user 
                         .DN = msRootDN
+                        msUserDN = ""
                         If msSearchAttr.Length > 0 Then 'Use the UserID to find the user if a search attribute has been defined
                             .Search(msSearchAttr & "=" & sFilterUserID)
                         End If
@@ -225,7 +230,7 @@ Public Class LDAPS
                 ' The HTML break separates this text from earlier messages in the shared
                 ' ErrorString.
                 msErrorString &= "Invalid LDAP Server information<br>" & ex.Message
-                moLDAP.Unbind() 'unbind or search won't work
+                If moLDAP IsNot Nothing Then moLDAP.Unbind() 'unbind or search won't work
                 Return AuthenticateResult.ServerError
             End Try
         End If
