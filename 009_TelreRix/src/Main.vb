@@ -167,6 +167,7 @@ Public Class Main
                 bServicesRunning = False
             End Try
         End While
+        scv.Close()
         Return bServicesRunning
     End Function
 
@@ -190,6 +191,7 @@ Public Class Main
                 MsgBox("Unable to start service: " & enum1.Key, MsgBoxStyle.Critical, Me.Text)
             End Try
         End While
+        scv.Close()
         MsgBox("Service start completed.", MsgBoxStyle.OkOnly, Me.Text)
 
         'Get the most recent status of the installed services
@@ -209,6 +211,7 @@ Public Class Main
                 MsgBox("Unable to stop service: " & enum1.Key, MsgBoxStyle.Critical, Me.Text)
             End Try
         End While
+        scv.Close()
         MsgBox("Service stop completed.", MsgBoxStyle.OkOnly, Me.Text)
 
         'Get the most recent status of the installed services
@@ -416,7 +419,7 @@ Public Class Main
                         bWorkFound = True
                         Try
                             'NOTE: You must execute installutil.exe !
-                            ProcessID = Shell("Installutil.exe /u " & sEXEName, AppWinStyle.Hide, False)
+                            ProcessID = Shell("Installutil.exe /u " & sEXEName, AppWinStyle.Hide, True)
                         Catch ex As Exception
                             MsgBox("Install Service Error. " & "Service: " & enum1.Key & " Error: " & ex.Message)
                             Exit Sub
@@ -439,7 +442,7 @@ Public Class Main
                     Try
                         'NOTE: You must execute installutil.exe !
                         bWorkFound = True
-                        ProcessID = Shell("Installutil.exe /u " & "BelvoDor.exe", AppWinStyle.Hide, False)
+                        ProcessID = Shell("Installutil.exe /u " & "BelvoDor.exe", AppWinStyle.Hide, True)
                     Catch ex As Exception
                         MsgBox("Install Service Error. " & "Service: " & sServiceName & " Error: " & ex.Message)
                         Exit Sub
@@ -450,10 +453,14 @@ Public Class Main
                 If Not bWorkFound Then Exit For
             Next
 
-            ' Shown even when the passes ran out with services still listed; the next line resets
-            ' the buttons from the real state.
-            MsgBox("Services uninstalled successfully.", MsgBoxStyle.OkOnly, Me.Text)
+            ' The buttons are reset from the real state, and success is shown only when a pass
+            ' found no service left to uninstall.
             ServicesInstalled = AreServicesInstalled()
+            If siPassCount > kWaitSeconds Then
+                MsgBox("Error uninstalling services.", MsgBoxStyle.Critical, Me.Text)
+            Else
+                MsgBox("Services uninstalled successfully.", MsgBoxStyle.OkOnly, Me.Text)
+            End If
         Catch ex As Exception
             MsgBox("Error uninstalling services.", MsgBoxStyle.Critical, Me.Text)
         Finally
