@@ -98,9 +98,16 @@ Public Class DigestAuthentication
                 If pair.Length > 2 And pair(0).ToLower.Trim = "uri" Then uri = createURI(pair)
             End If
         Next
+        ' A quoted uri may hold "," or "=", which the split above cuts; it is read whole here.
+        Dim quotedUri As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(hdrAuth, "[\s,]uri\s*=\s*""([^""]*)""", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If quotedUri.Success Then uri = quotedUri.Groups(1).Value
         Dim Method As String = request.HttpMethod
         Dim nRes As String = crypt.MD5Hash(Method & ":" & uri).ToLower
         Dim FullUserName As String = "digest:" & u.OverrideBlank(username).ToLower
+        If u.OverrideBlank(uri) <> request.RawUrl OrElse u.OverrideBlank(nonce) <> nonceValue() Then
+            sendAuthenticateRequest()
+            Return False
+        End If
 
         Try
             Dim nHA1 As String
