@@ -253,20 +253,17 @@ Public Class Folder
         ' MoveFoldersStructure, not here.
         If itemResponse.IsSuccess Then
             Dim folderInfo As DirectoryInfo = TryCast(fileSystemInfo, DirectoryInfo)
+            ' The security entry is moved before the source is deleted, because Delete drops the
+            ' entry kept at the source path.
+            updateSecurityPath(GetFullPath(), destFileOrFolder, False)
             result.AddResponses(MoveFoldersStructure(folderInfo, New DirectoryInfo(destFileOrFolder)))
         End If
 
         ' result holds only failures, so an empty result means the whole move succeeded. In that
         ' case the response from creating or finding the destination is returned.
         If result.Responses.Length > 0 Then
-            If (result.IsSuccess) Then
-                updateSecurityPath(GetFullPath(), destFolder.GetFullPath(), False)
-            End If
             Return result
         Else
-            If itemResponse.IsSuccess Then
-                updateSecurityPath(GetFullPath(), destFolder.GetFullPath(), False)
-            End If
             Return itemResponse
         End If
     End Function
@@ -321,7 +318,7 @@ Public Class Folder
             Me.CopyTo(tempFolder, tempName, True)
             dir = New DirectoryInfo(u.EndsWith(u.EndsWith(davTemp, "\") & tempName, "\"))
             tempFolder = New Folder(dir, Me.engine)
-            tempFolder.MoveTo(Me, destName)
+            tempFolder.MoveTo(destFolder, destName)
         Else
             ' The response from creating the folder is added even when it succeeds.
             If Not Directory.Exists(pathTo) Then
@@ -340,7 +337,7 @@ Public Class Folder
 
         ' isCopy True keeps the original security entry and adds one for the copy.
         If result.IsSuccess Then
-            updateSecurityPath(GetFullPath(), destFolder.GetFullPath(), True)
+            updateSecurityPath(GetFullPath(), pathTo, True)
         End If
 
         Me.writeMessage("End copyTo", LogLevel.Debug)
@@ -418,7 +415,8 @@ Public Class Folder
             Dim newProjPath As ProjectPath = DORLEMEX.getProjectPath(newPath.Replace("\", "/"))
             If origProjPath.projectNumber.ToLower = newProjPath.projectNumber.ToLower Then
                 Me.writeMessage("About to call updateSecurityPath", LogLevel.Debug)
-                DORLEMEX.sec.updatePath(origProjPath.projectNumber, origProjPath.path, newProjPath.path, isCopy)
+                ' newPath already ends in the destination name; sec.updatePath would append the source's name to it.
+                DORLEMEX.updateSecurityPath(origProjPath.projectNumber, origProjPath.path, newProjPath.path, isCopy)
             Else
                 Me.writeMessage("Projects are different, will not call updateSecurityPath", LogLevel.Debug)
             End If
@@ -553,8 +551,8 @@ Public Class Folder
     Private Function DeletePartial(ByVal folder As Folder, ByVal clientLockTokens As StringCollection) As List(Of ItemResponse)
 
         ' Walks depth-first. A file is kept and reported as Locked unless it has no locks or the
-        ' client sent every one of its tokens. Only those Locked entries are returned, and the
-        ' result of fileItem.Delete is not checked.
+        ' client sent every one of its tokens. Only those Locked entries and the failed results of
+        ' fileItem.Delete are returned.
         Me.writeMessage("Begin DeletePartial", LogLevel.Debug)
         Dim itemResponses As New List(Of ItemResponse)()
         For Each item As IHierarchyItem In folder.Children
@@ -576,7 +574,10 @@ Public Class Folder
             Dim activeLocks As LockInfo() = fileItem.ActiveLocks
 
             If activeLocks.Length = 0 OrElse ClientHasLocks(activeLocks, clientLockTokens) Then
-                fileItem.Delete()
+                Dim deleteResponse As WebDAVResponse = fileItem.Delete()
+                If Not deleteResponse.IsSuccess Then
+                    itemResponses.Add(New ItemResponse(fileItem.GetHierarchyPath(), deleteResponse))
+                End If
             Else
                 itemResponses.Add(New ItemResponse(fileItem.GetHierarchyPath(), New LockedResponse()))
             End If
