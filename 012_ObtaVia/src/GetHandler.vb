@@ -52,21 +52,25 @@ Public Class GetHandler
                         Next
 
                         zip.AppendFromDir = bi
-                        ' Errors from AppendFiles or WriteZipAndClose are only logged, and
-                        ' whatever file exists is still transmitted.
+                        ' Errors from AppendFiles or WriteZipAndClose are logged, and the zip is
+                        ' transmitted only when both succeed.
                         Dim success As Boolean = zip.AppendFiles("*", True)
                         If Not (success) Then
-                            writeMessage("Chilkat AppendFiles Zip error: " & zip.LastErrorText, LogLevel.Debug)
+                            writeMessage("Chilkat AppendFiles Zip error: " & zip.LastErrorText, LogLevel.Error)
                         End If
 
-                        success = zip.WriteZipAndClose()
-                        If Not (success) Then
-                            writeMessage("Chilkat WriteZipAndClose Zip error: " & zip.LastErrorText, LogLevel.Debug)
+                        Dim written As Boolean = zip.WriteZipAndClose()
+                        If Not (written) Then
+                            writeMessage("Chilkat WriteZipAndClose Zip error: " & zip.LastErrorText, LogLevel.Error)
                         End If
 
-                        HttpContext.Current.Response.ContentType = "application/x-zip-compressed"
-                        HttpContext.Current.Response.AppendHeader("Content-Disposition", "attachment; filename=" & folder.Name & ".zip")
-                        HttpContext.Current.Response.TransmitFile(zipfilename)
+                        If success And written Then
+                            HttpContext.Current.Response.ContentType = "application/x-zip-compressed"
+                            HttpContext.Current.Response.AppendHeader("Content-Disposition", "attachment; filename=""" & folder.Name & ".zip""")
+                            HttpContext.Current.Response.TransmitFile(zipfilename)
+                        Else
+                            HttpContext.Current.Response.StatusCode = 500
+                        End If
                     ElseIf Not Common.isOpenCompany(DORLEMEX.companyKey) Then
                         forbidden = True
                     End If
@@ -81,8 +85,8 @@ Public Class GetHandler
                 process = True
                 If Not Common.embed Then
                     ' EmbedOverride is a comma-separated list of extensions to show inline. A
-                    ' trailing comma is added so each entry matches as "ext,". With "pdf,jpg", the
-                    ' file "a.PDF" finds "pdf," and gets no attachment header.
+                    ' leading and trailing comma are added so each entry matches as ",ext,". With "pdf,jpg", the
+                    ' file "a.PDF" finds ",pdf," and gets no attachment header.
                     Dim d As String = u.OverrideBlank(u.GetAppSetting("EmbedOverride"))
                     Dim b As Boolean = False
                     If d.Length > 0 Then
@@ -92,7 +96,7 @@ Public Class GetHandler
                         ' character.
                         If i > 0 And i < item.Name.Length Then
                             Dim iext As String = item.Name.Substring(i + 1)
-                            If Not d.ToLower.IndexOf(iext.ToLower & ",") < 0 Then b = True
+                            If iext.Length > 0 AndAlso Not ("," & d.ToLower).IndexOf("," & iext.ToLower & ",") < 0 Then b = True
                         End If
 
                     End If
