@@ -24,7 +24,7 @@ Public Class Global_asax
             u.FolderExists(dir, True)
         End If
         ' With isDebug every level is written; otherwise only errors are. Without it, the Debug
-        ' messages below are dropped, including the start message and a failed Web.config update.
+        ' messages below are dropped, including the start message.
         ITHit.WebDAV.Logger.FileLogger.Level = IIf(isDebug, ITHit.WebDAV.Logger.LogLevel.All, ITHit.WebDAV.Logger.LogLevel.Error)
         ITHit.WebDAV.Logger.FileLogger.LogFile = logFilePath
 
@@ -67,11 +67,10 @@ Public Class Global_asax
                                 If Not col Is Nothing AndAlso col.Count > 0 Then
                                     elnRequestFiltering = CType(col.Item(0), XmlElement)
                                     ' Override to always be true for allowDoubleEscaping
-                                    If Not elnRequestFiltering Is Nothing Then
+                                    If Not elnRequestFiltering Is Nothing AndAlso Not String.Equals(elnRequestFiltering.GetAttribute("allowDoubleEscaping"), "true", StringComparison.OrdinalIgnoreCase) Then
                                         u.XMLSetAttrValue(docXML, elnRequestFiltering, "allowDoubleEscaping", "true")
-                                        ' This is set even when the attribute already reads true,
-                                        ' so the file is saved on every start where
-                                        ' requestFiltering exists.
+                                        ' This is set only when the attribute does not already
+                                        ' read true, so the file is saved only when it changes.
                                         blnChanged = True
                                     End If
                                 End If
@@ -85,9 +84,9 @@ Public Class Global_asax
                 End If
             End If
         Catch ex As Exception
-            ' This is logged at Debug level, so with isDebug off a failed update leaves no log
-            ' entry and startup carries on.
-            ObtaVia.writeMessage("Error updating WebDAV Web.config: " + ex.Message, DORLEMEX, ITHit.WebDAV.Logger.LogLevel.Debug)
+            ' This is logged at Error level, so a failed update is always recorded and startup
+            ' carries on.
+            ObtaVia.writeMessage("Error updating WebDAV Web.config: " + ex.Message, DORLEMEX, ITHit.WebDAV.Logger.LogLevel.Error)
         End Try
     End Sub
 
