@@ -212,6 +212,11 @@ Public Class Resource
             Return New NotAllowedResponse()
         End If
 
+        If Not Common.deleteIsAllowed(Me.fileSystemInfo.FullName, DORLEMEX) Then
+            writeMessage("Returning Not Allowed: Resource Class MoveTo() source", LogLevel.Debug)
+            Return New NotAllowedResponse()
+        End If
+
         Try
             ' A new name gives Created. An existing file is deleted and then replaced, which gives
             ' No Content.
@@ -350,6 +355,7 @@ Public Class Resource
                             System.IO.File.Replace(tempUploadName, strFilePath, Nothing, True)
                         Catch ex As Exception
                             writeMessage("Error renaming temp file: " + tempUploadName + " to " + strFilePath + ". Message: " + ex.Message, LogLevel.Debug)
+                            Throw
                         End Try
                         Try
                             writeMessage("Creating FileInfo object for " + strFilePath, LogLevel.Debug)
@@ -362,8 +368,7 @@ Public Class Resource
                     End If
                 End If
             ElseIf currentBytes < actualCL Then
-                writeMessage("Deleting temp file: " + tempUploadName, LogLevel.Debug)
-                System.IO.File.Delete(tempUploadName)
+                writeMessage("Keeping temp file for the next chunk: " + tempUploadName, LogLevel.Debug)
             End If
 
             ' Compares against the client's total, not actualCL. Fewer bytes gives Resume
@@ -383,6 +388,7 @@ Public Class Resource
 
         Catch ex As Exception
             writeMessage("Error in SaveFromStream. Message: " + ex.Message, LogLevel.Debug)
+            Throw
         End Try
         Return Nothing
     End Function
@@ -410,11 +416,19 @@ Public Class Resource
 
     Public ReadOnly Property BytesUploaded() As Long Implements IUploadProgress.BytesUploaded
         Get
-            ' Reads the target file's length, or the thumbnail length if one was built, not the
-            ' temporary upload file.
+            ' Reads the temporary upload file's length when one is in use, otherwise the target
+            ' file's length, or the thumbnail length if one was built.
+            Dim strTemp As String = getTempUploadName()
+            If Not DORLEMEX.isAttachment AndAlso Not Common.noTempFile AndAlso System.IO.File.Exists(strTemp) Then
+                Return New FileInfo(strTemp).Length
+            End If
             Return Me.ContentLength
         End Get
     End Property
+
+    Private Function getTempUploadName() As String
+        Return fileSystemInfo.FullName & "_" & DORLEMEX.userKey.ToString & ".tmp"
+    End Function
 
     Public ReadOnly Property TotalContentLength() As Long Implements IUploadProgress.TotalContentLength
         Get
@@ -460,15 +474,15 @@ Public Class Resource
         Dim strFullPath As String = fileSystemInfo.FullName
         Dim restrictedFiles As String = Common.restrictedFileTypes
         If Not DORLEMEX.isAttachment And Not Common.noTempFile Then
-            ' For "C:\docs\a.txt" and user 42 the temp name is "C:\docs\a.txt_42_<ticks>.tmp".
-            ' Adding the user and time keeps uploads from different users apart.
-            tempUploadName = strFullPath & "_" & DORLEMEX.userKey.ToString & "_" & DateAndTime.Now.Ticks.ToString & ".tmp"
+            ' For "C:\docs\a.txt" and user 42 the temp name is "C:\docs\a.txt_42.tmp".
+            ' Adding the user keeps uploads from different users apart, and later chunks reuse the same file.
+            tempUploadName = getTempUploadName()
             engine.tempUploadName = tempUploadName
             strFullPath = tempUploadName
         End If
 
         Dim file As New FileInfo(strFullPath)
-        Dim fileExt As String = file.Extension
+        Dim fileExt As String = fileSystemInfo.Extension
         If restrictedFiles.Length > 0 Then
             Dim arrRestricted() As String = Split(restrictedFiles, "|")
             For Each s As String In arrRestricted
@@ -491,6 +505,10 @@ Public Class Resource
                 'we are out of sync with the client.  We don't have all of the data that it should have already uploaded.
                 'so we should wait for the client to send the missing bytes.
                 Return 0
+            End If
+
+            If startIndex = 0 Then
+                fs.SetLength(0)
             End If
 
             ' Seek in case append to the existing partial file is required.
