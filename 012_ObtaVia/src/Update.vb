@@ -17,12 +17,12 @@ Public Class Update
             Dim req As System.Net.WebRequest
             req = System.Net.WebRequest.Create(url)
             If Not req Is Nothing Then
-                Dim stream As System.IO.Stream = req.GetResponse.GetResponseStream()
+                Dim memStream As MemoryStream
+                memStream = New MemoryStream()
+                Using resp As System.Net.WebResponse = req.GetResponse(), stream As System.IO.Stream = resp.GetResponseStream()
 
                 Dim buffer(4096) As Byte
                 Dim blockSize As Integer
-                Dim memStream As MemoryStream
-                memStream = New MemoryStream()
                 While True
                     blockSize = stream.Read(buffer, 0, 4096)
                     If blockSize > 0 Then
@@ -30,7 +30,8 @@ Public Class Update
                     End If
                     If blockSize <= 0 Then Exit While
                 End While
-                Dim byteArray(CInt(memStream.Length)) As Byte
+                End Using
+                Dim byteArray(CInt(memStream.Length) - 1) As Byte
                 If memStream.Length > 0 Then
                     memStream.Position = 0
                     memStream.Read(byteArray, 0, CInt(memStream.Length))
