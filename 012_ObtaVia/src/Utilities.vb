@@ -125,7 +125,7 @@ Public Class Utilities
     End Function
 
     Public Function BuildLink(ByVal sPageName As String, ByVal sQS As String, Optional ByVal AddCheckDirty As Boolean = False) As String
-        Dim sLink As String
+        Dim sLink As String = sPageName
         If Len(sQS) > 0 Then
             sLink = sPageName & "?" & EncryptQS(sQS)
         End If
@@ -160,7 +160,7 @@ Public Class Utilities
     Private Function GenerateRandomWebChar() As String
         Dim iSeed As Integer
         Dim result As String
-        iSeed = New Random().Next(0, 15)
+        iSeed = New Random().Next(0, 16)
         System.Threading.Thread.Sleep(12)
         Select Case iSeed
             Case 0 To 9
@@ -213,7 +213,7 @@ Public Class Utilities
 
             Case Range.ThisWeek
                 StartDate = Today.AddDays(-1 * Weekday(Today, vbSunday) + 1)
-                EndDate = StartDate.AddDays(7)
+                EndDate = StartDate.AddDays(6)
 
             Case Range.Today
                 StartDate = Today
@@ -235,7 +235,7 @@ Public Class Utilities
 
             Case Range.LastWeek
                 StartDate = Today.AddDays(-1 * Weekday(Today, vbSunday) - 6)
-                EndDate = StartDate.AddDays(7)
+                EndDate = StartDate.AddDays(6)
 
             Case Range.YearToDate
                 StartDate = CDate("1/1/" & Now.Year.ToString)
@@ -337,8 +337,8 @@ Public Class Utilities
         Dim sPath As String
         Dim iPos As Integer
         iPos = sFilePath.LastIndexOf("\")
-        sPath = Left(sFilePath, iPos)
-        If BuildPath Then
+        sPath = Left(sFilePath, Math.Max(iPos, 0))
+        If BuildPath And sPath.Length > 0 Then
             If Not Directory.Exists(sPath) Then
                 Directory.CreateDirectory(sPath)
             End If
@@ -780,7 +780,7 @@ Public Class Utilities
         If Not IsDate(sValue) Then
             If sErrMsg.Length > 0 Then
             End If
-            Return Nothing
+            Return sOverride
         End If
         Return CDate(sValue)
     End Function
@@ -793,7 +793,7 @@ Public Class Utilities
         Else
             If sErrMsg.Length > 0 Then
             End If
-            Return False
+            Return sOverride
         End If
     End Function
 
@@ -884,13 +884,15 @@ Public Class Utilities
                 Else
                     xFrag = doc.CreateDocumentFragment
                     xFrag.InnerXml = Value
-                    Return xNodeRef.AppendChild(xFrag)
+                    xNodeRef.AppendChild(xFrag)
+                    Return TryCast(xNodeRef, XmlElement)
                 End If
             End If
         Else
             xFrag = doc.CreateDocumentFragment
             xFrag.InnerXml = Value
-            Return Node.AppendChild(xFrag)
+            Node.AppendChild(xFrag)
+            Return TryCast(Node, XmlElement)
         End If
     End Function
 
@@ -1051,7 +1053,7 @@ Public Class Utilities
             Return result
 
         Catch ex As SystemException
-            Return ex.Message
+            Return ""
         End Try
     End Function
 
@@ -1084,21 +1086,20 @@ Public Class Utilities
             'Process the POST
             Dim request As HttpWebRequest = CType(WebRequest.Create(endPoint), HttpWebRequest)
             Dim bytes() As Byte = encoder.GetBytes(postData)
-            request.ContentType = contentType
+            request.ContentType = contentType.Split("|"c)(0)
             request.ContentLength = bytes.Length
             request.Method = postType
             request.Timeout = CInt(timeout)
-            Dim requestStream = request.GetRequestStream
-            requestStream.Write(bytes, 0, bytes.Length)
-            requestStream.Close()
+            Using requestStream = request.GetRequestStream
+                requestStream.Write(bytes, 0, bytes.Length)
+            End Using
 
-            requestStream = request.GetResponse.GetResponseStream()
-            Dim sr As New StreamReader(requestStream, System.Text.Encoding.UTF8)
-            Dim sline As String = sr.ReadToEnd()
-            requestStream.Close()
-            sr.Close()
-            requestStream = Nothing
-            Return sline.ToString
+            Using response = request.GetResponse
+                Using sr As New StreamReader(response.GetResponseStream(), System.Text.Encoding.UTF8)
+                    Dim sline As String = sr.ReadToEnd()
+                    Return sline.ToString
+                End Using
+            End Using
         Catch ex As Exception
             Return ""
         End Try
