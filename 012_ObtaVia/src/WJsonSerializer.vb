@@ -21,7 +21,7 @@ Public Class WJsonSerializer
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function DeserializeArray(ByVal value As String) As Array
-        ' This is a flat token scan with one current object. A value is stored only when a
+        ' This is a flat token scan; an object inside an array is read whole by dObj. A value is stored only when a
         ' property name comes before it, so bare elements such as [1,2] are dropped. An object is
         ' added only after a '[' has been seen.
         Dim reader As JsonReader = New JsonTextReader(New StringReader(value))
@@ -36,7 +36,11 @@ Public Class WJsonSerializer
                 Case JsonToken.StartArray
                     isArray = True
                 Case JsonToken.StartObject
-                    obj = New ASObject
+                    If isArray Then
+                        list.Add(dObj(reader))
+                    Else
+                        obj = New ASObject
+                    End If
                 Case JsonToken.PropertyName
                     key = reader.Value
                 Case JsonToken.EndObject
@@ -156,12 +160,11 @@ Public Class WJsonSerializer
                     list.Add(reader.Value)
                 Case JsonToken.Boolean
                     list.Add(reader.Value)
-                Case JsonToken.String
+                Case JsonToken.String, JsonToken.Date
                     list.Add(reader.Value)
                 Case JsonToken.EndArray
                     Return list.ToArray
-                ' Null and undefined elements are skipped, so [1,null,2] yields two elements. Date
-                ' tokens have no case here and are dropped too.
+                ' Null and undefined elements are skipped, so [1,null,2] yields two elements.
                 Case JsonToken.Null
                 Case JsonToken.Undefined
                 Case JsonToken.EndObject
@@ -338,7 +341,7 @@ Public Class WJsonSerializer
                 Case Else
                     ' all other types can be passed unchanged
                     If IsNumeric(row(col.ColumnName)) Then
-                        ret &= row(col.ColumnName)
+                        ret &= Convert.ToString(row(col.ColumnName), System.Globalization.CultureInfo.InvariantCulture)
                     Else
                         ret &= "'" & ut.JSSafe(row(col.ColumnName), False) & "'"
                     End If
