@@ -146,6 +146,10 @@ Public Class WebDAVHandler
 
             Catch ex As Exception
                 Common.writeMessage("Error: " & ex.Message & "; Call Stack: " & ex.StackTrace, dorlemexInterface, Logger.LogLevel.Error)
+                Try
+                    context.Response.StatusCode = 500
+                Catch
+                End Try
             End Try
 
             Common.writeMessage("Response Status Code: " & context.Response.StatusCode, dorlemexInterface, Logger.LogLevel.Debug)
