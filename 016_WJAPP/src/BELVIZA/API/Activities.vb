@@ -51,7 +51,7 @@ Public Class Activities
 
                 Else
                     Dim err1 As New com.TheSilentGroup.fluorine.ASObject
-                    err1.Add("error", err("errors")(0)("message").ToString)
+                    err1.Add("error", "Activity could not be deleted")
                     appendError(err1)
                 End If
             Next
@@ -153,6 +153,8 @@ Public Class Activities
                                 errors.Add("-504")
                             End If
                             
+                        else
+                            errors.Add("-504")
                         end if
                     else
                         errors.Add("-504")
@@ -260,9 +262,9 @@ Public Class Activities
                 ' Subject is required to create an activity. An item without one gets a -502 error
                 ' and is skipped.
                 If u.OverrideBlank(itm("subject")).length = 0 Then
-                    err.clear
-                    err.add("error", responseErrors("-502", "activity", Nothing))
-                    appendError(err)
+                    Dim skipped As New com.TheSilentGroup.fluorine.ASObject
+                    skipped.add("error", responseErrors("-502", "activity", Nothing))
+                    appendError(skipped)
                     Continue For
                 End If
 
@@ -330,7 +332,7 @@ Public Class Activities
         addField(activity, item, "Completed", "completed", False, 0)
         addField(activity, item, "DateCompleted", "dateCompleted", False, Nothing)
         addField(activity, item, "Notes", "notes", False, Nothing)
-        addField(activity, item, "GLCompanyKey", "glCompanyKey", False, Nothing)
+        addField(activity, item, "GLCompanyKey", "glCompanyKey", True, Nothing)
         ' The originator is always the calling user, never a value taken from the request item.
         activity.add("OriginatorUserKey", userKey)
         ' Custom field validation is skipped for items coming through this endpoint. Custom fields
