@@ -64,7 +64,7 @@ Namespace WJAPP.API
                     resultdelete = objPayment.deleteData(qs)
 
 
-                    result.Add("companyKey", item("companyKey"))
+                    result.Add("checkKey", item("checkKey"))
                     'validate returned results
                     If objPayment.errorsExist Then
                         result.Add("error", responseErrors(resultdelete, "company"))
@@ -343,7 +343,7 @@ Namespace WJAPP.API
                         addField(objDetail, detail, "InvoiceKey", "invoiceNumber")
                         addField(objDetail, detail, "InvoiceKey", "invoiceKey", True)
                         addField(objDetail, detail, "GLAccountKey", "glAccount")
-                        addField(objDetail, detail, "GLAccountKey", "glAccountKey")
+                        addField(objDetail, detail, "GLAccountKey", "glAccountKey", True)
                         addField(objDetail, detail, "Description", "description")
                         addField(objDetail, detail, "SalesTaxKey", "salesTaxID")
                         addField(objDetail, detail, "SalesTaxKey", "salesTaxKey", True)
@@ -431,8 +431,8 @@ Namespace WJAPP.API
         End Function
         ''' <summary>
         ''' Voids each item in the batch. The stored ReferenceNumber and ClientID are read from
-        ''' sptCheckGetDetail and passed with the key to Void. Every checkKey must resolve to a
-        ''' detail row, because Rows(0) throws when none does.
+        ''' sptCheckGetDetail and passed with the key to Void. A checkKey with no detail row is
+        ''' reported as a warning for that item and the rest of the batch continues.
         ''' </summary>
         Private Function voidPayments(parms As ASObject) As ASObject
             ' Implementation for voiding payments
@@ -448,6 +448,11 @@ Namespace WJAPP.API
                 d.AddParameter("@CheckKey", CheckKey)
                 Dim ds As DataSet = d.ExecuteDataset("sptCheckGetDetail")
                 Dim dt As DataTable = ds.Tables(0)
+                If dt.Rows.Count = 0 Then
+                    result.Add("warning", "There was a problem voiding this key. Either you do not have access or the key does not exist")
+                    appendError(result)
+                    Continue For
+                End If
                 Dim dr As DataRow = dt.Rows(0)
                 Dim referencenumber As String = u.OverrideBlank(dr("ReferenceNumber"), String.Empty)
                 Dim ClientId As String = u.OverrideBlank(dr("ClientID"), String.Empty)
