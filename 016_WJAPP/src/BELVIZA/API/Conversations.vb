@@ -273,7 +273,7 @@ Namespace WJAPP.API
                         Else
 
                             Dim response As New ASObject
-                            response.Add("error", errorResponse("errors")(0)("message").ToString)
+                            response.Add("error", "Conversation could not be deleted")
                             appendError(response)
 
                         End If
