@@ -627,7 +627,15 @@ Namespace WJAPP.API
 
 			End Try
 
-			Return value > 0
+			If value <= 0 Then
+
+				appendError(name & " is invalid.", "", 0L, StatusCodes.BAD_REQUEST)
+				setupResponse(context, StatusCodes.BAD_REQUEST, 0, "application/json")
+				Return False
+
+			End If
+
+			Return True
 
 		End Function
 
