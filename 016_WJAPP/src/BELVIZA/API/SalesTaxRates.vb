@@ -81,10 +81,9 @@ Namespace WJAPP.API
 
             Try
 
-                ' When a query string is present, only salesTaxKey is used. A query string without
-                ' salesTaxKey returns nothing and no error. A full list is loaded only when there
-                ' is no query string at all.
-                If request.QueryString.HasKeys Then
+                ' When salesTaxKey is present in the query string, only that rate is fetched.
+                ' Otherwise the full list is loaded, and isZap still applies to it.
+                If request.QueryString("salesTaxKey") IsNot Nothing Then
                     If request.QueryString("salesTaxKey") IsNot Nothing Then
                         If request.QueryString("salesTaxKey").Length > 0 Then
                             salesTaxKey = Decrypt(request.QueryString("salesTaxKey"))
