@@ -51,10 +51,18 @@ Public Class Vouchers
                             Dim voucherKey As Int64 = APIBase.Decrypt(Me.request.QueryString("voucherKey"))
                             request.clearParams()
                             request.addParam("VoucherKey", voucherKey)
-                            voucher.deleteData(request)
-                            response.Add("message", "Voucher Deleted.")
+                            Dim deleteResponse As ASObject = voucher.deleteData(request)
+                            If voucher.accessDenied Then
+                                appendError("Access denied.", "", 0, StatusCodes.FORBIDDEN)
+                                setupResponse(context, StatusCodes.FORBIDDEN)
+                            ElseIf deleteResponse Is Nothing OrElse RemoteObjectRequest.responseErrorsExist(deleteResponse) Then
+                                appendError("Voucher not deleted.", "", 0, StatusCodes.BAD_REQUEST)
+                                setupResponse(context, StatusCodes.BAD_REQUEST)
+                            Else
+                                response.Add("message", "Voucher Deleted.")
 
-                            appendSuccess(response)
+                                appendSuccess(response)
+                            End If
                         Else
                             errors.Add("-504")
                         End If
