@@ -91,7 +91,9 @@ Public Class review_invite_others
 	Protected Function getDueDate() As String
 		d.RemoveParameters()
 		d.AddParameter("ReviewRoundKey", u.OverrideBlank(row("ReviewRoundKey"), 0, ""))
-		With d.ExecuteDataRow("sptReviewRoundGetActiveReviewer")
+		Dim dr As System.Data.DataRow = d.ExecuteDataRow("sptReviewRoundGetActiveReviewer")
+		If dr Is Nothing Then Return ""
+		With dr
 			getDueDate = u.OverrideBlank(.Item("DueDate"), "")
 		End With
 	End Function
