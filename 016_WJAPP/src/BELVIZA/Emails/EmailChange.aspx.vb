@@ -126,7 +126,7 @@ Public Class EmailChange
 
         If d.Populated Then
             For Each row As DataRowView In dv
-                Me.msSpecs &= "<h4 style=""margin-bottom: 5px;"">" & row.Item("Subject") & "</h4><h5 style=""font-weight: normal; margin-top: 5px;"">" & row.Item("Description") & "</h5>" & GetCF(row)
+                Me.msSpecs &= "<h4 style=""margin-bottom: 5px;"">" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(row.Item("Subject"))) & "</h4><h5 style=""font-weight: normal; margin-top: 5px;"">" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(row.Item("Description"))) & "</h5>" & GetCF(row)
             Next row
         End If
     End Sub
