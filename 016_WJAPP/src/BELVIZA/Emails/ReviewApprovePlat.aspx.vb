@@ -52,7 +52,7 @@ Partial Public Class ReviewApprovePlat
         ' With no ExpiresTime given, the auth token in GenerateURL expires five days from now.
         expiresTime = u.OverrideBlank(QS("ExpiresTime", False), Date.Now.AddDays(5).ToString)
         'If Round is not supplied the deliverables information will not be generated
-        If mlUserKey = 0 Or mlCompanyKey = 0 Or arrDeliverables.Length = 0 Then Exit Sub
+        If mlUserKey = 0 Or mlCompanyKey = 0 Or arrDeliverables.Length = 0 Or u.OverrideBlank(qsHash("RoundKeys")).Length = 0 Then Exit Sub
         ' Sets the status label and message for the notification type. Approve and reject also
         ' hide the section. An unknown type leaves the label empty and the message unset.
         Select Case msMessageType
@@ -180,7 +180,7 @@ Partial Public Class ReviewApprovePlat
     ''' rows are limited to the UserKey from the decrypted query string.
     ''' </summary>
     Private Sub GetData()
-        Dim arrDel As Array = qsHash("RoundKeys").Split(",")
+        Dim arrDel As Array = u.OverrideBlank(qsHash("RoundKeys")).Split(",")
         ' Keeps the connection open so the #reviewRoundKeys temp table lasts across the commands
         ' below. SQL Server drops a session temp table when its connection closes. Auto-close is
         ' turned back on at the end.
