@@ -171,10 +171,10 @@ Partial Public Class ReviewEachCommentPlat
         d.RemoveParameters()
         d.AddParameter("@assignedUserKey", mlUserKey)
 
-        ' TOP 1 returns at most one row. The time zone comes from the deliverable owner, with 35
+        ' One row is returned per matching round. The time zone comes from the deliverable owner, with 35
         ' as the fallback. AssignedUserKey repeats the parameter so GetComments can read it from
         ' the row. Project columns stay null when no project matches.
-        sSQL = " SELECT TOP 1 d.*, p.ProjectNumber, p.ProjectName, s.Instructions, r.ReviewRoundKey, s.LoginRequired, r.RoundName, r.Files, " &
+        sSQL = " SELECT d.*, p.ProjectNumber, p.ProjectName, s.Instructions, r.ReviewRoundKey, s.LoginRequired, r.RoundName, r.Files, " &
         " p.OfficeKey, s.EnableRouting, s.DueDate As StepDueDate, ISNULL(u.TimeZoneIndex,35) As TimeZoneIndex, AssignedUserKey = @assignedUserKey" &
                 " FROM tReviewDeliverable d (NOLOCK)  " &
                 " INNER JOIN tReviewRound r (NOLOCK) ON r.ReviewDeliverableKey = d.ReviewDeliverableKey  " &
