@@ -155,6 +155,7 @@ Public Class ReviewInitialInvite
         sSQL += " AND s.Entity = 'tReviewRound'"
         sSQL += " AND su.AssignedUserKey = @assignedUserKey"
         d.RemoveParameters()
+        d.AddParameter("@assignedUserKey", mlUserKey)
         dv = d.ExecuteDataView(CommandType.Text, sSQL)
         If Not d.Populated Then
             msErrors = d.ErrorsHTML
