@@ -143,7 +143,7 @@ Public Class ReviewInitialInviteNotify
 
         d.RemoveParameters()
         d.AddParameter("@assignedUserKey", mlUserKey)
-        sql = " SELECT TOP 1 d.*, p.ProjectNumber, p.ProjectName, s.Instructions, r.ReviewRoundKey, s.LoginRequired, r.RoundName, r.Files, "
+        sql = " SELECT d.*, p.ProjectNumber, p.ProjectName, s.Instructions, r.ReviewRoundKey, s.LoginRequired, r.RoundName, r.Files, "
         sql &= " p.OfficeKey, s.EnableRouting, s.DueDate As StepDueDate, ISNULL(u.TimeZoneIndex,35) As TimeZoneIndex, s.ApprovalStepKey, AssignedUserKey = @assignedUserKey"
         sql &= " FROM tReviewDeliverable d (NOLOCK)  "
         sql &= " INNER JOIN tReviewRound r (NOLOCK) ON r.ReviewDeliverableKey = d.ReviewDeliverableKey  "
@@ -153,6 +153,7 @@ Public Class ReviewInitialInviteNotify
         sql &= " INNER JOIN #reviewRoundKeys ON r.ReviewRoundKey = #reviewRoundKeys.ReviewRoundKey"
         sql &= " AND s.Entity = 'tReviewRound' "
         d.RemoveParameters()
+        d.AddParameter("@assignedUserKey", mlUserKey)
         dv = d.ExecuteDataView(CommandType.Text, sql)
 
         If Not d.Populated Then
