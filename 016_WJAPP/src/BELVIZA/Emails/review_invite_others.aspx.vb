@@ -183,9 +183,8 @@ Namespace WJAPP.Emails
             d.RemoveParameters()
             d.AddParameter("@assignedUserKey", mlUserKey)
             ' AssignedUserKey echoes the requested user so that GetComments can read it from the
-            ' row. TOP 1 has no ORDER BY, so it returns at most one row and the query does not
-            ' decide which.
-            getKeys = " SELECT TOP 1 d.*, p.ProjectNumber, p.ProjectName, s.Instructions, r.ReviewRoundKey, s.LoginRequired, r.RoundName, r.Files, "
+            ' row. The query returns a row for each listed round.
+            getKeys = " SELECT d.*, p.ProjectNumber, p.ProjectName, s.Instructions, r.ReviewRoundKey, s.LoginRequired, r.RoundName, r.Files, "
             ' Owners with no tUser row fall back to time zone index 35.
             getKeys += " p.OfficeKey, s.EnableRouting, s.DueDate As StepDueDate, ISNULL(u.TimeZoneIndex,35) As TimeZoneIndex, AssignedUserKey = @assignedUserKey"
             getKeys += " FROM tReviewDeliverable d (NOLOCK)  "
