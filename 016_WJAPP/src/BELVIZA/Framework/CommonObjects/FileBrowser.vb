@@ -410,6 +410,7 @@ Public Class FileBrowser
                         err += "<br><br>  Stack Trace:  " + u.Encrypt(ex.StackTrace)
                         err += "<br><br> Serialized Email: " + u.Encrypt(json.SerializeASObject(newObject, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"))
                         serialized = err
+                        appendError(err)
                     End Try
                 End With
             Next
@@ -505,15 +506,19 @@ Public Class FileBrowser
         Dim moveOrCopy As String = u.OverrideBlank(parms("moveOrCopy"), "move")
         Dim overwrite As WebDAV.OverwriteOption = CType(CInt(u.OverrideBlank(parms("overwrite"), 0)), WebDAV.OverwriteOption)
         Dim opt As WebDAVSecurityItem
+        Dim srcOpt As WebDAVSecurityItem
         If projectKey <> 0 Then
             If checkAccess(projectKey) = False Then Return setResponseAccessDenied()
             opt = WebDAVUtils.getFolderSecurity(companyKey, userKey, projectKey, newPath)
+            srcOpt = WebDAVUtils.getFolderSecurity(companyKey, userKey, projectKey, path)
         Else
             opt = New WebDAVSecurityItem(True)
+            srcOpt = New WebDAVSecurityItem(True)
         End If
         Try
             If u.OverrideBlank(parms("itemType")) = "folder" Then
                 If opt.addFolder = False Then Return setResponseAccessDenied()
+                If moveOrCopy <> "copy" And srcOpt.renameMoveFolder = False Then Return setResponseAccessDenied()
                 If moveOrCopy = "copy" Then
                     wd.copyFolder(wd.pathEndsWith(path, False) + itemName, itemID, itemName, newPath, newFolderID, overwrite, False, True)
                 Else
@@ -521,6 +526,7 @@ Public Class FileBrowser
                 End If
             Else
                 If opt.addFile = False Then Return setResponseAccessDenied()
+                If moveOrCopy <> "copy" And srcOpt.renameMoveFile = False Then Return setResponseAccessDenied()
                 'TFS 1496
                 Dim searchResultItemPath = u.OverrideBlank(parms("searchResultItemPath"))
                 Dim searchResultItemID = u.OverrideBlank(parms("searchResultItemID"))
@@ -678,8 +684,15 @@ Public Class FileBrowser
         Return setResponse()
     End Function
 
+    Private Function canModifySecurity(ByVal projectKey As Long, ByVal path As String) As Boolean
+        If projectKey = 0 Then Return True
+        If checkAccess(projectKey) = False Then Return False
+        Return WebDAVUtils.getFolderSecurity(companyKey, userKey, projectKey, path).modifyFolderSecurity
+    End Function
+
     Public Function updateSecurity(ByVal request As ASObject) As ASObject
         If initRequest(request, True, True) = False Then Return response
+        If canModifySecurity(projectKey, path) = False Then Return setResponseAccessDenied()
         Dim dm As New DataManager(parms("securityGroups"))
         Dim items As Array = dm.updatedItems
         For Each item As ASObject In items
@@ -753,6 +766,7 @@ Public Class FileBrowser
     Public Function clearSecurity(ByVal request As ASObject) As ASObject
         If initRequest(request, True, True) = False Then Return response
         Dim projectKey As Long = u.OverrideBlank(parms("projectKey"), 0)
+        If canModifySecurity(projectKey, u.OverrideBlank(parms("path"))) = False Then Return setResponseAccessDenied()
         If projectKey = 0 Then projectKey = -1
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey)
@@ -764,11 +778,12 @@ Public Class FileBrowser
 
     Public Function archiveToggle(ByVal request As ASObject) As ASObject
         If initRequest(request) = False Then Return response
+        If checkAccess(projectKey) = False Then Return setResponseAccessDenied()
         If wd.archiveToggle() = True Then
             If u.OverrideBlank(parms("projectKey"), 0) < 0 Then
                 d.ExecNonQuery(CommandType.Text, "UPDATE tCampaign SET FilesArchived = CASE WHEN ISNULL(FilesArchived, 0) = 0 THEN 1 ELSE 0 END WHERE CampaignKey = " & (CLng(u.OverrideBlank(parms("projectKey"), 0)) * -1), True)
             Else
-                d.ExecNonQuery(CommandType.Text, "UPDATE tProject SET FilesArchived = CASE WHEN ISNULL(FilesArchived, 0) = 0 THEN 1 ELSE 0 END WHERE ProjectKey = " & u.OverrideBlank(parms("projectKey"), 0), True)
+                d.ExecNonQuery(CommandType.Text, "UPDATE tProject SET FilesArchived = CASE WHEN ISNULL(FilesArchived, 0) = 0 THEN 1 ELSE 0 END WHERE ProjectKey = " & projectKey, True)
             End If
         Else
             appendError("Error changing project archive status")
