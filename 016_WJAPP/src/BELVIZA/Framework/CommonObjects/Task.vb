@@ -351,7 +351,7 @@ Public Class Task
 
             End If
 
-            assignmentUpdatedRTN(taskKey)
+            assignmentUpdatedRTN(taskKey, 0)
 
 
             If task.item("SendEmailHandoff") Or task.item("NotifyHandoffEmail") Then
@@ -695,7 +695,9 @@ Public Class Task
 
                             End If
 
-                            GALTEVIO.Framework.ActivityBase.copyRecurringTaskToDos(userKey, projectKey, taskKey)
+                            If Not completedAssignment Then
+                                GALTEVIO.Framework.ActivityBase.copyRecurringTaskToDos(userKey, projectKey, taskKey)
+                            End If
                             addAutomationEvent("task", "taskCompleted", taskKey)
 
                         End If
@@ -765,6 +767,9 @@ Public Class Task
         Dim taskKey As Long = u.OverrideBlank(parms.Item("TaskKey"), 0)
 
         If checkAccess("tTaskUser", taskUserKey) = False Then Return setResponseAccessDenied()
+
+        Dim tuRow As DataRow = New GALTEVIO.Framework.Functions().GetTaskUser(taskUserKey)
+        If IsNothing(tuRow) OrElse u.OverrideBlank(tuRow.Item("TaskKey"), 0) <> taskKey Then Return setResponseAccessDenied()
 
         If (taskKey = 0) Then
             appendError("-6", "row")
@@ -885,7 +890,7 @@ Public Class Task
 
         'getting current week dates
         Dim currentDate = Me.Today
-        Dim daysSinceWeekStart As Integer = currentDate.DayOfWeek - 1
+        Dim daysSinceWeekStart As Integer = (CInt(currentDate.DayOfWeek) + 6) Mod 7
         Dim weekStart = currentDate.AddDays(-daysSinceWeekStart)
 
 
