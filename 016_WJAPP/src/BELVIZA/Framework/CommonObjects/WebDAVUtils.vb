@@ -189,7 +189,7 @@ Public Class WebDAVUtils
             Case WebDAV.ServerType.XML, WebDAV.ServerType.FileStorageWebservice
                 ' Only these two server types produce a link. The whole path is URL-encoded, so
                 ' its slashes are encoded too, and the auth token and size go in the query string.
-                Return util.EndsWith(options.serverURL, "\") & HttpUtility.UrlEncode(path) & "?a=" & util.getEncryptedAuthToken(userKey, companyKey, 5, "") & "&height=" & height.ToString & "&width=" & width.ToString
+                Return util.EndsWith(options.serverURL, "/") & HttpUtility.UrlEncode(path) & "?a=" & util.getEncryptedAuthToken(userKey, companyKey, 5, "") & "&height=" & height.ToString & "&width=" & width.ToString
             Case WebDAV.ServerType.FileStorageDB, WebDAV.ServerType.Amazon
                 Return ""
             Case Else
