@@ -312,7 +312,8 @@ Partial Public Class EDI
 					req.addParam("id", ImportedRow.Item("OpportunityID"))
 					resp = entityModule.getOpportunityByID(req)
 					Dim existingOpportunity As com.TheSilentGroup.Fluorine.ASObject = resp.Item("data").Item("opportunity")
-					entityKey = Long.Parse(u.OverrideBlank(existingOpportunity.Item("LeadKey"), 0, ""))
+					If Not IsNothing(existingOpportunity) Then entityKey = Long.Parse(u.OverrideBlank(existingOpportunity.Item("LeadKey"), 0, ""))
+					resp = New com.TheSilentGroup.Fluorine.ASObject
 				End If
 
 				If entityKey <= 0 Then
@@ -579,8 +580,8 @@ Partial Public Class EDI
 							Else
 								d.RemoveParameters(False)
 								d.AddParameter("@CheckApplKey", u.OverrideBlank(CheckApplKey), 0, 0)
-								dr = d.ExecuteDataRow("sptCheckApplGet")
-								dataCheckApplAP = u.getASObjectFromDataRow(dr, False)
+								Dim checkApplKeyRow As DataRow = d.ExecuteDataRow("sptCheckApplGet")
+								dataCheckApplAP = u.getASObjectFromDataRow(checkApplKeyRow, False)
 							End If
 							Dim deletedFlag = False
 
@@ -597,9 +598,9 @@ Partial Public Class EDI
 						Loop
 					End If
 				End If
-				' Because "invoices" is always added, resp is never empty here, so a Checks row
-				' always ends in update mode, even when no check was matched.
-				resp.Add("invoices", data.ToArray())
+				' "invoices" is added only when a check was loaded, so a Checks row that matched
+				' no check stays in insert mode.
+				If resp.Count > 0 Then resp.Add("invoices", data.ToArray())
 			Case EDI.ImportType.ProjectRequest
 				If ImportedRow.ContainsKey("RequestID") Then
 					entityKey = f.ValidProjectRequestID(companyKey, ImportedRow.Item("RequestID"), -1)
