@@ -222,9 +222,9 @@ Partial Public Class ReportingManager
             If val > -1 Then bIncludeOther = 0
             val = ClassKey
 
-            ' Any value other than -1, including 0, filters by equality. Unlike company and
-            ' office, a class key of 0 does not match null.
-            If ClassKey <> -1 Then sqlWhere.Append(" and t.ClassKey = " & val)
+            ' Any value other than -1, including 0, filters by class. As with company and
+            ' office, a class key of 0 matches null.
+            If ClassKey <> -1 Then sqlWhere.Append(" and isnull(t.ClassKey, 0) = " & val)
 
             ' This timeout covers both the insert below and the stored procedure.
             d.CommandTimeOut = 300
@@ -405,7 +405,7 @@ Partial Public Class ReportingManager
                     'Now restrict to company type.
                     val = iCompanyTypeKey
                     ' A null CompanyTypeKey counts as 0 here.
-                    If val <> 0 Then
+                    If val > 0 Then
                         sql = New StringBuilder
                         With sql
                             .Append("DELETE #tRpt")
