@@ -288,7 +288,7 @@ Partial Public Class ReportingManager
 
         val = parmCampaignKey
         Select Case val
-            Case Is > 0
+            Case Is > -1
                 includeOther = 0
         End Select
         val = parmDivisionKey
