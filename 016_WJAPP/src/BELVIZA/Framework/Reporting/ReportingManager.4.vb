@@ -37,16 +37,16 @@ Namespace WJAPP.Framework.Reporting
                 '  Reporting DB fields are named without spaces and parentheses -- fix actual DB or parse out
                 '  dynamic report -> fieldPair("name") looks like # of Days
                 If fieldPair("display") = 1 Then
+                    fieldName = CStr(fieldPair("name"))
+                    ' Field names are normalized before the lookup so they match the reporting
+                    ' columns, e.g. "# of Days (Net)" becomes "#_of_Days__Net_".
+                    fixedFieldName = fieldName.Replace("-", "_")
+                    fixedFieldName = fixedFieldName.Replace(" ", "_")
+                    fixedFieldName = fixedFieldName.Replace("(", "_")
+                    fixedFieldName = fixedFieldName.Replace(")", "_")
                     If isDynamicReport Then
                         formatString = CStr(fieldPair("formatString"))
                     Else
-                        fieldName = CStr(fieldPair("name"))
-                        ' Field names are normalized before the lookup so they match the reporting
-                        ' columns, e.g. "# of Days (Net)" becomes "#_of_Days__Net_".
-                        fixedFieldName = fieldName.Replace("-", "_")
-                        fixedFieldName = fixedFieldName.Replace(" ", "_")
-                        fixedFieldName = fixedFieldName.Replace("(", "_")
-                        fixedFieldName = fixedFieldName.Replace(")", "_")
                         rptField = CType(findNode(rptView("children"), fixedFieldName), ASObject)
                         If Not IsNothing(rptField) Then
                             formatString = CStr(rptField("formatString"))
