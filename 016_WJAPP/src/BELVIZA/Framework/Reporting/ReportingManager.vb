@@ -34,8 +34,7 @@ Namespace WJAPP.Framework.Reporting
 
                 Case "AdminCompany"
 
-                Case "AdminInvoices"
-                Case "AdminInvoices2"
+                Case "AdminInvoices", "AdminInvoices2"
 
                     r = "OwnerCompanyKey = " & companyKey
                 Case "IssuesList"
