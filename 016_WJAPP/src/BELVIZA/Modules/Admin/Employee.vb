@@ -333,6 +333,9 @@ Namespace WJAPP.Modules.Admin
 
 			d.RemoveParameters(False)
 			d.AddParameter("@CompanyKey", companyKey, 0, 0)
+			Dim addressUserKey As Long = u.OverrideBlank(parms("UserKey"), 0, "")
+			If addressUserKey <> userKey AndAlso checkAccess("tUser", addressUserKey, "adminemployee", True, False, False, "") = False Then Return setResponseAccessDenied()
+
 			d.AddParameter("@Entity", "tUser", 0, 0)
 			d.AddParameter("@EntityKey", u.OverrideBlank(parms("UserKey"), 0, ""), 0, 0)
 			d.AddParameter("@Active", DBNull.Value, 0, 0)
@@ -465,6 +468,9 @@ Namespace WJAPP.Modules.Admin
 				Return response
 			End If
 
+			Dim employeeKey As Long = u.OverrideBlank(parms("employeeKey"), userKey, "")
+			If employeeKey <> userKey AndAlso checkAccess("tUser", employeeKey, "adminemployee", True, False, False, "") = False Then Return setResponseAccessDenied()
+
 			Dim tempToken As String = f.CreateUserToken(u.OverrideBlank(parms("employeeKey"), userKey, ""), companyKey)
 			data.Add("publicUserToken", tempToken)
 			Return response
@@ -523,6 +529,7 @@ Namespace WJAPP.Modules.Admin
 			End If
 
 			Dim contactKey As Long = parms("UserKey")
+			If contactKey <> userKey AndAlso checkAccess("tUser", contactKey, "adminemployee", True, False, False, "") = False Then Return setResponseAccessDenied()
 			Dim saveRow As DataRow = f.GetUserRow(contactKey)
 			Dim contactObject As ASObject = u.getASObjectFromDataRow(saveRow, False)
 
