@@ -46,7 +46,8 @@ Namespace WJAPP.Modules.Admin
             ' Capture the highest existing key before posting so the entries the procedure creates
             ' can be told apart afterwards. For example, if the max is 500 and the procedure adds
             ' 501 and 502, the query below returns just those two.
-            maxKey = db.ExecScalar(CommandType.Text, sql)
+            Dim maxKeyValue As Object = db.ExecScalar(CommandType.Text, sql)
+            maxKey = If(maxKeyValue Is Nothing OrElse IsDBNull(maxKeyValue), 0L, CLng(maxKeyValue))
             db.RemoveParameters(False)
 
             'Post and Convert
