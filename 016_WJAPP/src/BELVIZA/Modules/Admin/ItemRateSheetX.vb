@@ -68,7 +68,7 @@ Public Class ItemRateSheetX
       db.RemoveParameters()
       db.AddParameter("@ItemRateSheetKey", SqlDbType.Int, 16, OverrideBlank(rateSheet.Item("ItemRateSheetKey"), 0, ""))
       db.AddParameter("@CompanyKey", SqlDbType.Int, 16, companyKey)
-      db.AddParameter("@RateSheetName", SqlDbType.VarChar, 50, DBValue(rateSheet.Item("RateSheetName")))
+      db.AddParameter("@RateSheetName", SqlDbType.VarChar, 100, DBValue(rateSheet.Item("RateSheetName")))
       db.AddParameter("@Active", SqlDbType.TinyInt, 16, DBValue(rateSheet.Item("Active")))
       db.ExecNonQuery("sptItemRateSheetUpdate")
 
@@ -164,6 +164,8 @@ Public Class ItemRateSheetX
         Return item.Item("ItemKey")
 
       End If
+      appendError("This Rate Sheet line could not be updated")
+      Return -1
     Catch ex As Exception
       appendError(ex.Message)
       Return -1
