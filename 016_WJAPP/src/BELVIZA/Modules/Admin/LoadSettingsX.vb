@@ -54,12 +54,12 @@ Partial Public Class LoadSettingsX
         End If
         d.AddParameter("@Description", SqlDbType.VarChar, 500, DBNull.Value)
 
-        ' Any failure for one account is swallowed, so that account is left out and the load
-        ' continues. The caller gets no sign that it happened.
+        ' A failure for one account is reported as a row error and the load goes on with the
+        ' other accounts, for example past one that already exists.
         Try
             d.ExecNonQuery("spLoadStandardGLAccount")
         Catch ex As Exception
-            'Ignore
+            appendError(ex.Message, "row", "", "")
         End Try
 
     End Sub
