@@ -289,6 +289,8 @@ Namespace WJAPP.Modules.CM
 
 			If Me.initRequest(request, True, False) = False Then Return Me.response
 
+			If Me.hasRight("prjEditCampaign") = False Then Return Me.setResponseAccessDenied()
+
 			Dim campaign As ASObject = parms("campaign")
 			Dim campaignKey As Long = u.OverrideBlank(campaign("CampaignKey"), 0)
 
