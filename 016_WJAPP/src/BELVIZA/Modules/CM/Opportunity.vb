@@ -66,6 +66,7 @@ Partial Public Class Opportunity
           appendError("-4", "row", "", "") 'can't edit row 
           Return response
         End If
+        dv.RowFilter = ""
       End If
 
 
