@@ -264,6 +264,7 @@ Public Class Production : Inherits RemoteObjectHandler
     d.AddParameter("@CampaignID", campaignID)
 
     Dim campRow As DataRow = d.ExecuteDataRow("sptCampaignGetByID")
+    If campRow Is Nothing Then Return setResponseAccessDenied()
     Dim campaignKey As Long = OverrideBlank(campRow("campaignKey"), 0)
 
     If Not checkAccess("tCampaign", campaignKey, "", True, False, True) Then
@@ -575,6 +576,13 @@ Public Class Production : Inherits RemoteObjectHandler
     d.AddParameter("@CampaignSegmentKey", campaignSegmentKey)
     Dim segmentRow As DataRow = d.ExecuteDataRow("sptCampaignSegmentGet")
 
+    If campaignKey <= 0 OrElse Not checkAccess("tCampaign", campaignKey) Then
+      Return setResponseAccessDenied()
+    End If
+    If campaignSegmentKey > 0 AndAlso (segmentRow Is Nothing OrElse OverrideNull(segmentRow("CampaignKey"), 0) <> campaignKey) Then
+      Return setResponseAccessDenied()
+    End If
+
     Dim whereClause As String = ""
     d.RemoveParameters()
     d.AddParameter("@CampaignSegmentKey", campaignSegmentKey)
@@ -609,10 +617,9 @@ Public Class Production : Inherits RemoteObjectHandler
       Dim projList As Integer
       d.RemoveParameters()
       d.AddParameter("@campaignKey", campaignKey.ToString)
-      sql = "Select MAX(CampaignOrder) from tProject (nolock) where CampaignKey = @campaignKey"
-      d.ExecNonQuery(CommandType.Text, sql)
-      projList = d.ReturnValue
-      projList = OverrideNull(projList, 0)
+      sql = "Select MAX(CampaignOrder) as MaxOrder from tProject (nolock) where CampaignKey = @campaignKey"
+      Dim maxOrderRow As DataRow = d.ExecuteDataRow(CommandType.Text, sql)
+      projList = OverrideNull(maxOrderRow("MaxOrder"), 0)
 
       For intProjCount = 0 To projectList.Length - 1
 
@@ -629,6 +636,9 @@ Public Class Production : Inherits RemoteObjectHandler
         Dim projectKey As Long = OverrideBlank(projectList(intProjCount)("ProjectKey"), 0, "")
 
         If OverrideBlank(projectList(intProjCount)("LinkProject"), 0, "") = 1 Then 'linkProject is 1 we are simply linking an existing project to the campaign
+          If projectKey <= 0 OrElse Not checkAccess("tProject", projectKey) Then
+            Continue For
+          End If
           d.RemoveParameters()
           d.AddParameter("@campaignKey", campaignKey.ToString)
           d.AddParameter("@campaignSegmentKey", campaignSegmentKey.ToString)
@@ -769,6 +779,15 @@ Public Class Production : Inherits RemoteObjectHandler
 
           CopyDefaultDash(companyKey, userKey, projectKey, newProjectKey)
 
+          d.RemoveParameters()
+          d.AddParameter("@ProjectKey", newProjectKey)
+          projectRow = d.ExecuteDataRow(System.Data.CommandType.StoredProcedure, "sptProjectGet")
+          If d.Populated Then
+            projectNumber = OverrideNull(projectRow("ProjectNumber"), "")
+            projectName = OverrideNull(projectRow("ProjectName"), "")
+            fullProjectName = OverrideNull(projectRow("ProjectNumber"), "") & " - " & OverrideNull(projectRow("ProjectName"), "")
+          End If
+
           'notify users of add
           notifyUsersOfAdd(newProjectKey, clientLabel)
 
@@ -854,6 +873,10 @@ Public Class Production : Inherits RemoteObjectHandler
 
       Dim _project As ASObject = projectList.GetValue(i)
 
+      If Not checkAccess("tProject", OverrideBlank(_project("ProjectKey"), 0, "")) Then
+        Return setResponseAccessDenied()
+      End If
+
       If hasMultipleSegments Then
         newProjectOrder = _project("OverAllCampaignOrder") - _project("UpdateProjectCampaignOrder")
       Else
@@ -920,6 +943,13 @@ Public Class Production : Inherits RemoteObjectHandler
       _segment = segmentList.GetValue(i)
 
       d.RemoveParameters()
+      d.AddParameter("@CampaignSegmentKey", OverrideBlank(_segment("CampaignSegmentKey"), 0, ""))
+      Dim segmentRow As DataRow = d.ExecuteDataRow("sptCampaignSegmentGet")
+      If segmentRow Is Nothing OrElse Not checkAccess("tCampaign", OverrideNull(segmentRow("CampaignKey"), 0)) Then
+        Return setResponseAccessDenied()
+      End If
+
+      d.RemoveParameters()
       d.AddParameter("@displayOrder", _segment("DisplayOrder").ToString)
       d.AddParameter("@campaignSegmentKey", _segment("CampaignSegmentKey").ToString)
       sql = "Update tCampaignSegment Set DisplayOrder = @displayOrder where CampaignSegmentKey = @campaignSegmentKey"
@@ -934,6 +964,9 @@ Public Class Production : Inherits RemoteObjectHandler
 
     For ii = 0 To projectList.Length - 1
       _project = projectList.GetValue(ii)
+      If Not checkAccess("tProject", OverrideBlank(_project("ProjectKey"), 0, "")) Then
+        Return setResponseAccessDenied()
+      End If
       newProjectOrder = _project("OverAllCampaignOrder") - _project("UpdateProjectCampaignOrder")
       If newProjectOrder < 1 Then
         newProjectOrder = 1
@@ -1048,7 +1081,8 @@ Public Class Production : Inherits RemoteObjectHandler
       End If
 
     Catch ex As Exception
-
+      d.AutoCloseConnection = True
+      Throw
     End Try
 
     d.AutoCloseConnection = True
@@ -1594,6 +1628,9 @@ Public Class Production : Inherits RemoteObjectHandler
     Dim campaignID As String = OverrideBlank(parms("campaignID"))
     Dim segmentKey As Long = OverrideBlank(parms("campaignSegmentKey"), 0, "")
     Dim projectKey As Long = OverrideBlank(parms("projectKey"), 0, "")
+    If projectKey <= 0 OrElse Not checkAccess("tProject", projectKey) Then
+      Return setResponseAccessDenied()
+    End If
     Dim projectRow As DataRow = GetProjectRow(projectKey)
 
     d.RemoveParameters()
@@ -1617,6 +1654,13 @@ Public Class Production : Inherits RemoteObjectHandler
     Dim campaignID As String = OverrideBlank(parms("campaignID"))
     Dim segmentKey As Long = OverrideBlank(parms("campaignSegmentKey"), 0, "")
     Dim segmentName As String = OverrideBlank(parms("segmentName"))
+
+    d.RemoveParameters()
+    d.AddParameter("@CampaignSegmentKey", segmentKey)
+    Dim segmentRow As DataRow = d.ExecuteDataRow("sptCampaignSegmentGet")
+    If segmentRow Is Nothing OrElse Not checkAccess("tCampaign", OverrideNull(segmentRow("CampaignKey"), 0)) Then
+      Return setResponseAccessDenied()
+    End If
 
     d.RemoveParameters()
     d.AddParameter("@CampaignSegmentKey", segmentKey)
