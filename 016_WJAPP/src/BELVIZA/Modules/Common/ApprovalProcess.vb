@@ -283,6 +283,7 @@ Public Class ApprovalProcess
                 ' ToShortDateString drops the time of day and formats by the current culture.
                 d.AddParameter("@DateCompleted", Now().ToShortDateString)
                 d.ExecNonQuery("sptApprovalStepReject")
+                ApprovalMoveStatus = MoveStatus.Cancelled
             Else
                 d.RemoveParameters()
                 d.AddParameter("@ApprovalStepKey", ApprovalStepKey)
@@ -336,10 +337,8 @@ Public Class ApprovalProcess
                                 ' SameStep must be set before NotifyUsers so only NextUser is
                                 ' mailed.
                                 ApprovalMoveStatus = MoveStatus.SameStep
-                                ' r must be supplied on this path and in SetupNextStep; when it is
-                                ' Nothing the exception is caught below and the call returns
-                                ' Cancelled.
-                                NotifyUsers(CurrentStep.Item("Action"), r.CompanyKey, UserKey)
+                                ' Without r the instance's own company key is used.
+                                NotifyUsers(CurrentStep.Item("Action"), If(r Is Nothing, Me.companyKey, r.CompanyKey), UserKey)
                             End If
                         End If
 
@@ -735,8 +734,10 @@ Public Class ApprovalProcess
     Public Sub SetupNextStep(ByVal s As DBSession, Optional ByVal r As Rights = Nothing)
         Dim lStepKey As Long
 
-        Me.userKey = r.user.Item("UserKey")
-        Me.companyKey = r.CompanyKey
+        If Not IsNothing(r) Then
+            Me.userKey = r.user.Item("UserKey")
+            Me.companyKey = r.CompanyKey
+        End If
 
         lStepKey = CurrentStep.Item("ApprovalStepKey")
 
@@ -755,8 +756,8 @@ Public Class ApprovalProcess
         u.logDebug(Steps.RowFilter)
 
 
-        ' With no later step the current one is marked complete and ApprovalMoveStatus is left
-        ' unchanged.
+        ' With no later step the current one is marked complete and ApprovalMoveStatus is set
+        ' to Complete.
         If Steps.Count = 0 Then
 
             ' No more steps. Then the whole thing is complete.
@@ -764,6 +765,7 @@ Public Class ApprovalProcess
             d.RemoveParameters()
             d.AddParameter("@ApprovalStepKey", lStepKey)
             d.ExecNonQuery("sptApprovalStepMarkCompleted")
+            ApprovalMoveStatus = MoveStatus.Complete
 
         Else
             u.logDebug("Current Step: " & CurrentStep.Item("Subject") & " \ " & CurrentStep.Item("DisplayOrder") & " \ " & CurrentStep.Item("Action") & " \ " & CurrentStep.Item("ApprovalStepKey"))
