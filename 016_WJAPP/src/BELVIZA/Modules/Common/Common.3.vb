@@ -193,19 +193,19 @@ Partial Public Class Common
 						Case "confirmation"
 							hasCustomSubject = True
 							If (actionType = 1) Then
-								customSubject = "Your project request for " & entityID & " " & channelPartnerName & " " & action_desc2 & action_desc
 								action_desc = "(SUBMITTED)"
 								action_desc2 = " has been "
+								customSubject = "Your project request for " & entityID & " " & channelPartnerName & " " & action_desc2 & action_desc
 							End If
 							If (actionType = 2) Then
-								customSubject = "Your project request for " & entityID & " " & channelPartnerName & " " & action_desc2 & action_desc
 								action_desc = "(RESUBMITTED)"
 								action_desc2 = " has been "
+								customSubject = "Your project request for " & entityID & " " & channelPartnerName & " " & action_desc2 & action_desc
 							End If
 							If (actionType = 5) Then
-								customSubject = "Your project request for " & entityID & " " & channelPartnerName & " " & action_desc2 & action_desc
 								action_desc = "(APPROVED)"
 								action_desc2 = " has been "
+								customSubject = "Your project request for " & entityID & " " & channelPartnerName & " " & action_desc2 & action_desc
 							End If
 							If customSubject.Length = 0 Then
 								customSubject = "Your project request for " & entityID & " " & channelPartnerName & " " & action_desc2 & action_desc
