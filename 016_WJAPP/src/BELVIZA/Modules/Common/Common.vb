@@ -28,6 +28,9 @@ Namespace WJAPP.Modules.Common
                     Return setResponseAccessDenied()
                 End If
 
+                If type = "Company" AndAlso checkAccess("tCompany", userKey, "cm_editacctinfo", True, False, False, "") = False Then Return setResponseAccessDenied()
+                If type = "User" AndAlso userKey <> Me.userKey AndAlso checkAccess("tUser", userKey, "adminemployee", True, False, False, "") = False Then Return setResponseAccessDenied()
+
                 ' 12.02.2020 also traversing out of the root upload file structure means an attacker has found a way to break out of the application-level assets directory and is possibly trying to do a weird filename payload
                 Dim uploadPathSafe As String = ResolveUnderRoot(uploadPath, OverrideBlank(path))
                 If uploadPathSafe.TrimEnd("\"c).Length <= IO.Path.GetFullPath(uploadPath).TrimEnd("\"c).Length OrElse fileName.Length = 0 Then
@@ -41,7 +44,7 @@ Namespace WJAPP.Modules.Common
                 Try
                     ' load image
                     If IO.File.Exists(fileFullPath) Then
-                        Dim originalImage As New Bitmap(fileFullPath)
+                        Using originalImage As New Bitmap(fileFullPath)
 
                         Dim thumbnailWidth As Integer = IIf(type = "Company", originalImage.Width, 50)
                         Dim thumbnailHeight As Integer = IIf(type = "Company", originalImage.Height, 50)
@@ -65,9 +68,10 @@ Namespace WJAPP.Modules.Common
                         End If
 
                         ' create thumbnail
-                        Dim thumb As New Bitmap(thumbnailWidth, thumbnailHeight)
-                        Dim g As Graphics = Graphics.FromImage(thumb)
+                        Using thumb As New Bitmap(thumbnailWidth, thumbnailHeight)
+                        Using g As Graphics = Graphics.FromImage(thumb)
                         g.DrawImage(originalImage, 0, 0, thumb.Width + 1, thumb.Height + 1)
+                        End Using
 
                         If IO.File.Exists(EndsWith(resourcePath, "\") & fileName) Then
                             IO.File.Delete(EndsWith(resourcePath, "\") & fileName)
@@ -79,6 +83,8 @@ Namespace WJAPP.Modules.Common
                         ' clean
                         originalImage.Dispose()
                         thumb.Dispose()
+                        End Using
+                        End Using
 
                         If type = "Company" Then
                             db.RemoveParameters(False)
@@ -109,6 +115,7 @@ Namespace WJAPP.Modules.Common
                 If type <> "User" Then
                     Return setResponseAccessDenied()
                 End If
+                If userKey <> Me.userKey AndAlso checkAccess("tUser", userKey, "adminemployee", True, False, False, "") = False Then Return setResponseAccessDenied()
 
                 ' storing images on filesystem instead of in database (for scalability)
                 Try
@@ -177,7 +184,7 @@ Namespace WJAPP.Modules.Common
                                 Return setResponse()
                         End Select
 
-                        Dim originalImage As New Bitmap(fileFullPath)
+                        Using originalImage As New Bitmap(fileFullPath)
 
                         Dim originalWidth As Integer = originalImage.Width
                         Dim originalHeight As Integer = originalImage.Height
@@ -200,9 +207,10 @@ Namespace WJAPP.Modules.Common
                         End If
 
                         ' create thumbnail
-                        Dim thumb As New Bitmap(thumbnailWidth, thumbnailHeight)
-                        Dim g As Graphics = Graphics.FromImage(thumb)
+                        Using thumb As New Bitmap(thumbnailWidth, thumbnailHeight)
+                        Using g As Graphics = Graphics.FromImage(thumb)
                         g.DrawImage(originalImage, 0, 0, thumb.Width + 1, thumb.Height + 1)
+                        End Using
 
                         If IO.File.Exists(EndsWith(resourcePath, "\") & fileName) Then
                             IO.File.Delete(EndsWith(resourcePath, "\") & fileName)
@@ -215,6 +223,8 @@ Namespace WJAPP.Modules.Common
                         ' clean
                         originalImage.Dispose()
                         thumb.Dispose()
+                        End Using
+                        End Using
 
                         db.RemoveParameters(False)
                         db.AddParameter("@CustomLogo", fileName, 0, 0)
