@@ -182,7 +182,9 @@ Inherits RemoteObjectHandler
             End Select
         End If
 
-        f.LogEvent(userKey, "WIP Unposting", WIPPostingKey, "Unposted", 0, "WIP Posting: " & PostingDate & " - " & Comment & " was unposted", PostingDate, "", 0)
+        If (DB.ReturnValue >= 0) Then
+            f.LogEvent(userKey, "WIP Unposting", WIPPostingKey, "Unposted", 0, "WIP Posting: " & PostingDate & " - " & Comment & " was unposted", PostingDate, "", 0)
+        End If
 
         Return setResponse()
     End Function
