@@ -25,6 +25,9 @@ Public Class FixedFees
 
         Dim initialLoad As Long = OverrideBlank(parms.Item("InitialLoad"), 0)
         Dim projectKey As Long = OverrideBlank(parms.Item("ProjectKey"), 0)
+        If checkAccess("tProject", projectKey) = False Then
+            Return setResponseAccessDenied()
+        End If
 
         Dim sInvoiceBy As String = OverrideBlank(parms.Item("InvoiceBy"), kInvoiceByOnLine)
 
@@ -41,7 +44,7 @@ Public Class FixedFees
 
         Dim month As Integer = dToday.Month
         Dim year As Integer = dToday.Year
-        dToday = CDate(CStr(month) + "/01/" + CStr(year))
+        dToday = New DateTime(year, month, 1)
         dToday = dToday.AddDays(-1)
 
         Dim ffOptions As New ASObject
@@ -163,6 +166,9 @@ Public Class FixedFees
         End If
 
         Dim projectKey As Long = OverrideBlank(parms.Item("ProjectKey"), 0)
+        If checkAccess("tProject", projectKey) = False Then
+            Return setResponseAccessDenied()
+        End If
         Dim lEstimateKey As Long = OverrideBlank(parms.Item("EstimateKey"), 0)
         Dim sInvoiceBy As String = OverrideBlank(parms.Item("InvoiceBy"), kInvoiceByOnLine)
 
@@ -262,6 +268,9 @@ Public Class FixedFees
         End If
 
         Dim projectKey As Long = OverrideBlank(parms.Item("ProjectKey"), 0)
+        If checkAccess("tProject", projectKey) = False Then
+            Return setResponseAccessDenied()
+        End If
         Dim throughDate As String = OverrideBlank(parms("ThroughDate"), Today)
 
         db.RemoveParameters()
@@ -650,7 +659,7 @@ Public Class FixedFees
         response.Item("InvoiceKey") = invoiceKey
         response.Item("InvoiceNumber") = sInvoiceNumber
         Dim asInvoice As ASObject = getASObjectFromDataRow(GetInvoiceRow(invoiceKey))
-        If isAvalaraEnabled <> 0 Then
+        If isAvalaraEnabled <> 0 AndAlso invoiceKey > 0 Then
             db.RemoveParameters()
             db.AddParameter("@InvoiceKey", asInvoice("InvoiceKey"))
             Dim dtInvoices As DataTable = db.ExecuteDataTable("sptInvoiceGetChildren")
