@@ -222,7 +222,7 @@ Namespace WJAPP.Modules.Projects
 				End Select
 
 			Catch ex As Exception
-
+				appendError(ex.Message)
 			End Try
 
 			Return setResponse()
