@@ -60,6 +60,7 @@ Partial Public Class Schedule
         Catch ex As Exception
             appendError("-12", "row")
         Finally
+            oDB.AutoCloseConnection = True
             req.saveScheduleMgr()
             setTaskOrder(projectKey)
             runProjectReschedule(projectKey)
