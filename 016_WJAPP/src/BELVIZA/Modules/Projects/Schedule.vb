@@ -171,6 +171,7 @@ Namespace WJAPP.Modules.Projects
 
             Dim taskChangeList As ASObject = parms("taskChangeList")
             For Each de As DictionaryEntry In taskChangeList
+                If Not checkAccess("tTask", OverrideBlank(de.Key, 0)) Then Return setResponseAccessDenied()
                 sendTaskChangeNotifications(OverrideBlank(de.Key, 0), automationList, setProjectStatus:=OverrideBlank(de.Value, True))
             Next
 
@@ -244,6 +245,7 @@ Namespace WJAPP.Modules.Projects
             Dim nextWorkDate As DateTime = parms("nextWorkDate")
 
             Dim projectKey As Long = OverrideBlank(insertBelowThisTask("ProjectKey"), 0)
+            If Not checkAccess("tProject", projectKey) Then Return setResponseAccessDenied()
 
             Dim requestObjects As New CopyRequestObjects(companyKey, userKey, projectKey, timeZoneIndex)
 
