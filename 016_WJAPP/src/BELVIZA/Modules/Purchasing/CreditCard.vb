@@ -114,6 +114,7 @@ Partial Public Class CreditCard
             If d.ReturnValue < 0 Then 'SP Failed
                 lRet = d.ReturnValue
                 appendError("-1", "row", voucherDetailKey, "voucherDeleteDetail")
+                Exit Sub
             End If
 
             'after successful delete, remove linked attachments
@@ -148,6 +149,7 @@ Partial Public Class CreditCard
             If d.ReturnValue < 0 Then 'SP Failed
                 lRet = d.ReturnValue
                 appendError("-100", "row", voucherDetailKey, "voucher")
+                Exit Sub
             End If
 
             'after successful delete, remove linked attachments
