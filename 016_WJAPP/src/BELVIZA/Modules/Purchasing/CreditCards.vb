@@ -368,7 +368,7 @@ Partial Public Class CreditCard : Inherits RemoteObjectHandler : Implements IVal
                 Dim req As New RemoteObjectRequest(request)
                 req.addParam("dataItem", i)
                 req.addParam("lineTaxes", lineTaxes.ToArray)
-                Dim resp As ASObject = updateDetail(request)
+                Dim resp As ASObject = updateDetail(req)
                 If (resp.Contains("errors")) Then
                     response("errors") = resp("errors")
                 End If
