@@ -174,6 +174,10 @@ Namespace WJAPP.Modules.Purchasing
 
 			Dim voucherKey As Long = u.OverrideBlank(parms("VoucherKey"), CLng(0), "")
 
+			If checkAccess("tVoucher", voucherKey) = False Then
+				Return setResponseAccessDenied()
+			End If
+
 			d.RemoveParameters()
 			d.AddParameter("@VoucherKey", voucherKey)
 
@@ -256,12 +260,12 @@ Namespace WJAPP.Modules.Purchasing
 			response("key") = voucherKey
 			response("ExchangeRateOK") = returnCode
 
-			If originalInvoiceDate = "1/1/0001 12:00:00 AM" And u.OverrideBlank(u.ToLocalDate(voucher("InvoiceDate").Length > 0, -1)) Then
+			If originalInvoiceDate = "1/1/0001 12:00:00 AM" And u.OverrideBlank(u.ToLocalDate(voucher("InvoiceDate"), -1)).Length > 0 Then
 				msg = "Invoice Date was updated to " & u.ToLocalDate(voucher("InvoiceDate"), -1)
 				f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UPDATED, voucher("ProjectKey"), msg,
 				voucher("InvoiceNumber"), voucher("VendorID"))
 			End If
-			If Not (originalInvoiceDate = "1/1/0001 12:00:00 AM") And u.OverrideBlank(u.ToLocalDate(voucher("InvoiceDate").Length > 0, -1)) Then
+			If Not (originalInvoiceDate = "1/1/0001 12:00:00 AM") And u.OverrideBlank(u.ToLocalDate(voucher("InvoiceDate"), -1)).Length > 0 Then
 				If Not (DateTime.Equals(u.OverrideBlank(u.ToLocalDate(originalInvoiceDate, -1)), u.ToLocalDate(voucher("InvoiceDate"), -1))) Then
 					msg = "Invoice Date changed from " & u.ToLocalDate(originalInvoiceDate, -1) & " to " & u.ToLocalDate(voucher("InvoiceDate"), -1)
 					f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UPDATED, voucher("ProjectKey"), msg,
@@ -269,12 +273,12 @@ Namespace WJAPP.Modules.Purchasing
 				End If
 			End If
 
-			If originalPostingDate = "1/1/0001 12:00:00 AM" And u.OverrideBlank(u.ToLocalDate(voucher("PostingDate").Length > 0, -1)) Then
+			If originalPostingDate = "1/1/0001 12:00:00 AM" And u.OverrideBlank(u.ToLocalDate(voucher("PostingDate"), -1)).Length > 0 Then
 				msg = "Posting Date was updated to " & u.ToLocalDate(voucher("PostingDate"), -1)
 				f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UPDATED, voucher("ProjectKey"), msg,
 				voucher("InvoiceNumber"), voucher("VendorID"))
 			End If
-			If Not (originalPostingDate = "1/1/0001 12:00:00 AM") And u.OverrideBlank(u.ToLocalDate(voucher("PostingDate").Length > 0, -1)) Then
+			If Not (originalPostingDate = "1/1/0001 12:00:00 AM") And u.OverrideBlank(u.ToLocalDate(voucher("PostingDate"), -1)).Length > 0 Then
 				If Not (DateTime.Equals(u.OverrideBlank(u.ToLocalDate(originalPostingDate, -1)), u.ToLocalDate(voucher("PostingDate"), -1))) Then
 					msg = "Posting Date changed from " & u.ToLocalDate(originalPostingDate, -1) & " to " & u.ToLocalDate(voucher("PostingDate"), -1)
 					f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UPDATED, voucher("ProjectKey"), msg,
@@ -282,12 +286,12 @@ Namespace WJAPP.Modules.Purchasing
 				End If
 			End If
 
-			If originalDueDate = "1/1/0001 12:00:00 AM" And u.OverrideBlank(u.ToLocalDate(voucher("DueDate").Length > 0, -1)) Then
+			If originalDueDate = "1/1/0001 12:00:00 AM" And u.OverrideBlank(u.ToLocalDate(voucher("DueDate"), -1)).Length > 0 Then
 				msg = "Due Date was updated to " & u.ToLocalDate(voucher("DueDate"), -1)
 				f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UPDATED, voucher("ProjectKey"), msg,
 				voucher("InvoiceNumber"), voucher("VendorID"))
 			End If
-			If Not (originalDueDate = "1/1/0001 12:00:00 AM") And u.OverrideBlank(u.ToLocalDate(voucher("DueDate").Length > 0, -1)) Then
+			If Not (originalDueDate = "1/1/0001 12:00:00 AM") And u.OverrideBlank(u.ToLocalDate(voucher("DueDate"), -1)).Length > 0 Then
 				If Not (DateTime.Equals(u.OverrideBlank(u.ToLocalDate(originalDueDate, -1)), u.ToLocalDate(voucher("DueDate"), -1))) Then
 					msg = "Due Date changed from " & u.ToLocalDate(originalDueDate, -1) & " to " & u.ToLocalDate(voucher("DueDate"), -1)
 					f.LogEvent(userKey, "Vendor Invoice", voucherKey, ACTION_UPDATED, voucher("ProjectKey"), msg,
