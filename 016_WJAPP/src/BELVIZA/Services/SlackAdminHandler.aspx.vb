@@ -123,6 +123,9 @@ Public Class SlackAdminHandler
 							companyHostedKey = CInt(u.OverrideBlank(row("HostedKey"), 0L, ""))
 
 							handlerRequest = IIf(UseSSL, "https://", "http://") & companyName & "/platinum/services/slackhandler.aspx?"
+							If companyName = "localhost/WJAPP" Then
+								handlerRequest = IIf(UseSSL, "https://", "http://") & companyName & "/services/slackhandler.aspx?"
+							End If
 							handlerRequest &= "data=" & u.Encrypt(outjson("callback_id") & "~" & outjson("channel")("id") & "~" & outjson("channel")("name") & "~" & outjson("user")("id") & "~" & outjson("user")("name") & "~" & companyHostedKey & "~" & outjson("team")("id"), True, False, False)
 							handlerRequest &= "&trigger_id=" & u.Encrypt(CType(outjson("trigger_id"), String), True, False, False)
 
