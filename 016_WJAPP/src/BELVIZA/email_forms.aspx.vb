@@ -5,7 +5,8 @@ Namespace WJAPP
         Public Class ClientInvoiceApproval
             Inherits Framework.MobilePage
             Protected dtInvoiceDetails As DataTable
-            Protected mlInvoiceKey, mlInvoiceTotalAmount, mlUserKey As Long
+            Protected mlInvoiceKey As Long
+            Protected mlInvoiceTotalAmount As Double, mlUserKey As Long
             Protected msInvoiceNumber, msClientName, msCampaignFullName, msApprovedByName, msApprovalComments, msEditLink As String
             Protected miCulture As Short
 
@@ -57,7 +58,7 @@ Namespace WJAPP
                 If d.Populated Then
                     msInvoiceNumber = u.OverrideNull(r("InvoiceNumber"), String.Empty)
                     msClientName = u.OverrideNull(r("ClientName"), String.Empty)
-                    mlInvoiceTotalAmount = Math.Round(u.OverrideNull(r("InvoiceTotalAmount"), 0, 2))
+                    mlInvoiceTotalAmount = u.OverrideNull(r("InvoiceTotalAmount"), 0, 2)
 
                     msApprovalComments = u.OverrideNull(r("ApprovalComments"), String.Empty)
                     msApprovedByName = u.OverrideNull(r("ApprovedByName"), String.Empty)
@@ -74,7 +75,8 @@ Namespace WJAPP
         Public Class ClientInvoiceRejected
             Inherits Framework.MobilePage
             Protected dtInvoiceDetails As DataTable
-            Protected mlInvoiceKey, mlInvoiceTotalAmount, mlUserKey As Long
+            Protected mlInvoiceKey As Long
+            Protected mlInvoiceTotalAmount As Double, mlUserKey As Long
             Protected msInvoiceNumber, msClientName, msCampaignFullName, msApprovedByName, msApprovalComments, msEditLink As String
             Protected miCulture As Short
 
@@ -126,7 +128,7 @@ Namespace WJAPP
                 If d.Populated Then
                     msInvoiceNumber = u.OverrideNull(r("InvoiceNumber"), String.Empty)
                     msClientName = u.OverrideNull(r("ClientName"), String.Empty)
-                    mlInvoiceTotalAmount = Math.Round(u.OverrideNull(r("InvoiceTotalAmount"), 0, 2))
+                    mlInvoiceTotalAmount = u.OverrideNull(r("InvoiceTotalAmount"), 0, 2)
 
                     msApprovalComments = u.OverrideNull(r("ApprovalComments"), String.Empty)
                     msApprovedByName = u.OverrideNull(r("ApprovedByName"), String.Empty)
