@@ -83,9 +83,9 @@ Namespace WJAPP
                 d.RemoveParameters()
                 d.AddParameter("@paymentDate", u.getSQLDate(dt))
                 d.AddParameter("@companyKey", companyKey.ToString())
-                ' The reel sequence is one more than the number of ABA payments already stored for
+                ' The reel sequence is one more than the number of distinct ABA batches already stored for
                 ' this date and company. For example, two earlier batches give 3.
-                Dim sql As String = "SELECT SUBSTRING(CheckNumber, 1, 7) AS Batch FROM tPayment (nolock) WHERE CheckNumber LIKE('ABA%') AND PaymentDate = @paymentDate  AND CompanyKey = @companyKey"
+                Dim sql As String = "SELECT DISTINCT LEFT(CheckNumber, CHARINDEX('-', CheckNumber, 5)) AS Batch FROM tPayment (nolock) WHERE CheckNumber LIKE('ABA%') AND PaymentDate = @paymentDate  AND CompanyKey = @companyKey"
 
                 Dim dt2 As DataView = d.ExecuteDataView(CommandType.Text, sql)
                 sequence = dt2.Count + 1
