@@ -69,8 +69,8 @@ Public Class ACHFile
         saturdayBusiness = u.OverrideBlank(options("saturdayBusiness"), False, "")
         companyDiscretionaryData = u.OverrideBlank(options("companyDiscretionaryData"))
         unbalanced = u.OverrideBlank(options("unbalanced"), False, "")
-        ' This service code follows the unbalanced option. Whether a balancing entry is written is
-        ' decided separately, from the ACHUnbalanced column in loadData.
+        ' This service code follows the unbalanced option. No balancing entry is written when this
+        ' option or the ACHUnbalanced column in loadData is set.
         If unbalanced Then batchServiceCode = "220"
 
         If u.OverrideBlank(options("overrideCustomization")).Length Then
@@ -258,11 +258,11 @@ Public Class ACHFile
                 ' serves as the entry count.
                 traceNumber += 1
                 detail = u.getASObjectFromDataRow(dr, False)
-                ' Savings accounts get 32; every other account type gets 22.
+                ' Savings accounts get 32; every other account type gets detailTransactionCode.
                 If u.OverrideBlank(dr("bankAccountType")) = "Saving" Then
                     detail("TransactionCode") = "32"
                 Else
-                    detail("TransactionCode") = "22"
+                    detail("TransactionCode") = detailTransactionCode
                 End If
                 detail("BankRoutingNumber") = u.Decrypt(dr("BankRoutingNumber"), True, False)
                 detail("BankAccountNumber") = u.Decrypt(dr("BankAccountNumber"), True, False)
@@ -281,14 +281,14 @@ Public Class ACHFile
                 ' In balanced mode, debits accumulate alongside credits, so the balancing entry
                 ' can debit the company for the full amount. For example, payments of 100.00 and
                 ' 250.00 give 350.00 credit and 350.00 debit.
-                If u.OverrideBlank(companyInfo("ACHUnbalanced"), 0, "") <> 1 Then
+                If Not unbalanced AndAlso u.OverrideBlank(companyInfo("ACHUnbalanced"), 0, "") <> 1 Then
                     batchControl("DebitAmountSum") += dr("PaymentAmount")
                 End If
                 batchControl("CreditAmountSum") += dr("PaymentAmount")
 
 
                 fileControl("EntryHash") += detail("BankRoutingNumber").Substring(0, 8)
-                If u.OverrideBlank(companyInfo("ACHUnbalanced"), 0, "") <> 1 Then
+                If Not unbalanced AndAlso u.OverrideBlank(companyInfo("ACHUnbalanced"), 0, "") <> 1 Then
                     fileControl("DebitAmountSum") += dr("PaymentAmount")
                 End If
                 fileControl("CreditAmountSum") += dr("PaymentAmount")
@@ -299,7 +299,7 @@ Public Class ACHFile
 
             ' The balancing entry's transaction code comes from balanceTransactionCode, so an "F"
             ' customization changes it.
-            If u.OverrideBlank(companyInfo("ACHUnbalanced"), 0, "") <> 1 Then
+            If Not unbalanced AndAlso u.OverrideBlank(companyInfo("ACHUnbalanced"), 0, "") <> 1 Then
                 'add the balance record
                 traceNumber += 1
                 Dim balanceRecord As New ASObject
