@@ -142,6 +142,7 @@ Namespace WJAPP.API
                     Case "DELETE"
                         deleteHandler()
                     Case Else
+                        appendError("unsupported method", "", Nothing, StatusCodes.METHOD_NOT_ALLOWED)
                         setupResponse(context, StatusCodes.METHOD_NOT_ALLOWED)
                 End Select
             Catch ex As Exception
@@ -1164,6 +1165,8 @@ Namespace WJAPP.API
                                 ElseIf dc.DataType.Name.ToLower = "decimal" Then
                                     If dc.ColumnName.ToLower = "exchangerate" Then
                                         roundingNumber = 6
+                                    Else
+                                        roundingNumber = 3
                                     End If
                                     ' Positive decimals are rounded to three places, or six for
                                     ' exchangerate. Zero and negative amounts take the other path,
