@@ -69,6 +69,7 @@ Namespace WJAPP.API
                 Exit Sub
             End If
 
+            Dim mediaService As New AttachmentMediaService(companyKey, userKey)
             For Each item In parms("array")
                 If u.OverrideBlank(item("entityKey")).Length = 0 Then
                     errData.Clear()
@@ -104,6 +105,11 @@ Namespace WJAPP.API
                         errData.Add("error", responseErrors("-505", "attachments"))
                         errData.Add("data", item)
                         appendError(errData)
+                        Continue For
+                    End If
+
+                    If AttachmentMediaService.NormalizeEntity(u.OverrideBlank(item("entity"), String.Empty)) <> "INVALID" AndAlso Not mediaService.CanAccessAttachments(AttachmentMediaService.NormalizeEntity(u.OverrideBlank(item("entity"), String.Empty)), _entityKey) Then
+                        appendError("Access denied.", "", 0, StatusCodes.FORBIDDEN)
                         Continue For
                     End If
                     Dim attachmentInfo As New ASObject
