@@ -81,7 +81,7 @@ Public Class CalendarResources : Inherits APIBase
         Dim bizObject As New MELVOTRO.Modules.Admin.CM.CalendarResource
         Dim calendarResourceTable As DataTable = New DataTable
         Try
-            If request.QueryString.HasKeys() Then
+            If request.QueryString("calendarResourceKey") IsNot Nothing Then
                 If request.QueryString("calendarResourceKey") IsNot Nothing Then
                     'querystring key found, get calendar resource data
                     If request.QueryString("calendarResourceKey").Length > 0 Then
@@ -214,7 +214,7 @@ Public Class CalendarResources : Inherits APIBase
                     Dim dError As New ASObject
                     'if the biz obj returned a gridKey, use that for the response
                     If OverrideBlank(resource("gridKey")).Length > 0 Then gridKey = resource("gridKey")
-                    dError.Add("error", responseErrors(results, "cal", StatusCodes.BAD_REQUEST))
+                    dError.Add("error", responseErrors(results, "calendarResources", StatusCodes.BAD_REQUEST))
                     appendError(dError)
                 Else
                     'successful update
