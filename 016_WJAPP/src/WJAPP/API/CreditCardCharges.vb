@@ -46,8 +46,18 @@ Namespace WJAPP.API
                             ' The response becomes deleteData's result, and the success message is
                             ' added to that object.
                             response = ccCharges.deleteData(rq)
-                            response.Add("message", "Credit Card Charges Deleted.")
-                            appendSuccess(response)
+                            If ccCharges.accessDenied Then
+                                appendError("Access denied.", "", 0, StatusCodes.FORBIDDEN)
+                                setupResponse(context, StatusCodes.FORBIDDEN)
+                            ElseIf response IsNot Nothing AndAlso GALTEVIO.Framework.RemoteObjectRequest.responseErrorsExist(response) Then
+                                Dim errorHier As ASObject = New ASObject
+                                errorHier.Add("error", responseErrors(response, "creditCardCharges", StatusCodes.BAD_REQUEST))
+                                appendError(errorHier)
+                                setupResponse(context, StatusCodes.BAD_REQUEST)
+                            Else
+                                response.Add("message", "Credit Card Charges Deleted.")
+                                appendSuccess(response)
+                            End If
                         Else
                             errors.Add("-504")
                         End If
