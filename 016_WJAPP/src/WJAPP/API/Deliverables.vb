@@ -161,8 +161,10 @@ Namespace WJAPP.API
 				End If
 				If results.ContainsKey("errors") Then
 					If (OverrideBlank(item("gridKey")).Length > 0) Then
-						' GridKey is set before the error is built and is not reset between items.
+						' GridKey is set before the error is built and is cleared when the item has none.
 						GridKey = CStr(item("gridKey"))
+					Else
+						GridKey = String.Empty
 					End If
 					' result set from remote object
 					[error].Add("error", responseErrors(results, "deliverables", APIBase.StatusCodes.BAD_REQUEST))
@@ -217,6 +219,8 @@ Namespace WJAPP.API
 				If results.ContainsKey("errors") Then
 					If (OverrideBlank(item("gridKey")).Length > 0) Then
 						GridKey = CStr(item("gridKey"))
+					Else
+						GridKey = String.Empty
 					End If
 					' result set from remote object
 					[error].Add("error", responseErrors(results, "deliverables", APIBase.StatusCodes.BAD_REQUEST))
