@@ -43,12 +43,12 @@ Public Class Employees
                         params.Add("SearchBy", Employee.APISearchBy.Name)
                     End If
                     If request.QueryString("email") IsNot Nothing AndAlso request.QueryString("email").Length > 0 Then
-                        params.Add("SearchText", u.OverrideBlank(request.QueryString("email")))
-                        params.Add("SearchBy", Employee.APISearchBy.Email)
+                        params("SearchText") = u.OverrideBlank(request.QueryString("email"))
+                        params("SearchBy") = Employee.APISearchBy.Email
                     End If
                     If request.QueryString("userId") IsNot Nothing AndAlso request.QueryString("userId").Length > 0 Then
-                        params.Add("SearchText", u.OverrideBlank(request.QueryString("userId")))
-                        params.Add("SearchBy", Employee.APISearchBy.UserID)
+                        params("SearchText") = u.OverrideBlank(request.QueryString("userId"))
+                        params("SearchBy") = Employee.APISearchBy.UserID
                     End If
 
                     response = dept.loadModule(requestObj)
@@ -308,6 +308,7 @@ Public Class Employees
             resArr.Clear()
             resArr.Add("error", responseErrors("-901", "adminEmployee"))
             Call appendError(resArr)
+            Call setupResponse(context, APIBase.StatusCodes.BAD_REQUEST)
             Exit Sub
         Else
             For Each record In parms("array")
