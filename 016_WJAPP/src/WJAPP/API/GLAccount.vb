@@ -205,7 +205,7 @@ Namespace WJAPP.API
 				error_data.Clear()
 				error_data.Add("error", responseErrors("-900", "glAccountUpdate"))
 				appendError(error_data)
-				setupResponse(context, StatusCodes.BAD_REQUEST, 0, "application/json")
+				setupResponse(context, StatusCodes.TOO_MANY_REQUESTS, 0, "application/json")
 			ElseIf parms("array").Length = 0 Then
 				error_data.Clear()
 				error_data.Add("error", responseErrors("-901", "glAccountUpdate"))
