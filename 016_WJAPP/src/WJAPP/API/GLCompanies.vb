@@ -139,7 +139,7 @@ Public Class GLCompanies
 			info = New ASObject
 
 			addEntityFields(info, item)
-			' Both POST and PUT pass False, so the two handlers process items the same way.
+			' POST passes False, so items are processed as new records; PUT passes True.
 			d = edi.ProcessData(info, False)
 			If d.ContainsKey("errors") Then
 				Dim d2 As New ASObject
@@ -190,7 +190,7 @@ Public Class GLCompanies
 			info = New ASObject
 
 			addEntityFields(info, item)
-			d = edi.ProcessData(info, False)
+			d = edi.ProcessData(info, True)
 			If d.ContainsKey("errors") Then
 				Dim d2 As New ASObject
 
