@@ -660,7 +660,7 @@ Public Class HttpHandler : Implements System.Web.IHttpHandler
                 Return False
             End If
 
-            If Not IsDBNull(dr("DateExpires")) And userKey = 0 Then
+            If Not IsDBNull(dr("DateExpires")) Then
                 Dim expires As Date = dr("DateExpires")
                 If expires < Now.ToUniversalTime Then
                     context.Response.Write("{""description"":""link has expired""}")
@@ -700,7 +700,7 @@ Public Class HttpHandler : Implements System.Web.IHttpHandler
         Else
             If isSSENotificationsRoute Then
                 companyKey = dr("CompanyKey")
-            ElseIf publicUserToken.Length = 0 And (route(3) = "authenticate" Or route(3) = "reports") Then
+            ElseIf publicUserToken.Length = 0 And (route(3).ToString.ToLower = "authenticate" Or route(3).ToString.ToLower = "reports") Then
                 companyKey = dr("CompanyKey")
             ElseIf publicUserToken.Length > 0 And route(3).ToString.ToLower = "reports" Then
                 companyKey = dr("CompanyKey")
