@@ -40,11 +40,19 @@ Public Class InsertionOrders : Inherits APIBase
                         ' catch below as an unknown error.
                         req.addParam("PurchaseOrderKey", Decrypt(request.QueryString("purchaseOrderKey")))
                         req.addParam("lists", "")
-                        ad.deleteData(req)
+                        Dim resp As ASObject = ad.deleteData(req)
 
-                        hIO.Add("message", "Insertion Order Deleted.")
+                        If ad.accessDenied Then
+                            appendError("Access denied.", "", 0, StatusCodes.FORBIDDEN)
+                            APIBase.setupResponse(context, StatusCodes.FORBIDDEN, 0, "application/json")
+                        ElseIf resp Is Nothing OrElse RemoteObjectRequest.responseErrorsExist(resp) Then
+                            appendError("Insertion order could not be deleted.", "", 0, StatusCodes.BAD_REQUEST)
+                            APIBase.setupResponse(context, StatusCodes.BAD_REQUEST, 0, "application/json")
+                        Else
+                            hIO.Add("message", "Insertion Order Deleted.")
 
-                        appendSuccess(hIO)
+                            appendSuccess(hIO)
+                        End If
                     Else
                         errors.Add("-504")
                     End If
@@ -414,7 +422,7 @@ Public Class InsertionOrders : Inherits APIBase
                 addField(detailEntry, entry, "UnitDescription", "unitDescription", False, Nothing)
                 addField(detailEntry, entry, "ChildGridKey", "childGridKey", False, Nothing)
 
-                If IsNothing(entry("fieldGroupID")) = False Then templateCustomFieldSetKey = ag.validFieldSetID(companyKey, entry("fieldGroupID"), -1)
+                If IsNothing(entry("fieldGroupID")) = False Then templateCustomFieldSetKey = ag.validFieldSetID(companyKey, entry("fieldGroupID"), -1) Else templateCustomFieldSetKey = 0
                 addCustomFieldsForDetailRows("PO_Detail", "CF_PO_Detail_", detailEntry, entry, "CF", "CustomFieldKey", templateCustomFieldSetKey)
 
                 al.Add(detailEntry)
