@@ -208,6 +208,12 @@ Public Class ItemRateSheets
                         req.clearParams()
                         req.addParam("itemRateSheetKey", Decrypt(request.QueryString.Item("itemRateSheetKey")))
                         svc.deleteItemRateSheet(req)
+                        If (svc.accessDenied) Then
+                            serviceData.Clear()
+                            serviceData.Add("error", responseErrors("-905", "serviceRateSheet"))
+                            appendError(serviceData)
+                            Exit Sub
+                        End If
                         data.Add("message", "Item Rate Sheet Deleted.")
                         appendSuccess(data)
                         Exit Sub
