@@ -46,7 +46,7 @@ Public Class JournalEntries
                 ' Decrypt, so a missing key is passed through it rather than read directly.
                 prms.Add("JournalEntryKey", Decrypt(OverrideBlank(entry("journalEntryKey"))))
                 data = je.deleteData(requestData)
-                response.Add("journalEntryKey", Encrypt(entry("journalEntryKey")))
+                response.Add("journalEntryKey", entry("journalEntryKey"))
                 If je.errorsExist = True Then
                     response.Add("error", Me.responseErrors(data, "journalEntryKey", StatusCodes.BAD_REQUEST))
                     Me.appendError(response)
@@ -256,7 +256,15 @@ Public Class JournalEntries
                 ' The encrypted key takes precedence over journalNumber. If neither resolves to a
                 ' key above zero, the entry is created through EDI below.
                 If OverrideBlank(entry("journalEntryKey")).Length > 0 Then
-                    journalEntryKey = CLng(Decrypt(entry("journalEntryKey")))
+                    Try
+                        journalEntryKey = CLng(Decrypt(entry("journalEntryKey")))
+                    Catch ex As Exception
+                        partialresult.Add("error", responseErrors(-2, "journalEntry", 0))
+                        'Keeping the following for backwards compatibility.
+                        If OverrideBlank(entry("gridKey")).Length > 0 Then Me.gridKey = entry("gridKey")
+                        Me.appendError(partialresult)
+                        Continue For
+                    End Try
                 ElseIf JournalNumber.Length > 0 Then
                     journalEntryKey = Jevent.validJournalEntry(companyKey, JournalNumber, -1)
                 End If
