@@ -35,13 +35,13 @@ Namespace WJAPP.API
                 ' A batch of more than 100 records is refused whole with TOO_MANY_REQUESTS and an
                 ' empty one with BAD_REQUEST. In both cases no record is touched.
                 resp.Clear()
-                resp.Add("error", responseErrors(-900, "contact"))
+                resp.Add("error", responseErrors(-900, "lead"))
                 appendError(resp)
                 setupResponse(context, StatusCodes.TOO_MANY_REQUESTS)
                 Exit Sub
             ElseIf parms.Item("array").Length = 0 Then      'Verify Leads were passed in post body
                 resp.Clear()
-                resp.Add("error", responseErrors(-901, "contact"))
+                resp.Add("error", responseErrors(-901, "lead"))
                 appendError(resp)
                 setupResponse(context, StatusCodes.BAD_REQUEST)
                 Exit Sub
@@ -58,8 +58,13 @@ Namespace WJAPP.API
                 ro.clearParams()
                 ro.addParam("lead", fields)
                 resp2 = lead.delete(ro)
-                resp.Add("message", "Lead Deleted.")
-                appendSuccess(resp)
+                If Utilities.OverrideBlank(resp2.Item("accessDenied"), False) Then
+                    resp.Add("error", responseErrors(-905, "lead"))
+                    appendError(resp)
+                Else
+                    resp.Add("message", "Lead Deleted.")
+                    appendSuccess(resp)
+                End If
             Next
 
         End Sub
