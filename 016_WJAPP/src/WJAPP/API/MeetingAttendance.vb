@@ -184,7 +184,8 @@ Namespace WJAPP.API
         End Function
 
         Private Function getSingleBodyItem() As ASObject
-            If Not (parms IsNot Nothing AndAlso parms.Contains("array")) OrElse parms("array").Length <> 1 Then
+            If Not (parms IsNot Nothing AndAlso parms.Contains("array")) OrElse parms("array").Length <> 1 _
+                OrElse TryCast(parms("array")(0), ASObject) Is Nothing Then
                 appendError("The request body must contain exactly one object.", "", 0, StatusCodes.BAD_REQUEST)
                 setupResponse(context, StatusCodes.BAD_REQUEST, 0, "application/json")
                 Return Nothing
