@@ -85,9 +85,11 @@ Public Class MiscCosts
 
             ' A POST row that already carries a miscCostKey is reported with error -5.
             If OverrideBlank(miscCost("miscCostKey")).Length > 0 Then
-                cRes = New ASObject
-                cRes.Add("error", responseErrors("-5", "miscCost"))
-                appendError(cRes)
+                Dim keyRes As New ASObject
+                keyRes.Add("error", responseErrors("-5", "miscCost"))
+                appendError(keyRes)
+                lineNumb = lineNumb + 1
+                Continue For
             End If
 
             addMiscCostsFields(params2, miscCost)
@@ -95,7 +97,7 @@ Public Class MiscCosts
 
             Dim milKey As Integer = 0
             If results.ContainsKey("errors") Then
-                cRes.Add("error", responseErrors(results, "misccost", APIBase.StatusCodes.BAD_REQUEST))
+                cRes("error") = responseErrors(results, "misccost", APIBase.StatusCodes.BAD_REQUEST)
                 isError = True
 
             Else
