@@ -56,8 +56,14 @@ Public Class Offices
                     req.addParam("lines", dm.toASObject)
                     ret = m.updateOffice(req)
 
-                    res.Add("message", "Office successfully Deleted.")
-                    appendSuccess(res)
+                    If Not ret Is Nothing AndAlso ret.ContainsKey("errors") Then
+                        Dim error2 As New ASObject
+                        error2.Add("error", responseErrors(ret, "offices", APIBase.StatusCodes.BAD_REQUEST))
+                        appendError(error2)
+                    Else
+                        res.Add("message", "Office successfully Deleted.")
+                        appendSuccess(res)
+                    End If
 
                 Next
             End If
@@ -65,7 +71,7 @@ Public Class Offices
     End Sub
 
     ''' <summary>
-    ''' With no query string, all of the company's offices are listed. With officeKey, one office is
+    ''' With no officeKey, all of the company's offices are listed. With officeKey, one office is
     ''' returned.
     ''' </summary>
     Public Overrides Sub getHandler()
@@ -78,9 +84,8 @@ Public Class Offices
 
         Try
 
-            ' Any query key, even isZap alone, leads here. Without officeKey the table stays
-            ' empty.
-            If request.QueryString.HasKeys Then
+            ' Only a request that carries the officeKey query key leads here.
+            If Not request.QueryString("officeKey") Is Nothing Then
                 If Not request.QueryString("officeKey") Is Nothing Then
                     If request.QueryString("officeKey").Length > 0 Then
                         officeKey = Decrypt(request.QueryString("officeKey"))
