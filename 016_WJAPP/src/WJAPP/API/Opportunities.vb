@@ -173,7 +173,7 @@ Public Class Opportunities
         opportunity.Add("competitors", u.OverrideBlank(opp.Item("Competitors")))
         opportunity.Add("folderName", u.OverrideBlank(opp.Item("FolderName")))
         opportunity.Add("glCompanyKey", Encrypt(u.OverrideBlank(opp.Item("GLCompanyKey"))))
-        opportunity.Add("glCompany", Encrypt(u.OverrideBlank(opp.Item("GLCompany"))))
+        opportunity.Add("glCompany", u.OverrideBlank(opp.Item("GLCompany")))
         opportunity.Add("multipleSegments", u.OverrideBlank(opp.Item("MultipleSegments")))
         opportunity.Add("labor", u.OverrideBlank(opp.Item("Labor")))
         opportunity.Add("leadStatusKey", u.OverrideBlank(Encrypt(opp.Item("LeadStatusKey"))))
@@ -299,6 +299,7 @@ Public Class Opportunities
 
                 ' Handle all user defined fields
                 addOpportunityFields(opportunity, item)
+                If opportunity.Count = 0 Then Continue For
                 output = importObj.ProcessData(opportunity, False)
                 ' The key is put on response even when errors come back. Response is appended only
                 ' on success, so callers see opportunityKey only for saved rows.
@@ -364,6 +365,7 @@ Public Class Opportunities
                 End If
 
                 addOpportunityFields(opportunity, item)
+                If opportunity.Count = 0 Then Continue For
                 ' Same path as postHandler, except ProcessData gets True instead of False.
                 output = importObj.ProcessData(opportunity, True)
                 If output.ContainsKey("leadKey") Then response.Add("opportunityKey", Encrypt(output.Item("leadKey")))
@@ -409,7 +411,7 @@ Public Class Opportunities
                 Dim contactContent As New ASObject
                 contactContent.Add("AddContact", 1)
                 contactContent.Add("FirstName", nameSplit(0))
-                If nameSplit.Length > 1 Then contactContent.Add("LastName", nameSplit(1))
+                If nameSplit.Length > 1 Then contactContent.Add("LastName", CStr(src.Item("contactName")).Substring(CStr(src.Item("contactName")).IndexOf(" ") + 1))
                 contactContent.Add("validationFieldMap", validationFieldMap)
 
                 ' Get Custom Fields
@@ -422,9 +424,9 @@ Public Class Opportunities
                     Dim errors As New ASObject
                     errors.Add("error", returnData.Item("errors"))
                     appendError(errors)
-                    ' On a contact import error this returns with dest holding only isImport,
-                    ' LeadKey, Subject and OpportunityID. The calling handler still passes dest to
-                    ' ProcessData.
+                    ' On a contact import error this returns with dest emptied, and the calling
+                    ' handler skips the row.
+                    dest.Clear()
                     Exit Sub
                 End If
             End If
@@ -504,8 +506,9 @@ Public Class Opportunities
                     Dim errors As New ASObject
                     errors.Add("error", returnData.Item("errors"))
                     appendError(errors)
-                    ' Same early return as the contact case: dest has every field up to
-                    ' LeadStageKey but no LinkedCompanyKey and no custom fields.
+                    ' Same early return as the contact case: dest is emptied and the row is
+                    ' skipped.
+                    dest.Clear()
                     Exit Sub
                 End If
             End If
