@@ -28,9 +28,8 @@ Public Class OpportunityOutcome : Inherits APIBase
 
 
     ''' <summary>
-    ''' Any query string at all picks the single-record branch. In that branch only
-    ''' opportunityOutcomeKey loads data, so a request with only isZap returns an empty list instead
-    ''' of all outcomes.
+    ''' Only an opportunityOutcomeKey in the query string picks the single-record branch. Any other
+    ''' request, such as one with only isZap, loads all outcomes.
     ''' </summary>
     Public Overrides Sub getHandler()
         Dim rq As New RemoteObjectRequest(companyKey, userKey)
@@ -40,7 +39,7 @@ Public Class OpportunityOutcome : Inherits APIBase
 
         Dim dt As New DataTable
         Try
-            If request.QueryString.HasKeys Then
+            If request.QueryString("opportunityOutcomeKey") IsNot Nothing Then
                 If request.QueryString("opportunityOutcomeKey") IsNot Nothing Then
                     If (request.QueryString("opportunityOutcomeKey").Length > 0) Then
                         ' The client only ever sees the encrypted key, as returned by POST and
