@@ -85,9 +85,9 @@ Public Class OpportunityStages : Inherits APIBase
 
         Dim dt As New DataTable
         Try
-            ' Any query string picks the single-record branch. A request with only isZap returns
-            ' an empty list, not all stages.
-            If request.QueryString.HasKeys Then
+            ' Only an opportunityStageKey picks the single-record branch. A request with only isZap
+            ' loads all stages.
+            If request.QueryString.HasKeys AndAlso request.QueryString("opportunityStageKey") IsNot Nothing Then
                 If request.QueryString("opportunityStageKey") IsNot Nothing Then
                     If (request.QueryString("opportunityStageKey").Length > 0) Then
                         OpportunityStagekey = Decrypt(request.QueryString("opportunityStageKey"))
@@ -150,9 +150,11 @@ Public Class OpportunityStages : Inherits APIBase
                 If tres.ContainsKey("errors") Then
                     Dim fres As New ASObject
                     ' gridKey is set before the error is built. A failing item without gridKey
-                    ' leaves it as an earlier item set it.
+                    ' clears it.
                     If u.OverrideBlank(itm("gridKey")).Length > 0 Then
                         gridKey = itm("gridKey")
+                    Else
+                        gridKey = ""
                     End If
                     fres.Add("error", responseErrors(tres, "opportunityStages", StatusCodes.BAD_REQUEST))
                     appendError(fres)
@@ -202,6 +204,8 @@ Public Class OpportunityStages : Inherits APIBase
                     Dim fres As New ASObject
                     If u.OverrideBlank(itm("gridKey")).Length > 0 Then
                         gridKey = itm("gridKey")
+                    Else
+                        gridKey = ""
                     End If
                     fres.Add("error", responseErrors(tres, "opportunityStages", StatusCodes.BAD_REQUEST))
                     appendError(fres)
