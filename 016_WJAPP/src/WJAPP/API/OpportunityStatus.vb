@@ -55,7 +55,7 @@ Public Class OpportunityStatus
 	End Sub
 
 	''' <summary>
-	''' No query string loads every stage through loadOppStatus. A non-blank opportunityStatusKey
+	''' No opportunityStatusKey loads every stage through loadOppStatus. A non-blank opportunityStatusKey
 	''' loads only that record.
 	''' </summary>
 	Public Overrides Sub getHandler()
@@ -66,7 +66,7 @@ Public Class OpportunityStatus
 		Dim dt As New DataTable
 
 		Try
-			If request.QueryString.HasKeys Then
+			If Not request.QueryString("opportunityStatusKey") Is Nothing Then
 				If Not request.QueryString("opportunityStatusKey") Is Nothing Then
 
 					If request.QueryString("opportunityStatusKey").Length > 0 Then
