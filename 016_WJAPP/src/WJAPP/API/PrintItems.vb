@@ -82,9 +82,9 @@ Namespace WJAPP.API
             Dim printItemtTable As New DataTable
 
             Try
-                ' A single item is fetched only for a non-empty printItemKey. With no query string
-                ' at all, the list branch runs.
-                If request.QueryString.HasKeys Then
+                ' A single item is fetched only for a non-empty printItemKey. With no printItemKey
+                ' in the query string, the list branch runs.
+                If Not request.QueryString("printItemKey") Is Nothing Then
                     If Not request.QueryString("printItemKey") Is Nothing Then
                         If request.QueryString("printItemKey").Length > 0 Then
 
