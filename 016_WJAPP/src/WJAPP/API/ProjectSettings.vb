@@ -338,9 +338,10 @@ Public Class ProjectSettingsService
   Private Function normalizedValue(ByVal name As String, ByVal value As Object) As Object
     If value Is Nothing OrElse Convert.IsDBNull(value) Then Return Nothing
     Dim key As String = name.ToLowerInvariant
-    ' Prefix matches cover every column that starts with "work", "planningproject", "exclude" or
-    ' "override". A column added later with one of these prefixes is also returned as a boolean.
-    If key.StartsWith("work") OrElse key = "autoidtask" OrElse key = "simpleschedule" OrElse key = "closed" OrElse key = "nonbillable" OrElse key = "donotpostwip" OrElse key = "expensesnotincluded" OrElse key = "showtransactionsoninvoices" OrElse key = "overrideratefornonbillableservices" OrElse key = "limitprojectservices" OrElse key.StartsWith("planningproject") OrElse key = "forecastasfixedfee" OrElse key = "active" OrElse key = "advancebill" OrElse key.StartsWith("exclude") OrElse key.StartsWith("override") Then Return booleanOrNull(value)
+    ' Prefix matches cover every column that starts with "work", "exclude" or "override", and every
+    ' non-date column that starts with "planningproject". A column added later with one of these
+    ' prefixes is also returned as a boolean.
+    If key.StartsWith("work") OrElse key = "autoidtask" OrElse key = "simpleschedule" OrElse key = "closed" OrElse key = "nonbillable" OrElse key = "donotpostwip" OrElse key = "expensesnotincluded" OrElse key = "showtransactionsoninvoices" OrElse key = "overrideratefornonbillableservices" OrElse key = "limitprojectservices" OrElse (key.StartsWith("planningproject") AndAlso Not TypeOf value Is Date) OrElse key = "forecastasfixedfee" OrElse key = "active" OrElse key = "advancebill" OrElse key.StartsWith("exclude") OrElse key.StartsWith("override") Then Return booleanOrNull(value)
     ' Dates are sent as round-trip ISO 8601 strings in the invariant culture, so the output does
     ' not depend on the server's locale.
     If TypeOf value Is Date Then Return CType(value, Date).ToString("o", Globalization.CultureInfo.InvariantCulture)
