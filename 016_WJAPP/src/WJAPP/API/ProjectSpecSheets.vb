@@ -30,6 +30,11 @@ Namespace WJAPP.API
                                 ' The specID is resolved to this company's numeric key before
                                 ' deleteSpec is called.
                                 Dim SpecSheetKey As Integer = (ProjectFunctions.validSpecSheet(companyKey, request.QueryString("specID"), -1))
+                                If SpecSheetKey <= 0 Then
+                                    appendError("The project spec sheet was not found.", "", 0, WJAPP.API.APIBase.StatusCodes.NOT_FOUND)
+                                    WJAPP.API.APIBase.setupResponse(context, WJAPP.API.APIBase.StatusCodes.NOT_FOUND, 0, "application/json")
+                                    Return
+                                End If
                                 objRequest.clearParams()
                                 objRequest.addParam("SpecSheetKey", SpecSheetKey)
                                 objSpec.deleteSpec(objRequest)
@@ -179,7 +184,7 @@ Namespace WJAPP.API
                 result = edi.ProcessData(reply, False)
 
                 If result.ContainsKey("specSheetKey") Then
-                    response.Add("specSheetKey", Encrypt(result("specSheets")))
+                    response.Add("specSheetKey", Encrypt(result("specSheetKey")))
                     fullSpecID = getFSID(result("specSheetKey"))
                     response.Add("fullSpecID", fullSpecID)
                 End If
@@ -239,15 +244,15 @@ Namespace WJAPP.API
 
                 addSpecSheetFields(reply, item, fieldSetKey)
 
-                ' Return ends the whole handler, not just this item. Later items in the batch are
-                ' not processed, and earlier ones stay applied.
+                ' An item that fails validation is skipped, and the rest of the batch is still
+                ' processed.
                 If validSpecSheet(reply, item, response) = False Then
-                    Return
+                    Continue For
                 End If
                 result = edi.ProcessData(reply, True)
 
                 If result.ContainsKey("specSheetKey") Then
-                    response.Add("specSheetKey", Encrypt(result("specSheets")))
+                    response.Add("specSheetKey", Encrypt(result("specSheetKey")))
                     fullSpecID = getFSID(result("specSheetKey"))
                     response.Add("fullSpecID", fullSpecID)
                 End If
