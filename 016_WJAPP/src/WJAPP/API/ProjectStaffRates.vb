@@ -47,6 +47,8 @@ Namespace WJAPP.API
                             Else
                                 addError("-7", "projects")
                             End If
+                        Else
+                            addError("-6", "projects")
                         End If
                     End If
                 Else
@@ -55,6 +57,7 @@ Namespace WJAPP.API
                 ' DataTable.Columns.Remove throws when a column does not exist, and the catch
                 ' below reports that as 500. These four identity columns are dropped so the
                 ' response carries rates without name, user ID or email.
+                If staffRatesTable.Columns.Count > 0 Then
                 staffRatesTable.Columns.Remove("firstName")
                 staffRatesTable.Columns.Remove("lastName")
                 staffRatesTable.Columns.Remove("userID")
@@ -66,6 +69,7 @@ Namespace WJAPP.API
                     data.Add("projectStaffRates", jsonArray)
                 Else
                     data.Add("projectStaffRates", getArrayListFromDataTable(staffRatesTable))
+                End If
                 End If
             Catch ex As Exception
                 appendError("Unknown error: " & ex.Message, "", 500)
