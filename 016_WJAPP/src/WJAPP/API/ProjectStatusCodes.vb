@@ -77,9 +77,9 @@ Namespace WJAPP.API
             Dim dt As New DataTable
             Try
 
-                ' Keys present but no projectStatusKey, for example only isZap=1, leave dt as the
-                ' empty new table. The reply is an empty list.
-                If Me.request.QueryString.HasKeys() Then
+                ' Only a projectStatusKey picks the single-record branch. A request with only
+                ' isZap=1 loads the full list.
+                If Not Me.request.QueryString("projectStatusKey") Is Nothing Then
 
                     If Not Me.request.QueryString("projectStatusKey") Is Nothing Then
                         If Me.request.QueryString("projectStatusKey").Length > 0 Then
@@ -159,8 +159,9 @@ Namespace WJAPP.API
 
                 If result.ContainsKey("errors") Then
                     Dim itemResult As New com.TheSilentGroup.Fluorine.ASObject
-                    ' gridKey changes only for records with a non-blank one, so it is not reset
-                    ' between records.
+                    ' gridKey is cleared for each record and set only for records with a
+                    ' non-blank one.
+                    gridKey = ""
                     If Me.u.OverrideBlank(obj("gridKey")).Length > 0 Then
                         gridKey = obj("gridKey")
                     End If
@@ -212,6 +213,7 @@ Namespace WJAPP.API
 
                 If result.ContainsKey("errors") Then
                     Dim itemResult As New com.TheSilentGroup.Fluorine.ASObject
+                    gridKey = ""
                     If Me.u.OverrideBlank(obj("gridKey")).Length > 0 Then
                         gridKey = obj("gridKey")
                     End If
