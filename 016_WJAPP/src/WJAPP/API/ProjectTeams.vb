@@ -158,7 +158,7 @@ Namespace WJAPP.API
 
             outData.Add(projectAssignedServices)
 
-            Me.data.Add("projectTeamData", outData)
+            Me.data("projectTeamData") = outData
           End If
         End If
 
