@@ -150,7 +150,7 @@ Public Class ProjectTeamsX
                     nhItem.Add("services", getArrayListFromDataTable(db.ExecuteDataTable(CommandType.Text, sql), Nothing, Nothing))
                     hashData.Add(nhItem)
 
-                    data.Add("projectTeamData", hashData)
+                    data("projectTeamData") = hashData
                 End If
 
             End If
