@@ -88,11 +88,10 @@ Public Class ProjectTypes
         Dim dt As New DataTable
 
         Try
-            ' Only a request with no query keys at all reaches the full list. Any key, such as
-            ' isZap on its own, takes this branch.
-            If (request.QueryString.HasKeys()) Then
-                ' When projectTypeKey is absent, dt stays an empty table and an empty projectType
-                ' list is returned without an error.
+            ' Only a request that carries a projectTypeKey takes this branch. Other keys, such as
+            ' isZap on its own, still reach the full list.
+            If (request.QueryString.HasKeys() AndAlso Not request.QueryString("projectTypeKey") Is Nothing) Then
+                ' projectTypeKey is present here, so dt is filled from the single record lookup.
                 If (Not request.QueryString("projectTypeKey") Is Nothing) Then
                     If (request.QueryString("projectTypeKey").Length > 0) Then
                         projectTypeKey = Decrypt(request.QueryString("projectTypeKey"))
