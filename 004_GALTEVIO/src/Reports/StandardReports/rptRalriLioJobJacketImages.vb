@@ -26,6 +26,7 @@ Public Class rptRalriLioJobJacketImages
                 Case "JPG", "JPEG", "BMP", "EMF", "EXIF", "GIF", "ICO", "PNG", "TIFF", "WMF"
                     If u.FileExists(sPath & sImageName) Then
 
+                        ctlImage.Height = 8.989583!
                         If img IsNot Nothing Then img.Dispose()
                         img = Image.FromFile(sPath & sImageName)
                         ctlImage.Image = img
