@@ -1329,7 +1329,7 @@ Public Class rptMediaInsertionOrder
         ' The subreport is attached only when this row has a premiums label. dvPremiums must be
         ' set before the run whenever that can happen. The count and the data both come from the
         ' same view.
-        If OverrideNull(Fields("PremiumsLabel"), "").Length > 0 Then
+        If OverrideNull(Fields("PremiumsLabel").Value, "").Length > 0 Then
             Dim rpt As New Reports.StandardReports.rptMediaInsertionOrderPremium
             rpt.premiumCount = dvPremiums.Count
             rpt.DataSource = dvPremiums

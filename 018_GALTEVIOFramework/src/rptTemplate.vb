@@ -137,8 +137,8 @@ Public Class rptTemplate
                     If c.Name = "txt" & firstColumnDataField Then
                         ' For example, level 3 with the 0.1 default puts the box 0.3 inches in.
                         indent = u.OverrideNull(Fields(levelField).Value, 0, 2) * indentAmount
+                        c.Width = c.Left + c.Width - indent
                         c.Left = indent
-                        c.Width = c.Width - indent
                     End If
                 End If
             Next

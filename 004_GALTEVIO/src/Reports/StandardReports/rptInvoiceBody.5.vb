@@ -398,6 +398,7 @@ Namespace Reports.StandardReports
             If Me.Fields("DisplayType").Value = 8 Then
                 Me.Detail.BackColor = System.Drawing.Color.LightGray
                 Me.Field1.Width = 7.0
+                Me.txtFieldValue.Visible = False
             Else
                 Me.Detail.BackColor = System.Drawing.Color.White
                 Me.Field1.Width = 1.5

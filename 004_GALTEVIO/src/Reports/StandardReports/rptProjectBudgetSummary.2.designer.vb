@@ -1222,7 +1222,7 @@ Partial Public Class rptProjectBudgetSummary
         Me.txtUnbilledExpensesGF1.Name = "txtUnbilledExpensesGF1"
         Me.txtUnbilledExpensesGF1.OutputFormat = resources.GetString("txtUnbilledExpensesGF1.OutputFormat")
         Me.txtUnbilledExpensesGF1.Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
-        Me.txtUnbilledExpensesGF1.SummaryGroup = "GroupHeader2"
+        Me.txtUnbilledExpensesGF1.SummaryGroup = "GroupHeader1"
         Me.txtUnbilledExpensesGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtUnbilledExpensesGF1.Text = Nothing
         Me.txtUnbilledExpensesGF1.Top = 0.03125!
@@ -1237,7 +1237,7 @@ Partial Public Class rptProjectBudgetSummary
         Me.txtTotalGrossGF1.Name = "txtTotalGrossGF1"
         Me.txtTotalGrossGF1.OutputFormat = resources.GetString("txtTotalGrossGF1.OutputFormat")
         Me.txtTotalGrossGF1.Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
-        Me.txtTotalGrossGF1.SummaryGroup = "GroupHeader2"
+        Me.txtTotalGrossGF1.SummaryGroup = "GroupHeader1"
         Me.txtTotalGrossGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtTotalGrossGF1.Text = Nothing
         Me.txtTotalGrossGF1.Top = 0.03125!
@@ -1268,7 +1268,7 @@ Partial Public Class rptProjectBudgetSummary
         Me.txtTotalAmountGF1.Name = "txtTotalAmountGF1"
         Me.txtTotalAmountGF1.OutputFormat = resources.GetString("txtTotalAmountGF1.OutputFormat")
         Me.txtTotalAmountGF1.Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
-        Me.txtTotalAmountGF1.SummaryGroup = "GroupHeader2"
+        Me.txtTotalAmountGF1.SummaryGroup = "GroupHeader1"
         Me.txtTotalAmountGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtTotalAmountGF1.Text = Nothing
         Me.txtTotalAmountGF1.Top = 0.03125!
@@ -1283,7 +1283,7 @@ Partial Public Class rptProjectBudgetSummary
         Me.txtEstimateGF1.Name = "txtEstimateGF1"
         Me.txtEstimateGF1.OutputFormat = resources.GetString("txtEstimateGF1.OutputFormat")
         Me.txtEstimateGF1.Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
-        Me.txtEstimateGF1.SummaryGroup = "GroupHeader2"
+        Me.txtEstimateGF1.SummaryGroup = "GroupHeader1"
         Me.txtEstimateGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtEstimateGF1.Text = Nothing
         Me.txtEstimateGF1.Top = 0.03125!
@@ -1298,7 +1298,7 @@ Partial Public Class rptProjectBudgetSummary
         Me.txtDifferenceGF1.Name = "txtDifferenceGF1"
         Me.txtDifferenceGF1.OutputFormat = resources.GetString("txtDifferenceGF1.OutputFormat")
         Me.txtDifferenceGF1.Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
-        Me.txtDifferenceGF1.SummaryGroup = "GroupHeader2"
+        Me.txtDifferenceGF1.SummaryGroup = "GroupHeader1"
         Me.txtDifferenceGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtDifferenceGF1.Text = Nothing
         Me.txtDifferenceGF1.Top = 0.03125!
@@ -1313,7 +1313,7 @@ Partial Public Class rptProjectBudgetSummary
         Me.txtWriteOffGF1.Name = "txtWriteOffGF1"
         Me.txtWriteOffGF1.OutputFormat = resources.GetString("txtWriteOffGF1.OutputFormat")
         Me.txtWriteOffGF1.Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
-        Me.txtWriteOffGF1.SummaryGroup = "GroupHeader2"
+        Me.txtWriteOffGF1.SummaryGroup = "GroupHeader1"
         Me.txtWriteOffGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtWriteOffGF1.Text = Nothing
         Me.txtWriteOffGF1.Top = 0.03125!
@@ -1328,7 +1328,7 @@ Partial Public Class rptProjectBudgetSummary
         Me.txtEstimateEGF1.Name = "txtEstimateEGF1"
         Me.txtEstimateEGF1.OutputFormat = resources.GetString("txtEstimateEGF1.OutputFormat")
         Me.txtEstimateEGF1.Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
-        Me.txtEstimateEGF1.SummaryGroup = "GroupHeader2"
+        Me.txtEstimateEGF1.SummaryGroup = "GroupHeader1"
         Me.txtEstimateEGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtEstimateEGF1.Text = Nothing
         Me.txtEstimateEGF1.Top = 0.03125!
@@ -1343,7 +1343,7 @@ Partial Public Class rptProjectBudgetSummary
         Me.txtEstimateLGF1.Name = "txtEstimateLGF1"
         Me.txtEstimateLGF1.OutputFormat = resources.GetString("txtEstimateLGF1.OutputFormat")
         Me.txtEstimateLGF1.Style = "font-size: 7pt; text-align: right; ddo-char-set: 1"
-        Me.txtEstimateLGF1.SummaryGroup = "GroupHeader2"
+        Me.txtEstimateLGF1.SummaryGroup = "GroupHeader1"
         Me.txtEstimateLGF1.SummaryType = GrapeCity.ActiveReports.SectionReportModel.SummaryType.SubTotal
         Me.txtEstimateLGF1.Text = Nothing
         Me.txtEstimateLGF1.Top = 0.03125!

@@ -18,6 +18,7 @@ Partial Public Class rptRalriLioJobJacketSpecs
         If Me.Fields("DisplayType").Value = 8 Then
             Me.Detail.BackColor = Drawing.Color.LightGray
             Me.Field1.Width = 7.0
+            Me.Field2.Visible = False
         Else
             ' Control settings carry over between records, so this branch must reset colour and
             ' width, or a title row's 7-inch caption would spill into later rows.

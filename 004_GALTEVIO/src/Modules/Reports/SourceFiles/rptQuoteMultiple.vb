@@ -1663,6 +1663,7 @@ Public Class rptQuoteMultiple
       txtPOAddress.Text = GALTEVIO.Modules.Reports.SourceFiles.Common.FormatAddress(Fields("vAddress1").Value, Fields("vAddress2").Value, Fields("vAddress3").Value,
     Fields("vCity").Value, Fields("vState").Value, Fields("vPostalCode").Value, "")
     Catch
+      Throw
     End Try
   End Sub
 
@@ -1687,6 +1688,7 @@ Public Class rptQuoteMultiple
         CFHeaderReport.Visible = False
       End If
     Catch
+      CFHeaderReport.Visible = False
     End Try
   End Sub
 
@@ -1731,7 +1733,7 @@ Public Class rptQuoteMultiple
         srSpec.Visible = False
       End If
     Catch ex As Exception
-
+      srSpec.Visible = False
     End Try
 
   End Sub

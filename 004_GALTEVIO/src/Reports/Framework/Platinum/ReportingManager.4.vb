@@ -43,9 +43,7 @@ Namespace Reports.Framework.Platinum
 
 				Case "AdminCompany"
 
-				Case "AdminInvoices"
-
-				Case "AdminInvoices2"
+				Case "AdminInvoices", "AdminInvoices2"
 
 					retval = "OwnerCompanyKey = " & companyKey
 				Case "AllExpenseReport"
