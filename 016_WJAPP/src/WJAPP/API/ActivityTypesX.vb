@@ -76,7 +76,7 @@ Public Class ActivityTypesX
 
         Try
             Try
-                If request.QueryString.HasKeys() Then
+                If request.QueryString("activityTypeKey") IsNot Nothing Then
                     If request.QueryString("activityTypeKey") IsNot Nothing Then
                         If request.QueryString("activityTypeKey").Length > 0 Then
                             currentId = Decrypt(request.QueryString("activityTypeKey"))

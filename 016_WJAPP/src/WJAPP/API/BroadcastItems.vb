@@ -72,9 +72,9 @@ Namespace WJAPP.API
             Dim dt As New DataTable
 
             Try
-                ' Any query string at all switches to single-item mode. So "?isZap=1" on its own
-                ' yields -504 and an empty broadcastItems, not the full list.
-                If request.QueryString.HasKeys Then
+                ' Only broadcastItemKey switches to single-item mode, so "?isZap=1" on its own
+                ' still yields the full list.
+                If Not request.QueryString("broadcastItemKey") Is Nothing Then
 
                     If Not request.QueryString("broadcastItemKey") Is Nothing AndAlso _
                         request.QueryString("broadcastItemKey").Length > 0 Then

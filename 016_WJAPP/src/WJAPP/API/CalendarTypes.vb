@@ -85,7 +85,7 @@ Public Class CalendarTypes : Inherits APIBase
         ' this key.
         Dim calendarTypeName As String = "calendarType"
         Try
-            If request.QueryString.HasKeys() Then
+            If request.QueryString(keyParamName) IsNot Nothing Then
                 If request.QueryString(keyParamName) IsNot Nothing Then
                     'querystring key found, get calendar type data
                     If request.QueryString(keyParamName).Length > 0 Then

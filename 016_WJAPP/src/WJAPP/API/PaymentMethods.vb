@@ -65,7 +65,7 @@ Public Class PaymentMethods
 		Dim dt As New DataTable
 
 		Try
-			If request.QueryString.HasKeys Then
+			If Not request.QueryString("paymentMethodKey") Is Nothing Then
 				If Not request.QueryString("paymentMethodKey") Is Nothing Then
 
 					If request.QueryString("paymentMethodKey").Length > 0 Then

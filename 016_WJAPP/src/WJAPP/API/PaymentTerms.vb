@@ -83,9 +83,9 @@ Namespace WJAPP.API
             Try
 
 
-                ' With no query string, every payment term for the company is listed. A single
+                ' With no paymentTermsKey, every payment term for the company is listed. A single
                 ' record is fetched only when paymentTermsKey is present and non-empty.
-                If request.QueryString.HasKeys Then
+                If Not request.QueryString("paymentTermsKey") Is Nothing Then
                     If Not request.QueryString("paymentTermsKey") Is Nothing Then
 
                         If request.QueryString("paymentTermsKey").Length > 0 Then

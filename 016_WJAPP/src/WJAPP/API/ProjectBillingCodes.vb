@@ -78,9 +78,9 @@ Namespace WJAPP.API
             Dim dt As New DataTable
             Try
 
-                ' If the query string has keys but no projectBillingKey, for example only isZap=1,
-                ' dt stays the empty new table. The reply is then an empty list.
-                If Me.request.QueryString.HasKeys() Then
+                ' Only a projectBillingKey picks the single-record branch. A request with only
+                ' isZap=1 loads the full list.
+                If Not Me.request.QueryString("projectBillingKey") Is Nothing Then
 
                     If Not Me.request.QueryString("projectBillingKey") Is Nothing Then
                         If Me.request.QueryString("projectBillingKey").Length > 0 Then

@@ -96,9 +96,8 @@ Public Class ReportGroups : Inherits APIBase
         Dim dt As New DataTable
 
         Try
-            ' A query string that has keys but no reportGroupKey loads nothing, so dt stays an
-            ' empty table.
-            If (request.QueryString.HasKeys() = True) Then
+            ' A query string without reportGroupKey, such as isZap alone, loads the full list.
+            If (request.QueryString("reportGroupKey") IsNot Nothing) Then
                 If (request.QueryString("reportGroupKey") IsNot Nothing) Then
                     If (request.QueryString("reportGroupKey").Length > 0) Then
                         reportGroupKey = Decrypt(request.QueryString("reportGroupKey"))

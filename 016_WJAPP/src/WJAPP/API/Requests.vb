@@ -337,7 +337,11 @@ Namespace WJAPP.API
                         ' Unlike requestKey, specID is not passed through Decrypt before the key
                         ' is resolved.
                         Dim specSheetKey As Integer = ag.validSpecSheet(companyKey, request.QueryString("specID"))
-
+                        If specSheetKey <= 0 Then
+                            appendError("The request spec sheet was not found.", "", 0, StatusCodes.NOT_FOUND)
+                            setupResponse(context, StatusCodes.NOT_FOUND, 0, "application/json")
+                            Return
+                        End If
                         remoteRequest.clearParams()
                         remoteRequest.addParam("SpecSheetKey", specSheetKey)
 

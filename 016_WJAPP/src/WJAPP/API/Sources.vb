@@ -67,9 +67,7 @@ Namespace WJAPP.API
             Dim dt As New DataTable
 
             Try
-                If request.QueryString.HasKeys Then
-                    ' If other keys are present but sourceKey is absent, dt stays the empty table
-                    ' created above and is returned without an error.
+                If request.QueryString("sourceKey") IsNot Nothing Then
                     If request.QueryString("sourceKey") IsNot Nothing Then
                         If request.QueryString("sourceKey").Length > 0 Then
                             sourceKey = Decrypt(request.QueryString("sourceKey"))

@@ -71,7 +71,7 @@ Public Class TitlesX
     Dim dt As New DataTable
     Try
       ' Load the title data
-      If request.QueryString.HasKeys Then
+      If request.QueryString("titleKey") IsNot Nothing Then
         If request.QueryString("titleKey") IsNot Nothing AndAlso request.QueryString("titleKey").Length > 0 Then
           titleKey = Decrypt(request.QueryString("titleKey"))
           options.clearParams()

@@ -68,9 +68,9 @@ Public Class CompanyTypes
         Dim cm As New MELVOTRO.Modules.Admin.CM.CompanyType()
         Dim dt As New DataTable
         Try
-            ' With no query keys, every company type is listed. With companyTypeKey, only that one
+            ' With no companyTypeKey, every company type is listed. With companyTypeKey, only that one
             ' record is returned.
-            If request.QueryString.HasKeys() Then
+            If request.QueryString("companyTypeKey") IsNot Nothing Then
                 If request.QueryString("companyTypeKey") IsNot Nothing Then
                     If request.QueryString("companyTypeKey").Length > 0 Then
                         companyTypeKey = Decrypt(request.QueryString("companyTypeKey"))

@@ -95,10 +95,8 @@ Public Class ExpenseReportItems
 
         Try
 
-            ' When the query string has any keys the full list is never loaded; without a
-            ' non-empty expenseReportItemKey, dt stays an empty table and an empty list is
-            ' returned.
-            If request.QueryString.HasKeys Then
+            ' Without expenseReportItemKey, such as with isZap alone, the full list is loaded.
+            If request.QueryString("expenseReportItemKey") IsNot Nothing Then
 
                 If request.QueryString("expenseReportItemKey") IsNot Nothing Then
 

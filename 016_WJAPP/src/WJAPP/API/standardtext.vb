@@ -73,10 +73,8 @@ Namespace WJAPP.API
             Dim ikey As String = "standardTextKey"
             Dim pn As String = "standardText"
             Try
-                ' Any query string key, isZap included, skips the load-all branch. Without a
-                ' non-empty standardTextKey, dt stays an empty table and an empty list is
-                ' returned.
-                If request.QueryString.HasKeys Then
+                ' Only a standardTextKey skips the load-all branch; isZap alone still loads all.
+                If Not IsNothing(request.QueryString(ikey)) Then
                     'retrieve one standard text
                     If Not IsNothing(request.QueryString(ikey)) Then
                         If request.QueryString(ikey).Length > 0 Then

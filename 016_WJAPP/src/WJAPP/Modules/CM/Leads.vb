@@ -856,7 +856,7 @@ Namespace WJAPP.Modules.CM
 
             canDeleteLeads = f.GetUserRight(userKey, "deleteLeads")
             canEditOthersLeads = f.GetUserRight(userKey, "editOtherLeads")
-            deleteByKey(lead("UserLeadKey"), userKey, companyKey)
+            If Not deleteByKey(lead("UserLeadKey"), userKey, companyKey) Then Return setResponseAccessDenied()
 
             Return response
 
