@@ -223,6 +223,7 @@ Public Class review_approve
 		d.RemoveParameters()
 		d.AddParameter("ReviewRoundKey", u.OverrideBlank(row("ReviewRoundKey"), 0))
 		Dim dr As DataRow = d.ExecuteDataRow("sptReviewRoundGetActiveReviewer")
+		If dr Is Nothing Then Return ""
 		Dim d2Due As String = u.OverrideBlank(dr("DueDate"), "")
 		Return d2Due
 	End Function

@@ -147,7 +147,7 @@ Public Class EmailRequest
 
         If d.Populated Then
             For Each dr In dvSpecs
-                msSpecs &= "<h4 style=""margin-bottom: 5px;"">" & dr.Item("Subject") & "</h4><h5 style=""font-weight: normal; margin-top: 5px;"">" & dr.Item("Description") & "</h5>" & GetCF(dr)
+                msSpecs &= "<h4 style=""margin-bottom: 5px;"">" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dr.Item("Subject"))) & "</h4><h5 style=""font-weight: normal; margin-top: 5px;"">" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dr.Item("Description"))) & "</h5>" & GetCF(dr)
             Next
         End If
     End Sub

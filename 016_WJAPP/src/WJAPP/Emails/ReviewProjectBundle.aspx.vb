@@ -170,7 +170,7 @@ Public Class ReviewEachComment
         Next
         d.RemoveParameters()
         d.AddParameter("@assignedUserKey", mlUserKey)
-        msSQL = " SELECT TOP 1 d.*, p.ProjectNumber, p.ProjectName, s.Instructions, r.ReviewRoundKey, s.LoginRequired, r.RoundName, r.Files, "
+        msSQL = " SELECT d.*, p.ProjectNumber, p.ProjectName, s.Instructions, r.ReviewRoundKey, s.LoginRequired, r.RoundName, r.Files, "
         ' Falls back to time zone index 35 when the owner has no user row or no time zone.
         msSQL += " p.OfficeKey, s.EnableRouting, s.DueDate As StepDueDate, ISNULL(u.TimeZoneIndex,35) As TimeZoneIndex, AssignedUserKey = @assignedUserKey"
         msSQL += " FROM tReviewDeliverable d (NOLOCK)  "
