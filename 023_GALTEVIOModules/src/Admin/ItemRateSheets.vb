@@ -38,7 +38,7 @@ Namespace Admin
                 d.RemoveParameters()
                 d.AddParameter("@ItemRateSheetKey", SqlDbType.Int, 16, u.OverrideBlank(dataItem("ItemRateSheetKey"), 0))
                 d.AddParameter("@CompanyKey", SqlDbType.Int, 16, companyKey)
-                d.AddParameter("@RateSheetName", SqlDbType.VarChar, 50, u.DBValue(dataItem("RateSheetName")))
+                d.AddParameter("@RateSheetName", SqlDbType.VarChar, 100, u.DBValue(dataItem("RateSheetName")))
                 d.AddParameter("@Active", SqlDbType.TinyInt, 16, u.DBValue(dataItem("Active")))
                 d.ExecNonQuery("sptItemRateSheetUpdate")
                 ' A negative return records an error, leaves response("key") unset and skips

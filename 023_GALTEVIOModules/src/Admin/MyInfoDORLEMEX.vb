@@ -204,6 +204,8 @@ Public Class MyInfoDORLEMEX
 
     Public Function generateUserToken(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
+        Dim employeeKey As Long = OverrideBlank(parms("employeeKey"), userKey, "")
+        If employeeKey <> userKey AndAlso checkAccess("tUser", employeeKey, "adminemployee", True, False, False, "") = False Then Return setResponseAccessDenied()
 
         Dim privateToken = Encrypt(Now.Ticks & "|" & OverrideBlank(parms("employeeKey"), userKey, "") & "|" & companyKey, True, True)
         Dim publicToken As String = ComputeHash(privateToken)

@@ -107,13 +107,12 @@ Public Class PreferenceSettings
 			Return response
 		End If
 
-		' The company must already have a journal entry. With none, max yields NULL, which CLng
-		' cannot convert.
+		' With no journal entry yet, max yields NULL, which is taken as 0.
 		Dim prevJEKey As Long
 		Dim sql As String = "select max(JournalEntryKey) as JournalEntryKey from tJournalEntry (nolock) where CompanyKey = " & CStr(companyKey)
 		With d
 			.RemoveParameters(False)
-			prevJEKey = CLng(.ExecScalar(CommandType.Text, sql))
+			prevJEKey = u.OverrideNull(.ExecScalar(CommandType.Text, sql), CLng(0))
 
 			.RemoveParameters(False)
 			.AddParameter("CompanyKey", companyKey, 0, 0)

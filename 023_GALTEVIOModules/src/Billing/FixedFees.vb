@@ -629,6 +629,8 @@ Namespace Billing
                 Return response
             End If
 
+            If Not checkAccess("tProject", u.OverrideBlank(parms("ProjectKey"), 0, "")) Then Return setResponseAccessDenied()
+
             Dim invoiceBy = u.OverrideBlank(parms("InvoiceBy"), "OneLine")
             d.RemoveParameters(False)
             d.AddParameter("@ProjectKey", u.OverrideBlank(parms("ProjectKey"), 0, ""))

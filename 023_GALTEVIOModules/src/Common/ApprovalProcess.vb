@@ -337,8 +337,7 @@ Namespace Common
                 msEntity = CurrentStep.Item("Entity")
                 mlEntityKey = CurrentStep.Item("EntityKey")
 
-                ' A rejection only writes the step and sends no mail. The method returns whatever
-                ' ApprovalMoveStatus already held.
+                ' A rejection only writes the step and sends no mail. The method returns Cancelled.
                 If Action = ActionType.Reject Then
                     'mark the step as rejected (declined)
                     'reject should only be marked on the actual step (not setup in multiple step routed processes)
@@ -348,6 +347,7 @@ Namespace Common
                     d.AddParameter("@Comments", Comments, 0, 0)
                     d.AddParameter("@DateCompleted", (Now).ToShortDateString(), 0, 0)
                     d.ExecNonQuery("sptApprovalStepReject")
+                    ApprovalMoveStatus = MoveStatus.Cancelled
 
                 Else
 
@@ -487,8 +487,8 @@ Namespace Common
             Steps.RowFilter = "DisplayOrder > " & CurrentStep.Item("DisplayOrder")
             u.logDebug(Steps.RowFilter)
 
-            ' On this branch the last step is marked completed, ApprovalMoveStatus keeps the value
-            ' it already had, and no mail is sent.
+            ' On this branch the last step is marked completed, ApprovalMoveStatus is set to
+            ' Complete, and no mail is sent.
             If Steps.Count = 0 Then
                 'no more steps are in the process
                 'setup current step (already complete) as complete on the process
@@ -496,6 +496,7 @@ Namespace Common
                 d.RemoveParameters(False)
                 d.AddParameter("@ApprovalStepKey", lStepKey, 0, 0)
                 d.ExecNonQuery("sptApprovalStepMarkCompleted")
+                ApprovalMoveStatus = MoveStatus.Complete
             Else
                 'set the current step as completed (just mark the date completed and other values) and establish the next step
                 u.logDebug("Current Step: " & CurrentStep.Item("Subject") & " \ " & CurrentStep.Item("DisplayOrder") & " \ " & CurrentStep.Item("Action") & " \ " & CurrentStep.Item("ApprovalStepKey"))

@@ -280,7 +280,7 @@ Partial Class post_wip
 
 		' The log text uses the posting date and comment from the current form, not from the
 		' posting being removed.
-		f.LogEvent(s, "WIP Unposting", mlUnpostKey, "Unposted", 0, "WIP Posting: " & mdtePostingDate & " - " & msComment & " was unposted", mdtePostingDate)
+		If d.ReturnValue >= 0 Then f.LogEvent(s, "WIP Unposting", mlUnpostKey, "Unposted", 0, "WIP Posting: " & mdtePostingDate & " - " & msComment & " was unposted", mdtePostingDate)
 
 	End Sub
 

@@ -204,10 +204,10 @@ Namespace Purchasing
 				dba.RemoveParameters(False)
 				dba.AddParameter("@VoucherDetailKey", voucherDetailKey, 0, 0)
 				dba.ExecNonQuery("sptVoucherDetailDelete")
-				' The attachment lookup below still runs when the line delete is refused.
 				If dba.ReturnValue < 0 Then
 					Dim retValue As Long = dba.ReturnValue
 					Me.appendError("This detail line could not be deleted", "row", "", "")
+					Exit Sub
 				End If
 				Dim attachmentSQL As String = "SELECT AttachmentKey FROM tAttachment (NOLOCK) WHERE AssociatedEntity = 'tVoucherDetail' AND EntityKey = " & voucherDetailKey
 				Dim attachmentDV As DataView

@@ -174,16 +174,16 @@ Namespace WJAPP.Modules.Billing
                     ' values. There are three outcomes: date removed, date set where none existed,
                     ' or date changed.
                     If header.Item("InvoiceDateChanged") Then
-                        If origInvoiceDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("InvoiceDate").Length = 0, -1)) Then
+                        If origInvoiceDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("InvoiceDate"), -1)).Length = 0 Then
                             strEvent = "Invoice Date was removed"
                             LogEvent(userKey, "Client Invoice", invoiceKey, ACTION_UPDATED, header.Item("ProjectKey"), strEvent, header("InvoiceNumber"), header("ClientID"), 0L)
                         End If
-                        If origInvoiceDate = "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("InvoiceDate").Length > 0, -1)) Then
+                        If origInvoiceDate = "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("InvoiceDate"), -1)).Length > 0 Then
                             strEvent = "Invoice Date was updated to " & ToLocalDate(header.Item("InvoiceDate"), -1)
                             LogEvent(userKey, "Client Invoice", invoiceKey, ACTION_UPDATED, header.Item("ProjectKey"), strEvent, header("InvoiceNumber"), header("ClientID"), 0L)
                         End If
 
-                        If origInvoiceDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("InvoiceDate").Length > 0, -1)) Then
+                        If origInvoiceDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("InvoiceDate"), -1)).Length > 0 Then
                             ' Logs only when the converted dates differ, so re-saving the same
                             ' date adds no entry.
                             If Not Date.Equals(CDate(OverrideBlank(ToLocalDate(origInvoiceDate, -1))), CDate(ToLocalDate(header.Item("InvoiceDate"), -1))) Then
@@ -195,16 +195,16 @@ Namespace WJAPP.Modules.Billing
 
                     ' Same three-way logging as the invoice date, driven by PostingDateChanged.
                     If header.Item("PostingDateChanged") Then
-                        If origPostingDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("PostingDate").Length = 0, -1)) Then
+                        If origPostingDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("PostingDate"), -1)).Length = 0 Then
                             strEvent = "Posting Date was removed"
                             LogEvent(userKey, "Client Invoice", invoiceKey, ACTION_UPDATED, header.Item("ProjectKey"), strEvent, header("InvoiceNumber"), header("ClientID"), 0L)
                         End If
-                        If origPostingDate = "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("PostingDate").Length > 0, -1)) Then
+                        If origPostingDate = "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("PostingDate"), -1)).Length > 0 Then
                             strEvent = "Posting Date was updated to " & ToLocalDate(header("PostingDate"), -1)
                             LogEvent(userKey, "Client Invoice", invoiceKey, ACTION_UPDATED, header.Item("ProjectKey"), strEvent, header("InvoiceNumber"), header("ClientID"), 0L)
                         End If
 
-                        If origPostingDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("PostingDate").Length > 0, -1)) Then
+                        If origPostingDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("PostingDate"), -1)).Length > 0 Then
                             If Not Date.Equals(CDate(OverrideBlank(ToLocalDate(origPostingDate, -1))), CDate(ToLocalDate(header.Item("PostingDate"), -1))) Then
                                 strEvent = "Posting Date changed from " & ToLocalDate(origPostingDate, -1) & " to " & ToLocalDate(header.Item("PostingDate"), -1)
                                 LogEvent(userKey, "Client Invoice", invoiceKey, ACTION_UPDATED, header.Item("ProjectKey"), strEvent, header("InvoiceNumber"), header("ClientID"), 0L)
@@ -214,17 +214,17 @@ Namespace WJAPP.Modules.Billing
                     ' Same three-way logging as the invoice date, driven by DueDateChanged.
                     If header.Item("DueDateChanged") Then
 
-                        If origDueDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("DueDate").Length = 0, -1)) Then
+                        If origDueDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("DueDate"), -1)).Length = 0 Then
                             strEvent = "Due Date was removed"
                             LogEvent(userKey, "Client Invoice", invoiceKey, ACTION_UPDATED, header.Item("ProjectKey"), strEvent, header("InvoiceNumber"), header("ClientID"), 0L)
                         End If
 
-                        If origDueDate = "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("DueDate").Length > 0, -1)) Then
+                        If origDueDate = "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("DueDate"), -1)).Length > 0 Then
                             strEvent = "Due Date was updated to " & ToLocalDate(header.Item("DueDate"), -1)
                             LogEvent(userKey, "Client Invoice", invoiceKey, ACTION_UPDATED, header.Item("ProjectKey"), strEvent, header("InvoiceNumber"), header("ClientID"), 0L)
                         End If
 
-                        If origDueDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("DueDate").Length > 0, -1)) Then
+                        If origDueDate <> "1/1/0001 12:00:00 AM" And OverrideBlank(ToLocalDate(header("DueDate"), -1)).Length > 0 Then
                             If Not Date.Equals(CDate(OverrideBlank(ToLocalDate(origDueDate, -1))), CDate(ToLocalDate(header.Item("DueDate"), -1))) Then
                                 strEvent = "Due Date changed from " & ToLocalDate(origDueDate, -1) & " to " & ToLocalDate(header.Item("DueDate"), -1)
                                 LogEvent(userKey, "Client Invoice", invoiceKey, ACTION_UPDATED, header.Item("ProjectKey"), strEvent, header("InvoiceNumber"), header("ClientID"), 0L)

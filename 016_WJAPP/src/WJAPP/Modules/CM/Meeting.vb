@@ -163,6 +163,7 @@ Public Class Meeting
     Function checkGoogleAuth(ByVal request As ASObject) As ASObject
         If initRequest(request) Then
             Dim userKey As Long = parms("UserKey")
+            If userKey <> Me.userKey AndAlso checkAccess("tUser", userKey, "adminemployee", True, False, False, "") = False Then Return setResponseAccessDenied()
             Dim userRow As DataRow = fun.GetUserRow(userKey)
             data.Add("GoogleCalendarAuthToken", u.getASObjectFromDataRow(userRow, False)("GoogleCalendarAuthToken"))
             Return setResponse()

@@ -97,19 +97,19 @@ Partial Public Class Request
                 Case "confirmation"
                     overrideSubject = True
                     If actionType = 1 Then
-                        subjectCustom = "Your project request for " & requestID & " - " & requestDescription & " " & action2 & status
                         status = "(SUBMITTED)"
                         action2 = " has been "
+                        subjectCustom = "Your project request for " & requestID & " - " & requestDescription & " " & action2 & status
                     End If
                     If actionType = 2 Then
-                        subjectCustom = "Your project request for " & requestID & " - " & requestDescription & " " & action2 & status
                         status = "(RESUBMITTED)"
                         action2 = " has been "
+                        subjectCustom = "Your project request for " & requestID & " - " & requestDescription & " " & action2 & status
                     End If
                     If actionType = 5 Then
-                        subjectCustom = "Your project request for " & requestID & " - " & requestDescription & " " & action2 & status
                         status = "(APPROVED)"
                         action2 = " has been "
+                        subjectCustom = "Your project request for " & requestID & " - " & requestDescription & " " & action2 & status
                     End If
                     If subjectCustom.Length = 0 Then
                         subjectCustom = "Your project request for " & requestID & " - " & requestDescription & " " & action2 & status

@@ -157,8 +157,8 @@ Partial Public Class Voucher
 
 
     ''' <summary>
-    ''' Deletes one line by key. Its attachments are deleted afterwards even when the procedure
-    ''' returned a negative value. Exceptions are caught and appended, so the caller continues with
+    ''' Deletes one line by key. Its attachments are deleted afterwards only when the procedure
+    ''' did not return a negative value. Exceptions are caught and appended, so the caller continues with
     ''' other lines.
     ''' </summary>
     Private Sub deleteLine(ByVal voucherDetailKey As Long)
@@ -174,6 +174,7 @@ Partial Public Class Voucher
             If d.ReturnValue < 0 Then
                 Dim rtn As Long = d.ReturnValue
                 appendError("-1", "row", voucherDetailKey, "voucherDeleteDetail")
+                Exit Sub
             End If
             d.RemoveParameters()
             d.AddParameter("@voucherDetailKey", voucherDetailKey)
@@ -219,6 +220,7 @@ Partial Public Class Voucher
             If d.ReturnValue < 0 Then
                 rtn = d.ReturnValue
                 appendError("-100", "row", voucherDetailKey, "voucher")
+                Exit Sub
             End If
 
             d.RemoveParameters()
