@@ -453,6 +453,7 @@ Public Class FileBrowser
                             errorText = errorText & "<br><br>  Stack Trace:  " & u.Encrypt(emailEx.StackTrace, True, False, False)
                             errorText = errorText & "<br><br> Serialized Email: " & u.Encrypt(ws.SerializeASObject(output, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), True, False, False)
                             emailBody = errorText
+                            appendError(errorText, "row", "", "")
                         End Try
                     End With
                 Next
@@ -525,17 +526,20 @@ Public Class FileBrowser
             Dim moveOrCopy As String = u.OverrideBlank(parms("moveOrCopy"), "move")
             Dim overwrite As WebDAV.OverwriteOption = u.OverrideBlank(parms("overwrite"), 0, "")
 
-            Dim sec As WebDAVSecurityItem
+            Dim sec As WebDAVSecurityItem, srcSec As WebDAVSecurityItem
             If projectKey <> 0 Then
                 If Not checkAccess(projectKey) Then Return setResponseAccessDenied()
                 sec = WebDAVUtils.getFolderSecurity(companyKey, userKey, projectKey, newPath)
+                srcSec = WebDAVUtils.getFolderSecurity(companyKey, userKey, projectKey, Me.path)
             Else
                 sec = New WebDAVSecurityItem(True)
+                srcSec = New WebDAVSecurityItem(True)
             End If
 
             Try
                 If u.OverrideBlank(parms("itemType")) = "folder" Then
                     If Not sec.addFolder Then Return setResponseAccessDenied()
+                    If moveOrCopy <> "copy" AndAlso Not srcSec.renameMoveFolder Then Return setResponseAccessDenied()
                     If moveOrCopy = "copy" Then
                         wd.copyFolder(wd.pathEndsWith(Me.path, False) & itemName, itemID, itemName, newPath, newFolderID, overwrite, False, True)
                     Else
@@ -546,6 +550,7 @@ Public Class FileBrowser
                     Dim searchResultItemPath As String = u.OverrideBlank(parms("searchResultItemPath")), searchResultItemID As String = u.OverrideBlank(parms("searchResultItemID"))
 
                     If Not sec.addFile Then Return setResponseAccessDenied()
+                    If moveOrCopy <> "copy" AndAlso Not srcSec.renameMoveFile Then Return setResponseAccessDenied()
                     If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then
                         If moveOrCopy = "copy" Then
                             wd.copyFile(wd.pathEndsWith(wd.webDAVServerURL, False) & searchResultItemPath, searchResultItemID, itemName, wd.setPath(newPath), newFolderID, overwrite, False)
@@ -728,8 +733,15 @@ Public Class FileBrowser
         Return response
     End Function
 
+    Private Function canModifySecurity(projectKey As Long, path As String) As Boolean
+        If projectKey = 0 Then Return True
+        If Not checkAccess(projectKey) Then Return False
+        Return WebDAVUtils.getFolderSecurity(companyKey, userKey, projectKey, path).modifyFolderSecurity
+    End Function
+
     Public Function updateSecurity(request As ASObject) As ASObject
         If initRequest(request, True, True) Then
+            If Not canModifySecurity(projectKey, Me.path) Then Return setResponseAccessDenied()
             Dim updater As New DataManager(parms("securityGroups"))
             For Each item As ASObject In updater.updatedItems
                 If item("Entity") = "tUser" Then
@@ -801,6 +813,7 @@ Public Class FileBrowser
     Public Function clearSecurity(request As ASObject) As ASObject
         If initRequest(request, True, True) Then
             Dim projectKey As Long = u.OverrideBlank(parms("projectKey"), 0, "")
+            If Not canModifySecurity(projectKey, u.OverrideBlank(parms("path"))) Then Return setResponseAccessDenied()
             If projectKey = 0 Then projectKey = -1
 
             d.RemoveParameters(False)
@@ -815,11 +828,12 @@ Public Class FileBrowser
 
     Public Function archiveToggle(request As ASObject) As ASObject
         If initRequest(request) Then
+            If Not checkAccess(projectKey) Then Return setResponseAccessDenied()
             If wd.archiveToggle() Then
                 If u.OverrideBlank(parms("projectKey"), 0, "") < 0 Then
                     d.ExecNonQuery(CommandType.Text, "UPDATE tCampaign SET FilesArchived = CASE WHEN ISNULL(FilesArchived, 0) = 0 THEN 1 ELSE 0 END WHERE CampaignKey = " & CStr(u.OverrideBlank(parms("projectKey"), 0, "") * -1), True)
                 Else
-                    d.ExecNonQuery(CommandType.Text, "UPDATE tProject SET FilesArchived = CASE WHEN ISNULL(FilesArchived, 0) = 0 THEN 1 ELSE 0 END WHERE ProjectKey = " & CStr(u.OverrideBlank(parms("projectKey"), 0, "")), True)
+                    d.ExecNonQuery(CommandType.Text, "UPDATE tProject SET FilesArchived = CASE WHEN ISNULL(FilesArchived, 0) = 0 THEN 1 ELSE 0 END WHERE ProjectKey = " & CStr(projectKey), True)
                 End If
             Else
                 appendError("Error changing project archive status", "row", "", "")

@@ -301,7 +301,7 @@ Public Class WebDAVUtils
         Select Case webDAVServerOptions.type
             Case WebDAV.ServerType.DORLEMEX, WebDAV.ServerType.MAC
                 ' UrlEncode is applied to the whole path, so its separators are encoded too.
-                Return u.EndsWith(webDAVServerOptions.serverURL, "\") & HttpUtility.UrlEncode(path) _
+                Return u.EndsWith(webDAVServerOptions.serverURL, "/") & HttpUtility.UrlEncode(path) _
                         & "?a=" & u.getAuthTicket(userKey, companyKey, "webdav", TimeSpan.FromDays(5), , u.getLegacyAuthToken(userKey, companyKey, 5)) _
                         & "&height=" & height.ToString & "&width=" & width.ToString
             Case WebDAV.ServerType.DROPBOX, WebDAV.ServerType.BOX_NET

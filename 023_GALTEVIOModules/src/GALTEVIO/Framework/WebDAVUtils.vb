@@ -201,7 +201,7 @@ Namespace Global.GALTEVIO.Framework
             Select Case serverOptions.type
                 Case GALTEVIO.Framework.WebDAV.ServerType.DGDrive, GALTEVIO.Framework.WebDAV.ServerType.TCDrive
                     ' The path is URL-encoded, and the auth token travels in the query string.
-                    Return u.EndsWith(serverOptions.serverURL, "\") & HttpUtility.UrlEncode(path) & "?a=" & u.getEncryptedAuthToken(userKey, companyKey, 5, "") & "&height=" & height.ToString() & "&width=" & width.ToString()
+                    Return u.EndsWith(serverOptions.serverURL, "/") & HttpUtility.UrlEncode(path) & "?a=" & u.getEncryptedAuthToken(userKey, companyKey, 5, "") & "&height=" & height.ToString() & "&width=" & width.ToString()
                 Case GALTEVIO.Framework.WebDAV.ServerType.Amazon, GALTEVIO.Framework.WebDAV.ServerType.DORLEMEXAmazon
                     Return ""
                 Case Else
