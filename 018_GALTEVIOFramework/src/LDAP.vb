@@ -121,12 +121,13 @@ Public Class LDAP
                 .Username = adminUser
                 .Password = msAdminPassword
             End With
+            Dim search As DirectoryServices.DirectorySearcher = Nothing
             Try
                 ' Reading NativeObject forces the bind. Any failure here, including network
                 ' errors, is reported as InvalidAdminCredentials.
                 nativeObj = entry.NativeObject
                 entry.Path = adsPath
-                Dim search As New DirectoryServices.DirectorySearcher(entry)
+                search = New DirectoryServices.DirectorySearcher(entry)
 
                 If msSearchAttr.Length > 0 Then
                     With search
@@ -164,6 +165,8 @@ Public Class LDAP
                         msErrorString += "Invalid login information"
                         u.logDebug("Invalid login information - 007 Invalid Password")
                         Return AuthenticateResult.InvalidPassword
+                    Finally
+                        user.Dispose()
                     End Try
                 End If
 
@@ -171,6 +174,9 @@ Public Class LDAP
                 Dim s As String = ex.StackTrace
                 msErrorString += "Administrator Login not valid for LDAP server."
                 Return AuthenticateResult.InvalidAdminCredentials
+            Finally
+                If search IsNot Nothing Then search.Dispose()
+                entry.Dispose()
             End Try
 
         Else
@@ -188,6 +194,7 @@ Public Class LDAP
                     If .ResultCode = 0 Then
                         ' Our moLDAP Manager Bind was successful, now find the User DN
                         .DN = msRootDN
+                        msUserDN = ""
                         'If we are using the AD power pack Find attribute is replaced by searchattr
                         If msSearchAttr.Length > 0 Then
                             ' Unlike the AD branch, when this search finds nothing the cn and uid
@@ -229,7 +236,7 @@ Public Class LDAP
                 End With
             Catch ex As Exception
                 msErrorString += "Invalid LDAP Server information<br>" & ex.Message
-                moLDAP.Unbind()
+                If moLDAP IsNot Nothing Then moLDAP.Unbind()
                 Return AuthenticateResult.ServerError
             End Try
 

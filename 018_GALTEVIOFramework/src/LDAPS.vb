@@ -92,6 +92,7 @@ Public Class LDAPS
                 .Username = ADAdminUser
                 .Password = msAdminPassword
             End With
+            Dim Searcher As DirectorySearcher = Nothing
             Try
                 ' DirectoryEntry binds lazily. Reading NativeObject forces the bind, so bad
                 ' admin credentials throw here and end in the outer Catch.
@@ -99,7 +100,7 @@ Public Class LDAPS
                 ' The same admin-authenticated entry is pointed at the search base, so the
                 ' user search runs with admin rights.
                 Entry.Path = oPath
-                Dim Searcher As DirectorySearcher = New DirectorySearcher(Entry)
+                Searcher = New DirectorySearcher(Entry)
                 ' With SearchAttr set, only that attribute is tried; without it, cn is tried
                 ' first and uid second.
                 If msSearchAttr.Length > 0 Then
@@ -135,12 +136,17 @@ Public Class LDAPS
                         msErrorString &= "Invalid login information"
                         u.logDebug("Invalid login information - 009 Invalid Password")
                         Return AuthenticateResult.InvalidPassword
+                    Finally
+                        UserEntry.Dispose()
                     End Try
                 End If
 
             Catch Exception As Exception
                 msErrorString &= "Administrator Login not valid for LDAP server."
                 Return AuthenticateResult.InvalidAdminCredentials
+            Finally
+                If Searcher IsNot Nothing Then Searcher.Dispose()
+                Entry.Dispose()
             End Try
         Else
             Try
@@ -158,6 +164,7 @@ Public Class LDAPS
                     If .ResultCode = 0 Then
                         ' DN now serves as the search base for the following Search calls.
                         .DN = msRootDN
+                        msUserDN = ""
                         If msSearchAttr.Length > 0 Then
                             .Search(msSearchAttr & "=" & EscapeFilterValue(UserID))
                         End If
@@ -201,7 +208,7 @@ Public Class LDAPS
                 End With
             Catch ex As Exception
                 msErrorString &= "Invalid LDAP Server information<br>" & ex.Message
-                moLDAP.Unbind()
+                If moLDAP IsNot Nothing Then moLDAP.Unbind()
                 Return AuthenticateResult.ServerError
             End Try
         End If
