@@ -169,12 +169,11 @@ Public Class [Global]
 										If Not cRSf3 Is Nothing Then
 											If cRSf3.Count > 0 Then
 												Dim cRSf4 As XmlElement = cRSf3(0)
-												If Not cRSf4 Is Nothing Then
+												If Not cRSf4 Is Nothing AndAlso Not String.Equals(cRSf4.GetAttribute("allowDoubleEscaping"), "true", StringComparison.OrdinalIgnoreCase) Then
 													'add allowDoubleEscaping="true"
 													u.XMLSetAttrValue(b, cRSf4, "allowDoubleEscaping", "true")
-													' Set whenever requestFiltering exists, even if
-													' allowDoubleEscaping was already true, so the file
-													' is saved on every such start.
+													' Set only when allowDoubleEscaping is not already
+													' true, so the file is saved only when it changes.
 													optFileRequiresUpdate = True
 												End If
 											End If

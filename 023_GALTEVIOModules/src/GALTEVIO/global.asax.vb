@@ -173,8 +173,8 @@ Public Class [Global]
                         xmlelemSWS = xmlsystemWebServer.Item(0)
                         If Not xmlelemSWS Is Nothing Then
                             ' Only the first security element and its first requestFiltering
-                            ' element are used. When requestFiltering exists, allowDoubleEscaping
-                            ' is set and the file is saved, even if the value was already true.
+                            ' element are used. When requestFiltering exists and allowDoubleEscaping
+                            ' is not already true, it is set and the file is saved.
                             Dim xmlSecurity As XmlNodeList = xmlelemSWS.GetElementsByTagName("security")
                             If Not xmlSecurity Is Nothing Then
                                 If xmlSecurity.Count > 0 Then
@@ -186,7 +186,7 @@ Public Class [Global]
                                             If xmlRequestFiltering.Count > 0 Then
                                                 Dim xmlelemRequestFiltering As XmlElement
                                                 xmlelemRequestFiltering = xmlRequestFiltering.Item(0)
-                                                If Not xmlelemRequestFiltering Is Nothing Then
+                                                If Not xmlelemRequestFiltering Is Nothing AndAlso Not String.Equals(xmlelemRequestFiltering.GetAttribute("allowDoubleEscaping"), "true", StringComparison.OrdinalIgnoreCase) Then
                                                     wjutil.XMLSetAttrValue(webconfig_xml, xmlelemRequestFiltering, "allowDoubleEscaping", "true")
                                                     xmlSaveFile = True
                                                 End If
