@@ -75,4 +75,22 @@ Public Class LayoutTests
         Assert.Contains(lines, Function(l) l.Contains("S2") AndAlso Not l.Contains("P2") AndAlso Not l.Contains("T2") AndAlso l.Contains("Low"))
     End Sub
 
+    <Fact>
+    Public Sub RecapRowWithoutBaseOrPlanDateShowsNoDataNotThePreviousRowsResult()
+        Dim t As New DataTable
+        For Each c In {"EstLabor", "ApprovedCOLabor", "TaskActualLabor", "EstHours", "ApprovedCOHours", "TaskActualHours", "TaskType", "TrackBudget"}
+            t.Columns.Add(c, GetType(Integer))
+        Next
+        For Each c In {"TaskFullName", "ActComplete", "BaseComplete", "PlanComplete"}
+            t.Columns.Add(c, GetType(String))
+        Next
+        t.Rows.Add(10, 0, 10, 5, 0, 5, 0, 1, "T1", "2024-03-10", "", "2024-03-08")
+        t.Rows.Add(10, 0, 10, 5, 0, 5, 0, 1, "T2", "2024-03-10", "", "")
+        Dim rpt As New rptProjectRecapAnalysis With {.DataSource = t}
+        rpt.Run()
+        Dim lines = Printed(rpt)
+        Assert.Contains(lines, Function(l) l.EndsWith("|T1") AndAlso l.Contains("2 Days Late (Plan)"))
+        Assert.Contains(lines, Function(l) l.EndsWith("|T2") AndAlso l.Contains("NO DATA") AndAlso Not l.Contains("Late"))
+    End Sub
+
 End Class

@@ -91,4 +91,32 @@ Public Class ReportTotalsTests
         Assert.Equal({12}, CType(calc.Invoke(pl, {7, 0, "month", -1, -1}), Array).Cast(Of Integer))
     End Sub
 
+    <Fact>
+    Public Sub WipPostingFooterTotalsOnlyItsOwnTransaction()
+        Dim t As New DataTable
+        t.Columns.Add("TransactionKey", GetType(Integer))
+        t.Columns.Add("SrcAmount", GetType(Decimal))
+        t.Rows.Add(1, 10D)
+        t.Rows.Add(1, 20D)
+        t.Rows.Add(2, 5D)
+        Dim rpt As New rptWIPPost With {.DataSource = t}
+        rpt.Run()
+        ' Both transactions share the page; the second footer totals its own 5, not the page's 35.
+        Assert.Contains("5", Printed(rpt))
+    End Sub
+
+    <Fact>
+    Public Sub ReconciliationRowWithoutBilledAmountStillPrints()
+        Dim t As New DataTable
+        t.Columns.Add("ProjectKey", GetType(Integer))
+        t.Columns.Add("InvoiceNumber", GetType(String))
+        For Each c In {"BilledAmount", "ActLaborGross", "ActExpenses"}
+            t.Columns.Add(c, GetType(Decimal))
+        Next
+        t.Rows.Add(1, "I1", DBNull.Value, 100D, 0D)
+        Dim rpt As New rptProjectReconciliationSummary With {.DataSource = t}
+        rpt.Run()
+        Assert.Contains(Printed(rpt), Function(l) l.Contains("I1"))
+    End Sub
+
 End Class

@@ -46,6 +46,17 @@ Public Class UpdateManagerTests
     End Sub
 
     <Fact>
+    Public Sub ConfigMgr_ReportsAFileItCannotLoadOrSave()
+        Dim dir As String = NewFolder()
+        File.WriteAllText(Path.Combine(dir, "UpdateManagerConfig.xml"), "<settings><sites><site id=""A"">")
+        Assert.False(New ConfigMgr(dir).LoadConfig())
+
+        Dim missing As New ConfigMgr(Path.Combine(dir, "missing"))
+        Assert.True(missing.LoadConfig())
+        Assert.False(missing.SaveConfig())
+    End Sub
+
+    <Fact>
     Public Sub GetReleaseData_MergesTheServiceAnswerIntoTheLocalReleases()
         DeclareFrameworkRelease()
         Dim serviceRoot As String = NewFolder()
@@ -125,6 +136,49 @@ Public Class UpdateManagerTests
         Dim batches As Collection = GetType(Release).GetMethod("GetSQLBatches", Hidden).Invoke(release, {script})
         Assert.Equal({"CREATE TABLE t (x int)", "INSERT t VALUES (1)", "SELECT x FROM t"}, batches.Cast(Of String).Select(Function(b) b.Trim()).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub SqlScripts_AreNotSplitWhereAWordEndsInGO()
+        Dim u As New Utilities
+        Dim script As String = u.ByteString(Encoding.UTF8.GetBytes("SELECT x FROM CARGO" & vbLf & "WHERE x > 1" & vbLf & "GO" & vbLf & "SELECT 2"), True)
+        Dim release As New Release(NewSite(), NewFolder())
+        Dim batches As Collection = GetType(Release).GetMethod("GetSQLBatches", Hidden).Invoke(release, {script})
+        Assert.Equal({"SELECT x FROM CARGO" & vbCrLf & "WHERE x > 1", "SELECT 2"}, batches.Cast(Of String).Select(Function(b) b.Trim()).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub WebAndTaskManagerPackages_FailWhenNotExtracted_AndCMPDeletesRunInTheCMPFolder()
+        Dim cfg As Config = NewSite()
+        cfg.Path = NewFolder()
+        cfg.CMPPath = NewFolder()
+        Dim appDir As String = NewFolder()
+        Dim release As New Release(cfg, appDir)
+        release.LoadReleaseData()
+        Dim installWeb As MethodInfo = GetType(Release).GetMethod("InstallWeb", Hidden)
+        Dim installTM As MethodInfo = GetType(Release).GetMethod("InstallTM", Hidden)
+
+        File.WriteAllText(Path.Combine(cfg.CMPPath, "old.txt"), "old")
+        Assert.True(CBool(installWeb.Invoke(release, {ZipOf("delete.txt", "old.txt"), "R1", True})))
+        Assert.False(File.Exists(Path.Combine(cfg.CMPPath, "old.txt")))
+
+        ' A file named like a folder of the package stops the extraction.
+        File.WriteAllText(Path.Combine(cfg.Path, "bin"), "")
+        Assert.False(CBool(installWeb.Invoke(release, {ZipOf("bin/app.dll", "x"), "R1", False})))
+        Directory.CreateDirectory(Path.Combine(appDir, "Update"))
+        File.WriteAllText(Path.Combine(appDir, "Update", "bin"), "")
+        Assert.False(CBool(installTM.Invoke(release, {ZipOf("bin/app.dll", "x"), "R1"})))
+    End Sub
+
+    Private Shared Function ZipOf(entryName As String, content As String) As Byte()
+        Using ms As New MemoryStream()
+            Using zip As New ZipArchive(ms, ZipArchiveMode.Create, True)
+                Using w As New StreamWriter(zip.CreateEntry(entryName).Open())
+                    w.Write(content)
+                End Using
+            End Using
+            Return ms.ToArray()
+        End Using
+    End Function
 
     <Fact>
     Public Sub ImportRelease_ReadsReleaseDataXmlAndUnpacksTheFiles()

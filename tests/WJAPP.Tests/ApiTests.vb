@@ -72,4 +72,34 @@ Public Class ApiTests
         End Try
     End Sub
 
+    ''' <summary>A REST endpoint with access to the table conversion its GET replies use.</summary>
+    Private Class Endpoint
+        Inherits WJAPP.API.APIBase
+        Public Overrides Sub getHandler()
+        End Sub
+        Public Overrides Sub postHandler()
+        End Sub
+        Public Overrides Sub putHandler()
+        End Sub
+        Public Overrides Sub deleteHandler()
+        End Sub
+        Public Function Rows(table As DataTable) As ArrayList
+            Return getArrayListFromDataTable(table)
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub RepliesRoundExchangeRatesToSixPlacesAndOtherDecimalsToThree()
+        Dim table As New DataTable()
+        table.Columns.Add("ExchangeRate", GetType(Decimal))
+        table.Columns.Add("Amount", GetType(Decimal))
+        table.Rows.Add(1.2345678D, 10.12345D)
+        table.Rows.Add(0.9876543D, 2.00049D)
+        Dim rows = New Endpoint().Rows(table)
+        Assert.Equal(1.234568D, CDec(CType(rows(0), ASObject)("exchangeRate")))
+        Assert.Equal(10.123D, CDec(CType(rows(0), ASObject)("amount")))
+        Assert.Equal(0.987654D, CDec(CType(rows(1), ASObject)("exchangeRate")))
+        Assert.Equal(2D, CDec(CType(rows(1), ASObject)("amount")))
+    End Sub
+
 End Class

@@ -50,6 +50,56 @@ Public Class PageTests
     End Sub
 
     <Fact>
+    Public Sub ReportFilter_AnyOfAndBlankConditionsOnNumberFieldsAreBuilt()
+        Dim rf As New WJMobile.Common.reportFilter()
+        SetField(rf, "dataTypes", New Hashtable From {{"Amount", CInt(TypeCode.Decimal)}, {"DueDate", CInt(TypeCode.DateTime)}})
+        Dim conditions As New DataTable()
+        For Each c In {"FieldName", "Condition", "Value1", "Value2"}
+            conditions.Columns.Add(c)
+        Next
+        Dim cond = Function(field As String, condition As String, v1 As String) As String
+                       Return CStr(Invoke(rf, "sFormatCondition", conditions.Rows.Add(field, condition, v1, "")))
+                   End Function
+
+        Assert.Equal("[Amount] IN (10,20)", cond("Amount", "Any Of", "10|20"))
+        Assert.Equal("[DueDate] IN ('2024-03-04','2024-03-05')", cond("DueDate", "Any Of", "2024-03-04|2024-03-05"))
+        Assert.Equal("[Amount] IS NULL ", cond("Amount", "Is Blank", ""))
+        ' A number condition that needs a value still adds nothing without one.
+        Assert.Equal("", cond("Amount", "Equal To", ""))
+    End Sub
+
+    <Fact>
+    Public Sub Save_WithTheEndBeforeTheStartAnswersWithTheError()
+        Dim pages As System.Web.UI.Page() = {New WJMobile.Phone.expenseReports(), New WJMobile.Phone.TimeEntry()}
+        For Each page In pages
+            Dim output As New StringWriter()
+            Serve(page, "", output)
+            Try
+                SetField(page, "parms", New com.TheSilentGroup.Fluorine.ASObject From {{"StartTime", 10}, {"EndTime", 9}})
+                Invoke(page, If(TypeOf page Is WJMobile.Phone.TimeEntry, "saveData", "save"))
+                Assert.Contains("cannot be less than", output.ToString())
+            Finally
+                HttpContext.Current = Nothing
+            End Try
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Calendar_SummaryMarksEveryDayOfAMultiDayEvent()
+        Dim page As New WJMobile.Phone.calendar()
+        Dim calMgr As New GALTEVIO.Framework.MobileCalendarManager(1, 1, "test")
+        SetField(calMgr, "useMilitaryTime", True)
+        SetField(page, "calMgr", calMgr)
+        Dim summary As New Hashtable()
+        Dim eventDays As New com.TheSilentGroup.Fluorine.ASObject()
+        Dim folder As New com.TheSilentGroup.Fluorine.ASObject From {{"section", "My Calendars"}, {"userKey", 1}, {"folderKey", 1}}
+        Dim ev As New com.TheSilentGroup.Fluorine.ASObject From {{"calendarKey", 5}, {"data", New com.TheSilentGroup.Fluorine.ASObject From {{"EventStart", #3/4/2024 10:00#}, {"EventEnd", #3/6/2024 9:00#}}}}
+        Invoke(page, "addSummaryEvent", summary, eventDays, folder, ev, New Hashtable())
+        Dim days As Hashtable = eventDays("2024-03")
+        Assert.Equal({"04", "05", "06"}, days.Keys.Cast(Of String)().OrderBy(Function(k) k).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub Attachment_ThumbnailKeepsTheImageShapeWithinTheTargetSize()
         Dim file As String = Path.Combine(Path.GetTempPath(), "wjmobile-thumb-" & Guid.NewGuid().ToString("N") & ".png")
         Using bmp As New Bitmap(400, 100)

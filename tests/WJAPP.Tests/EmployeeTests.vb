@@ -1,0 +1,24 @@
+''' <summary>The employee admin handler (Employee) asked about another user's record.</summary>
+Public Class EmployeeTests
+
+    ''' <summary>User 7 of company 3 without the employee admin right; the rights are given, so no database is asked.</summary>
+    Private Shared Function Handler() As WJAPP.Modules.Admin.Employee
+        Dim rights As New Rights(7, 3, False)
+        Dim cache = CType(GetType(Rights).GetField("right", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(rights), ASObject)
+        cache("adminemployee") = False
+        Return New WJAPP.Modules.Admin.Employee With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = rights}
+    End Function
+
+    Private Shared Function Request(parameters As ASObject) As ASObject
+        Return New ASObject From {{"parameters", parameters}, {"authentication", ""}}
+    End Function
+
+    <Fact>
+    Public Sub AnotherUsersTokensAndAddressesNeedTheEmployeeAdminRight()
+        ' Each call names user 12; without the right it is refused before the user's row is read.
+        Assert.True(CBool(Handler().checkGoogleAuth(Request(New ASObject From {{"UserKey", 12}}))("accessDenied")))
+        Assert.True(CBool(Handler().generateUserToken(Request(New ASObject From {{"employeeKey", 12}}))("accessDenied")))
+        Assert.True(CBool(Handler().getAddressList(Request(New ASObject From {{"UserKey", 12}}))("accessDenied")))
+    End Sub
+
+End Class
