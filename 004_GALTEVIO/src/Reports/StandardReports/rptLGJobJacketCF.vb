@@ -46,7 +46,7 @@ Namespace Reports.StandardReports
                 rtfFieldValue.Html = rtfFieldValue.Text
             Else
                 rtfFieldValue.Visible = False
-                Field2.Visible = True
+                Field2.Visible = Fields("DisplayType").Value <> 8
                 ' Overwrites the raw bound FieldValue with the formatted text.
                 Field2.Text = rtfFieldValue.Text
             End If

@@ -82,11 +82,15 @@ Partial Public Class fileUpload
 		If folderName.TrimEnd("\"c).Length <= IO.Path.GetFullPath(reportPath).TrimEnd("\"c).Length Then
 			Return
 		End If
+		If key <> userKey AndAlso permissions.checkAccess(companyKey, "tUser", key, "adminemployee") = False Then
+			appendError("Access Denied", "", 0L, "")
+			Return
+		End If
 
 		Dim FullPath As String = u.EndsWith(folderName, "\") & filename
 		Try
 			If IO.File.Exists(FullPath) Then
-				Dim myBitmap As New Bitmap(FullPath)
+				Using myBitmap As New Bitmap(FullPath)
 				Dim maxWidth As Integer = IIf(type = "Company", myBitmap.Width, 50)
 				Dim maxHeight As Integer = IIf(type = "Company", myBitmap.Height, 50)
 				If type = "Company" Then
@@ -107,13 +111,16 @@ Partial Public Class fileUpload
 				Else
 					filename = "avatar" & type & key.ToString & ".jpg"
 				End If
-				Dim myBitmapResized As New Bitmap(maxWidth, maxHeight)
-				Dim myGraphic As Graphics = Graphics.FromImage(myBitmapResized)
+				Using myBitmapResized As New Bitmap(maxWidth, maxHeight)
+				Using myGraphic As Graphics = Graphics.FromImage(myBitmapResized)
 				myGraphic.DrawImage(myBitmap, 0, 0, myBitmapResized.Width + 1, myBitmapResized.Height + 1)
+				End Using
 				If IO.File.Exists(u.EndsWith(UserLogoFolder, "\") & filename) Then IO.File.Delete(u.EndsWith(UserLogoFolder, "\") & filename)
 				myBitmapResized.Save(u.EndsWith(UserLogoFolder, "\") & filename, System.Drawing.Imaging.ImageFormat.Jpeg)
 				myBitmap.Dispose()
 				myBitmapResized.Dispose()
+				End Using
+				End Using
 
 				IO.File.Delete(FullPath)
 				IO.Directory.Delete(folderName)
