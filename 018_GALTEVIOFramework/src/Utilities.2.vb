@@ -433,7 +433,7 @@ Partial Public Class Utilities
         Dim RandomNumber As Integer
         Dim sRes As String = ""
 
-        RandomNumber = RandomClass.Next(0, 15)
+        RandomNumber = RandomClass.Next(0, 16)
         ' New Random() seeds itself from the system clock, so instances created back to back can
         ' produce the same digit; the pause lets the clock move between the three calls.
         Thread.Sleep(12)

@@ -175,8 +175,7 @@ Partial Public Class Utilities
         'errors if bad date time value or if it contains no date time characters
         If Not IsDate(sValue) Then
             If sErrMsg.Length > 0 Then ErrorAdd(sErrMsg)
-            ' Here an invalid date returns Nothing (Date.MinValue) rather than sOverride.
-            Return Nothing
+            Return sOverride
         End If
 
         ' Implicit conversion of the validated object to Date.
@@ -203,8 +202,7 @@ Partial Public Class Utilities
             Return sValue
         Else
             If sErrMsg.Length > 0 Then ErrorAdd(sErrMsg)
-            ' Unrecognised text returns False, not sOverride.
-            Return False
+            Return sOverride
         End If
 
     End Function

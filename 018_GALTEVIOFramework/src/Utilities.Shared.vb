@@ -445,13 +445,15 @@ Partial Public Class Utilities
                 Else
                     xFrag = doc.CreateDocumentFragment
                     xFrag.InnerXml = Value
-                    Return xNodeRef.AppendChild(xFrag)
+                    xNodeRef.AppendChild(xFrag)
+                    Return TryCast(xNodeRef, XmlElement)
                 End If
             End If
         Else
             xFrag = doc.CreateDocumentFragment
             xFrag.InnerXml = Value
-            Return Node.AppendChild(xFrag)
+            Node.AppendChild(xFrag)
+            Return TryCast(Node, XmlElement)
         End If
     End Function
 
@@ -509,21 +511,20 @@ Partial Public Class Utilities
             'Process the POST
             Dim request As HttpWebRequest = CType(WebRequest.Create(endPoint), HttpWebRequest)
             Dim bytes() As Byte = encoder.GetBytes(postData)
-            request.ContentType = contentType
+            request.ContentType = contentType.Split("|"c)(0)
             request.ContentLength = bytes.Length
             request.Method = postType
             request.Timeout = CInt(timeout)
-            Dim requestStream = request.GetRequestStream
-            requestStream.Write(bytes, 0, bytes.Length)
-            requestStream.Close()
+            Using requestStream = request.GetRequestStream
+                requestStream.Write(bytes, 0, bytes.Length)
+            End Using
 
-            requestStream = request.GetResponse.GetResponseStream()
-            Dim sr As New StreamReader(requestStream, System.Text.Encoding.UTF8)
-            Dim sline As String = sr.ReadToEnd()
-            requestStream.Close()
-            sr.Close()
-            requestStream = Nothing
-            Return sline.ToString
+            Using response = request.GetResponse
+                Using sr As New StreamReader(response.GetResponseStream(), System.Text.Encoding.UTF8)
+                    Dim sline As String = sr.ReadToEnd()
+                    Return sline.ToString
+                End Using
+            End Using
         Catch ex As Exception
             Return ""
         End Try

@@ -31,7 +31,7 @@ Partial Public Class Utilities
     Private Function sendWithHeaders(ByVal endPoint As String, ByVal postData As String, ByVal timeout As Long, ByVal postType As String, ByVal contentType As String, ByVal headers As IDictionary) As String
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls Or SecurityProtocolType.Tls12
         Dim request As HttpWebRequest = CType(WebRequest.Create(endPoint), HttpWebRequest)
-        request.ContentType = contentType
+        request.ContentType = contentType.Split("|"c)(0)
         request.Method = postType
         request.Timeout = CInt(timeout)
         If headers IsNot Nothing Then

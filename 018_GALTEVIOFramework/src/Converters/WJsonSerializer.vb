@@ -200,7 +200,7 @@ Public Class WJsonSerializer
 
     Private Function dArr(reader As JsonReader) As Array
         Dim ar As New ArrayList
-        ' Only objects, strings, booleans and numbers are kept. Null and undefined entries are
+        ' Only objects, strings, dates, booleans and numbers are kept. Null and undefined entries are
         ' skipped, so the result can be shorter than the JSON array.
         While reader.Read
             Select Case reader.TokenType
@@ -208,6 +208,8 @@ Public Class WJsonSerializer
                     ar.Add(DeserializeJSON(reader))
                 Case JsonToken.String
                     ar.Add(reader.Value)
+                Case JsonToken.Date
+                    ar.Add(CDate(reader.Value).ToString("yyyy'-'MM'-'dd'T'HH':'mm':'ss"))
                 Case JsonToken.Boolean
                     ar.Add(reader.Value)
                 Case JsonToken.Integer
@@ -377,7 +379,7 @@ Public Class WJsonSerializer
                     ' IsNumeric also accepts numeric text, so a string column holding "12" is
                     ' written unquoted.
                     If IsNumeric(row(oCol.ColumnName)) Then
-                        val &= row(oCol.ColumnName)
+                        val &= Convert.ToString(row(oCol.ColumnName), System.Globalization.CultureInfo.InvariantCulture)
                     Else
                         val &= "'" & u.JSSafe(row(oCol.ColumnName), False) & "'"
                     End If
