@@ -942,10 +942,7 @@ Public Class Production : Inherits RemoteObjectHandler
     For i = 0 To segmentList.Length - 1
       _segment = segmentList.GetValue(i)
 
-      d.RemoveParameters()
-      d.AddParameter("@CampaignSegmentKey", OverrideBlank(_segment("CampaignSegmentKey"), 0, ""))
-      Dim segmentRow As DataRow = d.ExecuteDataRow("sptCampaignSegmentGet")
-      If segmentRow Is Nothing OrElse Not checkAccess("tCampaign", OverrideNull(segmentRow("CampaignKey"), 0)) Then
+      If Not canAccessSegment(OverrideBlank(_segment("CampaignSegmentKey"), 0, "")) Then
         Return setResponseAccessDenied()
       End If
 
@@ -1133,6 +1130,13 @@ Public Class Production : Inherits RemoteObjectHandler
     Next
 
     Return setResponse()
+  End Function
+
+  Private Function canAccessSegment(ByVal segmentKey As Long) As Boolean
+    d.RemoveParameters()
+    d.AddParameter("@CampaignSegmentKey", segmentKey)
+    Dim segmentRow As DataRow = d.ExecuteDataRow("sptCampaignSegmentGet")
+    Return segmentRow IsNot Nothing AndAlso checkAccess("tCampaign", OverrideNull(segmentRow("CampaignKey"), 0))
   End Function
 
   Private Sub notifyUsersOfAdd(ByVal projectKey As Long, ByVal clientLabel As String)
@@ -1655,10 +1659,7 @@ Public Class Production : Inherits RemoteObjectHandler
     Dim segmentKey As Long = OverrideBlank(parms("campaignSegmentKey"), 0, "")
     Dim segmentName As String = OverrideBlank(parms("segmentName"))
 
-    d.RemoveParameters()
-    d.AddParameter("@CampaignSegmentKey", segmentKey)
-    Dim segmentRow As DataRow = d.ExecuteDataRow("sptCampaignSegmentGet")
-    If segmentRow Is Nothing OrElse Not checkAccess("tCampaign", OverrideNull(segmentRow("CampaignKey"), 0)) Then
+    If Not canAccessSegment(segmentKey) Then
       Return setResponseAccessDenied()
     End If
 
