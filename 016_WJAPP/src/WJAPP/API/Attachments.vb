@@ -108,7 +108,8 @@ Namespace WJAPP.API
                         Continue For
                     End If
 
-                    If AttachmentMediaService.NormalizeEntity(u.OverrideBlank(item("entity"), String.Empty)) <> "INVALID" AndAlso Not mediaService.CanAccessAttachments(AttachmentMediaService.NormalizeEntity(u.OverrideBlank(item("entity"), String.Empty)), _entityKey) Then
+                    Dim mediaEntity As String = AttachmentMediaService.NormalizeEntity(u.OverrideBlank(item("entity"), String.Empty))
+                    If mediaEntity <> "INVALID" AndAlso Not mediaService.CanAccessAttachments(mediaEntity, _entityKey) Then
                         appendError("Access denied.", "", 0, StatusCodes.FORBIDDEN)
                         Continue For
                     End If

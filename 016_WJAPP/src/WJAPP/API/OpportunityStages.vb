@@ -87,7 +87,7 @@ Public Class OpportunityStages : Inherits APIBase
         Try
             ' Only an opportunityStageKey picks the single-record branch. A request with only isZap
             ' loads all stages.
-            If request.QueryString.HasKeys AndAlso request.QueryString("opportunityStageKey") IsNot Nothing Then
+            If request.QueryString("opportunityStageKey") IsNot Nothing Then
                 If request.QueryString("opportunityStageKey") IsNot Nothing Then
                     If (request.QueryString("opportunityStageKey").Length > 0) Then
                         OpportunityStagekey = Decrypt(request.QueryString("opportunityStageKey"))

@@ -90,7 +90,7 @@ Public Class ProjectTypes
         Try
             ' Only a request that carries a projectTypeKey takes this branch. Other keys, such as
             ' isZap on its own, still reach the full list.
-            If (request.QueryString.HasKeys() AndAlso Not request.QueryString("projectTypeKey") Is Nothing) Then
+            If (Not request.QueryString("projectTypeKey") Is Nothing) Then
                 ' projectTypeKey is present here, so dt is filled from the single record lookup.
                 If (Not request.QueryString("projectTypeKey") Is Nothing) Then
                     If (request.QueryString("projectTypeKey").Length > 0) Then
