@@ -141,9 +141,9 @@ Public Class Projects : Inherits APIBase
                                     ' Doubling single quotes keeps the search text inside the
                                     ' string literal of the DataTable.Select expression. For
                                     ' example, O'Brien becomes 'O''Brien'. LIKE wildcards such as
-                                    ' * or % in the search text are not escaped, so they still act
-                                    ' as wildcards.
-                                    sSearchFor = sSearchFor.Replace("'", "''")
+                                    ' * or % in the search text are enclosed in brackets, so they
+                                    ' match as plain characters.
+                                    sSearchFor = sSearchFor.Replace("'", "''").Replace("*", "[*]").Replace("%", "[%]")
                                     ' This gives a contains match. For example,
                                     ' searchField=ProjectName with searchFor=web builds
                                     ' "(ProjectName like '%web%')".
@@ -225,6 +225,7 @@ Public Class Projects : Inherits APIBase
     ''' </summary>
     Private Sub projectDetails(ByVal lProjectKey As Long)
         'handle the options for this GET
+        Dim bAll As Boolean = False
         'IF all parameter is true, get everything
         If request.QueryString("all") IsNot Nothing Then
             ' all=true loads every section except split billing, which must still be asked for
@@ -240,12 +241,13 @@ Public Class Projects : Inherits APIBase
                 data = projectGet(lProjectKey, data, "specsheets")
                 data = projectGet(lProjectKey, data, "specsheetdata")
                 myEvent = myEvent & "all"
+                bAll = True
             End If
         End If
 
         'team info
         If request.QueryString("includeTeam") IsNot Nothing Then
-            If request.QueryString("includeTeam").ToLower = "true" Then
+            If Not bAll AndAlso request.QueryString("includeTeam").ToLower = "true" Then
                 data = projectGet(lProjectKey, data, "team")
                 myEvent = myEvent & "includeTeam"
             End If
@@ -253,7 +255,7 @@ Public Class Projects : Inherits APIBase
 
         'diary info
         If request.QueryString("includeDiary") IsNot Nothing Then
-            If request.QueryString("includeDiary").ToLower = "true" Then
+            If Not bAll AndAlso request.QueryString("includeDiary").ToLower = "true" Then
                 data = projectGet(lProjectKey, data, "diary")
                 myEvent = myEvent & "includeDiary"
             End If
@@ -261,7 +263,7 @@ Public Class Projects : Inherits APIBase
 
         'to dos
         If request.QueryString("includeTodos") IsNot Nothing Then
-            If request.QueryString("includeTodos").ToLower = "true" Then
+            If Not bAll AndAlso request.QueryString("includeTodos").ToLower = "true" Then
                 data = projectGet(lProjectKey, data, "todos")
                 myEvent = myEvent & "includeTodos"
             End If
@@ -269,7 +271,7 @@ Public Class Projects : Inherits APIBase
 
         'tasks
         If request.QueryString("includeTasks") IsNot Nothing Then
-            If request.QueryString("includeTasks").ToLower = "true" Then
+            If Not bAll AndAlso request.QueryString("includeTasks").ToLower = "true" Then
                 data = projectGet(lProjectKey, data, "tasks")
                 myEvent = myEvent & "includeTasks"
             End If
@@ -277,7 +279,7 @@ Public Class Projects : Inherits APIBase
 
         'misc costs
         If request.QueryString("includeMiscCosts") IsNot Nothing Then
-            If request.QueryString("includeMiscCosts").ToLower = "true" Then
+            If Not bAll AndAlso request.QueryString("includeMiscCosts").ToLower = "true" Then
                 data = projectGet(lProjectKey, data, "miscCosts")
                 myEvent = myEvent & "includeMiscCosts"
             End If
@@ -285,7 +287,7 @@ Public Class Projects : Inherits APIBase
 
         'estimates
         If request.QueryString("includeEstimates") IsNot Nothing Then
-            If request.QueryString("includeEstimates").ToLower = "true" Then
+            If Not bAll AndAlso request.QueryString("includeEstimates").ToLower = "true" Then
                 data = projectGet(lProjectKey, data, "estimates")
                 myEvent = myEvent & "includeEstimates"
             End If
@@ -293,7 +295,7 @@ Public Class Projects : Inherits APIBase
 
         'estimate data
         If request.QueryString("includeEstimateData") IsNot Nothing Then
-            If request.QueryString("includeEstimateData").ToLower = "true" Then
+            If Not bAll AndAlso request.QueryString("includeEstimateData").ToLower = "true" Then
                 data = projectGet(lProjectKey, data, "estimatedata")
                 myEvent = myEvent & "includeEstimateData"
             End If
@@ -301,7 +303,7 @@ Public Class Projects : Inherits APIBase
 
         'spec sheets
         If request.QueryString("includeSpecSheets") IsNot Nothing Then
-            If request.QueryString("includeSpecSheets").ToLower = "true" Then
+            If Not bAll AndAlso request.QueryString("includeSpecSheets").ToLower = "true" Then
                 data = projectGet(lProjectKey, data, "specsheets")
                 myEvent = myEvent & "includeSpecSheets"
             End If
@@ -309,7 +311,7 @@ Public Class Projects : Inherits APIBase
 
         'spec sheets data
         If request.QueryString("includeSpecSheetData") IsNot Nothing Then
-            If request.QueryString("includeSpecSheetData").ToLower = "true" Then
+            If Not bAll AndAlso request.QueryString("includeSpecSheetData").ToLower = "true" Then
                 data = projectGet(lProjectKey, data, "specsheetdata")
                 myEvent = myEvent & "includeSpecSheetData"
             End If
@@ -547,11 +549,15 @@ Public Class Projects : Inherits APIBase
             ' item's fields and custom fields from carrying into the next.
             oData.Clear()
             aData.Clear()
+            lCopyFromRequestKey = 0
             ' validateData changes item in place. It parses dates in the user's culture, moves
             ' them off non-working weekend days, converts them to UTC ISO strings, and fills
             ' defaults for new projects. It runs before template copying, so the weekend check
             ' sees the item's own workSat/workSun, not the template's.
-            validateData(item)
+            If Not validateData(item) Then
+                appendError("Invalid startDate or completeDate", "", Nothing, StatusCodes.BAD_REQUEST)
+                Continue For
+            End If
 
             Dim cf As New GALTEVIO.Framework.CFManager
             Dim fsKey As Long
@@ -714,7 +720,7 @@ Public Class Projects : Inherits APIBase
                         Dim oCopyRequest As ASObject = oProjModule.getRequestCFInfo(oRoRequest)
                         aData.Item("CF_Request") = oCopyRequest("data")("projectRequest")("CF")
                         If Not aData.Item("CF_Request") Is Nothing Then
-                            Dim lFieldNumber As Int16 = 0
+                            Dim lFieldNumber As Long = 0
                             If aData.Item("CF_Request")("fields").Length > 0 IsNot Nothing And aData.Item("CF").Count > 0 Then
                                 For j As Integer = 0 To aData.Item("CF_Request")("fields").Length - 1
                                     ' MapTo is the FieldDefKey of the project custom field that
@@ -820,7 +826,11 @@ Public Class Projects : Inherits APIBase
         For Each item In parms!array
             oData.Clear()
             aData.Clear()
-            validateData(item)
+            lCopyFromRequestKey = 0
+            If Not validateData(item) Then
+                appendError("Invalid startDate or completeDate", "", Nothing, StatusCodes.BAD_REQUEST)
+                Continue For
+            End If
 
             Dim isImportString As String = u.OverrideNull(item.Item("isImport"), "False")
             ' isImport is a class-level flag that is never reset inside the loop. Once one item in
@@ -962,7 +972,7 @@ Public Class Projects : Inherits APIBase
                             Dim oCopyRequest As ASObject = oProjModule.getRequestCFInfo(oRoRequest)
                             aData.Item("CF_Request") = oCopyRequest("data")("projectRequest")("CF")
                             If Not aData.Item("CF_Request") Is Nothing Then
-                                Dim lFieldNumber As Int16 = 0
+                                Dim lFieldNumber As Long = 0
                                 If aData.Item("CF_Request")("fields").Length > 0 IsNot Nothing And aData.Item("CF").Count > 0 Then
                                     For j As Integer = 0 To aData.Item("CF_Request")("fields").Length - 1
                                         lFieldNumber = aData.Item("CF_Request")("fields")(j)("MapTo")
@@ -1066,10 +1076,10 @@ Public Class Projects : Inherits APIBase
         Dim useAutoIDTask As Boolean = u.OverrideBlank(f.GetPreference(companyKey, "DefaultAutoIDTask"), 0)
         Dim useSimpleSchedule As Boolean = u.OverrideBlank(f.GetPreference(companyKey, "DefaultSimpleSchedule"), 0)
 
-        If Not u.ValidateDate(item.Item("startDate")) Then
+        If item.Item("startDate") IsNot Nothing AndAlso Not u.ValidateDate(item.Item("startDate")) Then
             Return False
         End If
-        If Not u.ValidateDate(item.Item("completeDate")) Then
+        If item.Item("completeDate") IsNot Nothing AndAlso Not u.ValidateDate(item.Item("completeDate")) Then
             Return False
         End If
 
