@@ -129,6 +129,7 @@ Public Class PurchaseItem
             End If
 
         Catch ex As Exception
+            appendError("Unknown error: " + ex.Message, "", 500, 0)
         End Try
     End Sub
 
