@@ -516,10 +516,10 @@ Public Class Receipts
             modelD.Add("state", r("State"))
             modelD.Add("postalCode", r("PostalCode"))
             modelD.Add("comment", r("Comment"))
-            modelD.Add("cCNumber", r("CCNumber"))
+            modelD.Add("cCNumber", u.maskCCData(u.Decrypt(u.OverrideBlank(r("CCNumber")), True)))
             modelD.Add("expMonth", r("ExpMonth"))
             modelD.Add("expYear", r("ExpYear"))
-            modelD.Add("cVV", Encrypt(r("CVV")))
+            modelD.Add("cVV", String.Empty)
             modelD.Add("authCode", r("AuthCode"))
             modelD.Add("openingTransaction", r("OpeningTransaction"))
             modelD.Add("currencyID", r("CurrencyID"))
@@ -578,6 +578,12 @@ Public Class Receipts
             ' receives along with the key. The first row of the first table is used.
             Dim _ds As DataSet = d.ExecuteDataset("sptCheckGetDetail")
             Dim _dt = _ds.Tables(0)
+            If _dt.Rows.Count = 0 Then
+                modelP = New com.TheSilentGroup.Fluorine.ASObject
+                modelP.Add("warning", "There was a problem voiding this key. Either you do not have access or the key does not exist")
+                appendError(modelP)
+                Continue For
+            End If
             Dim _dr = _dt.Rows(0)
 
             Dim referenceNumber As String = u.OverrideBlank(_dr("ReferenceNumber"), String.Empty)
