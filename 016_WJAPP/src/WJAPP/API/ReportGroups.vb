@@ -175,10 +175,12 @@ Public Class ReportGroups : Inherits APIBase
 
                 If (result.ContainsKey("errors")) Then
                     Dim error2 As New ASObject
-                    ' gridKey is set before responseErrors runs. It is never cleared between rows,
-                    ' so a failing row without gridKey keeps the value left by an earlier row.
+                    ' gridKey is set before responseErrors runs. It is cleared for a failing row
+                    ' without gridKey, so no value is carried over from an earlier row.
                     If (u.OverrideBlank(ln("gridKey")).Length > 0) Then
                         gridKey = ln("gridKey")
+                    Else
+                        gridKey = String.Empty
                     End If
                     error2.Add("error", responseErrors(result, "reportGroups", StatusCodes.BAD_REQUEST))
                     appendError(error2)
@@ -230,6 +232,8 @@ Public Class ReportGroups : Inherits APIBase
 
                     If (u.OverrideBlank(ln("gridKey")).Length > 0) Then
                         gridKey = ln("gridKey")
+                    Else
+                        gridKey = String.Empty
                     End If
                     error2.Add("error", responseErrors(result, "reportGroups", StatusCodes.BAD_REQUEST))
                     appendError(error2)
