@@ -360,8 +360,8 @@ Namespace WJAPP.API
                             Dim hideSubAccounts = OverrideBlank(profitAndLossDisplayOptions("hideSubAccounts"))
                             Dim showGLAccountNumber = OverrideBlank(profitAndLossDisplayOptions("showGLAccountNumber"))
 
-                            Dim showEBITDA = OverrideBlank("showEBITDA")
-                            Dim pctCalc = OverrideBlank("pctCalc")
+                            Dim showEBITDA = OverrideBlank(profitAndLossDisplayOptions("showEBITDA"))
+                            Dim pctCalc = OverrideBlank(profitAndLossDisplayOptions("pctCalc"))
 
                             Dim response = GetProfitAndLoss(startDate, endDate, GLCompanyString1, GLCompanyKeys1, OfficeString, OfficeKeys, classString1, classKeys1, DepartmentString, DepartmentKeys, displayMode1, OneColumnPer, cashBasis, cashBasisLegacy, hideZeroAccounts, hideSubAccounts, ComparativeDateList, ComparativeEndDate, budgetMonth, budgetYear, budget)
 
