@@ -278,7 +278,7 @@ Namespace WJAPP.API
                 ' Only names found by the stored procedure add a key. Each name costs one database
                 ' call, and keys are joined by commas in input order.
                 If d.Populated Then
-                    If i > 0 Then
+                    If classKeys <> "" Then
                         classKeys = classKeys & ","
                     End If
                     classKeys = classKeys & dr("ClassKey")
@@ -302,7 +302,7 @@ Namespace WJAPP.API
                 d.AddParameter("GLCompanyName", GLCompanyNameArray(i), 0, 0)
                 dr = d.ExecuteDataRow("sptGLCompanyGetByGLCompanyName")
                 If d.Populated Then
-                    If i > 0 Then
+                    If GLCompanyKeys <> "" Then
                         GLCompanyKeys = GLCompanyKeys & ","
                     End If
                     GLCompanyKeys = GLCompanyKeys & dr("GLCompanyKey")
