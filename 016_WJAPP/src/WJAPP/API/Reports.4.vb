@@ -62,11 +62,14 @@ Namespace WJAPP.API
                         ' skipped. Child rows can then be dropped without losing their totals.
                         TotalParent(data, "GLAccountKey", "ParentAccountKey" _
                                     , "Amount")
+                        If DisplayMode = "Comparative" And ComparativeBalanceDate.Length > 0 Then
+                            TotalParent(data, "GLAccountKey", "ParentAccountKey", "CompareAmount")
+                            TotalParent(data, "GLAccountKey", "ParentAccountKey", "Difference")
+                        End If
                     End If
                     data.DefaultView.Sort = "DisplayOrder asc"
-                    For Each dr As DataRow In data.Rows
+                    For Each dr As DataRow In data.DefaultView.ToTable().Rows
                         layer = New ASObject
-                        If exportData.Length > 0 Then exportData += vbCrLf
                         ' The empty branches skip a row: zero-amount rows when zero accounts are
                         ' hidden, and child rows when sub-accounts are rolled up.
                         If zero And dr.Item("Amount") = 0 Then
@@ -87,6 +90,7 @@ Namespace WJAPP.API
                                 layer.Add("CompareAmount", dr.Item("CompareAmount"))
                                 layer.Add("Difference", dr.Item("Difference"))
                             End If
+                            If exportData.Length > 0 Then exportData += vbCrLf
                             exportData += returnData
                             ' Rows are keyed by DisplayOrder, so that key gives the display
                             ' position.
@@ -97,6 +101,7 @@ Namespace WJAPP.API
                 Case "Monthly"
                     Dim transHash As New Hashtable
                     Dim totalHash As New Hashtable
+                    Dim monthHash As New Hashtable
                     params.addParam("EndDateList", EndDateList)
                     Dim dates() As String = EndDateList.Split(",")
                     For Each date1 As String In dates
@@ -123,13 +128,18 @@ Namespace WJAPP.API
                                 If Not transHash.Contains(dr.Item("AccountNumber")) Then
                                     transHash.Add(dr.Item("AccountNumber"), """" & dr.Item("AccountNumber") & """, """ & dr.Item("AccountName") & """")
                                     totalHash.Add(dr.Item("AccountNumber"), 0)
+                                    monthHash.Add(dr.Item("AccountNumber"), c - 1)
                                     If c > 1 Then
                                         For a As Byte = 1 To c - 1
                                             transHash(dr.Item("AccountNumber")) &= ", 0"
                                         Next
                                     End If
                                 End If
+                                For m As Integer = monthHash(dr.Item("AccountNumber")) + 1 To c - 1
+                                    transHash(dr.Item("AccountNumber")) &= ", 0"
+                                Next
                                 transHash(dr.Item("AccountNumber")) &= ", " & u.OverrideBlank(dr.Item("Amount"), 0, "", 2)
+                                monthHash(dr.Item("AccountNumber")) = c
                                 ' The total across all months decides below whether the
                                 ' zero-balance filter drops the account's line.
                                 totalHash(dr.Item("AccountNumber")) += u.OverrideBlank(dr.Item("Amount"), 0, "", 2)
@@ -146,6 +156,9 @@ Namespace WJAPP.API
                         Else
                             If exportData.Length > 0 Then exportData += vbCrLf
                             exportData += entry.Value
+                            For m As Integer = monthHash(entry.Key) + 1 To dates.Length
+                                exportData += ", 0"
+                            Next
                         End If
                     End While
 
