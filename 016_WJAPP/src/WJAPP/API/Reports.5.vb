@@ -88,7 +88,7 @@ Partial Public Class Reports
         ReportRequest.addParam("GLCompanyKeys", GLCompanyKeys)
         ReportRequest.addParam("OfficeKeys", OfficeKeys)
         ReportRequest.addParam("ClassKeys", ClassKeys)
-        ReportRequest.addParam("OfficeKeys", OfficeKeys)
+        ReportRequest.addParam("DepartmentKeys", DepartmentKeys)
         ReportRequest.addParam("UseCashBasisAccountType", CashBasisValue)
         ' Maps 0 to 1 and 1 to 0, so accrual is the opposite of cash basis.
         ReportRequest.addParam("AccrualBasis", Abs(CashBasisValue - 1))
@@ -289,7 +289,7 @@ Partial Public Class Reports
                 ' skipped. With only the two text columns, activeIdx stays 3 and every row is
                 ' hidden.
                 For activeIdx = 3 To hashDisplayIndex.Count
-                    If row.Item(hashDisplayIndex.Item(activeIdx)) <> 0 Then
+                    If Not IsDBNull(row.Item(hashDisplayIndex.Item(activeIdx))) AndAlso row.Item(hashDisplayIndex.Item(activeIdx)) <> 0 Then
                         activeIdx = -1
                         Exit For
                     End If
