@@ -19,7 +19,8 @@ Namespace WJAPP.API
       Dim args As New RemoteObjectRequest(companyKey, userKey)
       Dim results As New ASObject
       Dim i As Long = 0, recNo As Long
-      Dim runMode As Integer = Convert.ToInt32(OverrideBlank(request.QueryString("runMode"), 1))
+      Dim runMode As Integer
+      If Not Integer.TryParse(Convert.ToString(OverrideBlank(request.QueryString("runMode"), 1)), runMode) Then runMode = 0
       Dim includeYTD As String = OverrideBlank(request.QueryString("includeYTD"), 0)
       Dim useYTD As Integer
       ' An omitted date falls back to a wide fixed value so that it still passes validDate.
@@ -27,8 +28,10 @@ Namespace WJAPP.API
       Dim endDate As String = OverrideBlank(request.QueryString("endDate"), "2079-01-01T00:00:00")
       Dim startDateComp As String = OverrideBlank(request.QueryString("startDateComp"), "1900-01-02T00:00:00")
       Dim endDateComp As String = OverrideBlank(request.QueryString("endDateComp"), "2079-01-01T00:00:00")
-      Dim year As Integer = OverrideBlank(request.QueryString("year"), 1900)
-      Dim projectMode As Integer = Convert.ToInt32(OverrideBlank(request.QueryString("projectMode"), 0))
+      Dim year As Integer
+      If Not Integer.TryParse(Convert.ToString(OverrideBlank(request.QueryString("year"), 1900)), year) Then year = 1900
+      Dim projectMode As Integer
+      If Not Integer.TryParse(Convert.ToString(OverrideBlank(request.QueryString("projectMode"), 0)), projectMode) Then projectMode = -1
       Dim project As String = OverrideBlank(request.QueryString("project"))
       Dim projectKey As Integer
       Dim projectKeys As String
@@ -410,7 +413,7 @@ Namespace WJAPP.API
       ' Every filter is checked before the listing runs, and each valid one goes into
       ' dynamicOptions under its own key. Any failure returns errors.message, joined with "|",
       ' instead of the listing.
-      Dim layout As String = request.QueryString("layout")
+      Dim layout As String = OverrideBlank(request.QueryString("layout"), String.Empty)
       Dim allocateByValue As String = OverrideBlank(request.QueryString("allocateBy"), String.Empty)
       Dim startDate As String = OverrideBlank(request.QueryString("startDate"), "1900-01-02T00:00:00")
       Dim endDate As String = OverrideBlank(request.QueryString("endDate"), "2079-01-01T00:00:00")
