@@ -6,7 +6,7 @@ Namespace WJAPP.API
     Partial Public Class Reports
         Inherits APIBase
         Public Function getProjectBudgetAnalysis() As ASObject
-            Dim Layout As String = request.QueryString("layout")
+            Dim Layout As String = u.OverrideBlank(request.QueryString("layout"), String.Empty)
             Dim ProjectNumber As String = u.OverrideBlank(request.QueryString("projectNumber"), String.Empty)
             Dim DateRangeName As String = u.OverrideBlank(request.QueryString("dateRangeName"), String.Empty)
             ' These fallbacks give a wide open date range when the caller sends none. This way
@@ -295,8 +295,7 @@ Namespace WJAPP.API
                 End If
             End If
             If Currency.Length > 0 Then
-
-                dynamicOptions("CurrencyID") = CurrencyID
+                dynamicOptions("CurrencyID") = Currency
             End If
             If ParentCompanyName.Length > 0 Then
                 ' Parent company and client names are both resolved through ValidClient with the
@@ -524,7 +523,7 @@ Namespace WJAPP.API
                 Case "0"
                     retVal = 0
                 Case Else
-                    retVal = ValidBoolean(UserInput)
+                    retVal = ValidBoolean(UserInput, 0)
             End Select
             Return retVal
         End Function
