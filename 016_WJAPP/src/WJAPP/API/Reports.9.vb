@@ -11,7 +11,7 @@ Namespace WJAPP.API
 		''' Each comma-separated ID is validated against the company; IDs that fail are skipped
 		''' unless the ID is "is blank" in any case, whose returned key is still appended.
 		''' </summary>
-		Private Sub SetOfficeKeys(OfficeIDs As String, OfficeKeys As String)
+		Private Sub SetOfficeKeys(OfficeIDs As String, ByRef OfficeKeys As String)
 			Dim officeIDList() As String, officeID As String, officeKey As Long
 			officeIDList = OfficeIDs.Split(",")
 			For Each officeID In officeIDList
@@ -28,7 +28,7 @@ Namespace WJAPP.API
 			Next
 		End Sub
 
-		Private Sub SetDepartmentKeys(DepartmentIDs As String, DepartmentKeys As String)
+		Private Sub SetDepartmentKeys(DepartmentIDs As String, ByRef DepartmentKeys As String)
 			Dim departmentIDList() As String, departmentID As String, departmentKey As Long
 			departmentIDList = DepartmentIDs.Split(",")
 			For Each departmentID In departmentIDList
