@@ -240,6 +240,12 @@ Namespace WJAPP.API
                                         writeJson(res, cols, index, totCols)
                                     End If
                                 End If
+                            Case Else
+                                fa = New ASObject()
+                                fa.Add("error", "The reportID is not valid")
+                                appendError(fa)
+                                setupResponse(context, StatusCodes.BAD_REQUEST, 0, "application/json")
+                                buildResponse()
                         End Select
                     ElseIf request.QueryString("linkKey") IsNot Nothing Then
                         'We need to query the database and make sure that the link key is a valid one.
