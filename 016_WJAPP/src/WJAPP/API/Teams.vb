@@ -66,8 +66,8 @@ Namespace WJAPP.API
             Dim cols() As String = {"TeamKey", "UserID"}
             Try
                 If request.QueryString.HasKeys Then
-                    ' Any query string switches to these columns, except a teamKey lookup, which
-                    ' narrows back to TeamKey and UserID.
+                    ' Any query string switches to these columns, except a teamKey lookup or one with
+                    ' no recognised key, which narrow back to TeamKey and UserID.
                     cols = {"TeamKey", "TeamName", "UserName", "Active", "Email"}
                     ' Only the first present key is used, checked in the order teamKey, email,
                     ' userKey, userId.
@@ -102,7 +102,7 @@ Namespace WJAPP.API
                             Dim iUserKey As String = Decrypt(u.OverrideBlank(request.QueryString("userKey")))
                             m.clearParams()
                             m.addParam("Entity", "UserKey")
-                            m.addParam("EntityKey", u.OverrideBlank(request.QueryString("userKey")))
+                            m.addParam("EntityKey", iUserKey)
                             retData = t.getTeamUserData(m)
 
                         Else
@@ -119,6 +119,11 @@ Namespace WJAPP.API
                         Else
                             errors.Add("-504")
                         End If
+                    Else
+                        cols = {"TeamKey", "UserID"}
+                        m.clearParams()
+                        m.addParam("CompanyKey", companyKey)
+                        retData = t.getTeamUserList(m)
                     End If
                 Else
                     m.clearParams()
