@@ -73,7 +73,7 @@ Namespace WJAPP.API
                     request.addParamDM("lines", Nothing, Nothing, timeKeys.ToArray)
                     oResult = timesheet.updateData(request)
 
-                    newItem.Clear()
+                    newItem = New ASObject()
                     newItem.Add("TimeKey", u.Encrypt(obj("key"), True, False, False))
 
                     ' Access denied is reported per timesheet, and the remaining items are still
