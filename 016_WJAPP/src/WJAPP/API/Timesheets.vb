@@ -318,6 +318,7 @@ Namespace WJAPP.API
 
 							For Each ed As ASObject In er("errors")
 								Dim errDetail As New ArrayList
+								collError = New ASObject
 
 								If Not IsNothing(ed("message")) Then
 									errDetail.Add(ed("message"))
@@ -392,6 +393,10 @@ Namespace WJAPP.API
 			For Each s As Object In parms("array")
 				'Get userKey from userID if userKey isn't passed in
 				userKey = 0
+				startDate = String.Empty
+				endDate = String.Empty
+				dateWork = String.Empty
+				Dim errCount As Integer = Me.errors.Count
 				If s("userKey") IsNot Nothing Then
 					If s("userKey") <> "" Then
 						userKey = Decrypt(s("userKey"))
@@ -519,10 +524,10 @@ Namespace WJAPP.API
 
 				'Set the response data
 				'check for a time sheet creation error
-				If Me.errors.Count > 0 Then
-					If Not IsNothing(Me.errors(0)("error")(0)("message")) Then
+				If Me.errors.Count > errCount Then
+					If Not IsNothing(Me.errors(errCount)("error")(0)("message")) Then
 
-						Dim errorMessage As String = Me.errors(0)("error")(0)("message").ToString()
+						Dim errorMessage As String = Me.errors(errCount)("error")(0)("message").ToString()
 						Me.appendError(errorMessage)
 					End If
 					Exit For
@@ -712,6 +717,7 @@ Namespace WJAPP.API
 							For Each ed As ASObject In er("error")
 								Dim errDetail As New ArrayList
 								Dim xx As New ASObject
+								collError = New ASObject
 								If Not IsNothing(ed("message")) Then
 
 									xx.Add("message", ed("message"))
@@ -722,7 +728,7 @@ Namespace WJAPP.API
 								collError.Add("errorDetailLine" + counter.ToString, errDetail.ToArray)
 								'add child Grid Key for the UI ( importer )
 								If er("childGridKey") IsNot Nothing Then collError.Add("ChildGridKey", er("childGridKey"))
-								If Not IsNothing(ed("childGridKey")) Then collError.Add("ChildGridKey", ed("childGridKey"))
+								If Not IsNothing(ed("childGridKey")) Then collError("ChildGridKey") = ed("childGridKey")
 								collErrors.Add(collError)
 								collErrorsDetail.Add("Time sheet imported but time had an error")
 								collErrorsDetail.Add(collErrors)
@@ -837,6 +843,7 @@ Namespace WJAPP.API
 								retObj.Add("timesheetkey", timeSheetKeyString)
 								retObj.Add("Error", responseErrors("-702", "time"))
 								Me.appendError(retObj)
+								Continue For
 							End If
 							If resp("errors") IsNot Nothing Then
 								Dim errorData As New ASObject
@@ -863,7 +870,7 @@ Namespace WJAPP.API
 			For Each t As Object In parms("array")
 				timeKeys.Clear()
 				For Each k As Object In t("timeKeys")
-					request.Clear()
+					request = New ASObject
 					request.Add("TimeSheetKey", Decrypt(t("timesheetKey")))
 					Dim timeKey As String
 					Try
@@ -884,7 +891,7 @@ Namespace WJAPP.API
 				ro.addParam("timesheetKey", Decrypt(t("timesheetKey")))
 				ro.addParamDM("lines", Nothing, Nothing, timeKeys.ToArray)
 				resp = remoteObj.updateData(ro)
-				retObj.Clear()
+				retObj = New ASObject
 				If resp("accessDenied") Then
 					retObj.Add("errors", "Access Denied - user does Not have the proper security rights")
 					retObj.Add("timesheetKey", t("timesheetKey"))
@@ -917,9 +924,15 @@ Namespace WJAPP.API
 					'get user information for approver
 					Dim dobj As DataRow = tLib.GetUserRow(Me.userKey)
 					If u.OverrideBlank(dobj("TimeApprover"), 0, "") = 0 Then
-						Me.responseErrors("-610", "time")
+						Dim msResp As New ASObject
+						msResp.Add("timesheetKey", Item("timesheetKey"))
+						msResp.Add("error", Me.responseErrors("-610", "time"))
+						Me.appendError(msResp)
 					ElseIf u.OverrideBlank(Item("approverKey"), 0, "") <> u.OverrideBlank(dobj("TimeApprover"), 0, "") And u.OverrideBlank(Item("approverKey"), 0, "") > 0 Then
-						Me.responseErrors("-704", "time")
+						Dim msResp As New ASObject
+						msResp.Add("timesheetKey", Item("timesheetKey"))
+						msResp.Add("error", Me.responseErrors("-704", "time"))
+						Me.appendError(msResp)
 					ElseIf (u.OverrideBlank(Item("approverKey"), 0, "") = u.OverrideBlank(dobj("TimeApprover"), 0, "") And u.OverrideBlank(Item("approverKey"), 0, "") > 0) Or (u.OverrideBlank(dobj("TimeApprover"), 0, "") = Me.userKey Or u.OverrideBlank(dobj("BackupApprover"), 0, "") = Me.userKey Or u.OverrideBlank(ts("Status"), 0, "") = 2) Then
 						Me.processApprove(Item)
 					ElseIf (u.OverrideBlank(ts("Status"), 0, "") = 1 Or u.OverrideBlank(ts("Status"), 0, "") = 3) Then
@@ -948,6 +961,7 @@ Namespace WJAPP.API
 			End If
 			If u.OverrideBlank(item("Date")).Length > 0 And Not DateTime.TryParseExact(item("Date"), "MMddyyyy", Nothing, System.Globalization.DateTimeStyles.None, dateApprove) Then
 				errors.Add("You must enter a valid Date For the start Date parameter.  '" & item("date") & "' is not valid.")
+				Exit Sub
 			Else
 				'format date correctly
 				If u.OverrideBlank(item("date")).Length > 0 Then
@@ -997,6 +1011,7 @@ Namespace WJAPP.API
 			End If
 			If u.OverrideBlank(item("Date")).Length > 0 And Not DateTime.TryParseExact(item("Date"), "MMddyyyy", Nothing, System.Globalization.DateTimeStyles.None, dateApprove) Then
 				errors.Add("You must enter a valid Date For the start Date parameter.  '" & item("date") & "' is not valid.")
+				Exit Sub
 			Else
 				'format date correctly
 				If u.OverrideBlank(item("date")).Length > 0 Then
@@ -1043,6 +1058,7 @@ Namespace WJAPP.API
 			End If
 			If u.OverrideBlank(item("date")).Length > 0 And Not DateTime.TryParseExact(item("date"), "MMddyyyy", Nothing, System.Globalization.DateTimeStyles.None, dateApprove) Then
 				errors.Add("You must enter a valid date for the start date parameter.  '" & item("date") & "' is not valid.")
+				Exit Sub
 			Else
 				'format date correctly
 				If u.OverrideBlank(item("date")).Length > 0 Then
@@ -1155,7 +1171,7 @@ Namespace WJAPP.API
 						eResponse.Add("errors", responseErrors("-622", "time", 99))
 						Return eResponse
 					End If
-				ElseIf u.OverrideBlank(item("timesheetUserKey")).Length > 0 And u.OverrideBlank(item("userID")).Length = 0 Then
+				ElseIf u.OverrideBlank(item("timesheetUserKey")).Length > 0 Then
 					userKey = Decrypt(item("timesheetUserKey"))
 				End If
 				If userKey = 0 Then
@@ -1571,10 +1587,10 @@ Namespace WJAPP.API
 					End If
 					Return msResp
 				Else
-					Return Me.errors(0)
+					Return errResp
 				End If
 			Else
-				Return Me.errors(0)
+				Return errResp
 			End If
 		End Function
 
