@@ -254,7 +254,7 @@ Public Class VendorPayments
 		addField(dest, src, "GLCompanyKey", "glCompanyID")
 		addField(dest, src, "GLCompanyKey", "glCompanyKey", True)
 		addField(dest, src, "ClassKey", "classID")
-		addField(dest, src, "ClassKey", "classKey")
+		addField(dest, src, "ClassKey", "classKey", True)
 		addField(dest, src, "CurrencyID", "currencyID")
 		addField(dest, src, "ExchangeRate", "exchangeRate")
 		addField(dest, src, "CheckNumber", "checkNumber")
