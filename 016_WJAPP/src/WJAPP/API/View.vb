@@ -85,7 +85,13 @@ Public Class View
                 asReport = New ASObject
 
                 Me.reportKey = startReportKey
-                Dim reportKey As Long = saveListing(asReportInput)
+                Dim reportKey As Long
+                Try
+                    reportKey = saveListing(asReportInput)
+                Catch ex As Exception
+                    appendError("Unknown error: " & ex.Message)
+                    Continue For
+                End Try
 
                 If asResponse.ContainsKey("errors") Then
                     ' gridKey is set before responseErrors builds this item's error entry.
@@ -108,7 +114,7 @@ Public Class View
         ' d is shared by every save in the batch, so the previous item's parameters must be
         ' cleared before adding this item's.
         d.RemoveParameters(False)
-        d.AddParameter("@ReportKey", Me.reportKey)
+        d.AddParameter("@ReportKey", u.OverrideBlank(asReport.Item("reportKey"), 0L, ""))
         d.AddParameter("@Name", asReport.Item("name"))
         d.AddParameter("@ReportType", u.OverrideBlank(asReport.Item("reportType"), 0L, ""))
         d.AddParameter("@FieldDefinition", u.DBValue(asReport.Item("fieldDefinition")))
