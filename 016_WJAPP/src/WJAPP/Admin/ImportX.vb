@@ -167,7 +167,7 @@ Public Class ImportX
       End With
 
     Catch ex As Exception
-      appendError("A problem was encountered when parsing this file.", "row", "", "")
+      parseResponseErrorMessage = "A problem was encountered when parsing this file."
     End Try
 
     If parseResponseErrorMessage.Length = 0 Then
@@ -218,6 +218,7 @@ Public Class ImportX
         data.Add("syncHistoryKey", syncHistoryKey)
 
       Catch ex As Exception
+        appendError("A problem was encountered when loading this file.", "row", "", "")
       Finally
         d.Connection.Close()
       End Try
@@ -549,7 +550,7 @@ Public Class ImportX
         If isNumber(column.DataType.ToString) Then
           sb.Append(row.Item(column.ColumnName))
         Else
-          sb.Append(doubleQuote + row.Item(column.ColumnName) + doubleQuote)
+          sb.Append(doubleQuote + CStr(row.Item(column.ColumnName) & "").Replace(doubleQuote, doubleQuote & doubleQuote) + doubleQuote)
         End If
 
         sb.Append(delim)
@@ -941,6 +942,8 @@ Public Class ImportX
 
       End If
 
+      If Not colFound Then objTemp = Nothing
+
       If colFound Then
         columnMap.Add(colIndex, objTemp("label"))
         If u.OverrideBlank(objTemp("section")) = "header" Then
@@ -961,7 +964,7 @@ Public Class ImportX
       Else
         columnMap.Add(colIndex, "click to map")
         If parentChildMode = True Then
-          If u.OverrideBlank(objTemp("section")) = "header" Then
+          If objTemp IsNot Nothing AndAlso u.OverrideBlank(objTemp("section")) = "header" Then
             columnHeaderMap.Add(colIndex, colName)
           Else
             columnDetailMap.Add(colIndex, colName)
@@ -1059,7 +1062,7 @@ Public Class ImportX
             Else
               If populateOK Then
 
-                If CStr(curChar) = ksOpenHTML Then inHTML = True
+                inHTML = (CStr(curChar) = ksOpenHTML)
                 If CStr(curChar) = ksCloseHTML Then inHTML = False
 
                 If CStr(curChar) = ksStringQualifier And useTextQualifier Then
@@ -1084,7 +1087,7 @@ Public Class ImportX
                     If useTextQualifier And Not inHTML Then inQuotes = True
                   End If
                 ElseIf CStr(curChar) = ksOpenHTML Then
-                  inHTML = False
+                  inHTML = Not inQuotes
                   nameChars &= curChar
                 ElseIf CStr(curChar) = ksCloseHTML Then
                   inHTML = False
