@@ -167,7 +167,7 @@ Public Class _Default
             End If
         End If
         msFlashvars &= ifNotBlank("version", msAppVersion)
-        msFlashvars &= ifNotBlank("debug", u.OverrideBlank(Request.QueryString("debug"), u.OverrideBlank(u.GetAppSetting("debug"), "False")))
+        msFlashvars &= ifNotBlank("debug", Server.HtmlEncode(u.OverrideBlank(Request.QueryString("debug"), u.OverrideBlank(u.GetAppSetting("debug"), "False"))))
         msFlashvars &= ifNotBlank("aid", u.StripHTML(aid, False, False))
         msFlashvars &= ifNotBlank("k", u.StripHTML(k, False, False))
         msFlashvars &= ifNotBlank("io", Server.HtmlEncode(io))
@@ -239,7 +239,7 @@ Public Class _Default
             Else
                 'clear the a cookie
                 If Not Response.Cookies("a") Is Nothing Then
-                    If Response.Cookies("il") Is Nothing Then
+                    If Request.Cookies("il") Is Nothing Then
                         Response.Cookies("a").Expires = Now().AddDays(-10)
                         If u.OverrideBlank(u.GetAppSetting("secureCookies")).Length > 0 Then
                             Response.Cookies("a").Secure = True
@@ -247,8 +247,8 @@ Public Class _Default
                     End If
                 End If
             End If
-            msFlashVars &= ifNotBlank("bg", u.OverrideBlank(Me.QS("color", False), u.GetAppSetting("BackgroundColor")))
-            msFlashVars &= ifNotBlank("logopos", u.OverrideBlank(Me.QS("logopos", False), u.OverrideBlank(u.GetAppSetting("LogoPosition"), 2, ""), ""))
+            msFlashVars &= ifNotBlank("bg", Server.HtmlEncode(u.OverrideBlank(Me.QS("color", False), u.GetAppSetting("BackgroundColor"))))
+            msFlashVars &= ifNotBlank("logopos", Server.HtmlEncode(u.OverrideBlank(Me.QS("logopos", False), u.OverrideBlank(u.GetAppSetting("LogoPosition"), 2, ""), "")))
             msFlashVars &= ifNotBlank("logo", getCompanyLogo(companyKey))
             msFlashVars &= ifNotBlank("pwr", u.OverrideBlank(u.GetAppSetting("showPWReminder"), 0, ""))
         End If
