@@ -445,7 +445,7 @@ Public Class EmailBase
    Protected Function dateField(label As String, fieldName As String, Optional supressIfBlank As Boolean = False, Optional dateFormat As DateFormat = DateFormat.ShortFormat, Optional dataItem As ASObject = Nothing, Optional labelColor As EmailTextColor = EmailTextColor.Muted, Optional valueColor As EmailTextColor = EmailTextColor.Normal, Optional textSize As EmailTextSize = EmailTextSize.Normal, Optional insideTableCell As Boolean = False, Optional alignValue As HorizontalAlign = HorizontalAlign.Left) As String
       If dataItem Is Nothing Then dataItem = row
       If dataItem Is Nothing Then Return ""
-      Dim txt As String = formatDate(dataItem(fieldName), DateFormat.ShortFormat)
+      Dim txt As String = formatDate(dataItem(fieldName), dateFormat)
       If supressIfBlank And txt.Length = 0 Then
          Return ""
       Else
@@ -540,6 +540,7 @@ Public Class EmailBase
          Else
             imgData = File.ReadAllBytes(i)
          End If
+         Img.Dispose()
          Dim alignment As Long = u.OverrideBlank(f.GetPreference(companyKey, "ClientInvLogoPos"), 2, "")
          Select Case alignment
             Case 0 : Me.alignment = "left"
