@@ -302,12 +302,15 @@ Partial Public Class activity
 		If ds.Tables(0).Rows.Count > 0 Then
 			activityDetails = u.getASObjectFromDataRow(ds.Tables(0).Rows(0))
 			rootActivityKey = u.OverrideBlank(row("RootActivityKey"), 0)
+		Else
+			activityDetails = New ASObject
+			rootActivityKey = activityKey
 		End If
 		dtAtt = ds.Tables(2)
 		' This must run before the parameters are switched to the root key below, so the order
 		' links come from this activity, not its root.
 		Dim orderLinkData As ASObject = u.getASObjectFromDataRow(d.ExecuteDataRow("sptActivityGetOrderLinks"))
-		' rootActivityKey stays 0 when the detail set is empty, so that case also takes this
+		' rootActivityKey equals activityKey when the detail set is empty, so that case skips this
 		' branch.
 		If activityKey <> rootActivityKey Then
 			d.RemoveParameters(False)
