@@ -33,9 +33,9 @@ Public Class credit_card_reject
 		' ToString uses the server's current culture, so the format of this date text depends on
 		' server settings.
 		defaultExpiration = DateTime.Now.AddDays(30).ToString()
-		' The 30-day date is passed first, and the company's default expiration days are the
+		' The company's default expiration days are passed first, and the 30-day date is the
 		' fallback argument.
-		expiration = u.OverrideBlank(defaultExpiration, f.getCompanyEmailExpirationDaysDefault(u.OverrideBlank(companyKey, 0L, "")), "")
+		expiration = u.OverrideBlank(f.getCompanyEmailExpirationDaysDefault(u.OverrideBlank(companyKey, 0L, "")), defaultExpiration, "")
 
 		editLink = appLink("purchasing.creditcards.edit", voucherKey, "", 0 , companyKey, expiration)
 	End Sub
