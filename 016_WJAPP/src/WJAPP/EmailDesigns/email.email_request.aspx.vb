@@ -50,6 +50,7 @@ Public Class email_request
 
 		if not row is nothing then
 			status = u.OverrideNull(row("Status"), 0L)
+			cancelled = u.OverrideNull(row("Cancelled"), 0L)
 		
 			' Status values not listed here leave statusName empty.
 			select case status
