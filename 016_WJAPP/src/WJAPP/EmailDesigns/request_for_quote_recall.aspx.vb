@@ -22,7 +22,7 @@ Public Class request_for_quote_recall : Inherits EmailBase
   Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
 
-    If Not (initRequest()) Then setResponseAccessDenied() 'user has no access to these settings
+    If Not (initRequest()) Then setResponseAccessDenied() : Return 'user has no access to these settings
 
     quoteKey = key
     quoteReplyKey = u.OverrideBlank(io("quoteReplyKey"), 0)
