@@ -96,7 +96,8 @@ Public Class review_each_comment
 			s = "SELECT rc.*, ISNULL(u.TimeZoneIndex,35) As TimeZoneIndex from tReviewComment rc (NOLOCK) LEFT OUTER JOIN tUser u (NOLOCK) on rc.UserKey = u.UserKey where  rc.ReviewCommentKey = " & Me.reviewCommentKey.ToString()
 			d.RemoveParameters()
 			Me.reviewCommentRow = d.ExecuteDataRow(CommandType.Text, s)
-			Dim parentCommentKey As Long = u.OverrideBlank(Me.reviewCommentRow("ParentCommentKey"), 0)
+			Dim parentCommentKey As Long = 0
+			If Me.reviewCommentRow IsNot Nothing Then parentCommentKey = u.OverrideBlank(Me.reviewCommentRow("ParentCommentKey"), 0)
 			If parentCommentKey > 0 And parentCommentKey <> Me.reviewCommentKey Then
 				Me.replyMessage = renderTopComment(Me.reviewCommentRow)
 
