@@ -10,7 +10,10 @@ Public Class welcome_email : Inherits EmailBase
   Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
 
-    If Not (initRequest()) Then setResponseAccessDenied() 'user has no access to these settings
+    If Not (initRequest()) Then
+      setResponseAccessDenied() 'user has no access to these settings
+      Exit Sub
+    End If
 
     d.RemoveParameters()
     d.AddParameter("@CompanyKey", companyKey)
