@@ -29,6 +29,7 @@ Namespace WJAPP.Framework.CommonObjects
 			d.RemoveParameters(False)
 			d.AddParameter("@ActivityKey", activityKey, 0, 0)
 			Dim dr As DataRow = d.ExecuteDataRow("sptActivityGet")
+			If dr Is Nothing Then Return canDeleteActivities
 
 			Dim func As New GALTEVIO.Framework.Functions
 			Dim allowDelete As Boolean
@@ -95,7 +96,7 @@ Namespace WJAPP.Framework.CommonObjects
 							' The notice goes to the thread root. If the deleted item started the
 							' thread, that is its own key with threadDeleted set. Otherwise it is
 							' the parent key.
-							If dr("ProjectKey") > 0 Then diaryUpdatedRTN(companyKey, userKey, IIf(isFirstInThread, activityKey, parentActivityKey), "tProject", dr("ProjectKey"), isFirstInThread)
+							If u.OverrideBlank(dr("ProjectKey"), 0, "") > 0 Then diaryUpdatedRTN(companyKey, userKey, IIf(isFirstInThread, activityKey, parentActivityKey), "tProject", u.OverrideBlank(dr("ProjectKey"), 0, ""), isFirstInThread)
 							For Each campaignKey As Long In campaignKeys
 								diaryUpdatedRTN(companyKey, userKey, IIf(isFirstInThread, activityKey, parentActivityKey), "tCampaign", campaignKey, isFirstInThread)
 							Next
@@ -402,6 +403,7 @@ Namespace WJAPP.Framework.CommonObjects
 			' other side win every time.
 			If (activitySortDate > meetingSortDate Or unreadSort = 1 Or favoriteSort = 1) And currentActivityIndex >= 0 Then
 				currentActivityIndex += 1
+				Dim trustedForActivity As Boolean = (r.hasRight("viewOtherActivities", True) And utility.OverrideNull(activityRow("Private"), 0) <> 1) Or userKey = utility.OverrideBlank(activityRow("AssignedUserKey"), 0, "") Or userKey = utility.OverrideBlank(activityRow("OriginatorUserKey"), 0, "")
 				diaryEntry("Entity") = utility.OverrideBlank(activityRow("Entity"), ACTIVITY_ENTITY_ACTIVITY)
 				diaryEntry("EntityKey") = activityRow("EntityKey")
 				diaryEntry("Subject") = utility.OverrideBlank(activityRow("Subject"))
@@ -415,7 +417,7 @@ Namespace WJAPP.Framework.CommonObjects
 				diaryEntry("UnreadCount") = utility.OverrideBlank(activityRow("UnreadCount"), 0, "")
 				diaryEntry("AssignedUserKey") = utility.OverrideBlank(activityRow("AssignedUserKey"), 0, "")
 				diaryEntry("AssignedUserName") = utility.OverrideBlank(activityRow("AssignedUserName"))
-				diaryEntry("EmailList") = getEmailList(activityRow("EntityKey"), emailCount:=activityTotalReplies)
+				diaryEntry("EmailList") = If(utility.OverrideNull(activityRow("Private"), 0) = 1 And Not trustedForActivity, "", getEmailList(activityRow("EntityKey"), emailCount:=activityTotalReplies))
 				diaryEntry("EmailCount") = activityTotalReplies
 				diaryEntry("ShowReplyToolbar") = 1
 				diaryEntry("ParentActivityKey") = utility.OverrideBlank(activityRow("ParentActivityKey"), 0, "")
@@ -433,7 +435,7 @@ Namespace WJAPP.Framework.CommonObjects
 				diaryEntry("IsFavorite") = utility.OverrideBlank(activityRow("IsFavorite"), 0, "")
 				diaryEntry("IsFavoriteFrom") = utility.OverrideBlank(activityRow("IsFavoriteFrom"), "")
 				'hide attachments if user not trusted for activity.
-				If r.hasRight("viewOtherActivities", True) Or userKey = utility.OverrideBlank(activityRow("AssignedUserKey"), 0, "") Or userKey = utility.OverrideBlank(activityRow("OriginatorUserKey"), 0, "") Then diaryEntry("Attachments") = getAttachments(activityRow("EntityKey"), companyKey, userKey, "tActivity", True)
+				If trustedForActivity Then diaryEntry("Attachments") = getAttachments(activityRow("EntityKey"), companyKey, userKey, "tActivity", True)
 
 				' Setting the index to -1 marks the activity table as used up. getDiary's loop
 				' stops only when both indexes are -1.
@@ -464,7 +466,7 @@ Namespace WJAPP.Framework.CommonObjects
 				'Ensure that the object properties are there so that filteredDiary object is always the same (to avoid AMF3 transient behaviour)
 				diaryEntry("IsFavorite") = 0
 				diaryEntry("IsFavoriteFrom") = ""
-				diaryEntry("Attachments") = getAttachments(meetingRow("EntityKey"), companyKey, userKey, "Calendar", True)
+				diaryEntry("Attachments") = If(utility.OverrideBlank(meetingRow("Private"), 0, "") = 1 And utility.OverrideBlank(meetingRow("IsAttendee"), 0, "") = 0, Nothing, getAttachments(meetingRow("EntityKey"), companyKey, userKey, "Calendar", True))
 
 				If currentMeetingIndex > meetings.Rows.Count - 1 Then currentMeetingIndex = -1
 			End If
