@@ -9,8 +9,7 @@ Public Class ApprovalProcessV2App
     Protected Overrides Sub SendMail(userList As Hashtable, entity As String, entityKeys As String, messageType As String, s As GALTEVIO.Framework.DBSession, _
                                      Optional message As String = "", Optional subject As String = "", Optional ByVal fromRoot As Boolean = False, Optional reviewCommentKey As Long = 0)
         Dim fx As New GALTEVIO.Framework.Functions
-        ' Any exception ends the whole loop without a trace, so users after the failing one get
-        ' nothing.
+        ' An exception for one user is traced and the loop moves on to the next user.
         Try
             message = U.OverrideBlank(message)
 
@@ -18,6 +17,7 @@ Public Class ApprovalProcessV2App
             ' Each key is a user key. Each value is comma-separated entity keys: action keys for
             ' project requests, round keys for reviews, or a change request key.
             For Each user As DictionaryEntry In userList
+                Try
                 userRow = fx.GetUserRow(user.Key)
                 ' Users with no user row or not active are skipped entirely, with no notification
                 ' and no email.
@@ -85,6 +85,9 @@ Public Class ApprovalProcessV2App
                         End Select
                     End If
                 End If
+                Catch userEx As Exception
+                    U.logError(userEx.ToString())
+                End Try
             Next
         Catch ex As Exception
             'um we are ignoring errors at this point because its more important to process the list
@@ -129,12 +132,15 @@ Public Class ApprovalProcessV2App
                         activeUsers.RowFilter = "ActiveUser=1"
                     End If
 
+                    Dim missingDueDays As Long = expirationDays
+                    If expirationDays = -1 Then missingDueDays = defaultExpirationDays
+                    If expirationDays = 0 Then missingDueDays = 365
                     For Each userapproval As DataRowView In activeUsers
                         Dim userDueDate As String = U.OverrideNull(userapproval("DueDate"), "")
                         If Not IsDate(userDueDate) Then
-                            ' A user without a valid due date counts as due expirationDays from
+                            ' A user without a valid due date counts as due missingDueDays from
                             ' now, in local time, so it can become the latest date.
-                            userapproval("DueDate") = Date.Now.AddDays(expirationDays).ToString
+                            userapproval("DueDate") = Date.Now.AddDays(missingDueDays).ToString
                         End If
 
                         ' DateDiff is negative when this user's due date is later than the current
@@ -149,8 +155,8 @@ Public Class ApprovalProcessV2App
                     ' starts from midnight.
                     earliestDate = Format(latestDueDate, "MM/dd/yyyy")
                 Else
-                    ' The -1 and 0 rules apply only when the step returns no users. With users
-                    ' present, the raw preference value is used for missing due dates.
+                    ' The -1 and 0 rules apply here when the step returns no users. With users
+                    ' present, the same rules give the days used for missing due dates.
                     Select Case expirationDays
                         Case -1
                             'if set to -1, then use the default link expiration.
@@ -179,6 +185,7 @@ Public Class ApprovalProcessV2App
 
             If Not IsNothing(Me.NotifyList) Then
                 For Each notifyUser As DataRowView In Me.NotifyList
+                    Try
                     ' A row needs an email address and Active = 1; AssignedUserKey is used as the
                     ' recipient's user key.
                     If U.OverrideNull(notifyUser("Email")).Length > 0 And U.OverrideNull(notifyUser("Active")) = 1 Then
@@ -225,6 +232,9 @@ Public Class ApprovalProcessV2App
 
                         End Select
                     End If
+                    Catch notifyEx As Exception
+                        U.logError(notifyEx.ToString())
+                    End Try
                 Next
             End If
         Catch ex As Exception
