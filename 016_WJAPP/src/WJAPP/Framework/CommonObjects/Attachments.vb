@@ -55,6 +55,9 @@ Public Class Attachments
                 fx.LogEvent(companyKey, userKey, "Project Request", U.OverrideBlank(attachmentRow("EntityKey"), 0), "File Deleted", 0, "Attachment '" & U.OverrideBlank(attachmentRow("FileName")) & "' was deleted.", projectRequest("RequestID"))
             End If
 
+        Else
+            Me.appendError("The attachment could not be deleted.")
+            Return setResponse()
         End If
         setEndTime()
         Return response
