@@ -55,7 +55,7 @@ Public Class Calendar
         ' they appear in manageList.
         If newUserKey >= 0 Then
             Dim orgCalList As New ASObject()
-            For Each o As Object In otherLists("manageList")
+            For Each o As Object In If(otherLists("manageList"), New Object() {})
                 Dim manageUserKey As Long = u.OverrideBlank(o("UserKey"), 0)
                 If manageUserKey = userKey Or manageUserKey = newUserKey Then orgCalList(manageUserKey) = getOrganizerCalendars(manageUserKey, True, 0, False)
             Next
@@ -575,6 +575,10 @@ Public Class Calendar
     ''' occurrence into a deleted exception. The default option is 2.
     ''' </summary>
     Public Function deleteMeeting(ByVal meeting As asobject, ByVal attendees As AttendeeList) As Boolean
+        ' sendEmail reads DBEventStart and DBEventEnd, so the stored start and end must be set
+        ' before the cancellation is sent.
+        calMgr.setDBStartEnd(meeting, u.OverrideBlank(meeting("TimeZoneIndex"), -1))
+        sendEmail(meeting, True)
         '   Cancel recurring event
         If u.OverrideBlank(meeting("Recurring"), 0) = 1 And u.OverrideBlank(meeting("ParentKey"), 0) = 0 Then
             Select Case u.OverrideBlank(meeting("RecurringOption"), 2)
@@ -589,10 +593,6 @@ Public Class Calendar
                     meeting("Deleted") = 1
             End Select
         End If
-        ' sendEmail reads DBEventStart and DBEventEnd, so the stored start and end must be set
-        ' before the cancellation is sent.
-        calMgr.setDBStartEnd(meeting, u.OverrideBlank(meeting("TimeZoneIndex"), -1))
-        sendEmail(meeting, True)
         ' Set after the cancellation mail has gone out, before the delete call.
         meeting("noEmail") = True
         Return calMgr.delete(meeting, attendees.getFullArray)
@@ -1033,7 +1033,7 @@ Public Class Calendar
                                     End If
                                 End If
                             End If
-                        Else
+                        ElseIf u.OverrideBlank(tValue) <> "red" Then
                             tValue = "black"
                         End If
                         timeblocks(tKey) = tValue
