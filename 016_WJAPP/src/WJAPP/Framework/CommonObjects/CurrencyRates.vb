@@ -72,8 +72,8 @@ Public Class CurrencyRates
                         ' Each row is shifted back into the user's zone before it is returned.
                         r.Item("EffectiveDate") = f.ToLocalTime(r.Item("EffectiveDate"), tzOffset, -1, #1/1/1900#)
                     Next
+                    addTable(rateData.ToTable, "table", "")
                 End If
-                addTable(rateData.ToTable, "table", "")
                 '------------------------------------------------------------
                 ' Return Object
                 '------------------------------------------------------------
@@ -379,7 +379,7 @@ Public Class CurrencyRates
                 End If
 
                 Dim keys As Array = retData(0).Split("*")
-                If keys.Length = 0 Then
+                If keys.Length < 2 Then
                     Return setResponse()
                 End If
 
@@ -458,7 +458,7 @@ Public Class CurrencyRates
             End If
 
             Dim keys As Array = retData(0).Split("*")
-            If keys.Length = 0 Then
+            If keys.Length < 2 Then
                 Return 1
             End If
 
@@ -494,6 +494,10 @@ Public Class CurrencyRates
         Public Function httpPostXML(endPoint As String, Optional postData As String = "", Optional timeout As Long = 180000, Optional postType As String = "POST") As String
             Dim paramList As New System.Collections.Specialized.NameValueCollection
             Dim encoder As New System.Text.UTF8Encoding
+            Dim dataStream As Stream = Nothing
+            Dim webResp As WebResponse = Nothing
+            Dim stream As Stream = Nothing
+            Dim oReader As StreamReader = Nothing
             Try
                 ' Validation of SSL server certificates
                 System.Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(AddressOf certPolicy.CheckValidationResult)
@@ -508,13 +512,14 @@ Public Class CurrencyRates
                 objWebReequest.Timeout = timeout
 
                 ' Dispatch data
-                Dim dataStream As Stream = objWebReequest.GetRequestStream()
+                dataStream = objWebReequest.GetRequestStream()
                 dataStream.Write(buffer, 0, buffer.Length)
                 dataStream.Close()
 
                 ' Send the request and read response
-                Dim stream As Stream = objWebReequest.GetResponse.GetResponseStream()
-                Dim oReader = New StreamReader(stream, System.Text.Encoding.UTF8)
+                webResp = objWebReequest.GetResponse()
+                stream = webResp.GetResponseStream()
+                oReader = New StreamReader(stream, System.Text.Encoding.UTF8)
                 Dim result As String = oReader.ReadToEnd
 
                 stream.Close()
@@ -529,6 +534,11 @@ Public Class CurrencyRates
             Catch ex As Exception
                 Me.appendError("An error occurred while getting the exchange rate. Error = " & ex.Message, "row", "", "")
                 Return ""
+            Finally
+                If oReader IsNot Nothing Then oReader.Close()
+                If stream IsNot Nothing Then stream.Close()
+                If dataStream IsNot Nothing Then dataStream.Close()
+                If webResp IsNot Nothing Then webResp.Close()
             End Try
 
         End Function
