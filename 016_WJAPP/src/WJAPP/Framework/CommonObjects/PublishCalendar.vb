@@ -136,8 +136,8 @@ Public Class PublishCalendar
 
             Case 20 'next four weeks (sunday thru saturday)
                 startDate = Today.AddDays(-today.DayOfWeek)
-                ' Starts on this week's Sunday and ends 28 days later.
-                endDate = startDate.AddDays((7 * 4))
+                ' Starts on this week's Sunday and ends on the fourth Saturday, 27 days later.
+                endDate = startDate.AddDays((7 * 4) - 1)
 
             Case 21 'next month
                 ' AddMonths carries December into January of the next year.
@@ -367,7 +367,7 @@ Public Class PublishCalendar
                 projKey = row("ProjectKey")
                 taskKey = 0
 
-                clientDetail("children").Add(projDetail)
+                If clientDetail IsNot Nothing Then clientDetail("children").Add(projDetail)
                 projDetail("children") = New ArrayList
             End If
             ' A blank summary-task key resets taskKey. No summary node is made for that row, and
