@@ -28,7 +28,7 @@ Partial Public Class Time
                 Dim taskKey As Int64 = u.OverrideBlank(row("TaskKey"), 0, "")
                 Dim serviceKey As Int64 = u.OverrideBlank(row("ServiceKey"), 0, "")
                 Dim deliverableKey As Int64 = u.OverrideBlank(row("DeliverableKey"), 0, "")
-                Dim rateLevel As Integer = u.OverrideBlank(row("RateLevel"), 0, "")
+                Dim rateLevel As Integer = u.OverrideBlank(row("RateLevel"), 1, "")
                 Dim rowKey As String = TimeEntryRow.generateRowKey(projectKey, taskKey, serviceKey, deliverableKey, rateLevel)
                 Dim tew As TimeEntryRow
                 ' A repeated job line means the same project, task, service, deliverable and rate
@@ -316,6 +316,8 @@ Partial Public Class Time
                 .Remove("Comments")
                 .Remove("PauseHours")
                 .Remove("Locked")
+                .Remove("LockedTaskComplete")
+                .Remove("LockNotPredComplete")
                 .Remove("Overtime")
             End With
         End Sub
