@@ -105,6 +105,7 @@ Namespace WJAPP.Framework.CommonObjects
             Dim detailTaskKey As Long = 0
             Dim taskUserKey As Long = 0
             Dim deliverableKey As Long = 0
+            Dim insertedComplete As Boolean = False
 
             If dm.insertedItems.Length > 0 Then
                 projectKey = OverrideBlank(dm.insertedItems(0)("ProjectKey"), 0, "")
@@ -116,6 +117,7 @@ Namespace WJAPP.Framework.CommonObjects
                 If OverrideBlank(dm.insertedItems(0)("TaskComplete"), 0, "") = 1 Then
                     dm.insertedItems(0)("TaskComplete") = 0
                     completeStatus = 1
+                    insertedComplete = True
                 End If
             End If
             If dm.updatedItems.Length > 0 Then
@@ -162,7 +164,7 @@ Namespace WJAPP.Framework.CommonObjects
 
                 If dm.insertedItems.Length > 0 Then
                     'set original data manager as the data if original dm insertedItems passed in contained a row and the row had task complete set to true
-                    If OverrideBlank(dm.insertedItems(0)("TaskComplete"), 0, "") = 1 Then
+                    If insertedComplete Then
                         dm.insertedItems(0)("WorkDate") = Me.Today
                         req.addParamDM("lines", dm.insertedItems, dm.updatedItems, dm.deletedItems)
                     Else
@@ -171,7 +173,7 @@ Namespace WJAPP.Framework.CommonObjects
                 Else
                     If dm.updatedItems.Length > 0 Then
                         'set original data manager as the data if original dm has updates and the row had task complete set to true
-                        If OverrideBlank(dm.updatedItems(0)("TaskComplete"), 0, "") = 1 Then
+                        If completeStatus = 1 Then
                             dm.updatedItems(0)("WorkDate") = Me.Today
                             req.addParamDM("lines", dm.insertedItems, dm.updatedItems, dm.deletedItems)
                         Else
