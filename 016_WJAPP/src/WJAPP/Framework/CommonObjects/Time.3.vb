@@ -16,59 +16,59 @@ Partial Public Class Time
         Dim rVal As Date = Today
         Try
 
-            If inserteditems IsNot Nothing And u.OverrideBlank(inserteditems("H0"), 0, "") > 0 Then
+            If inserteditems IsNot Nothing AndAlso u.OverrideBlank(inserteditems("H0"), 0, "") > 0 Then
                 rVal = CDate(inserteditems("H0_Props")("WorkDate"))
             End If
 
-            If updateditems IsNot Nothing And u.OverrideBlank(updateditems("H0"), 0, "") > 0 Then
+            If updateditems IsNot Nothing AndAlso u.OverrideBlank(updateditems("H0"), 0, "") > 0 Then
                 rVal = CDate(updateditems("H0_Props")("WorkDate"))
             End If
 
-            If inserteditems IsNot Nothing And u.OverrideBlank(inserteditems("H1"), 0, "") > 0 Then
+            If inserteditems IsNot Nothing AndAlso u.OverrideBlank(inserteditems("H1"), 0, "") > 0 Then
                 rVal = CDate(inserteditems("H1_Props")("WorkDate"))
             End If
 
-            If updateditems IsNot Nothing And u.OverrideBlank(updateditems("H1"), 0, "") > 0 Then
+            If updateditems IsNot Nothing AndAlso u.OverrideBlank(updateditems("H1"), 0, "") > 0 Then
                 rVal = CDate(updateditems("H1_Props")("WorkDate"))
             End If
 
-            If inserteditems IsNot Nothing And u.OverrideBlank(inserteditems("H2"), 0, "") > 0 Then
+            If inserteditems IsNot Nothing AndAlso u.OverrideBlank(inserteditems("H2"), 0, "") > 0 Then
                 rVal = CDate(inserteditems("H2_Props")("WorkDate"))
             End If
 
-            If updateditems IsNot Nothing And u.OverrideBlank(updateditems("H2"), 0, "") > 0 Then
+            If updateditems IsNot Nothing AndAlso u.OverrideBlank(updateditems("H2"), 0, "") > 0 Then
                 rVal = CDate(updateditems("H2_Props")("WorkDate"))
             End If
 
-            If inserteditems IsNot Nothing And u.OverrideBlank(inserteditems("H3"), 0, "") > 0 Then
+            If inserteditems IsNot Nothing AndAlso u.OverrideBlank(inserteditems("H3"), 0, "") > 0 Then
                 rVal = CDate(inserteditems("H3_Props")("WorkDate"))
             End If
 
-            If updateditems IsNot Nothing And u.OverrideBlank(updateditems("H3"), 0, "") > 0 Then
+            If updateditems IsNot Nothing AndAlso u.OverrideBlank(updateditems("H3"), 0, "") > 0 Then
                 rVal = CDate(updateditems("H3_Props")("WorkDate"))
             End If
 
-            If inserteditems IsNot Nothing And u.OverrideBlank(inserteditems("H4"), 0, "") > 0 Then
+            If inserteditems IsNot Nothing AndAlso u.OverrideBlank(inserteditems("H4"), 0, "") > 0 Then
                 rVal = CDate(inserteditems("H4_Props")("WorkDate"))
             End If
 
-            If updateditems IsNot Nothing And u.OverrideBlank(updateditems("H4"), 0, "") > 0 Then
+            If updateditems IsNot Nothing AndAlso u.OverrideBlank(updateditems("H4"), 0, "") > 0 Then
                 rVal = CDate(updateditems("H4_Props")("WorkDate"))
             End If
 
-            If inserteditems IsNot Nothing And u.OverrideBlank(inserteditems("H5"), 0, "") > 0 Then
+            If inserteditems IsNot Nothing AndAlso u.OverrideBlank(inserteditems("H5"), 0, "") > 0 Then
                 rVal = CDate(inserteditems("H5_Props")("WorkDate"))
             End If
 
-            If updateditems IsNot Nothing And u.OverrideBlank(updateditems("H5"), 0, "") > 0 Then
+            If updateditems IsNot Nothing AndAlso u.OverrideBlank(updateditems("H5"), 0, "") > 0 Then
                 rVal = CDate(updateditems("H5_Props")("WorkDate"))
             End If
 
-            If inserteditems IsNot Nothing And u.OverrideBlank(inserteditems("H6"), 0, "") > 0 Then
+            If inserteditems IsNot Nothing AndAlso u.OverrideBlank(inserteditems("H6"), 0, "") > 0 Then
                 rVal = CDate(inserteditems("H6_Props")("WorkDate"))
             End If
 
-            If updateditems IsNot Nothing And u.OverrideBlank(updateditems("H6"), 0, "") > 0 Then
+            If updateditems IsNot Nothing AndAlso u.OverrideBlank(updateditems("H6"), 0, "") > 0 Then
                 rVal = CDate(updateditems("H6_Props")("WorkDate"))
             End If
 
@@ -298,7 +298,7 @@ Partial Public Class Time
             If IsNumeric(item) Then str &= CLng(item).ToString & ","
         Next
 
-        If str.Length > 0 Then str = str.Substring(0, str.Length - 1)
+        If str.Length > 0 Then str = str.Substring(0, str.Length - 1) Else str = "NULL"
 
         If u.OverrideBlank(f.GetPreference(companyKey, "ShowActualHours"), 0, "") <> 0 Then
 
@@ -338,6 +338,8 @@ Partial Public Class Time
 
         userKey = u.OverrideBlank(parms("UserKey"), 0, "")
         If userKey = 0 Then userKey = Me.userKey
+
+        If Not userCanAccessTime(userKey, False) Then Return setResponseAccessDenied()
 
         Dim forWeek As Int16 = u.OverrideBlank(parms("ForWeek"), 0, "")
 
