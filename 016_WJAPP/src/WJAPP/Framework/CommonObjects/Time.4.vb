@@ -160,6 +160,7 @@ Partial Public Class Time
 
         If Not initRequest(request) Then Return response
         Dim TimeSheetKey As Long = u.OverrideBlank(parms("timesheetKey"), 0, "")
+        If checkAccess("tTimesheet", TimeSheetKey) = False Then Return setResponseAccessDenied()
 
 
         Dim result As DataTable = getTimesheet(TimeSheetKey)
@@ -313,7 +314,7 @@ Partial Public Class Time
             Return response
         End If
 
-        If EndDate <> "" And DateTime.Compare(beginDateTimesheet, endDateTimesheet) > 31 Then
+        If EndDate <> "" And (endDateTimesheet - beginDateTimesheet).TotalDays > 31 Then
             appendError("-605")
             Return response
         End If
@@ -335,7 +336,7 @@ Partial Public Class Time
 
         Dim datesTimeSheets As New DataTable
         If Not AllowOverLap Or Not AllowCustomDates Or EndDate = "" Then
-            datesTimeSheets = getTimePeriods(userKey, companyKey)
+            datesTimeSheets = getTimePeriods(UserKeyTS, companyKey)
         End If
 
         If EndDate = "" Then
@@ -346,6 +347,7 @@ Partial Public Class Time
             Next
             If endDateTimesheet = Nothing Then
                 appendError("-607")
+                Return response
             End If
         End If
 
