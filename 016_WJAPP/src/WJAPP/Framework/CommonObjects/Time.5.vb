@@ -74,6 +74,11 @@ Partial Public Class Time
                     timeRow("RateLevel") = OverrideBlank(permissions.user("RateLevel"), 1, "")
                 End If
                 timeRow("WorkDate") = OverrideBlank(parms("workDate"), Today, "")
+            Else
+                timeRow("ServiceKey") = permissions.user("ServiceKey")
+                timeRow("ServiceDescription") = permissions.user("ServiceDescription")
+                timeRow("RateLevel") = OverrideBlank(permissions.user("RateLevel"), 1, "")
+                timeRow("WorkDate") = OverrideBlank(parms("workDate"), Today, "")
             End If
 
         ElseIf OverrideBlank(parms("TimeKey")).Length > 0 Then
@@ -188,7 +193,7 @@ Partial Public Class Time
             db.AddParameter("@ReviewDeliverableKey", parms("ReviewDeliverableKey"), 0, 0)
 
             Dim dr As DataRow = db.ExecuteDataRow("sptReviewDeliverableGet")
-            If Not dr Is Nothing Then
+            If Not dr Is Nothing AndAlso checkAccess("tProject", dr("ProjectKey"), "", True, False, True, "") Then
                 timeRow("ProjectKey") = dr("ProjectKey")
                 timeRow("ProjectNumber") = dr("ProjectNumber")
                 timeRow("ProjectName") = dr("ProjectName")
