@@ -125,9 +125,10 @@ Namespace WJAPP.Framework.CommonObjects
                         ' new key, so a failed insert keeps it.
                         If removeOldTimeEntry Then
                             Dim timeDeletedKey As Long = u.OverrideBlank(lines(i)("TimeDeletedKey"), 0L, "")
-                            sql = " DELETE tTime_DELETED WHERE Time_DELETED_Key  =  @TimeDeletedKey"
+                            sql = " DELETE tTime_DELETED WHERE Time_DELETED_Key  =  @TimeDeletedKey AND UserKey = @UserKey"
                             d.RemoveParameters(False)
                             d.AddParameter("@TimeDeletedKey", timeDeletedKey)
+                            d.AddParameter("@UserKey", timeUserKey)
                             d.ExecNonQuery(CommandType.Text, sql)
                         End If
                     End If
@@ -155,7 +156,7 @@ Namespace WJAPP.Framework.CommonObjects
                     End If
                 Next
             End If
-            response("otherData") = parms("otherData")
+            response("otherData") = otherData
             response("keyMap") = keyMap.ToArray
             Return setResponse()
         End Function
