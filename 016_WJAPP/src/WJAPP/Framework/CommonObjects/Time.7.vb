@@ -9,6 +9,26 @@ Partial Public Class Time
     Inherits TransactionEntryBase
     Implements IValidation
 
+    ''' <summary>
+    ''' Appends the row errors for a billed, posted, unregistered, paid or approved timesheet.
+    ''' </summary>
+    Private Sub checkTimesheetLocks(ByVal timesheetDR As DataRow, ByVal item As ASObject, ByVal timeKey As String)
+        If timesheetDR("Billed") = 1 Then appendError("-300", "row", timeKey, "time")
+        If timesheetDR("WipPost") = 1 Then appendError("-301", "row", timeKey, "time")
+        If timesheetDR("RegisteredUser") = 0 And Not CanBypassActiveCheck(u.OverrideBlank(item("APIBypassCode"))) Then appendError("-302", "row", timeKey, "time")
+        If timesheetDR("Paid") = 1 Then appendError("-308", "row", timeKey, "time")
+
+        WJAPP.API.APIBase.writeToFileLog("customization enabled APIByPasscode: ")
+
+        If timesheetDR("Status") = 4 Then
+            'Timesheet is approved
+            Dim rights As New GALTEVIO.Framework.Functions
+            If Not hasRight("accteditanytime", 1) Then
+                appendError("-402", "row", timeKey, "time")
+            End If
+        End If
+    End Sub
+
     Private Function updateLine(
         item As ASObject,
         timeSheetUserKey As Long,
@@ -71,20 +91,7 @@ Partial Public Class Time
             Dim timesheetDR As DataRow = db.ExecuteDataRow("sptTimeSheetGet")
             timeSheetUserKey = timesheetDR("UserKey")
             WJAPP.API.APIBase.writeToFileLog("timesheetuserkey is: " & timeSheetUserKey.ToString)
-            If timesheetDR("Billed") = 1 Then appendError("-300", "row", timeKey, "time")
-            If timesheetDR("WipPost") = 1 Then appendError("-301", "row", timeKey, "time")
-            If timesheetDR("RegisteredUser") = 0 And Not CanBypassActiveCheck(u.OverrideBlank(item("APIBypassCode"))) Then appendError("-302", "row", timeKey, "time")
-            If timesheetDR("Paid") = 1 Then appendError("-308", "row", timeKey, "time")
-
-            WJAPP.API.APIBase.writeToFileLog("customization enabled APIByPasscode: ")
-
-            If timesheetDR("Status") = 4 Then
-                'Timesheet is approved
-                Dim rights As New GALTEVIO.Framework.Functions
-                If Not hasRight("accteditanytime", 1) Then
-                    appendError("-402", "row", timeKey, "time")
-                End If
-            End If
+            checkTimesheetLocks(timesheetDR, item, timeKey)
 
             If workDate < timesheetDR("StartDate") Or workDate > timesheetDR("EndDate") Then
                 db.RemoveParameters()
@@ -104,6 +111,10 @@ Partial Public Class Time
                     appendError("-401", "row", timeKey, "time")
                     Return timeKey
                 End If
+                db.RemoveParameters()
+                db.AddParameter("@TimeSheetKey", timeSheetKey)
+                timesheetDR = db.ExecuteDataRow("sptTimeSheetGet")
+                If Not errorsExist Then checkTimesheetLocks(timesheetDR, item, timeKey)
             End If
 
             If errorsExist Then
@@ -140,7 +151,7 @@ Partial Public Class Time
             db.ExecNonQuery("spValidateTimeEntry")
 
             If db.ReturnValue < 0 Then
-                appendError(db.ReturnValue, "row", "")
+                appendError(db.ReturnValue, "row", timeKey, "time")
                 WJAPP.API.APIBase.writeToFileLog("invalid time entry: " & db.ReturnValue.ToString)
                 Return timeKey
             Else
