@@ -132,6 +132,7 @@ Partial Public Class Time
       ret.Item(4) = 0         'Wednesday
       ret.Item(5) = 0         'Thursday
       ret.Item(6) = 0         'Friday
+      ret.Item(7) = 0         'Saturday
       Dim userRow As DataRow = db.ExecuteDataRow("sptUserPreferenceGet")
       If db.Populated Then
         ret.Item(1) = ut.OverrideNull(userRow("HoursSunday"), 0.0, 2)  'Sunday
@@ -197,7 +198,7 @@ Partial Public Class Time
     Dim timeEntries As Object() = parms.Item("timeEntries")
     Dim copyUser As Int64
 
-    If timeEntries IsNot Nothing Then
+    If timeEntries IsNot Nothing AndAlso timeEntries.Length > 0 Then
       copyUser = ut.DBValue(timeEntries(0).Item("UserKey"))
     Else
       copyUser = userKey
@@ -215,7 +216,7 @@ Partial Public Class Time
       timeSheetKey = db.GetParameterValue("@TimeSheetKey")
     End If
 
-    If timeSheetKey > 0 Then
+    If timeSheetKey > 0 AndAlso timeEntries IsNot Nothing Then
       'tweaked to handle both task and timesheet copies in one request
       Dim validateTimes As Boolean = ut.DBBool(Me.permissions.user.Item("RequireUserTimeDetails"))
       loadPreferences(companyKey)
