@@ -112,6 +112,8 @@ Namespace WJAPP.Framework.CommonObjects
                 endDate = retValue("EndDate")
                 userKey = u.OverrideBlank(retValue("UserKey"), 0, "")
                 If Not userCanAccessTime(userKey, False) Then Return setResponseAccessDenied()
+                user = f.GetUserRow(userKey)
+                If user Is Nothing Then appendError("-998", "row", "", "") : Return setResponse()
                 response("timeSheet") = retValue
             End If
 
@@ -155,7 +157,8 @@ Namespace WJAPP.Framework.CommonObjects
             ' for admin users
             Dim doAdmin As Boolean = False
             ' specifically for selfApprove (when they are approving own time sheet
-            If user IsNot Nothing AndAlso u.OverrideBlank(user("Administrator"), 0, "") = 1 Then
+            Dim loginUser As DataRow = f.GetUserRow(Me.userKey)
+            If loginUser IsNot Nothing AndAlso u.OverrideBlank(loginUser("Administrator"), 0, "") = 1 Then
                 doAdmin = True
             End If
 
@@ -254,8 +257,8 @@ Namespace WJAPP.Framework.CommonObjects
             Dim canEditAnyTime As Boolean = hasRight("accteditanytime", True)
             Dim canViewAnyTime As Boolean = hasRight("billingviewalltime", True)
 
-            ' This runs before the sheet load below, so it uses the requested user and range
-            ' rather than the ones stored on the sheet.
+            ' This uses the requested user and range; a sheet load below recomputes it for the
+            ' sheet's owner and range.
             Dim locks As Hashtable = getLockedDays(allowOverlap, userKey, startDate, endDate)
 
             ''''''''''''''''''''''
@@ -284,6 +287,7 @@ Namespace WJAPP.Framework.CommonObjects
 
                     If user Is Nothing Then appendError("-998", "row", "", "") : Return setResponse()
                 End If
+                locks = getLockedDays(allowOverlap, userKey, startDate, endDate)
                 ' set whether we can approve the timesheet
                 If sheetUserKey <> Me.userKey Then
                     If u.OverrideBlank(user("TimeApprover"), 0, "") = Me.userKey _
