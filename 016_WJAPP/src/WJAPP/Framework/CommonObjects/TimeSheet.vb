@@ -349,7 +349,7 @@ Namespace WJAPP.Framework.CommonObjects
                     sql = "update tTimeSheet set OnTime = 0"
                 End If
                 If singleQuery Then
-                    sql += ", DateSubmitted = '" & dr("DateApproved") & "' where TimeSheetKey = " & timeSheetKey
+                    sql += ", DateSubmitted = '" & CDate(dr("DateApproved")).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' where TimeSheetKey = " & timeSheetKey
                 Else
                     sql &= " where TimeSheetKey = " & timeSheetKey
                 End If
@@ -484,12 +484,12 @@ Namespace WJAPP.Framework.CommonObjects
             End If
 
             If workDateMin.Length > 0 Then
-                sql &= " AND WorkDate >= '" & CDate(workDateMin) & "'"
+                sql &= " AND WorkDate >= '" & CDate(workDateMin).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
             End If
 
             If workDateMax.Length > 0 Then
-                sql &= " AND WorkDate <= '" & CDate(workDateMax) & "'"
+                sql &= " AND WorkDate <= '" & CDate(workDateMax).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
             End If
 
