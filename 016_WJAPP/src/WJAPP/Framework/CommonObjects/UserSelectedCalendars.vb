@@ -321,11 +321,11 @@ Public Class UserSelectedCalendars
         Next
 
         'Now look through the passed colorList, and return the first one not in the
-        'hashtable. Also add this color to the set.
+        'hashtable. Also add this color to the set when addThisColorToExisting is True.
 
         For Each defaultColor As String In defaultColorList
             If False = colorHT.Contains(defaultColor.ToUpper) Then
-                _addedColors.Add(defaultColor)
+                If addThisColorToExisting Then _addedColors.Add(defaultColor.ToUpper)
                 Return defaultColor.ToUpper
             End If
         Next
