@@ -19,6 +19,7 @@ Public Class Data
     Dim ser As WJsonSerializer = New WJsonSerializer
     Dim startTime As Date = Now
     Dim endTime As Date
+    Private Shared ReadOnly logLock As New Object
 
     Protected Sub Page_Load(sender as Object, e as EventArgs) Handles Me.Load
         Dim TimerStart As Date = Now
@@ -90,7 +91,7 @@ Public Class Data
         End If
         Response.ContentType = "application/json"
         If CBool(getAppSetting("compressJson", "True")) = False Or ob(Request("app")) = "internal" Then
-            Response.AppendHeader("Content-Encoding", "utf-8")
+            Response.Charset = "utf-8"
         Else
             Response.Filter = New System.IO.Compression.GZipStream(Response.Filter, System.IO.Compression.CompressionMode.Compress)
             Response.AppendHeader("Content-Encoding", "gzip")
@@ -99,18 +100,20 @@ Public Class Data
         If getAppSetting("LogServerCalls", "").Length > 0 Then
             Dim longTicks As Long = Now.Ticks - TimerStart.Ticks
             Dim myTimeSpan As TimeSpan = TimeSpan.FromTicks(longTicks)
-            Dim logString As String = sClass & "." & methodName & ", " & myTimeSpan.Milliseconds & "ms at " & Now.ToLongTimeString & " By "
+            Dim logString As String = sClass & "." & methodName & ", " & CLng(myTimeSpan.TotalMilliseconds) & "ms at " & Now.ToLongTimeString & " By "
             Dim authToken As String = ob(oRequest("authentication"))
             If authToken.Length > 0 Then
                 Using sha As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
                     logString &= BitConverter.ToString(sha.ComputeHash(System.Text.Encoding.UTF8.GetBytes(authToken)), 0, 8).Replace("-", "")
                 End Using
             End If
-            Dim oWriter As System.IO.StreamWriter
-            oWriter = New System.IO.StreamWriter(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "\log\" & Now.Year & Now.Month & Now.Day & "servercalls.wjlog", True)
-            oWriter.WriteLine(logString)
-            oWriter.Close()
-            oWriter = Nothing
+            SyncLock logLock
+                Dim oWriter As System.IO.StreamWriter
+                oWriter = New System.IO.StreamWriter(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "\log\" & Now.Year & Now.Month & Now.Day & "servercalls.wjlog", True)
+                oWriter.WriteLine(logString)
+                oWriter.Close()
+                oWriter = Nothing
+            End SyncLock
         End If
     End Sub
 
