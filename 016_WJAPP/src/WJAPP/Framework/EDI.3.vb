@@ -141,6 +141,7 @@ Partial Public Class EDI
                         parm("UpdateCustomFieldKey3") = 1
                         parm(parm("CF3EntityKeyField")) = newCustomFieldKey
                     End If
+                    newCustomFieldKey = 0
                 End If
             End If
 
@@ -939,7 +940,7 @@ Partial Public Class EDI
                         'only update existing projects
                         If parm(GetEntityKeyField(ImportType.ProjectUpdate, ValidationScope.AllFields)) > 0 Then
                             resp = entityModule.update(req)
-                            logCFs(resp("projectKey"))
+                            logCFs(resp("data")("ProjectKey"))
                         End If
 
                     Case 69
