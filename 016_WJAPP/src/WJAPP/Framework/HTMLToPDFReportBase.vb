@@ -137,11 +137,13 @@ Inherits MobilePage
                 Next
             End If
         End If
+        If grandTotalFieldList Is Nothing Then Return
         For Each groupField As String In grandTotalFieldList
             grandTotalObject(groupField) += u.OverrideBlank(dataItem(groupField), 0#)
         Next
     End Sub
     Public Function grandTotal(ByVal fieldName As String) As Double
+        If grandTotalObject Is Nothing Then Return 0#
         Return u.OverrideBlank(grandTotalObject(fieldName), 0#)
     End Function
 
@@ -186,7 +188,7 @@ Inherits MobilePage
             Dim rv As Boolean = False
             ' On a new group value the subtotals are reset before this row is added, so a subtotal
             ' includes the row that opened the group.
-            If dataItem(dataField) <> currentGroupValue Then
+            If currentGroupDataItem Is Nothing OrElse dataItem(dataField) <> currentGroupValue Then
                 rv = True
                 currentGroupValue = dataItem(dataField)
                 currentGroupDataItem = dataItem
@@ -226,7 +228,7 @@ Inherits MobilePage
             If printFormat Then
                 Return "<div style=""overflow: hidden; display: flex; flex-direction: row; padding-bottom: 10px;""><div style=""width: 25%!important; color: #7D7D7D !important;""><label style=""" & additionalHTMLClass & """>" & label & "</label>" & "</div>" & "<div style=""width: 75%!important;"">" & "<label>" & value & "</label>" & "</div></div>"
             Else
-                Return "<div class=""pad-t-s mutedDark """ & additionalHTMLClass & """>" & label & "</div>" & "<div class=""" & additionalHTMLClass & """>" & value & "</div>"
+                Return "<div class=""pad-t-s mutedDark " & additionalHTMLClass & """>" & label & "</div>" & "<div class=""" & additionalHTMLClass & """>" & value & "</div>"
             End If
         Else
             If printFormat Then
@@ -260,8 +262,9 @@ Inherits MobilePage
         If dataItem Is Nothing Then
             Return ""
         Else
-            ' The " - " separator is always present, even when both parts are blank.
+            ' The " - " separator is present unless both parts are blank, which gives "".
             Dim s As String = u.OverrideBlank(dataItem(idFieldName), idOverride) & " - " & u.OverrideBlank(dataItem(nameFieldName), nameOverride)
+            If s = " - " Then s = ""
             If supressIfBlank And s.Length = 0 Then
                 Return ""
             Else
