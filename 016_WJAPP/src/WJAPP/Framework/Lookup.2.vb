@@ -219,7 +219,7 @@ Namespace WJAPP.Framework
 						parms("includeParentCompany") = True
 						parms("includeSiblingCompanies") = True
 					End If
-					If permissions.Admin Or u.OverrideBlank(parms("viewOtherContacts"), False) Then
+					If permissions.Admin Then
 						parms("viewOtherContactsRight") = True
 					Else
 						parms("viewOtherContactsRight") = getRight("viewOtherContacts") Or clientLogin
@@ -455,7 +455,7 @@ Namespace WJAPP.Framework
 					If detailMode = "Description" Then
 						data("list") = packageLookupList(dt, "Description", "CurrencyID")
 					Else
-						data("list") = packageLookupList(dt, "CurrencyID", "Description")
+						data("list") = packageLookupList(dt, "CurrencyID", "CurrencyID", "Description")
 					End If
 
 				Case "writeoffreason"
@@ -960,10 +960,10 @@ Namespace WJAPP.Framework
 				Case "admininvoicebatch"
 					d.RemoveParameters()
 					data("list") = packageLookupList(d.ExecuteDataTable("sptBatchGetList"), "DDDisplay", "BatchKey")
-				Case "StringActionID"
+				Case "stringactionid"
 					d.RemoveParameters()
 					data("list") = d.ExecuteDataTable("sptAppStringGetActionIDs")
-				Case "AppString"
+				Case "appstring"
 					d.RemoveParameters()
 					d.AddParameter("@String", u.DBValue(parms("value")))
 					data("list") = d.ExecuteDataTable("sptAppStringSearch")
