@@ -154,7 +154,7 @@ Partial Public Class Lookup
         If searchValue <> "" Then
             ' Doubled quotes keep the value inside the filter literal, so O'Brien becomes
             ' O''Brien.
-            Dim filterValue As String = searchValue.Replace("'", "''")
+            Dim filterValue As String = System.Text.RegularExpressions.Regex.Replace(searchValue, "[\[\]\*%]", "[$0]").Replace("'", "''")
             Dim foundRows() As DataRow = dt.Select("TaskID Like '%" + filterValue + "%' OR TaskName Like '%" + filterValue + "%'")
             Dim tasks As New ArrayList
             For i As Integer = 0 To foundRows.Length - 1
