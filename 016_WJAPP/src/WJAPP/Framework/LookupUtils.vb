@@ -45,8 +45,8 @@ Public Class LookupUtils
 				isActive = u.OverrideNull(r(activeField), 0) = 1
 			End If
 			' The check runs before the increment. With the default of 500, rows stop being read
-			' once 501 have been counted.
-			If lkupCnt > maxLkup Then Exit For
+			' once 500 have been counted.
+			If lkupCnt >= maxLkup Then Exit For
 			lkupCnt += 1
 			If isActive Then	'is active
 				itm = New ASObject
