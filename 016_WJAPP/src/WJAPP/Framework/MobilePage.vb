@@ -193,7 +193,7 @@ Public Class MobilePage
     Protected Sub addInitVar(ByVal varName As String, ByVal varValue As String)
         ' Numeric values are written unquoted, so "12" gives var x=12;. Anything else is
         ' JavaScript-encoded inside single quotes.
-        If IsNumeric(varValue) Then
+        If Double.TryParse(varValue, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Nothing) Then
             initData &= "var " & varName & "=" & varValue & ";" & vbCrLf
         Else
             initData &= "var " & varName & "='" & HttpUtility.JavaScriptStringEncode(varValue) & "';" & vbCrLf
