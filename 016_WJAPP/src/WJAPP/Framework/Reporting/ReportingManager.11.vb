@@ -39,7 +39,10 @@ Partial Public Class ReportingManager
         ' how many group levels are involved?
         maxCols = rptGroups.item("children").Length
         dlmCount = 1
-        maxDelim = rptFields.item("children").Length
+        maxDelim = 0
+        For Each field In rptFields.item("children")
+            If field.item("display") = 1 Then maxDelim += 1
+        Next
         dlmCount = 1
 
 
@@ -58,27 +61,11 @@ Partial Public Class ReportingManager
         csv.Append(vbNewLine)
 
         If u.OverrideBlank(parms("includeHiddenFieldsInCSV"), False, "") Then
-            maxDelim += rptHideFields.Length
+            maxDelim += (rptHideFields.Length + 1) \ 2
         End If
 
         For Each dr In dv
             dlmCount = 1
-            If u.OverrideBlank(parms("includeHiddenFieldsInCSV"), False, "") Then
-                ' rptHideFields holds pairs, so only even indexes are read, and they are used as
-                ' column names.
-                For k = 0 To rptHideFields.Length - 1 Step 2
-                    dataValue = CStr(u.OverrideNull(dr.Item(rptHideFields(k))))
-                    ' Doubles embedded quotes, as CSV requires inside a quoted value, e.g. 5" pipe
-                    ' becomes 5"" pipe.
-                    dataValue = dataValue.Replace(Chr(34), Chr(34) & Chr(34))
-                    csv.Append(dataValue)
-                    If dlmCount < maxDelim Then
-                        csv.Append(fieldDelim & "," & fieldDelim)
-                    Else
-                        csv.Append(fieldDelim)
-                    End If
-                Next k
-            End If
 
             grpValue = ""
 
@@ -105,6 +92,23 @@ Partial Public Class ReportingManager
             dlmCount = 1
             '  check for normal fields
             If maxDelim > 0 Then csv.Append(fieldDelim)
+            If u.OverrideBlank(parms("includeHiddenFieldsInCSV"), False, "") Then
+                ' rptHideFields holds pairs, so only even indexes are read, and they are used as
+                ' column names.
+                For k = 0 To rptHideFields.Length - 1 Step 2
+                    dataValue = CStr(u.OverrideNull(dr.Item(rptHideFields(k))))
+                    ' Doubles embedded quotes, as CSV requires inside a quoted value, e.g. 5" pipe
+                    ' becomes 5"" pipe.
+                    dataValue = dataValue.Replace(Chr(34), Chr(34) & Chr(34))
+                    csv.Append(dataValue)
+                    If dlmCount < maxDelim Then
+                        csv.Append(fieldDelim & "," & fieldDelim)
+                    Else
+                        csv.Append(fieldDelim)
+                    End If
+                    dlmCount += 1
+                Next k
+            End If
             For Each field In rptFields.item("children")
                 If field.item("display") = 1 Then
                     If field.item("dataType") = "date" Then
