@@ -81,7 +81,7 @@ Partial Public Class ReportingManager
                     strField = Mid(strField, 1, intEnd - 1)
                     curNode = findNode(rptView, strField, "labelField")
                     If Not curNode Is Nothing Then
-                        formula = formula.Replace(strField, CStr(curNode("dataField")))
+                        formula = formula.Replace("[" & strField & "]", "[" & CStr(curNode("dataField")) & "]")
                     Else
                         System.Diagnostics.Debug.WriteLine("Can't find: " & strField)
                     End If
