@@ -101,7 +101,7 @@ Namespace WJAPP.Framework.Reporting
                     .CanShrink = True
                     ' Only the value 1 sets a page break; blank counts as 0.
                     If CInt(u.OverrideBlank(fieldRow("pageBreak"), 0, "")) = 1 Then
-                        .NewPage = DataDynamics.ActiveReports.NewPage.After
+                        .NewPage = DataDynamics.ActiveReports.NewPage.Before
                     End If
                     ' A missing colour means black. A bare hex value such as "FF0000" gets a "#"
                     ' so ColorConverter reads it as hex; values already starting with "0x" or "#"
