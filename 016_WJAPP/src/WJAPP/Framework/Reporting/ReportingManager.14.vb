@@ -287,6 +287,7 @@ Partial Public Class ReportingManager
                 If col("subTotal") = "1" Then ' Add Second Controls; otherwise subTotal="2" - do not add to subTotal row
                     tx = New DataDynamics.ActiveReports.TextBox
                     slno += 1
+                    subTotalsRequired = True
                     fieldName = col("name").Replace("-", "_").Replace(" ", "_").Replace("(", "_").Replace(")", "_")
                     tx = New DataDynamics.ActiveReports.TextBox
                     tx.Name = "ReportFooter" & slno & fieldName
