@@ -25,7 +25,7 @@ Namespace WJAPP.Framework.Reporting
                     For Each i As System.Xml.XmlAttribute In node.Attributes
                         ' Attributes whose names start with "_" are dropped; ASObjectToXMLString
                         ' skips "_" keys too, so such keys never round-trip.
-                        If Not i.Name.StartsWith("_") Then o(i.Name) = System.Web.HttpUtility.HtmlDecode(i.Value)
+                        If Not i.Name.StartsWith("_") Then o(i.Name) = i.Value
                     Next
                 End If
 
@@ -52,7 +52,7 @@ Namespace WJAPP.Framework.Reporting
 
                 If Not node.Attributes Is Nothing Then
                     For Each i As Xml.XmlAttribute In node.Attributes
-                        If Not i.Name.StartsWith("_") Then o(i.Name) = System.Web.HttpUtility.HtmlDecode(i.Value)
+                        If Not i.Name.StartsWith("_") Then o(i.Name) = i.Value
                     Next
 
                 End If
@@ -60,7 +60,7 @@ Namespace WJAPP.Framework.Reporting
                 ' written by ASObjectToXMLString comes back here as innerText.
                 If node.HasChildNodes Then
                     'it has only a simgle node. Simply transform it to a variable.
-                    o("innerText") = System.Web.HttpUtility.HtmlDecode(node.FirstChild.InnerText)
+                    o("innerText") = node.FirstChild.InnerText
                 End If
             Catch ex As Exception
                 Debug.Print(ex.Message)
