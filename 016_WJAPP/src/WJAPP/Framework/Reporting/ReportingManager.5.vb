@@ -112,6 +112,9 @@ Namespace WJAPP.Framework.Reporting
                                 If val1.Length > 0 Then val1 = "'" & val1 & "'"
                                 If val2.Length > 0 Then val2 = "'" & val2 & "'"
                             End If
+                        Else
+                            val1 = sqlNumberOrQuoted(val1)
+                            val2 = sqlNumberOrQuoted(val2)
                         End If
                     End If
                 End If
@@ -147,7 +150,6 @@ Namespace WJAPP.Framework.Reporting
                             condition = " BETWEEN " & val1 & " AND " & val2
                             condText = condText & "between " & val1 & " and " & val2
                         End If
-                        condDisplay.Append("<> ")
                     Case CONDITION_TYPE.NotBetween
                         If val1.Length > 0 And val2.Length > 0 Then
                             condition = " NOT BETWEEN " & val1 & " AND " & val2
@@ -269,14 +271,14 @@ Namespace WJAPP.Framework.Reporting
                                 Dim sDisplay As String = ""
                                 For ix As Integer = 0 To allVal.Length - 1
                                     If sSql.Length = 0 Then
-                                        sDisplay = sDisplay & "'" & u.DBSafe(allVal(ix).Trim) & "'"
-                                        sSql += " " & fieldNameWithBrackets(fieldName, True) & " LIKE '%," & u.DBSafe(allVal(ix).Trim) & ",%'"
+                                        sDisplay = sDisplay & "'" & allVal(ix).Trim & "'"
+                                        sSql += " " & fieldNameWithBrackets(fieldName, True) & " LIKE '%," & allVal(ix).Trim & ",%'"
                                     Else
-                                        sDisplay = sDisplay & ", '" & u.DBSafe(allVal(ix).Trim) & "'"
+                                        sDisplay = sDisplay & ", '" & allVal(ix).Trim & "'"
                                         If Me.customDMAUnited Then
-                                            sSql += " AND " & fieldNameWithBrackets(fieldName, True) & " LIKE '%," & u.DBSafe(allVal(ix).Trim) & ",%'"
+                                            sSql += " AND " & fieldNameWithBrackets(fieldName, True) & " LIKE '%," & allVal(ix).Trim & ",%'"
                                         Else
-                                            sSql += " OR " & fieldNameWithBrackets(fieldName, True) & " LIKE '%," & u.DBSafe(allVal(ix).Trim) & ",%'"
+                                            sSql += " OR " & fieldNameWithBrackets(fieldName, True) & " LIKE '%," & allVal(ix).Trim & ",%'"
                                         End If
                                     End If
                                 Next
@@ -290,9 +292,9 @@ Namespace WJAPP.Framework.Reporting
                                 Dim sSql As String = ""
                                 For i As Integer = 0 To allVal.Length - 1
                                     If sSql.Length = 0 Then
-                                        sSql += "'" & u.DBSafe(allVal(i).Trim) & "'"
+                                        sSql += "'" & allVal(i).Trim & "'"
                                     Else
-                                        sSql += ", '" & u.DBSafe(allVal(i).Trim) & "'"
+                                        sSql += ", '" & allVal(i).Trim & "'"
                                     End If
                                 Next
                                 condition = " IN (" & sSql & ")"
@@ -351,7 +353,7 @@ Namespace WJAPP.Framework.Reporting
                     leftParen = ""
                     rightParen = ""
                     andOr = u.OverrideBlank(filter("andOr")).Trim
-                    If andOr.Length = 0 Then
+                    If Not andOr.Equals("or", StringComparison.OrdinalIgnoreCase) Then
                         andStr = " and "
                     Else
                         andStr = " " & andOr & " "
@@ -362,7 +364,7 @@ Namespace WJAPP.Framework.Reporting
                     sqlSub.Append(leftParen & rightParen)
                     If rightParen.Length > 0 Then
                         andOr = u.OverrideBlank(filter("andOr")).Trim
-                        If andOr.Length = 0 Then
+                        If Not andOr.Equals("or", StringComparison.OrdinalIgnoreCase) Then
                             andStr = " and "
                         Else
                             andStr = " " & andOr & " "
@@ -443,6 +445,14 @@ Namespace WJAPP.Framework.Reporting
             End If
             If addBrackets Then rtn = "[" & rtn & "]"
             Return rtn
+        End Function
+
+        Private Function sqlNumberOrQuoted(ByVal val As String) As String
+            Dim num As Decimal
+            If val.Length = 0 OrElse Decimal.TryParse(val, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, num) Then
+                Return val
+            End If
+            Return "'" & val & "'"
         End Function
 
         Public Sub addCondDisplay(ByVal val As String)
