@@ -131,7 +131,7 @@ Namespace WJAPP.Framework.Reporting
                     End If
                     ' making sure Not to repeat sorting by same names used for group by
                     ' arr(1) should contain the long label of the column used for sorting
-                    If InStr(sqlOrderBy.ToString, arr(1)) = 0 Then
+                    If InStr(sqlOrderBy.ToString, bracketName(arr(1))) = 0 AndAlso InStr(sqlOrderBy.ToString, bracketName(Replace(arr(1), " ", "_"))) = 0 Then
                         If i = 0 Then
                             sqlOrderBy.Append(" " & sortName)
                         Else
@@ -332,7 +332,7 @@ Namespace WJAPP.Framework.Reporting
                         replaceStr = "[" & Mid(arr(i), 1, pos - 1) & "]"
                         replaceWithStr = Mid(arr(i), 1, pos - 1)
                         replaceWithStr = getCFFieldDefName(replaceWithStr, 3)
-                        replaceWithStr = "cf3" + replaceWithStr + ".FieldValue"
+                        replaceWithStr = "[cf3" + replaceWithStr + "].FieldValue"
                         ret = ret.Replace(replaceStr, replaceWithStr)
                     End If
                 ElseIf InStr(rec, cfPrefix2) > 0 Then
@@ -341,7 +341,7 @@ Namespace WJAPP.Framework.Reporting
                         replaceStr = "[" & Mid(arr(i), 1, pos - 1) & "]"
                         replaceWithStr = Mid(arr(i), 1, pos - 1)
                         replaceWithStr = getCFFieldDefName(replaceWithStr, 2)
-                        replaceWithStr = "cf2" + replaceWithStr + ".FieldValue"
+                        replaceWithStr = "[cf2" + replaceWithStr + "].FieldValue"
                         ret = ret.Replace(replaceStr, replaceWithStr)
                     End If
                 ElseIf InStr(rec, cfPrefix1) > 0 Then
@@ -350,7 +350,7 @@ Namespace WJAPP.Framework.Reporting
                         replaceStr = "[" & Mid(arr(i), 1, pos - 1) & "]"
                         replaceWithStr = Mid(arr(i), 1, pos - 1)
                         replaceWithStr = getCFFieldDefName(replaceWithStr, 1)
-                        replaceWithStr = "cf1" + replaceWithStr + ".FieldValue"
+                        replaceWithStr = "[cf1" + replaceWithStr + "].FieldValue"
                         ret = ret.Replace(replaceStr, replaceWithStr)
                     End If
                 End If
