@@ -123,6 +123,7 @@ Namespace WJAPP.Framework.Reporting
 
                 Return setResponse()
             End If
+            Return setResponse()
         End Function
 
         Private Sub getCustomFields()
