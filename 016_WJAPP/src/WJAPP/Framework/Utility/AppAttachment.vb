@@ -41,6 +41,8 @@ Namespace WJAPP.Framework.Utility
 						If CompanyKey1 <> companyKey Then
 							Return setResponseAccessDenied() 'Wrong Company
 						End If
+					Else
+						Return setResponseAccessDenied()
 					End If
 
 					Select Case serverOptions.type
@@ -119,7 +121,7 @@ Namespace WJAPP.Framework.Utility
 					Dim amazonPath As String = EndsWith(amazonKey, "/")
 					If webDavInfo("amazonPathPrefix").Length > 0 Then
 						amazonPath = amazonPath.Replace(webDavInfo("amazonPathPrefix"), "")
-						If webDavInfo("amazonPathPrefix") <> amazonKey.Substring(0, webDavInfo("amazonPathPrefix").Length) Then
+						If Not amazonKey.StartsWith(CStr(webDavInfo("amazonPathPrefix")), StringComparison.Ordinal) Then
 							Return setResponseAccessDenied() ' wrong project
 						End If
 					End If
