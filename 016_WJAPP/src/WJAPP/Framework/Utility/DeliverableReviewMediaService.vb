@@ -411,7 +411,7 @@ Public Class DeliverableReviewMediaService
         Dim thumbnailPath As String = Path.Combine(tempPath, "thumbnail.png")
         Try
             File.WriteAllBytes(sourcePath, source)
-            Dim pdf As New Document(sourcePath)
+            Using pdf As New Document(sourcePath)
             ' Returning from inside the Try still runs the Finally that removes the temp folder.
             If pdf.Pages.Count = 0 Then Return Nothing
 
@@ -427,6 +427,7 @@ Public Class DeliverableReviewMediaService
             device.RenderingOptions.UseFontHinting = True
             device.Process(pdf.Pages(1), thumbnailPath)
             Return File.ReadAllBytes(thumbnailPath)
+            End Using
         Finally
             Try
                 If Directory.Exists(tempPath) Then Directory.Delete(tempPath, True)
