@@ -206,7 +206,7 @@ Inherits GALTEVIO.Framework.RemoteObjectHandler
         Dim table As DataTable = d.ExecuteDataTable("sptAppMenuGetItem")
 
         'Replace variable URL items
-        If u.OverrideBlank(table.Rows(0).Item("Url")).Contains("[[") Then
+        If table.Rows.Count > 0 AndAlso u.OverrideBlank(table.Rows(0).Item("Url")).Contains("[[") Then
             Dim uRow As DataRow = f.GetUserRow(userKey)
             Dim uStart As Integer = table.Rows(0).Item("Url").indexOf("[[")
             Dim uStop As Integer = table.Rows(0).Item("Url").lastIndexOf("]]")
