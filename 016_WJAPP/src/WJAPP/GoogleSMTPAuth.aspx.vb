@@ -29,7 +29,9 @@ Namespace WJAPP
                 authorizationSuccessful = cGSMTT.processGoogleAuthResponse(AuthResponseCode, DecryptedState)
                 authorizationErrorMessage = cGSMTT.errorList(True)
             Catch ex As Exception
+                cGSMTT.writeToLog("Authorization callback failed: " & ex.ToString)
                 authorizationErrorMessage = cGSMTT.errorList(True)
+                If String.IsNullOrEmpty(authorizationErrorMessage) Then authorizationErrorMessage = "An unexpected error occurred trying to get authorization"
                 authorizationSuccessful = False
             End Try
         End Sub
@@ -54,7 +56,9 @@ Namespace WJAPP
                 authorizationSuccessful = cGET.processGoogleAuthResponse(AuthResponseCode, DecryptedState)
                 authorizationErrorMessage = cGET.errorList(True)
             Catch ex As Exception
+                cGET.writeToLog("Authorization callback failed: " & ex.ToString)
                 authorizationErrorMessage = cGET.errorList(True)
+                If String.IsNullOrEmpty(authorizationErrorMessage) Then authorizationErrorMessage = "An unexpected error occurred trying to get authorization"
                 authorizationSuccessful = False
             End Try
         End Sub
@@ -79,7 +83,9 @@ Namespace WJAPP
                 authorizationSuccessful = cGET.processGoogleAuthResponse(AuthResponseCode, DecryptedState)
                 authorizationErrorMessage = cGET.errorList(True)
             Catch ex As Exception
+                cGET.writeToLog("Authorization callback failed: " & ex.ToString)
                 authorizationErrorMessage = cGET.errorList(True)
+                If String.IsNullOrEmpty(authorizationErrorMessage) Then authorizationErrorMessage = "An unexpected error occurred trying to get authorization"
                 authorizationSuccessful = False
             End Try
         End Sub
