@@ -19,6 +19,7 @@ Namespace WJAPP.HTMLToPDFReports
             d.AddParameter("@StartDate", SqlDbType.DateTime, u.DBValue(io("StartDate")))
             d.AddParameter("@EndDate", SqlDbType.DateTime, u.DBValue(io("EndDate")))
             d.AddParameter("@GLCompanyKey", SqlDbType.Int, glCompanyKey)
+            If u.OverrideBlank(io("GLAccountKey"), 0, "") > 0 Then d.AddParameter("@GLAccountKey", SqlDbType.Int, u.OverrideBlank(io("GLAccountKey"), 0, ""))
             d.AddParameter("@Entity", u.DBValue(io("Entity")), 0, 0)
             d.AddParameter("@CashBasisMode", SqlDbType.Int, u.OverrideBlank(io("CashBasisMode"), 0, ""))
             d.AddParameter("@IncludeUnposted", SqlDbType.Int, u.OverrideBlank(io("IncludeUnposted"), 0, ""))
