@@ -68,6 +68,7 @@ Namespace WJAPP.HTMLToPDFReports
             specList = d.ExecuteArrayList("sptSpecSheetGetFromKeyList").ToArray
 
             If specList Is Nothing Then responseEnd()
+            If headerRow Is Nothing Then responseEnd()
 
             'get logo
             Dim glCompanyKey As Long = u.OverrideBlank(headerRow("GLCompanyKey"), -1, "")
