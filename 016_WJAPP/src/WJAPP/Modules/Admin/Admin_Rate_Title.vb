@@ -77,6 +77,7 @@ Public Class TitleRateSheetX
 
             If d.ReturnValue < 0 Then
                 appendError("This Rate Sheet could not be updated", "row")
+                Return setResponse()
             Else
                 response("key") = d.ReturnValue
             End If
@@ -126,6 +127,12 @@ Public Class TitleRateSheetX
                 data("TitleKey") = item("TitleKey")
                 Return item("TitleKey")
             End If
+
+            If newKey < 0 Then
+                appendError("This Rate Sheet line could not be updated", "row")
+                Return -1
+            End If
+            Return 0
         Catch ex As Exception
             appendError(ex.Message, "row")
             Return -1
