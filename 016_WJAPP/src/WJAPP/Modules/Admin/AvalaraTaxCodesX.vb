@@ -75,6 +75,7 @@ Public Class AvalaraTaxCodesX
             If lastInsertId < 0 Then
                 Dim language As Language = New Language(CInt(userKey))
                 appendError(language.translateString("adminAvalaraTaxCodes", -99, ""), "row", dataItem("AvalaraTaxCodeKey"), "")
+                Return lastInsertId
             End If
 
             ' For an addition, the audit entry uses the key returned by the procedure, because the
