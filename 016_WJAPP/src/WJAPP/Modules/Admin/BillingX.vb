@@ -229,7 +229,7 @@ Public Class BillingX
         Dim f As New Functions
 
         With validation
-            .validLength("ID", 100)
+            .validLength("WorkTypeID", 100)
             .validLength("WorkTypeName", 200)
 
             .validNumber("StandardPrice")
