@@ -9,6 +9,7 @@ Partial Public Class Company
 
     Public Function updateCalendarRights(ByVal request As ASObject) As ASObject
         If initRequest(request, True, False) = False Then Return response
+        If Not hasRight("adminsetup_security") Then Return setResponseAccessDenied()
 
         Dim securityGroupKey As Long = u.OverrideBlank(parms("SecurityGroupKey"), 0, "")
         Dim calendarRights As Array = parms("calendarRights")
