@@ -120,9 +120,8 @@ Namespace WJAPP.Modules.Admin
             Dim arrEvents As New ArrayList()
             Dim events As String = ""
 
-            ' The log text is built from the raw request value, not from the value sent to the
-            ' database.
-            toggleALL = CBool(parms("taggedAll"))
+            ' The log text is built from the request value, with a blank treated as False.
+            toggleALL = CBool(OverrideBlank(parms("taggedAll"), False))
 
             If toggleALL = True Then
                 arrEvents.Add("The System Notifications have been turned On")
@@ -269,7 +268,7 @@ Namespace WJAPP.Modules.Admin
             If Not checkAccess("", 0, "adminsetup_globaloptionslists") Then Return setResponseAccessDenied()
 
             d.RemoveParameters()
-            d.AddParameter("@companyMenu", Replace(parms("companyMenu"), "'", "''"))
+            d.AddParameter("@companyMenu", parms("companyMenu"))
             d.AddParameter("@companyKey", companyKey)
 
             Dim sSQL As String
