@@ -372,7 +372,7 @@ Partial Public Class Company
     Else
       data.Add("transactions", plResp.transactions)
       data.Add("requestID", plResp.requestID)
-      data.Add("accessToken", plResp.accessToken)
+      data.Add("accessToken", "")
     End If
 
     Return setResponse()
