@@ -39,6 +39,8 @@ Namespace WJAPP.Modules.Admin
 
                 If d.ReturnValue < SQLResults.Successful Then
 
+                    appendError("Unable to delete the bank connection", "row", "", "")
+
                     Select Case d.ReturnValue
 
                         Case SQLResults.InvalidPrimaryDependency
@@ -117,6 +119,7 @@ Namespace WJAPP.Modules.Admin
                      "WHERE pi.PlaidItemKey = @plaidItemKey " & _
                      "AND CompanyKey = @companyKey"
             dr = d.ExecuteDataRow(CommandType.Text, strSQL)
+            If dr Is Nothing Then appendError("Bank connection not found", "row", "", "") : Return setResponse()
 
             plaidConnect = New GALTEVIO.Framework.PlaidConnect("") : plaidResponse = plaidConnect.renewPublicToken(u.Decrypt(dr("AccessToken"), True, False), companyKey)
 
@@ -212,7 +215,9 @@ Namespace WJAPP.Modules.Admin
 
             If Not hasRight("adminsetup_GLSettings", True) Then Return setResponseAccessDenied()
 
-            plaidItemKey = u.OverrideBlank(parms("plaidItemKey"), 0L, "") : d.RemoveParameters(False)
+            plaidItemKey = u.OverrideBlank(parms("plaidItemKey"), 0L, "")
+            If Not checkAccess("tPlaidItem", plaidItemKey.ToString(), "", True, False, False, "") Then Return setResponseAccessDenied()
+            d.RemoveParameters(False)
             d.AddParameter("@PlaidItemKey", plaidItemKey, 0, 0)
             Me.addTable(d.ExecuteDataTable("sptPlaidItemAccounts"), "plaidItemAccounts", "")
 
@@ -450,6 +455,7 @@ Namespace WJAPP.Modules.Admin
                 If (strAccessKeyID.Length > 0 And strSecretAccessKey.Length = 0) Or (strSecretAccessKey.Length > 0 And strAccessKeyID.Length = 0) Then
 
                     appendError("You must enter both an Access Key ID and a Secret Access Key", "row", "", "")
+                    Return setResponse()
 
                 Else
 
