@@ -65,7 +65,8 @@ Namespace WJAPP.Modules.Admin
               db.RemoveParameters()
               db.AddParameter("@authToken", authToken)
               db.AddParameter("@webDavServerKey", OverrideBlank(server("webDavServerKey"), 0, ""))
-              db.ExecNonQuery(CommandType.Text, "UPDATE tWebDavServer SET AuthToken = @authToken WHERE WebDavServerKey = @webDavServerKey", True)
+              db.AddParameter("@companyKey", companyKey)
+              db.ExecNonQuery(CommandType.Text, "UPDATE tWebDavServer SET AuthToken = @authToken WHERE WebDavServerKey = @webDavServerKey AND CompanyKey = @companyKey", True)
             Else
               appendError("Unable to get Box authorization", "server", OverrideBlank(server("WebDavServerKey"), 0, ""))
             End If
