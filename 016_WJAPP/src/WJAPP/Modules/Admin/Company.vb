@@ -88,6 +88,9 @@ Partial Public Class Company
         'Parse the Request
         If Not initRequest(request) Then Return response
 
+        'Check Access
+        If Not hasRight("adminsetup_security") Then Return setResponseAccessDenied()
+
         Dim xls As New System.Text.StringBuilder
         Dim delimiter As String = ","
         Dim quote As String = """"
@@ -125,6 +128,9 @@ Partial Public Class Company
 
         'Parse the Request
         If Not initRequest(request) Then Return response
+
+        'Check Access
+        If Not hasRight("adminsetup_security") Then Return setResponseAccessDenied()
 
         'Get the Group
         Dim group As ASObject = parms("group")
@@ -194,6 +200,9 @@ Partial Public Class Company
         'Parse the Request
         If Not initRequest(request) Then Return response
 
+        'Check Access
+        If Not hasRight("adminsetup_security") Then Return setResponseAccessDenied()
+
         'Get the PasswordSettings
         Dim pwdSettings As ASObject = parms("passwordSettings")
 
@@ -240,6 +249,9 @@ Partial Public Class Company
     Public Function updateFileSystemRights(ByVal request As ASObject) As ASObject
         'Parse the request'
         If Not initRequest(request) Then Return response
+
+        'Check Access
+        If Not hasRight("adminsetup_security") Then Return setResponseAccessDenied()
 
         'Get the Passed Parameters'
         Dim webCredentials As ASObject = parms("webdavSecurity")
@@ -339,6 +351,9 @@ Partial Public Class Company
 
         'Parse the Request
         If Not initRequest(request) Then Return response
+
+        'Check Access
+        If Not hasRight("adminsetup_security") Then Return setResponseAccessDenied()
 
         'Get the passed parameters
         Dim securityGroupKey As Long = OverrideBlank(parms("SecurityGroupKey"), 0)
