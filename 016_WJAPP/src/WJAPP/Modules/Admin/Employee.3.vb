@@ -148,6 +148,7 @@ Namespace WJAPP.Modules.Admin
 
                 If updatedUserKey <= 0 Then
                     MyBase.appendError("The Employee record could not be updated")
+                    Return updatedUserKey
                 Else
                     data("UserKey") = d.ReturnValue
 
