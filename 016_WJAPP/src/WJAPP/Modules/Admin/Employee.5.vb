@@ -35,12 +35,13 @@ Namespace WJAPP.Modules.Admin
 
                 Dim parsedKey As Long
                 ' Every non-blank entry must parse as a Long or the whole request is refused
-                ' before anything is written. Blank entries, as in "12,,15", pass this check.
+                ' before anything is written. Blank entries, as in "12,,15", are dropped from the list.
                 For Each keyPart As String In Split(userKeys, ",")
                     If Trim(keyPart).Length > 0 AndAlso Not Long.TryParse(Trim(keyPart), parsedKey) Then
                         Throw New ArgumentException("Invalid user key list.")
                     End If
                 Next
+                userKeys = String.Join(",", Array.FindAll(Split(userKeys, ","), Function(part) Trim(part).Length > 0))
 
                 If CType(options.Item("defaultGLCompany"), Boolean) = True Then
                     If updateString.Length > 0 Then updateString += ", "
