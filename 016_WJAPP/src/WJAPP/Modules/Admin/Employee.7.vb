@@ -18,6 +18,10 @@ Partial Public Class Employee
 
     userKey = OverrideBlank(parms("employeeKey"), 0)
 
+    If checkAccess("tUser", userKey, "adminemployee") = False Then
+      Return setResponseAccessDenied()
+    End If
+
     Try
       d.RemoveParameters()
       d.AddParameter("@UserKey", userKey)
@@ -226,7 +230,7 @@ Partial Public Class Employee
       data.Add("GoalKey", key)
     End If
 
-    mapList.Add(createMapItem(OverrideBlank(line("GoalKey")), key))
+    If key > 0 Then mapList.Add(createMapItem(OverrideBlank(line("GoalKey")), key))
 
     response("keyMap") = mapList.ToArray
 
