@@ -21,6 +21,9 @@ Partial Public Class Employee
         Dim assignedProjectDetails As ASObject
         assignedProjectDetails = parms("AssignToProjects")
         Dim adminUserKey As Long = u.OverrideNull(parms("UserKey"))
+        If checkAccess("tUser", adminUserKey, "adminemployee", True) = False Then
+            Return setResponseAccessDenied()
+        End If
         d.RemoveParameters()
 
         If u.OverrideNull(assignedProjectDetails("ReassignToKey")) <> 0 Then
@@ -178,6 +181,9 @@ Partial Public Class Employee
     Public Function deleteLine(ByVal request As ASObject) As ASObject
         If initRequest(request, True) = False Then
             Return response
+        End If
+        If hasRight("adminemployee", True) = False Then
+            Return setResponseAccessDenied()
         End If
         Dim goalKey As Integer = u.OverrideNull(parms("GoalKey"))
 
