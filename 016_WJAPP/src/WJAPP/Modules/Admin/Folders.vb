@@ -287,6 +287,15 @@ Namespace WJAPP.Modules.Admin
 			Return (dtCompany IsNot Nothing AndAlso dtCompany.Rows.Count > 0)
 		End Function
 
+		Private Function folderInEntity(ByVal cmFolderKey As Long, ByVal entity As String) As Boolean
+			SQL.RemoveParameters()
+			SQL.AddParameter("@CMFolderKey", cmFolderKey)
+			SQL.AddParameter("@CompanyKey", companyKey)
+			SQL.AddParameter("@Entity", entity)
+			Dim dtEntity As DataTable = SQL.ExecuteDataTable(CommandType.Text, "Select CMFolderKey From tCMFolder (nolock) Where CMFolderKey = @CMFolderKey And CompanyKey = @CompanyKey And Entity = @Entity")
+			Return (dtEntity IsNot Nothing AndAlso dtEntity.Rows.Count > 0)
+		End Function
+
 		''' <summary>
 		''' Inserts the folder when CMFolderKey is 0 or blank, otherwise updates it. It may then
 		''' save per-group view and add permissions.
@@ -375,7 +384,7 @@ Namespace WJAPP.Modules.Admin
 				folder("BlockoutAttendees") = 1
 			End If
 
-			' An insert takes Entity from the request's entity parameter, not from the folder
+			' Insert and update take Entity from the request's entity parameter, not from the folder
 			' object.
 			If OverrideBlank(folder("CMFolderKey"), 0, "") = 0 Then
 
@@ -409,7 +418,7 @@ Namespace WJAPP.Modules.Admin
 			Else
 
 				' If folder isn't in Company then access denied
-				If Not folderInCompany(folder("CMFolderKey")) Then
+				If Not folderInCompany(folder("CMFolderKey")) OrElse Not folderInEntity(folder("CMFolderKey"), entity) Then
 					Return setResponseAccessDenied()
 				End If
 
@@ -421,7 +430,7 @@ Namespace WJAPP.Modules.Admin
 				SQL.AddParameter("@ParentFolderKey", OverrideBlank(folder("ParentFolderKey"), 0, ""))
 				SQL.AddParameter("@UserKey", OverrideBlank(folder("UserKey"), 0, ""))
 				SQL.AddParameter("@CompanyKey", companyKey)
-				SQL.AddParameter("@Entity", DBValue(folder("Entity")))
+				SQL.AddParameter("@Entity", entity)
 				SQL.AddParameter("@SyncFolderKey", DBValue(folder("SyncFolderKey"), 0))
 				SQL.AddParameter("@SyncDirection", DBValue(folder("SyncDirection"), 0))
 				SQL.AddParameter("@IncludeInSync", OverrideBlank(folder("IncludeInSync"), 0, ""))
@@ -531,7 +540,7 @@ Namespace WJAPP.Modules.Admin
 
 			' A missing folder, a non-numeric key, or a key from another account is refused before
 			' anything changes.
-			If folder Is Nothing OrElse Not Long.TryParse(OverrideBlank(folder("CMFolderKey")).ToString(), cmFolderKey) OrElse Not folderInCompany(cmFolderKey) Then
+			If folder Is Nothing OrElse Not Long.TryParse(OverrideBlank(folder("CMFolderKey")).ToString(), cmFolderKey) OrElse Not folderInCompany(cmFolderKey) OrElse Not folderInEntity(cmFolderKey, entity) Then
 				Return setResponseAccessDenied()
 			End If
 			' The parsed Long is written back because the helpers read folder("CMFolderKey") from
@@ -613,6 +622,7 @@ Namespace WJAPP.Modules.Admin
 					appendError("The folder could not be deleted because it contains contacts that you do not own and you do not have the right to modify contacts you do not own.")
 					Return
 				End If
+				dvContact.RowFilter = ""
 			End If
 
 			' DeleteAction 0 moves every contact to the target. DeleteAction 1 deletes them. Any
@@ -689,6 +699,7 @@ Namespace WJAPP.Modules.Admin
 					appendError("The folder could not be deleted because it contains companies that you do not own and you do not have the right to modify companies you do not own.")
 					Return
 				End If
+				dvCompany.RowFilter = ""
 			End If
 
 			If deleteOptions("DeleteAction") = 0 Then
@@ -765,6 +776,7 @@ Namespace WJAPP.Modules.Admin
 					appendError("The folder could not be deleted because it contains contacts that you do not own and you do not have the right to modify contacts you do not own.")
 					Return
 				End If
+				dvLead.RowFilter = ""
 			End If
 
 			If deleteOptions("DeleteAction") = 0 Then
@@ -810,7 +822,7 @@ Namespace WJAPP.Modules.Admin
 			deleteOptions = parms("deleteOptions")
 			folder = parms("folder")
 
-			Dim dvOpp As DataView = SQL.ExecuteDataView(CommandType.Text, "Select LeadKey  from tLead (nolock) Where CMFolderKey = " & SQLKey(folder("CMFolderKey")))
+			Dim dvOpp As DataView = SQL.ExecuteDataView(CommandType.Text, "Select LeadKey, AccountManagerKey  from tLead (nolock) Where CMFolderKey = " & SQLKey(folder("CMFolderKey")))
 			Dim drvOpp As DataRowView
 			Dim otherOpp As Boolean
 			Dim deleteOpp As Boolean
@@ -828,11 +840,12 @@ Namespace WJAPP.Modules.Admin
 
 			otherOpp = f.GetUserRight(userKey, "editOtherOpp")
 			If Not otherOpp Then
-				dvOpp.RowFilter = "OwnerKey <> " & userKey
+				dvOpp.RowFilter = "AccountManagerKey <> " & userKey
 				If dvOpp.Count > 0 Then
 					appendError("The folder could not be deleted because it contains opportunities that you do not own and you do not have the right to modify opportunities you do not own.")
 					Return
 				End If
+				dvOpp.RowFilter = ""
 			End If
 
 			If deleteOptions("DeleteAction") = 0 Then
@@ -873,7 +886,7 @@ Namespace WJAPP.Modules.Admin
 			deleteOptions = parms("deleteOptions")
 			folder = parms("folder")
 
-			Dim dvActivity As DataView = SQL.ExecuteDataView(CommandType.Text, "Select ActivityKey from tActivity (nolock) Where CMFolderKey = " & SQLKey(folder("CMFolderKey")))
+			Dim dvActivity As DataView = SQL.ExecuteDataView(CommandType.Text, "Select ActivityKey, OriginatorUserKey from tActivity (nolock) Where CMFolderKey = " & SQLKey(folder("CMFolderKey")))
 			Dim drvActivity As DataRowView
 			Dim otherActivities As Boolean
 			Dim deleteActivities As Boolean
@@ -890,11 +903,12 @@ Namespace WJAPP.Modules.Admin
 
 			otherActivities = f.GetUserRight(userKey, "editOtherActivities")
 			If Not otherActivities Then
-				dvActivity.RowFilter = "OwnerKey <> " & userKey
+				dvActivity.RowFilter = "OriginatorUserKey <> " & userKey
 				If dvActivity.Count > 0 Then
 					appendError("The folder could not be deleted because it contains activities that you do not own and you do not have the right to modify activities you do not own.")
 					Return
 				End If
+				dvActivity.RowFilter = ""
 			End If
 
 			If deleteOptions("DeleteAction") = 0 Then
