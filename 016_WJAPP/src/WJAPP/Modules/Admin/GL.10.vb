@@ -195,6 +195,7 @@ Namespace WJAPP.Modules.Admin
         Public Function testConnection(ByVal request As ASObject) As ASObject
             ' INITIAL
             If Not initRequest(request, True, False) Then Return response
+            If Not hasRight("adminsetup_GLSettings", True) Then Return setResponseAccessDenied()
             Dim hasErrors As Boolean = False
             Dim sql As String = Nothing
             Dim dr As DataRow = Nothing
@@ -217,7 +218,7 @@ Namespace WJAPP.Modules.Admin
 
             Try
                 If glaKey > 0 Then
-                    sql = "Select * From tGLAccount (nolock) Where GLAccountKey = " & glaKey
+                    sql = "Select * From tGLAccount (nolock) Where GLAccountKey = " & glaKey & " And CompanyKey = " & companyKey.ToString
                     d.RemoveParameters(False)
                     dr = d.ExecuteDataRow(CommandType.Text, sql)
 
