@@ -134,6 +134,9 @@ Partial Public Class GL
     Dim key As Long
     key = OverrideBlank(parms("checkFormatKey"))
 
+    ' The layout must belong to the current company before it is deleted.
+    If Not checkFormatIsOwned(key) Then Return setResponseAccessDenied()
+
     d.RemoveParameters()
     d.AddParameter("@CheckFormatKey", key)
     d.ExecNonQuery("sptCheckFormatDelete")
