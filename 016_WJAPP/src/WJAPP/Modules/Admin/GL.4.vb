@@ -61,14 +61,14 @@ Partial Public Class GL
 
             If File.Exists(filename_update) Then
 
-                Dim img As New Bitmap(filename_update)
+                Using img As New Bitmap(filename_update)
 
 
                 Dim width As Int32 = img.Width
                 Dim height As Int32 = img.Height
 
                 'physical dimensions at 96 dpi
-                Dim bmp As New Bitmap(width, height)
+                Using bmp As New Bitmap(width, height)
 
                 Dim g As Graphics = Graphics.FromImage(bmp)
 
@@ -92,6 +92,7 @@ Partial Public Class GL
                         imageFormat = ImageFormat.Png
                     Case Else
                         appendError("-4", "row")
+                        g.Dispose()
 
                         Return setResponse()
                 End Select
@@ -105,6 +106,7 @@ Partial Public Class GL
                 'dimension.  adding one to width and height would ensure no alteration and show only white as added space.
 
                 'clean up everything
+                g.Dispose()
                 img.Dispose()
                 bmp.Dispose()
 
@@ -123,6 +125,8 @@ Partial Public Class GL
                                                                                     "SignatureX = ISNULL(SignatureX, 0.0000), SignatureY = ISNULL(SignatureY, 0.0000) " & _
                                                                                     "WHERE CheckFormatKey = @CheckFormatKey AND CompanyKey = @CompanyKey")
 
+                End Using
+                End Using
             Else
                 'Return error that file is not found
                 appendError("-3", "row")
@@ -331,6 +335,11 @@ Partial Public Class GL
 
     Private Sub deletePositivePayDetail(ByVal item As ASObject)
 
+        If Not flatFileDetailIsOwned(u.OverrideBlank(item("FlatFileDetailKey"), 0, "")) Then
+            appendError("-1", "row", item("FlatFileDetailKey"), "adminPositivePayLayout")
+            Exit Sub
+        End If
+
         db.RemoveParameters()
 
         db.AddParameter("@FlatFileDetailKey", item("FlatFileDetailKey"))
@@ -373,6 +382,28 @@ Partial Public Class GL
 
         For Each row As DataRow In db.ExecuteDataTable("sptFlatFileGetList").Rows
             If u.OverrideNull(row("FlatFileKey"), 0) = flatFileKey Then Return True
+        Next
+
+        Return False
+
+    End Function
+
+    Private Function flatFileDetailIsOwned(ByVal flatFileDetailKey As Long) As Boolean
+
+        If flatFileDetailKey <= 0 Then Return False
+
+        db.RemoveParameters()
+        db.AddParameter("@CompanyKey", companyKey)
+        db.AddParameter("@Type", 1)
+
+        Dim layouts As DataTable = db.ExecuteDataTable("sptFlatFileGetList")
+
+        For Each layout As DataRow In layouts.Rows
+            db.RemoveParameters()
+            db.AddParameter("@FlatFileKey", layout("FlatFileKey"))
+            For Each row As DataRow In db.ExecuteDataSet("sptFlatFileGet").Tables(1).Rows
+                If u.OverrideNull(row("FlatFileDetailKey"), 0) = flatFileDetailKey Then Return True
+            Next
         Next
 
         Return False
