@@ -245,6 +245,9 @@ Namespace WJAPP.Modules.Admin
             If Not initRequest(request, True) Then
                 Return response
             End If
+            If Not checkAccess("", 0, "adminsetup_GLSettings", True) Then
+                Return setResponseAccessDenied()
+            End If
             Dim dragKey As Long = OverrideBlank(parms("dragKey"), 0)
             Dim displayOrder As Integer = OverrideBlank(parms("displayOrder"), 0)
 
