@@ -172,6 +172,7 @@ Partial Public Class GL
 
             If oldGLAccountKey < 0 Then
                 isNewAccount = True
+                If Not Me.checkAccess("", 0, "adminsetup_GLSettings") Then Return setResponseAccessDenied()
             Else
                 If Not Me.checkAccess("tGLAccount", oldGLAccountKey, "adminsetup_GLSettings") Then Return setResponseAccessDenied()
             End If
