@@ -11,6 +11,10 @@ Partial Public Class GL
     Public Function updateDataMultiple(ByVal request As ASObject) As ASObject
         If Not InitRequest(request, True, False) Then Return response
 
+        If Not hasRight("adminsetup_GLSettings", True) Then
+            Return setResponseAccessDenied()
+        End If
+
         Dim ret As Integer
         Dim createTableSQL As String = ""
         Dim sql As String = ""
@@ -231,6 +235,8 @@ Partial Public Class GL
                     For j As Object = 0 To originalList.Length - 1
                         If updatedAccounts(i)("GLAccountKey") = originalList(j)("GLAccountKey") Then
                             'this one needs to be updated
+                            changedGLAccountAccrual = False
+                            changedGLAccountCash = False
                             If updatedAccounts(i)("AccountType") <> originalList(j)("AccountType") Then
                                 changedGLAccountAccrual = True
                                 errString = "GL Account Type (Accrual)  Changed for Account Number: " & originalList(j)("AccountNumber").ToString & " from " & originalList(j)("AccountTypeDesc") & " to " & updatedAccounts(i)("AccountTypeDesc")
