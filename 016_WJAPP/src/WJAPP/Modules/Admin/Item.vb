@@ -114,6 +114,7 @@ Public Class Item
 			Select Case itemKey
 				Case -1
 					appendError(d.ReturnValue.ToString, "row", dataItem("ItemKey"), "adminItemUpdate")
+					Return itemKey
 			End Select
 
 			'MP2-387 Added in company access rights for a purchase item
