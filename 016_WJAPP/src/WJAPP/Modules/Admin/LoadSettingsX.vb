@@ -142,8 +142,6 @@ Namespace WJAPP.Modules.Admin
                     LoadFieldDef("Deliverable")
                     LoadFieldSet("Deliverable")
                     LoadFieldSet("DeliverableType")
-                    LoadFieldDef("Retainer")
-                    LoadFieldSet("Retainer")
                 End If
 
             Catch ex As Exception
@@ -222,7 +220,7 @@ Namespace WJAPP.Modules.Admin
                     d.AddParameter("@CompanyKey", SqlDbType.Int, 16, Me.companyKey, 0, 0)
                     d.AddParameter("@UserKey", SqlDbType.Int, 16, Me.userKey, 0, 0)
                     d.AddParameter("@RequestName", SqlDbType.VarChar, 200, u.DBValue(row("RequestName")), 0, 0)
-                    d.AddParameter("@FieldSetKey", SqlDbType.Int, 16, u.DBValue(row("FieldSetKey")), 0, 0)
+                    d.AddParameter("@FieldSetKey", SqlDbType.Int, 16, u.DBValue(lnFieldSet), 0, 0)
                     d.AddParameter("@RequestPrefix", SqlDbType.VarChar, 20, u.DBValue(row("RequestPrefix")), 0, 0)
                     d.AddParameter("@Description", SqlDbType.VarChar, 500, u.DBValue(row("Description")), 0, 0)
                     d.AddParameter("@ProjectDescription", SqlDbType.Text, Integer.MaxValue, u.DBValue(row("ProjectDescription")), 0, 0)
