@@ -108,6 +108,14 @@ Public Class MediaMarketX
 
     Private Function deleteMediaMarketLine(ByVal dataItem As ASObject) As Long
         Dim mediaMarketKey As Long = OverrideBlank(dataItem("MediaMarketKey"))
+        ' Only markets listed for the current company may be deleted.
+        db.RemoveParameters()
+        db.AddParameter("@CompanyKey", companyKey)
+        Dim ownedMarkets As DataTable = db.ExecuteDataTable("sptMediaMarketGetList")
+        If ownedMarkets.Select("MediaMarketKey = " & mediaMarketKey.ToString()).Length = 0 Then
+            appendError("The Media Market was not found.", "row", mediaMarketKey)
+            Return False
+        End If
         db.RemoveParameters()
         db.AddParameter("@MediaMarketKey", mediaMarketKey)
         db.ExecNonQuery("sptMediaMarketDelete")
