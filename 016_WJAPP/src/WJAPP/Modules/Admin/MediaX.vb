@@ -76,6 +76,14 @@ Public Class MediaX
     Private Function deleteRevisionReasonLine(ByVal dataItem As ASObject) As Long
         Dim MediaRevisionReasonKey As Long = OverrideBlank(dataItem("MediaRevisionReasonKey"))
         db.RemoveParameters()
+        db.AddParameter("@CompanyKey", companyKey)
+        db.AddParameter("@Active", DBNull.Value)
+        Dim companyReasons As DataTable = db.ExecuteDataTable("sptMediaRevisionReasonGetList")
+        If companyReasons.Select("MediaRevisionReasonKey = " & MediaRevisionReasonKey.ToString).Length = 0 Then
+            appendError("The Media Revision Reason could not be found.", "row")
+            Return False
+        End If
+        db.RemoveParameters()
         db.AddParameter("@MediaRevisionReasonKey", MediaRevisionReasonKey)
         db.ExecNonQuery("sptMediaRevisionReasonDelete")
         If db.ReturnValue < 0 Then
