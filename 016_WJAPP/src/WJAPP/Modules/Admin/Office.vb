@@ -163,8 +163,8 @@ Public Class Office
 
         Me.response = updateOffice(request)
 
-        '' Add OfficeKey from data
-        Me.response.Add("OfficeKey", Me.response.Item("data")("OfficeKey"))
+        '' Add OfficeKey from data when no office line has set it
+        If Not Me.response.ContainsKey("OfficeKey") Then Me.response.Add("OfficeKey", Me.response.Item("data")("OfficeKey"))
 
         Return Me.response
 
@@ -184,7 +184,7 @@ Public Class Office
             .validLength("OfficeName", 200)
 
             .validNumber("NextProjectNum")
-            .validLength("Project Number Prefix", 20)
+            .validLength("ProjectNumPrefix", 20)
             .validBoolean("Active")
 
         End With
