@@ -114,7 +114,7 @@ Namespace WJAPP.Modules.Admin
 			d.AddParameter("@RescheduleProjects", u.DBDateValue(IIf(u.OverrideBlank(item("RescheduleProjects")) = "", DBNull.Value, u.ToUTCTime(u.OverrideBlank(item("RescheduleProjects"), Date.MinValue), u.OverrideBlank(item("TimeZoneIndex"), timeZoneIndex)))))
 
 			d.AddParameter("@WJApp", 1)
-			d.AddParameter("@TimeZoneIndex", u.OverrideBlank(item("TimeZoneIndex"), 35))
+			d.AddParameter("@TimeZoneIndex", u.DBValue(item("TimeZoneIndex")))
 
 			d.AddParameter("@OfficeColor", u.OverrideBlank(item("OfficeColor"), ""))
 
@@ -140,7 +140,7 @@ Namespace WJAPP.Modules.Admin
 		Public Function updateEDI(ByVal request As ASObject) As ASObject
 			If Not initRequest(request) Then Return response
 			response = updateOffice(request)
-			response.Add("OfficeKey", response("data")("OfficeKey"))
+			If Not response.ContainsKey("OfficeKey") Then response.Add("OfficeKey", response("data")("OfficeKey"))
 			Return response
 		End Function
 
@@ -149,7 +149,7 @@ Namespace WJAPP.Modules.Admin
 				.validLength("OfficeID", 50)
 				.validLength("OfficeName", 200)
 				.validNumber("NextProjectNum", 0, False)
-				.validLength("Project Number Prefix", 20)
+				.validLength("ProjectNumPrefix", 20)
 				.validBoolean("Active", True)
 
 			End With
