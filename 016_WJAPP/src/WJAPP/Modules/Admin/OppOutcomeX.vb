@@ -26,6 +26,13 @@ Namespace WJAPP.Modules.Admin
         Public Function getData(ByVal request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
             If Not checkAccess("", , "adminsetup_CM") Then Return setResponseAccessDenied()
+            Dim outcomeKey As Long = CLng(OverrideBlank(parms("opportunityOutcomeKey"), 0L, ""))
+            If outcomeKey <> 0 Then
+                db.RemoveParameters()
+                db.AddParameter("@CompanyKey", companyKey)
+                Dim owned As DataTable = db.ExecuteDataTable("sptLeadOutcomeGetList")
+                If owned.Select("LeadOutcomeKey = " & outcomeKey.ToString()).Length = 0 Then Return setResponseAccessDenied()
+            End If
             db.RemoveParameters()
             ' The request field opportunityOutcomeKey feeds @LeadOutcomeKey, and no company key is
             ' passed for a single lookup.
