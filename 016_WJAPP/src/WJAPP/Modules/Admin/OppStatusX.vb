@@ -94,7 +94,7 @@ Public Class OppStatusX
         ' A return of -1 becomes a row error. Any other value is passed back as the saved key.
         Select Case db.ReturnValue
             Case -1
-                appendError(db.ReturnValue.ToString, "row", item("LeadStageKey"), "adminOppStatus")
+                appendError(db.ReturnValue.ToString, "row", item("LeadStatusKey"), "adminOppStatus")
             Case Else
         End Select
 
