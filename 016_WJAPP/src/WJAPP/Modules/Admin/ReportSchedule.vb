@@ -396,6 +396,9 @@ Public Class ReportSchedule
         Dim reportID As String = u.OverrideBlank(e("ReportID"), "")
         Dim viewKey As Long = u.OverrideBlank(e("ViewKey"), 0, "")
         Dim reportKey As Long = u.OverrideBlank(e("ReportKey"), 0, "")
+        If existingID > 0 And checkAccess("tCalendarReport", existingID) = False Then
+            Return setResponseAccessDenied()
+        End If
         d.RemoveParameters(False)
         d.AddParameter("@CalendarKey", existingID, 0)
         d.AddParameter("@ReportID", u.DBValue(reportID), 0)
@@ -456,6 +459,12 @@ Public Class ReportSchedule
             Dim deleteKeys As String = parms("keys")
             Dim tmpArray As Array = deleteKeys.Split(",")
             Dim e As ASObject
+            For Each checkKeyObj As Object In tmpArray
+                Dim checkKey As Long = u.OverrideBlank(checkKeyObj, 0, "")
+                If checkKey > 0 And checkAccess("tCalendarReport", checkKey) = False Then
+                    Return setResponseAccessDenied()
+                End If
+            Next
             For Each calendarKey As Object In tmpArray
                 d.RemoveParameters(False)
                 d.AddParameter("@CalendarKey", calendarKey, 0)
@@ -963,7 +972,7 @@ Public Class ReportSchedule
                 Dim startDate As Date = Convert.ToDateTime(rptRequest("parameters")("SingleEndDate")).ToShortDateString
                 Dim startYear As Integer = startDate.Year
                 Dim firstMonth As Integer = u.OverrideBlank(f.GetPreferenceRow(companyKey)("FirstMonth"), 1, "")
-                If startDate.Month + 1 < firstMonth Then
+                If startDate.Month < firstMonth Then
                     startYear -= 1
                 End If
                 If firstMonth = 1 Then
@@ -1292,9 +1301,7 @@ Public Class ReportSchedule
                     Dim thirdRangeKey As Integer = u.OverrideBlank(options("ThirdDateRange"), 5, "")
                     updateFinancialRange(returnData, thirdRangeKey, "StartDate3", "EndDate3")
                 End If
-            Case "AP1099Misc"
-            Case "AP1099INT"
-            Case "AP1096Misc"
+            Case "AP1099Misc", "AP1099INT", "AP1096Misc"
                 returnData = options
                 returnData("exportType") = exportType
                 Dim selectedRangeKey As Integer = u.OverrideBlank(options("DateRangeKey"), 17, "")
