@@ -531,7 +531,7 @@ Public Class RequestX
             ' Update the record
             dbCommand.RemoveParameters()
             dbCommand.AddParameter("@ApprovalStepDefKey", SqlDbType.Int, 16, DBValue(stepData("ApprovalStepDefKey")))
-            dbCommand.AddParameter("@CompanyKey", SqlDbType.Int, 16, DBValue(stepData("CompanyKey")))
+            dbCommand.AddParameter("@CompanyKey", SqlDbType.Int, 16, DBValue(companyKey))
             dbCommand.AddParameter("@Entity", SqlDbType.VarChar, 50, DBValue(stepData("Entity")))
             dbCommand.AddParameter("@EntityKey", SqlDbType.Int, 16, DBValue(stepData("EntityKey")))
             dbCommand.AddParameter("@Subject", DBValue(stepData("Subject")))
@@ -554,6 +554,8 @@ Public Class RequestX
     End Function
     Public Function updateApprovers(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
         If Not initRequest(request) Then Return response
+
+        If Not checkAccess("", 0, "adminsetup_projrequest", True) Then Return setResponseAccessDenied()
 
         Dim keys As New ArrayList
         Dim delusers As String = ""
@@ -599,6 +601,8 @@ Public Class RequestX
     End Function
     Public Function addSelectedSpecSheets(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
         If Not initRequest(request) Then Return response
+
+        If Not checkAccess("", 0, "adminsetup_projrequest", True) Then Return setResponseAccessDenied()
 
         Dim requestDefKey As Long = parms("requestDefKey")
         Dim addData As Array = parms("addData")
@@ -646,6 +650,8 @@ Public Class RequestX
     End Function
     Public Function addSelectedDeliverableTypes(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
         If Not initRequest(request) Then Return response
+
+        If Not checkAccess("", 0, "adminsetup_projrequest", True) Then Return setResponseAccessDenied()
 
         Dim requestDefKey As Long = parms("requestDefKey")
         Dim addData As Array = parms("addData")
@@ -898,6 +904,23 @@ Public Class RequestX
                     dbCommand.AddParameter("@RequestDefKey", SqlDbType.Int, 16, reqKey)
                     dbCommand.AddParameter("@FieldSetKey", SqlDbType.Int, 16, spec("FieldSetKey"))
                     dbCommand.ExecNonQuery("sptRequestDefListSpecInsert")
+
+                    If dbCommand.ReturnValue < 0 Then
+                        If dbCommand.ReturnValue = -1 Then appendError("-4", "row")
+                    End If
+                Next
+            End If
+
+            'deliverable types
+            If OverrideBlank(drCopy("DeliverableTypeList"), 0) <> 0 Then
+                dbCommand.RemoveParameters()
+                dbCommand.AddParameter("@RequestDefKey", copyRequestKey)
+                Dim arrType As Array = getArrayFromDataTable(dbCommand.ExecuteDataTable("sptRequestDefListTypeGet"))
+                For Each typ As Object In arrType
+                    dbCommand.RemoveParameters()
+                    dbCommand.AddParameter("@RequestDefKey", SqlDbType.Int, 16, reqKey)
+                    dbCommand.AddParameter("@DeliverableTypeKey", SqlDbType.Int, 16, typ("DeliverableTypeKey"))
+                    dbCommand.ExecNonQuery("sptRequestDefListTypeInsert")
 
                     If dbCommand.ReturnValue < 0 Then
                         If dbCommand.ReturnValue = -1 Then appendError("-4", "row")
