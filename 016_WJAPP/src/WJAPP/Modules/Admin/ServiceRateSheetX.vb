@@ -63,6 +63,7 @@ Public Class ServiceRateSheetX
 
             If d.ReturnValue < 0 Then
                 appendError("This Rate Sheet could not be updated")
+                Return setResponse()
             Else
                 response("key") = d.ReturnValue
             End If
@@ -321,7 +322,9 @@ Public Class ServiceRateSheetX
             If rowCount = 0 Then
                 data("ServiceKey") = item("ServiceKey")
                 Return CLng(item("ServiceKey"))
-
+            Else
+                appendError("This Rate Sheet detail could not be updated", "row", "", "")
+                Return -1
             End If
 
         Catch ex As Exception
