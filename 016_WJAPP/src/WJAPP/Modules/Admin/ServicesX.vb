@@ -55,10 +55,13 @@ Public Class ServicesX
             .AddParameter("@ServiceKey", parms("serviceKey"))
             .AddParameter("@ServiceCode", parms("serviceCode"))
             .AddParameter("@CompanyKey", companyKey)
-            Dim dr As DataRow = .ExecuteDataTable("sptServiceGet").Rows(0)
-            Dim item As New ASObject
-            item = util.getASObjectFromDataRow(dr)
-            data.Add("service", item)
+            Dim dt As DataTable = .ExecuteDataTable("sptServiceGet")
+            If dt.Rows.Count > 0 Then
+                Dim dr As DataRow = dt.Rows(0)
+                Dim item As New ASObject
+                item = util.getASObjectFromDataRow(dr)
+                data.Add("service", item)
+            End If
         End With
 
         Return Me.setResponse
@@ -136,7 +139,9 @@ Public Class ServicesX
                     End If
                 End If
             End If
-            updateChildEntityTable("tGLCompanyAccess", "tService", ret, "GLCompanyKey", CStr(item("GLCompanyKeys")))
+            If ret >= 0 Then
+                updateChildEntityTable("tGLCompanyAccess", "tService", ret, "GLCompanyKey", CStr(item("GLCompanyKeys")))
+            End If
             Return ret
         End With
 
@@ -162,6 +167,11 @@ Public Class ServicesX
         Dim selectedServiceKey As Long = util.OverrideBlank(parms("SelectedServiceKey"), CLng(0), "")
         Dim newServiceKey As Long = util.OverrideBlank(parms("NewServiceKey"), CLng(0), "")
         With Me.da
+            ' Both services must be listed for the current company.
+            .RemoveParameters()
+            .AddParameter("@CompanyKey", companyKey)
+            Dim owned As DataTable = .ExecuteDataset("sptServiceGetAllDetails").Tables(0)
+            If owned.Select("ServiceKey = " & selectedServiceKey.ToString).Length = 0 OrElse owned.Select("ServiceKey = " & newServiceKey.ToString).Length = 0 Then Return setResponseAccessDenied()
             .RemoveParameters()
             .AddParameter("@ServiceKey", selectedServiceKey)
             .AddParameter("@ReplaceByServiceKey", newServiceKey)
@@ -349,6 +359,9 @@ Public Class ServicesX
                 If ret = 0 Then
                     data("ServiceKey") = item("ServiceKey")
                     Return CLng(item("ServiceKey"))
+                Else
+                    appendError("This Rate Sheet detail could not be updated", "row", "", "")
+                    Return -1
                 End If
             End With
         Catch e As Exception
