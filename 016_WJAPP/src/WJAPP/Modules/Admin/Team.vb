@@ -172,6 +172,7 @@ Public Class Team
     Public Function insertTeamUser(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
         Dim objArray As Array
         Dim count, userKey, teamKey As Long
+        Dim result As Long = 0
 
         If Not initRequest(request) Then Return response
 
@@ -190,12 +191,13 @@ Public Class Team
                     d.addParameter("@UserKey", userKey)
 
                     Call d.execNonQuery("sptTeamUserInsert")
+                    If d.ReturnValue < 0 AndAlso result >= 0 Then result = d.ReturnValue
                 End If
             Next
 
         End If
-        If d.ReturnValue < 0 Then
-            Me.appendError((d.ReturnValue - 1).ToString, "row", parms("TeamKey"), "adminTeam")
+        If result < 0 Then
+            Me.appendError((result - 1).ToString, "row", parms("TeamKey"), "adminTeam")
         Else
             Dim dt As System.Data.DataTable
             d.removeParameters()
@@ -243,9 +245,12 @@ Public Class Team
 
         response = insertTeamUser(RO)
 
-        Dim userTable As System.Data.DataTable = response("data")("users")
+        Dim userTable As System.Data.DataTable = Nothing
+        If response("data") IsNot Nothing Then userTable = response("data")("users")
 
-        response.Add("TeamKey", userTable.Rows(0)("TeamKey"))
+        If userTable IsNot Nothing AndAlso userTable.Rows.Count > 0 Then
+            response.Add("TeamKey", userTable.Rows(0)("TeamKey"))
+        End If
 
         Return response
     End Function
