@@ -99,6 +99,7 @@ Public Class TitleX
 			Select Case Me.d.ReturnValue
 				Case -1
 					Me.appendError(Me.d.ReturnValue.ToString,"row",dataItem("ItemKey"),"adminTitleUpdate")
+					Return -1
 			End Select
 
 			' The procedure's return value is used as the title key for the service links, the
@@ -144,7 +145,7 @@ Public Class TitleX
 
 		Dim f = New GALTEVIO.Framework.Functions
 		With validation
-			.validLength("ID", 50)
+			.validLength("TitleID", 50)
 			.validLength("TitleName", 500)
 			.validNumber("HourlyRate", maxSize:=Nothing, isInteger:=False)
 			.validNumber("HourlyCost", maxSize:=Nothing, isInteger:=False)
