@@ -99,6 +99,7 @@ Namespace WJAPP.Modules.Admin
 #Region " Spec Defs "
         Public Function exportSpecDef(request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
+            If Not checkAccess("", 0, "adminsetup_specsheet") Then Return setResponseAccessDenied()
             Dim specFieldSetKey As Long
 
             Dim xmldoc As New XmlDocument
@@ -125,7 +126,8 @@ Namespace WJAPP.Modules.Admin
                     Dim specFieldDefs As DataSet = d.ExecuteDataset("spCF_tFieldSetGetForExport")
 
                     If d.Populated Then 'Let's grab the data to export
-                        xmldoc.LoadXml("<FieldSet FieldSetName=""" & FieldSetName & """></FieldSet>") ''Finally create the actual doc
+                        xmldoc.LoadXml("<FieldSet></FieldSet>") ''Finally create the actual doc
+                        xmldoc.DocumentElement.SetAttribute("FieldSetName", FieldSetName)
 
                         xmlele = xmldoc.DocumentElement
                         specFieldDefs.DataSetName = "FieldDefs"
@@ -157,6 +159,7 @@ Namespace WJAPP.Modules.Admin
         End Function
         Public Function importSpecDef(request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
+            If Not checkAccess("", 0, "adminsetup_specsheet") Then Return setResponseAccessDenied()
             Dim importData As ASObject = CType(parms("importData"), ASObject),
                 fileName As String = CType(importData("FileName"), String),
                 filePath As String = CType(importData("FilePath"), String),
@@ -381,6 +384,8 @@ Namespace WJAPP.Modules.Admin
 
             If Not initRequest(request) Then Return response
 
+            If Not checkAccess("", 0, "adminsetup_forms") Then Return setResponseAccessDenied()
+
             Dim formDef As ASObject = parms("formDef")
 
             d.RemoveParameters(False)
@@ -473,7 +478,7 @@ Namespace WJAPP.Modules.Admin
                     userKey,
                     "Tracking Form Def",
                     formDefKey,
-                    "Created",
+                    "Updated",
                     0,
                     "Tracking Form Def " & OverrideBlank(formDef("FormName") + " was updated"),
                     OverrideBlank(formDef("FormPrefix"), ""))
@@ -885,8 +890,12 @@ Namespace WJAPP.Modules.Admin
 
             update = update + " DELETE tFieldSetField WHERE FieldSetKey = @fieldSetKey AND FieldDefKey = @fieldDefKey"
 
+            Dim i As Integer = 0
             For Each oFieldDefField In fieldDefFields
-                update = update + " UPDATE tFieldSetField SET DisplayOrder = @displayOrder  WHERE FieldSetKey = @fieldSetKey AND FieldDefKey = @fieldDefKey"
+                i = i + 1
+                d.AddParameter("@fieldDefKey" & i, oFieldDefField("FieldDefKey"))
+                d.AddParameter("@displayOrder" & i, oFieldDefField("DisplayOrder"))
+                update = update + " UPDATE tFieldSetField SET DisplayOrder = @displayOrder" & i & "  WHERE FieldSetKey = @fieldSetKey AND FieldDefKey = @fieldDefKey" & i
             Next
 
             d.ExecNonQuery(CommandType.Text, update)
