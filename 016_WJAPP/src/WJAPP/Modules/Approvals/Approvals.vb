@@ -84,6 +84,10 @@ Namespace WJAPP.Modules.Approvals
                     If entity = "unsubmittedMeeting" Then
                         packageSetup(data, "", "adminUserSettings", "", "submittedMeetingApprovals")
 
+                    ElseIf entity = "tRequest" Or entity = "tRequestOthers" Then
+                        packageSetup(data, "", "adminUserSettings", "", "projectRequestApprovals")
+                    ElseIf entity = "tChange" Then
+                        packageSetup(data, "", "adminUserSettings", "", "changeRequestApprovals")
                     End If
                 End If
             End If
@@ -312,6 +316,7 @@ Namespace WJAPP.Modules.Approvals
             For Each worksheet As Object In worksheets
                 billingKey = OverrideBlank(worksheet("EntityKey"), 0, "")
                 entity = OverrideBlank(worksheet("Entity"), "")
+                worksheetResponse = Nothing
 
                 req.addParam("billingKey", billingKey)
                 req.addParam("billingID", OverrideBlank(worksheet("Reference")))
@@ -726,6 +731,9 @@ Namespace WJAPP.Modules.Approvals
                     Dim dRow As DataRowView = usersDV(0)
                     stepUserKey = OverrideNull(dRow.Item("ApprovalStepUserKey"), 0)
                     stepKey = OverrideNull(dRow.Item("ApprovalStepKey"), 0)
+                Else
+                    appendError(accessDeniedError, "row", CStr(requestKey), "request")
+                    Continue For
                 End If
 
                 approvalProcess.ApprovalMessage = "You have been sent this project request to review and approve"
@@ -988,7 +996,7 @@ Namespace WJAPP.Modules.Approvals
                     d.AddParameter("@Status", 4)
                     d.ExecNonQuery("sptRequestUpdateStatus")
 
-                    Return setResponse()
+                    Continue For
 
                 End If
 
@@ -1320,7 +1328,7 @@ Namespace WJAPP.Modules.Approvals
                 comments = OverrideBlank(chn("ApprovalComments"))
                 assignedUserKey = OverrideBlank(chn("AssignedUserKey"), 0, "")
 
-                If OverrideBlank(request("Action"), "").ToLower = "approve" Then
+                If OverrideBlank(chn("Action"), OverrideBlank(request("Action"), "")).ToLower = "approve" Then
                     moveStatus = approvalProcess.Approve(changeKey, GALTEVIO.Framework.Common.ApprovalProcessV2.ActionType.Approve, comments, "", userKey, userKey, s.UserName, , "tChange")
 
                     If moveStatus = GALTEVIO.Framework.Common.ApprovalProcessV2.MoveStatus.Complete Then
@@ -1343,7 +1351,7 @@ Namespace WJAPP.Modules.Approvals
                         changeReq.addParam("entityKey", chn("EntityKey"))
                         change.copyChangeAttachments(changeReq)
 
-                        Return setResponse()
+                        Continue For
                     End If
 
                     'not complete notify current step apprivers
