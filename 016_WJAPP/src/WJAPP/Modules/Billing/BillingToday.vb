@@ -276,6 +276,12 @@ Namespace WJAPP.Modules.Billing
             If Not initRequest(request, True, False) Then Return response
             d.RemoveParameters(False)
             d.AddParameter("@RecurTranKey", u.OverrideBlank(parms("recurTran")("RecurTranKey"), 0, ""), 0, 0)
+            If Not canGenerate(u.OverrideNull(d.ExecScalar(CommandType.Text, "select Entity from tRecurTran (nolock) where RecurTranKey = @RecurTranKey"), "")) Then
+                appendError("You do not have the right to create this kind of transaction", "row", "", "")
+                Return setResponse()
+            End If
+            d.RemoveParameters(False)
+            d.AddParameter("@RecurTranKey", u.OverrideBlank(parms("recurTran")("RecurTranKey"), 0, ""), 0, 0)
             Try
                 d.ExecNonQuery("sptRecurTranGenerate")
 
@@ -328,9 +334,10 @@ Namespace WJAPP.Modules.Billing
                     d.AddParameter("@RecurTranKey", u.OverrideBlank(selectedItems(nx)("RecurTranKey"), 0, ""), 0, 0)
                     Try
                         d.ExecNonQuery("sptRecurTranGenerate")
+                        selectedItems(nx)("NewKey") = d.ReturnValue
                     Catch ex As Exception
+                        appendError("The recurring transaction could not be generated updated. " & ex.Message, "row", "", "")
                     End Try
-                    selectedItems(nx)("NewKey") = d.ReturnValue
                 Else
                     oneWorked = oneWorked Or singleTransToGenerate
                 End If
@@ -757,6 +764,7 @@ Namespace WJAPP.Modules.Billing
                 End If
 
                 invoiceList = con("Invoices")
+                Dim contactMessage As String = emailMessage
 
                 invoiceNumbers = ""
                 invoiceKeys = ""
@@ -770,7 +778,7 @@ Namespace WJAPP.Modules.Billing
                     invoiceNumbers = invoiceNumbers & cp("InvoiceNumber")
                     invoiceKeys = invoiceKeys & cp("EntityKey")
                     If (includeComment And (u.OverrideBlank(cp("HeaderComment"))).Length > 0) Then
-                        emailMessage = emailMessage & vbCrLf & vbCrLf & u.OverrideBlank(cp("HeaderComment"))
+                        contactMessage = contactMessage & vbCrLf & vbCrLf & u.OverrideBlank(cp("HeaderComment"))
                     End If
                 Next
 
@@ -790,7 +798,7 @@ Namespace WJAPP.Modules.Billing
                         Next
 
                         .Subject = "Invoice Number" & IIf(invoiceList.Length > 1, "s", "") & ": " & invoiceNumbers
-                        .Body = emailMessage
+                        .Body = contactMessage
                         .From = fromEmail
                         .SendIndividual = False ' send just one message.
 
