@@ -66,6 +66,7 @@ Public Class ChargeBackBatch
 		Dim lError As Long
 
 		If Not initRequest(request, True, False) Then Return response
+		If Not hasRight("cbeditbatch", True) Then Return setResponseAccessDenied()
 		item = parms("item")
 
         d.RemoveParameters(False)
@@ -97,6 +98,7 @@ Public Class ChargeBackBatch
 		Dim lError As Long
 
 		If Not initRequest(request, True, False) Then Return response
+		If Not hasRight("cbeditbatch", True) Then Return setResponseAccessDenied()
 		item = parms("item")
 
         d.RemoveParameters(False)
@@ -124,6 +126,7 @@ Public Class ChargeBackBatch
 		Dim lError As Long
 
 		If Not initRequest(request, True, False) Then Return response
+		If Not hasRight("cbeditbatch", True) Then Return setResponseAccessDenied()
 
 		lCBBatchKey = u.OverrideBlank(parms("CBBatchKey"), 0, "")
 
@@ -144,6 +147,7 @@ Public Class ChargeBackBatch
 		Dim exTmp As Exception
 
 		If Not initRequest(request, True, False) Then Return response
+		If Not hasRight("cbeditbatch", True) Then Return setResponseAccessDenied()
         LogMessage("GenerateBatch started " & Now().ToShortDateString & " - " & Now.ToLongTimeString)
 
 		Try
@@ -186,7 +190,9 @@ Public Class ChargeBackBatch
 				Else
 					LogMessage("Generate Batch/Exec spCBGenerateAdjustment " & exTmp.Message)
 				End If
+				appendError("An error occurred when generating the batch", "row", "", "")
 			End Try
+			If Not errorsExist Then
 			Select Case d.ReturnValue
 				Case -100
 					appendError("An error occurred when generating the batch", "row", "", "")
@@ -207,6 +213,7 @@ Public Class ChargeBackBatch
 				Case 1
 					ValidateProjectTasks()
 			End Select
+			End If
 
             Try
                 d.ExecNonQuery(CommandType.Text, "DROP TABLE #tProj", True)
@@ -322,6 +329,7 @@ Public Class ChargeBackBatch
 
 		Catch ex As Exception
 			LogMessage("ValidateProjectTasks " & ex.Message())
+			appendError("The project/task numbers could not be validated", "row", "", "")
 		End Try
 	End Sub
 
@@ -404,7 +412,8 @@ Public Class ChargeBackBatch
             d.AddParameter("@CBBatchKey", SqlDbType.Int, 16, mlCBBatchKey, 0, 0)
             d.ExecNonQuery("sptCBPostingUpdateValidated")
         Catch exTmp
-
+            LogMessage("SetProjectTaskValidated " & exTmp.Message)
+            appendError("The posting validation status could not be updated", "row", "", "")
         End Try
 
         Try
@@ -422,6 +431,7 @@ Public Class ChargeBackBatch
 		Dim dv As DataView
 
 		If Not initRequest(request, True, False) Then Return response
+		If Not hasRight("cbeditbatch", True) Then Return setResponseAccessDenied()
         LogMessage("GenerateExportFile started " & Now().ToShortDateString & " - " & Now.ToLongTimeString)
 
 		Try
@@ -824,6 +834,7 @@ Public Class ChargeBackBatch
 			sw.Close()
 		Catch ex As Exception
 			LogMessage("ExportFile2008 " & ex.Message)
+			appendError("The export file could not be created", "row", "", "")
 		End Try
 	End Sub
 
