@@ -1318,7 +1318,7 @@ Namespace WJAPP.Modules.Billing
                     If sql.Length > 0 Then
                         sql = sql & ", "
                     End If
-                    sql = sql & "AccountManagerKey = " & Utilities.SQLValue(options.Item("AccountMangerKey"))
+                    sql = sql & "AccountManagerKey = " & Utilities.SQLValue(If(options.Item("AccountManagerKey"), options.Item("AccountMangerKey")))
                 End If
                 If CType(options.Item("changeProjectManager"), Boolean) Then
                     If sql.Length > 0 Then
@@ -1741,7 +1741,10 @@ Namespace WJAPP.Modules.Billing
                         appendError(db.ReturnValue.ToString, "row")
                     End If
                 End If
+            Else
+                appendError(-1, "row")
             End If
+            If errorsExist Then Return setResponse()
 
             dl.LogEvent(companyKey, userKey, "Client", clientKey, "Deleted", , "Client " & companyName & " was deleted", companyName, "")
             '   New code to notify users...
