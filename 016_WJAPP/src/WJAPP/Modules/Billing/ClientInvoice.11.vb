@@ -21,6 +21,11 @@ Partial Public Class ClientInvoice
 		Dim invoiceKey As Long = u.OverrideBlank(line("InvoiceKey"), 0)
 		Dim sQuery As String = ""
 
+		d.RemoveParameters()
+		d.AddParameter("@InvoiceLineKey", invoiceLineKey)
+		d.AddParameter("@InvoiceKey", invoiceKey)
+		If d.ExecuteDataTable(CommandType.Text, "select InvoiceLineKey from tInvoiceLine (nolock) where InvoiceLineKey = @InvoiceLineKey and InvoiceKey = @InvoiceKey").Rows.Count = 0 Then Return success
+
 		sQuery = "DELETE tInvoiceLineTax WHERE InvoiceLineKey = " & invoiceLineKey
 		d.RemoveParameters()
 		d.ExecNonQuery(CommandType.Text, sQuery)
