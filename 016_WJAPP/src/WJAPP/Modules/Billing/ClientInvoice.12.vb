@@ -76,7 +76,7 @@ Namespace WJAPP.Modules.Billing
 
 
 
-                If oFromAddress Is Nothing Or oFromAddress.Count = 0 Then
+                If oFromAddress Is Nothing OrElse oFromAddress.Count = 0 Then
                     appendError("-701") 'company address missing
                     Return setResponse()
                 End If
@@ -102,7 +102,7 @@ Namespace WJAPP.Modules.Billing
                 ' The client address is used as the tax address for any line whose project has no
                 ' address.
                 oToAddress = f.GetClientAddress(oInvoice.Item("ClientKey"), lAddressKey)
-                If oToAddress Is Nothing Or oToAddress.Count = 0 Then
+                If oToAddress Is Nothing OrElse oToAddress.Count = 0 Then
                     appendError("-702") 'to adddress missing
                     Return setResponse()
                 End If
@@ -170,7 +170,7 @@ Namespace WJAPP.Modules.Billing
                         Dim oAvalara As DataRow = d.ExecuteDataRow("sptAvalaraTaxCodeGetHierarchy")
                         ' A missing tax code on any line stops the whole calculation with -706.
                         ' The invoice is deleted first only when deleteInvoice was passed.
-                        If oAvalara Is Nothing Or u.OverrideNull(oAvalara.Item("AvalaraTaxCode")) = "" Then
+                        If oAvalara Is Nothing OrElse u.OverrideNull(oAvalara.Item("AvalaraTaxCode")) = "" Then
                             If bDeleteInvoice Then
                                 d.RemoveParameters()
                                 d.AddParameter("@InvoiceKey", lInvoiceKey)
@@ -230,7 +230,7 @@ Namespace WJAPP.Modules.Billing
                         d.AddParameter("@Entity", "tService")
                         d.AddParameter("@EntityKey", o.Item("BilledService"))
                         Dim oAvalara As DataRow = d.ExecuteDataRow("sptAvalaraTaxCodeGetHierarchy")
-                        If oAvalara Is Nothing Or u.OverrideNull(oAvalara.Item("AvalaraTaxCode")) = "" Then
+                        If oAvalara Is Nothing OrElse u.OverrideNull(oAvalara.Item("AvalaraTaxCode")) = "" Then
                             If bDeleteInvoice Then
                                 d.RemoveParameters()
                                 d.AddParameter("@InvoiceKey", lInvoiceKey)
@@ -296,7 +296,7 @@ Namespace WJAPP.Modules.Billing
                                         oLine.Item("EntityKey") = oLine.Item("ProjectKey")
                                     ElseIf u.OverrideBlank(oInvoice.Item("ProjectKey"), 0, "") > 0 Then
                                         oLine.Item("Entity") = "tProject"
-                                        oLine.Item("EntityKey") = oLine.Item("ProjectKey")
+                                        oLine.Item("EntityKey") = oInvoice.Item("ProjectKey")
                                     ElseIf u.OverrideBlank(oInvoice.Item("CampaignKey"), 0, "") > 0 Then
                                         oLine.Item("Entity") = "tCampaign"
                                         oLine.Item("EntityKey") = oInvoice.Item("CampaignKey")
@@ -323,7 +323,7 @@ Namespace WJAPP.Modules.Billing
                                 d.AddParameter("@Entity", oLine.Item("Entity"))
                                 d.AddParameter("@EntityKey", oLine.Item("EntityKey"))
                                 Dim oAvalara As DataRow = d.ExecuteDataRow("sptAvalaraTaxCodeGetHierarchy")
-                                If oAvalara Is Nothing Or u.OverrideNull(oAvalara.Item("AvalaraTaxCode")) = "" Then
+                                If oAvalara Is Nothing OrElse u.OverrideNull(oAvalara.Item("AvalaraTaxCode")) = "" Then
                                     If bDeleteInvoice Then
                                         d.RemoveParameters()
                                         d.AddParameter("@InvoiceKey", lInvoiceKey)
@@ -373,14 +373,14 @@ Namespace WJAPP.Modules.Billing
                 Else
                     oTaxResponse = avTax.adjustTransactionDORLEMEX(response)
                 End If
-                ' The stored Avalara tax rows are deleted before the response is checked. On a
-                ' failed response the old rows are gone and no new ones are written.
-                d.RemoveParameters()
-                d.AddParameter("@InvoiceKey", lInvoiceKey)
-                d.ExecNonQuery("sptInvoiceTaxAvalaraDelete")
+                ' The stored Avalara tax rows are deleted only after the response is checked. On
+                ' a failed response the old rows are kept and no new ones are written.
 
 
                 If u.OverrideBlank(oTaxResponse.errorMessage) = "" And Not oTaxResponse.hasError Then
+                    d.RemoveParameters()
+                    d.AddParameter("@InvoiceKey", lInvoiceKey)
+                    d.ExecNonQuery("sptInvoiceTaxAvalaraDelete")
                     For Each line In oTaxResponse.resp.Item("lines")
                         For Each oDetail In line.Item("details")
                             ' The service returns the rate as a fraction, so it is stored as a
@@ -414,21 +414,25 @@ Namespace WJAPP.Modules.Billing
                             d.AddParameter("@JurisName", oDetail.Item("jurisName"))
                             d.addParameter("@RateRuleID", u.OverrideBlank(oDetail.Item("rateRuleId")))
                             ' This returns the company's sales tax record for the jurisdiction. If
-                            ' no row or no key comes back, the invoice is always deleted, whatever
-                            ' deleteInvoice says, and -705 is returned.
+                            ' no row or no key comes back, the invoice is deleted when
+                            ' deleteInvoice was passed, and -705 is returned.
                             Dim oSalesTax As DataRow = d.ExecuteDataRow("sptSalesTaxAvalaraGetUpdate")
                             If Not oSalesTax Is Nothing Then
                                 If u.OverrideNull(oSalesTax.Item("SalesTaxKey")) = "" Then
-                                    d.RemoveParameters()
-                                    d.AddParameter("@InvoiceKey", lInvoiceKey)
-                                    d.ExecNonQuery("sptInvoiceDelete")
+                                    If bDeleteInvoice Then
+                                        d.RemoveParameters()
+                                        d.AddParameter("@InvoiceKey", lInvoiceKey)
+                                        d.ExecNonQuery("sptInvoiceDelete")
+                                    End If
                                     appendError("-705") 'sales tax did not update
                                     Return setResponse()
                                 End If
                             Else
-                                d.RemoveParameters()
-                                d.AddParameter("@InvoiceKey", lInvoiceKey)
-                                d.ExecNonQuery("sptInvoiceDelete")
+                                If bDeleteInvoice Then
+                                    d.RemoveParameters()
+                                    d.AddParameter("@InvoiceKey", lInvoiceKey)
+                                    d.ExecNonQuery("sptInvoiceDelete")
+                                End If
                                 appendError("-705") 'sales tax did not update
                                 Return setResponse()
                             End If
