@@ -212,7 +212,7 @@ Namespace WJAPP.Modules.Billing
                         If Not ChargeACH(lCheckKey, oGlobalSetting, oData("OpenAmount"), OverrideNull(oData("FirstName")), OverrideNull(oData("LastName")), OverrideNull(oData("Email")), "") Then
                             bError = True
                         Else
-                            sReferenceNumber = "ACH Receipt " & DateTime.Now.ToString("yyyyMMddmmsss")
+                            sReferenceNumber = "ACH Receipt " & DateTime.Now.ToString("yyyyMMddHHmmss")
                             ' The GL company ID is appended only when the client row has a
                             ' positive GLCompanyKey.
                             If OverrideBlank(oGlobalSetting("GLCompanyKey"), 0, "") > 0 Then
