@@ -248,6 +248,7 @@ Partial Public Class ClientInvoice
                 End If
             End If
 
+            dAmount = OverrideNull(drTable("OpenAmount"), 0, 2)
             If Not bError And CharAmount = 1 Then
                 oDB.RemoveParameters(False)
                 oDB.AddParameter("@CompanyKey", mlClientKey, 0, 0)
@@ -272,7 +273,7 @@ Partial Public Class ClientInvoice
                         AddCheckStatus(lCheckKey, response("data")("status"))
                         bError = True
                     Else
-                        sRef = "ACH Receipt " & Date.Now.ToString("yyyyMMddmmsss")
+                        sRef = "ACH Receipt " & Date.Now.ToString("yyyyMMddHHmmss")
                         If OverrideBlank(dr("GLCompanyKey"), 0, "") > 0 Then
                             sRef = sRef & OverrideBlank(dr("GLCompanyID"), String.Empty)
                         End If
@@ -383,6 +384,8 @@ Partial Public Class ClientInvoice
             oDB.RollbackTransaction()
             If CharAmount = 0 Then
                 appendError("An error occurred while processing the credit cards. " & ex.Message, "row", "", "")
+            Else
+                appendError("An error occurred while processing the ACH charge. " & ex.Message, "row", "", "")
             End If
             oData.LogEvent(userKey, "DORLEMEX-Private", 0, "billInvoices", 0, "An unexpected error has occurred when creating the receipt. " & ex.Message & ",st:" & ex.StackTrace, "", "", 0)
 
