@@ -104,6 +104,7 @@ Namespace WJAPP.Modules.Billing
 			GetDBContext.ExecNonQuery("sptCheckUpdate")
 
 			Dim depositKey As Long = GetDBContext.ReturnValue
+			Return True
 
 		End Function
 
