@@ -216,6 +216,9 @@ Namespace WJAPP.Modules.Billing
             cmd.AddParameter("@AllDetails", 1, 0, 0)
             cmd.AddParameter("@Platinum", 1, 0, 0)
             Dim ds As DataSet = cmd.ExecuteDataset("sptInvoiceGetDetail")
+            If ds.Tables(0).Rows.Count = 0 Then
+                Return Me.setResponseAccessDenied
+            End If
 
             'load Invoice header
             Dim drInvoice As DataRow = ds.Tables(0).Rows(0)
@@ -275,6 +278,9 @@ Namespace WJAPP.Modules.Billing
             ' This reads tInvoice directly instead of sptInvoiceGetDetail. The header therefore
             ' carries only the table's own columns.
             Dim drInvoice As DataRow = cmd.ExecuteDataRow(CommandType.Text, "select * from tInvoice (nolock) where InvoiceKey = @InvoiceKey")
+            If drInvoice Is Nothing Then
+                Return Me.setResponseAccessDenied
+            End If
 
             'Add header info with all columns to data object
             Dim aso As New com.TheSilentGroup.Fluorine.ASObject
