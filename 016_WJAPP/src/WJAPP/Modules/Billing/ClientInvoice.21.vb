@@ -60,13 +60,15 @@ Partial Public Class ClientInvoice
             ' Both addresses are checked before anything is written. A failure returns -701 or
             ' -702 with the database untouched.
             Dim companyAddressResponse As ASObject = GetCompanyAddress(GLCompanyKey, companyKey)
-            If companyAddressResponse Is Nothing Or companyAddressResponse.Count = 0 Then
+            If companyAddressResponse Is Nothing OrElse companyAddressResponse.Count = 0 Then
                 appendError("-701", "row", invoiceKey, "addinvoice")
+                DM.AutoCloseConnection = True
                 Return response
             End If
             Dim clientAddressResponse As ASObject = GetClientAddress(invoice("ClientKey"), 0)
-            If clientAddressResponse Is Nothing Or clientAddressResponse.Count = 0 Then
+            If clientAddressResponse Is Nothing OrElse clientAddressResponse.Count = 0 Then
                 appendError("-702", "row", invoiceKey, "addinvoice")
+                DM.AutoCloseConnection = True
                 Return response
             End If
             ' Only for new invoices, the tax service is asked for a transaction coded with the
@@ -78,6 +80,7 @@ Partial Public Class ClientInvoice
                 avalaraResponse = avalaraToken.getTransactionByCode(OverrideBlank(invoice("InvoiceNumber"), invoiceKey.ToString), invoiceKey)
                 If OverrideBlank(avalaraResponse.resp.Item("code") = OverrideBlank(invoice("InvoiceNumber"), invoiceKey.ToString)) Then
                     appendError("-707", "row", invoiceKey, "addinvoice")
+                    DM.AutoCloseConnection = True
                     Return response
                 End If
             End If
@@ -87,6 +90,7 @@ Partial Public Class ClientInvoice
         ' Posting from this method can therefore only follow an insert.
         If invoiceKey > 0 And OverrideBlank(invoice(ACTION_POSTED), 0, "") = 1 Then
             appendError("-905", "row", invoiceKey, "addinvoice")
+            DM.AutoCloseConnection = True
             Return response
         End If
         If invoiceKey > 0 Then 'We only want to do this on an update.
@@ -144,7 +148,7 @@ Partial Public Class ClientInvoice
             DM.AddParameter("@ClientKey", SqlDbType.Int, , DBValue(OverrideBlank(invoice("ClientKey"), 0, "")))
             DM.AddParameter("@ContactName", SqlDbType.VarChar, 100, DBValue(OverrideBlank(invoice("ContactName"), "")))
             DM.AddParameter("@PrimaryContactKey", SqlDbType.Int, , DBValue(OverrideBlank(invoice("PrimaryContactKey"), 0, "")))
-            DM.AddParameter("@AddressKey", SqlDbType.Int, , DBValue(lngNewInvoiceKey, 0))
+            DM.AddParameter("@AddressKey", SqlDbType.Int, , DBValue(OverrideBlank(invoice("AddressKey"), 0, ""), 0))
             DM.AddParameter("@AdvanceBill", SqlDbType.TinyInt, , OverrideBlank(invoice("AdvanceBill"), 0, ""))
             DM.AddParameter("@InvoiceNumber", SqlDbType.VarChar, 35, DBValue(OverrideBlank(invoice("InvoiceNumber"), "")))
             DM.AddParameter("@InvoiceDate", SqlDbType.SmallDateTime, , DBDateValue(invoice("InvoiceDate"), True))
@@ -300,6 +304,7 @@ Partial Public Class ClientInvoice
                 errStr = "The invoice could not be updated, an unexpected error occurred while saving the invoice."
                 errStr &= " " & ex.Message
                 appendError(errStr, "row", "", "")
+                DM.AutoCloseConnection = True
                 Return response
             End Try
         Else 'This is an update.
@@ -387,6 +392,7 @@ Partial Public Class ClientInvoice
             End If
             ' If the header update failed, no lines are saved.
             If errorsExist Then
+                DM.AutoCloseConnection = True
                 Return response
             End If
 
