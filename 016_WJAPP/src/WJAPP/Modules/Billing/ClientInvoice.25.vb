@@ -211,6 +211,7 @@ Partial Public Class ClientInvoice
                             End If
 
                             isPartiallyAccepted = False
+                            multiMark = False
                             If tos.Length > 0 Then
                                 Dim msgDTO As New EmailV2(companyKey, userKey)
                                 Dim asData As New ASObject
@@ -262,8 +263,8 @@ Partial Public Class ClientInvoice
                                                         (OverrideBlank(theseFunctions.GetPreference(companyKey, "ACHProcessor"), 0, "") > 0 And
                                                         fullAccept)
 
+                                    invoiceKey = invoiceKeyList(0)
                                     If isPartiallyAccepted Then
-                                        invoiceKey = invoiceKeyList(0)
                                         emailPageStatus = .processEmailPage(EmailV2.EmailType.ClientInvoicePartial, invoiceKey, asData, False, extraInfo)
                                     Else
                                         emailPageStatus = .processEmailPage(EmailV2.EmailType.ClientInvoice, invoiceKey, asData, False, extraInfo)
@@ -296,11 +297,14 @@ Partial Public Class ClientInvoice
                                     End If
 
                                     If emailPageStatus > 0 Then
-                                        If .sendMail("", "", 0, "", 0, True, True) Then
+                                        multiMark = .sendMail("", "", 0, "", 0, True, True)
+                                        If multiMark Then
                                             If atLeastOneAttachment Then
                                                 invoice("CurrentStatus") = 200
                                                 UpdateEmailedFlag(invoiceKey)
 
+                                                d.RemoveParameters(False)
+                                                d.ExecNonQuery(CommandType.Text, "DELETE #tInvoiceKeys", True)
                                                 Dim keyArray As System.Array = invoiceKeys.Split(",")
                                                 For Each keyValue In keyArray
                                                     d.RemoveParameters(False)
@@ -322,7 +326,6 @@ Partial Public Class ClientInvoice
                                                     theseFunctions.LogEvent(userKey, "Client Invoice", row("InvoiceKey"), "Email Sent", OverrideBlank(row("ProjectKey"), 0, ""), "Invoice " & row("InvoiceNumber") & " was emailed by " & userName & " to " & invoiceSenderEmail & " (" & tos & ")", "", "", 0)
 
                                                 Next
-                                                d.AutoCloseConnection = True
                                             Else
                                                 invoice("CurrentStatus") = 8
                                                 theseFunctions.LogEvent(userKey, "Client Invoice", invoiceKey, "Email Sent", OverrideBlank(drInvoice("ProjectKey"), 0, ""), "Invoice " & invoiceNumber.Trim & " was emailed by " & userName & " to " & multiTos & " but there were errors so not all were sent", "", "", 0)
@@ -421,7 +424,7 @@ Partial Public Class ClientInvoice
                                         If multipleAddresses <> 1 Then
                                             multiMark = .sendMail("", "", 0, "", 0, True, True)
                                         End If
-                                        If multiMark Or (multipleAddresses = 1) Then
+                                        If multiMark Then
                                             If isSendIndividual Then
                                                 invoice("CurrentStatus") = 200
                                                 UpdateEmailedFlag(invoiceKey)
@@ -452,6 +455,7 @@ Partial Public Class ClientInvoice
                         End If
 
                     Next
+                    d.AutoCloseConnection = True
 
 
                 Else
