@@ -274,6 +274,7 @@ Namespace WJAPP.Modules.Billing
 				response("UnappliedPrepaymentAmount") = prepaymentAmount
 
 			Catch ex As Exception
+				Throw
 			End Try
 
 			Return response
