@@ -185,6 +185,12 @@ Partial Public Class ClientInvoice : Inherits RemoteObjectHandler : Implements I
 
         Dim invoiceLineKey As Long = u.OverrideBlank(parms("InvoiceLineKey"))
 
+        d.RemoveParameters(False)
+        d.AddParameter("@InvoiceLineKey", SqlDbType.Int, 16, invoiceLineKey)
+        d.AddParameter("@InvoiceKey", SqlDbType.Int, 16, invoiceKey)
+        Dim lineRow As DataRow = d.ExecuteDataRow(CommandType.Text, "SELECT InvoiceLineKey FROM tInvoiceLine (NOLOCK) WHERE InvoiceLineKey = @InvoiceLineKey AND InvoiceKey = @InvoiceKey")
+        If lineRow Is Nothing Then Return setResponseAccessDenied()
+
         If enableAvalaraTax <> 0 Then
             d.RemoveParameters(False)
             d.AddParameter("@InvoiceKey", SqlDbType.Int, 16, invoiceKey)
