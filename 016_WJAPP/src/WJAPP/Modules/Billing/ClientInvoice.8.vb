@@ -535,6 +535,11 @@ Partial Public Class ClientInvoice
         Dim dropLine As ASObject = parms("dropLine")
         Dim dragLine As ASObject = parms("dragLine")
         Dim InvoiceKey As Long = OverrideBlank(parms("InvoiceKey"))
+
+        If Not checkAccess("tInvoice", InvoiceKey) Then 'check access rights
+            Return setResponseAccessDenied()
+        End If
+
         Dim moveLineKey As Long = OverrideBlank(dragLine("InvoiceLineKey"))
         Dim targetLineKey As Long
 
@@ -559,6 +564,11 @@ Partial Public Class ClientInvoice
         If Not initRequest(request, True, False) Then Return response
 
         Dim InvoiceKey As Long = OverrideBlank(parms("InvoiceKey"))
+
+        If Not checkAccess("tInvoice", InvoiceKey) Then 'check access rights
+            Return setResponseAccessDenied()
+        End If
+
         Dim moveLineKey As Long = OverrideBlank(parms("InvoiceLineKey"))
 
         db.RemoveParameters()
@@ -584,6 +594,11 @@ Partial Public Class ClientInvoice
         If Not initRequest(request, True, False) Then Return response
 
         Dim InvoiceKey As Long = OverrideBlank(parms("InvoiceKey"))
+
+        If Not checkAccess("tInvoice", InvoiceKey) Then 'check access rights
+            Return setResponseAccessDenied()
+        End If
+
         Dim moveLineKey As Long = OverrideBlank(parms("InvoiceLineKey"))
 
         db.RemoveParameters()
