@@ -28,6 +28,7 @@ Public Class CreditCardReceipt
 
     If u.OverrideBlank(parms("fromClientVendorPortal"), 0) = 1 Then
       ClientKey = parms("clientKey")
+      If Me.checkAccess("tCompany", ClientKey, "", True, False, True) = False Then Return MyBase.setResponseAccessDenied()
       db.RemoveParameters()
       db.AddParameter("@CompanyKey", u.DBValue(ClientKey))
 
@@ -69,6 +70,7 @@ Public Class CreditCardReceipt
 
     Dim invoicesToPay As New List(Of ASObject)
     For Each invKey In invoiceKeyArray
+      If invKey.ToString.Trim.Length = 0 Then Continue For
       Dim rows() As DataRow = dt.Select("InvoiceKey = " + invKey.ToString)
       For i As Integer = 0 To rows.Length - 1
         invoicesToPay.Add(u.getASObjectFromDataRow(rows(0)))
@@ -105,7 +107,7 @@ Public Class CreditCardReceipt
     If IsNothing(dr) = False Then
       ccInfo("CardHolderName") = u.OverrideNull(dr("CardHolderName"))
       ccInfo("CCNumberDisplay") = ccDisplay
-      ccInfo("CCNumber") = ccnum
+      ccInfo("CCNumber") = ccDisplay
       ccInfo("ExpMonth") = u.OverrideNull(dr("ExpMonth"))
       ccInfo("ExpYear") = u.OverrideNull(dr("ExpYear"))
     End If
@@ -213,7 +215,7 @@ Public Class CreditCardReceipt
 
           Dim receiptAddRequest As New RemoteObjectRequest(Me.companyKey, Me.userKey)
           Dim receiptAddParam As New ASObject
-          Dim depositID As String = "CC Receipt " + DateTime.Now.ToString("yyyyMMddmmsss")
+          Dim depositID As String = "CC Receipt " + DateTime.Now.ToString("yyyyMMddHHmmss")
           Dim glCompId As Boolean = False
           For Each invoice As ASObject In itemPair.Value
             receiptAddParam = request("parameters")("ccData")
@@ -456,6 +458,7 @@ Public Class CreditCardReceipt
       End With
     End If
 
+    Return MyBase.setResponse()
   End Function
 
   Public Function updateAddress(request As ASObject) As ASObject
@@ -502,6 +505,20 @@ Public Class CreditCardReceipt
     End If
 
     Return MyBase.setResponse()
+  End Function
+
+  'the saved card goes to the client masked; a masked number is charged with the card saved for the invoice's client
+  Private Function savedCCNumber(invoices As Array) As String
+    If invoices.Length = 0 Then Return String.Empty
+    db.RemoveParameters()
+    db.AddParameter("@InvoiceKey", u.OverrideBlank(invoices(0).Item("InvoiceKey"), 0, ""))
+    Dim drInvoice As DataRow = db.ExecuteDataRow("sptInvoiceGet")
+    If IsNothing(drInvoice) Then Return String.Empty
+    db.RemoveParameters()
+    db.AddParameter("@CompanyKey", drInvoice("ClientKey"))
+    Dim drClient As DataRow = db.ExecuteDataRow("sptCompanyGet")
+    If IsNothing(drClient) Then Return String.Empty
+    Return u.Decrypt(u.OverrideNull(drClient("CCNumber")), True)
   End Function
 
   Private Function setClientKey(invoiceKey As Long) As Long
@@ -556,6 +573,7 @@ Public Class CreditCardReceipt
         ccCurrencyID = u.OverrideBlank(invoices(0).Item("CurrencyID"), "USD")
       End If
       Dim ccNumber As String = u.OverrideBlank(ccData("CCNumber"))
+      If ccNumber.IndexOf("*") >= 0 Then ccNumber = savedCCNumber(invoices)
       address = ccData("Address1")
       address = u.AppendText(address, " ", ccData("Address2"), "<br>")
       address = u.AppendText(address, " ", ccData("Address3"), "<br>")
@@ -796,6 +814,7 @@ Public Class CreditCardReceipt
     End If
     Dim amount As Decimal = ccData("CheckAmount")
     Dim creditCardNumber As String = u.OverrideBlank(ccData("CCNumber"))
+    If creditCardNumber.IndexOf("*") >= 0 Then creditCardNumber = savedCCNumber(invoices)
     Dim expirationMonth As String = ccData("ExpMonth")
     Dim expirationYear As String = ccData("ExpYear")
     Dim CVV As String = ccData("CVV")
@@ -810,8 +829,9 @@ Public Class CreditCardReceipt
     Dim state As String = ccData("State")
     Dim postalCode = ccData("PostalCode")
     Dim cardHolderName = ccData("CardHolderName")
-    Dim firstName As String = cardHolderName.Split(" ")(0)
-    Dim lastName As String = cardHolderName.Split(" ")(1)
+    Dim nameParts() As String = CStr(cardHolderName).Trim().Split(New Char() {" "c}, 2)
+    Dim firstName As String = nameParts(0)
+    Dim lastName As String = If(nameParts.Length > 1, nameParts(1).Trim(), String.Empty)
     Dim authCode As String = String.Empty
 
     Dim apiLoginId As String = String.Empty
