@@ -45,7 +45,7 @@ Public Class ReviewEachComment
             mlRequestKey = u.OverrideBlank(QS("ReviewRoundKey", False), 0, "")
             mbCancel = u.OverrideBlank(QS("Cancel", False), False, "")
             msMessageType = u.OverrideBlank(QS("MessageType", False))
-            arrDeliverables = u.OverrideBlank(qsHash("RoundKeys")).Split("|")
+            arrDeliverables = u.OverrideBlank(qsHash("RoundKeys")).Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             mlApprovalStepKey = u.OverrideBlank(QS("ApprovalStepKey", False), 0, "")
             moveStatus = u.OverrideBlank(QS("MoveStatus", False), False, "")
             commentPage = u.OverrideBlank(QS("Page", False), 0, "")
@@ -121,11 +121,11 @@ Public Class ReviewEachComment
             End If
 
             iFileNbr = iFileNbr + 1
-            ' Page entries are added on top of the file's own entry. A file with PageCount 3 takes
-            ' keys 1 to 4, and the next file starts at 5.
+            ' Entries for the pages after the first are added after the file's own entry. A file
+            ' with PageCount 3 takes keys 1 to 3, and the next file starts at 4.
             If arRowcomp("PageCount") > 1 Then
                 Dim pageCountLooper As Integer = CInt(arRowcomp("PageCount"))
-                For i As Integer = 1 To pageCountLooper
+                For i As Integer = 2 To pageCountLooper
                     If arRowcomp("IsURL") = 1 Then
                         allPages.Add(iFileNbr, arRowcomp("FilePath"))
                     Else
