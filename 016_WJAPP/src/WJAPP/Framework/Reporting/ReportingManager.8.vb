@@ -231,7 +231,7 @@ Partial Public Class ReportingManager
 
         Dim pages As Long = 1
         If pageSize > 0 Then
-            pages = System.Math.Floor(CDbl(dt.Rows.Count) / CDbl(pageSize))
+            pages = System.Math.Max(0, System.Math.Floor(CDbl(dt.Rows.Count - 1) / CDbl(pageSize)))
         End If
 
         If Me.d.Populated Then
