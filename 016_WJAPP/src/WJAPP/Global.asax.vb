@@ -258,6 +258,7 @@ Public Class [Global]
 				If Not newSuffix.StartsWith("/") Then
 					newSuffix = "/" & newSuffix
 				End If
+				newSuffix = "/" & newSuffix.TrimStart("/"c, "\"c)
 
 				' 307 keeps the request method and body on the redirected request.
 				Response.StatusCode = 307
