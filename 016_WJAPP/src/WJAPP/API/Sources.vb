@@ -56,8 +56,8 @@ Namespace WJAPP.API
         End Sub
 
         ''' <summary>
-        ''' With query keys, this returns one source by its encrypted sourceKey. With no query keys,
-        ''' it returns the full list.
+        ''' With a sourceKey query key, this returns one source by its encrypted sourceKey. Without
+        ''' one, it returns the full list.
         ''' </summary>
         Public Overrides Sub getHandler()
             Dim objRequest As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
