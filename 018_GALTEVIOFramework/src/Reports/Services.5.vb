@@ -101,7 +101,7 @@ Partial Public Class Services
 				' A blank attribute counts as 0; only "1" starts a new page for the group.
 				Dim iPageBreak As Integer = Common.OverrideBlank(Common.XMLGetAttrValue(nodeGroup, "pageBreak"), 0)
 				If iPageBreak = 1 Then
-					.NewPage = 2
+					.NewPage = 1
 				End If
 
 				' Bare hex digits get a "#" so ColorConverter reads them as hex, e.g. "FF0000"

@@ -106,7 +106,7 @@ Private Sub setupRptGrouping()
             ' Only the exact value 1 sets a page break; a blank attribute becomes 0.
             Dim intPageBreak As Integer = OverrideBlank(XMLGetAttrValue(CType(xmlFieldNode, XmlElement), "pageBreak"), 0)
             If intPageBreak = 1 Then
-                .NewPage = CRG.SectionReportModel.NewPage.After
+                .NewPage = CRG.SectionReportModel.NewPage.Before
             End If
 
             ' The default is black. A bare hex value gets a "#" prefix so ColorConverter parses it

@@ -390,7 +390,7 @@ Partial Public Class ReportingManager
 			End Try
 
 			If spSize > 0 AndAlso dt IsNot Nothing Then
-				pages = Math.Floor(dt.Rows.Count / spSize)
+				pages = Math.Max(0, Math.Floor((dt.Rows.Count - 1) / spSize))
 			End If
 
 			If d.Populated And Not dt Is Nothing Then

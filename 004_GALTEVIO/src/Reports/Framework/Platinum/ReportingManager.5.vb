@@ -306,7 +306,7 @@ Partial Public Class ReportingManager
             If Not xmlNode.Attributes Is Nothing Then
                 For Each attr As System.Xml.XmlAttribute In xmlNode.Attributes
                     If Not attr.Name.StartsWith("_") Then
-                        rtnObj(attr.Name) = HttpUtility.HtmlDecode(attr.Value)
+                        rtnObj(attr.Name) = attr.Value
                     End If
                 Next
             End If
@@ -333,12 +333,12 @@ Partial Public Class ReportingManager
             If Not node.Attributes Is Nothing Then
                 For Each attr As System.Xml.XmlAttribute In node.Attributes
                     If Not attr.Name.StartsWith("_") Then
-                        rtnObj(attr.Name) = HttpUtility.HtmlDecode(attr.Value)
+                        rtnObj(attr.Name) = attr.Value
                     End If
                 Next
             End If
             If node.HasChildNodes Then
-                rtnObj("innerText") = HttpUtility.HtmlDecode(node.FirstChild.InnerText)
+                rtnObj("innerText") = node.FirstChild.InnerText
             End If
         Catch ex As Exception
             Debug.Print(ex.Message)
