@@ -134,7 +134,7 @@ namespace WJAPI.API
                         {
                             remoteRequest.clearParams();
                             remoteRequest.addParam("Entity", "UserKey");
-                            remoteRequest.addParam("EntityKey", u.OverrideBlank(request.QueryString["userKey"]));
+                            remoteRequest.addParam("EntityKey", Decrypt(request.QueryString["userKey"]));
                             TeamObj = team.getTeamUserData(remoteRequest);
                         }
                         else

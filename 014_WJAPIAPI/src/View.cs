@@ -101,7 +101,16 @@ namespace WJAPI.API
 					reqObj = new ASObject();
 
 					reportKey = startReportKey;
-					long viewKey = saveListing(asReport);
+					long viewKey;
+					try
+					{
+						viewKey = saveListing(asReport);
+					}
+					catch (Exception ex)
+					{
+						appendError("Unknown error: " + ex.Message);
+						continue;
+					}
 					if(Convert.ToBoolean(err.ContainsKey("errors")))
 					{
 						if(Convert.ToBoolean(u.OverrideBlank(asReport["gridKey"]).Length > 0))
@@ -183,7 +192,7 @@ namespace WJAPI.API
 			// parameters are cleared before new ones are added.
 			d.RemoveParameters();
 
-			d.AddParameter("@ReportKey", reportKey);
+			d.AddParameter("@ReportKey", u.OverrideBlank(asReport["reportKey"], 0L, ""));
 			d.AddParameter("@Name", asReport["name"]);
 			d.AddParameter("@ReportType", u.OverrideBlank(asReport["reportType"], 0, ""));
 			d.AddParameter("@FieldDefinition", u.DBValue(asReport["fieldDefinition"]));
