@@ -59,7 +59,7 @@ Partial Class email_review : Inherits GALTEVIO.Framework.Page
             mlRequestKey = u.OverrideBlank(Me.QS("ReviewRoundKey", False), 0, "")
             mbCancel = u.OverrideBlank(Me.QS("Cancel", False), False, "")
             msMessageType = u.OverrideBlank(Me.QS("MessageType", False))
-            arrDeliverables = u.OverrideBlank(qsHash("RoundKeys")).Split("|")
+            arrDeliverables = u.OverrideBlank(qsHash("RoundKeys")).Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             mlApprovalStepKey = u.OverrideBlank(Me.QS("ApprovalStepKey", False), 0, "")
             moveStatus = CLng(u.OverrideBlank(Me.QS("MoveStatus", False), False, ""))
             commentPage = CInt(u.OverrideBlank(Me.QS("Page", False), CLng(0), ""))

@@ -45,7 +45,7 @@ Partial Public Class ReviewEachCommentPlat
             mlRequestKey = u.OverrideBlank(QS("ReviewRoundKey"), 0)
             mbCancel = u.OverrideBlank(QS("Cancel"), False)
             msMessageType = u.OverrideBlank(QS("MessageType"))
-            arrDeliverables = u.OverrideBlank(qsHash.Item("RoundKeys")).Split("|")
+            arrDeliverables = u.OverrideBlank(qsHash.Item("RoundKeys")).Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             mlApprovalStepKey = u.OverrideBlank(QS("ApprovalStepKey"), 0)
             moveStatus = u.OverrideBlank(QS("MoveStatus"), False)
             commentPage = u.OverrideBlank(QS("Page"), 0)

@@ -43,7 +43,7 @@ Public Class ReviewInitialInvite
             mlRequestKey = u.OverrideBlank(QS("ReviewRoundKey"), 0)
             mbCancel = u.OverrideBlank(QS("Cancel"), False)
             msMessageType = u.OverrideBlank(QS("MessageType"))
-            arrDeliverables = u.OverrideBlank(qsHash("RoundKeys")).Split("|")
+            arrDeliverables = u.OverrideBlank(qsHash("RoundKeys")).Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             mlApprovalStepKey = u.OverrideBlank(QS("ApprovalStepKey"), 0)
             moveStatus = u.OverrideBlank(QS("MoveStatus"), False)
             commentPage = u.OverrideBlank(QS("Page"), 0)

@@ -50,9 +50,7 @@ Namespace WJAPP.Emails
                 mlRequestKey = u.OverrideBlank(QS("ReviewRoundKey"), 0)
                 mbCancel = u.OverrideBlank(QS("Cancel"), False)
                 msMessageType = u.OverrideBlank(QS("MessageType"))
-                ' Split always returns at least one element, so an empty RoundKeys still passes
-                ' the length check below.
-                arrDeliverables = u.OverrideBlank(qsHash.Item("RoundKeys")).Split("|")
+                arrDeliverables = u.OverrideBlank(qsHash.Item("RoundKeys")).Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
                 mlApprovalStepKey = u.OverrideBlank(QS("ApprovalStepKey"), 0)
                 moveStatus = u.OverrideBlank(QS("MoveStatus"), False)
                 commentPage = u.OverrideBlank(QS("Page"), 0)
