@@ -244,7 +244,7 @@ Namespace Admin
 			Dim results As Array = ret.Split("|")
 			If results.Length = 0 Then Return setResponse
 			Dim val As Array = results(0).Split("*")
-			If val.Length = 0 Then Return setResponse
+			If val.Length < 2 Then Return setResponse
 			Dim rate As Double = val(1)
 
 			d.RemoveParameters()
@@ -285,7 +285,7 @@ Namespace Admin
 			Dim results As Array = ret.Split("|")
 			If results.Length = 0 Then Return 1.0
 			Dim val As Array = results(0).Split("*")
-			If val.Length = 0 Then Return 1.0
+			If val.Length < 2 Then Return 1.0
 			Dim rate As Double = val(1)
 
 			d.RemoveParameters()
@@ -310,6 +310,9 @@ Namespace Admin
 		Public Function httpPostXML(ByVal endPoint As String, Optional ByVal postData As String = "", Optional ByVal timeout As Long = 180000, Optional ByVal postType As String = "POST") As String
 			Dim objContentParams As New System.Collections.Specialized.NameValueCollection
 			Dim objEncoder As New System.Text.UTF8Encoding
+			Dim objStream As System.IO.Stream = Nothing
+			Dim objResponse As System.Net.WebResponse = Nothing
+			Dim objReader As System.IO.StreamReader = Nothing
 			Try
 				System.Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(AddressOf certPolicy.CheckValidationResult)
 				Dim objRequest As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(endPoint), System.Net.HttpWebRequest)
@@ -321,12 +324,13 @@ Namespace Admin
 				objRequest.Timeout = timeout
 
 				'Create a request stream and post it using the UTF-8 encoder
-				Dim objStream As System.IO.Stream = objRequest.GetRequestStream()
+				objStream = objRequest.GetRequestStream()
 				objStream.Write(bytesToPost, 0, bytesToPost.Length)
 				objStream.Close()
 
-				objStream = objRequest.GetResponse().GetResponseStream
-				Dim objReader As New System.IO.StreamReader(objStream, System.Text.Encoding.UTF8)
+				objResponse = objRequest.GetResponse()
+				objStream = objResponse.GetResponseStream
+				objReader = New System.IO.StreamReader(objStream, System.Text.Encoding.UTF8)
 				Dim mystr As String = objReader.ReadToEnd()
 				objStream.Close()
 				objReader.Close()
@@ -339,6 +343,10 @@ Namespace Admin
 			Catch ex As Exception
 				appendError("An error occurred while getting the exchange rate. Error = " & ex.Message)
 				Return ""
+			Finally
+				If objReader IsNot Nothing Then objReader.Close()
+				If objStream IsNot Nothing Then objStream.Close()
+				If objResponse IsNot Nothing Then objResponse.Close()
 			End Try
 		End Function
 

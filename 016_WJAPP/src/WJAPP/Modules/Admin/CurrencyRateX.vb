@@ -148,7 +148,7 @@ Namespace WJAPP.Modules.Admin
 			If objRates.Length = 0 Then Return setResponse()
 			Dim objRate As Array
 			objRate = objRates(0).Split("*")
-			If objRate.Length = 0 Then Return setResponse()
+			If objRate.Length < 2 Then Return setResponse()
 			Dim newSourceRate As Double = objRate(1)
 
 			' if global company specified, save rate for this company only
@@ -418,6 +418,7 @@ Namespace WJAPP.Modules.Admin
 			Dim postStream As IO.Stream
 			Dim postReader As IO.StreamReader
 			Dim sReturned As String
+			Dim httpWResp As System.Net.WebResponse = Nothing
 
 			Try
 				' Avoid SSL/TLS/security errors
@@ -432,7 +433,8 @@ Namespace WJAPP.Modules.Admin
 				postStream = httpWReq.GetRequestStream()
 				postStream.Write(postByteArray, 0, postByteArray.Length)
 				postStream.Close()
-				postStream = httpWReq.GetResponse.GetResponseStream()
+				httpWResp = httpWReq.GetResponse
+				postStream = httpWResp.GetResponseStream()
 				postReader = New IO.StreamReader(postStream, System.Text.Encoding.UTF8)
 				sReturned = postReader.ReadToEnd()
 				postStream.Close()
@@ -444,6 +446,10 @@ Namespace WJAPP.Modules.Admin
 			Catch ex As Exception
 				appendError("An error occurred while getting the exchange rate. Error = " & ex.Message, "row", "", "")
 				Return ""
+			Finally
+				If postReader IsNot Nothing Then postReader.Close()
+				If postStream IsNot Nothing Then postStream.Close()
+				If httpWResp IsNot Nothing Then httpWResp.Close()
 			End Try
 
 		End Function
