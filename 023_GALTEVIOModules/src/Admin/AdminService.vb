@@ -439,6 +439,12 @@ Public Class MediaMarket
     End Sub
     Public Overrides Function deleteData(ByVal key As Long) As Boolean
         d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
+        If d.ExecuteDataTable("sptMediaMarketGetList").Select("MediaMarketKey = " & key.ToString).Length = 0 Then
+            appendError("This Media Market could not be deleted.", "delete", key)
+            Return False
+        End If
+        d.RemoveParameters()
         d.AddParameter("@MediaMarketKey", key)
 
         d.ExecNonQuery("sptMediaMarketDelete")

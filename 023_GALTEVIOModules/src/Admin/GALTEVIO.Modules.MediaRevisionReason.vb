@@ -20,6 +20,13 @@ Public Class MediaRevisionReason
 	''' </summary>
 	Public Overrides Function deleteData(ByVal key As Long) As Boolean
 		d.RemoveParameters(False)
+		d.AddParameter("@CompanyKey", companyKey)
+		d.AddParameter("@Active", DBNull.Value)
+		If d.ExecuteDataTable("sptMediaRevisionReasonGetList").Select("MediaRevisionReasonKey = " & key.ToString).Length = 0 Then
+			appendError("This Project Media Revision Reason could not be deleted.", "delete", key)
+			Return False
+		End If
+		d.RemoveParameters(False)
 		d.AddParameter("@MediaRevisionReasonKey", key)
 		d.ExecNonQuery("sptMediaRevisionReasonDelete")
 		If d.ReturnValue < 0 Then

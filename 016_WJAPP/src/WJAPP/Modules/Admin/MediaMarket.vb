@@ -100,6 +100,14 @@ Public Class MediaMarket
 	Private Function deleteMediaMarketLine(ByVal dataItem As ASObject) As Long
 		Dim key As Long = CLng(u.OverrideBlank(dataItem("MediaMarketKey")))
 
+		' Only markets listed for the current company may be deleted.
+		d.RemoveParameters()
+		d.AddParameter("@CompanyKey", companyKey)
+		If d.ExecuteDataTable("sptMediaMarketGetList").Select("MediaMarketKey = " & key.ToString).Length = 0 Then
+			appendError("The Media Market was not found.", "row", CStr(key))
+			Return 0
+		End If
+
 		d.RemoveParameters()
 		d.AddParameter("@MediaMarketKey", key)
 		d.ExecNonQuery("sptMediaMarketDelete")
