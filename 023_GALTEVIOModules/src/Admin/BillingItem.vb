@@ -102,7 +102,7 @@ Namespace Admin
             Dim f As New Framework.Functions
             Dim v As Framework.Validation = validation
 
-            v.validLength("ID", 100)
+            v.validLength("WorkTypeID", 100)
             v.validLength("WorkTypeName", 200)
             v.validNumber("StandardPrice", 0.0, False)
             v.setEntityKey("GLAccountKey", f.ValidGLAccount(v.s.CompanyKey, v.getFieldValue("GLAccountKey"), Framework.GLAccountType.None, False, -1, 0, 0), False, "")

@@ -121,7 +121,7 @@ Public Class Office
             .validLength("OfficeID", 50)
             .validLength("OfficeName", 200)
             .validNumber("NextProjectNum", 0, False)
-            .validLength("Project Number Prefix", 20)
+            .validLength("ProjectNumPrefix", 20)
             .validBoolean("Active", True)
 
 

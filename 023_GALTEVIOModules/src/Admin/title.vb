@@ -205,6 +205,7 @@ Public Class Title
                 Select Case retVal
                     Case -1
                         appendError("A duplicate Title ID is preventing this record from being saved.", "row")
+                        Return retVal
                 End Select
             End If
 
@@ -257,7 +258,7 @@ Public Class Title
         Dim o As New Functions
         With validation
             'Existing Data validation
-            .validLength("ID", 50)
+            .validLength("TitleID", 50)
             .validLength("TitleName", 500)
 
             'Field Validation

@@ -141,13 +141,14 @@ Public Class TeamX : Inherits RemoteObjectHandler : Implements IValidation
           dm.AddParameter("@TeamKey", TeamKey)
           dm.AddParameter("@UserKey", UserKey)
           dm.ExecNonQuery("sptTeamUserInsert")
+          If dm.ReturnValue < 0 AndAlso result >= 0 Then result = dm.ReturnValue
         End If
       Next
     End If
 
 
-    If dm.ReturnValue < 0 Then
-      appendError(CStr(dm.ReturnValue - 1), "row", parms("TeamKey"), "adminTeam")
+    If result < 0 Then
+      appendError(CStr(result - 1), "row", parms("TeamKey"), "adminTeam")
     Else
       dm.RemoveParameters()
       dm.AddParameter("@TeamKey", TeamKey)

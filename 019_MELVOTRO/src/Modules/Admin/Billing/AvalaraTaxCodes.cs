@@ -94,6 +94,7 @@ namespace MELVOTRO.Modules.Admin.Billing
 				{
 					Language lang = new Language((int)userKey);
 					appendError(lang.translateString("adminAvalaraTaxCodes", -99, ""), "row", dataItem["AvalaraTaxCodeKey"].ToString());
+					return newKey;
 				}
 
 				if (prevData.Count == 0)

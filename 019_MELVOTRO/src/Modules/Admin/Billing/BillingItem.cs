@@ -202,7 +202,7 @@ public class BillingItem : GALTEVIO.Framework.RemoteObjectHandler, GALTEVIO.Fram
 		public bool prepImport(ref GALTEVIO.Framework.Validation validation)
 		{	var f = new GALTEVIO.Framework.Functions();
             //
-			validation.validLength("ID", (long)100);
+			validation.validLength("WorkTypeID", (long)100);
 			validation.validLength("WorkTypeName", (long)200);
 			validation.validNumber("StandardPrice", 0.00);
 			validation.setEntityKey("GLAccountKey", f.ValidGLAccount(validation.s.CompanyKey, validation.getFieldValue("GLAccountKey"), GALTEVIO.Framework.GLAccountType.All, false));

@@ -85,6 +85,7 @@ namespace MELVOTRO.Modules.Admin.Billing
                 if (d.ReturnValue < 0)
                 {
                     appendError("This Rate Sheet could not be updated", "row");
+                    return setResponse();
                 }
                 else
                 {
@@ -150,6 +151,12 @@ namespace MELVOTRO.Modules.Admin.Billing
 
                     return Convert.ToInt64(item["TitleKey"]);
                     
+                }
+
+                if (result < 0)
+                {
+                    appendError("This Rate Sheet line could not be updated", "row");
+                    return -1;
                 }
             }
             catch (Exception e)
