@@ -38,6 +38,7 @@ Namespace WJAPP.Modules.Billing
             Dim invoiceAS As ASObject
             If OverrideBlank(parms("fromClientVendorPortal"), CLng(0), "") = 1 Then
                 clientKey = parms("clientKey")
+                If Not checkAccess("tCompany", clientKey, "", True, False, True, "") Then Return setResponseAccessDenied()
             Else
                 If Not checkAccess("tInvoice", invoiceKey, "", True, False, False, "") Then Return setResponseAccessDenied()
 
@@ -218,7 +219,7 @@ Namespace WJAPP.Modules.Billing
                         Dim newReceiptAS As ASObject = TryCast(receiptToAddAS("data")("newReceipt"), ASObject)
                         Dim rjAdd As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
                         Dim achInfoAS As New ASObject
-                        Dim achReferenceNumber As String = "ACH Receipt " & DateTime.Now.ToString("yyyyMMddmmsss")
+                        Dim achReferenceNumber As String = "ACH Receipt " & DateTime.Now.ToString("yyyyMMddHHmmss")
                         Dim updatedRefNumber As Boolean = False
                         For Each invoiceForGLCompanyAS As ASObject In entry.Value
                             achInfoAS = request("parameters")("achData")
@@ -349,6 +350,8 @@ Namespace WJAPP.Modules.Billing
                     End If
                 End With
             End If
+
+            Return setResponse()
         End Function
 
         Private Function getACHPaymentMethodKey() As Long

@@ -51,13 +51,13 @@ Partial Public Class MassBilling
                         intGLCompanyKey = OverrideBlank(retainerbillcriteria("GLCompanyKey"), 0)
                         Dim glcompany As ASObject = GetCompanyAddress(intGLCompanyKey, companyKey)
 
-                        If glcompany Is Nothing Or glcompany.Count = 0 Then
+                        If glcompany Is Nothing OrElse glcompany.Count = 0 Then
                             appendError("-701", "row", OverrideBlank(row("ProjectKey"), 0), "projects")
                             Exit Sub
                         End If
                         'get the client address for the selected project
                         Dim clientAddress As ASObject = GetClientAddress(retainerbillcriteria("ClientKey"), 0)
-                        If clientAddress Is Nothing Or clientAddress.Count = 0 Then
+                        If clientAddress Is Nothing OrElse clientAddress.Count = 0 Then
                             appendError("-702", "row", OverrideBlank(row("ProjectKey"), 0), "projects")
                             Exit Sub
                         End If
@@ -110,13 +110,13 @@ Partial Public Class MassBilling
                     intGLCompanyKey = OverrideBlank(retainerbillcriteria("GLCompanyKey"), 0)
                     Dim glcompany As ASObject = GetCompanyAddress(intGLCompanyKey, companyKey)
 
-                    If glcompany Is Nothing Or glcompany.Count = 0 Then
+                    If glcompany Is Nothing OrElse glcompany.Count = 0 Then
                         appendError("-701", "row", OverrideBlank(row("ProjectKey"), 0), "projects")
                         Exit Sub
                     End If
                     'get the client address for the selected project
                     Dim clientAddress As ASObject = GetClientAddress(retainerbillcriteria("ClientKey"), 0)
-                    If clientAddress Is Nothing Or clientAddress.Count = 0 Then
+                    If clientAddress Is Nothing OrElse clientAddress.Count = 0 Then
                         appendError("-702", "row", OverrideBlank(row("ProjectKey"), 0), "projects")
                         Exit Sub
                     End If
@@ -241,7 +241,7 @@ Partial Public Class MassBilling
                     'make sure an address exist for the display company for each project on which we are going to bill
                     Dim glcompany As ASObject = GetCompanyAddress(intGLCompanyKey, companyKey)
 
-                    If glcompany Is Nothing Or glcompany.Count = 0 Then
+                    If glcompany Is Nothing OrElse glcompany.Count = 0 Then
                         appendError("-701", "row", OverrideBlank(row("ProjectKey"), 0), "projects")
                         Exit Sub
                     End If
@@ -259,7 +259,7 @@ Partial Public Class MassBilling
                         For Each splitbillrow In splitbilling.Rows
                             'get the client address for the selected project
                             Dim clientAddress As ASObject = GetClientAddress(splitbillrow("ClientKey"), 0)
-                            If clientAddress Is Nothing Or clientAddress.Count = 0 Then
+                            If clientAddress Is Nothing OrElse clientAddress.Count = 0 Then
                                 ' Unlike the project-client check, this records -702 and keeps
                                 ' checking the remaining split clients instead of leaving.
                                 appendError("-702", "row", OverrideBlank(row("ProjectKey"), 0), "projects")
@@ -268,7 +268,7 @@ Partial Public Class MassBilling
                     Else 'just check for the client on the project
                         'get the client address for the selected project
                         Dim clientAddress As ASObject = GetClientAddress(rowASO("ClientKey"), 0)
-                        If clientAddress Is Nothing Or clientAddress.Count = 0 Then
+                        If clientAddress Is Nothing OrElse clientAddress.Count = 0 Then
                             appendError("-702", "row", OverrideBlank(row("ProjectKey"), 0), "projects")
                             Exit Sub
                         End If

@@ -1118,7 +1118,7 @@ Public Class Activity
         Dim bCanDelete As Boolean
         Dim sProjectNumber As String = ""
 
-        If Utilities.OverrideBlank(dr("ProjectKey"), 0, "") > 0 Then
+        If dr IsNot Nothing AndAlso Utilities.OverrideBlank(dr("ProjectKey"), 0, "") > 0 Then
             sProjectNumber = f.GetProjectNumber(Utilities.OverrideBlank(dr("ProjectKey"), 0, ""))
         End If
 

@@ -1522,7 +1522,7 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
             If CType(options.Item("changeAccountManager"), Boolean) Then
                 If whereCompany.Length > 0 Then whereCompany = whereCompany & ", "
 
-                whereCompany &= "AccountManagerKey = " & SQLValue(options.Item("AccountMangerKey"), False)
+                whereCompany &= "AccountManagerKey = " & SQLValue(If(options.Item("AccountManagerKey"), options.Item("AccountMangerKey")), False)
             End If
             If CType(options.Item("changeProjectManager"), Boolean) Then
                 If whereCompany.Length > 0 Then whereCompany = whereCompany & ", "

@@ -1112,6 +1112,7 @@ Public Class Vendor
                 End If
             End If
         End If
+        If DAL.ErrorCount > 0 OrElse DAL.ReturnValue < 0 Then Return setResponse()
 
         'log application history for client delete
         'NOTE: voucher, payment, purchase order, contact, address applicationhistory is logged in their delete functions.
