@@ -534,6 +534,10 @@ Public Class googleFinancials
         ' whose children are not is kept.
         If SkipSubAccounts Then
           TotalParent(dt)
+          If DisplayMode = "Comparative" And ComparativeBalanceDate.Length > 0 Then
+            TotalParent(dt, "GLAccountKey", "ParentAccountKey", "CompareAmount")
+            TotalParent(dt, "GLAccountKey", "ParentAccountKey", "Difference")
+          End If
         End If
 
         For Each dr As DataRow In dt.Rows
@@ -561,6 +565,7 @@ Public Class googleFinancials
         ' its running total across months for the zero-row test.
         Dim accountDictionary As New Hashtable
         Dim accountAmounts As New Hashtable
+        Dim accountMonths As New Hashtable
         oData.addParam("EndDateList", EndDateList)
         'Add all the date static column names first
         Dim MonthStartDate() As String = EndDateList.Split(",")
@@ -585,6 +590,7 @@ Public Class googleFinancials
             If accountDictionary.Contains(dr.Item("AccountNumber")) = False Then
               accountDictionary.Add(dr.Item("AccountNumber"), """" & dr.Item("AccountNumber") & """, """ & dr.Item("AccountName") & """")
               accountAmounts.Add(dr.Item("AccountNumber"), 0)
+              accountMonths.Add(dr.Item("AccountNumber"), count - 1)
               'if this is not month 1 add 0 for all preceeding months
               If count > 1 Then
                 ' An account first seen in month n gets n - 1 leading zeros so its amounts line up
@@ -595,7 +601,11 @@ Public Class googleFinancials
                 Next
               End If
             End If
+            For innerCount As Integer = accountMonths(dr.Item("AccountNumber")) + 1 To count - 1
+              accountDictionary(dr.Item("AccountNumber")) &= ", 0"
+            Next
             accountDictionary(dr.Item("AccountNumber")) &= ", " & u.OverrideBlank(dr.Item("Amount"), 0, , 2)
+            accountMonths(dr.Item("AccountNumber")) = count
             accountAmounts(dr.Item("AccountNumber")) += u.OverrideBlank(dr.Item("Amount"), 0, , 2)
           Next
         Next
@@ -611,6 +621,9 @@ Public Class googleFinancials
             sReturn = sReturn & vbCrLf
           End If
           sReturn = sReturn & item.Value
+          For innerCount As Integer = accountMonths(item.Key) + 1 To MonthStartDate.Length
+            sReturn &= ", 0"
+          Next
         Next
     End Select
     Return sReturn
