@@ -74,7 +74,7 @@ namespace MELVOTRO.Modules.Admin
                     if (isNumber(column.DataType.ToString()))
                         sb.Append(row[column.ColumnName]);
                     else
-                        sb.Append("\"" + row[column.ColumnName] + "\"");
+                        sb.Append("\"" + Convert.ToString(row[column.ColumnName]).Replace("\"", "\"\"") + "\"");
                     sb.Append(",");
                 }
                 sb.Remove(sb.Length - 1, 1);
