@@ -91,7 +91,8 @@ Public Class WebDAV
                         server("AuthToken") = ticket
                         d.RemoveParameters()
                         d.AddParameter("@AuthToken", ticket)
-                        d.ExecNonQuery(CommandType.Text, "UPDATE tWebDavServer SET AuthToken = @AuthToken WHERE WebDavServerKey = " & u.OverrideBlank(server("WebDavServerKey"), 0))
+                        d.AddParameter("@CompanyKey", companyKey)
+                        d.ExecNonQuery(CommandType.Text, "UPDATE tWebDavServer SET AuthToken = @AuthToken WHERE WebDavServerKey = " & u.OverrideBlank(server("WebDavServerKey"), 0) & " AND CompanyKey = @CompanyKey")
                     Else
                         appendError("Unable to get Box authorization", "server", u.OverrideBlank(server("WebDavServerKey"), 0))
                     End If

@@ -59,8 +59,10 @@ Namespace DA
 
 			Dim func As New Functions
 
-			' The delete's outcome is not returned to the client here.
-			func.DeleteAttachment(parms("AttachmentKey"), companyKey, userKey)
+			If Not func.DeleteAttachment(parms("AttachmentKey"), companyKey, userKey) Then
+				appendError("The attachment could not be deleted.")
+				Return setResponse()
+			End If
 
 			setEndTime()
 			Return response

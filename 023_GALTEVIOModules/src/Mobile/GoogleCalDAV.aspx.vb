@@ -32,7 +32,9 @@ Public Class GoogleCalDAV
             authorizationErrorMessage = tk.errorList(True)
 
         Catch ex As Exception
+            tk.writeToLog("Authorization callback failed: " & ex.ToString)
             authorizationErrorMessage = tk.errorList(True)
+            If String.IsNullOrEmpty(authorizationErrorMessage) Then authorizationErrorMessage = "An unexpected error occurred trying to get authorization"
             authorizationSuccessful = False
         End Try
 

@@ -290,6 +290,7 @@ Public Class Folders
                 appendError("The folder could not be deleted because it contains contacts that you do not own and you do not have the right to modify contacts you do not own.", "row", "", "")
                 Exit Sub
             End If
+            contacts.RowFilter = ""
         End If
 
         If parms("DeleteAction") = 0 Then
@@ -364,6 +365,7 @@ Public Class Folders
                 appendError("The folder could not be deleted because it contains companies that you do not own and you do not have the right to modify companies you do not own.", "row", "", "")
                 Exit Sub
             End If
+            companies.RowFilter = ""
         End If
 
         If parms("DeleteAction") = 0 Then
@@ -553,6 +555,7 @@ Public Class Folders
                 appendError("The folder could not be deleted because it contains contacts that you do not own and you do not have the right to modify contacts you do not own.", "row", "", "")
                 Exit Sub
             End If
+            userLeads.RowFilter = ""
         End If
 
         'if moving user leads to a new folder
@@ -604,7 +607,7 @@ Public Class Folders
         Dim folderMover As String
 
         'get all opportunities within the folder
-        opportunities = d.ExecuteDataView(CommandType.Text, "Select LeadKey  from tLead (nolock) Where CMFolderKey = " & CLng(u.OverrideBlank(parms("CMFolderKey"), 0, "")).ToString)
+        opportunities = d.ExecuteDataView(CommandType.Text, "Select LeadKey, AccountManagerKey  from tLead (nolock) Where CMFolderKey = " & CLng(u.OverrideBlank(parms("CMFolderKey"), 0, "")).ToString)
 
         'check if opportunities can be moved
         Dim f As New GALTEVIO.Framework.Functions
@@ -618,11 +621,12 @@ Public Class Folders
 
         Dim canEditOtherOpportunities As Boolean = f.GetUserRight(userKey, "editOtherOpp")
         If Not canEditOtherOpportunities Then
-            opportunities.RowFilter = "OwnerKey <> " & userKey
+            opportunities.RowFilter = "AccountManagerKey <> " & userKey
             If opportunities.Count > 0 Then
                 appendError("The folder could not be deleted because it contains opportunities that you do not own and you do not have the right to modify opportunities you do not own.", "row", "", "")
                 Exit Sub
             End If
+            opportunities.RowFilter = ""
         End If
 
         If parms("DeleteAction") = 0 Then
@@ -663,7 +667,7 @@ Public Class Folders
     Private Sub deleteFolderActivities()
 
         'get all Activities within the folder
-        Dim activities As DataView = d.ExecuteDataView(CommandType.Text, "Select ActivityKey from tActivity (nolock) Where CMFolderKey = " & CLng(u.OverrideBlank(parms("CMFolderKey"), 0, "")).ToString)
+        Dim activities As DataView = d.ExecuteDataView(CommandType.Text, "Select ActivityKey, OriginatorUserKey from tActivity (nolock) Where CMFolderKey = " & CLng(u.OverrideBlank(parms("CMFolderKey"), 0, "")).ToString)
 
         'check if activities can be moved
         Dim f As New GALTEVIO.Framework.Functions
@@ -679,11 +683,12 @@ Public Class Folders
 
         Dim canEditOtherActivities As Boolean = f.GetUserRight(userKey, "editOtherActivities")
         If Not canEditOtherActivities Then
-            activities.RowFilter = "OwnerKey <> " & userKey
+            activities.RowFilter = "OriginatorUserKey <> " & userKey
             If activities.Count > 0 Then
                 appendError("The folder could not be deleted because it contains activities that you do not own and you do not have the right to modify activities you do not own.", "row", "", "")
                 Exit Sub
             End If
+            activities.RowFilter = ""
         End If
 
         If parms("DeleteAction") = 0 Then

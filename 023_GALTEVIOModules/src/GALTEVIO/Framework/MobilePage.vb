@@ -200,7 +200,7 @@ Namespace Global.GALTEVIO.Framework
 #End Region
 
         Protected Sub addInitVar(ByVal varName As String, ByVal varValue As String)
-            If IsNumeric(varValue) Then
+            If Double.TryParse(varValue, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Nothing) Then
                 initData += "var " & varName & "=" & varValue & ";" & vbNewLine
             Else
                 initData += "var " & varName & "='" & System.Web.HttpUtility.JavaScriptStringEncode(varValue) & "';" & vbNewLine
