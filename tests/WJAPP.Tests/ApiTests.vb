@@ -102,4 +102,34 @@ Public Class ApiTests
         Assert.Equal(2D, CDec(CType(rows(1), ASObject)("amount")))
     End Sub
 
+    <Fact>
+    Public Sub AReceiptRepliesWithTheCardNumberMaskedAndNoSecurityCode()
+        ' Card receipts keep the number encrypted, as the card charge stores it, and the code as typed.
+        Dim u As New GALTEVIO.Framework.Utilities
+        Dim header As New DataTable()
+        For Each name In {"Address1", "Address2", "Address3", "AuthCode", "BCountry", "CCNumber", "CCProcessor", "CVV", "CardHolderName", "CashAccountName", "CashAccountNumber", "CheckAmount", "CheckDate", "CheckKey", "CheckMethod", "City", "ClassID", "ClassName", "Cleared", "ClientID", "ClientKey", "Comment", "CompanyName", "CurrencyID", "CustomerID", "DefaultSalesAccountKey", "DefaultSalesName", "DefaultSalesNumber", "DepositID", "Description", "Downloaded", "Email", "ExpMonth", "ExpYear", "GLCompanyID", "GLCompanyName", "OpeningTransaction", "ParentRecurringTranKey", "Phone1", "PostalCode", "Posted", "PostingDate", "PrepayAccountName", "PrepayAccountNumber", "RateHistory", "ReferenceNumber", "State"}
+            header.Columns.Add(name, GetType(Object))
+        Next
+        Dim row = header.NewRow()
+        row("CheckKey") = 7
+        row("ClientKey") = 3
+        row("CheckAmount") = 10.5
+        row("CCNumber") = u.Encrypt("4111111111111111", True)
+        row("CVV") = "123"
+        header.Rows.Add(row)
+        Dim receipt = GetType(WJAPP.API.Receipts).GetMethod("generateReceiptResponse", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(New WJAPP.API.Receipts("receipts"), {New ASObject From {{"CheckHeader", header}, {"Invoices", New ArrayList}}})
+        Assert.Equal("************1111", CType(receipt, ASObject)("cCNumber"))
+        Assert.Equal("", CType(receipt, ASObject)("cVV"))
+    End Sub
+
+    <Fact>
+    Public Sub ReportFilterActiveYesMeansActiveOnly()
+        ' The budget analysis sends Active as -1 all, 1 active only, 0 inactive only.
+        Dim validActive = GetType(WJAPP.API.Reports).GetMethod("validActive", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Dim reports As New WJAPP.API.Reports("reports")
+        Assert.Equal(1S, CShort(validActive.Invoke(reports, {"yes"})))
+        Assert.Equal(1S, CShort(validActive.Invoke(reports, {"True"})))
+        Assert.Equal(0S, CShort(validActive.Invoke(reports, {"no"})))
+    End Sub
+
 End Class

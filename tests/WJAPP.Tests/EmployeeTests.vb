@@ -21,4 +21,11 @@ Public Class EmployeeTests
         Assert.True(CBool(Handler().getAddressList(Request(New ASObject From {{"UserKey", 12}}))("accessDenied")))
     End Sub
 
+    <Fact>
+    Public Sub AnotherUsersCostsProjectsAndSalesGoalsNeedTheEmployeeAdminRight()
+        Assert.True(CBool(Handler().updateProjectCost(Request(New ASObject From {{"employeeKey", 12}, {"options", New ASObject From {{"HourlyCost", 99}}}}))("accessDenied")))
+        Assert.True(CBool(Handler().assignToProjects(Request(New ASObject From {{"UserKey", 12}, {"AssignToProjects", New ASObject From {{"ReassignToKey", 7}}}}))("accessDenied")))
+        Assert.True(CBool(Handler().deleteLine(Request(New ASObject From {{"GoalKey", 40}}))("accessDenied")))
+    End Sub
+
 End Class

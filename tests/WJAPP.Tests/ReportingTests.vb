@@ -1,4 +1,4 @@
-''' <summary>The reporting manager's dynamic-report helpers.</summary>
+''' <summary>The reporting manager's dynamic-report helpers and CSV export, and the HTML-to-PDF reports' groups and totals.</summary>
 Public Class ReportingTests
 
     Private Shared Sub SetField(target As Object, name As String, value As Object)
@@ -32,6 +32,63 @@ Public Class ReportingTests
         ' Without a session the value keeps its time and is written back as text.
         GetType(WJAPP.Framework.Reporting.ReportingManager).GetMethod("convertUTCTimes", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(manager, Nothing)
         Assert.Equal(stamp.ToString(), table.Rows(0)(0))
+    End Sub
+
+    ''' <summary>An HTML-to-PDF report page as the reports are: it groups and totals its rows with the base's helpers.</summary>
+    Private Class PdfReport
+        Inherits WJAPP.Framework.HTMLToPDFReportBase
+        Public Function Headers(field As String, rows As ASObject()) As Integer
+            Dim grouping = addGrouping(field, "Amount")
+            Dim count As Integer = 0
+            For Each item As ASObject In rows
+                If grouping.groupHeader(item) Then count += 1
+            Next
+            Return count
+        End Function
+        Public Function Total(field As String) As Double
+            Return grandTotal(field)
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub PdfReportOpensAGroupForABlankFirstValueAndTotalsNoRowsAsZero()
+        ' Clients "", "" then "B": two groups, the first one opened by the first row.
+        Dim rows = {New ASObject From {{"Client", ""}, {"Amount", 1}}, New ASObject From {{"Client", ""}, {"Amount", 2}}, New ASObject From {{"Client", "B"}, {"Amount", 3}}}
+        Assert.Equal(2, New PdfReport().Headers("Client", rows))
+        ' A report with no rows never added grand totals.
+        Assert.Equal(0.0, New PdfReport().Total("Amount"))
+    End Sub
+
+
+    <Fact>
+    Public Sub CsvOfAReportWithAFieldNotShownEndsEachLineWithTheLastShownColumn()
+        ' The listing shows Client and keeps Code out of the display.
+        Dim table As New DataTable
+        table.Columns.Add("Client", GetType(String))
+        table.Columns.Add("Code", GetType(String))
+        table.Rows.Add("Acme", "X1")
+        Dim shown As New ASObject From {{"display", 1}, {"name", "Client"}, {"displayHeading", "Client"}, {"dataType", "string"}}
+        Dim notShown As New ASObject From {{"display", 0}, {"name", "Code"}, {"displayHeading", "Code"}, {"dataType", "string"}}
+        Dim context As New HttpContext(New HttpRequest("Data.ashx", "http://127.0.0.1/Data.ashx", ""), New HttpResponse(New StringWriter()))
+        HttpContext.Current = context
+        Dim manager As WJAPP.Framework.Reporting.ReportingManager
+        Try
+            context.Application("defaultSearches") = New ASObject
+            context.Application("views") = New ASObject
+            manager = New WJAPP.Framework.Reporting.ReportingManager
+        Finally
+            context.Application.Remove("defaultSearches")
+            context.Application.Remove("views")
+            HttpContext.Current = Nothing
+        End Try
+        manager.parms = New ASObject
+        SetField(manager, "rptFields", New ASObject From {{"children", New Object() {shown, notShown}}})
+        SetField(manager, "rptGroups", New ASObject From {{"children", New Object() {}}})
+        SetField(manager, "rptConditions", New ASObject From {{"children", New Object() {}}})
+        SetField(manager, "isDynamicReport", True)
+        SetField(manager, "dt", table)
+        Dim csv = GetType(WJAPP.Framework.Reporting.ReportingManager).GetMethod("CSVRunReport", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(manager, New Object() {table.DefaultView, 1033})
+        Assert.Equal("""Client""" & vbNewLine & """Acme""" & vbNewLine, csv.ToString())
     End Sub
 
 End Class

@@ -1,0 +1,63 @@
+''' <summary>Setup and batch handlers (Company, GL, RequestX, Tracking, ChargeBackBatch) asked by a user without the right their change needs.</summary>
+Public Class RightsTests
+
+    ''' <summary>The rights of user 7 of company 3 with the named rights denied; the rights are given, so no database is asked.</summary>
+    Private Shared Function Without(ParamArray rightIDs As String()) As Rights
+        Dim rights As New Rights(7, 3, False)
+        Dim cache = CType(GetType(Rights).GetField("right", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(rights), ASObject)
+        For Each rightID In rightIDs
+            cache(rightID) = False
+        Next
+        Return rights
+    End Function
+
+    Private Shared Function Request(parameters As ASObject) As ASObject
+        Return New ASObject From {{"parameters", parameters}, {"authentication", ""}}
+    End Function
+
+    <Fact>
+    Public Sub SecurityGroupsAndPoliciesNeedTheSecuritySetupRight()
+        Dim handler As New WJAPP.Modules.Admin.Company With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("adminsetup_security")}
+        Assert.True(CBool(handler.updateSecurityGroup(Request(New ASObject From {{"group", New ASObject From {{"SecurityGroupKey", 12}, {"GroupName", "Staff"}}}}))("accessDenied")))
+        Assert.True(CBool(handler.updatePasswordSettings(Request(New ASObject From {{"passwordSettings", New ASObject}}))("accessDenied")))
+        Assert.True(CBool(handler.deleteSecurityGroup(Request(New ASObject From {{"SecurityGroupKey", 12}}))("accessDenied")))
+        Assert.True(CBool(handler.updateCalendarRights(Request(New ASObject From {{"SecurityGroupKey", 12}, {"calendarRights", New Object() {}}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub StoredBankLoginIsNotTestedWithoutTheGLSettingsRight()
+        ' Masked login and password ask for the stored ones of account 5, sent to the given bank address.
+        Dim handler As New WJAPP.Modules.Admin.GL With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("adminsetup_GLSettings")}
+        Dim entry As New ASObject From {{"GLAccountKey", 5}, {"CreditCardLogin", "****"}, {"CreditCardPassword", "****"}, {"FIOrg", "Bank"}, {"FIUrl", "http://127.0.0.1:1/ofx"}}
+        Assert.True(CBool(handler.testConnection(Request(New ASObject From {{"entry", entry}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub RequestDefinitionEditsNeedTheProjectRequestSetupRight()
+        Dim handler As New WJAPP.Modules.Admin.RequestX With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("adminsetup_projrequest")}
+        Dim approvers As New ASObject From {{"Data", New ASObject From {{"ApprovalStepDefKey", 21}}}, {"Users", New Object() {New ASObject From {{"AssignedUserKey", 7}}}}}
+        Assert.True(CBool(handler.updateApprovers(Request(approvers))("accessDenied")))
+        Dim specSheets As New ASObject From {{"requestDefKey", 5}, {"addData", New Object() {New ASObject From {{"FieldSetKey", 9}}}}}
+        Assert.True(CBool(handler.addSelectedSpecSheets(Request(specSheets))("accessDenied")))
+        Dim types As New ASObject From {{"requestDefKey", 5}, {"addData", New Object() {New ASObject From {{"DeliverableTypeKey", 4}}}}}
+        Assert.True(CBool(handler.addSelectedDeliverableTypes(Request(types))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub FormAndSpecSheetDefinitionWritesNeedTheirSetupRights()
+        Dim handler As New WJAPP.Modules.Admin.Tracking With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("adminsetup_forms", "adminsetup_specsheet")}
+        Assert.True(CBool(handler.insertFormDef(Request(New ASObject From {{"formDef", New ASObject From {{"FormName", "Change Order"}, {"FormPrefix", "CO"}}}}))("accessDenied")))
+        Dim importData As New ASObject From {{"FileName", "SpecSheet_9.xml"}, {"FilePath", "7_1"}}
+        Assert.True(CBool(handler.importSpecDef(Request(New ASObject From {{"importData", importData}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub ChargebackBatchChangesNeedTheBatchEditRight()
+        Dim handler As New WJAPP.Modules.Billing.ChargeBackBatch With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("cbeditbatch")}
+        Dim item As New ASObject From {{"CBBatchKey", 12}, {"StartDate", #3/1/2024#}, {"EndDate", #3/31/2024#}, {"AccountingDate", #3/31/2024#}, {"Type", 1}}
+        Assert.True(CBool(handler.Delete(Request(New ASObject From {{"CBBatchKey", 12}}))("accessDenied")))
+        Assert.True(CBool(handler.Update(Request(New ASObject From {{"item", item}}))("accessDenied")))
+        Assert.True(CBool(handler.GenerateBatch(Request(New ASObject From {{"item", item}, {"CBBatchKey", 12}}))("accessDenied")))
+    End Sub
+
+End Class
