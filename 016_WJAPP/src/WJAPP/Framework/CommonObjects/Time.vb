@@ -157,8 +157,7 @@ Namespace WJAPP.Framework.CommonObjects
             ' for admin users
             Dim doAdmin As Boolean = False
             ' specifically for selfApprove (when they are approving own time sheet
-            Dim loginUser As DataRow = f.GetUserRow(Me.userKey)
-            If loginUser IsNot Nothing AndAlso u.OverrideBlank(loginUser("Administrator"), 0, "") = 1 Then
+            If permissions.Admin Then
                 doAdmin = True
             End If
 
