@@ -159,7 +159,7 @@ Public Class Diary
 
         data("retainer") = activity
 
-        If Not MyBase.checkAccess("tCampaign", retainerKey, "", True, False, False, "") Then Return MyBase.setResponseAccessDenied()
+        If Not MyBase.checkAccess("tRetainer", retainerKey, "", True, False, False, "") Then Return MyBase.setResponseAccessDenied()
 
         If Not MyBase.loaded("loaded") Then
             MyBase.packageSetup(data, "", "prjnotes,prjnotesedit,prjEditOthersDiary,deleteActivities", "", "", "")
@@ -258,7 +258,7 @@ Public Class Diary
 
         Dim f As New GALTEVIO.Framework.Functions
 
-        If Not MyBase.checkAccess("tCampaign", retainerKey, "", True, False, False, "") Then Return MyBase.setResponseAccessDenied()
+        If Not MyBase.checkAccess("tRetainer", retainerKey, "", True, False, False, "") Then Return MyBase.setResponseAccessDenied()
 
         Dim s As String = ""
 
@@ -318,7 +318,7 @@ Public Class Diary
             End If
 
             Dim desktop As New Framework.Desktop
-            desktop.markRead(userKey, "tActivity", activityKey) 'mark read
+            desktop.markRead("tActivity", activityKey, userKey) 'mark read
 
             'need to add emails here
             s = "CREATE TABLE #UserKeys (UserKey int NULL, IsClient int NULL)"
@@ -424,13 +424,15 @@ Public Class Diary
 
         If Not ds Is Nothing Then
             Try
-                activityRow = ds.Tables(0).Rows(0)
                 If ds.Tables(0).Rows.Count > 0 Then
+                    activityRow = ds.Tables(0).Rows(0)
                     rootActivityKey = u.OverrideNull(activityRow("RootActivityKey"), 0)
                 End If
             Catch ex As Exception
                 'ok, even if project has been deleted...
             End Try
+
+            If activityRow Is Nothing Then Return setResponse()
 
             Dim activity As ASObject = u.getASObjectFromDataRow(activityRow, False)
             activity("RetainerKey") = u.OverrideBlank(parms("retainerKey"), 0, "")
@@ -561,6 +563,8 @@ Public Class Diary
     Public Function deleteThread(ByVal request As ASObject) As ASObject
         If Not initRequest(request, True, False) Then Return MyBase.response
 
+        If Not MyBase.checkAccess("tActivity", u.OverrideBlank(parms("activityKey"), 0, ""), "", True, False, False, "") Then Return MyBase.setResponseAccessDenied()
+
         canDeleteActivities = True
         canEditOtherActivities = True
 
@@ -612,6 +616,7 @@ Public Class Diary
 
     Public Function subscribeRetainerDiary(ByVal request As ASObject) As ASObject
         If Not initRequest(request, True, False) Then Return MyBase.response
+        If Not checkAccess("tActivity", u.OverrideBlank(parms("activityKey"), 0, ""), "", True, False, True, "") Then Return setResponseAccessDenied()
 
         d.RemoveParameters(False)
         d.AddParameter("@ActivityKey", u.OverrideBlank(parms("activityKey"), 0, ""), 0, 0)
