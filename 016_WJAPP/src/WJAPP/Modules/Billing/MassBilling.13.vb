@@ -60,6 +60,7 @@ Namespace WJAPP.Modules.Billing
                                 clientAd = GetClientAddress(proj("ClientKey"), 0)
                                 If clientAd Is Nothing OrElse clientAd.Count = 0 Then
                                     appendError("-702", "row", OverrideBlank(item("ProjectKey"), 0, ""), "projects")
+                                    Return
                                 End If
                             Next
                         Else
@@ -228,7 +229,7 @@ Namespace WJAPP.Modules.Billing
                         glCompanyKey = OverrideBlank(projectAd("GLCompanyKey"), 0, "")
                         Dim invoicingCompany As ASObject = GetCompanyAddress(glCompanyKey, Me.companyKey)
                         If invoicingCompany Is Nothing OrElse invoicingCompany.Count = 0 Then
-                            appendError("-701", "row", OverrideBlank(item("ProjectKey"), 0, ""), "projects")
+                            appendError("-701", "row", OverrideBlank(item("CampaignKey"), 0, ""), "campaigns")
                             Return
                         End If
 
