@@ -194,8 +194,8 @@ Partial Public Class MassBilling
                                 appendError("-706", "row")
                                 Return setResponse()
                             End If
-                            lin("Ref1") = u.OverrideBlank(heirarchyRow("Level"), u.OverrideBlank(lin("Entity")))
-                            lin("Ref2") = u.OverrideBlank(heirarchyRow("LevelKey"), u.OverrideBlank(lin("BilledService")))
+                            lin("Ref1") = u.OverrideBlank(heirarchyRow("Level"), If(u.OverrideBlank(lin("RetainerKey"), 0) > 0, "tRetainer", u.OverrideBlank(lin("Entity"), "MN")))
+                            lin("Ref2") = u.OverrideBlank(heirarchyRow("LevelKey"), If(u.OverrideBlank(lin("RetainerKey"), 0) > 0, lin("RetainerKey"), u.OverrideBlank(lin("EntityKey"))))
                             lin("AvalaraTaxCode") = heirarchyRow("AvalaraTaxCode")
                             If u.OverrideBlank(lin("RetainerKey"), 0) > 0 Then
                                 lin("Entity") = "tRetainer"
