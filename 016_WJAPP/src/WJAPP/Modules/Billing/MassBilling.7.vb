@@ -137,7 +137,7 @@ Partial Public Class MassBilling
                         ' Ref1 and Ref2 record the level at which the code was found. When the
                         ' lookup gives no level, they fall back to the row's own entity.
                         dr("Ref1") = u.OverrideBlank(rs("Level"), dr("Entity"))
-                        dr("Ref2") = u.OverrideBlank(rs("LevelKey"), u.OverrideBlank("EntityKey", 0, ""), "")
+                        dr("Ref2") = u.OverrideBlank(rs("LevelKey"), u.OverrideBlank(dr("EntityKey"), 0, ""), "")
                     End If
                     dr("AvalaraTaxCode") = rs("AvalaraTaxCode")
 
