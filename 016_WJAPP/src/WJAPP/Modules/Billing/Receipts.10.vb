@@ -95,6 +95,7 @@ Namespace WJAPP.Modules.Billing
                     summaryResp = objLibrary.loadBottomSummary(invoice.Key)
                     openAmount = summaryResp("CheckApplAmount")
                     invoiceGroups = listInvoice(invoice.Key)
+                    invoiceGroups("CheckApplAmount") = openAmount
                     origiAmount = invoiceGroups("amount")
 
                     ' A new application ("I") must not exceed the invoice's OpenAmount. An update
@@ -138,6 +139,7 @@ Namespace WJAPP.Modules.Billing
                         If Not IsNothing(invoice("InvoiceKey")) Then
                             invoiceGroups = listInvoice(invoice("InvoiceKey"))
                             cashAppliedAmount = invoiceGroups("amount")
+                            openAmount = u.OverrideNull(invoiceGroups("CheckApplAmount"), 0D)
                             Exit For
                         End If
                     Next
