@@ -243,7 +243,7 @@ Partial Public Class Receipts
     sb += " else u2.Email"
     sb += " end as Email "
     sb += " from vListing_Receipts r (nolock) "
-    sb += " LEFT OUTER JOIN tCheckAppl apl (nolock) on r.CheckKey = apl.CheckApplKey"
+    sb += " LEFT OUTER JOIN tCheckAppl apl (nolock) on r.CheckKey = apl.CheckKey"
     sb += " LEFT OUTER JOIN tInvoice i (nolock) on apl.InvoiceKey = i.InvoiceKey"
     sb += " LEFT OUTER JOIN vUserName u (nolock) on i.PrimaryContactKey = u.UserKey " & vbCrLf
     sb += " LEFT OUTER JOIN vUserName u2 (nolock) on r.[BillingEmailContactKey] = u2.UserKey " & vbCrLf
