@@ -22,7 +22,7 @@ Partial Public Class Receipts
         ' @NoOverApplyCheck below). The value is kept in a field because both the invoice lines
         ' and the sales line read it.
         checkOverApplyOnEachLine = u.OverrideBlank(parms("checkOverApplyOnEachLine"), False, "")
-        Dim checkKey As Long = u.OverrideBlank(parms("checkKey"), 0L, "")
+        Dim checkKey As Long = u.OverrideBlank(CType(parms("receipt"), ASObject)("CheckKey"), 0L, "")
 
 
         If Not checkAccess("tCheck", checkKey, "", True, False, False, "") Then Return setResponseAccessDenied()
@@ -134,6 +134,7 @@ Partial Public Class Receipts
             d.CommandTimeOut = 300
 
             Dim keyMap As New ArrayList
+            Dim rolledBack As Boolean = False
             If invoiceSet.Length > 0 Then
                 Dim itemMap As ASObject
                 For i As Long = 0 To invoiceSet.Length - 1
@@ -210,6 +211,8 @@ Partial Public Class Receipts
                     Catch e As Exception
                         appendError(e.Message & " ", "row", "", "")
                         d.RollbackTransaction()
+                        rolledBack = True
+                        Exit For
                     End Try
                 Next
             End If
@@ -218,7 +221,7 @@ Partial Public Class Receipts
 
             'We need to add the Sales app as well
             'but only if there is something to apply
-            If (u.OverrideBlank(salesData("GLAccountKey"), 0L, "") > 0) And (u.OverrideBlank(salesData("Amount"), 0.0, "", 2) <> 0) Then
+            If Not rolledBack AndAlso (u.OverrideBlank(salesData("GLAccountKey"), 0L, "") > 0) And (u.OverrideBlank(salesData("Amount"), 0.0, "", 2) <> 0) Then
                 Dim checkApplyResult As Long = -9999
                 Try
                     d.RemoveParameters(False)
