@@ -50,11 +50,12 @@ Namespace WJAPP.Modules.Billing
                         exchangeRate = OverrideBlank(rateResponse("data")("ExchangeRate"), 1, "", 6)
                     End If
                     If exchangeRate <= 0 Then exchangeRate = 1
-                    sql = "update tCheckAppl set GLCExchangeRate = " & exchangeRate & " where CheckApplKey = " & checkApplKey
+                    sql = "update tCheckAppl set GLCExchangeRate = " & exchangeRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where CheckApplKey = " & checkApplKey
                     DBParms.RemoveParameters()
                     DBParms.ExecNonQuery(CommandType.Text, sql, True)
                 End If
             Catch ex As Exception
+                appendError(ex.Message & " ", "row")
             End Try
         End Sub
 
