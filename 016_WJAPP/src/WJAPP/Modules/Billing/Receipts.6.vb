@@ -193,7 +193,7 @@ Namespace WJAPP.Modules.Billing
         Dim emailTO As String = u.OverrideBlank(email.Item("To"), "")
         request.Item("parameters").add("resend", True)
         Dim receipt As ASObject = parms.Item("receipt")
-        If Not receipt.Item("ReferenceNumber").ToString.Substring(0, 3) = "ACH" Then
+        If Not Left(receipt.Item("ReferenceNumber").ToString, 3) = "ACH" Then
           Dim ccr As New CreditCardReceipt
 
           ccr.emailCheckAuth(request)
@@ -267,6 +267,7 @@ Namespace WJAPP.Modules.Billing
 
     Public Function Unpost(request As ASObject) As ASObject
       If initRequest(request) Then
+        If Not hasRight("gl_unpost", True) Then Return setResponseAccessDenied()
         Dim dFunc As New GALTEVIO.Framework.Functions()
         Dim checkKey As Long = parms.Item("receipt").Item("CheckKey")
         Dim refNum As String = u.OverrideBlank(parms.Item("receipt").Item("ReferenceNumber"))
@@ -325,6 +326,7 @@ Namespace WJAPP.Modules.Billing
       If initRequest(request) Then
         Dim dFunc As New GALTEVIO.Framework.Functions()
         Dim checkKey As Long = parms.Item("receipt").Item("CheckKey")
+        If Not checkAccess("tCheck", checkKey, , True, False) Then Return setResponseAccessDenied()
         Dim refNum As String = parms.Item("receipt").Item("ReferenceNumber")
         Dim cliID As String = parms.Item("receipt").Item("ClientID")
         connTx.RemoveParameters()
