@@ -20,9 +20,9 @@ namespace AuthorizeNet.Api.Controllers.Bases
             request = apiRequest;
         }
 
-        public void Execute()
+        public void Execute(Environment environment = null)
         {
-            request.merchantAuthentication = MerchantAuthentication;
+            if (request.merchantAuthentication == null) request.merchantAuthentication = MerchantAuthentication;
             string text = "The payment gateway is not available here; the request was declined.";
             results.Clear();
             results.Add(text);

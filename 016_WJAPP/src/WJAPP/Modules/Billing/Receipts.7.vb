@@ -206,12 +206,15 @@ Partial Public Class Receipts
         Dim merchantTranId As String = CStr(drM("APITransactionKey"))
 
         Try
-            f.LogEvent(userKey, "DORLEMEX-Private", CLng(ReferenceNumber), "calling cm.ProcessCharge")
+            Dim refNumber As Long = 0
+            Long.TryParse(ReferenceNumber, refNumber)
+            f.LogEvent(userKey, "DORLEMEX-Private", refNumber, "calling cm.ProcessCharge")
 
+            Dim runEnvironment As AuthorizeNet.Environment
             If merchantTranId = "SANDBOX_TRANSACTION_KEY_1" Or merchantTranId = "SANDBOX_TRANSACTION_KEY_2" Then
-                ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.SANDBOX
+                runEnvironment = AuthorizeNet.Environment.SANDBOX
             Else
-                ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.PRODUCTION
+                runEnvironment = AuthorizeNet.Environment.PRODUCTION
             End If
 
             'define Marchant Login Credential:
@@ -219,7 +222,6 @@ Partial Public Class Receipts
             merchantLogCred.name = merchantLoginid
             merchantLogCred.Item = merchantTranId
             merchantLogCred.ItemElementName = ItemChoiceType.transactionKey
-            ApiOperationBase(Of ANetApiRequest, ANetApiResponse).MerchantAuthentication = merchantLogCred
 
 
             'create a credit card object:
@@ -261,10 +263,11 @@ Partial Public Class Receipts
             'Assign transaction object to request.
             Dim transRequest As New createTransactionRequest()
             transRequest.transactionRequest = transactionObj
+            transRequest.merchantAuthentication = merchantLogCred
 
             'Instantiate and execute controller
             Dim controller As New createTransactionController(transRequest)
-            controller.Execute()
+            controller.Execute(runEnvironment)
 
             ' Get the validation response from Authoriz.net:
             Dim apiResponse As createTransactionResponse
@@ -294,7 +297,7 @@ Partial Public Class Receipts
                             f.LogEvent(userKey, "Authorize.net", CheckKey, "Error message: " & apiResponse.transactionResponse.errors(0).errorText)
                             appendError(apiResponse.transactionResponse.errors(0).errorText)
                             ErrorAdd("Error Code: " & apiResponse.transactionResponse.errors(0).errorCode)
-                            Dim refcodeValues() As String = notSendingList.ToString().Split(","c)
+                            Dim refcodeValues() As String = String.Join(",", notSendingList).Split(","c)
                             For l As Integer = 0 To refcodeValues.Length - 1
                                 appendError(apiResponse.transactionResponse.errors(0).errorText, "row", refcodeValues(l).ToString)
                             Next
@@ -306,7 +309,7 @@ Partial Public Class Receipts
                         For l As Integer = 0 To apiResponse.transactionResponse.errors.Length - 1
                             f.LogEvent(userKey, "Authorize.net", CheckKey, "Error Code: " & apiResponse.transactionResponse.errors(l).errorCode)
                             f.LogEvent(userKey, "Authorize.net", CheckKey, "Error message: " & apiResponse.transactionResponse.errors(l).errorText)
-                            appendError(apiResponse.transactionResponse.errors(0).errorText)
+                            appendError(apiResponse.transactionResponse.errors(l).errorText)
                             ErrorAdd("Error Code: " & apiResponse.transactionResponse.errors(l).errorCode)
                         Next
                     Else
@@ -325,7 +328,7 @@ Partial Public Class Receipts
                     Next
                     f.LogEvent(userKey, "Authorize.net", CheckKey, "Error Code: " & resultErr)
                     ErrorAdd("Error Code: " & resultErr)
-                    Dim refcodeValues() As String = notSendingList.ToString().Split(","c)
+                    Dim refcodeValues() As String = String.Join(",", notSendingList).Split(","c)
                     For l As Integer = 0 To refcodeValues.Length - 1
                         appendError(resultErr, "row", refcodeValues(l).ToString)
                     Next
@@ -339,6 +342,7 @@ Partial Public Class Receipts
 
         Catch ex As Exception
             f.LogEvent(userKey, "Authorize.net", CheckKey, "processACH:" & ex.Message & ",st:" & ex.StackTrace)
+            appendError(ex.Message)
 
             Return setResponse()
         End Try
