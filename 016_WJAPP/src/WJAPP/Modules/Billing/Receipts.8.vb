@@ -256,7 +256,7 @@ Namespace WJAPP.Modules.Billing
             Dim ccPostalCode As String = OverrideNull(ccdata("PostalCode"))
             Dim ccEmail As String = ""
             Dim ccComment As String = OverrideNull(ccdata("Comment"))
-            ccEmail = OverrideNull(ccdata("CardHolderName"))
+            ccEmail = OverrideNull(ccdata("Email"))
             expmonth = OverrideNull(ccdata("ExpMonth"))
             expyear = OverrideNull(ccdata("ExpYear"))
 
@@ -277,20 +277,19 @@ Namespace WJAPP.Modules.Billing
             Dim anKey As String = prefRow("APITransactionKey")
             Try
                 'sfb9820
-                Dim emailAddress As String
-                ' referenceNumber must convert to Long here. A blank reference falls back to
-                ' companyKey.
-                f.LogEvent(userKey, "DORLEMEX-Private", CType(referenceNumber, Long), "calling cm.ProcessCharge")
+                Dim emailAddress As String = ccEmail
+                ' referenceNumber is logged as a Long when it converts, otherwise as 0. A blank
+                ' reference falls back to companyKey.
+                f.LogEvent(userKey, "DORLEMEX-Private", referenceLogKey(referenceNumber), "calling cm.ProcessCharge")
 
-                ' RunEnvironment and MerchantAuthentication are static on ApiOperationBase and
-                ' apply to every request in the process, so both are set before each charge. These
-                ' two transaction keys select the sandbox, and any other key runs against
-                ' production.
+                ' The environment and the merchant login go with this request alone. These two
+                ' transaction keys select the sandbox, and any other key runs against production.
+                Dim runEnvironment As AuthorizeNet.Environment
                 If anKey = "SANDBOX_TRANSACTION_KEY_1" Or anKey = "SANDBOX_TRANSACTION_KEY_2" Then
                     '"Sandbox"
-                    ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.SANDBOX
+                    runEnvironment = AuthorizeNet.Environment.SANDBOX
                 Else
-                    ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.PRODUCTION
+                    runEnvironment = AuthorizeNet.Environment.PRODUCTION
                 End If
 
                 Dim merchantAuthentication As merchantAuthenticationType = New merchantAuthenticationType() With {
@@ -299,7 +298,6 @@ Namespace WJAPP.Modules.Billing
                     .ItemElementName = ItemChoiceType.transactionKey
                 }
 
-                ApiOperationBase(Of ANetApiRequest, ANetApiResponse).MerchantAuthentication = merchantAuthentication
                 Dim creditCard As creditCardType = New creditCardType()
                 creditCard.cardNumber = CardNumber
                 ' The API expects "yyyy-mm". ExpYear "25" and ExpMonth "07" give "2025-07", so
@@ -325,9 +323,9 @@ Namespace WJAPP.Modules.Billing
             .billTo = billingData,
             .lineItems = lineItems
             }
-                Dim createRequest As createTransactionRequest = New createTransactionRequest() With {.transactionRequest = transactionRequest}
+                Dim createRequest As createTransactionRequest = New createTransactionRequest() With {.transactionRequest = transactionRequest, .merchantAuthentication = merchantAuthentication}
                 Dim controller As createTransactionController = New createTransactionController(createRequest)
-                controller.Execute()
+                controller.Execute(runEnvironment)
 
                 Dim apiResponse As createTransactionResponse = controller.GetApiResponse()
                 If (Not IsNothing(apiResponse)) Then
@@ -366,7 +364,7 @@ Namespace WJAPP.Modules.Billing
                             For i = 0 To apiResponse.transactionResponse.errors.Length - 1
                                 f.LogEvent(userKey, "Authorize.net", checkKey, "Error Code: " & apiResponse.transactionResponse.errors(i).errorCode)
                                 f.LogEvent(userKey, "Authorize.net", checkKey, "Error message: " & apiResponse.transactionResponse.errors(i).errorText)
-                                appendError(apiResponse.transactionResponse.errors(0).errorText, "row", "")
+                                appendError(apiResponse.transactionResponse.errors(i).errorText, "row", "")
                                 ErrorAdd("Error Code: " & apiResponse.transactionResponse.errors(i).errorCode)
                             Next
                         Else
@@ -398,9 +396,16 @@ Namespace WJAPP.Modules.Billing
 
                 Return setResponse()
             Catch ex As Exception
-                f.LogEvent(userKey, "DORLEMEX-Private", CType(referenceNumber, Long), "processACH:" & ex.Message & ",st:" & ex.StackTrace)
+                f.LogEvent(userKey, "DORLEMEX-Private", referenceLogKey(referenceNumber), "processACH:" & ex.Message & ",st:" & ex.StackTrace)
+                appendError(ex.Message, "row", "")
                 Return setResponse()
             End Try
+        End Function
+
+        Private Function referenceLogKey(ByVal referenceNumber As String) As Long
+            Dim key As Long
+            If Long.TryParse(referenceNumber, key) Then Return key
+            Return 0
         End Function
 
     End Class
