@@ -467,6 +467,7 @@ Namespace WJAPP.Modules.Billing
 
                 If .ReturnValue < 0 Then
                     appendError(.ReturnValue)
+                    Return setResponse()
                 End If
 
                 data.Add("RetainerKey", .ReturnValue)
@@ -969,6 +970,7 @@ Namespace WJAPP.Modules.Billing
             If Not initRequest(request) Then Return response
 
             Dim projectKey As Long = o.OverrideBlank(parms("projectKey"), 0)
+            If Not checkAccess("tProject", projectKey) Then Return setResponseAccessDenied()
             Dim user As DataRow = f.GetUserRow(userKey)
             Dim sql As String = ""
 
