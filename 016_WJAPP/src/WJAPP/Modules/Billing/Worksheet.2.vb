@@ -99,8 +99,9 @@ Namespace WJAPP.Modules.Billing
             ' all tasks.
             addTable(getLaborData(displayMode, projectKey, billingKey, , campaignKey), "labor")
             ' The task summary (mode 1) already carries estimated and actual expense columns, so
-            ' the separate expense table is added only for the other modes.
-            If displayMode <> 1 Then
+            ' the separate expense table is added only for the other modes, or when a campaign
+            ' key forces the service summary.
+            If displayMode <> 1 OrElse campaignKey > 0 Then
                 addTable(getBudgetSummaryExpenses(projectKey, billingKey, campaignKey), "expenses")
             End If
             Return setResponse()
@@ -220,7 +221,8 @@ Namespace WJAPP.Modules.Billing
                         End If
 
                         dv.Sort = "ProjectOrder"
-                        ' This replaces the earlier row filter. Every row with TaskKey above -1
+                        ' This replaces the earlier row filter, which is applied again below for a
+                        ' single task. Every row with TaskKey above -1
                         ' stays. The TaskKey -1 row stays only when one of the listed amounts is
                         ' non-zero. Rows below -1 are dropped.
                         dv.RowFilter = "(TaskKey = -1 AND (" & _
@@ -228,6 +230,9 @@ Namespace WJAPP.Modules.Billing
                                            "   ISNULL(ApprovedCOLabor, 0.0) <> 0.0 OR ISNULL(ApprovedCOExpense, 0.0) <> 0.0 OR ISNULL(ActualLabor, 0.0) <> 0.0 OR " & _
                                            "   ISNULL(ExpReceiptAmt, 0.0) <> 0.0 OR ISNULL(MiscCostAmt, 0.0) <> 0.0 OR ISNULL(OpenPOAmt, 0.0) <> 0.0 OR " & _
                                            "   ISNULL(VoucherAmt, 0.0) <> 0.0 )) OR (TaskKey > -1)"
+                        If entityKey > 0 Then
+                            dv.RowFilter = "(" & dv.RowFilter & ") AND TaskKey = " & entityKey.ToString
+                        End If
                     End If
                     dt = dv.ToTable
                 Case 2
@@ -442,6 +447,8 @@ Namespace WJAPP.Modules.Billing
             ' "ItemName, TransactionDate".
             If InStr(groupBy, sortOn) > 0 Then
                 transactions.Sort = groupBy
+            ElseIf String.IsNullOrEmpty(groupBy) Then
+                transactions.Sort = sortOn
             Else
                 transactions.Sort = groupBy & ", " & sortOn
             End If
