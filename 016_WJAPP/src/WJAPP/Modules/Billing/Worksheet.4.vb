@@ -196,7 +196,7 @@ Partial Public Class Worksheet
             Next
 
             ' Pipe-separated list of the columns handed to the rollup. The percentage columns and
-            ' FormatName are not in it and are not recalculated afterwards.
+            ' FormatName are not in it; PercentRemaining is recalculated after the rollup.
             Dim calcCols As String = ""
             calcCols = "EstHours|ApprovedCOHours|EstLabor|ApprovedCOLabor|EstExpenses|ApprovedCOExpense|ActHours|" &
                        "ActualLabor|ExpReceiptAmt|MiscCostAmt|VoucherAmt|AmountBilled|AllEstimatesAmountBilled|" &
@@ -204,6 +204,9 @@ Partial Public Class Worksheet
             ' The rollup runs after every row has its calculated values, so the derived columns
             ' are included.
             RollupValuesMulti(dv, "TaskKey", "SummaryTaskKey", calcCols)
+            For Each drv As DataRowView In dv
+                drv("PercentRemaining") = IIf(OverrideNull(drv("BudgetAmount"), 0, 2) > 0, OverrideNull(drv("AmountBilled"), 0, 2) / OverrideNull(drv("BudgetAmount"), 0, 2) * 100, 0)
+            Next
             ' DataView.ToTable keeps this sort order in the returned table.
             dv.Sort = "ProjectOrder"
         End If
