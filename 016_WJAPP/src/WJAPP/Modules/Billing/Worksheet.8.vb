@@ -178,6 +178,7 @@ Partial Public Class Worksheet
 
         If d.ReturnValue < 0 then
             appendError(d.ReturnValue - 100,"row",,)
+            Return setResponse()
         Else
 
             Select case status
