@@ -214,7 +214,7 @@ Public Class Activity
 
         Dim subject As String = Utilities.OverrideNull(ds.Tables(0).Rows(0)("Subject"))
 
-        If userKey <> ds.Tables(0).Rows(0)("AssignedUserKey") And _
+        If userKey <> Utilities.OverrideNull(ds.Tables(0).Rows(0)("AssignedUserKey"), 0) And _
            userKey <> Utilities.OverrideNull(ds.Tables(0).Rows(0)("OriginatorUserKey"), 0) Then
             If hasRight("viewOtherActivities") = False Then
                 Return setResponseAccessDenied()
@@ -368,7 +368,7 @@ Public Class Activity
             End If
         End If
 
-        packageSetup(data, "", "useActivities,editActivities,viewOtherActivities,editOtherActivitiess,moveFoldersActivities", "UseDraftsWithConversations")
+        packageSetup(data, "", "useActivities,editActivities,viewOtherActivities,editOtherActivities,moveFoldersActivities", "UseDraftsWithConversations")
 
         'to trigger initialization of webdav since we do not initialize it on startup
         If loaded("loaded") = False Then
@@ -915,8 +915,8 @@ Public Class Activity
         For Each dr As DataRow In dt.Rows
             dm.RemoveParameters()
             dm.AddParameter("@ActivityKey", activityKey)
-            dm.AddParameter("@UserKey", dr("UserKey"))
-            dm.AddParameter("@UserLeadKey", 0)
+            dm.AddParameter("@UserKey", If(dt.Columns.Contains("UserKey"), dr("UserKey"), 0))
+            dm.AddParameter("@UserLeadKey", If(dt.Columns.Contains("UserLeadKey"), dr("UserLeadKey"), 0))
             dm.AddParameter("@Action", "insert")
             dm.ExecNonQuery(CommandType.StoredProcedure, "sptActivityEmailUpdate")
         Next
@@ -957,6 +957,7 @@ Public Class Activity
                 dr = dm.ExecuteDataRow("sptActivityGet")
                 taskKey = Utilities.OverrideBlank(dr("TaskKey"), 0, "")
                 projectKey = Utilities.OverrideBlank(dr("ProjectKey"), 0, "")
+                projectNumber = ""
                 If projectKey > 0 Then
                     projectNumber = f.GetProjectNumber(Utilities.OverrideBlank(dr("ProjectKey"), 0, ""))
                 End If
@@ -1028,7 +1029,7 @@ Public Class Activity
 
         dm.RemoveParameters()
         dm.AddParameter("@ParentActivityKey", Utilities.OverrideBlank(oData("parentActivityKey"), 0, ""))
-        dm.AddParameter("@UserKey", Utilities.OverrideBlank(oData("userKey"), userKey, ""))
+        dm.AddParameter("@UserKey", userKey)
         dm.AddParameter("@Notes", Utilities.DBValue(oData("notes")))
 
         dm.ExecNonQuery("sptActivityReply")
@@ -1281,6 +1282,9 @@ Public Class Activity
         End If
 
         Dim activityKey As Long = Utilities.OverrideBlank(parms("ActivityKey"), 0, "")
+        If activityKey > 0 And checkAccess("tActivity", activityKey) = False Then
+            Return setResponseAccessDenied()
+        End If
         Dim emailToList As Array = parms("EmailToList")
         Dim action As String = parms("Action")
         Dim l As Long
@@ -1395,7 +1399,7 @@ Public Class Activity
                     If hasRight("moveFoldersActivities") = False Then
                         If Utilities.OverrideNull(aso.Item("UserKey"), 0) > 0 Then
                             dm.RemoveParameters()
-                            dvRights = dm.ExecuteDataView(CommandType.Text, "Select f.CMFolderKey from tCMFolder f (nolock) INNER JOIN #EntityKeys k On (f.UserKey = k.EntityKey) Where ISNULL(UserKey, 0) = 0 ")
+                            dvRights = dm.ExecuteDataView(CommandType.Text, "Select f.CMFolderKey from tActivity a (nolock) INNER JOIN #EntityKeys k On (a.ActivityKey = k.EntityKey) INNER JOIN tCMFolder f (nolock) On (a.CMFolderKey = f.CMFolderKey) Where ISNULL(f.UserKey, 0) = 0 ")
                             If dm.Populated Then
                                 appendError("-4", "row")
                                 dm.AutoCloseConnection = True
@@ -1545,7 +1549,7 @@ Public Class Activity
             data.Add("history", ActivityCore.getDiary(companyKey, userKey, "tActivity", thisActivityKey, unreadCount, activityMax, activityCount, search,,, replyOnly, thisActivityKey).ToArray)
         End If
         If activityCount > 0 Then
-            If activityCount > 10 Then
+            If activityCount > If(activityMax > 0, activityMax, 10) Then
                 data.Add("conversationHasMore", True)
             Else
                 data.Add("conversationHasMore", False)
