@@ -161,7 +161,7 @@ Namespace WJAPP.Modules.CM
                         response("errors") = cfMgr.errors.ToArray()
                     End If
 
-                    If OverrideBlank(data("CompanyAddress1"), "").Length > 0 Or OverrideBlank(data("CompanyAddress2"), "").Length > 0 Or OverrideBlank(data("CompanyAddress3"), "").Length > 0 Or OverrideBlank(data("CompanyCity"), "").Length > 0 Or OverrideBlank(data("CompanyState"), "").Length > 0 Or OverrideBlank(data("CompanyPostalCode"), "").Length > 0 Or OverrideBlank(data("CompanyCountry"), "").Length > 0 Then
+                    If clientCompanyKey > 0 AndAlso (OverrideBlank(data("CompanyAddress1"), "").Length > 0 Or OverrideBlank(data("CompanyAddress2"), "").Length > 0 Or OverrideBlank(data("CompanyAddress3"), "").Length > 0 Or OverrideBlank(data("CompanyCity"), "").Length > 0 Or OverrideBlank(data("CompanyState"), "").Length > 0 Or OverrideBlank(data("CompanyPostalCode"), "").Length > 0 Or OverrideBlank(data("CompanyCountry"), "").Length > 0) Then
                         db.RemoveParameters()
                         db.AddParameter("@OwnerCompanyKey", SqlDbType.Int, 16, CType(companyKey, Object))
                         db.AddParameter("@CompanyKey", SqlDbType.Int, 16, clientCompanyKey)
