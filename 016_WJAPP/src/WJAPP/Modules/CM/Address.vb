@@ -217,6 +217,14 @@ Namespace WJAPP.Modules.CM
 
             Try
                 d.RemoveParameters()
+                d.AddParameter("@AddressKey", addressKey)
+                dt = d.ExecuteDataTable("sptAddressGet")
+                If d.Populated AndAlso If(u.OverrideBlank(dt.Rows(0)("Entity"), "") = "", checkAccess("tCompany", u.OverrideBlank(dt.Rows(0)("CompanyKey"), 0L, "")), f.ValidEntityKey(companyKey, u.OverrideBlank(dt.Rows(0)("Entity"), ""), u.OverrideBlank(dt.Rows(0)("EntityKey"), 0L, ""))) = False Then
+                    appendError("-2", "row", , )
+                    Return setResponse()
+                End If
+
+                d.RemoveParameters()
                 d.AddParameter("@AddressKey", SqlDbType.Int, 16, addressKey)
                 d.ExecNonQuery("sptAddressDelete")
             Catch ex As Exception
@@ -251,7 +259,8 @@ Namespace WJAPP.Modules.CM
                 End If
 
                 If u.OverrideBlank(.getFieldValue("CompanyName"), "") <> "" Then
-                    keyLookup = mod_FW.validCompanyName(.companyKey, .getFieldValue("CompanyName"))
+                    Dim nameKey As Long = mod_FW.validCompanyName(.companyKey, .getFieldValue("CompanyName"))
+                    If nameKey > 0 Then keyLookup = nameKey
                     If keyLookup > 0 Then .setEntityKey("CompanyKey", keyLookup)
                 End If
                 If keyLookup <= 0 Then
