@@ -800,7 +800,7 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
         data.Add("conversation", diary.ToArray)
 
         If conversationHasMore > 0 Then
-            If conversationHasMore > 10 Then
+            If conversationHasMore > If(conversationMax > 0, conversationMax, 10) Then
                 data.Add("conversationHasMore", True)
             Else
                 data.Add("conversationHasMore", False)
@@ -938,7 +938,7 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
             Else
                 response("errors") = cm.errors.ToArray
             End If
-            If updateGLAccess Then updateGLCompanyAccess(companyData.Item("glAccessdata"), "tCompany", companyKeyNew)
+            If updateGLAccess And companyKeyNew > 0 Then updateGLCompanyAccess(companyData.Item("glAccessdata"), "tCompany", companyKeyNew)
         Catch obe As Exception
             appendError("-100", "row")
         End Try
@@ -1317,6 +1317,7 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
     Public Function deleteCompanyByKey(ByVal request As ASObject) As Boolean
         If Not initRequest(request, True) Then Return False
         Dim DeleteCompanyKey As Long = OverrideBlank(parms.Item("CompanyKey"), 0, "")
+        If Not checkAccess("tCompany", DeleteCompanyKey) Then Return False
         Return deleteCompanyByKey(DeleteCompanyKey)
     End Function
 
@@ -1393,6 +1394,7 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
                 Else
                     appendError(db.ReturnValue & ": " & "An unexpected error occurred when deleting the Company", "row")
                 End If
+                Return False
             Else
                 LogEvent(companyKey, userKey, "Company", DeleteCompanyKey, "Deleted", , "Company " & name & " was deleted", , )
                 'Also delete the logo if there is one...
@@ -1499,7 +1501,7 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
                         If OverrideNull(prev.Item("UserKey"), 0) > 0 Then
                             db.RemoveParameters()
                             dv = db.ExecuteDataView(CommandType.Text, "Select CMFolderKey from tCMFolder (nolock) Where ISNULL(UserKey, 0) = 0 and CMFolderKey in " &
-                                    "(Select CMFolderKey from tUser (nolock) Where UserKey in (" & keys & "))")
+                                    "(Select CMFolderKey from tCompany (nolock) Where CompanyKey in (" & keys & "))")
                             If db.Populated Then
                                 appendError("-201", "row")
                                 Return response
@@ -1604,11 +1606,15 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
         Dim fieldChangeName As String
         If Not initRequest(request, True) Then Return response
 
+        If Not hasRight("useCompanies", True) Then Return setResponseAccessDenied()
         options = parms.Item("options")
         keys = parms.Item("keys")
         CF = options.Item("CF")("fields")
         If CF.Length > 0 Then
             separtor = keys.Split(",")
+            For Each selectedKey As String In separtor
+                If Not checkAccess("tCompany", CLng(selectedKey)) Then Return setResponseAccessDenied()
+            Next
             fieldChangeName = ""
             For Each editCompanyKey In separtor
                 For Each field As Object In CF
