@@ -63,7 +63,7 @@ Public Class Contact
 
         'Set favorites
         If ifavorite = 1 Then
-            dt = searchContacts("", userKey, hasRight("viewOtherContacts"), ifavorite, -1)
+            dt = searchContacts("", userKey, hasRight("viewOtherContacts"), ifavorite, -1, criteriaOptions)
             addTable(dt, "favorites")
         End If
 
@@ -460,13 +460,16 @@ Public Class Contact
     Public Function getUserBasic(request As ASObject) As ASObject
         If Not initRequest(request, True) Then Return response
         Dim contactKey As Long = OverrideBlank(parms.Item("contactKey"), 0)
+        If Not checkAccess("tUser_Contact", contactKey, "useContacts") Then
+            Return setResponseAccessDenied()
+        End If
         db.RemoveParameters()
         db.AddParameter("@UserKey", contactKey)
         db.AddParameter("@AllDetails", CONTACT_DETAIL_TABLES.CONTACT_ONLY)
 
         Dim ds As DataSet = db.ExecuteDataset("sptUserGetAllDetails")
         Dim oTable As DataTable = ds.Tables(0)
-        If Not (oTable.Rows Is Nothing) Then
+        If oTable.Rows.Count > 0 Then
             ' should only have 1 user selected at a time 
             Dim cfm As New GALTEVIO.Framework.CFManager
             Dim tempData As New ASObject
@@ -1052,19 +1055,19 @@ Public Class Contact
             End If
             If options("changeSubscribeToDiary") Then
                 If setStatement.Length > 0 Then setStatement = setStatement & ", "
-                setStatement &= "SubscribeDiary = " & OverrideBlank(options("diaryRequired"), 0)
+                setStatement &= "SubscribeDiary = " & CInt(OverrideBlank(options("diaryRequired"), 0))
             End If
             If options("changeDefaultReviewer") Then
                 If setStatement.Length > 0 Then setStatement = setStatement & ", "
-                setStatement &= "DeliverableReviewer = " & OverrideBlank(options("reviewerRequired"), 0)
+                setStatement &= "DeliverableReviewer = " & CInt(OverrideBlank(options("reviewerRequired"), 0))
             End If
             If options("changeContactMethod") Then
                 If setStatement.Length > 0 Then setStatement = setStatement & ", "
                 setStatement &= "ContactMethod = " & SQLValue(options("ContactMethodKey"), 0)
-                setStatement &= ", DoNotCall = " & OverrideBlank(options("DoNotCall"), 0)
-                setStatement &= ", DoNotEmail = " & OverrideBlank(options("DoNotEmail"), 0)
-                setStatement &= ", DoNotFax = " & OverrideBlank(options("DoNotFax"), 0)
-                setStatement &= ", DoNotMail = " & OverrideBlank(options("DoNotMail"), 0)
+                setStatement &= ", DoNotCall = " & CInt(OverrideBlank(options("DoNotCall"), 0))
+                setStatement &= ", DoNotEmail = " & CInt(OverrideBlank(options("DoNotEmail"), 0))
+                setStatement &= ", DoNotFax = " & CInt(OverrideBlank(options("DoNotFax"), 0))
+                setStatement &= ", DoNotMail = " & CInt(OverrideBlank(options("DoNotMail"), 0))
             End If
             If options("changeContactFolder") Then
                 If setStatement.Length > 0 Then setStatement = setStatement & ", "
@@ -1092,7 +1095,7 @@ Public Class Contact
 
             If options("changeActiveContact") Then
                 If setStatement.Length > 0 Then setStatement = setStatement & ", "
-                setStatement &= "Active = " & OverrideBlank(options("activeContect"), 0)
+                setStatement &= "Active = " & CInt(OverrideBlank(options("activeContect"), 0))
             End If
 
             If setStatement.Length > 0 Then
@@ -1168,6 +1171,11 @@ Public Class Contact
         Dim aCF As Array
         If cVal.Length > 0 Then
             aCF = keys.Split(CChar(","))
+            For Each key In aCF
+                If Not checkAccess("tUser_Contact", key) Then
+                    Return setResponseAccessDenied()
+                End If
+            Next
             Dim myChangeValue As String = ""
 
             For i As Long = 0 To aCF.Length - 1
