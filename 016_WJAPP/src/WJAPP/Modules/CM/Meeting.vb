@@ -123,7 +123,7 @@ Public Class Meeting
                             End If
                         Next
                     Catch ex As Exception
-
+                        appendError("Error loading publish calendars")
                     End Try
                 End If
             End With
@@ -624,7 +624,7 @@ Public Class Meeting
                 fun.LogEvent(companyKey, userKey, "Meeting Approval", response("CalendarKey"), "Submitted")
 
                 'Create a notification for the approver
-                Dim approverRights As New Rights(userKey)
+                Dim approverRights As New Rights(approverKey)
                 Dim approver As DataRow = fun.GetUserRow(approverKey)
                 If approver IsNot Nothing Then
                     Dim mail As New EmailV2(companyKey, userKey)
@@ -721,7 +721,7 @@ Public Class Meeting
                     data("eventDetail") = eventDetail
                     data("status") = status
                     data("comments") = comments
-                    Dim meetingTimeZoneIndex = CInt(u.OverrideNull(u.OverrideBlank(eventDetail("TimeZoneIndex")), u.OverrideBlank(u.GetAppSetting("SystemTimeZoneIndex"), 35, "")))
+                    Dim meetingTimeZoneIndex = CInt(u.OverrideBlank(eventDetail("TimeZoneIndex"), u.OverrideBlank(u.GetAppSetting("SystemTimeZoneIndex"), 35, ""), ""))
                     Dim startDate = u.ToLocalTime(u.OverrideBlank(eventDetail("DBEventStart")), meetingTimeZoneIndex, u.OverrideBlank(eventDetail("TimeZoneIndex"), meetingTimeZoneIndex), , False)
                     Dim sUserEventStart As String
                     If u.OverrideBlank(eventDetail("AllDayEvent"), 0, "") = 1 Then
@@ -905,7 +905,7 @@ Public Class Meeting
                 Dim sm As New GALTEVIO.Framework.Sync.SyncManager
                 sm.processSync(New RemoteObjectRequest(companyKey, userKey))
             Catch ex As Exception
-
+                appendError("There was an error syncing")
             End Try
             Return setResponse()
         End If
@@ -1379,9 +1379,11 @@ Public Class Meeting
             Dim rr As New RemoteObjectRequest(companyKey, userKey)
             Dim res As ASObject
             Dim items As Array = parms("allItems")
+            Dim phone As Boolean = u.OverrideBlank(parms("phone"), False, "")
             For i As Integer = 0 To items.Length - 1
                 rr.clearParams()
                 rr.addParam("item", items(i))
+                rr.addParam("phone", phone)
                 res = toggleCalendarDisplay(rr)
             Next
             Return setResponse()
@@ -1714,7 +1716,7 @@ Public Class Meeting
                             appendError("Error importing ICS file")
                             Return setResponse()
                         End If
-                        Dim reader As New System.IO.StreamReader(fullFilePath, System.Text.Encoding.Default, True)
+                        Using reader As New System.IO.StreamReader(fullFilePath, System.Text.Encoding.Default, True)
                         Dim dataIn As String = u.OverrideBlank(reader.ReadToEnd)
                         If dataIn.Length > 0 Then
                             Dim folderKey As Long = u.OverrideBlank(parms("folderKey"), 0, "")
@@ -1730,6 +1732,7 @@ Public Class Meeting
                             End If
                         End If
                         reader.Close()
+                        End Using
 
                     Next
                 End If
