@@ -43,7 +43,7 @@ Partial Public Class Opportunity
         Next
         data.Add("conversation", conversation.ToArray)
         If total > 0 Then
-            If total > 10 Then
+            If total > If(limit > 0, limit, 10) Then
                 data.Add("conversationHasMore", True)
             Else
                 data.Add("conversationHasMore", False)
@@ -63,6 +63,10 @@ Partial Public Class Opportunity
 
         If Not initRequest(request) Then
             Return Me.response
+        End If
+
+        If Not MyBase.checkAccess("tLead", u.OverrideBlank(parms.Item("leadKey"), 0L), "") Then
+            Return setResponseAccessDenied()
         End If
 
         d.RemoveParameters()
@@ -97,6 +101,10 @@ Partial Public Class Opportunity
             MyBase.packageSetup(data, "", "", "", "oppHistory", "")
         End If
 
+        If Not MyBase.checkAccess("tLead", u.OverrideBlank(parms.Item("leadKey"), 0L), "") Then
+            Return setResponseAccessDenied()
+        End If
+
         d.RemoveParameters()
         d.AddParameter("LeadKey", u.OverrideBlank(parms.Item("leadKey"), 0))
         data.Item("opp") = d.ExecuteASObject("sptLeadGet")
@@ -112,6 +120,10 @@ Partial Public Class Opportunity
 
         If Not initRequest(request) Then
             Return Me.response
+        End If
+
+        If Not MyBase.checkAccess("tLead", u.OverrideBlank(parms.Item("leadKey"), 0L), "") Then
+            Return setResponseAccessDenied()
         End If
 
         d.RemoveParameters()
