@@ -33,6 +33,7 @@ Partial Public Class Opportunity
 
         'Permission check if we are in adding mode
         If Not checkAccess("tLead", OverrideNull(oppParms("LeadKey"), 0)) Then Return setResponseAccessDenied()
+        If LeadKey > 0 AndAlso Not checkAccess("tProject", LeadKey) Then Return setResponseAccessDenied()
         If oppParms("LeadKey") = 0 Then
             If Not hasRight("addOpp") Then Return setResponseAccessDenied()
         Else
@@ -128,6 +129,7 @@ Partial Public Class Opportunity
 
             dba.AddParameter("@ProjectKey", LeadKey)
             dt = dba.ExecuteDataTable("spProjectLoadProject")
+            If dt Is Nothing OrElse dt.Rows.Count = 0 Then Return setResponse()
             oProject = getASObjectFromDataRow(dt.Rows(0))
             Dim PriorClosed As Int16 = OverrideNull(oProject("Closed"), 0)
 
@@ -324,7 +326,7 @@ Partial Public Class Opportunity
                     If dba.Populated Then activeStatus = SQLValue(stsRow("IsActive"))
                     PreviousValue = PreviousValue & "ProjectStatusKey = " & ProjectStatusKey
                     dba.ExecNonQuery(CommandType.Text, "Update tProject Set " & PreviousValue & ", Active = " & activeStatus & " Where ProjectKey in (" & LeadKey & ")", True)
-                    LogEvent(companyKey, userKey, "Project", LeadKey, "Project Status Updated", LeadKey, "Prior Status: " & OverrideBlank(oProject("ProjectStatus"), "No Status") & "  Current Status: " & OverrideBlank(stsRow("ProjectStatus"), ""), OverrideNull(ProjectNumber))
+                    LogEvent(companyKey, userKey, "Project", LeadKey, "Project Status Updated", LeadKey, "Prior Status: " & OverrideBlank(oProject("ProjectStatus"), "No Status") & "  Current Status: " & OverrideBlank(If(stsRow IsNot Nothing, stsRow("ProjectStatus"), ""), ""), OverrideNull(ProjectNumber))
                 End If
 
             End If
