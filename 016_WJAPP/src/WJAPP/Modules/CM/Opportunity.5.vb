@@ -135,6 +135,7 @@ Partial Public Class Opportunity
         Dim currentCompanyKey As Long = u.OverrideBlank(parms("CurrentCompanyKey"))
         Dim contactFolderKeys As String = sanitizeKeyList(u.OverrideBlank(parms("ContactFolderKeys"), ""))
         Dim optionKey As Long = u.OverrideBlank(parms("optionKey"))
+        If optionKey = 1 AndAlso currentCompanyKey <> companyKey AndAlso Not Me.checkAccess("tCompany", currentCompanyKey) Then Return setResponseAccessDenied()
         Dim searchText As String = u.OverrideBlank(parms("SearchText"), "")
         Dim currentPeople As String = sanitizeKeyList(u.OverrideBlank(parms("CurrentPeople"), ""))
         Dim sql As String = ""
