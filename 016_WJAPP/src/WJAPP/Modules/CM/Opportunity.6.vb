@@ -255,6 +255,10 @@ Partial Public Class Opportunity
             Dim theResults As New ASObject
             ror.addParam("copyData", copyData)
             theResults = p.copyProjectFiles(ror)
+            Dim msg As String = getResponseErrorMessage(theResults)
+            If msg.Length > 0 Then
+                appendError(msg)
+            End If
 
             Return setResponse()
         Else
@@ -274,6 +278,10 @@ Partial Public Class Opportunity
             Dim theResults As New ASObject
             ror.addParam("copyAttData", copyAttData)
             theResults = p.copyProjectAttFiles(ror)
+            Dim msg As String = getResponseErrorMessage(theResults)
+            If msg.Length > 0 Then
+                appendError(msg)
+            End If
 
             Return setResponse()
         Else
