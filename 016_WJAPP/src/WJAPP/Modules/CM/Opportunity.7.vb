@@ -38,7 +38,7 @@ Namespace WJAPP.Modules.CM
           ' this check.
           If CDbl(.getFieldValue("ContactCompanyKey")) = 0 Then
             .addRowError("The company name is invalid")
-            Return .rowErrorsExist
+            Return Not .rowErrorsExist
           End If
         End If
 
@@ -50,6 +50,7 @@ Namespace WJAPP.Modules.CM
           iCompanyKey = CInt(.getFieldValue("LinkedCompanyKey"))
         Else
           .setEntityKey("LinkedCompanyKey", CLng(.getFieldValue("LinkedCompanyKey")))
+          iCompanyKey = CInt(.getFieldValue("LinkedCompanyKey"))
         End If
 
         .setEntityKey("ContactKey", validUser(.companyKey, .getFieldValue("ContactKey"), UserType.Client))
