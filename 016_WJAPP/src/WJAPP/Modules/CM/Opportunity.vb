@@ -217,8 +217,10 @@ Partial Public Class Opportunity
 
                 End Try
             End If
+            If entityKeys.Length = 0 AndAlso Not parms("entityKeys") Is Nothing Then entityKeys = Join(parms("entityKeys"), ",")
 
             db.AutoCloseConnection = False
+            Try
             db.RemoveParameters()
             db.ExecNonQuery(CommandType.Text, "CREATE TABLE #EntityKeys (EntityKey int null)", True)
             If Not (parms("entityKeys") Is Nothing) Then
@@ -240,7 +242,9 @@ Partial Public Class Opportunity
             db.AddParameter("UseLoad50Next", useNextLoad50)
 
             data.Add("activities", db.ExecuteDataTable("sptActivityGetToday"))
+            Finally
             db.AutoCloseConnection = True
+            End Try
         End If
 
         Return setResponse()
@@ -355,6 +359,9 @@ Partial Public Class Opportunity
     Public Function loadStakeholders(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim LeadKey As Long = OverrideBlank(parms("LeadKey"), 0, "")
+        If Not checkAccess("tLead", LeadKey) Then
+            Return setResponseAccessDenied()
+        End If
         Dim me1 As DataSet = getDetails(LeadKey)
         addTable(me1.Tables(3), "stakeholders")
         Return setResponse()
