@@ -52,6 +52,9 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
         d.RemoveParameters()
         d.AddParameter("@SocialMediaKey", socialMediaKey)
         dt = d.ExecuteDataTable("sptSocialMediaGet")
+        If d.Populated AndAlso CLng(OverrideBlank(dt.Rows(0)("EntityKey"), 0, "")) <> contactKey Then
+            Return setResponseAccessDenied()
+        End If
         addTable(dt, "socialMedia")
 
         'Get authentication token
@@ -88,6 +91,15 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
 
         If Not checkAccess("tUser_Contact", contactKey, channelName, False) Then
             Return setResponseAccessDenied()
+        End If
+
+        If socialMediaKey > 0 Then
+            d.RemoveParameters()
+            d.AddParameter("@SocialMediaKey", socialMediaKey)
+            dt = d.ExecuteDataTable("sptSocialMediaGet")
+            If d.Populated AndAlso CLng(OverrideBlank(dt.Rows(0)("EntityKey"), 0, "")) <> contactKey Then
+                Return setResponseAccessDenied()
+            End If
         End If
 
         Dim validation As New Validation(Me, columnMap, parms, userKey)
@@ -139,6 +151,13 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
         End If
 
         If Not checkAccess("tUser_Contact", contactKey, channelName, False) Then
+            Return setResponseAccessDenied()
+        End If
+
+        d.RemoveParameters()
+        d.AddParameter("@SocialMediaKey", socialMediaKey)
+        dt = d.ExecuteDataTable("sptSocialMediaGet")
+        If Not d.Populated OrElse CLng(OverrideBlank(dt.Rows(0)("EntityKey"), 0, "")) <> contactKey Then
             Return setResponseAccessDenied()
         End If
 
@@ -223,6 +242,8 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
                 postTimestamp = DateDiff(DateInterval.Hour, datePosted, Now).ToString + "h"
             ElseIf DateDiff(DateInterval.Month, datePosted, Now) < 12 Then
                 postTimestamp = DatePart(DateInterval.Day, datePosted).ToString + " " + toMonthAbv(DatePart(DateInterval.Month, datePosted))
+            Else
+                postTimestamp = DatePart(DateInterval.Day, datePosted).ToString + " " + toMonthAbv(DatePart(DateInterval.Month, datePosted)) + " " + DatePart(DateInterval.Year, datePosted).ToString
             End If
 
             postText = entry("text")
