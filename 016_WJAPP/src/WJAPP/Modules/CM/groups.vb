@@ -229,8 +229,10 @@ Public Class Groups
         d1 = selected(count)
 
         If d1("Entity") = "tUser" Then
+          parms("activity").Remove("UserLeadKey")
           parms("activity")("ContactKey") = d1("EntityKey")
         Else
+          parms("activity").Remove("ContactKey")
           parms("activity")("UserLeadKey") = d1("EntityKey")
         End If
 
