@@ -259,6 +259,7 @@ Public Class Budget
             ' if an external approver is set, otherwise the internal one. Example: an estimate
             ' total of 10,000 triggers at 8,000 actual.
             If projectHasBudgetWarning = 1 Then
+                joins.Append(" LEFT JOIN tProjectRollup pr (nolock) ON p.ProjectKey = pr.ProjectKey")
                 where.Append(" and (ISNULL(pr.LaborGross, 0) + ISNULL(pr.MiscCostGross, 0) + ISNULL(pr.ExpReceiptGross, 0) + ISNULL(pr.VoucherGross, 0) + ISNULL(pr.OpenOrderGross, 0)) >= " &
                              "   ((p.EstLabor + p.ApprovedCOLabor + p.EstExpenses + p.ApprovedCOExpense) * 0.8) ")
                 where.Append(" and " &
