@@ -83,6 +83,10 @@ Namespace WJAPP.Modules.Campaigns
         Public Function getFeed(ByVal request As ASObject) As ASObject
             If Not MyBase.initRequest(request, True, False) Then Return response
 
+            If Not checkAccess("tCampaign", parms("campaignKey"), "prjViewCampaign") Then
+                Return setResponseAccessDenied()
+            End If
+
             Dim campaignKey = OverrideBlank(parms("campaignKey"), 0, "")
 
             Dim userRow = functions.GetUserRow(userKey)
@@ -275,7 +279,7 @@ Namespace WJAPP.Modules.Campaigns
                             End If
                         End If
                     Catch ex As Exception
-                        ' do nothing
+                        MyBase.appendError(ex.Message, "row")
                     End Try
                     MyBase.data.Add("projects", projects)
 
@@ -325,6 +329,7 @@ Namespace WJAPP.Modules.Campaigns
 
                 Catch ex As Exception
                     MyBase.appendError(ex.Message, "row")
+                    newProjectKey = 0
                 End Try
                 tr = New ASObject
                 tr("copyProjectKey") = OverrideNull(dr("ProjectKey"), 0)
@@ -491,6 +496,10 @@ Namespace WJAPP.Modules.Campaigns
             If Not MyBase.initRequest(request, True, False) Then Return response
 
             Dim campaignKey = OverrideBlank(parms("campaignKey"), 0)
+
+            If Not checkAccess("tCampaign", campaignKey, "prjEditCampaign") Then
+                Return setResponseAccessDenied()
+            End If
 
             Dim campaignrow As DataRow = functions.GetCampaignRow(campaignKey)
 
