@@ -353,7 +353,7 @@ Public Class Diary
       ' ================================== _ end Add event Log entry _================================
 
       Dim desktop As WJAPP.Framework.Desktop = New WJAPP.Framework.Desktop
-      desktop.markRead(userKey, "tActivity", nedActivityKey)
+      desktop.markRead("tActivity", nedActivityKey, userKey)
 
       'update emailTo list
       sqlStmt = "CREATE TABLE #UserKeys (UserKey int NULL, IsClient int NULL)"
@@ -469,6 +469,7 @@ Public Class Diary
     Dim ds As DataSet = d.ExecuteDataset("sptActivityGetDiaryDetail")
     If Not ds Is Nothing Then
       'adding activity core details
+      If ds.Tables(0).Rows.Count = 0 Then Return setResponse()
       Try
         activity = ds.Tables(0).Rows(0)
         If ds.Tables(0).Rows.Count > 0 Then
@@ -546,6 +547,8 @@ Public Class Diary
     Dim activityKey As Long = u.OverrideBlank(thisActivity("ActivityKey"), 0, "")
     Dim campaignKey As Long = u.OverrideBlank(thisActivity("CampaignKey"), 0, "")
     Dim parentRow As DataRow = Nothing
+    If Not checkAccess("tCampaign", campaignKey, "", True, False, True, "") Then Return setResponseAccessDenied()
+    If Not checkAccess("tActivity", If(activityKey > 0, activityKey, CLng(u.OverrideBlank(thisActivity("ParentActivityKey"), 0, ""))), "", True, False, True, "") Then Return setResponseAccessDenied()
     Dim drCampaign As DataRow = f.GetCampaignRow(campaignKey)
 
 
@@ -608,6 +611,7 @@ Public Class Diary
   Public Function deleteThread(request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
     If Not Me.initRequest(request, True, False) Then Return response
 
+    If Not checkAccess("tActivity", u.OverrideBlank(parms("activityKey"), 0, ""), "", True, False, True, "") Then Return setResponseAccessDenied()
     Me.canDeleteActivities = True
     Me.canEditOtherActivities = True
     Me.deleteActivityByKey(u.OverrideBlank(parms("activityKey"), 0, ""), Me.userKey, Me.companyKey)
@@ -652,6 +656,8 @@ Public Class Diary
 
   Public Function subscribeCampaignDiary(request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
     If Not Me.initRequest(request, True, False) Then Return response
+
+    If Not checkAccess("tActivity", u.OverrideBlank(parms("activityKey"), 0, ""), "", True, False, True, "") Then Return setResponseAccessDenied()
 
     'run update statement
     d.RemoveParameters(False)
