@@ -98,8 +98,8 @@ Namespace WJAPP.Modules.Client
 						changeReq("ClientName") = OverrideNull(company("CompanyName"))
 					End If
 
-					If OverrideNull(company("ParentCompany"), 0) = 1 Or _
-					   OverrideNull(company("ParentCompanyKey"), 0) > 0 Then
+					If company IsNot Nothing AndAlso (OverrideNull(company("ParentCompany"), 0) = 1 Or _
+					   OverrideNull(company("ParentCompanyKey"), 0) > 0) Then
 						'this is a parent company - so set the child company key for the Project CFs to current logged in company
 						changeReq("ParentCompanyKey") = CType(OverrideNull(company("ParentCompanyKey"), OverrideNull(company("CompanyKey"))), Long)
 					End If
@@ -117,8 +117,8 @@ Namespace WJAPP.Modules.Client
 						changeReq("ClientName") = OverrideNull(rCompany("CompanyName"))
 					End If
 
-					If OverrideNull(rCompany("ParentCompany"), 0) = 1 Or _
-					   OverrideNull(rCompany("ParentCompanyKey"), 0) > 0 Then
+					If rCompany IsNot Nothing AndAlso (OverrideNull(rCompany("ParentCompany"), 0) = 1 Or _
+					   OverrideNull(rCompany("ParentCompanyKey"), 0) > 0) Then
 						'this is a parent company - so set the child company key for the Project CFs to current logged in company
 						changeReq("ParentCompanyKey") = CType(OverrideNull(rCompany("ParentCompanyKey"), OverrideNull(rCompany("CompanyKey"))), Long)
 					End If
@@ -216,7 +216,7 @@ Namespace WJAPP.Modules.Client
 			If initRequest(request) = False Then Return response
 			Dim changeKey As Long
 			changeKey = OverrideBlank(parms.Item("changeKey"), 0)
-			If checkAccess("tRequest", changeKey) = False Then Return setResponseAccessDenied()
+			If checkAccess("tChange", changeKey) = False Then Return setResponseAccessDenied()
 			d.RemoveParameters(False)
 			d.AddParameter("@Change", changeKey)
 			d.AddParameter("@FieldSetKey", OverrideBlank(parms.Item("fieldSetKey"), 0))
@@ -370,6 +370,7 @@ Namespace WJAPP.Modules.Client
 						If d.ReturnValue = -1 Then
 							' this entity has been updated by someone else. 
 							appendError("-2", "row")
+							Return setResponse()
 						End If
 					End If
 					cRow = GetChangeRequestRow(changeKey)
@@ -402,6 +403,8 @@ Namespace WJAPP.Modules.Client
 								Return setResponse()
 							End If
 						End If
+					Else
+						Return setResponse()
 					End If
 					changeKey = d.GetParameterValue("@oIdentity")
 					cRow = GetChangeRequestRow(changeKey)
