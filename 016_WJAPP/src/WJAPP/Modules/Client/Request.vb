@@ -320,6 +320,8 @@ Namespace WJAPP.Modules.Client
 
 			Dim cfm As New CFManager
 
+			If Not canAccessSpecSheet(specSheet) Then Return setResponseAccessDenied()
+
 			Dim cf As com.TheSilentGroup.Fluorine.ASObject = cfm.loadCF(specSheet("FieldSetKey"), OverrideNull(specSheet("CustomFieldKey"), 0), False, userKey)
 
 			Dim forceCF As Boolean = True
@@ -449,6 +451,8 @@ Namespace WJAPP.Modules.Client
 
 				Else
 
+					If Not clientKeyAllowed(OverrideBlank(projReq("ClientKey"), 0)) Then Return setResponseAccessDenied()
+
 					With d
 						.RemoveParameters(False)
 						.AddParameter("@CompanyKey", companyKey)
@@ -575,6 +579,9 @@ Namespace WJAPP.Modules.Client
 			With d
 				.RemoveParameters(False)
 				.AddParameter("@SpecSheetKey", OverrideBlank(parms("specSheetKey"), 0))
+				If Not canAccessSpecSheet(.ExecuteASObject("sptSpecSheetGet")) Then Return setResponseAccessDenied()
+				.RemoveParameters(False)
+				.AddParameter("@SpecSheetKey", OverrideBlank(parms("specSheetKey"), 0))
 				.AddParameter("@UserKey", userKey)
 				.ExecNonQuery("sptSpecSheetDelete")
 
@@ -599,6 +606,8 @@ Namespace WJAPP.Modules.Client
 			End With
 
 			Dim cfm As New CFManager
+
+			If Not canAccessSpecSheet(specSheet) Then Return setResponseAccessDenied()
 
 			Dim customFieldKey As Int64 = cfm.Copy(OverrideNull(specSheet("CustomFieldKey"), 0), userKey)
 
@@ -633,7 +642,7 @@ Namespace WJAPP.Modules.Client
 
 					Try
 						.RemoveParameters(False)
-						.ExecNonQuery(CommandType.Text, "UPDATE tSpecSheet SET DisplayOrder = " + OverrideBlank(requestSpec("DisplayOrder"), 0).ToString + " WHERE SpecSheetKey = " + OverrideBlank(requestSpec("SpecSheetKey"), 0).ToString, True)
+						.ExecNonQuery(CommandType.Text, "UPDATE tSpecSheet SET DisplayOrder = " + CLng(OverrideBlank(requestSpec("DisplayOrder"), 0)).ToString + " WHERE SpecSheetKey = " + CLng(OverrideBlank(requestSpec("SpecSheetKey"), 0)).ToString, True)
 					Catch ex As Exception
 
 					End Try
@@ -793,6 +802,22 @@ Namespace WJAPP.Modules.Client
 
 		End Function
 
+		Private Function canAccessSpecSheet(ByVal specSheet As com.TheSilentGroup.Fluorine.ASObject) As Boolean
+			If specSheet Is Nothing Then Return False
+			If OverrideBlank(specSheet("Entity")) <> "ProjectRequest" Then Return False
+			Return checkAccess("tRequest", CLng(OverrideBlank(specSheet("EntityKey"), 0)))
+		End Function
+
+		Private Function clientKeyAllowed(ByVal clientKey As Int64) As Boolean
+			If clientCompanyKey <= 0 OrElse clientKey = clientCompanyKey Then Return True
+			Dim ownRow As DataRow = fullCacheFuncs.GetCompanyRow(clientCompanyKey)
+			Dim clientRow As DataRow = fullCacheFuncs.GetCompanyRow(clientKey)
+			If ownRow Is Nothing OrElse clientRow Is Nothing Then Return False
+			Dim parentKey As Int64 = CLng(OverrideNull(ownRow("ParentCompanyKey"), 0))
+			If parentKey <= 0 Then parentKey = clientCompanyKey
+			Return clientKey = parentKey OrElse CLng(OverrideNull(clientRow("ParentCompanyKey"), 0)) = parentKey
+		End Function
+
 		Private Function specSheetComplete(ByVal requestKey As Int64) As Boolean
 
 			Dim txtSQL As String = "IF EXISTS (select ss.SpecSheetKey " & ControlChars.NewLine
@@ -808,7 +833,6 @@ Namespace WJAPP.Modules.Client
 			txtSQL = txtSQL + "                                                                  fsf.FieldDefKey = fd.FieldDefKey " & ControlChars.NewLine
 			txtSQL = txtSQL + "            where ss.Entity = 'ProjectRequest' " & ControlChars.NewLine
 			txtSQL = txtSQL + "              and ss.EntityKey =  " & requestKey & ControlChars.NewLine
-			txtSQL = txtSQL + "              and ss.SpecSheetKey = (Select max(SpecSheetKey) from tSpecSheet (nolock) where EntityKey = " & requestKey & ")" & ControlChars.NewLine
 			txtSQL = txtSQL + "              and fv.FieldValue is null " & ControlChars.NewLine
 			txtSQL = txtSQL + "              and fd.Active = 1 " & ControlChars.NewLine
 			txtSQL = txtSQL + "              and fd.Required = 1 " & ControlChars.NewLine
