@@ -159,10 +159,22 @@ Public Class APIDocsX
             myStreamReader.Close()
             myWebSource.Close()
         Catch ex As Net.WebException
-            Dim objReader As New System.IO.StreamReader(ex.Response.GetResponseStream())
-            Dim x As String = objReader.ReadToEnd()
-            Dim obj As Object = Newtonsoft.Json.JsonConvert.DeserializeObject(x)
-            outStr = obj.ToString()
+            If ex.Response Is Nothing Then
+                outStr = ex.Message
+            Else
+                Using errResponse As System.Net.WebResponse = ex.Response
+                    Using objReader As New System.IO.StreamReader(errResponse.GetResponseStream())
+                        Dim x As String = objReader.ReadToEnd()
+                        outStr = x
+                        Try
+                            Dim obj As Object = Newtonsoft.Json.JsonConvert.DeserializeObject(x)
+                            If obj IsNot Nothing Then outStr = obj.ToString()
+                        Catch jsonEx As Newtonsoft.Json.JsonException
+                            ' A body that is not JSON is returned as received.
+                        End Try
+                    End Using
+                End Using
+            End If
 
         End Try
         data("myResponse") = FormatJson(outStr)
