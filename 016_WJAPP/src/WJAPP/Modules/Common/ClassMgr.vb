@@ -4,6 +4,7 @@ Imports System.Web
 Imports System.Math
 Imports System.Web.Mail
 Imports System.Text.RegularExpressions
+Imports System.Globalization
 Imports GALTEVIO.Framework.Constants
 Imports com.TheSilentGroup.Fluorine
 
@@ -278,10 +279,10 @@ Namespace WJAPP.Modules.Common
                 Return sOutDate
             End If
 
-            ' The value is rebuilt as month/day/year before CDate parses it, then reformatted with
+            ' The value is rebuilt as month/day/year and parsed in that exact order, then reformatted with
             ' ToShortDateString so it matches the lookup keys.
             sOutDate = sDate.Substring(4, 2) & "/" & sDate.Substring(6, 2) & "/" & sDate.Substring(0, 4)
-            sOutDate = CDate(sOutDate).ToShortDateString()
+            sOutDate = DateTime.ParseExact(sOutDate, "MM/dd/yyyy", CultureInfo.InvariantCulture).ToShortDateString()
 
             Return sOutDate
         End Function
@@ -591,6 +592,7 @@ Namespace WJAPP.Modules.Common
         ''' must run inside a web request.
         ''' </summary>
         Public Sub New(ByVal lCompanyKey As Long, ByVal lProjectKey As Long, ByVal lUserKey As Long)
+            Me.New()
             'this assumes we want to load it all
 
             If lCompanyKey > 0 Then
