@@ -251,6 +251,8 @@ Partial Public Class Common
                                 tempText = tempText + device + temp(field)
                                 device = "|"
                             Next
+                        End If
+                        If Not tempValues Is Nothing OrElse tempText.Length > 0 Then
                             company(field) = CheckVal
                             company(field & "_label") = tempText
                         End If
@@ -276,6 +278,10 @@ Partial Public Class Common
 #Region " UPDATE CALLS "
     Function updateSettings(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
+        If Not hasSettingsRight(parms("groupID")) Then
+            appendError("-1", "row")
+            Return setResponse()
+        End If
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey)
         d.AddParameter("@GroupID", parms("groupID"))
@@ -333,6 +339,10 @@ Partial Public Class Common
 
     Function clearSettings(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
+        If Not hasSettingsRight(parms("groupID")) Then
+            appendError("-1", "row")
+            Return setResponse()
+        End If
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey)
         d.AddParameter("@Entity", OverrideBlank(parms("entity"), "securitygroup"))
@@ -340,6 +350,16 @@ Partial Public Class Common
         d.AddParameter("@GroupID", parms("groupID"))
         d.ExecNonQuery("sptAppSessionDeleteGroup")
         Return setResponse()
+    End Function
+
+    Private Function hasSettingsRight(ByVal groupID As Object) As Boolean
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
+        d.AddParameter("@GroupID", groupID)
+        Dim rightsKey As String = OverrideNull(d.ExecuteDataset("sptAppSettingGetSetup").Tables(1).Rows(0).Item("Rights"))
+        If rightsKey.Length = 0 Then Return True
+        Dim rights As New GALTEVIO.Framework.Rights(userKey)
+        Return rights.getRight(rightsKey)
     End Function
 #End Region
 
