@@ -75,7 +75,7 @@ Partial Public Class Common
                 retAction = EndsWith(publicSiteUrl, "/") & "api/beta1/notifications?notificationKey="
             Case "tproject", "tproject_status_update"
                 If OverrideBlank(hookItem.Item("Action")) = "D" Then
-                    Return "{""data"": {""projectKey"": """ + Encrypt(hookItem.Item("EntityKey"), True, False, False) + """, ""projectNumber"": """ + hookItem.Item("ProjectNumber") + """, " + """projectName"": """ + hookItem.Item("ProjectName") + """}}"
+                    Return "{""data"": {""projectKey"": """ + Encrypt(hookItem.Item("EntityKey"), True, False, False) + """, ""projectNumber"": """ + HttpUtility.JavaScriptStringEncode(Convert.ToString(hookItem.Item("ProjectNumber"))) + """, " + """projectName"": """ + HttpUtility.JavaScriptStringEncode(Convert.ToString(hookItem.Item("ProjectName"))) + """}}"
                 Else
                     retAction = EndsWith(publicSiteUrl, "/") & "api/beta1/projects?projectKey="
                 End If
