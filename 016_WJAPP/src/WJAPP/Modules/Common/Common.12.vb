@@ -194,8 +194,8 @@ Namespace WJAPP.Modules.Common
 						user("DateActivated") = u.ToLocalTime(user("DateActivated"), row("TimeZoneIndex"), -1, #1/1/1900#, False)
 					End If
 					If u.OverrideBlank(user("DueDate")).Length > 0 Then
-						user("DueDate") = u.ToLocalTime(user("DueDate"), row("TimeZoneIndex"), -1, #1/1/1900#, False)
 						user("OriginalDueDate") = u.ToLocalTime(user("DueDate"), row("TimeZoneIndex"), -1, #1/1/1900#, False)
+						user("DueDate") = u.ToLocalTime(user("DueDate"), row("TimeZoneIndex"), -1, #1/1/1900#, False)
 					End If
 					If u.OverrideBlank(user("NextReminder")).Length > 0 Then
 						' OriginalNextReminder is computed before NextReminder is overwritten, so
