@@ -34,7 +34,7 @@ Namespace WJAPP.Modules.Common
 
             ' These are the keys to keep, and they are excluded from deletion below.
             For Each objItem In arrUpdates
-                arrExclude.Add(objItem("AssignedUserKey"))
+                arrExclude.Add(CLng(objItem("AssignedUserKey")))
             Next
 
             d.RemoveParameters(False)
