@@ -121,9 +121,10 @@ Namespace WJAPP.Modules.Common
                                 ' completion above used reviewRoundKey.
                                 copyEntityAttachments(Entity, EntityKey)
 
-                                ' Completed paths return here, before entityComplete and
-                                ' entityRejected are written to data. Those two keys are only set
-                                ' on paths that fall through to the end of the method.
+                                ' Completed paths write entityComplete and entityRejected to data
+                                ' here and return without reaching the end of the method.
+                                data("entityComplete") = bCompleted
+                                data("entityRejected") = bRejected
                                 Return setResponse()
 
                             Else
@@ -309,6 +310,8 @@ Namespace WJAPP.Modules.Common
                                 db.AddParameter("@Status", 4)  ' Completed
                                 db.ExecNonQuery("sptRequestUpdateStatus")
 
+                                data("entityComplete") = bCompleted
+                                data("entityRejected") = bRejected
                                 Return setResponse()
                             Else
                                 If Not (approvalRes = MoveStatus.Ok_Waiting) Then
