@@ -197,7 +197,7 @@ Partial Public Class Common
             db.AddParameter("@Pause", SqlDbType.TinyInt, 16, OverrideBlank([step]("Pause"), 0, ""), 0, 0)
             db.AddParameter("@LoginRequired", SqlDbType.TinyInt, 16, OverrideBlank([step]("LoginRequired"), 0, ""), 0, 0)
             db.AddParameter("@SendReminder", SqlDbType.TinyInt, 16, OverrideBlank([step]("SendReminder"), 0, ""), 0, 0)
-            db.AddParameter("@DueDate", SqlDbType.DateTime, DBValue([step]("DueDate")))
+            db.AddParameter("@DueDate", SqlDbType.DateTime, DBValue(If(OverrideBlank([step]("DueDate")).Length > 0, CStr(ToUTCTime(CDate([step]("DueDate")), CInt([step]("TimeZoneIndex")))), "")))
             db.AddParameter("@ReminderType", SqlDbType.TinyInt, OverrideBlank([step]("ReminderType"), 0, ""))
             db.AddParameter("@ReminderInterval", SqlDbType.Int, OverrideBlank([step]("ReminderInterval"), 0, ""))
             db.AddParameter("@TimeZoneIndex", SqlDbType.Int, OverrideBlank([step]("TimeZoneIndex"), 0, ""))
@@ -239,7 +239,7 @@ Partial Public Class Common
               Case -1
                 appendError("-1003", "row", "", "")
             End Select
-            [step]("ApprovalStepKey") = OverrideBlank(db.GetParameterValue("@oIdentity"), 0, "")
+            [step]("ApprovalStepKey") = OverrideBlank([step]("ApprovalStepKey"), 0, "")
         End If
         If OverrideBlank([step]("SendReminder"), 0, "") = 1 Then
             GALTEVIO.Framework.Common.ApprovalProcessV2.SetReminder(CLng([step]("ApprovalStepKey")), 0, "tReviewRound", 0)
