@@ -62,7 +62,7 @@ Partial Public Class Common
             ' stored state is never checked.
             If OverrideBlank(rt("ReminderTime"), 0, "") > 0 Or OverrideBlank(rt("ReminderMinutes"), 0, "") > 0 Then 'reminder is set
                 If Item("type") = "activity" Then
-                    reminderArrayForKey = act(OverrideBlank(Item("CalendarKey"), 0, "").ToString)
+                    reminderArrayForKey = act(OverrideBlank(rt("ActivityKey"), 0, "").ToString)
                 Else
                     reminderArrayForKey = cal(OverrideBlank(Item("CalendarKey"), 0, "").ToString)
                 End If
