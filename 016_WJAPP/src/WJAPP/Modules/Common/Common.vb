@@ -250,6 +250,9 @@ Namespace WJAPP.Modules.Common
             d.AddParameter("@TaskUserKey", u.OverrideBlank(parms("taskUserKey"), 0, ""))
             Dim assignment As ASObject = getASObjectFromDataRow(d.ExecuteDataRow("sptTaskUserGetHandOff"))
             Dim taskData As ASObject = u.getASObjectFromDataRow(f.GetTaskRow(u.OverrideBlank(assignment("TaskKey"), 0L, "")))
+            If Not checkAccess("tProject", u.OverrideBlank(taskData("ProjectKey"), 0L, "")) Then
+                Return setResponseAccessDenied()
+            End If
 
             Dim planStart As Date = taskData("PlanStart")
             Dim planComplete As Date = taskData("PlanComplete")
