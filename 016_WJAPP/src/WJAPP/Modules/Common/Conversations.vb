@@ -196,6 +196,7 @@ Namespace WJAPP.Modules.Common
             ' A thread on a project or campaign skips the general activity right. Project threads
             ' were already checked against the project or task above.
             If projectKey = 0 AndAlso campaignKey = 0 Then If Not hasRight(IIf(isClientVendorLogin, "client_editconversations", "useActivities,editActivities")) Then Return setResponseAccessDenied()
+            If Not checkConnection("tCampaign", campaignKey) Then Return setResponseAccessDenied()
             If Not checkConnection("tCompany", u.OverrideBlank(parms("ContactCompanyKey"), 0L)) Then Return setResponseAccessDenied()
             If Not checkConnection("tUser_Contact", u.OverrideBlank(parms("ContactKey"), 0L)) Then Return setResponseAccessDenied()
             If Not checkConnection("tLead", u.OverrideBlank(parms("LeadKey"), 0L)) Then Return setResponseAccessDenied()
@@ -258,7 +259,7 @@ Namespace WJAPP.Modules.Common
             db.AddParameter("@Notes", u.DBValue(u.OverrideBlank(parms("Notes"), "")))
             db.AddParameter("@ActivityEntity", activityEntity)
             db.AddParameter("@GLCompanyKey", u.DBValue(parms("GLCompanyKey"), 0L))
-            db.AddParameter("@CampaignKey", u.DBValue(parms("CampaignKey"), 0L))
+            db.AddParameter("@CampaignKey", u.DBValue(campaignKey, 0L))
             Dim entityKey As Long = u.OverrideBlank(parms("EntityKey"), 0L)
             ' When Entity names one of these record types, EntityKey overrides the matching key
             ' parameter.
