@@ -105,11 +105,15 @@ Public Class NotificationGrowl
 						data("status") = u.OverrideBlank(meeting("Status"), 0L, "")
 					End If
 				Case Utilities.NotificationType.Form
-					d.RemoveParameters(False)
-					d.AddParameter("@FormKey", entityKey, 0, 0)
-					Dim dr As DataRow = d.ExecuteDataRow("sptFormGet")
-					If dr IsNot Nothing Then
-						messageLabels.Add(u.OverrideNull(dr("Subject")))
+					If checkAccess("tForm", entityKey, "", True, False, False, "") Then
+						d.RemoveParameters(False)
+						d.AddParameter("@FormKey", entityKey, 0, 0)
+						Dim dr As DataRow = d.ExecuteDataRow("sptFormGet")
+						If dr IsNot Nothing Then
+							messageLabels.Add(u.OverrideNull(dr("Subject")))
+						End If
+					Else
+						Return setResponse()
 					End If
 				Case Utilities.NotificationType.Request
 					If checkAccess("tRequest", entityKey, "", True, False, False, "") Then
