@@ -952,6 +952,9 @@ Public Class ScheduleMgr
                 SchedulingSetTaskDates(tm, False)
             End If
         Loop
+        If Len(ErrorString) > 0 Then
+            Return
+        End If
 
         ' set constrainted tasks
         If alParents.Count > 0 Then
@@ -1439,6 +1442,8 @@ Public Class ScheduleMgr
                         sConstraintDate = sMaxDate
                     Else
                         If CDate(sConstraintDate) < CDate(moDayMgr.FindNextDate(lDuration, msProjectStartDate, kFROM_PROJECT_START, bWorkAnyDay)) Then
+                            ' if the constrant date cannot be honored, set it to the max date
+                            sConstraintDate = sMaxDate
                         End If
                     End If
 
@@ -2131,6 +2136,7 @@ Public Class ScheduleMgr
             d.ExecNonQuery("spScheduleUpdateTasks")
 
         Catch ex As Exception
+            ErrorString = "The tasks could not be saved: " & ex.Message
         End Try
 
         Try
@@ -2506,6 +2512,7 @@ Public Class ScheduleMgr
             ' MoveTaskIn below reloads from the database when mbDBInterfaceRequired is True, so
             ' the move must be saved first.
             SchedulingUpdateTasks(lProjectKey)
+            If Len(ErrorString) > 0 Then Return False
 
         End If
 
@@ -2717,6 +2724,7 @@ Public Class ScheduleMgr
         If mbDBInterfaceRequired Then
             CircRemoveCircularPredecessors()
             SchedulingUpdateTasks(lProjectKey)
+            If Len(ErrorString) > 0 Then Return False
         End If
 
         Return True
@@ -2939,6 +2947,7 @@ Public Class ScheduleMgr
         ' remove any circular predecessors if they were created
         CircRemoveCircularPredecessors()
         SchedulingUpdateTasks(lProjectKey)
+        If Len(ErrorString) > 0 Then Return False
 
         Return True
 
@@ -3003,6 +3012,7 @@ Public Class ScheduleMgr
         If mbDBInterfaceRequired Then
             SchedulingUpdateTasks(lProjectKey)
         End If
+        If Len(ErrorString) > 0 Then Return False
 
         Return True
 
@@ -3054,6 +3064,7 @@ Public Class ScheduleMgr
         If mbDBInterfaceRequired Then
             SchedulingUpdateTasks(lProjectKey)
         End If
+        If Len(ErrorString) > 0 Then Return False
 
         Return True
 
