@@ -68,7 +68,7 @@ Public Class logo : Inherits WJAPP.Framework.MobilePage
                     'its a custom logo
                     If imageName.Length = 0 Then
                         pref = f.GetCompanyRow(u.OverrideBlank(Request.QueryString("k"), 0, ""))
-                        If pref IsNot Nothing Then imageName = CStr(pref("CustomLogo"))
+                        If pref IsNot Nothing Then imageName = u.OverrideBlank(pref("CustomLogo"), String.Empty)
                     End If
                     sendLogo(imageName, "logo")
                 Case "checkformatsignature"
