@@ -180,7 +180,7 @@ Public Class Dashboard
 		End If
 
 		Dim drC As DataRow = Nothing
-		If projectKey > 0 Then drC = f.GetCompanyRow(companyKey)
+		If projectKey > 0 AndAlso data("project") IsNot Nothing Then drC = f.GetCompanyRow(companyKey)
 		If Not drC Is Nothing Then
 			If u.OverrideBlank(drC("SlackBotUserOAuthToken")) <> "" And u.OverrideBlank(drC("SlackBotUserRefreshToken")) <> "" Then
 				Dim drUsr As ASObject = u.getASObjectFromDataRow(f.GetUserRow(userKey))
