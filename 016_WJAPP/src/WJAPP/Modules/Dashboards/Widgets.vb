@@ -126,7 +126,7 @@ Class Widgets
 		If u.OverrideBlank(params("IncludePlanningProjects"),0,"") = 0 Then
 			' The planning flag is read from the top-level request, not from Filter, and applies
 			' only when planning projects are excluded.
-			MainCondition &= " AND ISNULL(PlanningProject, 0) = " & SafeKeyList(u.OverrideBlank(parms("isPlanningProject"),0,""))
+			MainCondition &= " AND ISNULL(PlanningProject, 0) = " & u.DBBoolValue(u.OverrideBlank(parms("isPlanningProject"), False, ""))
 		End If
 
 		Dim permGLCoProject As Int16 = u.OverrideBlank(f.GetPreference(companyKey,"RestrictToGLCompany"), 0, "")
