@@ -55,6 +55,10 @@ Partial Class strata
                 xDoc.LoadXml(sRequestXML)
             Catch ex As Exception
                 Dim sError As String = ex.Message
+                xResponseDoc.LoadXml("<Response></Response>")
+                u.XMLAppendChild(xResponseDoc, xResponseDoc.DocumentElement, "Error", sError)
+                xResponseDoc.Save(Response.OutputStream)
+                Exit Sub
             End Try
 
             'set up a barebones response document
@@ -65,6 +69,7 @@ Partial Class strata
                 xRequest = xDoc.DocumentElement
 
                 VerifyVersion(xRequest)
+                If xResponse.SelectSingleNode("Error") IsNot Nothing Then Exit Sub
 
                 Select Case xRequest.Attributes("Type").Value
                     Case "VerifyVersion" : xResponseDoc.Save(Response.OutputStream)
