@@ -34,6 +34,9 @@ Namespace WJAPP.Modules.DataExchange
                         d.AddParameter("@CompanyKey", mlCompanyKey)
                         d.AddParameter("@LinkID", u.DBValue(dbNode(xItem, "LinkID", False)))
                         d.ExecNonQuery(CommandType.Text, sSQL)
+                        d.RemoveParameters(False)
+                        d.AddParameter("@CompanyKey", mlCompanyKey)
+                        oView = d.ExecuteDataView("sptStrataMediaMarketGetList")
 
                         If miClientVersion >= MIN_POSITIVE_CLIENT_LOGGING_VERSION Then
                             u.XMLAppendChild(xResponseDoc, xResponse, "Message", "The Market " & u.XMLGetNodeValue(xItem, "MarketName") & " was added", False)
@@ -45,10 +48,11 @@ Namespace WJAPP.Modules.DataExchange
                     oView.RowFilter = "MarketID = " & dbNode(xItem, "MarketID", True) & " and MediaMarketKey <> " & dbNode(xItem, "MediaMarketKey", False)
                     If oView.Count = 0 Then
                         sSQL = "Update tMediaMarket Set MarketName = @MarketName, MarketID = @MarketID"
-                        sSQL &= " Where MediaMarketKey = " & u.SQLKey(u.XMLGetNodeValue(xItem, "MediaMarketKey"))
+                        sSQL &= " Where MediaMarketKey = " & u.SQLKey(u.XMLGetNodeValue(xItem, "MediaMarketKey")) & " And CompanyKey = @CompanyKey"
                         d.RemoveParameters(False)
                         d.AddParameter("@MarketName", u.DBValue(dbNode(xItem, "MarketName", False)))
                         d.AddParameter("@MarketID", u.DBValue(dbNode(xItem, "MarketID", False)))
+                        d.AddParameter("@CompanyKey", mlCompanyKey)
                         d.ExecNonQuery(CommandType.Text, sSQL)
 
                         If miClientVersion >= MIN_POSITIVE_CLIENT_LOGGING_VERSION Then
@@ -120,7 +124,9 @@ Namespace WJAPP.Modules.DataExchange
                 End If
             Next
             If miClientVersion >= MIN_POSITIVE_CLIENT_LOGGING_VERSION And mbSuccessful = True Then
-                u.XMLAppendChild(xResponseDoc, xResponse, "Message", "Client " & u.XMLGetNodeValue(xItem, "CompanyName") & " was created or updated", False)
+                For Each xDone As XmlNode In xRequest.ChildNodes
+                    u.XMLAppendChild(xResponseDoc, xResponse, "Message", "Client " & u.XMLGetNodeValue(xDone, "CompanyName") & " was created or updated", False)
+                Next
             End If
             xResponseDoc.Save(Response.OutputStream)
 
@@ -209,7 +215,9 @@ Namespace WJAPP.Modules.DataExchange
             Next
 
             If miClientVersion >= MIN_POSITIVE_CLIENT_LOGGING_VERSION And mbSuccessful = True Then
-                u.XMLAppendChild(xResponseDoc, xResponse, "Message", "The division " & u.XMLGetNodeValue(xItem, "DivisionName") & " was created or updated", False)
+                For Each xDone As XmlNode In xRequest.ChildNodes
+                    u.XMLAppendChild(xResponseDoc, xResponse, "Message", "The division " & u.XMLGetNodeValue(xDone, "DivisionName") & " was created or updated", False)
+                Next
             End If
             xResponseDoc.Save(Response.OutputStream)
 
@@ -300,7 +308,9 @@ Namespace WJAPP.Modules.DataExchange
             Next
 
             If miClientVersion >= MIN_POSITIVE_CLIENT_LOGGING_VERSION And mbSuccessful = True Then
-                u.XMLAppendChild(xResponseDoc, xResponse, "Message", "Product " & u.XMLGetNodeValue(xItem, "ProductName") & " was created", False)
+                For Each xDone As XmlNode In xRequest.ChildNodes
+                    u.XMLAppendChild(xResponseDoc, xResponse, "Message", "Product " & u.XMLGetNodeValue(xDone, "ProductName") & " was created", False)
+                Next
             End If
             xResponseDoc.Save(Response.OutputStream)
 
