@@ -150,7 +150,7 @@ Partial Public Class strata
                         d.ExecNonQuery("sptVoucherRecalcAmounts")
 
                     Catch ex2 As Exception
-                        u.XMLAppendChild(xResponseDoc, xResponse, "Error", "75 - Error on Invoice Detail" & u.XMLGetNodeValue(x, "LinkID", Nothing) & " for invoice '" & sInvoiceNo & "' " & ex2.Message, False)
+                        u.XMLAppendChild(xResponseDoc, xResponse, "Error", "75 - Error on Invoice Detail" & u.XMLGetNodeValue(xLineDetail, "LinkID", Nothing) & " for invoice '" & sInvoiceNo & "' " & ex2.Message, False)
                         xResponseDoc.Save(Response.OutputStream)
                         Exit Sub
                     End Try
@@ -199,7 +199,7 @@ Partial Public Class strata
         If sInvoiceMonth.Length = 1 Then
             sInvoiceMonth = "0" & sInvoiceMonth
         End If
-        d.AddParameter("@InvoiceMonth", u.DBValue(dbNode(xInvoice, "InvoiceMonth", False)), 0, 0)
+        d.AddParameter("@InvoiceMonth", sInvoiceMonth, 0, 0)
         d.AddParameter("@InvoiceYear", "20" + u.DBValue(dbNode(xInvoice, "InvoiceYear", False)), 0, 0)
         d.AddParameter("@TotalInvoiceGross", SqlDbType.Decimal, 16, u.DBValue(dbNode(xInvoice, "DollarsApprovedGross", False)), 24, 6)
         d.AddParameter("@TotalInvoiceNet", SqlDbType.Decimal, 16, u.DBValue(dbNode(xInvoice, "DollarsApprovedNet", False)), 24, 6)
