@@ -144,7 +144,7 @@ Partial Public Class strata
     d.RemoveParameters()
 
     d.AddParameter("@CompanyKey", mlCompanyKey)
-    d.AddParameter("@LinkID", mlCompanyKey)
+    d.AddParameter("@LinkID", xRequest.GetAttribute("LinkID"))
     ds = d.ExecuteDataset("sptStrataBCOrderOrderGet")
 
     ds.WriteXml(Response.OutputStream)
