@@ -117,7 +117,7 @@ Public Class sync
         End If
       End If
     Catch ex As Exception
-      Response.Write(ex.Message & vbCrLf & ex.StackTrace)
+      Response.Write("An error occurred while processing the request")
       u.EmailError(ex.Message, ex.Message & vbCrLf & ex.StackTrace)
     End Try
   End Sub
@@ -207,7 +207,7 @@ Public Class sync
       If mbUseFolders Then
         SQL &= " AND EXISTS ( SELECT * FROM tCMFolderIncludeInSync WHERE CMFolderKey = v.CMFolderKey AND UserKey = " & mlUserKey & "  )"
 
-        SQL = SQL & " AND ( EXISTS (SELECT * FROM tCMFolder WHERE UserKey = " & mlUserKey & ") "
+        SQL = SQL & " AND ( EXISTS (SELECT * FROM tCMFolder WHERE UserKey = " & mlUserKey & " AND CMFolderKey = v.CMFolderKey) "
         SQL &= " OR "
         SQL &= "EXISTS (SELECT EntityKey "
         SQL &= "FROM tCMFolderSecurity "
@@ -349,7 +349,7 @@ Public Class sync
 
 
     Catch ex As Exception
-      Me.Response.Write(ex.Message)
+      Throw
     End Try
 
   End Sub
@@ -382,13 +382,18 @@ Public Class sync
           End If
         Else
           AddResult(sID, Update.GetAttrValue("LocalID"), "Error", "Could not determine the system ID", "Delete", Format(Now.ToUniversalTime(), "yyyy-MM-dd HH:mm:ss"))
+          Exit Sub
         End If
       End If
       d.RemoveParameters()
       Dim PrefRow As DataRow = d.ExecuteDataRow(CommandType.Text, "SELECT * FROM tPreference (NOLOCK) WHERE CompanyKey = " & mlCompanyKey.ToString)
       If Not PrefRow Is Nothing Then
         If u.OverrideNull(PrefRow("SyncDeletesContacts"), 0) = 1 Then
-          Call deleteContactByKey(lUserKey)
+          If deleteContactByKey(lUserKey) Then
+            AddResult(sID, Update.GetAttrValue("LocalID"), "OK", "Deleted", "Delete", Format(Now.ToUniversalTime(), "yyyy-MM-dd HH:mm:ss"))
+          Else
+            AddResult(sID, Update.GetAttrValue("LocalID"), "Error", "The contact could not be deleted", "Delete", Format(Now.ToUniversalTime(), "yyyy-MM-dd HH:mm:ss"))
+          End If
         Else
           AddResult("0", Update.GetAttrValue("LocalID"), "Not Allowed", "The server does not allow deleting contacts from the sync program", "Delete", Format(Now.ToUniversalTime(), "yyyy-MM-dd HH:mm:ss"))
           Exit Sub
@@ -461,7 +466,7 @@ Public Class sync
       Else
         If UpdateAllowed(row("USERKEY"), CurFolderKey) Then
           Call UpdateDORLEMEXContact(row, row("USERKEY"), CurFolderKey)
-          AddResult(lUserKey & "|" & lCompanyKey, Update.GetAttrValue("LocalID"), "OK", "", "Update", u.OverrideBlank(Format(Now.ToUniversalTime(), "yyyy-MM-dd HH:mm:ss"), Format(Date.Now(), "yyyy-MM-dd HH:mm:ss")))
+          AddResult(cID, Update.GetAttrValue("LocalID"), "OK", "", "Update", u.OverrideBlank(Format(Now.ToUniversalTime(), "yyyy-MM-dd HH:mm:ss"), Format(Date.Now(), "yyyy-MM-dd HH:mm:ss")))
         End If
       End If
 
@@ -909,7 +914,7 @@ Public Class sync
                       xNew = .NewChild("MonthOfYear", "0")
                       xNew = .NewChild("DayOfWeekMask", DayOfWeekMask)
                       xNew = .NewChild("Instance", "0")
-                      xNew = .NewChild("Interval", Interval)
+                      xNew = .NewChild("Interval", mP)
 
                     Case "Week"
                       MonthOfYear = CStr(u.OverrideBlank(us.GetAttribute("MonthRange"), 0))
@@ -925,7 +930,7 @@ Public Class sync
                       xNew = .NewChild("Instance", Interval)
                       xNew = .NewChild("MonthOfYear", MonthOfYear)
                       xNew = .NewChild("DayOfMonth", DayOfMonth)
-                      xNew = .NewChild("Interval", Interval)
+                      xNew = .NewChild("Interval", mP)
 
 
                   End Select
@@ -1010,9 +1015,9 @@ Public Class sync
                 xNew = .NewChild("Regenerate", 1)
                 .NewChild2("OriginalDate", CDate(u.OverrideNull(drvException("OriginalStart"), drvException("EventStart"))).ToShortDateString)
                 xNew = .NewChild("RecurrenceState", 3)
-                xNew = .NewChild("BusyStatus", u.OverrideNull(drv("ShowTimeAs"), 1) - 1)
+                xNew = .NewChild("BusyStatus", u.OverrideNull(drvException("ShowTimeAs"), 1) - 1)
 
-                If iDeleted = 1 Then
+                If u.OverrideNull(drvException("Deleted"), 0) = 1 Then
                   xNew = .NewChild("Deleted", "True")
                 Else
                   xNew = .NewChild("Deleted", "False")
@@ -1469,6 +1474,9 @@ Public Class sync
 
     Try
       Dim HA2 As String
+      If Nonce <> NonceValue() OrElse Realm <> "CreativeManager" OrElse uri <> Request.RawUrl Then
+        Return False
+      End If
       ' Calculate the digest just as the client did.
       ' Calculate HA1.
       Dim HA1 As String = crypt.MD5Hash(UserID & ":" & Realm & ":" & Passwd, , True).ToLower
@@ -1476,7 +1484,7 @@ Public Class sync
       ' Calculate HA2.
       HA2 = crypt.MD5Hash(HTTPMethod & ":" & uri, , True).ToLower
 
-      If CNonce Is Nothing Then
+      If CNonce.Length = 0 Then
         RequestDigest = crypt.MD5Hash(HA1 & ":" & Nonce & ":" & HA2, , True)
       Else
         RequestDigest = crypt.MD5Hash(HA1 & ":" & Nonce & ":" & Nc & ":" & CNonce & ":" & Qop & ":" & HA2, , True)
@@ -1510,12 +1518,8 @@ Public Class sync
     struAuthHeader = struAuthHeader & ", qop=" & Chr(34) & "auth" & Chr(34)
     struAuthHeader = struAuthHeader & ", stale=FALSE"
 
-    Dim struAuthHeader2 As String
-    struAuthHeader2 = "Basic realm=" & Chr(34) & "CreativeManager" & Chr(34)
-
 
     With Response
-      .AppendHeader("WWW-Authenticate", struAuthHeader2)
       .AppendHeader("WWW-Authenticate", struAuthHeader)
       .AppendHeader("Cache-Control", "no-cache")
       .ContentType = "text/xml"
