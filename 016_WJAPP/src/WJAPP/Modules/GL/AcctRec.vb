@@ -328,6 +328,9 @@ Namespace WJAPP.Modules.GL
             Dim CashAccountKey As Long = u.OverrideBlank(parms("CashAccountKey"), 0, "")
             Dim ErrorOccured As Boolean
 
+            d.AutoCloseConnection = False
+            d.BeginTransaction()
+
             If ProcessAll Then
                 Try
                     d.RemoveParameters(False)
@@ -347,12 +350,12 @@ Namespace WJAPP.Modules.GL
 
                 Catch ex As Exception
                     appendError("There was a problem saving", "row", "", "")
+                    d.RollbackTransaction()
+                    d.CloseConnection()
+                    d.AutoCloseConnection = True
                     Return setResponse()
                 End Try
             End If
-
-            d.AutoCloseConnection = False
-            d.BeginTransaction()
 
             For Each Item As com.TheSilentGroup.Fluorine.ASObject In Items
                 Try
@@ -627,12 +630,16 @@ Namespace WJAPP.Modules.GL
                         Dim sr As StreamReader
                         Dim lineString As String
                         sr = New StreamReader(importedTransactions)
-                        Do While Not sr.EndOfStream
-                            lineString = sr.ReadLine
-                            If lineString.Length > 0 Then
-                                lines.Add(parseLine(FIData, lineString))
-                            End If
-                        Loop
+                        Try
+                            Do While Not sr.EndOfStream
+                                lineString = sr.ReadLine
+                                If lineString.Length > 0 Then
+                                    lines.Add(parseLine(FIData, lineString))
+                                End If
+                            Loop
+                        Finally
+                            sr.Close()
+                        End Try
 
                 End Select
 
@@ -800,7 +807,7 @@ Namespace WJAPP.Modules.GL
 
                     If Not Microsoft.VisualBasic.IsNumeric(month) Then month = 1
                     If Not Microsoft.VisualBasic.IsNumeric(day) Then day = 1
-                    If Not Microsoft.VisualBasic.IsNumeric(year) Then year = 1900
+                    If Not Microsoft.VisualBasic.IsNumeric(year) Then year = 1900 Else year = System.Globalization.CultureInfo.CurrentCulture.Calendar.ToFourDigitYear(CInt(year))
                     Try
                         If DateTime.DaysInMonth(year, month) < day Then
                             day = DateTime.DaysInMonth(year, month)
