@@ -77,6 +77,7 @@ Public Class FinancialBudgets
 
     Public Function updateAdd(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
         If Not initRequest(request) Then Return response
+        If Not hasRight("gl_budget") Then Return setResponseAccessDenied()
 
         Dim oParms As com.TheSilentGroup.Fluorine.ASObject = parms.Item("item")
 
@@ -108,6 +109,7 @@ Public Class FinancialBudgets
                 response("GLBudgetKey") = lGLBudgetKey
 
             ElseIf iSelectBudgetType = 1 Then 'copy from Budget'
+                If Not checkAccess("tGLBudget", lFromBudget, "gl_budget") Then Return setResponseAccessDenied()
                 d.RemoveParameters()
                 d.AddParameter("@GLBudgetKey", lFromBudget)
                 d.AddParameter("@NewName", sNewName)
@@ -245,6 +247,7 @@ Public Class FinancialBudgets
             End If
 
         Catch ex As Exception
+            d.AutoCloseConnection = True
             appendError(ex.Message, "row")
         End Try
 
@@ -371,6 +374,7 @@ Public Class FinancialBudgets
         Dim acctSql As String
 
         d.AutoCloseConnection = False
+        Try
 
         acctSql = "create table #budget_detail (GLAccountKey int null, GLCompanyKey int null, OfficeKey int null, DepartmentKey int null, ClassKey int null, ClientKey int null)"
 
@@ -401,7 +405,9 @@ Public Class FinancialBudgets
         d.AddParameter("@Percent", dPercent)
         d.ExecNonQuery("sptGLBudgetAdjust")
 
-        d.AutoCloseConnection = True
+        Finally
+            d.AutoCloseConnection = True
+        End Try
 
         setEndTime()
         Return response
@@ -437,10 +443,12 @@ Public Class FinancialBudgets
             request("parameters").item("item").item("NewName") = request("parameters").item("item").item("BudgetName")
             oResponse = updateAdd(request)
             lBudgetKey = OverrideBlank(oResponse("GLBudgetKey"), 0, "")
+            If lBudgetKey = 0 Then Return oResponse
         Else
             Dim oRequest As New GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey)
 
             lBudgetKey = OverrideBlank(request("parameters").item("item").item("GLBudgetKey"), 0, "")
+            If Not checkAccess("tGLBudget", lBudgetKey, "gl_budget") Then Return setResponseAccessDenied()
             oRequest.clearParams()
             oRequest.addParam("GLBudgetKey", lBudgetKey)
             oRequest.addParam("BudgetName", request("parameters").item("item").item("BudgetName"))
