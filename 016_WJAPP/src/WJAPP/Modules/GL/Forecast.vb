@@ -133,6 +133,9 @@ Public Class Forecast
 		Dim sqlText As String = "select ISNULL(ActualCloseDate, EstCloseDate) as ForecastStartDate, * from tLead (nolock) where LeadKey = " & entityKey
 
 		If entity = "tLead" Then
+			If Not checkAccess("tLead", entityKey, "gl_forecast", True, False, False, "") Then
+				Return setResponseAccessDenied()
+			End If
 			sql.RemoveParameters(False)
 			Dim opportunity As ASObject = sql.ExecuteASObject(CommandType.Text, sqlText, "")
 			data("opportunity") = opportunity
@@ -501,6 +504,10 @@ Public Class Forecast
 			Return response
 		End If
 
+		If Not checkAccess("tForecast", u.OverrideBlank(parms("ForecastKey"), 0, ""), "gl_forecast", True, False, False, "") Then
+			Return setResponseAccessDenied()
+		End If
+
 		sql.RemoveParameters(False)
 		sql.AddParameter("@ForecastKey", u.OverrideBlank(parms("ForecastKey"), 0, ""), 0, 0)
 		sql.ExecNonQuery("sptForecastDelete")
@@ -681,23 +688,23 @@ Public Class Forecast
 
 			With tokenEmail
 				tokens("forecastName") = header("ForecastName")
-				tokens("types") = recipientKeys
 				tokens("startMonth") = u.OverrideBlank(header("StartMonth"), 1, "")
 				tokens("startYear") = u.OverrideBlank(header("StartYear"))
 
 				Dim subject As String = header("ForecastName") & .localizeSubject("|36825| - Please Review|", 300)
 
-				Dim emailKey As Integer = .processEmailPage(300, CLng(header("ForecastKey")), Nothing, True, tokens)
-				If emailKey > 0 Then
-					For Each de As DictionaryEntry In recipients
+				For Each de As DictionaryEntry In recipients
+					tokens("types") = de.Value
+					Dim emailKey As Integer = .processEmailPage(300, CLng(header("ForecastKey")), Nothing, True, tokens)
+					If emailKey > 0 Then
 						.clearAll(False)
 						.fromAddress = userEmail
 						.subject = subject
 						.addTo(de.Key, "")
 
 						.sendMail("", "", 0, emailKey, 0, True, True)
-					Next
-				End If
+					End If
+				Next
 			End With
 
 
