@@ -139,7 +139,7 @@ Public Class GLToday
             If parms.ContainsKey("settings") Then
                 Dim GLacctSettings As ASObject = parms("settings")
                 For Each de As DictionaryEntry In acctList
-                    If GLacctSettings.ContainsKey(de.Key) Then
+                    If Not GLacctSettings.ContainsKey(de.Key) Then
                         GLacctSettings(de.Key) = de.Value
                     End If
                 Next
@@ -170,7 +170,7 @@ Public Class GLToday
         If initRequest(request, True) Then
 
             Dim openItemQuery As OpenItemQuery = OverrideBlank(parms("openItemQuery"), 7)
-            getOpenItems(OpenItemQuery.OpenBankRecs, 0, dt)
+            getOpenItems(openItemQuery, 0, dt)
 
             addTable(dt, "openItems")
 
@@ -277,7 +277,7 @@ Public Class GLToday
 
     Public Function getDailyFeed(ByVal request As ASObject) As ASObject
         If initRequest(request, True) Then
-            Dim feedDate As Date = parms("actionDate")
+            Dim feedDate As Date = CDate(OverrideBlank(parms("actionDate"), Today))
             Dim actionDate As String = OverrideBlank(parms("actionDate"), Today.ToShortDateString)
             Dim currentUserOnly As Boolean = OverrideBlank(parms("currentUserOnly"), False)
             data("dailyFeed") = getDailyFeed(actionDate, OverrideBlank(parms("projectOption"), 0), feedDate, currentUserOnly)
@@ -378,6 +378,10 @@ Public Class GLToday
 
             d.RemoveParameters()
             d.AddParameter("@RecurTranKey", OverrideBlank(parms("recurTran")("RecurTranKey"), 0))
+            If Not canGenerate(OverrideNull(d.ExecScalar(CommandType.Text, "select Entity from tRecurTran (nolock) where RecurTranKey = @RecurTranKey"), "")) Then
+                appendError("You do not have the right to create this kind of transaction", "row")
+                Return setResponse()
+            End If
             Try
                 d.ExecNonQuery("sptRecurTranGenerate")
             Catch ex As Exception
@@ -423,9 +427,10 @@ Public Class GLToday
                         d.AddParameter("@RecurTranKey", OverrideBlank(selectedItems(index)("RecurTranKey"), 0))
                         Try
                             d.ExecNonQuery("sptRecurTranGenerate")
+                            selectedItems(index)("NewKey") = d.ReturnValue
                         Catch ex As Exception
+                            appendError("The recurring transaction could not be generated updated. " + ex.Message, "row")
                         End Try
-                        selectedItems(index)("NewKey") = d.ReturnValue
                     Else
                         anyBadEntries = anyBadEntries Or True
                     End If
