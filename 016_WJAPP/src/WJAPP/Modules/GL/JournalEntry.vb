@@ -325,6 +325,7 @@ Public Class JournalEntry
         End If
 
         Dim journalNumber As String = OverrideBlank(parms.Item("JournalNumber"))
+        If Not checkAccess("tJournalEntry", OverrideBlank(parms.Item("JournalEntryKey"), CLng(0), ""), "gl_journalentry") Then Return setResponseAccessDenied()
 
         db.RemoveParameters()
         db.AddParameter("@JournalEntryKey", OverrideBlank(parms.Item("JournalEntryKey"), CLng(0), ""))
@@ -618,14 +619,17 @@ Public Class JournalEntry
 
         Dim sql As String = ""
         If lineKey > 0 Then
+            db.RemoveParameters()
+            db.AddParameter("@JournalEntryDetailKey", lineKey)
+            If Not canEditEntry(OverrideNull(db.ExecScalar(CommandType.Text, "select JournalEntryKey from tJournalEntryDetail (nolock) where JournalEntryDetailKey = @JournalEntryDetailKey"), CLng(0))) Then Return setResponseAccessDenied()
 
             If isGLCRate Then
                 sql = "update tJournalEntryDetail set "
-                sql &= "GLCExchangeRate = " & glcExchangeRate
+                sql &= "GLCExchangeRate = " & glcExchangeRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sql &= " where JournalEntryDetailKey = " & lineKey
             Else
                 sql = "update tJournalEntryDetail set "
-                sql &= "ExchangeRate = " & exchangeRate
+                sql &= "ExchangeRate = " & exchangeRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sql &= " where JournalEntryDetailKey = " & lineKey
             End If
 
@@ -655,7 +659,15 @@ Public Class JournalEntry
         Return setResponse()
     End Function
 
+    Private Function canEditEntry(ByVal journalEntryKey As Long) As Boolean
+        Return checkAccess("tJournalEntry", journalEntryKey, "gl_journalentry") Or checkAccess("tJournalEntry", journalEntryKey, "gl_view_journalentry")
+    End Function
+
     Private Function updateLine(ByVal item As ASObject) As Long
+        If Not canEditEntry(OverrideBlank(item.Item("JournalEntryKey"), CLng(0), "")) Then
+            appendError("You do not have access to this journal entry", "row", OverrideBlank(item.Item("JournalEntryDetailKey"), CLng(0), ""), "journalEntryDetail")
+            Return 0
+        End If
         db.RemoveParameters()
         db.AddParameter("@JournalEntryDetailKey", SqlDbType.Int, 16, DBValue(item.Item("JournalEntryDetailKey")))
         db.AddParameter("@JournalEntryKey", SqlDbType.Int, 16, DBValue(item.Item("JournalEntryKey")))
@@ -686,6 +698,10 @@ Public Class JournalEntry
     Public Sub deleteLine(ByVal item As ASObject)
         db.RemoveParameters()
         db.AddParameter("@JournalEntryDetailKey", OverrideBlank(item.Item("JournalEntryDetailKey"), CLng(0), ""))
+        If Not canEditEntry(OverrideNull(db.ExecScalar(CommandType.Text, "select JournalEntryKey from tJournalEntryDetail (nolock) where JournalEntryDetailKey = @JournalEntryDetailKey"), CLng(0))) Then
+            appendError("You do not have access to this journal entry", "row", OverrideBlank(item.Item("JournalEntryDetailKey"), CLng(0), ""), "journalEntryDetail")
+            Exit Sub
+        End If
         db.ExecNonQuery("sptJournalEntryDetailDelete")
         Select Case db.ReturnValue
             Case -1
@@ -698,7 +714,7 @@ Public Class JournalEntry
             Return response
         End If
 
-        If Not hasRight("gl_journalentry") And Not hasRight("gl_view_journalentry") Then
+        If Not hasRight("gl_journalentry") Then
             Return setResponseAccessDenied()
         End If
         response("keyMap") = updateDM(parms("lines"), "lines", "JournalEntryDetailKey", New DataManager.UpdateMethodCall(AddressOf updateLine), New DataManager.UpdateMethodCall(AddressOf updateLine), New DataManager.DeleteMethodCall(AddressOf deleteLine))
@@ -716,6 +732,7 @@ Public Class JournalEntry
         Dim checkMCRounding As Integer = OverrideBlank(parms("CheckMCRounding"), CLng(0), "")
         Dim journalNumber As String = OverrideBlank(parms("JournalNumber"), "")
         Dim glCompanyKey As Long = OverrideBlank(parms("GLCompanyKey"), CLng(0), "")
+        If Not checkAccess("tJournalEntry", journalEntryKey, "gl_postjournalentry") Then Return setResponseAccessDenied()
 
         Dim MCRoundingError As Double = 0
         Dim MCRoundingType As String = ""
@@ -787,6 +804,7 @@ Public Class JournalEntry
         Dim journalEntryKey As Long = OverrideBlank(parms.Item("JournalEntryKey"), CLng(0), "")
         Dim journalNumber As String = OverrideBlank(parms.Item("JournalNumber"))
         Dim glCompanyKey As Long = OverrideBlank(parms.Item("GLCompanyKey"), CLng(0), "")
+        If Not checkAccess("tJournalEntry", journalEntryKey, "gl_unpost") Then Return setResponseAccessDenied()
 
         db.RemoveParameters()
         db.AddParameter("@JournalEntryKey", SqlDbType.Int, 16, journalEntryKey)
@@ -952,6 +970,7 @@ Public Class JournalEntry
         Dim je As ASObject = parms.Item("JournalEntry")
         Dim journalEntryKey As Long = OverrideBlank(je.Item("JournalEntryKey"), CLng(0), "")
         If Not checkAccess("tJournalEntry", journalEntryKey) Or journalEntryKey <= 0 Then Return setResponseAccessDenied()
+        If Not hasRight("gl_approvejournalentry") Then Return setResponseAccessDenied()
 
         Dim approvalComments As String = OverrideBlank(je.Item("ApprovalComments"), "")
         Dim journalLog As String = ""
@@ -1039,6 +1058,10 @@ Public Class JournalEntry
         db.AddParameter("@ApprovedDate", DBNull.Value)
         db.AddParameter("@ApprovalComments", approvalComments)
         db.ExecNonQuery("sptJournalEntryUpdateStatus")
+        If db.ReturnValue < 0 Then
+            appendError("there was an error updating journal entry status", "row")
+            Return setResponse()
+        End If
 
         If approvalComments.Length > 0 Then
             journalLog = "Journal entry " & jeNumber & " was rejected with comments: " & approvalComments
