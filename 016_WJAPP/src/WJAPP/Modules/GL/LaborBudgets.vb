@@ -108,6 +108,7 @@ Namespace WJAPP.Modules.GL
             Dim budgetKey As Long
 
             If initRequest(request) = False Then Return response
+            If hasRight("laborbud_edit") = False Then Return setResponseAccessDenied()
 
             budget = parms("item")
             availableHrsByMonth = u.OverrideBlank(budget("HrsByMonth"), 0)
@@ -159,13 +160,14 @@ Namespace WJAPP.Modules.GL
             Dim budget As ASObject
 
             If initRequest(request) = False Then Return response
+            If hasRight("laborbud_edit") = False Then Return setResponseAccessDenied()
 
             budget = parms("item")
 
 
             d.RemoveParameters()
             d.AddParameter("@LaborBudgetKey", SqlDbType.Int, , u.OverrideBlank(budget("LaborBudgetKey"), 0))
-            d.AddParameter("@CompanyKey", SqlDbType.Int, , u.OverrideBlank(budget("CompanyKey"), 0))
+            d.AddParameter("@CompanyKey", SqlDbType.Int, , companyKey)
             d.AddParameter("@BudgetName", SqlDbType.VarChar, 200, u.DBValue(budget("BudgetName")))
             d.AddParameter("@Active", SqlDbType.TinyInt, , u.OverrideBlank(budget("Active"), 1))
             d.ExecNonQuery("sptLaborBudgetUpdate")
@@ -199,7 +201,16 @@ Namespace WJAPP.Modules.GL
             d.AddParameter("@Year", SqlDbType.Int, , currentYear)
             d.ExecNonQuery("sptLaborBudgetCopy")
 
-            budgetKey = d.ReturnValue
+            If d.ErrorCount() = 0 Then
+                If d.ReturnValue < 0 Then
+                    appendError("This budget could not be copied", "row")
+                    budgetKey = 0
+                Else
+                    budgetKey = d.ReturnValue
+                End If
+            Else
+                budgetKey = 0
+            End If
 
             response("key") = budgetKey
 
@@ -229,6 +240,7 @@ Namespace WJAPP.Modules.GL
             Dim item As ASObject
 
             If initRequest(request) = False Then Return response
+            If hasRight("laborbud_edit") = False Then Return setResponseAccessDenied()
 
             item = parms("item")
 
@@ -296,6 +308,7 @@ Namespace WJAPP.Modules.GL
 
             If initRequest(request) = False Then Return response
 
+            If hasRight("laborbud_edit") = False Then Return setResponseAccessDenied()
             item = parms("item")
             lastData = u.OverrideBlank(parms("LastData"), 0)
 
@@ -363,6 +376,7 @@ Namespace WJAPP.Modules.GL
 
             If initRequest(request) = False Then Return response
 
+            If hasRight("laborbud_edit") = False Then Return setResponseAccessDenied()
             laborBudgetDetailKey = u.OverrideBlank(parms("LaborBudgetDetailKey"), 0)
             lastData = u.OverrideBlank(parms("LastData"), 0)
 
@@ -390,6 +404,7 @@ Namespace WJAPP.Modules.GL
 
             If initRequest(request) = False Then Return response
 
+            If hasRight("laborbud_edit") = False Then Return setResponseAccessDenied()
             budgetKey = u.OverrideBlank(parms("LaborBudgetKey"), 0)
             budget = parms("budget")
 
@@ -436,6 +451,7 @@ Namespace WJAPP.Modules.GL
             Dim result As ASObject
             Dim budgetKey As Long
             Dim dr As DataRow
+            Dim skipped As Boolean
 
             If initRequest(request) = False Then Return response
 
@@ -447,6 +463,10 @@ Namespace WJAPP.Modules.GL
                 d.AddParameter("@LaborBudgetKey", budgetKey)
                 d.AddParameter("@UserKey", item("UserKey"))
                 dr = d.ExecuteDataRow("sptLaborBudgetDetailGet")
+                If IsNothing(dr) Then
+                    skipped = True
+                    Continue For
+                End If
                 item("LaborBudgetKey") = budgetKey
                 item("LaborBudgetDetailKey") = dr("LaborBudgetDetailKey")
                 request("parameters")("item") = item
@@ -455,6 +475,7 @@ Namespace WJAPP.Modules.GL
 
             Next
 
+            If skipped Then appendError("Some budget lines could not be imported", "row")
             response("LaborBudgetKey") = budgetKey
 
             Return response
