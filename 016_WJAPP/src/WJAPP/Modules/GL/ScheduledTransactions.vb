@@ -129,9 +129,9 @@ Public Class ScheduledTransactions
 
 		' get the original user count
 
-		sSQL = "select count(*) as UserCount from tRecurTranUser (nolock) where RecurTranKey = "
-		sSQL = sSQL & OverrideBlank(recurTran("RecurTranKey"), 0, "")
+		sSQL = "select count(*) as UserCount from tRecurTranUser (nolock) where RecurTranKey = @RecurTranKey"
 		d.RemoveParameters()
+		d.AddParameter("@RecurTranKey", OverrideBlank(recurTran("RecurTranKey"), 0, ""))
 		lUserCount = d.ExecScalar(CommandType.Text, sSQL)
 
 		d.RemoveParameters()
@@ -287,6 +287,14 @@ Public Class ScheduledTransactions
 
 		If Not initRequest(request, , False) Then Return response
 
+		s = New GALTEVIO.Framework.DBSession
+		s.Load("user", userKey)
+
+		If Not canGenerate(OverrideBlank(parms("recurTran")("Entity"), "")) Then
+			appendError("-10003", "row")
+			Return setResponse()
+		End If
+
 		avalaraEnabled = OverrideBlank(wjdb.GetPreference(companyKey, "AvalaraEnabled"), 0, "")
 
 		d.RemoveParameters()
@@ -295,6 +303,7 @@ Public Class ScheduledTransactions
 			d.ExecNonQuery("sptRecurTranGenerate")
 		Catch ex As Exception
 			appendError("The recurring transaction could not be generated updated. " & ex.Message, "row")
+			Return setResponse()
 		End Try
 
 		If d.ReturnValue < 0 Then
@@ -303,7 +312,7 @@ Public Class ScheduledTransactions
 			Dim lNewKey As Long
 			lNewKey = d.ReturnValue
 			data.Add("NewKey", d.ReturnValue)
-			If avalaraEnabled <> 0 Then
+			If avalaraEnabled <> 0 AndAlso parms("recurTran")("Entity") = "INVOICE" Then
 				'Calculate invoice transaction taxes in Avalara
 				Dim requestAvalara As New RemoteObjectRequest(request)
 				Dim mClientInvoice As New Modules.Billing.ClientInvoice
