@@ -56,6 +56,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
 
   Public Function updateMultiple(request As ASObject) As ASObject
     If Not initRequest(request, True) Then Return response
+    If Not hasRight("bill_companysetupedit") Then Return setResponseAccessDenied
     Dim options As ASObject = parms.item("options")
     Dim keys As String = u.OverrideBlank(parms.Item("keys"))
     Dim sSql As String = ""
@@ -94,7 +95,11 @@ Public Class CompanyX : Inherits RemoteObjectHandler
     End If
 
     If Not IsDBNull(data.Item("company")("CCNumber")) AndAlso data.Item("company")("CCNumber") <> "" Then
-      data.Item("company")("CCNumber") = u.Decrypt(data.Item("company")("CCNumber"))
+      If hasRight("bill_invoiceresearch") Then
+        data.Item("company")("CCNumber") = u.Decrypt(data.Item("company")("CCNumber"))
+      Else
+        data.Item("company")("CCNumber") = ""
+      End If
     End If
     al.logAppHistory(companyKey, userKey, "Company", "jaldelio.company.edit", parms.Item("companyKey"), data.Item("company")("CompanyName").ToString)
     Return setResponse
@@ -1350,9 +1355,11 @@ Public Class CompanyX : Inherits RemoteObjectHandler
       appendError("Server:" & sServer & "<br>Error: " & ex.Message, "NJAdmin", "", "")
     End Try
 
-    dv.RowFilter = "Active=1"
+    If dv IsNot Nothing Then
+      dv.RowFilter = "Active=1"
 
-    d.ExecNonQuery(CommandType.Text, "Update tCompany Set CurrentUserCount = " & dv.Count & " Where HostedKey = " & u.OverrideBlank(company.item("HostedKey"), 0, "") & " and ServerKey = " & u.OverrideBlank(company.item("ServerKey"), 0, ""))
+      d.ExecNonQuery(CommandType.Text, "Update tCompany Set CurrentUserCount = " & dv.Count & " Where HostedKey = " & u.OverrideBlank(company.item("HostedKey"), 0, "") & " and ServerKey = " & u.OverrideBlank(company.item("ServerKey"), 0, ""))
+    End If
 
 
     Return setResponse
