@@ -46,6 +46,7 @@ Namespace WJAPP.Modules.JaldeLio
         End Function
         Overrides Function deleteData(ByVal request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
+            If hasRight("sys_admin") = False Then Return setResponseAccessDenied()
 
             d.RemoveParameters()
             d.AddParameter("@InvoiceIssuesKey", parms("InvoiceIssuesKey"))
