@@ -77,6 +77,8 @@ Public Class ProductsX
                 appendError("Error updating this record.", "row", , "adminUpdateProducts")
             End If
 
+            Return result
+
 
         Catch e As Exception
 
