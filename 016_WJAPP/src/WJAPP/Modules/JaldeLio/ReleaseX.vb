@@ -250,6 +250,7 @@ Public Class ReleaseX
     
     Public Function deleteReleaseNote(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
         If Not initRequest(request, True, False) Then Return response
+        If Not hasRight("sys_update", True) Then Return setResponseAccessDenied()
 
         d.RemoveParameters(False)
         d.AddParameter("@ReleaseDetailKey", SqlDbType.Int, 16, parms("releaseDetailKey"), 0, 0)
@@ -282,30 +283,36 @@ Public Class ReleaseX
         Try
             d.BeginTransaction()
 
-            If u.FileExists(path & FileName, True) Then
-                ' try to delete the file
-                Dim fi As System.IO.FileInfo = New FileInfo(path & FileName)
-                Try
-                    fi.Delete()
-                Catch
-                    d.RollbackTransaction()
-                    appendError("-707", "row", "", "NJAdmin")
-                    Return setResponse()
-                End Try
-            End If
-
             d.RemoveParameters(False)
             d.AddParameter("@ReleaseFileKey", SqlDbType.Int, 16, ReleaseFileKey, 0, 0)
             d.ExecNonQuery("sptReleaseFilesDelete")
             If d.ErrorCount = 0 Then
                 If d.ReturnValue < 0 Then
                     If d.ReturnValue = -1 Then appendError("-700", "row", "", "NJAdmin")
+                    d.RollbackTransaction()
                 Else
+                    If u.FileExists(path & FileName, True) Then
+                        ' try to delete the file
+                        Dim fi As System.IO.FileInfo = New FileInfo(path & FileName)
+                        Try
+                            fi.Delete()
+                        Catch
+                            d.RollbackTransaction()
+                            appendError("-707", "row", "", "NJAdmin")
+                            Return setResponse()
+                        End Try
+                    End If
                     d.CommitTransaction()
                 End If
+            Else
+                d.RollbackTransaction()
             End If
 
         Catch ex As Exception
+            Try
+                d.RollbackTransaction()
+            Catch
+            End Try
             appendError("-700", "row", "", "NJAdmin")
         End Try
 
@@ -425,13 +432,14 @@ Public Class ReleaseX
         ' GetReleaseFile
         '------------------------------------------------------------------------------
         Dim content() As Byte = Nothing
+        Dim fs As FileStream = Nothing
 
         Try
             Dim path As String = u.EndsWith(u.GetAppSetting("ReleaseFilePath"), "\") & ReleaseID
             Dim fi As System.IO.FileInfo = New FileInfo(u.EndsWith(path, "\") & FileName)
 
             ' Open the stream and read it back.
-            Dim fs As FileStream = fi.OpenRead()
+            fs = fi.OpenRead()
             Dim size As Long = fs.Length
             If size = 0 Then
                 Return content
@@ -444,7 +452,10 @@ Public Class ReleaseX
             fs = Nothing
             Return content
         Catch EX As Exception
+            appendError("-700", "row", "", "NJAdmin")
             Return content
+        Finally
+            If fs IsNot Nothing Then fs.Close()
         End Try
     End Function
 
