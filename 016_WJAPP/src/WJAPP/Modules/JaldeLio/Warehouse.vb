@@ -82,6 +82,12 @@ Namespace WJAPP.Modules.JaldeLio
                 Return response
             End If
 
+            'check permission to update user data
+            If Not (hasRight("sys_admin")) And Not (Me.userKey = CLng(u.OverrideBlank(parms("UserKey"), 0))) Then
+                appendError("-900", "row", "", "NJAdmin")
+                Return setResponseAccessDenied()
+            End If
+
             Try
                 d.RemoveParameters()
 
@@ -138,6 +144,11 @@ Namespace WJAPP.Modules.JaldeLio
                 Return response
             End If
 
+            If Not hasRight("sys_admin") Then
+                appendError("-900", "row", "", "NJAdmin")
+                Return setResponseAccessDenied()
+            End If
+
             d.RemoveParameters()
             d.AddParameter("@FirstName", SqlDbType.VarChar, 100, u.DBValue(u.OverrideBlank(parms("FirstName"))))
             d.AddParameter("@LastName", SqlDbType.VarChar, 100, u.DBValue(u.OverrideBlank(parms("LastName"))))
@@ -168,6 +179,11 @@ Namespace WJAPP.Modules.JaldeLio
 
             If Me.initRequest(request) = False Then
                 Return response
+            End If
+
+            If Not hasRight("sys_admin") Then
+                appendError("-900", "row", "", "NJAdmin")
+                Return setResponseAccessDenied()
             End If
 
             userId = CLng(parms("userKey"))
