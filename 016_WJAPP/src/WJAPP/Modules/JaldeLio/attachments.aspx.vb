@@ -87,8 +87,8 @@ Namespace WJAPP.Modules.JaldeLio
 							If d.ReturnValue < 0 Then
 								If d.ReturnValue = -1 Then
 									u.ErrorAdd("This value could not be added")
-									d.RollbackTransaction()
 								End If
+								d.RollbackTransaction()
 							Else
 								Try
 									oFile(0).SaveAs(FilePath & fileName)
@@ -100,6 +100,8 @@ Namespace WJAPP.Modules.JaldeLio
 								AttachmentKey = d.GetParameterValue("@oIdentity")
 								d.CommitTransaction()
 							End If
+						Else
+							d.RollbackTransaction()
 						End If
 					Else
 						If Entity.Length > 0 And EntityKey <> 0 Then
@@ -134,7 +136,7 @@ Namespace WJAPP.Modules.JaldeLio
 		End Sub
 
 		Private Shared Function blockedExtension(fileName As String) As Boolean
-			Return Array.IndexOf(BLOCKED_EXTENSIONS, Path.GetExtension(fileName).ToLowerInvariant()) >= 0
+			Return Array.IndexOf(BLOCKED_EXTENSIONS, Path.GetExtension(fileName.TrimEnd("."c, " "c)).ToLowerInvariant()) >= 0
 		End Function
 
 		Private Shared Function safeFileName(fileName As String) As String
@@ -145,7 +147,7 @@ Namespace WJAPP.Modules.JaldeLio
 		Private Shared Function replaceMultipleDots(fileName As String) As String
 			Dim firstDotIndex As Integer = fileName.IndexOf("..")
 			If firstDotIndex < 0 Then Return fileName
-			Dim dotRunEnd As Integer = firstDotIndex + 1
+			Dim dotRunEnd As Integer = fileName.Length
 			For i As Integer = firstDotIndex To fileName.Length - 1
 				If fileName.Substring(i, 1) <> "." Then
 					dotRunEnd = i
