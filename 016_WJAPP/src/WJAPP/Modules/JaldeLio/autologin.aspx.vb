@@ -8,7 +8,7 @@ Namespace WJAPP.Modules.JaldeLio
 		Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 			Dim sAuth As String = Request.Cookies("a")?.Value
 			If sAuth Is Nothing Then Response.[End]() : Exit Sub
-			Dim useHandoff As Boolean = CBool(Request.QueryString("plat"))
+			Dim useHandoff As Boolean = Not String.IsNullOrEmpty(Request.QueryString("plat")) AndAlso CBool(Request.QueryString("plat"))
 			If Not u.parseAuth(sAuth, userKey, companyKey, False, Nothing) Then Me.appendError("Invalid Authentication", "", 0L, "") : Response.[End]() : Exit Sub
 			Dim desk As New WJAPP.Framework.Desktop
 			Dim userInfo As ASObject = desk.checkUserActive(userKey, companyKey, False, False)
