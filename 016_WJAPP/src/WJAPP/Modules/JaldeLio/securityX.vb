@@ -80,6 +80,7 @@ Namespace WJAPP.Modules.JaldeLio
         End Function
         Public Function getSecurityGroupRights(request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
+            If Not hasRight("sys_admin") Then Return setResponseAccessDenied()
             d.RemoveParameters()
             d.AddParameter("@SecurityGroupKey", SqlDbType.Int, 16, parms("SecurityGroupKey"))
             data("assignedList") = d.ExecuteDataTable("sptRightAssignedGetGroupList")
