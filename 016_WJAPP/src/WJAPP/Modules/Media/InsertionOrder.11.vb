@@ -21,7 +21,7 @@ Partial Public Class InsertionOrder
     Else
       Recipients = getRecipients(purchaseOrderKey)
     End If
-    Dim row As DataRow
+    Dim row As Object
     Dim filePath As String
     For Each row In Recipients
       ' Only users not yet notified and with an email address are mailed, so calling this again
