@@ -38,10 +38,6 @@ Partial Public Class InsertionOrder
             Return setResponseAccessDenied()
         End If
 
-        ' delete attachments
-        deleteAttachments(key)
-
-
         ' Get this info for the log
         ' 
         ' will return an error if the row does not exist so rowcount should be
@@ -81,6 +77,9 @@ Partial Public Class InsertionOrder
 
 
         Else
+
+            ' delete attachments
+            deleteAttachments(key)
 
             ' If the get returned no row, entityType is still "", so the text becomes " was
             ' deleted".
@@ -311,8 +310,7 @@ Partial Public Class InsertionOrder
 
         ' check budget warnings
         Dim dt As DataTable = getBudgetWarnings(dataItem)
-        ' This is Nothing or an older table if the budget query fails, because its exception is
-        ' swallowed.
+        ' This is Nothing if the budget query fails, and its error is recorded in the response.
         data.Add("BudgetWarning", dt)
 
 
@@ -350,6 +348,7 @@ Partial Public Class InsertionOrder
         db.RemoveParameters()
         db.ExecNonQuery(CommandType.Text, sql, True)
 
+        dt = Nothing
         Try
 
             Dim projectkey As Long = OverrideBlank(updated("ProjectKey"), 0L)
@@ -363,6 +362,7 @@ Partial Public Class InsertionOrder
             ' keys from #items. It only sees the row inserted above.
             dt = db.ExecuteDataTable(CommandType.StoredProcedure, "spProjectOverBudgetMultiple")
         Catch ex As Exception
+            appendError(ex.Message + " ")
         End Try
         ' Closing the connection drops #items. This explicit close is required because auto-close
         ' was switched off above.
