@@ -47,13 +47,16 @@ Public Class MediaEstimate
 	Public Function getDashList(request As ASObject) As ASObject
 		If Not initRequest(request) Then Return response
 
+		If Not hasRight("media_editestimate") Then Return setResponseAccessDenied()
+
 		Dim projectKey As String = OverrideBlank(parms("projectKey"), 0, "")
 		Dim dt As DataTable
 		Dim sSQL As String = ""
 		cn.RemoveParameters()
 		If projectKey > 0 Then
-			sSQL = "select *, isnull(EstimateID + '-', '') + isnull(EstimateName, '') as FullEstimateName from tMediaEstimate (nolock) where ProjectKey = @ProjectKey"
+			sSQL = "select *, isnull(EstimateID + '-', '') + isnull(EstimateName, '') as FullEstimateName from tMediaEstimate (nolock) where ProjectKey = @ProjectKey and CompanyKey = @CompanyKey"
 			cn.AddParameter("@ProjectKey", projectKey)
+			cn.AddParameter("@CompanyKey", companyKey)
 		Else
 			sSQL = "select *, isnull(EstimateID + '-', '') + isnull(EstimateName, '') as FullEstimateName from tMediaEstimate (nolock) where CompanyKey = @CompanyKey"
 			cn.AddParameter("@CompanyKey", companyKey)
@@ -123,6 +126,7 @@ Public Class MediaEstimate
 		If Not initRequest(request) Then Return response
 
 		Dim estimateKey As Long = OverrideBlank(parms("MediaEstimateKey"), 0, "")
+		If Not checkAccess("tMediaEstimate", estimateKey, "media_editestimate") Then Return setResponseAccessDenied()
 		cn.RemoveParameters()
 		cn.AddParameter("@MediaEstimateKey", estimateKey)
 		dt = cn.ExecuteDataTable("sptPurchaseOrderGetForMediaEstimate")
