@@ -26,6 +26,10 @@ Public Class Publication
 
         Dim vendorKey As Long = CLng(u.OverrideBlank(parms("VendorKey"), 0))
 
+        If Not checkAccess("tCompany", vendorKey) Then
+            Return setResponseAccessDenied()
+        End If
+
         d.RemoveParameters()
         Dim sql As String = "SELECT ISNULL(DefaultAddressKey,0)"
         sql &= " FROM tCompany c"
@@ -61,6 +65,10 @@ Public Class Publication
         If vendorKey = 0 Then
             appendError("The vendor id is not valid", "row")
             Return setResponse()
+        End If
+
+        If Not checkAccess("tCompany", vendorKey) Then
+            Return setResponseAccessDenied()
         End If
 
         response("companyRow") = f.GetCompanyRow(vendorKey)
@@ -383,7 +391,7 @@ Public Class Publication
         Next
         data.Add("conversation", conversation.ToArray)
         If conversationFiltered > 0 Then
-            If conversationFiltered > 10 Then
+            If conversationFiltered > If(conversationMax > 0, conversationMax, 10) Then
                 data.Add("conversationHasMore", True)
             Else
                 data.Add("conversationHasMore", False)
