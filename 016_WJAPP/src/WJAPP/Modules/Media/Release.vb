@@ -60,10 +60,11 @@ Public Class Release : Inherits RemoteObjectHandler : Implements IValidation
             detail("TimeStamp") = UnixTS
             details2.Rows.Add(detail)
         Next
-        Dim bulk As New Data.SqlClient.SqlBulkCopy(u.GetAppSetting("ConnectionString"))
-        bulk.BulkCopyTimeout = 300
-        bulk.DestinationTableName = "tMediaPlanReleaseOrderWorker"
-        bulk.WriteToServer(details2)
+        Using bulk As New Data.SqlClient.SqlBulkCopy(u.GetAppSetting("ConnectionString"))
+            bulk.BulkCopyTimeout = 300
+            bulk.DestinationTableName = "tMediaPlanReleaseOrderWorker"
+            bulk.WriteToServer(details2)
+        End Using
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey)
         d.AddParameter("@UserKey", userKey)
