@@ -13,6 +13,9 @@ Namespace WJAPP.Modules.Media
             If Me.initRequest(request, True) = False Then Return Me.response
 
             Dim vendorKey As Long = u.OverrideBlank(parms.Item("VendorKey"), 0)
+            If Not checkAccess("tCompany", vendorKey) Then
+                Return setResponseAccessDenied()
+            End If
 
             d.RemoveParameters(False)
             Dim query As String = "SELECT ISNULL(DefaultAddressKey,0)"
@@ -46,6 +49,10 @@ Namespace WJAPP.Modules.Media
                     Me.appendError("The vendor id is not valid")
                     Return Me.setResponse
                 End If
+            End If
+
+            If Not checkAccess("tCompany", vendorKey) Then
+                Return setResponseAccessDenied()
             End If
 
             Me.response.Item("companyRow") = f.GetCompanyRow(vendorKey)
@@ -327,7 +334,7 @@ Namespace WJAPP.Modules.Media
             Me.data.Add("conversation", conversation.ToArray)
 
             If conversationTotalCount > 0 Then
-                If conversationTotalCount > 10 Then
+                If conversationTotalCount > If(conversationCount > 0, conversationCount, 10) Then
                     Me.data.Add("conversationHasMore", True)
                 Else
                     Me.data.Add("conversationHasMore", False)
