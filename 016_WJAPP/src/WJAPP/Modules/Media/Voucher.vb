@@ -256,6 +256,8 @@ Namespace WJAPP.Modules.Media
                                 mediaPlanDetailKey = f.ValidMediaPlanDetail(.companyKey, .getFieldValue("SpotLinkID"))
                                 .setEntityKey("MediaPlanDetailKey", mediaPlanDetailKey, True)
                             End If
+                        Else
+                            .addRowError("Invalid mediaPlanVoucherDetailKey")
                         End If
                     Else
                         mediaPlanDetailKey = f.ValidMediaPlanDetail(.companyKey, .getFieldValue("SpotLinkID"))
