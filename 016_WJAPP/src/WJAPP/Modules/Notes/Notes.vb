@@ -135,7 +135,7 @@ Namespace WJAPP.Modules.Notes
 
 			If Not checkAccess("", 0, "notes_view") Then Return setResponseAccessDenied()
 
-			If parms("entity") = "Company" And _
+			If u.OverrideBlank(parms("entity"), "Company") = "Company" And _
 				Not hasRight("notes_edit") Then
 				Return setResponseAccessDenied()
 
