@@ -239,7 +239,7 @@ Public Class ResourceManagement
 
                         d.RemoveParameters(False)
                         d.AddParameter("@PlanningProjectKey", u.OverrideNull(row("ProjectKey"), 0), 0, 0)
-                        d.AddParameter("@UserKey", userKey, 0, 0)
+                        d.AddParameter("@UserKey", getUserKey, 0, 0)
                         d.AddParameter("@ServiceKey", serviceKey, 0, 0)
 
                         Dim dsRetained As DataSet = d.ExecuteDataset("sptTaskUserHourGetForPlanningProject")
@@ -265,6 +265,7 @@ Public Class ResourceManagement
                     Next
 
                 Catch ex As Exception
+                    appendError(ex.Message)
                 End Try
 
                 addTable(reportData, "trafficTasks", "")
