@@ -224,11 +224,10 @@ Namespace WJAPP.Modules.Project
             If parms.ContainsKey("settings") Then
                 'loop through the returned parms and update our returned settings object by matching what is sent
                 Dim returnedSettings As ASObject = parms("settings")
-                ' Saved values win here: each saved key that the client also sent is overwritten
-                ' with the saved value. Keys only the client sent keep the client's value, and
-                ' saved keys the client left out drop out of settings.
+                ' Client values win here: each key the client sent keeps the client's value, and
+                ' saved keys the client left out are filled in from the saved settings.
                 For Each dictEntry As DictionaryEntry In settings
-                    If returnedSettings.ContainsKey(dictEntry.Key) Then returnedSettings(dictEntry.Key) = dictEntry.Value 'only update the returned settings that we allow to be set (as above)
+                    If Not returnedSettings.ContainsKey(dictEntry.Key) Then returnedSettings(dictEntry.Key) = dictEntry.Value 'keep the saved value for settings the client did not send
                 Next
                 'If we were changing settings here that we wanted to save, we would do that in the returnedSettings
                 settings = returnedSettings
@@ -451,7 +450,7 @@ Namespace WJAPP.Modules.Project
                 Return response
             End If
 
-            Dim currentDate As Date = parms("actionDate")
+            Dim currentDate As Date = CDate(u.OverrideBlank(parms("actionDate"), MyBase.Today))
             ' The same parameter is read twice: as a Date for the time zone lookup, and as a
             ' string that falls back to today's short date when blank.
             Dim ActionDate As String = u.OverrideBlank(parms("actionDate"), MyBase.Today.ToShortDateString)
