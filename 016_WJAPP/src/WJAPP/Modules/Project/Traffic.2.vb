@@ -159,7 +159,7 @@ Partial Public Class Traffic
             While currentSummaryKeysHT.Count > 0 And cnt < 5
                 For Each dr In dt.Rows
                     If Not atLeastOneTaskHasAProjectColor Then
-                        atLeastOneTaskHasAProjectColor = True
+                        If OverrideBlank(dr("ProjectColor"), "").Length > 0 Then atLeastOneTaskHasAProjectColor = True
                     End If
 
                     currentTaskKeysHT.Add(CLng(dr("TaskKey")), 0)
