@@ -1042,7 +1042,7 @@ Namespace WJAPP.Modules.Project
                     ' task rows, table 1 the assignments to recalc, table 2 the buckets, and table
                     ' 3 the view passed to loadForAssignmentFromList. The check is skipped when
                     ' EndDate falls before the current period start (OriginalCalendarProcess).
-                    If ds.Tables.Count < 4 Then
+                    If ds Is Nothing OrElse ds.Tables.Count < 4 Then
                         appendError("Less than 4 tables returned", "row")
                         appendError("DB Errors: " & d.ErrorsHTML)
                         Return setResponse()
@@ -1057,7 +1057,7 @@ Namespace WJAPP.Modules.Project
             pStamp = Now
 
             Dim dv As DataView
-            If d.Populated Then
+            If d.Populated AndAlso ds IsNot Nothing Then
                 If loadBuckets Then
                     dv = ds.Tables(2).DefaultView
                     Dim logApp As String = u.OverrideBlank(parms("application"))
@@ -1126,6 +1126,7 @@ Namespace WJAPP.Modules.Project
                     Dim taskUserHourValue As Double
                     For Each row As DataRowView In dv
                         Dim planningProjectHour As Double = 0
+                        taskUserHourValue = 0
                         Dim planningProjectBucketStart As Date = row("BucketStart")
 
                         d.RemoveParameters()
@@ -1208,12 +1209,11 @@ Namespace WJAPP.Modules.Project
                         For Each row As DataRowView In dv
                             Dim rowSearch As String = u.OverrideNull(row("TaskUserKey"), 0).ToString
                             row.BeginEdit()
-                            ' If Select fails here, for example on a date string it cannot parse
-                            ' in the filter, the error is ignored and the row keeps its current
-                            ' Hours.
+                            ' If Select fails here, the error is ignored and the row keeps its
+                            ' current Hours.
                             Try
                                 'Fix for JT-27015.
-                                Dim findString As String = "RetainerKey = " & u.OverrideNull(row("RetainerKey"), 0).ToString & " And BucketStart = '" & row("BucketStart") & "' AND UserKey = " & u.OverrideNull(row("UserKey"), 0).ToString & " AND ServiceKey = " & u.OverrideNull(row("ServiceKey"), 0).ToString
+                                Dim findString As String = "RetainerKey = " & u.OverrideNull(row("RetainerKey"), 0).ToString & " And BucketStart = #" & CDate(row("BucketStart")).ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "# AND UserKey = " & u.OverrideNull(row("UserKey"), 0).ToString & " AND ServiceKey = " & u.OverrideNull(row("ServiceKey"), 0).ToString
                                 Dim findRows() As DataRow = dt.Select(findString)
                                 If findRows.Length > 0 Then
                                     Dim findRow As DataRow = findRows(0)
@@ -1254,13 +1254,6 @@ Namespace WJAPP.Modules.Project
                     ' goes to loadForAssignmentFromList and to the client.
                     dv.RowFilter = ""
 
-                    Dim sendMeData As New ASObject
-                    sendMeData("rows") = getArrayFromDataTable(taskDone)
-
-                    GALTEVIO.Framework.TaskUserHour.loadForAssignmentFromList(companyKey, sendMeData("rows"), dv, ds.Tables(3).DefaultView, s("StartDate"), s("EndDate"))
-
-                    data("trafficBuckets") = dv.Table
-
                     Try
                         'This code creates grid for online task. Online task are not place in planning project so they should not show in bucket.
                         Dim dvOnline As DataView = taskDone.DefaultView
@@ -1273,7 +1266,7 @@ Namespace WJAPP.Modules.Project
 
                             d.RemoveParameters()
                             d.AddParameter("@PlanningProjectKey", u.OverrideNull(row("ProjectKey"), 0))
-                            d.AddParameter("@UserKey", userKey)
+                            d.AddParameter("@UserKey", u.OverrideNull(row("UserKey"), 0))
                             d.AddParameter("@ServiceKey", rowServiceKey)
                             Dim ds4 As DataSet = d.ExecuteDataset("sptTaskUserHourGetForPlanningProject")
 
@@ -1300,7 +1293,16 @@ Namespace WJAPP.Modules.Project
                             row.EndEdit()
                         Next
                     Catch e2 As Exception
+                        appendError(e2.Message)
                     End Try
+
+                    Dim sendMeData As New ASObject
+                    sendMeData("rows") = getArrayFromDataTable(taskDone)
+
+                    GALTEVIO.Framework.TaskUserHour.loadForAssignmentFromList(companyKey, sendMeData("rows"), dv, ds.Tables(3).DefaultView, s("StartDate"), s("EndDate"))
+
+                    data("trafficBuckets") = dv.Table
+
                     'End 1/12/09 mod
                     data.Add("trafficTasks", sendMeData)
                 End If
