@@ -362,12 +362,15 @@ Partial Public Class Traffic
 			Throw New Exception("Application parameter not set")
 		End If
 		Dim obj As ASObject = parms("detailItem")
-		Dim dateChanged As Boolean = DBBool(OverrideBlank(obj("DateChanged"), 0L, ""))
-		Dim descriptionChanged As Boolean = DBBool(OverrideBlank(obj("DescriptionChanged"), 0L, ""))
 		If Not obj Is Nothing Then
+			Dim dateChanged As Boolean = DBBool(OverrideBlank(obj("DateChanged"), 0L, ""))
+			Dim descriptionChanged As Boolean = DBBool(OverrideBlank(obj("DescriptionChanged"), 0L, ""))
 			Dim projKey As Long = OverrideBlank(obj("ProjectKey"), 0L, "")
 			If projKey > 0 Then
 				If Not checkAccess("tProject", projKey, "", True, False, False, "") Then
+					Return setResponseAccessDenied()
+				End If
+				If Not checkAccess("tTaskUser", OverrideBlank(obj("TaskUserKey"), 0L, ""), "", True, False, False, "") Then
 					Return setResponseAccessDenied()
 				End If
 				Dim sql As String
