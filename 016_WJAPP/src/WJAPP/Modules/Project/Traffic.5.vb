@@ -47,6 +47,7 @@ Namespace WJAPP.Modules.Project
                 ' The temp tables below live only as long as this connection, so it must stay open
                 ' until both stored procedure calls have read them.
                 d.AutoCloseConnection = False
+                Try
                 d.RemoveParameters(False)
 
                 Dim sql As String
@@ -210,9 +211,11 @@ Namespace WJAPP.Modules.Project
                 d.AddParameter("@PullOverDueAssignments", 1L, 0, 0)
                 addTable(d.ExecuteDataTable("sptTaskUserSearchTaskListRM"), "overdueTasks", "")
 
-                d.AutoCloseConnection = False
-
                 Return setResponse()
+
+                Finally
+                    d.AutoCloseConnection = True
+                End Try
 
             End If
 
