@@ -95,6 +95,7 @@ Partial Public Class Traffic
 				If Long.TryParse(part.Trim(), keyValue) Then safeKeys.Add(keyValue.ToString())
 			Next
 		End If
+		If safeKeys.Count > 0 Then
 		Dim sql As String = "SELECT DISTINCT ProjectKey FROM tTask (NOLOCK) WHERE TaskKey IN (" & String.Join(",", safeKeys) & ") "
 		d.RemoveParameters(False)
 		Dim dv As DataView = d.ExecuteDataView(CommandType.Text, sql)
@@ -107,6 +108,7 @@ Partial Public Class Traffic
 				Notifications.sendAssignmentNotification(projectKey, toUserKey, uSession.UserKey, u.OverrideBlank(uSession.UserEmail, ""), uSession.Culture, companyKey, Nothing, True, False)
 			End If
 		Next
+		End If
 		For Each item As DictionaryEntry In key2
 			scheduleUpdatedRTN(u.OverrideBlank(item.Key, 0, ""))
 		Next
