@@ -121,10 +121,11 @@ Namespace WJAPP.Modules.Project
                     Dim daySlots As New ArrayList
                     Dim trafficTime As New ArrayList
                     Dim blockoutDays As New ArrayList
-                    ' Rows are matched against us.Item("UserKey"), which is only replaced with the
-                    ' resolved key at the end of this iteration.
+                    ' Rows are matched against us.Item("UserKey"), which is replaced with the
+                    ' resolved key here.
                     uk = OverrideBlank(us.Item("UserKey"), 0)
                     If uk = -1 Then uk = userKey
+                    us.Item("UserKey") = uk
 
                     'Get the Task User Statuses for the user
                     dba.RemoveParameters()
