@@ -595,6 +595,7 @@ Public Class Billing
 
         Catch ex As Exception
             appendError(ex.Message, "row")
+            blnLogTransaction = False
             db.AutoCloseConnection = True
         End Try
 
@@ -636,11 +637,16 @@ Public Class Billing
                     Next
                 Else
                     clientAddress = SEP.GetClientAddress(invoiceHeader("ClientKey"))
+                    Dim blnTaxErrorsBefore As Boolean = errorsExist()
                     calculateTaxesAvalara(invoiceHeader, parms("Project"), invoiceAddress, clientAddress, mlGLCompanyKey)
+                    If Not blnTaxErrorsBefore AndAlso errorsExist() Then
+                        lnInvoiceKey = 0
+                        data("InvoiceKey") = lnInvoiceKey
+                    End If
                 End If
             End If
 
-            If db.Populated Then
+            If db.Populated And lnInvoiceKey > 0 Then
                 sInvoiceNumber = Utilities.OverrideNull(drInvoice("InvoiceNumber"), "")
                 sClientID = Utilities.OverrideNull(drInvoice("ClientID"), "")
                 If sInvoiceNumber.Length > 0 Then
@@ -1023,7 +1029,6 @@ Public Class Billing
                         lsComments = lsComments & " TaskID " & options("ToTaskID")
                     End If
                     lsComments = lsComments & " by " & SEP.GetUserName(userKey)
-                    lsComments = "Task changed to " & Utilities.OverrideBlank(options("ToTaskID"), Now(), "") & " by " & SEP.GetUserName(userKey)
 
             End Select
 
@@ -1472,6 +1477,7 @@ Public Class Billing
 
             If validateTaskChange(lWhiteRow, lProjectKey, lsToTaskID) Then
                 updateLabor(request)
+                If accessDenied Then Return setResponse()
                 ProjectRollup(lProjectKey)
 
                 If logTransaction Then
@@ -1663,6 +1669,7 @@ Public Class Billing
             appendError(ex.Message, "row")
             db.AutoCloseConnection = True
         End Try
+        db.AutoCloseConnection = True
         Return setResponse()
 
     End Function
@@ -1857,6 +1864,13 @@ Public Class Billing
 
         Dim newTimeKey As String
 
+        If Not checkAccess("tProject", Utilities.OverrideBlank(lTransaction("ProjectKey"), 0)) Then
+            Return setResponseAccessDenied()
+        End If
+        If msEntity = "LABOR" AndAlso Not checkAccess("tTime", 0, "", , , , msEntityKey) Then
+            Return setResponseAccessDenied()
+        End If
+
         If msEntity = "LABOR" Then
             If Utilities.OverrideBlank(lTransaction("WIPPostingInKey")) > 0 Then
                 'Change rate on time to new rate written down by transfer.
@@ -1950,6 +1964,9 @@ Public Class Billing
         Dim lServiceKey As Long = Utilities.OverrideBlank(parms("ServiceKey"), 0, "")
         For Each row In lTransactions
             strUIDTranKey = Utilities.OverrideNull(row("UIDTranKey"), "")
+            If Not checkAccess("tTime", 0, "", , , , strUIDTranKey) Then
+                Return setResponseAccessDenied()
+            End If
 
             db.RemoveParameters()
             db.AddParameter("@TimeKey", strUIDTranKey)
@@ -1966,6 +1983,12 @@ Public Class Billing
         If Not initRequest(request) Then Return response
 
         Dim lTimeEntry As Object = parms("TimeEntryRow")
+        If Not checkAccess("tTime", 0, "", , , , Utilities.OverrideBlank(lTimeEntry("TranKey"), "")) Then
+            Return setResponseAccessDenied()
+        End If
+        If Not checkAccess("tProject", Utilities.OverrideBlank(lTimeEntry("ProjectKey"), 0)) Then
+            Return setResponseAccessDenied()
+        End If
         db.RemoveParameters()
         db.AddParameter("@TimeKey", Utilities.OverrideBlank(lTimeEntry("TranKey"), ""))
         db.AddParameter("@ProjectKey", lTimeEntry("ProjectKey"))
@@ -2093,6 +2116,10 @@ Public Class Billing
         If Not initRequest(request) Then Return response
 
         Dim lTransaction As Object = parms("transaction")
+
+        If Not checkAccess("tProject", Utilities.OverrideBlank(lTransaction("ProjectKey"), 0)) Then
+            Return setResponseAccessDenied()
+        End If
 
         Try
             db.RemoveParameters()
@@ -2338,7 +2365,9 @@ Public Class Billing
 
         lRetVal = vf.ValidTaskIDPercentComplete("tTime", 0, msEntityKey, mlToProjectKey, msToTaskID, userKey)
 
-        If lRetVal = -2 Then
+        If lRetVal = -1 Then
+            appendError("-101", "row")
+        ElseIf lRetVal < 0 Then
             appendError("The task is 100% complete and you do not have the right to charge labor or expense to completed tasks.", "row")
         End If
 
