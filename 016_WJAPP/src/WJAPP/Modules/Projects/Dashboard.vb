@@ -144,6 +144,7 @@ Public Class Dashboard
     If Not initRequest(request) Then Return response
 
     Dim projectKey As Long = u.OverrideBlank(parms("projectKey"), -1, "")
+    If Not checkAccess("tProject", projectKey) Then Return setResponseAccessDenied()
     Dim showTime As Integer = u.OverrideBlank(parms("showTime"), 0, "")
     Dim reportKey As Integer = u.OverrideBlank(parms("reportKey"), -1, "")
 
@@ -509,6 +510,7 @@ Public Class Dashboard
     Dim projectData As ASObject = parms("projectData")
 
     Dim projectKey As Long = projectData("ProjectKey")
+    If Not checkAccess("tProject", projectKey) Then Return setResponseAccessDenied()
     Dim changedFields As New ArrayList
 
     'UpdateCF
@@ -648,6 +650,7 @@ Public Class Dashboard
       d.AddParameter("@ReviewDeliverableKey", reviewDeliverableKey)
       originalValue = d.ExecuteDataRow("sptReviewDeliverableGet")
     End If
+    If Not checkAccess("tReviewDeliverable", reviewDeliverableKey) Then Return setResponseAccessDenied()
 
     d.RemoveParameters()
     d.AddParameter("@ReviewDeliverableKey", reviewDeliverableKey)
@@ -672,6 +675,7 @@ Public Class Dashboard
 
     Dim projectData As ASObject = parms("projectData")
     Dim projectKey As Long = projectData("ProjectKey")
+    If Not checkAccess("tProject", projectKey) Then Return setResponseAccessDenied()
     Dim statusNotes As String = u.OverrideBlank(projectData("StatusNotes"))
     Dim detailedNotes As String = u.OverrideBlank(projectData("NextSteps"))
     Dim clientNotes As String = u.OverrideBlank(projectData("ClientNotes"))
@@ -682,6 +686,10 @@ Public Class Dashboard
       d.AddParameter("@UserKey", userKey)
       d.AddParameter("@ProjectKey", projectKey)
       currentProperties = d.ExecuteDataRow("sptProjectGet2")
+    End If
+    If currentProperties Is Nothing Then
+      appendError("The project could not be found")
+      Return setResponse()
     End If
 
     d.RemoveParameters()
