@@ -536,8 +536,10 @@ Namespace WJAPP.Modules.Projects
 
 
             If Not initRequest(request, True) Then Return response
+            If Not checkAccess("tReviewDeliverable", parms("ReviewDeliverableKey")) Then Return setResponseAccessDenied()
             toProjectKey = OverrideBlank(parms("ToProjectKey"), 0)
             If toProjectKey > 0 Then
+                If Not checkAccess("tProject", toProjectKey) Then Return setResponseAccessDenied()
                 db.RemoveParameters()
                 db.AddParameter("@CompanyKey", companyKey)
                 db.AddParameter("@UserKey", userKey)
@@ -575,6 +577,10 @@ Namespace WJAPP.Modules.Projects
                 entityProjectKey = OverrideBlank(item("ProjectKey"), 0)
                 requestKey = OverrideBlank(item("RequestKey"), 0)
                 deliverbleType = "P"
+                If Not getRight("approveadd") And Not (isClientVendorLogin And requestKey > 0) Then Return setResponseAccessDenied()
+                If OverrideBlank(item("ReviewDeliverableKey"), 0) > 0 Then
+                    If Not checkAccess("tReviewDeliverable", item("ReviewDeliverableKey")) Then Return setResponseAccessDenied()
+                End If
                 If updateStatus Then
                     If OverrideBlank(item("DeliverableStatusKey"), 0) > 0 Then
                         db.RemoveParameters()
@@ -586,8 +592,10 @@ Namespace WJAPP.Modules.Projects
                 End If
                 If requestKey = 0 Then
                     If entityProjectKey > 0 Then
+                        If Not checkAccess("tProject", entityProjectKey) Then Return setResponseAccessDenied()
                         projectRow = pm.GetProjectRow(entityProjectKey)
                     Else
+                        If Not checkAccess("tCampaign", entityProjectKey * -1) Then Return setResponseAccessDenied()
                         deliverbleType = "C"
                         projectRow = pm.GetCampaignRow(entityProjectKey * -1)
                     End If
@@ -687,7 +695,7 @@ Namespace WJAPP.Modules.Projects
             End If
 
             If Not item Is Nothing Then
-                deliverableUpdatedRTN(OverrideBlank(item("ReviewDeliverableKey"), 0))
+                deliverableUpdatedRTN(key)
             End If
             Return key
         End Function
@@ -1042,6 +1050,7 @@ Namespace WJAPP.Modules.Projects
 
             If Not initRequest(request, True) Then Return response
             reviewDeliverableKey = OverrideBlank(parms("ReviewDeliverableKey"), 0)
+            If Not checkAccess("tReviewDeliverable", reviewDeliverableKey) Then Return setResponseAccessDenied()
             statusKey = OverrideBlank(parms("DeliverableStatusKey"), 0)
             currentStatusKey = OverrideBlank(parms("CurrentDeliverableStatusKey"), 0)
             newStatusName = OverrideBlank(parms("NewStatusName"), "")
@@ -1177,6 +1186,7 @@ Namespace WJAPP.Modules.Projects
             cm = New CFManager
             CustomFieldKey = parms("CF")
             deliverableKey = parms("deliverableKey")
+            If Not checkAccess("tReviewDeliverable", deliverableKey) Then Return setResponseAccessDenied()
 
             If cm.validate(CustomFieldKey) Then
                 cm.save(CustomFieldKey, "Deliverable", deliverableKey, userKey)
@@ -1262,6 +1272,7 @@ Namespace WJAPP.Modules.Projects
             dbs = New DBSession
             dbs.Load("user", userKey)
             deliverableKey = parms("ReviewDeliverableKey")
+            If Not checkAccess("tReviewDeliverable", deliverableKey) Then Return setResponseAccessDenied()
             projectKey = OverrideBlank(parms("ProjectKey"), 0)
             deliverableName = OverrideBlank(parms("DeliverableName"))
 
@@ -1287,7 +1298,7 @@ Namespace WJAPP.Modules.Projects
                             Case Else
                         End Select
                     Case Else
-                        Me.deliverableUpdatedRTN(deliverableKey)
+                        Me.deliverableUpdatedRTN(deliverableKey, True)
                         If projectKey > 0 Then
                             f.LogEvent(companyKey, userKey, "Deliverable", deliverableKey, "Project Deliverable Deleted", projectKey, "Deliverable " & deliverableName & " was removed from the project", OverrideBlank(projectRow("ProjectNumber"), ""), "", 0)
                         Else
@@ -1298,7 +1309,7 @@ Namespace WJAPP.Modules.Projects
                         wd.clearReviewFolder(deliverableKey)
                 End Select
             Else
-                Me.deliverableUpdatedRTN(deliverableKey)
+                Me.deliverableUpdatedRTN(deliverableKey, True)
             End If
             Return setResponse()
         End Function
@@ -1316,6 +1327,9 @@ Namespace WJAPP.Modules.Projects
             keyMap = New ArrayList
             deliverbleList = deliverbleKeys.Split(",")
             For Each rowKey As Object In deliverbleList
+                If Not checkAccess("tReviewDeliverable", rowKey) Then Return setResponseAccessDenied()
+            Next
+            For Each rowKey As Object In deliverbleList
                 Dim deliverableName As String
                 Dim projectKey As Long
                 Dim projectRow As DataRow
@@ -1326,7 +1340,7 @@ Namespace WJAPP.Modules.Projects
                 Dim row As ASObject = db.ExecuteASObject("sptReviewDeliverableGet")
                 projectKey = OverrideBlank(row("ProjectKey"), 0)
                 deliverableName = OverrideBlank(row("DeliverableName"))
-                Dim newDeliverableKey As Long
+                Dim newDeliverableKey As Long = 0
                 If projectKey <> 0 Then
                     If projectKey > 0 Then
                         projectRow = f.GetProjectRow(projectKey)
@@ -1359,6 +1373,12 @@ Namespace WJAPP.Modules.Projects
                             wd.clearReviewFolder(deliverableKey)
                     End Select
 
+                Else
+                    db.RemoveParameters()
+                    db.AddParameter("@ReviewDeliverableKey", deliverableKey)
+                    db.ExecNonQuery("sptReviewDeliverableDelete")
+                    If db.ReturnValue = -1 Then newDeliverableKey = -1
+                    If db.ReturnValue >= 0 Then newDeliverableKey = deliverableKey
                 End If
                 obj = New ASObject
                 obj("OldReviewDeliverableKey") = deliverableKey
