@@ -220,7 +220,7 @@ Public Class Diary
 
 			'mark the post as read to remove from the desktop
 			Dim desk As WJAPP.Framework.Desktop = New WJAPP.Framework.Desktop
-			desk.markRead(userKey, "tActivity", activityKey)
+			desk.markRead("tActivity", activityKey, userKey)
 
 			sql = "CREATE TABLE #UserKeys (UserKey int NULL, IsClient int NULL)"
 			d.RemoveParameters()
@@ -292,7 +292,7 @@ Public Class Diary
 		d.AddParameter("@ProjectKey", DBNull.Value)
 		d.AddParameter("@UserKey", userKey)
 		Dim ds As DataSet = d.ExecuteDataset("sptActivityGetDiaryDetail")
-		If Not ds Is Nothing Then
+		If Not ds Is Nothing AndAlso ds.Tables(0).Rows.Count > 0 Then
 			Try
 				If ds.Tables(0).Rows.Count > 0 Then
 					vRow = ds.Tables(0).Rows(0)
@@ -426,6 +426,10 @@ Public Class Diary
 
 		If vProjectKey = 0 Then vProjectKey = projectKey
 
+		If Not checkAccess("tActivity", parentActivityKey) OrElse Not checkAccess("tProject", vProjectKey, prjnotes) Then
+			Return setResponseAccessDenied()
+		End If
+
 		Dim reply As ASObject = New ASObject
 		reply("ParentActivityKey") = dr("ActivityKey")
 		reply("Subject") = dr("Subject")
@@ -445,10 +449,6 @@ Public Class Diary
 
 		If vProjectKey > 0 Then
 			addTable(getSubscriptions(vProjectKey, False, taskKey), "defaultEmails")
-		End If
-
-		If Not checkAccess("tProject", vProjectKey, prjnotes) Then
-			Return setResponseAccessDenied()
 		End If
 
 
@@ -529,7 +529,7 @@ Public Class Diary
 								If channelID.Length > 0 Then
 									'Update project record with channelID
 									d.RemoveParameters()
-									d.AddParameter("@ProjectKey", parms("ProjectKey"), 0, 0)
+									d.AddParameter("@ProjectKey", dr("ProjectKey"), 0, 0)
 									d.AddParameter("@SlackChannelID", channelID, 0, 0)
 									d.ExecNonQuery("sptProjectUpdateSlackChannelID")
 
@@ -603,6 +603,9 @@ Public Class Diary
 		db.Load("user", userKey)
 
 		If u.OverrideBlank(vdata("ParentActivityKey"), CLng(0)) > 0 Then
+			If Not checkAccess("tActivity", u.OverrideBlank(vdata("ParentActivityKey"), CLng(0))) Then
+				Return setResponseAccessDenied()
+			End If
 			vParentRow = f.GetActivityRow(u.OverrideBlank(vdata("ParentActivityKey"), CLng(0)))
 		End If
 
@@ -686,6 +689,9 @@ Public Class Diary
 		canDeleteActivities = True
 		canEditOtherActivities = True
 		Dim activityKey As Long = u.OverrideBlank(parms("activityKey"), CLng(0))
+		If Not checkAccess("tActivity", activityKey) Then
+			Return setResponseAccessDenied()
+		End If
 		deleteActivityByKey(activityKey, userKey, companyKey)
 
 		Return setResponse()
@@ -702,6 +708,9 @@ Public Class Diary
 		Dim tabindex As Long = 0
 		Dim activityKey As Long = u.OverrideBlank(parms("ActivityKey"), CLng(0))
 		Dim clientVendorLogin As Integer = CInt(u.OverrideBlank(parms("ClientVendorLogin"), CLng(0)))
+		If Not checkAccess("tProject", u.OverrideBlank(parms("ProjectKey"), CLng(0))) Then
+			Return setResponseAccessDenied()
+		End If
 
 		d.RemoveParameters()
 		d.AddParameter("@ProjectKey", u.OverrideBlank(parms("ProjectKey"), CLng(0)))
@@ -735,6 +744,10 @@ Public Class Diary
 			Return response
 		End If
 
+		If Not checkAccess("tActivity", u.OverrideBlank(parms("activityKey"), CLng(0))) Then
+			Return setResponseAccessDenied()
+		End If
+
 		d.RemoveParameters()
 		d.AddParameter("@ActivityKey", u.OverrideBlank(parms("activityKey"), CLng(0)))
 		d.AddParameter("@UserKey", u.OverrideBlank(parms("userKey"), userKey))
@@ -747,6 +760,10 @@ Public Class Diary
 	Public Function sendDiaryEmailNotification(ByVal request As ASObject) As ASObject
 		Dim ok As Boolean = initRequest(request, True, False)
 		If Not ok Then Return setResponse()
+
+		If Not checkAccess("tActivity", u.OverrideBlank(parms("ActivityKey"), CLng(0))) Then
+			Return setResponseAccessDenied()
+		End If
 
 		d.RemoveParameters()
 		d.AddParameter("@ActivityKey", u.OverrideBlank(parms("ActivityKey"), CLng(0)))
@@ -871,6 +888,10 @@ Public Class Diary
 	Public Function getActivityAttachments(ByVal request As ASObject) As ASObject
 		Dim ok As Boolean = initRequest(request, True, False)
 		If Not ok Then Return setResponse()
+
+		If Not checkAccess("tActivity", u.OverrideBlank(parms("activityKey"), CLng(0))) Then
+			Return setResponseAccessDenied()
+		End If
 
 		d.RemoveParameters()
 		d.AddParameter("@AssociatedEntity", "tActivity")
