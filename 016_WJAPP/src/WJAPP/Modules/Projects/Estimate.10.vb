@@ -214,7 +214,7 @@ Partial Public Class Estimate
 		End If
 		data.Add("EstimateKey", estimateKey)
 
-		If pullFromSchedule = 1 Then
+		If pullFromSchedule = 1 And estimateKey > 0 Then
 			d.RemoveParameters(False)
 			d.AddParameter("@ProjectKey", projectKey, 0, 0)
 			d.AddParameter("@EstimateKey", estimateKey, 0, 0)
@@ -226,7 +226,7 @@ Partial Public Class Estimate
 		' d.ReturnValue holds the result of whichever command last ran on d, not necessarily
 		' sptEstimateInsert. The tax step also needs the company to have tax enabled and
 		' auto-calculation not disabled.
-		If d.ReturnValue >= 0 And avalaraEnabled <> 0 And Not disableAutoCalculate Then
+		If d.ReturnValue >= 0 And estimateKey > 0 And avalaraEnabled <> 0 And Not disableAutoCalculate Then
 			d.RemoveParameters(False)
 			d.AddParameter("@CompanyKey", companyKey)
 			d.AddParameter("@EstimateKey", estimateKey)
