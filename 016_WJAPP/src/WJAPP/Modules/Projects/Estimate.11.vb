@@ -203,7 +203,7 @@ Namespace WJAPP.Modules.Projects
         data.Add("avalaraDataUpdated", True)
       End If
       If avalaraEnabled And OverrideBlank(estimate!ApprovedQty, 0, "") <> OverrideBlank(ApprovedQty) Then
-        data.Add("avalaraDataUpdated", True)
+        data("avalaraDataUpdated") = True
       End If
 
       Dim DeleteStatement As String = "delete tEstimateNotify where EstimateKey = " & estimateKey
