@@ -53,7 +53,7 @@ Namespace WJAPP.Modules.Projects
                 Return Me.setResponseAccessDenied()
             End If
 
-            estimate = parms("estimate")
+            estimate = Nothing
             Dim comment As String = u.OverrideBlank(parms("ApprovalComments"), "")
             Dim internal As Integer = 1 ' default to internal approval (0 = external approval)
             Dim avaTaxEnabled As Long = u.OverrideBlank(f.GetPreference(companyKey, "AvalaraEnabled"), 0)
@@ -383,7 +383,7 @@ Namespace WJAPP.Modules.Projects
                 Return Me.setResponseAccessDenied()
             End If
 
-            estimate = parms("estimate")
+            estimate = Nothing
             Dim comment As String = u.OverrideBlank(parms("ApprovalComments"), "")
             Dim internal As Integer = 1 ' default to internal rejection
             Dim ds As DataSet
