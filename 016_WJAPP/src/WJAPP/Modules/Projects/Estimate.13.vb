@@ -184,7 +184,7 @@ Namespace WJAPP.Modules.Projects
             Return setResponseAccessDenied()
          End If
 
-         estimate = parms.Item("estimate")
+         estimate = Nothing
          Dim comments As String = u.OverrideBlank(parms.Item("ApprovalComments"), "")
          Dim internal As Integer = 1
 
@@ -316,6 +316,7 @@ Namespace WJAPP.Modules.Projects
 
          If d.ReturnValue <= 0 Then
             ' no rows affected!
+            appendError(-301)
          Else
             f.LogEvent(userKey, "Estimate", estimateKey, "Cancelled", projectKey, "Estimate " + estimateName + " was cancelled", projectNumber)
 
