@@ -36,6 +36,7 @@ Namespace WJAPP.Modules.Projects
             If errorsExist.Equals(False) Then
 
                 convertImportLines()
+                If errorsExist Then Return setResponse()
 
                 Dim dsMain As DataSet
                 Dim updateEstimate As Boolean = True
@@ -110,7 +111,7 @@ Namespace WJAPP.Modules.Projects
                 db.AddParameter("@SalesTaxKey", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("SalesTaxKey"), 0L, ""), 0L), 0, 0)	'//ByVal@SalesTaxKey int
                 db.AddParameter("@SalesTax2Key", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("SalesTax2Key"), 0L, ""), 0L), 0, 0)
                 db.AddParameter("@LaborTaxable", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("LaborTaxable"), 0L, "")), 0, 0)
-                db.AddParameter("@Contingency", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("Contingency"), 0.0, "", 2)), 0, 0)
+                db.AddParameter("@Contingency", DBValue(OverrideBlank(estimate("Contingency"), 0.0, "", 2)), 0, 0)
                 db.AddParameter("@ChangeOrder", SqlDbType.TinyInt, 16, DBValue(OverrideBlank(estimate("ChangeOrder"), 0L, "")), 0, 0)
                 db.AddParameter("@InternalApprover", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("InternalApprover"), 0L, "")), 0, 0)
                 db.AddParameter("@InternalDueDate", SqlDbType.SmallDateTime, 16, DBValue(OverrideBlank(estimate("InternalDueDate"), "")), 0, 0)
@@ -170,10 +171,12 @@ Namespace WJAPP.Modules.Projects
 
 
                         ' newKey is read from the identity output only for a new estimate. When
-                        ' the header already carried a key, newKey stays 0, and the logging,
-                        ' comment, status and response steps below receive that 0.
+                        ' the header already carried a key, newKey takes that key, and the
+                        ' logging, comment and status steps below receive it.
                         If estimateKey <= 0 Then
                             newKey = db.GetIdentity("@oIdentity")
+                        Else
+                            newKey = estimateKey
                         End If
 
 
@@ -264,11 +267,11 @@ Namespace WJAPP.Modules.Projects
                 End If
 
                 'Submit for approval already?
-                If updateEstimate = True And approvedEstimate = 1 Then
+                If updateEstimate = True And approvedEstimate = 1 And hasError = False And newKey > 0 Then
 
 
                     ' This only runs when the header's Approved is 1, because updateEstimate is
-                    ' never set to anything but True. It does not check hasError.
+                    ' never set to anything but True. It is skipped when the save failed.
                     db.RemoveParameters(False)
                     db.AddParameter("@EstimateKey", SqlDbType.Int, 16, newKey, 0, 0)	'//ByVal@EstimateKey int
                     ' Status 4 here matches the status later passed to sendEmail.
@@ -317,7 +320,7 @@ Namespace WJAPP.Modules.Projects
 
                 ' For a new estimate, the created key replaces estimateKey so the detail reload
                 ' returns the saved row. An existing key is left as sent.
-                If newKey > 0 Then
+                If newKey > 0 And estimateKey <= 0 Then
 
                     response.Item("key") = newKey
                     estimateKey = newKey
