@@ -348,6 +348,8 @@ Partial Public Class Estimate
             ds = dbData.ExecuteDataset("sptEstimateConvertImportLines")
         Catch ex3 As Exception
             appendError("Error converting import lines", "row")
+            dbData.AutoCloseConnection = True
+            Exit Sub
         End Try
         dbData.AutoCloseConnection = True
 
