@@ -261,6 +261,7 @@ Namespace WJAPP.Modules.Projects
 
             Dim estimateObject As ASObject = parms("estimate")
             Dim estProjectKey As Long = OverrideBlank(estimateObject("ProjectKey"), 0, "")
+            If Not checkAccess("tProject", estProjectKey, "", True, False, False, "") Then Return setResponseAccessDenied()
             Dim rtn As Long = rollupToOpportunity(estProjectKey)
 
             If rtn = 1 Then
