@@ -120,6 +120,7 @@ Partial Public Class Estimate
         ' must stay open from here until it is restored further down, or
         ' sptEstimateTaskExpenseToQuoteAll and the later select would not see the rows.
         d.AutoCloseConnection = False
+        Try
         d.RemoveParameters(False)
         Try
             ' Errors are ignored because the table can already exist on a connection kept open
@@ -204,12 +205,14 @@ Partial Public Class Estimate
             End If
         Next
 
+        Finally
         Try
             d.ExecNonQuery(CommandType.Text, "DROP TABLE #tExpense", True)
         Catch
         End Try
-        ' This restores the default only on the normal path through the method.
+        ' This restores the default on every path through the method.
         d.AutoCloseConnection = True
+        End Try
         Return setResponse()
     End Function
 End Class
