@@ -362,11 +362,11 @@ Public Class Files : Inherits RemoteObjectHandler
         Dim projectKey As Int64 = parms("ProjectKey")
         Dim moveOrCopy As String = u.OverrideBlank(parms("moveOrCopy"), "move")
 
-        Dim webdavOptions As ASObject = WebDAVUtils.initWebdav(companyKey, userKey, projectKey)
-
         If u.OverrideBlank(parms("campaign"), False, "") And projectKey > 0 Then
             projectKey = projectKey * -1
         End If
+
+        Dim webdavOptions As ASObject = WebDAVUtils.initWebdav(companyKey, userKey, projectKey)
 
         If webdavOptions("webdavType") <> WebDAV.ServerType.Amazon And MoveTo = "Top Level" Then
             MoveTo = ""
@@ -475,8 +475,8 @@ Public Class Files : Inherits RemoteObjectHandler
             For Each r As DataRow In securityTable.Rows
                 If u.OverrideBlank(r("ProjectKey"), 0, "") <> 0 And u.OverrideBlank(r("Path")).ToString.Length = 0 Then
                     Dim itemRow As ASObject = u.getASObjectFromDataRow(r)
-                    If Not alGroups(r("EntityKey")) Is Nothing Then
-                        itemRow("ParentKey") = alGroups(r("EntityKey"))("WebDavSecurityKey")
+                    If Not alGroups(CStr(r("EntityKey").ToString)) Is Nothing Then
+                        itemRow("ParentKey") = alGroups(CStr(r("EntityKey").ToString))("WebDavSecurityKey")
                     End If
                     alGroups(CStr(r("EntityKey").ToString)) = itemRow
                 End If
@@ -486,15 +486,15 @@ Public Class Files : Inherits RemoteObjectHandler
                 If u.OverrideBlank(r("ProjectKey"), 0, "") <> 0 Then
                     If u.OverrideBlank(r("Path")).ToString.Length = 0 Then
                         Dim itemRow As ASObject = u.getASObjectFromDataRow(r)
-                        If Not alGroups(r("EntityKey")) Is Nothing Then
-                            itemRow("ParentKey") = alGroups(r("EntityKey"))("WebDavSecurityKey")
+                        If Not alGroups(CStr(r("EntityKey").ToString)) Is Nothing Then
+                            itemRow("ParentKey") = alGroups(CStr(r("EntityKey").ToString))("WebDavSecurityKey")
                         End If
                         alGroups(CStr(r("EntityKey").ToString)) = itemRow
                     Else
                         If u.OverrideBlank(r("Path")) = currentPath.ToUpper Then
                             Dim aso As ASObject = u.getASObjectFromDataRow(r)
-                            If Not alGroups(r("EntityKey")) Is Nothing Then
-                                aso("ParentKey") = alGroups(r("EntityKey"))("WebDavSecurityKey")
+                            If Not alGroups(CStr(r("EntityKey").ToString)) Is Nothing Then
+                                aso("ParentKey") = alGroups(CStr(r("EntityKey").ToString))("WebDavSecurityKey")
                             End If
                             alGroups(CStr(r("EntityKey").ToString)) = aso
                         End If
@@ -774,7 +774,7 @@ Public Class Files : Inherits RemoteObjectHandler
             returnItem("CanDelete") = True
             returnItem("settings") = settings
 
-            If projectKey < 0 Then
+            If CLng(row("ProjectKey")) < 0 Then
                 If Not checkAccess("tCampaign", row("ProjectKey") * -1, "", True) Then
                     returnItem("CanView") = False
                 End If
@@ -852,10 +852,17 @@ Public Class Files : Inherits RemoteObjectHandler
         Dim strFileName As String = u.OverrideBlank(parms("fileName"))
         Dim strFolderPath As String = u.OverrideBlank(parms("path"))
 
+        If intProjectKey < 0 Then
+            If Not checkAccess("tCampaign", intProjectKey * -1, "", True) Then Return setResponseAccessDenied()
+        Else
+            If Not checkAccess("tProject", intProjectKey) Then Return setResponseAccessDenied()
+        End If
+        If Not WebDAVUtils.getFolderSecurity(companyKey, userKey, intProjectKey, strFolderPath).viewFolder Then Return setResponseAccessDenied()
+
         'ensures webDAV is properly initialized
         Dim asoProject As ASObject = WebDAVUtils.initWebdav(companyKey, userKey, intProjectKey)
 
-        Dim objSettings As New WebDAVServerOptions(u.OverrideBlank(parms("serverOptions"), loadServerOptions(intProjectKey).optionsString))
+        Dim objSettings As New WebDAVServerOptions(loadServerOptions(intProjectKey).optionsString)
         Dim webdavBox As BoxWebDav
         Dim objFolder As WebDAVListItem
         Dim strFileID As String
