@@ -146,6 +146,7 @@ Public Class MiscCosts
             d.AddParameter("@EnteredByKey", SqlDbType.Int, 16, userKey)
             d.AddParameter("@ExchangeRate", SqlDbType.Decimal, 16, rate, 24, 7)
             d.ExecNonQuery("sptMiscCostUpdate")
+            miscCostKey = d.ReturnValue
             If d.ReturnValue < 0 Then
                 Select Case d.ReturnValue
                     case -1
@@ -166,7 +167,7 @@ Public Class MiscCosts
         Catch ex as System.Exception
             appendError(ex.Message,"row","","")
         End Try
-        response("miscCostKey") = d.ReturnValue
+        response("miscCostKey") = miscCostKey
         return setResponse()
     End Function
 
