@@ -155,17 +155,18 @@ Namespace WJAPP.Modules.CM
             If Not initRequest(request) Then Return response
 
             Dim userLeadKey As Long = OverrideBlank(parms("userLeadKey"), 0, "")
+            If Not checkAccess("tUserLead", userLeadKey, "useLeads") Then Return setResponseAccessDenied()
 
             db.RemoveParameters(False)
             db.AddParameter("@UserLeadKey", userLeadKey)
             db.AddParameter("@AllDetails", 0)
             Dim ds As DataSet = db.ExecuteDataset("sptUserLeadGet")
             Dim dt As DataTable = ds.Tables(0)
-            If Not dt.Rows Is Nothing Then
+            If dt.Rows.Count > 0 Then
                 Dim cf As New GALTEVIO.Framework.CFManager
                 Dim dr As DataRow = dt.Rows(0)
                 data.Add("tUserLead", dt)
-                data("lead") = New ASObject
+                data("lead") = getASObjectFromDataRow(dr)
                 Dim key As Long = cf.getFieldSetKey("Contact", companyKey)
                 data("lead")("CF_Contact") = cf.loadCF(key, OverrideNull(data("lead")("UserCustomFieldKey"), 0), False, userKey)
                 key = cf.getFieldSetKey("Company", companyKey)
@@ -550,10 +551,10 @@ Namespace WJAPP.Modules.CM
                 Next
                 keys = String.Join(",", safeKeys)
 
-                Dim ssql As String = "SELECT OwnerKey, CMFolderKey, CustomFieldKey FROM tUser WHERE UserKey in (" & keys & ")"
+                Dim ssql As String = "SELECT OwnerKey, CMFolderKey FROM tUserLead WHERE UserLeadKey in (" & keys & ")"
                 Dim dv As DataView = db.ExecuteDataView(CommandType.Text, ssql)
 
-                If Not hasRight("editOtherContacts") Then
+                If Not hasRight("editOtherLeads") Then
 
                     dv.RowFilter = "OwnerKey <> " & userKey
                     If dv.Count > 0 Then
@@ -582,10 +583,10 @@ Namespace WJAPP.Modules.CM
 
                     If sets.Length > 0 Then sets &= ", "
                     sets &= "ContactMethod = " & SQLValue(options("ContactMethodKey"), 0)
-                    sets &= ", DoNotCall = " & OverrideBlank(options("DoNotCall"), 0, "")
-                    sets &= ", DoNotEmail = " & OverrideBlank(options("DoNotEmail"), 0, "")
-                    sets &= ", DoNotFax = " & OverrideBlank(options("DoNotFax"), 0, "")
-                    sets &= ", DoNotMail = " & OverrideBlank(options("DoNotMail"), 0, "")
+                    sets &= ", DoNotCall = " & CInt(OverrideBlank(options("DoNotCall"), 0, ""))
+                    sets &= ", DoNotEmail = " & CInt(OverrideBlank(options("DoNotEmail"), 0, ""))
+                    sets &= ", DoNotFax = " & CInt(OverrideBlank(options("DoNotFax"), 0, ""))
+                    sets &= ", DoNotMail = " & CInt(OverrideBlank(options("DoNotMail"), 0, ""))
 
                 End If
 
@@ -923,7 +924,7 @@ Namespace WJAPP.Modules.CM
 
             With mail
 
-                If contactKey > 0 Then subject = .localizeSubject("|36817|A lead was converted to a contact|", GALTEVIO.Framework.EmailV2.EmailType.cntConvertLeadToCont)
+                If contactKey > 0 OrElse subject.Length = 0 Then subject = .localizeSubject("|36817|A lead was converted to a contact|", GALTEVIO.Framework.EmailV2.EmailType.cntConvertLeadToCont)
                 vfields("contactKey") = contactKey
                 vfields("opportunityKey") = opportunityKey
                 vfields("activityKey") = activityKey
