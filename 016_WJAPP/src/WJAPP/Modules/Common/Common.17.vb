@@ -149,13 +149,13 @@ Namespace WJAPP.Modules.Common
             If db.Populated Then addTable(dt, "GLTransactions")
 
             If OverrideBlank(parms("GetPreviousTransactions"), 0L, "") > 0 Then
-                Dim dtStartDate As Date = CDate(StartDate)
+                Dim dtStartDate As Date = If(StartDate = "", Date.MinValue, Date.Parse(StartDate, System.Globalization.CultureInfo.InvariantCulture))
                 Dim lastDay As String
                 If dtStartDate.Year < 2000 Then
                     lastDay = "01/01/1950"
                 Else
                     dtStartDate = dtStartDate.AddDays(-1)
-                    lastDay = dtStartDate.ToShortDateString
+                    lastDay = dtStartDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 db.RemoveParameters()
                 db.AddParameter("@CompanyKey", companyKey)
@@ -207,7 +207,7 @@ Namespace WJAPP.Modules.Common
             RevalueRates = parms("RevalueRates")
             db.AutoCloseConnection = False
 
-            sSql = "create table #revaluerate (CurrencyID varchar(30) null, PreviousRate decimal(24,7) null, CurrentRate decimal(24,7) null) "
+            sSql = "create table #revaluerate (CurrencyID2 varchar(30) null, PreviousRate decimal(24,7) null, CurrentRate decimal(24,7) null) "
 
             db.RemoveParameters()
             db.ExecNonQuery(CommandType.Text, sSql)
@@ -296,13 +296,13 @@ Namespace WJAPP.Modules.Common
             If db.Populated Then addTable(dt, "GLTransactions")
 
             If OverrideBlank(parms("GetPreviousTransactions"), 0L, "") > 0 Then
-                Dim dtStartDate As Date = CDate(StartDate)
+                Dim dtStartDate As Date = If(StartDate = "", Date.MinValue, Date.Parse(StartDate, System.Globalization.CultureInfo.InvariantCulture))
                 Dim lastDay As String
                 If dtStartDate.Year < 2000 Then
                     lastDay = "01/01/1950"
                 Else
                     dtStartDate = dtStartDate.AddDays(-1)
-                    lastDay = dtStartDate.ToShortDateString
+                    lastDay = dtStartDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 db.RemoveParameters()
                 db.AddParameter("@CompanyKey", companyKey)
