@@ -41,8 +41,7 @@ Partial Public Class fileUpload
 
 	Private Function writeFile(ByVal MyFileCollection As HttpFileCollection, ByVal folderName As String, Optional ByVal fileName As String = "") As String
 		fileName = IO.Path.GetFileName(u.OverrideBlank(fileName, u.OverrideBlank(Request.Form("uploadFileName"), MyFileCollection.Item(0).FileName)))
-		Dim fnArray = fileName.Split(New Char() {"."c})
-		Dim wildCard As String = fnArray(0) & ".*"
+		Dim wildCard As String = IO.Path.GetFileNameWithoutExtension(fileName) & ".*"
 		If u.allowedFileType(fileName, "|jpg|jpeg|png|gif|csv|ofx|qbo|qfx|txt|xml|ics|", "aspx|asp|exe|dll") Then
 			If Not IO.Directory.Exists(folderName) Then IO.Directory.CreateDirectory(folderName)
 			Dim fileNamePath As String = folderName & "\" & wildCard
