@@ -551,10 +551,11 @@ Namespace WJAPP.Modules.Billing
             Try
                 ' ---send charge
                 cm.LogEvent(userKey, "ACH Receipt", referenceNumber, "calling cm.ProcessCharge", 0, "", "", "", 0)
+                Dim runEnvironment As AuthorizeNet.Environment
                 If ACHLoginID = "YOUR_SANDBOX_API_LOGIN_ID" Then
-                    ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.SANDBOX
+                    runEnvironment = AuthorizeNet.Environment.SANDBOX
                 Else
-                    ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.PRODUCTION
+                    runEnvironment = AuthorizeNet.Environment.PRODUCTION
                 End If
 
                 ' define the merchant information (authentication / transaction id)
@@ -563,8 +564,6 @@ Namespace WJAPP.Modules.Billing
                     .Item = ACHTransactionKey,
                     .ItemElementName = ItemChoiceType.transactionKey
                 }
-
-                ApiOperationBase(Of ANetApiRequest, ANetApiResponse).MerchantAuthentication = merchantAuthentication
 
                 Dim bankAccountType As New bankAccountType
                 Dim itemAccountTypeName As bankAccountTypeEnum
@@ -617,11 +616,12 @@ Namespace WJAPP.Modules.Billing
                     .currencyCode = "USD"
                 }
                 Dim createRequest As New createTransactionRequest With {
-                    .transactionRequest = transactionRequest
+                    .transactionRequest = transactionRequest,
+                    .merchantAuthentication = merchantAuthentication
                 }
                 ' instantiate the controller that will call the service
                 Dim controller As New createTransactionController(createRequest)
-                controller.Execute() ' execute the configured action
+                controller.Execute(runEnvironment) ' execute the configured action
 
                 Dim createResponse As createTransactionResponse = controller.GetApiResponse()
                 If Not IsNothing(createResponse) Then
@@ -686,10 +686,11 @@ Namespace WJAPP.Modules.Billing
             Dim achTransactionKey As String = achData("ACHTransactionKey")
             Dim testMode As Boolean = False
             Dim responseMessage As String
+            Dim runEnvironment As AuthorizeNet.Environment
             If achLoginID = "YOUR_SANDBOX_API_LOGIN_ID" Then
-                ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.SANDBOX
+                runEnvironment = AuthorizeNet.Environment.SANDBOX
             Else
-                ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.PRODUCTION
+                runEnvironment = AuthorizeNet.Environment.PRODUCTION
             End If
 
             ' define the merchant information (authentication / transaction id)
@@ -697,14 +698,14 @@ Namespace WJAPP.Modules.Billing
             merchantAuthentication.name = achLoginID
             merchantAuthentication.Item = achTransactionKey
             merchantAuthentication.ItemElementName = ItemChoiceType.transactionKey
-            ApiOperationBase(Of ANetApiRequest, ANetApiResponse).MerchantAuthentication = merchantAuthentication
 
             Dim request2 = New getMerchantDetailsRequest()
+            request2.merchantAuthentication = merchantAuthentication
 
             'instantiate the controller that will call the service
             Dim controller = New getMerchantDetailsController(request2)
 
-            controller.Execute()
+            controller.Execute(runEnvironment)
             'get the response from the service (errors contained if any)
             Dim response2 As getMerchantDetailsResponse = controller.GetApiResponse()
             Dim temp = String.Empty

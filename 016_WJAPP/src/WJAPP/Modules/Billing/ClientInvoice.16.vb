@@ -38,21 +38,20 @@ Partial Public Class ClientInvoice : Inherits RemoteObjectHandler : Implements I
             Try
                 .LogEvent(userKey, "ACH Receipt", checkKey, "calling cm.ChargeACH")
 
-                ' RunEnvironment and MerchantAuthentication are static on ApiOperationBase, so
-                ' they are shared by every request in the process and must be set right before
-                ' each Execute. Only this exact transaction key value selects the sandbox; any
-                ' other key charges in production.
+                ' The environment and the merchant login go with this request alone, not through
+                ' ApiOperationBase's shared settings. Only this exact transaction key value selects
+                ' the sandbox; any other key charges in production.
+                Dim runEnvironment As AuthorizeNet.Environment
                 If (gwPassword = "YOUR_SANDBOX_TRANSACTION_KEY") Then
-                    ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.SANDBOX
+                    runEnvironment = AuthorizeNet.Environment.SANDBOX
                 Else
-                    ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.PRODUCTION
+                    runEnvironment = AuthorizeNet.Environment.PRODUCTION
                 End If
 
                 Dim merchantAuthentication As New merchantAuthenticationType
                 merchantAuthentication.name = gwLoginID
                 merchantAuthentication.Item = gwPassword
                 merchantAuthentication.ItemElementName = ItemChoiceType.transactionKey
-                ApiOperationBase(Of ANetApiRequest, ANetApiResponse).MerchantAuthentication = merchantAuthentication
 
                 Dim bankAccountType As bankAccountTypeEnum
                 ' A blank ACHAccountType matches this first test and becomes checking. Any value
@@ -113,10 +112,11 @@ Partial Public Class ClientInvoice : Inherits RemoteObjectHandler : Implements I
 
                 Dim request As New createTransactionRequest
                 request.transactionRequest = transactionRequest
+                request.merchantAuthentication = merchantAuthentication
 
                 ' instantiate the controller that will call the service
                 Dim controller As New createTransactionController(request)
-                controller.Execute()
+                controller.Execute(runEnvironment)
 
                 Dim apiResponse As createTransactionResponse = controller.GetApiResponse()
 

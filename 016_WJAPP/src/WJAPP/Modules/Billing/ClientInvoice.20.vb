@@ -113,10 +113,11 @@ Namespace WJAPP.Modules.Billing
                 f.LogEvent(userKey, "DORLEMEX-Private", invoiceNumber, "calling cm.ProcessCharge")
                 ' Only these two transaction keys select the sandbox. Every other key goes to
                 ' production.
+                Dim runEnvironment As AuthorizeNet.Environment
                 If APITransactionKey = "SANDBOX_TRANSACTION_KEY_1" Or APITransactionKey = "SANDBOX_TRANSACTION_KEY_2" Then
-                    ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.SANDBOX
+                    runEnvironment = AuthorizeNet.Environment.SANDBOX
                 Else
-                    ApiOperationBase(Of ANetApiRequest, ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.PRODUCTION
+                    runEnvironment = AuthorizeNet.Environment.PRODUCTION
                 End If
 
                 Dim merchantAuthentication As merchantAuthenticationType = New merchantAuthenticationType()
@@ -125,10 +126,6 @@ Namespace WJAPP.Modules.Billing
                     .ItemElementName = ItemChoiceType.transactionKey
                     .Item = APITransactionKey
                 End With
-                ' RunEnvironment and MerchantAuthentication are shared static settings on
-                ' ApiOperationBase. They must be set before the controller is created and apply to
-                ' later requests in the same process.
-                ApiOperationBase(Of ANetApiRequest, ANetApiResponse).MerchantAuthentication = merchantAuthentication
                 ' Expects a two-digit year. Year "27" and month "04" give "2027-04".
                 Dim creditCard As New creditCardType With {.cardNumber = creditCardNumber, .expirationDate = "20" & expirationYear & "-" & expirationMonth, .cardCode = CVV}
                 Dim billingAddress As New customerAddressType With {.firstName = firstName, .lastName = lastName, .address = billingStreet, .city = city, .state = state, .zip = postalCode, .email = email}
@@ -146,9 +143,9 @@ Namespace WJAPP.Modules.Billing
                     .billTo = billingAddress
                     .lineItems = lineItems
                 End With
-                Dim request = New createTransactionRequest With {.transactionRequest = transactionRequest}
+                Dim request = New createTransactionRequest With {.transactionRequest = transactionRequest, .merchantAuthentication = merchantAuthentication}
                 Dim controller = New createTransactionController(request)
-                controller.Execute()
+                controller.Execute(runEnvironment)
                 Dim apiResponse = controller.GetApiResponse()
                 ' A missing response falls through to the controller's own results, which hold
                 ' errors raised before or during the call.

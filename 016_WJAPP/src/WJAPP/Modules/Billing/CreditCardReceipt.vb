@@ -850,14 +850,13 @@ Public Class CreditCardReceipt
     Try
       fx.LogEvent(userKey, "DORLEMEX-Private", referenceNumber, "calling cm.ProcessCharge")
 
+      Dim runEnvironment As AuthorizeNet.Environment
       If apiKey = "SANDBOX_TRANSACTION_KEY_1" Or apiKey = "SANDBOX_TRANSACTION_KEY_2" Then
-        AuthorizeNet.Api.Controllers.Bases.ApiOperationBase(Of AuthorizeNet.Api.Contracts.V1.ANetApiRequest, _
-          AuthorizeNet.Api.Contracts.V1.ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.SANDBOX
+        runEnvironment = AuthorizeNet.Environment.SANDBOX
         Console.WriteLine("Sample written for the SANDBOX environment.")
       Else
         'used for live Authorize.net 
-        AuthorizeNet.Api.Controllers.Bases.ApiOperationBase(Of AuthorizeNet.Api.Contracts.V1.ANetApiRequest, _
-        AuthorizeNet.Api.Contracts.V1.ANetApiResponse).RunEnvironment = AuthorizeNet.Environment.PRODUCTION
+        runEnvironment = AuthorizeNet.Environment.PRODUCTION
       End If
       'define the merchant information (access control list)
       Dim merchantAuthenticationType As AuthorizeNet.Api.Contracts.V1.merchantAuthenticationType = _
@@ -865,8 +864,6 @@ Public Class CreditCardReceipt
       merchantAuthenticationType.name = apiLoginId
       merchantAuthenticationType.Item = apiKey
       merchantAuthenticationType.ItemElementName = AuthorizeNet.Api.Contracts.V1.ItemChoiceType.transactionKey
-      AuthorizeNet.Api.Controllers.Bases.ApiOperationBase(Of AuthorizeNet.Api.Contracts.V1.ANetApiRequest, _
-        AuthorizeNet.Api.Contracts.V1.ANetApiResponse).MerchantAuthentication = merchantAuthenticationType
       'Define the customer as well as their credit card information
       Dim creditCard As AuthorizeNet.Api.Contracts.V1.creditCardType = _
         New AuthorizeNet.Api.Contracts.V1.creditCardType()
@@ -909,10 +906,11 @@ Public Class CreditCardReceipt
       Dim request1 As AuthorizeNet.Api.Contracts.V1.createTransactionRequest = _
       New AuthorizeNet.Api.Contracts.V1.createTransactionRequest()
       request1.transactionRequest = txnRequest
+      request1.merchantAuthentication = merchantAuthenticationType
 
       Dim controller As AuthorizeNet.Api.Controllers.createTransactionController = _
         New AuthorizeNet.Api.Controllers.createTransactionController(request1)
-      controller.Execute()
+      controller.Execute(runEnvironment)
 
       Dim response1 As AuthorizeNet.Api.Contracts.V1.createTransactionResponse = controller.GetApiResponse()
       'If (response1 is null) there's a communications error.  
@@ -969,6 +967,7 @@ Public Class CreditCardReceipt
       Return MyBase.setResponse()
     Catch ex As SystemException
       fx.LogEvent(userKey, "DORLEMEX-Private", referenceNumber, "processACH:" & ex.Message + ",st:" + ex.StackTrace)
+      MyBase.appendError(ex.Message, "row", "", "")
       Return MyBase.setResponse
     End Try
 
