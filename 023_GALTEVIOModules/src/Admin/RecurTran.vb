@@ -130,6 +130,12 @@ Namespace Admin
 
 			d.RemoveParameters(False)
 			d.AddParameter("@RecurTranKey", u.OverrideBlank(parms("recurTran")("RecurTranKey"), 0, ""), 0, 0)
+			s = New GALTEVIO.Framework.DBSession
+			s.Load("user", userKey, False)
+			If Not canGenerate(u.OverrideNull(d.ExecScalar(CommandType.Text, "select Entity from tRecurTran (nolock) where RecurTranKey = @RecurTranKey"), "")) Then
+				appendError("You do not have the right to create this kind of transaction", "row", "", "")
+				Return setResponse()
+			End If
 			Try
 				d.ExecNonQuery("sptRecurTranGenerate")
 			Catch ex As Exception
@@ -185,6 +191,7 @@ Namespace Admin
 						Try
 							d.ExecNonQuery("sptRecurTranGenerate")
 						Catch ex As Exception
+							appendError("The recurring transaction could not be generated updated. " & ex.Message, "row", "", "")
 						End Try
 					Else
 						noRight = True

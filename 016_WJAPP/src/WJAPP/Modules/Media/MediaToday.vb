@@ -453,7 +453,7 @@ Namespace WJAPP.Modules.Media
         Public Function getDailyFeed(request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
 
-            Dim ActionDate As Date = parms("actionDate")
+            Dim ActionDate As Date = CDate(OverrideBlank(parms("actionDate"), Today))
             Dim ActionDateStr As String = OverrideBlank(parms("actionDate"), Today.ToShortDateString)
             Dim currentUserOnly As Boolean = OverrideBlank(parms("currentUserOnly"), False, "")
             data("dailyFeed") = getDailyFeed(ActionDateStr, OverrideBlank(parms("projectOption"), 0, ""), ActionDate, currentUserOnly)
@@ -505,6 +505,10 @@ Namespace WJAPP.Modules.Media
 
             db.RemoveParameters(False)
             db.AddParameter("@RecurTranKey", OverrideBlank(parms("recurTran")("RecurTranKey"), 0, ""), 0, 0)
+            If Not canGenerate(OverrideNull(db.ExecScalar(CommandType.Text, "select Entity from tRecurTran (nolock) where RecurTranKey = @RecurTranKey"), "")) Then
+                appendError("You do not have the right to create this kind of transaction", "row", "", "")
+                Return setResponse()
+            End If
             Try
                 db.ExecNonQuery("sptRecurTranGenerate")
             Catch ex As Exception
@@ -547,9 +551,10 @@ Namespace WJAPP.Modules.Media
                         db.AddParameter("@RecurTranKey", OverrideBlank(selItms(index)("RecurTranKey"), 0, ""), 0, 0)
                         Try
                             db.ExecNonQuery("sptRecurTranGenerate")
+                            selItms(index)("NewKey") = db.ReturnValue
                         Catch ex As Exception
+                            appendError("The recurring transaction could not be generated updated. " & ex.Message, "row", "", "")
                         End Try
-                        selItms(index)("NewKey") = db.ReturnValue
                     Else
                         rowErr = rowErr Or RowErrorFlag
                     End If

@@ -324,7 +324,7 @@ Namespace WJAPP.Modules.Purchasing
                 Dim updatedsettings As ASObject = parms("settings")
 
                 For Each entry As DictionaryEntry In settings
-                    If updatedsettings.ContainsKey(entry.Key) Then
+                    If Not updatedsettings.ContainsKey(entry.Key) Then
                         updatedsettings(entry.Key) = entry.Value
                     End If
                 Next
@@ -451,7 +451,7 @@ Namespace WJAPP.Modules.Purchasing
 
         Public Function getDailyFeed(ByVal request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
-            Dim ActionDate As DateTime = parms("actionDate")
+            Dim ActionDate As DateTime = CDate(OverrideBlank(parms("actionDate"), Today))
             Dim ActionDateStr As String = OverrideBlank(parms("actionDate"), Today.ToShortDateString)
             Dim currentUserOnly As Boolean = OverrideBlank(parms("currentUserOnly"), False, "")
             data("dailyFeed") = getDailyFeed(ActionDateStr, OverrideBlank(parms("projectOption"), 0, ""), ActionDate, currentUserOnly)
@@ -510,6 +510,10 @@ Namespace WJAPP.Modules.Purchasing
 
             db.RemoveParameters(False)
             db.AddParameter("@RecurTranKey", OverrideBlank(parms("recurTran")("RecurTranKey"), 0, ""), 0, 0)
+            If Not canGenerate(OverrideNull(db.ExecScalar(CommandType.Text, "select Entity from tRecurTran (nolock) where RecurTranKey = @RecurTranKey"), "")) Then
+                MyBase.appendError("You do not have the right to create this kind of transaction", "row", "", "")
+                Return setResponse()
+            End If
             Try
                 db.ExecNonQuery("sptRecurTranGenerate")
             Catch ex As Exception
@@ -565,10 +569,10 @@ Namespace WJAPP.Modules.Purchasing
                     db.AddParameter("@RecurTranKey", OverrideBlank(selectedItems(i)("RecurTranKey"), 0, ""), 0, 0)
                     Try
                         db.ExecNonQuery("sptRecurTranGenerate")
+                        selectedItems(i)("NewKey") = db.ReturnValue
                     Catch ex As Exception
+                        MyBase.appendError("The recurring transaction could not be generated updated. " & ex.Message, "row", "", "")
                     End Try
-
-                    selectedItems(i)("NewKey") = db.ReturnValue
                 Else
                     rejected = rejected Or generated
                 End If
