@@ -48,15 +48,13 @@ Partial Public Class MassBilling
                         Dim oProjectSplitBilling As DataTable = d.ExecuteDataTable("sptProjectSplitBillingGetByProject")
                         'Check if Project Address Exists
                         If d.Populated Then 'If SplitBIll is On
-                            ' Every split-billing client without an address is reported, and the
-                            ' loop carries on without leaving the method.
                             For Each oProjectAddressRow In oProjectSplitBilling.Rows
                                 'for each row on split biling 
                                 oProjectAddress = f.GetClientAddress(oProjectAddressRow("ClientKey"), 0)
                                 If oProjectAddress Is Nothing OrElse oProjectAddress.Count = 0 Then
                                     'No project address
                                     appendError("-702", "row", u.OverrideBlank(oProject("ProjectKey"), 0, ""), "projects")
-
+                                    Exit Sub
                                 End If
 
                             Next

@@ -260,9 +260,8 @@ Partial Public Class MassBilling
                             'get the client address for the selected project
                             Dim clientAddress As ASObject = GetClientAddress(splitbillrow("ClientKey"), 0)
                             If clientAddress Is Nothing OrElse clientAddress.Count = 0 Then
-                                ' Unlike the project-client check, this records -702 and keeps
-                                ' checking the remaining split clients instead of leaving.
                                 appendError("-702", "row", OverrideBlank(row("ProjectKey"), 0), "projects")
+                                Exit Sub
                             End If
                         Next
                     Else 'just check for the client on the project
