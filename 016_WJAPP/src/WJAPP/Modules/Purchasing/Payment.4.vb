@@ -177,11 +177,12 @@ Partial Public Class Payment : Inherits RemoteObjectHandler : Implements IValida
                 End If
                 If exRate <= 0.0# Then exRate = 1.0#
 
-                Dim sqlUpdate As String = "update tPaymentDetail set GLCExchangeRate = " & exRate & " where PaymentDetailKey = " & paymentDetailKey
+                Dim sqlUpdate As String = "update tPaymentDetail set GLCExchangeRate = " & exRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where PaymentDetailKey = " & paymentDetailKey
                 db.RemoveParameters()
                 db.ExecNonQuery(CommandType.Text, sqlUpdate, True)
             End If
         Catch ex As Exception
+            appendError(ex.Message & " ", "row")
         End Try
     End Sub
    
