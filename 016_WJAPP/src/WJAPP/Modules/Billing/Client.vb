@@ -190,10 +190,10 @@ Namespace WJAPP.Modules.Billing
 
             data.Add("conversation", list.ToArray())
 
-            ' conversationHasMore is True only when more than 10 further entries exist. A count of
-            ' 1 to 10 reports False.
+            ' conversationHasMore is True only when more entries exist than the requested maximum
+            ' (10 when none is given).
             If moreActivity > 0 Then
-                If moreActivity > 10 Then
+                If moreActivity > If(maxActivity > 0, maxActivity, 10) Then
                     data.Add("conversationHasMore", True)
                 Else
                     data.Add("conversationHasMore", False)

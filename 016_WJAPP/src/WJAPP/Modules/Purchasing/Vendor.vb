@@ -643,9 +643,9 @@ Public Class Vendor
         data.Add("conversation", activities.ToArray)
 
         If conversationMaxTemp > 0 Then
-            ' hasMore is true only when more than ten items were reported. Exactly ten or fewer
-            ' means the list is complete.
-            If conversationMaxTemp > 10 Then
+            ' hasMore is true only when more items were reported than the requested maximum (ten
+            ' when none is given). Otherwise the list is complete.
+            If conversationMaxTemp > If(conversationMax > 0, conversationMax, 10) Then
                 data.Add("conversationHasMore", True)
             Else
                 'It ends up ten since they want to see more, but there are actually no more.
