@@ -1030,7 +1030,7 @@ Public Class Activity
 
         d.RemoveParameters()
         d.AddParameter("@ParentActivityKey", u.OverrideBlank(parms("parentActivityKey"), 0L, ""))
-        d.AddParameter("@UserKey", u.OverrideBlank(parms("userKey"), userKey, ""))
+        d.AddParameter("@UserKey", userKey)
         d.AddParameter("@Notes", u.DBValue(parms("notes")))
         d.ExecNonQuery("sptActivityReply")
         Dim activityKey As Long = d.ReturnValue

@@ -188,7 +188,7 @@ Namespace sales
                             ' then the user isn't attemping to move the selected companies
                             ' to either a public folder or his own private one
                             d.RemoveParameters()
-                            dv = d.ExecuteDataView(CommandType.Text, "Select CMFolderKey from tCMFolder (nolock) Where ISNULL(UserKey, 0) = 0 and CMFolderKey in (Select CMFolderKey from tUser (nolock) Where UserKey in (" & companyKeys & "))")
+                            dv = d.ExecuteDataView(CommandType.Text, "Select CMFolderKey from tCMFolder (nolock) Where ISNULL(UserKey, 0) = 0 and CMFolderKey in (Select CMFolderKey from tCompany (nolock) Where CompanyKey in (" & companyKeys & "))")
 
                             If d.Populated Then
                                 'then we have found a company that the user is trying to move to a private folder (not his)
