@@ -672,7 +672,7 @@ Public Class DayMgr
 
         If (Len(sDate) <> 8) Then Return sNewDate
         sNewDate = sDate.Substring(4, 2) & "/" & sDate.Substring(6, 2) & "/" & sDate.Substring(0, 4)
-        dNewDate = CDate(sNewDate)
+        dNewDate = Date.ParseExact(sNewDate, "MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         sNewDate = dNewDate.ToShortDateString
         Return sNewDate
 
@@ -709,6 +709,7 @@ Public Class DayMgr
     ''' no blocked days or Monday to Friday.
     ''' </summary>
     Public Sub New(ByVal lCompanyKey As Long, ByVal lProjectKey As Long, ByVal lUserKey As Long)
+        Me.New()
         If lCompanyKey > 0 Then
             LoadIdleDays(lCompanyKey, True, 0)
         End If

@@ -912,6 +912,7 @@ Public Class ScheduleMgr
           SchedulingSetTaskDates(otask)
         End If
       End While
+      If Len(ErrorString) > 0 Then Exit Sub
 
       If securedTaskList.Count > 0 Then
         Dim i As Long
@@ -1497,6 +1498,7 @@ Public Class ScheduleMgr
           If Len(sConstraintDate) = 0 Then
             sConstraintDate = sMaxDate
           ElseIf CDate(sConstraintDate) < CDate(moDayMgr.FindNextDate(lDuration, CDate(msProjectStartDate), kFROM_PROJECT_START, bWorkAnyDay)) Then
+            sConstraintDate = sMaxDate
           End If
       End Select
     Else
@@ -2296,7 +2298,9 @@ Public Class ScheduleMgr
     Try
       d.AddParameter("@ProjectKey", lProjectKey)
       d.ExecNonQuery("spScheduleUpdateTasks")
-    Catch : End Try
+    Catch ex As Exception
+      ErrorString = "The tasks could not be saved: " & ex.Message
+    End Try
 
     Try
       d.ExecNonQuery(CommandType.Text, "DROP TABLE #tTask", True)
@@ -2645,6 +2649,7 @@ Public Class ScheduleMgr
       CircRemoveCircularPredecessors()
       ' Update the tasks
       SchedulingUpdateTasks(lProjectKey)
+      If Len(ErrorString) > 0 Then Return False
     End If
 
     If bFromTaskDetailPage Then
@@ -2847,6 +2852,7 @@ Public Class ScheduleMgr
     If mbDBInterfaceRequired Then
       CircRemoveCircularPredecessors()
       SchedulingUpdateTasks(lProjectKey)
+      If Len(ErrorString) > 0 Then Return False
     End If
 
     Return True
@@ -3039,6 +3045,7 @@ Public Class ScheduleMgr
     CircRemoveCircularPredecessors()
 
     SchedulingUpdateTasks(lProjectKey)
+    If Len(ErrorString) > 0 Then Return False
 
     Return True
   End Function
@@ -3108,6 +3115,7 @@ Public Class ScheduleMgr
     If mbDBInterfaceRequired And loadDataFromDB Then
       SchedulingUpdateTasks(lProjectKey)
     End If
+    If Len(ErrorString) > 0 Then Return False
     Return True
 
   End Function
@@ -3164,6 +3172,7 @@ Public Class ScheduleMgr
     If mbDBInterfaceRequired Then
       SchedulingUpdateTasks(lProjectKey)
     End If
+    If Len(ErrorString) > 0 Then Return False
     Return True
 
   End Function
