@@ -403,7 +403,7 @@ Public Module Common
         Dim firstDot As Integer = fileName.IndexOf("..")
         If firstDot < 0 Then Return fileName
 
-        Dim lastDot As Integer = firstDot + 1
+        Dim lastDot As Integer = fileName.Length
         For i = firstDot To fileName.Length - 1
             If fileName.Substring(i, 1) <> "." Then
                 lastDot = i

@@ -624,7 +624,7 @@ Public Class WebDAV
         If stInd < 0 Then
             Return fileName
         End If
-        Dim endInd As Integer = stInd + 1
+        Dim endInd As Integer = fileName.Length
         Dim dotCount As Integer
 
         For i = stInd To fileName.Length - 1
