@@ -134,7 +134,7 @@ Namespace GL
 
 			If u.OverrideBlank(parms("GetPreviousTransactions"), 0L, "") > 0 Then
 				'-- get previous transactions
-				Dim prevDate As Date = CDate(startDate)
+				Dim prevDate As Date = If(startDate = "", Date.MinValue, Date.Parse(startDate, System.Globalization.CultureInfo.InvariantCulture))
 				Dim prevStartDate As String
 				' The range always starts at 01/01/1950. Before 2000 it ends there too; otherwise
 				' it ends the day before StartDate, so it does not overlap the main list.
@@ -142,7 +142,7 @@ Namespace GL
 					prevStartDate = "01/01/1950"
 				Else
 					prevDate = prevDate.AddDays(-1)
-					prevStartDate = prevDate.ToShortDateString()
+					prevStartDate = prevDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 				End If
 
 				d.RemoveParameters(False)

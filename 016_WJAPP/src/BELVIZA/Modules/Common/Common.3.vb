@@ -471,19 +471,16 @@ Partial Public Class Common
 		'Get the previous transactions if requested
 		Dim getPrevious As Long = OverrideBlank(criteria("GetPreviousTransactions"), 0)
 		If getPrevious > 0 Then
-			' startDate must be a value CDate can parse. An empty string raises an
-			' InvalidCastException here.
-			Dim theDate As DateTime = CDate(startDate)
+			Dim theDate As DateTime = If(startDate = "", Date.MinValue, Date.Parse(startDate, System.Globalization.CultureInfo.InvariantCulture))
 			Dim previousEndDate As String
 			' For start dates before 2000, the previous range is fixed to the single day it starts
 			' on. Otherwise it ends the day before startDate, so starting on the 1st of a month
-			' ends on the last day of the prior month. ToShortDateString formats with the current
-			' culture.
+			' ends on the last day of the prior month.
 			If theDate.Year < 2000 Then
 				previousEndDate = "01/01/1950"
 			Else
 				theDate = theDate.AddDays(-1)
-				previousEndDate = theDate.ToShortDateString()
+				previousEndDate = theDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 			End If
 
 			DAL.RemoveParameters()
