@@ -518,7 +518,10 @@ Public Class Change
             dal.AddParameter("@AttachmentFolder", u.OverrideBlank(changeRequest("AttachmentFolder")))
             dal.ExecNonQuery("sptChangeUpdate")
             If dal.ReturnValue < 0 Then
-                If dal.ReturnValue = -1 Then appendError("-2")
+                If dal.ReturnValue = -1 Then
+                    appendError("-2")
+                    Return setResponse()
+                End If
             End If
         Else
             For Each errorItem As ASObject In cfManager.errors
