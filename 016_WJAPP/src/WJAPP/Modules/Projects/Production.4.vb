@@ -112,7 +112,7 @@ Namespace WJAPP.Modules.Projects
 
             ' Unless planning projects are included, rows must match the isPlanningProject flag,
             ' which defaults to 0.
-            If (OverrideBlank(filter.Item("IncludePlanningProjects"), 0, "") = 0) Then rs0 &= " AND ISNULL(PlanningProject, 0) = " & OverrideBlank(parms.Item("isPlanningProject"), 0, "")
+            If (OverrideBlank(filter.Item("IncludePlanningProjects"), 0, "") = 0) Then rs0 &= " AND ISNULL(PlanningProject, 0) = " & DBBoolValue(OverrideBlank(parms.Item("isPlanningProject"), False, ""))
 
 
             Dim restrictToGLCompany As Short = u.OverrideBlank(GetPreference(companyKey, "RestrictToGLCompany"), 0, "")
