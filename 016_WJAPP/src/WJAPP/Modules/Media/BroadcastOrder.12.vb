@@ -88,7 +88,7 @@ Partial Public Class BroadcastOrder
         End If
         Dim reportFileName As String
         Dim sqlStr As String
-        For Each rcp As DataRow In recipients
+        For Each rcp As Object In recipients
             If u.OverrideBlank(rcp("NotificationSent"), 0, "") = 0 And u.OverrideBlank(rcp("Email")).ToString.Length > 0 Then
                 reportFileName = HttpContext.Current.Server.MapPath("report_files/" & getReportFile(request, POKey, rcp("UserKey")))
 

@@ -174,6 +174,7 @@ Partial Public Class BroadcastOrder
 
         Dim vendorID As String = OverrideBlank(parms("vendorID"))
         Dim vendorKey As Long = OverrideBlank(parms("vendorKey"), CLng(0), "")
+        If (Not checkAccess("tCompany", vendorKey)) Then Return setResponseAccessDenied()
 
         Dim contacts As ASObject = Nothing
 

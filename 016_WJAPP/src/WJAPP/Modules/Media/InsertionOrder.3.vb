@@ -222,7 +222,7 @@ Namespace WJAPP.Modules.Media
                         Select Case db.ReturnValue
                             Case -1
                                 appendError("Vendor Address information cannot be updated when the order is applied to a vendor invoice.", "row")
-                            Case 2
+                            Case -2
                                 appendError("Vendor Address information cannot be updated when the order is closed.", "row")
                             Case Else
                                 appendError("Vendor Address information cannot be updated, error: " & db.ReturnValue, "row")

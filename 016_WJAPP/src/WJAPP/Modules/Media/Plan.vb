@@ -713,10 +713,11 @@ Public Class Plan
         Try
 
             batchOpen = True
-            Dim bulkCopy As New SqlClient.SqlBulkCopy(GetAppSetting("ConnectionString"))
-            bulkCopy.BulkCopyTimeout = 300
-            bulkCopy.DestinationTableName = "tMediaPlanReleaseOrderWorker"
-            bulkCopy.WriteToServer(dt)
+            Using bulkCopy As New SqlClient.SqlBulkCopy(GetAppSetting("ConnectionString"))
+                bulkCopy.BulkCopyTimeout = 300
+                bulkCopy.DestinationTableName = "tMediaPlanReleaseOrderWorker"
+                bulkCopy.WriteToServer(dt)
+            End Using
 
             db.RemoveParameters()
             db.AddParameter("@CompanyKey", companyKey)
@@ -987,10 +988,11 @@ Public Class Plan
                             dr("TimeStamp") = timeStamp
                         Next
 
-                        Dim bulkCopy As New SqlClient.SqlBulkCopy(GetAppSetting("ConnectionString"))
-                        bulkCopy.BulkCopyTimeout = 300
-                        bulkCopy.DestinationTableName = "tMediaPlanDetailWorker"
-                        bulkCopy.WriteToServer(linesObject("insertedDataTable"))
+                        Using bulkCopy As New SqlClient.SqlBulkCopy(GetAppSetting("ConnectionString"))
+                            bulkCopy.BulkCopyTimeout = 300
+                            bulkCopy.DestinationTableName = "tMediaPlanDetailWorker"
+                            bulkCopy.WriteToServer(linesObject("insertedDataTable"))
+                        End Using
 
                         db.RemoveParameters()
                         db.AddParameter("@CompanyKey", companyKey)

@@ -157,6 +157,7 @@ Namespace WJAPP.Modules.Purchasing
 
             Dim vendorID As String = u.OverrideBlank(parms("vendorID"))
             Dim vendorKey As Int64 = u.OverrideBlank(parms("vendorKey"), 0)
+            If Not checkAccess("tCompany", vendorKey) Then Return setResponseAccessDenied()
             Dim contactasobject As ASObject = Nothing
 
             If vendorKey = 0 And vendorID.Length = 0 Then
