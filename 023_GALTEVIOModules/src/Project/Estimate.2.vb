@@ -61,6 +61,7 @@ Partial Public Class Estimate
 			lines = parms("lines")("insertedItems")
 			
 			convertImportLines()
+			If errorsExist Then Return setResponse()
 			
 			footerOnly = True
             ' Only the grid path reads Approved. In the full-form path approved stays 0.
@@ -139,7 +140,7 @@ Partial Public Class Estimate
 			.AddParameter("@SalesTaxKey", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("SalesTaxKey"), 0, ""), 0), 0, 0)
 			.AddParameter("@SalesTax2Key", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("SalesTax2Key"), 0, ""), 0), 0, 0)
 			.AddParameter("@LaborTaxable", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("LaborTaxable"), 0, "")), 0, 0)
-			.AddParameter("@Contingency", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("Contingency"), 0.0, "", 2)), 0, 0)
+			.AddParameter("@Contingency", DBValue(OverrideBlank(estimate("Contingency"), 0.0, "", 2)), 0, 0)
 			.AddParameter("@ChangeOrder", SqlDbType.TinyInt, 16, DBValue(OverrideBlank(estimate("ChangeOrder"), 0, "")), 0, 0)
 			.AddParameter("@InternalApprover", SqlDbType.Int, 16, DBValue(OverrideBlank(estimate("InternalApprover"), 0, "")), 0, 0)
 			.AddParameter("@InternalDueDate", SqlDbType.SmallDateTime, 16, DBValue(OverrideBlank(estimate("InternalDueDate"), "")), 0, 0)
@@ -196,9 +197,11 @@ Partial Public Class Estimate
 					End Select
 						
 					' The identity is only read for a new estimate. When an existing estimate is
-					' updated, newKey stays 0.
+					' updated, newKey takes its key.
 					If estimateKey <= 0 Then
 						newKey = .GetIdentity("@oIdentity")
+					Else
+						newKey = estimateKey
 					End If
 					
 					' Any exception in the lookups below, including a missing row for Rows(0),
@@ -254,7 +257,7 @@ Partial Public Class Estimate
 			
 			' Internal approval is only possible through the grid path, because approved is read
 			' only there.
-			If footerOnly And approved = 1 Then
+			If footerOnly And approved = 1 And Not myError And newKey > 0 Then
 				
 				.RemoveParameters(False)
 				.AddParameter("@EstimateKey", SqlDbType.Int, 16, newKey, 0, 0)
@@ -298,7 +301,7 @@ Partial Public Class Estimate
 			
 			' The response key and the reload key change only when a new estimate was created.
 			' Otherwise the details below are read with the incoming EstimateKey.
-			If newKey > 0 Then
+			If newKey > 0 And estimateKey <= 0 Then
                 response("key") = newKey
                 estimateKey = newKey
             End If

@@ -22,6 +22,7 @@ Partial Public Class Estimate
 		Dim estimateTaskExpenses As Array = parms("EstimateTaskExpenses")
 
 		d.AutoCloseConnection = False
+		Try
 		d.RemoveParameters()
 		Try : d.ExecNonQuery(CommandType.Text, "CREATE TABLE #tExpense (EstimateTaskExpenseKey int null, QuoteKey int null, QuoteDetailKey int null, QuoteNumber int null)", True) : Catch : End Try
 		Try : d.ExecNonQuery(CommandType.Text, "TRUNCATE TABLE #tExpense", True) : Catch : End Try
@@ -86,11 +87,13 @@ Partial Public Class Estimate
 			End If
 		Next
 
+		Finally
 		Try
 			d.ExecNonQuery(CommandType.Text, "DROP TABLE #tExpense", True)
 		Catch
 		End Try
 		d.AutoCloseConnection = True
+		End Try
 
 		Return setResponse()
 	End Function
@@ -171,6 +174,7 @@ Partial Public Class Estimate
 		Next
 
 		d.AutoCloseConnection = False
+		Try
 		d.RemoveParameters()
 		Try
 			sSelect = "CREATE TABLE #tExpense (ExpenseKey int identity(1,1), EstimateTaskExpenseKey int null, ItemType int null "
@@ -265,11 +269,13 @@ Partial Public Class Estimate
 			End If
 		Next
 
+		Finally
 		Try
 			d.ExecNonQuery(CommandType.Text, "DROP TABLE #tExpense", True)
 		Catch
 		End Try
 		d.AutoCloseConnection = True
+		End Try
 
 		Return setResponse()
 	End Function

@@ -317,6 +317,8 @@ sql += ")"
 			conversion = db.ExecuteDataset("sptEstimateConvertImportLines")
 		Catch e As Exception
 			appendError("Error converting import lines")
+			db.AutoCloseConnection = True
+			Exit Sub
 		End Try
 
 		db.AutoCloseConnection = True

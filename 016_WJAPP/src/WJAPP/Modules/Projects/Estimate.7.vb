@@ -99,6 +99,7 @@ Partial Public Class Estimate
         Next
 
         d.AutoCloseConnection = False
+        Try
 
         d.RemoveParameters()
         Try
@@ -236,11 +237,13 @@ Partial Public Class Estimate
         Catch ex As Exception
         End Try
 
+        Finally
         Try
             d.ExecNonQuery(CommandType.Text, "DROP TABLE #tExpense")
         Catch
         End Try
         d.AutoCloseConnection = True
+        End Try
 
         Return setResponse()
 
