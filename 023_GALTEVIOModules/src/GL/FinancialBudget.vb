@@ -377,6 +377,7 @@ Public Class FinancialBudget
         Catch ex As Exception
             ' Any failure in either branch is added to the response as an error instead of being
             ' thrown, and the response is still returned.
+            d.AutoCloseConnection = True
             appendError(ex.Message)
         End Try
 

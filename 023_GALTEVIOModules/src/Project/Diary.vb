@@ -374,6 +374,7 @@ Partial Public Class Diary
 			Return response
 		Else
 			Dim activityKey As Long = OverrideNull(parms("ActivityKey"), 0)
+			If Not checkAccess("tActivity", activityKey) Then Return setResponseAccessDenied()
 			Dim Action As String = OverrideNull(parms("Action"), "update")
 			Dim newMsg As String = ""
 			Dim newEmailData As DataTable = Nothing
@@ -390,6 +391,7 @@ Partial Public Class Diary
 		'' Subscribe to Diary
 		''*****************************************************
 		If Not initRequest(request, True) Then Return response
+		If Not checkAccess("tActivity", OverrideBlank(parms("activityKey"), 0)) Then Return setResponseAccessDenied()
 
 		dal.RemoveParameters()
 		dal.AddParameter("@ActivityKey", OverrideBlank(parms("activityKey"), 0))

@@ -82,7 +82,7 @@ Namespace WJAPP.Modules.Projects
                 Return setResponseAccessDenied()
             End If
 
-            packageSetup(data, "", "useActivities,editActivities,viewOtherActivities,editOtherActivitiess,fileAccess", "SendNotifyWhenSent,UseNewFileType,UseExistingFileType,UseUrlFileType,UseVimeoFileType,UseYouTubeFileType")
+            packageSetup(data, "", "useActivities,editActivities,viewOtherActivities,editOtherActivities,fileAccess", "SendNotifyWhenSent,UseNewFileType,UseExistingFileType,UseUrlFileType,UseVimeoFileType,UseYouTubeFileType")
 
             WebDAVUtils.initWebdav(companyKey, userKey, data)
 
