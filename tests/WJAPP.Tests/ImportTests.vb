@@ -1,4 +1,4 @@
-''' <summary>The list editors' CSV export and the import's file parser (Admin/ImportX).</summary>
+''' <summary>The list editors' CSV export, the import's file parser (Admin/ImportX) and an imported address's company.</summary>
 Public Class ImportTests
 
     ''' <summary>ImportX with access to its CSV export.</summary>
@@ -39,6 +39,14 @@ Public Class ImportTests
                          "2,""<a href=""""x,y"""">l</a>""" & vbCrLf)
         Assert.Equal("see <img alt=""5""> here", rows.Rows(0)(2))
         Assert.Equal("<a href=""x,y"">l</a>", rows.Rows(1)(2))
+    End Sub
+
+    <Fact>
+    Public Sub AddressRowKeepsItsCompanyKeyWhenItsCompanyNameMatchesNone()
+        Dim row As New ASObject From {{"CompanyKey", "12"}, {"CompanyName", "Acme Printing"}, {"AddressName", "Main"}}
+        Dim validation As New Validation(New WJAPP.Modules.CM.Address, New Hashtable, row, 0, New DBSession)
+        Assert.True(New WJAPP.Modules.CM.Address().prepImport(validation))
+        Assert.Equal(12L, row("CompanyKey"))
     End Sub
 
 End Class

@@ -31,4 +31,11 @@ Public Class ProjectsTests
         Assert.Equal(#3/4/2024#, TaskUserHour.getPreviousMonday(#3/4/2024#))
     End Sub
 
+    <Fact>
+    Public Sub StaffDetailUpdateWithoutADetailItemIsSkipped()
+        Dim traffic As New WJAPP.Modules.Project.Traffic With {.userKey = 7, .companyKey = 3, .isSynchronous = True}
+        Dim response = traffic.updateStaffScheduleDetail(New ASObject From {{"parameters", New ASObject From {{"application", "WJAPP"}}}, {"authentication", ""}})
+        Assert.False(response.ContainsKey("errors"))
+    End Sub
+
 End Class

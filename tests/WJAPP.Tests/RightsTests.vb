@@ -1,4 +1,4 @@
-''' <summary>Setup and batch handlers (Company, GL, RequestX, Tracking, ChargeBackBatch) asked by a user without the right their change needs.</summary>
+''' <summary>Setup and batch handlers (Company, GL, RequestX, Tracking, ChargeBackBatch, Warehouse, JournalEntry) asked by a user without the right their change needs.</summary>
 Public Class RightsTests
 
     ''' <summary>The rights of user 7 of company 3 with the named rights denied; the rights are given, so no database is asked.</summary>
@@ -49,6 +49,20 @@ Public Class RightsTests
         Assert.True(CBool(handler.insertFormDef(Request(New ASObject From {{"formDef", New ASObject From {{"FormName", "Change Order"}, {"FormPrefix", "CO"}}}}))("accessDenied")))
         Dim importData As New ASObject From {{"FileName", "SpecSheet_9.xml"}, {"FilePath", "7_1"}}
         Assert.True(CBool(handler.importSpecDef(Request(New ASObject From {{"importData", importData}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub UserAccountChangesOfOthersNeedTheAdminRight()
+        Dim handler As New WJAPP.Modules.JaldeLio.Warehouse With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("sys_admin")}
+        Assert.True(CBool(handler.updateData(Request(New ASObject From {{"UserKey", 12}, {"UserID", "jsmith"}, {"SecurityGroupKey", 1}}))("accessDenied")))
+        Assert.True(CBool(handler.saveNewUser(Request(New ASObject From {{"UserID", "jsmith"}, {"SecurityGroupKey", 1}}))("accessDenied")))
+        Assert.True(CBool(handler.deleteUser(Request(New ASObject From {{"userKey", 12}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub JournalEntryIsNotPostedWithoutThePostingRight()
+        Dim handler As New WJAPP.Modules.GL.JournalEntry With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("gl_postjournalentry")}
+        Assert.True(CBool(handler.post(Request(New ASObject From {{"JournalEntryKey", 15}, {"JournalNumber", "JE-15"}, {"GLCompanyKey", 0}}))("accessDenied")))
     End Sub
 
     <Fact>
