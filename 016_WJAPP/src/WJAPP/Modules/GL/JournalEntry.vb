@@ -660,7 +660,7 @@ Public Class JournalEntry
     End Function
 
     Private Function canEditEntry(ByVal journalEntryKey As Long) As Boolean
-        Return checkAccess("tJournalEntry", journalEntryKey, "gl_journalentry") Or checkAccess("tJournalEntry", journalEntryKey, "gl_view_journalentry")
+        Return checkAccess("tJournalEntry", journalEntryKey, "gl_journalentry,gl_view_journalentry")
     End Function
 
     Private Function updateLine(ByVal item As ASObject) As Long
