@@ -206,9 +206,7 @@ Partial Public Class Receipts
         Dim merchantTranId As String = CStr(drM("APITransactionKey"))
 
         Try
-            Dim refNumber As Long = 0
-            Long.TryParse(ReferenceNumber, refNumber)
-            f.LogEvent(userKey, "DORLEMEX-Private", refNumber, "calling cm.ProcessCharge")
+            f.LogEvent(userKey, "DORLEMEX-Private", referenceLogKey(ReferenceNumber), "calling cm.ProcessCharge")
 
             Dim runEnvironment As AuthorizeNet.Environment
             If merchantTranId = "SANDBOX_TRANSACTION_KEY_1" Or merchantTranId = "SANDBOX_TRANSACTION_KEY_2" Then
