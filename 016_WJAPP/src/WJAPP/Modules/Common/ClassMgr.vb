@@ -4,7 +4,6 @@ Imports System.Web
 Imports System.Math
 Imports System.Web.Mail
 Imports System.Text.RegularExpressions
-Imports System.Globalization
 Imports GALTEVIO.Framework.Constants
 Imports com.TheSilentGroup.Fluorine
 
@@ -282,7 +281,7 @@ Namespace WJAPP.Modules.Common
             ' The value is rebuilt as month/day/year and parsed in that exact order, then reformatted with
             ' ToShortDateString so it matches the lookup keys.
             sOutDate = sDate.Substring(4, 2) & "/" & sDate.Substring(6, 2) & "/" & sDate.Substring(0, 4)
-            sOutDate = DateTime.ParseExact(sOutDate, "MM/dd/yyyy", CultureInfo.InvariantCulture).ToShortDateString()
+            sOutDate = DateTime.ParseExact(sOutDate, "MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture).ToShortDateString()
 
             Return sOutDate
         End Function
