@@ -81,8 +81,12 @@ Public Class PlatScheduleSave
 
     Public Function save(ByVal tasksFromTemplate As Int16) As PlatSaveResponse
         resp = New PlatSaveResponse
-        ' An empty response has no errors, so callers see success even though nothing was saved.
-        If projectRow Is Nothing Then Return resp
+        ' When no row is passed, the project row is read from the database.
+        If projectRow Is Nothing Then projectRow = f.GetProjectRow(projectKey)
+        If projectRow Is Nothing Then
+            resp.appendError("Error saving schedule")
+            Return resp
+        End If
 
         Dim projectNumber As String = u.OverrideNull(projectRow.Item("ProjectNumber"))
 
@@ -117,25 +121,24 @@ Public Class PlatScheduleSave
 
             dLog.addDebugText("Before spScheduleFlashSaveDORLEMEX", False)
             d.RemoveParameters(False)
-            ' These parameters read newProjectData directly, not the fallback newProjectRow built
-            ' above.
-            d.AddParameter("@ProjectKey", u.OverrideBlank(newProjectData("ProjectKey"), 0&))
-            d.AddParameter("@ProjectStatusKey", u.OverrideBlank(newProjectData("ProjectStatusKey"), 0&))
-            d.AddParameter("@StartDate", u.DBValue(u.OverrideBlank(newProjectData("StartDate"), "")))
-            d.AddParameter("@CompleteDate", u.DBValue(u.OverrideBlank(newProjectData("CompleteDate"), "")))
-            d.AddParameter("@ScheduleDirection", u.OverrideBlank(newProjectData("ScheduleDirection"), 1&))
-            d.AddParameter("@DetailedNotes", SqlDbType.VarChar, 4000, u.DBValue(u.OverrideBlank(newProjectData("DetailedNotes"))))
-            d.AddParameter("@WorkMon", u.OverrideBlank(newProjectData("WorkMon"), 1&))
-            d.AddParameter("@WorkTue", u.OverrideBlank(newProjectData("WorkTue"), 1&))
-            d.AddParameter("@WorkWed", u.OverrideBlank(newProjectData("WorkWed"), 1&))
-            d.AddParameter("@WorkThur", u.OverrideBlank(newProjectData("WorkThur"), 1&))
-            d.AddParameter("@WorkFri", u.OverrideBlank(newProjectData("WorkFri"), 1&))
-            d.AddParameter("@WorkSat", u.OverrideBlank(newProjectData("WorkSat"), 0&))
-            d.AddParameter("@WorkSun", u.OverrideBlank(newProjectData("WorkSun"), 0&))
-            d.AddParameter("@Duration", u.OverrideBlank(newProjectData("Duration"), 0&))
-            d.AddParameter("@PercComp", u.OverrideBlank(newProjectData("PercComp"), 0&))
-            d.AddParameter("@AutoIDTask", u.OverrideBlank(newProjectData("AutoIDTask"), 0&))
-            d.AddParameter("@SimpleSchedule", u.OverrideBlank(newProjectData("SimpleSchedule"), 0&))
+            ' These parameters read newProjectRow, which includes the fallback built above.
+            d.AddParameter("@ProjectKey", u.OverrideBlank(newProjectRow("ProjectKey"), 0&))
+            d.AddParameter("@ProjectStatusKey", u.OverrideBlank(newProjectRow("ProjectStatusKey"), 0&))
+            d.AddParameter("@StartDate", u.DBValue(u.OverrideBlank(newProjectRow("StartDate"), "")))
+            d.AddParameter("@CompleteDate", u.DBValue(u.OverrideBlank(newProjectRow("CompleteDate"), "")))
+            d.AddParameter("@ScheduleDirection", u.OverrideBlank(newProjectRow("ScheduleDirection"), 1&))
+            d.AddParameter("@DetailedNotes", SqlDbType.VarChar, 4000, u.DBValue(u.OverrideBlank(newProjectRow("DetailedNotes"))))
+            d.AddParameter("@WorkMon", u.OverrideBlank(newProjectRow("WorkMon"), 1&))
+            d.AddParameter("@WorkTue", u.OverrideBlank(newProjectRow("WorkTue"), 1&))
+            d.AddParameter("@WorkWed", u.OverrideBlank(newProjectRow("WorkWed"), 1&))
+            d.AddParameter("@WorkThur", u.OverrideBlank(newProjectRow("WorkThur"), 1&))
+            d.AddParameter("@WorkFri", u.OverrideBlank(newProjectRow("WorkFri"), 1&))
+            d.AddParameter("@WorkSat", u.OverrideBlank(newProjectRow("WorkSat"), 0&))
+            d.AddParameter("@WorkSun", u.OverrideBlank(newProjectRow("WorkSun"), 0&))
+            d.AddParameter("@Duration", u.OverrideBlank(newProjectRow("Duration"), 0&))
+            d.AddParameter("@PercComp", u.OverrideBlank(newProjectRow("PercComp"), 0&))
+            d.AddParameter("@AutoIDTask", u.OverrideBlank(newProjectRow("AutoIDTask"), 0&))
+            d.AddParameter("@SimpleSchedule", u.OverrideBlank(newProjectRow("SimpleSchedule"), 0&))
             d.AddParameter("@UserKey", userKey)
             d.AddParameter("@Platinum", 1&)
             d.AddParameter("@ValidatePreds", 0&)
@@ -228,7 +231,7 @@ Public Class PlatScheduleSave
                 'track percComp changes
                 Dim tasksChangedTo100 As New ASObject
                 Dim anyStatusTaskChangedTo100 As Boolean = False
-                Dim statusTaskKey As Long = u.OverrideBlank(newProjectData("SetProjectStatusTaskKey"), 0&)
+                Dim statusTaskKey As Long = u.OverrideBlank(newProjectRow("SetProjectStatusTaskKey"), 0&)
                 For Each item As ASObject In tasksDM.updatedItems
                     ' Only a change into 100 counts; a task that was already 100 is left out.
                     If u.OverrideBlank(item("PercComp"), 0&) = 100 And u.OverrideBlank(item("OrigPercComp"), 0&) <> 100 Then
