@@ -24,7 +24,7 @@ Partial Public Class Production
 		If projectKey = 0 Then projectKey = linkedProjectKey
 
 		Dim restrictString As String = String.Empty
-		Dim pr As DataRow = f.GetProjectRow(OverrideBlank(dr("ProjectKey"), 0))
+		Dim pr As DataRow = f.GetProjectRow(projectKey)
 		Dim clientName As String = ""
 		If pr Is Nothing = False Then
 			If OverrideBlank(pr("ClientKey"), 0) > 0 Then
@@ -357,6 +357,7 @@ Partial Public Class Production
 
 	Function getProjectData(ByVal request As ASObject) As ASObject
 		If initRequest(request) = False Then Return response
+		If checkAccess("tProject", parms("ProjectKey")) = False Then Return setResponseAccessDenied()
 		d.RemoveParameters()
 
 		d.AddParameter("@ProjectKey", parms("ProjectKey"))
