@@ -171,9 +171,10 @@ End If
 		Public Function loadHandoff(ByVal request As ASObject) As ASObject
 			If Not initRequest(request) Then Return response
 			Dim taskAssignment As ASObject = parms("taskAssignment")
-			' Access is checked on the assignment's TaskUserKey, while the project is loaded from
-			' its ProjectKey.
+			' Access is checked on the assignment's TaskUserKey and on its ProjectKey, from which
+			' the project is loaded.
 			If Not checkAccess("tTaskUser", OverrideBlank(taskAssignment("TaskUserKey"), 0), "", True, False, False, "") Then Return setResponseAccessDenied()
+			If Not checkAccess("tProject", OverrideBlank(taskAssignment("ProjectKey"), 0), "", True, False, False, "") Then Return setResponseAccessDenied()
 			Dim row As DataRow = GetProjectRow(OverrideBlank(taskAssignment("ProjectKey"), 0))
 			addTable(row.Table, "project")
 			If Not loaded("loaded") Then
