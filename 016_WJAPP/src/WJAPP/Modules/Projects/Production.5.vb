@@ -185,19 +185,19 @@ Namespace WJAPP.Modules.Projects
         If newAct Then
           If taskKey > 0 Then
             proj.LogEvent(userKey, "Activity", activityKey, "ToDo Added", projectKey, "To Do added Subject """ & u.OverrideBlank(
-                           data("Subject")) & """", projectNumber)
+                           activity("Subject")) & """", projectNumber)
           Else
             proj.LogEvent(userKey, "Activity", activityKey, "Project ToDo Added", projectKey, "To Do added Subject """ & u.OverrideBlank(
-                     data("Subject")) & """", projectNumber)
+                     activity("Subject")) & """", projectNumber)
           End If
         End If
         If markedCompleted = 1 Then
           If taskKey > 0 Then
             proj.LogEvent(userKey, "Activity", activityKey, "ToDo Completed", projectKey, "To Do Completed Subject """ & u.OverrideBlank(
-                                       data("Subject")) & """", projectNumber)
+                                       activity("Subject")) & """", projectNumber)
           Else
             proj.LogEvent(userKey, "Activity", activityKey, "Project ToDo Completed", projectKey, "Project To Do Completed Subject """ & u.OverrideBlank(
-                     data("Subject")) & """", projectNumber)
+                     activity("Subject")) & """", projectNumber)
           End If
         End If
         response("ActivityKey") = activityKey
