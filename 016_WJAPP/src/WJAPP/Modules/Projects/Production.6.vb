@@ -329,6 +329,8 @@ Namespace WJAPP.Modules.Projects
 
             Dim deliverableKey As Long = u.OverrideBlank(parms("ReviewDeliverableKey"), 0)
             Dim ownerKey As Long = u.OverrideBlank(parms("OwnerKey"), 0)
+
+            If deliverableKey > 0 And Not checkAccess("tReviewDeliverable", deliverableKey) Then Return setResponseAccessDenied()
             Dim oldrdrow As DataRow = Nothing
             Dim newrdrow As DataRow = Nothing
 
@@ -337,6 +339,8 @@ Namespace WJAPP.Modules.Projects
                 db.AddParameter("@ReviewDeliverableKey", deliverableKey)
                 oldrdrow = db.ExecuteDataRow("sptReviewDeliverableGet")
             End If
+
+            If oldrdrow Is Nothing Then Return setResponse()
 
             db.RemoveParameters()
             db.AddParameter("@ReviewDeliverableKey", deliverableKey)
@@ -391,6 +395,8 @@ Namespace WJAPP.Modules.Projects
 
             Dim deliverableKey As Long = u.OverrideBlank(parms("ReviewDeliverableKey"), 0)
             Dim taskKey As Long = u.OverrideBlank(parms("TaskKey"), 0)
+
+            If deliverableKey > 0 And Not checkAccess("tReviewDeliverable", deliverableKey) Then Return setResponseAccessDenied()
             Dim oldrdrow As DataRow = Nothing
             Dim newrdrow As DataRow = Nothing
 
@@ -399,6 +405,8 @@ Namespace WJAPP.Modules.Projects
                 db.AddParameter("@ReviewDeliverableKey", deliverableKey)
                 oldrdrow = db.ExecuteDataRow("sptReviewDeliverableGet")
             End If
+
+            If oldrdrow Is Nothing Then Return setResponse()
 
             db.RemoveParameters()
             db.AddParameter("@ReviewDeliverableKey", deliverableKey)
