@@ -255,7 +255,7 @@ Partial Public Class Production
                 reUserKey = keys.GetValue(keysIdx)
                 'get the row(s) selected
                 Dim reTaskUserRow As DataRow = GetTaskUser(reUserKey)
-                reUserKey = reTaskUserRow("UserKey")
+                reUserKey = OverrideNull(reTaskUserRow("UserKey"), CLng(0))
 
                 Dim serviceValid As Boolean = False
                 ' Assignments with no user (key 0) count as valid for any service.
@@ -310,7 +310,7 @@ Partial Public Class Production
         Dim ReviewedByTraffic As Int32 = OverrideNull(row("ReviewedByTraffic"), CLng(0))
         Dim ReviewedByDate As String = OverrideNull(row("ReviewedByDate"), "")
 
-        If ReviewedByTraffic = 0 Or Len(ReviewedByDate) > 0 Then
+        If ReviewedByTraffic = 0 Or Len(ReviewedByDate) = 0 Then
             ReviewedByDate = ToUTCTime(Now, s.TimeZoneIndex)
         End If
 
