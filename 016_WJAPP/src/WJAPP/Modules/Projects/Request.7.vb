@@ -318,6 +318,7 @@ Partial Public Class Request
             appendError(ex.Message & vbCrLf & u.Encrypt(ex.StackTrace, True, False, False), "row", "", "")
         End Try
 
+        Return setResponse()
     End Function
 
 End Class
