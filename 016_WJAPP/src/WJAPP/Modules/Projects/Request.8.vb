@@ -223,7 +223,7 @@ Namespace WJAPP.Modules.Projects
             If u.OverrideBlank(parms("request")("SkipApprovalProcess"), False) <> True Then
                 'initiate approval process
                 Dim reqKey As Long = CLng(node("requestKey"))
-                Dim r_status As Integer = CInt(parms("request")("Status"))
+                Dim r_status As Integer = CInt(u.OverrideBlank(parms("request")("Status"), 0, ""))
 
                 rro.clearParams()
                 rro("parameters")("projectRequest") = parms("request")
