@@ -332,6 +332,10 @@ Namespace WJAPP.Modules.Projects
             Dim entity As String = u.OverrideBlank(parms("entity"), "")
             Dim entityKey As Long = u.OverrideBlank(parms("entityKey"), 0, "")
 
+            If entity <> "ProjectRequest" OrElse Not checkAccess("tRequest", entityKey, "pr_viewrequests,client_prview") Then
+                Return setResponseAccessDenied()
+            End If
+
             d.RemoveParameters()
             d.AddParameter("@Entity", entity)
             d.AddParameter("@EntityKey", entityKey)
