@@ -95,6 +95,13 @@ Public Class Request2
         Return d.ExecuteDataset("sptRequestGetApproval")
     End Function
 
+    Private Function stepInAccessibleRequest(approvalStepKey As Object) As Boolean
+        d.RemoveParameters()
+        d.AddParameter("@ApprovalStepKey", SqlDbType.Int, 16, u.DBValue(approvalStepKey))
+        Dim stepRow As DataRow = d.ExecuteDataRow("sptApprovalStepGet")
+        Return stepRow IsNot Nothing AndAlso u.OverrideNull(stepRow("Entity"), "") = "ProjectRequest" AndAlso checkAccess("tRequest", u.OverrideNull(stepRow("EntityKey"), 0))
+    End Function
+
     Private Function GetRequestDefInfo(requestDefKey As Long) As DataTable
         d.RemoveParameters()
         d.AddParameter("@RequestDefKey", requestDefKey)
@@ -151,6 +158,9 @@ Public Class Request2
         End If
         Dim entity As String = u.OverrideBlank(parms("entity"), "")
         Dim entityKey As Long = u.OverrideBlank(parms("entityKey"), 0)
+        If entity <> "ProjectRequest" OrElse checkAccess("tRequest", entityKey) = False Then
+            Return setResponseAccessDenied()
+        End If
         d.RemoveParameters()
         d.AddParameter("@Entity", entity)
         d.AddParameter("@EntityKey", entityKey)
@@ -460,12 +470,18 @@ Public Class Request2
         If initRequest(request) = False Then
             Return response
         End If
+        If hasRight("pr_editapproval") = False Then
+            Return setResponseAccessDenied()
+        End If
         Dim usersList As Array = parms("Users")
         Dim usersStepsList As New ArrayList
         Dim query As String = ""
         Dim querySend As Boolean = False
         Dim args As New ASObject
         args = parms("Data")
+        If stepInAccessibleRequest(args("ApprovalStepKey")) = False Then
+            Return setResponseAccessDenied()
+        End If
         For Each row In usersList
             usersStepsList.Add(CLng(row("AssignedUserKey")))
         Next
@@ -537,12 +553,22 @@ Public Class Request2
         If initRequest(request) = False Then
             Return response
         End If
+        If hasRight("pr_editapproval") = False Then
+            Return setResponseAccessDenied()
+        End If
         Dim usersList As Array = parms("NotifyUsers")
         Dim usersStepsList As New ArrayList
         Dim query As String = ""
         Dim querySend As Boolean = False
         Dim args As New ASObject
         args = parms("Data")
+        Dim stepEntityKey As Long = u.OverrideBlank(args("EntityKey"), 0)
+        If checkAccess("tRequest", stepEntityKey) = False Then
+            Return setResponseAccessDenied()
+        End If
+        If args("ApprovalStepKey") >= 1 AndAlso stepInAccessibleRequest(args("ApprovalStepKey")) = False Then
+            Return setResponseAccessDenied()
+        End If
         For Each row In usersList
             usersStepsList.Add(CLng(row("AssignedUserKey")))
         Next
@@ -706,7 +732,7 @@ Public Class Request2
         If initRequest(request) = False Then
             Return response
         End If
-        If hasRight("pr_editapproval") = False Then
+        If hasRight("pr_editapproval") = False OrElse stepInAccessibleRequest(parms("approvalStepKey")) = False Then
             Return setResponseAccessDenied()
         End If
         d.RemoveParameters()
