@@ -96,7 +96,7 @@ Public Class RequestSpecSheet
         Dim cfmanager As New GALTEVIO.Framework.CFManager
         Dim specSheet As New ASObject
         Dim keysString As String = parms.Item("keys")
-        Dim keys() As String = keysString.Split(",")
+        Dim keys() As String = keysString.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
         Dim fieldSetKey As Long
         If keys.Length > 0 Then
             Dim specSheetKey As Long = keys.GetValue(0)
