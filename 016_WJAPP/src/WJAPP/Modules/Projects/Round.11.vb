@@ -142,7 +142,7 @@ Namespace WJAPP.Modules.Projects
                             Dim isNull As Boolean = OverrideBlank(user("DueDate")) = ""
                             Dim nullStr As String = "NULL"
                             Dim d As Date = ToUTCTime(user("DueDate"), item("TimeZoneIndex"))
-                            nextUpdate = prefixStr & IIf(isNull, nullStr, "'" & d.ToString & "'")
+                            nextUpdate = prefixStr & IIf(isNull, nullStr, "'" & d.ToString("yyyy-MM-ddTHH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture) & "'")
                         End If
 
                         '
@@ -155,7 +155,7 @@ Namespace WJAPP.Modules.Projects
                             Dim suffixStr As String = "'"
                             Dim d As Date = user("NextReminder")
                             d = d.ToUniversalTime
-                            updateFields = prefixStr & IIf(isNull, nullStr, suffixStr & d.ToString & "'")
+                            updateFields = prefixStr & IIf(isNull, nullStr, suffixStr & d.ToString("yyyy-MM-ddTHH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture) & "'")
                         End If
 
                         '
