@@ -161,7 +161,7 @@ Partial Public Class Round
             dal.RemoveParameters(False)
             ' The round is marked with status 5 and today's date, and the next statement records
             ' it as the deliverable's last completed round.
-            dal.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 5, CompletedDate = '" & Today.ToShortDateString & "' Where ReviewRoundKey = " & utils.SQLKey(parms("ReviewRoundKey")), True)
+            dal.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 5, CompletedDate = '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' Where ReviewRoundKey = " & utils.SQLKey(parms("ReviewRoundKey")), True)
 
             dal.RemoveParameters(False)
             dal.ExecNonQuery(CommandType.Text, "Update tReviewDeliverable Set LastCompletedRoundKey = " & utils.SQLKey(parms("ReviewRoundKey")) & " Where ReviewDeliverableKey = " & utils.OverrideBlank(dr("ReviewDeliverableKey"), 0, ""), True)
@@ -232,7 +232,7 @@ Partial Public Class Round
         End If
 
         If result = ApprovalProcessV2.MoveStatus.Cancel Then
-            constMsg = getSubject(parms("ReviewRoundKey"), "newStep", app)
+            constMsg = getSubject(parms("ReviewRoundKey"), "cancel", app)
             app.NotifyNotifyUsers("tReviewRound", parms("ReviewRoundKey"), "newStep", sender, "", constMsg, False, 0, 0, 0, False, 0)
         End If
 
@@ -249,7 +249,7 @@ Partial Public Class Round
                 dal.ExecNonQuery("sptApprovalStepMarkCompleted")
             End If
 
-            constMsg = getSubject(parms("ReviewRoundKey"), "complete", app)
+            constMsg = getSubject(parms("ReviewRoundKey"), "reject", app)
             'complete code
             If notifyOn = 1 Then
                 app.NotifyNotifyUsers("tReviewRound", parms("ReviewRoundKey"), "complete", sender, "", constMsg, False, 0, 0, 0, False, 0)
