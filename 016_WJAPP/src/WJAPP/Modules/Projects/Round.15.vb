@@ -16,7 +16,7 @@ Namespace WJAPP.Modules.Projects
             'update reviewround status to reject
 
             d.RemoveParameters(False)
-            d.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 3, RejectedDate = '" & Today.ToShortDateString & "' " & _
+            d.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 3, RejectedDate = '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' " & _
                                              " Where ReviewRoundKey = " & u.SQLKey(parms("ReviewRoundKey")), True)
             d.RemoveParameters(False)
             Dim record As DataRow = d.ExecuteDataRow(CommandType.Text, "SELECT ReviewDeliverableKey FROM tReviewRound (NOLOCK) WHERE ReviewRoundKey = " & u.SQLKey(parms("ReviewRoundKey")))
