@@ -173,7 +173,7 @@ Namespace WJAPP.Modules.Projects
             d.AddParameter("@ReviewRoundFileKey", reviewRoundFileKey, 0, 0)
             Dim result As com.TheSilentGroup.Fluorine.ASObject = getASObjectFromDataRow(d.ExecuteDataRow("sptReviewRoundFileGetByKey"), False)
             If result IsNot Nothing Then
-                Dim box As New BoxWebDav(userKey, companyKey, System.Web.HttpContext.Current.Server, f.GetWebDAVServerOptions(companyKey, 0), Nothing)
+                Dim box As New BoxWebDav(userKey, companyKey, System.Web.HttpContext.Current.Server, f.GetWebDAVServerOptions(companyKey, u.OverrideNull(result("OfficeKey"), 0)), Nothing)
                 response("url") = box.downloadFileToOurServer(u.OverrideBlank(result("ReviewDeliverableKey"), 0, ""), u.OverrideBlank(result("ReviewRoundKey"), 0, ""), u.OverrideBlank(result("FilePath")), True)
             End If
 
@@ -194,10 +194,10 @@ Namespace WJAPP.Modules.Projects
             Dim options As WebDAVServerOptions = f.GetWebDAVServerOptions(companyKey, officeKey)
             If result IsNot Nothing Then
                 If options.isDORLEMEXAmazon Then
-                    Dim box As DORLEMEXAmazonWebDAV = AmazonWebDAV.getAmazonWD(userKey, companyKey, System.Web.HttpContext.Current.Server, f.GetWebDAVServerOptions(companyKey, 0), Nothing)
+                    Dim box As DORLEMEXAmazonWebDAV = AmazonWebDAV.getAmazonWD(userKey, companyKey, System.Web.HttpContext.Current.Server, options, Nothing)
                     response("url") = box.downloadFileToOurServer(u.OverrideBlank(result("ReviewDeliverableKey"), 0, ""), u.OverrideBlank(result("ReviewRoundKey"), 0, ""), u.OverrideBlank(result("FilePath")), True)
                 Else
-                    Dim box As AmazonWebDAV = AmazonWebDAV.getAmazonWD(userKey, companyKey, System.Web.HttpContext.Current.Server, f.GetWebDAVServerOptions(companyKey, 0), Nothing)
+                    Dim box As AmazonWebDAV = AmazonWebDAV.getAmazonWD(userKey, companyKey, System.Web.HttpContext.Current.Server, options, Nothing)
                     response("url") = box.downloadFileToOurServer(u.OverrideBlank(result("ReviewDeliverableKey"), 0, ""), u.OverrideBlank(result("ReviewRoundKey"), 0, ""), u.OverrideBlank(result("FilePath")), True)
                 End If
             End If
