@@ -17,7 +17,7 @@ Partial Public Class Round
 
         ' A key below 1, including a blank one, marks a new step and takes the insert branch; any
         ' other key updates the existing step.
-        If data.Item("ApprovalStepKey") < 1 Then
+        If OverrideBlank(data.Item("ApprovalStepKey"), 0, "") < 1 Then
             db.RemoveParameters(False)
             db.AddParameter("@CompanyKey", SqlDbType.Int, 16, DBValue(companyKey), 0, 0)
             db.AddParameter("@Entity", SqlDbType.VarChar, 50, "tReviewRound", 0, 0)
@@ -59,8 +59,8 @@ Partial Public Class Round
                 db.AddParameter("@Internal", SqlDbType.TinyInt, 0)
 
                 ' The default reviewer set depends on the step's routing flag; a blank
-                ' EnableRouting is passed as blank to getActiveUserFlag.
-                db.AddParameter("@EnableRouting", SqlDbType.Int, 16, getActiveUserFlag(CInt(OverrideBlank(data.Item("EnableRouting")))), 0, 0)
+                ' EnableRouting is passed as 0 to getActiveUserFlag.
+                db.AddParameter("@EnableRouting", SqlDbType.Int, 16, getActiveUserFlag(CInt(OverrideBlank(data.Item("EnableRouting"), 0, ""))), 0, 0)
                 db.AddParameter("@ActiveOnly", 1, 0, 0)
                 db.ExecNonQuery("sptApprovalStepUserDefaultsInsert")
                 If db.ReturnValue < 0 Then
