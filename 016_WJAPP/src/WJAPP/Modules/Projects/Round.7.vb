@@ -71,8 +71,10 @@ Namespace WJAPP.Modules.Projects
           sql &= " where ReviewCommentKey = " & SQLKey(comment("ParentCommentKey"))
           db.RemoveParameters()
           Dim uRow As DataRow = db.ExecuteDataRow(CommandType.Text, sql)
-          savePageInfo = OverrideBlank(uRow("UserKey"), 0, "")
-          callNotifyApprovers(aco, "tReviewRound", comment("ReviewRoundKey"), "comment", session, "", subject, False, uRow.Item("UserKey"), sendNotificationToCommentCreator, rtnCommentKey)
+          If Not uRow Is Nothing Then
+            savePageInfo = OverrideBlank(uRow("UserKey"), 0, "")
+            callNotifyApprovers(aco, "tReviewRound", comment("ReviewRoundKey"), "comment", session, "", subject, False, uRow.Item("UserKey"), sendNotificationToCommentCreator, rtnCommentKey)
+          End If
         End If
 
         If OverrideBlank(getPreference(companyKey, "SendAllComments"), 0, "") = 1 Then
