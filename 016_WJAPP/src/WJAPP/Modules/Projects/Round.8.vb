@@ -96,7 +96,7 @@ Partial Public Class Round
                     req.addParam("taskKey", existingTaskKey)
                     req.addParam("projectKey", projectKey)
                     req.addParam("percCompSeparate", percCompSeparate)
-                    req.addParam("sendNotifications", True)
+                    req.addParam("sendNotifications", sendNotifications <> 0)
                     Dim resp As com.TheSilentGroup.Fluorine.ASObject = scheduleHandler.updateAssignment(req)
                     assignmentKeyMaps.AddRange(resp("keyMap"))
                 Next
