@@ -53,6 +53,7 @@ Partial Public Class Round
             ' Writing the returned key back into round lets deliverableUpdatedRTN and updateLabel
             ' further down use the saved key rather than the negative one.
             round("ReviewDeliverableKey") = dataAccess.ReturnValue
+            deliverableKey = round("ReviewDeliverableKey")
             If hasExtendedHistory = True Then
                 ' Extended history passes project 0 here and the positive project key as the last
                 ' argument.
