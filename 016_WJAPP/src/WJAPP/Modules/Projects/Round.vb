@@ -167,7 +167,7 @@ Namespace WJAPP.Modules.Projects
                     datarow("ThumbnailUrl") = WebDAVUtils.getThumbnailURL(EndsWith("reviews", "/") & reviewDeliverableKey & "/" & reviewRoundKey & "/source/" & path, fileName, "96", userKey, companyKey, 0, "resource")
                 End If
 
-                datarow("Ext") = fileName.Substring(fileName.LastIndexOf(".") + 1)
+                datarow("Ext") = If(fileName.LastIndexOf(".") < 0, "", fileName.Substring(fileName.LastIndexOf(".") + 1))
             Next
 
 
