@@ -42,7 +42,7 @@ Namespace WJAPP.Modules.Projects
             End If
 
             Dim planStart As Date = CType(task.Item("PlanStart"), Date)
-            If Not IsDate(planStart) Then
+            If Not IsDate(task.Item("PlanStart")) Then
                 task.Item("PlanStart") = Today
                 planStart = CType(task.Item("PlanStart"), Date)
             End If
@@ -88,7 +88,7 @@ Namespace WJAPP.Modules.Projects
 
                 If recurringCounter < recurringOrder Then
                     'mark all prior occurrences complete (if not already)
-                    If CType(OverrideBlank(recTask.Item("PercComp"), 0), Long) < 0 Then
+                    If CType(OverrideBlank(recTask.Item("PercComp"), 0), Long) < 100 Then
                         recTask.Item("PercComp") = 100
                         If recTask.Item("ActStart") Is Nothing Then
                             recTask.Item("ActStart") = Today
