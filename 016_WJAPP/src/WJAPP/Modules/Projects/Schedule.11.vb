@@ -444,11 +444,11 @@ Partial Public Class Schedule
 
             End If
 
-            If oldTaskData("PlanStart") <> task("PlanStart") Then
+            If CBool(If(IsDBNull(oldTaskData("PlanStart")), PlanStart.Length > 0, oldTaskData("PlanStart") <> task("PlanStart"))) Then
                 addAutomationEvent("task", "planStart", taskKey, FormatDate(oldTaskData("PlanStart")), FormatDate(task("PlanStart")))
             End If
 
-            If oldTaskData("PlanComplete") <> task("PlanComplete") Then
+            If CBool(If(IsDBNull(oldTaskData("PlanComplete")), PlanComplete.Length > 0, oldTaskData("PlanComplete") <> task("PlanComplete"))) Then
                 addAutomationEvent("task", "planComplete", taskKey, FormatDate(oldTaskData("PlanComplete")), FormatDate(task("PlanComplete")))
             End If
 
