@@ -183,6 +183,8 @@ Namespace WJAPP.Modules.Projects
 
             response("updateProjectStatus") = pStatus
 
+            Return True
+
         End Function
 
         ''' <summary>
