@@ -41,6 +41,7 @@ Namespace WJAPP.Modules.Projects
 					If Not checkAccess("tTask", lTaskKey, "prjEditTasks") Then
 						Return setResponseAccessDenied()
 					End If
+					If lProjectKey = 0 Then lProjectKey = OverrideBlank(f.GetTaskRow(lTaskKey)("ProjectKey"), 0)
 					cn.RemoveParameters()
 					cn.AddParameter("@TaskKey", lTaskKey)
 					cn.AddParameter("@BaseStart", DBValue(oTask("PlanStart")))
@@ -64,6 +65,9 @@ Namespace WJAPP.Modules.Projects
 			Dim lProjectKey As Long = OverrideBlank(parms("projectKey"), 0)
 			Dim lCopyProjectKey As Long = OverrideBlank(parms("copyProjectKey"), 0)
 			If lCopyProjectKey = 0 Then Return response
+			If Not checkAccess("tProject", lProjectKey) OrElse Not checkAccess("tProject", lCopyProjectKey) Then
+				Return setResponseAccessDenied()
+			End If
 			cn.RemoveParameters()
 			cn.AddParameter("@ProjectKey", lProjectKey)
 			cn.AddParameter("@CopyProjectKey", lCopyProjectKey)
@@ -167,6 +171,9 @@ Namespace WJAPP.Modules.Projects
 
 			Dim sTaskKeys As String = parms("taskKeys")
 			Dim aTaskKeys As Array = sTaskKeys.Split(",")
+			For Each taskKey In aTaskKeys
+				If Not checkAccess("tTask", taskKey) Then Return setResponseAccessDenied()
+			Next
 			For Each taskKey In aTaskKeys
 				deleteTask(taskKey)
 			Next
