@@ -165,7 +165,7 @@ Partial Class Schedule
                             ' end 4 give Substring(3, 1) = "2". A ")" placed before "(" gives a
                             ' negative length and Substring throws.
                             lag = predecessor.Substring(beginPxSufx + 1, endPxSufx - (beginPxSufx + 1))
-                            If .validNumber(lag, 0, False) Then
+                            If IsNumeric(lag) Then
                                 parsedPred.Add("Lag", lag)
                             Else
                                 ' A bad lag only adds a row error; the predecessor is still added
@@ -246,13 +246,13 @@ Partial Class Schedule
                         ' user-or-service check.
                         If (validation.row("Action") Is Nothing) Or (validation.row("Action") = "") Then
                             ' if there is no action, then this is a new row.
-                            If validation.row("UserKey") Is Nothing And (validation.row("ServiceKey") Is Nothing Or IsDBNull(validation.row("ServiceKey"))) Then
+                            If u.OverrideBlank(validation.row("UserKey"), "") = "" And u.OverrideBlank(validation.row("ServiceKey"), "") = "" Then
                                 ' this row is incomplete.
                                 .addRowError("Either a service or a user is required.")
                             End If
                         ElseIf validation.row("Action") <> "delete" Then
                             ' if the action is not a delete, then check to see if the service or user is blank, either one is ok.
-                            If validation.row("UserKey") Is Nothing And (validation.row("ServiceKey") Is Nothing Or IsDBNull(validation.row("ServiceKey"))) Then
+                            If u.OverrideBlank(validation.row("UserKey"), "") = "" And u.OverrideBlank(validation.row("ServiceKey"), "") = "" Then
                                 ' this row is incomplete.
                                 .addRowError("Either a service or a user is required.")
                             End If
