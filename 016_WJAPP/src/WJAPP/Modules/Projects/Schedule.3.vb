@@ -233,8 +233,8 @@ Partial Public Class Schedule
     ''' <summary>
     ''' Builds data("updatedData") as I/U/D lists for project, tasks, taskUsers and preds by
     ''' matching the client's origData against the freshly loaded rows. updatedData is assigned at
-    ''' 236 before any diffing, so if something throws later, whatever was built up to that point is
-    ''' what gets returned.
+    ''' 236 before any diffing, and if something throws later, the exception is passed on to the
+    ''' caller.
     ''' </summary>
     Private Sub compareUpdateData(projectKey As Long, origData As ASObject, tasks As Array, taskUsers As Array, dtPreds As DataTable)
         'if there are updates from the queue processing - build updateData object
@@ -362,7 +362,7 @@ Partial Public Class Schedule
             Next
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
