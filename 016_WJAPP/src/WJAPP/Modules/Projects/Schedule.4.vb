@@ -70,6 +70,11 @@ Namespace WJAPP.Modules.Projects
                         End If
                     End If
                 Catch ex As Exception
+                    ' A null new value with no original is unchanged; any other failed comparison counts as a change.
+                    If Not IsDBNull(newRow(nVal.Key)) Then
+                        If updateHash Is Nothing Then updateHash = New ASObject
+                        updateHash(nVal.Key) = newRow(nVal.Key)
+                    End If
 
                 End Try
 
@@ -80,6 +85,9 @@ Namespace WJAPP.Modules.Projects
         End Function
         Public Function getRetainerBucketForAssignment(request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
+
+            ' Confirm access
+            If Not checkAccess("tProject", parms("projectKey"), "", True, False, False, "") Then Return setResponseAccessDenied()
 
             d.RemoveParameters(False)
             d.AddParameter("@PlanningProjectKey", u.OverrideBlank(parms("projectKey"), 0, ""), 0, 0)
