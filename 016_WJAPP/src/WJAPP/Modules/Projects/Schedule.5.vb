@@ -25,6 +25,7 @@ Namespace WJAPP.Modules.Projects
             Dim isComplete As Boolean = (OverrideBlank(Task("Details"), 0) = 1) ' at its most basic level
             Dim users As Array = parms("users")
             Dim projectKey As Long = Task("ProjectKey")
+            If Not checkAccess("tProject", projectKey, "") Then Return setResponseAccessDenied()
             Dim hasPredessor As Boolean = False
             Dim PlanComplete As Date = CDate(Task("PlanComplete"))
             Dim PlanStart As Date = IIf(isComplete, Task("PlanStart"), PlanComplete)
