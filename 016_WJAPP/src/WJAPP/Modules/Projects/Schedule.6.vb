@@ -152,6 +152,7 @@ Partial Public Class Schedule
             dLog.addDebugText("Save Completed Successfully")
         Catch ex As Exception
             dLog.addDebugText("Error saving: " & ex.Message, True)
+            appendError("An error occurred while saving the schedule")
         End Try
         response("dLog") = dLog.debugString
         Return setResponse()
@@ -159,6 +160,9 @@ Partial Public Class Schedule
 
     Public Function rolldownAssignments(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
+        If Not checkAccess("tProject", u.OverrideBlank(parms("projectKey"), 0L)) Then
+            Return setResponseAccessDenied()
+        End If
         d.RemoveParameters()
         d.AddParameter("@ProjectKey", u.OverrideBlank(parms("projectKey"), 0L))
         d.ExecNonQuery("spScheduleRolldownAssignments")
