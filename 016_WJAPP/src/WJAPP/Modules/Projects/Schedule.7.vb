@@ -421,7 +421,7 @@ Namespace WJAPP.Modules.Projects
       ' A missing task sends nothing.
       If Not taskRow Is Nothing Then
         projectKey = u.OverrideNull(taskRow.Item("ProjectKey"), 0)
-        scheduleUpdatedRTN(companyKey, userKey, projectKey)
+        scheduleUpdatedRTN(companyKey, loggedUserKey, projectKey)
       End If
 
     End Sub
