@@ -175,7 +175,7 @@ Namespace WJAPP.Modules.Projects
 							'check if the recurringTask is marked as dirty
 							If OverrideBlank(recurringTask("Dirty"), False, "") Then
 								If OverrideBlank(recurringTask("ToDelete"), False, "") Then 'marked to be deleted
-									deletedRecurringTasks.Add(OverrideBlank(recurringTask("TaskKey"), CLng(0), ""))
+									deletedRecurringTasks.Add(recurringTask)
 								Else
 									If Not OverrideBlank(recurringTask("RecurringActive"), False, "") Then 'this is new or a modified occurrence
 
