@@ -162,6 +162,8 @@ Partial Public Class Schedule
 
         If Not initRequest(request, True) Then Return response
 
+        If Not checkAccess("tProject", OverrideBlank(parms("ProjectKey"), 0, "")) Then Return setResponseAccessDenied()
+
         d.RemoveParameters()
         d.AddParameter("@ProjectKey", SqlDbType.Int, OverrideBlank(parms("ProjectKey"), 0, ""))
 
@@ -390,6 +392,8 @@ Partial Public Class Schedule
 
         If Not initRequest(request, True) Then Return response
 
+        If Not checkAccess("tTask", OverrideBlank(parms("taskKey"), 0, "")) Then Return setResponseAccessDenied()
+
         If Not _forAPI Then
             Dim row As DataRow = f.GetTaskRow(parms("taskKey"))
             Dim cfm As New GALTEVIO.Framework.CFManager
@@ -440,6 +444,10 @@ Partial Public Class Schedule
     Public Function getRecurringTasks(ByVal request As ASObject) As ASObject
 
         If Not initRequest(request, True) Then Return response
+
+        If Not checkAccess("tProject", u.OverrideBlank(parms.Item("projectKey"), 0, "")) Then Return setResponseAccessDenied()
+        If Not checkAccess("tTask", u.OverrideBlank(parms.Item("taskKey"), 0, "")) Then Return setResponseAccessDenied()
+        If Not checkAccess("tTask", u.OverrideBlank(parms.Item("recurringParentKey"), 0, "")) Then Return setResponseAccessDenied()
 
         d.RemoveParameters()
         d.AddParameter("@ProjectKey", u.DBValue(u.OverrideBlank(parms.Item("projectKey"), 0, ""), 0L))
