@@ -17,7 +17,7 @@ Partial Public Class Schedule
     Dim removeUser As Integer = u.OverrideBlank(parms("RemoveUser"), 0, "")
 
     Dim taskKeys As String = u.OverrideBlank(parms("taskKeys"), "")
-    Dim tksParms2 As Array = taskKeys.Split(",")
+    Dim tksParms2 As Array = taskKeys.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
     If tksParms2.Length = 0 Then
       Return response
     End If
