@@ -131,6 +131,8 @@ Partial Public Class Setup
             Return MyBase.response
         End If
         
+        If (MyBase.hasRight("prjEditTeam", True) = False) Then Return MyBase.setResponseAccessDenied()
+        
         Dim vProjectKey As Long = u.OverrideBlank(parms("ProjectKey"), 0L, "")
         Dim vAllEstimates As Integer = u.OverrideBlank(parms("AllEstimates"), 0L, "")
         Dim vAutoAssignUsers As Integer = u.OverrideBlank(parms("AutoAssignUsers"), 0L, "")
