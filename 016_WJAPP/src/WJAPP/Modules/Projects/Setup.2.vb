@@ -31,8 +31,9 @@ Partial Public Class Setup
 
 		Dim sSQL As String = "SELECT ClientDivisionKey, DivisionName "
 		sSQL &= "FROM tClientDivision (nolock) "
-		sSQL &= "WHERE Active = 1"
-		sSQL &= " AND CompanyKey = " & companyKey
+		sSQL &= "WHERE CompanyKey = " & companyKey
+		If activeOnly Then sSQL &= " AND Active = 1"
+		If clientKey > 0 Then sSQL &= " AND ClientKey = " & clientKey
 		sSQL &= " ORDER BY DivisionName"
 
 		d.RemoveParameters()
