@@ -57,6 +57,7 @@ Partial Public Class Setup
       Try
         copyCustomFields = cf.Copy(customFieldKey, userKey, checkNoCopyCF)
       Catch ex As Exception
+        appendWarning("There was a problem copying the Custom Fields")
         copyCustomFields = 0
       End Try
 
@@ -246,6 +247,8 @@ Partial Public Class Setup
     Dim copyProjectKey As Long = OverrideBlank(copyData("copyProjectKey"), 0)
     Dim destOfficeKey As Long = OverrideBlank(copyData("destOfficeKey"), 0)
     Dim projectKey As Long = OverrideBlank(copyData("projectKey"), 0)
+    If Not checkAccess("tProject", copyProjectKey, , True) Then Return setResponseAccessDenied()
+    If Not checkAccess("tProject", projectKey, , True) Then Return setResponseAccessDenied()
 
     Try
       If func.usingWebDAV(companyKey) Then
@@ -282,7 +285,8 @@ Partial Public Class Setup
         d.ExecNonQuery("sptDAFolderCopyProject")
       End If
     Catch ex As Exception
-
+      appendError("An error occurred copying the project files to the new project", "row")
+      func.LogEvent(userKey, "DORLEMEX-Private", 0, "An error occurred copying the project files to the new project: " & ex.Message)
     End Try
 
     Return setResponse()
@@ -297,6 +301,7 @@ Partial Public Class Setup
     Dim projectKey As Long = OverrideBlank(copyAttData("projectKey"), 0)
     Dim requestKey As Long = OverrideBlank(copyAttData("requestKey"), 0)
     Dim leadKey As Long = OverrideBlank(copyAttData("leadKey"), 0)
+    If Not checkAccess("tProject", projectKey, , True) Then Return setResponseAccessDenied()
 
     If requestKey > 0 Then
       copyRequestAttachments(projectKey, requestKey)
@@ -317,6 +322,8 @@ Partial Public Class Setup
     Dim copyProjectKey As Long = OverrideBlank(copyData("copyProjectKey"), 0)
     Dim projectKey As Long = OverrideBlank(copyData("projectKey"), 0)
 
+    If Not checkAccess("tProject", copyProjectKey, , True) Then Return setResponseAccessDenied()
+    If Not checkAccess("tProject", projectKey, , True) Then Return setResponseAccessDenied()
     copyProjectFileSecurity(copyProjectKey, projectKey)
 
     Return setResponse()
