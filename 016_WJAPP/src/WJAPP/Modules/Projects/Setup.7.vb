@@ -49,7 +49,9 @@ Partial Public Class Setup
         If Not initRequest(request, , False) Then Return response
 
         ' A blank project key is passed as 0.
-        notifyUsersOfChanges(OverrideBlank(parms("projectKey"), 0), parms("notifyChangedVals"))
+        Dim projectKey As Long = OverrideBlank(parms("projectKey"), 0)
+        If Not checkAccess("tProject", projectKey) Then Return setResponseAccessDenied()
+        notifyUsersOfChanges(projectKey, parms("notifyChangedVals"))
         Return setResponse()
 
     End Function
@@ -123,12 +125,16 @@ Partial Public Class Setup
                 ' the last one processed wins.
                 Me.data("CustomFieldKey") = cfmanager.updateMergedCustomFields(cfObj, "Project", obj, userKey, columns, "Project")
                 ' Each changed custom field is written to the event log and queued for one
-                ' notification, which is sent after the loop.
+                ' notification, which is sent against this row's key.
                 For Each item As String In cfmanager.ChangedValues
                     desc = "Custom Field " & item
                     LogEvent(companyKey, userKey, "Project", newKey, "CF_Field Updated", newKey, desc, OverrideNull(projectRow("ProjectNumber")))
                     addChangeValue(notifyChangedVals, "Project", GetUserName(userKey), desc)
                 Next
+                If notifyChangedVals.Count > 0 Then
+                    notifyUsersOfChanges(newKey, notifyChangedVals)
+                    notifyChangedVals = New ArrayList
+                End If
                 '-----------------------------------------------------
                 'End of Custom Field Update
                 '-----------------------------------------------------
@@ -145,12 +151,6 @@ Partial Public Class Setup
             keyMapItems.Add(createMapItem(key, key))
 
         Next
-
-        ' The notification goes out only when some custom field changed, and it is sent against
-        ' the key of the last row saved.
-        If notifyChangedVals.Count > 0 Then
-            notifyUsersOfChanges(newKey, notifyChangedVals)
-        End If
 
         setEndTime()
 
@@ -205,6 +205,10 @@ Partial Public Class Setup
                     LogEvent(companyKey, userKey, "Project", newKey, "CF_Field Updated", newKey, desc, OverrideNull(projectRow("ProjectNumber")))
                     addChangeValue(notifyChangedVals, "Project", GetUserName(userKey), desc)
                 Next
+                If notifyChangedVals.Count > 0 Then
+                    notifyUsersOfChanges(newKey, notifyChangedVals)
+                    notifyChangedVals = New ArrayList
+                End If
                 '-----------------------------------------------------
                 'End of Custom Field Update
                 '-----------------------------------------------------
@@ -222,10 +226,6 @@ Partial Public Class Setup
             keyMapItems.Add(createMapItem(key, key))
 
         Next
-
-        If notifyChangedVals.Count > 0 Then
-            notifyUsersOfChanges(newKey, notifyChangedVals)
-        End If
 
         setEndTime()
 
@@ -259,9 +259,13 @@ Partial Public Class Setup
         End If
 
 
-        ' The result of the save is not checked here; the key map always echoes the incoming
+        ' A failed save is reported as a row error; the key map always echoes the incoming
         ' project key.
-        updateProjectShared(project, columns)
+        Dim newKey As Long = updateProjectShared(project, columns)
+        If newKey < 0 Then
+            appendError(newKey, "row", projectKey, "updateProjectSingle")
+            response("hasRowErrors") = True
+        End If
 
         keyMapItems.Add(createMapItem(projectKey, projectKey))
 
