@@ -319,6 +319,8 @@ Namespace WJAPP.Modules.Projects
 
 			If Not InitRequest(request, True) Then Return response
 
+			If Not checkAccess("tProject", u.OverrideBlank(parms("ProjectKey"), 0)) Then Return setResponseAccessDenied()
+
 			Dim project As New ASObject
 
 			Dim cfm As New GALTEVIO.Framework.CFManager()
@@ -352,7 +354,7 @@ Namespace WJAPP.Modules.Projects
 			Dim defaultAcctMgr As Integer = u.OverrideBlank(f.GetPreference(companyKey, "DefaultProjectManager"), 0)
 			Dim fromReport As Integer = u.OverrideBlank(parms("FromReport"), 0)
 
-			If clientKey = 0 Then Return setResponse()
+			If clientKey = "" OrElse clientKey = "0" Then Return setResponse()
 
 			If Not checkAccess("CLIENT", CLng(clientKey)) Then Return setResponseAccessDenied()
 
