@@ -19,6 +19,13 @@ Public Class Specs
             packageSetup(Me.data, , "prjviewspecs,prjeditspecs", "RequireApprovalForSpecChanges,AutoRevisionSpecs", "projectSpecSheets")
         End If
 
+        'Check the spec belongs to this company
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
+        d.AddParameter("@SpecSheetKey", specSheetKey)
+        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
+        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Return setResponseAccessDenied()
+
         'Fetch Specsheet
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", specSheetKey)
@@ -414,6 +421,13 @@ Public Class Specs
 
         Dim specKey As Long = u.OverrideBlank(parms("selectedSpecSheetKey"), 0)
 
+        'Check the spec belongs to this company
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
+        d.AddParameter("@SpecSheetKey", specKey)
+        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
+        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Return setResponseAccessDenied()
+
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", specKey)
         Dim obj As com.TheSilentGroup.Fluorine.ASObject = d.ExecuteASObject("sptSpecSheetGet")
@@ -440,6 +454,13 @@ Public Class Specs
                                "projectSpecSheets|campaignSpecSheets")
 
         End If
+
+        'Check the spec belongs to this company
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
+        d.AddParameter("@SpecSheetKey", specSheetKey)
+        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
+        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Return setResponseAccessDenied()
 
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", specSheetKey)
@@ -660,7 +681,7 @@ Public Class Specs
 
             data("newSpecSheet") = newSpec
 
-            If ((specSheetKey = 0 Or autoRevisionSpecs = 1) And draftMode = 0) Or (autoRevisionSpecs = 0 And oldDraftMode = 1 And draftMode = 0) Then
+            If CLng(data("specSheetKey")) > 0 AndAlso (((specSheetKey = 0 Or autoRevisionSpecs = 1) And draftMode = 0) Or (autoRevisionSpecs = 0 And oldDraftMode = 1 And draftMode = 0)) Then
                 log = "ID " & fullSpecID & " - " & u.OverrideBlank(parms("Subject"))
 
                 If specSheetKey = 0 Or (autoRevisionSpecs = 0 And oldDraftMode = 1 And draftMode = 0) Then
@@ -673,7 +694,7 @@ Public Class Specs
 
             For Each key As String In cf.ChangedValues
                 log = "Spec Sheet Updated - ID " & fullSpecID & " - " & u.OverrideBlank(parms("Subject")) & ": " & key
-                f.LogEvent(companyKey, userKey, "Spec Sheets", specSheetKey, "CF_Field Updated", 0, log, u.OverrideBlank(parms("SpecID")))
+                f.LogEvent(companyKey, userKey, "Spec Sheets", IIf(newSpec, data("specSheetKey"), specSheetKey), "CF_Field Updated", 0, log, IIf(newSpec, specID, u.OverrideBlank(parms("SpecID"))))
             Next
 
 
@@ -693,6 +714,13 @@ Public Class Specs
         If initRequest(request, True, False) = False Then Return response
 
         Dim specSheetKey As Long = u.OverrideBlank(parms("SpecSheetKey"), 0)
+
+        'Check the spec belongs to this company
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
+        d.AddParameter("@SpecSheetKey", specSheetKey)
+        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
+        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Return setResponseAccessDenied()
 
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", specSheetKey)
@@ -808,13 +836,19 @@ Public Class Specs
         Dim ctr As Short
         Dim msg As String = ""
         Dim pos As Int32 = 5
-        Dim keys As Array = parms("keys").split(",")
+        Dim keys As Array = CStr(parms("keys")).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
         Dim DestEntity As String = u.OverrideBlank(parms("entity"), "Project")
         Dim DestEntityKey As Long = u.OverrideBlank(parms("entityKey"), 0)
 
         If keys.Length < 1 Then
             appendError("You must select at lease one specification to copy", "row")
             Return response
+        End If
+
+        If DestEntityKey < 0 OrElse DestEntity.ToLower = "campaign" Then
+            If Not checkAccess("tCampaign", Math.Abs(DestEntityKey)) Then Return setResponseAccessDenied()
+        ElseIf DestEntity.ToLower = "project" Then
+            If Not checkAccess("tProject", DestEntityKey) Then Return setResponseAccessDenied()
         End If
 
         For ctr = 0 To keys.Length - 1
@@ -841,6 +875,12 @@ Public Class Specs
             DestinationEntity = "Campaign"
             DestKey = DestKey * -1
         End If
+
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
+        d.AddParameter("@SpecSheetKey", SpecSheetKey)
+        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
+        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Exit Sub
 
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", SpecSheetKey)
@@ -943,6 +983,7 @@ Public Class Specs
 
         'Get CustomFields Group Key
         If CLng(u.OverrideBlank(parms("CustomFieldKey"), 0)) = 0 Then parms("CustomFieldKey") = u.OverrideNull(dr("CustomFieldKey"), 0)
+        If CLng(parms("CustomFieldKey")) <> CLng(u.OverrideNull(dr("CustomFieldKey"), 0)) Then Return setResponseAccessDenied()
 
         'Delete the spec
         d.RemoveParameters()
@@ -961,6 +1002,27 @@ Public Class Specs
     Public Function deleteVersionSpec(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 
         If initRequest(request, True, False) = False Then Return response
+
+        'Check Delete rights using sptSpecSheetValid
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
+        d.AddParameter("@SpecSheetKey", u.OverrideBlank(parms("SpecSheetKey"), 0))
+        Dim dvVersion As DataView = d.ExecuteDataView("sptSpecSheetValid")
+        If d.Populated = False OrElse dvVersion Is Nothing OrElse dvVersion.Count = 0 Then Return setResponseAccessDenied()
+
+        d.RemoveParameters()
+        d.AddParameter("@SpecSheetKey", parms("SpecSheetKey"))
+        Dim drVersion As DataRow = d.ExecuteDataRow("sptSpecSheetGet")
+        If d.Populated = False OrElse drVersion Is Nothing Then Return setResponseAccessDenied()
+
+        Select Case u.OverrideNull(drVersion("Entity"), "")
+            Case "Project"
+                If Not checkAccess("tProject", u.OverrideNull(drVersion("EntityKey"), 0), "prjdeletespecs") Then Return setResponseAccessDenied()
+            Case "Campaign"
+                If Not checkAccess("tCampaign", u.OverrideNull(drVersion("EntityKey"), 0), "prjdeletespecs") Then Return setResponseAccessDenied()
+        End Select
+
+        If CLng(u.OverrideBlank(parms("CustomFieldKey"), 0)) <> 0 AndAlso CLng(parms("CustomFieldKey")) <> CLng(u.OverrideNull(drVersion("CustomFieldKey"), 0)) Then Return setResponseAccessDenied()
 
         'Get CustomFields Group Key
         If CLng(u.OverrideBlank(parms("CustomFieldKey"), 0)) = 0 Then
