@@ -79,13 +79,14 @@ Namespace WJAPP.Modules.Purchasing
 					sql = "SELECT count(*) AS PaymentCount, Sum(PaymentAmount) AS TotalAmount FROM vPayment "
 					sql += "inner join #SelectedKeys (nolock) ON vPayment.PaymentKey = #SelectedKeys.SelectedKey"
 					r = d.ExecuteDataRow(CommandType.Text, sql)
-					If d.Populated Then
+					If d.Populated AndAlso u.OverrideNull(r.Item("PaymentCount"), 0) > 0 Then
 						' Sum returns NULL when no key matches, and this turns it into 0. The
 						' value is rounded to 2 places.
 						totalPaymentAmount = u.OverrideNull(r.Item("TotalAmount"), 0, 2)
 						paymentCount = u.OverrideNull(r.Item("PaymentCount"), 0)
 					Else
 						appendError("No payments have been selected", "row", "", "")
+						d.AutoCloseConnection = True
 						Return setResponse()
 					End If
 					' CheckNumberTemp is read because the numbers were just assigned with
@@ -209,6 +210,9 @@ Namespace WJAPP.Modules.Purchasing
 					If d.Populated Then
 						vendorId = u.OverrideNull(r("VendorID"), "")
 						checkNumber = u.OverrideNull(r("CheckNumber"), "")
+					Else
+						vendorId = ""
+						checkNumber = ""
 					End If
 					description = "Bacs file created for Payment " & checkNumber
 					' An example is "Bacs file created for Payment 1042 and payment posted".
