@@ -34,7 +34,7 @@ Namespace WJAPP.Modules.Purchasing
 
             Dim dv As DataView
             Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0, "")
-            Dim isAdmin As Boolean = OverrideBlank(parms("isAdmin"), False, "")
+            Dim isAdmin As Boolean = OverrideBlank(parms("isAdmin"), False, "") AndAlso checkAccess("tVoucher", voucherKey, "adminUserSettings", True, False, False, "")
 
             Dim boughtByKey As Long
             Dim apAccountKey As Long
@@ -243,7 +243,8 @@ Namespace WJAPP.Modules.Purchasing
             Dim key As Long
 
             key = OverrideBlank(parms("VoucherKey"), 0, "")
-            Dim isAdmin As Boolean = OverrideBlank(parms("isAdmin"), False, "")
+            If Not checkAccess("tVoucher", key, "purch_usecreditcard,purch_viewcreditcard", True, False, False, "") Then Return setResponseAccessDenied
+            Dim isAdmin As Boolean = OverrideBlank(parms("isAdmin"), False, "") AndAlso checkAccess("tVoucher", key, "adminUserSettings", True, False, False, "")
 
             d.RemoveParameters(False)
             d.AddParameter("@VoucherKey", key, 0, 0)
