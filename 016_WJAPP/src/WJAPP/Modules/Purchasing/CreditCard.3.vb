@@ -18,6 +18,10 @@ Partial Public Class CreditCard
         Dim voucher As ASObject
         voucher = parms("header")
 
+        If Not Me.checkAccess("tVoucher", 0, "purch_usecreditcard", True, False, False, "") Then
+            Return Me.setResponseAccessDenied()
+        End If
+
         Dim v_ProjectKey As Long = u.OverrideBlank(voucher("ProjectKey"), 0L, "")
 
         Dim vKey As Long = 0
