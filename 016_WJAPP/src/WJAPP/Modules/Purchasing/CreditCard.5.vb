@@ -207,7 +207,7 @@ Partial Public Class CreditCard
                     nSalesTax1Amount = OverrideBlank(item("SalesTax1Amount"), CDbl(0), "", 2)
                     nSalesTax2Amount = OverrideBlank(item("SalesTax2Amount"), CDbl(0), "", 2)
 
-                    ' Errors in these secondary updates add no error entry. The line stays saved
+                    ' Errors in these secondary updates add an error entry. The line stays saved
                     ' and its key is still returned.
                     Try
                         sSQLInsert = "UPDATE tVoucherDetail SET"
@@ -248,7 +248,7 @@ Partial Public Class CreditCard
                         End With
 
                     Catch ex As Exception
-
+                        appendError("Error saving a vendor invoice line: " & ex.Message, "row", CStr(lNewVoucherDetailKey), "voucher")
                     End Try
 
                 End If
