@@ -99,7 +99,7 @@ Partial Public Class CreditCard
 
 		Dim VoucherKey As Long = parms("voucher")("VoucherKey")
 		Dim sInvoiceNumber As String = Util.OverrideBlank(parms("voucher")("InvoiceNumber"), "")
-		Dim sVendorID As String = Util.OverrideBlank(parms("voucher")("VoucherID"), 0L, "")
+		Dim sVendorID As String = Util.OverrideBlank(parms("voucher")("VendorID"), "")
 
 		Try
 			db.RemoveParameters()
