@@ -31,10 +31,10 @@ Partial Public Class CreditCard
 
         'Recalc header amounts
         d.RemoveParameters()
-        d.AddParameter("@VoucherKey", voucherCCKey)
+        d.AddParameter("@VoucherKey", voucherKey)
         d.ExecNonQuery(System.Data.CommandType.StoredProcedure, "sptVoucherRollupAmounts", True)
         data.Add("header", getASObjectFromDataRow(d.ExecuteDataRow("sptVoucherGet")))
-        data.Add("summary", loadBottomSummary(voucherCCKey))
+        data.Add("summary", loadBottomSummary(voucherKey))
 
         Return setResponse()
     End Function
@@ -218,6 +218,9 @@ Partial Public Class CreditCard
         Dim voucherKey As Long = u.OverrideBlank(parms("VoucherKey"), 0)
         Dim approvedByKey As Long = u.OverrideBlank(parms("ApprovedByKey"), 0)
 
+        ' check permissions
+        If Not checkAccess("tVoucher", voucherKey, "purch_usecreditcard") Then Return setResponseAccessDenied()
+
         Dim sql As String = "update tVoucher set ApprovedByKey = " & approvedByKey & " where VoucherKey = " & voucherKey
         d.RemoveParameters()
         d.ExecNonQuery(System.Data.CommandType.Text, sql, True)
@@ -325,6 +328,7 @@ Partial Public Class CreditCard
             If status = Utilities.ApprovalStatus.Approved Then f.LogEvent(appDBsession, "Credit Card Charge", voucherKey, ACTION_APPROVED, 0, "Credit Card Charge " & invoiceNum & " was approved", invoiceNum, vendorId)
             If posted = 1 Then f.LogEvent(appDBsession, "Credit Card Charge", voucherKey, ACTION_POSTED, 0, "Credit Card Charge " & invoiceNum & " was posted", invoiceNum, vendorId)
         Catch ex As Exception
+            appendError("Error approving credit card charge", "row")
             Return
         End Try
 
