@@ -187,6 +187,10 @@ Namespace WJAPP.Modules.Purchasing
 
       Dim accountKey As Long = OverrideBlank(parms("GLAccountKey"), "0")
 
+      If Not checkAccess("tGLAccount", accountKey) Then
+        Return setResponseAccessDenied()
+      End If
+
       'GET ATTACHMENTS
       d.RemoveParameters()
       d.AddParameter("@GLAccountKey", accountKey)
@@ -283,6 +287,11 @@ Namespace WJAPP.Modules.Purchasing
 
       Dim aList As Array = parms("CCEntryKeys")
       Dim entryKey As Long
+      For Each entryKey In aList
+        If Not checkAccess("tCCEntry", entryKey) Then
+          Return setResponseAccessDenied()
+        End If
+      Next
       Try
         For Each entryKey In aList
           d.RemoveParameters()
@@ -389,6 +398,7 @@ Namespace WJAPP.Modules.Purchasing
       Dim voucherSplits As Array = parms("lines")("voucherSplits")
       Dim orderSplits As Array = parms("lines")("orderSplits")
       Dim ccEntryKey As Long = OverrideBlank(item("CCEntryKey"), 0, "")
+      Dim lineKey As Long = ccEntryKey
       Dim sql As String
       Dim s As Object
       Dim projectKey, entryKey, voucherKey, poDetailKey As Long
@@ -442,6 +452,9 @@ Namespace WJAPP.Modules.Purchasing
 
         d.ExecNonQuery("sptCCEntryUpdate")
 
+        If ccEntryKey = 0 And d.ReturnValue > 0 Then
+          ccEntryKey = d.ReturnValue
+        End If
 
         If _forAPI = True Then
           response("CCEntryKey") = d.ReturnValue
@@ -469,7 +482,7 @@ Namespace WJAPP.Modules.Purchasing
 
 
             'ONLY RE-INSERTING THOSE NOT REMOVED
-            If entryKey = ccEntryKey Then
+            If entryKey = lineKey Then
               sql = "INSERT tCCEntrySplit (CCEntryKey, ProjectKey, TaskKey, Amount, ExpenseAccountKey, GLCompanyKey, Markup, ItemKey, ShortDescription) " _
                        & " VALUES ( " & ccEntryKey & ", " & projectKey
 
@@ -527,7 +540,7 @@ Namespace WJAPP.Modules.Purchasing
             entryKey = OverrideBlank(s("CCEntryKey"), 0, "")
 
             'ONLY RE-INSERTING THOSE NOT REMOVED
-            If voucherKey > 0 And entryKey = ccEntryKey Then
+            If voucherKey > 0 And entryKey = lineKey Then
               sql = "INSERT tCCEntrySplit (CCEntryKey, VoucherKey, Amount) " _
                     & "VALUES (" & ccEntryKey _
                     & ", " & voucherKey _
@@ -551,7 +564,7 @@ Namespace WJAPP.Modules.Purchasing
 
 
             'ONLY RE-INSERTING THOSE NOT REMOVED
-            If poDetailKey > 0 And entryKey = ccEntryKey Then
+            If poDetailKey > 0 And entryKey = lineKey Then
               sql = "INSERT tCCEntrySplit (CCEntryKey, PurchaseOrderDetailKey, Amount, Quantity, UnitCost, Markup, Commission " _
                  & ", GrossAmount , UnitRate, LastVoucher ) " _
                  & " VALUES(" & ccEntryKey _
@@ -672,6 +685,7 @@ Namespace WJAPP.Modules.Purchasing
         If (d.Populated) Then
           If dv.Count = 1 Then
             chargedByKey = OverrideNull(dv(0)("UserKey"), 0)
+            gLCompanyKey = OverrideNull(dv(0)("GLCompanyKey"), 0)
           End If
         End If
 
