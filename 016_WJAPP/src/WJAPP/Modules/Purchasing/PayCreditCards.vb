@@ -190,6 +190,7 @@ Namespace WJAPP.Modules.Purchasing
 
             'Check Access
             If initRequest(request, True) = False Then Return response
+            If hasRight("purch_editpayment") = False Then Return setResponseAccessDenied()
             Dim dbAudit As New DBSession
             dbAudit.Load("user", userKey)
 
@@ -314,6 +315,7 @@ Namespace WJAPP.Modules.Purchasing
 
             'Check Access
             If initRequest(request, True) = False Then Return response
+            If hasRight("purch_editpayment") = False Then Return setResponseAccessDenied()
             Dim dbAudit As New DBSession
             dbAudit.Load("user", userKey)
 
