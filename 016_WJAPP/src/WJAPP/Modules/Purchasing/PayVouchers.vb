@@ -325,6 +325,7 @@ Namespace WJAPP.Modules.Purchasing
 		Public Function createPayments(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
 
 			If Not initRequest(request, True, False) Then Return response
+			If Not hasRight("purch_editpayment") Then Return setResponseAccessDenied()
 			Dim dbManager As New DBSession
 			dbManager.Load("user", Me.userKey)
 			Dim vouchers As System.Array = CType(parms("vouchers"), System.Array)
@@ -347,6 +348,7 @@ Namespace WJAPP.Modules.Purchasing
 
 			db.AutoCloseConnection = False
 
+			Try
 			db.RemoveParameters()
 			db.ExecNonQuery(CommandType.Text, "create table #tVoucherSelect (VoucherKey int, GLCompanyKey int null, VendorKey int NULL, OnePaymentPerVoucher int NULL, Amount money, Discount money, Exclude1099 money)", True)
 
@@ -383,7 +385,9 @@ Namespace WJAPP.Modules.Purchasing
 				End Select
 			End If
 
-			db.CloseConnection()
+			Finally
+				db.CloseConnection()
+			End Try
 
 			Return setResponse()
 
@@ -393,6 +397,7 @@ Namespace WJAPP.Modules.Purchasing
 		Public Function createCreditCardCharge(ByVal request As Fluorine.ASObject) As Fluorine.ASObject
 
 			If Not initRequest(request, True, False) Then Return response
+			If Not hasRight("purch_editpayment") Then Return setResponseAccessDenied()
 			Dim dbManager As New DBSession
 			dbManager.Load("user", Me.userKey)
 			Dim vouchers As System.Array = CType(parms("vouchers"), System.Array)
@@ -436,12 +441,14 @@ Namespace WJAPP.Modules.Purchasing
 			db.AddParameter("@CCAccountKey", SqlDbType.Int, CCAccountKey)
 			db.AddParameter("@PaymentDate", SqlDbType.SmallDateTime, paymentDate)
 			db.AddParameter("@ClassKey", SqlDbType.Int, DBValue(classKey, 0))
+			Dim insertSuccess As Boolean = True
 			Try
 				db.ExecNonQuery("sptVoucherProcessPaymentList")
 			Catch ex As Exception
+				insertSuccess = False
+				Me.appendError("The payment by credit card could not be created", "row")
 
 			End Try
-			Dim insertSuccess As Boolean = True
 			If db.ReturnValue < 0 Then
 				insertSuccess = False
 				Select Case db.ReturnValue
