@@ -130,7 +130,7 @@ Namespace WJAPP.Modules.Purchasing
                 d.AddParameter("@paymentKey", payment("PaymentKey"))
                 Dim emailSendLogKey As Long = d.ExecScalar(CommandType.Text, "SELECT EmailSendLogKey from tEmailSendLog WHERE EntityKey = @paymentKey and CompanyKey = @companyKey")
                 With util
-                    If .processEmailPage(GALTEVIO.Framework.EmailV2.EmailType.ACHAuthForm, CType(payment("PaymentKey") > 0, Long), EmailUtilData, False, Nothing) Then
+                    If .processEmailPage(GALTEVIO.Framework.EmailV2.EmailType.ACHAuthForm, CType(payment("PaymentKey"), Long), EmailUtilData, False, Nothing) Then
                         .addTo(u.OverrideNull(emailTo))
                         .subject = u.OverrideNull(emailSubject)
                         .from = u.OverrideBlank(emailFrom, userDBS.SystemEmail)
