@@ -181,7 +181,7 @@ Namespace WJAPP.Modules.Purchasing
 			sSQL &= " where e.CompanyKey = @companyKey"
 			sSQL &= " and EntityKey = @paymentKey"
 			sSQL &= " and Entity = 'tPayment'"
-			sSQL &= " order by ActionDate Asc"
+			sSQL &= " order by ActionDate Desc"
 			Dim recentEmail As DataTable = DB.ExecuteDataTable(CommandType.Text, sSQL)
 			addTable(recentEmail, "email")
 
@@ -205,6 +205,10 @@ Namespace WJAPP.Modules.Purchasing
 			End If
 
 			Dim getAllInvoicesAndCCCharges As Boolean = OverrideBlank(parms("getAllInvoicesAndCCCharges"), False)
+
+			If Not checkAccess("tCompany", OverrideBlank(parms("vendorKey"), 0)) Then
+				Return setResponseAccessDenied()
+			End If
 
 			DB.RemoveParameters()
 			DB.AddParameter("@CompanyKey", OverrideBlank(parms("vendorKey"), 0))
