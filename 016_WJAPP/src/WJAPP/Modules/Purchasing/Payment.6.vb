@@ -276,6 +276,8 @@ Partial Public Class Payment
 		Dim paymentKey As Long = u.OverrideBlank(parms("PaymentKey"), 0, "")
 		If paymentKey > 0 Then
 			If Not (checkAccess("tPayment", paymentKey, "purch_editpayment")) Then Return setResponseAccessDenied()
+		Else
+			Return setResponseAccessDenied()
 		End If
 
 		Dim deleteLines As Array = parms("deleteLines")
