@@ -135,7 +135,7 @@ Partial Public Class Payment
 				achf.createTextFile()
 
 				'-- set the CheckNumber to be the ACH-[file number from above]-[paymentKey].
-				sql = "UPDATE tPayment SET CheckNumberTemp = '" & "ACH-" & achRow("PaymentKey") & "-' + LTRIM(STR(PaymentKey)) " & "WHERE PaymentKey IN (" & paymentKeys & ") AND CompanyKey = " & companyKey
+				sql = "UPDATE tPayment SET CheckNumberTemp = '" & "ACH-" & paymentKeys.Split(",")(0) & "-' + LTRIM(STR(PaymentKey)) " & "WHERE PaymentKey IN (" & paymentKeys & ") AND CompanyKey = " & companyKey
 				d.RemoveParameters()
 				d.ExecNonQuery(CommandType.Text, sql, True)
 			End If
