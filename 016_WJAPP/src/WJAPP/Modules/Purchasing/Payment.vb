@@ -137,6 +137,7 @@ Namespace WJAPP.Modules.Purchasing
 
         Public Function getAccountCheckPrintList(ByVal request As ASObject) As ASObject
             If Not Me.initRequest(request) Then Return response
+            If Not hasRight("purch_printchecks") Then Return setResponseAccessDenied()
 
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", companyKey)
@@ -157,6 +158,7 @@ Namespace WJAPP.Modules.Purchasing
 
         Public Function getBatchTransactions(ByVal request As ASObject) As ASObject
             If Not Me.initRequest(request) Then Return response
+            If Not hasRight("purch_printchecks") Then Return setResponseAccessDenied()
 
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", companyKey)
