@@ -283,9 +283,9 @@ Partial Public Class PurchaseOrder
                 ' must be null 
                 If .columnExists("TaskKey") Then
 
-                    ' A negative project key rejects a task. The task is checked against the
-                    ' project only when the key is positive.
-                    If projectKey < 0 Then
+                    ' A negative project key, or no project with a task given, rejects the row.
+                    ' The task is checked against the project only when the key is positive.
+                    If projectKey < 0 Or (projectKey = 0 And .getFieldValue("TaskKey").Length > 0) Then
                         .addRowError("You may not specify a Task ID without providing a valid Project Number")
                     ElseIf projectKey > 0 Then
                         .setEntityKey("TaskKey", f.ValidTask(projectKey, .getFieldValue("TaskKey")))
