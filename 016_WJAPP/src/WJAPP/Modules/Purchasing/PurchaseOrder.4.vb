@@ -530,9 +530,9 @@ Namespace WJAPP.Modules.Purchasing
 
 			End Try
 
-			' This step runs whether or not errors exist; only the key > 0 test guards it.
+			' This step runs only when the order was saved without errors and the key is positive.
 			budgetWarning = u.OverrideBlank(parms.Item("POApproverLowerLimit"), False)
-			If budgetWarning And key > 0 Then
+			If budgetWarning And key > 0 And Not errorsExist Then
 				updateSelnorexApprover(key)
 			End If
 			' The key is positive on success, zero or negative when the header save failed, and
