@@ -468,7 +468,7 @@ Namespace WJAPP.Modules.Purchasing
 			With email
 				Dim localizedSubject As String = email.localizeSubject("|36431|Response to your request for quote|", EmailV2.EmailType.quoteReplyStatusChange)
 				If u.OverrideBlank(quoteReplyDR("ProjectFullName"), "") <> "" Then localizedSubject = localizedSubject & ": " & quoteReplyDR("ProjectFullName")
-				If drUsers("Email") IsNot Nothing And drUsers("Email") IsNot DBNull.Value Then
+				If drUsers IsNot Nothing AndAlso drUsers("Email") IsNot Nothing AndAlso drUsers("Email") IsNot DBNull.Value Then
 					email.addTo(CStr(drUsers("Email")), u.OverrideNull(drUsers("FirstName"), String.Empty) + " " + u.OverrideNull(drUsers("LastName"), String.Empty))
 					quoteProp("quoteReplyKey") = QuoteReplyKey
 					If email.processEmailPage(EmailV2.EmailType.quoteReplyStatusChange, QuoteKey, quoteProp) >0 Then	
@@ -499,6 +499,7 @@ Namespace WJAPP.Modules.Purchasing
 				Dim localizedSubject As String = .localizeSubject("|36432|The quote has been recalled|", EmailV2.EmailType.quoteRecalled)
 
 				For Each r As Object In dt.Rows
+					.clearAll()
 					Dim QuoteReplyKey As Int64 = u.OverrideBlank(r("QuoteReplyKey"), 0, "")
 					quoteProp("quoteReplyKey") = QuoteReplyKey
 					If r("Email") IsNot Nothing And r("Email") IsNot DBNull.Value Then
@@ -743,7 +744,7 @@ Namespace WJAPP.Modules.Purchasing
 					If db.ReturnValue = -1 Then
 						u.ErrorAdd("-105")
 
-					ElseIf db.ReturnValue = 2 Then
+					ElseIf db.ReturnValue = -2 Then
 						u.ErrorAdd("-106")
 					End If
 
@@ -1115,6 +1116,8 @@ Namespace WJAPP.Modules.Purchasing
 
 			Dim requestForQuote As ASObject = CType(parms, Hashtable)("requestForQuote")
 
+			If checkAccess("tQuote", u.OverrideBlank(CType(requestForQuote, Hashtable)("QuoteKey"), 0, "")) = False Then Return setResponseAccessDenied()
+
 			db.RemoveParameters()
 			db.AddParameter("@QuoteKey", u.DBValue(CType(requestForQuote, Hashtable)("QuoteKey")))
 			db.AddParameter("@PurchaseOrderTypeKey", u.DBValue(CType(requestForQuote, Hashtable)("PurchaseOrderTypeKey")))
@@ -1382,6 +1385,8 @@ Namespace WJAPP.Modules.Purchasing
 			If initRequest(request, True) = False Then Return response
 			Dim selectedKeys As String = u.OverrideBlank(CType(parms, Hashtable)("selectedKeys"), "")
 			Dim quoteKey As Long = u.OverrideBlank(CType(parms, Hashtable)("quoteKey"), 0, "")
+			If hasRight("quote_edit") = False Then Return setResponseAccessDenied()
+			If checkAccess("tQuote", quoteKey) = False Then Return setResponseAccessDenied()
 			Dim splitKeys As String() = Split(selectedKeys, "|", -1)
 			Dim i As Object
 			Dim spKey As Long
@@ -1449,6 +1454,11 @@ Namespace WJAPP.Modules.Purchasing
 			Dim quoteReplyKey As Long = CType(parms, Hashtable)("QuoteReplyKey")
 
 			db.RemoveParameters()
+			db.AddParameter("@QuoteReplyKey", quoteReplyKey)
+			Dim replyDR As DataRow = db.ExecuteDataRow("sptQuoteReplyGet")
+			If replyDR Is Nothing OrElse checkAccess("tQuote", u.OverrideNull(replyDR("QuoteKey"), 0)) = False Then Return setResponseAccessDenied()
+
+			db.RemoveParameters()
 			db.AddParameter("@QuoteReplyKey", SqlDbType.Int, 16, quoteReplyKey)
 			db.ExecNonQuery("sptQuoteReplyDelete")
 
@@ -1471,6 +1481,12 @@ Namespace WJAPP.Modules.Purchasing
 			Dim quoteDetailKey As Long = CType(parms, Hashtable)("QuoteDetailKey")
 
 			db.RemoveParameters()
+			db.AddParameter("@QuoteDetailKey", quoteDetailKey)
+			Dim detailDR As DataRow = db.ExecuteDataRow("sptQuoteDetailGet")
+			Dim quoteKey As Long = 0
+			If detailDR IsNot Nothing Then quoteKey = u.OverrideNull(detailDR("QuoteKey"), 0)
+
+			db.RemoveParameters()
 			db.AddParameter("@QuoteDetailKey", SqlDbType.Int, 16, quoteDetailKey)
 			db.ExecNonQuery("sptQuoteDetailDelete")
 
@@ -1487,7 +1503,7 @@ Namespace WJAPP.Modules.Purchasing
 				End If
 			End If
 
-			quoteDetailUpdatedRTN(quoteDetailKey)
+			If quoteKey > 0 Then quoteUpdatedRTN(quoteKey)
 
 			Return setResponse()
 
@@ -1498,6 +1514,8 @@ Namespace WJAPP.Modules.Purchasing
 
 			Dim quoteKey As Long = u.OverrideBlank(CType(parms, Hashtable)("quoteKey"), 0, "")
 			Dim SpecSheetKey As Long = u.OverrideBlank(CType(parms, Hashtable)("specSheetKey"), 0, "")
+			If hasRight("quote_edit") = False Then Return setResponseAccessDenied()
+			If checkAccess("tQuote", quoteKey) = False Then Return setResponseAccessDenied()
 
 			db.RemoveParameters()
 			db.AddParameter("@Entity", "Est")
