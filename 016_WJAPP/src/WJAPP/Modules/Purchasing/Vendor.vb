@@ -1066,8 +1066,9 @@ Public Class Vendor
             ' Any failure, including a key that CLng cannot convert, ends up as a single row error
             ' in the response.
             appendError(ex.Message, "row")
+        Finally
+            DAL.AutoCloseConnection = True
         End Try
-        DAL.AutoCloseConnection = True
 
         Return setResponse()
 
