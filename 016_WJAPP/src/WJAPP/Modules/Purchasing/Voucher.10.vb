@@ -70,7 +70,7 @@ Partial Public Class Voucher
                 Case -1
                     appendError("-1", "row", paymentDetailKey, "voucherPrepaymentsDelete")
                 Case Else
-                    appendError("An unexpected error occurred, error " & QDS.ReturnValue, "row", paymentDetailKey, "invoicePrepaymentsDelete")
+                    appendError("An unexpected error occurred, error " & QDS.ReturnValue, "row", paymentDetailKey, "voucherPrepaymentsDelete")
             End Select
         End If
 
