@@ -115,7 +115,6 @@ Partial Public Class Voucher
                 .setEntityKey("ApprovedByKey", f.validUser(validation.companyKey, validation.getFieldValue("ApprovedByKey"), GALTEVIO.Framework.UserType.unspecified, -1, 0), False, "")
                 If validation.getFieldValue("ApprovedByKey", 0) = 0 Then validation.setFieldValue("ApprovedByKey", validation.userKey)
 
-                .setFieldValue("ApprovedByKey", validation.userKey)
                 .validBoolean(ACTION_APPROVED, False)
                 'New Validations
                 If .validNumber("TermsPercent", 0.0, False) Then
