@@ -199,6 +199,9 @@ Partial Public Class Voucher
     Public Function loadBottomSummary(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+            Return setResponseAccessDenied()
+        End If
 
         data.Add("summary", loadBottomSummary(voucherKey))
         Return setResponse()
@@ -284,6 +287,9 @@ Partial Public Class Voucher
     Public Function getHeaderData(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+            Return setResponseAccessDenied()
+        End If
 
         getHeaderData(voucherKey)
 
@@ -294,6 +300,9 @@ Partial Public Class Voucher
     Public Function getPayments(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+            Return setResponseAccessDenied()
+        End If
 
         db.RemoveParameters()
         db.AddParameter("@VoucherKey", voucherKey)
@@ -350,6 +359,9 @@ Partial Public Class Voucher
     Public Function getDetailData(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+            Return setResponseAccessDenied()
+        End If
 
         db.RemoveParameters()
         db.AddParameter("@VoucherKey", voucherKey)
