@@ -146,7 +146,7 @@ Partial Public Class Voucher
                 End Select
 
 
-            ElseIf ret <> 1 Then
+            Else
                 If taxesMatch = 1 Then
                     d.RemoveParameters(False)
                     d.AddParameter("@VoucherKey", ret, 0, 0)
