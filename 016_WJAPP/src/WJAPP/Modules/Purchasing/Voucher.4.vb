@@ -189,7 +189,7 @@ Partial Public Class Voucher
                     Dim lWriteoffInvoiceLineKey As Long = -99
                     ' A billed date is needed only for write-offs or lines already tied to an
                     ' invoice line. If none is given, it defaults to today.
-                    If OverrideBlank(item("WriteOff"), 0, "") = 1 Or IsDBNull(item("InvoiceLineKey")) = False Then
+                    If OverrideBlank(item("WriteOff"), 0, "") = 1 Or (item("InvoiceLineKey") IsNot Nothing AndAlso IsDBNull(item("InvoiceLineKey")) = False) Then
                         sDateBilled = OverrideBlank(item("DateBilled"), Me.Today.ToShortDateString)
                     End If
                     dao.RemoveParameters(False)
@@ -223,8 +223,8 @@ Partial Public Class Voucher
 
                     dao.AddParameter("@voucherDetailKey", lNewVoucherDetailKey, 0, 0)
 
-                    ' Any failure in these follow-up updates is ignored, and the new key is still
-                    ' returned.
+                    ' Any failure in these follow-up updates is passed to the handler below, and 0
+                    ' is returned.
                     Try
                         sql = "UPDATE tVoucherDetail SET"
                         ' Imported lines take their display order from LineNumber rather than from
@@ -262,6 +262,7 @@ Partial Public Class Voucher
                         'Write off line should be skipped if the line is billed already.
                         dao.ExecNonQuery(CommandType.Text, sql, True)
                     Catch ex As Exception
+                        Throw
                     End Try
 
                 End If
