@@ -17,8 +17,6 @@ Namespace WJAPP.Modules.Purchasing
 
             If Not checkAccess("tVoucher", lVoucherKey, "", True, False, False, "") Then Return setResponseAccessDenied()
 
-            deleteAttachments(lVoucherKey)
-
             Dim ln As New GALTEVIO.Framework.Functions
 
             Dim sInvoiceNumber As String = ""
@@ -59,6 +57,7 @@ Namespace WJAPP.Modules.Purchasing
                 End Select
 
             Else
+                deleteAttachments(lVoucherKey)
                 ' log the voucher deletion
                 sLogComments = "Vendor Invoice " & sInvoiceNumber & " was deleted"
                 sLogComments = sLogComments & " (Total: " & " " & dVoucherTotal & ")"
@@ -106,7 +105,7 @@ Namespace WJAPP.Modules.Purchasing
             Dim bApproveVoucher As Boolean = u.OverrideBlank(data(ACTION_POSTED), False, "")
             Dim bPostVoucher As Boolean = u.OverrideBlank(data(ACTION_APPROVED), False, "")
 
-            If lineData("insertedItems").length > 0 Then isNewVoucher = True
+            If u.OverrideBlank(data("VoucherKey"), 0, "") <= 0 Then isNewVoucher = True
             bImport = True
             response("validationPassed") = 1
             d.BeginTransaction()
@@ -183,7 +182,7 @@ Namespace WJAPP.Modules.Purchasing
                         approve(lVoucherKey)
                     End If
                 Catch ex As Exception
-
+                    appendError(ex.Message, "row", "", "")
                 End Try
 
             End If
@@ -202,7 +201,7 @@ Namespace WJAPP.Modules.Purchasing
                         d.AddParameter("@voucherKey", lVoucherKey, 0, 0)
                         Dim sql1 As String = "select SalesTaxKey, SalesTax2Key, ExchangeRate from tVoucher (nolock) where VoucherKey = @voucherKey"
                         Dim currExRow As DataRow = d.ExecuteDataRow(CommandType.Text, sql1)
-                        If u.OverrideBlank(Val("ExchangeRate"), 0.0, "", 7) <> u.OverrideNull(currExRow("ExchangeRate"), 0.0, 7) Then
+                        If u.OverrideBlank(data("ExchangeRate"), 0.0, "", 7) <> u.OverrideNull(currExRow("ExchangeRate"), 0.0, 7) Then
                             lastExchangeRate = 1
                         End If
                     End If
@@ -228,6 +227,7 @@ Namespace WJAPP.Modules.Purchasing
                     voucherUpdatedRTN(lVoucherKey)
                 End If
             Catch ex As Exception
+                appendError(ex.Message, "row", "", "")
             End Try
 
             Return setResponse()
