@@ -73,6 +73,7 @@ Namespace WJAPP.Modules.Purchasing
             dataAccess.AddParameter("@UserKey", SqlDbType.Int, userKey)
             dataAccess.AddParameter("@ApprovalComments", DBNull.Value)
             dataAccess.ExecNonQuery("sptVoucherUpdateStatus")
+            Return True
 
         End Function
 
