@@ -123,6 +123,7 @@ Partial Public Class Voucher
             d.ExecNonQuery(CommandType.Text, sql, True)
             d.AutoCloseConnection = True
         Catch ex As Exception
+            appendError("The invoice could not be updated, billable cost update failed", "row", "", "")
 
         End Try
         d.AutoCloseConnection = True
