@@ -150,6 +150,7 @@ Partial Public Class Voucher
         Dim arrRecentVouchers As Array = recentVoucherKeys.Split(",")
 
             d.AutoCloseConnection = False
+            Try
             d.RemoveParameters()
             Try
                 d.ExecNonQuery(CommandType.Text, "CREATE TABLE #VoucherKeys (VoucherKey int null)", True)
@@ -169,7 +170,9 @@ Partial Public Class Voucher
             sql += " INNER JOIN #VoucherKeys (nolock) ON v.VoucherKey = #VoucherKeys.VoucherKey"
             sql += " order by v.VoucherKey desc "
             dt = d.ExecuteDataTable(CommandType.Text, sql)
+            Finally
             d.AutoCloseConnection = True
+            End Try
 
         Return dt
     End Function
