@@ -1240,12 +1240,12 @@ Public Class Reports
         Dim startDate As String = "1/1/1900"
         Dim stStartDate As String = CStr(reportOptions("StartDate"))
         Dim dtStartDate As DateTime = CDate(startDate)
-        DateTime.TryParse(stStartDate, dtStartDate)
+        If Not DateTime.TryParse(stStartDate, dtStartDate) Then dtStartDate = CDate(startDate)
         startDate = dtStartDate
         Dim endDate As String = "1/1/2079"
         Dim stEndDate As String = CStr(reportOptions("EndDate"))
         dtStartDate = CDate(endDate)
-        DateTime.TryParse(stEndDate, dtStartDate)
+        If Not DateTime.TryParse(stEndDate, dtStartDate) Then dtStartDate = CDate(endDate)
         endDate = dtStartDate
 
         Dim glCompanyName As String = u.OverrideBlank(reportOptions("GLCompanyNames"), String.Empty)
@@ -1269,43 +1269,43 @@ Public Class Reports
             comp.Append((u.GetAppSetting("PublicSiteAddress") & "/api/beta1/reports"))
             comp.Append(("?APIAccessToken=" & System.Uri.EscapeDataString(u.overrideBlank(userRow("APIAccessToken")))))
             comp.Append(("&UserToken=" & System.Uri.EscapeDataString(u.overrideBlank(userRow("PublicUserToken")))))
-            comp.Append(("&startDate=" & startDate))
-            comp.Append(("&endDate=" & endDate))
+            comp.Append(("&startDate=" & System.Uri.EscapeDataString(startDate)))
+            comp.Append(("&endDate=" & System.Uri.EscapeDataString(endDate)))
             If allocateBy.Length > 0 Then
-                comp.Append(("&allocateBy=" & allocateBy))
+                comp.Append(("&allocateBy=" & System.Uri.EscapeDataString(allocateBy)))
             End If
             If (glCompanyName.Length > 0) Then
-                comp.Append(("&glCompany=" & glCompanyName))
+                comp.Append(("&glCompany=" & System.Uri.EscapeDataString(glCompanyName)))
             End If
             If (companyType.Length > 0) Then
-                comp.Append(("&companyType=" & companyType))
+                comp.Append(("&companyType=" & System.Uri.EscapeDataString(companyType)))
             End If
             If (salesPerson.Length > 0) Then
-                comp.Append(("&salesPerson=" & salesPerson))
+                comp.Append(("&salesPerson=" & System.Uri.EscapeDataString(salesPerson)))
             End If
             If (AccountManager.Length > 0) Then
-                comp.Append(("&accountManager=" & AccountManager))
+                comp.Append(("&accountManager=" & System.Uri.EscapeDataString(AccountManager)))
             End If
             If (office.Length > 0) Then
-                comp.Append(("&office=" & office))
+                comp.Append(("&office=" & System.Uri.EscapeDataString(office)))
             End If
             If (ParentCompanyName.Length > 0) Then
-                comp.Append(("&parentCompany=" & ParentCompanyName))
+                comp.Append(("&parentCompany=" & System.Uri.EscapeDataString(ParentCompanyName)))
             End If
             If (ClassNames.Length > 0) Then
-                comp.Append(("&classID=" & ClassNames))
+                comp.Append(("&classID=" & System.Uri.EscapeDataString(ClassNames)))
             End If
             If (BudgetName.Length > 0) Then
-                comp.Append(("&budget=" & BudgetName))
+                comp.Append(("&budget=" & System.Uri.EscapeDataString(BudgetName)))
             End If
             If (BudgetMonth.Length > 0) Then
-                comp.Append(("&budgetMonth=" & BudgetMonth))
+                comp.Append(("&budgetMonth=" & System.Uri.EscapeDataString(BudgetMonth)))
             End If
             If (SubtractCostsBeforeAllocation.Length > 0) Then
-                comp.Append(("&subtractCosts=" & SubtractCostsBeforeAllocation))
+                comp.Append(("&subtractCosts=" & System.Uri.EscapeDataString(SubtractCostsBeforeAllocation)))
             End If
 
-            comp.Append(("&layout=" + reportOptions("reportName")))
+            comp.Append(("&layout=" + System.Uri.EscapeDataString(u.OverrideBlank(reportOptions("reportName")))))
             comp.Append(("&reportID=" & "clientplm"))
             comp.Append(("&output=" & "csv"")"))
             data.Add("googleString", comp.ToString)
@@ -1322,12 +1322,12 @@ Public Class Reports
         Dim startDate As String = "1/1/1900"
         Dim stStartDate As String = CStr(reportOptions("StartDate"))
         Dim dtStartDate As DateTime = CDate(startDate)
-        DateTime.TryParse(stStartDate, dtStartDate)
+        If Not DateTime.TryParse(stStartDate, dtStartDate) Then dtStartDate = CDate(startDate)
         startDate = dtStartDate
         Dim endDate As String = "1/1/2079"
         Dim stEndDate As String = CStr(reportOptions("EndDate"))
         dtStartDate = CDate(endDate)
-        DateTime.TryParse(stEndDate, dtStartDate)
+        If Not DateTime.TryParse(stEndDate, dtStartDate) Then dtStartDate = CDate(endDate)
         endDate = dtStartDate
 
         Dim glCompanyName As String = u.OverrideBlank(reportOptions("GLCompanyNames"), String.Empty)
@@ -1354,55 +1354,55 @@ Public Class Reports
             comp.Append((u.GetAppSetting("PublicSiteAddress") & "/api/beta1/reports"))
             comp.Append(("?APIAccessToken=" & System.Uri.EscapeDataString(u.overrideBlank(userRow("APIAccessToken")))))
             comp.Append(("&UserToken=" & System.Uri.EscapeDataString(u.overrideBlank(userRow("PublicUserToken")))))
-            comp.Append(("&startDate=" & startDate))
-            comp.Append(("&endDate=" & endDate))
+            comp.Append(("&startDate=" & System.Uri.EscapeDataString(startDate)))
+            comp.Append(("&endDate=" & System.Uri.EscapeDataString(endDate)))
 
             If allocateBy.Length > 0 Then
-                comp.Append(("&allocateBy=" & allocateBy))
+                comp.Append(("&allocateBy=" & System.Uri.EscapeDataString(allocateBy)))
             End If
             If (glCompanyName.Length > 0) Then
-                comp.Append(("&glCompany=" & glCompanyName))
+                comp.Append(("&glCompany=" & System.Uri.EscapeDataString(glCompanyName)))
             End If
             If (office.Length > 0) Then
-                comp.Append(("&office=" & office))
+                comp.Append(("&office=" & System.Uri.EscapeDataString(office)))
             End If
             If (projectType.Length > 0) Then
-                comp.Append(("&projectType=" & projectType))
+                comp.Append(("&projectType=" & System.Uri.EscapeDataString(projectType)))
             End If
             If (projectStaus.Length > 0) Then
-                comp.Append(("&projectStatus=" & projectStaus))
+                comp.Append(("&projectStatus=" & System.Uri.EscapeDataString(projectStaus)))
             End If
             If (companyType.Length > 0) Then
-                comp.Append(("&companyType=" & companyType))
+                comp.Append(("&companyType=" & System.Uri.EscapeDataString(companyType)))
             End If
             If (ParentCompanyName.Length > 0) Then
-                comp.Append(("&parentCompany=" & ParentCompanyName))
+                comp.Append(("&parentCompany=" & System.Uri.EscapeDataString(ParentCompanyName)))
             End If
             If (ClientName.Length > 0) Then
-                comp.Append(("&ClientName=" & ClientName))
+                comp.Append(("&ClientName=" & System.Uri.EscapeDataString(ClientName)))
             End If
             If (CampaignName.Length > 0) Then
-                comp.Append(("&Campaign=" & CampaignName))
+                comp.Append(("&Campaign=" & System.Uri.EscapeDataString(CampaignName)))
             End If
             If (salesPerson.Length > 0) Then
-                comp.Append(("&salesPerson=" & salesPerson))
+                comp.Append(("&salesPerson=" & System.Uri.EscapeDataString(salesPerson)))
             End If
             If (divsionName.Length > 0) Then
-                comp.Append(("&clientDivsion=" & divsionName))
+                comp.Append(("&clientDivsion=" & System.Uri.EscapeDataString(divsionName)))
             End If
             If (productName.Length > 0) Then
-                comp.Append(("&clientProduct=" & productName))
+                comp.Append(("&clientProduct=" & System.Uri.EscapeDataString(productName)))
             End If
             If (AccountManager.Length > 0) Then
-                comp.Append(("&accountManager=" & AccountManager))
+                comp.Append(("&accountManager=" & System.Uri.EscapeDataString(AccountManager)))
             End If
             If (offices.Length > 0) Then
-                comp.Append(("&office=" & offices))
+                comp.Append(("&office=" & System.Uri.EscapeDataString(offices)))
             End If
             If (SubtractCostsBeforeAllocation.Length > 0) Then
-                comp.Append(("&subtractCosts=" & SubtractCostsBeforeAllocation))
+                comp.Append(("&subtractCosts=" & System.Uri.EscapeDataString(SubtractCostsBeforeAllocation)))
             End If
-            comp.Append(("&layout=" + reportOptions("reportName")))
+            comp.Append(("&layout=" + System.Uri.EscapeDataString(u.OverrideBlank(reportOptions("reportName")))))
             comp.Append(("&reportID=" & "projectplm"))
             comp.Append(("&output=" & "csv"")"))
             data.Add("googleString", comp.ToString)
@@ -1433,13 +1433,13 @@ Public Class Reports
         Dim StartDate As String = "1/1/1900"
         Dim stStartDate As String = CStr(reportOptions("StartDate"))
         Dim dtStartDate As DateTime = CDate(StartDate)
-        DateTime.TryParse(stStartDate, dtStartDate)
+        If Not DateTime.TryParse(stStartDate, dtStartDate) Then dtStartDate = CDate(StartDate)
         StartDate = dtStartDate
 
         Dim EndDate As String = "1/1/2079"
         Dim stEndDate As String = CStr(reportOptions("EndDate"))
         dtStartDate = CDate(EndDate)
-        DateTime.TryParse(stEndDate, dtStartDate)
+        If Not DateTime.TryParse(stEndDate, dtStartDate) Then dtStartDate = CDate(EndDate)
         EndDate = dtStartDate
 
         Dim GLCompanyName As String = u.OverrideBlank(reportOptions("GLCompanyName"), String.Empty)
@@ -1482,77 +1482,77 @@ Public Class Reports
             comp.Append((u.GetAppSetting("PublicSiteAddress") & "/api/beta1/reports"))
             comp.Append(("?APIAccessToken=" & System.Uri.EscapeDataString(u.overrideBlank(userRow("APIAccessToken")))))
             comp.Append(("&UserToken=" & System.Uri.EscapeDataString(u.overrideBlank(userRow("PublicUserToken")))))
-            comp.Append(("&startDate=" & StartDate))
-            comp.Append(("&endDate=" & EndDate))
+            comp.Append(("&startDate=" & System.Uri.EscapeDataString(StartDate)))
+            comp.Append(("&endDate=" & System.Uri.EscapeDataString(EndDate)))
             comp.Append(("&limitPOA=" & LimitProjectsOnActivty.ToString))
             If DateRangeName.Length > 0 Then
-                comp.Append(("&dateRangeName=" & DateRangeName))
+                comp.Append(("&dateRangeName=" & System.Uri.EscapeDataString(DateRangeName)))
             End If
             If (ProjectKey > 0) Then
-                comp.Append(("&projectNumber=" & ProjectNumber))
+                comp.Append(("&projectNumber=" & System.Uri.EscapeDataString(ProjectNumber)))
             End If
             If (GLCompanyKey > -1) Then
-                comp.Append(("&glCompany=" & GLCompanyName))
+                comp.Append(("&glCompany=" & System.Uri.EscapeDataString(GLCompanyName)))
             End If
             If (OfficeName.Length > 0) Then
-                comp.Append(("&offices=" & OfficeName))
+                comp.Append(("&offices=" & System.Uri.EscapeDataString(OfficeName)))
             End If
             If (PlanningProjectKey > -1) Then
-                comp.Append(("&planningNumber=" & PlanningProjectNumber))
+                comp.Append(("&planningNumber=" & System.Uri.EscapeDataString(PlanningProjectNumber)))
             End If
             If (ProjectTypeName.length > 0) Then
-                comp.Append(("&projectTypes=" & ProjectTypeName))
+                comp.Append(("&projectTypes=" & System.Uri.EscapeDataString(ProjectTypeName)))
             End If
             If (TeamKey > -1) Then
-                comp.Append(("&teamName=" & TeamName))
+                comp.Append(("&teamName=" & System.Uri.EscapeDataString(TeamName)))
             End If
             If (ProjectStatusName.Length > 0) Then
-                comp.Append(("&projectStatuss=" & ProjectStatusName))
+                comp.Append(("&projectStatuss=" & System.Uri.EscapeDataString(ProjectStatusName)))
             End If
             If (ProjectBillingStatus.length > 0) Then
-                comp.Append(("&projectBillings=" & ProjectBillingStatus))
+                comp.Append(("&projectBillings=" & System.Uri.EscapeDataString(ProjectBillingStatus)))
             End If
             If (BillingGroupKey > -1) Then
-                comp.Append(("&billingGroup=" & BillingGroup))
-                comp.Append(("&billingGroupName=" & BillingGroupName))
+                comp.Append(("&billingGroup=" & System.Uri.EscapeDataString(BillingGroup)))
+                comp.Append(("&billingGroupName=" & System.Uri.EscapeDataString(BillingGroupName)))
             End If
             comp.Append(("&projectHasBW=" & ProjectHasBudgetWarning.ToString))
             comp.Append(("&active=" & Active.ToString))
             comp.Append(("&closed=" & Closed.ToString))
             If (NotClosedBefore.Length > 0) Then
-                comp.Append(("&notClosedBefore=" & NotClosedBefore))
+                comp.Append(("&notClosedBefore=" & System.Uri.EscapeDataString(NotClosedBefore)))
             End If
             If (CurrencyID.Length > 0) Then
-                comp.Append(("&currencyID=" & CurrencyID))
+                comp.Append(("&currencyID=" & System.Uri.EscapeDataString(CurrencyID)))
             End If
             If (ParentClientKey > -1) Then
-                comp.Append(("&parentCompany=" & ParentCustomerID))
+                comp.Append(("&parentCompany=" & System.Uri.EscapeDataString(ParentCustomerID)))
             End If
             If (ClientNames.Length > 0) Then
-                comp.Append(("&clientNames=" & ClientNames))
+                comp.Append(("&clientNames=" & System.Uri.EscapeDataString(ClientNames)))
             End If
             If (CampaignKey > -1) Then
-                comp.Append(("&campaignID=" & CampaignID))
+                comp.Append(("&campaignID=" & System.Uri.EscapeDataString(CampaignID)))
             End If
             comp.Append(("&activeCO=" & ActiveCampaignsOnly.ToString))
 
             If (ClientDivisionKey > -1) Then
-                comp.Append(("&divisionName=" & DivisionName))
+                comp.Append(("&divisionName=" & System.Uri.EscapeDataString(DivisionName)))
             End If
             If (ClientProductKey > -1) Then
-                comp.Append(("&productName=" & ProductName))
+                comp.Append(("&productName=" & System.Uri.EscapeDataString(ProductName)))
             End If
             If (AccountManagers.Length > 0) Then
-                comp.Append(("&accountManagers=" & AccountManagers))
+                comp.Append(("&accountManagers=" & System.Uri.EscapeDataString(AccountManagers)))
             End If
 
             If (ProjectManagers.Length > 0) Then
-                comp.Append(("&projectManagers=" & ProjectManagers))
+                comp.Append(("&projectManagers=" & System.Uri.EscapeDataString(ProjectManagers)))
             End If
             If (BillingManagerKey > -1) Then
-                comp.Append(("&billingManager=" & BillingManagerName))
+                comp.Append(("&billingManager=" & System.Uri.EscapeDataString(BillingManagerName)))
             End If
-            comp.Append(("&layout=" + reportOptions("ReportName")))
+            comp.Append(("&layout=" + System.Uri.EscapeDataString(u.OverrideBlank(reportOptions("ReportName")))))
             comp.Append(("&reportID=" & "prjbudanal"))
             comp.Append(("&output=" & "csv"")"))
 
@@ -1803,7 +1803,7 @@ Public Class Reports
         Dim theStartYear As String = parms("StartYear") & "-" & parms("StartMonth") & "-01 00:00:00"
         Dim theEndYear = parms("StartYear") & "-" & parms("StartMonth") & "-"
         Dim lastDay As Integer = u.LastDayOfMonth(CInt(parms("StartMonth")), parms("StartYear"))
-        Dim theEndDate As String = theEndYear & lastDay.ToString & " 11:59:59"
+        Dim theEndDate As String = theEndYear & lastDay.ToString & " 23:59:59"
 
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey)
