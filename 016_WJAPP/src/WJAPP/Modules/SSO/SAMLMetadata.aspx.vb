@@ -13,7 +13,11 @@ Public Class SAMLMetadata
   Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     Dim lsHost As String
     lsHost = Request.Url.Host
-    msPrefix = lsHost.Substring(0, lsHost.IndexOf("."))
+    If lsHost.IndexOf(".") < 0 Then
+      msPrefix = lsHost
+    Else
+      msPrefix = lsHost.Substring(0, lsHost.IndexOf("."))
+    End If
 
     msAppPath = u.AppVirtualPath
   End Sub
