@@ -39,7 +39,9 @@ Public Class SAMLService
     End Try
 
     'can use the relaystate to return users back to where they were
-    If IsNothing(lsRelayState) Then
+    Dim relayUri As Uri = Nothing
+    If IsNothing(lsRelayState) OrElse Not Uri.TryCreate(lsRelayState, UriKind.Absolute, relayUri) _
+        OrElse Not String.Equals(relayUri.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) Then
       'Use the origin Url as the relaystate
       Dim originalUrl As String = Request.Url.GetLeftPart(UriPartial.Path)
       u.logDebug("[SAML] originalUrl '" & originalUrl & "'")
@@ -54,7 +56,7 @@ Public Class SAMLService
     u.logDebug("[SAML] targetUrl '" & lsRelayState & "'")
 
     lsSSOURLPrefix = Request.Url.Host
-    lsSSOPrefix = lsSSOURLPrefix.Substring(0, lsSSOURLPrefix.IndexOf("."))
+    lsSSOPrefix = If(lsSSOURLPrefix.IndexOf(".") > -1, lsSSOURLPrefix.Substring(0, lsSSOURLPrefix.IndexOf(".")), lsSSOURLPrefix)
     u.logDebug("[SAML] url '" & lsSSOURLPrefix & "'")
     u.logDebug("[SAML] @SSOURLPrefix '" & lsSSOPrefix & "'")
     d.RemoveParameters(False)
@@ -137,7 +139,7 @@ Public Class SAMLService
           'IF SSORedirectURL IS PRESENT, USE IT
           'OTHERWISE DISPLAY ERROR MESSAGE
           If u.OverrideBlank(ldrPreference("SSORedirectURL")).Length > 0 Then
-            Response.Redirect(ldrPreference("SSORedirectURL"))
+            Response.Redirect(ldrPreference("SSORedirectURL"), False)
           Else
             msMsg = "Invalid login information"
             u.logDebug("[SAML] Invalid login information - 001")
