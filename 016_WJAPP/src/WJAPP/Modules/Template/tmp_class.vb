@@ -70,7 +70,7 @@ Public Class tmp_class
         myHttpWebRequest.Headers.Add("Gov-Vendor-Version", System.Web.HttpUtility.UrlEncode("DORLEMEX_Version=" & System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString))
         myHttpWebRequest.Headers.Add("Gov-Vendor-License-IDs", "")
         myHttpWebRequest.Headers.Add("Gov-Vendor-Public-IP", System.Web.HttpUtility.UrlEncode(System.Web.HttpContext.Current.Request.ServerVariables("LOCAL_ADDR")))
-        myHttpWebRequest.Headers.Add("Gov-Vendor-Forwarded", "by=" & System.Web.HttpUtility.UrlEncode(System.Web.HttpContext.Current.Request.ServerVariables("LOCAL_ADDR") & "&for=" & System.Web.HttpContext.Current.Request.ServerVariables("REMOTE_ADDR")))
+        myHttpWebRequest.Headers.Add("Gov-Vendor-Forwarded", "by=" & System.Web.HttpUtility.UrlEncode(System.Web.HttpContext.Current.Request.ServerVariables("LOCAL_ADDR")) & "&for=" & System.Web.HttpUtility.UrlEncode(System.Web.HttpContext.Current.Request.ServerVariables("REMOTE_ADDR")))
 
         ' #tbl is a temporary table, so it exists only on this connection. AutoCloseConnection
         ' stays False until the final select has read it back; closing the connection earlier
