@@ -100,7 +100,7 @@ Public Class Forms
         d.AddParameter("@FormDefKey", formDefKey)
         d.AddParameter("@UserKey", userKey)
         Dim formDef As ASObject = d.ExecuteASObject("sptFormDefGetDetails")
-        Dim CFkey As Long = formDef("FieldSetKey")
+        Dim CFkey As Long = OverrideBlank(formDef("FieldSetKey"), 0)
 
         Dim CFm As New CFManager
         data("form")("CF") = CFm.loadCF(CFkey, OverrideBlank(data("form")("CustomFieldKey"), 0), False, userKey)
@@ -121,6 +121,7 @@ Public Class Forms
 
     Public Function updateAddForm(ByVal request As ASObject) As ASObject
         If Not (initRequest(request)) Then Return response
+        If Not checkAccess("", 0, "formadd") Then Return setResponseAccessDenied()
         Dim f As ASObject = parms("form")
         Dim formKey As Long
 
@@ -148,6 +149,10 @@ Public Class Forms
                         Return setResponse()
                     End If
                 End If
+            End If
+            If d.ErrorCount > 0 OrElse d.ReturnValue < 0 Then
+                appendError(d.ReturnValue.ToString(), "row")
+                Return setResponse()
             End If
 
             formKey = d.GetParameterValue("@oIdentity")
@@ -288,17 +293,15 @@ Public Class Forms
                         End If
                     Next
 
-                    If notify Then
-                        If assignedTo > 0 And bNotifyReassigned And Not assigned Then
-                            If ValidateEMail(OverrideNull(uRow0("Email")), "") Then
-                                .addTo(uRow0("Email"))
-                            End If
+                    If assignedTo > 0 And bNotifyReassigned And Not assigned Then
+                        If ValidateEMail(OverrideNull(uRow0("Email")), "") Then
+                            .addTo(uRow0("Email"))
                         End If
+                    End If
 
-                        If author > 0 And bNotifyUpdate And Not creator And Not bClose Then
-                            If ValidateEMail(OverrideNull(uRow("Email")), "") Then
-                                .addTo(uRow("Email"))
-                            End If
+                    If author > 0 And bNotifyUpdate And Not creator And Not bClose Then
+                        If ValidateEMail(OverrideNull(uRow("Email")), "") Then
+                            .addTo(uRow("Email"))
                         End If
                     End If
                 Else
@@ -329,6 +332,8 @@ Public Class Forms
             For Each e As ASObject In CFm.errors
                 appendError(e("message"), "row")
             Next
+            bClose = False
+            bOpen = False
         End If
 
         If bClose Then
@@ -406,8 +411,10 @@ Public Class Forms
                     ErrorAdd("-1")
             End If
         End If
-        Dim description As String = "A tracking form " + subject + " was deleted."
-        LogEvent(companyKey, userKey, "Tracking Form", formKey, "Deleted", 0, description, formID)
+        If d.ErrorCount = 0 AndAlso d.ReturnValue >= 0 Then
+            Dim description As String = "A tracking form " + subject + " was deleted."
+            LogEvent(companyKey, userKey, "Tracking Form", formKey, "Deleted", 0, description, formID)
+        End If
         response("formKey") = formKey
 
         Return setResponse()
