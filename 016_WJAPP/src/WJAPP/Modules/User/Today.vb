@@ -310,6 +310,7 @@ Public Class Today
         d.AddParameter("@ActionID", parms("actionID"))
         d.AddParameter("@OnlyYourOpenAssignments", u.OverrideBlank(parms("OnlyYourOpenAssignments")))
         Dim dt As DataTable = d.ExecuteDataTable("sptAppFavoriteGetList")
+        d.AutoCloseConnection = True
         addTable(dt, "favorites")
 
         Return setResponse()
@@ -835,6 +836,7 @@ Public Class Today
         Dim entity As String = u.OverrideBlank(parms("Entity"), "employee")
         ' A missing EntityKey becomes 0, and the value is used as the user key for the listing.
         Dim entityKey As Long = u.OverrideBlank(parms("EntityKey"), 0, "")
+        If entityKey <> 0 AndAlso Not userCanAccessTime(entityKey) Then Return Me.setResponseAccessDenied()
 
         ' pass along user name
         If Not loaded("loaded") Then packageSetup(data, , , , "connectionsTimesheets")
