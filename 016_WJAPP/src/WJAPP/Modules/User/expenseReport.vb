@@ -57,9 +57,14 @@ Namespace WJAPP.Modules.User
 
       End If
 
+      Dim listUserKey As Long = u.OverrideBlank(parms("userKey"), userKey)
+      If Not checkExpenseApprover(listUserKey) And Not userCanAccessExpenseReport(listUserKey, 0L, 0L) Then
+        Return setResponseAccessDenied()
+      End If
+
       d.RemoveParameters()
       d.AddParameter("@CompanyKey", companyKey)
-      d.AddParameter("@UserKey", u.OverrideBlank(parms("userKey"), userKey))
+      d.AddParameter("@UserKey", listUserKey)
       dt = d.ExecuteDataTable("sptExpenseEnvelopeList")
       data.Add("expenseEnvelopes", dt)
 
@@ -179,6 +184,9 @@ Namespace WJAPP.Modules.User
       If Not initRequest(request) Then Return response
 
       Dim expenseEnvelopeKey As Long = u.OverrideBlank(parms("ExpenseEnvelopeKey"), 0L, "")
+      If expenseEnvelopeKey > 0 And Not checkAccess("tExpenseEnvelope", expenseEnvelopeKey) Then
+        Return setResponseAccessDenied()
+      End If
       d.RemoveParameters()
       d.AddParameter("@ExpenseEnvelopeKey", expenseEnvelopeKey)
       dt = d.ExecuteDataTable("sptExpenseReportLoadAttachments")
@@ -335,6 +343,9 @@ Namespace WJAPP.Modules.User
 
       Dim expenseEnvelopeKey As Long = u.OverrideBlank(parms("ExpenseEnvelopeKey"), 0L)
       If expenseEnvelopeKey > 0 Then
+        If Not checkAccess("tExpenseEnvelope", expenseEnvelopeKey) Then
+          Return setResponseAccessDenied()
+        End If
         Dim row As DataRow
         d.RemoveParameters()
         d.AddParameter("@ExpenseEnvelopeKey", expenseEnvelopeKey)
@@ -600,6 +611,10 @@ Namespace WJAPP.Modules.User
         Return setResponseAccessDenied()
       End If
 
+      If Not checkExpenseApprover(expenseUserKey) Then
+        Return setResponseAccessDenied()
+      End If
+
       Dim expenseApproverEmail As String = ""
       Dim userRow As DataRow = f.GetUserRow(expenseUserKey)
 
@@ -835,7 +850,7 @@ Namespace WJAPP.Modules.User
         envelopeNumber = u.OverrideBlank(dt.Rows(0)("EnvelopeNumber"), "")
 
         f.LogEvent(userKey, "Expense Report", expenseEnvelopeKey, "Vendor Invoice Created", , "Expense Report " & envelopeNumber & " had a voucher created", envelopeNumber)
-        f.LogEvent(userKey, "Vendor Invoice", expenseEnvelopeKey, "Vendor Invoice Created", , "Vendor Invoice " & envelopeNumber & " had a voucher created", envelopeNumber)
+        f.LogEvent(userKey, "Vendor Invoice", createInvoice, "Vendor Invoice Created", , "Vendor Invoice " & envelopeNumber & " had a voucher created", envelopeNumber)
       End If
 
     End Function
