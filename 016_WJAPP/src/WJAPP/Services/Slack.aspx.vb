@@ -70,8 +70,8 @@ Namespace WJAPP.Services
                     slackThreadTS = u.Decrypt(u.OverrideBlank(reqNV("thread_ts")), True, False)
                     'decrypt the userkey, clientid, test
                     'check the text for a tilda (to know if we are going to create a discussion or convo)
-                    If notes.IndexOf("~") > 0 Then
-                        msgparts = notes.Split(CChar("~"))
+                    If notes.IndexOf("~") >= 0 Then
+                        msgparts = notes.Split(New Char() {"~"c}, 2)
                         subject = msgparts(0)
                         message = msgparts(1)
                     Else
@@ -137,7 +137,7 @@ Namespace WJAPP.Services
                     End If
                     Dim res As String
                     If Not result("errors") Is Nothing Then
-                        res = "{""response_type"":""in_channel"",""text"":""There was an error posting your message: " & result("errors")(0) & """}"
+                        res = "{""response_type"":""in_channel"",""text"":""There was an error posting your message: " & System.Web.HttpUtility.JavaScriptStringEncode(CStr(result("errors")(0))) & """}"
                         slackLog.insertSlackLog(userKey, clientID, "SlackHandler - Incoming Message", user, team, "in", text, "There was an error posting your message: " & result("errors")(0), projectKey)
                     Else
                         res = "{""response_type"":""in_channel"",""text"":""Your message was successfully posted!!""}"
@@ -161,7 +161,7 @@ Namespace WJAPP.Services
                     team = dta(6)
 
                     If command_p = "/getprojectstatus" Or command_p = "/postconversation" Then
-                        Dim ptext() As String = text.Split(CChar("~"))
+                        Dim ptext() As String = text.Split(New Char() {"~"c}, 2)
                         If ptext.Length > 1 Then
                             subject = ptext(0)
                             notes = ptext(1)
@@ -248,13 +248,15 @@ Namespace WJAPP.Services
                                 blockComp = blockBody
                                 If u.OverrideBlank(rv("ClientName")) <> "" And
                                 u.OverrideBlank(rv("FullProjectName")) <> "" Then
-                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", rv("FullProjectName") & " / " & rv("ClientName")).Replace("[PROJECTLINK]", env & projectLinkBase & rv("ProjectKey"))
+                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", System.Web.HttpUtility.JavaScriptStringEncode(CStr(rv("FullProjectName") & " / " & rv("ClientName")))).Replace("[PROJECTLINK]", env & projectLinkBase & rv("ProjectKey"))
                                 ElseIf u.OverrideBlank(rv("ClientName")) <> "" And
                                 u.OverrideBlank(rv("FullProjectName")) = "" Then
-                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", rv("ClientName")).Replace("[PROJECTLINK]", "")
+                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", System.Web.HttpUtility.JavaScriptStringEncode(u.OverrideBlank(rv("ClientName")))).Replace("[PROJECTLINK]", "")
                                 ElseIf u.OverrideBlank(rv("ClientName")) = "" And
                                 u.OverrideBlank(rv("FullProjectName")) <> "" Then
-                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", rv("FullProjectName")).Replace("[PROJECTLINK]", env & projectLinkBase & rv("ProjectKey"))
+                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", System.Web.HttpUtility.JavaScriptStringEncode(u.OverrideBlank(rv("FullProjectName")))).Replace("[PROJECTLINK]", env & projectLinkBase & rv("ProjectKey"))
+                                Else
+                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", "N/A").Replace("[PROJECTLINK]", "")
                                 End If
                                 blockComp = blockComp.Replace("[FEEDENTRY]", System.Web.HttpUtility.JavaScriptStringEncode(u.OverrideBlank(rv("EntitySubject"), "N/A").Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")))
                                 blockComp = blockComp.Replace("[FEEDDATETIME]", u.FormatDateTime(rv("ActionDate"), -1).ToString & " by " & u.OverrideBlank(rv("ActionBy"), "N/A"))
@@ -360,9 +362,9 @@ Namespace WJAPP.Services
                             If i <= 24 Then
                                 blockComp = blockBody
                                 If u.OverrideBlank(rv("ClientName")) <> "" Then
-                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", rv("ProjectFullName") & " / " & rv("ClientName")).Replace("[PROJECTLINK]", env & projectLinkBase & rv("ProjectKey"))
+                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", System.Web.HttpUtility.JavaScriptStringEncode(CStr(rv("ProjectFullName") & " / " & rv("ClientName")))).Replace("[PROJECTLINK]", env & projectLinkBase & rv("ProjectKey"))
                                 Else
-                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", rv("ProjectFullName")).Replace("[PROJECTLINK]", env & projectLinkBase & rv("ProjectKey"))
+                                    blockComp = blockComp.Replace("[PROJECTCLIENT]", System.Web.HttpUtility.JavaScriptStringEncode(u.OverrideBlank(rv("ProjectFullName")))).Replace("[PROJECTLINK]", env & projectLinkBase & rv("ProjectKey"))
                                 End If
                                 blockComp = blockComp.Replace("[SUMMARYTASK]", System.Web.HttpUtility.JavaScriptStringEncode(u.OverrideBlank(rv("SummaryTaskName"), "N/A").Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")))
                                 blockComp = blockComp.Replace("[TASK]", System.Web.HttpUtility.JavaScriptStringEncode(u.OverrideBlank(rv("TaskName")).Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")))
@@ -378,6 +380,8 @@ Namespace WJAPP.Services
                                     End If
                                 Else
                                     blockComp = blockComp.Replace("[DUEBY]", "N/A")
+                                    blockComp = blockComp.Replace("[DAYS]", "N/A")
+                                    blockComp = blockComp.Replace("[OVERDUE]", "")
                                 End If
 
                                 blocks &= blockComp & ","
@@ -486,9 +490,9 @@ Namespace WJAPP.Services
                     d.AddParameter("@SlackBotUserRefreshToken", u.Encrypt(refreshToken, True, False, False), 0, 0)
                     d.ExecNonQuery("sptPreferenceUpdateSlack")
                     Response.Write("companyKey:" & companyKey & br)
-                    Response.Write("accessToken:" & botUserOAuthToken & br)
+                    Response.Write("accessToken:" & New String("*"c, botUserOAuthToken.Length) & br)
                     Response.Write("expiresIn:" & expiresIn & br)
-                    Response.Write("refreshToken:" & refreshToken & br)
+                    Response.Write("refreshToken:" & New String("*"c, refreshToken.Length) & br)
                     slackLog.insertSlackLog(userKey, companyKey, "SlackHandler - Auth", "", "", "", keysParts(0) & "~" & keysParts(1), "", 0)
                 End If
 
