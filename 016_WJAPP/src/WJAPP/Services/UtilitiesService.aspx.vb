@@ -74,6 +74,7 @@ Partial Class UtilitiesService
       End If
 
     Catch ex As Exception
+      AppendError(ex.Message)
     End Try
 
     SendResponse()
@@ -85,12 +86,13 @@ Partial Class UtilitiesService
     Dim iCount As Int16
 
     'Get the procedure to run ... Exit if none sent in
-    If u.OverrideBlank(u.XMLGetAttrValue(xRequest, "Procedure"), u.XMLGetNodeValue(xRequest, "Procedure")).Length = 0 Then
+    Dim sProcedure As String = u.OverrideBlank(u.XMLGetAttrValue(xRequest, "Procedure"), u.XMLGetNodeValue(xRequest, "Procedure"))
+    If sProcedure.Length = 0 Then
       AppendError("No Procedure Specified")
       Exit Sub
     End If
 
-    If Not ProcedureAllowed(u.XMLGetAttrValue(xRequest, "Procedure")) Then
+    If Not ProcedureAllowed(sProcedure) Then
       AppendError("Procedure Not Allowed")
       Exit Sub
     End If
@@ -123,7 +125,7 @@ Partial Class UtilitiesService
     Next
 
     Try
-      dsResponse = d.ExecuteDataset(u.XMLGetAttrValue(xRequest, "Procedure"))
+      dsResponse = d.ExecuteDataset(sProcedure)
     Catch ex As Exception
       AppendError(ex.Message)
     End Try
@@ -212,15 +214,21 @@ Partial Class UtilitiesService
     Dim oTimeZone As GALTEVIO.Framework.Win32TimeZone
 
     d.RemoveParameters()
-    d.AddParameter("@Entity", u.OverrideBlank(u.XMLGetNodeValue(xRequest, "Entity"), "user"))
-    d.AddParameter("@EntityKey", u.OverrideBlank(u.XMLGetNodeValue(xRequest, "EntityKey"), mlUserKey, ""))
+    Dim sEntity As String = u.OverrideBlank(u.XMLGetNodeValue(xRequest, "Entity"), "user")
+    d.AddParameter("@Entity", sEntity)
+    If sEntity.ToLower = "user" Then
+      d.AddParameter("@EntityKey", mlUserKey)
+    Else
+      d.AddParameter("@EntityKey", u.OverrideBlank(u.XMLGetNodeValue(xRequest, "EntityKey"), mlUserKey, ""))
+    End If
 
     Try
 
       Try
         row = d.ExecuteDataRow("sptSessionGet")
       Catch ex As Exception
-        Response.Write(ex.Message)
+        AppendError(ex.Message)
+        Exit Sub
       End Try
 
       If d.Populated Then
