@@ -111,12 +111,12 @@ Namespace WJAPP.Services
 					.RemoveParameters()
 					.AddParameter("@FieldSetKey", SqlDbType.Int, 16, u.DBValue(mlFieldSetKey))
 					mdvFields = d.ExecuteDataView("spCF_GetFieldSetFields")
-					' Field definitions carry no values, so this column holds the posted text that
-					' UpdateField writes.
-					mdvFields.Table.Columns.Add("FieldValue", System.Type.GetType("System.String"))
 					If mdvFields Is Nothing Then
 						u.ErrorAdd("The data requested cannot be found")
 					Else
+						' Field definitions carry no values, so this column holds the posted text that
+						' UpdateField writes.
+						mdvFields.Table.Columns.Add("FieldValue", System.Type.GetType("System.String"))
 						mbIsPopulated = True
 					End If
 				End With
