@@ -308,6 +308,7 @@ Public Class site_admin
         Dim sDate As String
         Try
             sDate = xRequest.GetAttribute("Date")
+            If sDate = "" Then sDate = Today.ToShortDateString
         Catch ex As Exception
             sDate = Today.ToShortDateString
         End Try
@@ -547,7 +548,7 @@ Public Class site_admin
         ' There is no fallback here. A non-numeric CompanyKey throws out of the handler.
         mlCompanyKey = xRequest.GetAttribute("CompanyKey")
         sNotifyMail = u.OverrideNull(xRequest.GetAttribute("NotifyEmail"), "")
-        iWithPassword = u.OverrideNull(xRequest.GetAttribute("WithPassword"), "0")
+        If xRequest.HasAttribute("WithPassword") Then iWithPassword = u.OverrideNull(xRequest.GetAttribute("WithPassword"), "0")
 
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
