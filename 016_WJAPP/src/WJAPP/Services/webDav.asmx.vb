@@ -259,7 +259,7 @@ Namespace WJAPP.Services
         End Sub
         Private Sub updateAttachmentFileName()
             d.RemoveParameters()
-            d.ExecNonQuery(CommandType.Text, "UPDATE tAttachment SET FileName = '" & u.SQLValue(u.OverrideBlank(parms.Item("fileName"))) & "' WHERE AttachmentKey = " & u.OverrideBlank(parms.Item("attachmentKey"), 0L), True)
+            d.ExecNonQuery(CommandType.Text, "UPDATE tAttachment SET FileName = " & u.SQLValue(u.OverrideBlank(parms.Item("fileName"))) & " WHERE AttachmentKey = " & u.OverrideBlank(parms.Item("attachmentKey"), 0L), True)
         End Sub
         Private Sub getProjects()
             d.RemoveParameters()
@@ -525,7 +525,7 @@ Namespace WJAPP.Services
                             End If
                         End If
                     Else
-                        If pathArray.Length > p + 1 Then
+                        If pathArray.Length >= p + 1 Then
                             projectPath.projectFolderName = pathArray(p)
                             projectPath.projectNumber = serverOptions.getProjectNumber(projectPath.projectFolderName)
                             If pathArray.Length >= p + 2 Then
