@@ -44,8 +44,10 @@ Public Class web_to_lead_hubspot
 
         Dim UserID As String = u.OverrideBlank(parms("associated-owner")("email"), "")
 
-		If UserID.Length = 0 Then
+		If InStr(UserID, "@", CompareMethod.Text) = 0 Then
 			LogError("No UserID included on POST")
+			Response.Write("-1")
+			Exit Sub
 		End If
 
 		d.RemoveParameters(False)
@@ -53,10 +55,14 @@ Public Class web_to_lead_hubspot
         Dim row As DataRow = d.ExecuteDataRow("sptUserGetByID")
 		If Not d.Populated Then
 			LogError("Nothing returned from sptUserGetByID")
+			Response.Write("-1")
+			Exit Sub
 		Else
 			Dim userKey As Long = u.OverrideNull(row("UserKey"), 0)
 			If userKey = 0 Then
 				LogError("UserKey from sptUserGetByID is 0")
+				Response.Write("-1")
+				Exit Sub
 			Else
 				s.Load("user", userKey, False)
 			End If
