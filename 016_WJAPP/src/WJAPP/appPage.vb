@@ -247,7 +247,7 @@ Public Class AppPage
     End Sub
     Protected Function readBody() As String
         Dim length As Long = Request.InputStream.Length
-        Dim bytearray(length) As Byte
+        Dim bytearray(length - 1) As Byte
         Request.InputStream.Read(bytearray, 0, Request.InputStream.Length)
         Dim ms As New System.IO.MemoryStream(bytearray)
         Dim sr As System.IO.StreamReader = New System.IO.StreamReader(CType(ms, System.IO.Stream))
@@ -255,7 +255,7 @@ Public Class AppPage
         Dim ln As String = ""
         Do
             ln = sr.ReadLine
-            sb.Append(ln & vbNewLine)
+            If ln IsNot Nothing Then sb.Append(ln & vbNewLine)
         Loop Until ln Is Nothing
         sr.Close()
         Return sb.ToString
@@ -479,6 +479,10 @@ Public Class AppPage
                 loginParms.Item("UserID") = u.OverrideBlank(parms.Item("UserID"))
                 loginParms.Item("Password") = u.OverrideBlank(parms.Item("NewPassword"))
                 params.Item("parameters") = loginParms
+            Else
+                data = loginResp.Item("data")
+                oResponse.Item("data") = data
+                Exit Sub
             End If
         End If
         loginResp = login.login(params)
