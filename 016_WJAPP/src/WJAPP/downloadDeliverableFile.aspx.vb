@@ -56,6 +56,7 @@ Public Class downloadDeliverableFile
             If (oDownloadFile.Exists) Then
 
                 Dim sFile As New System.IO.FileStream(oDownloadFile.FullName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+                Try
 
                 Dim lChunkSize As Long = u.OverrideBlank(u.GetAppSetting("DownloadChunkSize"), CLng(1024000), "")
                 Dim lStartPosition As Long
@@ -84,6 +85,9 @@ Public Class downloadDeliverableFile
                 ' file bytes.
                 Response.Close()
                 Response.End()
+                Finally
+                    If (sFile IsNot Nothing) Then sFile.Close()
+                End Try
             End If
         End If
     End Sub
