@@ -8,7 +8,7 @@ Namespace WJAPP
             Dim u As New GALTEVIO.Framework.Utilities
             Dim d As New GALTEVIO.Framework.DAL()
 
-            Dim AuthCookie As String = Request.Cookies("a").Value
+            Dim AuthCookie As String = If(Request.Cookies("a") Is Nothing, "", Request.Cookies("a").Value)
             If AuthCookie.Length > 0 Then
                 Dim UserKey As Long = 0
                 Dim CompanyKey As Long = 0
