@@ -74,7 +74,7 @@ Public Class AppSession
     ''' </summary>
     Public Function getValueN(ByVal id As String, Optional ByVal override As Long = 0, Optional ByVal decimals As Int32 = 0) As Decimal
         Dim val As String = getValue(id)
-        getValueN = u.OverrideBlank(val, 0, , decimals)
+        getValueN = u.OverrideBlank(val, override, , decimals)
     End Function
     Public Function getValues(ByVal ids As String, Optional ByVal groupID As String = "") As F.ASObject
         Dim sessions As New F.ASObject
@@ -172,6 +172,7 @@ Public Class AppSession
             d.ExecNonQuery("sptAppSessionSetValue")
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine(ex.Message)
+            appendError(ex.Message)
         End Try
     End Sub
     Public Sub setValue(ByVal id As String, ByVal value As F.ASObject, Optional ByVal groupID As String = "")
