@@ -40,7 +40,7 @@ Public Class AvaTaxResponse
         Get
             Dim d As String = ""
 
-            If resp("error") IsNot Nothing AndAlso resp("error")("details").Length > 0 Then
+            If resp("error") IsNot Nothing AndAlso resp("error")("details") IsNot Nothing AndAlso resp("error")("details").Length > 0 Then
                 For Each detail As com.TheSilentGroup.Fluorine.ASObject In resp("error")("details")
                     ' Each description keeps a trailing space, so details "A" and "B" give "A B ".
                     d += detail("description") + " "
