@@ -129,17 +129,26 @@ Public Class AvalaraAvaTax
     Dim res As ASObject
     Dim requestTime As DateTime = New DateTime
     Dim responseTime As DateTime = New DateTime
+    Dim sent As Boolean = False
     Try
       requestTime = DateTime.UtcNow
       If (methodType = HTTPService.HTTPMethod.HTTP_GET) Then
         res = jsonSer.DeserializeObject(HTTPService.Send(url & postData, "", methodType, contentType, getAuthHeader() & "^" & getClientHeader(), True, "", "", encodedContentLength, True, True, False, False, ""))
       Else
-        res = jsonSer.DeserializeObject(HTTPService.Send(url, jsonSer.SerializeASObject(req, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), methodType, contentType, getAuthHeader() & "^" & getClientHeader(), True, "", "", encodedContentLength, True, True, False, False, ""))
+        Dim rawResp As String = HTTPService.Send(url, jsonSer.SerializeASObject(req, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), methodType, contentType, getAuthHeader() & "^" & getClientHeader(), True, "", "", encodedContentLength, True, True, False, False, "")
+        sent = True
+        res = jsonSer.DeserializeObject(rawResp)
       End If
       responseTime = DateTime.UtcNow
       insertAvalaraLog(companyKey, userKey, entity, entityKey, url, methodType.ToString, contentType, "Authorization:Basic ********" & "^" & getClientHeader(), IIf(postData = "", jsonSer.SerializeASObject(req, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), postData), jsonSer.SerializeASObject(res, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), u.OverrideBlank(res("errorMessage")), requestTime, responseTime, res("id"))
       Return New AvaTaxResponse(res)
     Catch ex As Exception
+      ' the request already reached the service; do not send it again
+      If sent Then
+        If res IsNot Nothing Then Return New AvaTaxResponse(res)
+        ret.Add("error", createAvalaraErrorObject("AVATAXEXCEPTION", "ex", ex.Message))
+        Return New AvaTaxResponse(ret)
+      End If
       ' second try
       Try
 
@@ -155,8 +164,8 @@ Public Class AvalaraAvaTax
       Catch ex3 As Exception
         Try
           responseTime = DateTime.UtcNow
-          insertAvalaraLog(companyKey, userKey, "", 0, url, methodType.ToString, contentType.ToString, "Authorization:Basic ********" & "^" & getClientHeader(), IIf(postData = "", jsonSer.SerializeASObject(req, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), postData), "", u.OverrideBlank(ex.Message), requestTime, responseTime)
-          Return New AvaTaxResponse(jsonSer.DeserializeObject(ex.Message))
+          insertAvalaraLog(companyKey, userKey, "", 0, url, methodType.ToString, contentType.ToString, "Authorization:Basic ********" & "^" & getClientHeader(), IIf(postData = "", jsonSer.SerializeASObject(req, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), postData), "", u.OverrideBlank(ex3.Message), requestTime, responseTime)
+          Return New AvaTaxResponse(jsonSer.DeserializeObject(ex3.Message))
         Catch ex4 As Exception
           ret.Add("error", createAvalaraErrorObject("AVATAXEXCEPTION", "ex3", ex3.Message))
           insertAvalaraLog(companyKey, userKey, entity, entityKey, url, methodType.ToString, contentType.ToString, "Authorization:Basic ********" & "^" & getClientHeader(), IIf(postData = "", jsonSer.SerializeASObject(req, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), postData), "", u.OverrideBlank(ex3.Message), requestTime, responseTime)
@@ -775,7 +784,7 @@ Public Class AvalaraAvaTax
       transaction.Add("code", invoiceHdr("InvoiceNumber"))
 
       transaction.Add("companyCode", AVATAX_COMPANY_CODE)
-      transaction.Add("date", "2020-04-01 00:00:00")
+      transaction.Add("date", invoiceHdr("SalesTaxDocDate"))
       transaction.Add("customerCode", invoiceHdr("Client_ContractID"))
       If (invoiceHdr("TaxExempt") = 1 And (invoiceHdr("TaxExemptionExpires") > Date.Now Or invoiceHdr("TaxExemptionExpiresOverride") = 1)) Then
         transaction.Add("entityUseCode", invoiceHdr("TaxExemptionReasonCode"))
@@ -869,6 +878,14 @@ Public Class AvalaraAvaTax
         Dim entity As String = "tInvoice"
         Dim entityKey As Integer = invoiceHdr("InvoiceKey")
 
+        ' IAT. Only affects Revenue Sharing. Line amounts are multiplied by the invoice's percentage split.
+        Dim rate As Double
+        If (u.OverrideBlank(invoiceHdr("PercentageSplit"), 0.0, "", 2) = 0) Then
+          rate = 1
+        Else
+          rate = u.OverrideBlank(invoiceHdr("PercentageSplit"), 0.0, "", 2) / 100
+        End If
+
         '  create transaction structure
         Dim transaction As New ASObject
         If (AVATAX_DOC_RECORDING_DISABLED = True) Then
@@ -926,7 +943,7 @@ Public Class AvalaraAvaTax
             Dim tempLine As New ASObject
             tempLine.Add("number", invoice("data")("expenses")(i)("Key"))
             tempLine.Add("quantity", invoice("data")("expenses")(i)("Quantity"))
-            tempLine.Add("amount", invoice("data")("expenses")(i)("AmountBilled"))
+            tempLine.Add("amount", invoice("data")("expenses")(i)("AmountBilled") * rate)
             tempLine.Add("taxCode", invoice("data")("expenses")(i)("AvalaraTaxCode"))
             tempLine.Add("itemCode", invoice("data")("expenses")(i)("Entity") & "|" & invoice("data")("expenses")(i)("EntityKey"))
             tempLine.Add("description", invoice("data")("expenses")(i)("BilledItemID") & "-" & invoice("data")("expenses")(i)("BilledItemName"))
@@ -946,7 +963,7 @@ Public Class AvalaraAvaTax
             Dim tempLine As New ASObject
             tempLine.Add("number", invoice("data")("labor")(i)("Key"))
             tempLine.Add("quantity", invoice("data")("labor")(i)("BilledHours"))
-            tempLine.Add("amount", invoice("data")("labor")(i)("BilledAmount"))
+            tempLine.Add("amount", invoice("data")("labor")(i)("BilledAmount") * rate)
             tempLine.Add("taxCode", invoice("data")("labor")(i)("AvalaraTaxCode"))
             tempLine.Add("itemCode", invoice("data")("labor")(i)("Entity") & "|" & invoice("data")("labor")(i)("EntityKey"))
             tempLine.Add("description", invoice("data")("labor")(i)("BilledServiceCode") & "-" & invoice("data")("labor")(i)("BilledServiceDescription"))
@@ -966,7 +983,7 @@ Public Class AvalaraAvaTax
               Dim tempLine As New ASObject
               tempLine.Add("number", invoice("data")("manualLines")(i)("Key"))
               tempLine.Add("quantity", invoice("data")("manualLines")(i)("Quantity"))
-              tempLine.Add("amount", invoice("data")("manualLines")(i)("TotalAmount"))
+              tempLine.Add("amount", invoice("data")("manualLines")(i)("TotalAmount") * rate)
               tempLine.Add("taxCode", invoice("data")("manualLines")(i)("AvalaraTaxCode"))
               tempLine.Add("itemCode", invoice("data")("manualLines")(i)("Entity") & "|" & invoice("data")("manualLines")(i)("EntityKey"))
               tempLine.Add("description", u.OverrideBlank(invoice("data")("manualLines")(i)("ItemID"), "MN") & "-" & u.OverrideBlank(invoice("data")("manualLines")(i)("ItemName"), u.OverrideBlank(invoice("data")("manualLines")(i)("LineSubject"), "0")))
