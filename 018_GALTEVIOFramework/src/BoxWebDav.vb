@@ -119,6 +119,7 @@ Public Class BoxWebDav
                     If pdcfFo.HasNextImage() Then
                         pdcfFo.GetNextImage(u.EndsWith(tempRoot, "\") & thumbnailName, Drawing.Imaging.ImageFormat.Png)
                     End If
+                    pdcfFo.Close()
                 End If
             End If
             If u.FileExists(tempThumbnailPath) Then
@@ -289,6 +290,7 @@ Public Class BoxWebDav
         Dim fileID As String = u.OverrideBlank(item("ID"))
         If folderID.Length > 0 Then
             Dim folder As WebDAVListItem = getFolderFromBox(folderID)
+            If folder Is Nothing OrElse Not folder.hasChildren Then Return Nothing
             For Each child As WebDAVListItem In folder.children
                 With child
                     If .type = WebDAVListItem.ListItemType.FILE Then
@@ -484,7 +486,7 @@ Public Class BoxWebDav
                 newFolderID = ""
                 i = 0
                 j = 0
-                If useCache And folderCache.containsChild(nodes(intCounter)) Then
+                If useCache And folderCache.containsChild(nodes(intCounter)) AndAlso folderCache.getChild(nodes(intCounter)).folder IsNot Nothing Then
                     folderCache = folderCache.getChild(nodes(intCounter))
                     treeFolder = folderCache.folder
                     parentID = treeFolder.id
@@ -563,7 +565,7 @@ Public Class BoxWebDav
         Return u.EndsWith(serverOptions.rootPath, "/") & MyBase.setPath(path)
     End Function
     Public Overrides Function getRelativePath(ByVal path As String) As String
-        If path.StartsWith(rootPath) Then
+        If rootPath.Length > 0 AndAlso path.StartsWith(rootPath) Then
             Return path.Replace(rootPath, "")
         End If
         Return path
@@ -574,7 +576,7 @@ Public Class BoxWebDav
         If bResp.hasError() Then Return Nothing
         If bResp.unauthorized Then
             If Not getNewAccessCode() Then Return Nothing
-            Return getFolderFromBox(folderID, deep)
+            Return getFolderFromBox(folderID, deep, offset)
         End If
         Return createFolderItem(bResp.resp, deep)
     End Function
@@ -712,8 +714,8 @@ Public Class BoxWebDav
                 If srcFolder.hasChildren Then
                     For Each child As WebDAVListItem In srcFolder.children
                         With child
-                            If child.type = WebDAVListItem.ListItemType.FOLDER Then
-                                copyFilesInFolders(sPath & child.name, dPath & child.name)
+                            If child.type = WebDAVListItem.ListItemType.FOLDER AndAlso child.name = itemName Then
+                                copyFilesInFolders(u.EndsWith(sPath, "/") & child.name, u.EndsWith(dPath, "/") & child.name)
                             End If
                         End With
                     Next
@@ -893,7 +895,7 @@ Public Class BoxWebDav
                             Else
                                 nm = fileInfo_Orig.name
                             End If
-                            targetName = nm & " (" & moveAttempts.ToString & ")." & fileInfo_Orig.name.Substring(iDotLoc + 1)
+                            targetName = nm & " (" & moveAttempts.ToString & ")" & If(iDotLoc >= 0, fileInfo_Orig.name.Substring(iDotLoc), "")
                         End If
                         If updateBoxProperties(srcID, "resource", targetName) Then
                             Dim moveCopyStatus_Copy As String = performMoveCopy(mode, type, srcID, nParentID)
@@ -932,7 +934,7 @@ Public Class BoxWebDav
                 oldItemName = (pathEndsWith(bPath.path, False) & itemName).Replace(srcBasePath, "")
             End If
             newItemName = pathEndsWith(tBPath.path, False) & targetName
-            If srcBasePath.Length > 0 Then
+            If destBasePath.Length > 0 Then
                 newItemName = (pathEndsWith(tBPath.path, False) & targetName).replace(destBasePath, "")
             End If
             raiseMoveCopyComplete(WebDAVListItem.ListItemType.FILE, mode, oldItemName, newItemName)
@@ -1232,7 +1234,7 @@ Public Class BoxWebDav
                 roundFolderExisted = True
             End If
             Dim bPathRound As New BoxPath(formatPath("", roundFolderID))
-            Dim roundFolder As WebDAVListItem = getFolder(bPathRound)
+            Dim roundFolder As WebDAVListItem = If(bPathRound.id >= 0, getFolder(bPathRound), Nothing)
             If roundFolder IsNot Nothing Then
                 If Not roundFolderExisted Then
                     d.RemoveParameters(False)
@@ -1255,7 +1257,7 @@ Public Class BoxWebDav
                 d.ExecNonQuery(CommandType.Text, "UPDATE tReviewDeliverable SET FolderID = @FolderID WHERE ReviewDeliverableKey = " & reviewDeliverableKey, True)
                 roundFolderID = newFolder(formatPath("", deliverableFolderID), reviewRoundKey.ToString)
                 Dim bPathRound As New BoxPath(formatPath("", roundFolderID))
-                Dim roundFolder As WebDAVListItem = getFolder(bPathRound)
+                Dim roundFolder As WebDAVListItem = If(bPathRound.id >= 0, getFolder(bPathRound), Nothing)
                 If roundFolder IsNot Nothing Then
                     d.RemoveParameters(False)
                     d.AddParameter("@FolderID", roundFolderID, 0, 0)
@@ -1546,7 +1548,7 @@ Public Class BoxWebDav
         Return MyBase.setPath(path).ToLower
     End Function
     Public Overrides Function search(ByVal searchText As String, Optional ByVal searchAllProjects As Boolean = False) As Array
-        Dim bResp As BoxResponse = callServer(URL & "search?query=" & searchText, , HTTPService.HTTPMethod.HTTP_GET, authHeader, , True, , "https://dl.boxcloud.com")
+        Dim bResp As BoxResponse = callServer(URL & "search?query=" & Uri.EscapeDataString(searchText), , HTTPService.HTTPMethod.HTTP_GET, authHeader, , True, , "https://dl.boxcloud.com")
         addRawResponse(bResp.resp)
         If bResp.unauthorized Then
             If Not getNewAccessCode() Then Return New ArrayList().ToArray
