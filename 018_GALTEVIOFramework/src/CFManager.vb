@@ -453,10 +453,10 @@ Public Class CFManager
                 Else
                     If (cfField("DisplayType") = STCFDisplayType.DropDown OrElse cfField("DisplayType") = STCFDisplayType.RadioButton) Then
                         'check it's in the approved list
-                        includedValues = "|" & cfField("ValueList") & "|"
-                        ' An empty value passes because InStr returns 1 for an empty search
-                        ' string. Whether a value is required is checked above.
-                        If InStr(1, includedValues, cfValue) = 0 Then
+                        includedValues = trimValueList(cfField("ValueList"))
+                        ' An empty value passes here. Whether a value is required is checked
+                        ' above.
+                        If cfValue.Length > 0 AndAlso InStr(1, includedValues, "|" & cfValue.Trim & "|") = 0 Then
                             addError("The value in field '" & cfField("Caption") & "' is not one of the possible options", cfKey)
                         End If
                     ElseIf (cfField("DisplayType") = STCFDisplayType.MultiCheckbox) Then
@@ -492,9 +492,9 @@ Public Class CFManager
                             Dim cb As String = cfValue.ToUpper
                             Select Case cb
                                 Case "YES", "Y", "TRUE", "ON", "1", "CHECKED", "ACTIVE"  'valid checked value
-                                    Me.Validated = True
+                                    Me.Validated = (errors.Count = 0)
                                 Case "NO", "N", "FALSE", "OFF", "0", "UNCHECKED", "IN-ACTIVE", "INACTIVE" 'valid unchecked value
-                                    Me.Validated = True
+                                    Me.Validated = (errors.Count = 0)
                                 Case Else
                                     ' This error is keyed to "row" rather than the field key, so a
                                     ' client cannot tie it to the field.
@@ -528,7 +528,7 @@ Public Class CFManager
             Case ENTITY_Forms : Return IIf(getField, "FormKey", "tForm")
             Case ENTITY_PO_Detail : Return IIf(getField, "PurchaseOrderDetailKey", "tPurchaseOrderDetail")
             Case ENTITY_PO_Header : Return IIf(getField, "PurchaseOrderKey", "tPurchaseOrder")
-            Case ENTITY_Quote_Header : Return IIf(getField, "QouteKey", "tQuote")
+            Case ENTITY_Quote_Header : Return IIf(getField, "QuoteKey", "tQuote")
             Case ENTITY_Quote_Detail : Return IIf(getField, "QuoteDetailKey", "tQuoteDetail")
             Case ENTITY_RequestDef : Return IIf(getField, "RequestKey", "tRequest")
             Case ENTITY_Spec : Return IIf(getField, "SpecSheetKey", "tSpecSheet")
@@ -772,6 +772,7 @@ Public Class CFManager
             Prefix = "CF_"
         End If
 
+        d.RemoveParameters()
         d.AddParameter("@AssociatedEntity", Entity)
         d.AddParameter("@OwnerEntityKey", EntityKey)
         Dim dv As DataView = d.ExecuteDataView("spCF_GetFieldDefs")
@@ -1101,19 +1102,22 @@ Public Class CFManager
                             Else
 
                                 If (ci.DateTimeFormat.ShortDatePattern.Substring(0, 4) = "dd/M" Or ci.DateTimeFormat.ShortDatePattern.Substring(0, 3) = "d/M") _
-                                    And u.OverrideNull(entityData(prefixedCFFieldName), "") <> "" Then
+                                    And u.OverrideNull(entityData(cfFieldName2), "") <> "" Then
                                     parts = newFieldValue.Split("/")
+                                    If parts.Length < 3 Then Return -9995
                                     newFieldValue = parts(1) & "/" & parts(0) & "/" & parts(2)
                                 End If
                                 If field("DisplayType") = STCFDisplayType.DateFormat And (ci.DateTimeFormat.ShortDatePattern.Substring(0, 4) = "dd.M" Or ci.DateTimeFormat.ShortDatePattern.Substring(0, 3) = "d.M") _
-                                  And u.OverrideNull(entityData(prefixedCFFieldName), "") <> "" Then
+                                  And u.OverrideNull(entityData(cfFieldName2), "") <> "" Then
                                     parts = newFieldValue.Split(".")
+                                    If parts.Length < 3 Then Return -9995
                                     newFieldValue = parts(1) & "/" & parts(0) & "/" & parts(2)
                                 End If
 
                                 If field("DisplayType") = STCFDisplayType.DateFormat And (ci.DateTimeFormat.ShortDatePattern.Substring(0, 4) = "dd-M" Or ci.DateTimeFormat.ShortDatePattern.Substring(0, 3) = "d-M") _
-                                    And u.OverrideNull(entityData(prefixedCFFieldName), "") <> "" Then
+                                    And u.OverrideNull(entityData(cfFieldName2), "") <> "" Then
                                     parts = newFieldValue.Split("-")
+                                    If parts.Length < 3 Then Return -9995
                                     newFieldValue = parts(1) & "/" & parts(0) & "/" & parts(2)
                                 End If
 
@@ -1162,8 +1166,8 @@ Public Class CFManager
                                     End If
                                 End If
                             Case STCFDisplayType.DropDown, STCFDisplayType.RadioButton
-                                Dim pos As String = "|" & field("ValueList") & "|"
-                                If InStr(1, pos, newFieldValue) = 0 Then
+                                Dim pos As String = trimValueList(field("ValueList"))
+                                If newFieldValue.Length > 0 AndAlso InStr(1, pos, "|" & newFieldValue.Trim & "|") = 0 Then
                                     Return -9994
                                 End If
                             Case STCFDisplayType.MultiCheckbox
