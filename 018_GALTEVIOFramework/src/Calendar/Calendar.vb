@@ -924,7 +924,7 @@ Public Class Calendar
         dteScheduleEnd = DateAdd("h", 18, mdteStartDate)
 
         ' We will override these times if there are events before 7am or past 6pm
-        moRSEvents.RowFilter = "StartDate = #" & mdteStartDate & "# and DisplayType = 1"
+        moRSEvents.RowFilter = "StartDate = #" & mdteStartDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "# and DisplayType = 1"
         moRSEvents.Sort = "StartTime"
         If moRSEvents.Count > 0 Then
             r = moRSEvents(0)
@@ -1035,7 +1035,7 @@ Public Class Calendar
 
                         Else
                             r = moRSEvents(lPullerIdx - 1)
-                            If Format(r("StartTime"), "hhh:mm tt") = Format(dteTick, "hhh:mm tt") Then
+                            If r("StartTime") >= dteTick And r("StartTime") < dteHolder Then
                                 'This is where the event is supposed to start
                                 ' Calculate its duration in terms of ticks (we know that ticks are 15 min long)
                                 lColSpan = DateDiff("n", r("StartTime"), r("EndTime")) \ 15
@@ -1122,7 +1122,7 @@ Public Class Calendar
                 dteScheduleStart = dteScheduleStart.AddDays(1)
                 dteScheduleEnd = dteScheduleEnd.AddDays(1)
             End If
-            moRSEvents.RowFilter = "StartDate = #" & dteDayHolder & "# and DisplayType = 1"
+            moRSEvents.RowFilter = "StartDate = #" & dteDayHolder.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "# and DisplayType = 1"
             moRSEvents.Sort = "StartTime"
             If moRSEvents.Count > 0 Then
                 r = moRSEvents(0)
@@ -1307,7 +1307,7 @@ Public Class Calendar
                                 sHTML = sHTML & "<td class=""" & sCellClass & """ width=" & iCellWidth & ">&nbsp;</td>"
                             Else
                                 r = moRSEvents(j - 1)
-                                If Format(r("StartTime"), "hhh:mm tt") = Format(dteEventStart, "hhh:mm tt") Then
+                                If r("StartTime") >= dteEventStart And r("StartTime") < dteTemp Then
                                     lEventLengthInTicks = DateDiff("n", r("StartTime"), r("EndTime")) \ 15
                                     sHTML = sHTML & "<td valign=top class=""" & msDayClass2 & """ width=" & iCellWidth & " rowspan=" & lEventLengthInTicks & ">"
                                     sHTML = sHTML & FormatEventATag(r("Subject"), r("PopupDescription"), r("Href"))
@@ -1392,12 +1392,13 @@ Public Class Calendar
         Dim r As DataRowView
 
         sHTML = ""
+        Dim sEventDate As String = dteEventDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' Select that day's events
         moRSEvents.RowFilter = ""
         If moRSEvents.Count > 0 Then
             If Len(sStartTime) > 0 And Len(sEndTime) > 0 Then
-                sRowFilter = "StartTime <= #" & dteEventDate & " " & sEndTime & "# and EndTime >= #" & dteEventDate & " " & sStartTime & "#"
+                sRowFilter = "StartTime <= #" & sEventDate & " " & sEndTime & "# and EndTime >= #" & sEventDate & " " & sStartTime & "#"
                 If iDisplayType = 1 Then
                     sRowFilter = sRowFilter & " and DisplayType = 1"
                 ElseIf iDisplayType = 2 Then
@@ -1405,11 +1406,11 @@ Public Class Calendar
                 End If
             Else
                 If iDisplayType = 1 Then
-                    sRowFilter = "(StartDate = #" & dteEventDate & "# and DisplayType = 1) OR (EndDate = #" & dteEventDate & "# and DisplayType = 1)"
+                    sRowFilter = "(StartDate = #" & sEventDate & "# and DisplayType = 1) OR (EndDate = #" & sEventDate & "# and DisplayType = 1)"
                 ElseIf iDisplayType = 2 Then
-                    sRowFilter = "StartDate <= #" & dteEventDate & "# and EndDate >= #" & dteEventDate & "# and DisplayType = 2"
+                    sRowFilter = "StartDate <= #" & sEventDate & "# and EndDate >= #" & sEventDate & "# and DisplayType = 2"
                 Else
-                    sRowFilter = "(StartDate <= #" & dteEventDate & "# AND EndDate >= #" & dteEventDate & "#)"
+                    sRowFilter = "(StartDate <= #" & sEventDate & "# AND EndDate >= #" & sEventDate & "#)"
                 End If
             End If
 
@@ -1507,13 +1508,14 @@ Public Class Calendar
         Dim r As DataRowView
 
         sHTML = ""
+        Dim sEventDate As String = dteEventDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         moRSEvents.RowFilter = ""
 
         ' Select that day's events
         If moRSEvents.Count > 0 Then
             If Len(sStartTime) > 0 And Len(sEndTime) > 0 Then
-                sRowFilter = "StartTime <= #" & dteEventDate & " " & sEndTime & "# and EndTime >= #" & dteEventDate & " " & sStartTime & "#"
+                sRowFilter = "StartTime <= #" & sEventDate & " " & sEndTime & "# and EndTime >= #" & sEventDate & " " & sStartTime & "#"
                 If iDisplayType = 1 Then
                     sRowFilter = sRowFilter & " and DisplayType = 1"
                 ElseIf iDisplayType = 2 Then
@@ -1521,11 +1523,11 @@ Public Class Calendar
                 End If
             Else
                 If iDisplayType = 1 Then
-                    sRowFilter = "(StartDate = #" & dteEventDate & "# and DisplayType = 1) OR (EndDate = #" & dteEventDate & "# and DisplayType = 1)"
+                    sRowFilter = "(StartDate = #" & sEventDate & "# and DisplayType = 1) OR (EndDate = #" & sEventDate & "# and DisplayType = 1)"
                 ElseIf iDisplayType = 2 Then
-                    sRowFilter = "StartDate <= #" & dteEventDate & "# and EndDate >= #" & dteEventDate & "# and DisplayType = 2"
+                    sRowFilter = "StartDate <= #" & sEventDate & "# and EndDate >= #" & sEventDate & "# and DisplayType = 2"
                 Else
-                    sRowFilter = "(StartDate <= #" & dteEventDate & "# AND EndDate >= #" & dteEventDate & "#)"
+                    sRowFilter = "(StartDate <= #" & sEventDate & "# AND EndDate >= #" & sEventDate & "#)"
                 End If
             End If
 
@@ -1582,11 +1584,11 @@ Public Class Calendar
         Dim dteEnd As DateTime
 
         'Create start of calendar date object based on month and year passed
-        dteStart = miMonth & "/1/" & miYear
+        dteStart = New DateTime(CInt(miYear), CInt(miMonth), 1)
         'Set start date of calendar to previous number of days to start calendar on Sunday
         dteStart = dteStart.AddDays(1 - Weekday(dteStart))
 
-        dteEnd = miMonth & "/1/" & miYear
+        dteEnd = New DateTime(CInt(miYear), CInt(miMonth), 1)
         dteEnd = dteEnd.AddMonths(1)
         dteEnd = dteEnd.AddDays(-1)
         'Set end date of calendar to next number of days to start calendar on Sunday
