@@ -560,10 +560,11 @@ Public Class ChargeMgr
       If u.ValidateNumber(msExpMonth, "") Then
         ' "7" becomes "07" and "13" is rejected; three or more digits are rejected as too large.
         If msExpMonth.Length = 2 Then
-          If CInt(msExpMonth) > 12 Then
+          If CInt(msExpMonth) > 12 OrElse CInt(msExpMonth) = 0 Then
             u.ErrorAdd("You have entered an invalid expiration month")
           End If
         ElseIf msExpMonth.Length = 1 Then
+          If CInt(msExpMonth) = 0 Then u.ErrorAdd("You have entered an invalid expiration month")
           msExpMonth = "0" & msExpMonth
         Else
           u.ErrorAdd("The expiration month number is too large")
