@@ -421,14 +421,20 @@ Public Class ListManager
 
                             If adjustAllDay Then
                                 If OverrideBlank(blockout("AllDayEvent"), 0, "") = 1 Then
-                                    ' Only the start is moved forward a day here. The end is
-                                    ' rebuilt from dayCount a few lines below.
+                                    ' The start may move forward a day and the end back a day,
+                                    ' and dayCount is recomputed from the adjusted dates.
                                     If DateAndTime.Hour(blockout("EventStart")) > 12 Then
                                         blockoutEventStartAdjust = DateAdd(DateInterval.Day, 1, blockout("EventStart"))
                                     End If
 
                                     If DateAndTime.Hour(blockout("EventEnd")) < 12 Then
                                         blockoutEventEndAdjust = DateAdd(DateInterval.Day, -1, blockout("EventEnd"))
+                                    End If
+
+                                    dayCount = DateDiff(DateInterval.Day, blockoutEventStartAdjust, blockoutEventEndAdjust) + 1
+
+                                    If Not dayCount > 0 Then
+                                        dayCount = 1
                                     End If
                                 End If
                             End If
