@@ -65,6 +65,7 @@ Public Class Login
             CType(data, Hashtable).Add("portalQS", u.EncryptQS(qs))
         Catch ex As Exception
             u.logError(ex.Message)
+            appendError("An error occurred while loading the session")
         End Try
         setEndTime()
         Return response
@@ -341,7 +342,7 @@ Public Class Login
             s.SetValue("UseBillingTitles", u.OverrideNull(dr("UseBillingTitles"), 0))
             s.SetValue("ForcePlatinum", u.OverrideNull(dr("ForcePlatinum"), 0))
         End If
-        msCustomizations = u.OverrideNull(dr("Customizations"))
+        If dr IsNot Nothing Then msCustomizations = u.OverrideNull(dr("Customizations")) Else msCustomizations = ""
         Dim table = d.ExecuteDataTable("sptStringCompanyGetList")
         Dim stringSession As DBSession = New DBSession
         stringSession.Load("strings", UserKey)
@@ -422,7 +423,7 @@ Public Class Login
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", CType(parms, Hashtable)("CompanyKey"))
         Dim dr As DataRow = d.ExecuteDataRow("sptPreferenceGetPhotos")
-        CType(response, Hashtable)("LogoName") = u.OverrideNull(dr("LargeLogo"))
+        If dr IsNot Nothing Then CType(response, Hashtable)("LogoName") = u.OverrideNull(dr("LargeLogo"))
         setEndTime()
         Return response
     End Function
@@ -531,6 +532,7 @@ Public Class Login
                     Else
 
                         ' else we are in the edit client screen launched from an employee it will return the reset to true or false
+                        If Not (initRequest(request, True)) Then Return response
                         CType(data, Hashtable)("requestUserKey") = u.OverrideNull(dr("UserKey"), 0)
                         CType(data, Hashtable)("requestCompanyKey") = u.OverrideNull(dr("OwnerCompanyKey"), u.OverrideNull(dr("CompanyKey"), 0))
                         CType(data, Hashtable)("email") = toEmail
