@@ -306,9 +306,8 @@ Namespace CommonFunctions
                     sql &= " AND i.ItemType <> 3 " & vbCrLf
                 End If
 
-                ' Unlike the restricted branches, this filter is added even with no search text.
-                ' The LIKE form then becomes '%%', which keeps only rows with a non-null ItemName
-                ' or ItemID.
+                ' As in the restricted branches, this filter is added only when there is search text.
+                If dbSafeUpperValue.Length > 0 Then
                 If validateInput Then
                     sql &= " AND (" & vbCrLf
                     sql &= "     UPPER(i.ItemName) = '" & dbSafeUpperValue & "' " & vbCrLf
@@ -319,6 +318,7 @@ Namespace CommonFunctions
                     sql &= "      UPPER(i.ItemName) like '%" & dbSafeUpperValue & "%' " & vbCrLf
                     sql &= " OR   UPPER(i.ItemID) like '%" & dbSafeUpperValue & "%' " & vbCrLf
                     sql &= "     )" & vbCrLf
+                End If
                 End If
 
                 sql &= " order by i.ItemType, i.ItemID, i.ItemName" & vbCrLf
