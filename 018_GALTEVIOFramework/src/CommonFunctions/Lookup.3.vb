@@ -118,6 +118,11 @@ Partial Public Class Lookup
                     sql &= " AND c.ActiveClient = 1"
                 End If
 
+                'populate includeUseOnly
+                If includeUseOnly Then
+                    sql &= " AND ISNULL(c.DoNotUse, 0) = 0"
+                End If
+
                 'populate ParentClient
                 If parentClientKey > 0 Then
                     sql &= " and (c.ParentCompanyKey = " & parentClientKey & " OR c.CompanyKey = " & parentClientKey & ")"
@@ -250,7 +255,7 @@ Partial Public Class Lookup
                 End If
             Else
                 'client vendors can only see their own companies, regardless of viewOtherCompaniesRight setting
-                If Not viewOtherCompaniesRight And parentCompanyKey = 0 Then
+                If parentCompanyKey = 0 Then
                     sql &= " and c.ContactOwnerKey = " & userKey
                 End If
             End If
@@ -306,7 +311,7 @@ Partial Public Class Lookup
                 End If
             Else
                 'client vendors can only see their own companies, regardless of viewOtherCompaniesRight setting
-                If Not viewOtherCompaniesRight And parentCompanyKey = 0 Then
+                If parentCompanyKey = 0 Then
                     sql &= " And ContactOwnerKey = " & userKey
                 End If
             End If
