@@ -101,7 +101,7 @@ Namespace CommonFunctions
 							"
 				End If
 
-				If validateInput Then
+				If validateInput AndAlso dbSafeUpperValue.Length > 0 Then
 					sql += " AND UPPER(OfficeName) = '" & dbSafeUpperValue & "' 
 							"
 				Else
