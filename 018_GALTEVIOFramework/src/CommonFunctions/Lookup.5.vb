@@ -361,28 +361,32 @@ Namespace CommonFunctions
                         sql &= " AND v.Active = 1" & vbCrLf
                     End If
 
+                    If onlyApprovalUsers = True Then
+                        sql &= " AND (v.UserKey IN (SELECT UserKey FROM tUser WHERE TimeApprover = " & userKey.ToString() & " OR BackupApprover = " & userKey.ToString() & ") OR v.UserKey = " & userKey.ToString() & ")" & vbCrLf
+                    End If
+
                     If searchMode = "usersAndTeam" And projectKey > 0 Then
                         If filterService = True Then
                             If serviceKey > 0 Then
-                                sql &= "UNION Select v.*, u.DefaultServiceKey as ServiceKey, s.Description from vUserName v (nolock) "
+                                sql &= "UNION Select v.*" & IIf(includeDefaultService, ", u.DefaultServiceKey as ServiceKey, s.Description", "").ToString() & " from vUserName v (nolock) "
                                 sql &= "inner join tUser u (nolock) on v.UserKey = u.UserKey "
                                 sql &= "left join tService s (nolock) on u.DefaultServiceKey = s.ServiceKey "
                                 sql &= " Where v.UserKey in (select distinct a.UserKey from tAssignment a (nolock) inner join tUser u (nolock) on a.UserKey = u.UserKey where u.Active = 1 and a.ProjectKey = " & projectKey & " and a.UserKey in (select UserKey from tUserService (nolock) where ServiceKey = " & serviceKey & ")) "
                             Else
                                 If currentUserKey > 0 Then
-                                    sql &= "UNION Select v.*, u.DefaultServiceKey as ServiceKey, s.Description from vUserName v (nolock) "
+                                    sql &= "UNION Select v.*" & IIf(includeDefaultService, ", u.DefaultServiceKey as ServiceKey, s.Description", "").ToString() & " from vUserName v (nolock) "
                                     sql &= "inner join tUser u (nolock) on v.UserKey = u.UserKey "
                                     sql &= "left join tService s (nolock) on u.DefaultServiceKey = s.ServiceKey "
                                     sql &= " Where v.UserKey in (select distinct a.UserKey from tAssignment a (nolock) inner join tUser u (nolock) on a.UserKey = u.UserKey where u.Active = 1 and a.ProjectKey = " & projectKey & " and a.UserKey in (select distinct(UserKey) from tUserService (nolock) where ServiceKey in ( select ServiceKey from tUserService (nolock) where  UserKey = " & currentUserKey & "))) "
                                 Else
-                                    sql &= "UNION Select v.*, u.DefaultServiceKey as ServiceKey, s.Description from vUserName v (nolock) "
+                                    sql &= "UNION Select v.*" & IIf(includeDefaultService, ", u.DefaultServiceKey as ServiceKey, s.Description", "").ToString() & " from vUserName v (nolock) "
                                     sql &= "inner join tUser u (nolock) on v.UserKey = u.UserKey "
                                     sql &= "left join tService s (nolock) on u.DefaultServiceKey = s.ServiceKey "
                                     sql &= " Where v.UserKey in (select distinct a.UserKey from tAssignment a (nolock) inner join tUser u (nolock) on a.UserKey = u.UserKey where u.Active = 1 and a.ProjectKey = " & projectKey & ") "
                                 End If
                             End If
                         Else
-                            sql &= "UNION Select v.*, u.DefaultServiceKey as ServiceKey, s.Description from vUserName v (nolock) "
+                            sql &= "UNION Select v.*" & IIf(includeDefaultService, ", u.DefaultServiceKey as ServiceKey, s.Description", "").ToString() & " from vUserName v (nolock) "
                             sql &= "inner join tUser u (nolock) on v.UserKey = u.UserKey "
                             sql &= "left join tService s (nolock) on u.DefaultServiceKey = s.ServiceKey "
                             sql &= " Where v.UserKey in (select distinct a.UserKey from tAssignment a (nolock) inner join tUser u (nolock) on a.UserKey = u.UserKey where u.Active = 1 and a.ProjectKey = " & projectKey & ") "
@@ -402,7 +406,7 @@ Namespace CommonFunctions
                         Select Case Perm
                             Case "gl_postjournalentry"
                                 'we want only those users in the security group that has the journal entry right
-                                sql &= " AND UserKey IN (SELECT UserKey "
+                                sql &= " AND v.UserKey IN (SELECT UserKey "
                                 sql &= "FROM tUser (NOLOCK) "
                                 sql &= "WHERE SecurityGroupKey IN (SELECT EntityKey "
                                 sql &= "FROM tRightAssigned (NOLOCK) "
@@ -411,8 +415,8 @@ Namespace CommonFunctions
                     Next
 
                     ' app 2902 (ORDER Ticket 205089)
-                    If onlyApprovalUsers = True Then
-                        sql &= " AND (UserKey IN (SELECT UserKey FROM tUser WHERE TimeApprover = " & userKey.ToString() & " OR BackupApprover = " & userKey.ToString() & ") OR UserKey = " & userKey.ToString() & ")"
+                    If onlyApprovalUsers = True And searchMode = "usersAndTeam" And projectKey > 0 Then
+                        sql &= " AND (v.UserKey IN (SELECT UserKey FROM tUser WHERE TimeApprover = " & userKey.ToString() & " OR BackupApprover = " & userKey.ToString() & ") OR v.UserKey = " & userKey.ToString() & ")"
                     End If
 
                     sql &= " Order By v.UserName"
@@ -633,6 +637,7 @@ Namespace CommonFunctions
                     sql &= " FROM vUserName u (nolock) "
                     sql &= " INNER JOIN tTaskUser tu (nolock) ON u.UserKey = tu.UserKey"
                     sql &= " WHERE u.Active = 1 AND tu.TaskKey = " & taskKey.ToString()
+                    sql &= " AND tu.TaskKey IN (SELECT t.TaskKey FROM tTask t (nolock) INNER JOIN tProject p (nolock) ON t.ProjectKey = p.ProjectKey WHERE p.CompanyKey = " & companyKey & ")"
                     If validateInput Then
                         sql &= " AND UPPER(UserName) = '" & dbSafeUpperValue & "' " & vbCrLf
                     Else
