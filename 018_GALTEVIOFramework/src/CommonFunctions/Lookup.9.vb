@@ -64,10 +64,11 @@ Namespace CommonFunctions
                 sql &= " AND ISNULL(i.InvoiceTotalAmount, 0) - ISNULL(AmountReceived, 0) - ISNULL(WriteoffAmount, 0) - ISNULL(i.RetainerAmount, 0) <> 0 " & vbCrLf ' open only
                 'Access
                 sql &= " and uglca.UserKey = " & UserKey & vbCrLf
-                ' In this branch the GL company filter is always applied, even when glCompanyKey
-                ' is 0. ISNULL maps a missing GLCompanyKey to 0, so a key of 0 returns only
-                ' invoices with no GL company.
-                sql &= " and ISNULL(i.GLCompanyKey, 0) = " & glCompanyKey & vbCrLf
+                ' In this branch the GL company filter is applied only when glCompanyKey is set.
+                ' Otherwise the access join alone limits the invoices to the user's GL companies.
+                If glCompanyKey > 0 Then
+                    sql &= " and ISNULL(i.GLCompanyKey, 0) = " & glCompanyKey & vbCrLf
+                End If
 
 
                 If dbSafeUpperValue.Length > 0 Then
