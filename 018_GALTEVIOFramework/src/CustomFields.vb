@@ -214,10 +214,10 @@ Public Class CustomFields
                 .RemoveParameters()
                 .AddParameter("@FieldSetKey", SqlDbType.Int, 16, (u.DBValue(mlFieldSetKey)))
                 mdvFields = .ExecuteDataView("spCF_GetFieldSetFields")
-                mdvFields.Table.Columns.Add("FieldValue", Type.GetType("System.String"))
                 If mdvFields Is Nothing Then
                     u.ErrorAdd("The data requested cannot be found")
                 Else
+                    mdvFields.Table.Columns.Add("FieldValue", Type.GetType("System.String"))
                     mbIsPopulated = True
                 End If
             End With
@@ -353,7 +353,7 @@ Public Class CustomFields
                                 sFieldValue = u.ToLocalDate(sFieldValue, userRights.Culture)
                         End Select
 
-                        sRow = sRow + "<span>" + sFieldValue + "</span>"
+                        sRow = sRow + "<span>" + HttpUtility.HtmlEncode(sFieldValue) + "</span>"
 
                         sRow = sRow + "</div><hr />"
 
@@ -407,22 +407,22 @@ Public Class CustomFields
                                         If IsNumeric(sFieldValue) Then
                                             sRow = sRow + ">" & u.FormatNumber(sFieldValue, userRights.Culture, u.OverrideBlank(dr("DecimalPlaces"), 4)) & "</td></tr>"
                                         Else
-                                            sRow = sRow + ">" + sFieldValue + "&nbsp;</td></tr>"
+                                            sRow = sRow + ">" + HttpUtility.HtmlEncode(sFieldValue) + "&nbsp;</td></tr>"
                                         End If
                                     Case STCFDisplayType.Currency
                                         If IsNumeric(sFieldValue) Then
                                             sRow = sRow + ">" & u.FormatCurrency(sFieldValue, userRights.Culture) & "</td></tr>"
                                         Else
-                                            sRow = sRow + ">" + sFieldValue + "&nbsp;</td></tr>"
+                                            sRow = sRow + ">" + HttpUtility.HtmlEncode(sFieldValue) + "&nbsp;</td></tr>"
                                         End If
                                     Case STCFDisplayType.DateFormat
                                         If IsDate(sFieldValue) Then
                                             sRow = sRow + ">" + u.ToLocalDate(sFieldValue, userRights.Culture) + "</td></tr>"
                                         Else
-                                            sRow = sRow + ">" + sFieldValue + "&nbsp;</td></tr>"
+                                            sRow = sRow + ">" + HttpUtility.HtmlEncode(sFieldValue) + "&nbsp;</td></tr>"
                                         End If
                                     Case Else
-                                        sRow = sRow + ">" & Replace(sFieldValue, vbCrLf, "<br>") & "&nbsp;</td></tr>"
+                                        sRow = sRow + ">" & Replace(HttpUtility.HtmlEncode(sFieldValue), vbCrLf, "<br>") & "&nbsp;</td></tr>"
                                 End Select
                             End If
                         End If
@@ -858,7 +858,7 @@ Public Class CustomFields
 
         mbValidated = True
         Dim dt As New DataTable()
-        dt = mdvFields.Table.Copy()
+        If mbIsPopulated Then dt = mdvFields.Table.Copy()
         If mbIsPopulated Then
             With mdvFields
                 .RowFilter = ""
@@ -921,7 +921,7 @@ Public Class CustomFields
                             End If
                         Case STCFDisplayType.RadioButton, STCFDisplayType.DropDown
                             sDisplayValues = "|" & dr("ValueList") & "|"
-                            If InStr(1, sDisplayValues, sFieldValue) = 0 Then
+                            If sFieldValue.Length > 0 And InStr(1, sDisplayValues, "|" & sFieldValue & "|") = 0 Then
                                 u.ErrorAdd("The value in field '" & dr("Caption") & "' is not one of the possible options")
                                 mbValidated = False
                             End If
