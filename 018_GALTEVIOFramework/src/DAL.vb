@@ -100,8 +100,7 @@ Partial Public Class DAL
                     Return False
                 End If
 
-            Case SqlDbType.DateTime, SqlDbType.SmallDateTime, _
-                      SqlDbType.Timestamp
+            Case SqlDbType.DateTime, SqlDbType.SmallDateTime
 
                 If Not IsDate(Value) Then
                     mcolErrors.Add("The parameter value " & _
@@ -747,9 +746,12 @@ Partial Public Class DAL
         'Execute a Non Query Command and return the return value
 
         If retryDeadlock = False Then
-            PrepareCommand(CommandType.StoredProcedure, sCommandText)
-            mlReturnValue = moCommand.ExecuteNonQuery()
-            FinishCommand()
+            Try
+                PrepareCommand(CommandType.StoredProcedure, sCommandText)
+                mlReturnValue = moCommand.ExecuteNonQuery()
+            Finally
+                FinishCommand()
+            End Try
         Else
             Dim f As New Functions
             Try
@@ -819,12 +821,15 @@ Partial Public Class DAL
     Public Function ExecNonQuery(ByVal oCommandType As CommandType, ByVal sCommandText As String, Optional SkipSQLInjectionTest As Boolean = True) As Long
         'Deprecated: use the overload above.
         'Execute a Non Query Command and return the return value
-        PrepareCommand(oCommandType, sCommandText)
-        ' ExecuteNonQuery returns the rows affected, or -1 when the batch reports none (for
-        ' example under SET NOCOUNT ON). It is not the procedure's RETURN value, which is read
-        ' through ReturnValue.
-        mlReturnValue = moCommand.ExecuteNonQuery()
-        FinishCommand()
+        Try
+            PrepareCommand(oCommandType, sCommandText)
+            ' ExecuteNonQuery returns the rows affected, or -1 when the batch reports none (for
+            ' example under SET NOCOUNT ON). It is not the procedure's RETURN value, which is read
+            ' through ReturnValue.
+            mlReturnValue = moCommand.ExecuteNonQuery()
+        Finally
+            FinishCommand()
+        End Try
         Return mlReturnValue
 
     End Function
@@ -944,6 +949,7 @@ Partial Public Class DAL
 
         Dim oTable As DataTable = ExecuteDataTable(oCommandType, sCommandText)
         Dim arr As New ArrayList
+        If oTable Is Nothing Then Return arr
         Dim ht As ASObject
 
         For Each _row As DataRow In oTable.Rows
@@ -992,11 +998,14 @@ Partial Public Class DAL
 
         ' AT Function completion the recordset and associated
         ' connection is implicitly scoped for destruction
-        PrepareCommand(oCommandType, sCommandText)
-        ' ExecuteScalar returns the first column of the first row, or Nothing when no row comes
-        ' back.
-        oValue = moCommand.ExecuteScalar()
-        FinishCommand()
+        Try
+            PrepareCommand(oCommandType, sCommandText)
+            ' ExecuteScalar returns the first column of the first row, or Nothing when no row comes
+            ' back.
+            oValue = moCommand.ExecuteScalar()
+        Finally
+            FinishCommand()
+        End Try
         Return oValue
 
     End Function
@@ -1021,8 +1030,8 @@ Partial Public Class DAL
     ''' </summary>
     Public Function bulkCopyFromArray(ByVal sourceArray As Array, ByVal destinationTableName As String, Optional columnMappings As String = "") As Boolean
 
-        ' The test is case-sensitive, so only a lowercase "dbo." prefix is kept as given.
-        If destinationTableName.StartsWith("dbo.") = False Then destinationTableName = "dbo." & destinationTableName
+        ' A name with no schema gets the dbo schema. A qualified name is kept as given.
+        If destinationTableName.Contains(".") = False Then destinationTableName = "dbo." & destinationTableName
 
         Try
 
@@ -1038,7 +1047,7 @@ Partial Public Class DAL
                             Dim ss As String() = s.Split("|")
                             ' Entries with more than one "|" are skipped.
                             If ss.Length = 2 Then
-                                .ColumnMappings.Add(ss(0), ss(1))
+                                .ColumnMappings.Add(ss(1), ss(1))
                                 ' Keyed by destination so the column loop below can look up the
                                 ' source property name.
                                 colMapHash(ss(1)) = ss(0)
@@ -1074,12 +1083,15 @@ Partial Public Class DAL
                 Next sRow
 
                 .DestinationTableName = destinationTableName
+                If Not moConnection.State = ConnectionState.Open Then moConnection.Open()
                 .WriteToServer(destTable, DataRowState.Added)
+                FinishCommand()
 
             End With
             Return True
         Catch ex As Exception
             AddError(ex.Message)
+            FinishCommand()
             Return False
         End Try
 
@@ -1096,7 +1108,7 @@ Partial Public Class DAL
         ' Two errors "A" and "B" give "A<br />B".
         For Each err As String In mcolErrors
             If sRet.Length > 0 Then sRet &= "<br />"
-            sRet &= err
+            sRet &= HttpUtility.HtmlEncode(err)
         Next
 
         Return sRet
