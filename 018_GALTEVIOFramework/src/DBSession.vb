@@ -214,28 +214,27 @@ Public Class DBSession
 
                 'Load up the document
                 Try
-                    ' A parse failure is logged and swallowed. For users, the rights, strings,
-                    ' user row and hasRights are then left unset.
+                    ' A parse failure is logged and the document starts empty. Load errors below
+                    ' go to the caller.
                     moDOMDoc.loadXML(CType(oData("Data"), String))
                     moRootNode = moDOMDoc.DocumentElement
-
-                    'If we're loading a user object, also load their rights across
-                    If Entity = "user" Then
-
-                        rights.Load("rights", EntityKey)
-                        strings.Load("strings", EntityKey)
-
-                        'dont love this but cant seem to find a way to populate the user object
-                        loaduserFromDB(EntityKey)
-                        ' Only set once a stored user document has parsed and the user row is
-                        ' loaded.
-                        hasRights = True
-
-                    End If
-
                 Catch ex As Exception
                     u.logError(ex.Message)
+                    Init()
                 End Try
+
+                'If we're loading a user object, also load their rights across
+                If Entity = "user" Then
+
+                    rights.Load("rights", EntityKey)
+                    strings.Load("strings", EntityKey)
+
+                    'dont love this but cant seem to find a way to populate the user object
+                    loaduserFromDB(EntityKey)
+                    ' Only set once the user row is loaded.
+                    hasRights = True
+
+                End If
 
             End If
 
