@@ -275,8 +275,7 @@ Public Class DORLEMEXAmazonWebDAV
                     Dim info As FileInfo = New FileInfo(thumbnailFilePath)
                     byteCount = info.Length
 
-                    Dim bit As System.Drawing.Image
-                    bit = System.Drawing.Image.FromFile(thumbnailFilePath)
+                    Using bit As System.Drawing.Image = System.Drawing.Image.FromFile(thumbnailFilePath)
                     ' Only images taller than 400 px are scaled, down to a height of 400. Example:
                     ' a 1000 x 1600 image gives a scale of 0.25 and a 250 x 400 bitmap.
                     If (bit.Height > 400) Then
@@ -310,6 +309,7 @@ Public Class DORLEMEXAmazonWebDAV
                             End Using
                         End Using
                     End If
+                    End Using
 
                     ' After resizing, fileSize is the size of the resized file.
                     .Item("fileSize") = byteCount
