@@ -180,7 +180,7 @@ Friend Class DTD_Class
         Next
 
         'Inline DTD
-        If DTDi.Short_Name = Nothing Then
+        If DTDi.Short_Name Is Nothing Then
             ' The caller's text is written as given: "abc" becomes <!DOCTYPE Inline DTD "abc">
             ' followed by a blank line.
             tmp = "<!DOCTYPE Inline DTD """ & Public_Identifier & """>" & vbNewLine & vbNewLine
