@@ -120,9 +120,9 @@ Public Class DataManager
     End Sub
 
     Public Sub setParentKey(ByVal parentKeyField As String, ByVal oldKeyValue As Long, ByVal newKeyValue As Long)
-        setParentKeyForArray(Me.insertedItems, parentKeyField, oldKeyValue, newKeyValue)
-        setParentKeyForArray(Me.updatedItems, parentKeyField, oldKeyValue, newKeyValue)
-        setParentKeyForArray(Me.deletedItems, parentKeyField, oldKeyValue, newKeyValue)
+        If Me.insertedItems IsNot Nothing Then setParentKeyForArray(Me.insertedItems, parentKeyField, oldKeyValue, newKeyValue)
+        If Me.updatedItems IsNot Nothing Then setParentKeyForArray(Me.updatedItems, parentKeyField, oldKeyValue, newKeyValue)
+        If Me.deletedItems IsNot Nothing Then setParentKeyForArray(Me.deletedItems, parentKeyField, oldKeyValue, newKeyValue)
     End Sub
     ''' <summary>
     ''' The items array must not be Nothing; Nothing entries inside it are skipped.
