@@ -84,7 +84,7 @@ Public Class DigestAuthentication
         Dim credkey As String
         Dim credvalue As String
         For i As Long = 0 To credlist.Length - 1
-            credcolon = credlist(i).Split("=")
+            credcolon = credlist(i).Split(New Char() {"="c}, 2)
             If credcolon.Length = 2 Then
                 credvalue = credcolon(1)
                 If credvalue.StartsWith("""") Then
@@ -135,13 +135,13 @@ Public Class DigestAuthentication
         Try
             Dim ha1 As String = crypt.MD5Hash(jwtUsernameFromHeader & ":" & jwtRealmFromHeader & ":" & currentPasswordValue, , True).ToLower
             Dim ha2 As String = crypt.MD5Hash(httpMethod & ":" & jwtUriFromHeader, , True).ToLower
-            If jwtCnonceFromHeader Is Nothing Then
+            If String.IsNullOrEmpty(jwtCnonceFromHeader) Then
                 computedResponse = crypt.MD5Hash(ha1 & ":" & jwtNonceFromHeader & ":" & ha2, , True)
             Else
                 computedResponse = crypt.MD5Hash(ha1 & ":" & jwtNonceFromHeader & ":" & jwtNonceCountFromHeader & ":" & jwtCnonceFromHeader & ":" & jwtQopFromHeader & ":" & ha2, , True)
             End If
 
-            If computedResponse.ToLower <> jwtResponseFromHeader.ToLower Then
+            If computedResponse.ToLower <> jwtResponseFromHeader.ToLower OrElse jwtNonceFromHeader <> nonceValue() Then
                 sendAuthenticateRequest()
                 Return False
             End If
