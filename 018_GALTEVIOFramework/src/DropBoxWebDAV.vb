@@ -94,6 +94,7 @@ Public Class DropBoxWebDAV
                         ' Single quotes are doubled so the token stays inside the SQL string
                         ' literal.
                         d.ExecNonQuery(CommandType.Text, "UPDATE tWebDavServer SET AuthToken = '" & authToken.Replace("'", "''") & "' WHERE WebDavServerKey = " & serverOptions.webDavServerKey, True)
+                        parseAuthToken(serverOptions.authToken, authToken, authTokenSecret)
                         Return True
                     End If
                 End If
@@ -467,7 +468,7 @@ Public Class DropBoxWebDAV
         If idx >= 0 And idx < path.Length Then
             parentFolder = path.Substring(0, idx)
         End If
-        Return performMoveCopy(moveCopyMode.MOVE, "resource", getFullPath(path, relativePath), getFullPath(pathEndsWith(parentFolder, relativePath) & newName))
+        Return performMoveCopy(moveCopyMode.MOVE, "resource", getFullPath(path, relativePath), getFullPath(pathEndsWith(parentFolder, False) & newName, relativePath))
     End Function
 
     Public Overrides Function renameFolder(
@@ -593,6 +594,7 @@ Public Class DropBoxWebDAV
                         If deliverableFolder IsNot Nothing Then
                             'deliverable folder already exists, move the round folder from the x-ized folder into it
                             moveFolder(pathEndsWith("reviews", False) & "X" & reviewDeliverableKey.ToString & "X", reviewRoundKey.ToString, delieverablePath, WebDAV.OverwriteOption.REPLACE, False, False)
+                            folder = getFolder(path, False)
                         Else
                             'just rename the x-ized folder
                             If renameFolder(pathEndsWith("reviews", False) & "X" & reviewDeliverableKey.ToString & "X", reviewDeliverableKey.ToString, False, False) Then
@@ -647,7 +649,7 @@ Public Class DropBoxWebDAV
           ByVal newFileName As String) Implements IReview.copySourceFileToRound
         ' For a resource, newFileName is appended to both paths. sourceFilePath must therefore be
         ' the folder holding a file already named newFileName.
-        internalMoveCopy(moveCopyMode.COPY, "resource", sourceFilePath, roundFolder.id, newFileName, WebDAV.OverwriteOption.REPLACE)
+        internalMoveCopy(moveCopyMode.COPY, "resource", sourceFilePath, roundFolder.id, newFileName, WebDAV.OverwriteOption.REPLACE, True, False)
     End Sub
 
     Public Function sourceFileDownloadURL(
@@ -782,14 +784,14 @@ Public Class DropBoxWebDAV
         ' timestamp and nonce that were signed. No request is made; the link is for the client to
         ' use.
         If returnURLStringDoNotCallServer Then
-            Return url & "?oauth_consumer_key=" & APP_KEY & "&oauth_nonce=" & nonce & "&oauth_signature_method=HMAC-SHA1&oauth_timestamp=" & timeStamp & "&oauth_token=" & authToken & "&oauth_version=1.0&oauth_signature=" & sig
+            Return url & "?oauth_consumer_key=" & APP_KEY & "&oauth_nonce=" & nonce & "&oauth_signature_method=HMAC-SHA1&oauth_timestamp=" & timeStamp & "&oauth_token=" & authToken & "&oauth_version=1.0&oauth_signature=" & OAuthBase.UrlEncode(sig)
         End If
         Dim authHeader As String = ""
         ' The URL is rebuilt from the normalized URL and parameters that went into the signature,
         ' including query parameters such as root and path. oauth_signature is appended last
         ' because it is not part of what is signed.
         If authInURLInsteadOfHeader Then
-            url = normalizedUrl & "?" & normalizedRequestParameters & "&oauth_signature=" & sig
+            url = normalizedUrl & "?" & normalizedRequestParameters & "&oauth_signature=" & OAuthBase.UrlEncode(sig)
         Else
             authHeader = "Authorization: OAuth realm=""" & OAuthBase.UrlEncode(DOMAIN) & ""","
             authHeader = authHeader & "oauth_consumer_key=""" & APP_KEY & ""","
