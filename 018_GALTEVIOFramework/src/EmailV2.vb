@@ -23,6 +23,7 @@ Public Class EmailV2
     Private _lastEmailKey As Long
 
     Private trans As AS_Framework.ASObject
+    Private transActionID As String = ""
 #End Region
     Enum EmailType
         CalendarNotification = 10
@@ -570,7 +571,7 @@ Public Class EmailV2
         Return value
     End Function
     Private Function translate(ByVal stringKey As Long, ByVal actionID As String) As String
-        If trans Is Nothing Then loadTrans(actionID)
+        If trans Is Nothing OrElse transActionID <> actionID Then loadTrans(actionID)
         If Not trans Is Nothing Then
             If stringKey > 0 Then
                 If Not DirectCast(trans, Hashtable)("S" & stringKey.ToString) Is Nothing Then Return DirectCast(trans, Hashtable)("S" & stringKey.ToString)
@@ -579,6 +580,8 @@ Public Class EmailV2
         Return ""
     End Function
     Private Sub loadTrans(ByVal actionID As String)
+        trans = Nothing
+        transActionID = actionID
         Try
             Dim url As String = "https://wjstrings.s3.amazonaws.com/emailv2.subjects." & actionID.ToLower & "_" & langID & ".json"
             Dim val As String = u.RenderPageFromDifferentDomain(url)
