@@ -125,7 +125,7 @@ Public Class Encryptor
         Else
             Dim b() As Byte
             b = crypt.HashString(Source & Key)
-            Return byteConv.GetString(b)
+            Return Encoding.GetEncoding("iso-8859-1").GetString(b)
         End If
 
 
