@@ -78,7 +78,7 @@ Class Encryptor2
 
    
     Private Shared Function IsBase64(val) As Boolean
-        Dim RG As New Regex("^([A-Za-z0-9+\/]{4})*([A-Za-z0-9+\/]{4}|[A-Za-z0-9+\/]{3}=|[A-Za-z0-9+\/]{2})==$")
+        Dim RG As New Regex("^([A-Za-z0-9+\/]{4})*([A-Za-z0-9+\/]{4}|[A-Za-z0-9+\/]{3}=|[A-Za-z0-9+\/]{2}==)$")
         Try
             Dim M As Match = RG.Match(val)
             If M.Success Then
