@@ -52,12 +52,12 @@ Public Class EncryptorNet
       Dim lessSize As Integer = 0
       Dim moreSize As Integer = _CryptoService.LegalKeySizes(0).MinSize
 
-      While (Key.Length * 8) > moreSize
+      While (Key.Length * 8) > moreSize AndAlso moreSize < _CryptoService.LegalKeySizes(0).MaxSize
         lessSize = moreSize
         moreSize += _CryptoService.LegalKeySizes(0).SkipSize
       End While
 
-      sTemp = Key.PadRight(moreSize / 8, " ")
+      sTemp = Key.PadRight(moreSize / 8, " ").Substring(0, moreSize \ 8)
 
     Else
       sTemp = Key
@@ -67,15 +67,30 @@ Public Class EncryptorNet
 
   End Function
 
+  Private Function FromText(ByVal Source As String) As Byte()
+
+    If Source.Length Mod 2 = 0 AndAlso System.Text.RegularExpressions.Regex.IsMatch(Source, "^[0-9A-F]*$") Then
+      Dim b(Source.Length \ 2 - 1) As Byte
+      For i As Integer = 0 To b.Length - 1
+        b(i) = Convert.ToByte(Source.Substring(i * 2, 2), 16)
+      Next
+      Return b
+    End If
+
+    Return Convert.FromBase64String(Source)
+
+  End Function
+
   Public Function Encrypt(ByVal Source As String, ByVal Key As String, Optional ByVal UseHex As Boolean = True) As String
 
     Dim Output As String
 
-    Dim sourceBytes() As Byte = ASCIIEncoding.ASCII.GetBytes(Source)
+    Dim sourceBytes() As Byte = Encoding.UTF8.GetBytes(Source)
     Dim ms As New MemoryStream()
 
     Dim byteHash As Byte() = GetLegalKey(Key)
     _CryptoService.Key = byteHash
+    ReDim Preserve byteHash(_CryptoService.BlockSize \ 8 - 1)
     _CryptoService.IV = byteHash
 
     Try
@@ -90,7 +105,7 @@ Public Class EncryptorNet
         Dim HexRet As String = ""
         Dim b() As Byte = ms.ToArray
         For i As Long = 0 To b.Length - 1
-          HexRet = HexRet & Hex(b(i))
+          HexRet = HexRet & b(i).ToString("X2")
         Next
         Output = HexRet.ToUpper
       Else
@@ -112,17 +127,18 @@ Public Class EncryptorNet
 
     Dim Output As String
 
-    Dim sourceBytes() As Byte = Convert.FromBase64String(Source)
-
-    Dim ms As New MemoryStream(sourceBytes, 0, sourceBytes.Length)
-
-    Dim byteHash As Byte() = GetLegalKey(Key)
-    _CryptoService.Key = byteHash
-    _CryptoService.IV = byteHash
-
-    Dim ic As ICryptoTransform = _CryptoService.CreateDecryptor()
-
     Try
+
+      Dim sourceBytes() As Byte = FromText(Source)
+
+      Dim ms As New MemoryStream(sourceBytes, 0, sourceBytes.Length)
+
+      Dim byteHash As Byte() = GetLegalKey(Key)
+      _CryptoService.Key = byteHash
+      ReDim Preserve byteHash(_CryptoService.BlockSize \ 8 - 1)
+      _CryptoService.IV = byteHash
+
+      Dim ic As ICryptoTransform = _CryptoService.CreateDecryptor()
 
       Dim cs As New CryptoStream(ms, ic, CryptoStreamMode.Read)
       Dim RDR As New StreamReader(cs)
@@ -145,7 +161,7 @@ Public Class EncryptorNet
     Dim CryptoService As New MD5CryptoServiceProvider
     Dim ascii As New ASCIIEncoding
 
-    Dim Ret As String = ascii.GetString(CryptoService.ComputeHash(ascii.GetBytes(Source & Key)))
+    Dim Ret As String = Encoding.GetEncoding("iso-8859-1").GetString(CryptoService.ComputeHash(ascii.GetBytes(Source & Key)))
 
     Return Ret
 
