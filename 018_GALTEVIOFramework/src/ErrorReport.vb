@@ -42,6 +42,7 @@ Public Class ErrorReport
             Catch ex As Exception
                 Message &= ex.Message
             Finally
+                SW.Dispose()
                 SW = Nothing
             End Try
         Catch ex As Exception
