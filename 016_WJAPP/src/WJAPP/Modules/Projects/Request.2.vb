@@ -275,7 +275,7 @@ Partial Public Class Request
         Dim arrayRequestKeys As String() = keys.Split(",")
         Dim fieldGroupKey As Long
         Dim requestRow As DataRow
-        If arrayRequestKeys.Length > 0 Then
+        If arrayRequestKeys.Length > 0 AndAlso arrayRequestKeys(0).Length > 0 Then
             requestKey = arrayRequestKeys.GetValue(0)
             requestRow = GetProjectRequestRow(requestKey)
             fieldGroupKey = requestRow("FieldSetKey")
