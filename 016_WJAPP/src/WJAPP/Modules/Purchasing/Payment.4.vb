@@ -52,7 +52,12 @@ Partial Public Class Payment : Inherits RemoteObjectHandler : Implements IValida
         Dim checkNumber = u.OverrideBlank(payment("CheckNumber"))
         Dim vendorID As String = u.OverrideBlank(payment("VendorID"))
         Dim paymentDetailKey As Long = 0
-        Dim paymentKey As Long = 0
+        Dim paymentKey As Long = u.OverrideBlank(payment("PaymentKey"), 0, "")
+        If paymentKey > 0 Then
+            If Not checkAccess("tPayment", paymentKey, "purch_editpayment") Then
+                Return setResponseAccessDenied()
+            End If
+        End If
         paymentKey = updatePaymentHeader(payment)
         response("PaymentKey") = paymentKey
 
