@@ -319,6 +319,7 @@ Public Class googleFinancials
     ' therefore kept open across the creates, the inserts and the procedure call, and auto-close
     ' is restored afterwards.
     dt.AutoCloseConnection = False
+    Try
     dt.RemoveParameters()
     dt.ExecNonQuery(CommandType.Text, "CREATE TABLE #ClassKeys (ClassKey int NULL)", True)
 
@@ -362,7 +363,9 @@ Public Class googleFinancials
     dt.AddParameter("@UserKey", mlUserKey)
 
     dr = dt.ExecuteDataRow("sptGoogleGetRE")
+    Finally
     dt.AutoCloseConnection = True
+    End Try
 
     If dt.Populated Then
       Return dr.Item("RetainedEarnings")
@@ -1092,10 +1095,10 @@ Public Class googleFinancials
         Next
 
         oResults = ProfitAndLoss.getMultiColumnData(oData)
-        ' The difference is Transactions1 minus Transactions2 and is stored as Transactions3, so
-        ' it only has meaning with two date ranges.
+        ' The difference is Transactions1 minus Transactions2 and is stored under the number after
+        ' the last label (Transactions3 for two ranges), so it only has meaning with two date ranges.
         If ShowDifference = "1" Then
-          oResults.Item("data")("Transactions3") = getDifferenceDataTable(oResults.Item("data").Item("Transactions1"), oResults.Item("data").Item("Transactions2"))
+          oResults.Item("data")("Transactions" & (oDisplayDates.Count + 1).ToString) = getDifferenceDataTable(oResults.Item("data").Item("Transactions1"), oResults.Item("data").Item("Transactions2"))
           Dim oDate As New ASObject
           oDate.Item("Label") = "Difference"
           oDisplayDates.Add(oDate)
@@ -1165,7 +1168,7 @@ Public Class googleFinancials
           oResults.Item("data").Item("Transactions5") = oBudget.Item("data").Item("Transactions")
 
           oDate = New ASObject
-          oDate.Item("Label") = u.OverrideBlank(GetBudgetName(GLBudgetKey) & " YTD", "Budget YTD")
+          oDate.Item("Label") = u.OverrideBlank(GetBudgetName(GLBudgetKey), "Budget") & " YTD"
           oDisplayDates.Add(oDate)
           oAmountDates = oDisplayDates.ToArray
 
@@ -1178,6 +1181,8 @@ Public Class googleFinancials
           oAmountDates = oDisplayDates.ToArray
         End If
       Case "getReport"
+        StartDate = u.OverrideBlank(StartDate, u.getSQLDate(Date.Today))
+        EndDate = u.OverrideBlank(EndDate, u.getSQLDate(Date.Today))
         Dim oDisplayDates As New ArrayList
         Dim oActualDate As New ASObject
         oActualDate.Item("Label") = Date.Parse(StartDate).ToShortDateString & " - " & Date.Parse(EndDate).ToShortDateString
@@ -1403,7 +1408,7 @@ Public Class googleFinancials
   ''' match exactly one active user.
   ''' </summary>
   Protected Function ValidateTicket(ByVal sAuthTicket As String, Optional ByVal sAPIToken As String = Nothing, Optional ByVal sUserToken As String = Nothing) As Boolean
-    If IsNothing(sUserToken) Then
+    If String.IsNullOrEmpty(sUserToken) Then
       Return u.parseAuth(sAuthTicket, mlUserKey, mlCompanyKey, True, Nothing)
     Else
       Dim iUserKey As Long
