@@ -78,7 +78,7 @@ Public Class WJsonSerializer
                         prop = ""
                     Else
                         ' this should be a separate value in the array
-                        If reader.TokenType = JsonToken.String Then
+                        If reader.TokenType <> JsonToken.Null Then
                             ar.Add(reader.Value)
                         End If
                     End If
