@@ -188,6 +188,7 @@ Partial Public Class Request
         Dim asData As New com.thesilentgroup.fluorine.AsObject
         asData = parms("Data")
         arrUsers = parms("Users")
+        If Not stepInAccessibleRequest(asData("ApprovalStepKey")) Then Return Me.setResponseAccessDenied()
 
         For Each deleteData In arrUsers
             arrIDs.Add(deleteData("AssignedUserKey"))

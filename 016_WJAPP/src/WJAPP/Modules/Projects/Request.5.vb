@@ -20,6 +20,8 @@ Partial Public Class Request
 
         Dim _step As New Fluorine.ASObject
         _step = CType(parms("Data"), Fluorine.ASObject)
+        If Not checkAccess("tRequest", OverrideBlank(_step("EntityKey"), 0, "")) Then Return setResponseAccessDenied()
+        If _step("ApprovalStepKey") >= 1 AndAlso Not stepInAccessibleRequest(_step("ApprovalStepKey")) Then Return setResponseAccessDenied()
 
         If _step("ApprovalStepKey") < 1 Then
             'insert

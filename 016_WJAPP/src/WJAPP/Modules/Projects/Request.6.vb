@@ -456,7 +456,7 @@ Partial Public Class Request
     ' populates: divApprovals.aspx
     Public Function deleteStep(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
         If Not initRequest(request, True) Then Return response
-        If Not hasRight("pr_editapproval") Then Return Me.setResponseAccessDenied()
+        If Not hasRight("pr_editapproval") OrElse Not stepInAccessibleRequest(parms.Item("approvalStepKey")) Then Return Me.setResponseAccessDenied()
         d.RemoveParameters()
         d.AddParameter("@ApprovalStepKey", SqlDbType.Int, 16, DBValue(parms.Item("approvalStepKey")))
         d.ExecNonQuery("sptApprovalStepDelete")
@@ -466,6 +466,13 @@ Partial Public Class Request
             End If
         End If
         Return Me.setResponse
+    End Function
+
+    Private Function stepInAccessibleRequest(ByVal approvalStepKey As Object) As Boolean
+        d.RemoveParameters()
+        d.AddParameter("@ApprovalStepKey", SqlDbType.Int, 16, DBValue(approvalStepKey))
+        Dim stepRow As DataRow = d.ExecuteDataRow("sptApprovalStepGet")
+        Return stepRow IsNot Nothing AndAlso u.OverrideNull(stepRow("Entity"), "") = "ProjectRequest" AndAlso checkAccess("tRequest", u.OverrideNull(stepRow("EntityKey"), 0))
     End Function
 
 #End Region
