@@ -53,7 +53,7 @@ Namespace WJAPP.Modules.Projects
 						End If
 
 						frw.RemoveParameters()
-						frw.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 5, CompletedDate = '" & Today.ToShortDateString() & "' Where ReviewRoundKey = " & reviewRoundKey)
+						frw.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 5, CompletedDate = '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' Where ReviewRoundKey = " & reviewRoundKey)
 						frw.RemoveParameters()
 						frw.ExecNonQuery(CommandType.Text, "Update tReviewDeliverable Set LastCompletedRoundKey = " & u.SQLKey(parms("ReviewRoundKey")) & " Where ReviewDeliverableKey = " & u.OverrideBlank(rev("ReviewDeliverableKey"), 0))
 

@@ -100,12 +100,12 @@ Partial Public Class Round : Inherits GALTEVIO.Framework.TransactionEntryBase
                     If util.OverrideBlank(approvalUser("DueDate")) <> util.OverrideBlank(approvalUser("OriginalDueDate")) Then
                         ' A blank due date is stored as NULL. Otherwise it is converted to UTC
                         ' from the step's TimeZoneIndex.
-                        UpdatedFields = ",DueDate=" & If(util.OverrideBlank(approvalUser("DueDate")) = "", "NULL", "'" & util.ToUTCTime(CDate(approvalUser("DueDate")), CInt(entityData("TimeZoneIndex"))).ToString & "'")
+                        UpdatedFields = ",DueDate=" & If(util.OverrideBlank(approvalUser("DueDate")) = "", "NULL", "'" & util.ToUTCTime(CDate(approvalUser("DueDate")), CInt(entityData("TimeZoneIndex"))).ToString("yyyy-MM-ddTHH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture) & "'")
                     End If
                     If util.OverrideBlank(approvalUser("NextReminder")) <> util.OverrideBlank(approvalUser("OriginalNextReminder")) Then
                         ' Unlike DueDate, this converts from the server's local time with
                         ' ToUniversalTime and ignores TimeZoneIndex.
-                        NextReminder = ",NextReminder=" & If(util.OverrideBlank(approvalUser("NextReminder")) = "", "NULL", "'" & CDate(approvalUser("NextReminder")).ToUniversalTime.ToString & "'")
+                        NextReminder = ",NextReminder=" & If(util.OverrideBlank(approvalUser("NextReminder")) = "", "NULL", "'" & CDate(approvalUser("NextReminder")).ToUniversalTime.ToString("yyyy-MM-ddTHH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture) & "'")
                     End If
                     ' stepUsers is filtered to this user, so row 0 is their stored row. A changed
                     ' DisplayOrder writes order plus any changed date fields in one statement.
@@ -276,11 +276,11 @@ Partial Public Class Round : Inherits GALTEVIO.Framework.TransactionEntryBase
                 ' Only this path sets ResendNotification to 1, and only it reports
                 ' resendOptionUpdate as true.
                 If redoNotification Then ' datedue switch to on, send notification again 
-                    dueDate = util.ToUTCTime(CDate(userDueDate), timeZoneIndex).ToString
+                    dueDate = util.ToUTCTime(CDate(userDueDate), timeZoneIndex).ToString("yyyy-MM-ddTHH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
                     cmdText = "Update tApprovalStepUser Set ResendNotification = 1, DueDate = '" & dueDate & "' Where ApprovalStepKey = " & util.DBValue(ApprovalStepKey).ToString & " And AssignedUserKey = " & util.SQLKey(userData.Item("AssignedUserKey"))
                     modified = True
                 Else
-                    dueDate = util.ToUTCTime(CDate(userDueDate), timeZoneIndex).ToString
+                    dueDate = util.ToUTCTime(CDate(userDueDate), timeZoneIndex).ToString("yyyy-MM-ddTHH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
                     cmdText = "Update tApprovalStepUser Set ResendNotification = 0, DueDate = '" & dueDate & "' Where ApprovalStepKey = " & util.DBValue(ApprovalStepKey).ToString & " And AssignedUserKey = " & util.SQLKey(userData.Item("AssignedUserKey"))
                     modified = False
 
@@ -296,7 +296,7 @@ Partial Public Class Round : Inherits GALTEVIO.Framework.TransactionEntryBase
                 cmdText = "Update tApprovalStepUser Set  DueDate = NULL " & " Where ApprovalStepKey = " & util.DBValue(ApprovalStepKey).ToString & " And AssignedUserKey = " & util.SQLKey(userData.Item("AssignedUserKey"))
                 modified = False
             Else
-                dueDate = util.ToUTCTime(CDate(userDueDate), timeZoneIndex).ToString
+                dueDate = util.ToUTCTime(CDate(userDueDate), timeZoneIndex).ToString("yyyy-MM-ddTHH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
                 cmdText = "Update tApprovalStepUser Set  DueDate = '" & dueDate & "' Where ApprovalStepKey = " & util.DBValue(ApprovalStepKey).ToString & " And AssignedUserKey = " & util.SQLKey(userData.Item("AssignedUserKey"))
                 modified = False
             End If

@@ -50,7 +50,7 @@ Partial Public Class Round
                             func.LogEvent(companyKey, userKey, "Deliverable", OverrideBlank(additionalInfo("ReviewDeliverableKey"), 0), "Round Completed", OverrideBlank(additionalInfo("ProjectKey"), 0), MessageText, OverrideBlank(additionalInfo("ProjectNumber"), ""), "")
                         End If
                         db.RemoveParameters()
-                        db.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 5, CompletedDate = '" & Today.ToShortDateString & "' Where ReviewRoundKey = " & additionalInfo("ReviewRoundKey"))
+                        db.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 5, CompletedDate = '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' Where ReviewRoundKey = " & additionalInfo("ReviewRoundKey"))
                         db.RemoveParameters()
                         db.ExecNonQuery(CommandType.Text, "Update tReviewDeliverable Set LastCompletedRoundKey = " & additionalInfo("ReviewRoundKey") & " Where ReviewDeliverableKey = " & OverrideBlank(additionalInfo("ReviewDeliverableKey"), 0))
                     End If
@@ -149,7 +149,7 @@ Partial Public Class Round
 
                 '9/16/2013 - update round to completed since there are no users for the round
                 db.RemoveParameters()
-                db.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 5, CompletedDate = '" & Today.ToShortDateString & "' Where ReviewRoundKey = " & SQLKey(parms.Item("round").Item("ReviewRoundKey")))
+                db.ExecNonQuery(CommandType.Text, "Update tReviewRound Set Status = 5, CompletedDate = '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' Where ReviewRoundKey = " & SQLKey(parms.Item("round").Item("ReviewRoundKey")))
                 '12/11/2019 - update the deliverable with the new last completed round
                 db.RemoveParameters()
                 db.ExecNonQuery(CommandType.Text, "Update tReviewDeliverable Set LastCompletedRoundKey = " & SQLKey(parms.Item("round").Item("ReviewRoundKey")) & " Where ReviewDeliverableKey = " & OverrideBlank(parms.Item("round").Item("ReviewDeliverableKey"), 0))
