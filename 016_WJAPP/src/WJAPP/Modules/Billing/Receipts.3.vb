@@ -88,7 +88,7 @@ Partial Public Class Receipts
     sb.Append(" where e.CompanyKey = @companyKey")
     sb.Append(" And EntityKey = @checkKey")
     sb.Append(" And Entity = 'tCheck'")
-    sb.Append(" order by ActionDate Asc")
+    sb.Append(" order by ActionDate Desc")
     Dim dtEmailNote As DataTable
     dtEmailNote = db.ExecuteDataTable(CommandType.Text, sb.ToString())
     addTable(dtEmailNote, "email")
