@@ -582,7 +582,7 @@ Public Class Projects : Inherits APIBase
                         oProjectTemplate = oProjModule.getCopyProjectDefaults(oRoRequest)
                         oProjectTemplate = oProjectTemplate("data")("project")
 
-                        If oProjectTemplate.Count > 0 Then
+                        If oProjectTemplate IsNot Nothing AndAlso oProjectTemplate.Count > 0 Then
                             '----------------------------------
                             'copy the defaults from the project
                             '----------------------------------
@@ -640,7 +640,7 @@ Public Class Projects : Inherits APIBase
 
                         ' Unlike All mode, the item's own projectType is kept here, and the source
                         ' type is used only when the item has none.
-                        If oProjectTemplate.Count > 0 Then
+                        If oProjectTemplate IsNot Nothing AndAlso oProjectTemplate.Count > 0 Then
                             '----------------------------------
                             'copy the defaults from the project
                             '----------------------------------
@@ -907,7 +907,7 @@ Public Class Projects : Inherits APIBase
                             oRoRequest.addParam("ProjectKey", lProjectKey)
                             oProjectTemplate = oProjModule.getCopyProjectDefaults(oRoRequest)
                             oProjectTemplate = oProjectTemplate("data")("project")
-                            If oProjectTemplate.Count > 0 Then
+                            If oProjectTemplate IsNot Nothing AndAlso oProjectTemplate.Count > 0 Then
                                 '----------------------------------
                                 'copy the defaults from the project
                                 '----------------------------------
