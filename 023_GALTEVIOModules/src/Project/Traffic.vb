@@ -2124,7 +2124,7 @@ Public Class Traffic
             Dim dteComplete As Date
 
             'Get UTC time at the moment..
-            If iReviewedByTraffic = 0 Or Len(sReviewedByDate) > 0 Then
+            If iReviewedByTraffic = 0 Or Len(sReviewedByDate) = 0 Then
                 sReviewedByDate = f.ToUTCTime(Now, s.TimeZoneIndex)
             End If
 

@@ -87,7 +87,7 @@ Namespace Purchasing
                 Sql &= InClause
 
                 DataRow = d.ExecuteDataRow(CommandType.Text, Sql)
-                If d.Populated Then
+                If d.Populated AndAlso OverrideNull(DataRow("PaymentCount"), 0L) > 0 Then
                     TotalAmount = OverrideNull(DataRow("TotalAmount"), 0.0, 2)
                     PaymentCount = OverrideNull(DataRow("PaymentCount"), 0L)
                 Else
@@ -275,6 +275,9 @@ Namespace Purchasing
                 If d.Populated Then
                     VendorID = OverrideNull(PaymentDataRow("VendorID"), "")
                     CheckNumber = OverrideNull(PaymentDataRow("CheckNumber"), "")
+                Else
+                    VendorID = ""
+                    CheckNumber = ""
                 End If
                 Comment = "Bacs file created for Payment " & CheckNumber
                 If PostPayment > 0 Then

@@ -1103,7 +1103,7 @@ Namespace Purchasing
 
 			Dim voucherKey As Long = parms("voucher")("VoucherKey")
 			Dim invoiceNumber As String = u.OverrideBlank(parms("voucher")("InvoiceNumber"), "")
-			Dim voucherID As String = u.OverrideBlank(parms("voucher")("VoucherID"), 0, "")
+			Dim voucherID As String = u.OverrideBlank(parms("voucher")("VendorID"), "")
 
 			Try
 				d.RemoveParameters()

@@ -196,6 +196,7 @@ Public Class CreditCardEntry
                 If db.Populated Then
                     If users.Count = 1 Then
                         UserKeyGL = OverrideNull(users(0)("UserKey"), 0)
+                        companyKeyGL = OverrideNull(users(0)("GLCompanyKey"), 0)
                     End If
                 End If
 

@@ -495,10 +495,10 @@ Public Class CustomFields
                 .RemoveParameters(False)
                 .AddParameter("@FieldSetKey", SqlDbType.Int, 16, u.DBValue(mlFieldSetKey), 0, 0)
                 mdvFields = .ExecuteDataView("spCF_GetFieldSetFields")
-                mdvFields.Table.Columns.Add("FieldValue", Type.GetType("System.String"))
                 If mdvFields Is Nothing Then
                     u.ErrorAdd("The data requested cannot be found")
                 Else
+                    mdvFields.Table.Columns.Add("FieldValue", Type.GetType("System.String"))
                     mbIsPopulated = True
                 End If
             End With
@@ -736,10 +736,9 @@ Public Class CustomFields
 
                     Case STCFDisplayType.DropDown, STCFDisplayType.RadioButton
                         sValueList = "|" & drTmp("ValueList") & "|"
-                        ' InStr returns 1 when the searched-for string is empty, so an empty value
-                        ' always passes here. Emptiness is covered only by the Required check
-                        ' above.
-                        If InStr(1, sValueList, sNewValue) = 0 Then
+                        ' An empty value always passes here. Emptiness is covered only by the
+                        ' Required check above.
+                        If sNewValue.Length > 0 And InStr(1, sValueList, "|" & sNewValue & "|") = 0 Then
                             u.ErrorAdd("The value in field '" & drTmp("Caption") & "' is not one of the possible options")
                             mbValidated = False
                         End If
