@@ -104,7 +104,6 @@ namespace GALTEVIO.ServerSentEvents
 
                     case SqlDbType.DateTime:
                     case SqlDbType.SmallDateTime:
-                    case SqlDbType.Timestamp:
                         DateTime d;
                         if (DateTime.TryParse(Convert.ToString(Value), out d) == false)
                         {

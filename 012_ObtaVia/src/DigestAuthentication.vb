@@ -63,7 +63,7 @@ Public Class DigestAuthentication
         Dim val As String
         Dim uri As String, realm As String, nonce As String, cnonce As String, nc As String, qop As String, response As String, username As String
         For tmp = 0 To params.Length - 1
-            pair = params(tmp).Split("=")
+            pair = params(tmp).Split(New Char() {"="c}, 2)
             If pair.Length = 2 Then
                 val = pair(1)
                 If val.StartsWith("""") Then

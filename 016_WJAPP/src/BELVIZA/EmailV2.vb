@@ -585,12 +585,13 @@ Public Class EmailV2
   End Function
 
   Private trans As ASObject
+  Private transActionID As String = ""
 
   Private Function translate(ByVal stringKey As Long, ByVal actionID As String) As String
 
-    ' Translations load once per instance, for the type of the first non-English call; later types
-    ' reuse that table. A failed load leaves trans Nothing and is retried on the next call.
-    If trans Is Nothing Then loadTrans(actionID)
+    ' Translations load once per instance and type. A failed load leaves trans Nothing and is
+    ' retried on the next call.
+    If trans Is Nothing OrElse transActionID <> actionID Then loadTrans(actionID)
     If trans IsNot Nothing Then
       If stringKey > 0 Then
         ' Entries are keyed "S" plus the string key, e.g. "S12".
@@ -606,6 +607,8 @@ Public Class EmailV2
 
   Private Sub loadTrans(ByVal actionID As String)
 
+    trans = Nothing
+    transActionID = actionID
     ' Any failure here is swallowed. translate then returns "" and localizeSubject returns its
     ' input unchanged.
     Try
