@@ -86,4 +86,17 @@ Public Class CalendarTests
         Assert.Equal(New DateTime(2024, 3, 12, 14, 0, 0), CDate(rec.dtResult.Rows(2)("EventEnd")))
     End Sub
 
+    <Fact>
+    Public Sub RenderDay_ShowsOffQuarterEventUnderDayFirstCulture()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+            Dim cal As New GALTEVIO.Framework.Calendar.Calendar With {.StartDate = New DateTime(2024, 3, 25)}
+            cal.AddEvent(1, 1, "Review", "", "", New DateTime(2024, 3, 25, 9, 10, 0), New DateTime(2024, 3, 25, 10, 10, 0), "", "", 1)
+            Assert.Contains("Review", cal.RenderDay(80, 400))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
 End Class

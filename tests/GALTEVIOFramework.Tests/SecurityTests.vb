@@ -94,6 +94,12 @@ Public Class SignInTests
     End Sub
 
     <Fact>
+    Public Sub EncryptorNet_HexRoundTrip_LongKey()
+        Dim key As String = "a key longer than thirty-two characters"
+        Assert.Equal("Straße 42", New EncryptorNet().Decrypt(New EncryptorNet().Encrypt("Straße 42", key), key))
+    End Sub
+
+    <Fact>
     Public Sub DigestAuthentication_WithoutHeader_ChallengesWith401()
         Dim context As System.Web.HttpContext = WebContext.Begin()
         Try

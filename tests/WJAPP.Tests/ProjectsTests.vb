@@ -1,4 +1,4 @@
-''' <summary>Project billing worksheet actions and the schedule's blockout days.</summary>
+''' <summary>Project billing worksheet actions, the schedule's blockout days and its recurring tasks.</summary>
 Public Class ProjectsTests
 
     <Fact>
@@ -36,6 +36,22 @@ Public Class ProjectsTests
         Dim traffic As New WJAPP.Modules.Project.Traffic With {.userKey = 7, .companyKey = 3, .isSynchronous = True}
         Dim response = traffic.updateStaffScheduleDetail(New ASObject From {{"parameters", New ASObject From {{"application", "WJAPP"}}}, {"authentication", ""}})
         Assert.False(response.ContainsKey("errors"))
+    End Sub
+
+    <Fact>
+    Public Sub RecurringTaskClosesEarlierOccurrencesAndStartsABlankPlanToday()
+        Dim workDays As New ASObject From {{"1", 1}, {"2", 1}, {"3", 1}, {"4", 1}, {"5", 1}, {"6", 1}, {"7", 1}}
+        Dim earlier As New ASObject From {{"RecurringOrder", 1}, {"PlanStart", #3/4/2024#}, {"PercComp", 50}}
+        Dim task As New ASObject From {{"RecurringFreq", 1}, {"RecurringOrder", 2}, {"RecurringMax", 2}, {"recurringTasks", New Object() {earlier}}}
+        Call New Schedule().validateRecurringTasks(task, workDays, New ASObject)
+        Assert.Equal(100, CInt(earlier("PercComp")))
+        Assert.Equal(Today, CDate(task("PlanStart")))
+    End Sub
+
+    <Fact>
+    Public Sub SpecCopyWithNoSpecSelectedAsksForOne()
+        Dim response = New Specs With {.userKey = 7, .companyKey = 3, .isSynchronous = True}.CopySpecs(New ASObject From {{"parameters", New ASObject From {{"keys", ""}, {"entityKey", 12}}}, {"authentication", ""}})
+        Assert.True(response.ContainsKey("errors"))
     End Sub
 
 End Class

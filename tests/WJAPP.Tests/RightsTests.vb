@@ -1,4 +1,4 @@
-''' <summary>Setup and batch handlers (Company, GL, RequestX, Tracking, ChargeBackBatch, Warehouse, JournalEntry) asked by a user without the right their change needs.</summary>
+''' <summary>Setup and batch handlers (Company, GL, RequestX, Request2, Tracking, Forms, ChargeBackBatch, Warehouse, JournalEntry, PayCreditCards, Voucher) asked by a user without the right their change needs.</summary>
 Public Class RightsTests
 
     ''' <summary>The rights of user 7 of company 3 with the named rights denied; the rights are given, so no database is asked.</summary>
@@ -44,11 +44,26 @@ Public Class RightsTests
     End Sub
 
     <Fact>
+    Public Sub RequestApprovalStepEditsNeedTheApprovalRight()
+        Dim handler As New WJAPP.Modules.Projects.Request2 With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("pr_editapproval")}
+        Dim stepEdit As New ASObject From {{"Data", New ASObject From {{"ApprovalStepKey", 21}, {"EntityKey", 5}}}, {"Users", New Object() {New ASObject From {{"AssignedUserKey", 7}}}}, {"NotifyUsers", New Object() {}}}
+        Assert.True(CBool(handler.updateApprovers(Request(stepEdit))("accessDenied")))
+        Assert.True(CBool(handler.updateStep(Request(stepEdit))("accessDenied")))
+    End Sub
+
+    <Fact>
     Public Sub FormAndSpecSheetDefinitionWritesNeedTheirSetupRights()
         Dim handler As New WJAPP.Modules.Admin.Tracking With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("adminsetup_forms", "adminsetup_specsheet")}
         Assert.True(CBool(handler.insertFormDef(Request(New ASObject From {{"formDef", New ASObject From {{"FormName", "Change Order"}, {"FormPrefix", "CO"}}}}))("accessDenied")))
         Dim importData As New ASObject From {{"FileName", "SpecSheet_9.xml"}, {"FilePath", "7_1"}}
         Assert.True(CBool(handler.importSpecDef(Request(New ASObject From {{"importData", importData}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub TrackingFormIsNotAddedWithoutTheFormAddRight()
+        Dim handler As New WJAPP.Modules.User.Forms With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("formadd")}
+        Dim form As New ASObject From {{"FormDefKey", 4}, {"FormPrefix", "CO"}, {"Subject", "Change"}, {"CF", New ASObject}}
+        Assert.True(CBool(handler.updateAddForm(Request(New ASObject From {{"form", form}}))("accessDenied")))
     End Sub
 
     <Fact>
@@ -72,6 +87,20 @@ Public Class RightsTests
         Assert.True(CBool(handler.Delete(Request(New ASObject From {{"CBBatchKey", 12}}))("accessDenied")))
         Assert.True(CBool(handler.Update(Request(New ASObject From {{"item", item}}))("accessDenied")))
         Assert.True(CBool(handler.GenerateBatch(Request(New ASObject From {{"item", item}, {"CBBatchKey", 12}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub CardPaymentsAreNotCreatedWithoutThePaymentEditRight()
+        Dim handler As New WJAPP.Modules.Purchasing.PayCreditCards With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("purch_editpayment")}
+        Dim vouchers As Object() = {New ASObject From {{"VoucherKey", 40}, {"OpenAmount", 125.5}}}
+        Assert.True(CBool(handler.createPayments(Request(New ASObject From {{"vouchers", vouchers}, {"search", New ASObject From {{"CashAccountKey", 5}, {"PaymentDate", "3/1/2024"}}}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub VoucherPaymentsAndLinesAreNotReadWithoutAVoucherRight()
+        Dim handler As New WJAPP.Modules.Purchasing.Voucher With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("purch_editvoucher", "purch_viewvoucher")}
+        Assert.True(CBool(handler.getPayments(Request(New ASObject From {{"VoucherKey", 40}}))("accessDenied")))
+        Assert.True(CBool(handler.getDetailData(Request(New ASObject From {{"VoucherKey", 40}}))("accessDenied")))
     End Sub
 
 End Class
