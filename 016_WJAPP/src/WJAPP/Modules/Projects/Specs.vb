@@ -19,12 +19,7 @@ Public Class Specs
             packageSetup(Me.data, , "prjviewspecs,prjeditspecs", "RequireApprovalForSpecChanges,AutoRevisionSpecs", "projectSpecSheets")
         End If
 
-        'Check the spec belongs to this company
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
-        d.AddParameter("@SpecSheetKey", specSheetKey)
-        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
-        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Return setResponseAccessDenied()
+        If Not specSheetInCompany(specSheetKey) Then Return setResponseAccessDenied()
 
         'Fetch Specsheet
         d.RemoveParameters()
@@ -421,12 +416,7 @@ Public Class Specs
 
         Dim specKey As Long = u.OverrideBlank(parms("selectedSpecSheetKey"), 0)
 
-        'Check the spec belongs to this company
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
-        d.AddParameter("@SpecSheetKey", specKey)
-        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
-        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Return setResponseAccessDenied()
+        If Not specSheetInCompany(specKey) Then Return setResponseAccessDenied()
 
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", specKey)
@@ -455,12 +445,7 @@ Public Class Specs
 
         End If
 
-        'Check the spec belongs to this company
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
-        d.AddParameter("@SpecSheetKey", specSheetKey)
-        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
-        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Return setResponseAccessDenied()
+        If Not specSheetInCompany(specSheetKey) Then Return setResponseAccessDenied()
 
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", specSheetKey)
@@ -715,12 +700,7 @@ Public Class Specs
 
         Dim specSheetKey As Long = u.OverrideBlank(parms("SpecSheetKey"), 0)
 
-        'Check the spec belongs to this company
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
-        d.AddParameter("@SpecSheetKey", specSheetKey)
-        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
-        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Return setResponseAccessDenied()
+        If Not specSheetInCompany(specSheetKey) Then Return setResponseAccessDenied()
 
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", specSheetKey)
@@ -876,11 +856,7 @@ Public Class Specs
             DestKey = DestKey * -1
         End If
 
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
-        d.AddParameter("@SpecSheetKey", SpecSheetKey)
-        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
-        If d.Populated = False OrElse dvValid Is Nothing OrElse dvValid.Count = 0 Then Exit Sub
+        If Not specSheetInCompany(SpecSheetKey) Then Exit Sub
 
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", SpecSheetKey)
@@ -1004,11 +980,7 @@ Public Class Specs
         If initRequest(request, True, False) = False Then Return response
 
         'Check Delete rights using sptSpecSheetValid
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
-        d.AddParameter("@SpecSheetKey", u.OverrideBlank(parms("SpecSheetKey"), 0))
-        Dim dvVersion As DataView = d.ExecuteDataView("sptSpecSheetValid")
-        If d.Populated = False OrElse dvVersion Is Nothing OrElse dvVersion.Count = 0 Then Return setResponseAccessDenied()
+        If Not specSheetInCompany(u.OverrideBlank(parms("SpecSheetKey"), 0)) Then Return setResponseAccessDenied()
 
         d.RemoveParameters()
         d.AddParameter("@SpecSheetKey", parms("SpecSheetKey"))
@@ -1049,6 +1021,15 @@ Public Class Specs
 
         Return setResponse()
 
+    End Function
+
+    'Check the spec belongs to this company
+    Private Function specSheetInCompany(ByVal specSheetKey As Long) As Boolean
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
+        d.AddParameter("@SpecSheetKey", specSheetKey)
+        Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
+        Return d.Populated AndAlso dvValid IsNot Nothing AndAlso dvValid.Count > 0
     End Function
 
 #End Region
