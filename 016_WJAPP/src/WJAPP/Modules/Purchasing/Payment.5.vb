@@ -272,12 +272,12 @@ Namespace WJAPP.Modules.Purchasing
             Dim glActKey As Int64 = OverrideBlank(parms("GLAccountKey"))
             ' A blank ACHEnabled counts as 1, so a request without the flag enables ACH.
             Dim isACH As Integer = OverrideBlank(parms("ACHEnabled"), 1)
+            If Not checkAccess("tGLAccount", glActKey) Then Return setResponseAccessDenied()
 
             Try
                 ds.RemoveParameters(False)
                 ds.AddParameter("@GLAccountKey", glActKey)
                 ds.AddParameter("@ACHEnabled", isACH)
-                ds.AddParameter("@CompanyKey", companyKey)
                 ' With ACH disabled, the ID goes null and every file-creation option goes to 0,
                 ' whatever the client sent. Bank name, account and routing numbers are still
                 ' saved. IIf evaluates both branches, so the parms lookup runs either way.
@@ -299,13 +299,7 @@ Namespace WJAPP.Modules.Purchasing
                 ds.AddParameter("@ACHSaturdayBusiness", OverrideBlank(parms("ACHSaturdayBusiness"), False, ""))
                 ds.AddParameter("@ACHCompanyDiscretionaryData", DBValue(OverrideBlank(parms("ACHCompanyDiscretionaryData"))))
                 ds.AddParameter("@ACHExtendedOptions", DBValue(OverrideBlank(parms("ACHExtendedOptions"))))
-                ' The procedure runs only when the account belongs to companyKey.
-                ds.ExecNonQuery(CommandType.Text, "IF EXISTS (SELECT 1 FROM tGLAccount WHERE GLAccountKey = @GLAccountKey AND CompanyKey = @CompanyKey)" & vbCrLf & _
-                    "EXEC sptGLAccountUpdateACH @GLAccountKey = @GLAccountKey, @ACHEnabled = @ACHEnabled, @ACHID = @ACHID, @FIName = @FIName, " & _
-                    "@BankAccountNumber = @BankAccountNumber, @BankRoutingNumber = @BankRoutingNumber, @ACHAllCaps = @ACHAllCaps, @ACHUnbalanced = @ACHUnbalanced, " & _
-                    "@ACHStandardFileName = @ACHStandardFileName, @ACHUseCompanyIDAsOrigin = @ACHUseCompanyIDAsOrigin, @ACHLeftAlignIDNumbers = @ACHLeftAlignIDNumbers, " & _
-                    "@ACHDoNotUseFileReference = @ACHDoNotUseFileReference, @AlternatePayerName = @AlternatePayerName, @ACHAlternateFileOriginID = @ACHAlternateFileOriginID, " & _
-                    "@ACHSaturdayBusiness = @ACHSaturdayBusiness, @ACHCompanyDiscretionaryData = @ACHCompanyDiscretionaryData, @ACHExtendedOptions = @ACHExtendedOptions", True)
+                ds.ExecNonQuery("sptGLAccountUpdateACH")
             Catch ex As Exception
                 appendError(ex.Message, "row", , )
             End Try
