@@ -20,7 +20,7 @@ Partial Public Class Voucher
     Public Overrides Function getData(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
-        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher,purch_viewvoucher") Then
             Return setResponseAccessDenied()
         End If
 
@@ -199,7 +199,7 @@ Partial Public Class Voucher
     Public Function loadBottomSummary(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
-        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher,purch_viewvoucher") Then
             Return setResponseAccessDenied()
         End If
 
@@ -212,7 +212,7 @@ Partial Public Class Voucher
         If Not initRequest(request) Then Return response
 
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
-        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher,purch_viewvoucher") Then
             Return setResponseAccessDenied()
         End If
         Dim act As New WJAPP.Modules.CM.Activity
@@ -287,7 +287,7 @@ Partial Public Class Voucher
     Public Function getHeaderData(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
-        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher,purch_viewvoucher") Then
             Return setResponseAccessDenied()
         End If
 
@@ -300,7 +300,7 @@ Partial Public Class Voucher
     Public Function getPayments(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
-        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher,purch_viewvoucher") Then
             Return setResponseAccessDenied()
         End If
 
@@ -359,7 +359,7 @@ Partial Public Class Voucher
     Public Function getDetailData(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
         Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0)
-        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher") And Not checkAccess("tVoucher", voucherKey, "purch_viewvoucher") Then
+        If Not checkAccess("tVoucher", voucherKey, "purch_editvoucher,purch_viewvoucher") Then
             Return setResponseAccessDenied()
         End If
 
