@@ -94,8 +94,6 @@ Public Class DigestAuthentication
                     Case "algorithm"
                         ' this is always MD5. No point in acknowledging what's passed.
                 End Select
-            Else 'If the URI contains "?" the pair is split. Recombine. 
-                If pair.Length > 2 And pair(0).ToLower.Trim = "uri" Then uri = createURI(pair)
             End If
         Next
         ' A quoted uri may hold "," or "=", which the split above cuts; it is read whole here.
@@ -178,13 +176,5 @@ Public Class DigestAuthentication
     End Function
     Private Function nonceValue() As String
         Return crypt.MD5Hash(request.ServerVariables("REMOTE_ADDR") & ":" & Now.Day & ":" & cryptKey)
-    End Function
-    Private Function createURI(ByVal vals() As String) As String
-        Dim retVal As String = ""
-        For tmp As Integer = 1 To vals.Length - 1
-            retVal &= vals(tmp).Replace("""", "")
-            If vals(tmp).Contains("?") Or vals(tmp).Contains("&") Then retVal &= "="
-        Next
-        Return retVal
     End Function
 End Class

@@ -114,11 +114,6 @@ Public Class DigestAuthentication
                     Case "algorithm"
                         jwtAlgorithmFromHeader = credvalue
                 End Select
-            ElseIf credcolon.Length > 2 And credcolon(0).ToLower.Trim = "uri" Then
-                'the uri element could have trailing formatting information (e.g. query string) with 
-                'embedded commas.  If the request string is split into multiple elements this keeps
-                'us from generating an unexpected digest.
-                jwtUriFromHeader = createURI(credcolon)
             End If
         Next
         d.RemoveParameters()
@@ -157,15 +152,5 @@ Public Class DigestAuthentication
     End Function
     Private Function nonceValue() As String
         Return crypt.MD5Hash(request.ServerVariables("REMOTE_ADDR") & ":" & Now.Day & ":" & cryptKey, , True)
-    End Function
-    Private Function createURI(vals() As String) As String
-        Dim combinedVals As String = ""
-        For i As Integer = 1 To vals.Length - 1
-            combinedVals = combinedVals & vals(i).Replace("""", "")
-            If vals(i).Contains("?") Or vals(i).Contains("&") Then
-                combinedVals = combinedVals & "="
-            End If
-        Next
-        Return combinedVals
     End Function
 End Class

@@ -15,18 +15,6 @@ Namespace WJAPP.Modules.Purchasing
 			realTimeUtil.realTimeNotification(companyKey, loggedUserKey, "quoteUpdated", params)
 		End Sub
 
-		Private Sub quoteDetailUpdatedRTN(ByVal quoteDetailKey As Long)
-			db.RemoveParameters()
-			db.AddParameter("@QuoteDetailKey", quoteDetailKey)
-			Dim dr As DataRow = db.ExecuteDataRow("sptQuoteDetailGet")
-			If dr IsNot Nothing Then
-				Dim quoteKey As Long = u.OverrideNull(dr("QuoteKey"), 0)
-				If quoteKey > 0 Then
-					quoteUpdatedRTN(quoteKey)
-				End If
-			End If
-		End Sub
-
 		Public Function init(ByVal request As ASObject) As ASObject
 			If initRequest(request, True) = False Then Return response
 

@@ -272,14 +272,12 @@ Public Class Forms
             With e
                 If d.Populated Then
                     'track who gets emailed.  Start with notification list
-                    Dim notify As Boolean = False
                     Dim assigned As Boolean = False
                     Dim creator As Boolean = False
 
                     For Each row In subscriptions
                         If ValidateEMail(OverrideNull(row("Email")), "") Then
                             .addTo(row("Email"))
-                            notify = True
                         End If
                         If assignedTo > 0 Then
                             If OverrideBlank(row("UserKey"), 0) = assignedTo Then
