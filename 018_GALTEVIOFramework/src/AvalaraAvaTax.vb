@@ -556,12 +556,7 @@ Public Class AvalaraAvaTax
         End If
 
         ' IAT. Only affects Revenue Sharing. Line amounts are multiplied by the invoice's percentage split.
-        Dim rate As Double
-        If (u.OverrideBlank(invoiceHdr("PercentageSplit"), 0.0, "", 2) = 0) Then
-          rate = 1
-        Else
-          rate = u.OverrideBlank(invoiceHdr("PercentageSplit"), 0.0, "", 2) / 100
-        End If
+        Dim rate As Double = percentageSplitRate(invoiceHdr)
 
         '  create transaction structure
         Dim transaction As New ASObject
@@ -879,12 +874,7 @@ Public Class AvalaraAvaTax
         Dim entityKey As Integer = invoiceHdr("InvoiceKey")
 
         ' IAT. Only affects Revenue Sharing. Line amounts are multiplied by the invoice's percentage split.
-        Dim rate As Double
-        If (u.OverrideBlank(invoiceHdr("PercentageSplit"), 0.0, "", 2) = 0) Then
-          rate = 1
-        Else
-          rate = u.OverrideBlank(invoiceHdr("PercentageSplit"), 0.0, "", 2) / 100
-        End If
+        Dim rate As Double = percentageSplitRate(invoiceHdr)
 
         '  create transaction structure
         Dim transaction As New ASObject
@@ -1298,6 +1288,13 @@ Public Class AvalaraAvaTax
 #End Region
 
 #Region "AvalaraHelperFunctions"
+  Private Function percentageSplitRate(invoiceHdr As ASObject) As Double
+    If (u.OverrideBlank(invoiceHdr("PercentageSplit"), 0.0, "", 2) = 0) Then
+      Return 1
+    End If
+    Return u.OverrideBlank(invoiceHdr("PercentageSplit"), 0.0, "", 2) / 100
+  End Function
+
   Private Function getAuthHeader() As String
     Dim userPass As String = AVATAX_ACCOUNT_ID & ":" & AVATAX_LICENSE_KEY
 
