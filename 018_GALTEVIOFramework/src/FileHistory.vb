@@ -214,12 +214,12 @@ Public Class FileHistory
     d.AddParameter("@DestFileName", destFileName, 0, 0)
     d.AddParameter("@UserKey", userKey, 0, 0)
 
-    ' When a destination project is given, the current project is the source. Otherwise
-    ' srcProjectKey is used if set. With neither, @SourceProjectKey is not sent.
-    If projectKey > 0 And destProjectKey > 0 Then
-      d.AddParameter("@SourceProjectKey", projectKey, 0, 0)
-    ElseIf srcProjectKey > 0 Then
+    ' srcProjectKey is used if set. Otherwise, when a destination project is given, the current
+    ' project is the source. With neither, @SourceProjectKey is not sent.
+    If srcProjectKey > 0 Then
       d.AddParameter("@SourceProjectKey", srcProjectKey, 0, 0)
+    ElseIf projectKey > 0 And destProjectKey > 0 Then
+      d.AddParameter("@SourceProjectKey", projectKey, 0, 0)
     End If
 
     d.ExecNonQuery("sptWebDavMoveCopyFile")
