@@ -231,7 +231,7 @@ Partial Public Class Functions
         ' The blank rule is checked again here, so a blank name never reaches the project checks.
         If Len(FullNameOrEmail) = 0 And localUserKey = 0 Then Return overrideIfBlank
         Dim retUserKey As Long = 0
-        Dim validUserKey As Long = validUser(companyKey, FullNameOrEmail, UserType.All, overrideIfBlank, localUserKey)
+        Dim validUserKey As Long = validUser(companyKey, FullNameOrEmail, UserType, overrideIfBlank, localUserKey)
         Dim FoundValid As Boolean = False
 
         ' Not found from validUser (0) skips both project checks and returns 0.
@@ -431,11 +431,23 @@ Partial Public Class Functions
     ''' <returns></returns>
     Public Function validLeadID(companyKey As Long, LeadID As String, Optional ByVal overrideIfBlank As Long = -1, Optional ByVal localLeadKey As Long = 0) As Long
         If Len(LeadID) = 0 And localLeadKey = 0 Then Return overrideIfBlank
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
-        d.AddParameter("@LeadID", Left(LeadID.Trim, 100))
+        Dim dv As DataView
+        If localLeadKey > 0 Then
+            d.RemoveParameters()
+            d.AddParameter("@LeadKey", localLeadKey)
+            dv = d.ExecuteDataView("sptLeadGet")
+            If d.Populated Then
+                If Not u.OverrideBlank(dv.Table.Rows(0).Item("CompanyKey"), 0, "") = companyKey Then
+                    Return 0
+                End If
+            End If
+        Else
+            d.RemoveParameters()
+            d.AddParameter("@CompanyKey", companyKey)
+            d.AddParameter("@LeadID", Left(LeadID.Trim, 100))
 
-        Dim dv As DataView = d.ExecuteDataView("sptLeadGetByID")
+            dv = d.ExecuteDataView("sptLeadGetByID")
+        End If
         ' The first matching lead is used when the ID is not unique.
         If Not d.Populated Then Return 0
 
