@@ -655,17 +655,17 @@ Partial Public Class Functions
                     End If
 
                     If Len(u.OverrideNull(drv("SummaryTaskName"), "")) > 0 Then
-                        bodyString &= vbNewLine & u.OverrideNull(drv("SummaryTaskName")).Trim
+                        bodyString &= vbNewLine & EncodeForBody(u.OverrideNull(drv("SummaryTaskName")).Trim, sendPlatinumAssignmentEmail)
                     End If
                     If Len(u.OverrideNull(drv("TaskID"), "")) > 0 Then
-                        bodyString &= vbNewLine & u.OverrideNull(drv("TaskID")).Trim & " - " & u.OverrideNull(drv("TaskName")).Trim & vbNewLine
+                        bodyString &= vbNewLine & EncodeForBody(u.OverrideNull(drv("TaskID")).Trim & " - " & u.OverrideNull(drv("TaskName")).Trim, sendPlatinumAssignmentEmail) & vbNewLine
                     Else
-                        bodyString &= vbNewLine & u.OverrideNull(drv("TaskName")).Trim & vbNewLine
+                        bodyString &= vbNewLine & EncodeForBody(u.OverrideNull(drv("TaskName")).Trim, sendPlatinumAssignmentEmail) & vbNewLine
                     End If
 
                     bodyString &= "Due : " & u.ToLocalDate(u.OverrideNull(drv("PlanComplete"), ""), iCulture) & "   " & u.OverrideNull(drv("DueBy")) & vbNewLine
                     If Len(u.OverrideNull(drv("Description"), "")) > 0 Then
-                        bodyString &= vbNewLine & u.OverrideNull(drv("Description"), "").Replace(vbLf, vbNewLine) & vbNewLine & vbNewLine
+                        bodyString &= vbNewLine & EncodeForBody(u.OverrideNull(drv("Description"), "").Replace(vbCrLf, vbLf).Replace(vbLf, vbNewLine), sendPlatinumAssignmentEmail) & vbNewLine & vbNewLine
                     End If
                     bodyString &= "Assigned To" & vbNewLine & strAssignmentMsg
 
@@ -693,5 +693,10 @@ Partial Public Class Functions
         Next
 
     End Sub
+
+    Private Function EncodeForBody(ByVal text As String, ByVal html As Boolean) As String
+        If html Then Return HttpUtility.HtmlEncode(text)
+        Return text
+    End Function
 
 End Class
