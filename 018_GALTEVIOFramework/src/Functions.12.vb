@@ -71,7 +71,7 @@ Partial Public Class Functions
         If Len(u.OverrideNull(drv.Item("Description"), "")) > 0 Then
             ' Bare LF is turned into CrLf so the CrLf to <br> replacement in the HTML branch
             ' also breaks these lines. Otherwise they would run together in the HTML body.
-            sMsg &= vbCrLf & u.OverrideNull(drv.Item("Description"), "").Replace(vbLf, vbCrLf) & vbCrLf & vbCrLf
+            sMsg &= vbCrLf & u.OverrideNull(drv.Item("Description"), "").Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf) & vbCrLf & vbCrLf
         End If
         sMsg &= "Assigned To " & vbCrLf & sList
 
