@@ -660,6 +660,7 @@ Partial Public Class Functions
             dr("label") = fam.Name
             dt.Rows.Add(dr)
         Next
+        familyCollection.Dispose()
         Return dt
     End Function
 
