@@ -267,8 +267,8 @@ Partial Public Class Functions
         Dim ActiveOnly As Int16 = u.OverrideBlank(Parms("ActiveOnly"), 0, "")
         Dim SuppressZeroRows As Int32 = u.OverrideBlank(Parms("SuppressZeroRows"), 0, "")
         Dim ExcludeContractor As Int16 = u.OverrideBlank(Parms("ExcludeContractor"), 0, "")
-        Dim StartingMonth As Integer = CInt(u.OverrideBlank(Parms("StartingMonth")))
-        Dim NumberOfMonths As Integer = CInt(u.OverrideBlank(Parms("NumberOfMonths")))
+        Dim StartingMonth As Integer = CInt(u.OverrideBlank(Parms("StartingMonth"), 0, ""))
+        Dim NumberOfMonths As Integer = CInt(u.OverrideBlank(Parms("NumberOfMonths"), 0, ""))
         Dim YTDLastMonth As Int16 = u.OverrideBlank(Parms("YTDLastMonth"), 0, "")
         Dim IsStaffInGroup As Int16 = 0
 
