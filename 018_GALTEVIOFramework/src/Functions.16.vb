@@ -95,7 +95,7 @@ Partial Public Class Functions
         qry &= "Where p.CompanyKey = " & companyKey
         d.RemoveParameters()
         Dim row As DataRow = d.ExecuteDataRow(CommandType.Text, qry)
-        If row("EmailLinkExpirationDays") > 0 Then
+        If Not row Is Nothing AndAlso row("EmailLinkExpirationDays") > 0 Then
             Return Date.Now.ToUniversalTime().AddDays(row("EmailLinkExpirationDays"))
         Else
             Dim nextYear As Date = Date.Now.ToUniversalTime()
