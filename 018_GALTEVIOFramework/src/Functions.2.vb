@@ -44,27 +44,26 @@ Partial Public Class Functions
 
         'Security check to make sure we are not getting brute forced
         Dim ipAddr As String = System.Web.HttpContext.Current.Request.UserHostAddress
-        If System.Web.HttpContext.Current.Application("LoginAttempts") Is Nothing Then
-            System.Web.HttpContext.Current.Application.Lock()
-            System.Web.HttpContext.Current.Application("LoginAttempts") = New ASObject
-            System.Web.HttpContext.Current.Application("LoginAttempts").Add(ipAddr, Date.Now.Ticks)
-            System.Web.HttpContext.Current.Application.UnLock()
-        Else
-            If System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr) Then
-                If DateDiff(DateInterval.Second, New Date(CLng(System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr))), New Date(Date.Now.Ticks)) < u.OverrideBlank(u.GetAppSetting("LoginAttempFrequency"), 2, "") Then
-                    asoResult("ErrorString") = "Login Attempt too frequent please wait and try again"
-                    asoResult("ErrorCode") = 3
-                    Return asoResult
-                End If
-                System.Web.HttpContext.Current.Application.Lock()
-                System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr) = Date.Now.Ticks
-                System.Web.HttpContext.Current.Application.UnLock()
+        System.Web.HttpContext.Current.Application.Lock()
+        Try
+            If System.Web.HttpContext.Current.Application("LoginAttempts") Is Nothing Then
+                System.Web.HttpContext.Current.Application("LoginAttempts") = New ASObject
+                System.Web.HttpContext.Current.Application("LoginAttempts").Add(ipAddr, Date.Now.Ticks)
             Else
-                System.Web.HttpContext.Current.Application.Lock()
-                System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr) = Date.Now.Ticks
-                System.Web.HttpContext.Current.Application.UnLock()
+                If System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr) Then
+                    If DateDiff(DateInterval.Second, New Date(CLng(System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr))), New Date(Date.Now.Ticks)) < u.OverrideBlank(u.GetAppSetting("LoginAttempFrequency"), 2, "") Then
+                        asoResult("ErrorString") = "Login Attempt too frequent please wait and try again"
+                        asoResult("ErrorCode") = 3
+                        Return asoResult
+                    End If
+                    System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr) = Date.Now.Ticks
+                Else
+                    System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr) = Date.Now.Ticks
+                End If
             End If
-        End If
+        Finally
+            System.Web.HttpContext.Current.Application.UnLock()
+        End Try
 
         Dim objLDAP As Object
         Dim bolLDAP As Boolean = False
@@ -133,7 +132,7 @@ Partial Public Class Functions
                     ldapRes = objLDAP.Authenticate(userID, password)
                 End If
             Catch ex As Exception
-                u.logToFile("LDAP Authentication Error (2) for " & u.OverrideBlank(userID.ToString) & ": " & ldapRes.ToString, 1, "LDAPErrors.wjlog")
+                u.logToFile("LDAP Authentication Error (2) for " & u.OverrideBlank(userID.ToString) & ": " & ldapRes.ToString & " - " & ex.Message, 1, "LDAPErrors.wjlog")
 
                 'If the initial LDAP Server did not work, try the 2nd one if it exists
                 If CStr(u.OverrideBlank(u.GetAppSetting("2LDAPServer"))).Length > 0 Then
@@ -154,6 +153,10 @@ Partial Public Class Functions
                                        CShort(u.OverrideBlank(u.GetAppSetting("2LDAPSearchScope"), 2, "")))
                     End If
                     ldapRes = objLDAP.Authenticate(userID, password)
+                Else
+                    asoResult("ErrorString") = "Unable to contact the LDAP server"
+                    asoResult("ErrorCode") = 3
+                    Return asoResult
                 End If
             End Try
         End If
@@ -199,7 +202,12 @@ Partial Public Class Functions
             End If
         Catch ex As Exception
             Debug.WriteLine(ex.Message)
-            'fail silently
+            'a refused login has no row and a negative return value, handled below; otherwise the call failed
+            If d.ReturnValue >= 0 Then
+                asoResult("ErrorString") = "Unable to process login, please try again"
+                asoResult("ErrorCode") = 3
+                Return asoResult
+            End If
         End Try
 
 
