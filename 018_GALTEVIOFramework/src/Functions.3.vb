@@ -556,7 +556,7 @@ Partial Public Class Functions
                 'Return 0 if taskId is empty or info not found
                 If TaskID.Length = 0 Then Return 0
 
-                Key = ValidTask(CompanyKey, TaskID, TaskRestriction.BudgetOnly, -1L)
+                Key = ValidTask(ProjectKey, TaskID, TaskRestriction.BudgetOnly, -1L)
 
                 If Key = 0 Then
                     Return 0
