@@ -205,7 +205,7 @@ Partial Public Class Functions
 
     Public Function GetCompanyKey(ByVal CompanyName As String) As Long
         d.RemoveParameters(False)
-        d.AddParameter("@UserKey", SqlDbType.VarChar, 50, CompanyName, 0, 0)
+        d.AddParameter("@CompanyName", SqlDbType.VarChar, 50, CompanyName, 0, 0)
         d.ExecNonQuery("sptCompanyGetKey")
         ' Returns 0 when the procedure reports no match.
         If d.Populated Then
@@ -573,6 +573,8 @@ Partial Public Class Functions
                 Return "Rejected"
             Case 4
                 Return "Approved"
+            Case 5
+                Return "Posted"
             Case Else
                 Return "???"
         End Select
