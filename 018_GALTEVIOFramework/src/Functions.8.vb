@@ -63,7 +63,7 @@ Partial Public Class Functions
 		Dim compKey As Long = -1
 		With validation
 			If Not .row("details") Is Nothing Then
-				If TypeOf (.row("details")) Is Array Then
+				If TypeOf (.row("details")) Is Array AndAlso CType(.row("details"), Array).Length > 0 Then
 					Dim row As ASObject
 					row = .row("details")(0)
 					' Only the first detail row is used to find the project.
@@ -272,6 +272,7 @@ Partial Public Class Functions
 		d.ExecNonQuery("sptAttachmentDelete")
 		If usingWebDAV(CompanyKey) Then
 			If sPath = "" Then
+				d.CommitTransaction()
 				Return True
 			End If
 			'remove from webDAV
@@ -581,8 +582,8 @@ Partial Public Class Functions
 				userIDLeft = sUserID.Substring(0, 4)
 				userIDRight = sUserID.Substring(sUserID.Length() - 4, 4)
 			Else
-				userIDLeft = sPassword
-				userIDRight = sPassword
+				userIDLeft = sUserID
+				userIDRight = sUserID
 			End If
 
 			If sPassword.Contains(sUserID) = False And sPassword.Contains(userIDLeft) = False And sPassword.Contains(userIDRight) = False Then
@@ -628,6 +629,7 @@ Partial Public Class Functions
 		End If
 		If bSimilarToUserID = False Then
 			sErrMsg = sErrMsg & "Passwords may not be similar to the User ID<br />"
+			iReturn = -1
 		End If
 
 		Return iReturn
