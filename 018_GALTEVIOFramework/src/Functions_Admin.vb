@@ -573,7 +573,7 @@ Partial Public Class Functions
     Dim d As New DAL
 
     With d
-      .AddParameter("@AccountNumber", SqlDbType.Int, AccountNumber)
+      .AddParameter("@AccountNumber", SqlDbType.VarChar, AccountNumber)
       .AddParameter("@CompanyKey", lCompanyKey, 0, 0)
       Return (.ExecuteDataRow("sptGLAccountGet"))
     End With
