@@ -60,8 +60,8 @@ Partial Public Class Functions
         Dim ActiveOnly As Short = u.OverrideBlank(Parms("ActiveOnly"), 0, "")
         Dim SuppressZeroRows As Integer = u.OverrideBlank(Parms("SuppressZeroRows"), 0, "")
         Dim ExcludeContractor As Short = u.OverrideBlank(Parms("ExcludeContractor"), 0, "")
-        Dim StartingMonth As Integer = u.OverrideBlank(Parms("StartingMonth"))
-        Dim NumberOfMonths As Integer = u.OverrideBlank(Parms("NumberOfMonths"))
+        Dim StartingMonth As Integer = u.OverrideBlank(Parms("StartingMonth"), 0, "")
+        Dim NumberOfMonths As Integer = u.OverrideBlank(Parms("NumberOfMonths"), 0, "")
         Dim YTDLastMonth As Short = u.OverrideBlank(Parms("YTDLastMonth"), 0, "")
         Dim IsStaffInGroup As Short = 0
         ' SumBy1 is read again with a default of 0, so SumByMonth is sent only when the caller
@@ -214,7 +214,7 @@ Partial Public Class Functions
         If GLCompanyKeys.Length > 0 Then result += "gLCompanyKeys=""" & GLCompanyKeys & """, "
         If OfficeKeys.Length > 0 Then result += "officeKeys=""" & OfficeKeys & """, "
         If ClassKeys.Length > 0 Then result += "classKeys=""" & ClassKeys & """, "
-        If DepartmentKeys.Length > 0 Then result += "departmentKeys=""" & DepartmentKeys & ""","
+        If DepartmentKeys.Length > 0 Then result += "departmentKeys=""" & DepartmentKeys & """, "
         If rangeValue.Length > 0 Then result += "displayMode=""" & rangeValue & """, "
         If OneColumnPer.Length > 0 Then result += "oneColumnPer=""" & OneColumnPer & """, "
         If StartDate.Length > 0 Then result += "startDate=""" & StartDate & """, "
@@ -278,7 +278,7 @@ Partial Public Class Functions
 
         'Once we have the tasks loaded, pull in the "timeline" level items for those tasks within our project
         'we will add these to the grid via javascript
-        Dim parms As String = "-1," & u.OverrideBlank(projectKeys)
+        Dim parms As String = "-1" & If(u.OverrideBlank(projectKeys).Length > 0, "," & u.OverrideBlank(projectKeys), "")
 
         'create temp keys table for query
         d.AutoCloseConnection = False
@@ -310,8 +310,8 @@ Partial Public Class Functions
 
         Dim params As New Hashtable
         params.Add("UserID", userID)
-        ' These credentials travel inside the encrypted query string, which is also stored in
-        ' the log row.
+        ' These credentials travel inside the encrypted query string; the log row stores it
+        ' without the password.
         params.Add("Password", pw)
 
         Return vPaymentPost(vPaymentMethod.VCard_GetAuthToken, "", params, userKey, localHost).authToken
@@ -391,7 +391,7 @@ Partial Public Class Functions
             d.RemoveParameters(False)
             d.AddParameter("@UserKey", userKey, 0, 0)
             d.AddParameter("@Method", m, 0, 0)
-            d.AddParameter("@QS", qs, 0, 0)
+            d.AddParameter("@QS", If(parms.Contains("Password"), u.Encrypt(s.Replace("|Password=" & CStr(parms("Password")), "|Password="), True, True, False), qs), 0, 0)
             d.AddParameter("@VPaymentLogKey", SqlDbType.UniqueIdentifier, ParameterDirection.Output)
             d.ExecNonQuery("sptVPaymentLogInsert")
             ' If the log insert returns no key, the Guid constructor throws, the catch below
