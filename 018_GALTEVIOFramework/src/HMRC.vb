@@ -171,6 +171,7 @@ Public Class HMRC
         Catch ex As Exception
             'Errors array needs initializing incase many results from return are displayed or not
             Dim statusCode As Integer = getErrorCode(ex.Message)
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             If statusCode = 404 Then
                 'No records found
             Else
@@ -179,6 +180,8 @@ Public Class HMRC
             Dim AS4 as new asobject
             AS4.add("obligations", New Object() {})
             data("apiResponse") = AS4
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -230,9 +233,12 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             appendError(-9999, "row", "", "")
             data("apiResponse")("return") = New ASObject
             data("apiResponse")("return")("periodKey") = periodKey
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -313,6 +319,7 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             'Errors array needs initializing incase many results from return are displayed or not
             Dim statusCode As Integer = getErrorCode(ex.Message)
             If statusCode = 404 Then
@@ -323,6 +330,8 @@ Public Class HMRC
             Dim emptyResult As New ASObject
             emptyResult.Add("liabilities", New Object() {})
             data("apiResponse") = emptyResult
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -403,6 +412,7 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             'Errors array needs initializing incase many results from return are displayed or not
             Dim statusCode As Integer = getErrorCode(ex.Message)
             If statusCode = 404 Then
@@ -413,6 +423,8 @@ Public Class HMRC
             Dim emptyResult As New ASObject
             emptyResult.Add("payments", New Object() {})
             data("apiResponse") = emptyResult
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -481,6 +493,7 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             Dim statusCode As Integer = getErrorCode(ex.Message)
             If statusCode = 403 Then
                 appendError(-2, "row", "", "")
@@ -490,6 +503,8 @@ Public Class HMRC
             data("apiResponse")("return") = New ASObject
             data("apiResponse")("return")("periodKey") = submitted
 
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -525,7 +540,10 @@ Public Class HMRC
             apiResponseStream.Close()
             apiResponse.Close()
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             appendError(ex.Message, "row", "", "")
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -558,7 +576,10 @@ Public Class HMRC
             apiResponseStream.Close()
             apiResponse.Close()
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             appendError(ex.Message, "row", "", "")
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -595,7 +616,10 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             appendError(ex.Message, "row", "", "")
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -639,7 +663,10 @@ Public Class HMRC
             respStream.Close()
             apiResponse.Close()
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             appendError("There was a problem contacting the service. Please try again later.", "row", "", "")
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -676,7 +703,10 @@ Public Class HMRC
             apiResponseStream.Close()
             apiResponse.Close()
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             appendError(ex.Message, "row", "", "")
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return setResponse()
@@ -728,7 +758,11 @@ Public Class HMRC
                 respJson.Close()
             End If
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             appendError(-9999, "row", "", "")
+            _authToken = ""
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return _authToken
@@ -777,7 +811,7 @@ Public Class HMRC
             Else
                 'check if access token has expired
                 'If currenttime is 3 minutes before tokenexpiry and Not _state.hasSCope(SCope) Or AuthToken is blank.... then refresh token
-                If Now.AddMinutes(-3) > _authTokenExp or Not _state.HasScope(Scope) Or _authToken.Length = 0 Then
+                If Now.AddMinutes(3) > _authTokenExp or Not _state.HasScope(Scope) Or _authToken.Length = 0 Then
                     'Call refresh token
                     If Not _state.HasScope(Scope) Then 
                         _state.AddScope(Scope)
@@ -796,7 +830,10 @@ Public Class HMRC
                 End If
             End If
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
             appendError(-9999, "row", "", "")
+        Finally
+            If apiResponse IsNot Nothing Then apiResponse.Close()
         End Try
 
         Return _authToken
