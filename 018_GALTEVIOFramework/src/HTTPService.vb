@@ -75,6 +75,7 @@ Public Class HTTPService
         End If
 
         'Create a WebRequest object to the specified URL 
+        If Method = HTTPMethod.HTTP_GET AndAlso PostData <> "" Then URL &= If(URL.Contains("?"), "&", "?") & PostData
         Dim req As HttpWebRequest
         Try
             req = CType(WebRequest.Create(URL), HttpWebRequest)
@@ -102,7 +103,7 @@ Public Class HTTPService
         Try
 
             ' This sets a private field on the single process-wide settings instance, so it
-            ' affects every request in the AppDomain until the Finally block below resets it.
+            ' affects every request in the AppDomain until it is reset below.
             If allowUnsafeHeaderParsing Then
                 Dim settings As SettingsSection = New SettingsSection()
                 Dim assy = System.Reflection.Assembly.GetAssembly(settings.GetType)
@@ -178,7 +179,9 @@ Public Class HTTPService
                 'Custom content types e.g. text/xml ; charset=utf-8 (when writing SOAP)
                 req.ContentType = ContentType
                 'Whether we wish to post an encoded contentlength or not
-                If encodedContentLength Then
+                If Method = HTTPMethod.HTTP_GET Then
+                    ' A GET carries its data in the query string, so no body length is set.
+                ElseIf encodedContentLength Then
                     req.ContentLength = Encoding.UTF8.GetBytes(PostData).Length
                 Else
                     req.ContentLength = PostData.Length
@@ -193,10 +196,11 @@ Public Class HTTPService
             If Method = HTTPMethod.HTTP_PUT Then
                 Dim bytes As Byte() = Encoding.UTF8.GetBytes(PostData)
                 If req.ContentLength < bytes.Length Then req.ContentLength = bytes.Length
-                Dim wrt_1 As Stream = req.GetRequestStream()
+                Using wrt_1 As Stream = req.GetRequestStream()
 
-                wrt_1.Write(bytes, 0, bytes.Length)
-                wrt_1.Close()
+                    wrt_1.Write(bytes, 0, bytes.Length)
+                    wrt_1.Close()
+                End Using
             End If
 
             If debugHTTPSend Then
@@ -219,10 +223,11 @@ Public Class HTTPService
                 If debugHTTPSend Then
                     u.writeToLog("<<i2> streaming ", "httpsend.wjlog")
                 End If
-                Dim wrt_1 As Stream = req.GetRequestStream()
+                Using wrt_1 As Stream = req.GetRequestStream()
 
-                wrt_1.Write(bytes, 0, bytes.Length)
-                wrt_1.Close()
+                    wrt_1.Write(bytes, 0, bytes.Length)
+                    wrt_1.Close()
+                End Using
                 If debugHTTPSend Then
                     u.writeToLog("<<i2> closing ", "httpsend.wjlog")
                 End If
@@ -231,6 +236,15 @@ Public Class HTTPService
             If debugHTTPSend Then
                 u.writeToLog("<<exception> " + ex.Message, "httpsend.wjlog")
                 u.writeToLog("<<trace> " + ex.StackTrace, "httpsend.wjlog")
+            End If
+
+            If allowUnsafeHeaderParsing Then
+                Dim settings As SettingsSection = New SettingsSection()
+                Dim assy = System.Reflection.Assembly.GetAssembly(settings.GetType)
+                Dim settingsType = assy.GetType("System.Net.Configuration.SettingsSectionInternal")
+                Dim obj = settingsType.InvokeMember("Section", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetProperty, Nothing, Nothing, Nothing)
+                Dim FI As Reflection.FieldInfo = settingsType.GetField("useUnsafeHeaderParsing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                FI.SetValue(obj, False)
             End If
 
             ' Failures before the response is requested are tagged EXCEPTION A, so callers can
