@@ -140,8 +140,9 @@ Public Class Language
                 End If
 
             End If
+            Return u.OverrideBlank(vals(2))
         End If
-        Return u.OverrideBlank(vals(2))
+        Return u.OverrideBlank(text)
     End Function
 
 
