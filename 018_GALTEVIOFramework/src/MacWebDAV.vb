@@ -71,7 +71,7 @@ Public Class MacWebDAV
       Return ""
     End If
 
-    Dim props(1) As ITHit.WebDAV.Client.[Property]
+    Dim props(0) As ITHit.WebDAV.Client.[Property]
     props(0) = New ITHit.WebDAV.Client.[Property](New ITHit.WebDAV.Client.PropertyName("Ping", "dorlemex"), "Test")
 
     Try
