@@ -482,6 +482,7 @@ Public Class MobileCalendarManager
                                 End If
 
                                 For Each rDR As DataRow In dtCache.Rows
+                                    If CDate(rDR("EventEnd")) < startDate Or CDate(rDR("EventStart")) > endDate Then Continue For
                                     Dim calendarItem As New ASObject
                                     calendarItem.Item("calendarKey") = calendarKey
                                     calendarItem.Item("folderKey") = folderKey
@@ -792,6 +793,8 @@ SkipToNextEvent:
                 arrAttendees = u.getArrayFromDataTable(d.ExecuteDataTable("spCalendarManagerGetEventAttendeesFromLog"))
             End If
         End If
+
+        If eventData Is Nothing Then Return Nothing
 
         If u.OverrideBlank(eventData("Recurring"), 0) = 1 Or u.OverrideBlank(eventData("ParentKey"), 0) > 0 Then
             setupRecurrence(eventData)
@@ -1186,7 +1189,7 @@ SkipToNextEvent:
         ' Only the last comma is replaced with " and ". A single day has no comma and is returned
         ' as is, and no days gives an empty string.
         Dim commaIndex As Integer = s.LastIndexOf(",")
-        If commaIndex >= 0 Then s = s.Substring(0, commaIndex) & " and " & s.Substring(commaIndex + 1)
+        If commaIndex >= 0 Then s = s.Substring(0, commaIndex) & " and " & s.Substring(commaIndex + 2)
 
         Return s
     End Function
@@ -1353,10 +1356,15 @@ SkipToNextEvent:
         Dim eventData As ASObject = getEvent(calendarKey, False)
         Dim e As Date = eventData("EventStart")
 
-        ' EventStart is local in the viewer's zone, so it is turned back into UTC, and the end is
-        ' rebuilt from Duration. For example, a 90-minute event ends 90 minutes after the UTC
-        ' start.
-        eventData("DBEventStart") = u.ToUTCTime(e, timeZoneIndex)
+        ' EventStart is local in the zone getEvent used, so it is turned back into UTC from that
+        ' zone, and the end is rebuilt from Duration. For example, a 90-minute event ends 90
+        ' minutes after the UTC start.
+        Dim eventTimeZone As Integer = u.OverrideBlank(eventData("TimeZoneIndex"), 0)
+        If u.OverrideBlank(eventData("AllDayEvent"), 0) = 1 And Not timeZoneIndex = eventTimeZone Then
+            eventData("DBEventStart") = u.ToUTCTime(e, eventTimeZone)
+        Else
+            eventData("DBEventStart") = u.ToUTCTime(e, timeZoneIndex)
+        End If
         eventData("DBEventEnd") = DateAdd(DateInterval.Minute, u.OverrideBlank(eventData("Duration"), 0), CDate(eventData("DBEventStart")))
 
         With ro
