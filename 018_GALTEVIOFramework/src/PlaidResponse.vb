@@ -34,56 +34,56 @@ Public Class PlaidResponse
         Get
             ' A reply counts as failed when either error_code or error_message holds any non-blank
             ' text.
-            Return IIf(u.OverrideBlank(_resp.Item("error_code")).Length > 0 Or u.OverrideBlank(_resp.Item("error_message")).Length > 0, True, False)
+            Return IIf(u.OverrideBlank(resp.Item("error_code")).Length > 0 Or u.OverrideBlank(resp.Item("error_message")).Length > 0, True, False)
         End Get
     End Property
 
     Public ReadOnly Property errorMessage As String
         Get
-            Return u.OverrideBlank(_resp.Item("error_message"))
+            Return u.OverrideBlank(resp.Item("error_message"))
         End Get
     End Property
 
     Public ReadOnly Property token() As String
         Get
-            Return u.OverrideBlank(_resp.Item("public_token"))
+            Return u.OverrideBlank(resp.Item("public_token"))
         End Get
     End Property
 
     Public ReadOnly Property link_token() As String
         Get
-            Return u.OverrideBlank(_resp.Item("link_token"))
+            Return u.OverrideBlank(resp.Item("link_token"))
         End Get
     End Property
 
 
     Public ReadOnly Property item() As ASObject
         Get
-            Return IIf(_resp.Item("item") IsNot Nothing, _resp.Item("item"), Nothing)
+            Return IIf(resp.Item("item") IsNot Nothing, resp.Item("item"), Nothing)
         End Get
     End Property
 
     Public ReadOnly Property transactions() As Array
         Get
-            Return IIf(_resp.Item("transactions") IsNot Nothing, _resp.Item("transactions").toArray(), Nothing)
+            Return If(resp.Item("transactions") IsNot Nothing, resp.Item("transactions").toArray(), Nothing)
         End Get
     End Property
 
     Public ReadOnly Property requestID As String
         Get
-            Return IIf(_resp.Item("request_id") IsNot Nothing, _resp.Item("request_id"), Nothing)
+            Return IIf(resp.Item("request_id") IsNot Nothing, resp.Item("request_id"), Nothing)
         End Get
     End Property
 
     Public ReadOnly Property accessToken As String
         Get
-            Return IIf(_resp.Item("access_token") IsNot Nothing, _resp.Item("access_token"), Nothing)
+            Return IIf(resp.Item("access_token") IsNot Nothing, resp.Item("access_token"), Nothing)
         End Get
     End Property
 
     Public ReadOnly Property glAccountKey As Long
         Get
-            Return IIf(_resp.Item("glAccountKey") IsNot Nothing, _resp.Item("glAccountKey"), Nothing)
+            Return IIf(resp.Item("glAccountKey") IsNot Nothing, resp.Item("glAccountKey"), Nothing)
         End Get
     End Property
     Public Sub New(Optional resp As ASObject = Nothing)
