@@ -293,6 +293,9 @@ Public Class Pop3Core
         Catch ex As Exception
             u.WriteToFile(u.EndsWith(HttpContext.Current.Request.PhysicalApplicationPath, "\") & "POPConnectLogin.wjlog", ex.Message & vbCrLf & oMailMan.LastErrorText)
             Return False
+        Finally
+            oMailMan.Pop3EndSession()
+            oMailMan.Dispose()
         End Try
         ' Reached only when the OAuth connect fails; ErrorString is left unchanged in that
         ' case.
@@ -398,6 +401,7 @@ Public Class Pop3Imap
             oImap.Login(msPopUserID, msPopPassword)
         End If
 
+        oImap.SelectMailbox("Inbox")
         Dim oMessageSet As Chilkat.MessageSet
         ' True makes the search return UIDs. Messages are only fetched, never removed,
         ' whatever Debug says.
@@ -427,6 +431,9 @@ Public Class Pop3Imap
         Dim oMessageSet As Chilkat.MessageSet
 
         oMessageSet = oImap.GetAllUids
+        If IsNothing(oMessageSet) Then
+            Return Nothing
+        End If
         bundle = oImap.FetchBundle(oMessageSet)
 
         ' An empty set gives count -1, so the loop runs zero times.
@@ -561,6 +568,9 @@ Public Class Pop3Imap
         oImap.SelectMailbox("Inbox")
         Dim oMessageSet As Chilkat.MessageSet
         oMessageSet = oImap.GetAllUids
+        If IsNothing(oMessageSet) Then
+            Return 0
+        End If
         Return oMessageSet.Count
     End Function
 
