@@ -264,7 +264,7 @@ Public Class FixedWidthReport
                 If dataValue.Contains(".") Then
                     ' Cuts after the second decimal digit without rounding, so "1234.567" becomes
                     ' "1234.56".
-                    dataValue = dataValue.Substring(0, dataValue.IndexOf(".") + 3)
+                    dataValue = (dataValue & "00").Substring(0, dataValue.IndexOf(".") + 3)
                 End If
                 ' Keeps digits and characters matching the placeholder, dropping the point and
                 ' separators, so "1,234.56" becomes "123456".
@@ -331,7 +331,7 @@ Public Class FixedWidthReport
                 ' This is the same two-decimal cut as format 3, but the point is kept below, so
                 ' "12.345" becomes "12.34".
                 If dataValue.Contains(".") Then
-                    dataValue = dataValue.Substring(0, dataValue.IndexOf(".") + 3)
+                    dataValue = dataValue.Substring(0, Math.Min(dataValue.Length, dataValue.IndexOf(".") + 3))
                 End If
                 For i As Integer = 0 To dataValue.Length - 1
                     If IsNumeric(dataValue.Substring(i, 1)) Or dataValue.Substring(i, 1) = "." Or dataValue.Substring(i, 1) = fieldSpec("Placeholder") Then formatData += dataValue.Substring(i, 1)
@@ -849,7 +849,7 @@ Public Class FixedWidthReport
         record.Add(getFieldData(recordTypeId, "C", , , True))
         ' leftAlign False with placeholder "0" right-aligns and zero-fills, so 37 payees become
         ' "00000037".
-        record.Add(getFieldData(numberOfPayees, dv.Count.ToString, "Number of Payees", "0", False))
+        record.Add(getFieldData(numberOfPayees, dvClone.Count.ToString, "Number of Payees", "0", False))
         record.Add(getFieldData(priorYearLagacyCustomIdentifier, , , , True))
         record.Add(getFieldData(controlTotal1, numbersOnly(boxTotals("01").ToString), "Control Total 1", "0", False))
         record.Add(getFieldData(controlTotal2, numbersOnly(boxTotals("02").ToString), "Control Total 2", "0", False))
@@ -939,7 +939,7 @@ Public Class FixedWidthReport
 
         body.Add(getFieldData(recordTypeId, "K", , , True))
         ' Counts only the rows for this state and company.
-        body.Add(getFieldData(numberOfPayees, dvClone.Count.ToString, , , True))
+        body.Add(getFieldData(numberOfPayees, dvClone.Count.ToString, , "0", False))
         body.Add(getFieldData(filler, , , , True))
         body.Add(getFieldData(controlTotal1, numbersOnly(boxTotals("01").ToString), "Control Total 1", "0", False))
         body.Add(getFieldData(controlTotal2, numbersOnly(boxTotals("02").ToString), "Control Total 2", "0", False))
