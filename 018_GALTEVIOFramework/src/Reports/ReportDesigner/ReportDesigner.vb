@@ -92,7 +92,7 @@ Namespace Reports.ReportDesigner
             ' throws. Only the throw adds an error message.
             Dim reportKey As Long = -9999
             Dim ba As AMF3.ByteArray
-            ba = report("Watermark")
+            If Not report Is Nothing Then ba = report("Watermark")
             Dim baLength As Long = 0
             If Not ba Is Nothing Then baLength = ba.Length
             ' When no watermark arrives, baLength is 0 and this declares bImage(-1), an empty
