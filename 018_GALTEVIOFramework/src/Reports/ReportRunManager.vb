@@ -99,7 +99,7 @@ Public Class ReportRunManager
         _culture = culture
         ' The folder is unique per user and second. folderNameSalt separates runs by the same user
         ' within the same second.
-        _folderName = userKey & "_" & Now.Month & Now.Day & Now.Year & Now.Hour & Now.Minute & Now.Second & folderNameSalt
+        _folderName = userKey & "_" & Now.ToString("MMddyyyyHHmmss", CultureInfo.InvariantCulture) & folderNameSalt
 
         ' The shared path is used only when CommonFilePath is set and SaveReportsLocal is blank or
         ' 0. Otherwise files go under the site root.
