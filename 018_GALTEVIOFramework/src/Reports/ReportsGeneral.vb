@@ -209,10 +209,10 @@ Namespace Reports
             For Each node In children
                 node.CalcDiff(reverse, hideSub, sumSubTotals, budgetYTD)
                 If node.Total Then
-                    ' When a child is a total row, this node's diff and diffPct are copied into
-                    ' its categoryDiff keys.
-                    If Not Me.ContainsKey("categoryDiff") Then Me.Add("categoryDiff" & yearSuffix, Me.Item("diff" & yearSuffix)) Else Me.Item("categoryDiff" & yearSuffix) = Me.Item("diff" & yearSuffix)
-                    If Not Me.ContainsKey("categoryDiffPct") Then Me.Add("categoryDiffPct" & yearSuffix, Me.Item("diffPct" & yearSuffix)) Else Me.Item("categoryDiffPct" & yearSuffix) = Me.Item("diffPct" & yearSuffix)
+                    ' When a child is a total row, its diff and diffPct are copied into this
+                    ' node's categoryDiff keys.
+                    If Not Me.ContainsKey("categoryDiff" & yearSuffix) Then Me.Add("categoryDiff" & yearSuffix, node.Item("diff" & yearSuffix)) Else Me.Item("categoryDiff" & yearSuffix) = node.Item("diff" & yearSuffix)
+                    If Not Me.ContainsKey("categoryDiffPct" & yearSuffix) Then Me.Add("categoryDiffPct" & yearSuffix, node.Item("diffPct" & yearSuffix)) Else Me.Item("categoryDiffPct" & yearSuffix) = node.Item("diffPct" & yearSuffix)
                 End If
             Next
             ' Parent rows read the parentTotal keys. A category row that is not a parent gets no
