@@ -113,6 +113,7 @@ Namespace Reports
                     sql.Length = 0
                     s = String.Empty
                 Catch ex As Exception
+                    sql.Length = 0
                     response.Item("calcWarnings").Add("There was an error updating '" + col.Key + "'. " + ex.Message.Replace(System.Environment.NewLine, " "))
                 End Try
             Next
@@ -120,6 +121,10 @@ Namespace Reports
         End Sub
 
 #Region "SelectDynamicData"
+
+        Private Function containsColumnName(ByVal text As String, ByVal name As String) As Boolean
+            Return Regex.IsMatch(text, "(?<!\w)" & Regex.Escape(name) & "(?!\w)")
+        End Function
 
         Private Sub selectDynamicData()
             Dim selectSql As String
@@ -199,7 +204,7 @@ Namespace Reports
             Next
             If userFields.Length > 0 Then
                 For temp = 0 To userFields.Length - 1
-                    If InStr(sql.ToString, userFields(temp)) = 0 Then
+                    If Not containsColumnName(sql.ToString, userFields(temp)) Then
                         If sql.Length > 0 Then sql.Append("," & userFields(temp)) Else sql.Append(" " & userFields(temp))
                     End If
                 Next
@@ -247,7 +252,7 @@ Namespace Reports
 
             If userGroupBy.Length > 0 Then
                 For temp = 0 To userGroupBy.Length - 1
-                    If InStr(sqlGroupBy.ToString, userGroupBy(temp)) = 0 Then
+                    If Not containsColumnName(sqlGroupBy.ToString, userGroupBy(temp)) Then
                         If sqlGroupBy.Length > 0 Then sqlGroupBy.Append("," & userGroupBy(temp)) Else sqlGroupBy.Append(" group by " & userGroupBy(temp))
                     Else
                         If userGroupBy(temp) = "ProjectNumber" Then
@@ -460,13 +465,16 @@ Namespace Reports
                             Thread.CurrentThread.CurrentCulture = culture
                             Thread.CurrentThread.CurrentUICulture = culture
 
+                            Try
                             response("fileName") = _rptInit.exportReport(rpt, "report", CType(exportType, ReportRunManager.exportType))
                             response("fileQS") = "report_files/" & response("fileName")
                             response("useCommonFilePath") = _rptInit.useCommonFilePath
 
+                            Finally
                             Dim enUSCulture As New System.Globalization.CultureInfo(1033)
                             Thread.CurrentThread.CurrentCulture = enUSCulture
                             Thread.CurrentThread.CurrentUICulture = enUSCulture
+                            End Try
 
                             'default culture.
                         End If
