@@ -91,6 +91,7 @@ Public MustInherit Class StandardReportBase
             System.Threading.Thread.CurrentThread.CurrentCulture = changeCulture
             System.Threading.Thread.CurrentThread.CurrentUICulture = changeCulture
 
+            Try
             ' export the report
             response.Item("fileName") = runMgr.exportReport(rpt, reportName, reportExportType)
 
@@ -106,10 +107,12 @@ Public MustInherit Class StandardReportBase
             ' This tells the caller which base folder the returned file path is relative to.
             response.Item("useCommonFilePath") = runMgr.useCommonFilePath
 
+            Finally
             '  reset the culture code
             Dim resetCulture As New System.Globalization.CultureInfo(1033)
             System.Threading.Thread.CurrentThread.CurrentCulture = resetCulture
             System.Threading.Thread.CurrentThread.CurrentUICulture = resetCulture
+            End Try
         End If
     End Sub
 
