@@ -348,7 +348,7 @@ Public Class Rights
   Public ReadOnly Property TimeZoneIndex As Long
     Get
       ' A user's TimeZone wins. A blank SystemTimeZoneIndex app setting falls back to 35.
-      If _userKey > 0 Then Return u.OverrideNull(user("TimeZone"), u.OverrideBlank(u.GetAppSetting("SystemTimeZoneIndex"), 35, ""))
+      If _userKey > 0 AndAlso Not user Is Nothing Then Return u.OverrideNull(user("TimeZone"), u.OverrideBlank(u.GetAppSetting("SystemTimeZoneIndex"), 35, ""))
       Return u.OverrideBlank(u.GetAppSetting("SystemTimeZoneIndex"), 35, "")
     End Get
   End Property
