@@ -359,7 +359,9 @@ Public Class SMTP
             If msSmtpUserID.Length > 0 Then
                 mailman.SmtpUsername = msSmtpUserID
             End If
-            If msSmtpPassword.Length > 0 Then
+            If mbUseOAuth Then
+                mailman.OAuth2AccessToken = msOAuthAccessToken
+            ElseIf msSmtpPassword.Length > 0 Then
                 mailman.SmtpPassword = msSmtpPassword
             End If
             ' Connect and authenticate to the SMTP server
@@ -374,7 +376,7 @@ Public Class SMTP
                 mailman.StartTLS = True
             End If
 
-            If Not moEmail.GetPlainTextBody() Is Nothing Then
+            If Not moEmail.GetPlainTextBody() Is Nothing AndAlso Not moEmail.HasHtmlBody() Then
                 moEmail.SetHtmlBody(moEmail.GetPlainTextBody().Replace(vbCrLf, "<br>"))
             End If
             If includeSignature = True Then
@@ -413,6 +415,7 @@ Public Class SMTP
                 End Select
             End If
             If SendIndividual Then
+                Dim sOriginalBody As String = moEmail.Body
                 Do While iDict.MoveNext
 
                     moEmail.AddTo(iDict.Value, iDict.Key)
@@ -477,6 +480,12 @@ Public Class SMTP
                             ' SMTP path not set.
 
                             If emailStatus = 1 Then
+                                Do While iDictCc.MoveNext
+                                    moEmail.AddCC(iDictCc.Value, iDictCc.Key)
+                                Loop
+                                Do While iDictBcc.MoveNext
+                                    moEmail.AddBcc(iDictBcc.Value, iDictBcc.Key)
+                                Loop
                                 If Not mailman.SendEmail(moEmail) Then
 
                                     If u.GetAppSetting("PublicSIteAddress").ToLower.Contains("evrebex.com") Then
@@ -551,6 +560,9 @@ Public Class SMTP
                         u.ErrorAdd("An error has occurred during send: " & ex.Message)
                     Finally
                         moEmail.ClearTo()
+                        moEmail.ClearCC()
+                        moEmail.ClearBcc()
+                        If moEmail.Body <> sOriginalBody Then moEmail.SetHtmlBody(sOriginalBody)
                     End Try
 
                 Loop
@@ -660,6 +672,12 @@ Public Class SMTP
                             Loop
 
 
+                            iDict.Reset()
+                            iDictCc.Reset()
+                            iDictBcc.Reset()
+                            moEmail.ClearTo()
+                            moEmail.ClearCC()
+                            moEmail.ClearBcc()
                             While iDict.MoveNext
                                 moEmail.AddTo(iDict.Value, iDict.Key)
                                 If logEmailToDB Then
@@ -731,6 +749,7 @@ Public Class SMTP
             End If
         Catch ex As Exception
             LogError(ex.Message)
+            Return False
         Finally
             urlKey = 0
             mailman.Dispose()
@@ -885,6 +904,7 @@ Public Class SMTP
 
 				' Get the Match object from the Currently selected capture
 				Dim match As Match = re.Match(cap.Value)
+				If Not match.Success Then Continue For
 				Dim base64Value As String = match.Value.Replace("data:image/png;base64,", "")
 				Dim imageData As New BinData()
 				imageData.AppendEncoded(base64Value, "base64")
@@ -963,8 +983,10 @@ Public Class SMTP
                 If styleIdx >= 0 Then
                     If BodyHTML.Substring(styleIdx, 25) <> "<style id=""mobileStyleTag" Then
                         BodyHTML = BodyHTML.Replace(BodyHTML.Substring(styleIdx, (BodyHTML.IndexOf("</style>", styleIdx) - BodyHTML.IndexOf("<style", styleIdx)) + 8), "")
+                        startIdx = styleIdx
+                    Else
+                        startIdx = styleIdx + 2
                     End If
-                    startIdx = styleIdx + 2
                 Else
                     startIdx = -1
                 End If
