@@ -414,6 +414,7 @@ Public Class SlackConnect
 
             If channelID = "" Then
                 respData = getSlackChannelIDFromChannelName(channelName)
+                If respData.hasError Then Return respData
 
                 channelID = respData.resp("current_id")
             End If
@@ -428,6 +429,12 @@ Public Class SlackConnect
 
             URL &= "?channel=" & channelID
             respData = sendSlackRequest(req, URL, postData, HTTPService.HTTPMethod.HTTP_GET)
+
+            If respData.hasError Then
+                errorData.Add("error", respData.resp("error"))
+                errorData.Add("error_message", respData.resp("error_message"))
+                Return New SlackResponse(errorData)
+            End If
 
             usersArr = respData.resp("members")
             Dim usersStr As String = ""
@@ -541,6 +548,7 @@ Public Class SlackConnect
                 ' The name is normalized before the lookup, matching how createSlackChannel names
                 ' channels.
                 respData = getSlackChannelIDFromChannelName(safeSlackChannelName(channelName))
+                If respData.hasError Then Return respData
                 channelID = respData.resp("current_id")
             End If
 
@@ -586,6 +594,7 @@ Public Class SlackConnect
         Try
             Dim req As New ASObject
 
+            URL &= "?user=" & userName
             respData = sendSlackRequest(req, URL, postData, HTTPService.HTTPMethod.HTTP_GET)
 
             If respData.hasError Then
