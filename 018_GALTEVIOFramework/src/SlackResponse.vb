@@ -43,9 +43,9 @@ Public Class SlackResponse
         Get
             Select Case CType(_resp, Hashtable)("error")
                 Case "invalid_auth"
-                    CType(_resp, Hashtable)("error") = "Some aspect of authentication cannot be validated. Either the provided token is invalid or the request originates from an IP address disallowed from making the request."
+                    CType(_resp, Hashtable)("error_message") = "Some aspect of authentication cannot be validated. Either the provided token is invalid or the request originates from an IP address disallowed from making the request."
                 Case "restricted_action"
-                    CType(_resp, Hashtable)("error") = "Error: Restricted Action.  Please check your Slack admin section Settings & Permissions and make sure Channel Management is set to Everyone."
+                    CType(_resp, Hashtable)("error_message") = "Error: Restricted Action.  Please check your Slack admin section Settings & Permissions and make sure Channel Management is set to Everyone."
                 Case "already_in_channel"
                     CType(_resp, Hashtable)("error_message") = "This Slack User already exists in the channel."
                 Case "not_in_channel"
@@ -167,7 +167,7 @@ Public Class SlackResponse
     ''' The reply may be Nothing. resp then returns an empty object.
     ''' </summary>
     Public Sub New(Optional ByVal resp As ASObject = Nothing)
-        _resp = resp
+        _resp = If(resp, New ASObject)
     End Sub
 
 End Class
