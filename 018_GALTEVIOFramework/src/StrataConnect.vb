@@ -309,10 +309,8 @@ Public Class StrataConnect
 
                 For Each invoiceEstimate As ASObject In response("invoiceEstimates")
                     For Each invoiceDetail As ASObject In invoiceEstimate("invoiceDetails")
-                        ' Every value below comes from invoiceDetail. A detail with several
-                        ' order lines therefore writes the same row once per line, and a
-                        ' detail with no order lines writes nothing.
-                        For Each invoiceOrderLine As ASObject In invoiceDetail("invoiceOrderLines")
+                        ' Every value below comes from invoiceDetail, so each detail writes
+                        ' one row.
 
                             d.RemoveParameters()
                             d.AddParameter("@MediaPlanVoucherDetailKey", 0)
@@ -332,7 +330,6 @@ Public Class StrataConnect
                             d.AddParameter("@Gross", u.OverrideBlank(invoiceDetail("invoiceDetailGrossCost"), 0.0, "", 2))
                             d.AddParameter("@AmountToBill", u.OverrideBlank(invoiceDetail("netCharge"), 0.0, "", 2))
                             d.ExecNonQuery("sptMediaPlanVoucherDetailUpdate")
-                        Next
                     Next
                 Next
             End If
@@ -408,7 +405,7 @@ Public Class StrataConnect
     Public Function logOff() As StrataResponse
         Dim url As String = "https://api.adazzle.com/FinancialBridgeAuth/api/V4/app/logoff"
         Dim contentType As String = "application/json"
-        Dim headers As String = "Ocp-Apim-Subscription-Key:YOUR_SUBSCRIPTION_KEY"
+        Dim headers As String = "Ocp-Apim-Subscription-Key:" & strataOrderAPISubscriptionKey
         Dim response As ASObject
 
 
@@ -508,10 +505,10 @@ Public Class StrataConnect
         Dim headers As String = ""
         Dim contentType As String = "application/json"
         If type = STRATA_API_TYPE.ORDER Then
-            url &= "/" & id.ToString() & "/response"
+            url = STRATA_BASE_URL & "/FinancialBridgeOrders/api/V4/orders/" & id.ToString() & "/response"
             headers = "Ocp-Apim-Subscription-Key:" & strataOrderAPISubscriptionKey
         Else
-            url &= "/" & id.ToString() & "/response"
+            url = STRATA_BASE_URL & "/FinancialBridgeAP/api/V4/invoices/" & id.ToString() & "/response"
             headers = "Ocp-Apim-Subscription-Key:" & strataInvoiceAPISubscriptionKey
         End If
         Dim response As ASObject
