@@ -30,22 +30,22 @@ Public Class StrataResponse
     ''' </summary>
     Public ReadOnly Property hasError As Boolean
         Get
-            Return IIf(u.OverrideBlank(_resp.Item("error_code")).Length > 0, True, False)
+            Return IIf(u.OverrideBlank(resp.Item("error_code")).Length > 0, True, False)
         End Get
     End Property
     Public ReadOnly Property errorMessage As String
         Get
-            Return u.OverrideBlank(_resp.Item("error_code"))
+            Return u.OverrideBlank(resp.Item("error_code"))
         End Get
     End Property
     Public ReadOnly Property token As String
         Get
-            Return u.OverrideBlank(_resp.Item("token"))
+            Return u.OverrideBlank(resp.Item("token"))
         End Get
     End Property
     Public ReadOnly Property item As com.TheSilentGroup.Fluorine.ASObject
         Get
-            Return IIf(_resp.Item("item") IsNot Nothing, _resp.Item("item"), Nothing)
+            Return IIf(resp.Item("item") IsNot Nothing, resp.Item("item"), Nothing)
         End Get
     End Property
 
