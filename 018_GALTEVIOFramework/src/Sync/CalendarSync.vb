@@ -124,8 +124,8 @@ Namespace Sync
 						sSQL &= " AND	(ISNULL(t.PercComp, 0) <> 100 OR 1 = 0)"
 					End If
 					d.RemoveParameters(False)
-					d.AddParameter("@StartDate", CStr(startDate), 0, 0)
-					d.AddParameter("@EndDate", CStr(endDate), 0, 0)
+					d.AddParameter("@StartDate", u.DBDateValue(startDate, False), 0, 0)
+					d.AddParameter("@EndDate", u.DBDateValue(endDate, False), 0, 0)
 					' Types 1 and 2 filter on TaskType, type 3 keeps only tasks not hidden from
 					' the client, and type 4 adds no filter.
 					Select Case subOpts.TaskType
@@ -967,7 +967,7 @@ Namespace Sync
 			d.AddParameter("@UID", If(UID, ""), 0, 0)
 			d.ExecNonQuery(CommandType.Text, sSQL, True)
 
-			eventProperties.applicationItemKey = u.OverrideBlank(response.Item("ActivityKey"), 0, "")
+			eventProperties.applicationItemKey = activityKey
 
 			Return True
 
