@@ -27,7 +27,7 @@ Namespace Sync
             Me.userKey = userKey
             Me.eventType = eventType
 
-            If eventData IsNot Nothing Then
+            If getEventResponse IsNot Nothing Then
                 Select Case eventType
                     Case enEventType.activity
                         eventData = u.getASObjectFromFirstRow(getEventResponse, "activity")
@@ -72,12 +72,12 @@ Namespace Sync
         Public Sub New(getEventResponse As DataRow, userKey As Long, Optional eventType As enEventType = enEventType.calendar)
             Me.userKey = userKey
             Me.eventType = eventType
-            If eventData IsNot Nothing Then
+            If getEventResponse IsNot Nothing Then
                 Select Case eventType
                     Case enEventType.forms
                         eventDataRow = getEventResponse
                         editLevel = 2
-                        calendarKey = u.OverrideBlank(eventData("FormKey"), 0)
+                        calendarKey = u.OverrideBlank(eventDataRow("FormKey"), 0)
                         UID = u.OverrideBlank(eventData("UID"))
                         _eventLoaded = True
 
@@ -85,7 +85,7 @@ Namespace Sync
                     Case enEventType.tasks
                         eventDataRow = getEventResponse
                         editLevel = 2
-                        calendarKey = u.OverrideBlank(eventData("TaskKey"), 0)
+                        calendarKey = u.OverrideBlank(eventDataRow("TaskKey"), 0)
                         UID = u.OverrideBlank(eventData("UID"))
                         _eventLoaded = True
 
