@@ -90,10 +90,10 @@ Namespace Sync
                 ' Every element read below is required. One missing element throws
                 ' NullReferenceException and aborts the whole batch.
                 For Each appItem In xmlDoc.SelectNodes("response/folder/item")
-                    ' Only folder type 1 builds items. Any other type leaves the list empty, and
+                    ' Only folder type 2 builds items. Any other type leaves the list empty, and
                     ' the result still has an "items" key.
                     Select Case folder.folderType
-                        Case 1 ' contacts
+                        Case 2 ' contacts
                             Dim contactItem As Contact = New Contact
                             contactItem.anniversary = appItem.SelectSingleNode("anniversary").InnerText
                             ' The text is implicitly converted to the Long key, so a non-numeric
@@ -133,7 +133,7 @@ Namespace Sync
                             contactItem.salutation = appItem.SelectSingleNode("salutation").InnerText
                             contactItem.spouse = appItem.SelectSingleNode("spouse").InnerText
                             items.Add(contactItem)
-                        Case 2 ' events
+                        Case 1 ' events
                         Case Else
                     End Select
                 Next
@@ -230,6 +230,9 @@ Namespace Sync
                 Optional ByVal strUID As String = "",
                 Optional ByVal strPWD As String = "") As String
 
+            Dim oStream As IO.Stream = Nothing
+            Dim oStreamReader As IO.StreamReader = Nothing
+            Dim oResponse As Net.WebResponse = Nothing
             Try
                 'Track the object references we need to explicitly close
                 Dim oHttpWRQ As Net.HttpWebRequest
@@ -268,7 +271,7 @@ Namespace Sync
 
                 ' Method and ContentLength must be set before this call, because they cannot be
                 ' changed once the stream is open. A GET method makes this call throw.
-                Dim oStream As IO.Stream = oHttpWRQ.GetRequestStream()
+                oStream = oHttpWRQ.GetRequestStream()
                 oStream.Write(byteData, 0, byteData.Length)
                 oStream.Close()
 
@@ -276,12 +279,13 @@ Namespace Sync
                 Console.WriteLine("Getting Response stream ...")
 
                 ' A non-success HTTP status throws WebException here, which is rewrapped below.
-                oStream = oHttpWRQ.GetResponse().GetResponseStream()
+                oResponse = oHttpWRQ.GetResponse()
+                oStream = oResponse.GetResponseStream()
 
                 Console.WriteLine("Reading stream ... ")
 
                 ' The body is decoded as UTF-8 whatever charset the response declares.
-                Dim oStreamReader As New IO.StreamReader(oStream, System.Text.Encoding.UTF8)
+                oStreamReader = New IO.StreamReader(oStream, System.Text.Encoding.UTF8)
 
                 Dim strResponse As String
 
@@ -303,6 +307,10 @@ Namespace Sync
                 ' Only the message text is carried over, and the original exception is not
                 ' attached.
                 Throw New Exception("COMMUNICATIONS: " & ex.Message & " " & Erl() & "")
+            Finally
+                If oStreamReader IsNot Nothing Then oStreamReader.Close()
+                If oStream IsNot Nothing Then oStream.Close()
+                If oResponse IsNot Nothing Then oResponse.Close()
             End Try
 
         End Function
