@@ -89,6 +89,7 @@ Namespace Sync
             Me.application = application
             Me.userTimeZoneIndex = userTZIndx
             Me.con = con
+            Me.add = add
             Me.initialized = True
 
         End Sub
@@ -130,6 +131,7 @@ Namespace Sync
             If Not IsNothing(syncDSAdd) Then syncDSAdd.Clear()
             If Not IsNothing(syncDSUpdate) Then syncDSUpdate.Clear()
             If Not IsNothing(syncDSDelete) Then syncDSDelete.Clear()
+            If Not IsNothing(syncCommit) Then syncCommit.Clear()
             syncHasFatalErrors = False
             syncFatalErrors = New ArrayList
             syncCurrentFolder = folder
@@ -291,7 +293,18 @@ Namespace Sync
 
         Public Sub endSync(ByRef folders As ArrayList, Optional ByVal userKey As Long = 0)
 
-            execUserData("update tSyncItem set Active = 0")
+            If folders IsNot Nothing Then
+                For Each fld As Folder In folders
+                    Try
+                        d.RemoveParameters()
+                        d.AddParameter("@CompanyKey", companyKey)
+                        d.AddParameter("@ApplicationFolderKey", fld.applicationCMFolderKey)
+                        d.ExecNonQuery(CommandType.Text, "update tSyncItem set Active = 0 where CompanyKey = @CompanyKey and ApplicationFolderKey = @ApplicationFolderKey", True)
+                    Catch ex As Exception
+                        addError("User database error executing 'update tSyncItem set Active = 0'. Details: " & ex.Message)
+                    End Try
+                Next
+            End If
 
         End Sub
 
@@ -434,7 +447,7 @@ Namespace Sync
                     tItemsWE = syncTruthItems.GetEnumerator
                     While tItemsWE.MoveNext
                         tItem = tItemsWE.Value
-                        If syncDataStoreCheckItems.ContainsKey(tItem.dataStoreItemID) = False Then
+                        If syncDataStoreCheckItems IsNot Nothing AndAlso syncDataStoreCheckItems.ContainsKey(tItem.dataStoreItemID) = False Then
                             If tItem.dataStoreDeletion = 0 Then
                                 Select Case syncCurrentFolder.folderType
                                     Case FOLDER_TYPE_CONTACTS
@@ -560,7 +573,11 @@ Namespace Sync
                         Next
 
                         ' CHECK FOR APPLICATION FOLDER ITEMS THAT ARE NO LONGER PRESENT
+                        Dim errorCountBefore As Integer = errors.Count
                         Dim appItemsDeleted As Hashtable = getAppItemsCheckForDeletes(syncCurrentFolder)
+                        If errors.Count > errorCountBefore Then
+                            Exit Sub
+                        End If
                         tItemsWE = syncTruthItems.GetEnumerator
                         While tItemsWE.MoveNext
                             tItem = tItemsWE.Value
@@ -645,14 +662,17 @@ Namespace Sync
 
                 u.logToFile("   > Process folder app commits ", 2, "logfile.wjlog")
                 ' TO HANDLE DUPLICATE ITEMS CALL syncFolderAppCommit AFTER tItemsWE CHECK FOR POSSIBLE DUPLICATE ITEMS
+                Dim priorErrors As ArrayList = CType(errors.Clone(), ArrayList)
                 syncFolderAppCommit()
+                errors.InsertRange(0, priorErrors)
 
                 If application = MODE_GOOGLE Then syncExceptionCleanup()
 
             Catch ex As Exception
                 u.logToFile("Core.syncItems exception -->" & ex.Message, 1, "logfile.wjlog")
-                u.logToFile("dsItem -->" & dsItem.dataStoreItemID, 1, "logfile.wjlog")
-                u.logToFile("appItem -->" & appItem.applicationItemKey, 1, "logfile.wjlog")
+                addError(ex.Message)
+                If dsItem IsNot Nothing Then u.logToFile("dsItem -->" & dsItem.dataStoreItemID, 1, "logfile.wjlog")
+                If appItem IsNot Nothing Then u.logToFile("appItem -->" & appItem.applicationItemKey, 1, "logfile.wjlog")
 
             End Try
 
@@ -841,7 +861,7 @@ Namespace Sync
                 Dim row As DataRow = d.ExecuteDataRow(CommandType.Text, "SELECT * FROM tSyncItem (NOLOCK) WHERE ApplicationFolderKey = " & syncCurrentFolder.applicationCMFolderKey & " AND ApplicationItemKey = " & u.OverrideBlank(appEvent.calendarKey, CType(0, Long), ""))
                 If d.Populated Then
                     If row.Table.Rows.Count > 0 Then
-                        If syncDataStoreCheckItems.ContainsKey(row("DataStoreItemID")) = False Then
+                        If syncDataStoreCheckItems IsNot Nothing AndAlso syncDataStoreCheckItems.ContainsKey(row("DataStoreItemID")) = False Then
                             If calendarEvent.dataStoreItemID <> row("DataStoreItemID") Then
                                 Return False
                             End If
@@ -916,10 +936,10 @@ Namespace Sync
             Dim dsItem As ISyncItem = Nothing
             Dim appItem As ISyncItem = Nothing
             Dim tItem As TruthItem = Nothing
-            Try
                 ' ENFORCE SYNC RULES ON EACH ITEM
                 Dim tItemsWE As IDictionaryEnumerator = syncTruthItems.GetEnumerator
                 While tItemsWE.MoveNext()
+                    Try
                     tItem = tItemsWE.Value
                     dsItem = tItem.dataStoreItem
                     appItem = tItem.applicationItem
@@ -1044,14 +1064,14 @@ Namespace Sync
                                 End Select
                         End Select
                     End If
+                    Catch ex As Exception
+                        u.logToFile("Core.mingleItems exception -->" & ex.Message, 1, "logfile.wjlog")
+                        addError(ex.Message)
+                        If dsItem IsNot Nothing Then u.logToFile("dsItem -->" & dsItem.dataStoreItemID, 1, "logfile.wjlog")
+                        If appItem IsNot Nothing Then u.logToFile("appItem -->" & appItem.applicationItemKey, 1, "logfile.wjlog")
+                        If tItem IsNot Nothing Then u.logToFile("truthItem -->" & tItem.applicationItemKey & "--" & tItem.updateAction, 1, "logfile.wjlog")
+                    End Try
                 End While
-            Catch ex As Exception
-                u.logToFile("Core.mingleItems exception -->" & ex.Message, 1, "logfile.wjlog")
-                u.logToFile("dsItem -->" & dsItem.dataStoreItemID, 1, "logfile.wjlog")
-                u.logToFile("appItem -->" & appItem.applicationItemKey, 1, "logfile.wjlog")
-                u.logToFile("truthItem -->" & tItem.applicationItemKey & "--" & tItem.updateAction, 1, "logfile.wjlog")
-
-            End Try
 
         End Sub
 
@@ -1158,11 +1178,11 @@ Namespace Sync
                                 source = target
                                 Exit Sub
                             Else
-                                sVal = Convert.ChangeType(pInfo.GetValue(source, Nothing), pInfo.PropertyType).ToString
+                                sVal = Convert.ChangeType(pInfo.GetValue(target, Nothing), pInfo.PropertyType).ToString
                                 If source.GetType.GetProperty(pInfo.Name).PropertyType.Name.ToLower = "string" Then
                                     source.GetType.GetProperty(pInfo.Name).SetValue(source, sVal, Nothing)
                                 Else
-                                    source.GetType.GetProperty(pInfo.Name).SetValue(source, pInfo.GetValue(source, Nothing), Nothing)
+                                    source.GetType.GetProperty(pInfo.Name).SetValue(source, pInfo.GetValue(target, Nothing), Nothing)
                                 End If
                             End If
                         End If
@@ -1689,18 +1709,19 @@ Namespace Sync
                         If d.ReturnValue = -1 Then
                             strError += "Problem adding to databases."
                         End If
+                        addError(strError)
                     Else
                         contactItem.applicationItemKey = d.ReturnValue
                         If Len(contactItem.businessAddressStreet) > 0 Then
-                            addAddress(contactItem.applicationItemKey, contactItem.businessAddressStreet, contactItem.businessAddressStreet2, contactItem.businessAddressStreet3, contactItem.businessAddressCity, contactItem.businessAddressState, contactItem.businessAddressPostalCode, contactItem.businessAddressCountry, 1, 1, "Default Business")
+                            addAddress(contactItem.applicationItemKey, contactItem.businessAddressStreet, contactItem.businessAddressStreet2, contactItem.businessAddressStreet3, contactItem.businessAddressCity, contactItem.businessAddressState, contactItem.businessAddressPostalCode, contactItem.businessAddressCountry, 1, 1, add, "Default Business")
                         End If
 
                         If Len(contactItem.homeAddressStreet) > 0 Then
-                            addAddress(contactItem.applicationItemKey, contactItem.homeAddressStreet, contactItem.homeAddressStreet2, contactItem.homeAddressStreet3, contactItem.homeAddressCity, contactItem.homeAddressState, contactItem.homeAddressPostalCode, contactItem.homeAddressCountry, 1, 2, "Default Home")
+                            addAddress(contactItem.applicationItemKey, contactItem.homeAddressStreet, contactItem.homeAddressStreet2, contactItem.homeAddressStreet3, contactItem.homeAddressCity, contactItem.homeAddressState, contactItem.homeAddressPostalCode, contactItem.homeAddressCountry, 1, 2, add, "Default Home")
                         End If
 
                         If Len(contactItem.otherAddressStreet) > 0 Then
-                            addAddress(contactItem.applicationItemKey, contactItem.otherAddressStreet, contactItem.otherAddressStreet2, contactItem.otherAddressStreet3, contactItem.otherAddressCity, contactItem.otherAddressState, contactItem.otherAddressPostalCode, contactItem.otherAddressCountry, 1, 3, "Default Other")
+                            addAddress(contactItem.applicationItemKey, contactItem.otherAddressStreet, contactItem.otherAddressStreet2, contactItem.otherAddressStreet3, contactItem.otherAddressCity, contactItem.otherAddressState, contactItem.otherAddressPostalCode, contactItem.otherAddressCountry, 1, 3, add, "Default Other")
                         End If
                     End If
                 End If
@@ -1779,7 +1800,7 @@ Namespace Sync
                 r("State") = state
                 add.updateAddress(r)
             Else
-                addAddress(entityKey, street, street2, street3, city, state, postalCode, country, active, mode, addressName)
+                addAddress(entityKey, street, street2, street3, city, state, postalCode, country, active, mode, add, addressName)
             End If
 
         End Sub
@@ -1878,21 +1899,22 @@ Namespace Sync
                         If d.ReturnValue = -1 Then
                             strError += "Problem adding to databases."
                         End If
+                        addError(strError)
                     Else
                         If Len(contactItem.businessAddressStreet) > 0 Or Len(contactItem.businessAddressState) > 0 Or Len(contactItem.businessAddressCity) > 0 Then
-                            updateAddress(contactItem.applicationItemKey, contactItem.businessAddressStreet, contactItem.businessAddressStreet2, contactItem.businessAddressStreet3, contactItem.businessAddressCity, contactItem.businessAddressState, contactItem.businessAddressPostalCode, contactItem.businessAddressCountry, 1, 1, "Default Business")
+                            updateAddress(contactItem.applicationItemKey, contactItem.businessAddressStreet, contactItem.businessAddressStreet2, contactItem.businessAddressStreet3, contactItem.businessAddressCity, contactItem.businessAddressState, contactItem.businessAddressPostalCode, contactItem.businessAddressCountry, 1, 1, add, "Default Business")
                         Else
                             deleteAddress(contactItem.applicationItemKey, 1)
                         End If
 
                         If Len(contactItem.homeAddressStreet) > 0 Or Len(contactItem.homeAddressState) > 0 Or Len(contactItem.homeAddressCity) > 0 Then
-                            updateAddress(contactItem.applicationItemKey, contactItem.homeAddressStreet, contactItem.homeAddressStreet2, contactItem.homeAddressStreet3, contactItem.homeAddressCity, contactItem.homeAddressState, contactItem.homeAddressPostalCode, contactItem.homeAddressCountry, 1, 2, "Default Home")
+                            updateAddress(contactItem.applicationItemKey, contactItem.homeAddressStreet, contactItem.homeAddressStreet2, contactItem.homeAddressStreet3, contactItem.homeAddressCity, contactItem.homeAddressState, contactItem.homeAddressPostalCode, contactItem.homeAddressCountry, 1, 2, add, "Default Home")
                         Else
                             deleteAddress(contactItem.applicationItemKey, 2)
                         End If
 
                         If Len(contactItem.otherAddressStreet) > 0 Or Len(contactItem.otherAddressState) > 0 Or Len(contactItem.otherAddressCity) > 0 Then
-                            updateAddress(contactItem.applicationItemKey, contactItem.otherAddressStreet, contactItem.otherAddressStreet2, contactItem.otherAddressStreet3, contactItem.otherAddressCity, contactItem.otherAddressState, contactItem.otherAddressPostalCode, contactItem.otherAddressCountry, 1, 3, "Default Other")
+                            updateAddress(contactItem.applicationItemKey, contactItem.otherAddressStreet, contactItem.otherAddressStreet2, contactItem.otherAddressStreet3, contactItem.otherAddressCity, contactItem.otherAddressState, contactItem.otherAddressPostalCode, contactItem.otherAddressCountry, 1, 3, add, "Default Other")
                         Else
                             deleteAddress(contactItem.applicationItemKey, 3)
                         End If
@@ -2044,7 +2066,7 @@ Namespace Sync
                             End If
                             u.logToFile("   >>>    calling calsync update  " & eventItem.subject, 3, "logfile.wjlog")
                             If calendar.updateEvent(eventItem, CMEvent, Nothing, changeEventStatus) Then
-                                addError(StatusCodes.NO_CONTENT)
+                                u.logToFile("   >>>    calsync update done  " & eventItem.subject, 3, "logfile.wjlog")
                             Else
                                 addError(StatusCodes.INTERNAL_SERVER_ERROR)
                             End If
@@ -2255,7 +2277,7 @@ Namespace Sync
             End If
             If errorsExist() Then
                 If result.ContainsKey("errors") Then
-                    result("errors").Add(errors)
+                    result("errors") = errors
                 Else
                     result.Add("errors", errors)
                 End If
