@@ -199,7 +199,7 @@ Namespace Sync
                 d.AddParameter("@GoogleAuthTokenExpireSeconds", authTokenExpireSeconds)
                 d.AddParameter("@GoogleRefreshToken", SqlDbType.VarChar, 1000, refreshToken)
                 d.ExecNonQuery("sptUserPreferenceUpdateGoogleAuth")
-                loadToken()
+                loadToken(True)
                 If _authToken.Length > 0 And _refreshToken.Length > 0 Then
                     Return True
                 End If
@@ -278,9 +278,11 @@ Namespace Sync
         Public Sub writeToLog(messageString As String)
             If u.FileExists(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "LogGoogleOAuthMessages.txt") Then
                 Dim d As String = Now.ToString
-                Dim s As New System.IO.StreamWriter(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "log\GoogleCalDAVOAuth.wjlog", True)
-                s.WriteLine(d & ": " & messageString)
-                s.Close()
+                SyncLock GoogleToken.logLock
+                    Using s As New System.IO.StreamWriter(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "log\GoogleCalDAVOAuth.wjlog", True)
+                        s.WriteLine(d & ": " & messageString)
+                    End Using
+                End SyncLock
             End If
         End Sub
 
