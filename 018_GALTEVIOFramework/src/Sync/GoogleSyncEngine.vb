@@ -86,13 +86,13 @@ Public Class GoogleSyncEngine
         ' WebPublicSiteAddress and SiteID. If it is Nothing while the file exists, the call throws
         ' and False is returned. On success inProcess stays True until synchronize's Finally
         ' clears it.
+        Dim fReader As System.IO.StreamReader = Nothing
         Try
 
             inProcess = True
             Dim fileData As String
             Dim fName As System.IO.FileInfo
             Dim fPath As String = AppDomain.CurrentDomain.BaseDirectory.ToString & "TaskManagerConfig.xml"
-            Dim fReader As System.IO.StreamReader
 
             fName = New System.IO.FileInfo(fPath)
             If fName.Exists() Then
@@ -133,6 +133,7 @@ Public Class GoogleSyncEngine
             fReader = Nothing
             fName = Nothing
         Catch ex As Exception
+            If fReader IsNot Nothing Then fReader.Close()
             logMessage("LoadSettings" + ex.Message, 0, "")
             inProcess = False
             Return False
@@ -185,6 +186,7 @@ Public Class GoogleSyncEngine
                 If mbInstallSiteDebug Then
                     Dim fReaderRequestUsers As New System.IO.StreamReader(AppDomain.CurrentDomain.BaseDirectory.ToString & "requestUsers.xml")
                     Dim responseRequestUsers As String = fReaderRequestUsers.ReadToEnd()
+                    fReaderRequestUsers.Close()
                     ' responseXML starts as Nothing; initRequestXML creates it before LoadXml.
                     initRequestXML()
                     responseXML.LoadXml(responseRequestUsers)
@@ -880,8 +882,9 @@ Public Class GoogleSyncEngine
             logMessage("      COMPLETED - appendExFolder", loggingLevel.detail, "")
         Catch ex As Exception
             ' On any missing node the error is only logged, and folderXML keeps what was built so
-            ' far, so the request still goes out.
+            ' far with <details> closed, so the request still goes out well formed.
             logMessage("********** ERROR EXCEPTION (appendExFolder): " & ex.Message, loggingLevel.errors, "")
+            If Not folderXML.EndsWith("</details>") Then folderXML += "</details>"
         End Try
     End Sub
 
