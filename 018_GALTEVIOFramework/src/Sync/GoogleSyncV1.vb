@@ -530,8 +530,8 @@ Namespace Sync
                 gService.setUserCredentials(msGoogleUserID, msGooglePassword)
 
                 sPostData = "accountType=HOSTED_OR_GOOGLE&" & _
-                "Email=" & msGoogleUserID & "&" & _
-                "Passwd=" & msGooglePassword & "&" & _
+                "Email=" & HttpUtility.UrlEncode(msGoogleUserID) & "&" & _
+                "Passwd=" & HttpUtility.UrlEncode(msGooglePassword) & "&" & _
                 "source=Evrebex-syncApp-1&service=cl"
 
                 ' ClientLogin is posted only as a credential check. An empty reply means sign-in
@@ -544,7 +544,7 @@ Namespace Sync
                 End If
 
                 oQuery = New CalendarQuery()
-                oQuery.Uri = New System.Uri("http://www.google.com/calendar/feeds/default/owncalendars/full")
+                oQuery.Uri = New System.Uri("https://www.google.com/calendar/feeds/default/owncalendars/full")
                 hCalFeed = gService.Query(oQuery)
 
                 logMessage("    STARTING - getGoogleFolders", 2, "")
@@ -654,8 +654,8 @@ Namespace Sync
                 ' Add a check for the login. If it is successful then we can allow the user to not have to login to
                 ' google on a regular basis.
                 Dim sPostData As String = "accountType=HOSTED_OR_GOOGLE&" & _
-                "Email=" + msGoogleUserID + "&" & _
-                "Passwd=" + msGooglePassword + "&" & _
+                "Email=" + HttpUtility.UrlEncode(msGoogleUserID) + "&" & _
+                "Passwd=" + HttpUtility.UrlEncode(msGooglePassword) + "&" & _
                 "source=Evrebex-syncApp-1&service=cl"
 
                 ' An empty reply raises. The catch sets mbSuccessfulLogin to False without
@@ -770,9 +770,9 @@ Namespace Sync
 
                             End If
 
-                            ' exceptionList.lastModified holds the newest update time over every
-                            ' cancelled instance in the feed, not one value per series.
-                            If CDate(gEvent.Updated.ToUniversalTime) > exceptionList.lastModified Then exceptionList.lastModified = CDate(gEvent.Updated.ToUniversalTime)
+                            ' exceptionList.exUpdated holds the newest update time of the cancelled
+                            ' instances of each series, keyed by series UID.
+                            If CDate(gEvent.Updated.ToUniversalTime) > CDate(exceptionList.exUpdated(gEvent.Uid.Value)) Then exceptionList.exUpdated(gEvent.Uid.Value) = CDate(gEvent.Updated.ToUniversalTime)
                         End If
 
                     End If
@@ -922,10 +922,10 @@ Namespace Sync
                 eXML += generateChildNode("body", gEvent.Content.Content, True)
                 eXML += generateChildNode("dateCreated", gEvent.Published.ToUniversalTime, True)
                 ' Reports the newer of two times: the entry's own update time, or the newest
-                ' cancelled-instance time gathered in getEvents. A series whose only change was a
-                ' cancelled instance still gets a later lastModified.
-                If exceptionList.lastModified > CDate(gEvent.Updated.ToUniversalTime) Then
-                    eXML += generateChildNode("lastModified", exceptionList.lastModified, True)
+                ' cancelled-instance time gathered in getEvents for its own UID. A series whose only
+                ' change was a cancelled instance still gets a later lastModified.
+                If CDate(exceptionList.exUpdated(gEvent.Uid.Value)) > CDate(gEvent.Updated.ToUniversalTime) Then
+                    eXML += generateChildNode("lastModified", CDate(exceptionList.exUpdated(gEvent.Uid.Value)), True)
                 Else
                     eXML += generateChildNode("lastModified", gEvent.Updated.ToUniversalTime, True)
                 End If
@@ -954,7 +954,7 @@ Namespace Sync
 
                         eXML += generateChildNode("attendeeStatus", iAttendeeStatus, True)
                         hasEventInfo = True
-                    ElseIf Not hasEventInfo Then
+                    ElseIf Not hasEventInfo AndAlso x = gEvent.Participants.Count - 1 Then
                         eXML += generateChildNode("attendeeStatus", 1, False)
                         hasEventInfo = True
                     End If
@@ -1438,9 +1438,10 @@ Namespace Sync
             Try
                 logMessage("    STARTING - updateEvents", 2, "")
 
-                ' The whole loop shares one Try. The first failing update ends the loop, and later
-                ' events in the response are not updated.
+                ' Each event has its own Try, so one failed update does not stop the remaining
+                ' updates.
                 For Each eventElement As XmlElement In responseItemsXML.SelectNodes("response/folder/update/event")
+                    Try
                     folderID = New Uri(eventElement.SelectSingleNode("dataStoreItemID").InnerText)
                     ' The event is fetched by its stored dataStoreItemID and changed in place, so
                     ' fields not set here keep their Google values.
@@ -1640,6 +1641,7 @@ Namespace Sync
 
                         Dim gWhen As [When]
                         If CBool(eventElement.SelectSingleNode("allDayEvent").InnerText) Then
+                            If startDate.ToShortDateString <> endDate.ToShortDateString Then endDate = endDate.AddDays(1)
                             gWhen = New [When](New DateTime(startDate.Year, startDate.Month, startDate.Day), New DateTime(endDate.Year, endDate.Month, endDate.Day), True)
                         Else
                             ' An OriginalEvent link is set only for timed exceptions whose parent
@@ -1673,6 +1675,7 @@ Namespace Sync
 
                     Dim reminder As Reminder = New Reminder()
                     reminder.Minutes = eventElement.SelectSingleNode("reminder").InnerText
+                    gEvent.Reminders.Clear()
                     gEvent.Reminders.Add(reminder)
 
                     If u.DBBool(eventElement.SelectSingleNode("isPrivate").InnerText) Then
@@ -1687,6 +1690,9 @@ Namespace Sync
 
                     Dim resultEvent As AtomEntry = myService.Update(gEvent)
 
+                    Catch ex As Exception
+                        logMessage("********** ERROR EXCEPTION: (updateEvents) " & ex.Message, 0, "")
+                    End Try
                 Next
                 logMessage("    COMPLETED - updateEvents" & vbNewLine, 2, "")
 
@@ -2213,7 +2219,7 @@ Namespace Sync
                         gEvent.Delete()
                     Catch ex As Exception
                         ' A 404 means the entry is already gone and is not treated as an error.
-                        If ex.InnerException.Message <> "The remote server returned an error: (404) Not Found." Then
+                        If ex.InnerException Is Nothing OrElse ex.InnerException.Message <> "The remote server returned an error: (404) Not Found." Then
                             logMessage("********** ERROR INNER EXCEPTION: (deleteEvents [immediateDelete] ) " & ex.Message, 0, "")
                             Throw New Exception(ex.Message)
                         End If
