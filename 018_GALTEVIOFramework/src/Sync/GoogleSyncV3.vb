@@ -437,7 +437,9 @@ Public Class GoogleSyncV3
             tokens = getAccessToken()
         Else
             tokens = getRefreshToken()
-            msGoogleRefreshToken = CStr(CType(tokens, Hashtable)("refresh_token"))
+            If tokens IsNot Nothing Then
+                msGoogleRefreshToken = CStr(CType(tokens, Hashtable)("refresh_token"))
+            End If
         End If
         If tokens Is Nothing Then
             Throw New Exception("100 - oauth response is nothing ... can't get access token")
@@ -506,18 +508,28 @@ Public Class GoogleSyncV3
             req.ContentLength = rData.Length
             req.Method = postType
             req.Timeout = timeout
-            Dim reqStream As System.IO.Stream = req.GetRequestStream
-            reqStream.Write(rData, 0, rData.Length)
-            reqStream.Close()
-            reqStream = req.GetResponse().GetResponseStream()
-            Dim oStreamReader As New System.IO.StreamReader(reqStream, System.Text.Encoding.UTF8)
-            Dim sResult As String = oStreamReader.ReadToEnd()
-            reqStream.Close()
-            oStreamReader.Close()
-            req = Nothing
-            reqStream = Nothing
-            oStreamReader = Nothing
-            Return sResult.ToString
+            Dim reqStream As System.IO.Stream = Nothing
+            Dim oResponse As Net.WebResponse = Nothing
+            Dim oStreamReader As System.IO.StreamReader = Nothing
+            Try
+                reqStream = req.GetRequestStream
+                reqStream.Write(rData, 0, rData.Length)
+                reqStream.Close()
+                oResponse = req.GetResponse()
+                reqStream = oResponse.GetResponseStream()
+                oStreamReader = New System.IO.StreamReader(reqStream, System.Text.Encoding.UTF8)
+                Dim sResult As String = oStreamReader.ReadToEnd()
+                reqStream.Close()
+                oStreamReader.Close()
+                req = Nothing
+                reqStream = Nothing
+                oStreamReader = Nothing
+                Return sResult.ToString
+            Finally
+                If oStreamReader IsNot Nothing Then oStreamReader.Close()
+                If reqStream IsNot Nothing Then reqStream.Close()
+                If oResponse IsNot Nothing Then oResponse.Close()
+            End Try
         Catch ex As Exception
             logMessage("The remote request could not be processed.  An error occurred. Error = " & ex.Message, 0)
             Return ""
@@ -541,7 +553,7 @@ Public Class GoogleSyncV3
 
         logMessage("    STARTING - getGoogleFolders", 2)
         Try
-            If refreshToken.Length = 0 Then
+            If msGoogleRefreshToken.Length = 0 Then
                 ajaxResponse = getRefreshToken()
                 If ajaxResponse Is Nothing Then
                     Return
@@ -565,7 +577,7 @@ Public Class GoogleSyncV3
             eventsResults = serializer.DeserializeObject(str)
 
             For ix As Integer = 0 To CInt(eventsResults("items").length - 1)
-                appendFolder(CType(eventsResults("items")(ix), ASObject), mlUserKey)
+                folderXML &= appendFolder(CType(eventsResults("items")(ix), ASObject), mlUserKey)
             Next
 
         Catch ex As Exception
@@ -715,7 +727,7 @@ Public Class GoogleSyncV3
         'get calendar id
         getToken()
         auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
-        calendarID = folder.SelectSingleNode("folderID").InnerText
+        calendarID = Uri.EscapeDataString(folder.SelectSingleNode("folderID").InnerText)
 
         response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & calendarID & "/events" & query, "", HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", auth, False, "", "", False, True, True, True, False, "")
 
@@ -930,7 +942,7 @@ Public Class GoogleSyncV3
                 If serializer Is Nothing Then
                     serializer = New Converters.WJsonSerializer
                 End If
-                calendarID = responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText
+                calendarID = Uri.EscapeDataString(responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText)
                 If CDbl(eventElement.SelectSingleNode("instanceType").InnerText) = 3 Then
                     'Add Events Exceptions
                     eventResult = addEventExceptions(responseItemsXML, eventElement, calendarID)
@@ -1028,7 +1040,7 @@ Public Class GoogleSyncV3
                 If serializer Is Nothing Then
                     serializer = New Converters.WJsonSerializer
                 End If
-                calendarID = responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText
+                calendarID = Uri.EscapeDataString(responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText)
                 eventID = eventElement.SelectSingleNode("dataStoreItemID").InnerText
                 'Get Existing Event
                 getToken()
@@ -1079,7 +1091,7 @@ Public Class GoogleSyncV3
                     End If
                     getToken()
                     auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
-                    response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText & "/events/" & eventUri, "", HTTPService.HTTPMethod.HTTP_DELETE, "application/json", auth, False, "", "", False, True, True, True, False, "")
+                    response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & Uri.EscapeDataString(responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText) & "/events/" & eventUri, "", HTTPService.HTTPMethod.HTTP_DELETE, "application/json", auth, False, "", "", False, True, True, True, False, "")
                     eventResult = serializer.DeserializeObject(response)
 
                 Catch ex As Exception
@@ -1109,7 +1121,7 @@ Public Class GoogleSyncV3
                                 End If
                                 getToken()
                                 auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
-                                response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText & "/events/" & eventElement.SelectSingleNode("dataStoreItemID").InnerText, "", HTTPService.HTTPMethod.HTTP_DELETE, "application/json", auth, False, "", "", False, True, True, True, False, "")
+                                response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & Uri.EscapeDataString(responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText) & "/events/" & eventElement.SelectSingleNode("dataStoreItemID").InnerText, "", HTTPService.HTTPMethod.HTTP_DELETE, "application/json", auth, False, "", "", False, True, True, True, False, "")
                                 eventResult = serializer.DeserializeObject(response)
 
                             Catch ex As Exception
@@ -1443,34 +1455,41 @@ Public Class GoogleSyncV3
             End If
 
             query = "?v=3.0&group=" & HttpUtility.UrlEncode(folder.SelectSingleNode("folderID").InnerText)
-            response = HTTPService.Send("https://www.google.com/m8/feeds/contacts/default/full" & query, "", HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", auth, False, "", "", False, True, True, True, False, "")
+            Dim nextUrl As String = "https://www.google.com/m8/feeds/contacts/default/full" & query
+            Do While nextUrl.Length > 0
+                response = HTTPService.Send(nextUrl, "", HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", auth, False, "", "", False, True, True, True, False, "")
 
-            Dim oData As New XmlDocument
-            oData.LoadXml(response)
-            Dim nsMgr As New XmlNamespaceManager(oData.NameTable)
-            nsMgr.AddNamespace("a", "http://www.w3.org/2005/Atom")
-            nsMgr.AddNamespace("gContact", "http://schemas.google.com/contact/2008")
-            nsMgr.AddNamespace("batch", "http://schemas.google.com/gdata/batch")
-            nsMgr.AddNamespace("gd", "http://schemas.google.com/g/2005")
+                Dim oData As New XmlDocument
+                oData.LoadXml(response)
+                Dim nsMgr As New XmlNamespaceManager(oData.NameTable)
+                nsMgr.AddNamespace("a", "http://www.w3.org/2005/Atom")
+                nsMgr.AddNamespace("gContact", "http://schemas.google.com/contact/2008")
+                nsMgr.AddNamespace("batch", "http://schemas.google.com/gdata/batch")
+                nsMgr.AddNamespace("gd", "http://schemas.google.com/g/2005")
 
-            For Each contact As XmlElement In oData.SelectNodes("a:feed/a:entry", nsMgr)
-                Dim addContact As Boolean = False
-                For Each contactGroup As XmlElement In contact.SelectNodes("gContact:groupMembershipInfo", nsMgr)
-                    If contactGroup.SelectSingleNode("@href").Value.Contains(folder.SelectSingleNode("folderID").InnerText) Then
-                        updatedDate = contact.SelectSingleNode("a:updated", nsMgr).InnerText
-                        If updatedDate.ToUniversalTime > cStartDate Then
-                            eventsXML &= appendContact(oData, nsMgr, contact)
+                For Each contact As XmlElement In oData.SelectNodes("a:feed/a:entry", nsMgr)
+                    Dim addContact As Boolean = False
+                    For Each contactGroup As XmlElement In contact.SelectNodes("gContact:groupMembershipInfo", nsMgr)
+                        If contactGroup.SelectSingleNode("@href").Value.Contains(folder.SelectSingleNode("folderID").InnerText) Then
+                            updatedDate = contact.SelectSingleNode("a:updated", nsMgr).InnerText
+                            If updatedDate.ToUniversalTime > cStartDate Then
+                                eventsXML &= appendContact(oData, nsMgr, contact)
+                            End If
+                            Dim eVal As New EntityCheck
+                            eVal.lastModified = getNodeValue(contact, "a:updated", nsMgr, Nothing)
+                            eVal.permanentURL = getNodeValue(contact, "a:id", nsMgr, Nothing)
+                            eVal.etag = getNodeValue(contact, "@gd:etag", nsMgr, Nothing)
+                            allDSEventsXML &= appendCheckForDeletes(eVal)
                         End If
-                        Dim eVal As New EntityCheck
-                        eVal.lastModified = getNodeValue(contact, "a:updated", nsMgr, Nothing)
-                        eVal.permanentURL = getNodeValue(contact, "a:id", nsMgr, Nothing)
-                        eVal.etag = getNodeValue(contact, "@gd:etag", nsMgr, Nothing)
-                        allDSEventsXML &= appendCheckForDeletes(eVal)
-                    End If
-                Next
+                    Next
 
-            Next
-            logMessage("          - GetEvents ... Number of Records: " & oData.SelectNodes("a:feed/a:entry", nsMgr).Count, 1)
+                Next
+                logMessage("          - GetEvents ... Number of Records: " & oData.SelectNodes("a:feed/a:entry", nsMgr).Count, 1)
+                nextUrl = ""
+                If oData.SelectSingleNode("a:feed/a:link[@rel='next']/@href", nsMgr) IsNot Nothing Then
+                    nextUrl = oData.SelectSingleNode("a:feed/a:link[@rel='next']/@href", nsMgr).Value
+                End If
+            Loop
         Catch ex As Exception
             logMessage("      ERROR - in getContats ... " & ex.Message, 0)
         End Try
@@ -1564,7 +1583,7 @@ Public Class GoogleSyncV3
                 addContact &= "</entry>"
                 addContactsXML &= addContact
             Catch ex As Exception
-
+                logMessage("********** ERROR EXCEPTION: (addContacts) " & ex.Message, 0)
             End Try
         Next
     End Sub
@@ -1806,7 +1825,7 @@ Public Class GoogleSyncV3
                     sMonth = birthdate.Month
                 End If
 
-                sDate = birthdate.Year & "-" & sMonth & "-" & birthdate.Day
+                sDate = birthdate.Year & "-" & sMonth & "-" & birthdate.Day.ToString("00")
                 If root.SelectSingleNode("gContact:birthday/@when", nsMgr) IsNot Nothing Then
                     root.SelectSingleNode("gContact:birthday/@when", nsMgr).Value = sDate
                 Else
@@ -1816,7 +1835,7 @@ Public Class GoogleSyncV3
                 End If
             Else
                 If root.SelectSingleNode("gContact:birthday/@when", nsMgr) IsNot Nothing Then
-                    root.RemoveChild(root.SelectSingleNode("gContact:birthday/@when", nsMgr))
+                    root.RemoveChild(root.SelectSingleNode("gContact:birthday", nsMgr))
                 End If
             End If
         Catch ex As Exception
@@ -1949,8 +1968,8 @@ Public Class GoogleSyncV3
                     End If
                 End If
             Else
-                If root.SelectSingleNode("a:entry/gd:structuredPostalAddress[@rel='http://schemas.google.com/g/2005#other']/gd:formattedAddress", nsMgr) IsNot Nothing Then
-                    root.RemoveChild(root.SelectSingleNode("a:entry/gd:structuredPostalAddress[@rel='http://schemas.google.com/g/2005#other']/gd:formattedAddress", nsMgr))
+                If root.SelectSingleNode("gd:structuredPostalAddress[@rel='" & addressTypeRel & "']/gd:formattedAddress", nsMgr) IsNot Nothing Then
+                    root.SelectSingleNode("gd:structuredPostalAddress[@rel='" & addressTypeRel & "']", nsMgr).RemoveChild(root.SelectSingleNode("gd:structuredPostalAddress[@rel='" & addressTypeRel & "']/gd:formattedAddress", nsMgr))
                 End If
 
 
@@ -2030,19 +2049,19 @@ Public Class GoogleSyncV3
         Dim sRequestXML As String = ""
         Dim sMonth As String = ""
         sRequestXML &= "<category scheme='http://schemas.google.com/g/2005#kind' term='http://schemas.google.com/contact/2008#contact'/>"
-        sRequestXML &= "<title>" & u.XMLGetNodeValue(contactElement, "firstName", Nothing) & " " & u.XMLGetNodeValue(contactElement, "lastName", Nothing) & "</title>"
+        sRequestXML &= "<title>" & System.Security.SecurityElement.Escape(u.XMLGetNodeValue(contactElement, "firstName", Nothing) & " " & u.XMLGetNodeValue(contactElement, "lastName", Nothing)) & "</title>"
 
         If u.XMLGetNodeValue(contactElement, "notes", Nothing).Length > 0 Then
-            sRequestXML &= "<content>" & u.XMLGetNodeValue(contactElement, "notes", Nothing) & "</content>"
+            sRequestXML &= "<content>" & System.Security.SecurityElement.Escape(u.XMLGetNodeValue(contactElement, "notes", Nothing)) & "</content>"
         End If
         If u.XMLGetNodeValue(contactElement, "firstName", Nothing).Length > 0 Or u.XMLGetNodeValue(contactElement, "lastName", Nothing).Length > 0 Then
             sRequestXML &= "<gd:name>"
             If u.XMLGetNodeValue(contactElement, "firstName", Nothing).Length > 0 Then
-                sRequestXML &= "<gd:givenName>" & u.XMLGetNodeValue(contactElement, "firstName", Nothing) & "</gd:givenName>"
+                sRequestXML &= "<gd:givenName>" & System.Security.SecurityElement.Escape(u.XMLGetNodeValue(contactElement, "firstName", Nothing)) & "</gd:givenName>"
 
             End If
             If u.XMLGetNodeValue(contactElement, "lastName", Nothing).Length > 0 Then
-                sRequestXML &= "<gd:familyName>" & u.XMLGetNodeValue(contactElement, "lastName", Nothing) & "</gd:familyName>"
+                sRequestXML &= "<gd:familyName>" & System.Security.SecurityElement.Escape(u.XMLGetNodeValue(contactElement, "lastName", Nothing)) & "</gd:familyName>"
             End If
             sRequestXML &= "</gd:name>"
         End If
@@ -2054,13 +2073,13 @@ Public Class GoogleSyncV3
             Else
                 sMonth = birthdate.Month
             End If
-            sRequestXML &= "<gContact:birthday when='" & birthdate.Year & "-" & sMonth & "-" & birthdate.Day & "'/>"
+            sRequestXML &= "<gContact:birthday when='" & birthdate.Year & "-" & sMonth & "-" & birthdate.Day.ToString("00") & "'/>"
         End If
 
         If u.XMLGetNodeValue(contactElement, "company", Nothing).Length > 0 Or u.XMLGetNodeValue(contactElement, "jobTitle", Nothing).Length > 0 Then
             sRequestXML &= "<gd:organization rel='http://schemas.google.com/g/2005#work'>"
             If u.XMLGetNodeValue(contactElement, "company", Nothing).Length > 0 Then
-                sRequestXML &= "<gd:orgName>" & u.XMLGetNodeValue(contactElement, "company", Nothing) & "</gd:orgName>"
+                sRequestXML &= "<gd:orgName>" & System.Security.SecurityElement.Escape(u.XMLGetNodeValue(contactElement, "company", Nothing)) & "</gd:orgName>"
             End If
             If u.XMLGetNodeValue(contactElement, "jobTitle", Nothing).Length > 0 Then
                 sRequestXML &= "<gd:orgTitle>" & u.XMLGetNodeValue(contactElement, "jobTitle", Nothing) & "</gd:orgTitle>"
