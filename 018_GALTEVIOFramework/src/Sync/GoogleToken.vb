@@ -153,7 +153,7 @@ Namespace Sync
                 d.AddParameter("@GoogleRefreshToken", SqlDbType.VarChar, 1000, refreshToken, 0, 0)
                 d.ExecNonQuery("sptUserUpdateGoogleAuth")
                 writeToLog("Returned from sptUserUpdateGoogleAuth...loadToken next")
-                loadToken(False)
+                loadToken(True)
                 writeToLog("Back from loadToken")
                 If _authToken.Length > 0 And _refreshToken.Length > 0 Then
                     writeToLog("returning True")
@@ -231,14 +231,19 @@ Namespace Sync
             Return "(" & value.Length & " characters)"
         End Function
 
+        Friend Shared ReadOnly logLock As New Object
+
         Public Sub writeToLog(ByVal messageString As String)
             If Not u.FileExists(AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "LogGoogleOAuthMessages.txt") Then
                 Exit Sub
             End If
             Dim currentDateTime As String = Now().ToString
-            Dim streamwriter As New System.IO.StreamWriter(AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "log\GoogleCalDAVOAuth.wjlog", True)
-            streamwriter.WriteLine(currentDateTime & ": " & messageString)
-            streamwriter.Close()
+            SyncLock logLock
+                Using streamwriter As New System.IO.StreamWriter(AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "log\GoogleCalDAVOAuth.wjlog", True)
+                    streamwriter.WriteLine(currentDateTime & ": " & messageString)
+                    streamwriter.Close()
+                End Using
+            End SyncLock
         End Sub
 
     End Class
