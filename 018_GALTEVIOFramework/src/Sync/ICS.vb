@@ -305,7 +305,7 @@ Public Class ICS
         mrowCalendar.Item("ReminderTime") = 0
 
         'Ensure that the organizer email is not used if the user creating the task (reminder) is also assigned to it
-        mlCalendarKey = u.OverrideNull(mrowCalendar.Item("CalendarKey"), 0)
+        mlCalendarKey = 0
         msEntity = "Organizer"
         mlEntityKey = 0
 
@@ -337,7 +337,7 @@ Public Class ICS
         mrowCalendar.Item("ReminderTime") = 0
 
         'Ensure that the organizer email is not used if the user creating the task (reminder) is also assigned to it
-        mlCalendarKey = u.OverrideNull(mrowCalendar.Item("CalendarKey"), 0)
+        mlCalendarKey = 0
         msEntity = "Organizer"
         mlEntityKey = 0
 
@@ -390,6 +390,7 @@ Public Class ICS
     End Function
 
     Private Function BuildData(ByVal beginTag As Boolean, ByVal endTag As Boolean, ByVal timeZoneIndex As Integer, Optional ByVal ver10 As Boolean = False, Optional ByVal clientID As Integer = 0, Optional ByVal CMFolderKey As Long = -1, Optional ByVal RequestSource As String = "", Optional ByVal forceICSTimeZone As Boolean = False, Optional ByVal noTimeZoneBlock As Boolean = False, Optional ByVal includeAttendees As Boolean = True, Optional ByVal includeReminderTime As Boolean = True, Optional ByVal calendarFeed As Boolean = False, Optional ByVal noTZID As Boolean = False, Optional ByVal includeDescription As Boolean = False, Optional ByVal trimDescription As Boolean = False) As Boolean
+        Dim startLength As Integer = msICS.Length
         Try
             Dim dteAlarm As Date
             Dim dteLocal As Date
@@ -552,26 +553,24 @@ Public Class ICS
 
             If u.OverrideNull(mrowCalendar.Item("AllDayEvent"), 0) = 1 Then
                 If ver10 Then
-                    ' DTEND is rebuilt at the rule's month and day like DTSTART. Then the day and
-                    ' month counts DateDiff finds between EventStart and EventEnd are added, and
-                    ' any one-month push made to DTSTART is repeated.
+                    ' DTEND is rebuilt at the rule's month and day like DTSTART. Then any one-month
+                    ' push made to DTSTART is repeated, and the time from EventStart to EventEnd is
+                    ' added.
                     If DateAndTime.Day(u.OverrideNull(mrowCalendar.Item("EventStart"), CDate("1/1/1900"))) > u.OverrideNull(mrowCalendar.Item("ByMonthDay"), 0) Or u.OverrideNull(mrowCalendar.Item("ByMonth"), 0) > DateAndTime.Month(u.OverrideNull(mrowCalendar.Item("EventStart"), CDate("1/1/1900"))) Then
-                        Dim monthDiff As Long = DateAndTime.DateDiff(DateInterval.Month, mrowCalendar.Item("EventStart"), mrowCalendar.Item("EventEnd"))
-                        Dim dayDiff As Long = DateAndTime.DateDiff(DateInterval.Day, mrowCalendar.Item("EventStart"), mrowCalendar.Item("EventEnd"))
                         Dim year As Integer = 0
 
                         If beginNewEvent Then
-                            year = DateAndTime.Year(mrowCalendar.Item("EventEnd")) + 1
+                            year = DateAndTime.Year(mrowCalendar.Item("EventStart")) + 1
                         Else
-                            ' Example: start and end in 2020 keep 2020. Start in 2020 and end in
-                            ' 2021 gives 2022.
-                            year = DateAndTime.Year(mrowCalendar.Item("EventEnd")) + (DateAndTime.Year(mrowCalendar.Item("EventEnd")) - DateAndTime.Year(mrowCalendar.Item("EventStart")))
+                            ' The start's year is kept, as for DTSTART. The time to EventEnd is
+                            ' added below.
+                            year = DateAndTime.Year(mrowCalendar.Item("EventStart"))
                         End If
 
                         Dim month As Integer
 
                         If mrowCalendar.Item("ByMonth") = 0 Then
-                            month = DateAndTime.Month(mrowCalendar.Item("EventEnd"))
+                            month = DateAndTime.Month(mrowCalendar.Item("EventStart"))
                         Else
                             month = mrowCalendar.Item("ByMonth")
                         End If
@@ -579,17 +578,16 @@ Public Class ICS
                         Dim day As Integer
 
                         If mrowCalendar.Item("ByMonthDay") = 0 Then
-                            day = DateAndTime.Day(mrowCalendar.Item("EventEnd"))
+                            day = DateAndTime.Day(mrowCalendar.Item("EventStart"))
                         Else
                             day = mrowCalendar.Item("ByMonthDay")
                         End If
 
-                        Dim dteEnd As Date = New Date(year, month, CType(day, Integer), DateAndTime.Hour(mrowCalendar.Item("EventEnd")), DateAndTime.Minute(mrowCalendar.Item("EventEnd")), DateAndTime.Second(mrowCalendar.Item("EventEnd")))
-
-                        dteEnd = dteEnd.AddDays(dayDiff)
-                        dteEnd = dteEnd.AddMonths(monthDiff)
+                        Dim dteEnd As Date = New Date(year, month, CType(day, Integer), DateAndTime.Hour(mrowCalendar.Item("EventStart")), DateAndTime.Minute(mrowCalendar.Item("EventStart")), DateAndTime.Second(mrowCalendar.Item("EventStart")))
 
                         If tempDateAllDay Then dteEnd = dteEnd.AddMonths(1)
+
+                        dteEnd = dteEnd.Add(CDate(mrowCalendar.Item("EventEnd")).Subtract(CDate(mrowCalendar.Item("EventStart"))))
 
                         addDateLine("DTEND", tzID, timeZoneIndex, dteEnd, False, , , , noTZID)
 
@@ -606,21 +604,18 @@ Public Class ICS
                 If ver10 Then
 
                     If DateAndTime.Day(u.OverrideNull(mrowCalendar.Item("EventStart"), CDate("1/1/1900"))) > u.OverrideNull(mrowCalendar.Item("ByMonthDay"), 0) Or u.OverrideNull(mrowCalendar.Item("ByMonth"), 0) > DateAndTime.Month(u.OverrideNull(mrowCalendar.Item("EventStart"), CDate("1/1/1900"))) Then
-                        Dim monthDiff As Long = DateAndTime.DateDiff(DateInterval.Month, mrowCalendar.Item("EventStart"), mrowCalendar.Item("EventEnd"))
-                        Dim dayDiff As Long = DateAndTime.DateDiff(DateInterval.Day, mrowCalendar.Item("EventStart"), mrowCalendar.Item("EventEnd"))
-
                         Dim year As Integer = 0
 
                         If beginNewEvent Then
-                            year = DateAndTime.Year(mrowCalendar.Item("EventEnd")) + 1
+                            year = DateAndTime.Year(mrowCalendar.Item("EventStart")) + 1
                         Else
-                            year = DateAndTime.Year(mrowCalendar.Item("EventEnd")) + (DateAndTime.Year(mrowCalendar.Item("EventEnd")) - DateAndTime.Year(mrowCalendar.Item("EventStart")))
+                            year = DateAndTime.Year(mrowCalendar.Item("EventStart"))
                         End If
 
                         Dim month As Integer
 
                         If mrowCalendar.Item("ByMonth") = 0 Then
-                            month = DateAndTime.Month(mrowCalendar.Item("EventEnd"))
+                            month = DateAndTime.Month(mrowCalendar.Item("EventStart"))
                         Else
                             month = mrowCalendar.Item("ByMonth")
                         End If
@@ -628,17 +623,16 @@ Public Class ICS
                         Dim day As Integer
 
                         If mrowCalendar.Item("ByMonthDay") = 0 Then
-                            day = DateAndTime.Day(mrowCalendar.Item("EventEnd"))
+                            day = DateAndTime.Day(mrowCalendar.Item("EventStart"))
                         Else
                             day = mrowCalendar.Item("ByMonthDay")
                         End If
 
-                        Dim dteEnd As Date = New Date(year, month, CType(day, Integer), DateAndTime.Hour(mrowCalendar.Item("EventEnd")), DateAndTime.Minute(mrowCalendar.Item("EventEnd")), DateAndTime.Second(mrowCalendar.Item("EventEnd")))
-
-                        dteEnd = dteEnd.AddDays(dayDiff)
-                        dteEnd = dteEnd.AddMonths(monthDiff)
+                        Dim dteEnd As Date = New Date(year, month, CType(day, Integer), DateAndTime.Hour(mrowCalendar.Item("EventStart")), DateAndTime.Minute(mrowCalendar.Item("EventStart")), DateAndTime.Second(mrowCalendar.Item("EventStart")))
 
                         If tempDateAllDay Then dteEnd = dteEnd.AddMonths(1)
+
+                        dteEnd = dteEnd.Add(CDate(mrowCalendar.Item("EventEnd")).Subtract(CDate(mrowCalendar.Item("EventStart"))))
 
                         addDateLine("DTEND", tzID, timeZoneIndex, dteEnd, True, , , , noTZID)
 
@@ -783,7 +777,7 @@ Public Class ICS
                             If tzID = "GMT" Or IsNothing(tzID) Or alwaysGMT Then
                                 If calendarFeed Then
                                     If mrowCalendar.Item("AllDayEvent") = 1 Then
-                                        addDateLine("EXDATE;VALUE=DATE", tzID, timeZoneIndex, dv.Item("OriginalStart"), False, noTZID)
+                                        addDateLine("EXDATE;VALUE=DATE", tzID, timeZoneIndex, FormatICSDate(CDate(dv.Item("OriginalStart")), False), False, noTZID)
                                     Else
                                         'Fix the recurrence id which should not have a seconds component
                                         If IsDate(mrowCalendar.Item("EventStart")) And IsDate(dv.Item("OriginalStart")) Then
@@ -849,6 +843,7 @@ Public Class ICS
 
             Return True
         Catch ex As Exception
+            msICS = msICS.Substring(0, startLength)
             Return False
         End Try
     End Function
@@ -1003,7 +998,8 @@ Public Class ICS
 
                 tzID = getTZID(xmlTimeZone)
 
-                AddLine("TZID:" & tzID & " X-LIC-LOCATION:" & tzID)
+                AddLine("TZID:" & tzID)
+                AddLine("X-LIC-LOCATION:" & tzID)
 
                 Dim nodeListStandard As XmlNodeList = xmlTimeZone.SelectNodes("standard")
                 Dim nodeListDaylight As XmlNodeList = xmlTimeZone.SelectNodes("daylight")
@@ -1140,8 +1136,8 @@ Public Class ICS
     Private Sub GetAttendees()
         Dim dv As DataView
 
-        ' Positive keys are calendar events. Zero and negative keys come from BuildActivityICS,
-        ' which stores the activity key negated.
+        ' Positive keys are calendar events. Zero and negative keys take the activity branch;
+        ' BuildActivityICS stores the activity key negated.
         If mlCalendarKey > 0 Then
             d.RemoveParameters(False)
             d.AddParameter("@CalendarKey", mlCalendarKey, 0, 0)
@@ -1215,6 +1211,7 @@ Public Class ICS
 
         miPattern = u.OverrideNull(mrowCalendar.Item("Pattern"), 0)
         msRangeEndType = u.OverrideNull(mrowCalendar.Item("RecurringEndType"), "")
+        mbRangeNoEnd = False : mbRangeEndOccurence = False : mbRangeEndByDate = False
         ' The end type strings must match the stored values exactly, including the spelling
         ' "Occurence".
         If msRangeEndType = "NoEndDate" Then
@@ -1384,6 +1381,7 @@ Public Class ICS
 
         miPattern = u.OverrideNull(mrowCalendar.Item("Pattern"), 0)
         msRangeEndType = u.OverrideNull(mrowCalendar.Item("RecurringEndType"), "")
+        mbRangeNoEnd = False : mbRangeEndOccurence = False : mbRangeEndByDate = False
         If msRangeEndType = "NoEndDate" Then
             mbRangeNoEnd = True
             msRecurRangeEndDate = ""
@@ -1431,7 +1429,7 @@ Public Class ICS
                     nRECURR = miMonths
                 Else 'Week
                     nFREQ = nFREQ & "P"
-                    nPATTERN = miWeekRange & "+ "
+                    nPATTERN = IIf(miWeekRange = 5, "1- ", miWeekRange & "+ ")
 
                     Select Case miDayRange
                         Case 1 'Day of the week of the month
@@ -1535,6 +1533,11 @@ Public Class ICS
     ''' takes 2 for workdays, 3 for weekends, or 4 to 10 for Sunday to Saturday.
     ''' </summary>
     Protected Sub GetSettings()
+        mbDayPattern = False : mbDayPatternNumber = False : mbDayPatternWeekday = False : mbWeekPattern = False
+        mbMonthPattern = False : mbMonthDayPattern = False : mbMonthWeekPattern = False
+        mbYearPattern = False : mbYearDatePattern = False : mbYearMonthPattern = False : mbYearWeekPattern = False
+        mbSunday = False : mbMonday = False : mbTuesday = False : mbWednesday = False
+        mbThursday = False : mbFriday = False : mbSaturday = False
 
         Select Case u.OverrideNull(mrowCalendar.Item("Freq"))
             Case "DAILY"
