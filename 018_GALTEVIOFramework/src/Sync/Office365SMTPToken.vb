@@ -103,7 +103,8 @@ Public Class Office365SMTPToken
 		d.AddParameter("@CompanyKey", s.CompanyKey)
 		Dim objDataRow As DataRow = d.ExecuteDataRow("sptPreferenceGetOffice365Auth")
 
-		data.Add("Office365SMTPAuthToken", u.getASObjectFromDataRow(objDataRow)("Office365SMTPAuthToken"))
+		Dim smtpAuthToken As String = u.OverrideBlank(u.getASObjectFromDataRow(objDataRow)("Office365SMTPAuthToken"))
+		data.Add("Office365SMTPAuthToken", smtpAuthToken.Length > 0)
 
 		Return setResponse()
 	End Function
@@ -153,6 +154,9 @@ Public Class Office365SMTPToken
 					appendError("Error: Unable to validate user and company (2)")
 					Return False
 				End If
+			Else
+				appendError("Error: Unable to validate user and company (3)")
+				Return False
 			End If
 
 			Dim returnURL As String = getReturnURL()
@@ -188,7 +192,7 @@ Public Class Office365SMTPToken
 			d.AddParameter("@Office365AuthTokenExpireSeconds", authTokenExpireSeconds)
 			d.AddParameter("@Office365RefreshToken", SqlDbType.VarChar, 5000, refreshToken)
 			d.ExecNonQuery("sptPreferenceUpdateOffice365Auth")
-			loadToken()
+			loadToken(True)
 
 			If _authToken.Length > 0 And _refreshToken.Length > 0 Then Return True
 		End If
