@@ -56,7 +56,8 @@ Public Class SyncManager
                     ' Claiming the row keeps the next SELECT from picking it again. If a later
                     ' step throws, the row stays claimed, so the loop moves on instead of retrying
                     ' the same entry forever.
-                    d.ExecNonQuery(CommandType.Text, "UPDATE tSyncCalendar SET Processing = 1, ProcessingID = '" & processorID.Replace("'", "''") & "' WHERE CalendarKey = " & CLng(r("CalendarKey")), True)
+                    ' Only an unclaimed row is taken. If another run claimed it first, it is skipped.
+                    If d.ExecNonQuery(CommandType.Text, "UPDATE tSyncCalendar SET Processing = 1, ProcessingID = '" & processorID.Replace("'", "''") & "' WHERE CalendarKey = " & CLng(r("CalendarKey")) & " AND ISNULL(Processing,0) = 0", True) = 0 Then Exit Try
 
                     d.RemoveParameters(False)
                     ' Attendees marked 'X' are handled as deletions by the loop below.
