@@ -258,16 +258,16 @@ Namespace Sync
                 Dim verb As String = u.OverrideBlank(Me.request.RequestType).ToUpper
 
                 If LOG_DEBUG Then u.logDebug("CalDAV Request Verb: " & verb & "; Path: " & Me.path & vbCrLf & "; Body: " & Me.body & vbCrLf & vbCrLf)
-                ' A blank body gets 200 here before authentication runs, so only requests that
-                ' carry a body reach the verb handlers below.
-                If u.OverrideBlank(Me.body).Length = 0 Then
+                ' A blank body gets 200 here before authentication runs, except for GET, DELETE
+                ' and OPTIONS, which go on to the verb handlers below.
+                If u.OverrideBlank(Me.body).Length = 0 AndAlso verb <> "GET" AndAlso verb <> "DELETE" AndAlso verb <> "OPTIONS" Then
                     Me.setupResponse(StatusCodes.OK)
                     Exit Sub
                 End If
                 ' Despite its name, noBody becomes True as soon as any character is not NUL. A
                 ' body made only of NUL characters is answered like an empty one: OPTIONS is still
-                ' served, DELETE goes on to authentication, and every other verb gets 200 with
-                ' nothing done.
+                ' served, GET and DELETE go on to authentication, and every other verb gets 200
+                ' with nothing done.
                 Dim noBody As Boolean = False
                 For i As Long = 0 To Me.body.Length - 1
                     If Asc(Me.body.Substring(CInt(i), 1)) <> 0 Then
@@ -281,7 +281,7 @@ Namespace Sync
                     If verb = "OPTIONS" Then
                         Me.options()
                         Exit Sub
-                    ElseIf verb <> "DELETE" Then
+                    ElseIf verb <> "DELETE" AndAlso verb <> "GET" Then
                         Me.setupResponse(StatusCodes.OK)
                         Exit Sub
                     End If
@@ -424,7 +424,7 @@ Namespace Sync
                 End If
                 Dim ics As String = csync.getICSTextIncludingChildren(event_Renamed, s.SystemEmail("system@mailhost.example"), True, True, folder.CMFolderKey)
                 If ics.Length > 0 Then response.Write(ics)
-                Me.setupResponse(StatusCodes.OK, ics.Length, "text/calendar")
+                Me.setupResponse(StatusCodes.OK, System.Text.Encoding.UTF8.GetByteCount(ics), "text/calendar")
                 logDebug("CalDAV Response StatusCode: " & Me.response.StatusCode & ". Body: " & ics)
             Else
                 Me.setupResponse(StatusCodes.NOT_FOUND)
@@ -922,8 +922,8 @@ Namespace Sync
                         End If
                 End Select
             End If
-            ' The Content-Length is the length of the serialized XML string.
-            setupResponse(StatusCodes.MULTISTATUS, contentLength:=root.OuterXml.Length)
+            ' The Content-Length is the UTF-8 byte count of the serialized XML string.
+            setupResponse(StatusCodes.MULTISTATUS, contentLength:=System.Text.Encoding.UTF8.GetByteCount(x.OuterXml))
 
             Me.response.Write(x.OuterXml)
 
