@@ -134,7 +134,7 @@ Public Class iCalFeed
         End If
 
         ' The publish entity gets no feed-token check or log entry here. Its k and a values are
-        ' forwarded as received by getPublishCalendar.
+        ' forwarded URL-encoded by getPublishCalendar.
         Select Case qs.entity
             Case ENTITY_CALENDAR, ENTITY_PROJECT, ENTITY_CAMPAIGN, ENTITY_RESOURCE
                 Dim feedToken As Long = getFeedToken(userKey, qs.key, qs.entity, False)
@@ -495,7 +495,7 @@ Public Class iCalFeed
     Private Function getPublishCalendar() As String
         Dim sData As String
         Dim appURL As String = u.AppUrl() & "/services/publishCalendar.aspx"
-        Dim sURL As String = appURL & "?k=" & request("k") & "&entity=publish&a=" & request("a")
+        Dim sURL As String = appURL & "?k=" & HttpUtility.UrlEncode(request("k")) & "&entity=publish&a=" & HttpUtility.UrlEncode(request("a"))
         sData = HTTPService.Send(sURL, "", HTTPService.HTTPMethod.HTTP_GET, "", "", False, "", "", False, True, True, True, False, "")
         Return sData
     End Function
