@@ -215,7 +215,7 @@ Public Class icsParserEventProperties
 
 				End Try
 				' Only the lowercase "mailto:" prefix is removed.
-				If VSACustomization = True Then organizerEmail = u.OverrideBlank(iCalEvent.Organizer.Value).Replace("mailto:", "")
+				If VSACustomization = True AndAlso iCalEvent.Organizer IsNot Nothing Then organizerEmail = u.OverrideBlank(iCalEvent.Organizer.Value).Replace("mailto:", "")
 			End If
 			If .Duration IsNot Nothing Then
 				If .Duration.Value.Days >= 1 Then
@@ -275,10 +275,13 @@ Public Class icsParserEventProperties
 			' RECURRENCE-ID marks a changed occurrence of a series; originalStart then holds its
 			' original start in UTC.
 			If Not .Recurrence_ID Is Nothing Then originalStart = .Recurrence_ID.UTC
-			' If Created is missing, the exception also skips Last_Modified, so both keep their
-			' defaults.
+			' A missing Created or Last_Modified keeps its own default; each is read separately.
 			Try
 				dateCreated = .Created.Date
+			Catch ex As Exception
+
+			End Try
+			Try
 				lastModified = .Last_Modified.Date
 			Catch ex As Exception
 
