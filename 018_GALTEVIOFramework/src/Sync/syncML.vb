@@ -113,7 +113,7 @@ Public Class SyncML
 
                     Else
                         'Add in name space for use with all named space values if it isnt already there
-                        nsMgr.AddNamespace(xmlNamespace.Name, xmlNamespace.Value)
+                        nsMgr.AddNamespace(xmlNamespace.LocalName, xmlNamespace.Value)
                     End If
                 End If
 
@@ -143,7 +143,7 @@ Public Class SyncML
 
                         Else
                             'Call the main request handler and pass along the namespace prefix by obtaining the name of the xmlNamespace object.
-                            response.Write(requestHandler(xmlNamespace.Name & ":"))
+                            response.Write(requestHandler(xmlNamespace.LocalName & ":"))
                         End If
 
                     End If
@@ -166,14 +166,14 @@ Public Class SyncML
 
                         'unknown consequence --> Andriod/iPads use long running apps so they wont move from app to app as often as newton devices, there is a law of probability chances that we could get the same session of another newton user.  In this scanario, the refresh of credentials is recommended, and the best method is go ahead and send a generic request, make sure the syncml body starts with something other than alert, put or maybe this another person trying to force sync without knowing user info.
 
-                        respQS = _utils.Encrypt(userKey & "|" & companyKey & "|" & xmlRequest.SelectSingleNode("s11:SyncML/s11:SyncHdr/s11:SessionID", nsMgr).InnerText & "|" & timeZoneIndex & "|" & lastSessionID & "|" & syncDirection & "|" & defaultContactCMFolderKey & "|" & defaultCalendarCMFolderKey, True, False, False)
+                        respQS = _utils.Encrypt(userKey & "|" & companyKey & "|" & xmlRequest.SelectSingleNode("*[local-name()='SyncML']/*[local-name()='SyncHdr']/*[local-name()='SessionID']").InnerText & "|" & timeZoneIndex & "|" & lastSessionID & "|" & syncDirection & "|" & defaultContactCMFolderKey & "|" & defaultCalendarCMFolderKey, True, False, False)
                         'Send a generic response back to the request to pass authenication error.
 
                         If Not xmlNamespace Is Nothing Then
                             If xmlNamespace.Name = "xmlns" Then
                                 generateResponseWithNS("s11:")
                             Else
-                                generateResponseWithNS(xmlNamespace.Value & ":")
+                                generateResponseWithNS(xmlNamespace.LocalName & ":")
                             End If
                         Else
                             generateResponse()
@@ -290,11 +290,11 @@ Public Class SyncML
                             generateResponseWithNS(ns)
                         Else
                             logError("Class: SyncML | Msg: error updating tSyncActivity")
-                            generateErrorResponse()
+                            generateErrorResponse(ns)
                         End If
                     Else
                         logError("Class: SyncML | Msg: error inserting into tSyncItem")
-                        generateErrorResponse()
+                        generateErrorResponse(ns)
                     End If
 
                     addFinalNode()
@@ -356,7 +356,7 @@ Public Class SyncML
                                 appendServerInfo(ns, generateResponseWithNS(ns))
                         End Select
 
-                        sessionID = xmlRequest.SelectSingleNode("s11:SyncML/s11:SyncHdr/s11:SessionID", nsMgr).InnerText
+                        sessionID = xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "SessionID", nsMgr).InnerText
                         updateRespQS()
 
                         addFinalNode()
@@ -610,7 +610,7 @@ Public Class SyncML
 
         If itemList.ContainsKey("error") Then
             'This should never happen
-            generateErrorResponse()
+            generateErrorResponse(ns)
         Else
 
             'Generate the XML Nodes to the response object.
@@ -904,6 +904,11 @@ Public Class SyncML
 #End Region
 
 #Region "Calendar Functions"
+    Private Function nsPrefix(ByVal node As Xml.XmlNode) As String
+        If node.NamespaceURI = "" Then Return ""
+        Return nsMgr.LookupPrefix(node.NamespaceURI) & ":"
+    End Function
+
     Private Function isValidDay(ByVal day As String) As Boolean
         Select Case day
             Case "SU"
@@ -1074,12 +1079,13 @@ Public Class SyncML
     Private Function addTruthEvent(ByVal data As Xml.XmlElement, ByVal action As Integer) As icsParserEventProperties
         Dim ics As New icsParser(icsParser.PARSER_COMPONENT.EW)
         Dim cData As String
+        Dim ns As String = nsPrefix(data)
 
         If action = 5 Then
 
             Dim evt As New icsParserEventProperties
 
-            evt.dataStoreItemID = data.SelectSingleNode("Source/LocURI").InnerText
+            evt.dataStoreItemID = data.SelectSingleNode(ns & "Source/" & ns & "LocURI", nsMgr).InnerText
             evt.itemAction = action
 
             Return evt
@@ -1088,18 +1094,18 @@ Public Class SyncML
 
             'it is probess to check the meta data type for utf-8 than char text or UTF-16, this is windows UTF-8.  encoding type will need to be addressed when upgrading systems to anything other than XP  using its language files.  all UI controls should be showing utf-8 or higher entity reference and can be translated into almost any language as the entity references are actually based on their method, for instance &copy; is denoted as 02a9 so for versions of Windows that support more of UTF16 for Chinese and other lanuguge system pulic features, windwos is only using UTF-8 for its default encodning.
 
-            If Not data.SelectSingleNode("Meta/s:Format", nsMgr) Is Nothing Then
-                If data.SelectSingleNode("Meta/s:Format", nsMgr).InnerText = "b64" Then
+            If Not data.SelectSingleNode(ns & "Meta/s:Format", nsMgr) Is Nothing Then
+                If data.SelectSingleNode(ns & "Meta/s:Format", nsMgr).InnerText = "b64" Then
                     Dim enc As New System.Text.UTF8Encoding
-                    cData = enc.GetString(Convert.FromBase64String(data.SelectSingleNode("Data").InnerText))
-                ElseIf data.SelectSingleNode("Meta/s:Format", nsMgr).InnerText = "bin" Then
-                    cData = data.SelectSingleNode("Data").InnerText
+                    cData = enc.GetString(Convert.FromBase64String(data.SelectSingleNode(ns & "Data", nsMgr).InnerText))
+                ElseIf data.SelectSingleNode(ns & "Meta/s:Format", nsMgr).InnerText = "bin" Then
+                    cData = data.SelectSingleNode(ns & "Data", nsMgr).InnerText
 
-                ElseIf data.SelectSingleNode("Meta/s:Format", nsMgr).InnerText = "des;b64" Then
+                ElseIf data.SelectSingleNode(ns & "Meta/s:Format", nsMgr).InnerText = "des;b64" Then
 
                 End If
             Else
-                cData = data.SelectSingleNode("Data").InnerText
+                cData = data.SelectSingleNode(ns & "Data", nsMgr).InnerText
 
             End If
 
@@ -1109,7 +1115,7 @@ Public Class SyncML
                     Dim rtn As icsParserEventProperties = New icsParserEventProperties(ics.events(0), icsParser.PARSER_COMPONENT.EW, 35)
 
                     With rtn
-                        .dataStoreItemID = data.SelectSingleNode("Source/LocURI").InnerText
+                        .dataStoreItemID = data.SelectSingleNode(ns & "Source/" & ns & "LocURI", nsMgr).InnerText
                         .itemAction = action
 
                         Return rtn
@@ -1126,6 +1132,7 @@ Public Class SyncML
     End Function
 
     Private Sub calendarHandler(ByVal data As Xml.XmlElement)
+        Dim ns As String = nsPrefix(data)
         Dim f As New Folder
         Dim sendItems As New ArrayList
         Dim itemList As Hashtable
@@ -1150,36 +1157,36 @@ Public Class SyncML
         For Each i In data.ChildNodes
             Select Case i.Name.ToString.ToLower
                 Case "replace"
-                    If data.SelectSingleNode("Replace/Meta/s:Type", nsMgr) Is Nothing Then
-                        Select Case data.SelectSingleNode("Replace/Item/Meta/s:Type", nsMgr).InnerText.ToString.ToLower
+                    If i.SelectSingleNode(ns & "Meta/s:Type", nsMgr) Is Nothing Then
+                        Select Case i.SelectSingleNode(ns & "Item/" & ns & "Meta/s:Type", nsMgr).InnerText.ToString.ToLower
                             Case META_CALENDAR
-                                For Each j As Xml.XmlElement In data.SelectNodes("Replace/Item")
+                                For Each j As Xml.XmlElement In i.SelectNodes(ns & "Item", nsMgr)
                                     sendItems.Add(addTruthEvent(j, 2))
                                 Next
                         End Select
                     Else
                         'NEWTON URL: SEND Replace Command WITHOUT ITEM NODE IF NEWTON ONLY HAS ONE TYPE OF ITEM IN A DATAFOLDER (I.E. CONTACT OR APPOINTMENT).
-                        Select Case data.SelectSingleNode("Replace/Meta/s:Type", nsMgr).InnerText.ToString.ToLower
+                        Select Case i.SelectSingleNode(ns & "Meta/s:Type", nsMgr).InnerText.ToString.ToLower
                             Case META_CALENDAR
-                                For Each j As Xml.XmlElement In data.SelectNodes("Replace/Item")
+                                For Each j As Xml.XmlElement In i.SelectNodes(ns & "Item", nsMgr)
                                     sendItems.Add(addTruthEvent(j, 2))
                                 Next
                         End Select
                     End If
 
                 Case "add"
-                    If data.SelectSingleNode("Add/Meta/s:Type", nsMgr) Is Nothing Then
-                        Select Case data.SelectSingleNode("Add/Item/Meta/s:Type", nsMgr).InnerText.ToString.ToLower
+                    If i.SelectSingleNode(ns & "Meta/s:Type", nsMgr) Is Nothing Then
+                        Select Case i.SelectSingleNode(ns & "Item/" & ns & "Meta/s:Type", nsMgr).InnerText.ToString.ToLower
                             Case META_CALENDAR
-                                For Each j As Xml.XmlElement In data.SelectNodes("Add/Item")
+                                For Each j As Xml.XmlElement In i.SelectNodes(ns & "Item", nsMgr)
                                     sendItems.Add(addTruthEvent(j, 3))
                                 Next
                         End Select
                     Else
                         'NEWTON URL: SEND Add Command WITHOUT ITEM NODE IF NEWTON ONLY HAS ONE TYPE OF ITEM IN A DATAFOLDER (I.E. CONTACT OR APPOINTMENT).
-                        Select Case data.SelectSingleNode("Add/Meta/s:Type", nsMgr).InnerText.ToString.ToLower
+                        Select Case i.SelectSingleNode(ns & "Meta/s:Type", nsMgr).InnerText.ToString.ToLower
                             Case META_CALENDAR
-                                For Each j As Xml.XmlElement In data.SelectNodes("Add/Item")
+                                For Each j As Xml.XmlElement In i.SelectNodes(ns & "Item", nsMgr)
                                     sendItems.Add(addTruthEvent(j, 3))
                                 Next
                         End Select
@@ -1187,33 +1194,33 @@ Public Class SyncML
                     End If
 
                 Case "put"
-                    If data.SelectSingleNode("Put/Meta/s:Type", nsMgr) Is Nothing Then
-                        Select Case data.SelectSingleNode("Put/Item/Meta/s:Type", nsMgr).InnerText.ToString.ToLower
+                    If i.SelectSingleNode(ns & "Meta/s:Type", nsMgr) Is Nothing Then
+                        Select Case i.SelectSingleNode(ns & "Item/" & ns & "Meta/s:Type", nsMgr).InnerText.ToString.ToLower
                             Case META_CALENDAR
-                                For Each j As Xml.XmlElement In data.SelectNodes("Put/Item")
+                                For Each j As Xml.XmlElement In i.SelectNodes(ns & "Item", nsMgr)
                                     sendItems.Add(addTruthEvent(j, 3))
                                 Next
                         End Select
                     Else
                         'NEWTON URL: SEND Put Command WITHOUT ITEM NODE IF NEWTON ONLY HAS ONE TYPE OF ITEM IN A DATAFOLDER (I.E. CONTACT OR APPOINTMENT).
-                        Select Case data.SelectSingleNode("Put/Meta/s:Type", nsMgr).InnerText.ToString.ToLower
+                        Select Case i.SelectSingleNode(ns & "Meta/s:Type", nsMgr).InnerText.ToString.ToLower
                             Case META_CALENDAR
-                                For Each j As Xml.XmlElement In data.SelectNodes("Put/Item")
+                                For Each j As Xml.XmlElement In i.SelectNodes(ns & "Item", nsMgr)
                                     sendItems.Add(addTruthEvent(j, 3))
                                 Next
                         End Select
                     End If
 
                 Case "delete"
-                    If data.SelectSingleNode("Delete/Meta/s:Type", nsMgr) Is Nothing Then
-                        For Each j As Xml.XmlElement In data.SelectNodes("Delete/Item")
+                    If i.SelectSingleNode(ns & "Meta/s:Type", nsMgr) Is Nothing Then
+                        For Each j As Xml.XmlElement In i.SelectNodes(ns & "Item", nsMgr)
                             sendItems.Add(addTruthEvent(j, 5))
                         Next
                         'NEWTON URL: SEND Replace Command WITHOUT ITEM NODE IF NEWTON ONLY HAS ONE TYPE OF ITEM IN A DATAFOLDER (I.E. CONTACT OR APPOINTMENT). 
                     Else
-                        Select Case data.SelectSingleNode("Delete/Meta/s:Type", nsMgr).InnerText.ToString.ToLower
+                        Select Case i.SelectSingleNode(ns & "Meta/s:Type", nsMgr).InnerText.ToString.ToLower
                             Case META_CALENDAR
-                                For Each j As Xml.XmlElement In data.SelectNodes("Delete/Item")
+                                For Each j As Xml.XmlElement In i.SelectNodes(ns & "Item", nsMgr)
                                     sendItems.Add(addTruthEvent(j, 5))
                                 Next
                         End Select
@@ -1229,7 +1236,7 @@ Public Class SyncML
 
         If itemList.ContainsKey("error") Then
             'This should never happen
-            generateErrorResponse()
+            generateErrorResponse(ns)
         Else
             'Generate the XML Nodes to the response object.
             generateItemXML(itemList("add"), "Add")
@@ -1315,13 +1322,17 @@ Public Class SyncML
             _dataAccess.AddParameter("@userKey", userKey, 0, 0)
             _dataAccess.AddParameter("@companyKey", companyKey, 0, 0)
             _dataAccess.AddParameter("@sessionID", sessionID, 0, 0)
-            _dataAccess.AddParameter("@sourceURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Source/LocURI").InnerText, 0, 0)
+            _dataAccess.AddParameter("@sourceURI", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "Source/" & ns & "LocURI", nsMgr).InnerText, 0, 0)
             _dataAccess.AddParameter("@folderKey", defaultCalendarCMFolderKey, 0, 0)
             _dataAccess.AddParameter("@data", xmlStr, 0, 0)
             _dataAccess.ExecNonQuery("sptSyncActivityUpdate")
         End If
 
-        generateResponse()
+        If ns = "" Then
+            generateResponse()
+        Else
+            generateResponseWithNS(ns)
+        End If
 
     End Sub
 
@@ -1375,7 +1386,7 @@ Public Class SyncML
                     attChild.Value = XMLNS_NAMESPACE_URI
 
                     xmlResponse.SelectSingleNode("SyncBody/Status[TargetRef='" & targetRef(cmdCnt).SelectSingleNode(".").InnerText & "']/Item/Data/Anchor").Attributes.Prepend(attChild)
-                    xmlResponse.SelectSingleNode("SyncBody/Status[TargetRef='" & targetRef(cmdCnt).SelectSingleNode(".").InnerText & "']/Item/Data/Anchor").AppendChild(generateChildNode("Next", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncBody/" & ns & "Alert/" & ns & "Item" & ns & "[Target/LocURI='" & targetRef(cmdCnt).SelectSingleNode(".").InnerText & "']/" & ns & "Meta/s:Anchor/s:Next", nsMgr).InnerText))
+                    xmlResponse.SelectSingleNode("SyncBody/Status[TargetRef='" & targetRef(cmdCnt).SelectSingleNode(".").InnerText & "']/Item/Data/Anchor").AppendChild(generateChildNode("Next", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncBody/" & ns & "Alert/" & ns & "Item[" & ns & "Target/" & ns & "LocURI='" & targetRef(cmdCnt).SelectSingleNode(".").InnerText & "']/" & ns & "Meta/s:Anchor/s:Next", nsMgr).InnerText))
 
                     'If enumerating on server items is more prominent then a match on the alert datasource and the addition/update/delete source on a datastore item type is in order.  While this should be done, its the article reference point that must match the root id of the nodechild only.  the target reference is how we find the datafolder to get this information.  In theory we could have a syncbody with a folder item type like calendar space then a content type of contact.  That makes three matches for any full enumeration. 1 matches the datastore, that datastore either has the itemtype or it does not.  the intemtype must exist to be mapped, 2nd match is to see if the contenttype is mapped to that itemtype. now we message matching for each content commmand for again the syncbody cmd is based on acontenttype
 
@@ -1507,7 +1518,9 @@ Public Class SyncML
         xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("MsgID", xmlRequest.SelectSingleNode("SyncML/SyncHdr/MsgID").InnerText))
         xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Target"))
         xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Source"))
-        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("RespURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target/LocURI").InnerText & "?QS=" & respQS))
+        Dim respURI As String = xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target/LocURI").InnerText
+        respURI = respURI.Substring(0, IIf(respURI.Contains("?QS"), respURI.IndexOf("?QS"), respURI.Length))
+        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("RespURI", respURI & "?QS=" & respQS))
         xmlResponse.SelectSingleNode("SyncHdr/Target").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Source").InnerText))
         xmlResponse.SelectSingleNode("SyncHdr/Source").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target").InnerText))
 
@@ -1518,12 +1531,12 @@ Public Class SyncML
         xmlResponse.SelectSingleNode("SyncBody").AppendChild(createStatus(authStatus, 1, 1, 0, "SyncHdr", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target/LocURI").InnerText, xmlRequest.SelectSingleNode("SyncML/SyncHdr/Source/LocURI").InnerText))
         xmlResponse.SelectSingleNode("SyncBody").AppendChild(createStatus(508, 2, 1, 1, "Alert", deviceID, truthDBID))
 
-        xmlResponse.SelectSingleNode("SyncBody/Status[Data='500']").AppendChild(generateChildNode("Item"))
+        xmlResponse.SelectSingleNode("SyncBody/Status[Data='508']").AppendChild(generateChildNode("Item"))
         xmlResponse.SelectSingleNode("SyncBody/Status/Item").AppendChild(generateChildNode("Data"))
         xmlResponse.SelectSingleNode("SyncBody/Status/Item/Data").AppendChild(generateChildNode("Anchor"))
 
         'Quick fix until we make funoption for the newton
-        attChild = xmlRequest.CreateAttribute("xmlns")
+        attChild = xmlRoot.CreateAttribute("xmlns")
         attChild.Value = XMLNS_NAMESPACE_URI
 
         xmlResponse.SelectSingleNode("SyncBody/Status/Item/Data/Anchor").Attributes.Prepend(attChild)
@@ -1532,7 +1545,7 @@ Public Class SyncML
         hdnNode = xmlResponse.SelectSingleNode("SyncBody")
 
         For Each i In xmlRequest.SelectSingleNode("SyncML/SyncBody").ChildNodes
-            hdnNode.AppendChild(i)
+            hdnNode.AppendChild(xmlRoot.ImportNode(i, True))
         Next
 
         xmlResponse.SelectSingleNode("SyncBody/Alert/CmdID").InnerText = 3
@@ -1868,7 +1881,7 @@ Public Class SyncML
 
                 Case "get"
                     'may have to take the meta data type (desktop or newton) into account here as a split point for the auth process.  the main reason for the below code in  not clear, I think it was intended to create challenge response information to receive credentials.
-                    i += 1
+                    mCount += 1
                     Select Case i.SelectSingleNode("Meta/Type").InnerText.ToString.ToLower
                         Case "application/vnd.syncml-devinf+xml"
                             'Send Server an Unauthenticated Response Status which will cause the device to request credentials in plain text
@@ -2000,7 +2013,9 @@ Public Class SyncML
             xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Target"))
             xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Source"))
 
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("RespURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target/LocURI").InnerText & "?QS=" & respQS))
+            Dim respURI As String = xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target/LocURI").InnerText
+            respURI = respURI.Substring(0, IIf(respURI.Contains("?QS"), respURI.IndexOf("?QS"), respURI.Length))
+            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("RespURI", respURI & "?QS=" & respQS))
             xmlResponse.SelectSingleNode("SyncHdr/Target").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Source").InnerText))
             xmlResponse.SelectSingleNode("SyncHdr/Source").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target").InnerText))
         Else
@@ -2042,12 +2057,14 @@ Public Class SyncML
                 userKey = qs(0)
                 companyKey = qs(1)
                 sessionID = qs(2)
-                timeZoneIndex = qs(3)
-                lastSessionID = qs(4)
-                syncDirection = qs(5)
+                If qs.Length > 7 Then
+                    timeZoneIndex = qs(3)
+                    lastSessionID = qs(4)
+                    syncDirection = qs(5)
 
-                defaultContactCMFolderKey = qs(6)
-                defaultCalendarCMFolderKey = qs(7)
+                    defaultContactCMFolderKey = qs(6)
+                    defaultCalendarCMFolderKey = qs(7)
+                End If
 
                 If userKey > 0 And companyKey > 0 And sessionID.Length > 0 And timeZoneIndex > 0 Then
                     'return session or sessionID
@@ -2075,7 +2092,7 @@ Public Class SyncML
         Else
             'Validate Credentials 
             If xmlRequest.SelectSingleNode("SyncML/SyncHdr/Cred") Is Nothing Then
-                If xmlRequest.SelectSingleNode("s11:SyncML/s11:SyncHdr/s11:Cred", nsMgr) Is Nothing Then
+                If Not nsMgr.HasNamespace("s11") OrElse xmlRequest.SelectSingleNode("s11:SyncML/s11:SyncHdr/s11:Cred", nsMgr) Is Nothing Then
                     Return False
                 Else
                     Return validateCredentials("s11:")
