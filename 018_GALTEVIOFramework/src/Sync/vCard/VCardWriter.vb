@@ -82,7 +82,14 @@ Namespace Sync.vCard
 				Return ""
 			End If
 			' Each flag name in a combined value becomes its own type parameter.
-			Return ";" + types.ToString("G").Replace(","C, ";"C)
+			Dim s As New StringBuilder
+			For Each f As PhoneTypes In [Enum].GetValues(GetType(PhoneTypes))
+				Dim n = Convert.ToInt64(f)
+				If n <> 0 AndAlso (n And (n - 1)) = 0 AndAlso (types And f) = f Then
+					s.Append(";"c).Append(f.ToString())
+				End If
+			Next
+			Return s.ToString()
 		End Function
 
 		Private Shared Function HomeWorkTypeToString(homeWorkType As HomeWorkTypes) As String
