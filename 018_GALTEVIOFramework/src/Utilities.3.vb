@@ -88,7 +88,7 @@ Partial Public Class Utilities
                 For Each subsection In groupings
                     tValue = OverrideNull(item(subsection("name")), "").ToUpper
                     csv.Append(Chr(34))
-                    csv.Append(subsection("name").ToString.ToUpper & ":  " & tValue)
+                    csv.Append(subsection("name").ToString.ToUpper & ":  " & tValue.Replace("""", """"""))
                     csv.Append(Chr(34))
                     csv.append(vbCrLf)
                     count = count + 1
@@ -144,7 +144,7 @@ Partial Public Class Utilities
         If Not IsNumeric(Val) Then Return ""
 
         ci(Culture).NumberFormat.NumberDecimalDigits = Decimals
-        Return CDbl(Val).ToString("n", ci(-1))
+        Return CDbl(Val).ToString("n", ci(Culture))
     End Function
     ''' <summary>
     ''' None of the arguments may be Nothing, since each is read with ToString. Blank address lines
@@ -178,8 +178,8 @@ Partial Public Class Utilities
             If IsDBNull(Val) Then Return ""
             If Not IsNumeric(Val) Then Return ""
 
-            ci(Culture).NumberFormat.NumberDecimalDigits = Decimals
-            Return CDbl(Val).ToString("c", ci(-1))
+            ci(Culture).NumberFormat.CurrencyDecimalDigits = Decimals
+            Return CDbl(Val).ToString("c", ci(Culture))
         Catch ex As Exception
             logError("u.FormatCurrency error: " & ex.Message & vbCrLf & "Stack Trace: " & ex.StackTrace)
         End Try
@@ -251,7 +251,7 @@ Partial Public Class Utilities
         If Not IsDate(Val) Then Return ""
 
         dt = CDate(Val)
-        Return Format(dt, ci(Culture).DateTimeFormat.ShortDatePattern) & " " & Format(dt, ci(-1).DateTimeFormat.ShortTimePattern)
+        Return Format(dt, ci(Culture).DateTimeFormat.ShortDatePattern) & " " & Format(dt, ci(Culture).DateTimeFormat.ShortTimePattern)
     End Function
 
     Public Function FormatTime(ByVal Val As Object, Optional ByVal Culture As Integer = -1) As String
@@ -391,7 +391,7 @@ Partial Public Class Utilities
 
         Dim dt As Date = CDate(Val)
         Try
-            Return Format(dt, ci(-1).DateTimeFormat.ShortDatePattern & " " & ci(-1).DateTimeFormat.ShortTimePattern)
+            Return Format(dt, ci(CultureIndex).DateTimeFormat.ShortDatePattern & " " & ci(CultureIndex).DateTimeFormat.ShortTimePattern)
         Catch
             Return Val
         End Try
@@ -435,7 +435,7 @@ Partial Public Class Utilities
     ''' </summary>
     Public Function LastDayOfMonth(ByVal month As Integer, Optional ByRef year As Integer = 0) As Integer
         If year = 0 Then year = Date.Today.Year
-        Dim datInDate As Date = CDate(month.ToString & "/1/" & year.ToString)
+        Dim datInDate As Date = New Date(year, month, 1)
         datInDate = datInDate.AddMonths(1)
 
         Dim datOutDate As Date = datInDate.AddDays(-1)
