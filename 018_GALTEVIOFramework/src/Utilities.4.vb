@@ -414,16 +414,16 @@ Partial Public Class Utilities
         '// handle date range type
         Select Case Range
             Case Utilities.Range.ThisYear
-                ' Dates are built as text in month/day/year form and converted with the current
-                ' culture.
-                StartDate = "1/1/" & Now.Year.ToString
+                ' Dates are built from the year, month and day numbers, so the culture does not
+                ' matter.
+                StartDate = New DateTime(Now.Year, 1, 1)
                 ' Year and month ranges end on the last day of the period. Adding one period and
                 ' subtracting one day does this.
                 EndDate = StartDate.AddYears(1)
                 EndDate = EndDate.AddDays(-1)
 
             Case Utilities.Range.ThisMonth
-                StartDate = Now.Month & "/1/" & Now.Year
+                StartDate = New DateTime(Now.Year, Now.Month, 1)
                 EndDate = StartDate.AddMonths(1)
                 EndDate = EndDate.AddDays(-1)
 
@@ -439,16 +439,16 @@ Partial Public Class Utilities
                 EndDate = Today
 
             Case Utilities.Range.LastYear
-                StartDate = "1/1/" & Now.Year - 1
+                StartDate = New DateTime(Now.Year - 1, 1, 1)
                 EndDate = StartDate.AddYears(1)
                 EndDate = EndDate.AddDays(-1)
 
             Case Utilities.Range.LastMonth
                 ' January wraps to December of the previous year.
                 If Now.Month = 1 Then
-                    StartDate = "12/1/" & Now.Year - 1
+                    StartDate = New DateTime(Now.Year - 1, 12, 1)
                 Else
-                    StartDate = Now.Month - 1 & "/1/" & Now.Year
+                    StartDate = New DateTime(Now.Year, Now.Month - 1, 1)
                 End If
                 EndDate = StartDate.AddMonths(1)
                 EndDate = EndDate.AddDays(-1)
@@ -460,11 +460,11 @@ Partial Public Class Utilities
                 EndDate = StartDate.AddDays(7)
 
             Case Utilities.Range.YearToDate '// YTD is exactly that.
-                StartDate = "1/1/" & Now.Year.ToString
+                StartDate = New DateTime(Now.Year, 1, 1)
                 EndDate = Today
 
             Case Utilities.Range.MonthToDate '// MMT is exactly that.
-                StartDate = Now.Month & "/1/" & Now.Year
+                StartDate = New DateTime(Now.Year, Now.Month, 1)
                 EndDate = Today
 
         End Select
@@ -496,7 +496,7 @@ Partial Public Class Utilities
             sLine = ""
             Do
                 sLine = reader.ReadLine()
-                builder.Append(sLine & vbCrLf)
+                If sLine IsNot Nothing Then builder.Append(sLine & vbCrLf)
             Loop Until sLine Is Nothing
 
             reader.Close()
