@@ -120,8 +120,8 @@ Partial Public Class Utilities
     Public Function SQLValue(ByVal oValue As Object, ByVal NullEquivalent As Long) As String
         If IsNothing(oValue) Then Return "NULL"
         If Len(oValue.ToString) = 0 Then Return "NULL"
-        ' This compares with a Long first, so a non-empty value must convert to a number.
-        If oValue = NullEquivalent Then Return "NULL"
+        ' Only a numeric value is compared with the Long; other text is quoted below.
+        If IsNumeric(oValue) AndAlso oValue = NullEquivalent Then Return "NULL"
         If IsNumeric(oValue) Then Return oValue.ToString
         Return "'" & DBSafe(oValue.ToString) & "'"
     End Function
