@@ -103,7 +103,7 @@ Partial Public Class Utilities
         End If
 
         'error if number out of range
-        If CLng(sValue) > 999999999999999999 Then
+        If CDbl(sValue) > 999999999999999999 Then
             If sErrMsg.Length > 0 Then ErrorAdd(sErrMsg)
             Return sOverride
         End If
