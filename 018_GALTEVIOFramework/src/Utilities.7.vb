@@ -161,6 +161,7 @@ Partial Public Class Utilities
                                 ' still runs.
                                 If fontFaceFound Then
                                     If fontSizeFound Then
+                                        fontWithSize = "<font face=" & Chr(34) & "arial" & Chr(34) & " size=" & Chr(34) & If(largeFont, "2", "1") & Chr(34) & ">"
                                         matchEval = New System.Text.RegularExpressions.MatchEvaluator(AddressOf fixHardReturnWthJustDiv)
                                         richTextBoxData = noHTCompare.Replace(richTextBoxData, matchEval)
                                         ' Setting this skips the fill-in pass; only blank-block
@@ -408,9 +409,9 @@ Partial Public Class Utilities
                             End If
                         Else
                             If largeFont Then
-                                richTextBoxData = System.Text.RegularExpressions.Regex.Replace(richTextBoxData, "<( )*div", "<div class=" & Chr(34) & "flexText usr" & Chr(34) & ">" & "<font face=" & Chr(34) & "arial" & Chr(34) & " size=" & Chr(34) & "2" & Chr(34) & ">")
+                                richTextBoxData = System.Text.RegularExpressions.Regex.Replace(richTextBoxData, "<( )*div([^>])*>", "<div class=" & Chr(34) & "flexText usr" & Chr(34) & ">" & "<font face=" & Chr(34) & "arial" & Chr(34) & " size=" & Chr(34) & "2" & Chr(34) & ">")
                             Else
-                                richTextBoxData = System.Text.RegularExpressions.Regex.Replace(richTextBoxData, "<( )*div", "<div class=" & Chr(34) & "flexText usr" & Chr(34) & ">" & "<font face=" & Chr(34) & "arial" & Chr(34) & " size=" & Chr(34) & "1" & Chr(34) & ">")
+                                richTextBoxData = System.Text.RegularExpressions.Regex.Replace(richTextBoxData, "<( )*div([^>])*>", "<div class=" & Chr(34) & "flexText usr" & Chr(34) & ">" & "<font face=" & Chr(34) & "arial" & Chr(34) & " size=" & Chr(34) & "1" & Chr(34) & ">")
                             End If
                         End If
 
@@ -804,7 +805,7 @@ Partial Public Class Utilities
 
                 'ok we have a match!
                 Dim firstFont As New System.Text.RegularExpressions.Regex("<font face=([^>]*)")
-                Dim addFirstFont As New System.Text.RegularExpressions.MatchEvaluator(AddressOf setCurrentFont)
+                Dim addFirstFont As New System.Text.RegularExpressions.MatchEvaluator(AddressOf setCurrentFontFace)
                 outputStr = firstFont.Replace(m.ToString, addFirstFont, 1)
 
                 outputStr = "<div class=" & Chr(34) & "flexText usr" & Chr(34) & ">" & outputStr & "</font></div>"
