@@ -196,7 +196,7 @@ Partial Public Class Utilities
             Return legacyTicket
         End If
         If lifetime = AuthTicket.NO_EXPIRY Then Throw New ArgumentException("a ticket that never expires needs legacyTicket")
-        Return getEncryptedAuthToken(userKey, companyKey, DateTime.UtcNow.Add(lifetime).ToString, extra)
+        Return getEncryptedAuthToken(userKey, companyKey, DateTime.UtcNow.Add(lifetime).ToString, If(scope = "twofactor", "2fa", extra), scope)
     End Function
 
     Public Function getLegacyAuthToken(ByVal userKey As Long, ByVal companyKey As Long, ByVal daysToExpire As Long, Optional ByVal extra As String = "") As String
@@ -475,16 +475,17 @@ Partial Public Class Utilities
         moDataView = Nothing
     End Sub
     Public Function JSSafe(ByVal oVal As Object, Optional ByVal bReplaceByBlank As Boolean = False) As String
-        Dim sCleaned As String
+        Dim sCleaned As String = Replace(OverrideNull(oVal), "\", "\\")
         If bReplaceByBlank Then
-            sCleaned = Replace(OverrideNull(oVal), "'", "")
+            sCleaned = Replace(sCleaned, "'", "")
             sCleaned = Replace(sCleaned, Chr(34), "")
         Else
-            sCleaned = Replace(OverrideNull(oVal), "'", "\'")
+            sCleaned = Replace(sCleaned, "'", "\'")
             sCleaned = Replace(sCleaned, Chr(34), "\'")
         End If
 
         sCleaned = Replace(sCleaned, ";", "")
+        sCleaned = Replace(sCleaned, "</", "<\/")
         sCleaned = Replace(sCleaned, vbCrLf, "<br>")
 
         Return sCleaned
