@@ -301,7 +301,7 @@ Public Class Validation
             Try
                 ' This runs only after the string form passed the number check, so the conversion
                 ' to Double cannot fail on bad text.
-                Dim value As Double = getFieldValue(field, 0)
+                Dim value As Double = getFieldValue(field, 0R)
                 ' The branch order picks the message. If both negatives and zero are forbidden, a
                 ' value like -5 reports "greater than 0" rather than "0 or greater".
                 If Not negaitveAllowed And Not zeroAllowed And value <= 0 Then
@@ -334,7 +334,7 @@ Public Class Validation
                 If isInteger Then
                     ' The string is converted to a number for Mod. For example, "3.5" Mod 1 gives
                     ' 0.5 and is rejected, while "4" gives 0 and passes.
-                    If sValue Mod 1 > 0 Then
+                    If sValue Mod 1 <> 0 Then
                         addRowError("The value '" & sValue.ToString & "' in field " & getFriendlyFieldName(field) & " is not a valid integer")
                         Return False
                     End If
@@ -430,7 +430,7 @@ Public Class Validation
                     Return True
                 End If
             Else
-                Return True
+                Return False
             End If
         Catch ex As Exception
             appendError("validTimeZone: " & ex.Message)
@@ -674,9 +674,9 @@ Public Class Validation
     End Sub
 
     Public Function convertLineAmount(ByVal lineAmountField As String, ByVal headerExchRateField As String, ByVal lineExchRateField As String) As Double
-        Dim dLineAmount As Double = getFieldValue(lineAmountField, 0)
-        Dim dHeaderExchRate As Double = getFieldValue(headerExchRateField, 1)
-        Dim dLineExchRate As Double = getFieldValue(lineExchRateField, 1)
+        Dim dLineAmount As Double = getFieldValue(lineAmountField, 0R)
+        Dim dHeaderExchRate As Double = getFieldValue(headerExchRateField, 1R)
+        Dim dLineExchRate As Double = getFieldValue(lineExchRateField, 1R)
         ' Blank rates default to 1, and zero or negative rates are forced to 1, which keeps the
         ' division defined.
         If dLineExchRate <= 0 Then dLineExchRate = 1
