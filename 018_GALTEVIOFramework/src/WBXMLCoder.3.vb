@@ -218,7 +218,7 @@ Partial Public Class WBXMLCoder
 					.Add("top", &H9E, 0)
 					.Add("unknown", &H9F, 0)
 					.Add("wrap", &HA0, 0)
-					.Add("Www.", &HA1, 0)
+					.Add("www.", &HA1, 0)
 
 				End With
 
