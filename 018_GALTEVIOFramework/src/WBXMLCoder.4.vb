@@ -114,6 +114,8 @@ Partial Public Class WBXMLCoder
                 Dim Public_Identifier As Boolean = False 'True = Public Identifier has been successfully read
 
                 Global_DTD = DTD_Object.Get3(Content_Type)
+                Global_XML_Type = Global_DTD.XML_Type
+                Global_Public_Identifier = Global_DTD.Hex_Value
 
                 If Global_DTD.Hex_Value = 0 Then
                     String_Table_Enabled = True
@@ -174,7 +176,7 @@ Partial Public Class WBXMLCoder
 
             If DTD_Found = True Then 'Try to identify the XML from the DTD and extract the public identifier
                 Dim DTD_String As String = Me.Global_ML_Array(Global_ML_Array_Pointer).ML_Value
-                Encode_DTD(DTD_String)
+                Encode_DTD(DTD_String, Content_Type)
             Else 'Build the coded based on the object content info
                 Encode_DTD("", Content_Type)
             End If
@@ -295,6 +297,7 @@ Partial Public Class WBXMLCoder
                     ' The trailing "/" is cut off before the lookup. This element is never pushed
                     ' and gets no END byte, so its tag byte carries neither flag bit.
                     Hex = Tag_Tokens.Item(Mid(Global_ML_Array(Global_ML_Array_Pointer).ML_Value, 1, Global_ML_Array(Global_ML_Array_Pointer).ML_Value.Length - 1), Code_Page)
+                    If Hex = 255 Then Hex = 4
 
                     'You don't update the attributes if there are no contents
 
@@ -304,6 +307,9 @@ Partial Public Class WBXMLCoder
                         Me.Global_Tag_Code_Page = Code_Page
                     End If
                     Me.Add_Encoded_Byte(Hex)
+                    If Hex = 4 Then
+                        Add_Encoded_Byte(Me.String_Table.Add_To_String_Table(Mid(Global_ML_Array(Global_ML_Array_Pointer).ML_Value, 1, Global_ML_Array(Global_ML_Array_Pointer).ML_Value.Length - 1)))
+                    End If
 
                 Else
                     'Error with tag
@@ -616,8 +622,8 @@ Partial Public Class WBXMLCoder
         Dim Create_String_1 As Boolean = False
         Dim Create_String_2 As Boolean = False
 
-        ' Only the current attribute page is searched.
-        For Pointer = 1 To Me.Attribute_Value_Tokens.Code_Page(Me.Global_Attribute_Code_Page).Count
+        ' Only the current attribute page is searched. A page with no value tokens has none to match.
+        For Pointer = 1 To If(Me.Global_Attribute_Code_Page > Me.Attribute_Value_Tokens.Code_Page_Count, 0, Me.Attribute_Value_Tokens.Code_Page(Me.Global_Attribute_Code_Page).Count)
             If Attribute_Value = "" Then Exit Sub
             'Find longest instance of a known attribute
 
