@@ -27,6 +27,7 @@ Partial Public Class WBXMLCoder
             ReDim Preserve Code_Pages(Count)
             Tag_Pointers(Count) = Tag_Pointer
             Tag_Descriptions(Count) = Tag_Description
+            Code_Pages(Count) = Code_Page
         End Sub
         Public Sub PopOne()
             Count -= 1
@@ -251,6 +252,7 @@ Friend Class Attribute_Start_Value_Collection_Class
                             ' Mid is 1-based, so with start value "ab" and value "abcd" the
                             ' remainder is "cd".
                             New_Value = Mid(Attribute_Value, .Attribute_Start_Value_Element(Element_Index).Attribute_Start_Value.Length + 1)
+                            Code_Page_Found = CODE_PAGE_COUNTER
                             ' Only a start value that covers the whole attribute value ends the
                             ' search. A partial prefix match keeps scanning, and a later match
                             ' replaces both the code and New_Value.
