@@ -142,7 +142,7 @@ Partial Public Class WBXMLCoder
                     .Add(&H18, "prf:JavaScriptVersion", 2)
                     .Add(&H19, "prf:PreferenceForFrames", 2)
                     .Add(&H1A, "prf:TablesCapable", 2)
-                    .Add(&H1B, "Prf:XhtmlVersion", 2)
+                    .Add(&H1B, "prf:XhtmlVersion", 2)
                     .Add(&H1C, "prf:XhtmlModules", 2)
 
                     ' Page 3 shares &H5 to &HC with page 2, and from &HD on it holds the push
@@ -2661,8 +2661,8 @@ Partial Public Class WBXMLCoder
                     .Add(&H28, "circle", 0)
                     .Add(&H29, "ellipse", 0)
                     .Add(&H2A, "rad", 0)
-                    .Add(&H2B, "semi -minor", 0)
-                    .Add(&H2C, "semi -major", 0)
+                    .Add(&H2B, "semi-minor", 0)
+                    .Add(&H2C, "semi-major", 0)
                     .Add(&H2D, "qop", 0)
                     .Add(&H2E, "alt-acc", 0)
                     .Add(&H2F, "dir-acc", 0)
