@@ -65,6 +65,8 @@ Public Class WBXMLDebug
 
             Next X
 
+            Debug_Info(5, ": " & vbCrLf & output)
+
         Catch
             Debug_Info(5, ": " & vbCrLf & output)
             Debug_Error(5, "HexDebug", Err.Number, Err.Description, "Error Source:" & Err.Source)
