@@ -91,14 +91,16 @@ Public Class WBXMLParser
             Case "?"
                 Add_New_Element(ML_Element_Type.CDATA)
                 ' "<?" and "<!" are stored as CDATA with the leading "?" or "!" and without ">".
-                ' The value ends at the first ">", even inside a comment. A ">" must follow,
-                ' because InStr returning 0 makes the Mid length negative and throw.
+                ' The value ends at the first ">", even inside a comment, or at the end of the
+                ' page when no ">" follows.
                 index = InStr(Page_Pointer, ML_Page, ">")
+                If index = 0 Then index = Len(ML_Page) + 1
                 ML_Page_Array(ML_Page_Array_Count).ML_Value = Mid(ML_Page, Page_Pointer, (index - Page_Pointer))
                 Page_Pointer = index
             Case "!"
                 Add_New_Element(ML_Element_Type.CDATA)
                 index = InStr(Page_Pointer, ML_Page, ">")
+                If index = 0 Then index = Len(ML_Page) + 1
                 ML_Page_Array(ML_Page_Array_Count).ML_Value = Mid(ML_Page, Page_Pointer, index - Page_Pointer)
                 Page_Pointer = index
             Case "/"
@@ -106,17 +108,17 @@ Public Class WBXMLParser
                 Get_Past_Spaces()
                 Add_New_Element(ML_Element_Type.Tag)
                 index = InStr(Page_Pointer, ML_Page, ">")
+                If index = 0 Then index = Len(ML_Page) + 1
                 ML_Page_Array(ML_Page_Array_Count).ML_Value = "/" & Trim(Mid(ML_Page, Page_Pointer, index - Page_Pointer))
                 Page_Pointer = index
             Case Else
                 Add_New_Element(ML_Element_Type.Tag)
-                ' A space or ">" must follow the name. Past the end, Mid returns "" and this loop
-                ' does not stop.
+                ' The name ends at a space, ">" or the end of the page, where Mid returns "".
                 Do
                     ML_Page_Array(ML_Page_Array_Count).ML_Value &= Current_Char
                     Page_Pointer += 1
                     Current_Char = Mid(ML_Page, Page_Pointer, 1)
-                Loop While ((Current_Char <> " ") And (Current_Char <> ">"))
+                Loop While ((Current_Char <> " ") And (Current_Char <> ">") And (Current_Char <> ""))
                 If Current_Char = " " Then 'TAKE MULTIPLE SPACES AFTER TAG NAME, LIKE < elem      name = "value">
                     While Mid(ML_Page, Page_Pointer + 1, 1) = " "
                         Page_Pointer += 1
@@ -170,14 +172,13 @@ Public Class WBXMLParser
         'Loop Thru Page Starting At The Pointer And See When The Attribute Section Ends (If It Ends)
         For x = Page_Pointer To ML_Page.Length()
             ch_char = Mid(ML_Page, x, 1)
-            ' Double quotes toggle, so a ">" inside a double-quoted value does not end the
-            ' section. Single quotes are not tracked here.
-            If ch_char = Chr(34) Then
-                If quote_count > 0 Then
-                    quote_count = 0
-                Else
-                    quote_count = 1
-                End If
+            ' A double quote, or a single quote after "=", opens a value that only the same quote
+            ' closes, so a ">" inside a quoted value does not end the section.
+            If quote_count = 0 AndAlso (ch_char = Chr(34) Or (ch_char = "'" AndAlso Right(RTrim(Mid(ML_Page, Page_Pointer, x - Page_Pointer)), 1) = "=")) Then
+                quote_type = ch_char
+                quote_count = 1
+            ElseIf quote_count > 0 And ch_char = quote_type Then
+                quote_count = 0
             ElseIf ch_char = ">" And quote_count = 0 Then
                 attribute_length = x - Page_Pointer + 1
                 MLa_Temp = Mid(ML_Page, Page_Pointer, attribute_length)
@@ -186,7 +187,7 @@ Public Class WBXMLParser
             End If
         Next
         ' Leaves Page_Pointer on the closing ">". Example: a space at 10 and ">" at 25 give a
-        ' length of 16 and a pointer of 25. If no ">" is found outside double quotes, MLa_Temp
+        ' length of 16 and a pointer of 25. If no ">" is found outside quotes, MLa_Temp
         ' stays "" and the length stays 0.
         Page_Pointer = Page_Pointer + (MLa_Temp.Length - 1)
         Do
@@ -200,6 +201,7 @@ Public Class WBXMLParser
                     ' Get_Tag sets the text mode after return, so leaving here skips nothing it
                     ' needs.
                     If Current_Char = ">" Then Exit Sub
+                    If Current_Char = "=" Then ql = ql - 1 : Exit Select
                     Add_New_Element(ML_Element_Type.Attribute_Name)
                     Do
                         ML_Page_Array(ML_Page_Array_Count).ML_Value = ML_Page_Array(ML_Page_Array_Count).ML_Value & (Mid(MLa_Temp, ql, 1))
@@ -218,6 +220,9 @@ Public Class WBXMLParser
                 Case "="
                     Add_New_Element(ML_Element_Type.Attribute_Value)
                     ql = ql + 1
+                    Do While Mid(MLa_Temp, ql, 1) = " " And Mid(MLa_Temp, ql + 1, 1) <> ">" And Mid(MLa_Temp, ql + 1, 1) <> "/"
+                        ql = ql + 1
+                    Loop
 
 
                     If Mid(MLa_Temp, ql, 1) = Chr(34) Or Mid(MLa_Temp, ql, 1) = "'" Then
