@@ -32,6 +32,7 @@ Public Class WebDAV
     ''' <param name="companyKey">Webdav domain company.  For users that need to access other client's files, this is their own company key and the client's clientID will be used as the folder.</param>
     ''' <remarks></remarks>
     Public Sub New(ByVal userKey As Long, ByVal companyKey As Long, ByRef server As HttpServerUtility, Optional ByRef response As ASObject = Nothing, Optional ByVal webDAVOptionString As String = "")
+        Me.response = response
         ' An explicit option string wins. Otherwise the options are looked up for the company
         ' alone, with office key 0.
         setCustomActiveFolder()
@@ -79,6 +80,7 @@ Public Class WebDAV
     End Sub
 
     Public Sub New(ByVal userKey As Long, ByVal companyKey As Long, ByRef server As HttpServerUtility, ByRef response As ASObject, ByVal projectKey As Long, ByVal projectNumber As String, ByVal projectName As String, ByVal clientID As String, ByVal clientName As String, ByVal webDAVOptionString As String, projectFilesArchived As Short, Optional ByVal srcProjectKey As Integer = 0)
+        Me.response = response
         setCustomActiveFolder()
         ' Options always come from the string here; no database lookup is made.
         serverOptions = New WebDAVServerOptions(webDAVOptionString)
@@ -180,6 +182,9 @@ Public Class WebDAV
                 .companyKey = companyKey
                 .userKey = userKey
             End With
+        End If
+        If serverOptions Is Nothing Then
+            serverOptions = f.GetWebDAVServerOptions(companyKey, 0L)
         End If
 
         'depending on the server that the client is using we will use the proper class to initiate the connection
@@ -295,10 +300,10 @@ Public Class WebDAV
     Public Function getDownloadLink(ByVal path As String) As String
         Return wd.getDownloadLink(path, False, False)
     End Function
-    Public Function getDownloadLink(ByVal path As String, Optional forEmail As Boolean = False) As String
+    Public Function getDownloadLink(ByVal path As String, forEmail As Boolean) As String
         Return wd.getDownloadLink(path, forEmail, False)
     End Function
-    Public Function getDownloadLink(ByVal path As String, Optional forEmail As Boolean = False, Optional forProjectFiles As Boolean = False) As String
+    Public Function getDownloadLink(ByVal path As String, forEmail As Boolean, forProjectFiles As Boolean) As String
         Return wd.getDownloadLink(path, forEmail, forProjectFiles)
     End Function
     Public Function getRelativePath(ByVal path As String) As String
@@ -520,8 +525,9 @@ Public Class WebDAV
     ''' one millisecond give the same name.
     ''' </summary>
     Public Shared Function getAttachmentFolder(ByVal entity As String, ByVal entityKey As String) As String
-        Return entity & "_" & entityKey & "_" & Now.Year.ToString & "_" & Now.Month.ToString & "_" & Now.Day.ToString & "_" & Now.Hour.ToString _
-                & "_" & Now.Minute & "_" & Now.Second & "_" & Now.Millisecond.ToString
+        Dim t As Date = Now
+        Return entity & "_" & entityKey & "_" & t.Year.ToString & "_" & t.Month.ToString & "_" & t.Day.ToString & "_" & t.Hour.ToString _
+                & "_" & t.Minute & "_" & t.Second & "_" & t.Millisecond.ToString
     End Function
 
     Private response As ASObject
