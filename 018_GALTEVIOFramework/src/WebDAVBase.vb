@@ -176,7 +176,7 @@ Public MustInherit Class WebDAVBase
 			item("ID") = folder("ID")
 			stringList.Add(item)
 			If folder.Contains("children") Then
-				buildFolderPathStrings(stringList, display, folder("children"))
+				buildFolderPathStrings(stringList, display, folder("children"), extraSpace)
 			End If
 		Next
 	End Sub
@@ -192,7 +192,7 @@ Public MustInherit Class WebDAVBase
 					Dim children As Array = Me.getFolderHierarchy(Me.pathEndsWith(path) & u.OverrideBlank(folder("Name")))
 					' The "children" key is set only when a folder has subfolders.
 					' buildFolderPathStrings relies on its absence to stop recursing.
-					If children.Length > 0 Then
+					If children IsNot Nothing AndAlso children.Length > 0 Then
 						folder("children") = children
 					End If
 				End If
@@ -611,6 +611,7 @@ Public MustInherit Class WebDAVBase
 				projKey = prj("ProjectKey")
 			Else
 				prj = New ASObject
+				projKey = 0
 				dal.RemoveParameters(False)
 				dal.AddParameter("@CompanyKey", Me.companyKey, 0, 0)
 				dal.AddParameter("@UserKey", 0L, 0, 0)
@@ -741,7 +742,7 @@ Public MustInherit Class WebDAVBase
 			' project node still ends in False.
 			If oldProjectName <> newProjectName2 Then
 				Me.projectUpdateHeader(newProjectNumber)
-				If (TypeOf (Me) Is AmazonWebDAV Or TypeOf (Me) Is DORLEMEXAmazonWebDAV) And newClientID <> Me.clientID And oldProjectName <> newProjectName2 Then
+				If (TypeOf (Me) Is AmazonWebDAV Or TypeOf (Me) Is DORLEMEXAmazonWebDAV) And Not Me.serverOptions.clientFolder = WebDAVServerOptions.ClientOption.NOT_USED And newClientID <> Me.clientID And oldProjectName <> newProjectName2 Then
 					Return Me.renameFolder(Me.pathEndsWith(projectMovedPath, False), newProjectName2, False, True)
 				Else
 					Return Me.renameFolder(Me.pathEndsWith(projectMovedPath, False) & oldProjectName, newProjectName2, False, True)
