@@ -271,18 +271,23 @@ Public Class WebDAVFileSync
             d.AddParameter("@ProjectKey", If(srcProjectKey = 0, projectKey, srcProjectKey), 0, 0)
             ' Stored paths are relative, so the server's full path prefix is stripped from srcPath
             ' before the lookup.
-            d.AddParameter("@Path", srcPath.Replace(wd.getFullPath("", True), ""), 0, 0)
+            srcPath = srcPath.Replace(wd.getFullPath("", True), "")
+            d.AddParameter("@Path", srcPath, 0, 0)
             ' Lists every file below the folder; each file is then moved or copied on its own.
             d.AddParameter("@Recursive", 1, 0, 0)
             Dim dv As DataView = d.ExecuteDataView("sptWebDavFileGetList")
             If d.Populated Then
                 'remove the group folder name
                 Dim index As Integer = srcPath.LastIndexOf("/")
-                ' Cutting srcPath back to its parent makes each sub path begin with the folder's
-                ' own name. "Docs/Old" with a file in "Docs/Old/Sub" gives "Old/Sub", so the
-                ' folder is rebuilt under destPath.
-                If index >= 0 And index < srcPath.Length Then
+                ' For a move or copy, cutting srcPath back to its parent makes each sub path begin
+                ' with the folder's own name. "Docs/Old" with a file in "Docs/Old/Sub" gives
+                ' "Old/Sub", so the folder is rebuilt under destPath. A rename keeps srcPath, so
+                ' destPath takes the folder's place.
+                If mode = WebDAVBase.moveCopyMode.RENAME Then
+                ElseIf index >= 0 And index < srcPath.Length Then
                     srcPath = srcPath.Substring(0, index)
+                Else
+                    srcPath = ""
                 End If
                 For Each dr As DataRowView In dv
                     Dim subfolder As String = getSubPath(srcPath, u.OverrideNull(dr("Path")))
@@ -341,6 +346,7 @@ Public Class WebDAVFileSync
     Private Function getSubPath(ByVal parentPath As String, ByVal path As String) As String
         parentPath = u.OverrideBlank(parentPath)
         path = u.OverrideBlank(path)
+        If parentPath.Length = 0 Then Return path
         If path.StartsWith(parentPath) Then
             If path.Length > parentPath.Length Then
                 Return path.Substring(parentPath.Length + 1)
