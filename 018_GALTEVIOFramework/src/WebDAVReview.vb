@@ -58,6 +58,7 @@ Public Class WebDAVReview
                                             wd.appendReviewError("Error uploading captured website image")
                                         End Try
                                     Next
+                                    deleteTempFolder(convertedPath)
                                     Return New GenerateReviewResponse(createFileString(imageCount, "png"), GENERATE_STEP.COMPLETE, reviewRoundFileKey)
                                 Else
                                     Return New GenerateReviewResponse(filePath, GENERATE_STEP.COMPLETE, reviewRoundFileKey)
@@ -116,6 +117,10 @@ Public Class WebDAVReview
                                                 Catch ex As Exception
                                                     wd.appendReviewError("Error downloading source file")
                                                 End Try
+                                                If Not System.IO.File.Exists(tempFilePath) Then
+                                                    deleteTempFolder(convertedPath)
+                                                    Return New GenerateReviewResponse("", "Error downloading source file", 1, reviewRoundFileKey)
+                                                End If
                                                 Return New GenerateReviewResponse(convertedPath, tempFilePath, nextFileNumber, roundFolder.id, GENERATE_STEP.GENERATE, reviewRoundFileKey)
                                             Case Else
                                                 'Handles all other supported file types
@@ -176,6 +181,7 @@ Public Class WebDAVReview
 
                     Catch ex As Exception
                         wd.appendReviewError("Error uploading converted file. " & ex.Message)
+                        deleteTempFolder(convertedPath)
                         Return New GenerateReviewResponse
                     End Try
                     currentUploadPage += 1
@@ -184,16 +190,27 @@ Public Class WebDAVReview
                         Return New GenerateReviewResponse(convertedPath, nextFileNumber, roundFolderID, pageCount, currentUploadPage, GENERATE_STEP.UPLOAD)
                     Else
                         'We completed the upload step
-                        Return New GenerateReviewResponse(createFileString(pageCount, "png"), "", 1, 0)
+                        deleteTempFolder(convertedPath)
+                        Return New GenerateReviewResponse(createFileString(pageCount, "png"), "", 1, reviewRoundFileKey)
                     End If
             End Select
         Catch ex As Exception
-            Return New GenerateReviewResponse
+            wd.appendReviewError("Error generating review file. " & ex.Message)
+            Return New GenerateReviewResponse("", "Error generating review file.", 1, reviewRoundFileKey)
         End Try
         Return New GenerateReviewResponse
     End Function
     Private Sub downloadStep()
 
+    End Sub
+    Private Sub deleteTempFolder(convertedPath As String)
+        Try
+            Dim tempFolderPath As String = System.IO.Path.GetDirectoryName(convertedPath)
+            If System.IO.Path.GetFileName(tempFolderPath).StartsWith("reviewTemp_") AndAlso System.IO.Directory.Exists(tempFolderPath) Then
+                System.IO.Directory.Delete(tempFolderPath, True)
+            End If
+        Catch ex As Exception
+        End Try
     End Sub
     Private Function getTempFolderPath() As String
         Dim MapPath As String = u.MapPath(".")
