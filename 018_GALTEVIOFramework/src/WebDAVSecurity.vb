@@ -155,14 +155,14 @@ Public Class WebDAVSecurityList
         For Each secItem As WebDAVSecurityItem In pathList
             If Not foundStarting Then
                 If startingPath.Length <= secItem.path.Length Then
-                    If secItem.path.Substring(0, startingPath.Length) = startingPath Then
+                    If secItem.path.ToUpper.Substring(0, startingPath.Length) = startingPath Then
                         foundStarting = True
                     End If
                 End If
             End If
             If foundStarting Then
                 If startingPath.Length <= secItem.path.Length Then
-                    If secItem.path.Substring(0, startingPath.Length) <> startingPath Then
+                    If secItem.path.ToUpper.Substring(0, startingPath.Length) <> startingPath Then
                         foundStarting = False
                     End If
                 End If
