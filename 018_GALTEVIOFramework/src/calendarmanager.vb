@@ -370,7 +370,11 @@ Public Class CalendarManager
 
         Dim calendarKey As Long = u.OverrideBlank(parms("calendarKey"), 0)
 
-        userKey = u.OverrideBlank(parms("userKey"), userKey)
+        Dim targetUserKey As Long = u.OverrideBlank(parms("userKey"), userKey)
+        If targetUserKey <> userKey Then
+            If Not f.MayUpdateAttendee(companyKey, userKey, targetUserKey) Then Return setResponseAccessDenied()
+        End If
+        userKey = targetUserKey
 
         If Not u.OverrideBlank(parms("newEvent"), False) Then
 
@@ -721,8 +725,10 @@ Public Class CalendarManager
 
         If u.OverrideBlank(parms("setOrganizerCalendar"), False) Then
             Dim sOrganizerFolderKey As String = u.OverrideBlank([event]("OrganizerFolderKey"), 0).ToString
-            If sOrganizerFolderKey = "0" Then sOrganizerFolderKey = "NULL"
-            Dim sSQL As String = "UPDATE tCalendarAttendee SET CMFolderKey = " & sOrganizerFolderKey & " WHERE CalendarKey = " & lCalendarKey & " AND Entity = 'Organizer'"
+            d.RemoveParameters()
+            If sOrganizerFolderKey = "0" Then d.AddParameter("@CMFolderKey", DBNull.Value) Else d.AddParameter("@CMFolderKey", sOrganizerFolderKey)
+            d.AddParameter("@CalendarKey", lCalendarKey)
+            Dim sSQL As String = "UPDATE tCalendarAttendee SET CMFolderKey = @CMFolderKey WHERE CalendarKey = @CalendarKey AND Entity = 'Organizer'"
             d.ExecNonQuery(CommandType.Text, sSQL, True)
         End If
 
@@ -811,6 +817,7 @@ Public Class CalendarManager
             lCalendarKey = u.OverrideNull(row("CalendarKey"), 0)
 
             With ro
+                .clearParams()
                 .addParam("application", sApplication)
                 .addParam("calendarKey", lCalendarKey)
                 .addParam("noEmail", True)
@@ -1463,6 +1470,7 @@ Public Class CalendarManager
         For i = 0 To attendees.Length - 1
             attendeeType = attendees(i)("Entity")
             attendeeKey = attendees(i)("EntityKey")
+            status = attendees(i)("Status")
             If attendeeType = "Group" Then
                 groupString = groupString & "," & attendeeKey
 
@@ -1573,10 +1581,10 @@ Public Class CalendarManager
         If links Is Nothing Then Exit Sub
 
         'Carry out insert for each, then deletes for each
+        Dim i As Long
+        Dim data As ASObject
         Dim inserts As Array = links("insertedItems")
         If Not inserts Is Nothing Then
-            Dim i As Long
-            Dim data As ASObject
             For i = 0 To inserts.Length - 1
                 data = inserts(i)
 
@@ -1587,9 +1595,11 @@ Public Class CalendarManager
                 d.AddParameter("@Action", "insert")
                 d.ExecNonQuery("sptCalendarLinkUpdate")
             Next
+        End If
 
-            'now the deletes...
-            Dim deletes As Array = links("deletedItems")
+        'now the deletes...
+        Dim deletes As Array = links("deletedItems")
+        If Not deletes Is Nothing Then
             For i = 0 To deletes.Length - 1
                 data = deletes(i)
 
@@ -1862,7 +1872,7 @@ Public Class CalendarManager
             d.RemoveParameters()
             d.ExecNonQuery(CommandType.Text, sSQLSent, True)
         Catch ex As Exception
-
+            MyBase.appendError("Unable to send meeting notifications: " & ex.Message, "row")
         End Try
 
     End Sub
@@ -2194,9 +2204,10 @@ Public Class CalendarManager
             ",c.Phone,c.Fax,c.WebSite" &
             ",(select 1 from tUser where UserKey = " & contactUserKey & " and CompanyKey = " & contactCompanyKey & ") as ContactValid" &
             " from tCompany c (nolock) left join tAddress a (nolock) on c.DefaultAddressKey = a.AddressKey" &
-            " where c.CompanyKey = " & contactCompanyKey
+            " where c.CompanyKey = " & contactCompanyKey & " and ISNULL(c.OwnerCompanyKey, c.CompanyKey) = @CompanyKey"
 
         d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
         Me.addTable(d.ExecuteDataTable(CommandType.Text, sSQL))
 
         Return setResponse()
