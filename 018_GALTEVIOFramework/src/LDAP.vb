@@ -78,7 +78,6 @@ Public Class LDAP
     ''' <summary>
     '''   Now we will do the authentication
     '''   DN must have the CN of the user (user ID) and also should have the base containers (rootDN)
-    '''   Otherwise, if using an invalid name, but a blank password it will validate.
     ''' </summary>
     ''' <param name="UserID"></param>
     ''' <param name="Password"></param>
@@ -91,11 +90,12 @@ Public Class LDAP
             Dim adminUser As String = ""
             Dim rootDN As String = ""
             Dim adsPath As String
-            ' ldapPath never carries the port. adsPath adds it only when it differs from 389.
+            ' ldapPath and adsPath add the port only when it differs from 389.
             Dim ldapPath As String = "LDAP://" & msServerName
 
             If Not (miServerPort = 389) Then
                 adsPath = "LDAP://" & msServerName & ":" & miServerPort
+                ldapPath &= ":" & miServerPort
 
             Else
                 adsPath = "LDAP://" & msServerName
@@ -213,7 +213,7 @@ Public Class LDAP
                             .DN = msUserDN
                             .Password = Password
                             .Bind()
-                            If .ResultCode = 0 Then
+                            If .ResultCode = 0 AndAlso Not String.IsNullOrEmpty(Password) Then
                                 ' Attributes are captured while bound as the user, before Unbind.
                                 mAttributes = .Attributes
                                 .Unbind()
@@ -226,6 +226,7 @@ Public Class LDAP
                                 Return AuthenticateResult.InvalidPassword
                             End If
                         Else
+                            .Unbind()
                             Return AuthenticateResult.LDAPUserNotFound
                         End If
                     Else
