@@ -70,8 +70,8 @@ Public Class LDAPS
             Dim ADAdminUser As String = ""
             Dim ADRootDN As String = ""
             Dim oPath As String = "LDAP://" & msServerName
-            Dim oAdminPath As String = oPath
             If miServerPort <> 389 Then oPath = oPath & ":" & miServerPort
+            Dim oAdminPath As String = oPath
             ' AdminUserID may carry its own bind base as "user/base". For example,
             ' "admin/dc=example,dc=com" binds "admin" against "dc=example,dc=com" instead of
             ' RootDN.
@@ -185,7 +185,7 @@ Public Class LDAPS
                             .Password = Password
                             .Bind()
 
-                            If .ResultCode = 0 Then
+                            If .ResultCode = 0 AndAlso Not String.IsNullOrEmpty(Password) Then
                                 mAttributes = .Attributes
 
                                 .Unbind()
