@@ -83,6 +83,7 @@ Namespace Reports
 				End If
 
 				'Set Pct's here
+				If _type <> ProfitAndLossType.CORPORATE Then Continue For
 				Dim incomeRevenueTotal As Double = setGLAccountNodeTotals(GLAccounts(0).children(0).children(0), column)
 				Dim incomeCostOfSalesTotal As Double = setGLAccountNodeTotals(GLAccounts(0).children(0).children(1), column)
 				Dim grossProfitTotal As Double = incomeRevenueTotal - incomeCostOfSalesTotal
