@@ -134,9 +134,8 @@ Public Class DesignerEngine
     End Sub
 
     ''' <summary>
-    ''' Resets _report, _subReports, _sections and _layout, but not _controlLayoutProperties.
-    ''' Entries from an earlier call stay there and, because additions skip existing names, win
-    ''' over same-named ones from the new layout.
+    ''' Resets _report, _subReports, _sections, _controlLayoutProperties and _layout, so entries
+    ''' from an earlier call do not stay.
     ''' </summary>
     Public Function newReport(entity As String, layoutKey As Long) As Boolean
         'Create new report object
@@ -148,6 +147,7 @@ Public Class DesignerEngine
         _report = New DesignerActiveReportBase
         _subReports = New Hashtable
         _sections = New Hashtable
+        _controlLayoutProperties = New Hashtable
         _layout = New LayoutReport
 
         ' Loading must finish first, because generateReport reads _layout.sections and the header,
