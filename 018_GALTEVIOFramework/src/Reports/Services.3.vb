@@ -372,7 +372,7 @@ Partial Public Class Services
 					term = Mid(term, 1, indx - 1)
 					For Each n In rptAllFields.SelectNodes("field")
 						If l.XMLGetAttrValue(n, "columnHeading") = term Then
-							formula = formula.Replace(term, l.XMLGetAttrValue(n, "name"))
+							formula = formula.Replace("[" & term & "]", "[" & l.XMLGetAttrValue(n, "name") & "]")
 							Exit For
 						End If
 					Next
