@@ -260,7 +260,7 @@ Namespace Reports
         Private Function fieldDisplayed(ByVal FieldName As String) As Boolean
 
             Dim node As XmlNode = rptFields.SelectSingleNode("field[@name='" & FieldName & "' and @display='1']")
-            Return IsNothing(node)
+            Return Not IsNothing(node)
 
         End Function
 
