@@ -3560,7 +3560,10 @@ Public Class ScheduleMgr
                           "PlanStart", _
                           "PlanComplete", _
                           "BudgetTaskKey", _
-                          "PredecessorsComplete")
+                          "PredecessorsComplete", _
+                          "MustFinishOnPredComplete", _
+                          "RecurringFreq", _
+                          "RecurringParentKey")
 
 
     mdvTasks = New DataView(dt)
