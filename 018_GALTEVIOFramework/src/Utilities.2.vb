@@ -78,17 +78,17 @@ Partial Public Class Utilities
             ' Now perform the case-insensitive replacement.
             Dim Source As String = Search.ToString() ' Set a string to our source string. This isn't entirely neccessary, you could modify 'Search' instead if you'd like.
             Dim Builder As New StringBuilder ' Case-insensitive replacement requires the StringBuilder in System.Text. Make a new instance of it.
-            Dim CurrentIndex As Int16 = 0 ' We want to index our current location. 'short' is used to save memory.
-            Dim LastIndex As Int16 = 0
-            Dim NextIndex As Int16
+            Dim CurrentIndex As Integer = 0 ' We want to index our current location.
+            Dim LastIndex As Integer = 0
+            Dim NextIndex As Integer
 
-            NextIndex = CShort(Source.IndexOf(SearchFor, StringComparison.CurrentCultureIgnoreCase)) ' Make 'NextIndex' the next index of the 'SearchFor'. 'StringComparison.CurrentCultureIgnoreCase' here specifies case-insensitive searching.
+            NextIndex = Source.IndexOf(SearchFor, StringComparison.CurrentCultureIgnoreCase) ' Make 'NextIndex' the next index of the 'SearchFor'. 'StringComparison.CurrentCultureIgnoreCase' here specifies case-insensitive searching.
             While NextIndex <> -1 ' We want to keep going until no more 'SearchFor's can be found.
-                Builder.Append(Source.Substring(LastIndex, CShort(NextIndex - LastIndex))) ' Append the part of the source string between 'LastIndex' and the beginning of the next occurence of 'SearchFor'.
+                Builder.Append(Source.Substring(LastIndex, NextIndex - LastIndex)) ' Append the part of the source string between 'LastIndex' and the beginning of the next occurence of 'SearchFor'.
                 Builder.Append(ReplaceWith) ' Append the 'ReplaceWith', as we're no longer with the case with incorrect case.
-                NextIndex = CShort(NextIndex + SearchFor.Length) ' Make 'NextIndex' the end of the last occurence of 'SearchFor'.
+                NextIndex = NextIndex + SearchFor.Length ' Make 'NextIndex' the end of the last occurence of 'SearchFor'.
                 LastIndex = NextIndex ' Make 'LastIndex' 'NextIndex', so that we can later append the text between this occurence and the next occurence.
-                NextIndex = CShort(Source.IndexOf(SearchFor, NextIndex, StringComparison.CurrentCultureIgnoreCase)) ' Find the next occurence.
+                NextIndex = Source.IndexOf(SearchFor, NextIndex, StringComparison.CurrentCultureIgnoreCase) ' Find the next occurence.
             End While
             Builder.Append(Source.Substring(LastIndex)) ' Append the last part of the source string that is after the last occurence of 'SearchFor'.
             Return Builder.ToString() ' Make the 'Replace' return a string of the StringBuilder with all the appended data.
@@ -149,11 +149,11 @@ Partial Public Class Utilities
             ' Create a request for the URL.   
             Dim request As WebRequest = WebRequest.Create(url)
             ' Get the response.  
-            Dim response As WebResponse = request.GetResponse()
+            Using response As WebResponse = request.GetResponse()
             ' Get the stream containing content returned by the server.  
             Dim dataStream As Stream = response.GetResponseStream()
             ' Open the stream using a StreamReader for easy access.  
-            Dim reader As New StreamReader(dataStream)
+            Using reader As New StreamReader(dataStream)
             ' Read the content.  
             Dim result As New StringBuilder()
             Dim currentLine As String
@@ -167,6 +167,8 @@ Partial Public Class Utilities
             ' Cleanup the streams and the response.  
             reader.Close()
             Return result.ToString()
+            End Using
+            End Using
 
         Catch ex As System.Net.WebException
 
@@ -176,7 +178,11 @@ Partial Public Class Utilities
             Dim sErr As String = "There was an error generating the body of this email. In order to clear up this error, please send this message and the URL below to support@mailhost.example<br><br>"
 
             If ex.Response IsNot Nothing Then
-                sErr &= Encrypt(New System.IO.StreamReader(ex.Response.GetResponseStream()).ReadToEnd, True, False, False)
+                Using errResponse As WebResponse = ex.Response
+                    Using errReader As New System.IO.StreamReader(errResponse.GetResponseStream())
+                        sErr &= Encrypt(errReader.ReadToEnd, True, False, False)
+                    End Using
+                End Using
             End If
             sErr &= "<br>" & Encrypt(ex.Message, True, False, False)
             sErr &= "<br> URL: " & url
@@ -605,11 +611,11 @@ Partial Public Class Utilities
 
             'get rid of the timestamps for now
             Dim SD As String = "'" & getSQLDate(StartDate) & "'"
-            Dim ED As String = "'" & getSQLDate(EndDate) & "'"
+            Dim ED As String = "'" & getSQLDate(EndDate.AddDays(1)) & "'"
             Dim sVal As String = ""
             ' AddAnd prefixes " AND" so the clause can follow an existing condition.
             If AddAnd Then sVal &= " AND"
-            sVal &= " " & FieldName & " BETWEEN " & SD & " AND " & ED
+            sVal &= " " & FieldName & " >= " & SD & " AND " & FieldName & " < " & ED
 
             Return sVal
 
