@@ -36,6 +36,7 @@ Public Class WebDAVUtils
 
                 webDAVServerOptions = New WebDAVServerOptions(f.GetWebDAVServerOptions(companyKey, officeKey).optionsString)
 
+                If projectRow IsNot Nothing Then
                 Dim clientPath As String = webDAVServerOptions.getClientNode( _
                         u.OverrideNull(projectRow.Item("WebDavClientID"), "None"), _
                         u.OverrideNull(projectRow.Item("WebDavCompanyName"), "No Client"), _
@@ -70,6 +71,7 @@ Public Class WebDAVUtils
                 If projectKey > 0 Then
                     data("requestKey") = u.OverrideNull(projectRow.Item("RequestKey"), 0)
                     data("campaignKey") = u.OverrideBlank(projectRow.Item("CampaignKey"), 0, "")
+                End If
                 End If
             Else
                 webDAVServerOptions = New WebDAVServerOptions(f.GetWebDAVServerOptions(companyKey, 0).optionsString)
