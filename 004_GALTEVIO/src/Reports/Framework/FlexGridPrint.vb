@@ -424,7 +424,7 @@ Public Class FlexGridPrint
 
         ' The folder name combines userKey with the current time components, so each export gets
         ' its own folder.
-        Dim logFolder As String = userKey & "_" & Now.Month & Now.Day & Now.Year & Now.Hour & Now.Minute & Now.Second
+        Dim logFolder As String = userKey & "_" & Now.ToString("MMddyyyyHHmmss", CultureInfo.InvariantCulture)
 
         Dim basePath As String = ""
         Dim tmpPath As String = u.MapPath(".")

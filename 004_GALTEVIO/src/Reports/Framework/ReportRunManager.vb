@@ -149,9 +149,8 @@ Public Class ReportRunManager
 				_reportPath = u.EndsWith(rootPath, "\") & cup & "\" & "scheduled_reports"
 			End If
 		Else
-			' Parts are joined with no zero padding or separators, so folderNameSalt is the only
-			' part the caller controls to tell folders apart.
-			_folderName = userKey & "_" & Now.Month & Now.Day & Now.Year & Now.Hour & Now.Minute & Now.Second & folderNameSalt
+			' folderNameSalt is the only part the caller controls to tell folders apart.
+			_folderName = userKey & "_" & Now.ToString("MMddyyyyHHmmss", CultureInfo.InvariantCulture) & folderNameSalt
 			If u.GetAppSetting("CommonFilePath").Length > 0 Then
 				' A blank or zero SaveReportsLocal sends files to CommonFilePath. Any other number
 				' keeps them under rootPath. This is the only place _useCommonFilePath becomes

@@ -148,7 +148,7 @@ Namespace Modules.Reports.SourceFiles
 			msReportName = sReport
 			msRootPath = sOutputPath
 			'Add a top level folder for this session to avoid multiple people creating the exact same file name at the same time
-			msFolderName = oSession.UserKey & "_" & Now.Month & Now.Day & Now.Year & Now.Hour & Now.Minute & Now.Second
+			msFolderName = oSession.UserKey & "_" & Now.ToString("MMddyyyyHHmmss", System.Globalization.CultureInfo.InvariantCulture)
 			s = oSession
 			ci = u.ci(s.Culture)
 
