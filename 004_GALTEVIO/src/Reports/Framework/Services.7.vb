@@ -224,7 +224,7 @@ Partial Public Class Services
 
 		If userGroupBy.Length > 0 Then
 			For order = 0 To userGroupBy.Length - 1
-				If InStr(sqlGroupBy.ToString, userGroupBy(order)) = 0 Then
+				If Not Regex.IsMatch(sqlGroupBy.ToString, "(?<!\w)" & Regex.Escape(userGroupBy(order)) & "(?!\w)") Then
 					If sqlGroupBy.Length > 0 Then
 						sqlGroupBy.Append("," & userGroupBy(order))
 					Else
@@ -429,12 +429,15 @@ Partial Public Class Services
 					Thread.CurrentThread.CurrentCulture = defaultCulture
 					Thread.CurrentThread.CurrentUICulture = defaultCulture
 
+					Try
 					response("fileName") = rr.exportReport(rpt, "report", exportType)
 					response("fileQS") = "report_files/" & response("fileName")
 					response("useCommonFilePath") = rr.useCommonFilePath
+					Finally
 					defaultCulture = New CultureInfo(1033)
 					Thread.CurrentThread.CurrentCulture = defaultCulture
 					Thread.CurrentThread.CurrentUICulture = defaultCulture
+					End Try
 				End If
 			End If
 

@@ -200,7 +200,7 @@ Partial Public Class ReportingManager
 					End If
 
 					If foundSortOrder Then
-						bFound = InStr(sql.ToString, userFields(x)) <> 0
+						bFound = Regex.IsMatch(sql.ToString, "(?<!\w)" & Regex.Escape(userFields(x)) & "(?!\w)")
 						If bFound = False Then
 							If sql.Length > 0 Then
 								sql.Append("," & userFields(x))
@@ -249,7 +249,7 @@ Partial Public Class ReportingManager
 			If userGroupBy.Length > 0 Then
 				For x As Integer = 0 To userGroupBy.Length - 1
 
-					bFound = InStr(sqlGroupBy.ToString, userGroupBy(x)) <> 0
+					bFound = Regex.IsMatch(sqlGroupBy.ToString, "(?<!\w)" & Regex.Escape(userGroupBy(x)) & "(?!\w)")
 					If bFound = False Then
 						If sqlGroupBy.Length > 0 Then
 							sqlGroupBy.Append("," & userGroupBy(x))

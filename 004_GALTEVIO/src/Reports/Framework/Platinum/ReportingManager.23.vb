@@ -219,6 +219,7 @@ Namespace Reports.Framework.Platinum
                         System.Threading.Thread.CurrentThread.CurrentCulture = ci
                         System.Threading.Thread.CurrentThread.CurrentUICulture = ci
 
+                        Try
                         If calendarReportKey > 0 Then
                             Dim fileName As String
                             fileName = rrm.exportReport(rpt, scheduleReportName, exportType)
@@ -239,10 +240,12 @@ Namespace Reports.Framework.Platinum
                         End If
 
 
+                        Finally
                         ' Now, after the report is run switch back to US English for the rest of the system
                         Dim ci2 As New CultureInfo(CInt(1033))
                         System.Threading.Thread.CurrentThread.CurrentCulture = ci2
                         System.Threading.Thread.CurrentThread.CurrentUICulture = ci2
+                        End Try
                     End If
                 End If
 

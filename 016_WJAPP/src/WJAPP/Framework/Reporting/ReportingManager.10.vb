@@ -291,14 +291,17 @@ Partial Public Class ReportingManager
                             exportCulture = New CultureInfo(reportRM.culture)
                             Thread.CurrentThread.CurrentCulture = exportCulture
                             Thread.CurrentThread.CurrentUICulture = exportCulture
+                            Try
                             ' This branch always uses the base name "report", while the other
                             ' rendered branch uses UniqueName(reportKey).
                             data("fileName") = reportRM.exportReport(rpt, "report", exportType)
                             data("fileQS") = "report_files/" & data("fileName")
                             data("useCommonFilePath") = reportRM.useCommonFilePath
+                            Finally
                             exportCulture = New CultureInfo(1033)
                             Thread.CurrentThread.CurrentCulture = exportCulture
                             Thread.CurrentThread.CurrentUICulture = exportCulture
+                            End Try
                         End If
                     End If
                 Else

@@ -102,7 +102,7 @@ Partial Public Class ReportingManager
         'selected group by cols by user
         If userFields.Length > 0 Then
             For i = 0 To userFields.Length - 1
-                If InStr(sql.ToString, userFields(i)) = 0 Then
+                If Not Regex.IsMatch(sql.ToString, "(?<!\w)" & Regex.Escape(userFields(i)) & "(?!\w)") Then
                     If sql.Length > 0 Then
                         sql.Append("," & userFields(i))
                     Else
@@ -144,7 +144,7 @@ Partial Public Class ReportingManager
         Next
         If userGroupBy.Length > 0 Then
             For i = 0 To userGroupBy.Length - 1
-                If InStr(sqlGroupBy.ToString, userGroupBy(i)) = 0 Then
+                If Not Regex.IsMatch(sqlGroupBy.ToString, "(?<!\w)" & Regex.Escape(userGroupBy(i)) & "(?!\w)") Then
                     If sqlGroupBy.Length > 0 Then
                         sqlGroupBy.Append("," & userGroupBy(i))
                     Else
