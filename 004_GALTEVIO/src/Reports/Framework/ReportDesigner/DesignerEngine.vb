@@ -177,14 +177,15 @@ Public Class DesignerEngine
     '============================================================================================
 
     Public Function newReport(ByVal entity As String, ByVal layoutKey As Int64) As Boolean
-        ' The report, the sub-report and sections tables and the layout are replaced here. The
-        ' controlLayoutProperties table keeps entries from earlier calls on this instance.
+        ' The report, the sub-report, sections and controlLayoutProperties tables and the layout
+        ' are replaced here.
         Me.entity = entity
         Me.layoutKey = layoutKey
 
         _report = New DesignerActiveReportBase()
         _subReports = New Hashtable()
         _sections = New Hashtable()
+        _controlLayoutProperties = New Hashtable()
         _layout = New LayoutReport()
 
         ' The layout must be fully loaded (report row, sections and items) before generateReport

@@ -103,7 +103,7 @@ Namespace Reports.Framework.ReportDesigner
             ' written, and sections or items saved with this key have no valid parent.
             Dim reportKey As Long = -9999
 
-            Dim watermark As ByteArray = CType(report("Watermark"), ByteArray)
+            Dim watermark As ByteArray = If(report Is Nothing, Nothing, CType(report("Watermark"), ByteArray))
             Dim length As Long = 0
             If watermark IsNot Nothing Then length = watermark.Length
             ' When no watermark is sent, length is 0 and the upper bound is -1, which gives an

@@ -1018,7 +1018,7 @@ Public Class Layout
 
     Protected Function UpdateLayoutReport(ByVal report As ASObject, ByVal layoutKey As Long) As Long
         Dim reportKey As Long = -9999
-        Dim ImageData As String = OverrideBlank(report.Item("Watermark"), "")
+        Dim ImageData As String = If(report Is Nothing, "", OverrideBlank(report.Item("Watermark"), ""))
         Dim imageBytes As Byte() = System.Convert.FromBase64String(ImageData.Substring(ImageData.LastIndexOf(",") + 1))
         Try
 
