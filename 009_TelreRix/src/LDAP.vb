@@ -69,6 +69,7 @@ Public Class LDAP
         sPathName = sConnName
         If miServerPort <> 389 Then
           sPathName &= ":" & miServerPort
+          sConnName &= ":" & miServerPort
         End If
         Dim de As DirectoryEntry
         Dim deRoot As Object
