@@ -25,7 +25,7 @@ Public Class SecurityList
         For Each item As SecurityItem In pathList
             'For finding paths that start with the startingPath, but do not have view folder rights set
             If Not hide And startingPath.Length <= item.path.Length Then
-                If item.path.Substring(0, startingPath.Length) = startingPath Then
+                If item.path.ToUpper.Substring(0, startingPath.Length) = startingPath Then
                     hide = True
                 End If
             End If
@@ -33,7 +33,7 @@ Public Class SecurityList
             If hide Then
                 'Turn off the hide after this because the next leaf directory may have full view rights.
                 If startingPath.Length <= item.path.Length Then
-                    If item.path.Substring(0, startingPath.Length) <> startingPath Then
+                    If item.path.ToUpper.Substring(0, startingPath.Length) <> startingPath Then
                         hide = False
                     End If
                 End If

@@ -56,15 +56,16 @@ Public Class Utilities
     End Sub 'Dispose 
 
     Public Function JSSafe(ByVal oVal As Object, Optional ByVal bReplaceByBlank As Boolean = False) As String
-        Dim iResult As String
+        Dim iResult As String = Replace(OverrideNull(oVal), "\", "\\")
         If bReplaceByBlank Then
-            iResult = Replace(OverrideNull(oVal), "'", "")
+            iResult = Replace(iResult, "'", "")
             iResult = Replace(iResult, """", "")
         Else
-            iResult = Replace(OverrideNull(oVal), "'", "\'")
+            iResult = Replace(iResult, "'", "\'")
             iResult = Replace(iResult, """", "\'")
         End If
         iResult = Replace(iResult, ";", "")
+        iResult = Replace(iResult, "</", "<\/")
         iResult = Replace(iResult, vbCrLf, "<br>")
         Return iResult
     End Function
