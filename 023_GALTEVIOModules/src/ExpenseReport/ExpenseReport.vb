@@ -97,7 +97,7 @@ Namespace ExpenseReport
 						projectCurrencyID = OverrideBlank(dr("CurrencyID"), "")
 						.setFieldValue("PCurrencyID", projectCurrencyID)
 					End If
-					If .getFieldValue("PExchangeRate", 1) <= 0 Or .getFieldValue("PCurrencyID").Length = 0 Then .setFieldValue("PExchangeRate", 1)
+					If .getFieldValue("PExchangeRate", 1R) <= 0 Or .getFieldValue("PCurrencyID").Length = 0 Then .setFieldValue("PExchangeRate", 1)
 
 					v1 = .getFieldValue("DefaultGLCompanyKey", 0)
 
@@ -115,8 +115,8 @@ Namespace ExpenseReport
 					End If
 					.validLength("Description", 100)
 
-					If .validNumber("SalesTax1Amount", 0) Then If .getFieldValue("SalesTax1Amount", 0) > 0 And .getFieldValue("SalesTaxKey", 0) = 0 Then .addRowError("There is no Sales Tax 1 ID on this Expense Report to apply to the tax amount on this line")
-					If .validNumber("SalesTax2Amount", 0) Then If .getFieldValue("SalesTax2Amount", 0) > 0 And .getFieldValue("SalesTax2Key", 0) = 0 Then .addRowError("There is no Sales Tax 2 ID on this Expense Report to apply to the tax amount on this line")
+					If .validNumber("SalesTax1Amount", 0) Then If .getFieldValue("SalesTax1Amount", 0R) > 0 And .getFieldValue("SalesTaxKey", 0) = 0 Then .addRowError("There is no Sales Tax 1 ID on this Expense Report to apply to the tax amount on this line")
+					If .validNumber("SalesTax2Amount", 0) Then If .getFieldValue("SalesTax2Amount", 0R) > 0 And .getFieldValue("SalesTax2Key", 0) = 0 Then .addRowError("There is no Sales Tax 2 ID on this Expense Report to apply to the tax amount on this line")
 
 					'is Task Percent Complete Valid
 					If projectKey > 0 And nameKey > 0 Then

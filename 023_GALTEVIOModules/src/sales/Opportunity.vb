@@ -826,11 +826,11 @@ Namespace sales
 				' A field that fails its number check leaves its variable at 0, so it drops out of
 				' the sale amount check and the VALLELOR below.
 				If .validNumber("SaleAmount",0) Then
-					SaleAmount = .getFieldValue("SaleAmount",0)
+					SaleAmount = .getFieldValue("SaleAmount",0R)
 				End If
 			
 				If .validNumber("OutsideCostsGross",0) Then
-					OutsideCostsGross = .getFieldValue("OutsideCostsGross",0)
+					OutsideCostsGross = .getFieldValue("OutsideCostsGross",0R)
 				End If
 			
 				If .validNumber("OutsideCostsPerc",0) Then
@@ -839,18 +839,18 @@ Namespace sales
                     If u.OverrideBlank(.getFieldValue("OutsideCostsPerc"), 0, "") > 100 Then
                         .setFieldValue("OutsideCostsPerc", 100)
                     End If
-					OutsideCostsPerc = .getFieldValue("OutsideCostsPerc",0)
+					OutsideCostsPerc = .getFieldValue("OutsideCostsPerc",0R)
 				End If
 			
 				If .validNumber("MediaGross",0) Then
-					MediaGross = .getFieldValue("MediaGross",0)
+					MediaGross = .getFieldValue("MediaGross",0R)
 				End If
 			
 				If .validNumber("MediaPerc",0) Then
                     If u.OverrideBlank(.getFieldValue("MediaPerc"), 0, "") > 100 Then
                         .setFieldValue("MediaPerc", 100)
                     End If
-					MediaPerc = .getFieldValue("MediaPerc",0)
+					MediaPerc = .getFieldValue("MediaPerc",0R)
 				End If
 
                 .validDate("BidDate")

@@ -90,7 +90,7 @@ Partial Public Class ClientInvoice
                 End If
                 ' This runs whether or not MultiCurrency is on, so a missing, zero or negative
                 ' rate always ends up as 1.
-                If .getFieldValue("ExchangeRate", 1) <= 0 Then .setFieldValue("ExchangeRate", 1)
+                If .getFieldValue("ExchangeRate", 1R) <= 0 Then .setFieldValue("ExchangeRate", 1)
 
 
                 ' Validate Project and ClientRollup

@@ -74,26 +74,26 @@ Namespace WJAPP.Modules.CM
         .validLength("CurrentStatus", 300)
         .validNumber("Probability", 100, True)
 
-        If .validNumber("Labor", 0, False) Then dLaborCosts = .getFieldValue("Labor", 0) ' Run Labor Validation First
-        If .validNumber("SaleAmount", 0, False) Then dTotalSales = .getFieldValue("SaleAmount", 0)
-        If .validNumber("OutsideCostsGross", 0, False) Then dOutsideCosts = .getFieldValue("OutsideCostsGross", 0)
+        If .validNumber("Labor", 0, False) Then dLaborCosts = .getFieldValue("Labor", 0R) ' Run Labor Validation First
+        If .validNumber("SaleAmount", 0, False) Then dTotalSales = .getFieldValue("SaleAmount", 0R)
+        If .validNumber("OutsideCostsGross", 0, False) Then dOutsideCosts = .getFieldValue("OutsideCostsGross", 0R)
 
         If .validNumber("OutsideCostsPerc", 0, False) Then
           ' Percentages above 100 are stored as 100, and the next read picks up the capped value.
           If OverrideBlank(.getFieldValue("OutsideCostsPerc"), 0, "") > 100 Then
             .setFieldValue("OutsideCostsPerc", 100)
           End If
-          dOutsidePerc = .getFieldValue("OutsideCostsPerc", 0)
+          dOutsidePerc = .getFieldValue("OutsideCostsPerc", 0R)
         End If
 
-        If .validNumber("MediaGross", 0, False) Then dMediaCosts = .getFieldValue("MediaGross", 0)
+        If .validNumber("MediaGross", 0, False) Then dMediaCosts = .getFieldValue("MediaGross", 0R)
 
         If .validNumber("MediaPerc", 0, False) Then
           If OverrideBlank(.getFieldValue("MediaPerc"), 0, "") > 100 Then
             .setFieldValue("MediaPerc", 100)
           End If
 
-          dMediaPerc = .getFieldValue("MediaPerc", 0)
+          dMediaPerc = .getFieldValue("MediaPerc", 0R)
         End If
 
         .validDate("BidDate")

@@ -88,7 +88,7 @@ Namespace WJAPP.Modules.Media
                     End If
                     ' A zero or negative rate becomes 1, so line conversions never multiply or
                     ' divide by a non-positive rate.
-                    If .getFieldValue("ExchangeRate", 1) <= 0 Then validation.setFieldValue("ExchangeRate", 1)
+                    If .getFieldValue("ExchangeRate", 1R) <= 0 Then validation.setFieldValue("ExchangeRate", 1)
                     dblExchRate = .getFieldValue("ExchangeRate", 1, 6)
                     ' Lines convert amounts with this header rate, so it has to be pushed before
                     ' the line rows are prepped.
@@ -286,7 +286,7 @@ Namespace WJAPP.Modules.Media
 
                     ' A line whose project has no currency, or whose rate is not positive, uses a
                     ' project rate of 1.
-                    If validation.getFieldValue("PExchangeRate", 1) <= 0 Or validation.getFieldValue("PCurrencyID").Length = 0 Then validation.setFieldValue("PExchangeRate", 1)
+                    If validation.getFieldValue("PExchangeRate", 1R) <= 0 Or validation.getFieldValue("PCurrencyID").Length = 0 Then validation.setFieldValue("PExchangeRate", 1)
 
                     If validation.columnExists("TaskKey") Then
                         ' A task needs a valid project. With no project at all (key 0), the task
@@ -316,8 +316,8 @@ Namespace WJAPP.Modules.Media
                     If validation.columnExists("SalesTax2Amount") And validation.getFieldValue("SalesTax2Key", 0) = 0 Then validation.addRowError("You may not specify a sales tax 2 amount without a valid Sales Tax 2 ID")
                     ' SalesTaxAmount is the sum only when either part is positive, e.g. 3.50 +
                     ' 1.25 = 4.75. Otherwise it is left untouched.
-                    If validation.getFieldValue("SalesTax1Amount", 0) > 0 Or validation.getFieldValue("SalesTax2Amount", 0) > 0 Then
-                        validation.setFieldValue("SalesTaxAmount", validation.getFieldValue("SalesTax1Amount", 0) + validation.getFieldValue("SalesTax2Amount", 0))
+                    If validation.getFieldValue("SalesTax1Amount", 0R) > 0 Or validation.getFieldValue("SalesTax2Amount", 0R) > 0 Then
+                        validation.setFieldValue("SalesTaxAmount", validation.getFieldValue("SalesTax1Amount", 0R) + validation.getFieldValue("SalesTax2Amount", 0R))
                     End If
 
                     ' Both conversions read the header ExchangeRate and the line PExchangeRate set

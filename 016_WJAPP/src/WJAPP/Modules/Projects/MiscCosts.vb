@@ -372,7 +372,7 @@ Public Class MiscCosts
                         .setFieldValue("DateBilled", Today)
                     End If
                     If not .columnExists("AmountBilled") Then
-                        .setFieldValue("AmountBilled", .getFieldValue("BillableCost", 0))
+                        .setFieldValue("AmountBilled", .getFieldValue("BillableCost", 0R))
                     End If
                 End If
             End If
