@@ -542,6 +542,7 @@ Partial Class invoicetemplate_layout
         For Each f In oFonts.Families
             msFontDD &= "<option value='" & f.GetName(0) & "'>" & f.GetName(0) & "</option>"
         Next
+        oFonts.Dispose()
     End Sub
 
     ''' <summary>

@@ -482,6 +482,7 @@ Namespace Admin
 				' no matter which culture the request runs under.
 				sRet &= "<option value='" & fnt.GetName(0) & "'>" & fnt.GetName(0) & "</option>"
 			Next
+			installedFonts.Dispose()
 			Return u.DDSetSelected(sRet, SetValue)
 		End Function
 
