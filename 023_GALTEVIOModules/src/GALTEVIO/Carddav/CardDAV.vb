@@ -410,10 +410,10 @@ Public Class CardDAV
             End If
 
             If principalChanged Then
-                setupResponse(StatusCodes.MOVED_PERMANENTLY, xmlResponse.OuterXml.Length, "text/xml")
+                setupResponse(StatusCodes.MOVED_PERMANENTLY, System.Text.Encoding.UTF8.GetByteCount(xmlResponse.OuterXml), "text/xml")
                 response.AddHeader("Location", thisHref)
             Else
-                setupResponse(StatusCodes.MULTISTATUS, xmlResponse.OuterXml.Length, "text/xml")
+                setupResponse(StatusCodes.MULTISTATUS, System.Text.Encoding.UTF8.GetByteCount(xmlResponse.OuterXml), "text/xml")
             End If
 
             response.AddHeader("Date", Now.ToUniversalTime.ToString("ddd, d MMM yyyy H:mm:ss") & " GMT")
@@ -496,7 +496,7 @@ Public Class CardDAV
             Dim addrNode As XmlNode = XMLAppendChild(xmlResponse, addrpropNode, "address-data", CARDDAV_NAMESPACE_URI, vcard)
             addrNode.InnerText = Regex.Replace(addrNode.InnerText, "\0", "")
         End If
-        setupResponse(StatusCodes.MULTISTATUS, responseRoot.OuterXml.Length)
+        setupResponse(StatusCodes.MULTISTATUS, System.Text.Encoding.UTF8.GetByteCount(xmlResponse.OuterXml))
         response.Write(xmlResponse.OuterXml)
         log("Response StatusCode: " & response.StatusCode & ". Body: " & xmlResponse.OuterXml, "REPORT", True)
 
