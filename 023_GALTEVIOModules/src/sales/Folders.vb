@@ -835,7 +835,7 @@ Public Class Folders
         Dim ojHeaderCollection As New WebHeaderCollection
         ojHeaderCollection.Add("Authorization", "GoogleLogin auth=" & key)
 
-        getRequest = HttpWebRequest.Create("http://www.google.com/calendar/feeds/default/owncalendars/full")
+        getRequest = HttpWebRequest.Create("https://www.google.com/calendar/feeds/default/owncalendars/full")
         getRequest.Method = "GET"
         getRequest.Headers = ojHeaderCollection
         getRequest.AllowAutoRedirect = False
@@ -1128,8 +1128,8 @@ Public Class Folders
 
     Private Function httpPostXML(ByVal endPoint As String, Optional ByVal postData As String = "", Optional ByVal timeout As Long = 180000, Optional ByVal postType As String = "POST") As String
 
-        Dim postStream As IO.Stream
-        Dim postStreamReader As IO.StreamReader
+        Dim postStream As IO.Stream = Nothing
+        Dim postStreamReader As IO.StreamReader = Nothing
         Dim postRequest As HttpWebRequest
         Dim bytePostData As Byte()
         Dim responseText As String
@@ -1166,6 +1166,9 @@ Public Class Folders
         Catch ex As Exception
             appendError("The remote request could not be processed.  An error occurred. Error = " & ex.Message, "row", "", "")
             httpPostXML = ""
+        Finally
+            If postStreamReader IsNot Nothing Then postStreamReader.Close()
+            If postStream IsNot Nothing Then postStream.Close()
         End Try
 
     End Function
