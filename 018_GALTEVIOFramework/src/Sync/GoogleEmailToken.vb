@@ -104,7 +104,7 @@ Public Class GoogleEmailToken
         d.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
         Dim dr As DataRow = d.ExecuteDataRow("sptPreferenceGetGoogleAuth")
 
-        data.Add("GoogleEmailAuthToken", u.getASObjectFromDataRow(dr, False)("GoogleEmailAuthToken"))
+        data.Add("GoogleEmailAuthToken", u.OverrideBlank(u.getASObjectFromDataRow(dr, False)("GoogleEmailAuthToken")).Length > 0)
 
         '*** WE DO NOT want to return other stuff to save it from being used in sidebar
         Return setResponse()
@@ -393,10 +393,9 @@ Public Class GoogleEmailToken
         If u.FileExists(AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "LogGoogleOAuthMessages.txt") Then
             Dim timeNow As String = Now.ToString()
             '*** append message to log
-            Dim sw As New StreamWriter(AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "log\GoogleEmailOAuth.wjlog", True)
-            sw.WriteLine(timeNow & ": " & messageString)
-            sw.Close()
-            sw = Nothing
+            Using sw As New StreamWriter(AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "log\GoogleEmailOAuth.wjlog", True)
+                sw.WriteLine(timeNow & ": " & messageString)
+            End Using
         End If
     End Sub
 

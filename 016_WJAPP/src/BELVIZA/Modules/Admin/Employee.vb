@@ -533,7 +533,7 @@ Namespace WJAPP.Modules.Admin
 			Dim saveRow As DataRow = f.GetUserRow(contactKey)
 			Dim contactObject As ASObject = u.getASObjectFromDataRow(saveRow, False)
 
-			Me.data.Add("GoogleAuthToken", contactObject("GoogleAuthToken"))
+			Me.data.Add("GoogleAuthToken", u.OverrideBlank(contactObject("GoogleAuthToken")).Length > 0)
 
 			Return setResponse()
 		End Function

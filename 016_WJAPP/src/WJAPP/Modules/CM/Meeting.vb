@@ -165,7 +165,7 @@ Public Class Meeting
             Dim userKey As Long = parms("UserKey")
             If userKey <> Me.userKey AndAlso checkAccess("tUser", userKey, "adminemployee", True, False, False, "") = False Then Return setResponseAccessDenied()
             Dim userRow As DataRow = fun.GetUserRow(userKey)
-            data.Add("GoogleCalendarAuthToken", u.getASObjectFromDataRow(userRow, False)("GoogleCalendarAuthToken"))
+            data.Add("GoogleCalendarAuthToken", u.OverrideBlank(u.getASObjectFromDataRow(userRow, False)("GoogleCalendarAuthToken")).Length > 0)
             Return setResponse()
         End If
         Return response
