@@ -48,6 +48,31 @@ Public Class CalendarTests
     End Sub
 
     <Fact>
+    Public Sub IcsWriter_WritesZoneIdOnItsOwnLine()
+        Dim table As New DataTable()
+        For Each name As String In {"CalendarKey", "TimeZoneIndex", "Recurring", "AllDayEvent", "ParentKey", "Sequence", "ShowTimeAs", "ReminderTime"}
+            table.Columns.Add(name, GetType(Integer))
+        Next
+        For Each name As String In {"EventStart", "EventEnd", "DateCreated", "LastModified"}
+            table.Columns.Add(name, GetType(DateTime))
+        Next
+        For Each name As String In {"Location", "Subject", "Description", "UID"}
+            table.Columns.Add(name, GetType(String))
+        Next
+        Dim row As DataRow = table.Rows.Add(7, NewYorkIndex(), 0, 0, 0, 0, 1, 0, New DateTime(2024, 3, 5, 14, 30, 0), New DateTime(2024, 3, 5, 15, 30, 0), New DateTime(2024, 3, 1), New DateTime(2024, 3, 2), "", "Planning", "", "ev-7")
+        Try
+            Dim zones As New XmlDocument()
+            zones.LoadXml("<timeZones><timeZone><index>" & NewYorkIndex() & "</index><tzid>America/New_York</tzid></timeZone></timeZones>")
+            WebContext.Begin().Application("xmlTimeZones") = zones
+            Dim text As String = New ICS(New DAL, "system@127.0.0.1").BuildICS(row, includeAttendees:=False)
+            Assert.Contains("TZID:America/New_York" & vbCrLf & "X-LIC-LOCATION:America/New_York" & vbCrLf, text)
+            Assert.Contains("DTSTART;TZID=America/New_York:20240305T093000" & vbCrLf, text)
+        Finally
+            WebContext.End("xmlTimeZones", "TimeZones")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TimeZoneConversion_FollowsDaylightTime()
         Dim ny As Integer = NewYorkIndex()
         Try
@@ -97,6 +122,26 @@ Public Class CalendarTests
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub SyncCore_DataStoreChangeReachesApplicationItem()
+        Dim appItem As New Contact With {.firstName = "Ann", .email = "ann@old.example"}
+        Dim truth As New TruthItem With {.applicationItem = appItem, .dataStoreItem = New Contact With {.firstName = "Anna", .email = "anna@new.example"}}
+        GetType(Core).GetMethod("pushItemFieldsDSApp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New Core(), New Object() {truth})
+        Assert.Equal("Anna", appItem.firstName)
+        Assert.Equal("anna@new.example", appItem.email)
+    End Sub
+
+    <Fact>
+    Public Sub GoogleContactEntry_EscapesTextAndPadsBirthday()
+        Dim contact As New XmlDocument()
+        contact.LoadXml("<contact><firstName>Tom &amp; Jerry</firstName><lastName>Smith</lastName><company>A&lt;B&gt;</company><birthday>1980-03-05</birthday></contact>")
+        Dim details As String = CStr(GetType(GoogleSyncV3).GetMethod("generateContactDetails", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New GoogleSyncV3("https://127.0.0.1"), New Object() {contact.DocumentElement, ""}))
+        Dim entry As New XmlDocument()
+        entry.LoadXml("<entry xmlns='http://www.w3.org/2005/Atom' xmlns:gd='http://schemas.google.com/g/2005' xmlns:gContact='http://schemas.google.com/contact/2008'>" & details & "</entry>")
+        Assert.Equal("Tom & Jerry Smith", entry.DocumentElement("title").InnerText)
+        Assert.Contains("when='1980-03-05'", details)
     End Sub
 
 End Class

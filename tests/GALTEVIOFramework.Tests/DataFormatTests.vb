@@ -65,4 +65,27 @@ Public Class DataFormatTests
         Assert.False(parser.load("BEGIN:VCALENDAR" & vbCrLf & "END:VCALENDAR"))
     End Sub
 
+    <Fact>
+    Public Sub Language_TextWithoutNumberComesBackAsIs()
+        Assert.Equal("", New Language(0).translateString(""))
+    End Sub
+
+    <Fact>
+    Public Sub LastDayOfMonth_UnderDayFirstCulture()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+            Assert.Equal(29, New Utilities().LastDayOfMonth(2, 2024))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PlaidResponse_EmptyReplyReadsWithoutError()
+        Dim reply As New PlaidResponse()
+        Assert.False(reply.hasError)
+        Assert.Null(reply.transactions)
+    End Sub
+
 End Class

@@ -60,4 +60,28 @@ Public Class MailTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SendMail_DeliversToCcAndBcc()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Try
+            Dim received As Task(Of String) = ReceiveOne(listener)
+            Dim mail As New SMTP()
+            mail.SMTPServer = "127.0.0.1"
+            mail.SMTPPort = CStr(CType(listener.LocalEndpoint, IPEndPoint).Port)
+            mail.FromAddress = "system@example.com"
+            mail.AddTo("ann@example.com", "Ann")
+            mail.AddCc("bob@example.com", "Bob")
+            mail.AddBcc("cy@example.com", "Cy")
+            mail.Subject = "Status report"
+            mail.SetHTMLBody("<p>All tasks done</p>")
+            Assert.True(mail.SendMail(logEmailToDB:=False))
+            Assert.True(received.Wait(TimeSpan.FromSeconds(20)))
+            Assert.Contains("RCPT TO:<bob@example.com>", received.Result)
+            Assert.Contains("RCPT TO:<cy@example.com>", received.Result)
+        Finally
+            listener.Stop()
+        End Try
+    End Sub
+
 End Class

@@ -75,6 +75,16 @@ Public Class ReportTests
         Assert.Contains("FIELD(S) MISSING", CStr(CType(CType(gap("errors"), ArrayList)(0), ASObject)("message")))
     End Sub
 
+    <Fact>
+    Public Sub FixedWidthReport_AmountWithOneDecimal_KeepsItsRecord()
+        Dim records As New DataTable()
+        records.Columns.Add("Amount")
+        records.Rows.Add("12.5")
+        ' Currency (format 3) pads to cents; format 8 keeps the point.
+        Dim report As New FixedWidthReport(Layout({1, 6, True, "Amount", "0", 1, 2, 3, 0}, {7, 12, True, "Amount", "0", 1, 2, 8, 0}), records, New ReportRunManager(), "payments", New ASObject())
+        Assert.Equal("0012500012.5", GetType(FixedWidthReport).GetField("fileContent", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(report).ToString().TrimEnd())
+    End Sub
+
     Private Shared Function ListingWhere(conditions As String) As Services
         Dim svc As New Services()
         svc.isSynchronous = True
@@ -103,6 +113,12 @@ Public Class ReportTests
 
         Dim bad As Services = ListingWhere("<condition columnName='Client' condition='1' parameter1='Acme' dataType='string' leftParenthesis='((' rightParenthesis=')'/>")
         Assert.Contains("errors in your filter", CStr(CType(CType(bad.response("errors"), ArrayList)(0), ASObject)("message")))
+    End Sub
+
+    <Fact>
+    Public Sub ExcelSearchCriteria_LastFieldKeepsItsClosingQuote()
+        Dim criteria As String = New Functions().getExcelSearchCriteria(New ASObject From {{"DepartmentKeys", "3|4"}})
+        Assert.Equal(" searchCriteria = [ departmentKeys=""3,4"" ], ", criteria)
     End Sub
 
 End Class

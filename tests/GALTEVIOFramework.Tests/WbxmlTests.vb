@@ -20,4 +20,20 @@ Public Class WbxmlTests
         Dim decoded As String = New WBXMLCoder().Decode_Page(wbxml)
         Assert.Equal(xml, decoded.Replace(vbCrLf, "").Replace(vbTab, ""))
     End Sub
+
+    <Fact>
+    Public Sub WBXMLCoder_UnknownEmptyTagRoundTrip()
+        ' An unknown self-closing tag is written as LITERAL with its name, like an unknown open tag.
+        Dim xml As String = "<?xml version=""1.0""?><!DOCTYPE SyncML PUBLIC ""-//SYNCML//DTD SyncML 1.1//EN"" ""http://www.syncml.org/docs/syncml_represent_v11_20020213.dtd"">" &
+            "<SyncML><SyncBody><XEmpty/><Final/></SyncBody></SyncML>"
+        Dim wbxml As String = New WBXMLCoder().Encode_Page(xml)
+        Assert.Equal(xml, New WBXMLCoder().Decode_Page(wbxml).Replace(vbCrLf, "").Replace(vbTab, ""))
+    End Sub
+
+    <Fact>
+    Public Sub WBXMLParser_TruncatedClosingTag()
+        Dim parser As New WBXMLParser With {.ML_Page = "<a><b>x</b"}
+        parser.ML_Parse()
+        Assert.Equal("/b", parser.ML_Page_Array(parser.ML_Page_Array_Count).ML_Value)
+    End Sub
 End Class
