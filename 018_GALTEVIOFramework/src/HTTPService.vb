@@ -104,14 +104,7 @@ Public Class HTTPService
 
             ' This sets a private field on the single process-wide settings instance, so it
             ' affects every request in the AppDomain until it is reset below.
-            If allowUnsafeHeaderParsing Then
-                Dim settings As SettingsSection = New SettingsSection()
-                Dim assy = System.Reflection.Assembly.GetAssembly(settings.GetType)
-                Dim settingsType = assy.GetType("System.Net.Configuration.SettingsSectionInternal")
-                Dim obj = settingsType.InvokeMember("Section", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetProperty, Nothing, Nothing, Nothing)
-                Dim FI As Reflection.FieldInfo = settingsType.GetField("useUnsafeHeaderParsing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                FI.SetValue(obj, allowUnsafeHeaderParsing)
-            End If
+            If allowUnsafeHeaderParsing Then setUnsafeHeaderParsing(True)
 
             If debugHTTPSend Then
                 u.writeToLog("<<b> setting TLS", "httpsend.wjlog")
@@ -238,14 +231,7 @@ Public Class HTTPService
                 u.writeToLog("<<trace> " + ex.StackTrace, "httpsend.wjlog")
             End If
 
-            If allowUnsafeHeaderParsing Then
-                Dim settings As SettingsSection = New SettingsSection()
-                Dim assy = System.Reflection.Assembly.GetAssembly(settings.GetType)
-                Dim settingsType = assy.GetType("System.Net.Configuration.SettingsSectionInternal")
-                Dim obj = settingsType.InvokeMember("Section", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetProperty, Nothing, Nothing, Nothing)
-                Dim FI As Reflection.FieldInfo = settingsType.GetField("useUnsafeHeaderParsing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                FI.SetValue(obj, False)
-            End If
+            If allowUnsafeHeaderParsing Then setUnsafeHeaderParsing(False)
 
             ' Failures before the response is requested are tagged EXCEPTION A, so callers can
             ' tell which phase failed.
@@ -318,19 +304,24 @@ Public Class HTTPService
             Throw New Exception("<<EXCEPTION B>> :: " + ex.Message + "[[TRACE]] : " + ex.StackTrace)
         Finally
             ' The flag is always reset to False, not to whatever it held before the call.
-            If allowUnsafeHeaderParsing Then
-                Dim settings As SettingsSection = New SettingsSection()
-                Dim assy = System.Reflection.Assembly.GetAssembly(settings.GetType)
-                Dim settingsType = assy.GetType("System.Net.Configuration.SettingsSectionInternal")
-                Dim obj = settingsType.InvokeMember("Section", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetProperty, Nothing, Nothing, Nothing)
-                Dim FI As Reflection.FieldInfo = settingsType.GetField("useUnsafeHeaderParsing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                FI.SetValue(obj, False)
-            End If
+            If allowUnsafeHeaderParsing Then setUnsafeHeaderParsing(False)
             ' The response is only released by closing this reader.
             If getresponse IsNot Nothing Then getresponse.Close()
         End Try
         Return responseText
     End Function
+
+    ''' <summary>
+    ''' Sets the private useUnsafeHeaderParsing field on the single process-wide settings instance.
+    ''' </summary>
+    Private Shared Sub setUnsafeHeaderParsing(ByVal value As Boolean)
+        Dim settings As SettingsSection = New SettingsSection()
+        Dim assy = System.Reflection.Assembly.GetAssembly(settings.GetType)
+        Dim settingsType = assy.GetType("System.Net.Configuration.SettingsSectionInternal")
+        Dim obj = settingsType.InvokeMember("Section", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetProperty, Nothing, Nothing, Nothing)
+        Dim FI As Reflection.FieldInfo = settingsType.GetField("useUnsafeHeaderParsing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        FI.SetValue(obj, value)
+    End Sub
 
 
 #End Region
