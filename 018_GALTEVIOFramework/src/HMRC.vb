@@ -171,7 +171,7 @@ Public Class HMRC
         Catch ex As Exception
             'Errors array needs initializing incase many results from return are displayed or not
             Dim statusCode As Integer = getErrorCode(ex.Message)
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             If statusCode = 404 Then
                 'No records found
             Else
@@ -233,7 +233,7 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             appendError(-9999, "row", "", "")
             data("apiResponse")("return") = New ASObject
             data("apiResponse")("return")("periodKey") = periodKey
@@ -319,7 +319,7 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             'Errors array needs initializing incase many results from return are displayed or not
             Dim statusCode As Integer = getErrorCode(ex.Message)
             If statusCode = 404 Then
@@ -412,7 +412,7 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             'Errors array needs initializing incase many results from return are displayed or not
             Dim statusCode As Integer = getErrorCode(ex.Message)
             If statusCode = 404 Then
@@ -493,7 +493,7 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             Dim statusCode As Integer = getErrorCode(ex.Message)
             If statusCode = 403 Then
                 appendError(-2, "row", "", "")
@@ -540,7 +540,7 @@ Public Class HMRC
             apiResponseStream.Close()
             apiResponse.Close()
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             appendError(ex.Message, "row", "", "")
         Finally
             If apiResponse IsNot Nothing Then apiResponse.Close()
@@ -576,7 +576,7 @@ Public Class HMRC
             apiResponseStream.Close()
             apiResponse.Close()
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             appendError(ex.Message, "row", "", "")
         Finally
             If apiResponse IsNot Nothing Then apiResponse.Close()
@@ -616,7 +616,7 @@ Public Class HMRC
                 apiResponse.Close()
             End If
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             appendError(ex.Message, "row", "", "")
         Finally
             If apiResponse IsNot Nothing Then apiResponse.Close()
@@ -663,7 +663,7 @@ Public Class HMRC
             respStream.Close()
             apiResponse.Close()
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             appendError("There was a problem contacting the service. Please try again later.", "row", "", "")
         Finally
             If apiResponse IsNot Nothing Then apiResponse.Close()
@@ -703,7 +703,7 @@ Public Class HMRC
             apiResponseStream.Close()
             apiResponse.Close()
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             appendError(ex.Message, "row", "", "")
         Finally
             If apiResponse IsNot Nothing Then apiResponse.Close()
@@ -758,7 +758,7 @@ Public Class HMRC
                 respJson.Close()
             End If
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             appendError(-9999, "row", "", "")
             _authToken = ""
         Finally
@@ -830,7 +830,7 @@ Public Class HMRC
                 End If
             End If
         Catch ex As Exception
-            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            closeErrorResponse(ex)
             appendError(-9999, "row", "", "")
         Finally
             If apiResponse IsNot Nothing Then apiResponse.Close()
@@ -934,6 +934,13 @@ Public Class HMRC
         newDateStr = rawDate.Year.ToString() & "-" & IIf(rawDate.Month < 10, "0", "") & rawDate.Month.ToString() & "-" & IIf(rawDate.Day < 10, "0", "") & rawDate.Day.ToString()
         Return newDateStr
     End Function
+
+    ''' <summary>
+    ''' Closes the response a failed request carries, so its connection goes back to the pool.
+    ''' </summary>
+    Private Shared Sub closeErrorResponse(ex As Exception)
+        If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+    End Sub
 
     ''' <summary>
     ''' Get status code of error returned from server
