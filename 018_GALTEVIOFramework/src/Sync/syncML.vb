@@ -1511,18 +1511,7 @@ Public Class SyncML
         xmlNsURI.AddNamespace("meta", XMLNS_NAMESPACE_URI)
 
         'Create XML Header
-        xmlResponse.AppendChild(generateChildNode("SyncHdr"))
-        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("VerDTD", xmlRequest.SelectSingleNode("SyncML/SyncHdr/VerDTD").InnerText))
-        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("VerProto", xmlRequest.SelectSingleNode("SyncML/SyncHdr/VerProto").InnerText))
-        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("SessionID", xmlRequest.SelectSingleNode("SyncML/SyncHdr/SessionID").InnerText))
-        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("MsgID", xmlRequest.SelectSingleNode("SyncML/SyncHdr/MsgID").InnerText))
-        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Target"))
-        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Source"))
-        Dim respURI As String = xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target/LocURI").InnerText
-        respURI = respURI.Substring(0, IIf(respURI.Contains("?QS"), respURI.IndexOf("?QS"), respURI.Length))
-        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("RespURI", respURI & "?QS=" & respQS))
-        xmlResponse.SelectSingleNode("SyncHdr/Target").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Source").InnerText))
-        xmlResponse.SelectSingleNode("SyncHdr/Source").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target").InnerText))
+        createHeader()
 
         'Create SyncBody Element
         xmlResponse.AppendChild(generateChildNode("SyncBody"))
