@@ -880,9 +880,9 @@ Public Class Utilities
         If sValue.ToString.Length = 0 Then Return sOverride
         If Not IsNumeric(sValue) Then
             If sErrMsg.Length > 0 Then ErrorAdd(sErrMsg)
-            ' A non-numeric value returns 0 rather than sOverride: ("x", 5) gives 0 while ("", 5)
-            ' gives 5. CLng rounds halves to even, so "2.5" gives 2.
-            Return 0
+            ' A non-numeric value returns sOverride, as a blank one does: ("x", 5) and ("", 5)
+            ' both give 5. CLng rounds halves to even, so "2.5" gives 2.
+            Return sOverride
         End If
         Return CLng(sValue)
     End Function
@@ -920,8 +920,8 @@ Public Class Utilities
         If sValue.ToString.Length = 0 Then Return sOverride
         If Not IsDate(sValue) Then
             If sErrMsg.Length > 0 Then ErrorAdd(sErrMsg)
-            ' A value that is not a date returns Nothing, which is Date.MinValue, not sOverride.
-            Return Nothing
+            ' A value that is not a date returns sOverride, as a blank one does.
+            Return sOverride
         End If
         Return CDate(sValue)
     End Function
@@ -938,10 +938,10 @@ Public Class Utilities
         If IsNothing(sValue) Then Return sOverride
         If sValue.ToString.Length = 0 Then Return sOverride
         ' Only "true" or "false", in any letter case, convert. "1" or "yes" records sErrMsg and
-        ' returns False whatever sOverride is.
+        ' returns sOverride.
         If UCase(sValue.ToString) = "TRUE" Or UCase(sValue.ToString) = "FALSE" Then Return CBool(sValue)
         If sErrMsg.Length > 0 Then ErrorAdd(sErrMsg)
-        Return False
+        Return sOverride
     End Function
     ''' <summary>
     ''' Will return a "" if the value passed is nothing or empty
@@ -977,12 +977,14 @@ Public Class Utilities
         ' for Find, and the caller's Sort is restored at the end. Parents receive their result in
         ' sRollupFieldName itself, replacing their own dates.
         sSort = oDataView.Sort
+        Dim sFilter As String = oDataView.RowFilter
         moDataView = oDataView
         moDataView.Sort = sKeyField
         RollupDate(0, oDataView.Table.Copy.DefaultView, _
             sKeyField, sParentKeyField, sRollupFieldName, _
             sRollupFieldName, Direction)
         oDataView.Sort = sSort
+        oDataView.RowFilter = sFilter
 
     End Sub
     ''' <summary>
@@ -1102,6 +1104,7 @@ Public Class Utilities
         ' rows hidden by the caller's RowFilter are rolled up too. Here sRollupFieldName is both
         ' source and target, so each parent's own value is replaced by the sum of its leaves.
         sSort = oDataView.Sort
+        Dim sFilter As String = oDataView.RowFilter
         moDataView = oDataView
         moDataView.Sort = sKeyField
         ' The total for the rows under key 0 is returned but not kept.
@@ -1109,6 +1112,7 @@ Public Class Utilities
             sKeyField, sParentKeyField, sRollupFieldName, _
             sRollupFieldName)
         oDataView.Sort = sSort
+        oDataView.RowFilter = sFilter
 
     End Sub
     ''' <summary>
@@ -1133,12 +1137,14 @@ Public Class Utilities
         sSort = oDataView.Sort
         moDataView = oDataView
         moDataView.Sort = sKeyField
-        ' This overload clears the caller's RowFilter before the walk, and it is not put back.
+        Dim sFilter As String = oDataView.RowFilter
+        ' This overload clears the caller's RowFilter before the walk, and puts it back afterwards.
         moDataView.RowFilter = ""
         Rollup(0, oDataView.Table.Copy.DefaultView, _
             sKeyField, sParentKeyField, sRollupFieldName, _
             sParentRollupFieldName)
         oDataView.Sort = sSort
+        oDataView.RowFilter = sFilter
     End Sub
     ''' <summary>
     ''' Rolls up the Values in a field and stores the value
@@ -1423,11 +1429,13 @@ Public Class Utilities
     Public Sub DDCtlSetList(ByRef ctl As System.Web.UI.WebControls.DropDownList, _
             ByVal val As Object)
         Dim li As System.Web.UI.WebControls.ListItem
-        ' Matching is on Value, exact and case-sensitive. An item already selected stays selected,
-        ' and a DropDownList with two selected items throws when rendered, so the old selection
-        ' must be cleared first.
+        ' Matching is on Value, exact and case-sensitive. A DropDownList with two selected items
+        ' throws when rendered, so the old selection is cleared first.
         li = ctl.Items.FindByValue(val.ToString)
-        If Not IsNothing(li) Then li.Selected = True
+        If Not IsNothing(li) Then
+            ctl.ClearSelection()
+            li.Selected = True
+        End If
     End Sub
     ''' <summary>
     ''' 12/6/2004
@@ -1445,6 +1453,7 @@ Public Class Utilities
         Dim li As System.Web.UI.WebControls.ListItem
         li = ctl.Items.FindByValue(val.ToString)
         If Not IsNothing(li) Then
+            ctl.ClearSelection()
             li.Selected = True
             Exit Sub
         End If
@@ -1543,6 +1552,7 @@ Public Class Utilities
 
         If dv Is Nothing Then
             If OptionIfEmpty Then Return "<option value=''></option>"
+            Return ""
         End If
         ' A missing field yields a single warning option instead of an exception.
         If Not dv.Table.Columns.Contains(sDisplayText) Then Return "<option value=''>********** Display Field Does Not Exist *******************</option>"
@@ -2583,7 +2593,7 @@ Public Class Utilities
                     If Not System.IO.Directory.Exists(Destination & sFolder) Then
                         System.IO.Directory.CreateDirectory(Destination & sFolder)
                     End If
-                    CopyFolder(sFolders(i), Destination & sFolder, IncludeSubfolders, OverWrite)
+                    sError = sError & CopyFolder(sFolders(i), Destination & sFolder, IncludeSubfolders, OverWrite)
                 Next
             End If
             sFiles = System.IO.Directory.GetFiles(Source)
