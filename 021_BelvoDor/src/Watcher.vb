@@ -100,15 +100,23 @@ Private Sub LoadServicesFromConfig() 'Reads services.xml to determine what servi
             For Each xNode As XmlElement In xml.SelectNodes("services/service")
                 If Not IsNothing(xNode) Then
                     ' Entries are keyed by the "name" attribute, which later serves as the
-                    ' ServiceName. A duplicate name makes Add throw, so loading stops at that
-                    ' entry.
-                    mhServices.Add(xNode.GetAttribute("name"), xNode)
+                    ' ServiceName. A duplicate name makes Add throw, so that entry is logged and
+                    ' skipped.
+                    Try
+                        mhServices.Add(xNode.GetAttribute("name"), xNode)
+                    Catch ex As Exception
+                        LogMessage("Error loading service entry: " + ex.Message)
+                    End Try
                 End If
             Next
             LogMessage("Service Config File Loaded")
         Else
             LogMessage("Error loading Service config file.")
         End If
+    Catch ex As Exception
+        LogMessage("Error loading Service config file: " + ex.Message)
+    End Try
+    Try
         mbRestartServices = u.OverrideBlank(ConfigurationSettings.AppSettings("RestartServices"), False, "")
         If mbRestartServices = True Then
             ' The restart is set 24 hours after loading, so a load at 08:00 gives 08:00 the next
@@ -117,7 +125,7 @@ Private Sub LoadServicesFromConfig() 'Reads services.xml to determine what servi
             LogMessage("Restart Time set to: " + CStr(mdteRestartTime))
         End If
     Catch ex As Exception
-        LogMessage("Error loading Service config file.")
+        LogMessage("Error reading RestartServices setting: " + ex.Message)
     End Try
 End Sub
 
@@ -150,6 +158,7 @@ Private Sub StopAllServices()
             ' Waits a fixed 10 seconds per configured service, even one that was not running,
             ' before checking whether it is still stuck in StopPending.
             System.Threading.Thread.Sleep(10000)
+            svc.Refresh()
             If svc.Status = ServiceControllerStatus.StopPending Then
                 LogMessage("Service: " + CStr(svc.ServiceName) + " is 'Stopping', attempting to kill process")
                 Dim pr() As Process
