@@ -37,8 +37,8 @@ Public Class ActivationHistory
         If initRequest(request) Then
             Dim sAttachSize As String
             Dim f As New Framework.Functions
+            companyKey = u.OverrideBlank(parms.Item("CompanyKey"), 0)
             If f.usingWebDAV(companyKey) Then
-                companyKey = u.OverrideBlank(parms.Item("CompanyKey"), 0)
                 Dim dr As DataRow = d.ExecuteDataRow(CommandType.Text, "SELECT SUM(CAST(Size as bigint)) AS FileSize FROM tAttachment (nolock) where CompanyKey=" & companyKey)
                 If Not dr Is Nothing Then
                     sAttachSize = formatSizeLabel(u.OverrideNull(dr.Item("FileSize"), 0))
@@ -290,7 +290,7 @@ Public Class ActivationHistory
             Dim f As New Framework.Functions
             If alAttachmentKey > 0 Then
                 f.DeleteAttachment(alAttachmentKey, companyKey, userKey)
-            Else
+            ElseIf Array.IndexOf(HttpUtility.UrlDecode(msPath).Replace("\", "/").Split("/"c), "..") < 0 Then
                 u.logDebug(vbCrLf & "Delete Attachment from Activation History. Path: " & msPath & vbCrLf & "UserKey: " & vbCrLf & userKey.ToString & vbCrLf + vbCrLf)
                 Dim dav As New Framework.WebDAV(userKey, companyKey, HttpContext.Current.Server, response, f.GetWebDAVServerOptions(companyKey).optionsString)
                 dav.deleteFolder(dav.pathEndsWith(dav.webDAVServerURL, False) & "attachments/" & msPath)
