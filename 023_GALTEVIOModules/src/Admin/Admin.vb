@@ -106,6 +106,8 @@ Namespace Admin
                     Return key
                 ElseIf key < 0 Then
                     ''this is an error, not a business rule violation
+                    Me.appendError("There was an error saving this Team.")
+                    Return key
 
                 ElseIf key > 0 And Len(DirectCast(dataItem, Hashtable)("UserKey")) > 0 Then
                     'the add timesheet will always try to add a Team.  But we don't want this here.
@@ -230,6 +232,7 @@ Namespace Admin
             Dim f As com.TheSilentGroup.Fluorine.ASObject
             f = DirectCast(parms, Hashtable)("item")
             d.AutoCloseConnection = False
+            Try
             d.RemoveParameters()
 
             Try
@@ -275,7 +278,9 @@ Namespace Admin
             sSQL = "UPDATE tTask SET TimelineSegmentKey = " & CLng(u.OverrideBlank(DirectCast(f, Hashtable)("TimelineSegmentKey"), 0, "")).ToString & " WHERE TaskKey IN (SELECT TaskKey FROM #TaskKeys)"
             d.ExecNonQuery(CommandType.Text, sSQL, True)
 
-            d.AutoCloseConnection = True
+            Finally
+                d.AutoCloseConnection = True
+            End Try
             Return setResponse()
         End Function
 
