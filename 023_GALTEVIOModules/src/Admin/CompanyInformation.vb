@@ -70,6 +70,8 @@ Public Class CompanyInformation
             d.ExecNonQuery("sptCompanyAddressUpdate")
         Catch sqlex As SqlException
             Debug.WriteLine(sqlex.Message)
+            appendError(sqlex.Message)
+            Return 0
         End Try
 
         Return companyKey
