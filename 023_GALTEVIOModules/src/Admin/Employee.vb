@@ -80,6 +80,7 @@ Public Class Employee
         key = u.OverrideBlank(parms("userKey"), 0)
 
         dsData = getDataSet(key, filterKeys)
+        If filterKeys Is Nothing Then Return setResponse()
 
         For vp = 0 To filterKeys.Length - 1
             filteredData.Add(filterKeys(vp), dsData.Tables(vp))
@@ -850,7 +851,6 @@ Public Class Employee
                         Next
                     Else
                         'Remove from tblUserGLCompanyAccess
-                        updateUserGLCompanyAccess &= " UPDATE tUserGLCompanyAccess SET GLCompanyKey = NULL WHERE UserKey IN (" & userKeys & ") AND GLCompanyKey = @GLCompanyKey"
                         updateUserGLCompanyAccess &= " DELETE FROM tUserGLCompanyAccess WHERE UserKey IN (" & userKeys & ") AND GLCompanyKey = @GLCompanyKey"
                     End If
                 End If
