@@ -159,10 +159,10 @@ Public Class Item
 		Dim glAry As Array = parms("glCompanies")
 		Dim cmd As String = ""
 		d.BeginTransaction()
-		'delete all rows for this Entity and company.
-		cmd = "DELETE tGLCompanyAccess where Entity = 'tItem' and CompanyKey = " & companyKey.ToString()
-		d.ExecNonQuery(CommandType.Text, cmd, True)
 		Try
+			'delete all rows for this Entity and company.
+			cmd = "DELETE tGLCompanyAccess where Entity = 'tItem' and CompanyKey = " & companyKey.ToString()
+			d.ExecNonQuery(CommandType.Text, cmd, True)
 			' Each entry must supply Entity, EntityKey and GLCompanyKey.
 			For Each Item As Object In glAry
 
