@@ -70,6 +70,7 @@ Namespace Admin
             ' The base update runs first so that a company inserted in this request has its new
             ' key in newResponse("data").
             Dim newResponse As ASObject = MyBase.updateAll(request)
+            If newResponse.ContainsKey("errors") Then Return newResponse
 
             Try
                 If Not newResponse.ContainsKey("errors") Then
