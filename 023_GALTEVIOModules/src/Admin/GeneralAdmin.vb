@@ -248,7 +248,10 @@ Public Class WebDAV
         End Select
 
         d.RemoveParameters()
-        d.ExecNonQuery(CommandType.Text, "UPDATE tWebDavServer SET PreTokenKey = '" & preTokenKey & "' WHERE WebDavServerKey = " & u.OverrideBlank(item("WebDavServerKey"), 0))
+        d.AddParameter("@PreTokenKey", preTokenKey)
+        d.AddParameter("@WebDavServerKey", u.OverrideBlank(item("WebDavServerKey"), 0))
+        d.AddParameter("@CompanyKey", companyKey)
+        d.ExecNonQuery(CommandType.Text, "UPDATE tWebDavServer SET PreTokenKey = @PreTokenKey WHERE WebDavServerKey = @WebDavServerKey AND CompanyKey = @CompanyKey")
 
         response("PreTokenKey") = preTokenKey
         Return setResponse()
@@ -260,7 +263,9 @@ Public Class WebDAV
         Dim servers As Array = parms("servers")
         For Each server As ASObject In servers
             d.RemoveParameters()
-            d.ExecNonQuery(CommandType.Text, "UPDATE tWebDavServer SET PreTokenKey = NULL, AuthToken = NULL, RefreshToken = NULL WHERE WebDavServerKey = " & u.OverrideBlank(server("WebDavServerKey"), 0))
+            d.AddParameter("@WebDavServerKey", u.OverrideBlank(server("WebDavServerKey"), 0))
+            d.AddParameter("@CompanyKey", companyKey)
+            d.ExecNonQuery(CommandType.Text, "UPDATE tWebDavServer SET PreTokenKey = NULL, AuthToken = NULL, RefreshToken = NULL WHERE WebDavServerKey = @WebDavServerKey AND CompanyKey = @CompanyKey")
         Next
         response("servers") = servers
 
