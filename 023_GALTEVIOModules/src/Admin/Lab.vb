@@ -71,7 +71,7 @@ Namespace Admin
       
 
         ''' <summary>
-        ''' Runs follow-up work for a toggled lab. Exceptions return False and record no error.
+        ''' Runs follow-up work for a toggled lab. Exceptions return False and record an error.
         ''' </summary>
         Public Function labUpdated(labKey As Long, _
                            labID As String, _
@@ -97,6 +97,7 @@ Namespace Admin
 
                 Return True
             Catch ex As Exception
+                appendError(ex.Message, "row")
                 Return False
             End Try
 
