@@ -85,6 +85,7 @@ Namespace Admin
 			' the one transaction; it is closed explicitly after commit or rollback.
 			db.AutoCloseConnection = False
 			db.BeginTransaction()
+			Try
 
 			pLayoutKey = UpdateLayoutHeader(layout)
 			If pLayoutKey > 0 Then
@@ -154,7 +155,12 @@ Namespace Admin
 			Else
 				db.CommitTransaction()
 			End If
-			db.CloseConnection()
+			Catch
+				db.RollbackTransaction()
+				Throw
+			Finally
+				db.CloseConnection()
+			End Try
 			response("key") = pLayoutKey
 
 			Return setResponse()
