@@ -120,11 +120,11 @@ Public Class Services
     Dim query As String = ""
     d.BeginTransaction()
 
-    query = "DELETE tGLCompanyAccess where Entity = 'tService' and CompanyKey = " + companyKey.ToString
-    ' The delete runs inside the transaction, so a failed insert below undoes it as well.
-    d.ExecNonQuery(CommandType.Text, query, True)
-
     Try
+      query = "DELETE tGLCompanyAccess where Entity = 'tService' and CompanyKey = " + companyKey.ToString
+      ' The delete runs inside the transaction, so a failed insert below undoes it as well.
+      d.ExecNonQuery(CommandType.Text, query, True)
+
       For Each dr As Object In data
         d.RemoveParameters(False)
         d.AddParameter("@Entity", u.DBValue(dr("Entity")), 0, 0)
