@@ -77,9 +77,11 @@ Public Class address_pu
         Case "Cancel"
           Me.AddScript("CloseWindow", "window.close();")
         Case "Delete"
-          Me.Delete()
-          'refresh parent page
-          AddScript("refresh", "window.opener.Submit('RefreshParent');")
+          If Me.s.Right("cm_editcontacts") AndAlso Me.s.Right("cm_allowdelete") Then
+            Me.Delete()
+            'refresh parent page
+            AddScript("refresh", "window.opener.Submit('RefreshParent');")
+          End If
         Case Else
           Me.Update()
           'refresh parent page
