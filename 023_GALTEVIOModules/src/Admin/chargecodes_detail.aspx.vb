@@ -84,6 +84,8 @@ Public Class chargecodes_detail
     Private Sub ClearForm()
         mlCBCodeKey = 0
         msCBCode = ""
+        msProjectNumber = ""
+        msTaskNumber = ""
         miActive = 0
 
     End Sub
