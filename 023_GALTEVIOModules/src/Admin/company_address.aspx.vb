@@ -295,7 +295,7 @@ Public Class company_address
     d.AddParameter("@AddressKey", SqlDbType.Int, 16, mlDefaultAddressKey, 0, 0)
     row = d.ExecuteDataRow("sptAddressGet")
 
-    If d.Populated Then
+    If d.Populated AndAlso u.OverrideNull(row("OwnerCompanyKey"), 0L) = mlCompanyKey Then
 
       msAddressName = u.OverrideNull(row("AddressName"))
       msAddress1 = u.OverrideNull(row("Address1"))
