@@ -41,7 +41,6 @@ Namespace Admin
 			miActive = u.OverrideBlank(Request.Form("_active"), 1, "")
 
 			AddField("_sort", msSort)
-			AddField("_active", miActive)
 
 			If IsPostBack And msPostAction.Length = 0 Then
 
@@ -66,6 +65,7 @@ Namespace Admin
 
 				End Select
 			End If
+			AddField("_active", miActive)
 			With d
 				.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
 				.AddParameter("@Active", miActive, 0, 0)
