@@ -62,6 +62,7 @@ Namespace Admin
 			dv.Table.Columns.Add("Size", GetType(System.String))
 
 			Dim drv As DataRowView
+			msKeys = ""
 			For Each drv In dv
 				' Keys are joined with "|" and the trailing pipe is trimmed, as in 12|15|20. The
 				' list goes out in the hidden Keys field so Update knows which CHK_ checkboxes to
