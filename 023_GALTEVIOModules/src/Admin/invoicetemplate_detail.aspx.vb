@@ -469,6 +469,11 @@ Public Class invoicetemplate_detail
 
 		d.ExecNonQuery("sptInvoiceTemplateUpdate")
 
+		If d.ErrorCount > 0 Then
+			msErrors = d.ErrorsHTML
+			Exit Sub
+		End If
+
 		' Any negative return value aborts without changing mode or status. Only -1 produces a
 		' message; other negatives fail silently. On success, the record is reloaded so the form
 		' shows what the procedure stored.
