@@ -286,7 +286,7 @@ Namespace Admin
         ' Update field from existing Record to maintain
         '
         d.AddParameter("@ApprovalUsers", u.DBValue(row("ApprovalUsers")), 0, 0)
-        d.AddParameter("@NotifyUsers", u.DBValue(row("ApprovalUsers")), 0, 0)
+        d.AddParameter("@NotifyUsers", u.DBValue(row("NotifyUsers")), 0, 0)
 
         ' Update the record
         '
@@ -456,7 +456,7 @@ Namespace Admin
       msFields = Split(sFields, "|")
 
       For lCounter = 0 To UBound(msFields)
-        InsertField(msFields(lCounter), lCounter + 1)
+        If msFields(lCounter).Length > 0 Then InsertField(msFields(lCounter), lCounter + 1)
       Next lCounter
 
     End Sub
