@@ -38,6 +38,7 @@ Namespace Admin
         Private msSelectedNames As String
         Private msSelectedKeysSG As String
         Private msSelectedNamesSG As String
+        Private mbSaved As Boolean
         ''' <summary>
         ''' Used as the confirmation text when a new definition is started.
         ''' </summary>
@@ -83,7 +84,7 @@ Namespace Admin
                         ' and field set key they write under. A failed save skips both, so the
                         ' stored lists stay as they were.
                         If mbAddMode Then Insert() Else Update()
-                        If u.ErrorCount = 0 Then
+                        If u.ErrorCount = 0 And mbSaved Then
                             UpdateSelected()
                             UpdateSelectedSG()
                         End If
@@ -341,6 +342,7 @@ Namespace Admin
                         u.ErrorAdd("This value could not be updated")
                     End If
                 Else
+                    mbSaved = (d.ErrorCount = 0)
                     mbAddMode = False
                     msStatus = "(Updated)"
                     ' Reloading replaces the posted values with what was stored, including the
@@ -412,6 +414,7 @@ Namespace Admin
                         mlRequestDefKey = d.GetParameterValue("@oIdentity")
                         Me.ViewState.Item("RequestDefKey") = mlRequestDefKey
                         mbAddMode = False
+                        mbSaved = True
                         msStatus = "(Added)"
 
                         ' Reloading shows the stored values, including the field set key and audit
@@ -429,11 +432,7 @@ Namespace Admin
         ''' </summary>
         Private Sub Delete()
 
-            ' The definition's custom-field set is deleted before the definition row.
-            d.RemoveParameters()
-            d.AddParameter("@FieldSetKey", mlFieldSetKey)
-            d.ExecNonQuery("spCF_tFieldSetDelete")
-
+            ' The definition's custom-field set is deleted once the definition row is gone.
             d.RemoveParameters()
             d.AddParameter("@RequestDefKey", SqlDbType.Int, 16, mlRequestDefKey)
             d.ExecNonQuery("sptRequestDefDelete")
@@ -445,6 +444,10 @@ Namespace Admin
                     End If
                     mbAddMode = False
                 Else
+                    d.RemoveParameters()
+                    d.AddParameter("@FieldSetKey", mlFieldSetKey)
+                    d.ExecNonQuery("spCF_tFieldSetDelete")
+
                     AddRefreshListScript(LIST_RequestDef)
                     ' Response.Redirect ends the request here, so nothing after this call runs.
                     Response.Redirect(msListingPage)
