@@ -63,8 +63,12 @@ Public Class RequestRejectReason
             Dim retVal As Long
             retVal = d.ReturnValue
 
-            ' No return code is inspected, so a negative result is stored and returned without any
-            ' error message.
+            ' A negative return code means the save failed; it is reported and not stored as the key.
+            If retVal < 0 Then
+                appendError("This reason could not be saved.", "row")
+                Return retVal
+            End If
+
             data(primaryKeyField) = retVal
 
             Return retVal
