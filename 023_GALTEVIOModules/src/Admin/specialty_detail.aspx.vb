@@ -64,9 +64,9 @@ Public Class specialty_detail
                 mbAddMode = True
             Else
                 GetData()
-                ' If GetData finds no row it clears the form, including the key, but the page
-                ' still stays in edit mode.
-                mbAddMode = False
+                ' If GetData finds no row it clears the form, including the key, so the page
+                ' falls back to add mode.
+                mbAddMode = (mlSkillSpecialtyKey = 0)
             End If
         Else    'The page is being 'posted back' to itself
             ' State comes back from the hidden fields written at the end of the previous load, so
@@ -96,7 +96,11 @@ Public Class specialty_detail
                 Case Else
                     'Called when user hits enter in a text box or similar
                     'Acts just like hitting 'save'
-                    Update()
+                    If mbAddMode Then
+                        Insert()
+                    Else
+                        Update()
+                    End If
             End Select
         End If
 
@@ -250,6 +254,8 @@ Public Class specialty_detail
         d.AddParameter("@Description", SqlDbType.VarChar, 1000, u.DBValue(msDescription))
 
         d.ExecNonQuery("sptSkillSpecialtyUpdate")
+
+        If d.ErrorCount <> 0 Then Exit Sub
 
         'Return Value Parsing Go Here
         If d.ReturnValue < 0 Then
