@@ -41,6 +41,7 @@ Partial Class taskassignmenttype_detail
 		msListingPage = "taskassignmenttype.aspx"
 
 		mlTaskAssignmentTypeKey = u.OverrideBlank(QS("TaskAssignmentTypeKey"), CType(0, Long), "")
+		If IsPostBack Then mlTaskAssignmentTypeKey = u.OverrideBlank(Request.Form("TaskAssignmentTypeKey"), mlTaskAssignmentTypeKey, "")
 
 
 		' Action
@@ -99,7 +100,15 @@ Partial Class taskassignmenttype_detail
 				' saves the form (including validation).
 				Case Else
 					' Nothing selected. flag as needing updated i.e. coming back from calendar popup
-					Update()
+					If mbAddMode Then
+						Insert()
+						If u.ErrorCount = 0 Then
+							InsertFieldSet()
+							GetData()
+						End If
+					Else
+						Update()
+					End If
 			End Select
 		End If
 
