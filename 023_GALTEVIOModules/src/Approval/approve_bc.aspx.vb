@@ -91,14 +91,16 @@ Public Class approve_bc
 		If IsPostBack Then
 			ReadForm()
 			CheckCompany()
-			Select Case msCommandButton
-				Case "Approve"
-					Approve()
-					CloseForm()
-				Case "Reject"
-					Reject()
-					CloseForm()
-			End Select
+			If miStatus = 2 Then
+				Select Case msCommandButton
+					Case "Approve"
+						Approve()
+						CloseForm()
+					Case "Reject"
+						Reject()
+						CloseForm()
+				End Select
+			End If
 		End If
 
 		With ctlFormButtons
@@ -145,6 +147,7 @@ Public Class approve_bc
 		Dim orow As DataRow = d.ExecuteDataRow("sptPurchaseOrderGet")
 		If d.Populated Then
 			If orow("CompanyKey") <> s.CompanyKey Then Response.Redirect("approval_list.aspx")
+			miStatus = u.OverrideNull(orow("Status"), 0)
 		End If
 	End Sub
 	Private Function ValidateForm() As Boolean
