@@ -126,22 +126,22 @@ Public Class approve_changeorders
     End Sub
 
     Private Sub Approve()
+        SendChangeOrder(4)
         d.RemoveParameters(False)
         d.AddParameter("@ChangeOrderKey", mlChangeOrderKey, 0, 0)
         d.AddParameter("@Status", 4, 0, 0)
         d.AddParameter("@ApprovalComments", msApprovalComments, 0, 0)
         d.ExecNonQuery("sptChangeOrderChangeStatus")
-        SendChangeOrder(4)
         msStatus = "(Approved)"
     End Sub
 
     Private Sub Reject()
+        SendChangeOrder(3)
         d.RemoveParameters(False)
         d.AddParameter("@ChangeOrderKey", mlChangeOrderKey, 0, 0)
         d.AddParameter("@Status", 3, 0, 0)
         d.AddParameter("@ApprovalComments", msApprovalComments, 0, 0)
         d.ExecNonQuery("sptChangeOrderChangeStatus")
-        SendChangeOrder(3)
         msStatus = "(Rejected)"
     End Sub
 
