@@ -109,6 +109,7 @@ Namespace Approval
 							If ValidateForm() Then
 								Approve()
 
+								If msStatus = "(Approved)" Then
                 ' Only the internal approver is logged as "internally". Anyone else acting,
                 ' including the external approver, is logged as the client.
                 If mlInternalApprover = Session("UserKey") Then
@@ -118,6 +119,7 @@ Namespace Approval
                 End If
 
 								CloseForm()
+								End If
 							End If
 						Case "Reject"
 							If ValidateForm() Then
