@@ -106,6 +106,7 @@ Namespace Approval
             AddField("mobile", mbMobile)
 
             AddField("ExpenseUserKey", mlExpenseUserKey)
+            AddField("EnvelopeNumber", msEnvelopeNumber)
 
             GetList()
 
@@ -122,6 +123,8 @@ Namespace Approval
             GetButton("Save", "CommandButton")
 
             msApprovalComments = OverrideBlank(Request.Form("ApprovalComments"), "")
+
+            msEnvelopeNumber = OverrideBlank(Request.Form("EnvelopeNumber"), "")
 
             mbMobile = OverrideBlank(Request.Form("mobile"), "")
 
