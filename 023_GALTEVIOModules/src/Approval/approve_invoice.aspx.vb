@@ -473,9 +473,9 @@ End Function
 Protected Function FormatSubject(ByVal row As DataRowView) As String
 
   If row("LineType") = 1 Then
-    Return "<div style=""font-weight:bold; margin-left:" & (10 * u.OverrideNull(row("LineLevel"), 0)) & "px"">" & row("LineSubject") & "</div>"
+    Return "<div style=""font-weight:bold; margin-left:" & (10 * u.OverrideNull(row("LineLevel"), 0)) & "px"">" & Server.HtmlEncode(u.OverrideNull(row("LineSubject"))) & "</div>"
   Else
-    Return "<div style=""margin-left:" & (10 * u.OverrideNull(row("LineLevel"), 0)) & "px"">" & row("LineSubject") & "</div>"
+    Return "<div style=""margin-left:" & (10 * u.OverrideNull(row("LineLevel"), 0)) & "px"">" & Server.HtmlEncode(u.OverrideNull(row("LineSubject"))) & "</div>"
   End If
 
 End Function
@@ -484,7 +484,7 @@ Protected Function FormatAmount(ByVal row As DataRowView) As String
   Dim sStart As String = ""
 
   If row("LineType") = 1 Then
-    If row("RollupTotal") > 0 Then
+    If row("RollupTotal") <> 0 Then
       Return "<b>" & u.FormatCurrency(row("RollupTotal"), s.Culture, 2) & "</b>"
     Else
       Return "&nbsp;"
