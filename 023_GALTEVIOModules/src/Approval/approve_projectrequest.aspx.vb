@@ -340,9 +340,10 @@ Partial Public Class approve_projectrequest
 
       Dim oSmtp As New SMTP(s)
 
-      If u.ValidateEMail(rRequest("NotifyEmail"), "") Then
+      Dim bNotify As Boolean = u.ValidateEMail(rRequest("NotifyEmail"), "")
         If miAction = ApprovalProcess.ActionType.Approve Then
           If ap.ProcessComplete("ProjectRequest", mlRequestKey) Then ' approved
+            If bNotify Then
             With oSmtp
               .AddTo(rRequest("NotifyEmail"))
               If .GetBodyFromPage(s.CompanyKey, "requests", u.BuildLink("email_request.aspx", "CompanyKey=" & s.CompanyKey & "&UserKey=" & s.UserKey & "&RequestKey=" & mlRequestKey), , True) Then
@@ -352,6 +353,7 @@ Partial Public Class approve_projectrequest
                 .SendMail()
               End If
             End With
+            End If
 
             'Mark as approved
             d.RemoveParameters()
@@ -389,6 +391,7 @@ Partial Public Class approve_projectrequest
             rejectMsg = rejectMsg & vbCrLf & "  Reason: " & msRejectReason
           End If
 
+          If bNotify Then
           With oSmtp
 
             If .GetBodyFromPage(s.CompanyKey, "requests", u.BuildLink("email_request.aspx", "CompanyKey=" & s.CompanyKey & "&UserKey=" & s.UserKey & "&RequestKey=" & mlRequestKey), , True) Then
@@ -402,6 +405,7 @@ Partial Public Class approve_projectrequest
             End If
 
           End With
+          End If
 
           ' Mark as rejected
           d.RemoveParameters()
@@ -415,7 +419,6 @@ Partial Public Class approve_projectrequest
           msStatus = "(Rejected)"
 
         End If
-      End If
 
       CloseForm()
 
