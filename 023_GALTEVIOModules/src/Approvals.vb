@@ -458,7 +458,7 @@ Public Class Approvals
                 Dim row As DataRow = d.ExecuteDataRow("sptEstimateGet")
 
                 ' If it is the external approver dont treat them as the internal approver.
-                If row("ExternalApprover") = Me.s.UserKey Then
+                If u.OverrideNull(row("ExternalApprover"), 0) = Me.s.UserKey Then
                     bInternal = False
                 End If
 
@@ -655,14 +655,14 @@ Public Class Approvals
 
         Dim mailer As New SMTP(Me.s)
         ' Check for complete approval state
-        If u.ValidateEMail(reqRow("NotifyEmail"), "") Then
+        Dim bNotify As Boolean = u.ValidateEMail(reqRow("NotifyEmail"), "")
             If newStatus = 1 Then
                 If approve.ProcessComplete("ProjectRequest", requestKey) Then
-                    mailer.AddTo(reqRow("NotifyEmail"))
-                    If mailer.GetBodyFromPage(Me.s.CompanyKey, "requests", u.BuildLink("email_request.aspx", _
+                    If bNotify AndAlso mailer.GetBodyFromPage(Me.s.CompanyKey, "requests", u.BuildLink("email_request.aspx", _
                                                         "CompanyKey=" & Me.s.CompanyKey & _
                                                         "&UserKey=" & Me.s.UserKey & "&RequestKey=" & requestKey), fromRoot) Then
                         ' Tokens for subject replaced in the Approve function above
+                        mailer.AddTo(reqRow("NotifyEmail"))
                         mailer.Subject = u.OverrideBlank(reqRow("ApproveEmailSubject"), "Your project request (" & fullReqID & ") has been reviewed and approved").ToString.Replace("@@REQUESTNUMBER@@", fullReqID)
                         mailer.ReplaceText("[MESSAGE]", "Your request has been reviewed and approved")
                         mailer.From = u.OverrideBlank(Me.s.UserEmail, Me.s.SystemEmail("system@mailer.example"))
@@ -687,7 +687,7 @@ Public Class Approvals
                 If reqReason.Length > 0 Then reason &= vbNewLine & "  Reason: " & reqReason
 
                 ' Request rejected, notify requester
-                If mailer.GetBodyFromPage(Me.s.CompanyKey,
+                If bNotify AndAlso mailer.GetBodyFromPage(Me.s.CompanyKey,
                                         "requests",
                                         u.BuildLink("email_request.aspx", _
                                                     "CompanyKey=" & Me.s.CompanyKey & _
@@ -699,7 +699,7 @@ Public Class Approvals
                     mailer.ReplaceText("[MESSAGE]", reason)
                     mailer.From = u.OverrideBlank(Me.s.UserEmail, Me.s.SystemEmail("system@mailer.example"))
                     mailer.SendMail()
-                Else
+                ElseIf bNotify Then
                     Me.appendError("The request rejected, but there was a problem creating the email to notify the requester", "row")
                 End If
                 ' Mark the Request as rejected
@@ -710,7 +710,6 @@ Public Class Approvals
                 d.AddParameter("@RequestRejectReasonKey", u.DBValue(rejectReasonKey, 0))
                 d.ExecNonQuery("sptRequestUpdateStatus")
             End If
-        End If
         reqRow = Nothing
         approve = Nothing
     End Sub
