@@ -75,8 +75,10 @@ Public Class approve_digitalart
 					UpdateComments()
 				Case "Save"
 				Case Else
-					Update()
-					If msCommandButton = "Complete Review" Then FinalizeApproval()
+					If miAllowApproval = 1 Then
+						Update()
+						If msCommandButton = "Complete Review" Then FinalizeApproval()
+					End If
 			End Select
 		End If
 
@@ -355,7 +357,7 @@ Public Class approve_digitalart
 	Protected Function FormatDescription(ByVal row As DataRowView) As String
 
 		If u.OverrideNull(row.Item("Description")).Length > 0 Then
-			Return  "<tr><td class=""formlabel"">" & Replace(row.Item("Description"), vbCrLf, "<br>") & "</td></tr>"
+			Return  "<tr><td class=""formlabel"">" & Replace(HttpUtility.HtmlEncode(row.Item("Description")), vbCrLf, "<br>") & "</td></tr>"
 		End If
 
 		Return ""
@@ -492,7 +494,7 @@ Public Class approve_digitalart
 	End Function
 
 	Private Function ThumbnailPage(ByRef row As DataRowView) As String
-		If row("AttachmentKey") > 0 Then
+		If u.OverrideNull(row("AttachmentKey"), 0) > 0 Then
 			ThumbnailPage = u.BuildLink("../commonpages/attachment_thumbnail.aspx", "AttachmentKey=" & row.Item("AttachmentKey"), False)
 		Else
 			Dim file As New GALTEVIO.Modules.DigitalAssets.File(s)
@@ -508,7 +510,7 @@ Public Class approve_digitalart
 	End Function
 
 	Private Function ViewItemPage(ByRef row As DataRowView) As String
-		If row("AttachmentKey") > 0 Then
+		If u.OverrideNull(row("AttachmentKey"), 0) > 0 Then
 			ViewItemPage = u.BuildLink("../projectreview/view_item.aspx", "ApprovalItemKey=" & row.Item("ApprovalItemKey"), False)
 		Else
 			Dim file As New GALTEVIO.Modules.DigitalAssets.File(s)
