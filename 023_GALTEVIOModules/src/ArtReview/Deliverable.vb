@@ -82,7 +82,7 @@ Namespace ArtReview
 
 					If OverrideBlank(deliverable("ReviewDeliverableKey"), CLng(0)) = 0 Then
 						'update the activity log
-						oFunc.LogEvent(companyKey, userKey, "Deliverable", CLng(d.ReturnValue), "Project Deliverable Added", projectKey, "Deliverable " & deliverable("DeliverableName") & " was added to the project", OverrideBlank(projectRow("ProjectNumber"), ""))
+						oFunc.LogEvent(companyKey, userKey, "Deliverable", CLng(d.ReturnValue), "Project Deliverable Added", projectKey, "Deliverable " & deliverable("DeliverableName") & " was added to the project", If(projectRow Is Nothing, "", OverrideBlank(projectRow("ProjectNumber"), "")))
 						getDeliverable(d.ReturnValue)
 					End If
 
@@ -151,7 +151,7 @@ Namespace ArtReview
 					Case Else
 				End Select
 			Else
-				oFunc.LogEvent(companyKey, userKey, "Deliverable", key, "Project Deliverable Deleted", projectKey, "Deliverable " & DeliverableName & " was removed from the project", OverrideBlank(projectRow("ProjectNumber"), ""))
+				oFunc.LogEvent(companyKey, userKey, "Deliverable", key, "Project Deliverable Deleted", projectKey, "Deliverable " & DeliverableName & " was removed from the project", If(projectRow Is Nothing, "", OverrideBlank(projectRow("ProjectNumber"), "")))
 				Dim webDAV As New Framework.WebDAV(userKey, companyKey, HttpContext.Current.Server)
 				webDAV.clearReviewFolder(key, 0)
 			End If
