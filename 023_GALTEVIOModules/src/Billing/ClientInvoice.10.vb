@@ -57,6 +57,7 @@ Partial Public Class ClientInvoice
         ' Keeps one connection open across the calls below so the session-scoped #tInvoice stays
         ' visible. The setting is restored after the drop.
         d.AutoCloseConnection = False
+        Try
 
         d.RemoveParameters(False)
         ' Errors are swallowed so a #tInvoice left on this connection does not stop the run. The
@@ -151,8 +152,10 @@ Partial Public Class ClientInvoice
 
         Next
 
+        Finally
         Try : d.ExecNonQuery(CommandType.Text, "DROP TABLE #tInvoice", True) : Catch : End Try
         d.AutoCloseConnection = True
+        End Try
 
         Return setResponse()
 
