@@ -102,17 +102,24 @@ Partial Public Class ClientInvoice
 
         d.RemoveParameters(False)
         d.AddParameter("@InvoiceKey", invoiceKey, 0, 0)
-        ' The return value of the status change is not checked here, so the event is logged and
-        ' status 3 is returned either way.
+        ' A negative return value means the status change was refused, so the stored status is
+        ' returned and no event is logged.
         d.AddParameter("@Status", 3, 0, 0) 'Rejected
         d.AddParameter("@ApprovalComments", approvalComments, 0, 0)
 
         d.ExecNonQuery("sptInvoiceChangeStatus")
+        Dim changeResult As Integer = CInt(d.ReturnValue)
 
         d.RemoveParameters(False)
         d.AddParameter("@InvoiceKey", invoiceKey, 0, 0)
 
         row = d.ExecuteDataRow(CommandType.StoredProcedure, "sptInvoiceGet")
+
+        If changeResult < 0 Then
+            appendError("The invoice could not be rejected.", "row", "", "")
+            If Not IsNothing(row) Then data.Add("status", u.OverrideNull(row("InvoiceStatus"), 0L))
+            Return setResponse()
+        End If
 
         If Not IsNothing(row) Then
             invoiceNumber = CStr(u.OverrideNull(row("InvoiceNumber"), "")).Trim
