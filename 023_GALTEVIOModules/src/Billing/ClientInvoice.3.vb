@@ -387,7 +387,7 @@ Namespace Billing
 
 			'change the invoice status
 			'Added this to the end so the Date Approved can also be logged
-			If (newRecord And prevStatus = 1) Then
+			If (newRecord And prevStatus = 1 And logEvent) Then
 				d.RemoveParameters(False)
 				d.AddParameter("@InvoiceKey", SqlDbType.Int, 16, invoiceKey, 0, 0)
 				d.AddParameter("@Status", SqlDbType.Int, 16, 4, 0, 0)
