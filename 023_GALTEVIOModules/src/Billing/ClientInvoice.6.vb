@@ -83,7 +83,7 @@ Namespace Billing
                         d.AddParameter("@State", SqlDbType.VarChar, 50, u.DBValue(u.OverrideBlank(address("State"), "")), 0, 0)
                         d.AddParameter("@PostalCode", SqlDbType.VarChar, 20, u.DBValue(u.OverrideBlank(address("PostalCode"), "")), 0, 0)
                         d.AddParameter("@Country", SqlDbType.VarChar, 50, u.DBValue(u.OverrideBlank(address("Country"), "")), 0, 0)
-                        d.AddParameter("@Active", SqlDbType.Int, 16, u.OverrideBlank(address("Active"), ""), 0, 0)
+                        d.AddParameter("@Active", SqlDbType.Int, 16, u.DBValue(u.OverrideBlank(address("Active"), "")), 0, 0)
                         d.ExecNonQuery("sptAddressUpdate")
                     End If
                 End If
