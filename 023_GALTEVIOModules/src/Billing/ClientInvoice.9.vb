@@ -43,6 +43,12 @@ Namespace Billing
 
                     Dim dOpenAmount As Double = OverrideNull(drInvoice("OpenAmount"), 0.0, 2)
 
+                    If dOpenAmount <= 0 Then
+                        data("status") = "This invoice has no open amount to bill."
+                        setEndTime()
+                        Return response
+                    End If
+
                     db.RemoveParameters()
                     db.AddParameter("@CompanyKey", companyKey)
                     Dim drCompany As DataRow = db.ExecuteDataRow("sptCompanyGet")
@@ -289,7 +295,7 @@ Namespace Billing
                             db.AddParameter("@CCNumber", SqlDbType.VarChar, 200, DBValue(Encrypt(sCCNumber, True, False, False)))
                             db.AddParameter("@ExpMonth", SqlDbType.VarChar, 2, DBValue(sExpMonth))
                             db.AddParameter("@ExpYear", SqlDbType.VarChar, 2, DBValue(sExpYear))
-                            db.AddParameter("@CVV", SqlDbType.VarChar, 10, DBValue(sCVV))
+                            db.AddParameter("@CVV", SqlDbType.VarChar, 10, System.DBNull.Value)
                             db.AddParameter("@AuthCode", SqlDbType.VarChar, 100, DBValue(.AuthCode))
                             db.AddParameter("@ReferenceNumber", SqlDbType.VarChar, 100, DBValue(Right(sCCNumber, 4) & "-" & .AuthCode))
                             db.ExecNonQuery("sptCheckUpdateCC")
