@@ -386,7 +386,7 @@ Namespace Billing
                 classKey = u.OverrideNull(dr("ClassKey"), 0)
                 classID = u.OverrideNull(dr("ClassID"), "")
                 className = u.OverrideNull(dr("ClassName"), "")
-                accountManagerKey = u.OverrideNull(dr("AccountManager"), "")
+                accountManagerKey = u.OverrideNull(dr("AccountManager"), 0)
                 accountManagerName = u.OverrideNull(dr("AccountManagerName"), "")
                 billingContactKey = u.OverrideNull(dr("BillingContact"), 0)
                 billingContactName = u.OverrideNull(dr("BillingContactName"), "")
