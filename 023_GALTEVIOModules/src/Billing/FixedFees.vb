@@ -215,6 +215,7 @@ Namespace Billing
 
             d.AddParameter("@AddProjectDescription", SqlDbType.Int, 16, u.OverrideBlank(parameters("AddProjectDescription"), 0, ""))
 
+            If Not errorsExist Then
             Try
 
                 d.ExecNonQuery("spFixedFeesCreateInvoice")
@@ -230,6 +231,8 @@ Namespace Billing
                                 Me.appendError("Some projects have different GL companies, one invoice per GL company must be created")
                             Case -1
                                 Me.appendError("A class is missing")
+                            Case Is > -1000, Is <= -3000
+                                Me.appendError("The invoice could not be created, an unexpected error " & d.ReturnValue & " occurred.")
                         End Select
 
                         ' The bounds make -1000 itself part of this range and -2000 part of the
@@ -253,6 +256,7 @@ Namespace Billing
             Catch ex As Exception
                 Me.appendError("An unexpected error occurred while creating the invoice." & vbCrLf & ex.Message)
             End Try
+            End If
 
 
             ' Auto-close is turned back on only after the stored procedure has run, because #line
