@@ -402,7 +402,7 @@ Namespace Billing
                 d.AddParameter("@CCNumber", SqlDbType.VarChar, 200, DBValue(ccNo))
                 d.AddParameter("@ExpMonth", SqlDbType.VarChar, 2, DBValue(ch("ExpMonth")))
                 d.AddParameter("@ExpYear", SqlDbType.VarChar, 2, DBValue(ch("ExpYear")))
-                d.AddParameter("@CVV", SqlDbType.VarChar, 10, DBValue(ch("CVV")))
+                d.AddParameter("@CVV", SqlDbType.VarChar, 10, DBNull.Value)
                 d.AddParameter("@AuthCode", SqlDbType.VarChar, 100, DBValue(ch("AuthCode")))
                 d.AddParameter("@ReferenceNumber", SqlDbType.VarChar, 100, DBValue(refNo))
                 d.ExecNonQuery("sptCheckUpdateCC")
@@ -447,6 +447,10 @@ Namespace Billing
 
             d.RemoveParameters()
             d.AddParameter("@CheckKey", OverrideBlank(parms("CheckKey"), 0L))
+            Dim ds As DataSet = d.ExecuteDataset("sptCheckGetDetail")
+
+            d.RemoveParameters()
+            d.AddParameter("@CheckKey", OverrideBlank(parms("CheckKey"), 0L))
             d.ExecNonQuery("sptCheckDelete")
             If d.ErrorCount = 0 Then
                 If d.ReturnValue < 0 Then
@@ -468,9 +472,6 @@ Namespace Billing
                     End Select
                 Else
 
-                    d.RemoveParameters()
-                    d.AddParameter("@CheckKey", OverrideBlank(parms("CheckKey"), 0L))
-                    Dim ds As DataSet = d.ExecuteDataset("sptCheckGetDetail")
                     ch = ds.Tables(0).Rows(0)
 
                     actionTaken = "Receipt was deleted"
