@@ -191,7 +191,7 @@ Partial Public Class chargebackbatch_detail
 
   ''' <summary>
   ''' Runs spCBGenerateBatch and turns its return value into messages. Exceptions from the procedure
-  ''' call are caught and dropped, so the outcome is judged only by ReturnValue.
+  ''' call are caught and reported as a generation error.
   ''' </summary>
   Private Sub GenerateBatch()
     Dim iReturnValue As Long
@@ -222,10 +222,11 @@ Partial Public Class chargebackbatch_detail
         .AddParameter("@CBBatchKey", SqlDbType.Int, 16, mlCBBatchKey, 0, 0)
 
         .ExecNonQuery("spCBGenerateBatch")
+        iReturnValue = .ReturnValue
       Catch ex As Exception
+        iReturnValue = -100
       End Try
 
-      iReturnValue = .ReturnValue
       Select Case iReturnValue
         Case 1
           ' Return value 1 means postings were generated, and only then are their codes sent to
@@ -288,10 +289,11 @@ Partial Public Class chargebackbatch_detail
         .AddParameter("@CBBatchKey", SqlDbType.Int, 16, mlCBBatchKey, 0, 0)
 
         .ExecNonQuery("spCBGenerateAdjustment")
+        iReturnValue = .ReturnValue
       Catch ex As Exception
+        iReturnValue = -100
       End Try
 
-      iReturnValue = .ReturnValue
       Select Case iReturnValue
         Case 1
           Try
@@ -525,6 +527,7 @@ Partial Public Class chargebackbatch_detail
 				.AddParameter("@CBBatchKey", SqlDbType.Int, 16, mlCBBatchKey, 0, 0)
 				.ExecNonQuery("sptCBPostingUpdateValidated")
 			Catch Ex As Exception
+				u.ErrorAdd("The validation results could not be saved. " & Ex.Message)
 			End Try
 
 			Try
