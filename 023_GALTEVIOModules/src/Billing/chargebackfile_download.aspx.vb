@@ -36,6 +36,7 @@ Public Class chargebackfile_download
                 Dim tBinary As System.IO.BinaryReader
 
                 tFileStream = New System.IO.FileStream(tFileInfo.FullName, IO.FileMode.Open, IO.FileAccess.Read)
+                Try
                 lChunk = OverrideBlank(GetAppSetting("DownloadChunkSize"), 1024000L, "")
                 lSize = tFileStream.Length
                 tBinary = New System.IO.BinaryReader(tFileStream)
@@ -55,7 +56,10 @@ Public Class chargebackfile_download
                     lBytesRead += lChunk
                 Loop
 
-                tFileStream.Close()
+                Finally
+                    If tBinary IsNot Nothing Then tBinary.Close()
+                    tFileStream.Close()
+                End Try
                 tFileStream = Nothing
 
                 Response.Close()
