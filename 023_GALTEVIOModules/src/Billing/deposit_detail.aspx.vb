@@ -206,6 +206,7 @@ Public Class deposit_detail
             msDepositID = OverrideNull(row("DepositID"), "")
             mlGLAccountKey = OverrideNull(row("GLAccountKey"), 0L)
             mdteDepositDate = OverrideNull(row("DepositDate"), "")
+            miCleared = OverrideNull(row("Cleared"), 0L)
             msGLAccountNumber = OverrideNull(row("AccountNumber"))
             msGLAccountName = OverrideNull(row("AccountName"))
             mlGLCompanyKey = OverrideNull(row("GLCompanyKey"), 0L)
