@@ -97,7 +97,7 @@ Public Class email_invoice
             .AddParameter("@InvoiceKey", SqlDbType.Int, 16, mlInvoiceKey, 0, 0)
             row = .ExecuteDataRow("sptInvoiceGet")
 
-            If d.Populated Then
+            If d.Populated AndAlso u.OverrideNull(row("CompanyKey"), 0) = mlCompanyKey Then
                 mlInvoiceKey = u.OverrideNull(row("InvoiceKey"), 0)
                 mlCompanyKey = u.OverrideNull(row("CompanyKey"), 0)
                 msInvoiceNumber = u.OverrideNull(row("InvoiceNumber"), "")
