@@ -104,6 +104,9 @@ Partial Class invoice_advbill
 				Case "Unapprove"
 					UnApprove
 					GetInvoiceInfo
+				Case "Reject"
+					Reject
+					GetInvoiceInfo
 				Case "Print"
 					Print
 				Case "CreateCredit"
@@ -204,6 +207,9 @@ Partial Class invoice_advbill
 					GetInvoiceInfo
 				Case "Unapprove"
 					UnApprove
+					GetInvoiceInfo
+				Case "Reject"
+					Reject
 					GetInvoiceInfo
 				Case "Print"
 					Print
@@ -378,6 +384,7 @@ Partial Class invoice_advbill
 		Dim dr as DataRow = d.ExecuteDataRow("sptInvoiceGetFull")
 		If d.Populated = False Then
 			AddCloseScript
+			Exit Function
 		End If
 		msClientName = u.OverrideNull(dr("ClientName"))
 		msInvoiceNumber = u.OverrideNull(dr("InvoiceNumber"))
@@ -479,6 +486,15 @@ Partial Class invoice_advbill
 		Return(success)		
 	End Function
 
+	Private Sub Reject()
+		If mlApprovedByKey <> s.UserKey Then Exit Sub
+		d.RemoveParameters()
+		d.AddParameter("@InvoiceKey", mlInvoiceKey)
+		d.AddParameter("@Status", icTRANSACTION_REJECTED)
+		d.ExecNonQuery("sptInvoiceChangeStatus")
+		miInvoiceStatus = icTRANSACTION_REJECTED
+	End Sub
+
 	Protected Sub ProjectRollup()
 		If not mhAdvanceBillInvoiceKeys.ContainsKey(cstr(mlInvoiceKey)) Then
 			mhAdvanceBillInvoiceKeys.Add(cstr(mlInvoiceKey),cstr(mlInvoiceKey))	
@@ -526,6 +542,10 @@ Partial Class invoice_advbill
 
 	private function Post() as boolean
 
+		If Not s.Right("gl_postclientinvoice") Then
+			Return False
+		End If
+
 		d.RemoveParameters()
 		d.AddParameter("@CompanyKey", s.CompanyKey)
 		d.AddParameter("@InvoiceKey", mlInvoiceKey)
@@ -543,6 +563,7 @@ Partial Class invoice_advbill
 	
 	private function UnPost() as boolean
 
+		If Not s.Right("gl_unpost") Then Return False
 		d.RemoveParameters()
 		d.AddParameter("@InvoiceKey", mlInvoiceKey)
 		d.AddParameter("@UserKey", s.UserKey)
@@ -614,6 +635,7 @@ Partial Class invoice_advbill
 	
 	private sub Approve() 
 
+		If mlApprovedByKey <> s.UserKey Then Exit Sub
 		d.RemoveParameters()
 		d.AddParameter("@InvoiceKey", mlInvoiceKey)
 		d.AddParameter("@Status", icTRANSACTION_APPROVED)
