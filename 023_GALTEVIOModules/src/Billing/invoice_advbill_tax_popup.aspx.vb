@@ -115,7 +115,7 @@ Namespace Billing
                         d.AddParameter("@InvoiceKey", SqlDbType.Int, mlInvoiceKey)
                         d.AddParameter("@AdvBillInvoiceKey", SqlDbType.Int, mlAdvBillInvoiceKey)
                         d.ExecNonQuery("sptInvoiceAdvanceBillTaxInsertMultiple")
-                        d.AutoCloseConnection = False
+                        d.AutoCloseConnection = True
 
 
                         ' Tells the opening window to refresh so it shows the saved amounts.
