@@ -143,6 +143,9 @@ Public Class invoice_cc
       sSQL &= " FROM tInvoice i (NOLOCK)"
       sSQL &= " INNER JOIN tCompany c (NOLOCK) ON i.ClientKey = c.CompanyKey"
       sSQL &= " WHERE InvoiceKey IN (" & CleanKeys(msInvoiceKeys) & ")"
+      sSQL &= " AND i.CompanyKey = @CompanyKey"
+      d.RemoveParameters(False)
+      d.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
       dv = d.ExecuteDataView(CommandType.Text, sSQL)
       For Each drv In dv
         lClientKey = u.OverrideNull(drv("InvoiceKey"), 0)
@@ -206,11 +209,14 @@ Public Class invoice_cc
       sSQL &= " ,OpenAmount = ISNULL(i.InvoiceTotalAmount, 0) - ISNULL(AmountReceived, 0) - ISNULL(WriteoffAmount, 0) - ISNULL(i.RetainerAmount, 0)"
       sSQL &= " FROM" & vbTab & "tInvoice i (NOLOCK)"
       sSQL &= " WHERE" & vbTab & "#tMassBill.InvoiceKey = i.InvoiceKey"
+      sSQL &= " AND i.CompanyKey = @CompanyKey"
+      d.RemoveParameters(False)
+      d.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
       d.ExecNonQuery(CommandType.Text, sSQL, True)
       
       If miBillMethod = BillMethods.OnePerInvoice Then
         
-        sSQL = "SELECT * FROM #tMassBill "
+        sSQL = "SELECT * FROM #tMassBill WHERE ClientKey IS NOT NULL AND OpenAmount > 0 "
         dv = d.ExecuteDataView(CommandType.Text, sSQL)
         If d.Populated Then
           
@@ -309,7 +315,7 @@ Public Class invoice_cc
         
       Else ' client
         
-        sSQL = "SELECT DISTINCT ClientKey, ISNULL(GLCompanyKey, 0) AS GLCompanyKey FROM #tMassBill "
+        sSQL = "SELECT DISTINCT ClientKey, ISNULL(GLCompanyKey, 0) AS GLCompanyKey FROM #tMassBill WHERE ClientKey IS NOT NULL "
         dvClient = d.ExecuteDataView(CommandType.Text, sSQL)
         If d.Populated Then
           
@@ -588,7 +594,7 @@ Public Class invoice_cc
             d.AddParameter("@CCNumber", SqlDbType.VarChar, 200, u.DBValue(u.Encrypt(sCCNumber, True, False, False)), 0, 0)
             d.AddParameter("@ExpMonth", SqlDbType.VarChar, 2, u.DBValue(sExpMonth), 0, 0)
             d.AddParameter("@ExpYear", SqlDbType.VarChar, 2, u.DBValue(sExpYear), 0, 0)
-            d.AddParameter("@CVV", SqlDbType.VarChar, 10, u.DBValue(sCVV), 0, 0)
+            d.AddParameter("@CVV", SqlDbType.VarChar, 10, DBNull.Value, 0, 0)
             d.AddParameter("@AuthCode", SqlDbType.VarChar, 100, u.DBValue(.AuthCode), 0, 0)
             d.AddParameter("@ReferenceNumber", SqlDbType.VarChar, 100, u.DBValue(Right(sCCNumber, 4) & "-" & .AuthCode), 0, 0)
             d.ExecNonQuery("sptCheckUpdateCC")
