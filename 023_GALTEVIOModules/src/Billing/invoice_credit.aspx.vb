@@ -88,6 +88,9 @@ Public Class invoice_credit
                     Case "Unapprove"
                         Call UnApprove()
                         Call GetInvoiceInfo()
+                    Case "Reject"
+                        Call Reject()
+                        Call GetInvoiceInfo()
                     Case "Print"
                         Call Print()
                     Case "Save"
@@ -168,6 +171,9 @@ Public Class invoice_credit
                         Call GetInvoiceInfo()
                     Case "Unapprove"
                         Call UnApprove()
+                        Call GetInvoiceInfo()
+                    Case "Reject"
+                        Call Reject()
                         Call GetInvoiceInfo()
                     Case "Print"
                         Call Print()
@@ -410,6 +416,7 @@ Public Class invoice_credit
     End Sub
 
     Private Function Post() As Boolean
+        If Not s.Right("gl_postclientinvoice") Then Return False
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", s.CompanyKey)
         d.AddParameter("@InvoiceKey", mlInvoiceKey)
@@ -424,6 +431,7 @@ Public Class invoice_credit
     End Function
 
     Private Function UnPost() As Boolean
+        If Not s.Right("gl_unpost") Then Return False
         d.RemoveParameters()
         d.AddParameter("@InvoiceKey", mlInvoiceKey)
         d.AddParameter("@UserKey", s.UserKey)
@@ -484,11 +492,21 @@ Public Class invoice_credit
     End Sub
 
     Private Sub Approve()
+        If mlApprovedByKey <> s.UserKey Then Exit Sub
         d.RemoveParameters()
         d.AddParameter("@InvoiceKey", mlInvoiceKey)
         d.AddParameter("@Status", 4) 'Approved
         d.ExecNonQuery("sptInvoiceChangeStatus")
         miInvoiceStatus = 4
+    End Sub
+
+    Private Sub Reject()
+        If mlApprovedByKey <> s.UserKey Then Exit Sub
+        d.RemoveParameters()
+        d.AddParameter("@InvoiceKey", mlInvoiceKey)
+        d.AddParameter("@Status", 3) 'Rejected
+        d.ExecNonQuery("sptInvoiceChangeStatus")
+        miInvoiceStatus = 3
     End Sub
 
     Private Sub UnApprove()
