@@ -236,7 +236,7 @@ Public Class invoice_header
                         End If
                     End If
                 Case "Post"
-                    Call Post()
+                    If s.Right("gl_postclientinvoice") Then Call Post()
                 Case "Unpost"
                     If UnPost() Then GetData()
                 Case "WriteOff"
@@ -787,7 +787,7 @@ Public Class invoice_header
         d.AddParameter("@InvoiceKey", mlInvoiceKey, 0, 0)
         row = d.ExecuteDataRow("sptInvoiceGet")
 
-        If d.Populated Then
+        If d.Populated AndAlso u.OverrideNull(row("CompanyKey"), 0) = s.CompanyKey Then
             mlCompanyKey = u.OverrideNull(row("CompanyKey"), 0)
             mlInvoiceKey = u.OverrideNull(row("InvoiceKey"), 0)
             mlClientKey = u.OverrideNull(row("ClientKey"), 0)
@@ -1109,6 +1109,7 @@ Public Class invoice_header
     End Function
 
     Private Function UnPost() As Boolean
+        If Not s.Right("gl_unpost") Then Return False
         d.RemoveParameters(False)
         d.AddParameter("@InvoiceKey", mlInvoiceKey, 0, 0)
         d.AddParameter("@UserKey", s.UserKey, 0, 0)
@@ -1175,6 +1176,14 @@ Public Class invoice_header
 
     Private Sub Approve()
         If Not ValidateFormForApproval() Then Exit Sub
+
+        d.RemoveParameters(False)
+        d.AddParameter("@InvoiceKey", mlInvoiceKey, 0, 0)
+        Dim rowApprover As DataRow = d.ExecuteDataRow("sptInvoiceGet")
+        If Not d.Populated OrElse u.OverrideNull(rowApprover("ApprovedByKey"), 0) <> s.UserKey Then
+            u.ErrorAdd("You are not the approver for this invoice")
+            Exit Sub
+        End If
 
         d.RemoveParameters(False)
         d.AddParameter("@InvoiceKey", mlInvoiceKey, 0, 0)
@@ -1314,16 +1323,16 @@ Public Class invoice_header
 
     Protected Function FormatSubject(ByVal row As DataRowView) As String
         If row("LineType") = 1 Then
-            FormatSubject = "<div style=""font-weight:bold; margin-left:" & 10 * u.OverrideNull(row("LineLevel"), 0) & "px"">" & row("LineSubject") & "</div>"
+            FormatSubject = "<div style=""font-weight:bold; margin-left:" & 10 * u.OverrideNull(row("LineLevel"), 0) & "px"">" & Server.HtmlEncode(u.OverrideNull(row("LineSubject"))) & "</div>"
         Else
-            FormatSubject = "<div style=""margin-left:" & 10 * u.OverrideNull(row("LineLevel"), 0) & "px"">" & row("LineSubject") & "</div>"
+            FormatSubject = "<div style=""margin-left:" & 10 * u.OverrideNull(row("LineLevel"), 0) & "px"">" & Server.HtmlEncode(u.OverrideNull(row("LineSubject"))) & "</div>"
         End If
     End Function
 
     Protected Function FormatAmount(ByVal row As DataRowView) As String
         FormatAmount = ""
         If row("LineType") = 1 Then
-            If row("RollupTotal") > 0 Then
+            If row("RollupTotal") <> 0 Then
                 FormatAmount = "<b>" & u.FormatCurrency(row("RollupTotal"), s.Culture, 2) & "</b>"
             Else
                 FormatAmount = "&nbsp;"
