@@ -202,29 +202,37 @@ Public Class invoice_line
             ReadOtherSalesTaxes()
             Select Case msCommandButton
                 Case "Save"
-                    If mbAddMode = True Then
-                        Insert()
+                    If InvoiceLocked() Then
+                        ErrorAdd("This invoice is locked and its lines can not be changed")
                     Else
-                        Update()
-                    End If
-                    ' After a successful save of a manually entered line (BillFrom 1), the form
-                    ' resets for the next line. A line built from transactions stays loaded.
-                    If ErrorCount = 0 Then
-                        If miBillFrom = 1 Then
-                            ClearForm()
-                            mbAddMode = True
+                        If mbAddMode = True Then
+                            Insert()
+                        Else
+                            Update()
                         End If
+                        ' After a successful save of a manually entered line (BillFrom 1), the form
+                        ' resets for the next line. A line built from transactions stays loaded.
+                        If ErrorCount = 0 Then
+                            If miBillFrom = 1 Then
+                                ClearForm()
+                                mbAddMode = True
+                            End If
+                        End If
+                        ' Reloads the header after the save, because the stored procedure can change
+                        ' totals and status that the tabs and actions below depend on.
+                        GetInvoiceInfo()
                     End If
-                    ' Reloads the header after the save, because the stored procedure can change
-                    ' totals and status that the tabs and actions below depend on.
-                    GetInvoiceInfo()
                 Case "New"
                     ClearForm()
                     mbAddMode = True
                 Case "Cancel"
                     Cancel()
                 Case "Delete"
-                    Delete()
+                    If InvoiceLocked() Then
+                        ErrorAdd("This invoice is locked and its lines can not be changed")
+                    Else
+                        Delete()
+                    End If
                     ' Delete redirects on success, and Response.Redirect ends the request. This
                     ' reload therefore runs only when the delete was refused.
                     GetInvoiceInfo()
@@ -265,11 +273,11 @@ Public Class invoice_line
                     msEntityID = ""
                     msEntityDescription = ""
                 Case "Post"
-                    Post()
+                    If s.Right("gl_postclientinvoice") = True Then Post()
                 Case "Unpost"
                     ' The line is reloaded only after a successful unpost or write-off. On failure
                     ' the posted form values stay on screen with the error.
-                    If UnPost() Then
+                    If s.Right("gl_unpost") = True AndAlso UnPost() Then
                         GetData()
                     End If
                 Case "WriteOff"
@@ -279,7 +287,10 @@ Public Class invoice_line
                 Case "SubmitForApproval"
                     SubmitForApproval()
                 Case "Approve"
-                    Approve()
+                    If mlApprovedByKey = s.UserKey Then Approve()
+                    GetData()
+                Case "Reject"
+                    If mlApprovedByKey = s.UserKey Then Reject()
                     GetData()
                 Case "Unapprove"
                     UnApprove()
@@ -526,6 +537,15 @@ Public Class invoice_line
 
         SetFocus("LineType")
     End Sub
+
+    ''' <summary>
+    ''' Same lock rule as Page_Load, using the header values loaded by GetInvoiceInfo.
+    ''' </summary>
+    Private Function InvoiceLocked() As Boolean
+        If (miInvoiceStatus = 1) Or (miInvoiceStatus = 3) Then Return False
+        If (miPaid = 1) Or (miWIPPost = 1) Or (miPosted = 1) Or (miChildLocked = 1) Then Return True
+        Return Not s.Right("accteditanytime")
+    End Function
 
     ''' <summary>
     ''' Returns the company preference for posting sales using detail. It returns 0 when no
@@ -986,6 +1006,8 @@ Public Class invoice_line
         d.AddParameter("@InvoiceKey", SqlDbType.Int, 16, DBValue(mlInvoiceKey))
         row = d.ExecuteDataRow("sptInvoiceGet")
         If d.Populated = False Then
+            ErrorAdd("The invoice could not be found")
+            Exit Sub
         End If
         miInvoiceStatus = CType(OverrideNull(row("InvoiceStatus"), 1), Short)
         mlClientKey = OverrideNull(row("ClientKey"), 0)
@@ -1418,6 +1440,14 @@ Public Class invoice_line
         miInvoiceStatus = 4
     End Sub
 
+    Private Sub Reject()
+        d.RemoveParameters()
+        d.AddParameter("@InvoiceKey", mlInvoiceKey)
+        d.AddParameter("@Status", 3)
+        d.ExecNonQuery("sptInvoiceChangeStatus")
+        miInvoiceStatus = 3
+    End Sub
+
     Private Sub UnApprove()
         d.RemoveParameters()
         d.AddParameter("@InvoiceKey", mlInvoiceKey)
@@ -1670,9 +1700,9 @@ Public Class invoice_line
 
             Dim lInvoiceLineKey As Long = CType(node("InvoiceLineKey"), Long)
 
-            ' The child filter runs on a copy of the table, so the sort on dv stays as it is.
+            ' The child filter runs on a separate view of the table, so the sort on dv stays as it is.
             ' dv.Find and the outer loop in setHiddenFlags depend on that sort.
-            Dim dvChild As DataView = dv.Table.Copy.DefaultView
+            Dim dvChild As DataView = New DataView(dv.Table)
             dvChild.RowFilter = "ParentLineKey = " & lInvoiceLineKey
 
             If dvChild.Count > 0 Then
@@ -1703,9 +1733,9 @@ Public Class invoice_line
     Protected Function FormatSubject(ByVal row As DataRowView) As String
         If row("LineType") = LINE_TYPE_SUMMARY Then
             ' Indents 10 pixels per level. For example, LineLevel 3 gives margin-left:30px.
-            Return "<div style=""font-weight:bold; margin-left:" & CType(10 * OverrideNull(row("LineLevel"), 0), String) & "px"">" & row("LineSubject") & "</div>"
+            Return "<div style=""font-weight:bold; margin-left:" & CType(10 * OverrideNull(row("LineLevel"), 0), String) & "px"">" & Server.HtmlEncode(OverrideNull(row("LineSubject"), "")) & "</div>"
         Else
-            Return "<div style=""margin-left:" & CType(10 * OverrideNull(row("LineLevel"), 0), String) & "px"">" & row("LineSubject") & "</div>"
+            Return "<div style=""margin-left:" & CType(10 * OverrideNull(row("LineLevel"), 0), String) & "px"">" & Server.HtmlEncode(OverrideNull(row("LineSubject"), "")) & "</div>"
         End If
     End Function
 
