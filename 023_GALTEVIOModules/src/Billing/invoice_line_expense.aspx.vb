@@ -85,7 +85,7 @@ Partial Class invoice_line_expense
 							End If
 						End If
 					Next
-					' Whatever rows were queued before a stop are still passed on.
+					' Nothing is applied when a row could not be queued.
 					UpdateExpensesMultiple()
 					If u.ErrorCount = 0 Then
 						ctlFormButtons.Updated()
@@ -196,7 +196,7 @@ Partial Class invoice_line_expense
 		sInsert = sInsert & " VALUES (" & sActionN
 		sInsert = sInsert & " , '" & Replace(Entity, "'", "''") & "' "
 		sInsert = sInsert & " , " & EntityKey & " "
-		sInsert = sInsert & " , " & AmountBilled
+		sInsert = sInsert & " , " & AmountBilled.ToString(System.Globalization.CultureInfo.InvariantCulture)
 		sInsert = sInsert & " , " & ProjectKey
 		sInsert = sInsert & " , 0 " ' must pass something for POHasVoucher to get 0 default to work.
 		sInsert = sInsert & " ) "
@@ -205,6 +205,7 @@ Partial Class invoice_line_expense
 		Try
 			d.ExecNonQuery(CommandType.Text, sInsert, True)
 		Catch ex As Exception
+			u.ErrorAdd("There was an error updating expense entries, try again")
 		End Try
 		
 	End Sub
@@ -214,6 +215,11 @@ Partial Class invoice_line_expense
 	''' failures, and each is shown as a message.
 	''' </summary>
 	Private Sub UpdateExpensesMultiple()
+		' A row that could not be queued stops the whole change, so no part of it is applied.
+		If u.ErrorCount > 0 Then
+			d.AutoCloseConnection = True
+			Exit Sub
+		End If
 		d.RemoveParameters(False)
 		d.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
 		d.ExecNonQuery("sptInvoiceLineUpdateExpensesMultiple")
