@@ -65,7 +65,7 @@ Public Class invoice_line_labor
 					sBilledRate = Util.OverrideBlank(Request.Form("BilledRate_" & FixKey(r("TimeKey"))))
 
 					If IsNumeric(sBilledHours) And IsNumeric(sBilledRate) Then
-						If sBilledHours < 0 And sBilledRate < 0 Then
+						If sBilledHours < 0 Or sBilledRate < 0 Then
 							Util.ErrorAdd("All Hours and Rates must be greater than 0")
 							Exit For
 						End If
@@ -240,8 +240,8 @@ Public Class invoice_line_labor
 
 		sSQL &= " VALUES ( " & sParam & " "
 		sSQL &= " , '" & TimeKey.ToString & "' "
-		sSQL &= " , " & BilledHours
-		sSQL &= " , " & BilledRate
+		sSQL &= " , " & BilledHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+		sSQL &= " , " & BilledRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
 		sSQL &= " , " & ProjectKey
 		sSQL &= " ) "
 
@@ -250,7 +250,7 @@ Public Class invoice_line_labor
 		Try
 			db.ExecNonQuery(CommandType.Text, sSQL, True)
 		Catch ex As Exception
-
+			Util.ErrorAdd("There was an error updating time entries, try again")
 		End Try
 
 	End Sub
@@ -261,6 +261,12 @@ Public Class invoice_line_labor
 	''' closing the connection that held the temp table.
 	''' </summary>
 	Private Sub UpdateTimeMultiple()
+
+		' A row that could not be staged stops the whole change, so no part of it is applied.
+		If Util.ErrorCount > 0 Then
+			db.AutoCloseConnection = True
+			Exit Sub
+		End If
 
 		db.RemoveParameters()
 		db.AddParameter("@InvoiceLineKey", SqlDbType.Int, mlInvoiceLineKey)
