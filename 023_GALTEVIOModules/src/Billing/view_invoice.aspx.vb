@@ -283,7 +283,7 @@ Public Class view_invoice
         Dim sReturn As String = ""
 
         If row("LineType") = 1 Then
-            If row("RollupTotal") > 0 Then
+            If row("RollupTotal") <> 0 Then
                 FormatAmount = "<b>" & u.FormatCurrency(row("RollupTotal"), s.Culture, 2) & "</b>"
             Else
                 FormatAmount = "&nbsp;"
