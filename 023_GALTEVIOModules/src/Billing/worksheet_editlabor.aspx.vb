@@ -258,13 +258,12 @@ Partial Class worksheet_editlabor
 
 		Dim msDD As String
 		If mlRateLevel = 0 Then
-			Return mlRateLevel = 1
-		Else
-			' The description column depends on the rate level. For example, level 3 reads
-			' Description3.
-			msDD = u.DDBuildDropDown(dvServices, "Description" & mlRateLevel, "ServiceKey", "")
-			Return u.DDSetSelected(msDD, mlServiceKey)
+			mlRateLevel = 1
 		End If
+		' The description column depends on the rate level. For example, level 3 reads
+		' Description3.
+		msDD = u.DDBuildDropDown(dvServices, "Description" & mlRateLevel, "ServiceKey", "")
+		Return u.DDSetSelected(msDD, mlServiceKey)
 
 	End Function
 
