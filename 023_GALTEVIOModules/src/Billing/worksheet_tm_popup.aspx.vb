@@ -1013,9 +1013,9 @@ Partial Class worksheet_tm_popup
     End If
     If OverrideNull(row("EditComments")).Length > 0 Then 'Case 1 or case 2
       If sComment.Length > 0 Then
-        sComment &= "<br><b>Worksheet Comments:</b> " & OverrideNull(row("EditComments"))
+        sComment &= "<br><b>Worksheet Comments:</b> " & Server.HtmlEncode(OverrideNull(row("EditComments")))
       Else
-        sComment = OverrideNull(row("EditComments"))
+        sComment = Server.HtmlEncode(OverrideNull(row("EditComments")))
       End If
     End If
     If OverrideNull(row("TransferComment")).Length > 0 Then
