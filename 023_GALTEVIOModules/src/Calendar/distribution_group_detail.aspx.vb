@@ -233,6 +233,18 @@ Partial Public Class distribution_group_detail
     End Sub
 
     Private Sub Delete()
+        'Only a group in the user's own list (the company's global groups and the user's personal ones) is deleted
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", s.CompanyKey)
+        d.AddParameter("@UserKey", s.UserKey)
+        Dim dvGroups As DataView = d.ExecuteDataView("sptDistributionGroupGetList")
+        dvGroups.RowFilter = "DistributionGroupKey = " & mlDistributionGroupKey
+        If dvGroups.Count = 0 Then
+            AppendError("This group can not be deleted")
+            mbAddMode = False
+            Return
+        End If
+
         d.RemoveParameters()
         d.AddParameter("@DistributionGroupKey", SqlDbType.Int, 16, u.DBValue(mlDistributionGroupKey))
         d.ExecNonQuery("sptDistributionGroupDelete")
