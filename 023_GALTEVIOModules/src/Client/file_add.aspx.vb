@@ -83,38 +83,41 @@ Public Class file_add
 				msNotificationComment = OverrideBlank(Request.Form("NotificationComment"))
 
 				Dim oUpload As New Upload
-				Dim oFile As UploadedFile = oUpload.Files("UploadFile")
+				Try
+					Dim oFile As UploadedFile = oUpload.Files("UploadFile")
 
-				If mlRevisionsToKeep < 0 Then
-					mlRevisionsToKeep = 0
-				End If
+					If mlRevisionsToKeep < 0 Then
+						mlRevisionsToKeep = 0
+					End If
 
-				If DBBool(Request.Form("chkVersions")) Then
-					mlRevisionsToKeep = 0
-				End If
+					If DBBool(Request.Form("chkVersions")) Then
+						mlRevisionsToKeep = 0
+					End If
 
-				If oUpload.Files.Count = 0 Then
-					ErrorAdd("You did not select a file to upload")
-				Else
-					If Request.Files(0).ContentLength = 0 Or oFile Is Nothing Then
-						ErrorAdd("Your file was not received")
+					If oUpload.Files.Count = 0 Then
+						ErrorAdd("You did not select a file to upload")
 					Else
-						moFile = New GALTEVIO.Modules.DigitalAssets.File(s)
-						mlFileKey = moFile.AddFile(mlFolderKey, oFile, mlClientFolderKey, DBBool(miTrackRevisions), mlRevisionsToKeep, msDescription, msVersionComments)
-						oUpload.Dispose()
-
-						If mlFileKey > 0 Then
-							UpdateAttributes()
-							NotifyUsers()
-							f.LogEvent(s, "FileVersion", moFile.CurrentVersionKey, "File Added", glProjectKey, msVersionComments, "", "", 0L)
-							ctlFormButtons.StatusMsg = "Your file was added"
-							SetDefaults()
-							mlFileKey = moFile.FileKey
+						If Request.Files(0).ContentLength = 0 Or oFile Is Nothing Then
+							ErrorAdd("Your file was not received")
 						Else
-							ErrorAdd(moFile.ErrorText)
+							moFile = New GALTEVIO.Modules.DigitalAssets.File(s)
+							mlFileKey = moFile.AddFile(mlFolderKey, oFile, mlClientFolderKey, DBBool(miTrackRevisions), mlRevisionsToKeep, msDescription, msVersionComments)
+
+							If mlFileKey > 0 Then
+								UpdateAttributes()
+								NotifyUsers()
+								f.LogEvent(s, "FileVersion", moFile.CurrentVersionKey, "File Added", glProjectKey, msVersionComments, "", "", 0L)
+								ctlFormButtons.StatusMsg = "Your file was added"
+								SetDefaults()
+								mlFileKey = moFile.FileKey
+							Else
+								ErrorAdd(moFile.ErrorText)
+							End If
 						End If
 					End If
-				End If
+				Finally
+					oUpload.Dispose()
+				End Try
 			End If
 
 		Else
@@ -161,7 +164,7 @@ Public Class file_add
 		dv.Sort = "FolderName"
 		Dim drv As DataRowView
 		For Each drv In dv
-			sDD &= "<option value='" & drv("ClientFolderKey") & "'>" & "".PadLeft(CInt(Level * 5), "."c) & OverrideNull(drv("FolderName")) & "</option>"
+			sDD &= "<option value='" & drv("ClientFolderKey") & "'>" & "".PadLeft(CInt(Level * 5), "."c) & HttpUtility.HtmlEncode(CStr(OverrideNull(drv("FolderName")))) & "</option>"
 			sDD &= BuildClientFolderDD(CLng(drv("ClientFolderKey")), dv.Table.Copy.DefaultView, Level + 1)
 		Next
 		drv = Nothing
@@ -232,8 +235,8 @@ Public Class file_add
 						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20' nowrap>Copy & paste this address into your browser if the above link does not work:<br />" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_detail.aspx&ProjectKey=" & glProjectKey & "&FileKey=" & mlFileKey, False) & "</td></tr>"
 					Else
 						'Contact Vendor - Send link to download file
-						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20'><a href=""" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_download.aspx&ProjectKey=" & mlFileKey, False) & """>Click here to download this file</a></td></tr>"
-						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20' nowrap>Copy & paste this address into your browser if the above link does not work:<br />" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_download.aspx&ProjectKey=" & mlFileKey, False) & "</td></tr>"
+						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20'><a href=""" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_download.aspx&ProjectKey=" & glProjectKey & "&FileKey=" & mlFileKey, False) & """>Click here to download this file</a></td></tr>"
+						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20' nowrap>Copy & paste this address into your browser if the above link does not work:<br />" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_download.aspx&ProjectKey=" & glProjectKey & "&FileKey=" & mlFileKey, False) & "</td></tr>"
 					End If
 
 					If msNotificationComment.Length > 0 Then
