@@ -80,31 +80,34 @@ Public Class file_newversion
 			msVersionComments = OverrideBlank(Request.Form("VersionComments"))
 			msNotificationComment = OverrideBlank(Request.Form("NotificationComment"))
 			Dim oUpload As New Upload
-			Dim oFile As UploadedFile = oUpload.Files("UploadFile")
+			Try
+				Dim oFile As UploadedFile = oUpload.Files("UploadFile")
 
-			If oUpload.Files.Count = 0 Or oFile Is Nothing Then
-				ErrorAdd("You did not select a file to upload")
-			Else
-				If oFile.ContentLength = 0 Then
-					ErrorAdd("Your file was not received")
+				If oUpload.Files.Count = 0 Or oFile Is Nothing Then
+					ErrorAdd("You did not select a file to upload")
 				Else
-					If moFile.UpdateVersion(oFile, msVersionComments, 1) Then
-						NotifyUsers()
-						f.LogEvent(s, "FileVersion", moFile.CurrentVersionKey, "File Updated", glProjectKey, msVersionComments, "", "", 0L)
-
-						'Check in file if requested
-						If DBBool(Request.Form("CheckInFile")) Then
-							moFile.CheckIn(mlFileKey, s.UserKey)
-							f.LogEvent(s, "FileVersion", moFile.CurrentVersionKey, "File Checked In", glProjectKey, "", "", "", 0L)
-						End If
-
-						Response.Redirect(BuildLink("../client/project_files.aspx", "ProjectKey=" & glProjectKey & "&FileKey=" & mlFileKey, False))
+					If oFile.ContentLength = 0 Then
+						ErrorAdd("Your file was not received")
 					Else
-						ErrorAdd(moFile.ErrorText)
+						If moFile.UpdateVersion(oFile, msVersionComments, 1) Then
+							NotifyUsers()
+							f.LogEvent(s, "FileVersion", moFile.CurrentVersionKey, "File Updated", glProjectKey, msVersionComments, "", "", 0L)
+
+							'Check in file if requested
+							If DBBool(Request.Form("CheckInFile")) Then
+								moFile.CheckIn(mlFileKey, s.UserKey)
+								f.LogEvent(s, "FileVersion", moFile.CurrentVersionKey, "File Checked In", glProjectKey, "", "", "", 0L)
+							End If
+
+							Response.Redirect(BuildLink("../client/project_files.aspx", "ProjectKey=" & glProjectKey & "&FileKey=" & mlFileKey, False))
+						Else
+							ErrorAdd(moFile.ErrorText)
+						End If
 					End If
-					oUpload.Dispose()
 				End If
-			End If
+			Finally
+				oUpload.Dispose()
+			End Try
 		End If
 	End Sub
 
@@ -141,8 +144,8 @@ Public Class file_newversion
 						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20' nowrap>Copy & paste this address into your browser if the above link does not work:<br />" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_detail.aspx&ProjectKey=" & glProjectKey & "&FileKey=" & mlFileKey, False) & "</td></tr>"
 					Else
 						'Contact Vendor - Send link to download file
-						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20'><a href=""" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_download.aspx&ProjectKey=" & mlFileKey, False) & """>Click here to download this file</a></td></tr>"
-						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20' nowrap>Copy & paste this address into your browser if the above link does not work:<br />" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_download.aspx&ProjectKey=" & mlFileKey, False) & "</td></tr>"
+						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20'><a href=""" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_download.aspx&ProjectKey=" & glProjectKey & "&FileKey=" & mlFileKey, False) & """>Click here to download this file</a></td></tr>"
+						sMessage = sMessage & "<tr><td class='formlabel' width='100%' height='20' nowrap>Copy & paste this address into your browser if the above link does not work:<br />" & BuildLink(EndsWith(GetAppSetting("PublicSiteAddress"), "/") & "mobile/content_portal.aspx", "ContentSource=../da/file_download.aspx&ProjectKey=" & glProjectKey & "&FileKey=" & mlFileKey, False) & "</td></tr>"
 					End If
 
 					If msNotificationComment.Length > 0 Then
