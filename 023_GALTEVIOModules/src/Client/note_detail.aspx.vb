@@ -71,8 +71,10 @@ Public Class note_detail
         Case Is = "Save"
           If mbAddMode Then
             Insert()
-          Else
+          ElseIf NoteOwnerKey(mlProjectNoteKey) = s.UserKey Then
             Update()
+          Else
+            u.ErrorAdd("You do not have permission to edit this note")
           End If
 
           If u.ErrorCount = 0 Then
@@ -85,7 +87,11 @@ Public Class note_detail
         Case Is = "Cancel"
           Cancel()
         Case Is = "Delete"
-          Delete()
+          If NoteOwnerKey(mlProjectNoteKey) = s.UserKey Then
+            Delete()
+          Else
+            u.ErrorAdd("You do not have permission to delete this note")
+          End If
           If u.ErrorCount = 0 Then
             Response.Redirect(msListingPage)
           End If
@@ -196,6 +202,17 @@ Public Class note_detail
 
   End Sub
 
+  Private Function NoteOwnerKey(ByVal lProjectNoteKey As Long) As Long
+
+    d.RemoveParameters(False)
+    d.AddParameter("@ProjectNoteKey", SqlDbType.Int, 16, lProjectNoteKey, 0S, 0S)
+    row = d.ExecuteDataRow("sptProjectNoteGet")
+
+    If d.Populated Then Return u.OverrideNull(row("AddedByKey"), CLng(0))
+    Return 0
+
+  End Function
+
   Private Sub GetData()
 
     d.RemoveParameters(False)
@@ -291,6 +308,9 @@ Public Class note_detail
         ctlFormButtons.Added()
         GetData()
       End If
+    Else
+      u.ErrorAdd(d.ErrorsHTML)
+      mbAddMode = True
     End If
 
   End Sub
