@@ -175,6 +175,10 @@ Public Class project_calendar
                    "<option value='2018'>2018</option>" & _
                    "<option value='2019'>2019</option>" & _
                    "<option value='2020'>2020</option>"
+        Dim iYearOpt As Integer
+        For iYearOpt = 2021 To Math.Max(Now.Year, CInt(miYear))
+            msYearDD &= "<option value='" & iYearOpt & "'>" & iYearOpt & "</option>"
+        Next
 
         'Add the tabs and toolbar to the page
         oFTabs = CType(Me.ctlFormTabs, FormTabs)
@@ -192,9 +196,9 @@ Public Class project_calendar
         End If
         oButtons = Nothing
 
-        ' Date.Parse reads this string with the current culture. Under a month-first culture
-        ' "3/1/2020" is 1 March.
-        dteStartDate = Date.Parse(miMonth & "/1/" & miYear)
+        ' The start date is built from the month and year numbers, so it does not depend on the
+        ' current culture.
+        dteStartDate = New Date(miYear, miMonth, 1)
         AddField("MonthCalendar", "1")
         AddField("ProjectKey", mlProjectKey.ToString)
     End Sub
@@ -417,7 +421,7 @@ Public Class project_calendar
                         'Loop thru the return values and add to the calendar
                         If bDisplay Then
                             sLink = u.BuildLink("calendar_detail.aspx", "CalendarKey=" & oRow("CalendarKey") & "&rStartDate=" & oEventRow("EventStart") & "&rEndDate=" & oEventRow("EventEnd"), False)
-                            moCal.AddEvent(1, oRow("CalendarKey"), u.OverrideNull(oRow("Subject")), sTmp, u.OverrideNull(oRow("Location")), DateAdd(DateInterval.Day, DateDiff(DateInterval.Day, CDate(oRow("EventStart")), CDate(oEventRow("EventStart"))), ToLocalTime(oRow("EventStart"), mlTimeZoneIndex, u.OverrideNull(oRow("TimeZoneIndex"), CLng(-1)), oRecurrence.dteStartDate)), DateAdd(DateInterval.Day, DateDiff(DateInterval.Day, CDate(oRow("EventEnd")), CDate(oEventRow("EventEnd"))), ToLocalTime(oRow("EventEnd"), mlTimeZoneIndex, u.OverrideNull(oRow("TimeZoneIndex"), CLng(-1)), oRecurrence.dteStartDate)), u.OverrideNull(oRow("TypeColor"), "#cccccc"), sLink, iDurationType, "", 3)
+                            moCal.AddEvent(1, oRow("CalendarKey"), u.OverrideNull(oRow("Subject")), sTmp, u.OverrideNull(oRow("Location")), DateAdd(DateInterval.Day, DateDiff(DateInterval.Day, CDate(oRow("EventStart")), CDate(oEventRow("EventStart"))), ToLocalTime(oRow("EventStart"), mlTimeZoneIndex, u.OverrideNull(oRow("TimeZoneIndex"), CLng(-1)), oRecurrence.dteStartDate)), DateAdd(DateInterval.Day, DateDiff(DateInterval.Day, CDate(oRow("EventEnd")), CDate(oEventRow("EventEnd"))), ToLocalTime(oRow("EventEnd"), mlTimeZoneIndex, u.OverrideNull(oRow("TimeZoneIndex"), CLng(-1)), oRecurrence.dteEndDate)), u.OverrideNull(oRow("TypeColor"), "#cccccc"), sLink, iDurationType, "", 3)
                         End If
                     Next
                     'Clean up
