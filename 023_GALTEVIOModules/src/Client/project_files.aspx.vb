@@ -388,7 +388,7 @@ Partial Class project_files
 		If msSearchText.Length > 0 Then
 			Select Case miSearchType
 				Case kExactPhrase
-					sSQL &= " and tDAFile.Description like '" & u.DBSafe(msSearchText) & "'"
+					sSQL &= " and tDAFile.Description like '" & msSearchText & "'"
 				Case kAnyWord
 					sSQL &= " and " & FormatAnyWordSearch()
 				Case kAllWords
@@ -396,7 +396,7 @@ Partial Class project_files
 			End Select
 		End If
 		If msFileName.Length > 0 Then
-			sSQL &= " and lower(FileName) like '" & LCase(u.Replace(msFileName, "'", "''")) & "' "
+			sSQL &= " and lower(FileName) like '" & LCase(msFileName) & "' "
 		End If
 
 		Return sSQL
@@ -431,18 +431,10 @@ Partial Class project_files
 
 		aryWords = Split(msSearchText, " ")
 		For iCounter = 0 To UBound(aryWords)
-			If mbWholeWords = True Then
-				If iCounter = 0 Then
-					sSQL &= " tDAFile.Description like '" & aryWords(iCounter) & "'"
-				Else
-					sSQL &= " and tDAFile.Description like '" & aryWords(iCounter) & "'"
-				End If
+			If iCounter = 0 Then
+				sSQL &= " tDAFile.Description like '%" & aryWords(iCounter) & "%'"
 			Else
-				If iCounter = 0 Then
-					sSQL &= " tDAFile.Description like '" & aryWords(iCounter) & "%'"
-				Else
-					sSQL &= " and tDAFile.Description like '" & aryWords(iCounter) & "%'"
-				End If
+				sSQL &= " and tDAFile.Description like '%" & aryWords(iCounter) & "%'"
 			End If
 		Next
 		Return sSQL
