@@ -68,7 +68,9 @@ Partial Class specs
 			LoadCF()
 			Select Case msCommandButton
 				Case "Save"
-					If mbAddMode Then
+					If Not s.Right("client_editprojectspecs") Then
+						u.ErrorAdd("You do not have rights to edit specifications")
+					ElseIf mbAddMode Then
 						Insert()
 					Else
 						Update()
@@ -79,7 +81,11 @@ Partial Class specs
 				Case "Cancel"
 					Cancel()
 				Case "Delete"
-					Delete()
+					If s.Right("client_editprojectspecs") Then
+						Delete()
+					Else
+						u.ErrorAdd("You do not have rights to edit specifications")
+					End If
 				Case "GetSpecDef"
 					GetSpecDef()
 				Case "GO"
@@ -304,6 +310,9 @@ Partial Class specs
 			d.ExecNonQuery("spCF_tObjectFieldSetDelete")
 		Catch
 			d.RollbackTransaction()
+			u.ErrorAdd("This value could not be deleted")
+			mbAddMode = False
+			Exit Sub
 		End Try
 
 		Try 'If this was added as part of a request and being deleted thru a workflow, might not have anything else to delete.
