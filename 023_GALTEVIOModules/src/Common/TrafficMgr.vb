@@ -1902,7 +1902,7 @@ Namespace Common
 
 				' plan start of activity <= beginning of current cal and
 				' plan end of activity is >= end of current cal
-				If (DateTime.Compare(dteTaskStart, dteBeginCol) >= 0 And DateTime.Compare(dteTaskStart, dteEnd) < 0) _
+				If (DateTime.Compare(dteTaskStart, dteBeginCol) >= 0 And (DateTime.Compare(dteTaskStart, dteEnd) < 0 Or (lZoom = 1 And DateTime.Compare(dteTaskStart, dteEnd) = 0))) _
 					Or (DateTime.Compare(dteTaskEnd, dteBeginCol) >= 0 And DateTime.Compare(dteTaskEnd, dteEnd) < 0) _
 					Or (DateTime.Compare(dteTaskStart, dteBeginCol) <= 0 And DateTime.Compare(dteTaskEnd, dteEnd) >= 0) Then
 					' A bar is drawn when the task starts or ends inside the range, or spans all
@@ -1951,7 +1951,7 @@ Namespace Common
 
 						' plan start of activity <= beginning of current cal and
 						' plan end of activity is >= end of current cal
-						If (DateTime.Compare(dteTaskStart, dteBeginCol) >= 0 And DateTime.Compare(dteTaskStart, dteEnd) < 0) _
+						If (DateTime.Compare(dteTaskStart, dteBeginCol) >= 0 And (DateTime.Compare(dteTaskStart, dteEnd) < 0 Or (lZoom = 1 And DateTime.Compare(dteTaskStart, dteEnd) = 0))) _
 							Or (DateTime.Compare(dteTaskEnd, dteBeginCol) >= 0 And DateTime.Compare(dteTaskEnd, dteEnd) < 0) _
 							Or (DateTime.Compare(dteTaskStart, dteBeginCol) <= 0 And DateTime.Compare(dteTaskEnd, dteEnd) >= 0) Then
 							sb.Append("</tr>")
