@@ -52,8 +52,11 @@ Namespace CommonPages
         ''' </summary>
         Protected Sub Minimize_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles Minimize.Click
             Dim oDash As New DashConfig
-            oDash.UpdateDisplaySetting(DashboardModuleKey, s.UserKey, DisplayStatus.minimized)
-            oDash.CleanUp()
+            Try
+                oDash.UpdateDisplaySetting(DashboardModuleKey, s.UserKey, DisplayStatus.minimized)
+            Finally
+                oDash.CleanUp()
+            End Try
             oDash = Nothing
             DisplayStatus = DisplayStatus.minimized
 
@@ -63,8 +66,11 @@ Namespace CommonPages
 
         Protected Sub Maximize_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles Maximize.Click
             Dim oDash As New DashConfig
-            oDash.UpdateDisplaySetting(DashboardModuleKey, s.UserKey, DisplayStatus.maximized)
-            oDash.CleanUp()
+            Try
+                oDash.UpdateDisplaySetting(DashboardModuleKey, s.UserKey, DisplayStatus.maximized)
+            Finally
+                oDash.CleanUp()
+            End Try
             oDash = Nothing
             DisplayStatus = DisplayStatus.maximized
 
@@ -73,8 +79,11 @@ Namespace CommonPages
 
         Protected Sub Close_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles Close.Click
             Dim oDash As New DashConfig
-            oDash.UpdateDisplaySetting(DashboardModuleKey, s.UserKey, DisplayStatus.closed)
-            oDash.CleanUp()
+            Try
+                oDash.UpdateDisplaySetting(DashboardModuleKey, s.UserKey, DisplayStatus.closed)
+            Finally
+                oDash.CleanUp()
+            End Try
             oDash = Nothing
             DisplayStatus = DisplayStatus.closed
 
