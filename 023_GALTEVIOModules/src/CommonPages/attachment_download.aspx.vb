@@ -88,6 +88,7 @@ Namespace CommonPages
 
                         If fiFile.Exists Then
                             stStream = New System.IO.FileStream(fiFile.FullName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+                            Try
                             lBytesInChunk = OverrideBlank(GetAppSetting("DownloadChunkSize"), 1024000, "")
                             lTotalFileLength = stStream.Length
                             brBinary = New System.IO.BinaryReader(stStream)
@@ -111,6 +112,9 @@ Namespace CommonPages
                             stStream = Nothing
                             Response.Close()
                             Response.End()
+                            Finally
+                                If stStream IsNot Nothing Then stStream.Close()
+                            End Try
                         End If
 
                     End If
