@@ -29,10 +29,8 @@ Namespace CommonPages
 
             ClientVendorAllowed = True
 
-            If lCompanyKey = 0 Then
-                InitPage()
-                lCompanyKey = s.CompanyKey
-            End If
+            InitPage()
+            lCompanyKey = s.CompanyKey
 
             If Len(OverrideBlank(QS("AttachmentKey", False))) > 0 Then
                 mlAttachmentKey = QS("AttachmentKey", False)
@@ -55,7 +53,7 @@ Namespace CommonPages
                         path = OverrideNull(dr("Path"))
                         fileName = OverrideNull(dr("FileName"))
                         fileID = OverrideNull(dr("FileID"))
-                        Response.Redirect(EndsWith(sOptions.serverURL, "/") & "attachments/" & Server.UrlEncode(EndsWith(path, "/") & fileName) & "?a=" & Encrypt("0|" & lCompanyKey, True, False, False) & "&height=" & mlSize.ToString & "&width=" & mlSize.ToString)
+                        Response.Redirect(EndsWith(sOptions.serverURL, "/") & "attachments/" & Uri.EscapeDataString(EndsWith(path, "/") & fileName).Replace("%2F", "/") & "?a=" & Encrypt("0|" & lCompanyKey, True, False, False) & "&height=" & mlSize.ToString & "&width=" & mlSize.ToString)
                     Else
                         msFullPath &= mlAttachmentKey & "." & FileExtension(dr("FileName"))
                         oFile = New System.IO.FileInfo(msFullPath)
@@ -92,7 +90,11 @@ Namespace CommonPages
             oGraphics.Clear(Color.White)
             oGraphics.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
             oStringFormat.Alignment = StringAlignment.Center
-            oGraphics.DrawString(FileExtension(sName).ToUpper, New Font("arial black", 24, FontStyle.Italic), Brushes.Black, mlSize / 2, 30, oStringFormat)
+            Using oFont As New Font("arial black", 24, FontStyle.Italic)
+                oGraphics.DrawString(FileExtension(sName).ToUpper, oFont, Brushes.Black, mlSize / 2, 30, oStringFormat)
+            End Using
+            oGraphics.Dispose()
+            oStringFormat.Dispose()
             Response.ContentType = "image/gif"
             oBitmap.Save(Response.OutputStream, Imaging.ImageFormat.Gif)
             oBitmap.Dispose()
