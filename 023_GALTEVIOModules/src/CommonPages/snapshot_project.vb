@@ -53,9 +53,8 @@ Public MustInherit Class snapshot_project
         End Get
         Set(ByVal Value As Long)
             mlProjectKey = Value
-            ' Only the first ProjectKey is stored in Parameters. Page_Load reads the key back from
-            ' Parameters, so a later set is overwritten at load.
-            If Not Parameters.ContainsKey("ProjectKey") Then Parameters.Add("ProjectKey", Value)
+            ' The latest ProjectKey is stored in Parameters, where Page_Load reads the key back.
+            Parameters("ProjectKey") = Value
         End Set
     End Property
 
@@ -66,15 +65,15 @@ Public MustInherit Class snapshot_project
         End If
 
         If Not IsNothing(s) Then
-            ' Both branches pass 1 as the default for all three options, which replaces the field
-            ' initialisers (1, 0 and 3) before SetLayout reads them.
+            ' Both branches pass 1 as the default for the first two options and 3 for the allocation,
+            ' which replaces the field initialisers (1, 0 and 3) before SetLayout reads them.
             miIncludeUnapprovedTransactions = u.OverrideBlank(s.Session("IncludeUnapprovedTransactions"), 1)
             miIncludeSalesTaxes = u.OverrideBlank(s.Session("snap_includesalestaxes"), 1)
-            miAllocateBy = u.OverrideBlank(s.Session("snap_allocateby"), 1)
+            miAllocateBy = u.OverrideBlank(s.Session("snap_allocateby"), 3)
         Else
             miIncludeUnapprovedTransactions = 1
             miIncludeSalesTaxes = 1
-            miAllocateBy = 1
+            miAllocateBy = 3
         End If
 
         Maximize.Visible = Not HideControls
@@ -151,9 +150,9 @@ Public MustInherit Class snapshot_project
                         mdTotalAmountBilled = u.OverrideNull(Snap("BilledAmount"), 0.0) + u.OverrideNull(Snap("AdvanceBilledOpen"), 0.0)
 
                     Else
-                        ' With no rollup row the panel hides and Exit Sub skips the edit-mode
-                        ' check below, so even edit mode shows nothing.
-                        pnlDashPart.Visible = False
+                        ' With no rollup row the panel hides unless in edit mode, and Exit Sub
+                        ' skips the edit-mode check below.
+                        pnlDashPart.Visible = bIsEditMode
                         Exit Sub
                     End If
 
