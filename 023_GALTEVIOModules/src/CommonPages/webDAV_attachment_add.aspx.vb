@@ -54,7 +54,7 @@ Partial Public Class webDAV_attachment_add
 				Case WebDAV.ServerType.Box
 					Dim box As New BoxWebDav(s.UserKey, s.CompanyKey, Server, opt)
 					aryBoxAttachments = box.getFolderItems(box.formatPath("", folderID))
-				Case WebDAV.ServerType.Mac
+				Case WebDAV.ServerType.Mac, WebDAV.ServerType.[Nothing]
 					Dim mac As New MacWebDAV(s.UserKey, s.CompanyKey, Server, opt)
 					aryBoxAttachments = mac.getAttachmentList(folderPath)
 				' Types of 100 and above are the DORLEMEX servers on AWS, the same as the GET
