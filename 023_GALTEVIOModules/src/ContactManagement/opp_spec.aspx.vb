@@ -338,6 +338,8 @@ Partial Class opp_spec
 			d.ExecNonQuery("spCF_tObjectFieldSetDelete")
 		Catch
 			d.RollbackTransaction()
+			u.ErrorAdd("This value could not be deleted")
+			Exit Sub
 		End Try
 
 		Try
@@ -347,6 +349,8 @@ Partial Class opp_spec
 			d.ExecNonQuery("sptSpecSheetDelete")
 		Catch
 			d.RollbackTransaction()
+			u.ErrorAdd("This value could not be deleted")
+			Exit Sub
 		End Try
 
 		If d.ErrorCount = 0 Then
@@ -362,6 +366,8 @@ Partial Class opp_spec
 				AddCloseScript()
 			End If
 
+		Else
+			d.RollbackTransaction()
 		End If
 	End Sub
 
