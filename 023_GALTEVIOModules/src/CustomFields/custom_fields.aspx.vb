@@ -183,7 +183,7 @@ Public Class custom_fields
     Private Function IsLocalPage(ByVal sPage As String) As Boolean
         If String.IsNullOrEmpty(sPage) Then Return True
         Dim sPath As String = sPage.Trim().Split("?"c)(0)
-        If sPath.StartsWith("//") OrElse sPath.StartsWith("\\") OrElse sPath.StartsWith("/\") Then Return False
+        If sPath.StartsWith("//") OrElse sPath.StartsWith("\\") OrElse sPath.StartsWith("/\") OrElse sPath.StartsWith("\/") Then Return False
         Return Not sPath.Contains(":")
     End Function
 
