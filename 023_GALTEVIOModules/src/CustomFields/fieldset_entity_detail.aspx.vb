@@ -193,6 +193,8 @@ Public Class fieldset_entity_detail
 	End Sub
 
 	Private Sub Update()
+		If Not IsOwnFieldSet() Then Return
+
 		d.RemoveParameters(False)
 
 		d.AddParameter("@FieldSetKey", SqlDbType.Int, 16, DBValue(mlFieldSetKey), 0, 0)
@@ -232,7 +234,18 @@ Public Class fieldset_entity_detail
 
 	End Sub
 
+	Private Function IsOwnFieldSet() As Boolean
+		d.RemoveParameters(False)
+		d.AddParameter("@FieldSetKey", mlFieldSetKey, 0, 0)
+		row = d.ExecuteDataRow("spCF_tFieldSetGet")
+		Return d.Populated AndAlso OverrideNull(row("OwnerEntityKey"), 0) = mlOwnerEntityKey
+	End Function
+
 	Private Sub Delete()
+		If Not IsOwnFieldSet() Then
+			u.ErrorAdd("This record cannot be deleted")
+			Return
+		End If
 		d.RemoveParameters(False)
 		d.AddParameter("@FieldSetKey", SqlDbType.Int, 16, DBValue(mlFieldSetKey), 0, 0)
 		d.ExecNonQuery("spCF_tFieldSetDelete")
@@ -348,7 +361,7 @@ Public Class fieldset_entity_detail
 
 		Dim lsOptions As String = ""
 
-		If Not IsPostBack Then
+		If Not IsPostBack OrElse msCommandButton = "Cancel" Then
 			' First read in existing from DB
 			d.RemoveParameters(False)
 
