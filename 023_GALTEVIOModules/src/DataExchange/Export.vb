@@ -540,7 +540,7 @@ Public Class Export
             sb.Append(AddQuotes(u.ToLocalDate(rHeader("DueDate"), -1)) & ",,,")
             sb.Append(AddQuotes(rHeader("APAccount")) & ",,,,FALSE,FALSE,")
             sb.Append(rHeader("LineCount") & ",,,,,")
-            sb.Append(Left(AddQuotes(rDetail("ShortDescription")), 160) & ",")
+            sb.Append(AddQuotes(Left(u.OverrideNull(rDetail("ShortDescription")), 160)) & ",")
             sb.Append(AddQuotes(rDetail("ExpenseAccount")) & ",,")
             sb.Append(AddQuotes(rDetail("TotalCost")) & ",,FALSE,,")
             sb.Append(CStr(i) & vbNewLine)
