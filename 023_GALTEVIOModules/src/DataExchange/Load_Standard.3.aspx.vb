@@ -96,7 +96,7 @@ Partial Class load_standard
 				For Each oRow As DataRow In .Rows
 					InsertLayout(OverrideNull(oRow("LayoutName"), ""),
 											 OverrideNull(oRow("Entity"), ""),
-											 OverrideNull(oRow("TaskDetailOption"), ""))
+											 OverrideNull(oRow("TaskDetailOption"), 0))
 				Next
 				msbStatus.Append("<br>Loaded Layout")
 			Catch ex As Exception
