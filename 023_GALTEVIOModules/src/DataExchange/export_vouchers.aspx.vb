@@ -38,7 +38,7 @@ Public Class export_vouchers
     UsingCalendar = True
     InitPage("dataexchange", "")
 
-    ' Hidden before the post back branch so that leaving early on a date error never shows a
+    ' Hidden before the post back branch so that skipping the export on a date error never shows a
     ' download area.
     tblFile.Visible = False
 
@@ -58,8 +58,8 @@ Public Class export_vouchers
         u.ValidateDate(mdteStartDate, "The start date is not a valid date format")
       If mdteEndDate.Length > 0 Then _
         u.ValidateDate(mdteEndDate, "The end date is not a valid date format")
-      ' Leaving here also skips the crumbs and buttons set up below.
-      If u.ErrorCount > 0 Then Exit Sub
+      ' A date error skips only the export; the crumbs and buttons below are still set up.
+      If u.ErrorCount = 0 Then
 
       'build the data export object
       With loExport
@@ -83,6 +83,7 @@ Public Class export_vouchers
       Else
         trFileDownload.Visible = True
         trNoData.Visible = False
+      End If
       End If
     End If
 
