@@ -86,7 +86,7 @@ Public Class icsImport
                   Dim syncman As New SyncManager
                   syncman.processSync(New Framework.RemoteObjectRequest(companyKey, userKey))
 
-                  setupResponse(StatusCodes.NO_CONTENT)
+                  If Response.StatusCode < 400 Then setupResponse(StatusCodes.NO_CONTENT)
                 Else
                   'we got an insert error
                   setupResponse(StatusCodes.INTERNAL_SERVER_ERROR)
@@ -102,8 +102,10 @@ Public Class icsImport
                     Dim syncman As New SyncManager
                     syncman.processSync(New Framework.RemoteObjectRequest(companyKey, userKey))
 
-                    setupResponse(StatusCodes.OK)
-                    Response.Write("Woohoo! You're event was updated.")
+                    If Response.StatusCode < 400 Then
+                      setupResponse(StatusCodes.OK)
+                      Response.Write("Woohoo! You're event was updated.")
+                    End If
                   Else
                     setupResponse(StatusCodes.INTERNAL_SERVER_ERROR)
                     Response.Write("AWKWARD! We've run into a problem and the event could not be updated")
