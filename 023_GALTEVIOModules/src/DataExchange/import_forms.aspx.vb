@@ -63,6 +63,7 @@ Public Class import_forms
 			If mlFormDefKey > 0 Then GetFormInfo()
 			If msCommandButton = "Upload" Then
 				Dim oUp As New WebSupergoo.ABCUpload6.Upload
+				Try
 				Dim oFile As WebSupergoo.ABCUpload6.UploadedFile
 				Dim sPath As String
 				Dim sFileName As String
@@ -101,7 +102,7 @@ Public Class import_forms
 					Case Else
 						ksDelimiter = ","
 				End Select
-				Data = u.ReadFile(sFileName, ksDelimiter, """")
+				Data = u.ReadFile(sFileName, ksDelimiter, IIf(miTextQualifier = 1, "", """"))
 				If u.ErrorCount = 0 Then
 					If Data Is Nothing Then
 						u.ErrorAdd(u.ErrorGetHTML(False))
@@ -119,6 +120,9 @@ Public Class import_forms
 				Else
 					msSuccessMsg = u.ErrorGetHTML(False)
 				End If
+				Finally
+					oUp.Dispose()
+				End Try
 			End If
 		End If
 	End Sub
@@ -266,6 +270,7 @@ Public Class import_forms
 				sSQL = "Update tForm Set CustomFieldKey = " & lCustomKey & " Where FormKey = " & lKey
 				d.ExecNonQuery(CommandType.Text, sSQL, True)
 			Next
+			If u.ErrorCount > 0 Then d.RollbackTransaction()
 		Catch ex As Exception
 			u.ErrorAdd(ex.Message)
 			d.RollbackTransaction()
