@@ -35,6 +35,7 @@ Public Class import_specsheets
                     Response.Redirect(msListingPage)
                 Else
                     Dim oUp As New WebSupergoo.ABCUpload6.Upload
+                    Try
                     Dim oFile As WebSupergoo.ABCUpload6.UploadedFile
                     Dim oStream As System.IO.Stream
                     Dim lContentLength As Long
@@ -47,7 +48,6 @@ Public Class import_specsheets
                     If Not IsNothing(oFile) Then
                         If Request.Files(0).ContentLength = 0 Or (oFile Is Nothing) Then
                             u.ErrorAdd("Your file was not received")
-                            oUp.Dispose()
                             Exit Sub
                         End If
 
@@ -58,6 +58,7 @@ Public Class import_specsheets
                         If Not IsNothing(oStream) Then
                             Dim oReader As New System.IO.StreamReader(oStream)
                             sXML = oReader.ReadToEnd()
+                            oReader.Close()
                             objXMLDoc = New XmlDocument
                             ' With no resolver, DTDs and external entities referenced by the
                             ' uploaded document are not fetched.
@@ -90,6 +91,9 @@ Public Class import_specsheets
                             End If
                         End If
                     End If
+                    Finally
+                        oUp.Dispose()
+                    End Try
                 End If
 
             Catch ex As Exception
@@ -119,8 +123,8 @@ Public Class import_specsheets
         Try
             Dim idx As Integer
             Dim FieldDef As XmlNode
-            ' With no fields element or a blank FieldSetName nothing is written and True is still
-            ' returned, so the page shows success.
+            ' With no fields element or a blank FieldSetName nothing is written and False is
+            ' returned, so the page shows an error.
             If Not IsNothing(FieldDefs) And FieldSetName.Length > 0 Then
                 d.RemoveParameters()
                 d.AddParameter("@OwnerEntityKey", s.CompanyKey)
@@ -159,6 +163,8 @@ Public Class import_specsheets
                         d.ExecNonQuery("spImportSpecSheetFieldDef")
                     Next
                 End If
+            Else
+                Return False
             End If
             Return True
         Catch ex As Exception
