@@ -38,6 +38,7 @@ Public Class import_standard
 			' reported together. Nothing is saved while any error exists.
 			If miImportType = 0 Then u.ErrorAdd("An Import Type was not selected")
 			Dim oUp As New WebSupergoo.ABCUpload6.Upload
+			Try
 
 			Dim oFile As WebSupergoo.ABCUpload6.UploadedFile
 
@@ -84,6 +85,9 @@ Public Class import_standard
                     u.ErrorAdd(ex.Message)
                 End Try
             End If
+			Finally
+				oUp.Dispose()
+			End Try
         End If
 
 		With ctlFormTabs
