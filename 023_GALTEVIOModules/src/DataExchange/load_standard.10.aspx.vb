@@ -25,12 +25,14 @@ Partial Class load_standard
 			d.AddParameter("@ParentAccountNumber", SqlDbType.VarChar, 100, sParentAccountNumber)
 		End If
 		d.AddParameter("@Description", SqlDbType.VarChar, 500, DBNull.Value)
-		' Every exception from the procedure is swallowed, not only duplicates. The caller carries
-		' on either way and is never told whether the account was added.
+		' Only duplicate-key errors from the procedure pass silently. Any other error is added to
+		' the status and the load goes on with the next account.
 		Try
 			d.ExecNonQuery("spLoadStandardGLAccount")
-		Catch ex As Exception
+		Catch ex As System.Data.SqlClient.SqlException When ex.Number = 2627 OrElse ex.Number = 2601
 			' just let it pass on dups
+		Catch ex As Exception
+			msbStatus.Append("<br>GL Account " & sAccountNumber & " Error: " & ex.Message)
 		End Try
 	End Sub
 
