@@ -573,17 +573,18 @@ Partial Class load_standard
 
 	''' <summary>
 	''' This builds a name from server local time, formatted as yyyyMMdd-HHmmss. For example,
-	''' 9:05:07 gives "090507" for the time part. DateTime.Now is read separately for each part.
+	''' 9:05:07 gives "090507" for the time part. DateTime.Now is read once for all parts.
 	''' </summary>
 	Private Function getBaseFileName() As String
 		Dim bFileName As String = ""
 		' first set the time stamp
-		Dim _YYYY As String = Year(System.DateTime.Now).ToString()
-		Dim _MM As String = prependZero(Month(System.DateTime.Now).ToString(), 2)
-		Dim _DD As String = prependZero(Day(System.DateTime.Now).ToString(), 2)
-		Dim _HH As String = prependZero(Hour(System.DateTime.Now).ToString(), 2)
-		Dim _MI As String = prependZero(Minute(System.DateTime.Now).ToString(), 2)
-		Dim _SS As String = prependZero(Second(System.DateTime.Now).ToString(), 2)
+		Dim dtNow As DateTime = System.DateTime.Now
+		Dim _YYYY As String = Year(dtNow).ToString()
+		Dim _MM As String = prependZero(Month(dtNow).ToString(), 2)
+		Dim _DD As String = prependZero(Day(dtNow).ToString(), 2)
+		Dim _HH As String = prependZero(Hour(dtNow).ToString(), 2)
+		Dim _MI As String = prependZero(Minute(dtNow).ToString(), 2)
+		Dim _SS As String = prependZero(Second(dtNow).ToString(), 2)
 
 		' Only the exact string "1" selects the backup prefix.
 		If msRefresh = "1" Then
