@@ -56,9 +56,9 @@ Namespace DataExchange
                         ' Approver, rate sheet, activity type and terms keys are always sent as
                         ' null. The data set supplies no key values for them.
                         .AddParameter("@DefaultARApproverKey", System.Data.SqlDbType.Int, 16, DBNull.Value, 0, 0)
-                        ' This reads the DefaultARApprover column, so the AR and AP approvers get
-                        ' the same value.
-                        .AddParameter("@DefaultAPApprover", System.Data.SqlDbType.Int, 16, DBValue(OverrideNull(vClientDefaultDR("DefaultARApprover"), 1)), 0, 0)
+                        ' This reads the DefaultAPApprover column, so the AP approver is set
+                        ' apart from the AR approver.
+                        .AddParameter("@DefaultAPApprover", System.Data.SqlDbType.Int, 16, DBValue(OverrideNull(vClientDefaultDR("DefaultAPApprover"), 1)), 0, 0)
                         .AddParameter("@DefaultAPApproverKey", System.Data.SqlDbType.Int, 16, DBNull.Value, 0, 0)
                         .AddParameter("@ExpenseNumPrefix", System.Data.SqlDbType.VarChar, 10, DBValue(OverrideNull(vClientDefaultDR("ExpenseNumPrefix"), "EXP")), 0, 0)
                         .AddParameter("@NextExpenseNum", System.Data.SqlDbType.Int, 16, DBValue(OverrideNull(vClientDefaultDR("NextExpenseNum"), 1000)), 0, 0)
