@@ -533,7 +533,7 @@ Namespace DataExchange
                                 Case -10
                                     XMLAppendChild(xResponseDoc, xResponse, "Error", "41 - The invoice " & DBValue(dbNode(xNode, "InvoiceNumber", False)) & " has already been posted and could not be updated or added to.", False)
                                 Case -11
-                                    XMLAppendChild(xResponseDoc, xResponse, "Error", "42 - The project specified on an order line item " & DBValue(dbNode(xNode, "PODetailLinkID", False)) & " is linked to a project that does not allow additional costs.", False)
+                                    XMLAppendChild(xResponseDoc, xResponse, "Error", "42 - The project specified on an order line item " & DBValue(dbNode(xDetail, "BuyItemNumber", False)) & " is linked to a project that does not allow additional costs.", False)
                                 Case -12
                                     XMLAppendChild(xResponseDoc, xResponse, "Error", "43 - The system could not insert invoice detail line #" & DBValue(dbNode(xDetail, "InvoiceItemNumber", False)) & " on invoice " & DBValue(dbNode(xNode, "InvoiceNumber", False)) & ".", False)
                                 Case -20
