@@ -186,7 +186,8 @@ Partial Public Class Desktop
 			Dim oRequest As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(requestURL), System.Net.HttpWebRequest)
 			oRequest.Method = "GET"
 
-			Dim oResponseStream As IO.Stream = oRequest.GetResponse.GetResponseStream()
+			Using oResponse As System.Net.WebResponse = oRequest.GetResponse
+			Dim oResponseStream As IO.Stream = oResponse.GetResponseStream()
 			Dim readStream As New IO.StreamReader(oResponseStream, System.Text.Encoding.UTF8)
 
 			Dim rSSXML As String = readStream.ReadToEnd()
@@ -200,6 +201,7 @@ Partial Public Class Desktop
 			oResponseStream = Nothing
 			readStream = Nothing
 			data.Add("tRSS", rSSXML)
+			End Using
 		Catch ex As Exception
 			appendError("The system was not able to connect to the specified feed", "row", "", "")
 			appendError(ex.Message, "row", "", "")
