@@ -152,10 +152,8 @@ Partial Public Class Desktop
    Dim FTHours As Single = u.OverrideBlank(parms("FullTimeHours"), 2080, "")
    Dim glCompanyKey As Long = u.OverrideBlank(parms("GLCompanyKey"), 0, "")
 
-   ' Any exception stops the remaining reads and is swallowed. The metrics not yet read keep
-   ' their zero defaults and are still rated below. For example, CurrentRatio 0 rates warning,
-   ' while ClientConcentration 0 rates ok. Order matters: CollectionPeriodDays is read last, so
-   ' it is lost if any earlier procedure fails.
+   ' Any exception stops the remaining reads and is returned as an error, so the zero
+   ' defaults of unread metrics are never rated as real values.
    Try
 
      ' Each procedure gets its own parameter list, rebuilt from scratch before the call.
@@ -315,7 +313,8 @@ Partial Public Class Desktop
      data("CollectionPeriodDays") = u.OverrideNull(dr("MetricVal"), 0, 2)
 
    Catch ex As Exception
-
+     appendError(ex.Message, "row", "", "")
+     Return setResponse()
    End Try
 
    ' Compared as a fraction: 0.30 (30%) rates watch, and 0.36 rates warning. A value of exactly
