@@ -65,11 +65,13 @@ Partial Public Class Desktop
       d.AddParameter("@UserKey", userKey, 0, 0)
       ' Blank GLAccountType and GLCompanyKey parameters are passed through OverrideBlank with 0.
       dt = d.ExecuteDataTable("sptGLAccountGetBalance")
+      If d.ErrorCount > 0 Then appendError(d.Errors()(0), "row", "", "")
       addTable(dt, "table", "")
     Catch ex As Exception
+      appendError(ex.Message, "row", "", "")
     End Try
 
-    ' Exceptions above are swallowed, so a failure returns a response without the table.
+    ' Exceptions above are recorded as errors, so a failure returns a response without the table.
     Return setResponse()
 
   End Function
@@ -408,8 +410,8 @@ Partial Public Class Desktop
       End If
 
       Dim sSearchString As String
-      ' The search text is URL-encoded before getLocation uses it.
-      sSearchString = System.Web.HttpUtility.UrlEncode(Me.parms("searchString"))
+      ' The search text is URL-encoded by getLocation.
+      sSearchString = Me.parms("searchString")
       DirectCast(data, Hashtable).Add("locations", getLocation(sSearchString, False).ToArray())
     Catch ex As Exception
       ' A generic message is appended first, followed by the exception detail.
