@@ -31,7 +31,7 @@ Partial Public Class Desktop
         logDebug(">>> getLocation - accesstoken")
         Dim o As ASObject
         Dim url As String = WEATHERSERVER & "?m=location" _
-                                    & "&search=" & search
+                                    & "&search=" & HttpUtility.UrlEncode(search)
 
         logDebug(">>> getlocation - url")
         logDebug(url)
@@ -58,6 +58,9 @@ Partial Public Class Desktop
                 End If
             Next
             If findZip Then
+                If CType(r("array"), System.Collections.ICollection).Count = 0 Then
+                    Throw New Exception("No city was found for the zip code")
+                End If
                 Return r("array")(0)("CityId")
             Else
                 Return a
