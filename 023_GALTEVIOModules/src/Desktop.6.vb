@@ -46,9 +46,9 @@ Partial Public Class Desktop
             connection.RemoveParameters(False)
             connection.AddParameter("@CompanyKey", companyKey)
             connection.AddParameter("@UserKey", userKey)
-            ' The date goes as a short date string, so its format follows the server's current
-            ' culture.
-            connection.AddParameter("@Date", dWorkDate.ToShortDateString())
+            ' The date goes as a yyyyMMdd string, which the database reads the same way under any
+            ' language setting.
+            connection.AddParameter("@Date", dWorkDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture))
             connection.AddParameter("@TimeSheetKey", SqlDbType.Int, ParameterDirection.Output)
             connection.ExecNonQuery("sptTimeSheetGetByDate")
 
@@ -96,7 +96,7 @@ Partial Public Class Desktop
                     connection.AddParameter("@UserKey", userKey)
                     connection.AddParameter("@TaskKey", DBValue(OverrideBlank(itmUpdate("TaskKey"), Long.Parse(0), ""), Long.Parse(0)))
                     connection.AddParameter("@TimeSheetKey", DBValue(timeSheetKey, Long.Parse(0)))
-                    connection.AddParameter("@WorkDate", dWorkDate.ToShortDateString())
+                    connection.AddParameter("@WorkDate", dWorkDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture))
                     connection.AddParameterDec("@ActualHours", OverrideBlank(itmUpdate("hours"), 0.0, "", 2))
                     connection.AddParameter("@ServiceKey", OverrideBlank(itmUpdate("ServiceKey"), Long.Parse(0), ""))
                     connection.AddParameter("@RateLevel", RateLevel)
