@@ -119,7 +119,7 @@ Partial Public Class Desktop
                     ' total.
                     If Not OverrideNull(timeSheetDRV("TimeKey"), "") = "" Then
                         taskIKids.Add(childTask)
-                        timeSheetTotal += OverrideNull(timeSheetDRV("ActualHours"), 0.0, 2)
+                        timeSheetTotal += OverrideNull(timeSheetDRV("ActualHours"), 0.0, 4)
                     End If
                 Next
                 ' The last sheet is never followed by a key change, so its total has to be
@@ -288,7 +288,7 @@ Partial Public Class Desktop
         If dte < nextMonday Then
             Return -1 ' This Week
         Else
-            Return OverrideBlank(DateDiff(DateInterval.Day, nextMonday, dte) / 7, 0, "")
+            Return OverrideBlank(DateDiff(DateInterval.Day, nextMonday, dte) \ 7, 0, "")
         End If
     End Function
 
