@@ -68,6 +68,12 @@ Partial Public Class Desktop
     Dim subList As New ArrayList
     h("children") = subList
 
+    If projectKey <> 0 Then
+      ' With no grouping level, project nodes go directly under the section.
+      aryProjects = subList
+      projHash = New Hashtable
+    End If
+
     Dim isNewWeek As Boolean = False
     For Each dr As DataRowView In dvTasks
       ' handle main levels
@@ -79,7 +85,7 @@ Partial Public Class Desktop
             ' medium label.
             If currPriority <> OverrideNull(dr("Priority"), CType(0, Long)) Then
               isNewWeek = True
-              currPriority = CType(dr("Priority"), Int16)
+              currPriority = CType(OverrideNull(dr("Priority"), CType(0, Long)), Int16)
               h = New ASObject
               h("Entity") = "Priority"
               h("EntityKey") = currPriority
@@ -286,7 +292,7 @@ Partial Public Class Desktop
 
     Dim hProject As New ASObject
 
-    dvTasks.Sort = "Priority,ProjectNumber,ProjectOrder"
+    dvTasks.Sort = "ProjectNumber,ProjectOrder"
 
     hProject("Entity") = "Section"
     hProject("EntityKey") = 1
@@ -365,7 +371,7 @@ Partial Public Class Desktop
     Dim currController As ArrayList = Nothing
     Dim h As ASObject
 
-    dvTasks.Sort = "Priority,ProjectNumber,ProjectOrder"
+    dvTasks.Sort = "ProjectNumber,ProjectOrder"
 
     For Each dr As DataRowView In dvTasks
 
