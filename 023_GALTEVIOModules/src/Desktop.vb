@@ -103,6 +103,7 @@ Partial Public Class Desktop
                             Try
                                 .ExecNonQuery(CommandType.Text, sSQL, True)
                             Catch ex As Exception
+                                appendError("Error updating temp tables for custom fields", "row", "", "")
                             End Try
                         End If
                     Next
