@@ -72,6 +72,8 @@ Public Class ClientFolder
       mdvFolders.RowFilter = "ClientFolderKey = " & mlFolderKey
       If mdvFolders.Count > 0 Then
         mdrFolder = mdvFolders(0)
+      Else
+        mdrFolder = Nothing
       End If
     End Set
   End Property
@@ -179,6 +181,10 @@ Public Class ClientFolder
     Dim lCurrentFolderKey As Long = Me.CurrentFolderKey
     'sets the current folderkey which also sets the drFolder used below
     Me.CurrentFolderKey = FolderKey
+    If mdrFolder Is Nothing Then
+      Me.CurrentFolderKey = lCurrentFolderKey
+      Return ""
+    End If
     msDisplayPath = "<a class=""" & CSS & """ href=""" & TargetURL & FolderKey & """>" & System.Net.WebUtility.HtmlEncode(Convert.ToString(mdrFolder("FolderName"))) & "</a>"
     BuildPath(mdrFolder("ParentFolderKey"), mdvFolders.Table.Copy().DefaultView, TargetURL, CSS)
     'Always return the current folderkey to whatever it was coming in
