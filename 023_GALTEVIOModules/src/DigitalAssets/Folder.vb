@@ -131,18 +131,22 @@ Public Class Folder
       u.ErrorAdd("A name is required")
       Return False
     End If
-    If sName.IndexOf("~") > 0 _
-    Or sName.IndexOf("'") > 0 _
-    Or sName.IndexOf("""") > 0 _
-    Or sName.IndexOf("#") > 0 _
-    Or sName.IndexOf("$") > 0 _
-    Or sName.IndexOf("%") > 0 _
-    Or sName.IndexOf("^") > 0 _
-    Or sName.IndexOf("&") > 0 _
-    Or sName.IndexOf("*") > 0 _
-    Or sName.IndexOf("@") > 0 _
-    Or sName.IndexOf("!") > 0 Then
-      u.ErrorAdd("The name can not contain any special characters '""#$%^~&*@!")
+    If sName.IndexOf("~") >= 0 _
+    Or sName.IndexOf("'") >= 0 _
+    Or sName.IndexOf("""") >= 0 _
+    Or sName.IndexOf("#") >= 0 _
+    Or sName.IndexOf("$") >= 0 _
+    Or sName.IndexOf("%") >= 0 _
+    Or sName.IndexOf("^") >= 0 _
+    Or sName.IndexOf("&") >= 0 _
+    Or sName.IndexOf("*") >= 0 _
+    Or sName.IndexOf("@") >= 0 _
+    Or sName.IndexOf("!") >= 0 _
+    Or sName.IndexOf("\") >= 0 _
+    Or sName.IndexOf("/") >= 0 _
+    Or sName = "." _
+    Or sName = ".." Then
+      u.ErrorAdd("The name can not contain any special characters '""#$%^~&*@!\/ or be . or ..")
       Return False
     End If
     Return True
@@ -234,7 +238,7 @@ Public Class Folder
     If ParentFolderKey = 0 Then 'project root folder
       sSystemPath = CStr(ProjectKey)
     Else
-      GetFolder(ParentFolderKey, UserKey)
+      If GetFolder(ParentFolderKey, UserKey) Is Nothing Then Return False
       Dim sPath As String = FolderPath(ParentFolderKey)
       If sPath.Length > 0 Then sPath = u.EndsWith(sPath, "\")
       sSystemPath = ProjectKey & "\" & sPath & FolderName
@@ -259,11 +263,12 @@ Public Class Folder
           Case -2
             u.ErrorAdd("A folder with this name already exists")
         End Select
+        d.RollbackTransaction()
         Return False
       End If
       mlFolderKey = d.ReturnValue
       If ParentFolderKey = 0 Then
-        If u.FolderExists(RootDirectory & mlFolderKey, True) Then
+        If u.FolderExists(RootDirectory & sSystemPath, True) Then
           d.CommitTransaction()
           Return True
         Else
