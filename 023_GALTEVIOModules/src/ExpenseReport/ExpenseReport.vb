@@ -283,6 +283,7 @@ Namespace ExpenseReport
 			Dim calculateSalesTaxHeader As Boolean = OverrideBlank(parms("calculateSalesTaxHeader"), False)
 			Dim id As String
 			Dim rowNo As Integer
+			Dim anyLineTaxable As Boolean = False
 
 			id = "grdReceipts"
 			rowNo = -1
@@ -298,17 +299,19 @@ Namespace ExpenseReport
 
 						If OverrideBlank(line("Taxable"), 0) = 1 Then
 							SalesTax1Amount += OverrideBlank(line("SalesTax1Amount"), 0, "", 2)
+							anyLineTaxable = True
 						End If
 
 						If OverrideBlank(line("Taxable2"), 0) = 1 Then
 							SalesTax2Amount += OverrideBlank(line("SalesTax2Amount"), 0, "", 2)
+							anyLineTaxable = True
 						End If
 
 					End If
 				Next
 			End If
 			If calculateSalesTaxHeader Then
-				If OverrideBlank(line("Taxable"), 0) = 1 Or OverrideBlank(line("Taxable2"), 0) = 1 Then
+				If anyLineTaxable Then
 					SalesTaxAmount = SalesTax1Amount + SalesTax2Amount
 				End If
 			End If
@@ -607,6 +610,7 @@ Namespace ExpenseReport
 				Else
 					appendError("Error submitting Expense Report", "row")
 				End If
+				Return response
 			End If
 
 			Dim smpt As New GALTEVIO.Framework.SMTP(companyKey)
