@@ -395,7 +395,8 @@ Public Class FileBrowser
                 downLoadLink = u.EndsWith(uploadPath, "/") & HttpContext.Current.Server.UrlEncode(WebDAV.safeFileName(file("name"), uploadWebDAV.serverOptions).Replace(",", "_")).Replace("+", "%20")
                 bodyHtml += "<br><a href='" & HttpUtility.HtmlAttributeEncode(downLoadLink & "?a=" & authToken) & "'>" & HttpUtility.HtmlEncode(WebDAV.safeFileName(file("name"), uploadWebDAV.serverOptions).Replace(",", "_")) & "</a>          "
             End If
-            downLoadLink = downLoadLink.Substring(downLoadLink.LastIndexOf(parms("projectNumber")) + parms("projectNumber").length())
+            Dim projectNumberIndex As Integer = downLoadLink.LastIndexOf(parms("projectNumber"))
+            If projectNumberIndex >= 0 Then downLoadLink = downLoadLink.Substring(projectNumberIndex + parms("projectNumber").length())
             If uploadWebDAV.serverOptions.isBox Then
                 downLoadLink = HttpContext.Current.Server.UrlEncode(file("name"))
                 downLoadLink = u.EndsWith(parms("uploadPath").Substring(parms("uploadPath").LastIndexOf(parms("projectNumber")) + parms("projectNumber").length()), "/") & downLoadLink
