@@ -51,6 +51,7 @@ Partial Class form_otherinfo
     msListingPage = u.BuildLink("form_detail.aspx", "FormKey=" & mlFormKey & "&FormDefKey=" & mlFormDefKey)
 
     GetFormDefData()
+    GetData()
 
     If mlFormDefKey = 0 Then
       Response.Redirect("formlist.aspx")
@@ -71,7 +72,9 @@ Partial Class form_otherinfo
         'Process Buttons
         Select Case msCommandButton
           Case "Save"
-            InsertFields()
+            If miOnlyAuthorEdit = 0 Or (miOnlyAuthorEdit = 1 And mlAuthor = s.UserKey) Then
+              InsertFields()
+            End If
         End Select
       End If
     End If
@@ -127,7 +130,9 @@ Partial Class form_otherinfo
 
     Dim s As Object = Split(Request.Form("SelectedKeys"), "|")
     For i As Object = 0 To UBound(s)
-      InsertField(s(i))
+      If Len(Trim(s(i))) > 0 Then
+        InsertField(s(i))
+      End If
     Next
 
   End Function
