@@ -169,10 +169,13 @@ Public Class formdef_detail
     miNotifyAuthorOnClose = 1
     miNotifyAuthorOnUpdate = 0
     miUniqueNumbers = 0
+    miOnlyAuthorEdit = 0
     msDisplayColor = Nothing
 
     msSelectedKeys = ""
     msSelectedNames = ""
+    msSelectedKeysSG = ""
+    msSelectedNamesSG = ""
 
   End Sub
 
@@ -281,10 +284,10 @@ Public Class formdef_detail
     d.AddParameter("@UniqueNumbers", SqlDbType.TinyInt, 16, u.DBValue(miUniqueNumbers), 0, 0)
     d.ExecNonQuery("sptFormDefUpdate")
 
-    ' Only a return of -1 adds a message. On success GetData reloads the row so the page shows
-    ' what was stored.
-    If d.ReturnValue < 0 Then
-      If d.ReturnValue = -1 Then u.ErrorAdd("This value could not be updated")
+    ' Only a data layer error or a return of -1 adds a message. On success GetData reloads the row
+    ' so the page shows what was stored.
+    If d.ErrorCount > 0 Or d.ReturnValue < 0 Then
+      If d.ErrorCount > 0 Or d.ReturnValue = -1 Then u.ErrorAdd("This value could not be updated")
     Else
       mbAddMode = False
       msStatus = "(Updated)"
@@ -487,7 +490,9 @@ Public Class formdef_detail
       Dim iLoop As Short
 
       For iLoop = 0 To UBound(sKeys)
-        sOutput = sOutput & "<option value='" & Server.HtmlEncode(sKeys(iLoop)) & "'>" & Server.HtmlEncode(sValues(iLoop)) & "</option>"
+        If sKeys(iLoop).Length > 0 Then
+          sOutput = sOutput & "<option value='" & Server.HtmlEncode(sKeys(iLoop)) & "'>" & Server.HtmlEncode(sValues(iLoop)) & "</option>"
+        End If
       Next
 
       Return sOutput
