@@ -256,7 +256,7 @@ Public Class Exchange
                     d.ExecNonQuery("sptSyncFolderUpdate")
                 
                     If d.ErrorCount = 0 Then
-                        dv.RowFilter = "FolderID='" & folder.SelectSingleNode("permanentURL").InnerText & "'"
+                        dv.RowFilter = "FolderID='" & folder.SelectSingleNode("permanentURL").InnerText.Replace("'", "''") & "'"
                         If dv.Count > 0 Then dv.Delete(0)
                         dv.RowFilter = ""
                     End If
@@ -507,11 +507,11 @@ Public Class Exchange
                                             setDayValue(Appt, RTrim(LTrim(day(iDayCount))))
                                         Next
                                     End If 
-                                    Appt.exDate = xmlValue(objItem.SelectSingleNode("deletedExceptions"))
-                                    If Appt.exDate.Length > 0 Then
-                                        Appt.exDateList = Appt.exDate.Split("|"c)
-                                    End If
                                 End If 
+                                Appt.exDate = xmlValue(objItem.SelectSingleNode("deletedExceptions"))
+                                If Appt.exDate.Length > 0 Then
+                                    Appt.exDateList = Appt.exDate.Split("|"c)
+                                End If
                                 Appt.byMonth = CInt(recurHashtable("BYMONTH"))
                                 If Not recurHashtable.Contains("BYSETPOS") Then
                                     If Not recurHashtable.Contains("BYDAY") Then
@@ -624,6 +624,7 @@ Public Class Exchange
  
         Catch ex As Exception
             u.logToFile("Exchange.synchronize exception -->" & ex.Message, 1, LOG_FILE)
+            addError(ex.Message)
         End Try
     End Sub
     
@@ -785,7 +786,7 @@ Public Class Exchange
         If eventItem.eventEnd.ToString = "1/1/0001 12:00:00 AM" Then
             eventXML.AppendChild(generateChildNode("endDateTimeLocal", ""))
         Else
-            eventXML.AppendChild(generateChildNode("endDateTimeLocal", CStr(u.ToLocalTime(eventItem.eventEnd, CInt(mlTimeZoneIndex), -1, #1/1/1900#, False))))
+            eventXML.AppendChild(generateChildNode("endDateTimeLocal", CStr(u.ToLocalTime(eventItem.eventEnd, CInt(mlUserTimeZoneIndex), -1, #1/1/1900#, False))))
         End If
         eventXML.AppendChild(generateChildNode("location", eventItem.location))
         eventXML.AppendChild(generateChildNode("recurrenceRangeEnd", u.OverrideNull(eventItem.recurringEndDate)))
@@ -797,7 +798,7 @@ Public Class Exchange
         eventXML.AppendChild(generateChildNode("reminder", CStr(eventItem.reminderTime)))
         eventXML.AppendChild(generateChildNode("showTimeAs", CStr(eventItem.showTimeAs)))
         eventXML.AppendChild(generateChildNode("startDateTime", CStr(eventItem.eventStart)))
-        If eventItem.eventEnd.ToString = "1/1/0001 12:00:00 AM" Then
+        If eventItem.eventStart.ToString = "1/1/0001 12:00:00 AM" Then
             eventXML.AppendChild(generateChildNode("startDateTimeLocal", ""))
         Else
             eventXML.AppendChild(generateChildNode("startDateTimeLocal", CStr(u.ToLocalTime(eventItem.eventStart, CInt(mlUserTimeZoneIndex), -1, #1/1/1900#, False))))
@@ -832,7 +833,7 @@ Public Class Exchange
     
     Private Function generateTimeZoneInfo() As String 
         Dim fromZone As Long 
-        If mlTimeZoneIndex = 0 Then 
+        If mlUserTimeZoneIndex = 0 Then 
             fromZone = mlTimeZoneIndex
         Else 
             fromZone = mlUserTimeZoneIndex
