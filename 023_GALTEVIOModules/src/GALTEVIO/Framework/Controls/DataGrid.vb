@@ -1049,7 +1049,7 @@ Namespace Global.GALTEVIO.Framework.Controls
 					' lStart is the number of rows skipped. Page 2 at 50 per page gives lStart 50
 					' and lEnd 100, so rows 51 to 100 are shown. A start beyond the data falls
 					' back to page 1.
-					If lStart > mlRecordCount Then
+					If lStart >= mlRecordCount Then
 						lStart = 0
 					End If
 					lEnd = lStart + mlRecordsPerPage
@@ -1191,7 +1191,7 @@ Namespace Global.GALTEVIO.Framework.Controls
 					If bUsePage Then
 						' The class alternates on every row shown. Because msDetailCSS starts
 						' empty, the first row gets DetailCSS1.
-						If msDetailCSS.ToLower = msDetailCSS1 Then
+						If msDetailCSS = msDetailCSS1 Then
 							msDetailCSS = msDetailCSS2
 						Else
 							msDetailCSS = msDetailCSS1
@@ -1217,7 +1217,7 @@ Namespace Global.GALTEVIO.Framework.Controls
 						End If
 
 
-						If Not (drwPrior Is Nothing) Then
+						If Not (drwPrior Is Nothing) AndAlso Not (mbUsePaging And llRecordIndex = lStart + 1) Then
 
 							' Footers are written innermost group first (reverse order), so an
 							' inner footer always comes before the footer of the group that
@@ -1270,14 +1270,13 @@ Namespace Global.GALTEVIO.Framework.Controls
 													If oGroup.SubTotalText.Length > 0 And oDataItem.ShowSubTotalText Then
 														' SubTotalText is filled from drwPrior, the last row
 														' of the group being closed. The template's DataRow
-														' at the next line is the row that starts the next
-														' group.
+														' at the next line is that same row.
 														sText = BuildGroupText(oGroup.SubTotalText, drwPrior)
 													End If
 
 													oGroupFooterTemplate = New GroupFooterTemplate(sText)
 													oGroupFooterTemplate.SubTotals = oGroup.SubTotals
-													oGroupFooterTemplate.DataRow = drw
+													oGroupFooterTemplate.DataRow = drwPrior
 													If Not IsNothing(oGroup.FooterTemplate) Then
 														oGroup.FooterTemplate.InstantiateIn(oGroupFooterTemplate)
 													Else
@@ -1688,9 +1687,8 @@ Namespace Global.GALTEVIO.Framework.Controls
 
 								sb_Detail.Append("</td>" & vbCrLf)
 
-								' Summed ("|") columns reuse the dValue left by the rendering
-								' branch above for this same cell. Rendering must therefore happen
-								' before totalling.
+								' Summed ("|") columns are added up again from the row here, the
+								' same way as for rows outside the current page.
 								If mbShowTotals Then
 									If oDataItem.ShowSubTotal Then
 										bIgnoreTotal = True
@@ -1705,6 +1703,14 @@ Namespace Global.GALTEVIO.Framework.Controls
 
 										If bIgnoreTotal Then
 											If oDataItem.DataField.IndexOf("|") > 0 Then
+												sArr = Split(oDataItem.DataField, "|")
+												dValue = 0
+												For ourLoop = 0 To UBound(sArr)
+													dValue += u.OverrideNull(drw(sArr(ourLoop)), 0, 2)
+												Next
+												If oDataItem.RoundValues Then
+													dValue = Math.Round(dValue, oDataItem.RoundValuesTo)
+												End If
 												oDataItem.SubTotal += dValue
 											Else
 												' Only numeric values reach the grand total. The
@@ -1793,9 +1799,9 @@ Namespace Global.GALTEVIO.Framework.Controls
 													sb_Detail.Append(TemplateToText(oGroupFooterTemplate))
 												Else
 													' With only a grid-level footer template, this
-													' end-of-data footer writes the plain subtotal text
-													' and does not instantiate that template.
-													sb_Detail.Append(sText)
+													' end-of-data footer instantiates that template.
+													moGroupFooterTemplate.InstantiateIn(oGroupFooterTemplate)
+													sb_Detail.Append(TemplateToText(oGroupFooterTemplate))
 												End If
 
 												sb_Detail.Append("</td>" & vbCrLf)
@@ -1932,8 +1938,8 @@ Namespace Global.GALTEVIO.Framework.Controls
 					sb.Append("</table>" & vbCrLf)
 
 
-					' ScrollHeight is in pixels, e.g. 300 gives "height=300px".
-					sb.Append("<div style=""overflow=auto; width=auto; height=" & mlScrollHeight & "px;"">" & vbCrLf)
+					' ScrollHeight is in pixels, e.g. 300 gives "height:300px".
+					sb.Append("<div style=""overflow:auto; width:auto; height:" & mlScrollHeight & "px;"">" & vbCrLf)
 					sb.Append("<table" & Attr("cellpadding", CStr(miCellPadding)) & Attr("cellspacing", CStr(miCellSpacing)))
 					sb.Append(Attr("width", msWidth) & Attr("height", msHeight) & Attr("border", CStr(miBorder)) & ">")
 					sb.Append(sb_Detail.ToString)
@@ -2094,9 +2100,8 @@ Namespace Global.GALTEVIO.Framework.Controls
 
 
 				For lp = LBound(vs) To UBound(vs)
-					' No "&" goes before the first pair. Every later pair adds one, because the
-					' first pair already leaves the builder longer than 2 characters.
-					If sb.Length > 2 Then sb.Append("&")
+					' No "&" goes before the first pair. Every later pair adds one.
+					If lp > LBound(vs) Then sb.Append("&")
 					sb.Append(vs(lp) & "=")
 					If lp <= UBound(vv) Then
 						If Left(vv(lp), 1) = "[" Then
@@ -2108,7 +2113,11 @@ Namespace Global.GALTEVIO.Framework.Controls
 								If PageVariables.Contains(l) Then
 									sb.Append(PageVariables(l))
 								Else
-									sb.Append(oRow(l))
+									If EncryptQS Then
+										sb.Append(oRow(l))
+									Else
+										sb.Append(System.Web.HttpUtility.UrlEncode(Convert.ToString(oRow(l))))
+									End If
 								End If
 							End If
 						Else
