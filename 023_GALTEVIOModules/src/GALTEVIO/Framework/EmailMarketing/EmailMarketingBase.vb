@@ -385,7 +385,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
                         d.ExecNonQuery("sptUserLeadDelete")
                     Case "tUser"
                         Dim userInfo As DataRow = fn.GetUserRow(entityKey)
-                        userOwner = fn.GetUserName(u.OverrideBlank(userInfo("OwnerKey"), 0, ""))
+                        userOwner = fn.GetUserName(entityKey)
                         If u.OverrideNull(userInfo("OwnerKey"), 0) > 0 Then
                             userCreated = fn.GetUserName(userInfo("OwnerKey"))
                         End If
