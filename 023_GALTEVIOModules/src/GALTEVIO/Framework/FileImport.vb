@@ -46,6 +46,7 @@ Public Class FileImport
     Private columnMapValidationDetail As Hashtable
     Private columnTranslation As Hashtable
     Private columnMapCnt As Integer
+    Private headerNames As New Hashtable(System.StringComparer.OrdinalIgnoreCase)
     Private validateRowMap As Hashtable
 
     ''' <summary>
@@ -211,6 +212,7 @@ Public Class FileImport
             columnMap.Add("0", "")
             columnMap.Add("1", "")
             columnMapCnt = 2
+            headerNames = New Hashtable(System.StringComparer.OrdinalIgnoreCase)
 
             'Get 1st line from text file
             sLine = oText.ReadLine()
@@ -251,7 +253,7 @@ Public Class FileImport
                         ' In a quoted header a delimiter ends the name only right after a closing
                         ' qualifier; otherwise it belongs to the name.
                         If sPrevChar = ksStringQualifier Then
-                            If Not data.Columns.Contains(sWord) Then
+                            If Not isDuplicateHeader(sWord) Then
                                 addColumn(sWord)
                             Else
                                 appendError("There are duplicate columns specified", "")
@@ -266,7 +268,7 @@ Public Class FileImport
                         End If
 
                         If iPos = Len(sLine) - 1 And iLinePos <= data.Columns.Count Then
-                            If Not data.Columns.Contains(sWord) Then
+                            If Not isDuplicateHeader(sWord) Then
                                 addColumn(sWord)
                             Else
                                 appendError("There are duplicate columns specified", "")
@@ -277,7 +279,7 @@ Public Class FileImport
                             sWord = ""
                         End If
                     Else
-                        If Not data.Columns.Contains(sWord) Then
+                        If Not isDuplicateHeader(sWord) Then
                             addColumn(sWord.Trim())
                         Else
                             appendError("There are duplicate columns specified", "")
@@ -296,7 +298,7 @@ Public Class FileImport
                             sWord &= sChar
 
                             If iPos = Len(sLine) - 1 Then
-                                If Not data.Columns.Contains(sWord) Then
+                                If Not isDuplicateHeader(sWord) Then
                                     addColumn(sWord.Trim())
                                 Else
                                     appendError("There are duplicate columns specified", "")
@@ -314,7 +316,7 @@ Public Class FileImport
                         End If
 
                         If iPos = Len(sLine) - 1 Then
-                            If Not data.Columns.Contains(sWord) Then
+                            If Not isDuplicateHeader(sWord) Then
                                 addColumn(sWord.Trim())
                             Else
                                 appendError("There are duplicate columns specified", "")
@@ -334,6 +336,11 @@ Public Class FileImport
             appendError("SetupTable: " & ex.Message, "")
         End Try
     End Sub
+
+    Private Function isDuplicateHeader(ByVal colName As String) As Boolean
+        Dim sName As String = colName.Trim()
+        Return sName.Length > 0 AndAlso headerNames.Contains(sName)
+    End Function
 
     ''' <summary>
     ''' Adds the next positional column. When inclFieldNames is "true" and the header text matches
@@ -387,6 +394,7 @@ Public Class FileImport
             End If
         Else
             columnMap.Add(columnMapCnt.ToString, "")
+            If colName.Trim().Length > 0 AndAlso Not headerNames.Contains(colName.Trim()) Then headerNames.Add(colName.Trim(), columnMapCnt.ToString)
         End If
 
         columnMapCnt += 1
@@ -1871,7 +1879,7 @@ Public Class FileImport
             Else
                 Dim fieldVal As String = getField(row, field)
                 If fieldVal.Length > length Then
-                    addRowError(row, "The value in field " & field & " is longer (" & u.OverrideNull(CType(row, Hashtable).Item(field.ToUpper)).Length & " characters) than the allowed value of " & length)
+                    addRowError(row, "The value in field " & field & " is longer (" & fieldVal.Length & " characters) than the allowed value of " & length)
                     Return False
                 Else
                     Return True
@@ -1993,10 +2001,12 @@ Public Class FileImport
                         Return True
                     Else
                         If numfield > maxSize Then
+                            addRowError(row, "The value '" & numfield & "' in field " & field & " is larger than the allowed value of " & maxSize)
                             Return False
                         End If
                     End If
                 End If
+                Return True
             End If
         Catch ex As Exception
             appendError("validNumber: " & ex.Message, "")
@@ -2257,7 +2267,7 @@ Public Class FileImport
                 Case CustomFields.STCFDisplayType.DropDown, CustomFields.STCFDisplayType.RadioButton
                     'If Valuelist Does Not Contain Current Value Error
                     validList = "|" & drv("ValueList") & "|"
-                    If InStr(1, validList, fieldVal) = 0 Then
+                    If fieldVal.Length > 0 And InStr(1, validList, "|" & fieldVal & "|") = 0 Then
                         addRowError(row, "The value in field '" & drv("Caption") & "' is not one of the possible options")
                         validCF = False
                     End If
