@@ -447,8 +447,8 @@ Public Class Import
 
 		sSQLCompanyFields &= "Active, OwnerCompanyKey, ContactOwnerKey, DateAdded, DateUpdated"
 		' DateAdded and DateUpdated are both set to local time minus ten minutes, formatted as
-		' text in the current culture.
-		sSQLCompanyVals &= "1 ," & CStr(mlCompanyKey) & ", " & mlUserKey & ", '" & Now.AddMinutes(-10) & "'," & " '" & Now.AddMinutes(-10) & "'"
+		' sortable ISO 8601 text in the invariant culture.
+		sSQLCompanyVals &= "1 ," & CStr(mlCompanyKey) & ", " & mlUserKey & ", '" & Now.AddMinutes(-10).ToString("s", System.Globalization.CultureInfo.InvariantCulture) & "'," & " '" & Now.AddMinutes(-10).ToString("s", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
 		' The trailing Select runs in the same batch and returns the identity value as CompanyKey.
 		sBSQL = "Insert Into tCompany (" & sSQLCompanyFields & ") Values (" & sSQLCompanyVals & ")" & vbCrLf &
@@ -756,7 +756,7 @@ Public Class Import
 			sSetStr &= "CustomFieldKey = " & CStr(mlCFHKey) & " ,"
 		End If
 
-		sSetStr &= "DateUpdated = '" & Now.AddMinutes(-10) & "'"
+		sSetStr &= "DateUpdated = '" & Now.AddMinutes(-10).ToString("s", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
 		sSQL = "Update tCompany Set " & sSetStr & " Where CompanyKey = " & CompanyKey
 
@@ -896,10 +896,10 @@ Public Class Import
 		ods = d.ExecuteDataRow(CommandType.Text, SQLGet)
 
 		' An existing default address is updated in place with the given fields plus Active = 1.
-		' Otherwise a new default address is inserted and linked.
+		' Otherwise, when default address fields are given, a new default address is inserted and linked.
 		If u.OverrideNull(ods("DefaultAddressKey"), 0) > 0 Then
 			d.ExecuteDataRow(CommandType.Text, "Update tAddress Set " & sAddressSetStr & " Where AddressKey = " & ods("DefaultAddressKey"))
-		Else
+		ElseIf bUseAddress Then
 
 			'**********Insert Address************
 			sBSQL = "Insert Into tAddress (" & sSQLAddress & ") Values (" & sSQLAddressVals & ")" & vbCrLf &
@@ -1065,7 +1065,7 @@ Public Class Import
 		sSQLVals &= "" & mlCFDKey & " ,"
 
 		sSQLFields &= "CompanyKey, Active, ShowHints, OwnerCompanyKey, DateAdded, DateUpdated"
-		sSQLVals &= CStr(CompanyKey) & ", 1, 1 ," & mlCompanyKey & ", '" & Now.AddMinutes(-10) & "'," & " '" & Now.AddMinutes(-10) & "'"
+		sSQLVals &= CStr(CompanyKey) & ", 1, 1 ," & mlCompanyKey & ", '" & Now.AddMinutes(-10).ToString("s", System.Globalization.CultureInfo.InvariantCulture) & "'," & " '" & Now.AddMinutes(-10).ToString("s", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
 		sBSQL = "Insert Into tUser (" & sSQLFields & ") Values (" & sSQLVals & ")" & vbCrLf &
 			" Select @@Identity as UserKey"
@@ -1185,7 +1185,7 @@ Public Class Import
 
 		If Len(sSetStr) = 0 Then Return
 
-		sSetStr &= "DateUpdated = '" & Now.AddMinutes(-10) & "'"
+		sSetStr &= "DateUpdated = '" & Now.AddMinutes(-10).ToString("s", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
 		sSQL = "Update tUser Set " & sSetStr & " Where UserKey = " & UserKey
 
