@@ -49,7 +49,7 @@ Public MustInherit Class TransactionEntryBase
     Protected Function findKey(ByVal keyMapArray As Array, ByVal oldKey As Long) As Long
         Dim foundKey As Long = 0
         For Each keyMap As Object In keyMapArray
-            If keyMap.OldKey = oldKey Then foundKey = keyMap.NewKey
+            If keyMap.OldKey = oldKey AndAlso keyMap.NewKey > 0 Then foundKey = keyMap.NewKey
             If foundKey > 0 Then Exit For
         Next
         Return foundKey
