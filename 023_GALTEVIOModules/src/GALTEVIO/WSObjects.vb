@@ -397,6 +397,7 @@ Namespace Global.GALTEVIO
                 tskMessage.Code = "1"
                 tskMessage.Severity = SeverityEnum.Fatal
                 GetResult.DORLEMEX.RequestorStack.ServiceMessages(0) = tskMessage
+                GetResult.DORLEMEX.RequestorStack.HighestSeverity = SeverityEnum.Fatal
                 Return GetResult
             End If
             d.RemoveParameters(False)
@@ -407,6 +408,7 @@ Namespace Global.GALTEVIO
                 tskMessage.Code = "1"
                 tskMessage.Severity = SeverityEnum.Fatal
                 GetResult.DORLEMEX.RequestorStack.ServiceMessages(0) = tskMessage
+                GetResult.DORLEMEX.RequestorStack.HighestSeverity = SeverityEnum.Fatal
                 Return GetResult
             End If
             'Add paramters
@@ -438,6 +440,7 @@ Namespace Global.GALTEVIO
                         tskMessage.Code = "1"
                         tskMessage.Severity = SeverityEnum.Fatal
                         GetResult.DORLEMEX.RequestorStack.ServiceMessages(0) = tskMessage
+                        GetResult.DORLEMEX.RequestorStack.HighestSeverity = SeverityEnum.Fatal
                     Case -2
                         'Immediate Error
                         tskMessage.Message = "AssetID Field not found"
@@ -445,6 +448,7 @@ Namespace Global.GALTEVIO
                         tskMessage.Code = "1"
                         tskMessage.Severity = SeverityEnum.Fatal
                         GetResult.DORLEMEX.RequestorStack.ServiceMessages(0) = tskMessage
+                        GetResult.DORLEMEX.RequestorStack.HighestSeverity = SeverityEnum.Fatal
                 End Select
                 Return GetResult
             End If
