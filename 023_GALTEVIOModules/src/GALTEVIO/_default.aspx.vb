@@ -112,9 +112,9 @@ Namespace Global.GALTEVIO
 				End If
 
 				oResult("data")("fullName") = goLogin.GetUserName(decrypt(oResult("data")("UserKey"), True, False))
-
-				oResponse("data") = oResult("data")				
 			End If
+
+			oResponse("data") = oResult("data")
 		End Sub
 
 		Private Function validateLogin(ByVal userID As String, ByVal password As String) As ASObject
