@@ -121,7 +121,7 @@ Public Class [Global]
                                             wjutil.XMLSetAttrValue(webconfig_xml, NewNode, "scriptProcessor", "C:\Windows\Microsoft.NET\Framework64\v4.0.30319\aspnet_isapi.dll")
                                             wjutil.XMLSetAttrValue(webconfig_xml, NewNode, "resourceType", "Unspecified")
                                             wjutil.XMLSetAttrValue(webconfig_xml, NewNode, "requireAccess", "Script")
-                                            wjutil.XMLSetAttrValue(webconfig_xml, NewNode, "preCondition", "classicMode,runtimeVersionv2.0,bitness32")
+                                            wjutil.XMLSetAttrValue(webconfig_xml, NewNode, "preCondition", "classicMode,runtimeVersionv4.0,bitness64")
                                             wjutil.XMLSetAttrValue(webconfig_xml, NewNode, "type", "GALTEVIO.Framework.CommonFunctions.WJHttpHandler")
                                             xmlSaveFile = True
                                         End If
