@@ -161,6 +161,9 @@ Public Class RoundReview
                     s, "", sSubject, False, 0, CInt(Comment("Page")), CInt(iNotifyParentCommentKey))
 
             End If
+        Else
+            oResponse.Add("Error", "The comment could not be saved")
+            Return
         End If
         oResponse("data")("ErrorCode") = 0
 
