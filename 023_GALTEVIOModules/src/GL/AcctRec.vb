@@ -167,6 +167,10 @@ Namespace GL
             Else
               incDec = "Increase"
             End If
+          ElseIf uploadOptions("FileContents") = "withdrawls_positive" AndAlso u.OverrideBlank(transaction("Amount"), 0, "") < 0 Then
+            'Imported file contains Credits as negatives; flip them to positive Increases.
+            incDec = "Increase"
+            transaction("Amount") *= -1
           Else
             'In QB, imports go directly to Accounts, and so have no +/- 
             'assigned to them. If there are not +/- numbers, then Increases are automatically set to Positive,
@@ -381,6 +385,13 @@ Namespace GL
 
       'Use the Overrideblank logic to return the OverrideData if the resulting cell is empty
       If br Is Nothing Then br = ""
+      If containsDecimal = True AndAlso br.ToString.Length > 0 AndAlso Not br.ToString.Contains(".") Then
+        'If there's no decimal, insert one two spots from the end
+        While br.ToString.Length < 2
+          br = "0" & br
+        End While
+        br = br.ToString.Insert(br.ToString.Length - 2, ".")
+      End If
       If OverrideData Is Nothing Then OverrideData = br
 
       Return u.OverrideBlank(br.Replace("\*\", ","), OverrideData)
