@@ -264,6 +264,7 @@ Namespace GL
                 d.ExecNonQuery("spGLPostJournalEntry")
             Catch ex As Exception
                 appendError(ex.Message)
+                Return Me.setResponse()
             End Try
 
             ' The closed date is looked up only to word the error message. It must be resolved
