@@ -271,7 +271,7 @@ Partial Class laborbudget_detail
     If mdTarget <= 0 Then u.ErrorAdd("The target percentage must be greater than 0")
     If mlAvailable <= 0 Then u.ErrorAdd("The available hours must be greater than 0")
 
-    If mdTarget > mlAvailable Then u.ErrorAdd("The target hours must be less than or equal to the available hours")
+    If mdTarget > 100 Then u.ErrorAdd("The target percentage must be less than or equal to 100")
 
     If u.ErrorCount = 0 Then
       d.RemoveParameters(False)
