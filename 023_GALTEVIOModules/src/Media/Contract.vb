@@ -96,6 +96,8 @@ Public Class Contract : Inherits TransactionEntryBase
                 Select Case dba.ReturnValue
                     Case -1 'duplicate ID
                         MyBase.appendError("This Contract ID is already in use", "row", "", "")
+                    Case Else
+                        MyBase.appendError("There was a problem saving this contract", "row", "", "")
                 End Select
             End If
         Catch ex As Exception
