@@ -591,8 +591,8 @@ Namespace Media
 						d.AddParameter("@Comments", DBValue(oPricingPeriod.comments))
 						d.AddParameter("@StartDate", SqlDbType.SmallDateTime, DBValue(oPricingPeriod.startDate))
 						d.AddParameterDec("@Quantity", iQty)
-						d.AddParameter("@TotalGross", iQty * iVendorcost)
-						d.AddParameter("@TotalNet", iQty * iVendorcost)
+						d.AddParameter("@TotalGross", If(ps.pricingType = 5, iVendorcost, If(ps.pricingType = 1, iQty * iVendorcost / 1000, iQty * iVendorcost)))
+						d.AddParameter("@TotalNet", If(ps.pricingType = 5, iVendorcost, If(ps.pricingType = 1, iQty * iVendorcost / 1000, iQty * iVendorcost)))
 						d.AddParameter("@IlStatus", sLineUnits)
 						d.AddParameter("@IlCost", iVendorcost)
 						d.AddParameter("@IlNetPercent", 0)
@@ -750,8 +750,8 @@ Namespace Media
 			Dim iUnitsPerCurrentLineWeek As Long
 			Dim dTotalCostPerPOD As Decimal = Nothing
 
-			' The end day is not counted here: 20 Jan to 9 Feb gives 20.
-			Dim iTotalBasisDays As Long = DateDiff(DateInterval.Day, OriginalStartDate, OriginalEndDate)
+			' The end day is counted here: 20 Jan to 9 Feb gives 21.
+			Dim iTotalBasisDays As Long = DateDiff(DateInterval.Day, OriginalStartDate, OriginalEndDate) + 1
 
 			' DateDiff by month counts calendar-month boundaries crossed, not whole months. 31 Jan
 			' to 1 Feb gives 1, so the period splits into two one-day lines. The loop below makes
@@ -799,10 +799,10 @@ Namespace Media
 
 			Dim bIsFinalChunk As Boolean = False
 
-			' Worked example for CPM, 100,000 units at 5, from 20 Jan to 9 Feb. The basis is 20
+			' Worked example for CPM, 100,000 units at 5, from 20 Jan to 9 Feb. The basis is 21
 			' days with one month boundary, so there are two lines. The first line is 20 to 31
-			' Jan: 12 days, fraction 0.6, 60,000 units, gross 300. The final line is 1 to 9 Feb:
-			' 40,000 units, gross 500 - 300 = 200.
+			' Jan: 12 days, fraction 12/21, 57,143 units, gross 286. The final line is 1 to 9 Feb:
+			' 42,857 units, gross 500 - 286 = 214.
 			For iIncrement = 0 To iTotalLineMonths
 				ph = New Hashtable
 				' The LinkID depends only on the order id and the month index. The lookup below
@@ -1083,7 +1083,7 @@ Namespace Media
 				' The token from the returned profile, not the password, configures the DfaUser
 				' used for all later services.
 				up = ls.authenticate(DFAUserID, DFAPassword)
-				config.Add("userName", msDFAUserID)
+				config.Add("userName", DFAUserID)
 				config.Add("authToken", up.token)
 
 				mDFAUser = New [Lib].DfaUser(config)
