@@ -283,6 +283,7 @@ Public Class Worksheet
 						d.CommitTransaction()
 					Catch ex As Exception
 						d.RollbackTransaction()
+						appendError(ex.Message, "row")
 					Finally
 						d.AutoCloseConnection = True
 					End Try
@@ -326,6 +327,7 @@ Public Class Worksheet
 						d.CommitTransaction()
 					Catch ex As Exception
 						d.RollbackTransaction()
+						appendError(ex.Message, "row")
 					Finally
 						d.AutoCloseConnection = True
 					End Try
