@@ -851,7 +851,7 @@ Public Class io_detail
       miBilled = u.OverrideNull(row("Billed"), 0)
       miHeaderGetMarkupFrom = u.OverrideNull(row("GetMarkupFrom"), 2)
       mdHeaderMarkup = u.OverrideNull(row("IOCommission"), CDbl(0), 2)
-      mcAppliedCost = u.OverrideNull(row("AppliedCost"), CDbl(0), 2)
+      mcAppliedNet = u.OverrideNull(row("AppliedCost"), CDbl(0), 2)
       mlHeaderGLCompanyKey = u.OverrideNull(row("GLCompanyKey"), 0)
       msMediaEstimateID = u.OverrideNull(row("EstimateID"))
       mlUserDate1Days = u.OverrideNull(row("Date1Days"), 0)
