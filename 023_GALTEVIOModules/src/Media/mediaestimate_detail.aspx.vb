@@ -104,7 +104,7 @@ Partial Public Class mediaestimate_detail
         ' edits on the form must be saved first.
         Case "UpdateOrders"
           UpdateOrders()
-          ctlFormButtons.StatusMsg = "( Orders Updated )"
+          If u.ErrorCount = 0 And d.ErrorCount = 0 Then ctlFormButtons.StatusMsg = "( Orders Updated )"
         Case "ChangeClient"
           msClientID = u.OverrideBlank(Request.Form("ClientID"))
           If msClientID.Length > 0 Then
@@ -430,14 +430,16 @@ Partial Public Class mediaestimate_detail
 
       ' -1 means the estimate ID is a duplicate. Other negative codes add no message and leave the
       ' form as entered. On success GetData reloads the stored row.
-      If d.ReturnValue() < 0 Then
-        If d.ReturnValue() = -1 Then
-          u.ErrorAdd("An estimate with this ID already exists")
+      If d.ErrorCount = 0 Then
+        If d.ReturnValue() < 0 Then
+          If d.ReturnValue() = -1 Then
+            u.ErrorAdd("An estimate with this ID already exists")
+          End If
+        Else
+          mbAddMode = False
+          ctlFormButtons.Updated()
+          GetData()
         End If
-      Else
-        mbAddMode = False
-        ctlFormButtons.Updated()
-        GetData()
       End If
     End If
 
