@@ -96,6 +96,10 @@ Partial Class copytimesheet
 
 		mlCopyTimeSheetKey = CLng(u.OverrideBlank(Request.Form("CopyTimeSheetKey")))
 		mlUserKey = CLng(u.OverrideBlank(Request.Form("UserKey")))
+		If mlUserKey <> s.UserKey And Not s.Right("billingviewalltime") Then
+			mlUserKey = s.UserKey
+			u.ErrorAdd("The selected user is not available")
+		End If
 		mdteCopyStartDate = u.OverrideBlank(Request.Form("CopyStartDate"))
 		miLinkSource = CShort(u.OverrideBlank(Request.Form("LinkSource")))
 		msReturnPage = u.OverrideBlank(Request.Form("ReturnPage"))
