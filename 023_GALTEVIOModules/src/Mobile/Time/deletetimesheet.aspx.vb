@@ -56,7 +56,7 @@ Public Class deletetimesheet
 					SetAllowDelete()
 					If mbAllowDelete = True Then
 						Delete()
-						RedirectPage(False)
+						If d.ReturnValue >= 0 Then RedirectPage(False)
 					End If
 			End Select
 		Else
@@ -193,7 +193,7 @@ Public Class deletetimesheet
 			If mlUserKey <> s.UserKey And s.Right("billingviewalltime") = False Then
 				Response.Redirect("mytimesheets.aspx")
 			End If
-			If row("Billed") = 1 Or row("WipPost") = 1 Then
+			If u.OverrideNull(row("Billed"), 0) = 1 Or u.OverrideNull(row("WipPost"), 0) = 1 Then
 				mbLocked = True
 			Else
 				mbLocked = False
