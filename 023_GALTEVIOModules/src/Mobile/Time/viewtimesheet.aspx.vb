@@ -161,7 +161,7 @@ Public Class viewtimesheet
             miUserRateLevel = u.OverrideNull(row("RateLevel"), 1)                  'USER'S RATE LEVEL. IF USER IS NOT FOUND, ASSUME LOWEST RATE LEVEL...
             miBilled = CShort(u.OverrideNull(row("Billed"), 0))                          'DETERMINE IF TIME HAS BEEN BILLED - IF SO, LOCK THE DATA.
             miWip = CShort(u.OverrideNull(row("WipPost"), 0))               'SAME AS BILLED.
-            If row("Billed") = 1 Or row("WipPost") = 1 Then
+            If miBilled = 1 Or miWip = 1 Then
                 mbLocked = True
             Else
                 mbLocked = False
