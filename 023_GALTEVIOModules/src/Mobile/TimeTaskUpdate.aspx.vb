@@ -178,10 +178,12 @@ Partial Class timetaskupdate
                                 InsertTime()
                             End If
 
-                            mlTaskKey = 0
+                            If u.ErrorCount = 0 Then
+                                mlTaskKey = 0
 
-                            Response.Write(f.CloseScript())
-                            Exit Sub
+                                Response.Write(f.CloseScript())
+                                Exit Sub
+                            End If
                         End If
                     End If
 
@@ -480,7 +482,7 @@ Partial Class timetaskupdate
             miBilled = u.OverrideNull(row("Billed"), 0)
             miWip = u.OverrideNull(row("WipPost"), 0)
             ' A timesheet that is billed or posted to WIP is locked.
-            If row("Billed") = 1 Or row("WipPost") = 1 Then mbLocked = True Else mbLocked = False
+            If miBilled = 1 Or miWip = 1 Then mbLocked = True Else mbLocked = False
         End If
     End Sub
 
