@@ -125,14 +125,18 @@ Public Class activities_detail
       
       Select Case msCommandButton
         Case "Save"
-          Update()
+          If mlActivityKey > 0 AndAlso Not CanModifyActivity("editOtherActivities") Then
+            u.ErrorAdd("You do not have the right to edit this activity")
+          Else
+            Update()
+          End If
           If Me.u.ErrorCount = 0 Then
             SaveNotify()
             NotifyUsers()
             UpdateCF()
+            GetData()
+            mbEditMode = FALSE
           End If
-          GetData()
-          mbEditMode = FALSE
           
         Case "New"
           ClearForm()
@@ -147,7 +151,11 @@ Public Class activities_detail
           Cancel()
           
         Case "Delete"
-          Delete()
+          If CanModifyActivity("deleteActivities") Then
+            Delete()
+          Else
+            u.ErrorAdd("You do not have the right to delete this activity")
+          End If
           If Me.u.ErrorCount = 0 Then Response.Redirect(msListingPage)
           
         Case "DeleteAttachment"
@@ -473,10 +481,10 @@ Public Class activities_detail
           matchSS2Size = reSS2Size.Match(matchStyle.Value)
           If matchSS2Size.Value.Length > 0 And matchSize.Value.Length > 0 Then replstyle = replstyle.Replace(matchSS2Size.Value, "")
 
-          replsize = replsize.Replace("""", "")
-          replsize = replsize.Replace(" ", "")
+          replstyle = reEquals.Match(replstyle).Value.Replace("""", "")
+          replstyle = replstyle.Replace(" ", "")
 
-          replacement = "<span style=""" & replsize & ";" & replacement & """>"
+          replacement = "<span style=""" & replstyle & ";" & replacement & """>"
         Else
           replacement = "<span style=""" & replacement & """>"
         End If
@@ -528,6 +536,21 @@ Public Class activities_detail
   Private Sub Cancel()
     Response.Redirect(msListingPage)
   End Sub
+
+  Private Function CanModifyActivity(ByVal sRight As String) As Boolean
+    Dim rOR As New GALTEVIO.Framework.RemoteObjectRequest(s.CompanyKey, s.UserKey)
+    Dim rProxy As New GALTEVIO.Modules.sales.Activity()
+    Dim lAddedByKey As Long = 0
+    If s.ClientVendorLogin = TRUE Then Return FALSE
+    If mlActivityKey > 0 Then
+      rOR.addParam("ActivityKey", mlActivityKey)
+      Dim oPackage As Fluorine.ASObject = rProxy.getData(rOR)
+      Dim dvActivity As Data.DataView = oPackage("data")("activity").DefaultView
+      If dvActivity.Count > 0 Then lAddedByKey = u.OverrideNull(dvActivity(0)("AddedByKey"), 0)
+    End If
+    mlAddedByKey = lAddedByKey
+    Return (lAddedByKey = s.UserKey OrElse s.Session("LoggedAdministrator", False) = TRUE OrElse s.Right(sRight) = TRUE)
+  End Function
   
   Private Sub GetData()
     Dim rOR As New GALTEVIO.Framework.RemoteObjectRequest(s.CompanyKey, s.UserKey)
@@ -684,9 +707,10 @@ Public Class activities_detail
       d.AddParameter("@ActivityEntity", u.OverrideNull(msActivityEntity, "Activity"))
 
       d.ExecNonQuery("sptActivityUpdate")
+      Dim lUpdateResult As Long = d.ReturnValue
 
       If mlActivityKey = 0 Then
-        mlActivityKey = d.ReturnValue
+        mlActivityKey = lUpdateResult
         If mlProjectKey > 0 Then
           d.RemoveParameters()
           d.AddParameter("@ActivityKey", mlActivityKey)
@@ -706,7 +730,7 @@ Public Class activities_detail
         End If
       End If
 
-      If d.ReturnValue < 0 Then
+      If lUpdateResult < 0 Then
         u.ErrorAdd("This value could not be updated")
       Else
         mbAddMode = False
@@ -810,7 +834,7 @@ Public Class activities_detail
     d.AddParameter("@AssociatedEntity", SqlDbType.VarChar, 50, "tActivity")
     d.AddParameter("@EntityKey", SqlDbType.Int, 16, mlActivityKey)
     AttList.Theme = mlTheme
-    AttList.DataSource = mdvAttachments
+    AttList.DataSource = d.ExecuteDataView("sptAttachmentGetEntityList")
     AttList.DataBind()
     If d.Populated Then mbHasAttachments = TRUE
   End Sub
