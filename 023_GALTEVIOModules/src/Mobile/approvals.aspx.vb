@@ -466,7 +466,7 @@ Partial Class approvals
             Next
         End If
 
-        'Billing Worksheet Approved status 3-Approved, 2-rejected
+        'Billing Worksheet Approved status 4-Approved, 3-rejected
         For Each row In dvBWA
 
             If u.DBBool(u.OverrideBlank(Request.Form("BWA_" & row("EntityKey")), 0, "")) Then
@@ -714,7 +714,7 @@ Partial Class approvals
             If u.DBBool(u.OverrideBlank(Request.Form("CO_" & row("EntityKey")), 0, "")) Then
                 d.RemoveParameters(False)
                 d.AddParameter("@EstimateKey", row("EntityKey"), 0, 0)
-                d.AddParameter("@Status", 4, 0, 0)
+                d.AddParameter("@Status", Status, 0, 0)
                 d.AddParameter("@Comments", DBNull.Value, 0, 0)
                 d.AddParameter("@ApprovedQty", 0, 0, 0)
                 If s.ClientVendorLogin Then
@@ -724,11 +724,13 @@ Partial Class approvals
                 End If
                 d.ExecNonQuery("sptEstimateChangeStatus")
                 If d.ReturnValue >= 0 Then
-                    o.SendEstimateEmail(CLng(row("EntityKey")), 4)
-                    If row("InternalApprover") = s.UserKey Then
-                        f.LogEvent(s, "Estimate", CLng(row("EntityKey")), "Estimate Approval", CLng(row("ProjectKey")), "Estimate " & row("Reference") & " was approved internally", CStr(row("ProjectNumber")), "", 0)
-                    Else
-                        f.LogEvent(s, "Estimate", CLng(row("EntityKey")), "Estimate Approval", CLng(row("ProjectKey")), "Estimate " & row("Reference") & " was approved by the client", CStr(row("ProjectNumber")), "", 0)
+                    o.SendEstimateEmail(CLng(row("EntityKey")), Status)
+                    If Status = 4 Then
+                        If row("InternalApprover") = s.UserKey Then
+                            f.LogEvent(s, "Estimate", CLng(row("EntityKey")), "Estimate Approval", CLng(row("ProjectKey")), "Estimate " & row("Reference") & " was approved internally", CStr(row("ProjectNumber")), "", 0)
+                        Else
+                            f.LogEvent(s, "Estimate", CLng(row("EntityKey")), "Estimate Approval", CLng(row("ProjectKey")), "Estimate " & row("Reference") & " was approved by the client", CStr(row("ProjectNumber")), "", 0)
+                        End If
                     End If
                 Else
                     Select Case d.ReturnValue
