@@ -656,7 +656,7 @@ Partial Public Class calendar_detail
             Else
                 mlCalendarKey = oResult("calendarKey")
 
-                oCAM.sendNotificationsByCalendarKey(mlCalendarKey)
+                If mbSendNotifications Then oCAM.sendNotificationsByCalendarKey(mlCalendarKey)
 
                 mbAddMode = False
                 ctlFormButtons.Updated()
@@ -846,7 +846,7 @@ Partial Public Class calendar_detail
         aRequest.addParam("event", oResult)
 
         aRequest.addParam("comments", u.OverrideBlank(Request.Form("Comments"), " "))
-        aRequest.addParam("CalendarKey", iStatus)
+        aRequest.addParam("status", iStatus)
 
         oCalendarManager.updateAttendance(aRequest)
 
