@@ -301,8 +301,8 @@ Namespace Mobile
 					mbAddMode = False
 					ctlFormButtons.Updated()
 					GetData()
+					UpdateDatabases()
 				End If
-				UpdateDatabases()
 			End If
 		End Sub
 
