@@ -76,8 +76,10 @@ Partial Public Class contact_edit
 			Select Case msCommandButton
 
 				Case "Save" '---------------------------------------------------------------------SAVE
-					If mbAddMode Then Insert() Else Update()
-					If u.ErrorCount = 0 Then UpdateCF()
+					If s.Right("cm_editcontacts") Then
+						If mbAddMode Then Insert() Else Update()
+						If u.ErrorCount = 0 Then UpdateCF()
+					End If
 
 
 				Case "New" '-----------------------------------------------------------------------NEW
@@ -88,7 +90,7 @@ Partial Public Class contact_edit
 					Cancel()
 
 				Case "Delete" '-----------------------------------------------------------------DELETE
-					Delete()
+					If s.Right("cm_editcontacts") AndAlso s.Right("cm_allowdelete") Then Delete()
 
 				Case "ChangeCompany" 'Sent from picker window
 					msCompanyName = f.GetCompanyName(mlCompanyKey)
@@ -127,7 +129,7 @@ Partial Public Class contact_edit
 		AddField("CompanyName", msCompanyName)
 		AddField("UserKey", mlUserKey)
 		AddField("CustomFieldKey", mlCustomFieldKey)
-		AddField("OldTimeZoneIndex", mlTimeZoneIndex)
+		AddField("OldTimeZoneIndex", miOldTimeZoneIndex)
 
 	End Sub
 
@@ -264,6 +266,7 @@ Partial Public Class contact_edit
 			msEmail = u.OverrideNull(row("Email"), "")
 			msSystemID = u.OverrideNull(row("SystemID"), "")
 			mlTimeZoneIndex = u.OverrideNull(row("TimeZoneIndex"), u.OverrideBlank(u.GetAppSetting("SystemTimeZoneIndex"), 35L, ""))
+			miOldTimeZoneIndex = mlTimeZoneIndex
 			mlCustomFieldKey = u.OverrideNull(row("CustomFieldKey"), 0L)
 			mlAddressKey = u.OverrideNull(row("AddressKey"), 0L)
 			msDefaultCalendarColor = u.OverrideBlank(row("DefaultCalendarColor"), "")
