@@ -97,7 +97,7 @@ Namespace Mobile
 "WHERE" & vbCrLf & _
 "	OwnerCompanyKey = " & s.CompanyKey.ToString
 			
-			If Not s.Right("viewOtherContacts") Then szSQL &= "	AND [Contact Owner] = " & u.DBSafe(s.UserName) & vbCrLf
+			If Not s.Right("viewOtherContacts") Then szSQL &= "	AND [Contact Owner] = '" & u.DBSafe(s.UserName) & "'" & vbCrLf
 			
 			If u.OverrideBlank(f.getPreference(s.CompanyKey, "UseContactFolders"), 0, "") = 1 Then
 				szSQL &= "   AND CMFolderKey in (" & GetFolders() & ")" & vbCrLf
