@@ -437,7 +437,7 @@ Namespace Project
 
                     Dim m As New Framework.KeyMap(response("keyMap"))
 
-                    For i As Integer = 0 To projs.Length - 1
+                    For i As Integer = 0 To If(projs Is Nothing, -1, projs.Length - 1)
                         obj = projs(i)
                         If Not obj Is Nothing Then
                             If OverrideBlank(obj("Entity")) = "tProject" Then
@@ -798,6 +798,7 @@ Namespace Project
                     If Len(errorHTML) > 0 Then appendWarning(errorHTML)
                 Catch ex As Exception
                     newCustomFieldKey = 0
+                    appendWarning(ex.Message)
                 End Try
             Else
                 newCustomFieldKey = 0
@@ -870,6 +871,7 @@ Namespace Project
                         projects = copyProjects(copyCampaignKey, campaignKey, glCompanyKey, currencyID, clientKey, clientDivisionKey, copyEstimates)
                     End If
                 Catch ex As Exception
+                    appendError(ex.Message, "row")
                 End Try
                 data.Add("projects", projects)
                 data.Add("CampaignKey", campaignKey)
@@ -913,6 +915,7 @@ Namespace Project
             Dim dv As DataView = db.ExecuteDataView(CommandType.Text, fields)
             For Each drv In dv
                 ' Copy each project
+                projKey = 0
                 Try
 
                     projKey = copyProject(drv, newCampaignKey, glCompanyKey, currencyID, clientKey, clientDivisionKey, copyEstimates, contactKey, accountManagerKey)
