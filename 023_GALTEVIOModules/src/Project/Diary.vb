@@ -113,7 +113,7 @@ Partial Public Class Diary
 		End If
 
 		Dim dtEmailTo As New DataTable
-		dtEmailTo = ds.Tables(2)
+		If Not ds Is Nothing Then dtEmailTo = ds.Tables(2)
 		Dim strEmailToNames As String = getUserNames(dtEmailTo)
 		response("EmailToNames") = strEmailToNames
 
@@ -129,7 +129,7 @@ Partial Public Class Diary
 		Dim sql As String = _
 			"SELECT ae.*, v.UserName, ISNULL(v.ClientVendorLogin, 0) AS ClientVendorLogin " & _
 			"FROM	tActivityEmail ae (nolock) INNER JOIN vUserName v (nolock) ON ae.UserKey = v.UserKey " & _
-			"WHERE	ActivityKey = " & OverrideBlank(parms("ActivityKey"), 0)
+			"WHERE	ActivityKey = " & CLng(OverrideBlank(parms("ActivityKey"), 0))
 		Dim dt As DataTable = dal.ExecuteDataTable(CommandType.Text, sql)
 		If Not dt Is Nothing Then
 			response("EmailToNames") = getUserNames(dt)
