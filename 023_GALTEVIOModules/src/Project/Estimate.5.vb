@@ -160,10 +160,10 @@ Partial Public Class Estimate
         If d.Populated Then
           For Each row As DataRowView In dv
             Dim lProjEstimateKey = CLng(u.OverrideNull(row("ProjectEstimateKey")))
-            ' projectKey and sEstimateName are reassigned on every row, so each project estimate's
+            ' lProjKey and sEstimateName are set on every row, so each project estimate's
             ' log entry carries its own project. ProjectNumber is not reassigned and keeps the
             ' campaign's value.
-            projectKey = CLng(u.OverrideNull(row("ProjectKey")))
+            Dim lProjKey = CLng(u.OverrideNull(row("ProjectKey")))
             sEstimateName = u.OverrideNull(row("EstimateName"))
 
             d.RemoveParameters(False)
@@ -176,10 +176,10 @@ Partial Public Class Estimate
             d.ExecNonQuery("sptEstimateChangeStatus")
             ' Each project estimate is handled on its own. A refusal appends an error but does not
             ' stop the remaining rows or undo the campaign approval.
-            If d.ReturnValue > 0 Then
+            If d.ReturnValue >= 0 Then
               'Email out notification
               sendEmail(lProjEstimateKey, 4, user)
-              f.LogEvent(user, "Estimate", lProjEstimateKey, "Approved", projectKey, "Estimate " & sEstimateName & " was approved internally",
+              f.LogEvent(user, "Estimate", lProjEstimateKey, "Approved", lProjKey, "Estimate " & sEstimateName & " was approved internally",
                          ProjectNumber, "", 0L)
             Else
               Select Case d.ReturnValue
