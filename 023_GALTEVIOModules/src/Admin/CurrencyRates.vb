@@ -28,7 +28,7 @@ Namespace Admin
 				.validDate("EffectiveDate")
 
 				Dim exchangeRate As Double = .getFieldValue("ExchangeRate")
-				If exchangeRate <= 0.0 Then .setEntityKey("ExchangeRate", 1)
+				If exchangeRate <= 0.0 Then .setFieldValue("ExchangeRate", 1)
 			End With
 			Return Not validation.rowErrorsExist
 		End Function
@@ -63,9 +63,9 @@ Namespace Admin
 				For Each dvRow As DataRowView In dv
 					dvRow("EffectiveDate") = f.ToLocalTime(dvRow("EffectiveDate"), CInt(enteredTimeZone))
 				Next
+				addTable(dv.ToTable)
 			End If
 
-			addTable(dv.ToTable)
 			Return setResponse()
 		End Function
 
@@ -160,7 +160,7 @@ Namespace Admin
 
 			'Get setting for blocking the daily rate feed
 			Dim blockRateFromFeed As Long = 0
-			Dim data As DataRow = f.GetPreferenceRow(companyKey)
+			Dim data As DataRow = f.GetPreferenceRow(lCompanyKey)
 			If Not data Is Nothing Then blockRateFromFeed = u.OverrideNull(data("BlockCurrencyDailyRates"), 0)
 
 			If rateHistory > 1 And blockRateFromFeed = 0 Then
@@ -390,7 +390,12 @@ Namespace Admin
 				rate = d.GetParameterValue("@ExchangeRate")
 				rateHistory = d.GetParameterValue("@RateHistory")
 
-				If rateHistory > 1 Then
+				'Get setting for blocking the daily rate feed
+				Dim blockRateFromFeed As Long = 0
+				Dim prefs As DataRow = f.GetPreferenceRow(companyKey)
+				If Not prefs Is Nothing Then blockRateFromFeed = u.OverrideNull(prefs("BlockCurrencyDailyRates"), 0)
+
+				If rateHistory > 1 And blockRateFromFeed = 0 Then
 
 					getRateFromFeed(companyKey, glCompanyKey, currencyID, asOfDate)
 
