@@ -77,7 +77,7 @@ Namespace Admin
 					Dim i As Int16
 					For i = 0 To items.Length - 1
 						d.RemoveParameters(False)
-						d.AddParameter("@RecurTranKey", dataItem("RecurTranKey"), 0, 0)
+						d.AddParameter("@RecurTranKey", If(response("key"), dataItem("RecurTranKey")), 0, 0)
 						d.AddParameter("@UserKey", items(i)("UserKey"), 0, 0)
 						d.AddParameter("@Selected", u.OverrideNull(items(i)("userSelected"), 0), 0, 0)
 						d.ExecNonQuery("sptRecurTranUserUpdate")
