@@ -186,6 +186,24 @@ Public Class myinfo_specialty_detail
 
     Private Sub Update()
         If ValidateForm() Then
+            ' The update below finds the record by person and specialty, so another specialty
+            ' is another record: it is added and the edited record deleted.
+            Dim lEditedKey As Long = mlUserSkillSpecialtyKey
+            d.RemoveParameters()
+            d.AddParameter("@UserSkillSpecialtyKey", lEditedKey)
+            row = d.ExecuteDataRow("sptUserSkillSpecialtyGet")
+            If d.Populated AndAlso u.OverrideNull(row("SkillSpecialtyKey"), 0L) <> mlSkillSpecialtyKey Then
+                Insert()
+                mbAddMode = False
+                If mlUserSkillSpecialtyKey <> lEditedKey Then
+                    d.RemoveParameters(False)
+                    d.AddParameter("@UserSkillSpecialtyKey", SqlDbType.Int, 16, lEditedKey)
+                    d.ExecNonQuery("sptUserSkillSpecialtyDelete")
+                    msStatus = "(Updated)"
+                End If
+                Exit Sub
+            End If
+
             d.RemoveParameters(False)
             d.AddParameter("@UserKey", SqlDbType.Int, 16, u.DBValue(mlUserKey))
             d.AddParameter("@SkillSpecialtyKey", SqlDbType.Int, 16, u.DBValue(mlSkillSpecialtyKey))
