@@ -579,7 +579,10 @@ Namespace Common
 
             If d.Populated Then
                 'get the current step
+                Steps.RowFilter = "ActiveStep = 1"
+                If Steps.Count = 0 Then Steps.RowFilter = ""
                 CurrentStep = Steps(0).Row
+                Steps.RowFilter = ""
 
                 ' Cancel sets the Cancelled status on this object, so calling it first makes this
                 ' method gather the users of every active step instead of the current one.
