@@ -49,11 +49,11 @@ Public Class CardDAV
 
 
     Private Class UrlDetails
-        Public Shared userId As String
-        Public Shared folderName As String
-        Public Shared uid As String
-        Public Shared ownerKey As Int64
-        Public Shared folders As Boolean = False
+        <ThreadStatic()> Public Shared userId As String
+        <ThreadStatic()> Public Shared folderName As String
+        <ThreadStatic()> Public Shared uid As String
+        <ThreadStatic()> Public Shared ownerKey As Int64
+        <ThreadStatic()> Public Shared folders As Boolean
 
         Public Shared Function clear()
             userId = Nothing
@@ -207,7 +207,7 @@ Public Class CardDAV
                 Return
             End If
 
-            If UrlDetails.folderName.Length > 0 Then
+            If u.OverrideBlank(UrlDetails.folderName).Length > 0 Then
                 thisHref = thisHref.Replace(UrlDetails.folderName, HttpUtility.UrlPathEncode(UrlDetails.folderName))
             End If
 
@@ -467,6 +467,17 @@ Public Class CardDAV
         parseURL(assignedPath)
         Dim contactFolder As DataRow = getCMFolderByName(UrlDetails.folderName)
 
+        If contactFolder Is Nothing Then
+            setupResponse(StatusCodes.NOT_FOUND)
+            Return
+        End If
+
+        checkSecurity(u.OverrideNull(contactFolder("UserKey"), 0L), u.OverrideNull(contactFolder("CMFolderKey"), 0L))
+        If Not canView Then
+            setupResponse(StatusCodes.FORBIDDEN)
+            Return
+        End If
+
         Dim folderName As String
 
         If Not contactFolder Is Nothing Then
@@ -517,6 +528,7 @@ Public Class CardDAV
 
         checkSecurity(u.OverrideNull(contactFolder("UserKey"), 0L), u.OverrideNull(contactFolder("CMFolderKey"), 0L))
 
+        perm = canEdit
         If perm = True Then
             If UrlDetails.folderName = u.OverrideNull(contactFolder("FolderName")) Then
                 sc.init(userKey, companyKey, , "CardDav", New GALTEVIO.Modules.sales.Contact, New GALTEVIO.Modules.sales.Address(companyKey, , "tUser"))
@@ -632,6 +644,10 @@ Public Class CardDAV
                 email = v.Emails(i).Address
             End If
         Next
+
+        If email = "" AndAlso v.Emails.Count > 0 Then
+            email = v.Emails(0).Address
+        End If
 
         c = New Contact
         c.anniversary = v.Anniversary
@@ -962,7 +978,7 @@ Public Class CardDAV
                 d.AddParameter("UserID", UrlDetails.userId)
 
                 Dim owner As DataRow = d.ExecuteDataRow("sptUserGetByID")
-                ownerKey = owner("UserKey")
+                If owner IsNot Nothing Then ownerKey = owner("UserKey")
             End If
             UrlDetails.ownerKey = ownerKey
         End If
