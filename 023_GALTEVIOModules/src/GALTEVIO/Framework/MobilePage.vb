@@ -86,7 +86,7 @@ Namespace Global.GALTEVIO.Framework
                     Response.Cookies("a").Value = token
                 ElseIf OverrideBlank(Request.Cookies("a").Value).Length = 0 Then
                     Response.Cookies("a").Value = token
-                ElseIf Not Response.Cookies("a").Value = token Then
+                ElseIf Not Request.Cookies("a").Value = token Then
                     Response.Cookies("a").Value = token
                 End If
                 sAuth = token
