@@ -33,16 +33,18 @@ Namespace Global.GALTEVIO.Framework
 
             If projectKey <> 0 Then
                 Dim pRow = f.GetWebDavProjectFolderRow(projectKey)
-                clientNode = serverOptions.getClientNode(u.OverrideNull(pRow.Item("WebDavClientID"), "None"), u.OverrideNull(pRow.Item("WebDavCompanyName"), "No Client"), True)
-                projectNode = serverOptions.getProjectNode(pRow.Item("WebDavProjectNumber"), pRow.Item("WebDavProjectName"), True)
-                ' Only a FilesArchived value of 1 places the project under the archive folder.
-                ' Anything else, blank included, counts as active.
-                If u.OverrideBlank(pRow.Item("FilesArchived"), 0, "") = 1 Then projectType = "archive" Else projectType = "active"
+                If Not pRow Is Nothing Then
+                    clientNode = serverOptions.getClientNode(u.OverrideNull(pRow.Item("WebDavClientID"), "None"), u.OverrideNull(pRow.Item("WebDavCompanyName"), "No Client"), True)
+                    projectNode = serverOptions.getProjectNode(pRow.Item("WebDavProjectNumber"), pRow.Item("WebDavProjectName"), True)
+                    ' Only a FilesArchived value of 1 places the project under the archive folder.
+                    ' Anything else, blank included, counts as active.
+                    If u.OverrideBlank(pRow.Item("FilesArchived"), 0, "") = 1 Then projectType = "archive" Else projectType = "active"
+                End If
             End If
 
             Dim p As New Global.com.TheSilentGroup.Fluorine.ASObject()
 
-            If projectKey <> 0 Then
+            If projectKey <> 0 AndAlso projectType IsNot Nothing Then
                 Dim pRow = f.GetWebDavProjectFolderRow(projectKey)
 
                 ' The leading folder is "archive" or "active", then the client node, then the
