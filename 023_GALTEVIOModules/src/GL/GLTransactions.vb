@@ -22,6 +22,7 @@ Namespace GL
 		' Temp tables live only for the current connection, so it must stay open until the last
 		' procedure that reads them has run; it is switched back at the end.
 		d.AutoCloseConnection = False
+		Try
 
 		Dim sql As String = ""
 
@@ -161,7 +162,9 @@ Namespace GL
 				If d.Populated Then addTable(dt, "PreviousGLTransactions", "")
 			End If
 
+		Finally
 			d.AutoCloseConnection = True
+		End Try
 
 			setEndTime()
 
