@@ -308,11 +308,11 @@ Public Class Timesheet
                 rs("CanView") = False
                 rs("CanEdit") = False
             Else
-                If timesheet("Billed") = 1 Then
+                If OverrideNull(timesheet("Billed"), 0) = 1 Then
                     rs("Reason") = "Time Entries on this Time Sheet have been billed"
                     rs("CanView") = True
                     rs("CanEdit") = False
-                ElseIf timesheet("WipPost") = 1 Then
+                ElseIf OverrideNull(timesheet("WipPost"), 0) = 1 Then
                     rs("Reason") = "Time Entries on this Time Sheet have been posted to WIP"
                     rs("CanView") = True
                     rs("CanEdit") = False
@@ -794,11 +794,11 @@ Public Class Timesheet
             Dim dr As DataRow = d.ExecuteDataRow("sptTimeSheetGet")
             userKey = dr("UserKey")
 
-            If dr("Billed") = 1 Then
+            If OverrideNull(dr("Billed"), 0) = 1 Then
                 Me.appendError("The timesheet can not be updated because it has been billed")
             End If
 
-            If dr("WipPost") = 1 Then
+            If OverrideNull(dr("WipPost"), 0) = 1 Then
                 Me.appendError("The timesheet can not be updated because it has been posted to WIP")
             End If
 
@@ -1005,12 +1005,12 @@ Public Class Timesheet
             d.AddParameter("@TimeSheetKey", timesheetKey)
             Dim dr As DataRow = d.ExecuteDataRow("sptTimeSheetGet")
 
-            If dr("Billed") = 1 Then
+            If OverrideNull(dr("Billed"), 0) = 1 Then
                 Me.appendError("The timesheet can not be updated because it has been billed")
                 Return response
             End If
 
-            If dr("WipPost") = 1 Then
+            If OverrideNull(dr("WipPost"), 0) = 1 Then
                 Me.appendError("The timesheet can not be updated because it has been posted to WIP")
                 Return response
             End If

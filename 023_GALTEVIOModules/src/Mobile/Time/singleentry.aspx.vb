@@ -534,7 +534,7 @@ Partial Class singleentry
             miUserRateLevel = u.OverrideNull(row("RateLevel"), 1)
             miBilled = u.OverrideNull(row("Billed"), 0)
             miWip = u.OverrideNull(row("WipPost"), 0)
-            If row("Billed") = 1 Or row("WipPost") = 1 Or row("BillingDetail") = 1 Then
+            If miBilled = 1 Or miWip = 1 Or u.OverrideNull(row("BillingDetail"), 0) = 1 Then
                 mbLocked = True
             Else
                 mbLocked = False

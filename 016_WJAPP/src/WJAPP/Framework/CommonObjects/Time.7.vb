@@ -13,8 +13,8 @@ Partial Public Class Time
     ''' Appends the row errors for a billed, posted, unregistered, paid or approved timesheet.
     ''' </summary>
     Private Sub checkTimesheetLocks(ByVal timesheetDR As DataRow, ByVal item As ASObject, ByVal timeKey As String)
-        If timesheetDR("Billed") = 1 Then appendError("-300", "row", timeKey, "time")
-        If timesheetDR("WipPost") = 1 Then appendError("-301", "row", timeKey, "time")
+        If u.OverrideNull(timesheetDR("Billed"), 0) = 1 Then appendError("-300", "row", timeKey, "time")
+        If u.OverrideNull(timesheetDR("WipPost"), 0) = 1 Then appendError("-301", "row", timeKey, "time")
         If timesheetDR("RegisteredUser") = 0 And Not CanBypassActiveCheck(u.OverrideBlank(item("APIBypassCode"))) Then appendError("-302", "row", timeKey, "time")
         If timesheetDR("Paid") = 1 Then appendError("-308", "row", timeKey, "time")
 

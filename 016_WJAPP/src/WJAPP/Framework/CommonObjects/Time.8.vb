@@ -45,11 +45,11 @@ Partial Public Class Time
     db.AddParameter("@TimeSheetKey", key)
     Dim row As DataRow = db.ExecuteDataRow("sptTimeSheetGet")
     If db.Populated Then
-      If row("Billed") = 1 Then
+      If ut.OverrideNull(row("Billed"), 0) = 1 Then
         appendError("-300", "row", rowKey, "time")  'already billed
         Return
       End If
-      If row("WipPost") = 1 Then
+      If ut.OverrideNull(row("WipPost"), 0) = 1 Then
         appendError("-301", "row", rowKey, "time")  'posted to WIP
         Return
       End If
