@@ -54,6 +54,10 @@ Public Class addtimesheet
             mlUserKey = s.UserKey
         Else
             mlUserKey = u.OverrideBlank(Request.Form("UserKey"), 0, "")
+            If mlUserKey <> s.UserKey And Not s.Right("billingviewalltime") Then
+                mlUserKey = s.UserKey
+                u.ErrorAdd("The selected user is not available")
+            End If
             ReadForm()
             If msCommandButton = "Create Time Sheet" Then CreateTimeSheet()
         End If
