@@ -421,7 +421,7 @@ Namespace Mobile
                 d.RemoveParameters()
                 d.AddParameter("@CompanyKey", s.CompanyKey)
                 d.AddParameter("@UserKey", s.UserKey)
-                d.AddParameter("@Date", Now.ToShortDateString)
+                d.AddParameter("@Date", Now.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture))
                 d.AddParameter("@TimeSheetKey", SqlDbType.Int, ParameterDirection.Output)
                 d.ExecNonQuery("sptTimeSheetGetByDate")
 
@@ -445,7 +445,7 @@ Namespace Mobile
                                     d.AddParameter("@UserKey", s.UserKey)
                                     d.AddParameter("@TaskKey", lTaskKey)
                                     d.AddParameter("@TimeSheetKey", lTimeSheetKey)
-                                    d.AddParameter("@WorkDate", Now.ToShortDateString)
+                                    d.AddParameter("@WorkDate", Now.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture))
                                     d.AddParameter("@ActualHours", dHours)
                                     d.AddParameter("@ServiceKey", mlServiceKey)
                                     d.AddParameter("@RateLevel", mlRateLevel)
