@@ -146,6 +146,7 @@ Public Class attachment
                 bitmap.Save(Response.OutputStream, ImageFormat.Gif)
                 drawFont.Dispose()
                 graphic.Dispose()
+                sf.Dispose()
                 bitmap.Dispose()
         End Select
 

@@ -1638,7 +1638,7 @@ Public Class CalendarManager
 
             Select Case options.type
                 Case WebDAV.ServerType.INVALID_SERVER, WebDAV.ServerType.MAC
-                    attachment = u.EndsWith(options.serverURL, "/") & "attachments/" & serverTgt.UrlEncode(u.EndsWith(filePath, "/") & filename) & "?a=" & u.Encrypt("0|" & companyKey.ToString, True)
+                    attachment = u.EndsWith(options.serverURL, "/") & "attachments/" & Uri.EscapeDataString(u.EndsWith(filePath, "/") & filename).Replace("%2F", "/") & "?a=" & u.Encrypt("0|" & companyKey.ToString, True)
                 Case WebDAV.ServerType.BOX_NET
                     Dim box As New BoxWebDav(userKey, companyKey, serverTgt, options)
                     attachment = box.getDownloadLink(fileID)

@@ -618,7 +618,7 @@ Public Class EmailBase
          Select Case wd.type
             Case ServerType.WebDAV, ServerType.SharePoint
                'Path eventually is something like 10xxx/CUSTOMERKEYXXX/, redirects you back to download file
-               str = u.EndsWith(wd.serverURL, "/") & "attachments/" & u.EndsWith(HttpContext.Current.Server.UrlEncode(path), "/") & HttpContext.Current.Server.UrlEncode(name) & "?a=" & u.Encrypt("0|" & companyKey, True)
+               str = u.EndsWith(wd.serverURL, "/") & "attachments/" & Uri.EscapeDataString(u.EndsWith(path, "/") & name).Replace("%2F", "/") & "?a=" & u.Encrypt("0|" & companyKey, True)
             Case ServerType.Box
                Dim bwd As New BoxWebDav(userKey, companyKey, HttpContext.Current.Server, wd)
                If u.OverrideBlank(fileid) = "" Then

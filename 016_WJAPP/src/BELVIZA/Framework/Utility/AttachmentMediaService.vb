@@ -471,8 +471,8 @@ Public Class AttachmentMediaService
 
     Select Case webDAVServerOptions.type
       Case GALTEVIO.Framework.WebDAV.ServerType.DORLEMEX, GALTEVIO.Framework.WebDAV.ServerType.NetGain
-        ' Path and file name are encoded as one value, so the separating "/" is encoded too.
-        Return u.EndsWith (webDAVServerOptions.serverURL, "/") & "attachments/" & server.UrlEncode (u.EndsWith (path, "/") & fileName) & "?a=" & u.Encrypt ("0|" & companyKey, True, False, False)
+        ' Path and file name are escaped as one value, keeping each "/" as a separator.
+        Return u.EndsWith (webDAVServerOptions.serverURL, "/") & "attachments/" & Uri.EscapeDataString (u.EndsWith (path, "/") & fileName).Replace ("%2F", "/") & "?a=" & u.Encrypt ("0|" & companyKey, True, False, False)
       Case GALTEVIO.Framework.WebDAV.ServerType.Box
         Dim boxDav As New GALTEVIO.Framework.BoxWebDav (userKey, companyKey, server, webDAVServerOptions, Nothing)
         ' Without a stored FileID the file is looked up by folder path and name. An empty string

@@ -47,7 +47,7 @@ Namespace WJAPP.Framework.Utility
 
 					Select Case serverOptions.type
 						Case WebDAV.ServerType.WebDAVRW, WebDAV.ServerType.WebDAVRO
-							url = EndsWith(serverOptions.serverURL, "/") & "attachments/" & System.Web.HttpContext.Current.Server.UrlEncode(EndsWith(path, "/") & file) & "?a=" & Encrypt("0|" & companyKey, True, False, False)
+							url = EndsWith(serverOptions.serverURL, "/") & "attachments/" & Uri.EscapeDataString(EndsWith(path, "/") & file).Replace("%2F", "/") & "?a=" & Encrypt("0|" & companyKey, True, False, False)
 						Case WebDAV.ServerType.Box
 							Dim box As New BoxWebDav(userKey, companyKey, System.Web.HttpContext.Current.Server, serverOptions, Nothing)
 							If OverrideBlank(fileId) = "" Then
