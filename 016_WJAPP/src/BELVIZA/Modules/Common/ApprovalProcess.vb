@@ -439,8 +439,12 @@ Public Class ApprovalProcess
         Steps = d.ExecuteDataView("sptApprovalStepGetActive")
 
         If d.Populated Then
-            ' Steps(0) is taken without filtering on ActiveStep, unlike GetCurrentStep.
+            ' The step with ActiveStep = 1 is current, as in GetCurrentStep; the first row only
+            ' when none is marked.
+            Steps.RowFilter = "ActiveStep = 1"
+            If Steps.Count = 0 Then Steps.RowFilter = ""
             CurrentStep = Steps(0).Row
+            Steps.RowFilter = ""
 
             ' If it's cancelled then notify everybody who was involved.
             If ApprovalMoveStatus = MoveStatus.Cancelled Then
