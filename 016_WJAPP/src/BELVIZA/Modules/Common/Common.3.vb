@@ -320,9 +320,10 @@ Partial Public Class Common
 
 		Dim transactions As String
 		' The connection stays open from here on, so the temporary tables created below exist for
-		' every later command and procedure call on this DAL. It is set back to True only at the
-		' end of a normal run.
+		' every later command and procedure call on this DAL. It is set back to True when the
+		' run ends, whether or not a statement throws.
 		DAL.AutoCloseConnection = False
+		Try
 
 		' This is created before GenerateRevalueRates runs, on the same open connection.
 		transactions = "create table #revaluerate (CurrencyID2 varchar(30) null, PreviousRate decimal(24,7) null, CurrentRate decimal(24,7) null) "
@@ -503,7 +504,9 @@ Partial Public Class Common
 				addTable(dt, "PreviousGLTransactions")
 			End If
 		End If
-		DAL.AutoCloseConnection = True
+		Finally
+			DAL.AutoCloseConnection = True
+		End Try
 		Return setResponse()
 	End Function
 End Class

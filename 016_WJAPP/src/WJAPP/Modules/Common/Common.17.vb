@@ -48,6 +48,7 @@ Namespace WJAPP.Modules.Common
             IncludeUnPosting = OverrideBlank(parms("IncludeUnpostingHistory"), 0L, "") <> 0
             RevalueRates = parms("RevalueRates")
             db.AutoCloseConnection = False
+            Try
 
             sSQL = "create table #revaluerate (CurrencyID2 varchar(30) null, PreviousRate decimal(24,7) null, CurrentRate decimal(24,7) null) "
 
@@ -171,7 +172,9 @@ Namespace WJAPP.Modules.Common
                 dt = db.ExecuteDataTable("sptTransactionDetailList")
                 If db.Populated Then addTable(dt, "PreviousGLTransactions")
             End If
-            db.AutoCloseConnection = True
+            Finally
+                db.AutoCloseConnection = True
+            End Try
             Return setResponse()
 
         End Function
@@ -206,6 +209,7 @@ Namespace WJAPP.Modules.Common
             IncludeUnPosting = OverrideBlank(parms("IncludeUnpostingHistory"), 0L, "") <> 0
             RevalueRates = parms("RevalueRates")
             db.AutoCloseConnection = False
+            Try
 
             sSql = "create table #revaluerate (CurrencyID2 varchar(30) null, PreviousRate decimal(24,7) null, CurrentRate decimal(24,7) null) "
 
@@ -319,7 +323,9 @@ Namespace WJAPP.Modules.Common
                 If db.Populated Then addTable(dt, "PreviousGLTransactions")
             End If
 
-            db.AutoCloseConnection = True
+            Finally
+                db.AutoCloseConnection = True
+            End Try
             Return setResponse()
 
         End Function
