@@ -650,6 +650,7 @@ Public Class ImportX
 
     Private columnTranslation As Hashtable
     Private columnMapCnt As Integer
+    Private headerNames As New Hashtable(System.StringComparer.OrdinalIgnoreCase)
     Private validateRowMap As Hashtable
     Private entityKeys As New Hashtable
     Private entityKey As Long
@@ -787,6 +788,7 @@ Public Class ImportX
         columnMap.Add("col_0", "")
         columnMapCnt = 1
         columnMapFileHeaders = New ASObject
+        headerNames = New Hashtable(System.StringComparer.OrdinalIgnoreCase)
 
         If parentChildMode Then
           dtData.Columns.Add("col_1", Type.GetType("System.String"))
@@ -833,7 +835,7 @@ Public Class ImportX
             If inName Then
               'ignores textqualifier instance in the value
               If cLastChar = ksStringQualifier Then
-                If Not dtData.Columns.Contains(nameChars) Then 'if name already used throw error
+                If Not headerNames.Contains(nameChars.Trim) Then 'if name already used throw error
                   addColumn(nameChars)
                 Else
                   appendError("There are duplicate columns specified", "row", "", "")
@@ -848,7 +850,7 @@ Public Class ImportX
               End If
               'this handles last column
               If iLoop = Len(sLine) - 1 And colNum <= dtData.Columns.Count Then
-                If Not dtData.Columns.Contains(nameChars) Then 'if name already used throw error
+                If Not headerNames.Contains(nameChars.Trim) Then 'if name already used throw error
                   addColumn(nameChars)
                 Else
                   appendError("There are duplicate columns specified", "row", "", "")
@@ -859,7 +861,7 @@ Public Class ImportX
                 nameChars = ""
               End If
             Else
-              If Not dtData.Columns.Contains(nameChars) Then 'if name already used throw error
+              If Not headerNames.Contains(nameChars.Trim) Then 'if name already used throw error
                 addColumn(nameChars.Trim)
               Else
                 appendError("There are duplicate columns specified", "row", "", "")
@@ -877,7 +879,7 @@ Public Class ImportX
                 inName = False
                 nameChars &= curChar
                 If iLoop = Len(sLine) - 1 Then
-                  If Not dtData.Columns.Contains(nameChars) Then 'if name already used throw error
+                  If Not headerNames.Contains(nameChars.Trim) Then 'if name already used throw error
                     addColumn(nameChars.Trim)
                   Else
                     appendError("There are duplicate columns specified", "row", "", "")
@@ -895,7 +897,7 @@ Public Class ImportX
                 nameChars &= curChar
               End If
               If iLoop = Len(sLine) - 1 Then
-                If Not dtData.Columns.Contains(nameChars) Then 'if name already used throw error
+                If Not headerNames.Contains(nameChars.Trim) Then 'if name already used throw error
                   addColumn(nameChars.Trim)
                 Else
                   appendError("There are duplicate columns specified", "row", "", "")
@@ -963,6 +965,7 @@ Public Class ImportX
         End If
       Else
         columnMap.Add(colIndex, "click to map")
+        If colName.Trim.Length > 0 AndAlso Not headerNames.Contains(colName.Trim) Then headerNames.Add(colName.Trim, colIndex)
         If parentChildMode = True Then
           If objTemp IsNot Nothing AndAlso u.OverrideBlank(objTemp("section")) = "header" Then
             columnHeaderMap.Add(colIndex, colName)
