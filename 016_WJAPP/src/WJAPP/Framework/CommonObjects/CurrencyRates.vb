@@ -591,7 +591,12 @@ Public Class CurrencyRates
 
                     ' If there is no daily rate history
                     ' then get the daily rate from getRateFeed and retry
-                    If rateHistory > 1 Then
+                    Dim blockCurrencyDailyRates As Long = 0
+                    Dim preferences As DataRow = f.GetPreferenceRow(companyKey)
+                    If preferences IsNot Nothing Then
+                        blockCurrencyDailyRates = u.OverrideNull(preferences("BlockCurrencyDailyRates"), 0)
+                    End If
+                    If rateHistory > 1 And blockCurrencyDailyRates = 0 Then
                         getRateFromFeed(companyKey, glCompanyKey, currencyID, asOfDate, "")
                         .RemoveParameters(False)
                         .AddParameter("@CompanyKey", companyKey, 0, 0)

@@ -98,8 +98,9 @@ Namespace WJAPP.Modules.Admin
 				For Each drv In dv
 					drv("EffectiveDate") = common.ToLocalTime(CDate(drv("EffectiveDate")), CInt(timeZoneIndex), -1, #1/1/1900#)
 				Next
+				Return dv.ToTable()
 			End If
-			Return dv.ToTable()
+			Return Nothing
 		End Function
 
 		Public Function getRateFromFeed(ByVal request As ASObject) As ASObject
