@@ -86,7 +86,7 @@ Public Class [Global]
 					Dim cSystemWS As XmlElement = l(0)
 					If Not cSystemWS Is Nothing Then
 						'should be in system.webserver handlers add - 
-						'<add name="CalDAVOptions" path="*" verb="OPTIONS" modules="IsapiModule" scriptProcessor="C:\Windows\Microsoft.NET\Framework64\v4.0.30319\aspnet_isapi.dll" resourceType="Unspecified" requireAccess="Script" preCondition="classicMode,runtimeVersionv2.0,bitness32" type="GALTEVIO.Framework.CommonFunctions.WJHttpHandler" />
+						'<add name="CalDAVOptions" path="*" verb="OPTIONS" modules="IsapiModule" scriptProcessor="C:\Windows\Microsoft.NET\Framework64\v4.0.30319\aspnet_isapi.dll" resourceType="Unspecified" requireAccess="Script" preCondition="classicMode,runtimeVersionv4.0,bitness64" type="GALTEVIO.Framework.CommonFunctions.WJHttpHandler" />
 						'Only add NO OMPTION
 						Dim cHandla As XmlNodeList = cSystemWS.GetElementsByTagName("handlers")
 						If Not cHandla Is Nothing Then
@@ -112,7 +112,7 @@ Public Class [Global]
 											u.XMLSetAttrValue(a, newHndlas, "scriptProcessor", "C:\Windows\Microsoft.NET\Framework64\v4.0.30319\aspnet_isapi.dll")
 											u.XMLSetAttrValue(a, newHndlas, "resourceType", "Unspecified")
 											u.XMLSetAttrValue(a, newHndlas, "requireAccess", "Script")
-											u.XMLSetAttrValue(a, newHndlas, "preCondition", "classicMode,runtimeVersionv2.0,bitness32")
+											u.XMLSetAttrValue(a, newHndlas, "preCondition", "classicMode,runtimeVersionv4.0,bitness64")
 											u.XMLSetAttrValue(a, newHndlas, "type", "GALTEVIO.Framework.CommonFunctions.WJHttpHandler")
 											optRequiresUpdate = True
 										End If
