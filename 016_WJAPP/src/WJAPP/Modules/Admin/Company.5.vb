@@ -300,7 +300,7 @@ Partial Public Class Company
       dfaLoginUserGoogle = mDFAUser.GetService(DfaService.v1_19.LoginRemoteService)
       user = dfaLoginUserGoogle.authenticate(DFAUserID, DFAPassword)
 
-      _billboardCredentials.Add("userName", msDFAUserID)
+      _billboardCredentials.Add("userName", DFAUserID)
       _billboardCredentials.Add("authToken", user.token)
       mDFAUser = New DfaUser(_billboardCredentials)
 
