@@ -889,6 +889,7 @@ Public Class Layout
 
         objData.AutoCloseConnection = False
         objData.BeginTransaction()
+        Try
         layoutKey = UpdateLayoutHeader(layoutObj)
         If layoutKey > 0 Then
             'Delete current children
@@ -948,7 +949,12 @@ Public Class Layout
         Else
             objData.CommitTransaction()
         End If
-        objData.CloseConnection()
+        Catch
+            objData.RollbackTransaction()
+            Throw
+        Finally
+            objData.CloseConnection()
+        End Try
 
         response("key") = layoutKey
         Return setResponse()
