@@ -340,7 +340,7 @@ Namespace WJAPP.Modules.Billing
                 DB.AddParameter("@CCNumber", SqlDbType.VarChar, 200, OverrideBlank(company("CCNumber")))
                 DB.AddParameter("@ExpMonth", SqlDbType.VarChar, 2, company("ExpMonth"))
                 DB.AddParameter("@ExpYear", SqlDbType.VarChar, 2, company("ExpYear"))
-                DB.AddParameter("@CVV", SqlDbType.VarChar, 10, company("CVV"))
+                DB.AddParameter("@CVV", SqlDbType.VarChar, 10, DBNull.Value)
                 DB.AddParameter("@AuthCode", SqlDbType.VarChar, 100, authCode)
                 DB.AddParameter("@CurrencyID", SqlDbType.VarChar, 10, currencyID)
                 DB.AddParameter("@CashAccountKey", SqlDbType.Int, DBValue(iCCProcessingCashAccountKey, 0))

@@ -310,7 +310,7 @@ Partial Public Class ClientInvoice
             db.AddParameter("@CCNumber", SqlDbType.VarChar, 200, DBValue(Encrypt(sCCNumber, True)))
             db.AddParameter("@ExpMonth", SqlDbType.VarChar, 2, DBValue(sExpMonth))
             db.AddParameter("@ExpYear", SqlDbType.VarChar, 2, DBValue(sExpYear))
-            db.AddParameter("@CVV", SqlDbType.VarChar, 10, DBValue(sCVV))
+            db.AddParameter("@CVV", SqlDbType.VarChar, 10, DBNull.Value)
             db.AddParameter("@AuthCode", SqlDbType.VarChar, 100, DBValue(oc.AuthCode))
             db.AddParameter("@ReferenceNumber", SqlDbType.VarChar, 100, DBValue(Right(sCCNumber, 4) & "-" & oc.AuthCode))
             db.ExecNonQuery("sptCheckUpdateCC")

@@ -375,7 +375,7 @@ Public Class CreditCardReceipt
       db.AddParameter("@CCNumber", SqlDbType.VarChar, 200, u.DBValue(ccNumberEncrypted))
       db.AddParameter("@ExpMonth", SqlDbType.VarChar, 2, u.DBValue(ccData("ExpMonth")))
       db.AddParameter("@ExpYear", SqlDbType.VarChar, 2, u.DBValue(ccData("ExpYear")))
-      db.AddParameter("@CVV", SqlDbType.VarChar, 10, u.DBValue(ccData("CVV")))
+      db.AddParameter("@CVV", SqlDbType.VarChar, 10, DBNull.Value)
       db.AddParameter("@AuthCode", SqlDbType.VarChar, 100, u.DBValue(ccData("AuthCode")))
       db.AddParameter("@CurrencyID", SqlDbType.VarChar, 10, currencyID)
       db.AddParameter("@CashAccountKey", SqlDbType.Int, u.DBValue(accountKey, 0))
