@@ -661,6 +661,9 @@ Namespace WJAPP.Modules.GL
                         Else
                             transactionType = "Increase"
                         End If
+                    ElseIf FIData("FileContents") = "withdrawls_positive" AndAlso u.OverrideBlank(parsedline("Amount"), 0, "", 2) < 0 Then
+                        transactionType = "Increase"
+                        parsedline("Amount") *= -1
                     Else
                         transactionType = "Decrease"
                     End If
@@ -860,6 +863,12 @@ Namespace WJAPP.Modules.GL
             End If
 
             If results Is Nothing Then results = ""
+            If HasNoDecimal AndAlso results.ToString.Length > 0 AndAlso Not results.ToString.Contains(".") Then
+                Do While results.ToString.Length < 2
+                    results = "0" & results
+                Loop
+                results = results.ToString.Insert(results.ToString.Length - 2, ".")
+            End If
             If OverrideData Is Nothing Then OverrideData = results
 
             results = u.OverrideBlank(results.Replace("\*\", ","), OverrideData)
