@@ -764,6 +764,7 @@ Public Class JournalEntry
             db.ExecNonQuery("spGLPostJournalEntry")
         Catch ex As Exception
             appendError(ex.Message, "row")
+            Return setResponse()
         End Try
 
         Dim fnc As New Functions
