@@ -322,7 +322,7 @@ Namespace WJAPP.Modules.Projects
                 If d.Populated Then
                     For Each row As DataRowView In dv
                         Dim projectEstimateKey As Long = u.OverrideNull(row("ProjectEstimateKey"))
-                        projectKey = u.OverrideNull(row("ProjectKey"))
+                        Dim lProjKey As Long = u.OverrideNull(row("ProjectKey"))
                         estName = u.OverrideNull(row("EstimateName"))
 
                         d.RemoveParameters(False)
@@ -332,11 +332,11 @@ Namespace WJAPP.Modules.Projects
                         d.AddParameter("@ApprovedQty", 0)
                         d.AddParameter("@Internal", 1)
                         d.ExecNonQuery("sptEstimateChangeStatus")
-                        If d.ReturnValue > 0 Then
+                        If d.ReturnValue >= 0 Then
                             sendEmail(projectEstimateKey, EstimateStatus.Approved)
-                            f.LogEvent(userKey, "Estimate", projectEstimateKey, "Approved", projectKey,
+                            f.LogEvent(userKey, "Estimate", projectEstimateKey, "Approved", lProjKey,
                                   "Estimate " & estName & " was approved internally", projNum)
-                            addAutomationEvent("project", "budgetApproved", projectKey, projectEstimateKey.ToString, "", Nothing, False, Nothing)
+                            addAutomationEvent("project", "budgetApproved", lProjKey, projectEstimateKey.ToString, "", Nothing, False, Nothing)
                             estimateUpdatedRTN(projectEstimateKey)
                         End If
                     Next
