@@ -1178,7 +1178,7 @@ Public Class RemoteObjectHandler
         Dim newKey As Long = Nothing
 
         For Each rw In keyMapArray
-            If rw.OldKey = oldKey Then newKey = rw.NewKey
+            If rw.OldKey = oldKey AndAlso rw.NewKey > 0 Then newKey = rw.NewKey
             If newKey > 0 Then Exit For
         Next
 
