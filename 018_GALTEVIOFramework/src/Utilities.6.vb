@@ -344,6 +344,7 @@ Partial Public Class Utilities
 
         'Save current sort - We'll reset later
         Dim sSort As String = oDataView.Sort
+        Dim sHoldFilter As String = oDataView.RowFilter
 
         '**sort by Key Field
         moDataView = oDataView
@@ -354,6 +355,7 @@ Partial Public Class Utilities
 
         'Reset Sort
         oDataView.Sort = sSort
+        oDataView.RowFilter = sHoldFilter
 
     End Sub
 
@@ -384,8 +386,8 @@ Partial Public Class Utilities
                 sSubDate = RollupDate(CLng(oRow.Item(sKeyField)), oDataView.Table.Copy.DefaultView, sKeyField, sParentKeyField, sRollupFieldName, sParentRollupFieldName, Direction)
                 'Set values back to GridDataView
                 moDataView.Sort = sKeyField
-                ' Clears the filter so Find can reach any row. The caller's RowFilter is not
-                ' restored afterwards.
+                ' Clears the filter so Find can reach any row. RollupDates puts the caller's
+                ' RowFilter back afterwards.
                 moDataView.RowFilter = ""
                 ' Find returns -1 when the key is missing.
                 lRow = OverrideNull(moDataView.Find(oRow.Item(sKeyField)), -1)
@@ -450,6 +452,7 @@ Partial Public Class Utilities
 
         'Save current sort - We'll reset later
         Dim sSort As String = oDataView.Sort
+        Dim sHoldFilter As String = oDataView.RowFilter
 
         '**sort by Key Field
         moDataView = oDataView
@@ -460,6 +463,7 @@ Partial Public Class Utilities
 
         'Reset Sort
         oDataView.Sort = sSort
+        oDataView.RowFilter = sHoldFilter
 
     End Sub
 
@@ -470,6 +474,7 @@ Partial Public Class Utilities
 
         'Save current sort - We'll reset later
         Dim sSort As String = oDataView.Sort
+        Dim sHoldFilter As String = oDataView.RowFilter
 
         '**sort by Key Field
         moDataView = oDataView
@@ -481,6 +486,7 @@ Partial Public Class Utilities
 
         'Reset Sort
         oDataView.Sort = sSort
+        oDataView.RowFilter = sHoldFilter
 
     End Sub
     Public Sub RollupValues(ByRef oDataView As DataView, ByVal sKeyField As String, ByVal sParentKeyField As String, ByVal sRollupFieldName As String, ByVal sParentRollupFieldName As String, ByVal sFilter As String)
@@ -560,6 +566,7 @@ Partial Public Class Utilities
         'verify that view is not nothing and save current view sort
         If oDataView Is Nothing Then Exit Sub
         Dim sSort As String = oDataView.Sort
+        Dim sHoldFilter As String = oDataView.RowFilter
 
         'change sort to keyfield
         moDataView = oDataView
@@ -578,6 +585,7 @@ Partial Public Class Utilities
 
         'restore original view sort
         oDataView.Sort = sSort
+        oDataView.RowFilter = sHoldFilter
     End Sub
 
     ''' <summary>

@@ -587,6 +587,7 @@ Partial Public Class Utilities
 
         If dv Is Nothing Then
             If OptionIfEmpty Then Return "<option value=''></option>"
+            Return ""
         End If
         ' A missing field yields a single warning option instead of an exception.
         If Not dv.Table.Columns.Contains(sDisplayText) Then Return "<option value=''>********** Display Field Does Not Exist *******************</option>"
