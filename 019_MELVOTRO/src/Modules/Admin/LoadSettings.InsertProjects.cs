@@ -121,8 +121,12 @@ namespace MELVOTRO.Modules.Admin
             try {
                 d.ExecNonQuery("spLoadStandardGLAccount");
             }
-            catch (Exception) 
+            catch (System.Data.SqlClient.SqlException ex) when (ex.Number == 2627 || ex.Number == 2601)
             {
+            }
+            catch (Exception ex)
+            {
+                msbStatus.Append("<br>GL Account " + sAccountNumber + " Error: " + ex.Message);
             }
         }
 
