@@ -83,6 +83,9 @@ Partial Class invoice_payment
         Case "Unapprove"
           UnApprove()
           GetInvoiceInfo()
+        Case "Reject"
+          Reject()
+          GetInvoiceInfo()
         Case "Print"
           Print()
         Case "Save"
@@ -247,7 +250,8 @@ Partial Class invoice_payment
     d.AddParameter("@InvoiceKey", SqlDbType.Int, 16, u.DBValue(mlInvoiceKey), 0, 0)
     Dim dr As DataRow = d.ExecuteDataRow("sptInvoiceGetFull")
     If Not d.Populated Then
-      ' ERROR
+      AddCloseScript()
+      Exit Function
     End If
     msClientName = u.OverrideNull(dr("ClientName"))
     msInvoiceNumber = u.OverrideNull(dr("InvoiceNumber"))
@@ -367,6 +371,7 @@ Partial Class invoice_payment
   End Function
 
   Private Function Post() As Boolean
+    If Not s.Right("gl_postclientinvoice") Then Return False
     Dim lRet As Int32
     d.RemoveParameters()
     d.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
@@ -384,6 +389,7 @@ Partial Class invoice_payment
   End Function
 
   Private Function UnPost() As Boolean
+    If Not s.Right("gl_unpost") Then Return False
     Dim lRet As Int32
     d.RemoveParameters()
     d.AddParameter("@InvoiceKey", mlInvoiceKey, 0, 0)
@@ -451,9 +457,18 @@ Partial Class invoice_payment
   End Sub
 
   Private Sub Approve()
+    If mlApprovedByKey <> s.UserKey Then Exit Sub
     d.RemoveParameters()
     d.AddParameter("@InvoiceKey", mlInvoiceKey, 0, 0)
     d.AddParameter("@Status", 4, 0, 0)
+    d.ExecNonQuery("sptInvoiceChangeStatus")
+  End Sub
+
+  Private Sub Reject()
+    If mlApprovedByKey <> s.UserKey Then Exit Sub
+    d.RemoveParameters()
+    d.AddParameter("@InvoiceKey", mlInvoiceKey, 0, 0)
+    d.AddParameter("@Status", 3, 0, 0)
     d.ExecNonQuery("sptInvoiceChangeStatus")
   End Sub
 
