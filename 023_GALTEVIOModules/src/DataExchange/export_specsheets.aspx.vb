@@ -90,6 +90,7 @@ Public Class export_specsheets
             Dim fi As New IO.FileInfo(u.EndsWith(msFolder, "\") & msFileName)
             If fi.Exists Then
               Dim bt As IO.FileStream = New IO.FileStream(fi.FullName, IO.FileMode.Open, IO.FileAccess.Read)
+              Try
               ' The chunk size falls back to 1024000 bytes. It must fit an Int32 because of the
               ' CInt below.
               Dim lngChunkSize As Long = u.OverrideBlank(u.GetAppSetting("DownloadChunkSize"), 1024000, "")
@@ -119,6 +120,9 @@ Public Class export_specsheets
               ' would skip any later code.
               bt.Close()
               bt = Nothing
+              Finally
+                If bt IsNot Nothing Then bt.Close()
+              End Try
 
               Response.End()
 
