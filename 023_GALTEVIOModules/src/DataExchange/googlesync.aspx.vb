@@ -749,6 +749,7 @@ Public Class googlesync
             Next
         Catch ex As Exception
             u.logToFile(" **** GoogleSync Error (synchronize - exception) - " & ex.Message & "**** ", 1, "logfile.wjlog")
+            addError(ex.Message)
         End Try
 
     End Sub
@@ -1025,7 +1026,7 @@ Public Class googlesync
 
         Dim timezoneInfoXML As XmlElement
         Dim timeZone As Int64
-        If mlTimeZoneIndex = 0 Then
+        If tzIdz = 0 Then
             timeZone = mlTimeZoneIndex
         Else
             timeZone = tzIdz
