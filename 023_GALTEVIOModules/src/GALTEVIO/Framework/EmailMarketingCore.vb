@@ -959,7 +959,7 @@ Namespace Global.GALTEVIO.Framework
                     Case "U"
                         entity = "tUser"
                         rowDR = f.GetUserRow(entityKey)
-                        name = f.GetUserName(u.OverrideBlank(rowDR("OwnerKey"), 0, ""))
+                        name = f.GetUserName(entityKey)
                         If u.OverrideNull(rowDR("OwnerKey"), 0) > 0 Then
                             owner = f.GetUserName(CLng(rowDR("OwnerKey")))
                         End If
