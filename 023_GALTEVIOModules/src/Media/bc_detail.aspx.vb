@@ -1246,7 +1246,7 @@ Namespace Media
 				mlHeaderTaskKey = u.OverrideNull(row("TaskKey"), 0)
 				miHeaderGetMarkupFrom = u.OverrideNull(row("GetMarkupFrom"), 2)
 				mdHeaderMarkup = u.OverrideNull(row("BCCommission"), 0, 2)
-				mcAppliedCost = u.OverrideNull(row("AppliedCost"), 0, 2)
+				mcAppliedNet = u.OverrideNull(row("AppliedCost"), 0, 2)
 				miBilled = u.OverrideNull(row("Billed"), 0)
 				msFlightStartDate = u.OverrideNull(row("FlightStartDate"), "")
 				msFlightEndDate = u.OverrideNull(row("FlightEndDate"), "")
