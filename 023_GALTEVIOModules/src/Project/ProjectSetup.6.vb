@@ -69,7 +69,7 @@ Namespace Project
             '  read in session variables.
             Dim iIncludeUnApprovedTransactions As Short = u.OverrideBlank(dbsession.Session("IncludeUnapprovedTransactions"), 1, "")
             Dim iIncludeSalesTaxes As Short = u.OverrideBlank(dbsession.Session("snap_includesalestaxes"), 1, "")
-            Dim iAllocateBy As Short = u.OverrideBlank(dbsession.Session("snap_allocateby"), 1, "")
+            Dim iAllocateBy As Short = u.OverrideBlank(dbsession.Session("snap_allocateby"), 3, "")
             Dim iRateCalcMethod As Short = u.OverrideBlank(dbsession.Session("snap_ratecalcmethod"), 1, "")
 
             Dim dWIPTotal As Double = 0
