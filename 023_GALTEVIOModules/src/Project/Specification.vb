@@ -485,6 +485,8 @@ Public Class Specification
             Else
                 d.CommitTransaction()
             End If
+        Else
+            d.RollbackTransaction()
         End If
 
         Return d

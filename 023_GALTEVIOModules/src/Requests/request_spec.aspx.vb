@@ -369,6 +369,8 @@ Namespace Requests
 				d.ExecNonQuery("spCF_tObjectFieldSetDelete")
 			Catch
 				d.RollbackTransaction()
+				u.ErrorAdd("This value could not be deleted")
+				Exit Sub
 			End Try
 
 			' then delete this record
@@ -379,6 +381,8 @@ Namespace Requests
 				d.ExecNonQuery("sptSpecSheetDelete")
 			Catch
 				d.RollbackTransaction()
+				u.ErrorAdd("This value could not be deleted")
+				Exit Sub
 			End Try
 
 			If d.ErrorCount = 0 Then
@@ -392,6 +396,8 @@ Namespace Requests
 					End If
 					mbAddMode = False
 				End If
+			Else
+				d.RollbackTransaction()
 			End If
 
 
