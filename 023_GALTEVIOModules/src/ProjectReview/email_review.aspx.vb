@@ -96,7 +96,7 @@ Public Class email_review
 
 	Protected Function FormatDescription(ByVal row As DataRowView) As String
 		If u.OverrideNull(row("Description")).Length > 0 Then
-			Return "<tr><td class=""formlabel"">" & Replace(row("Description"), Chr(13) & Chr(10), "<br>") & "</td></tr>"
+			Return "<tr><td class=""formlabel"">" & Replace(HttpUtility.HtmlEncode(row("Description")), Chr(13) & Chr(10), "<br>") & "</td></tr>"
 		Else
 			Return ""
 		End If

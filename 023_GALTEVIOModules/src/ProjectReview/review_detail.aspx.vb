@@ -1347,7 +1347,7 @@ Namespace ProjectReview
 
         Private Function ThumbnailPage(ByRef row As DataRowView) As String
 
-            If row("AttachmentKey") > 0 Then
+            If u.OverrideNull(row("AttachmentKey"), 0) > 0 Then
 
                 Return u.BuildLink("../commonpages/attachment_thumbnail.aspx", "AttachmentKey=" & row("AttachmentKey"))
 
