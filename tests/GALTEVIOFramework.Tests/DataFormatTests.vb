@@ -37,6 +37,28 @@ Public Class DataFormatTests
     End Sub
 
     <Fact>
+    Public Sub DDBuildDropDown_NoViewAndNoEmptyOptionGivesNothingToList()
+        Assert.Equal("", New Utilities().DDBuildDropDown(CType(Nothing, DataView), "Name", "Key", False))
+    End Sub
+
+    <Fact>
+    Public Sub RollupValues_KeepsTheCallersRowFilter()
+        Dim table As New DataTable()
+        table.Columns.Add("Key", GetType(Integer))
+        table.Columns.Add("ParentKey", GetType(Integer))
+        table.Columns.Add("Amount", GetType(Double))
+        table.Rows.Add(1, 0, 0.0)
+        table.Rows.Add(2, 1, 5.0)
+        table.Rows.Add(3, 1, 7.5)
+        Dim view As DataView = table.DefaultView
+        view.RowFilter = "ParentKey = 0"
+        Dim u As New Utilities()
+        u.RollupValues(view, "Key", "ParentKey", "Amount")
+        Assert.Equal(1, view.Count)
+        Assert.Equal(12.5, CDbl(view(0)("Amount")))
+    End Sub
+
+    <Fact>
     Public Sub VCardWriter_EncodesNonAsciiAsQuotedPrintable()
         Dim card As New vCard.VCard With {.Surname = "Müller", .GivenName = "Ann", .FormattedName = "Ann Müller", .Org = "Acme"}
         card.Phones.Add(New vCard.PhoneNumber With {.Number = "555-1234", .HomeWorkTypes = vCard.HomeWorkTypes.WORK, .PhoneTypes = vCard.PhoneTypes.VOICE})

@@ -50,8 +50,21 @@ Public Class DataExchangeTests
         Assert.StartsWith("This file contains two columns with the same name (Name)", errors(0)("message"))
     End Sub
 
-    ''' <summary>An Export's text after one of its formatters ran over the given rows.</summary>
-    Private Shared Function Formatted(ByVal rows As DataTable, ByVal formatter As String) As String
+    ' Header names are checked against each other, not against the positional column names: a
+    ' header "2" or "3" is taken, and an unmapped column named twice is refused.
+    <Fact>
+    Public Sub ParseFile_ChecksHeaderNamesNotColumnPositions()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        Dim response As ASObject = Parse("Name,2,3" & vbCrLf & "Acme,5,6" & vbCrLf)
+        Assert.Null(response("errors"))
+        Assert.Equal({"1", "not imported", "Acme", "5", "6"}, CType(response("data"), ASObject)("table").Rows(0).ItemArray)
+
+        Dim errors As ArrayList = Parse("Name,Notes,Notes" & vbCrLf & "Acme,x,y" & vbCrLf)("errors")
+        Assert.Equal("There are duplicate columns specified", errors(0)("message"))
+    End Sub
+
+    ''' <summary>An Export's text after one of its formatters ran over the given rows (and detail rows).</summary>
+    Private Shared Function Formatted(ByVal rows As DataTable, ByVal formatter As String, Optional ByVal details As DataTable = Nothing) As String
         ' Made without running its field set-up (its DAL, Utilities and StringBuilder); the fields the
         ' formatters read are set here, as GetData sets them from the database.
         Dim t As Type = GetType(GALTEVIO.Modules.DataExchange.Export)
@@ -60,6 +73,7 @@ Public Class DataExchangeTests
         t.GetField("u", flags).SetValue(export, New GALTEVIO.Framework.Utilities())
         t.GetField("sb", flags).SetValue(export, New System.Text.StringBuilder())
         t.GetField("dvHeader", flags).SetValue(export, rows.DefaultView)
+        If details IsNot Nothing Then t.GetField("dvDetail", flags).SetValue(export, details.DefaultView)
         t.GetField("mbHasRecords", flags).SetValue(export, True)
         t.GetMethod(formatter, flags).Invoke(export, Nothing)
         Return t.GetField("sb", flags).GetValue(export).ToString()
@@ -83,6 +97,28 @@ Public Class DataExchangeTests
         Dim lines As String() = Formatted(customers, "FormatCustomersPeachTree").Split({vbCrLf}, StringSplitOptions.None)
         Assert.Equal(49, lines(0).Split(","c).Length)
         Assert.Equal("ACME,""Acme, Inc."",FALSE,FALSE,Ann Lee,1 Main St,,Leeds,WY,LS1,UK,,,,,,,,,,,555,,,,,4000," & New String(","c, 21), lines(1))
+    End Sub
+
+    ' A voucher line whose description holds a comma and runs past 160 characters is cut to 160
+    ' and still closed by its quote in the Peachtree CSV.
+    <Fact>
+    Public Sub Export_Vouchers_CutsALongDescriptionInsideItsQuotes()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        Dim vouchers As New DataTable()
+        For Each c In {"VoucherKey", "VendorID", "InvoiceNumber", "InvoiceDate", "DueDate", "APAccount", "LineCount"}
+            vouchers.Columns.Add(c, GetType(String))
+        Next
+        vouchers.Rows.Add("1", "V1", "INV1", DBNull.Value, DBNull.Value, "2000", "1")
+        Dim lines As New DataTable()
+        lines.Columns.Add("VoucherKey", GetType(Integer))
+        For Each c In {"ShortDescription", "ExpenseAccount", "TotalCost"}
+            lines.Columns.Add(c, GetType(String))
+        Next
+        Dim description As String = "Paper, ream " & New String("x"c, 170)
+        lines.Rows.Add(1, description, "6000", "12.50")
+
+        Dim rows As String() = Formatted(vouchers, "FormatVouchersPeachtree", lines).Split({vbCrLf}, StringSplitOptions.None)
+        Assert.EndsWith("," & """" & Left(description, 160) & """,6000,,12.50,,FALSE,,1", rows(1))
     End Sub
 
 End Class

@@ -38,4 +38,33 @@ Public Class GridTests
                         "</tr><tr><td class=""listfooter"">&nbsp;</td>" & vbCrLf & "<td class=""listfooter"" align=""right"">3.75</td>" & vbCrLf & "</tr></table>", html)
     End Sub
 
+    ' A summed column shown through DisplayText still adds its fields into the total row.
+    <Fact>
+    Public Sub DataGrid_TotalsSummedColumnShownAsText()
+        Dim rows As New DataTable()
+        rows.Columns.Add("Price", GetType(Double))
+        rows.Columns.Add("Tax", GetType(Double))
+        rows.Rows.Add(10, 2.5)
+        rows.Rows.Add(4, 0.5)
+        Dim session As New GALTEVIO.Framework.DBSession()
+        GetType(GALTEVIO.Framework.DBSession).GetField("strings", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(session, New GALTEVIO.Framework.DBSession())
+
+        Dim grid As New DataGrid With {.s = session, .DataSource = rows.DefaultView, .ShowTotals = True}
+        grid.AddDataItem(New DataItem With {.DataField = "Price|Tax", .HeaderText = "Gross", .DisplayText = "incl. tax", .ShowSubTotal = True})
+
+        Dim configSystem As FieldInfo = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim appConfig As Object = configSystem.GetValue(Nothing)
+        HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New StringWriter()))
+        Dim sw As New StringWriter()
+        Try
+            grid.DataBind()
+            grid.RenderControl(New HtmlTextWriter(sw))
+        Finally
+            HttpContext.Current = Nothing
+            configSystem.SetValue(Nothing, appConfig)
+        End Try
+
+        Assert.EndsWith("<td class=""listfooter"">17</td>" & vbCrLf & "</tr></table>", sw.ToString())
+    End Sub
+
 End Class

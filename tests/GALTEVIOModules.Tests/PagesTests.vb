@@ -33,4 +33,55 @@ Public Class PagesTests
         Assert.Equal("", New CustomFields().RenderForInput())
     End Sub
 
+    ''' <summary>A page's protected method, run on a page made without its constructor (Mono's Page reads the web configuration there).</summary>
+    Private Shared Function PageCall(pageType As Type, method As String, ParamArray args As Object()) As Object
+        Dim page As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(pageType)
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        GetType(GALTEVIO.Framework.Page).GetField("u", flags).SetValue(page, New GALTEVIO.Framework.Utilities())
+        Return pageType.GetMethod(method, flags).Invoke(page, args)
+    End Function
+
+    ' Text that users entered is written into the review and approval pages as text.
+    <Fact>
+    Public Sub ReviewAndApproval_FormatUserText_EncodesIt()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        Dim items As New DataTable()
+        items.Columns.Add("Description", GetType(String))
+        items.Rows.Add("Tom & Jerry" & vbCrLf & "Width < 10 cm")
+        Assert.Equal("<tr><td class=""formlabel"">Tom &amp; Jerry<br>Width &lt; 10 cm</td></tr>",
+                     PageCall(GetType(GALTEVIO.Modules.Approve.approve_digitalart), "FormatDescription", items.DefaultView(0)))
+
+        Dim lines As New DataTable()
+        lines.Columns.Add("LineType", GetType(Integer))
+        lines.Columns.Add("LineLevel", GetType(Integer))
+        lines.Columns.Add("LineSubject", GetType(String))
+        lines.Rows.Add(2, 1, "Banners <300x250> & print")
+        Dim configSystem As FieldInfo = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim appConfig As Object = configSystem.GetValue(Nothing)
+        HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New StringWriter()))
+        Try
+            Assert.Equal("<div style=""margin-left:10px"">Banners &lt;300x250&gt; &amp; print</div>",
+                         PageCall(GetType(GALTEVIO.Modules.Approval.approve_invoice), "FormatSubject", lines.DefaultView(0)))
+        Finally
+            HttpContext.Current = Nothing
+            configSystem.SetValue(Nothing, appConfig)
+        End Try
+    End Sub
+
+    ' A no-detail summary line (1) holds a sub item detail line (2), which holds line 3: both are hidden.
+    <Fact>
+    Public Sub InvoiceLine_HiddenFlags_HideGrandchildrenOfNoDetailSummary()
+        Dim lines As New DataTable()
+        For Each c In {"InvoiceLineKey", "ParentLineKey", "DisplayOption", "DOHidden"}
+            lines.Columns.Add(c, GetType(Integer))
+        Next
+        lines.Columns.Add("LineSubject", GetType(String))
+        lines.Rows.Add(1, 0, 1, 0, "Design")
+        lines.Rows.Add(2, 1, 2, 0, "Layout")
+        lines.Rows.Add(3, 2, 2, 0, "Proofs")
+        PageCall(GetType(GALTEVIO.Modules.Billing.invoice_line), "setHiddenFlags", New DataView(lines) With {.Sort = "InvoiceLineKey"})
+
+        Assert.Equal({0, 1, 1}, lines.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("DOHidden"))).ToArray())
+    End Sub
+
 End Class
