@@ -1085,14 +1085,14 @@ Partial Public Class DAL
                 .DestinationTableName = destinationTableName
                 If Not moConnection.State = ConnectionState.Open Then moConnection.Open()
                 .WriteToServer(destTable, DataRowState.Added)
-                FinishCommand()
 
             End With
             Return True
         Catch ex As Exception
             AddError(ex.Message)
-            FinishCommand()
             Return False
+        Finally
+            FinishCommand()
         End Try
 
     End Function
