@@ -56,10 +56,8 @@ Partial Public Class Functions
                         asoResult("ErrorCode") = 3
                         Return asoResult
                     End If
-                    System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr) = Date.Now.Ticks
-                Else
-                    System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr) = Date.Now.Ticks
                 End If
+                System.Web.HttpContext.Current.Application("LoginAttempts")(ipAddr) = Date.Now.Ticks
             End If
         Finally
             System.Web.HttpContext.Current.Application.UnLock()
