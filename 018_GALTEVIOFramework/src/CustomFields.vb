@@ -858,8 +858,8 @@ Public Class CustomFields
 
         mbValidated = True
         Dim dt As New DataTable()
-        If mbIsPopulated Then dt = mdvFields.Table.Copy()
         If mbIsPopulated Then
+            dt = mdvFields.Table.Copy()
             With mdvFields
                 .RowFilter = ""
                 For Each dr In .Table.Rows
