@@ -1993,39 +1993,21 @@ Public Class SyncML
 
 #Region "Verify Header Info"
     Private Sub createHeader(Optional ByVal ns As String = "")
-        If ns = "" Then
-            xmlResponse.AppendChild(generateChildNode("SyncHdr"))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("VerDTD", xmlRequest.SelectSingleNode("SyncML/SyncHdr/VerDTD").InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("VerProto", xmlRequest.SelectSingleNode("SyncML/SyncHdr/VerProto").InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("SessionID", xmlRequest.SelectSingleNode("SyncML/SyncHdr/SessionID").InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("MsgID", xmlRequest.SelectSingleNode("SyncML/SyncHdr/MsgID").InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Target"))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Source"))
+        xmlResponse.AppendChild(generateChildNode("SyncHdr"))
+        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("VerDTD", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "VerDTD", nsMgr).InnerText))
+        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("VerProto", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "VerProto", nsMgr).InnerText))
+        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("SessionID", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "SessionID", nsMgr).InnerText))
+        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("MsgID", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "MsgID", nsMgr).InnerText))
+        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Target"))
+        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Source"))
 
-            Dim respURI As String = xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target/LocURI").InnerText
-            respURI = respURI.Substring(0, IIf(respURI.Contains("?QS"), respURI.IndexOf("?QS"), respURI.Length))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("RespURI", respURI & "?QS=" & respQS))
-            xmlResponse.SelectSingleNode("SyncHdr/Target").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Source").InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr/Source").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode("SyncML/SyncHdr/Target").InnerText))
-        Else
-            xmlResponse.AppendChild(generateChildNode("SyncHdr"))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("VerDTD", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "VerDTD", nsMgr).InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("VerProto", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "VerProto", nsMgr).InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("SessionID", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "SessionID", nsMgr).InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("MsgID", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "MsgID", nsMgr).InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Target"))
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("Source"))
+        'Backslash Found in NewtonXML' URI Following Sync Target LocURI.  Need to crop off the ?QS string and add in our own response object QS
+        Dim respURI As String = xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "Target/" & ns & "LocURI", nsMgr).InnerText
+        respURI = respURI.Substring(0, IIf(respURI.Contains("?QS"), respURI.IndexOf("?QS"), respURI.Length))
 
-            'Backslash Found in NewtonXML' URI Following Sync Target LocURI.  Need to crop off the ?QS string and add in our own response object QS
-            Dim respURI As String = xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "Target/" & ns & "LocURI", nsMgr).InnerText
-            respURI = respURI.Substring(0, IIf(respURI.Contains("?QS"), respURI.IndexOf("?QS"), respURI.Length))
-
-            xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("RespURI", respURI & "?QS=" & respQS))
-            xmlResponse.SelectSingleNode("SyncHdr/Target").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "Source", nsMgr).InnerText))
-            xmlResponse.SelectSingleNode("SyncHdr/Source").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "Target", nsMgr).InnerText))
-
-
-        End If
+        xmlResponse.SelectSingleNode("SyncHdr").AppendChild(generateChildNode("RespURI", respURI & "?QS=" & respQS))
+        xmlResponse.SelectSingleNode("SyncHdr/Target").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "Source", nsMgr).InnerText))
+        xmlResponse.SelectSingleNode("SyncHdr/Source").AppendChild(generateChildNode("LocURI", xmlRequest.SelectSingleNode(ns & "SyncML/" & ns & "SyncHdr/" & ns & "Target", nsMgr).InnerText))
 
     End Sub
 
