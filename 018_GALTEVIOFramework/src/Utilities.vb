@@ -196,7 +196,7 @@ Partial Public Class Utilities
             Return legacyTicket
         End If
         If lifetime = AuthTicket.NO_EXPIRY Then Throw New ArgumentException("a ticket that never expires needs legacyTicket")
-        Return getEncryptedAuthToken(userKey, companyKey, DateTime.UtcNow.Add(lifetime).ToString, If(scope = "twofactor", "2fa", extra), scope)
+        Return getEncryptedAuthToken(userKey, companyKey, DateTime.UtcNow.Add(lifetime).ToString, extra, scope)
     End Function
 
     Public Function getLegacyAuthToken(ByVal userKey As Long, ByVal companyKey As Long, ByVal daysToExpire As Long, Optional ByVal extra As String = "") As String
@@ -212,6 +212,7 @@ Partial Public Class Utilities
             Return AuthTicket.Mint(userKey, companyKey, scope, v2Expiry(scope, expiresUtc), lastPositionText)
         End If
 
+        If scope = "twofactor" Then lastPositionText = "2fa"
         If lastPositionText.Length > 0 Then
             lastPositionText = "|" & lastPositionText
         End If
