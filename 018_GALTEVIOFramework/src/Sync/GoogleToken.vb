@@ -241,7 +241,6 @@ Namespace Sync
             SyncLock logLock
                 Using streamwriter As New System.IO.StreamWriter(AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "log\GoogleCalDAVOAuth.wjlog", True)
                     streamwriter.WriteLine(currentDateTime & ": " & messageString)
-                    streamwriter.Close()
                 End Using
             End SyncLock
         End Sub
