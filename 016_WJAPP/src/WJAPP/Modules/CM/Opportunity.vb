@@ -207,17 +207,14 @@ Partial Public Class Opportunity
             End If
         Else
             Dim entityKeys As String = ""
+            If Not parms("entityKeys") Is Nothing Then entityKeys = Join(parms("entityKeys"), ",")
             If OverrideBlank(parms("topicRTN")).Length > 0 Then
                 Try
-                    If Not parms("entityKeys") Is Nothing Then
-                        entityKeys = Join(parms("entityKeys"), ",")
-                    End If
                     logClientRTNRequest(0, userKey, OverrideBlank(parms("aid")), "", "loadActivities", 0, 0, "topicRTN:" & parms("topicRTN") & "; mode:" & parms("mode") & "; entityKeys:" & entityKeys)
                 Catch e As Exception
 
                 End Try
             End If
-            If entityKeys.Length = 0 AndAlso Not parms("entityKeys") Is Nothing Then entityKeys = Join(parms("entityKeys"), ",")
 
             db.AutoCloseConnection = False
             Try
