@@ -1341,6 +1341,9 @@ Namespace WJAPP.Modules.Projects
                 projectKey = OverrideBlank(row("ProjectKey"), 0)
                 deliverableName = OverrideBlank(row("DeliverableName"))
                 Dim newDeliverableKey As Long = 0
+                db.RemoveParameters()
+                db.AddParameter("@ReviewDeliverableKey", deliverableKey)
+                db.ExecNonQuery("sptReviewDeliverableDelete")
                 If projectKey <> 0 Then
                     If projectKey > 0 Then
                         projectRow = f.GetProjectRow(projectKey)
@@ -1348,9 +1351,6 @@ Namespace WJAPP.Modules.Projects
                         projectRow = f.GetCampaignRow(projectKey * -1)
 
                     End If
-                    db.RemoveParameters()
-                    db.AddParameter("@ReviewDeliverableKey", deliverableKey)
-                    db.ExecNonQuery("sptReviewDeliverableDelete")
                     Select Case db.ReturnValue
                         Case Is < 0
 
@@ -1374,9 +1374,6 @@ Namespace WJAPP.Modules.Projects
                     End Select
 
                 Else
-                    db.RemoveParameters()
-                    db.AddParameter("@ReviewDeliverableKey", deliverableKey)
-                    db.ExecNonQuery("sptReviewDeliverableDelete")
                     If db.ReturnValue = -1 Then newDeliverableKey = -1
                     If db.ReturnValue >= 0 Then newDeliverableKey = deliverableKey
                 End If
