@@ -619,9 +619,7 @@ Public Class JournalEntry
 
         Dim sql As String = ""
         If lineKey > 0 Then
-            db.RemoveParameters()
-            db.AddParameter("@JournalEntryDetailKey", lineKey)
-            If Not canEditEntry(OverrideNull(db.ExecScalar(CommandType.Text, "select JournalEntryKey from tJournalEntryDetail (nolock) where JournalEntryDetailKey = @JournalEntryDetailKey"), CLng(0))) Then Return setResponseAccessDenied()
+            If Not canEditLine(lineKey) Then Return setResponseAccessDenied()
 
             If isGLCRate Then
                 sql = "update tJournalEntryDetail set "
@@ -663,6 +661,12 @@ Public Class JournalEntry
         Return checkAccess("tJournalEntry", journalEntryKey, "gl_journalentry,gl_view_journalentry")
     End Function
 
+    Private Function canEditLine(ByVal journalEntryDetailKey As Long) As Boolean
+        db.RemoveParameters()
+        db.AddParameter("@JournalEntryDetailKey", journalEntryDetailKey)
+        Return canEditEntry(OverrideNull(db.ExecScalar(CommandType.Text, "select JournalEntryKey from tJournalEntryDetail (nolock) where JournalEntryDetailKey = @JournalEntryDetailKey"), CLng(0)))
+    End Function
+
     Private Function updateLine(ByVal item As ASObject) As Long
         If Not canEditEntry(OverrideBlank(item.Item("JournalEntryKey"), CLng(0), "")) Then
             appendError("You do not have access to this journal entry", "row", OverrideBlank(item.Item("JournalEntryDetailKey"), CLng(0), ""), "journalEntryDetail")
@@ -696,12 +700,12 @@ Public Class JournalEntry
     End Function
 
     Public Sub deleteLine(ByVal item As ASObject)
-        db.RemoveParameters()
-        db.AddParameter("@JournalEntryDetailKey", OverrideBlank(item.Item("JournalEntryDetailKey"), CLng(0), ""))
-        If Not canEditEntry(OverrideNull(db.ExecScalar(CommandType.Text, "select JournalEntryKey from tJournalEntryDetail (nolock) where JournalEntryDetailKey = @JournalEntryDetailKey"), CLng(0))) Then
+        If Not canEditLine(OverrideBlank(item.Item("JournalEntryDetailKey"), CLng(0), "")) Then
             appendError("You do not have access to this journal entry", "row", OverrideBlank(item.Item("JournalEntryDetailKey"), CLng(0), ""), "journalEntryDetail")
             Exit Sub
         End If
+        db.RemoveParameters()
+        db.AddParameter("@JournalEntryDetailKey", OverrideBlank(item.Item("JournalEntryDetailKey"), CLng(0), ""))
         db.ExecNonQuery("sptJournalEntryDetailDelete")
         Select Case db.ReturnValue
             Case -1
