@@ -643,6 +643,7 @@ Public Class Dashboard
     dbs.Load("user", userKey)
     Dim reviewDeliverableKey As Long = u.OverrideBlank(parms("ReviewDeliverableKey"), 0, "")
     Dim deliverableStatusKey As Long = u.OverrideBlank(parms("DeliverableStatusKey"), 0, "")
+    If Not checkAccess("tReviewDeliverable", reviewDeliverableKey) Then Return setResponseAccessDenied()
     Dim originalValue As DataRow = Nothing
     Dim currentValue As DataRow = Nothing
     If reviewDeliverableKey > 0 Then
@@ -650,7 +651,6 @@ Public Class Dashboard
       d.AddParameter("@ReviewDeliverableKey", reviewDeliverableKey)
       originalValue = d.ExecuteDataRow("sptReviewDeliverableGet")
     End If
-    If Not checkAccess("tReviewDeliverable", reviewDeliverableKey) Then Return setResponseAccessDenied()
 
     d.RemoveParameters()
     d.AddParameter("@ReviewDeliverableKey", reviewDeliverableKey)
