@@ -287,6 +287,9 @@ Namespace WJAPP.Modules.Admin
 			Return (dtCompany IsNot Nothing AndAlso dtCompany.Rows.Count > 0)
 		End Function
 
+		''' <summary>
+		''' Like folderInCompany, with the folder's Entity also required to match.
+		''' </summary>
 		Private Function folderInEntity(ByVal cmFolderKey As Long, ByVal entity As String) As Boolean
 			SQL.RemoveParameters()
 			SQL.AddParameter("@CMFolderKey", cmFolderKey)
@@ -417,8 +420,8 @@ Namespace WJAPP.Modules.Admin
 
 			Else
 
-				' If folder isn't in Company then access denied
-				If Not folderInCompany(folder("CMFolderKey")) OrElse Not folderInEntity(folder("CMFolderKey"), entity) Then
+				' If folder isn't in Company or is of another entity then access denied
+				If Not folderInEntity(folder("CMFolderKey"), entity) Then
 					Return setResponseAccessDenied()
 				End If
 
@@ -540,7 +543,7 @@ Namespace WJAPP.Modules.Admin
 
 			' A missing folder, a non-numeric key, or a key from another account is refused before
 			' anything changes.
-			If folder Is Nothing OrElse Not Long.TryParse(OverrideBlank(folder("CMFolderKey")).ToString(), cmFolderKey) OrElse Not folderInCompany(cmFolderKey) OrElse Not folderInEntity(cmFolderKey, entity) Then
+			If folder Is Nothing OrElse Not Long.TryParse(OverrideBlank(folder("CMFolderKey")).ToString(), cmFolderKey) OrElse Not folderInEntity(cmFolderKey, entity) Then
 				Return setResponseAccessDenied()
 			End If
 			' The parsed Long is written back because the helpers read folder("CMFolderKey") from
