@@ -178,10 +178,6 @@ Partial Public Class Worksheet
                 ' Example: budget 2,000 minus billed 500 leaves RemainingInv 1,500.
                 drv("RemainingInv") = drv("BudgetAmount") - OverrideNull(drv("AmountBilled"), 0, 2)
                 drv("TotalActual") = OverrideNull(drv("ActualLabor"), 0, 2) + OverrideNull(drv("ExpReceiptAmt"), 0, 2) + OverrideNull(drv("MiscCostAmt"), 0, 2) + OverrideNull(drv("VoucherAmt"), 0, 2)
-                ' This is AmountBilled / BudgetAmount * 100, e.g. 500 / 2,000 gives 25. A zero or
-                ' negative budget gives 0. IIf evaluates both branches, so the division still runs
-                ' when the budget is 0.
-                drv("PercentRemaining") = IIf(OverrideNull(drv("BudgetAmount"), 0, 2) > 0, OverrideNull(drv("AmountBilled"), 0, 2) / OverrideNull(drv("BudgetAmount"), 0, 2) * 100, 0)
                 ' With both parts present the label is "TaskID - TaskName", otherwise whichever
                 ' one is present.
                 If OverrideNull(drv("TaskName")).Length > 0 Then
@@ -196,7 +192,7 @@ Partial Public Class Worksheet
             Next
 
             ' Pipe-separated list of the columns handed to the rollup. The percentage columns and
-            ' FormatName are not in it; PercentRemaining is recalculated after the rollup.
+            ' FormatName are not in it; PercentRemaining is calculated after the rollup.
             Dim calcCols As String = ""
             calcCols = "EstHours|ApprovedCOHours|EstLabor|ApprovedCOLabor|EstExpenses|ApprovedCOExpense|ActHours|" &
                        "ActualLabor|ExpReceiptAmt|MiscCostAmt|VoucherAmt|AmountBilled|AllEstimatesAmountBilled|" &
@@ -205,6 +201,9 @@ Partial Public Class Worksheet
             ' are included.
             RollupValuesMulti(dv, "TaskKey", "SummaryTaskKey", calcCols)
             For Each drv As DataRowView In dv
+                ' This is AmountBilled / BudgetAmount * 100, e.g. 500 / 2,000 gives 25. A zero or
+                ' negative budget gives 0. IIf evaluates both branches, so the division still runs
+                ' when the budget is 0.
                 drv("PercentRemaining") = IIf(OverrideNull(drv("BudgetAmount"), 0, 2) > 0, OverrideNull(drv("AmountBilled"), 0, 2) / OverrideNull(drv("BudgetAmount"), 0, 2) * 100, 0)
             Next
             ' DataView.ToTable keeps this sort order in the returned table.
