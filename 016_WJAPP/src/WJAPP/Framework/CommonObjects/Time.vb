@@ -256,9 +256,9 @@ Namespace WJAPP.Framework.CommonObjects
             Dim canEditAnyTime As Boolean = hasRight("accteditanytime", True)
             Dim canViewAnyTime As Boolean = hasRight("billingviewalltime", True)
 
-            ' This uses the requested user and range; a sheet load below recomputes it for the
-            ' sheet's owner and range.
-            Dim locks As Hashtable = getLockedDays(allowOverlap, userKey, startDate, endDate)
+            ' Read below for the user and range the entries are loaded for: the sheet's owner and
+            ' range when a sheet is loaded, otherwise the requested ones.
+            Dim locks As Hashtable
 
             ''''''''''''''''''''''
             ' do the load
@@ -378,6 +378,7 @@ Namespace WJAPP.Framework.CommonObjects
                     timeEntries = New TimeEntryList(getArrayFromDataTable(d.ExecuteDataTable("sptTimeGetList"), False), startDate, endDate, allowOverlap, locks, canEditAnyTime, hideWeekend)
                 End If
             Else
+                locks = getLockedDays(allowOverlap, userKey, startDate, endDate)
                 ' grant rights.   We are actually impersonating this user populating their time sheet.
                 If Not checkAccess("tUser_Employee", userKey, "", True, False, False, "") Then Return setResponseAccessDenied()
                 d.RemoveParameters(False)
