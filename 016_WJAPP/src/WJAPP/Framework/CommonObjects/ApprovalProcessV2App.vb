@@ -125,6 +125,13 @@ Public Class ApprovalProcessV2App
                 sp.RemoveParameters(False)
                 sp.AddParameter("@ApprovalStepKey", approvalStepKey)
                 Dim activeUsers As DataView = sp.ExecuteDataView("sptApprovalStepUserGetList")
+                ' The days from now used for missing due dates, or for the link when the step
+                ' returns no users.
+                Dim dueDays As Long = expirationDays
+                'if set to -1, then use the default link expiration.
+                If expirationDays = -1 Then dueDays = defaultExpirationDays
+                'if set to 0, then set the link expiration 1 year from now.
+                If expirationDays = 0 Then dueDays = 365
                 If sp.Populated Then
                     If enableRouting = True Then
                         ' With routing on, only the users marked active take part in the latest
@@ -132,15 +139,12 @@ Public Class ApprovalProcessV2App
                         activeUsers.RowFilter = "ActiveUser=1"
                     End If
 
-                    Dim missingDueDays As Long = expirationDays
-                    If expirationDays = -1 Then missingDueDays = defaultExpirationDays
-                    If expirationDays = 0 Then missingDueDays = 365
                     For Each userapproval As DataRowView In activeUsers
                         Dim userDueDate As String = U.OverrideNull(userapproval("DueDate"), "")
                         If Not IsDate(userDueDate) Then
-                            ' A user without a valid due date counts as due missingDueDays from
-                            ' now, in local time, so it can become the latest date.
-                            userapproval("DueDate") = Date.Now.AddDays(missingDueDays).ToString
+                            ' A user without a valid due date counts as due dueDays from now, in
+                            ' local time, so it can become the latest date.
+                            userapproval("DueDate") = Date.Now.AddDays(dueDays).ToString
                         End If
 
                         ' DateDiff is negative when this user's due date is later than the current
@@ -155,18 +159,7 @@ Public Class ApprovalProcessV2App
                     ' starts from midnight.
                     earliestDate = Format(latestDueDate, "MM/dd/yyyy")
                 Else
-                    ' The -1 and 0 rules apply here when the step returns no users. With users
-                    ' present, the same rules give the days used for missing due dates.
-                    Select Case expirationDays
-                        Case -1
-                            'if set to -1, then use the default link expiration.
-                            earliestDate = Format(Date.Now.ToUniversalTime.AddDays(defaultExpirationDays), "MM/dd/yyyy")
-                        Case 0
-                            'if set to 0, then set the link expiration 1 year from now.
-                            earliestDate = Format(Date.Now.ToUniversalTime.AddDays(365), "MM/dd/yyyy")
-                        Case Else
-                            earliestDate = Format(Date.Now.ToUniversalTime.AddDays(expirationDays), "MM/dd/yyyy")
-                    End Select
+                    earliestDate = Format(Date.Now.ToUniversalTime.AddDays(dueDays), "MM/dd/yyyy")
                 End If
 
                 'return format with a time that is the same for all emails sent in this approval step, but varys day to day.
