@@ -944,8 +944,6 @@ Public Class ImportX
 
       End If
 
-      If Not colFound Then objTemp = Nothing
-
       If colFound Then
         columnMap.Add(colIndex, objTemp("label"))
         If u.OverrideBlank(objTemp("section")) = "header" Then
@@ -967,11 +965,8 @@ Public Class ImportX
         columnMap.Add(colIndex, "click to map")
         If colName.Trim.Length > 0 AndAlso Not headerNames.Contains(colName.Trim) Then headerNames.Add(colName.Trim, colIndex)
         If parentChildMode = True Then
-          If objTemp IsNot Nothing AndAlso u.OverrideBlank(objTemp("section")) = "header" Then
-            columnHeaderMap.Add(colIndex, colName)
-          Else
-            columnDetailMap.Add(colIndex, colName)
-          End If
+          ' An unmapped column has no section, so it goes with the detail columns.
+          columnDetailMap.Add(colIndex, colName)
         Else
           columnMapFileHeaders.Add(colIndex, colName)
         End If
@@ -1066,7 +1061,6 @@ Public Class ImportX
               If populateOK Then
 
                 inHTML = (CStr(curChar) = ksOpenHTML)
-                If CStr(curChar) = ksCloseHTML Then inHTML = False
 
                 If CStr(curChar) = ksStringQualifier And useTextQualifier Then
                   inQuotes = True
