@@ -927,35 +927,8 @@ Public Class Specs
 
         Dim specKey As Long = u.OverrideBlank(parms("SpecSheetKey"), 0)
 
-        'Check Delete rights using sptSpecSheetValid
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", companyKey)
-        d.AddParameter("@SpecSheetKey", specKey)
-        Dim dvSpecs As DataView = d.ExecuteDataView("sptSpecSheetValid")
-
-        If d.Populated = False OrElse dvSpecs Is Nothing OrElse dvSpecs.Count = 0 Then
-            Return setResponseAccessDenied()
-        End If
-
-        'Find Entity and Entitykey of deleted Specsheet (could be Project, campaign, lead, etc..)
-        d.RemoveParameters()
-        d.AddParameter("@SpecSheetKey", specKey)
-        Dim dr As DataRow = d.ExecuteDataRow("sptSpecSheetGet")
-
-        If d.Populated = False OrElse dr Is Nothing Then
-            Return setResponseAccessDenied()
-        End If
-
-        Dim entity As String = u.OverrideNull(dr("Entity"), "")
-        Dim entityKey As Long = u.OverrideNull(dr("EntityKey"), 0)
-
-        'Determine type of access for deleting spec
-        Select Case entity
-            Case "Project"
-                If Not checkAccess("tProject", entityKey, "prjdeletespecs") Then Return setResponseAccessDenied()
-            Case "Campaign"
-                If Not checkAccess("tCampaign", entityKey, "prjdeletespecs") Then Return setResponseAccessDenied()
-        End Select
+        Dim dr As DataRow = getDeletableSpecSheetRow(specKey)
+        If dr Is Nothing Then Return setResponseAccessDenied()
 
         'Get CustomFields Group Key
         If CLng(u.OverrideBlank(parms("CustomFieldKey"), 0)) = 0 Then parms("CustomFieldKey") = u.OverrideNull(dr("CustomFieldKey"), 0)
@@ -979,34 +952,12 @@ Public Class Specs
 
         If initRequest(request, True, False) = False Then Return response
 
-        'Check Delete rights using sptSpecSheetValid
-        If Not specSheetInCompany(u.OverrideBlank(parms("SpecSheetKey"), 0)) Then Return setResponseAccessDenied()
-
-        d.RemoveParameters()
-        d.AddParameter("@SpecSheetKey", parms("SpecSheetKey"))
-        Dim drVersion As DataRow = d.ExecuteDataRow("sptSpecSheetGet")
-        If d.Populated = False OrElse drVersion Is Nothing Then Return setResponseAccessDenied()
-
-        Select Case u.OverrideNull(drVersion("Entity"), "")
-            Case "Project"
-                If Not checkAccess("tProject", u.OverrideNull(drVersion("EntityKey"), 0), "prjdeletespecs") Then Return setResponseAccessDenied()
-            Case "Campaign"
-                If Not checkAccess("tCampaign", u.OverrideNull(drVersion("EntityKey"), 0), "prjdeletespecs") Then Return setResponseAccessDenied()
-        End Select
-
-        If CLng(u.OverrideBlank(parms("CustomFieldKey"), 0)) <> 0 AndAlso CLng(parms("CustomFieldKey")) <> CLng(u.OverrideNull(drVersion("CustomFieldKey"), 0)) Then Return setResponseAccessDenied()
+        Dim dr As DataRow = getDeletableSpecSheetRow(u.OverrideBlank(parms("SpecSheetKey"), 0))
+        If dr Is Nothing Then Return setResponseAccessDenied()
 
         'Get CustomFields Group Key
-        If CLng(u.OverrideBlank(parms("CustomFieldKey"), 0)) = 0 Then
-
-            d.RemoveParameters()
-            d.AddParameter("@SpecSheetKey", parms("SpecSheetKey"))
-            Dim dr As DataRow = d.ExecuteDataRow("sptSpecSheetGet")
-
-            If d.Populated Then
-                parms("CustomFieldKey") = u.OverrideNull(dr("CustomFieldKey"), 0)
-            End If
-        End If
+        If CLng(u.OverrideBlank(parms("CustomFieldKey"), 0)) = 0 Then parms("CustomFieldKey") = u.OverrideNull(dr("CustomFieldKey"), 0)
+        If CLng(parms("CustomFieldKey")) <> CLng(u.OverrideNull(dr("CustomFieldKey"), 0)) Then Return setResponseAccessDenied()
 
         'Delete the spec version
         d.RemoveParameters()
@@ -1030,6 +981,32 @@ Public Class Specs
         d.AddParameter("@SpecSheetKey", specSheetKey)
         Dim dvValid As DataView = d.ExecuteDataView("sptSpecSheetValid")
         Return d.Populated AndAlso dvValid IsNot Nothing AndAlso dvValid.Count > 0
+    End Function
+
+    'Check the spec belongs to this company and the user may delete it; returns its row, or Nothing when denied
+    Private Function getDeletableSpecSheetRow(ByVal specSheetKey As Long) As DataRow
+        'Check Delete rights using sptSpecSheetValid
+        If Not specSheetInCompany(specSheetKey) Then Return Nothing
+
+        'Find Entity and Entitykey of deleted Specsheet (could be Project, campaign, lead, etc..)
+        d.RemoveParameters()
+        d.AddParameter("@SpecSheetKey", specSheetKey)
+        Dim dr As DataRow = d.ExecuteDataRow("sptSpecSheetGet")
+
+        If d.Populated = False OrElse dr Is Nothing Then Return Nothing
+
+        Dim entity As String = u.OverrideNull(dr("Entity"), "")
+        Dim entityKey As Long = u.OverrideNull(dr("EntityKey"), 0)
+
+        'Determine type of access for deleting spec
+        Select Case entity
+            Case "Project"
+                If Not checkAccess("tProject", entityKey, "prjdeletespecs") Then Return Nothing
+            Case "Campaign"
+                If Not checkAccess("tCampaign", entityKey, "prjdeletespecs") Then Return Nothing
+        End Select
+
+        Return dr
     End Function
 
 #End Region
