@@ -58,7 +58,7 @@ Namespace WJAPP.Modules.User
       End If
 
       Dim listUserKey As Long = u.OverrideBlank(parms("userKey"), userKey)
-      If Not checkExpenseApprover(listUserKey) And Not userCanAccessExpenseReport(listUserKey, 0L, 0L) Then
+      If Not userCanAccessExpenseReport(listUserKey, 0L, 0L) AndAlso Not checkExpenseApprover(listUserKey) Then
         Return setResponseAccessDenied()
       End If
 
