@@ -366,62 +366,7 @@ Namespace Admin
 			Dim projectRow As DataRow = d.ExecuteDataRow(CommandType.StoredProcedure, "sptProjectGetMinimal")
 			If d.Populated Then currencyID = u.OverrideNull(projectRow("CurrencyID"), "")
 
-			If currencyID.Length > 0 Then
-
-				d.RemoveParameters()
-				d.AddParameter("@CompanyKey", companyKey)
-				d.AddParameter("@GLCompanyKey", glCompanyKey)
-				d.AddParameter("@CurrencyID", currencyID)
-				d.AddParameter("@AsOfDate", asOfDate)
-
-				Dim prmRate As New SqlClient.SqlParameter("@ExchangeRate", 1)
-				prmRate.SqlDbType = SqlDbType.Decimal
-				prmRate.Precision = 24
-				prmRate.Scale = 7
-				prmRate.Direction = ParameterDirection.Output
-				d.Parameters.Add(prmRate)
-
-				Dim prmRateHistory As New SqlClient.SqlParameter("@RateHistory", 1)
-				prmRateHistory.SqlDbType = SqlDbType.Int
-				prmRateHistory.Direction = ParameterDirection.Output
-				d.Parameters.Add(prmRateHistory)
-
-				d.ExecNonQuery(CommandType.StoredProcedure, "sptCurrencyGetRate")
-				rate = d.GetParameterValue("@ExchangeRate")
-				rateHistory = d.GetParameterValue("@RateHistory")
-
-				'Get setting for blocking the daily rate feed
-				Dim blockRateFromFeed As Long = 0
-				Dim prefs As DataRow = f.GetPreferenceRow(companyKey)
-				If Not prefs Is Nothing Then blockRateFromFeed = u.OverrideNull(prefs("BlockCurrencyDailyRates"), 0)
-
-				If rateHistory > 1 And blockRateFromFeed = 0 Then
-
-					getRateFromFeed(companyKey, glCompanyKey, currencyID, asOfDate)
-
-					d.RemoveParameters()
-					d.AddParameter("@CompanyKey", companyKey)
-					d.AddParameter("@GLCompanyKey", glCompanyKey)
-					d.AddParameter("@CurrencyID", currencyID)
-					d.AddParameter("@AsOfDate", asOfDate)
-
-					prmRate = New SqlClient.SqlParameter("@ExchangeRate", 1)
-					prmRate.SqlDbType = SqlDbType.Decimal
-					prmRate.Precision = 24
-					prmRate.Scale = 7
-					prmRate.Direction = ParameterDirection.Output
-					d.Parameters.Add(prmRate)
-
-					prmRateHistory = New SqlClient.SqlParameter("@RateHistory", 1)
-					prmRateHistory.SqlDbType = SqlDbType.Int
-					prmRateHistory.Direction = ParameterDirection.Output
-					d.Parameters.Add(prmRateHistory)
-
-					d.ExecNonQuery(CommandType.StoredProcedure, "sptCurrencyGetRate")
-					rate = d.GetParameterValue("@ExchangeRate")
-					rateHistory = d.GetParameterValue("@RateHistory")
-				End If
-			End If
+			If currencyID.Length > 0 Then rate = getRate(companyKey, glCompanyKey, currencyID, asOfDate, rateHistory)
 
 			data.Add("CurrencyID", currencyID)
 			data.Add("ExchangeRate", rate)
