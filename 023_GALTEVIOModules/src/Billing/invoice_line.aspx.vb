@@ -334,22 +334,7 @@ Public Class invoice_line
             End Select
         End If
 
-        ' Status 1 and 3 are always editable. Any other status is locked if the invoice is paid,
-        ' WIP posted, posted, or a locked child. If none of those apply, it is locked unless the
-        ' user has the accteditanytime right.
-        If (miInvoiceStatus = 1) Or (miInvoiceStatus = 3) Then
-            mbLocked = False
-        Else
-            If (miPaid = 1) Or (miWIPPost = 1) Or (miPosted = 1) Or (miChildLocked = 1) Then
-                mbLocked = True
-            Else
-                If s.Right("accteditanytime") Then
-                    mbLocked = False
-                Else
-                    mbLocked = True
-                End If
-            End If
-        End If
+        mbLocked = InvoiceLocked()
         ' Save, New and Delete buttons are added only when the invoice is unlocked. A locked
         ' invoice is read-only on this page.
         If mbLocked = False Then
@@ -539,7 +524,9 @@ Public Class invoice_line
     End Sub
 
     ''' <summary>
-    ''' Same lock rule as Page_Load, using the header values loaded by GetInvoiceInfo.
+    ''' Status 1 and 3 are always editable. Any other status is locked if the invoice is paid,
+    ''' WIP posted, posted, or a locked child. If none of those apply, it is locked unless the
+    ''' user has the accteditanytime right. It uses the header values loaded by GetInvoiceInfo.
     ''' </summary>
     Private Function InvoiceLocked() As Boolean
         If (miInvoiceStatus = 1) Or (miInvoiceStatus = 3) Then Return False
