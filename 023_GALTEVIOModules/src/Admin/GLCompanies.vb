@@ -73,27 +73,25 @@ Namespace Admin
             If newResponse.ContainsKey("errors") Then Return newResponse
 
             Try
-                If Not newResponse.ContainsKey("errors") Then
-                    For Each changedEntityValue As ASObject In changedEntityValues
-                        companyKey = 0
-                        ' Access rows without a positive company key belong to the company just
-                        ' inserted by the base update.
-                        If changedEntityValue("GLCompanyKey") > 0 Then
-                            companyKey = changedEntityValue("GLCompanyKey")
-                        Else
-                            companyKey = newResponse("data")("GLCompanyKey")
-                        End If
-                        If Not companies.ContainsKey(companyKey) Then companies.Add(companyKey, New Hashtable)
-                        companyEntities = companies(companyKey)
+                For Each changedEntityValue As ASObject In changedEntityValues
+                    companyKey = 0
+                    ' Access rows without a positive company key belong to the company just
+                    ' inserted by the base update.
+                    If changedEntityValue("GLCompanyKey") > 0 Then
+                        companyKey = changedEntityValue("GLCompanyKey")
+                    Else
+                        companyKey = newResponse("data")("GLCompanyKey")
+                    End If
+                    If Not companies.ContainsKey(companyKey) Then companies.Add(companyKey, New Hashtable)
+                    companyEntities = companies(companyKey)
 
-                        If Not companyEntities.ContainsKey(changedEntityValue("Entity")) Then
-                            changedEntityValue("GLCompanyKey") = companyKey
-                            companyEntities.Add(changedEntityValue("Entity"), New ArrayList)
-                        End If
-                        entitiesKeys = companyEntities(changedEntityValue("Entity"))
-                        entitiesKeys.Add(changedEntityValue("EntityKey"))
-                    Next
-                End If
+                    If Not companyEntities.ContainsKey(changedEntityValue("Entity")) Then
+                        changedEntityValue("GLCompanyKey") = companyKey
+                        companyEntities.Add(changedEntityValue("Entity"), New ArrayList)
+                    End If
+                    entitiesKeys = companyEntities(changedEntityValue("Entity"))
+                    entitiesKeys.Add(changedEntityValue("EntityKey"))
+                Next
 
                 d.RemoveParameters()
                 d.AddParameter("@CompanyKey", Me.companyKey)
