@@ -14,11 +14,13 @@ Namespace Global.GALTEVIO.Framework
             Dim officeKey As Long = 0
             ' Server options can differ per office. The project's office key selects them, and
             ' without a project, or with no row for it, office 0 is used.
+            ' The same project row also supplies the folder names and project fields below.
+            Dim pRow As DataRow = Nothing
             If projectKey <> 0 Then
-                Dim projectRow As DataRow = f.GetWebDavProjectFolderRow(projectKey)
+                pRow = f.GetWebDavProjectFolderRow(projectKey)
 
-                If Not projectRow Is Nothing Then
-                    officeKey = u.OverrideNull(projectRow("OfficeKey"), 0)
+                If Not pRow Is Nothing Then
+                    officeKey = u.OverrideNull(pRow("OfficeKey"), 0)
                 End If
             End If
 
@@ -31,22 +33,17 @@ Namespace Global.GALTEVIO.Framework
             Dim projectNode As String
             Dim projectType As String
 
-            If projectKey <> 0 Then
-                Dim pRow = f.GetWebDavProjectFolderRow(projectKey)
-                If Not pRow Is Nothing Then
-                    clientNode = serverOptions.getClientNode(u.OverrideNull(pRow.Item("WebDavClientID"), "None"), u.OverrideNull(pRow.Item("WebDavCompanyName"), "No Client"), True)
-                    projectNode = serverOptions.getProjectNode(pRow.Item("WebDavProjectNumber"), pRow.Item("WebDavProjectName"), True)
-                    ' Only a FilesArchived value of 1 places the project under the archive folder.
-                    ' Anything else, blank included, counts as active.
-                    If u.OverrideBlank(pRow.Item("FilesArchived"), 0, "") = 1 Then projectType = "archive" Else projectType = "active"
-                End If
+            If Not pRow Is Nothing Then
+                clientNode = serverOptions.getClientNode(u.OverrideNull(pRow.Item("WebDavClientID"), "None"), u.OverrideNull(pRow.Item("WebDavCompanyName"), "No Client"), True)
+                projectNode = serverOptions.getProjectNode(pRow.Item("WebDavProjectNumber"), pRow.Item("WebDavProjectName"), True)
+                ' Only a FilesArchived value of 1 places the project under the archive folder.
+                ' Anything else, blank included, counts as active.
+                If u.OverrideBlank(pRow.Item("FilesArchived"), 0, "") = 1 Then projectType = "archive" Else projectType = "active"
             End If
 
             Dim p As New Global.com.TheSilentGroup.Fluorine.ASObject()
 
-            If projectKey <> 0 AndAlso projectType IsNot Nothing Then
-                Dim pRow = f.GetWebDavProjectFolderRow(projectKey)
-
+            If Not pRow Is Nothing Then
                 ' The leading folder is "archive" or "active", then the client node, then the
                 ' project node. An empty client node is left out, so a project with no client sits
                 ' directly under the type folder.
