@@ -69,7 +69,6 @@ Public Class activities_detail
   
   Dim mdvFolders As Data.DataView
   Dim mdvNotes As Data.DataView
-  Dim mdvAttachments As Data.DataView
   Dim mdvEmail As Data.DataView
   Dim mdvProjects As Data.DataView
   Dim mdvUser As Data.DataView
@@ -601,7 +600,6 @@ Public Class activities_detail
       msActivityEntity = u.OverrideNull(drvActivity("ActivityEntity"), "Activity")
 
       mdvEmail = oPackage("data")("email").DefaultView
-      mdvAttachments = oPackage("data")("attachments").DefaultView
       mdvProjects = oPackage("data")("linksProject").DefaultView
       mdvUser = oPackage("data")("linksUser").DefaultView
       mdvUserLead = oPackage("data")("linksUserLead").DefaultView
