@@ -3,14 +3,7 @@ Public Class EmployeeTests
 
     ''' <summary>User 7 of company 3 without the employee admin right; the rights are given, so no database is asked.</summary>
     Private Shared Function Handler() As WJAPP.Modules.Admin.Employee
-        Dim rights As New Rights(7, 3, False)
-        Dim cache = CType(GetType(Rights).GetField("right", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(rights), ASObject)
-        cache("adminemployee") = False
-        Return New WJAPP.Modules.Admin.Employee With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = rights}
-    End Function
-
-    Private Shared Function Request(parameters As ASObject) As ASObject
-        Return New ASObject From {{"parameters", parameters}, {"authentication", ""}}
+        Return New WJAPP.Modules.Admin.Employee With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("adminemployee")}
     End Function
 
     <Fact>

@@ -34,7 +34,7 @@ Public Class ProjectsTests
     <Fact>
     Public Sub StaffDetailUpdateWithoutADetailItemIsSkipped()
         Dim traffic As New WJAPP.Modules.Project.Traffic With {.userKey = 7, .companyKey = 3, .isSynchronous = True}
-        Dim response = traffic.updateStaffScheduleDetail(New ASObject From {{"parameters", New ASObject From {{"application", "WJAPP"}}}, {"authentication", ""}})
+        Dim response = traffic.updateStaffScheduleDetail(Request(New ASObject From {{"application", "WJAPP"}}))
         Assert.False(response.ContainsKey("errors"))
     End Sub
 
@@ -50,7 +50,7 @@ Public Class ProjectsTests
 
     <Fact>
     Public Sub SpecCopyWithNoSpecSelectedAsksForOne()
-        Dim response = New Specs With {.userKey = 7, .companyKey = 3, .isSynchronous = True}.CopySpecs(New ASObject From {{"parameters", New ASObject From {{"keys", ""}, {"entityKey", 12}}}, {"authentication", ""}})
+        Dim response = New Specs With {.userKey = 7, .companyKey = 3, .isSynchronous = True}.CopySpecs(Request(New ASObject From {{"keys", ""}, {"entityKey", 12}}))
         Assert.True(response.ContainsKey("errors"))
     End Sub
 

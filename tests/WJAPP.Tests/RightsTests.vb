@@ -1,20 +1,6 @@
 ''' <summary>Setup and batch handlers (Company, GL, RequestX, Request2, Tracking, Forms, ChargeBackBatch, Warehouse, JournalEntry, PayCreditCards, Voucher) asked by a user without the right their change needs.</summary>
 Public Class RightsTests
 
-    ''' <summary>The rights of user 7 of company 3 with the named rights denied; the rights are given, so no database is asked.</summary>
-    Private Shared Function Without(ParamArray rightIDs As String()) As Rights
-        Dim rights As New Rights(7, 3, False)
-        Dim cache = CType(GetType(Rights).GetField("right", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(rights), ASObject)
-        For Each rightID In rightIDs
-            cache(rightID) = False
-        Next
-        Return rights
-    End Function
-
-    Private Shared Function Request(parameters As ASObject) As ASObject
-        Return New ASObject From {{"parameters", parameters}, {"authentication", ""}}
-    End Function
-
     <Fact>
     Public Sub SecurityGroupsAndPoliciesNeedTheSecuritySetupRight()
         Dim handler As New WJAPP.Modules.Admin.Company With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("adminsetup_security")}

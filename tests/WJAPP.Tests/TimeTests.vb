@@ -5,16 +5,7 @@ Public Class TimeTests
 
     ''' <summary>User 7 of company 3 with none of the timesheet rights; the rights are given, so no database is asked.</summary>
     Private Shared Function Handler() As Time
-        Dim rights As New Rights(7, 3, False)
-        Dim cache = CType(GetType(Rights).GetField("right", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(rights), ASObject)
-        For Each r In {"billingusetimesheet", "billingeditanyone", "billingviewalltime", "billingviewusersiapprove", "billingeditusersiapprove"}
-            cache(r) = False
-        Next
-        Return New Time With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = rights}
-    End Function
-
-    Private Shared Function Request(parameters As ASObject) As ASObject
-        Return New ASObject From {{"parameters", parameters}, {"authentication", ""}}
+        Return New Time With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("billingusetimesheet", "billingeditanyone", "billingviewalltime", "billingviewusersiapprove", "billingeditusersiapprove")}
     End Function
 
     <Fact>
