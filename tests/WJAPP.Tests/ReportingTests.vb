@@ -5,6 +5,21 @@ Public Class ReportingTests
         target.GetType().GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.DeclaredOnly).SetValue(target, value)
     End Sub
 
+    ''' <summary>The manager is made inside a request; with searches and views already in the application state it reads no XML.</summary>
+    Private Shared Function NewManager() As WJAPP.Framework.Reporting.ReportingManager
+        Dim context As New HttpContext(New HttpRequest("Data.ashx", "http://127.0.0.1/Data.ashx", ""), New HttpResponse(New StringWriter()))
+        HttpContext.Current = context
+        Try
+            context.Application("defaultSearches") = New ASObject
+            context.Application("views") = New ASObject
+            Return New WJAPP.Framework.Reporting.ReportingManager
+        Finally
+            context.Application.Remove("defaultSearches")
+            context.Application.Remove("views")
+            HttpContext.Current = Nothing
+        End Try
+    End Function
+
     <Fact>
     Public Sub DynamicReportLocalDateColumnIsFoundByItsNormalizedName()
         ' A dynamic report names its field "Date Paid (Net)"; the data column is "Date_Paid__Net_".
@@ -13,19 +28,7 @@ Public Class ReportingTests
         table.Columns.Add("Date_Paid__Net_", GetType(Object))
         table.Rows.Add(stamp)
         Dim field As New ASObject From {{"display", 1}, {"name", "Date Paid (Net)"}, {"dataType", "date"}, {"formatString", "LocalDate"}}
-        ' The manager is made inside a request; with searches and views already in the application state it reads no XML.
-        Dim context As New HttpContext(New HttpRequest("Data.ashx", "http://127.0.0.1/Data.ashx", ""), New HttpResponse(New StringWriter()))
-        HttpContext.Current = context
-        Dim manager As WJAPP.Framework.Reporting.ReportingManager
-        Try
-            context.Application("defaultSearches") = New ASObject
-            context.Application("views") = New ASObject
-            manager = New WJAPP.Framework.Reporting.ReportingManager
-        Finally
-            context.Application.Remove("defaultSearches")
-            context.Application.Remove("views")
-            HttpContext.Current = Nothing
-        End Try
+        Dim manager = NewManager()
         SetField(manager, "rptFields", New ASObject From {{"children", New Object() {field}}})
         SetField(manager, "isDynamicReport", True)
         SetField(manager, "dt", table)
@@ -69,18 +72,7 @@ Public Class ReportingTests
         table.Rows.Add("Acme", "X1")
         Dim shown As New ASObject From {{"display", 1}, {"name", "Client"}, {"displayHeading", "Client"}, {"dataType", "string"}}
         Dim notShown As New ASObject From {{"display", 0}, {"name", "Code"}, {"displayHeading", "Code"}, {"dataType", "string"}}
-        Dim context As New HttpContext(New HttpRequest("Data.ashx", "http://127.0.0.1/Data.ashx", ""), New HttpResponse(New StringWriter()))
-        HttpContext.Current = context
-        Dim manager As WJAPP.Framework.Reporting.ReportingManager
-        Try
-            context.Application("defaultSearches") = New ASObject
-            context.Application("views") = New ASObject
-            manager = New WJAPP.Framework.Reporting.ReportingManager
-        Finally
-            context.Application.Remove("defaultSearches")
-            context.Application.Remove("views")
-            HttpContext.Current = Nothing
-        End Try
+        Dim manager = NewManager()
         manager.parms = New ASObject
         SetField(manager, "rptFields", New ASObject From {{"children", New Object() {shown, notShown}}})
         SetField(manager, "rptGroups", New ASObject From {{"children", New Object() {}}})
