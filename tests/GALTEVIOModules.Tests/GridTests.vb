@@ -1,5 +1,22 @@
 Public Class GridTests
 
+    ''' <summary>The grid's HTML, bound and rendered inside a request on 127.0.0.1.</summary>
+    Private Shared Function Rendered(grid As DataGrid) As String
+        ' Mono's System.Web swaps in its web configuration when first touched; App.config's is put back after.
+        Dim configSystem As FieldInfo = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim appConfig As Object = configSystem.GetValue(Nothing)
+        HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New StringWriter()))
+        Dim sw As New StringWriter()
+        Try
+            grid.DataBind()
+            grid.RenderControl(New HtmlTextWriter(sw))
+        Finally
+            HttpContext.Current = Nothing
+            configSystem.SetValue(Nothing, appConfig)
+        End Try
+        Return sw.ToString()
+    End Function
+
     ' The grid sorts its view, marks the sorted column, alternates the row classes, encodes text,
     ' formats numbers and writes the total row.
     <Fact>
@@ -18,19 +35,7 @@ Public Class GridTests
         grid.AddDataItem(New DataItem With {.DataField = "Name", .HeaderText = "Name"})
         grid.AddDataItem(New DataItem With {.DataField = "Amount", .HeaderText = "Amount", .FormatString = "Number", .DecimalPlaces = 2, .ShowSubTotal = True, .Align = "right"})
 
-        ' Mono's System.Web swaps in its web configuration when first touched; App.config's is put back after.
-        Dim configSystem As FieldInfo = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim appConfig As Object = configSystem.GetValue(Nothing)
-        HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New StringWriter()))
-        Dim sw As New StringWriter()
-        Try
-            grid.DataBind()
-            grid.RenderControl(New HtmlTextWriter(sw))
-        Finally
-            HttpContext.Current = Nothing
-            configSystem.SetValue(Nothing, appConfig)
-        End Try
-        Dim html As String = sw.ToString()
+        Dim html As String = Rendered(grid)
 
         Assert.Contains("Amount&nbsp;<img align=absmiddle src=""../images/0/sort_dn.gif""></td>", html)
         Assert.EndsWith("</tr><tr><td height=""20"" class=""list1"">C</td>" & vbCrLf & "<td height=""20"" align=""right"" class=""list1"">2.25</td>" & vbCrLf &
@@ -52,19 +57,7 @@ Public Class GridTests
         Dim grid As New DataGrid With {.s = session, .DataSource = rows.DefaultView, .ShowTotals = True}
         grid.AddDataItem(New DataItem With {.DataField = "Price|Tax", .HeaderText = "Gross", .DisplayText = "incl. tax", .ShowSubTotal = True})
 
-        Dim configSystem As FieldInfo = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim appConfig As Object = configSystem.GetValue(Nothing)
-        HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New StringWriter()))
-        Dim sw As New StringWriter()
-        Try
-            grid.DataBind()
-            grid.RenderControl(New HtmlTextWriter(sw))
-        Finally
-            HttpContext.Current = Nothing
-            configSystem.SetValue(Nothing, appConfig)
-        End Try
-
-        Assert.EndsWith("<td class=""listfooter"">17</td>" & vbCrLf & "</tr></table>", sw.ToString())
+        Assert.EndsWith("<td class=""listfooter"">17</td>" & vbCrLf & "</tr></table>", Rendered(grid))
     End Sub
 
 End Class
