@@ -302,7 +302,7 @@ Partial Public Class Estimate
 			Function getRateLevels(ByVal request As ASObject) As ASObject
 		If Not initRequest(request, True, False) Then Return response
 		Dim aSO As ASObject = parms("levels")
-		Dim lServiceKey As Long = u.OverrideBlank(aSO("ServiceKey"))
+		Dim lServiceKey As Long = u.OverrideBlank(aSO("ServiceKey"), 0, "")
 		Dim dsMulti As DataSet
 
 		d.RemoveParameters()
