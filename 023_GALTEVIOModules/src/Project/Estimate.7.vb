@@ -86,6 +86,10 @@ Namespace Project
                 d.RemoveParameters(False)
                 d.ExecNonQuery(CommandType.Text, sql, True)
 
+                sql = "drop table #standardrate"
+                d.RemoveParameters(False)
+                d.ExecNonQuery(CommandType.Text, sql, True)
+
                 d.AutoCloseConnection = True
 
                 MyBase.setEndTime()
