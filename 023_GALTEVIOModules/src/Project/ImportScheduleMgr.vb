@@ -473,7 +473,12 @@ Public Class ImportScheduleMgr
 					Try
 						errors = errors & sSQL & vbCrLf & "GO" & vbCrLf
 						d.ExecNonQuery(CommandType.Text, sSQL, True)
-					Catch
+					Catch exInsert As Exception
+						LogMessage("InsertTasks: " & exInsert.Message & vbCrLf & sSQL)
+						If taskIndex.Contains(.lTaskKey.ToString()) Then
+							thisTask = CType(taskIndex(.lTaskKey.ToString()), ASObject)
+							thisTask("1") = thisTask(("1")) & exInsert.Message
+						End If
 					End Try
 				End With
 			End While
