@@ -80,6 +80,8 @@ Public Class ProjectRequest
             dtCustomFieldDefs.Rows.Add(New Object() {row("FieldDefKey")})
         Next
 
+        addTable(dtCustomFieldDefs, "table", "")
+
         Return setResponse()
     End Function
 
