@@ -380,7 +380,10 @@ Partial Public Class ProjectSetup
                     End If
                 Next
 
-                If Not objScheduleMgr.InsertTasks(lngProjectKey, colUniqueTasks) Then blnSavingValue = True
+                If Not objScheduleMgr.InsertTasks(lngProjectKey, colUniqueTasks) Then
+                    blnSavingValue = True
+                    AppendError("The tasks could not be inserted")
+                End If
             End If
 
             'now schedule the tasks
