@@ -105,7 +105,7 @@ Partial Public Class ProjectSetup
                 d.ExecNonQuery("sptDAFolderCopyProject")
             End If
         Catch ex As Exception
-
+            appendWarning("An error occurred copying the project files to the new project: " & ex.Message)
         End Try
 
         Return Me.setResponse()
@@ -132,6 +132,7 @@ Partial Public Class ProjectSetup
                 appendWarning("An error occurred copying the project files to the new project")
             End If
         Catch ex As Exception
+            appendWarning("An error occurred copying the project files to the new project: " & ex.Message)
         End Try
         Return Me.setResponse()
     End Function
@@ -205,6 +206,7 @@ Partial Public Class ProjectSetup
                     appendWarning(errors)
                 End If
             Catch rollbackEx As Exception
+                appendWarning("An error occurred copying custom fields: " & rollbackEx.Message)
                 retKey = 0
             End Try
             Return retKey
@@ -408,11 +410,13 @@ Partial Public Class ProjectSetup
         Dim folderObj As New GALTEVIO.Modules.DigitalAssets.Folder(s)
         Dim folderID As Long
 
-        folderObj.AddNew(projectKey, 0, projectKey.ToString(), s.UserKey)
-        folderObj.GetFolders(projectKey, s.UserKey)
-        folderID = folderObj.CurrentFolderKey
+        If useWebDAV = False Then
+            folderObj.AddNew(projectKey, 0, projectKey.ToString(), s.UserKey)
+            folderObj.GetFolders(projectKey, s.UserKey)
+            folderID = folderObj.CurrentFolderKey
+        End If
 
-        If folderID > 0 Then
+        If useWebDAV = True Or folderID > 0 Then
             Dim dv As DataView
             Dim dr As DataRowView
             Dim fileRoot As String
