@@ -140,16 +140,6 @@ Partial Public Class ProjectSetup
                 If oldProjectNumber <> projectNumber Or oldProjectName <> projectName Or Not oldClientKey = clientKey Then
                     ' Project has changed. Track things and prepare to process webdav project update
                     companyChanged = True
-                    If oldProjectNumber <> projectNumber Then
-                        ' These number and name change entries are logged before the update
-                        ' procedure runs, so they are written even if the update later returns an
-                        ' error code.
-                        f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Number Changed", projectKey, "Old Project Number:" & oldProjectNumber & ". New Project Number: " & projectNumber, projectNumber, "", 0)
-                    End If
-
-                    If oldProjectName <> projectName Then
-                        f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Name Changed", projectKey, "Old Project Name:" & oldProjectName & ". New Project Name: " & projectName, projectName, "", 0)
-                    End If
 
                 Else
                     ' Project has NOT changed. We won't rename the folder, even though it may have changed office/server
@@ -419,6 +409,15 @@ Partial Public Class ProjectSetup
             ''''''''''''''''''''''''''''''''''''''''''''''''''''
             ' If we make it to this point, then officeKey changes and companyChanges have been approved. 
             If companyChanged = True Then
+                ' The number and name change entries are logged only after the update succeeded.
+                If oldProjectNumber <> projectNumber Then
+                    f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Number Changed", projectKey, "Old Project Number:" & oldProjectNumber & ". New Project Number: " & projectNumber, projectNumber, "", 0)
+                End If
+
+                If oldProjectName <> projectName Then
+                    f.LogEvent(companyKey, userKey, "Project", projectKey, "Project Name Changed", projectKey, "Old Project Name:" & oldProjectName & ". New Project Name: " & projectName, projectName, "", 0)
+                End If
+
                 Dim safeProjectNumber As String = projectNumber
                 Dim safeProjectName As String = projectName
                 Dim webDavServerOptions As WebDAVServerOptions = f.GetWebDAVServerOptions(companyKey, DBUtil.OverrideBlank(project("OfficeKey"), 0, ""))
@@ -467,7 +466,7 @@ Partial Public Class ProjectSetup
                     ' client key is passed.
                     webdav.projectChanged(safeProjectNumber, safeProjectName, IIf(oldClientKey = clientKey, -1, clientKey))
                 Catch ex As Exception
-
+                    appendWarning("The project has been saved. However, its WebDAV folders could not be renamed: " & ex.Message, "", 0, "")
                 End Try
             End If
 
