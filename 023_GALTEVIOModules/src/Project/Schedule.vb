@@ -345,12 +345,12 @@ Public Class Schedule
 			' There was a problem creating the temp tables, well get out of here.  Error information was 
 			' already added to the response object
 			d.AutoCloseConnection = True 'Disconnect from the database
-			Exit Function
+			Return response
 		End If
 
 		If Not UpdateScheduleFillTables() Then
 			d.AutoCloseConnection = True 'Disconnect from the database
-			Exit Function
+			Return response
 		End If
 
 		d.RemoveParameters()
@@ -572,12 +572,12 @@ Public Class Schedule
 			' There was a problem creating the temp tables, well get out of here.  Error information was 
 			' already added to the response object
 			d.AutoCloseConnection = True 'Disconnect from the database
-			Exit Function
+			Return response
 		End If
 
 		If Not UpdateScheduleFillTables() Then
 			d.AutoCloseConnection = True 'Disconnect from the database
-			Exit Function
+			Return response
 		End If
 
 		d.RemoveParameters()
@@ -1547,6 +1547,7 @@ Public Class Schedule
 			End If
 		Next
 
+		Return response
 	End Function
 
 	Public Function CopyTasks(ByVal request As ASObject) As ASObject
