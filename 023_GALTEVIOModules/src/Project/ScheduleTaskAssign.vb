@@ -239,19 +239,18 @@ Public Class ScheduleTaskAssign
 
                 dWkNextWeekStartDate = getNextWeekStartDate(startDate)
                 dWkNextWeekStartDate = DateAdd("d", (numSlots - 2) * 7 + 6, dWkNextWeekStartDate)
-                iNumDays = DateDiff("d", startDate, dWkNextWeekStartDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1)
+                iNumDays = DateDiff("d", startDate, dWkNextWeekStartDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1) + 1
             Case 2
                 dWkNextWeekStartDate = DateAdd("m", (numSlots - 1), startDate)
 
                 Dim iCurMonth As Integer = dWkNextWeekStartDate.Month
                 Dim iCurYear As Integer = dWkNextWeekStartDate.Year
 
-                Dim sLastDayOfMonth As String = iCurMonth & "/1/" & iCurYear
-                dWkNextWeekStartDate = CDate(sLastDayOfMonth)
+                dWkNextWeekStartDate = New Date(iCurYear, iCurMonth, 1)
                 dWkNextWeekStartDate = DateAdd(DateInterval.Month, 1, dWkNextWeekStartDate)
                 dWkNextWeekStartDate = DateAdd(DateInterval.Day, -1, dWkNextWeekStartDate)
 
-                iNumDays = DateDiff("d", startDate, dWkNextWeekStartDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1)
+                iNumDays = DateDiff("d", startDate, dWkNextWeekStartDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1) + 1
         End Select
 
         Return iNumDays
@@ -333,7 +332,7 @@ Public Class ScheduleTaskAssign
                 For iDay = 1 To numDays
 
                     dWkDate = DateAdd(DateInterval.Day, iDay - 1, startDate)
-                    iWkWeek = DatePart(DateInterval.WeekOfYear, dWkDate, FirstDayOfWeek.Monday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1)
+                    iWkWeek = CInt(DateDiff(DateInterval.WeekOfYear, startDate, dWkDate, FirstDayOfWeek.Monday))
 
                     If iWkWeek <> iWkCurWeek Then
                         iWkSlot = iWkSlot + 1
