@@ -285,9 +285,8 @@ Public Class Specification
             ' copy instead of sharing the source's set.
             lCustomFieldKey = CopyCustomFields(lOrigCustomFieldKey)
 
-            ' A sheet is inserted only when the source has a custom field record. Sheets with
-            ' CustomFieldKey 0 or null produce no copy.
-            If lOrigCustomFieldKey > 0 Then
+            ' A sheet whose custom fields could not be copied is not inserted.
+            If lOrigCustomFieldKey = 0 OrElse lCustomFieldKey > 0 Then
 
                 d.RemoveParameters(False)
                 ' The copy is always attached to a Project, keyed by DestProjectKey, whatever
@@ -323,6 +322,7 @@ Public Class Specification
                 End If
             Catch exc As Exception
                 lReturnVal = 0
+                appendError(exc.Message, "row", "", "")
             End Try
 
             Return lReturnVal
@@ -355,6 +355,9 @@ Public Class Specification
             d.AddParameter("@SpecSheetKey", SqlDbType.Int, 16, key, 0, 0)
             d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
             d.ExecNonQuery("sptSpecSheetDelete")
+            If d.ReturnValue < 0 Then
+                appendError("This Specification could not be deleted", "row", "", "")
+            End If
 
         Catch exc As Exception
             appendError(exc.Message, "row", "", "")
@@ -466,7 +469,9 @@ Public Class Specification
             d.AddParameter("@ObjectFieldSetKey", SqlDbType.Int, 16, mlCustomFieldKey, 0, 0)
             d.ExecNonQuery("spCF_tObjectFieldSetDelete")
         Catch exc As Exception
+            appendError(exc.Message, "row", "", "")
             d.RollbackTransaction()
+            Return d
         End Try
 
         Try
