@@ -89,9 +89,9 @@ Namespace Project
                         End If
                         ' Grouping depends on this sort. A new user node starts whenever
                         ' AssignedUserKey differs from the previous row, so one user's rows must
-                        ' be adjacent. Two users with the same name can interleave and produce
-                        ' more than one node each.
-                        dv.Sort = "AssignedUserName,DisplayOrder"
+                        ' be adjacent. Sorting by AssignedUserKey after the name keeps users with
+                        ' the same name apart.
+                        dv.Sort = "AssignedUserName,AssignedUserKey,DisplayOrder"
                         Dim userArray As ArrayList = Nothing
                         For Each drv As DataRowView In dv
                             ' A null AssignedUserKey becomes 0, so all unassigned rows fall into
@@ -188,7 +188,7 @@ Namespace Project
                                 dvToDos.RowFilter = "TaskKey IS NULL"
                                 ' Same grouping rule as the task branch: rows of one assigned user
                                 ' must be adjacent after this sort.
-                                dvToDos.Sort = "AssignedUserName,DisplayOrder"
+                                dvToDos.Sort = "AssignedUserName,AssignedUserKey,DisplayOrder"
                                 If dvToDos.Count > 0 Then
                                     Dim treeArray As New ArrayList()
                                     ' The root node gets a children key only when project-level
@@ -253,7 +253,7 @@ Namespace Project
 
                                     ' A task with a null TaskKey filters on "TaskKey = 0".
                                     dvToDos.RowFilter = "TaskKey = " & taskKey
-                                    dvToDos.Sort = "AssignedUserName,DisplayOrder"
+                                    dvToDos.Sort = "AssignedUserName,AssignedUserKey,DisplayOrder"
                                     If dvToDos.Count > 0 Then
                                         For Each todoDRV As DataRowView In dvToDos
                                             Dim assUserKey As Long = OverrideNull(todoDRV("AssignedUserKey"), 0L)
