@@ -1501,8 +1501,10 @@ Public Class Traffic
         If Not initRequest(request) Then Return response
 
         Dim sSQL As String = "UPDATE tTask SET Priority = " & OverrideBlank(parms("priority"), 2, "").ToString & " WHERE TaskKey = " & OverrideBlank(parms("taskKey"), 0, "").ToString
+        sSQL &= " AND ProjectKey IN (SELECT ProjectKey FROM tProject (nolock) WHERE CompanyKey = @CompanyKey)"
 
         d.RemoveParameters(False)
+        d.AddParameter("@CompanyKey", companyKey)
         d.ExecNonQuery(CommandType.Text, sSQL)
 
         Return setResponse()
@@ -2050,6 +2052,7 @@ Public Class Traffic
 
     Public Function updateSelected(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
+        s.Load("user", userKey)
 
         Dim records As Array = parms("request")
         miSetCompleteTo = parms("setCompletedDateTo")
