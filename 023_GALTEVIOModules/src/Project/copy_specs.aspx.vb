@@ -137,7 +137,7 @@ Namespace Project
 				lCustomFieldKey = u.OverrideNull(row("CustomFieldKey"), 0)
 				lNewCustomfieldKey = CopyCustomFields(lCustomFieldKey)
 
-				If lCustomFieldKey > 0 Then
+				If lCustomFieldKey = 0 OrElse lNewCustomfieldKey > 0 Then
 					d.RemoveParameters()
 
 					d.AddParameter("@Entity", SqlDbType.VarChar, 50, "Project")
@@ -172,6 +172,9 @@ Namespace Project
 					End If
 				Catch ex As Exception
 					CopyCustomFields = 0
+					u.ErrorAdd("There was an error saving a project spec custom fields ")
+					u.ErrorAdd(ex.Message)
+					mbCustomFieldCopyError = True
 				End Try
 			Else
 				Return 0
