@@ -128,17 +128,23 @@ Namespace Project
 
 		Protected Function FormatTask(ByVal row As DataRowView) As String
 			If row("TaskType") = 1 Then
-				Return "<div style=""font-family:arial;font-weight:bold;font-size:9px; margin-left:" & 10 * u.OverrideNull(row("TaskLevel"), 0) & "px"">" & u.OverrideNull(row("TaskID"), "") & " - " & row("TaskName") & "</div>"
+				Return "<div style=""font-family:arial;font-weight:bold;font-size:9px; margin-left:" & 10 * u.OverrideNull(row("TaskLevel"), 0) & "px"">" & u.OverrideNull(row("TaskID"), "") & " - " & HttpUtility.HtmlEncode(CStr(u.OverrideNull(row("TaskName"), ""))) & "</div>"
 			Else
-				Return "<div style=""font-family:arial;font-size:9px; margin-left:" & 10 * u.OverrideNull(row("TaskLevel"), 0) & "px"">" & u.OverrideNull(row("TaskID"), "") & " - " & row("TaskName") & "</div>"
+				Return "<div style=""font-family:arial;font-size:9px; margin-left:" & 10 * u.OverrideNull(row("TaskLevel"), 0) & "px"">" & u.OverrideNull(row("TaskID"), "") & " - " & HttpUtility.HtmlEncode(CStr(u.OverrideNull(row("TaskName"), ""))) & "</div>"
 			End If
+		End Function
+
+		Private Function ScriptText(ByVal value As String) As String
+			value = HttpUtility.HtmlEncode(value)
+			value = value.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n")
+			Return HttpUtility.HtmlAttributeEncode(value)
 		End Function
 
 		Protected Function StatusLight(ByVal row As DataRowView) As String
 
 			If row("TaskType") = 2 Then
 
-				StatusLight = "<a href='javascript:void(0);' onmouseout='return nd()' onmouseover=""return overlib('Start: " & u.ShortDate(u.OverrideNull(row("PlanStart")), "MM/dd/yy h:mm tt") & " <br>Finish: " & u.ShortDate(u.OverrideNull(row("PlanComplete")), "MM/dd/yy h:mm tt") & " <br>Complete: " & u.OverrideNull(row("PercComp"), 0) & "% <br>" & u.OverrideNull(row("ScheduleNote")) & "', CAPTION, 'Task Status')""><img border=0 src='../images/" & mlTheme & "/status_" & u.OverrideBlank(row("TaskStatus"), 1, "") & ".gif'></a>"
+				StatusLight = "<a href='javascript:void(0);' onmouseout='return nd()' onmouseover=""return overlib('Start: " & u.ShortDate(u.OverrideNull(row("PlanStart")), "MM/dd/yy h:mm tt") & " <br>Finish: " & u.ShortDate(u.OverrideNull(row("PlanComplete")), "MM/dd/yy h:mm tt") & " <br>Complete: " & u.OverrideNull(row("PercComp"), 0) & "% <br>" & ScriptText(CStr(u.OverrideNull(row("ScheduleNote"), ""))) & "', CAPTION, 'Task Status')""><img border=0 src='../images/" & mlTheme & "/status_" & u.OverrideBlank(row("TaskStatus"), 1, "") & ".gif'></a>"
 
 			Else
 				Return "&nbsp;"
