@@ -94,6 +94,7 @@ Public Class invoice_linetax_pu
 			' This filter replaces the availability filter, so a selected key is named even if it
 			' is inactive or one of the line's own taxes.
 			dv.RowFilter = "SalesTaxKey = " & lTaxKey
+			sTaxName = ""
 			If dv.Count > 0 Then
 				sTaxName = u.OverrideNull(dv(0)("SalesTaxName"), "")
 			End If
