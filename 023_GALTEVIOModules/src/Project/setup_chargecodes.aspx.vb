@@ -97,6 +97,7 @@ Partial Class setup_chargecodes
         ' Update and Delete use this query-string key, because ReadForm does not read back the
         ' hidden CBCodePercentKey field. A missing or blank key gives 0, which means add mode.
         mlCBCodePercentKey = u.OverrideBlank(QS("CBCodePercentKey", False), 0L, "")
+        If mlCBCodePercentKey <> 0 AndAlso Not IsProjectRecord() Then mlCBCodePercentKey = 0
 
         If IsPostBack = False Then
             '-----------------------------------------------------------------------------------
@@ -177,6 +178,16 @@ Partial Class setup_chargecodes
         AddField("CBCode", msCBCode)
 
     End Sub
+
+    Private Function IsProjectRecord() As Boolean
+        With d
+            .RemoveParameters(False)
+            .AddParameter("@CBCodePercentKey", SqlDbType.Int, 16, mlCBCodePercentKey, 0, 0)
+            row = .ExecuteDataRow("sptCBCodePercentGet")
+            If Not d.Populated Then Return False
+            Return CStr(u.OverrideNull(row("Entity"), "")) = "tProject" AndAlso CLng(u.OverrideNull(row("EntityKey"), 0L)) = glProjectKey
+        End With
+    End Function
 
     Private Sub GetList()
         '----------------------------------------------------------
@@ -311,6 +322,9 @@ Partial Class setup_chargecodes
             ' This key comes from the stored procedure's return value and is 0 when the call
             ' records an error.
             mlCBCodeKey = ValidateProjectTask(msProjectNumber, msTaskNumber)
+            If mlCBCodeKey = 0 Then
+                u.ErrorAdd("The Project/Task numbers do not match an active charge code")
+            End If
         Else
             ' Errors for percentage and required fields were already added, so the user sees them
             ' together with the service error.
@@ -552,7 +566,9 @@ Partial Class setup_chargecodes
                 ' sptCBCodePercentUpdate returns -1 when the total allocation would exceed 100%,
                 ' and -2 when the code is already on this project. Any other negative value adds
                 ' no message.
-                If .ReturnValue < 0 Then
+                If .ErrorCount > 0 Then
+                    u.ErrorAdd("The charge code allocation could not be saved")
+                ElseIf .ReturnValue < 0 Then
                     If .ReturnValue = -1 Then
                         u.ErrorAdd("This amount will cause the total allocated to be greater than 100%")
                     End If
@@ -562,7 +578,7 @@ Partial Class setup_chargecodes
                 Else
                     ' set mode for USER CONTROL 
                     mbAddMode = False
-                    ' Updated is only reached for a non-negative return value.
+                    ' Updated is only reached when the call succeeds with a non-negative return value.
                     ctlFormButtons.Updated()
                     ' Refill in case of store-procedure inserted data
                     GetData()
@@ -626,6 +642,8 @@ Partial Class setup_chargecodes
                         ' Refill in case of store-procedure inserted data
                         GetData()
                     End If
+                Else
+                    u.ErrorAdd("The charge code allocation could not be saved")
                 End If
             End With
 
