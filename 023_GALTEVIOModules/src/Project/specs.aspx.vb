@@ -95,6 +95,8 @@ Namespace Project
                             Update()
                         End If
                     Case "New" : ClearForm()
+                        moCF = New GALTEVIO.Framework.Controls.CustomFields
+                        moCF.Session = s
                         mbAddMode = True
                     Case "Cancel" : Cancel()
                     Case "Delete" : Delete()
@@ -285,7 +287,7 @@ Namespace Project
         End Sub
 
         Private Sub Update()
-            If ValidateForm() Then
+            If s.Right("prjeditspecs") AndAlso ValidateForm() Then
 
                 d.RemoveParameters(False)
                 d.AddParameter("@SpecSheetKey", SqlDbType.Int, 16, u.DBValue(mlSpecSheetKey), 0, 0)
@@ -319,7 +321,7 @@ Namespace Project
         Private Sub Insert()
             ' ValidateForm must run before the parameters are built because it can set
             ' mlCustomFieldKey.
-            If ValidateForm() Then
+            If s.Right("prjeditspecs") AndAlso ValidateForm() Then
                 d.RemoveParameters(False)
                 d.AddParameter("@Entity", SqlDbType.VarChar, 50, msEntity, 0, 0)
                 d.AddParameter("@EntityKey", SqlDbType.Int, 16, u.DBValue(glProjectKey), 0, 0)
@@ -358,6 +360,7 @@ Namespace Project
         End Sub
 
         Private Sub Delete()
+            If Not s.Right("prjeditspecs") Then Exit Sub
             Dim moSpec As New Specification
             ' Deletes the custom-field set together with the sheet. d is replaced, so the checks
             ' below read the result of this delete.
