@@ -46,7 +46,6 @@ Public Class traffic_projects_task_pu
             ReadForm()
             Select Case msCommandButton
                 Case "Save"
-                    UpdateProject()
                     Update()
                     If u.ErrorCount = 0 Then
                         RescheduleTaskAndProject()
@@ -103,6 +102,8 @@ Public Class traffic_projects_task_pu
 
     Private Sub Update()
         If ValidateForm() Then
+            UpdateProject()
+            If u.ErrorCount > 0 Then Exit Sub
             d.RemoveParameters(False)
             d.AddParameter("@TaskKey", SqlDbType.Int, mlTaskKey)
             d.AddParameter("@PlanDuration", SqlDbType.Int, u.DBValue(mlPlanDuration))
@@ -113,7 +114,7 @@ Public Class traffic_projects_task_pu
             d.AddParameter("@PercComp", SqlDbType.Int, mlPercComp)
             d.ExecNonQuery("sptTaskQuickUpdate")
 
-            If msComments.Length > 0 Then
+            If Not Request.Form("Comments") Is Nothing Then
                 Dim sSQL As String
                 sSQL = "UPDATE tTask SET Comments = @Comments "
                 sSQL = sSQL & " WHERE TaskKey = @TaskKey"
