@@ -311,6 +311,7 @@ Public Class traffic_projects_tasks
 		Try
 			d.ExecNonQuery(CommandType.Text, sSQL)
 		Catch
+			u.ErrorAdd("The project list could not be loaded.")
 		End Try
 
 		' fill in the task dates for each selected task
@@ -337,6 +338,7 @@ Public Class traffic_projects_tasks
 			Try
 				d.ExecNonQuery(CommandType.Text, sSQL)
 			Catch
+				u.ErrorAdd("The dates for task " & u.OverrideNull(drvProjectTask.Item("TaskID")) & " could not be loaded.")
 			End Try
 		Next drvProjectTask
 
@@ -346,6 +348,7 @@ Public Class traffic_projects_tasks
 		Try
 			mdvProjectTask = d.ExecuteDataView(CommandType.Text, sSQL)
 		Catch
+			u.ErrorAdd("The project list could not be loaded.")
 		End Try
 
 		'drop the temp table
