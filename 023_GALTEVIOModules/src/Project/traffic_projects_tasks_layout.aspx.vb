@@ -143,7 +143,7 @@ Public Class traffic_projects_tasks_layout
 	Private Sub MoveUp()
 
 		Dim iIdx As Integer
-		Dim asTaskID() As String
+		Dim asTaskID() As String = New String() {}
 
 		Dim dtProject As DataTable = New DataTable
 		Dim drNew As DataRow
@@ -178,7 +178,7 @@ Public Class traffic_projects_tasks_layout
 	Private Sub MoveDown()
 
 		Dim iIdx As Integer
-		Dim asTaskID() As String
+		Dim asTaskID() As String = New String() {}
 
 		Dim dtProject As DataTable = New DataTable
 		Dim drNew As DataRow
