@@ -210,6 +210,9 @@ Public Class billing_schedule
             d.AddParameter("@NextBillDate", SqlDbType.SmallDateTime, 16, u.DBValue(mdteNextBillDate), 0S, 0S)
             d.AddParameter("@TaskKey", SqlDbType.Int, 16, u.DBValue(mlTaskKey), 0S, 0S)
             d.AddParameter("@Comments", SqlDbType.VarChar, 4000, u.DBValue(Left(msComments, 4000)), 0S, 0S)
+            d.AddParameter("@AdvanceBill", miAdvanceBill, 0S, 0S)
+            d.AddParameter("@PercentBudget", SqlDbType.Decimal, 16, u.DBValue(mdPercentBudget, 0L), 0S, 0S)
+            d.AddParameter("@DollarAmount", SqlDbType.Decimal, 16, u.DBValue(mdDollarAmount, 0L), 0S, 0S)
             d.AddIdentity("@oIdentity")
             d.ExecNonQuery("sptBillingScheduleInsert")
             If d.ErrorCount = 0 Then
