@@ -846,10 +846,12 @@ Namespace ProjectEstimate
         d.AddParameter("@DepartmentKey", u.DBValue(mlDepartmentKey, 0), 0, 0)
         d.ExecNonQuery("sptInvoiceInsertProjectOneLine")
         mlNewInvoiceKey = d.ReturnValue
-        ' Only -1 gets a message here. Any other non-positive key leaves mlNewInvoiceKey at or
-        ' below 0, which still keeps Page_Load from opening an invoice.
+        ' -1 means the project has no client. Any other non-positive key is a general failure.
+        ' Either one leaves mlNewInvoiceKey at or below 0, which keeps Page_Load from opening an invoice.
         If mlNewInvoiceKey = -1 Then
           u.ErrorAdd("You must assign a " & s.LangS("Client") & " to the project before you can bill it")
+        ElseIf mlNewInvoiceKey <= 0 Then
+          u.ErrorAdd("There was an error creating the invoice")
         End If
       End If
     End Sub
