@@ -54,6 +54,7 @@ Public Class ProjectManager
         prjKey = f.ValidProject(companyKey, "", userKey, ProjectActiveStatus.None, -1, 0, ProjectKey)
         If ProjectKey > 0 And prjKey = 0 Then
             response("Valid") = 0
+            Return response
         Else
             response("Valid") = 1
         End If
