@@ -163,6 +163,8 @@ Public Class edit_item
             d.AddParameter("@ApprovalItemKey", SqlDbType.Int, 16, u.DBValue(mlApprovalItemKey), 0, 0)
             d.AddParameter("@ItemName", SqlDbType.VarChar, 200, u.DBValue(msItemName), 0, 0)
             d.AddParameter("@Description", SqlDbType.VarChar, 6000, u.DBValue(msItemDescription), 0, 0)
+            d.AddParameter("@URL", SqlDbType.VarChar, 1000, u.DBValue(msURL), 0, 0)
+            d.AddParameter("@URLName", SqlDbType.VarChar, 300, u.DBValue(msURLName), 0, 0)
             d.AddParameter("@Visible", SqlDbType.TinyInt, 16, u.DBValue(miVisible), 0, 0)
             d.AddParameter("@FileHeight", SqlDbType.Int, 16, u.DBValue(mlFileHeight), 0, 0)
             d.AddParameter("@FileWidth", SqlDbType.Int, 16, u.DBValue(mlFileWidth), 0, 0)
