@@ -192,7 +192,9 @@ Namespace ProjectReview
                         Cancel()
 
                     Case "Delete"
-                        Delete()
+                        If s.Right("approvedelete") Then
+                            Delete()
+                        End If
 
                     Case "Send"
                         SendRequest()
@@ -807,6 +809,7 @@ Namespace ProjectReview
                             strBody = strBody & Chr(13) & Chr(10) & oSMTP.LastError
                             .Body = strBody
                             .From = s.SystemEmail("system@mailhost.example")
+                            .SendMail()
                         End With
 
                         u.ErrorAdd(oSMTP.LastError)
@@ -1514,7 +1517,7 @@ Namespace ProjectReview
                 For Each drAttachment In mdvClientAttachments
                     sClientAttachments.Append("<BR>")
                     sClientAttachments.Append("<a href=""" & u.BuildLink("../commonpages/attachment_download.aspx", "AttachmentKey=" & drAttachment("AttachmentKey")) & """ target=""_new"">")
-                    sClientAttachments.Append("<img src=""../images/" & mlTheme & "/icon_view.gif"" border=0 align=absmiddle>&nbsp;&nbsp;" & u.OverrideNull(drAttachment("FileName"), "") & "</a>")
+                    sClientAttachments.Append("<img src=""../images/" & mlTheme & "/icon_view.gif"" border=0 align=absmiddle>&nbsp;&nbsp;" & Server.HtmlEncode(u.OverrideNull(drAttachment("FileName"), "")) & "</a>")
                 Next
 
                 Return sClientAttachments.ToString
