@@ -57,7 +57,7 @@ Public Class reviews
 		PageList.Theme = mlTheme
 		PageList.DataSource = d.ExecuteDataView("sptApprovalGetProjectList")
 		If msSort.Length > 0 Then
-			PageList.Sort = "Status, " & msSort
+			PageList.Sort = msSort
 		Else
 			PageList.Sort = "Status"
 		End If
