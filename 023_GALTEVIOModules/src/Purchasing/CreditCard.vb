@@ -200,7 +200,7 @@ Namespace Purchasing
 
 				ccCharge("PostingDate") = u.OverrideBlank(ccCharge("PostingDate"), "")
 				ccCharge("DateReceived") = u.OverrideBlank(ccCharge("InvoiceDate"), "")
-				ccCharge("DueDate") = "01/01/2025"
+				ccCharge("DueDate") = u.OverrideBlank(ccCharge("DueDate"), u.OverrideBlank(ccCharge("InvoiceDate"), ""))
 				ccCharge("ProjectKey") = 0
 			End If
 
@@ -290,7 +290,7 @@ Namespace Purchasing
 
 						For i As Integer = 0 To vouchers.Length - 1
 							Dim dbl1099Amt As Double = u.OverrideBlank(vouchers(i)("Exclude1099"), 0.0, "", 2)
-							dvCurrVouchers.RowFilter = "VoucherCCKey = " & vouchers(i)("VoucherCCKey").ToString
+							dvCurrVouchers.RowFilter = "VoucherKey = " & u.OverrideBlank(vouchers(i)("VoucherKey"), 0, "")
 
 							Dim dblOrgInvoice1099Amt As Double = 0
 							If dvCurrVouchers.Count = 1 Then
@@ -736,8 +736,6 @@ Namespace Purchasing
 				vendorID = u.OverrideNull(dr("VendorID"), "")
 			End If
 
-			deleteAttachments(voucherKey)
-
 			d.RemoveParameters()
 			d.AddParameter("@VoucherKey", voucherKey)
 			d.ExecNonQuery("sptVoucherDeleteCC")
@@ -748,6 +746,8 @@ Namespace Purchasing
 						appendError("This record cannot be deleted", "row")
 				End Select
 			Else
+				deleteAttachments(voucherKey)
+
 				logMessage = "Credit Card Charge was deleted"
 
 				If invoiceNumber <> "" Then
@@ -1037,7 +1037,7 @@ Namespace Purchasing
 				Dim f As New Functions()
 				dr = f.GetCompanyRow(vendorKey)
 
-				If d.Populated Then
+				If Not dr Is Nothing Then
 					salesKey1 = u.OverrideNull(dr("VendorSalesTaxKey"), 0)
 					salesKey2 = u.OverrideNull(dr("VendorSalesTax2Key"), 0)
 				End If
@@ -1070,7 +1070,7 @@ Namespace Purchasing
 			If d.Populated Then
 				glAccountKey = u.OverrideNull(dr("ItemAcctKey"),
 									   u.OverrideNull(dr("VendorAcctKey"),
-										u.OverrideNull(dr("CompanyAcctKey"))))
+										u.OverrideNull(dr("CompanyAcctKey"), 0)))
 			End If
 
 			Dim f As New Functions()
@@ -1079,7 +1079,7 @@ Namespace Purchasing
 			Dim salesKey1 As Long = 0
 			Dim salesKey2 As Long = 0
 
-			If d.Populated Then
+			If Not dr Is Nothing Then
 				salesKey1 = u.OverrideNull(dr("VendorSalesTaxKey"), 0)
 				salesKey2 = u.OverrideNull(dr("VendorSalesTax2Key"), 0)
 			End If
@@ -1283,11 +1283,16 @@ Namespace Purchasing
 					d.AddParameter("@VoucherKey", voucherKey)
 					d.ExecNonQuery("spGLPostVoucher")
 
-					f.LogEvent(dbAdmin, "Credit Card Charge", voucherKey, "Posted", 0, "Credit Card Charge " & invoiceNumber & " was posted.", invoiceNumber, vendorID)
+					If d.ReturnValue < 0 Then
+						appendError(f.GetPostingErrorMessage("VOUCHER", d.ReturnValue, u.ToLocalDate(dbAdmin.Session("GL_GLClosedDate"), dbAdmin.Culture)), "row")
+					Else
+						f.LogEvent(dbAdmin, "Credit Card Charge", voucherKey, "Posted", 0, "Credit Card Charge " & invoiceNumber & " was posted.", invoiceNumber, vendorID)
+					End If
 				End If
 
 			Catch ex As Exception
 				' There can be no return values
+				appendError(ex.Message, "row")
 			End Try
 		End Sub
 
@@ -1592,7 +1597,9 @@ Namespace Purchasing
 			Try
 				d.ExecNonQuery("sptVoucherProcessPaymentList")
 			Catch ex As Exception
-				' errors handled below
+				' return value errors are handled below
+				createOK = False
+				appendError(ex.Message, "row")
 			End Try
 
 
