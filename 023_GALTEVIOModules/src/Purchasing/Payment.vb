@@ -291,6 +291,7 @@ Public Class Payment
 		' transaction. Any error appended along the way rolls all of them back below.
 		d.AutoCloseConnection = False
 		d.BeginTransaction()
+		Dim originalPaymentKey As Long = u.OverrideBlank(header("PaymentKey"), 0)
 		paymentKey = updatePaymentHeader(header)
 		header("PaymentKey") = paymentKey
 		' Detail lines are saved only when sptPaymentUpdate returned a real key. A negative key is
@@ -324,7 +325,7 @@ Public Class Payment
 		End If
 		If errorsExist Then
 			d.RollbackTransaction()
-			paymentKey = header("PaymentKey")
+			paymentKey = originalPaymentKey
 		Else
 			d.CommitTransaction()
 		End If
@@ -659,6 +660,7 @@ Public Class Payment
 			d.CommitTransaction()
 		Else
 			d.RollbackTransaction()
+			keyMap.Clear()
 		End If
 		d.CloseConnection()
 		d.AutoCloseConnection = True
@@ -1094,7 +1096,7 @@ Public Class Payment
 		" INNER JOIN tGLAccount gla (nolock) ON p.CashAccountKey = gla.GLAccountKey" &
 		" WHERE PaymentKey In ("
 
-		If paymentKeys.Length = 0 Then
+		If paymentKeys.Length = 0 OrElse u.OverrideBlank(parms("PaymentKeys"), "") = "" Then
 			appendError("No payments have been selected")
 		End If
 		For paymentCount = 0 To paymentKeys.Length - 1
@@ -1291,7 +1293,7 @@ Public Class Payment
 		Dim filterCCAccountKey As Long
 		Dim restrictToGLCompany As Integer
 		Dim sSQL As String
-		Dim sWhere As String
+		Dim sWhere As String = ""
 		Dim paymentDate As Date
 		Dim items As DataView
 		Dim item As DataRowView
@@ -1312,7 +1314,7 @@ Public Class Payment
 		CCAccepted = u.OverrideBlank(parms("CCAccepted"), 0)
 		VCardAccepted = u.OverrideBlank(parms("VCardAccepted"), 0)
 		filterCCAccountKey = u.OverrideBlank(parms("FilterCCAccountKey"), 0)
-		dueByDate = parms("DueByDate")
+		If u.OverrideBlank(parms("DueByDate"), "") <> "" Then dueByDate = parms("DueByDate")
 		restrictToGLCompany = u.OverrideBlank(parms("RestrictToGLCompany"), 0)
 		paymentDate = u.OverrideNull(parms("PaymentDate"), Me.Today)
 		Dim orderBy1 As String = u.OverrideBlank(parms("OrderBy1"), 0)
@@ -1375,7 +1377,7 @@ Public Class Payment
 			If glCompanyKey >= 0 Then sSQL &= " and ISNULL(vv.GLCompanyKey,0) = " & glCompanyKey & ControlChars.CrLf
 			If vendorKey > 0 Then sSQL &= " and vv.VendorKey = " & vendorKey & ControlChars.CrLf
 			If companyTypeKey > 0 Then sSQL &= " and vv.CompanyTypeKey = " & companyTypeKey & ControlChars.CrLf
-			If Len(dueByDate) > 0 Then sSQL &= " and vv.DueDate <= '" & dueByDate & "'" & ControlChars.CrLf
+			If dueByDate <> Date.MinValue Then sSQL &= " and vv.DueDate <= '" & dueByDate & "'" & ControlChars.CrLf
 			If classKey > 0 Then sSQL &= " and vv.ClassKey = " & classKey & ControlChars.CrLf
 			If postedOnly = 1 Then sSQL &= " and vv.Posted = 1 " & ControlChars.CrLf
 			If CCAccepted = 1 Then sSQL &= " and c.CCAccepted = 1 " & ControlChars.CrLf
@@ -1400,7 +1402,8 @@ Public Class Payment
 
 			If clientKey > 0 Then sSQL &= " and ISNULL(vv.ProjectClientKey, 0) = '" & clientKey & "'" & ControlChars.CrLf
 
-			If Len(endDate) > 0 Then sSQL &= " and vv.PostingDate <= '" & Replace(endDate, "'", "''") & "' and vv.PostingDate >= '" & Replace(startDate, "'", "''") & "'" & ControlChars.CrLf
+			If Len(startDate) > 0 Then sSQL &= " and vv.PostingDate >= '" & Replace(startDate, "'", "''") & "'" & ControlChars.CrLf
+			If Len(endDate) > 0 Then sSQL &= " and vv.PostingDate <= '" & Replace(endDate, "'", "''") & "'" & ControlChars.CrLf
 
 			' ORDER BY clause
 			queue.Add("1", "vv.VendorName")
@@ -1469,7 +1472,7 @@ Public Class Payment
 		sql &= " where CompanyKey = " & companyKey
 		If Not u.OverrideBlank(parms("GLCompanyKey"), 0) < 0 Then sql &= " and isnull(GLCompanyKey, 0) = " & u.OverrideBlank(parms("GLCompanyKey"), 0)
 		If restrictToGLCompany = 1 Then sql &= " and isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & " ) "
-		sql &= " and GLAccountKey = " & u.OverrideBlank(parms("CashAccountKey"), 0)
+		sql &= " and GLAccountKey = " & CLng(Val(u.OverrideBlank(parms("CashAccountKey"), 0))).ToString
 		sql &= " and TransactionDate <= '" & CDate(parms("PaymentDate")).ToShortDateString & "'"
 
 		dr = d.ExecuteDataRow(CommandType.Text, sql)
@@ -1610,7 +1613,7 @@ Public Class Payment
 			' clause.
 			newPaymentKeys = newPaymentKeys.Replace("|", ",")
 			sql = "select c.VendorID, p.* from tPayment p (nolock) "
-			sql &= " inner join tCompany c (nolock) on p.CompanyKey = c.CompanyKey "
+			sql &= " inner join tCompany c (nolock) on p.VendorKey = c.CompanyKey "
 			sql &= " where p.PaymentKey in (" & newPaymentKeys & ")"
 			d.RemoveParameters()
 
@@ -1737,7 +1740,7 @@ Public Class Payment
 		' closing date replaces the one the client sent.
 		If MultipleCompanyClosingDate = 1 And GLCompanyKey > 0 Then
 			Dim myFunctions As New GALTEVIO.Framework.Functions()
-			Dim drGLCompanies As DataRow = myFunctions.GetCompanyRow(GLCompanyKey)
+			Dim drGLCompanies As DataRow = myFunctions.GetGLCompanyRow(GLCompanyKey)
 			GLClosedDate = u.OverrideNull(drGLCompanies("GLCloseDate"), "")
 		End If
 
