@@ -319,6 +319,8 @@ Namespace Purchasing
         End Function
 
         Public Function getRevisionReasons(ByVal request As ASObject) As ASObject
+            If Not initRequest(request) Then Return response
+
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", System.Data.SqlDbType.Int, companyKey)
             d.AddParameter("@Active", System.Data.SqlDbType.TinyInt, 1)
