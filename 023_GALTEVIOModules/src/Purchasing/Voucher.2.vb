@@ -141,6 +141,7 @@ Namespace Purchasing
 					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting line taxes into #tax table failed", "row", "", "")
+					oDBFramework.AutoCloseConnection = True
 					setEndTime()
 					Return response
 				End Try
@@ -159,6 +160,7 @@ Namespace Purchasing
 					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting order taxes into #tax table failed", "row", "", "")
+					oDBFramework.AutoCloseConnection = True
 					setEndTime()
 					Return response
 				End Try
@@ -177,6 +179,7 @@ Namespace Purchasing
 					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting order taxes into #tax table failed", "row", "", "")
+					oDBFramework.AutoCloseConnection = True
 					setEndTime()
 					Return response
 				End Try
@@ -195,6 +198,7 @@ Namespace Purchasing
 					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting order taxes into #tax table failed", "row", "", "")
+					oDBFramework.AutoCloseConnection = True
 					setEndTime()
 					Return response
 				End Try
@@ -213,6 +217,7 @@ Namespace Purchasing
 					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting order taxes into #tax table failed", "row", "", "")
+					oDBFramework.AutoCloseConnection = True
 					setEndTime()
 					Return response
 				End Try
@@ -231,6 +236,7 @@ Namespace Purchasing
 					oDBFramework.ExecNonQuery(CommandType.Text, sSQL, True)
 				Catch ex As Exception
 					appendError("The vendor invoice could not be updated, inserting time entry into #labor table failed", "row", "", "")
+					oDBFramework.AutoCloseConnection = True
 					setEndTime()
 					Return response
 				End Try
