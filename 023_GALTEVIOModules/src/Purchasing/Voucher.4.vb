@@ -172,7 +172,7 @@ Partial Public Class Voucher
 
     Catch ex As Exception
       ' An exception is reported twice, once against the line and once against the whole row.
-      appendError("Error saving a vendor invoice line: " & ex.Message, "lines", lVoucherDetailKey, "")
+      appendError("Error saving a vendor invoice line: " & ex.Message, sRemovedFromList, lVoucherDetailKey, "")
       appendError("Error saving a vendor invoice line: " & ex.Message, "row", "", "")
     End Try
 
