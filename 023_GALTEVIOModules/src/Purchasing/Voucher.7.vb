@@ -104,7 +104,6 @@ Namespace Purchasing
                 If val.getFieldValue("ApprovedByKey", 0) = 0 Then
                     val.setFieldValue("ApprovedByKey", val.userKey)
                 End If
-                val.setFieldValue("ApprovedByKey", val.userKey)
                 val.validBoolean("Approved", False)
 
                 If val.validNumber("TermsPercent", 0) Then
