@@ -394,7 +394,7 @@ Namespace Purchasing
                 DB.AddParameter("@CheckClosedDate", SqlDbType.Int, 0)
                 DB.ExecNonQuery("spGLPostVoucher")
               Catch ex As Exception
-
+                appendError("The reversal voucher could not be posted: " & ex.Message, "row", "", "")
               End Try
             End If
           End If
@@ -480,7 +480,7 @@ Namespace Purchasing
                   DB.AddParameter("@CheckClosedDate", SqlDbType.Int, 0)
                   DB.ExecNonQuery("spGLPostVoucher")
                 Catch ex As Exception
-
+                  appendError("The reversal voucher could not be posted: " & ex.Message, "row", "", "")
                 End Try
               End If
             End If
