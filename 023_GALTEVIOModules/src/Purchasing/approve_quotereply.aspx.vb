@@ -611,6 +611,7 @@ Public Class approve_quotereply
         If lCFKey > 0 Then
             With moCF
                 .ObjectFieldSetKey = lCFKey
+                .GetData()
                 FormatFooterMultiple = "<table border='0' cellspacing='0' cellpadding='0'>" & .RenderForDisplay(s, False) & "</table>"
 
             End With
@@ -643,6 +644,12 @@ Public Class approve_quotereply
 
     End Function
 
+    Private Function HtmlOrSpace(ByVal value As Object) As String
+        Dim sValue As String = u.OverrideNull(value, "")
+        If sValue.Length = 0 Then Return "&nbsp;"
+        Return Server.HtmlEncode(sValue)
+    End Function
+
     Protected Function FormatCostMultiple(ByVal row As DataRowView) As String
         Dim msb As New StringBuilder
         Dim lQuoteDetailKey As Long = u.OverrideNull(row("QuoteDetailKey"), 0)
@@ -658,11 +665,11 @@ Public Class approve_quotereply
         If Len(u.OverrideNull(row("Quote1"), "")) > 0 Then
             msQtyView = u.OverrideNull(row("Quantity"), 0, 2).ToString()
             msb.Append("<tr><td width='1' class='" & msListClass & "'>&nbsp;</td>")
-            msb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote1"), "") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote1"), "")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='70'>" & msQtyView & "")
             msb.Append("<input type='hidden' name='Quantity1_" & lQuoteDetailKey & "' value='" & msQtyView & "'>")
             msb.Append("</td>")
-            msb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription"), "&nbsp;") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='100'>")
             msb.Append("<input type='text' name='UnitCost1_" & lQuoteDetailKey & "' class='textbox' size='10' value='" & Math.Round(u.OverrideNull(row("UnitCost"), 0, 2), 2) & "' onchange='CalcTotal(1," & lQuoteDetailKey & ");'>")
             msb.Append("</td>")
@@ -674,11 +681,11 @@ Public Class approve_quotereply
         If Len(u.OverrideNull(row("Quote2"), "")) > 0 Then
             msQtyView = u.OverrideNull(row("Quantity2"), 0, 2).ToString()
             msb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            msb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote2"), "") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote2"), "")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='70'>" & msQtyView)
             msb.Append("<input type='hidden' name='Quantity2_" & lQuoteDetailKey & "' value='" & msQtyView & "'>")
             msb.Append("</td>")
-            msb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription2"), "&nbsp;") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription2")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='100'>")
             msb.Append("<input type='text' name='UnitCost2_" & lQuoteDetailKey & "' class='textbox' size='10' value='" & Math.Round(u.OverrideNull(row("UnitCost2"), 0, 2), 2) & "' onchange='CalcTotal(2," & lQuoteDetailKey & ");'>")
             msb.Append("</td>")
@@ -690,11 +697,11 @@ Public Class approve_quotereply
         If Len(u.OverrideNull(row("Quote3"), "")) > 0 Then
             msQtyView = u.OverrideNull(row("Quantity3"), 0, 2).ToString()
             msb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            msb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote3"), "") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote3"), "")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='70'>" & msQtyView)
             msb.Append("<input type='hidden' name='Quantity3_" & lQuoteDetailKey & "' value='" & msQtyView & "'>")
             msb.Append("</td>")
-            msb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription3"), "&nbsp;") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription3")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='100'>")
             msb.Append("<input type='text' name='UnitCost3_" & lQuoteDetailKey & "' class='textbox' size='10' value='" & Math.Round(u.OverrideNull(row("UnitCost3"), 0, 2), 2) & "' onchange='CalcTotal(3," & lQuoteDetailKey & ");'>")
             msb.Append("</td>")
@@ -706,11 +713,11 @@ Public Class approve_quotereply
         If Len(u.OverrideNull(row("Quote4"), "")) > 0 Then
             msQtyView = u.OverrideNull(row("Quantity4"), 0, 2).ToString()
             msb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            msb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote4"), "") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote4"), "")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='70'>" & msQtyView)
             msb.Append("<input type='hidden' name='Quantity4_" & lQuoteDetailKey & "' value='" & msQtyView & "'>")
             msb.Append("</td>")
-            msb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription4"), "&nbsp;") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription4")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='100'>")
             msb.Append("<input type='text' name='UnitCost4_" & lQuoteDetailKey & "' class='textbox' size='10' value='" & Math.Round(u.OverrideNull(row("UnitCost4"), 0, 2), 2) & "' onchange='CalcTotal(4," & lQuoteDetailKey & ");'>")
             msb.Append("</td>")
@@ -722,11 +729,11 @@ Public Class approve_quotereply
         If Len(u.OverrideNull(row("Quote5"), "")) > 0 Then
             msQtyView = u.OverrideNull(row("Quantity5"), 0, 2).ToString()
             msb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            msb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote5"), "") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote5"), "")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='70'>" & msQtyView)
             msb.Append("<input type='hidden' name='Quantity5_" & lQuoteDetailKey & "' value='" & msQtyView & "'>")
             msb.Append("</td>")
-            msb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription5"), "&nbsp;") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription5")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='100'>")
             msb.Append("<input type='text' name='UnitCost5_" & lQuoteDetailKey & "' class='textbox' size='10' value='" & Math.Round(u.OverrideNull(row("UnitCost5"), 0, 2), 2) & "' onchange='CalcTotal(5," & lQuoteDetailKey & ");'>")
             msb.Append("</td>")
@@ -738,11 +745,11 @@ Public Class approve_quotereply
         If Len(u.OverrideNull(row("Quote6"), "")) > 0 Then
             msQtyView = u.OverrideNull(row("Quantity6"), 0, 2).ToString()
             msb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            msb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote6"), "") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote6"), "")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='70'>" & msQtyView)
             msb.Append("<input type='hidden' name='Quantity6_" & lQuoteDetailKey & "' value='" & msQtyView & "'>")
             msb.Append("</td>")
-            msb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription6"), "&nbsp;") & "</td>")
+            msb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription6")) & "</td>")
             msb.Append("<td class='" & msListClass & "' width='100'>")
             msb.Append("<input type='text' name='UnitCost6_" & lQuoteDetailKey & "' class='textbox' size='10' value='" & Math.Round(u.OverrideNull(row("UnitCost6"), 0, 2), 2) & "' onchange='CalcTotal(6," & lQuoteDetailKey & ");'>")
             msb.Append("</td>")
