@@ -98,14 +98,16 @@ Partial Public Class check_expense
 				Case "Delete"
 					' Refresh the check info (since we delete values this will update the prepayment number and 
 					' available values.
-					GetCheckInfo()
 					Delete()
+					GetCheckInfo()
+
+					If u.ErrorCount = 0 Then ClearForm() : mbAddMode = True
 
 				Case "Post"
-					If u.ErrorCount = 0 Then Post()
+					If u.ErrorCount = 0 And s.Right("gl_postpayment") = True Then Post()
 
 				Case "Unpost"
-					Unpost()
+					If s.Right("gl_postpayment") = True Then Unpost()
 
 				Case "Void"
 					If u.ErrorCount = 0 Then [Void]()
@@ -263,7 +265,7 @@ Partial Public Class check_expense
 			End If
 		End If
 
-		If mcExclude1099 > 0 Then
+		If mcExclude1099 <> 0 Then
 			If ((mcAmount > 0 And (mcExclude1099 < 0 Or mcExclude1099 > mcAmount)) Or (mcAmount <= 0 And (mcExclude1099 > 0 Or mcExclude1099 < mcAmount))) Then
 				u.ErrorAdd("The amount excluded from the 1099 is invalid")
 			End If
