@@ -141,8 +141,9 @@ Partial Public Class check_selectprint
 	' The default format is applied only when the account changes, so a format the user picked
 	' survives later postbacks.
 	If msCommandButton = "Change Account" Then
-        SetDefaultCheckFormat
+        If Not mbUseMultiCompanyPayments Then SetDefaultCheckFormat
     End If
+    GetCheckFormatPassword
     
     If msCommandButton = "RunReport" Then
 	  GetSelected
