@@ -191,7 +191,7 @@ Partial Class check_selectvoucher
       ' A blank due-by date defaults to today and skips validation.
       mdteDueBy = Now.ToShortDateString
     Else
-      bError = Not u.ValidateDate(mdteDueBy, "The due by date is not a valid date")
+      bError = bError Or Not u.ValidateDate(mdteDueBy, "The due by date is not a valid date")
     End If
 
     If bError Then Return
@@ -376,7 +376,7 @@ Partial Class check_selectvoucher
 
         ' A checkbox name whose suffix is not numeric is skipped without an error.
         If Long.TryParse(sVoucherKey, lVoucherKey) Then
-          d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & lVoucherKey & ", " & dblAmount & "," & dblDiscount & ")", True)
+          d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & lVoucherKey & ", " & dblAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & dblDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")", True)
         End If
       End If
     Next
