@@ -92,7 +92,7 @@ Public Class check_voucher
                 End If
 
                 If sExclude1099Amount.Length > 0 Then
-                  If IsNumeric(sExclude1099Amount) Then
+                  If IsNumeric(sExclude1099Amount) And IsNumeric(sAmount) Then
                     'they don't match so something else is wrong, display a message
                     If (CDbl(sAmount) < 0 And CDbl(sAmount) - CDbl(sExclude1099Amount) > 0) Or (CDbl(sAmount) >= 0 And CDbl(sAmount) - CDbl(sExclude1099Amount) < 0) Then u.ErrorAdd("An amount excluded from the 1099 may not be more than the amount paid")
 
@@ -130,7 +130,7 @@ Public Class check_voucher
                 If sDiscAmount.Length = 0 Then sDiscAmount = 0
                 If sExclude1099Amount.Length = 0 Then sExclude1099Amount = 0
                 If sAmount.Length > 0 Then
-                  If IsNumeric(sAmount) Then
+                  If IsNumeric(sAmount) And IsNumeric(sDiscAmount) And IsNumeric(sExclude1099Amount) Then
                     If CDbl(sAmount) <> 0 Then
                       If oPageDR.Item("Applied") = 1 Then
                         Update(oPageDR("PaymentDetailKey"), oPageDR("VoucherKey"), sDiscAmount, sExclude1099Amount, sAmount)
@@ -177,9 +177,9 @@ Public Class check_voucher
           If u.ErrorCount = 0 Then
             Select Case msCommandButton
               Case "Post"
-                If u.ErrorCount = 0 Then Post()
+                If u.ErrorCount = 0 And s.Right("gl_postpayment") = True Then Post()
               Case "Unpost"
-                Unpost()
+                If s.Right("gl_postpayment") = True Then Unpost()
               Case "Void"
                 If u.ErrorCount = 0 Then Void()
             End Select
