@@ -104,6 +104,9 @@ Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs
         Exit Sub
     Else
         GetData()
+        If mlQuoteKey = 0 Then
+            Exit Sub
+        End If
         LoadCF()
 
         If miAction = 1 Then   'pending notice
@@ -161,6 +164,11 @@ Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs
 
         If d.Populated Then
 
+
+            If CType(u.OverrideNull(row("CompanyKey"), 0), Long) <> mlCompanyKey Then
+                mlQuoteKey = 0
+                Exit Sub
+            End If
 
             mlQuoteKey = u.OverrideNull(row("QuoteKey"), 0)
             mlQuoteNumber = u.OverrideNull(row("QuoteNumber"), 0)
