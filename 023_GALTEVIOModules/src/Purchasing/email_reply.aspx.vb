@@ -80,6 +80,11 @@ Partial Class email_reply
         d.AddParameter("@QuoteReplyKey", SqlDbType.Int, 16, mlQuoteReplyKey, 0, 0)
         row = d.ExecuteDataRow("sptQuoteReplyGetDetail")
 
+        If d.Populated AndAlso u.OverrideNull(row("QuoteKey"), 0) <> mlQuoteKey Then
+            mlQuoteReplyKey = 0
+            Exit Sub
+        End If
+
         'Quote
         mRowQuote = row
 
@@ -108,6 +113,10 @@ Partial Class email_reply
         row = d.ExecuteDataRow("sptQuoteGet")
 
         If d.Populated Then
+            If row("CompanyKey") <> s.CompanyKey Then
+                mlQuoteKey = 0
+                Exit Sub
+            End If
             mlQuoteNumber = u.OverrideNull(row("QuoteNumber"), 0)
             miQuoteStatus = CInt(u.OverrideNull(row("Status"), 0))
             mlCustomFieldKey = u.OverrideNull(row("CustomFieldKey"), 0)
@@ -211,6 +220,7 @@ Partial Class email_reply
         If lCF > 0 Then
             With moCF
                 .ObjectFieldSetKey = lCF
+                .GetData()
                 FormatFooter = "<table border='0' cellspacing='0' cellpadding='0'>" & .RenderForDisplay(s, False) & "</table>"
             End With
         End If
@@ -218,7 +228,7 @@ Partial Class email_reply
         If sDesc.Length > 0 Then
             FormatFooter = FormatFooter & Replace(row("LongDescription"), vbCrLf, "<br>", , , CompareMethod.Binary) & "<br>"
         End If
-        FormatFooter = FormatFooter & row("Comments")
+        FormatFooter = FormatFooter & Server.HtmlEncode(u.OverrideNull(row("Comments"), ""))
 
     End Function
 
@@ -228,6 +238,7 @@ Partial Class email_reply
         If lCF > 0 Then
             With moCF
                 .ObjectFieldSetKey = lCF
+                .GetData()
                 FormatFooterMultiple = "<table border='0' cellspacing='0' cellpadding='0'>" & .RenderForDisplay(s, False) & "</table>"
             End With
         End If
@@ -239,8 +250,14 @@ Partial Class email_reply
         If sLongDesc.Length > 0 Then
             FormatFooterMultiple = FormatFooterMultiple & Replace(row("LongDescription"), vbCrLf, "<br>", , , CompareMethod.Binary) & "<br>"
         End If
-        FormatFooterMultiple = FormatFooterMultiple & "<br>Comments:<br><textarea rows=3 cols=60 name='" & row("QuoteDetailKey") & "_Comments' class='textbox'>" & row("Comments") & "</textarea>"
+        FormatFooterMultiple = FormatFooterMultiple & "<br>Comments:<br><textarea rows=3 cols=60 name='" & row("QuoteDetailKey") & "_Comments' class='textbox'>" & Server.HtmlEncode(u.OverrideNull(row("Comments"), "")) & "</textarea>"
 
+    End Function
+
+    Private Function HtmlOrSpace(ByVal value As Object) As String
+        Dim sValue As String = u.OverrideNull(value, "")
+        If sValue.Length = 0 Then Return "&nbsp;"
+        Return Server.HtmlEncode(sValue)
     End Function
 
 	Protected Function FormatCostMultiple(ByVal row As DataRowView) As String
@@ -263,9 +280,9 @@ Partial Class email_reply
 		If Len(u.OverrideNull(row("Quote1"), "")) > 0 Then
             sQty = u.FormatNumber(row("Quantity"), s.Culture, 3)
             sb.Append("<tr><td width='1' class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote1"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote1"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty & "</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("UnitCost"), 0.0, 2), 2) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("TotalCost"), 0.0, 2), 2) & "</td>")
             sb.Append("</tr>")
@@ -273,9 +290,9 @@ Partial Class email_reply
         If Len(u.OverrideNull(row("Quote2"), "")) > 0 Then
             sQty = u.FormatNumber(row("Quantity2"), s.Culture, 3)
             sb.Append("<tr><td width='1' class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote2"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote2"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty & "</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription2"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription2")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("UnitCost2"), 0.0, 2), 2) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("TotalCost2"), 0.0, 2), 2) & "</td>")
             sb.Append("</tr>")
@@ -283,9 +300,9 @@ Partial Class email_reply
         If Len(u.OverrideNull(row("Quote3"), "")) > 0 Then
             sQty = u.FormatNumber(row("Quantity3"), s.Culture, 3)
             sb.Append("<tr><td width='1' class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote3"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote3"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty & "</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription3"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription3")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("UnitCost3"), 0.0, 2), 2) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("TotalCost3"), 0.0, 2), 2) & "</td>")
             sb.Append("</tr>")
@@ -293,9 +310,9 @@ Partial Class email_reply
         If Len(u.OverrideNull(row("Quote4"), "")) > 0 Then
             sQty = u.FormatNumber(row("Quantity4"), s.Culture, 3)
             sb.Append("<tr><td width='1' class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote4"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote4"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty & "</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription4"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription4")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("UnitCost4"), 0.0, 2), 2) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("TotalCost4"), 0.0, 2), 2) & "</td>")
             sb.Append("</tr>")
@@ -303,9 +320,9 @@ Partial Class email_reply
         If Len(u.OverrideNull(row("Quote5"), "")) > 0 Then
             sQty = u.FormatNumber(row("Quantity5"), s.Culture, 3)
             sb.Append("<tr><td width='1' class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote5"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote5"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty & "</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription5"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription5")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("UnitCost5"), 0.0, 2), 2) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("TotalCost5"), 0.0, 2), 2) & "</td>")
             sb.Append("</tr>")
@@ -313,9 +330,9 @@ Partial Class email_reply
         If Len(u.OverrideNull(row("Quote6"), "")) > 0 Then
             sQty = u.FormatNumber(row("Quantity6"), s.Culture, 3)
             sb.Append("<tr><td width='1' class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote6"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote6"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty & "</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription6"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription6")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("UnitCost6"), 0.0, 2), 2) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>" & Math.Round(u.OverrideNull(row("TotalCost6"), 0.0, 2), 2) & "</td>")
             sb.Append("</tr>")
