@@ -522,7 +522,7 @@ Public Class misccost_OLD
 						d.AddParameter("@ItemRateSheetKey", SqlDbType.Int, mlItemRateSheet)
 						d.AddParameter("@ItemKey", SqlDbType.Int, mlItemKey)
 						rowRateSheet = d.ExecuteDataRow("sptItemRateSheetDetailGetRate")
-						mcUnitRate = u.OverrideNull(rowRateSheet.Item("UnitRate"), 0, 4)
+						If IsNothing(rowRateSheet) Then mcUnitRate = 0 Else mcUnitRate = u.OverrideNull(rowRateSheet.Item("UnitRate"), 0, 4)
 						If mcUnitRate <> 0 And mcUnitCost <> 0 Then
 							' Markup is a percentage over cost. Rate 12 and cost 10 give (12 - 10)
 							' / 10 * 100 = 20. It is skipped when either is zero, which avoids
@@ -547,7 +547,7 @@ Public Class misccost_OLD
 						d.AddParameter("@ItemRateSheetKey", SqlDbType.Int, mlItemRateSheet)
 						d.AddParameter("@ItemKey", SqlDbType.Int, mlItemKey)
 						rowRateSheet = d.ExecuteDataRow("sptItemRateSheetDetailGetRate")
-						mdMarkup = u.OverrideNull(rowRateSheet.Item("Markup"), 0, 4)
+						If IsNothing(rowRateSheet) Then mdMarkup = 0 Else mdMarkup = u.OverrideNull(rowRateSheet.Item("Markup"), 0, 4)
 						mcUnitRate = mcUnitCost * (1 + (mdMarkup / 100))
 					End If
 				End If
