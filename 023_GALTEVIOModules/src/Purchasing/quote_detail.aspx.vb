@@ -125,8 +125,10 @@ Public Class quote_detail
                     SetStandardTextDD()
                 Case "SendQuote"
                     Update()
-                    UpdateStatus(2)
-                    SendEmail()
+                    If u.ErrorCount = 0 Then
+                        UpdateStatus(2)
+                        SendEmail()
+                    End If
                 Case "Recall"
                     Update()
                     UpdateStatus(1)
@@ -548,14 +550,9 @@ Public Class quote_detail
     End Sub
 
     Private Sub Delete()
-        f.DeleteAttachments("Quotes", mlQuoteKey, s.CompanyKey, s.UserKey)
-
         d.RemoveParameters()
         d.AddParameter("@QuoteKey", u.DBValue(mlQuoteKey))
         Dim oDV As DataView = d.ExecuteDataView("sptQuoteReplyGetList")
-        For Each oDRV As DataRowView In oDV
-            f.DeleteAttachments("QuoteReply", u.OverrideNull(oDRV("QuoteReplyKey"), 0), s.CompanyKey, s.UserKey)
-        Next
 
         d.RemoveParameters()
         d.AddParameter("@QuoteKey", u.DBValue(mlQuoteKey))
@@ -566,6 +563,10 @@ Public Class quote_detail
                 AppendError("This quote can not be deleted")
                 mbAddMode = False
             Else
+                f.DeleteAttachments("Quotes", mlQuoteKey, s.CompanyKey, s.UserKey)
+                For Each oDRV As DataRowView In oDV
+                    f.DeleteAttachments("QuoteReply", u.OverrideNull(oDRV("QuoteReplyKey"), 0), s.CompanyKey, s.UserKey)
+                Next
                 AddCloseScript()
             End If
         End If
