@@ -118,7 +118,7 @@ Partial Class quote_replies
 
                 Case "Complete Reply"
                     If Not mbAddMode Then Update()
-                    UpdateStatus(3)
+                    If u.ErrorCount = 0 Then UpdateStatus(3)
                     mbAddMode = False
 
                 Case "Reopen"
@@ -982,12 +982,12 @@ Partial Class quote_replies
     Protected Function ApprovedQtyDD() As String
         ApprovedQtyDD = "<option value='0'>Select an option before creating a PO</option>"
 
-        If msQuote1.Length > 0 Then ApprovedQtyDD &= "<option value='1'>" & msQuote1 & "</option>"
-        If msQuote2.Length > 0 Then ApprovedQtyDD &= "<option value='2'>" & msQuote2 & "</option>"
-        If msQuote3.Length > 0 Then ApprovedQtyDD &= "<option value='3'>" & msQuote3 & "</option>"
-        If msQuote4.Length > 0 Then ApprovedQtyDD &= "<option value='4'>" & msQuote4 & "</option>"
-        If msQuote5.Length > 0 Then ApprovedQtyDD &= "<option value='5'>" & msQuote5 & "</option>"
-        If msQuote6.Length > 0 Then ApprovedQtyDD &= "<option value='6'>" & msQuote6 & "</option>"
+        If msQuote1.Length > 0 Then ApprovedQtyDD &= "<option value='1'>" & Server.HtmlEncode(msQuote1) & "</option>"
+        If msQuote2.Length > 0 Then ApprovedQtyDD &= "<option value='2'>" & Server.HtmlEncode(msQuote2) & "</option>"
+        If msQuote3.Length > 0 Then ApprovedQtyDD &= "<option value='3'>" & Server.HtmlEncode(msQuote3) & "</option>"
+        If msQuote4.Length > 0 Then ApprovedQtyDD &= "<option value='4'>" & Server.HtmlEncode(msQuote4) & "</option>"
+        If msQuote5.Length > 0 Then ApprovedQtyDD &= "<option value='5'>" & Server.HtmlEncode(msQuote5) & "</option>"
+        If msQuote6.Length > 0 Then ApprovedQtyDD &= "<option value='6'>" & Server.HtmlEncode(msQuote6) & "</option>"
 
     End Function
 
@@ -1066,6 +1066,12 @@ Partial Class quote_replies
 
     End Function
 
+    Private Function HtmlOrSpace(ByVal value As Object) As String
+        Dim sValue As String = u.OverrideNull(value, "")
+        If sValue.Length = 0 Then Return "&nbsp;"
+        Return Server.HtmlEncode(sValue)
+    End Function
+
     Protected Function FormatCostMultiple(ByVal row As DataRowView) As String
         Dim sb As New System.Text.StringBuilder
         If msListClass = "list2" Then
@@ -1084,11 +1090,11 @@ Partial Class quote_replies
         If Len(u.OverrideNull(row("Quote1"), "")) > 0 Then
             Dim sQty As String = u.OverrideNull(row("Quantity"), 0, 2).ToString
             sb.Append("<tr><td width='1' class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote1"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote1"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty)
             sb.Append("<input type='hidden' name='Quantity1_" & lKey & "' value='" & sQty & "'>")
             sb.Append("</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>")
             sb.Append("<input type='text' name='UnitCost1_" & lKey & "' class='textbox' size='10' value='" & u.OverrideNull(row("UnitCost"), 0, 4) & "' onchange='CalcTotal(1," & lKey & ");'>")
             sb.Append("</td>")
@@ -1101,11 +1107,11 @@ Partial Class quote_replies
         If Len(u.OverrideNull(row("Quote2"), "")) > 0 Then
             Dim sQty As String = u.OverrideNull(row("Quantity2"), 0, 2).ToString
             sb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote2"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote2"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty)
             sb.Append("<input type='hidden' name='Quantity2_" & lKey & "' value='" & sQty & "'>")
             sb.Append("</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription2"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription2")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>")
             sb.Append("<input type='text' name='UnitCost2_" & lKey & "' class='textbox' size='10' value='" & u.OverrideNull(row("UnitCost2"), 0, 4) & "' onchange='CalcTotal(2," & lKey & ");'>")
             sb.Append("</td>")
@@ -1118,11 +1124,11 @@ Partial Class quote_replies
         If Len(u.OverrideNull(row("Quote3"), "")) > 0 Then
             Dim sQty As String = u.OverrideNull(row("Quantity3"), 0, 2).ToString
             sb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote3"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote3"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty)
             sb.Append("<input type='hidden' name='Quantity3_" & lKey & "' value='" & sQty & "'>")
             sb.Append("</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription3"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription3")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>")
             sb.Append("<input type='text' name='UnitCost3_" & lKey & "' class='textbox' size='10' value='" & u.OverrideNull(row("UnitCost3"), 0, 4) & "' onchange='CalcTotal(3," & lKey & ");'>")
             sb.Append("</td>")
@@ -1135,11 +1141,11 @@ Partial Class quote_replies
         If Len(u.OverrideNull(row("Quote4"), "")) > 0 Then
             Dim sQty As String = u.OverrideNull(row("Quantity4"), 0, 2).ToString
             sb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote4"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote4"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty)
             sb.Append("<input type='hidden' name='Quantity4_" & lKey & "' value='" & sQty & "'>")
             sb.Append("</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription4"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription4")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>")
             sb.Append("<input type='text' name='UnitCost4_" & lKey & "' class='textbox' size='10' value='" & u.OverrideNull(row("UnitCost4"), 0, 4) & "' onchange='CalcTotal(4," & lKey & ");'>")
             sb.Append("</td>")
@@ -1152,11 +1158,11 @@ Partial Class quote_replies
         If Len(u.OverrideNull(row("Quote5"), "")) > 0 Then
             Dim sQty As String = u.OverrideNull(row("Quantity5"), 0, 2).ToString
             sb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote5"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote5"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty)
             sb.Append("<input type='hidden' name='Quantity5_" & lKey & "' value='" & sQty & "'>")
             sb.Append("</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription5"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription5")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>")
             sb.Append("<input type='text' name='UnitCost5_" & lKey & "' class='textbox' size='10' value='" & u.OverrideNull(row("UnitCost5"), 0, 4) & "' onchange='CalcTotal(5," & lKey & ");'>")
             sb.Append("</td>")
@@ -1169,11 +1175,11 @@ Partial Class quote_replies
         If Len(u.OverrideNull(row("Quote6"), "")) > 0 Then
             Dim sQty As String = u.OverrideNull(row("Quantity6"), 0, 2).ToString
             sb.Append("<tr><td class='" & msListClass & "'>&nbsp;</td>")
-            sb.Append("<td class='" & msListClass & "' width='100'>" & u.OverrideNull(row("Quote6"), "") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='100'>" & Server.HtmlEncode(u.OverrideNull(row("Quote6"), "")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='70'>" & sQty)
             sb.Append("<input type='hidden' name='Quantity6_" & lKey & "' value='" & sQty & "'>")
             sb.Append("</td>")
-            sb.Append("<td class='" & msListClass & "' width='70'>" & u.OverrideNull(row("UnitDescription6"), "&nbsp;") & "</td>")
+            sb.Append("<td class='" & msListClass & "' width='70'>" & HtmlOrSpace(row("UnitDescription6")) & "</td>")
             sb.Append("<td class='" & msListClass & "' width='100'>")
             sb.Append("<input type='text' name='UnitCost6_" & lKey & "' class='textbox' size='10' value='" & u.OverrideNull(row("UnitCost6"), 0, 4) & "' onchange='CalcTotal(6," & lKey & ");'>")
             sb.Append("</td>")
