@@ -95,9 +95,12 @@ Namespace Purchasing
                         Else
                             Call Update()
                         End If
-                        Call UpdateStatus(2)
-                        Call SendEmail()
-                        Response.Redirect(u.BuildLink("quote_replies.aspx", "QuoteKey=" & mlQuoteKey, False))
+                        If u.ErrorCount = 0 Then
+                            Call UpdateStatus(2)
+                            If SendEmail() OrElse u.ErrorCount = 0 Then
+                                Response.Redirect(u.BuildLink("quote_replies.aspx", "QuoteKey=" & mlQuoteKey, False))
+                            End If
+                        End If
                     Case "Recall"
                         If Not mbAddMode Then
                             Call Update()
