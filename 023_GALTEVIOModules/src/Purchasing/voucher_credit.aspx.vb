@@ -388,6 +388,7 @@ Public Class voucher_credit
   End Sub
 
   Private Sub Post()
+    If Not s.Right("gl_postvoucher") Then Exit Sub
     d.RemoveParameters(False)
     d.AddParameter("@CompanyKey", SqlDbType.Int, mlCompanyKey)
     d.AddParameter("@VoucherKey", SqlDbType.Int, mlVoucherKey)
@@ -400,6 +401,7 @@ Public Class voucher_credit
   End Sub
 
   Private Sub UnPost()
+    If Not s.Right("GL_unpost") Then Exit Sub
     d.RemoveParameters(False)
     d.AddParameter("@VoucherKey", SqlDbType.Int, mlVoucherKey)
     d.AddParameter("@UserKey", s.UserKey, 0, 0)
