@@ -103,11 +103,11 @@ Partial Class voucher_recurring
                     ' Refresh tables
                     GetInvoiceInfo()
                 Case "Post"
-                    Post()
+                    If s.Right("gl_postvoucher") Then Post()
                 Case "Unpost"
-                    UnPost()
+                    If s.Right("GL_unpost") Then UnPost()
                 Case "Approve"
-                    Approve()
+                    If mlApprovedByKey = s.UserKey Then Approve()
 
                 Case "Unapprove"
                     Unapprove()
