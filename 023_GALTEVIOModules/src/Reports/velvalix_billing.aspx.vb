@@ -43,9 +43,8 @@ Public Class velvalix_billing
         ' report.
         If IsPostBack Then
             If InputValid() Then
-                ' GroupBy1 is always sent as 4, the Client option. The first grouping list's
-                ' selection only affects how miGroupBy1 re-renders.
-                AddParam("GroupBy1", CStr(4))
+                ' GroupBy1 is sent as the first grouping list's selection.
+                AddParam("GroupBy1", CStr(miGroupBy1))
                 AddParam("GroupBy2", CStr(miGroupBy2))
                 AddParam("Break1", CStr(miBreak1))
                 AddParam("Break2", CStr(miBreak2))
