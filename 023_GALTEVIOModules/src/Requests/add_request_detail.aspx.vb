@@ -103,6 +103,7 @@ Partial Class add_request_detail
 
       Else
 
+         mlRequestDefKey = u.OverrideBlank(Request.Form("RequestDefKey"), 0)
          GetRequestDefInfo()
          ReadForm()
          LoadCF()
@@ -232,12 +233,15 @@ Partial Class add_request_detail
       If trClientID.Visible Then
          If mlParentCompanyKey > 0 Then
             mlClientKey = u.OverrideBlank(Request.Form("ClientKey"), 0)
+            d.RemoveParameters()
+            d.AddParameter("@ParentCompanyKey", mlParentCompanyKey)
+            If d.ExecuteDataView("sptCompanyGetChildrenIncludeParent").Table.Select("CompanyKey = " & mlClientKey).Length = 0 Then mlClientKey = 0
          Else
             msClientID = u.OverrideBlank(Request.Form("ClientID"))
             mlClientKey = f.ValidClient(s.CompanyKey, msClientID, eClientStatus.Active)
          End If
       Else
-         mlClientKey = u.OverrideBlank(Request.Form("ClientKey"), 0)
+         mlClientKey = s.Session("ClientVendorKey", 0)
       End If
 
       mlRequestDefKey = u.OverrideBlank(Request.Form("RequestDefKey"), 0)
@@ -376,10 +380,8 @@ Partial Class add_request_detail
          d.AddParameter("@CampaignID", SqlDbType.VarChar, 50, u.DBValue(msCampaignID))
 
          d.ExecNonQuery("sptRequestUpdate")
-         If d.ReturnValue < 0 Then
-            If d.ReturnValue = -1 Then
-               u.ErrorAdd("This value could not be updated")
-            End If
+         If d.ErrorCount > 0 Or d.ReturnValue < 0 Then
+            u.ErrorAdd("This value could not be updated")
          Else
             mbAddMode = False
             msStatus = "(Updated)"
@@ -417,6 +419,8 @@ Partial Class add_request_detail
             If d.ReturnValue < 0 Then
                If d.ReturnValue = -1 Then
                   u.ErrorAdd("This request could not be added because a spec sheet is missing from the project request definition")
+               Else
+                  u.ErrorAdd("This request could not be added")
                End If
                mbAddMode = True
             Else
@@ -426,6 +430,8 @@ Partial Class add_request_detail
                msStatus = "(Added)"
                GetData()
             End If
+         Else
+            u.ErrorAdd("This request could not be added")
          End If
 
       End If
@@ -437,6 +443,7 @@ Partial Class add_request_detail
       d.RemoveParameters()
       d.AddParameter("@RequestDefKey", mlRequestDefKey)
       drSpec = d.ExecuteDataRow("sptRequestDefGet")
+      If Not d.Populated Then Exit Sub
       msRequestName = u.OverrideNull(drSpec("RequestName"))
       ' first step is project detail so increment the step count for each spec
       mlStepCount = u.OverrideNull(drSpec("SpecCount"), 0) + 1
