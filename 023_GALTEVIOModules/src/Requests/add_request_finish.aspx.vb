@@ -215,7 +215,7 @@ Public Class add_request_finish
 				  "CompanyKey=" & s.CompanyKey &
 				  "&UserKey=" & s.UserKey &
 				  "&RequestKey=" & mlRequestKey)) Then
-					o.Subject = u.OverrideBlank(orow.Item("SendForApprovalEmailSubject"), "Your project request (" & msNum & ") has been submitted")
+					o.Subject = u.OverrideBlank(orow.Item("SendForApprovalEmailSubject"), "Your project request (" & msNum & ") has been submitted").ToString.Replace("@@REQUESTNUMBER@@", msNum)
 					o.ReplaceText("[MESSAGE]", u.OverrideBlank(orow.Item("ConfirmationMessage"), "Your request has been submitted"))
 					' set the From with the unsubmitter's info
 					o.From = u.OverrideBlank(s.UserEmail, s.SystemEmail("system@mailer.example"))
