@@ -85,6 +85,9 @@ Partial Class email_request
 		msStyle = "../styles.aspx?CK=" & s.CompanyKey
 
 		GetData()
+		If mlRequestKey = 0 Then
+			Exit Sub
+		End If
 		GetSpecs()
 
 	End Sub
@@ -94,6 +97,11 @@ Partial Class email_request
 		d.RemoveParameters()
 		d.AddParameter("@RequestKey", SqlDbType.Int, 16, mlRequestKey)
 		row = d.ExecuteDataRow("sptRequestGet")
+
+		If d.Populated AndAlso u.OverrideNull(row.Item("CompanyKey"), 0) <> s.CompanyKey Then
+			mlRequestKey = 0
+			Exit Sub
+		End If
 
 		If d.Populated Then
 			mlRequestKey = u.OverrideNull(row.Item("RequestKey"), 0)
@@ -144,7 +152,7 @@ Partial Class email_request
 		If d.Populated Then
 
 			For Each row As DataRowView In ds
-				msSpecs &= "<h4>" & row("Subject") & "</h4><h5>" & row("Description") & "</h5>" & GetCF(row)
+				msSpecs &= "<h4>" & Server.HtmlEncode(Convert.ToString(row("Subject"))) & "</h4><h5>" & Server.HtmlEncode(Convert.ToString(row("Description"))) & "</h5>" & GetCF(row)
 			Next
 		End If
 	End Sub
