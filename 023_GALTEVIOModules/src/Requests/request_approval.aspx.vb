@@ -161,6 +161,8 @@ Partial Class request_approval
       .AddAction("Copy Request", "Submit('Copy');")
     End With
 
+    GetList()
+
     If mbCompletedProcess = False Then
       ctlFormButtons.AddStandardButtons(mbAddMode)
       AddSecondButton()
@@ -169,8 +171,6 @@ Partial Class request_approval
     Else
       tblEditForm.Visible = False
     End If
-
-    GetList()
 
     AddField("RequestKey", mlRequestKey)
     AddField("ApprovalStepKey", mlApprovalStepKey)
@@ -477,7 +477,9 @@ Partial Class request_approval
     Else
       mlRequestKey = ro("key")
       ViewState("RequestKey") = mlRequestKey
-      GetData()
+      GetRequestData()
+      ClearForm()
+      mbAddMode = True
 
       msStatus = "(Copied)"
     End If
