@@ -45,7 +45,7 @@ Namespace Requests
 
         Private Function ValidateForm() As Boolean
 
-            If mdPercentage < 0 Then
+            If mdPercentage <= 0 Then
                 u.ErrorAdd("The Percentage allocated to the charge code must be greater than 0")
             End If
 
