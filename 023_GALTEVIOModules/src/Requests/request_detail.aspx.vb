@@ -141,18 +141,22 @@ Namespace Requests
           Case "Save"
             If mbAddMode Then
               Insert()
-            Else
+            ElseIf (s.ClientVendorLogin AndAlso s.Right("client_predit")) OrElse (Not s.ClientVendorLogin AndAlso s.Right("pr_editrequests")) Then
               Update()
             End If
           Case "Cancel"
             Cancel()
           Case "Delete"
-            Delete()
+            If (s.ClientVendorLogin AndAlso s.Right("client_prdelete")) OrElse (Not s.ClientVendorLogin AndAlso s.Right("pr_deleterequests")) Then
+              Delete()
+            End If
           Case "New"
             Response.Redirect("add_request.aspx")
           Case "sendforapproval"
             Update()
-            SendForApproval()
+            If u.ErrorCount = 0 Then
+              SendForApproval()
+            End If
           Case "resendforapproval"
             Update()
             If u.ErrorCount = 0 Then
@@ -315,12 +319,13 @@ Namespace Requests
       If trClientID.Visible Then
         If mlParentCompanyKey > 0 Then
           mlClientKey = u.OverrideBlank(Request.Form("ClientKey"), 0, "")
+          If Not IsChildClient(mlClientKey) Then mlClientKey = 0
         Else
           msClientID = u.OverrideBlank(Request.Form("ClientID"))
           mlClientKey = f.ValidClient(s.CompanyKey, msClientID, 1, -1)
         End If
       Else
-        mlClientKey = u.OverrideBlank(Request.Form("ClientKey"), 0, "")
+        mlClientKey = s.Session("ClientVendorKey", 0)
       End If
       mlRequestDefKey = u.OverrideBlank(Request.Form("RequestDefKey"), 0, "")
       mlCustomFieldKey = u.OverrideBlank(Request.Form("CustomFieldKey"), 0, "")
@@ -550,17 +555,9 @@ Namespace Requests
 
     Private Sub Delete()
 
-      '*** Delete in Approval Process
-      Dim moApproval As New GALTEVIO.Modules.Common.ApprovalProcess
-      moApproval.Delete("ProjectRequest", mlRequestKey)
-      moApproval = Nothing
-
       row = f.GetProjectRequestRow(mlRequestKey)
 
       If u.ErrorCount = 0 Then
-        '** Delete all attachments for this request.
-        f.DeleteAttachments("ProjectRequest", mlRequestKey, s.CompanyKey, s.UserKey)
-
         d.RemoveParameters(False)
         d.AddParameter("@RequestKey", SqlDbType.Int, 16, mlRequestKey, 0, 0)
         d.AddParameter("@UserKey", SqlDbType.Int, 16, s.UserKey, 0, 0)
@@ -574,6 +571,14 @@ Namespace Requests
             End If
             mbAddMode = False
           Else
+            '*** Delete in Approval Process
+            Dim moApproval As New GALTEVIO.Modules.Common.ApprovalProcess
+            moApproval.Delete("ProjectRequest", mlRequestKey)
+            moApproval = Nothing
+
+            '** Delete all attachments for this request.
+            f.DeleteAttachments("ProjectRequest", mlRequestKey, s.CompanyKey, s.UserKey)
+
             f.LogEvent(s.CompanyKey, s.UserKey, "Project Request", mlRequestKey, "Project Request Deleted", 0, "This project request was deleted.", row("RequestID"), "", 0)
             AddCloseScript()
           End If
@@ -666,6 +671,16 @@ Namespace Requests
       d.RemoveParameters(False)
       d.AddParameter("@ParentCompanyKey", mlParentCompanyKey, 0, 0)
       Return (u.DDSetSelected(u.DDBuildDropDown(d.ExecuteDataView("sptCompanyGetChildrenIncludeParent"), "CompanyName", "CompanyKey", True), CStr(mlClientKey)))
+    End Function
+
+    Private Function IsChildClient(ByVal lClientKey As Long) As Boolean
+      d.RemoveParameters(False)
+      d.AddParameter("@ParentCompanyKey", mlParentCompanyKey, 0, 0)
+      Dim view As DataView = d.ExecuteDataView("sptCompanyGetChildrenIncludeParent")
+      For Each drv As DataRowView In view
+        If CLng(u.OverrideNull(drv("CompanyKey"), 0)) = lClientKey Then Return True
+      Next
+      Return False
     End Function
 
 #Region " Custom Fields "
