@@ -153,8 +153,8 @@ Partial Class email_review : Inherits GALTEVIO.Framework.Page
             If s.Length > 0 Then
                 If lmi = commentPage Or commentPage = 0 Then
                     allPages.Add(lmi, lmoWebDav.getReviewRoundFileURL(dr("ReviewDeliverableKey"), dr("ReviewRoundKey"), lmi.ToString() & "." & s, False, True, Nothing))
-                    lmi += 1
                 End If
+                lmi += 1
             End If
         Next
         Return lmyString
@@ -287,17 +287,17 @@ Partial Class email_review : Inherits GALTEVIO.Framework.Page
             If mlApprovalStepKey = ldr("ApprovalStepKey") Or mlApprovalStepKey = 0 Then
 
                 If lmlStepKeyTest <> ldr("ApprovalStepKey") Then
-                    s &= "<tr><td colspan=""2""><span style=""font-family:Tahoma;font-size:16pt;margin-bottom:2px;margin-top:15px;display:block;"">" & ldr("Subject") & "</span></td></tr>"
-                    s &= "<tr><td colspan=""2""><span style=""font-family:Tahoma;font-size:12pt;margin-bottom:15px;margin-top:3px;"">" & ldr("Instructions") & "</span></td></tr>"
+                    s &= "<tr><td colspan=""2""><span style=""font-family:Tahoma;font-size:16pt;margin-bottom:2px;margin-top:15px;display:block;"">" & HttpUtility.HtmlEncode(Convert.ToString(ldr("Subject"))) & "</span></td></tr>"
+                    s &= "<tr><td colspan=""2""><span style=""font-family:Tahoma;font-size:12pt;margin-bottom:15px;margin-top:3px;"">" & HttpUtility.HtmlEncode(Convert.ToString(ldr("Instructions"))) & "</span></td></tr>"
                 End If
 
                 Select Case u.OverrideBlank(ldr("Action"), 0, "")
                     Case 1
-                        s += "<tr><td style=""width:350px""><span style=""font-family:Tahoma;font-size:12pt;width:350px;margin-left:60px;margin-top:3px;margin-bottom:2px;"">" & ldr("UserName") & "</span></td><td style=""font-family:Tahoma;font-size:12pt;margin-top:3px;margin-bottom:2px;"">" & ldr("ActionDescription") & "</td></tr>"
+                        s += "<tr><td style=""width:350px""><span style=""font-family:Tahoma;font-size:12pt;width:350px;margin-left:60px;margin-top:3px;margin-bottom:2px;"">" & HttpUtility.HtmlEncode(Convert.ToString(ldr("UserName"))) & "</span></td><td style=""font-family:Tahoma;font-size:12pt;margin-top:3px;margin-bottom:2px;"">" & ldr("ActionDescription") & "</td></tr>"
                     Case 2
-                        s += "<tr><td style=""width:350px""><span style=""font-family:Tahoma;font-size:12pt;width:350px;margin-left:60px;margin-top:3px;;margin-bottom:2px;"">" & ldr("UserName") & "</span></td><td style=""font-family:Tahoma;font-size:12pt;margin-top:3px;margin-bottom:2px;""><b>" & ldr("ActionDescription") & "</b></td></tr>"
+                        s += "<tr><td style=""width:350px""><span style=""font-family:Tahoma;font-size:12pt;width:350px;margin-left:60px;margin-top:3px;;margin-bottom:2px;"">" & HttpUtility.HtmlEncode(Convert.ToString(ldr("UserName"))) & "</span></td><td style=""font-family:Tahoma;font-size:12pt;margin-top:3px;margin-bottom:2px;""><b>" & ldr("ActionDescription") & "</b></td></tr>"
                     Case Else
-                        s += "<tr><td style=""width:350px""><span style=""font-family:Tahoma;font-size:12pt;width:350px;margin-left:60px;margin-top:3px;;margin-bottom:2px;"">" & ldr("UserName") & "</span></td><td style=""font-family:Tahoma;font-size:12pt;color:Gray;margin-top:3px;margin-bottom:2px;"">" & ldr("ActionDescription") & "</td></tr>"
+                        s += "<tr><td style=""width:350px""><span style=""font-family:Tahoma;font-size:12pt;width:350px;margin-left:60px;margin-top:3px;;margin-bottom:2px;"">" & HttpUtility.HtmlEncode(Convert.ToString(ldr("UserName"))) & "</span></td><td style=""font-family:Tahoma;font-size:12pt;color:Gray;margin-top:3px;margin-bottom:2px;"">" & ldr("ActionDescription") & "</td></tr>"
                 End Select
 
             End If
