@@ -232,6 +232,8 @@ Public Class lookup_glaccount
 				Return "Income Accounts"
 			Case 8
 				Return "Expense Accounts"
+			Case 9
+				Return "Asset Accounts"
 		End Select
 
 	End Function
