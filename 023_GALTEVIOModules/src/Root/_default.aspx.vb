@@ -95,7 +95,7 @@ Partial Public Class _default
 
         End If
 
-        If msFlashVars.Length = 0 Then
+        If msFlashVars = """" Then
             msFlashVars &= "macSupport=0"
 
         End If
@@ -107,11 +107,11 @@ Partial Public Class _default
                 msUserID = cookie.Value
 
             End If
-            msFlashVars &= "&loginUserID=" & msUserID & "&RequestCompanyKey=" & u.OverrideBlank(QS("ck", False), 0, "") & "&RequestColor=" & u.OverrideBlank(QS("color", False), u.GetAppSetting("BackgroundColor"))
-            msFlashVars &= "&LogoPos=" & u.OverrideBlank(QS("logopos", False), u.OverrideBlank(u.GetAppSetting("LogoPosition"), 2, ""), "")
-            msFlashVars &= "&InitObjectParms=" & u.OverrideBlank(QS("initobjectparms", False))
-            msFlashVars &= "&InitObjectVals=" & u.OverrideBlank(QS("initobjectvals", False))
-            msFlashVars &= "&debug=" & u.OverrideBlank(QS("debug", False))
+            msFlashVars &= "&loginUserID=" & HttpUtility.UrlEncode(CStr(msUserID)) & "&RequestCompanyKey=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("ck", False), 0, ""))) & "&RequestColor=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("color", False), u.GetAppSetting("BackgroundColor"))))
+            msFlashVars &= "&LogoPos=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("logopos", False), u.OverrideBlank(u.GetAppSetting("LogoPosition"), 2, ""), "")))
+            msFlashVars &= "&InitObjectParms=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("initobjectparms", False))))
+            msFlashVars &= "&InitObjectVals=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("initobjectvals", False))))
+            msFlashVars &= "&debug=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("debug", False))))
             msFlashVars &= "&help=" & u.OverrideBlank(u.GetAppSetting("HelpLocation"))
 
             If u.OverrideBlank(u.GetAppSetting("showPWReminder"), 0, "") = 1 Then
@@ -120,7 +120,7 @@ Partial Public Class _default
             End If
 
             If u.OverrideBlank(Request.QueryString("QS")).Length > 0 Then
-                msFlashVars &= "&ActionID=" & u.OverrideBlank(QS("actionid", False), "") & "&ActionKey=" & u.OverrideBlank(QS("actionkey", False), 0, "")
+                msFlashVars &= "&ActionID=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("actionid", False), ""))) & "&ActionKey=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("actionkey", False), 0, "")))
 
                 Dim oCookie As System.Web.HttpCookie = Request.Cookies("UserKey")
                 If Not oCookie Is Nothing Then
@@ -247,8 +247,8 @@ Partial Public Class _default
                 End If
             Else
                 msFlashVars &= "&Authentication=" & oResp("data")("Authentication") & "&UserKey=" & oResp("data")("UserKey")
-                msFlashVars &= "&RequestColor=" & u.OverrideBlank(Request.Form("color"), u.GetAppSetting("BackgroundColor"))
-                msFlashVars &= "&LogoPos=" & u.OverrideBlank(Request.Form("logopos"), u.OverrideBlank(u.GetAppSetting("LogoPosition"), 2, ""), "")
+                msFlashVars &= "&RequestColor=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(Request.Form("color"), u.GetAppSetting("BackgroundColor"))))
+                msFlashVars &= "&LogoPos=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(Request.Form("logopos"), u.OverrideBlank(u.GetAppSetting("LogoPosition"), 2, ""), "")))
             End If
         End If
 
