@@ -78,7 +78,7 @@ Namespace Root
         If u.GetAppSetting("DemoSite") = "1" Then lKey = 280
         'User will be allowed to log in for 15 min window only.
         If u.OverrideBlank(Request.QueryString("QS")).Length > 0 Then
-          If u.OverrideBlank(Request.QueryString("forever"), 0, "") = 0 Then
+          If u.OverrideBlank(QS("forever", False), 0, "") = 0 Then
             Dim lDate As Long = u.OverrideBlank(QS("Date", False), 0, "")
             Dim dt As Date
             dt = Now.AddMinutes(-15).ToUniversalTime()
@@ -133,6 +133,10 @@ Namespace Root
             lastrLogin("parameters") = lastrParameters
 
             lasData = lLogin.login(lastrLogin)
+
+            If lasData("data")("ErrorCode") = 0 Then
+              msFlashVars = "Authentication=" & lasData("data")("Authentication") & "&UserKey=" & lasData("data")("UserKey")
+            End If
 
           Else
 
