@@ -89,7 +89,9 @@ Partial Public Class lookup_chargecodes
     If d.Populated Then
       If ldvList.Count > 1 Then
         PageList.DataSource = ldvList
+        SetPaging(PageList, ldvList)
         PageList.DataBind()
+        mlRecordCount = PageList.RecordCount
         Exit Sub
       End If
     End If
