@@ -185,6 +185,7 @@ Public Class lookup_project
 		Catch ex As Exception
 			LogError(sSQL)
 			LogError(ex.Message)
+			Throw
 		End Try
 
 
@@ -271,7 +272,7 @@ Public Class lookup_project
 		If miTemplate = 1 Then
 			bCheckRight = False
 		End If
-		If s.UserKey <> mlUserKey Then bCheckRight = False
+		If bCheckRight And s.UserKey <> mlUserKey Then mlUserKey = s.UserKey
 
 		If u.GetAppSetting("MaxRows").Length > 0 Then
 			[sTop] = "Top " & u.GetAppSetting("MaxRows") & " "
