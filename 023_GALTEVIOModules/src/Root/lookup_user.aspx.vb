@@ -289,7 +289,7 @@ Public Class lookup_user
 		If Not dvSkill Is Nothing Then
 			dvSkill.RowFilter = "SkillKey = " & mlSkillKey
 			For Each dvw In dvSkill
-				sbOptions &= "<option value='" & dvw("SkillSpecialtyKey") & "'>" & dvw("SpecialtyName") & "</option>"
+				sbOptions &= "<option value='" & dvw("SkillSpecialtyKey") & "'>" & Server.HtmlEncode(dvw("SpecialtyName").ToString()) & "</option>"
 			Next
 		End If
 		Return u.DDSetSelected(sbOptions, mlSpecialtyKey)
