@@ -101,9 +101,8 @@ Public Class lookup_voucher
 
 	Private Sub GetList()
 
-		' The phrase must hold a numeric vendor key. CLng raises an exception on blank or other
-		' text.
-		d.AddParameter("@VendorKey", CLng(msSearchPhrase))
+		' The phrase must hold a numeric vendor key. A blank or other text passes vendor key 0.
+		d.AddParameter("@VendorKey", If(IsNumeric(msSearchPhrase), CLng(msSearchPhrase), 0L))
 
 		Dim dv		As DataView = d.ExecuteDataView( "sptPaymentGetVoucherLookup")
 		' The sort is applied only when a column name is set and the procedure returned a view.
