@@ -194,6 +194,9 @@ Public Class Import_Process
         importParmsVal = OverrideBlank(parms.Item("importParms"))
         importParms = importParmsVal.Split("|")
 
+        If Not isSynchronous AndAlso (Convert.ToInt64(importParms(0)) <> companyKey OrElse Convert.ToInt64(importParms(1)) <> userKey) Then
+            Throw New Exception("Import parameters do not match the current session.")
+        End If
         companyKey = Convert.ToInt64(importParms(0))
         userKey = Convert.ToInt64(importParms(1))
         delimiter = importParms(2)
