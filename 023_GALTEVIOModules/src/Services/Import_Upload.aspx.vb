@@ -29,8 +29,11 @@ Public Class Import_Upload
 
             savedFileName = file.WinSafeFileName
 
+            Dim ext As String = FileExtension(file.WinSafeFileName) & ""
+            If IsServerExecutable(ext) Then Throw New InvalidOperationException("File type not accepted.")
+
             If FolderExists(uploadLocation, True) Then
-                uploadLocation += companyKey & "-" & userKey & "-" & Hour(Now()) & "-" & Minute(Now()) & "-" & Second(Now()) & "." & FileExtension(file.WinSafeFileName)
+                uploadLocation += companyKey & "-" & userKey & "-" & Now().ToString("yyyyMMdd-H-m-s") & "-" & Guid.NewGuid().ToString("N") & "." & ext
                 If file.MacBinary Then
                     file.SaveSFM(uploadLocation)
                 Else
@@ -38,12 +41,20 @@ Public Class Import_Upload
                 End If
             End If
         Catch ex As Exception
+            uploadLocation = ""
         End Try
 
 
+        Response.ContentType = "text/plain"
+        Response.AddHeader("X-Content-Type-Options", "nosniff")
         Response.Write(companyKey.ToString() & "|" & userKey.ToString() & "|" & delimiter & "|" & inclFieldNames & "|" & importType & "|" & uploadLocation)
 
     End Sub
+
+    Private Shared Function IsServerExecutable(ByVal ext As String) As Boolean
+        Dim blocked As String() = {"asp", "aspx", "asa", "asax", "ascx", "ashx", "asmx", "axd", "cdx", "cer", "config", "cshtml", "vbhtml", "master", "rem", "soap", "svc", "shtml", "shtm", "stm", "idc", "php", "exe", "dll", "bat", "cmd"}
+        Return Array.IndexOf(blocked, ext.Trim().Trim("."c).ToLowerInvariant()) >= 0
+    End Function
 
 End Class
 End Namespace
