@@ -358,7 +358,7 @@ Public Class WebDAV
   Private Sub updateAttachmentFileName()
 
     oCN.RemoveParameters(False)
-    oCN.ExecNonQuery(CommandType.Text, "UPDATE tAttachment SET FileName = '" & SQLValue(OverrideBlank(parms("fileName")), False) & "' WHERE AttachmentKey = " & OverrideBlank(parms("attachmentKey"), 0, ""), True)
+    oCN.ExecNonQuery(CommandType.Text, "UPDATE tAttachment SET FileName = " & SQLValue(OverrideBlank(parms("fileName")), True) & " WHERE AttachmentKey = " & OverrideBlank(parms("attachmentKey"), 0, ""), True)
 
   End Sub
 
@@ -674,7 +674,7 @@ Public Class WebDAV
             End If
           End If
         Else
-          If relPathSplit.Length > (y + 1) Then
+          If relPathSplit.Length > y Then
             projectPath.projectFolderName = relPathSplit(y)
             projectPath.projectNumber = serverOptions.getProjectNumber(projectPath.projectFolderName)
 
