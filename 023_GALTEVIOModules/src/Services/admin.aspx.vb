@@ -69,7 +69,7 @@ Partial Public Class admin
             dsResponse = d.ExecuteDataset("sptClassGetList")
 
         Catch ex As Exception
-            Response.Write(ex.Message)
+            AppendError(ex.Message, "", "", -1)
         End Try
 
         If d.Populated Then
@@ -101,7 +101,7 @@ Partial Public Class admin
             End If
 
         Catch ex As Exception
-            Response.Write(ex.Message)
+            AppendError(ex.Message, "", "", -1)
         End Try
 
     End Sub
