@@ -32,8 +32,7 @@ Partial Public Class attachments
         Dim byBuffer() As Byte
         Dim lBytesRead As Long
         Dim iAttachmentKey As Long
-        Dim lCompanyKey As Long = OverrideBlank(Request.Form("CompanyKey"), 0, "")
-        If lCompanyKey = 0 Then lCompanyKey = OverrideBlank(Request.QueryString("CompanyKey"), 0, "")
+        Dim lCompanyKey As Long = s.CompanyKey
         Dim sFileRoot As String = GetAppSetting("FileRoot")
         If Not sFileRoot.EndsWith("\") Then
             sFileRoot &= "\"
@@ -80,7 +79,6 @@ Partial Public Class attachments
                 Dim sFileName As String = oFile.WinSafeFileName
                 Dim lAddedBy As Long = OverrideBlank(Request.Form("UserKey"), 0, "")
                 Dim sComments As String = OverrideBlank(Request.Form("FileComments"), "")
-                sComments = DBSafe(sComments)
 
                 If sAssociatedEntity.Length > 0 And lEntityKey > 0 Then
                     moData.RemoveParameters(False)
