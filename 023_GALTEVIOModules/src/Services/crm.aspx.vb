@@ -63,7 +63,7 @@ Namespace Services
                 moData.AddParameter("@UserKey", SqlDbType.Int, 34511)
                 dsResponse = moData.ExecuteDataset("sp_Q_ContactGet")
             Catch ex As Exception
-                Response.Write(ex.Message)
+                AppendError(ex.Message, "", "", -1)
             End Try
 
             If moData.Populated Then
@@ -134,7 +134,7 @@ Namespace Services
                 End If
 
             Catch ex As Exception
-                Response.Write(ex.Message)
+                AppendError(ex.Message, "", "", -1)
             End Try
         End Sub
 
@@ -153,7 +153,7 @@ Namespace Services
                 End If
 
             Catch ex As Exception
-                Response.Write(ex.Message)
+                AppendError(ex.Message, "", "", -1)
             End Try
         End Sub
 
