@@ -92,6 +92,7 @@ Public Class functions
             End If
         Catch ex As Exception
             d.RemoveParameters()
+            AppendError("Could Not Load Task Tree")
 
         End Try
 
