@@ -87,7 +87,8 @@ Partial Class runreport
 
             resultData = report.run(resultObject)
 
-            Response.Redirect(GetAppSetting("PublicSiteAddress") & "/report_files/" & resultData.Item("fileName"))
+            Response.Redirect(GetAppSetting("PublicSiteAddress") & "/report_files/" & resultData.Item("fileName"), False)
+            Context.ApplicationInstance.CompleteRequest()
 
         Catch ex As Exception
 
