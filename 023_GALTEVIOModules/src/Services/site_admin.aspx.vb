@@ -53,6 +53,7 @@ Public Class site_admin
         xRequestDoc.LoadXml(Request.Form("xml"))
       Catch exc As Exception
         Dim s As String = exc.Message
+        Response.StatusCode = 400
       End Try
       
       ' Response Header XML
@@ -133,7 +134,7 @@ Public Class site_admin
     
     Dim sSQL As String
     
-    sSQL = "Select CompanyKey, UserKey, FirstName, LastName, Email, UserID, Password, Administrator " & _
+    sSQL = "Select CompanyKey, UserKey, FirstName, LastName, Email, UserID, Administrator " & _
            "from tUser " & _
            "Where Active = 1 " & _
            "and OwnerCompanyKey is null "
@@ -300,6 +301,7 @@ Public Class site_admin
       sProductVersion = xRequest.GetAttribute("ProductVersion")
     Catch exc As Exception
       mlCompanyKey = 0
+      Throw
     End Try
     
     sSQL = "Update tPreference Set ProductVersion = '" & Replace(sProductVersion, "'", "''") & "' " & _
@@ -370,6 +372,7 @@ Public Class site_admin
     End Try
     
     ds	= new DataSet()
+    If usageDate = "" Then usageDate = Today.ToShortDateString()
     stopDate = CDate(usageDate).AddDays(15)
 		If stopDate > Today Then
 			stopDate = Today
