@@ -21,6 +21,8 @@ Public Class Staplegun
     ''' </summary>
     Private apiGUID As String = System.Guid.NewGuid.ToString("N")
 
+    Private Shared ReadOnly logLock As New Object
+
 #Region "Page Controls"
 
 #End Region
@@ -756,6 +758,8 @@ Public Class Staplegun
         Dim oInfo As New ASObject
         Dim oCFData As New ASObject
 
+        If arrCFData.Length = 0 Then Return oCFData
+
         For i As Integer = 0 To arrCFData.Length - 1
             oData = New ASObject
             oData.Add("fieldName", Nothing)
@@ -793,18 +797,20 @@ Public Class Staplegun
     'RETURNS:           nothing
     Private Sub writeToLog(ByVal apiMsg As String)
         Dim sNow As String = Now.ToString
-        ' The file is opened in append mode and closed again for every line, under log\ in the
-        ' application base folder.
-        Dim sw As New StreamWriter(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "log\StaplegunAPI.txt", True)
+        SyncLock logLock
+            ' The file is opened in append mode and closed again for every line, under log\ in the
+            ' application base folder.
+            Dim sw As New StreamWriter(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "log\StaplegunAPI.txt", True)
 
-        If apiMsg = "" Then
-            sw.WriteLine(apiMsg)
-        Else
-            sw.WriteLine(apiGUID & ": " & sNow & ": " & apiMsg)
-        End If
+            If apiMsg = "" Then
+                sw.WriteLine(apiMsg)
+            Else
+                sw.WriteLine(apiGUID & ": " & sNow & ": " & apiMsg)
+            End If
 
-        sw.Close()
-        sw = Nothing
+            sw.Close()
+            sw = Nothing
+        End SyncLock
     End Sub
 
     'PURPOSE:           Write Errors to Log File
