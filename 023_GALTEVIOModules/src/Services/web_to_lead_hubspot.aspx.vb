@@ -35,7 +35,11 @@ Namespace Services
 
             Dim userEmail As String = u.OverrideBlank(parms("associated-owner")("email"), "")               'This is the user associated on Hubspot as the lead owner
 
-            If userEmail.Length = 0 Then LogError("No UserID included on POST")
+            If userEmail.Length = 0 OrElse InStr(userEmail, "@", CompareMethod.Text) = 0 Then
+                LogError("No UserID included on POST")
+                Response.Write("-1")
+                Return
+            End If
 
             'Get the user key from tUser
             d.RemoveParameters()
@@ -45,10 +49,14 @@ Namespace Services
 
             If Not d.Populated Then
                 LogError("Nothing returned from sptUserGetByID")
+                Response.Write("-1")
+                Return
             Else
                 Dim userKey As Long = u.OverrideNull(userRow("UserKey"), 0L)
                 If userKey = 0 Then
                     LogError("UserKey from sptUserGetByID is 0")
+                    Response.Write("-1")
+                    Return
                 Else
                     s.Load("user", userKey)
                 End If
@@ -78,11 +86,11 @@ Namespace Services
             LogError("validateLead 1")
 
             ' Check for required values
-            If u.OverrideBlank(parms("properties")("hs_email_optout")("value")).Length > 0 Then
+            If u.OverrideBlank(parms("properties")("email")("value")).Length > 0 Then
 
                 LogError("validateLead 2")
 
-                If Not u.ValidateEMail(CStr(parms("properties")("hs_email_optout")("value")), "") Then
+                If Not u.ValidateEMail(CStr(parms("properties")("email")("value")), "") Then
                     LogError("No Email address was included")
                     Return False
                 End If
@@ -90,7 +98,7 @@ Namespace Services
 
             LogError("validateLead 3")
 
-            If u.OverrideBlank(parms("properties")("company_type")("value")).Length > 0 Then
+            If parms("properties").ContainsKey("company_type") AndAlso u.OverrideBlank(parms("properties")("company_type")("value")).Length > 0 Then
 
                 LogError("validateLead 4")
 
