@@ -69,7 +69,7 @@ Public Class Timesheet
                 End If
 
                 .validDate("DateBilled")
-                If .columnExists("DateBilled") And OverrideBlank(.getFieldValue("Approved"), 0, "") = 0 Then
+                If .columnExists("DateBilled") AndAlso OverrideBlank(.getFieldValue("DateBilled")).Length > 0 And OverrideBlank(.getFieldValue("Approved"), 0, "") = 0 Then
                     .addRowError("Time entries marked as billed may only be on approved Timesheets")
                 End If
 
@@ -1024,6 +1024,13 @@ Public Class Timesheet
                 Me.appendError("The timesheet can not be updated because time entries are on a vendor invoice")
             End If
 
+            If dr("Status") = 4 Then
+                Dim f As New Functions
+                If Not f.GetUserRight(Me.userKey, "accteditanytime") Then
+                    Me.appendError("This timesheet has been approved and may not be updated")
+                End If
+            End If
+
             If Me.errorsExist Then
                 response("timesheetError") = True
                 Return response
@@ -1144,8 +1151,7 @@ Public Class Timesheet
                     newEndDate = DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Month, 1, DateAdd(DateInterval.Day, -15, newStartDate)))
                 End If
             Case 5
-                numberOfDays = DateDiff(DateInterval.Day, newStartDate, DateAdd(DateInterval.Month, 1, newStartDate))
-                newEndDate = newStartDate.AddDays(numberOfDays - 1)
+                newEndDate = DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Month, 1, newStartDate))
         End Select
         '//END - Determine what the new EndDate will be
 
