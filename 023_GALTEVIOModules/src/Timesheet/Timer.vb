@@ -9,7 +9,7 @@ Public Class Timer
 			Return response
 		End If
 		
-		Dim userKey As Long = u.OverrideBlank(parms("userKey"), 0, "")
+		Dim userKey As Long = Me.userKey
 
 		d.RemoveParameters(False)
 		d.AddParameter("@UserKey", userKey, 0, 0)
@@ -50,7 +50,7 @@ Public Class Timer
 		
 		If u.OverrideBlank(parms("DeleteTimer"), 0, "") = 1
 			d.RemoveParameters(False)
-			d.AddParameter("@TimerKey", parms("TimerKey"), 0, 0)
+			d.AddParameter("@TimerKey", timerKey, 0, 0)
 			d.ExecNonQuery("sptTimerDelete")
 		End If
 		
@@ -89,7 +89,8 @@ Public Class Timer
 			d.AddParameter("@RateLevel", u.OverrideBlank(parms("RateLevel"), 1, ""), 0, 0)
 			d.AddParameter("@Comments", u.DBValue(parms("Comments")), 0, 0)
 			d.AddParameter("@Paused", u.DBValue(parms("Paused")), 0, 0)
-			Dim timerKey As Integer = d.ExecNonQuery("sptTimerUpdate")
+			d.ExecNonQuery("sptTimerUpdate")
+			Dim timerKey As Long = d.ReturnValue
 			
 			d.RemoveParameters(False)
 			d.AddParameter("@TimerKey", timerKey, 0, 0)
