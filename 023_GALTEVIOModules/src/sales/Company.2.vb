@@ -219,6 +219,8 @@ Partial Public Class Company
 
         Catch ex As SqlClient.SqlException
             Debug.WriteLine(ex.Message)
+            appendError(ex.Message, "row", "", "")
+            Return (-1)
         End Try
 
         response.Add("AccountUpdate", DBCommand.ReturnValue)
