@@ -103,6 +103,9 @@ Partial Public Class Company
                 Else
                     ' An existing main address that now holds no data is deleted, and the
                     ' company's default address is cleared.
+                    d.RemoveParameters()
+                    d.AddParameter("@CompanyKey", key)
+                    d.ExecNonQuery(CommandType.Text, "Update tCompany Set DefaultAddressKey = NULL Where CompanyKey = @CompanyKey")
                     addresses.deleteAddress(parms("companyAddress")("AddressKey"))
                     hash("DefaultAddressKey") = 0
                 End If
