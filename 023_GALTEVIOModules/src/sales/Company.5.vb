@@ -239,6 +239,8 @@ Partial Public Class Company
                 End Select
                 Return Nothing
             End If
+        Else
+            Return False
         End If
 
         Contact = New Contact
@@ -303,6 +305,8 @@ Partial Public Class Company
                 Functions.LogEvent(DBSession, "Company", DeleteCompanyKey, "Deleted", 0, "Company " & companyName & " was deleted", contactOwnerName, "", 0)
 
             End If
+        Else
+            Return False
         End If
 
 
