@@ -186,6 +186,8 @@ Namespace sales
                 If .getFieldValue("VendorID").Length > 0 And .getFieldValue("Vendor").Length = 0 Then
                     .setFieldValue("Vendor", 1)
                 End If
+                .validBoolean("Vendor")
+                .validBoolean("VCardAccepted")
                 ' A company that is not a vendor cannot accept VCard payments, so the flag is
                 ' cleared.
                 If OverrideBlank(.getFieldValue("Vendor"), 0, "") = 0 Then
