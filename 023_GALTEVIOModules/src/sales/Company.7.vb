@@ -132,13 +132,13 @@ Partial Public Class Company
 							End If
 						Else
 							' set mergeFromRow
-							fromCompKeys.Add(row2("CompanyKey"))
 							mergeToCompanyResp = getDataBasic(row2("CompanyKey"))
 							mergeFromRow = rOb.getASObjectFromFirstRow(mergeToCompanyResp, "tCompany")
 							If mergeFromRow("CompanyKey") Is Nothing Then
 								addRowError(row, "The company to merge from could not be found, please refresh your list using the 'Find Duplicates' button")
 								Continue For
 							End If
+							fromCompKeys.Add(row2("CompanyKey"))
 							mergeCompany(mergeFromRow, mergeToCompany)
 						End If
 						counter += 1
@@ -161,9 +161,9 @@ Partial Public Class Company
 							dal.ExecNonQuery("sptCompanyMerge")
 							If dal.ReturnValue <> 1 Then
 								If dal.ReturnValue = -110 Then
-									addDetailErrors(rows, "Can not merge companies with same GL Budget Account Entries")
+									addRowError(row, "Can not merge companies with same GL Budget Account Entries")
 								Else
-									addDetailErrors(rows, "There were some errors trying to merge some of the duplicate Companies")
+									addRowError(row, "There were some errors trying to merge some of the duplicate Companies")
 								End If
 								Exit For
 							End If
@@ -172,7 +172,7 @@ Partial Public Class Company
 						mergeToCompany("noWebDAV") = True
 						updateCompany(mergeToCompany)
 						' set the status of this entry to merged
-						If row("status").ToString.Length = 0 Then
+						If OverrideBlank(row("status")).Length = 0 Then
 							row("status") = "merged"
 						End If
 					End If
@@ -238,6 +238,7 @@ Partial Public Class Company
 				End If
 			Next
 
+			If mergeFromCompanyKeys.Length = 0 Then mergeFromCompanyKeys = "null"
 			sql = "select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey.ToString & " and CompanyKey in (" & mergeFromCompanyKeys & ")"
 
 			If parms("mergeDirection") = 1 Then
@@ -265,7 +266,6 @@ Partial Public Class Company
 						End If
 					Else
 						' set mergeFromRow
-						fromCompKeys.Add(row2("CompanyKey"))
 						mergeToCompanyResp = getDataBasic(row2("CompanyKey"))
 						mergeFromRow = rOb.getASObjectFromFirstRow(mergeToCompanyResp, "tCompany")
 						If mergeFromRow("CompanyKey") Is Nothing Then
@@ -273,6 +273,7 @@ Partial Public Class Company
 							addDetailErrors(rows, "The Company to merge from could not be found, please refresh your list using the 'Find Duplicates' button")
 							Continue For
 						End If
+						fromCompKeys.Add(row2("CompanyKey"))
 						' Merge saves gl accounts now, no need to move over
 						mergeCompany(mergeFromRow, mergeToCompany)
 					End If
@@ -286,6 +287,7 @@ Partial Public Class Company
 						addDetailErrors(rows, errs(cnt)("message"))
 					Next
 					response.Remove("errors")
+					errOccured = True
 				Else
 					' merge child companies
 					For cnt As Integer = 0 To fromCompKeys.Count - 1
@@ -305,9 +307,11 @@ Partial Public Class Company
 						End If
 					Next
 				End If
-				mergeToCompany("noWebDAV") = True
-				updateCompany(mergeToCompany)
-				If Not errOccured Then setStatusAllRows(rows, "merged")
+				If Not errOccured Then
+					mergeToCompany("noWebDAV") = True
+					updateCompany(mergeToCompany)
+					setStatusAllRows(rows, "merged")
+				End If
 			Else
 				errOccured = True
 				addDetailErrors(rows, "No Companies were found to merge, please refresh your list using the 'Find Duplicates' button")
@@ -403,6 +407,8 @@ Partial Public Class Company
 			sqlstring &= "WHERE ClientKey = " & ClientKey
 		End If
 
+		sqlstring &= " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ")"
+
 		If hasAcess Then
 			sqlstring &= " AND ProjectKey in (Select ProjectKey from tAssignment (nolock) where UserKey = " & userKey & ")"
 		End If
@@ -439,6 +445,7 @@ Partial Public Class Company
 			sqlstring &= "WHERE ClientKey = " & ClientKey
 		End If
 
+		sqlstring &= " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ")"
 		sqlstring &= " Order By [Invoice Number]"
 
 		dal.RemoveParameters(False)
@@ -471,6 +478,7 @@ Partial Public Class Company
 			sqlstring &= "WHERE ClientKey = " & ClientKey
 		End If
 
+		sqlstring &= " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ")"
 		sqlstring &= " Order By [Date Received]"
 
 		dal.RemoveParameters(False)
