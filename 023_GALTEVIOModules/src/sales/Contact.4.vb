@@ -23,7 +23,7 @@ Partial Public Class Contact
             Dim sSQLQuery As String = "Select UserKey, OwnerKey, CMFolderKey from tUser (nolock) Where UserKey in (" & userKeys & ")"
             Dim dv As DataView = db.ExecuteDataView(CommandType.Text, sSQLQuery)
 
-            If parms.Item("editOthers") = False Then
+            If Not f.GetUserRight(Me.userKey, "editOtherContacts") Then
                 dv.RowFilter = "OwnerKey <> " & Me.userKey
                 If dv.Count > 0 Then
                     appendError("You do not have the right to update all of the selected users", "row", "", "")
@@ -44,7 +44,7 @@ Partial Public Class Contact
                     End If
                 End If
                 If parms.Item("moveToPrivate") = False Then
-                    If OverrideNull(folder("UserKey"), 0L) > 0 Then
+                    If Not (IsNothing(folder)) AndAlso OverrideNull(folder("UserKey"), 0L) > 0 Then
                         'they were trying to move to a private folder but didn't have the right
                         db.RemoveParameters(False)
                         dv = db.ExecuteDataView(CommandType.Text, "Select CMFolderKey from tCMFolder (nolock) Where ISNULL(UserKey, 0) = 0 and CMFolderKey in (Select CMFolderKey from tUser (nolock) Where UserKey in (" & userKeys & "))")
