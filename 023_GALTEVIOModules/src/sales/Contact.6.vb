@@ -206,9 +206,9 @@ Partial Public Class Contact : Inherits GALTEVIO.Framework.RemoteObjectHandler :
                     fieldName = fieldName.Replace("]", "")
 
                     If row(fieldName) Is Nothing Then
-                        where.Append(" and " & field.Item("field") & " is null ")
+                        where.Append(" and [" & fieldName & "] is null ")
                     Else
-                        where.Append(" and " & field.Item("field") & " = '" & Replace(row(fieldName), "'", "''") & "'")
+                        where.Append(" and [" & fieldName & "] = '" & Replace(row(fieldName), "'", "''") & "'")
                     End If
                 Next
 
@@ -250,13 +250,13 @@ Partial Public Class Contact : Inherits GALTEVIO.Framework.RemoteObjectHandler :
 
                             Else 'merging from it to the first one so don't update
 
-                                deleteList.Add(child("UserKey"))
                                 userObj = getUserBasic(child("UserKey"))
                                 fromUserRow = RemoteObjectRequest.getASObjectFromFirstRow(userObj, "contact")
                                 If fromUserRow.Item("UserKey") Is Nothing Then
                                     addRowError(row, "The contact to merge from could not be found, please refresh your list using the 'Find Duplicates' button")
                                     Continue For
                                 End If
+                                deleteList.Add(child("UserKey"))
 
                                 'cycle through all the fields in the from contact and if any are null in the to contact 
                                 'then move them over, fields already populated will be left as they are despite which is better
@@ -267,7 +267,7 @@ Partial Public Class Contact : Inherits GALTEVIO.Framework.RemoteObjectHandler :
                         Next
 
                         'Do the update of the to record
-                        updateContact(toUserRow)
+                        If toUserRow.Item("UserKey") IsNot Nothing Then updateContact(toUserRow)
 
                         'Cycle through the deleteList and move all the related data for each one into the up item
                         If response.ContainsKey("errors") Then
@@ -290,7 +290,7 @@ Partial Public Class Contact : Inherits GALTEVIO.Framework.RemoteObjectHandler :
                                     Exit For
                                 End If
                             Next
-                            If row("status").ToString.Length = 0 Then
+                            If u.OverrideBlank(row("status")).Length = 0 Then
                                 row("status") = "merged"
                             End If
 
@@ -347,9 +347,9 @@ Partial Public Class Contact : Inherits GALTEVIO.Framework.RemoteObjectHandler :
                 row = rows(i)
                 If u.OverrideBlank(row("selected"), 0) = 1 And u.OverrideBlank(row("status")) <> "merged" Then
                     If userKeys.Length > 0 Then
-                        userKeys = userKeys & "," & row("UserKey").ToString
+                        userKeys = userKeys & "," & CLng(row("UserKey")).ToString
                     Else
-                        userKeys = row("UserKey")
+                        userKeys = CLng(row("UserKey")).ToString
                     End If
                 End If
             Next
@@ -386,7 +386,6 @@ Partial Public Class Contact : Inherits GALTEVIO.Framework.RemoteObjectHandler :
 
                         Else 'merging from it to the first one so don't update
 
-                            deleteList.Add(child("UserKey"))
                             userObj = getUserBasic(child("UserKey"))
                             fromUserRow = RemoteObjectRequest.getASObjectFromFirstRow(userObj, "contact")
                             If fromUserRow.Item("UserKey") Is Nothing Then
@@ -394,6 +393,7 @@ Partial Public Class Contact : Inherits GALTEVIO.Framework.RemoteObjectHandler :
                                 addDetailErrors(rows, "The contact to merge from could not be found, please refresh your list using the 'Find Duplicates' button")
                                 Continue For
                             End If
+                            deleteList.Add(child("UserKey"))
 
                             'cycle through all the fields in the from contact and if any are null in the to contact 
                             'then move them over, fields already populated will be left as they are despite which is better
@@ -404,10 +404,11 @@ Partial Public Class Contact : Inherits GALTEVIO.Framework.RemoteObjectHandler :
                     Next
 
                     'Do the update of the to record
-                    updateContact(toUserRow)
+                    If toUserRow.Item("UserKey") IsNot Nothing Then updateContact(toUserRow)
 
                     'Cycle through the deleteList and move all the related data for each one into the up item
                     If response.ContainsKey("errors") Then
+                        abort = True
                         Dim errList As ArrayList = response("errors")
                         For k As Integer = 0 To errList.Count - 1
                             addDetailErrors(rows, errList(k).item("message"))
