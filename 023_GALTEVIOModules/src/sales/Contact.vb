@@ -24,6 +24,7 @@ Partial Public Class Contact : Inherits RemoteObjectHandler : Implements IValida
             Select Case request("StaplegunAPI")
                 Case "updateMultiAdd"
                     'Do Not Validate - Handled Within Function
+                    If Not TypeOf Current.Handler Is Services.Staplegun Then Return MyBase.initRequest(request, True, validateClientLogin)
                 Case Else
                     appendError("Call to initRequest with an invalid function: " & request("StaplegunAPI"), request("method"))
                     Return False
