@@ -255,6 +255,7 @@ Public Class Forecast
             Next
         Catch ex As Exception
             appendError(ex.Message, "row", "", "")
+            Return setResponse()
         End Try
         'once the emails have been sent (assuming they don't throw an exception)
         'mark the notifications as sent
