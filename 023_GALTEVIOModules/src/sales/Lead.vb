@@ -301,7 +301,7 @@ Namespace sales
                 Dim sql As String = "Select UserLeadKey, OwnerKey, CMFolderKey from tUserLead Where UserLeadKey in (" & leadKeys & ")"
                 Dim view As DataView = d.ExecuteDataView(CommandType.Text, sql)
 
-                If parms("editOthers") = False Then
+                If Not (New Functions).GetUserRight(userKey, "editOtherLeads") Then
                     view.RowFilter = "OwnerKey <> " & userKey
                     If view.Count > 0 Then
                         appendError("You do not have the right to update all of the selected users", "row")
@@ -604,8 +604,8 @@ Namespace sales
             If Not initRequest(request) Then Return response
             Dim func As New Functions
             Dim leadData As ASObject = parms("lead")
-            canDeleteLeads = func.GetUserRight(leadData("UserKey"), "deleteLeads")
-            canEditOthersLeads = func.GetUserRight(leadData("UserKey"), "editOtherLeads")
+            canDeleteLeads = func.GetUserRight(userKey, "deleteLeads")
+            canEditOthersLeads = func.GetUserRight(userKey, "editOtherLeads")
             deleteByKey(leadData("UserLeadKey"), userKey, companyKey)
             Return response
         End Function
@@ -706,9 +706,9 @@ Namespace sales
                         field = field.Replace("[", "")
                         field = field.Replace("]", "")
                         If userLeadRow(field) Is Nothing Then
-                            sqlFieldWhere &= " and " & fieldItem("field") & " is null "
+                            sqlFieldWhere &= " and [" & field & "] is null "
                         Else
-                            sqlFieldWhere &= " and " & fieldItem("field") & " = '" & Replace(userLeadRow(field), "'", "''") & "'"
+                            sqlFieldWhere &= " and [" & field & "] = '" & Replace(userLeadRow(field), "'", "''") & "'"
                         End If
                     Next
 
@@ -751,7 +751,6 @@ Namespace sales
                                     Continue For
                                 End If
                             Else
-                                dupeArray.Add(dr("UserLeadKey"))
                                 ' merging from some lead into our merge to lead
                                 dupeLead = ro.getASObjectFromFirstRow(getDataBasic(dr("UserLeadKey")), "tUserLead")
                                 If dupeLead("UserLeadKey") Is Nothing Then
@@ -759,6 +758,7 @@ Namespace sales
                                     Continue For
                                 End If
 
+                                dupeArray.Add(dr("UserLeadKey"))
                                 mergeLead(dupeLead, fullLead)
 
                             End If
@@ -766,7 +766,7 @@ Namespace sales
                             counter = counter + 1
                         Next
 
-                        updateLead(fullLead)
+                        If Not fullLead("UserLeadKey") Is Nothing Then updateLead(fullLead)
 
                         If response.ContainsKey("errors") Then
                             Dim errors As ArrayList = response("errors")
@@ -787,7 +787,7 @@ Namespace sales
                                 End If
                             Next
 
-                            If userLeadRows(i)("status").ToString.Length = 0 Then
+                            If u.OverrideBlank(userLeadRows(i)("status")).Length = 0 Then
                                 userLeadRows(i)("status") = "merged"
                             End If
                         End If
@@ -873,7 +873,6 @@ Namespace sales
                                 Exit For
                             End If
                         Else
-                            dupeArray.Add(dr("UserLeadKey"))
                             ' merging from some lead into our merge to lead
                             dupeLead = ro.getASObjectFromFirstRow(getDataBasic(dr("UserLeadKey")), "tUserLead")
                             If dupeLead("UserLeadKey") Is Nothing Then
@@ -881,6 +880,7 @@ Namespace sales
                                 addDetailErrors(userLeadRows, "The lead to merge from could not be found, please refresh your list using the 'Find Duplicates' button")
                                 Continue For
                             End If
+                            dupeArray.Add(dr("UserLeadKey"))
 
                             mergeLead(dupeLead, fullLead)
 
@@ -889,7 +889,7 @@ Namespace sales
                         counter = counter + 1
                     Next
 
-                    updateLead(fullLead)
+                    If Not fullLead("UserLeadKey") Is Nothing Then updateLead(fullLead)
 
                     If response.ContainsKey("errors") Then
                         Dim errors As ArrayList = response("errors")
