@@ -267,9 +267,9 @@ Namespace sales
 
             sQuery = "select * from vListing_Lead (nolock) Where ContactKey = " & contactUserKey
 
-			' When ViewOtherManagers is False, only opportunities managed by the caller are
-			' returned.
-			If parms("ViewOtherManagers") = False Then
+			' When ViewOtherManagers is False, or the caller lacks the right to other
+			' opportunities, only opportunities managed by the caller are returned.
+			If parms("ViewOtherManagers") = False OrElse Not f.GetUserRight(userKey, "viewOtherOpp") Then
 				sQuery &= " AND AccountManagerKey = " & userKey.ToString
 			End If
 
