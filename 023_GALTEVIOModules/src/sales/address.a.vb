@@ -210,7 +210,7 @@ Public Class Address
 		Dim i As Integer
 		For i = 0 To deletedAddresses.Length - 1
 			address = deletedAddresses(i)
-			addressKey = u.OverrideBlank(address("AddressKey"), 0, "")
+			addressKey = getNewKey(u.OverrideBlank(address("AddressKey"), 0, ""))
 			deleteAddress(addressKey)
 		Next
 	End Sub
@@ -222,10 +222,10 @@ Public Class Address
 			d.ExecNonQuery("sptAddressDelete")
 			If d.ErrorCount = 0 Then
 				If d.ReturnValue < 0 Then
-					If d.ReturnValue = -1 Then u.ErrorAdd("Address " & addressName & " could not be deleted")
+					If d.ReturnValue = -1 Then u.ErrorAdd("Address " & addressKey & " could not be deleted")
 				End If
 			Else
-				u.ErrorAdd("Address " & addressName & " could not be deleted")
+				u.ErrorAdd("Address " & addressKey & " could not be deleted")
 			End If
 		End If
 	End Sub
