@@ -41,8 +41,10 @@ Public Class leadUser_email
             oData.RemoveParameters()
             oData.AddParameter("@ActivityKey", mlActivityKey)
             row = oData.ExecuteDataRow("sptActivityGet")
-            msActivitySubject = row("Subject")
-            msActivityAssignTo = row("AssignedUserName")
+            If row IsNot Nothing Then
+                msActivitySubject = oUtils.overrideBlank(row("Subject"), "")
+                msActivityAssignTo = oUtils.overrideBlank(row("AssignedUserName"), "")
+            End If
             If Len(msSubject) = 0 Then
                 msSubject = "A lead was converted to a activity by "
             End If
@@ -54,7 +56,9 @@ Public Class leadUser_email
             oData.RemoveParameters()
             oData.AddParameter("@LeadKey", mlOpportunityKey)
             row = oData.ExecuteDataRow("sptLeadGet")
-            msOpportunitySubject = row("Subject")
+            If row IsNot Nothing Then
+                msOpportunitySubject = oUtils.overrideBlank(row("Subject"), "")
+            End If
             If Len(msSubject) = 0 Then
                 msSubject = "A lead was converted to a opportunity by "
             End If
