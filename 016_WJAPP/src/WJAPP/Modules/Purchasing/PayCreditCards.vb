@@ -283,7 +283,7 @@ Namespace WJAPP.Modules.Purchasing
                 newPayKeys = newPayKeys.Replace("|", ",")
                 If Not Regex.IsMatch(newPayKeys, "^\s*\d+\s*(,\s*\d+\s*)*$") Then newPayKeys = "NULL"
                 newPaySQL = "select c.VendorID, p.* from tPayment p (nolock) "
-                newPaySQL &= " inner join tCompany c (nolock) on p.CompanyKey = c.CompanyKey "
+                newPaySQL &= " inner join tCompany c (nolock) on p.VendorKey = c.CompanyKey "
                 newPaySQL &= " where p.PaymentKey in (" & newPayKeys & ")"
                 db.RemoveParameters()
                 Dim pv As DataView = db.ExecuteDataView(CommandType.Text, newPaySQL)
@@ -444,7 +444,7 @@ Namespace WJAPP.Modules.Purchasing
                 newPayKeys = newPayKeys.Replace("|", ",")
                 If Not Regex.IsMatch(newPayKeys, "^\s*\d+\s*(,\s*\d+\s*)*$") Then newPayKeys = "NULL"
                 newPaySQL = "select c.VendorID, p.* from tPayment p (nolock) "
-                newPaySQL &= " inner join tCompany c (nolock) on p.CompanyKey = c.CompanyKey "
+                newPaySQL &= " inner join tCompany c (nolock) on p.VendorKey = c.CompanyKey "
                 newPaySQL &= " where p.PaymentKey in (" & newPayKeys & ")"
                 db.RemoveParameters()
                 Dim pv As DataView = db.ExecuteDataView(CommandType.Text, newPaySQL)

@@ -170,7 +170,7 @@ Namespace WJAPP.Modules.Purchasing
 				db.AddParameter("@companyTypeKey", companyTypeKey)
 				sql &= " And vv.CompanyTypeKey = @companyTypeKey" & vbCrLf
 			End If
-			If Len(dueByDate) > 0 Then
+			If dueByDate <> Date.MinValue Then
 				db.AddParameter("@dueDate", dueByDate)
 				sql &= " And vv.DueDate <= @dueDate" & vbCrLf
 			End If
