@@ -69,6 +69,7 @@ Public Class email_review
 
 		mlTheme = s.Theme
 		msStyle = "../styles.aspx?CK=" & s.CompanyKey
+		GetList()
 	End Sub
 
 	Private Sub GetData()
@@ -127,7 +128,7 @@ Public Class email_review
 			End If
 
 			'Add the rest
-			sb &= row("URL") & """ target=""_new""><img src=""../images/" & mlTheme & "/icon_view.gif"" border=0 align=absmiddle>&nbsp;&nbsp;" & row("URLName") & "</a>"
+			sb &= HttpUtility.HtmlEncode(row("URL")) & """ target=""_new""><img src=""../images/" & mlTheme & "/icon_view.gif"" border=0 align=absmiddle>&nbsp;&nbsp;" & HttpUtility.HtmlEncode(row("URLName")) & "</a>"
 			sb &= "</td></tr>"
 		End If
 		Return sb
