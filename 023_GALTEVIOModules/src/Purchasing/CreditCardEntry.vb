@@ -75,7 +75,7 @@ Public Class CreditCardEntry
                 Dim projectCount As Integer = OverrideBlank(updatedItems(ii).Item("ProjectCount"), 0, "")
                 Dim voucherCount As Integer = OverrideBlank(updatedItems(ii).Item("VoucherCount"), 0, "")
 
-                updateCCEntry(updatedItems(ii))
+                If updateCCEntry(updatedItems(ii)) < 0 Then Continue For
                 Try
 
                     '   DELETE SPLITS
@@ -488,8 +488,9 @@ Public Class CreditCardEntry
 
         For Each voucher In voucherKeys
             If voucher("VoucherKey") > 0 Then
-                ccEntryKey = "UPDATE tVoucher SET CCEntryKey = 0 WHERE VoucherKey = " & CLng(voucher("VoucherKey")) & " AND CCEntryKey IS NULL "
+                ccEntryKey = "UPDATE tVoucher SET CCEntryKey = 0 WHERE VoucherKey = " & CLng(voucher("VoucherKey")) & " AND CCEntryKey IS NULL AND CompanyKey = @CompanyKey"
                 db.RemoveParameters()
+                db.AddParameter("@CompanyKey", companyKey)
                 db.ExecNonQuery(CommandType.Text, ccEntryKey, True)
             End If
         Next
