@@ -121,9 +121,6 @@ Namespace Purchasing
 		Private Function deleteVoucher(ByVal voucherKey As Long) As Boolean
 
 			Dim result As Boolean
-			' Attachments are removed before the invoice is read. This happens whether or not the
-			' delete below succeeds.
-			Me.deleteAttachments(voucherKey)
 
 			Dim functions As New GALTEVIO.Framework.Functions()
 			Dim dbSession As New GALTEVIO.Framework.DBSession
@@ -161,6 +158,7 @@ Namespace Purchasing
 							Me.appendError("This vendor invoice can not be deleted because it has detail lines that could not be deleted", "row", "", "")
 					End Select
 				Else
+					Me.deleteAttachments(voucherKey)
 					objectName = "Vendor Invoice " & voucherNumber & " was deleted"
 					objectName = objectName & " (Total: " & CStr(voucherTotal) & ")"
 					' The user session is loaded so the log entry is recorded against the current
