@@ -420,7 +420,7 @@ Namespace Requests
 			d.RemoveParameters()
 			d.AddParameter("@RequestDefKey", mlRequestDefKey)
 			Dim oRow As DataRow = d.ExecuteDataRow("sptRequestDefGet")
-			miRequesterToProjectTeam = CInt(u.OverrideNull(oRow("RequesterToProjectTeam"), 0))
+			If d.Populated Then miRequesterToProjectTeam = CInt(u.OverrideNull(oRow("RequesterToProjectTeam"), 0))
 		End Sub
 
 		Private Sub CopyRequest()
@@ -438,7 +438,9 @@ Namespace Requests
 			Else
 				mlRequestKey = CLng(oResp("key"))
 				ViewState("RequestKey") = mlRequestKey
-				GetData()
+				GetRequestData()
+				ClearForm()
+				mbAddMode = True
 				msStatus = "(Copied)"
 			End If
 		End Sub
