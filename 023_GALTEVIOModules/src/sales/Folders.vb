@@ -840,26 +840,30 @@ Public Class Folders
         getRequest.Headers = ojHeaderCollection
         getRequest.AllowAutoRedirect = False
         getRequest.Timeout = 180000
-        getStream = getRequest.GetResponse().GetResponseStream()
-        getStreamReader = New IO.StreamReader(getStream, System.Text.Encoding.UTF8)
-        responseValue = getStreamReader.ReadToEnd()
         Dim oHTTP As System.Net.HttpWebResponse = CType(getRequest.GetResponse(), System.Net.HttpWebResponse)
-
-        If oHTTP.StatusDescription.Contains("Moved Temporarily") Then
-
-            getRequest = HttpWebRequest.Create(getRequest.GetResponse().Headers.Item("Location"))
-            getRequest.Method = "GET"
-            getRequest.Headers = ojHeaderCollection
-            getRequest.AllowAutoRedirect = False
-            getRequest.Timeout = 180000
-            getStream = getRequest.GetResponse().GetResponseStream()
+        Try
+            getStream = oHTTP.GetResponseStream()
             getStreamReader = New IO.StreamReader(getStream, System.Text.Encoding.UTF8)
             responseValue = getStreamReader.ReadToEnd()
 
-        End If
+            If oHTTP.StatusDescription.Contains("Moved Temporarily") Then
 
-        getStream.Close()
-        getStreamReader.Close()
+                getRequest = HttpWebRequest.Create(oHTTP.Headers.Item("Location"))
+                getRequest.Method = "GET"
+                getRequest.Headers = ojHeaderCollection
+                getRequest.AllowAutoRedirect = False
+                getRequest.Timeout = 180000
+                getStreamReader.Close()
+                getStream = getRequest.GetResponse().GetResponseStream()
+                getStreamReader = New IO.StreamReader(getStream, System.Text.Encoding.UTF8)
+                responseValue = getStreamReader.ReadToEnd()
+
+            End If
+        Finally
+            If getStreamReader IsNot Nothing Then getStreamReader.Close()
+            oHTTP.Close()
+        End Try
+
         getRequest = Nothing
         getStream = Nothing
         getStreamReader = Nothing
@@ -1141,7 +1145,7 @@ Public Class Folders
 
             postRequest = HttpWebRequest.Create(endPoint)
             bytePostData = utf8.GetBytes(postData)
-            postRequest.ContentType = "application/x-www-form-urlencoded|application/xml"
+            postRequest.ContentType = "application/x-www-form-urlencoded"
             postRequest.ContentLength = bytePostData.Length
 
             postRequest.Method = postType
