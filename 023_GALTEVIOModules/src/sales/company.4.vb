@@ -157,7 +157,7 @@ Namespace sales
                 Dim folder As com.TheSilentGroup.Fluorine.ASObject
 
                 ' If we're trying to update All companies that we don't own
-                If parms("editOthers") = False Then
+                If Not f.GetUserRight(userKey, "editOtherCompanies") Then
                     dv.RowFilter = "ContactOwnerKey <> " & userKey
 
                     If dv.Count > 0 Then
@@ -184,7 +184,7 @@ Namespace sales
                         ' then the user isn't attemping to move the selected companies
                         ' to either a public folder or his own private one
 
-                        If u.OverrideNull(folder("UserKey"), 0) > 0 Then
+                        If Not IsNothing(folder) AndAlso u.OverrideNull(folder("UserKey"), 0) > 0 Then
                             ' then the user isn't attemping to move the selected companies
                             ' to either a public folder or his own private one
                             d.RemoveParameters()
@@ -301,10 +301,10 @@ Namespace sales
 
             If Not initRequest(request) Then Return response
 
-            Dim logo As String = u.OverrideBlank(parms("CustomLogo"), "NULL")
+            Dim logo As String = u.OverrideBlank(parms("CustomLogo"), "")
             Dim logoCompanyKey As Long = u.OverrideBlank(parms("CompanyKey"), 0, "")
 
-            Dim sql As String = "Update tCompany SET CustomLogo = '" & logo.Replace("'", "''") & "' WHERE CompanyKey = " & logoCompanyKey
+            Dim sql As String = "Update tCompany SET CustomLogo = " & If(logo.Length = 0, "NULL", "'" & logo.Replace("'", "''") & "'") & " WHERE CompanyKey = " & logoCompanyKey
 
             d.ExecNonQuery(CommandType.Text, sql, True)
 
