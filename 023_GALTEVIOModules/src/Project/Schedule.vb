@@ -30,6 +30,7 @@ Public Class Schedule
 			Select Case request.Item("StaplegunAPI")
 				Case "quickTaskAdd"
 					'Add to cases for new functions in this module
+					If Not TypeOf System.Web.HttpContext.Current.Handler Is Services.Staplegun Then Return MyBase.initRequest(request, , validateClientLogin)
 				Case Else
 					appendError("Call to initRequest with an invalid function: " & request.Item("StaplegunAPI"), request.Item("method"))
 					Return False
