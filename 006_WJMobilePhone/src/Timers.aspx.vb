@@ -192,7 +192,8 @@ Public Class Timers
             d.addParameter("@RateLevel", u.OverrideBlank(parms("RateLevel"), 1))
             d.addParameter("@Comments", u.DBValue(parms("Comments")))
             d.addParameter("@Paused", u.DBValue(parms("Paused")))
-            mlTimerKey = d.ExecNonQuery("sptTimerUpdate")
+            d.ExecNonQuery("sptTimerUpdate")
+            mlTimerKey = d.ReturnValue
 
             d.removeParameters(False)
             d.addParameter("@TimerKey", mlTimerKey)

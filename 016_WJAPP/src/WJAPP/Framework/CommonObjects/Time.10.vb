@@ -333,8 +333,9 @@ Namespace WJAPP.Framework.CommonObjects
             d.AddParameter("@DeliverableKey", u.DBValue(u.OverrideBlank(CType(parms, Hashtable)("ReviewDeliverableKey"), 0L, ""), 0L), 0, 0)
             d.AddParameter("@ActivityKey", u.DBValue(u.OverrideBlank(CType(parms, Hashtable)("ActivityKey"), 0L, ""), 0L), 0, 0)
 
-            ' The value returned here is used as the key of the timer just saved.
-            timerKey = d.ExecNonQuery("sptTimerUpdate")
+            ' The procedure's return value is the key of the timer just saved.
+            d.ExecNonQuery("sptTimerUpdate")
+            timerKey = d.ReturnValue
 
             ' The saved timer is then explicitly unpaused, so a new or restarted timer is always
             ' running.
