@@ -77,6 +77,8 @@ Partial Class specs
 					End If
 				Case "New"
 					ClearForm()
+					moCF = New GALTEVIO.Framework.Controls.CustomFields
+					moCF.Session = s
 					mbAddMode = True
 				Case "Cancel"
 					Cancel()

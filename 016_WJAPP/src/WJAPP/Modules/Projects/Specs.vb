@@ -869,7 +869,7 @@ Public Class Specs
             lNewCustomFieldKey = CopyCustomFields(lOldCustomFieldKey)
 
             ' Copy Spec to Destination Project/Campaign
-            If lOldCustomFieldKey > 0 Then
+            If lOldCustomFieldKey = 0 OrElse lNewCustomFieldKey > 0 Then
                 d.RemoveParameters()
                 d.AddParameter("@Entity", SqlDbType.VarChar, 50, DestinationEntity)
                 d.AddParameter("@EntityKey", SqlDbType.Int, DestKey)
@@ -904,6 +904,7 @@ Public Class Specs
 
             Catch ex As Exception
                 lNewCustomFieldKey = 0
+                appendError(ex.Message, "row")
 
             End Try
 
