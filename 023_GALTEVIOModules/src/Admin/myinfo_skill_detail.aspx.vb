@@ -272,7 +272,7 @@ Namespace Admin
 				sLinks = sLinks & "<a href=""" & BuildLink("myinfo_specialty_detail.aspx", "UserSkillSpecialtyKey=" & row("UserSkillSpecialtyKey") & "&UserKey=" & mlUserKey & "&SkillKey=" & row("SkillKey"), False) & """><img src=""../images/" & mlTheme & "/icon_edit.gif"" alt=""Edit the Specialty"" align=absmiddle border=0></a>"
 				sLinks = sLinks & "&nbsp;&nbsp;"
 
-				sLinks = sLinks & row("SpecialtyName")
+				sLinks = sLinks & Server.HtmlEncode(OverrideNull(row("SpecialtyName")))
 			End If
 
 			FormatSpecialty = sLinks

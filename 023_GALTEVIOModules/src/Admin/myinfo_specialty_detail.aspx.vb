@@ -342,7 +342,7 @@ Public Class myinfo_specialty_detail
 
             sResults = sResults & "&nbsp;&nbsp;"
 
-            sResults = sResults & row("SpecialtyName")
+            sResults = sResults & Server.HtmlEncode(u.OverrideNull(row("SpecialtyName")))
         End If
 
         Return sResults
