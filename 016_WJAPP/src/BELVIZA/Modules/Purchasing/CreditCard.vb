@@ -272,16 +272,6 @@ Partial Public Class CreditCard
             sVendorID = u.OverrideNull(drw("VendorID"), "")
         End If
 
-        Dim lCCEntryKey As Long = 0
-        If Not IsNothing(drw) Then lCCEntryKey = u.OverrideNull(drw("CCEntryKey"), 0)
-        If lCCEntryKey > 0 Then
-            Dim sSQL As String = "UPDATE tAttachment Set AssociatedEntity = 'tCCEntry', EntityKey = " & lCCEntryKey & " " &
-                "WHERE CompanyKey = " & companyKey & " And SUBSTRING(Path, 1, 9) = 'tCCEntry_' AND EntityKey = " & lVoucherKey
-            d.ExecNonQuery(System.Data.CommandType.Text, sSQL)
-        Else
-            deleteAttachments(lVoucherKey)
-        End If
-
         d.RemoveParameters()
         d.AddParameter("@VoucherKey", lVoucherKey)
         d.ExecNonQuery("sptVoucherDeleteCC")
@@ -299,6 +289,16 @@ Partial Public Class CreditCard
                     appendError("-4", "row")
             End Select
         Else
+            Dim lCCEntryKey As Long = 0
+            If Not IsNothing(drw) Then lCCEntryKey = u.OverrideNull(drw("CCEntryKey"), 0)
+            If lCCEntryKey > 0 Then
+                Dim sSQL As String = "UPDATE tAttachment Set AssociatedEntity = 'tCCEntry', EntityKey = " & lCCEntryKey & " " &
+                    "WHERE CompanyKey = " & companyKey & " And SUBSTRING(Path, 1, 9) = 'tCCEntry_' AND EntityKey = " & lVoucherKey
+                d.ExecNonQuery(System.Data.CommandType.Text, sSQL)
+            Else
+                deleteAttachments(lVoucherKey)
+            End If
+
             sLogDescription = "Credit Card Charge was deleted"
             If sInvoiceNumber <> "" Then
                 sLogDescription = "Credit Card Charge " & sInvoiceNumber & " was deleted"

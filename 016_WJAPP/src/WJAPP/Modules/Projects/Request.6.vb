@@ -426,14 +426,6 @@ Partial Public Class Request
 
         If canDelete = False Then Return setResponseAccessDenied()
 
-        'delete approvals
-        Dim process As New WJAPP.Modules.Common.ApprovalProcess
-        process.Delete("ProjectRequest", requestKey)
-        process = Nothing
-
-        'delete attachments
-        f.DeleteAttachments("ProjectRequest", requestKey, companyKey, userKey)
-
         d.RemoveParameters()
         d.AddParameter("@RequestKey", requestKey)
         d.AddParameter("@UserKey", userKey)
@@ -442,6 +434,14 @@ Partial Public Class Request
             If d.ReturnValue < 0 Then
                 appendError(-1)
             Else
+                'delete approvals
+                Dim process As New WJAPP.Modules.Common.ApprovalProcess
+                process.Delete("ProjectRequest", requestKey)
+                process = Nothing
+
+                'delete attachments
+                f.DeleteAttachments("ProjectRequest", requestKey, companyKey, userKey)
+
                 f.LogEvent(companyKey, userKey, "Project Request", requestKey, "Project Request Deleted", 0, "This project request was deleted.", CStr(requestRow.Item("RequestID")))
                 requestUpdatedRTN(requestKey, True)
                 notificationApprovalStatusUpdate(companyKey, userKey, GALTEVIO.Framework.Utilities.NotificationType.ProjectRequest, requestKey, "deleted", True)

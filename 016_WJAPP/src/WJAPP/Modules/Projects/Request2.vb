@@ -711,9 +711,6 @@ Public Class Request2
             Return setResponseAccessDenied()
         End If
 
-        f.DeleteAttachments("ProjectRequest", requestKey, companyKey, userKey)
-
-
         d.RemoveParameters()
         d.AddParameter("@RequestKey", requestKey)
         d.AddParameter("@UserKey", userKey)
@@ -722,6 +719,7 @@ Public Class Request2
             If d.ReturnValue < 0 Then
                 appendError(-1, "row")
             Else
+                f.DeleteAttachments("ProjectRequest", requestKey, companyKey, userKey)
                 u.notificationApprovalStatusUpdate(companyKey, userKey, Utilities.NotificationType.ProjectRequest, requestKey, "deleted")
             End If
         End If

@@ -1410,14 +1410,9 @@ Namespace WJAPP.Modules.Purchasing
 
 			If checkAccess("tQuote", quoteKey) = False Then Return setResponseAccessDenied()
 
-			fw.DeleteAttachments("Quotes", quoteKey, companyKey, userKey)
-
 			db.RemoveParameters()
 			db.AddParameter("@QuoteKey", u.DBValue(quoteKey))
 			Dim dv As DataView = db.ExecuteDataView("sptQuoteReplyGetList")
-			For Each dr As DataRowView In dv
-				fw.DeleteAttachments("QuoteReply", u.OverrideNull(dr("QuoteReplyKey"), 0), companyKey, userKey)
-			Next
 
 			db.RemoveParameters()
 			db.AddParameter("@QuoteKey", u.DBValue(quoteKey))
@@ -1427,6 +1422,10 @@ Namespace WJAPP.Modules.Purchasing
 				If db.ReturnValue < 0 Then
 					appendError("-109", "row")
 				Else
+					fw.DeleteAttachments("Quotes", quoteKey, companyKey, userKey)
+					For Each dr As DataRowView In dv
+						fw.DeleteAttachments("QuoteReply", u.OverrideNull(dr("QuoteReplyKey"), 0), companyKey, userKey)
+					Next
 					quoteUpdatedRTN(quoteKey, True)
 				End If
 			End If
