@@ -85,12 +85,17 @@ Public Class EmailRequest
         End If
 
         GetData()
+        If mlRequestKey = 0 Then Exit Sub
         GetSpecs()
     End Sub
     Private Sub GetData()
         Dim row As DataRow
 
         row = bi.GetProjectRequestRow(mlRequestKey)
+        If row.ItemArray.Length > 0 AndAlso u.OverrideNull(row.Item("CompanyKey"), 0) <> s.CompanyKey Then
+            mlRequestKey = 0
+            Exit Sub
+        End If
         If row.ItemArray.Length > 0 Then
             mlRequestKey = u.OverrideNull(row.Item("RequestKey"), 0)
             mlCompanyKey = u.OverrideNull(row.Item("CompanyKey"), 0)
