@@ -52,15 +52,17 @@ Public Class lead_conversion
             d.RemoveParameters(False)
             d.AddParameter("@ActivityKey", mlActivityKey, 0, 0)
             dr = d.ExecuteDataRow("sptActivityGet")
-            msActivitySubject = dr("Subject")
-            msActivityAssignTo = dr("AssignedUserName")
+            If dr IsNot Nothing Then
+                msActivitySubject = u.OverrideBlank(dr("Subject"), "")
+                msActivityAssignTo = u.OverrideBlank(dr("AssignedUserName"), "")
+            End If
             If msSubject.Length = 0 Then msSubject = "A lead was converted to a activity by "
         End If
         If mlOpportunityKey > 0 Then
             d.RemoveParameters(False)
             d.AddParameter("@LeadKey", mlOpportunityKey, 0, 0)
             dr = d.ExecuteDataRow("sptLeadGet")
-            msOpportunitySubject = dr("Subject")
+            If dr IsNot Nothing Then msOpportunitySubject = u.OverrideBlank(dr("Subject"), "")
             If msSubject.Length = 0 Then msSubject = "A lead was converted to a opportunity by "
         End If
     End Sub
