@@ -96,8 +96,6 @@ Namespace WJAPP.Modules.Purchasing
 						' parameter list below.
 						Dim voucherKey As Long = OverrideNull(d.GetParameterValue("@VoucherKey"), 0)
 						If voucherKey > 0 Then
-							' A failed post is swallowed. The caller still gets a normal response
-							' and the reversing voucher stays unposted.
 							Try
 								d.RemoveParameters(False)
 								d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
@@ -108,8 +106,7 @@ Namespace WJAPP.Modules.Purchasing
 								d.AddParameter("@CheckClosedDate", SqlDbType.Int, 0)
 								d.ExecNonQuery("spGLPostVoucher")
 							Catch ex As Exception
-								'likely a period closed error
-								'nothing we can do about that so the voucher is left in temp
+								appendError("The reversal voucher could not be posted: " & ex.Message, "row", "", "")
 							End Try
 						End If
 					End If
@@ -198,8 +195,6 @@ Namespace WJAPP.Modules.Purchasing
 						If autoPostReversal = 1 Then
 							Dim voucherKey As Long = OverrideNull(d.GetParameterValue("@VoucherKey"), 0)
 							If voucherKey > 0 Then
-								' Same as the detail path: a posting failure is swallowed per
-								' order, and the loop goes on with the next order.
 								Try
 									d.RemoveParameters(False)
 									d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
@@ -210,8 +205,7 @@ Namespace WJAPP.Modules.Purchasing
 									d.AddParameter("@CheckClosedDate", SqlDbType.Int, 0)
 									d.ExecNonQuery("spGLPostVoucher")
 								Catch ex As Exception
-									'likely a period closed error
-									'nothing we can do about that so the voucher is left in temp
+									appendError("The reversal voucher could not be posted: " & ex.Message, "row", "", "")
 								End Try
 							End If
 						End If
