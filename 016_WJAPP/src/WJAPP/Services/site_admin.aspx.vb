@@ -55,12 +55,12 @@ Public Class site_admin
                 Exit Sub
             End If
 
-            ' A parse failure is swallowed. xDoc stays empty, nothing is dispatched and the body
-            ' is empty.
+            ' A parse failure gets 400. xDoc stays empty and nothing is dispatched.
             Try
                 xDoc.LoadXml(Request.Form("xml"))
             Catch ex As Exception
                 Dim sError As String = ex.Message
+                Response.StatusCode = 400
             End Try
             xResponseDoc.LoadXml("<Response></Response>")
             xResponse = xResponseDoc.DocumentElement
@@ -247,13 +247,13 @@ Public Class site_admin
         Dim sSQL As String = ""
         Dim sProductVersion As String = ""
 
-        ' If CompanyKey fails to convert, ProductVersion is never read. The update then runs for
-        ' key 0 with an empty version.
+        ' If CompanyKey fails to convert, the error is raised and no update runs.
         Try
             mlCompanyKey = xRequest.GetAttribute("CompanyKey")
             sProductVersion = xRequest.GetAttribute("ProductVersion")
         Catch ex As Exception
             mlCompanyKey = 0
+            Throw
         End Try
 
         sSQL = "Update tPreference Set ProductVersion = @ProductVersion Where CompanyKey = " & mlCompanyKey

@@ -101,7 +101,7 @@ Public Class web_to_lead_hubspot
         End If
 
 		LogError("validateLead 3")
-		If u.OverrideBlank(parms("properties")("company_type")("value")).Length > 0 Then
+		If parms("properties").ContainsKey("company_type") AndAlso u.OverrideBlank(parms("properties")("company_type")("value")).Length > 0 Then
 			LogError("validateLead 4")
 			d.RemoveParameters(False)
 			d.AddParameter("@CompanyKey", s.CompanyKey, 0, 0)
