@@ -403,6 +403,7 @@ Partial Public Class Functions
                     d.AddParameter("@ItemKey", SqlDbType.Int, Key)
 
                     row2 = d.ExecuteDataRow("sptItemRateSheetDetailGetRate")
+                    If row2 Is Nothing Then Return Nothing
 
                     ' When the rate sheet line uses a unit rate, the unit rate is returned in
                     ' place of a markup, so callers must check the sheet's mode before treating

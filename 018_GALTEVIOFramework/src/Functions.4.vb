@@ -74,6 +74,7 @@ Partial Public Class Functions
                     d.AddParameter("@ItemRateSheetKey", SqlDbType.Int, drProject("ItemRateSheetKey"))
                     d.AddParameter("@ItemKey", SqlDbType.Int, lItemKey)
                     Dim drItemRateSheet As DataRow = d.ExecuteDataRow("sptItemRateSheetDetailGetRate")
+                    If drItemRateSheet Is Nothing Then Return 0
                     Dim value As Double = u.OverrideNull(drItemRateSheet("Markup"), 0.0, 4)
                     Return value
                 End If
@@ -148,6 +149,7 @@ Partial Public Class Functions
                     d.AddParameter("@ItemRateSheetKey", SqlDbType.Int, drProject("ItemRateSheetKey"))
                     d.AddParameter("@ItemKey", SqlDbType.Int, lItemKey)
                     Dim drItemRateSheet As DataRow = d.ExecuteDataRow("sptItemRateSheetDetailGetRate")
+                    If drItemRateSheet Is Nothing Then Return 0
                     Dim value As Double = u.OverrideNull(drItemRateSheet("Markup"), 0.0, 4)
                     Return value
                 End If
