@@ -504,7 +504,7 @@ Public Class GoogleSyncV3
             System.Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(AddressOf certPolicy.CheckValidationResult)
             Dim req As Net.HttpWebRequest = CType(Net.WebRequest.Create(endPoint), Net.HttpWebRequest)
             Dim rData As Byte() = u.GetBytes(postData)
-            req.ContentType = "application/x-www-form-urlencoded|application/xml"
+            req.ContentType = "application/x-www-form-urlencoded"
             req.ContentLength = rData.Length
             req.Method = postType
             req.Timeout = timeout
