@@ -187,6 +187,7 @@ Public Class po_detailtax_pu
         Continue For
       End If
       dv.RowFilter = "SalesTaxKey = " & lSalesTaxKey.ToString()
+      strSelectedTax = ""
       If dv.Count > 0 Then
         strSelectedTax = OverrideNull(dv(0)("SalesTaxName"), "")
       End If
