@@ -280,15 +280,15 @@ Namespace Purchasing
                         SetFocus("ItemID")
 
                     Case "Post"
-                        Post()
+                        If s.Right("gl_postvoucher") Then Post()
                         GetInvoiceInfo()
 
                     Case "Unpost"
-                        UnPost()
+                        If s.Right("GL_unpost") Then UnPost()
                         GetInvoiceInfo()
 
                     Case "Approve"
-                        Approve()
+                        If mlApprovedByKey = s.UserKey Then Approve()
                         GetInvoiceInfo()
 
                     Case "Unapprove"
