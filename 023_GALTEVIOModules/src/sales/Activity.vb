@@ -267,7 +267,7 @@ Public Class Activity
             Dim sql As String = "Select ActivityKey, AssignedUserKey, OriginatorUserKey, CMFolderKey from tActivity (nolock) Where ActivityKey in (" & keys & ")"
             Dim dv As DataView = d.ExecuteDataView(CommandType.Text, sql)
 
-            If parms("editOthers") = False Then
+            If Not f.GetUserRight(userKey, "editOtherActivities") Then
                 dv.RowFilter = "AssignedUserKey <> " & userKey & " and OriginatorUserKey <> " & userKey
                 If dv.Count > 0 Then
                     appendError("You do not have the right to update all of the selected users", "row")
