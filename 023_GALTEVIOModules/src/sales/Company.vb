@@ -243,9 +243,9 @@ Namespace sales
 
             sql = "SELECT * FROM vListing_Project (nolock)  "
             If u.OverrideBlank(Functions.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
-                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") Order By [Project Number]"
+                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ") Order By [Project Number]"
             Else
-                sql &= "WHERE ClientKey = " & targetCompanyKey & " Order By [Project Number]"
+                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ") Order By [Project Number]"
             End If
             dt = DAL.ExecuteDataTable(CommandType.Text, sql)
             addTable(dt, "projects", "")
@@ -267,9 +267,9 @@ Namespace sales
 
             sql = "SELECT * FROM vListing_Estimate (nolock) "
             If u.OverrideBlank(Functions.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
-                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") Order By [Project Number], [Estimate Number]"
+                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ") Order By [Project Number], [Estimate Number]"
             Else
-                sql &= "WHERE ClientKey = " & targetCompanyKey & " Order By [Project Number], [Estimate Number]"
+                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ") Order By [Project Number], [Estimate Number]"
             End If
             dt = DAL.ExecuteDataTable(CommandType.Text, sql)
             addTable(dt, "estimates", "")
@@ -299,6 +299,7 @@ Namespace sales
             Else
                 sql &= "WHERE ClientKey = " & targetCompanyKey.ToString
             End If
+            sql &= " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ")"
 
             sql &= u.getSQLDateRange(InvoiceStartDate, InvoiceEndDate, "[Invoice Date]", True)
             sql &= u.getSQLDateRange(PostingStartDate, PostingEndDate, "[Posting Date]", True)
@@ -329,6 +330,7 @@ Namespace sales
             Else
                 sql &= "WHERE ClientKey = " & targetCompanyKey.ToString
             End If
+            sql &= " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ")"
 
             sql &= u.getSQLDateRange(ReceivedStartDate, ReceivedEndDate, "[Date Received]", True)
             sql &= u.getSQLDateRange(PostingStartDate, PostingEndDate, "[Posting Date]", True)
