@@ -84,4 +84,21 @@ Public Class PagesTests
         Assert.Equal({0, 1, 1}, lines.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("DOHidden"))).ToArray())
     End Sub
 
+    ' Week zoom from Monday 22 Dec 2025 over two slots: the week across New Year stays one slot,
+    ' and the last slot runs to its Sunday.
+    <Fact>
+    Public Sub ScheduleTaskAssign_WeekZoom_KeepsTheNewYearWeekWhole()
+        Dim t As Type = GetType(GALTEVIO.Modules.Project.ScheduleTaskAssign)
+        Dim svc As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(t)
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim days As Integer = CInt(t.GetMethod("getNumDays", flags).Invoke(svc, New Object() {#12/22/2025#, 1, 2}))
+        Dim hours(days + 1) As Double
+        For i As Integer = 1 To days
+            hours(i) = 1
+        Next
+        Dim slots = CType(t.GetMethod("getZoomTotalHours", flags).Invoke(svc, New Object() {hours, #12/22/2025#, "1", 2, days}), Double())
+
+        Assert.Equal({7.0, 7.0}, slots.Skip(1).Take(2).ToArray())
+    End Sub
+
 End Class
