@@ -1113,8 +1113,9 @@ Namespace WJAPP.Modules.Purchasing
 
       Dim voucherKey As Long = OverrideBlank(parms("VoucherKey"), 0, "")
       If voucherKey > 0 Then
-        sql = "UPDATE tVoucher SET CCEntryKey = 0 WHERE VoucherKey = " & voucherKey.ToString & " And CCEntryKey Is NULL "
+        sql = "UPDATE tVoucher SET CCEntryKey = 0 WHERE VoucherKey = " & voucherKey.ToString & " And CCEntryKey Is NULL And CompanyKey = @CompanyKey"
         d.RemoveParameters()
+        d.AddParameter("@CompanyKey", companyKey)
         d.ExecNonQuery(CommandType.Text, sql, True)
       End If
 
