@@ -1584,7 +1584,7 @@ Namespace Purchasing
 				voucherKey = u.OverrideBlank(line("VoucherKey"), 0, "")
 				fAmount = u.OverrideBlank(line("OpenAmount"), 0.0, "", 2)
 				fDiscAmount = u.OverrideBlank(line("DiscountAmount"), 0.0, "", 2)
-				d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & voucherKey & ", " & fAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & fDiscAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")", True)
+				d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & voucherKey & ", " & u.SQLNumber(fAmount) & "," & u.SQLNumber(fDiscAmount) & ")", True)
 			Next
 
 			d.RemoveParameters()

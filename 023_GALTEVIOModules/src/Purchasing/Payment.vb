@@ -1538,7 +1538,7 @@ Public Class Payment
 			DiscountAmount = u.OverrideBlank(item("DiscountAmount"), 0, "", 2)
 
 			' Only the key, open amount and discount are filled. The other columns stay null.
-			d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & VoucherKey & ", " & OpenAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & DiscountAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")", True)
+			d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & VoucherKey & ", " & u.SQLNumber(OpenAmount) & "," & u.SQLNumber(DiscountAmount) & ")", True)
 		Next
 		' PayCreditCard 0 pays the selected vendor invoices. Any other value pays credit card
 		' charges for one vendor, using the total, finance charge and finance account from
@@ -1810,7 +1810,7 @@ Public Class Payment
 			VoucherKey = u.OverrideBlank(item("VoucherKey"), 0)
 			OpenAmount = u.OverrideBlank(item("OpenAmount"), 0, "", 2)
 			DiscountAmount = u.OverrideBlank(item("DiscountAmount"), 0, "", 2)
-			d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & VoucherKey & ", " & OpenAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & DiscountAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")", True)
+			d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & VoucherKey & ", " & u.SQLNumber(OpenAmount) & "," & u.SQLNumber(DiscountAmount) & ")", True)
 		Next
 		d.RemoveParameters()
 		d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)

@@ -376,7 +376,7 @@ Partial Class check_selectvoucher
 
         ' A checkbox name whose suffix is not numeric is skipped without an error.
         If Long.TryParse(sVoucherKey, lVoucherKey) Then
-          d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & lVoucherKey & ", " & dblAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & dblDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")", True)
+          d.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & lVoucherKey & ", " & u.SQLNumber(dblAmount) & "," & u.SQLNumber(dblDiscount) & ")", True)
         End If
       End If
     Next

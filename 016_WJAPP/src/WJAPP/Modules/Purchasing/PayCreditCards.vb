@@ -237,7 +237,7 @@ Namespace WJAPP.Modules.Purchasing
                 amnt = OverrideBlank(o("OpenAmount"), 0, "", 2)
                 discAmnt = OverrideBlank(o("DiscountAmount"), 0, "", 2)
 
-                db.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & vk & ", " & amnt.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & discAmnt.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")", True)
+                db.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & vk & ", " & SQLNumber(amnt) & "," & SQLNumber(discAmnt) & ")", True)
 
             Next
 
@@ -487,7 +487,7 @@ Namespace WJAPP.Modules.Purchasing
                 Dim vk As Int64 = OverrideBlank(o("VoucherKey"), 0, "")
                 Dim amnt As Double = OverrideBlank(o("OpenAmount"), 0, "", 2)
                 Dim discAmnt As Double = OverrideBlank(o("DiscountAmount"), 0, "", 2)
-                db.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & vk & ", " & amnt.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & discAmnt.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")", True)
+                db.ExecNonQuery(CommandType.Text, "insert #tVoucherSelect (VoucherKey,Amount,Discount) values (" & vk & ", " & SQLNumber(amnt) & "," & SQLNumber(discAmnt) & ")", True)
             Next
 
             db.RemoveParameters()
