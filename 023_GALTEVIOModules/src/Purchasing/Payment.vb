@@ -1096,7 +1096,7 @@ Public Class Payment
 		" INNER JOIN tGLAccount gla (nolock) ON p.CashAccountKey = gla.GLAccountKey" &
 		" WHERE PaymentKey In ("
 
-		If paymentKeys.Length = 0 OrElse u.OverrideBlank(parms("PaymentKeys"), "") = "" Then
+		If u.OverrideBlank(parms("PaymentKeys"), "") = "" Then
 			appendError("No payments have been selected")
 		End If
 		For paymentCount = 0 To paymentKeys.Length - 1
