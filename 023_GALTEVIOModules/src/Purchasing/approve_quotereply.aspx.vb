@@ -644,12 +644,6 @@ Public Class approve_quotereply
 
     End Function
 
-    Private Function HtmlOrSpace(ByVal value As Object) As String
-        Dim sValue As String = u.OverrideNull(value, "")
-        If sValue.Length = 0 Then Return "&nbsp;"
-        Return Server.HtmlEncode(sValue)
-    End Function
-
     Protected Function FormatCostMultiple(ByVal row As DataRowView) As String
         Dim msb As New StringBuilder
         Dim lQuoteDetailKey As Long = u.OverrideNull(row("QuoteDetailKey"), 0)

@@ -1066,12 +1066,6 @@ Partial Class quote_replies
 
     End Function
 
-    Private Function HtmlOrSpace(ByVal value As Object) As String
-        Dim sValue As String = u.OverrideNull(value, "")
-        If sValue.Length = 0 Then Return "&nbsp;"
-        Return Server.HtmlEncode(sValue)
-    End Function
-
     Protected Function FormatCostMultiple(ByVal row As DataRowView) As String
         Dim sb As New System.Text.StringBuilder
         If msListClass = "list2" Then

@@ -281,6 +281,12 @@ Public Class Page
 	Protected Sub AddField(ByVal Key As String, Optional ByVal Value As String = "")
 		RegisterHiddenField(Key, Value)
 	End Sub
+	' Encoded text for a table cell; a blank value gives a non-breaking space.
+	Protected Function HtmlOrSpace(ByVal value As Object) As String
+		Dim sValue As String = u.OverrideNull(value, "")
+		If sValue.Length = 0 Then Return "&nbsp;"
+		Return Server.HtmlEncode(sValue)
+	End Function
 
 	Function ToLocalTime(ByVal dteTime As DateTime, ByVal TimeZoneIndex As Integer, Optional ByVal organizerTimeZoneIndex As Integer = -1, Optional daylightCheckDate As DateTime = #1/1/1900 12:00:00 AM#) As DateTime
 		Dim arrTimeZones() As Win32TimeZone
