@@ -89,7 +89,6 @@ Partial Class email_reply
         mRowQuote = row
 
         If d.Populated Then
-            mlQuoteKey = u.OverrideNull(row("QuoteKey"), 0)
             mlQuoteReplyNumber = u.OverrideNull(row("QuoteReplyNumber"), 0)
             mlQuoteReplyStatus = u.OverrideNull(row("QuoteReplyStatus"), 0)
             msStatusName = GetStatusString()
