@@ -126,7 +126,7 @@ Partial Class check_confimprint
 		If d.Populated Then
 			bPrintStubs = (u.OverrideNull(drFormat("ShowDetail1"), 0) + u.OverrideNull(drFormat("ShowDetail2"), 0)) > 0
 			' For example, a grid height of 3.4 gives Floor(17) = 17 detail lines per page.
-			dPageHeight = CDbl(u.OverrideNull(drFormat("GridHeight"), 0.0))
+			dPageHeight = u.OverrideNull(drFormat("GridHeight"), 0.0)
 			'Page Height is the height of the detail grid.  It multiplied by 5 to convert from screen rows to printer lines (1.2" by 1")
 			If dPageHeight > 0 Then mkMaxDetail = CInt(Math.Floor(dPageHeight * 5))
 		End If
