@@ -97,7 +97,8 @@ Namespace Purchasing
                         End If
                         If u.ErrorCount = 0 Then
                             Call UpdateStatus(2)
-                            If SendEmail() OrElse u.ErrorCount = 0 Then
+                            Call SendEmail()
+                            If u.ErrorCount = 0 Then
                                 Response.Redirect(u.BuildLink("quote_replies.aspx", "QuoteKey=" & mlQuoteKey, False))
                             End If
                         End If
