@@ -113,6 +113,16 @@ Namespace Requests
         End If
       End If
 
+      Dim mbSaveDelete As Boolean
+      Dim mbSave As Boolean
+      If s.ClientVendorLogin Then
+        mbSaveDelete = s.Right("client_prdelete")
+        mbSave = s.Right("client_predit")
+      Else
+        mbSaveDelete = s.Right("pr_deleterequests")
+        mbSave = s.Right("pr_editrequests")
+      End If
+
       If Not IsPostBack Then
         If mlRequestKey = 0 Then
           ClearForm()
@@ -141,13 +151,13 @@ Namespace Requests
           Case "Save"
             If mbAddMode Then
               Insert()
-            ElseIf (s.ClientVendorLogin AndAlso s.Right("client_predit")) OrElse (Not s.ClientVendorLogin AndAlso s.Right("pr_editrequests")) Then
+            ElseIf mbSave Then
               Update()
             End If
           Case "Cancel"
             Cancel()
           Case "Delete"
-            If (s.ClientVendorLogin AndAlso s.Right("client_prdelete")) OrElse (Not s.ClientVendorLogin AndAlso s.Right("pr_deleterequests")) Then
+            If mbSaveDelete Then
               Delete()
             End If
           Case "New"
@@ -216,16 +226,6 @@ Namespace Requests
       End With
 
       '** Set Buttons
-      Dim mbSaveDelete As Boolean
-      Dim mbSave As Boolean
-      If s.ClientVendorLogin Then
-        mbSaveDelete = s.Right("client_prdelete")
-        mbSave = s.Right("client_predit")
-      Else
-        mbSaveDelete = s.Right("pr_deleterequests")
-        mbSave = s.Right("pr_editrequests")
-      End If
-
       With ctlFormButtons
         If mbSave Then
           .AddButton("Save")
