@@ -9,8 +9,6 @@ Public Class Timer
 			Return response
 		End If
 		
-		Dim userKey As Long = Me.userKey
-
 		d.RemoveParameters(False)
 		d.AddParameter("@UserKey", userKey, 0, 0)
 		Dim dt As DataTable = d.ExecuteDataTable("sptTimerGetList")
