@@ -301,7 +301,7 @@ Namespace sales
                 Dim sql As String = "Select UserLeadKey, OwnerKey, CMFolderKey from tUserLead Where UserLeadKey in (" & leadKeys & ")"
                 Dim view As DataView = d.ExecuteDataView(CommandType.Text, sql)
 
-                If Not (New Functions).GetUserRight(userKey, "editOtherLeads") Then
+                If Not f.GetUserRight(userKey, "editOtherLeads") Then
                     view.RowFilter = "OwnerKey <> " & userKey
                     If view.Count > 0 Then
                         appendError("You do not have the right to update all of the selected users", "row")
