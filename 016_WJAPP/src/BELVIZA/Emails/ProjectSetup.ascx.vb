@@ -116,9 +116,9 @@ Public Class ProjectSetup
     End Sub
     Protected Function FormatTask(ByVal row As DataRow) As String
         If row("TaskType") = 1 Then
-            Return "<div style=""font-family:arial;font-weight:bold;font-size:9px; margin-left:" & (10 * u.OverrideNull(row("TaskLevel"), 0)) & "px"">" & u.OverrideNull(row("TaskID"), "") & " - " & System.Web.HttpUtility.HtmlEncode(CStr(u.OverrideNull(row("TaskName"), ""))) & "</div>"
+            Return "<div style=""font-family:arial;font-weight:bold;font-size:9px; margin-left:" & (10 * u.OverrideNull(row("TaskLevel"), 0)) & "px"">" & u.OverrideNull(row("TaskID"), "") & " - " & System.Web.HttpUtility.HtmlEncode(u.OverrideNull(row("TaskName"), "")) & "</div>"
         Else
-            Return "<div style=""font-family:arial;font-size:9px; margin-left:" & (10 * u.OverrideNull(row("TaskLevel"), 0)) & "px"">" & u.OverrideNull(row("TaskID"), "") & " - " & System.Web.HttpUtility.HtmlEncode(CStr(u.OverrideNull(row("TaskName"), ""))) & "</div>"
+            Return "<div style=""font-family:arial;font-size:9px; margin-left:" & (10 * u.OverrideNull(row("TaskLevel"), 0)) & "px"">" & u.OverrideNull(row("TaskID"), "") & " - " & System.Web.HttpUtility.HtmlEncode(u.OverrideNull(row("TaskName"), "")) & "</div>"
         End If
     End Function
     Protected Function GetAssigned(ByVal taskKey As String) As String

@@ -1142,7 +1142,7 @@ Namespace WJAPP.API
                             ' Time and transaction keys are encrypted from their text form, with
                             ' no zero check and no renaming through fieldMap.
                             If dc.ColumnName.ToLower = "time_key" Or dc.ColumnName.ToLower = "timekey" Or dc.ColumnName.ToLower = "transaction_key" Or dc.ColumnName.ToLower = "transactionkey" Then
-                                rowData.Add(toCamelCase(dc.ColumnName), Encrypt(u.OverrideBlank(CStr(dr(dc.ColumnName).ToString))))
+                                rowData.Add(toCamelCase(dc.ColumnName), Encrypt(u.OverrideBlank(dr(dc.ColumnName).ToString)))
                             Else
                                 If Not fieldMap(dc.ColumnName) Is Nothing Then
                                     rowData.Add(toCamelCase(CStr(fieldMap(dc.ColumnName))), IIf(u.OverrideBlank(dr(dc.ColumnName), 0) = 0, "", Encrypt(u.OverrideBlank(dr(dc.ColumnName), 0))))

@@ -463,8 +463,8 @@ Public Class Approvals
         ' Totals are summed from the unrounded detail values and rounded only at the end, half
         ' away from zero. 0.004 + 0.004 = 0.008 becomes 0.01. 2.345 becomes 2.35 and -2.345
         ' becomes -2.35.
-        totals("detailTotal") = CDec(Math.Round(detailTotal, 2, MidpointRounding.AwayFromZero))
-        totals("homeCurrencyTotal") = CDec(Math.Round(homeCurrencyTotal, 2, MidpointRounding.AwayFromZero))
+        totals("detailTotal") = Math.Round(detailTotal, 2, MidpointRounding.AwayFromZero)
+        totals("homeCurrencyTotal") = Math.Round(homeCurrencyTotal, 2, MidpointRounding.AwayFromZero)
         header("details") = details
         header("count") = details.Count
         header("totals") = totals

@@ -27,13 +27,13 @@ Public Class Contacts
 
         ' Batches must hold 1 to 100 items. More than 100 gives 429 and an empty array gives 400,
         ' and either way no item is processed.
-        If CType(Me.parms("array"), Object).Length > 100 Then
+        If Me.parms("array").Length > 100 Then
             'Too many objects in array
             hData.Clear()
             hData.Add("error", Me.responseErrors("-900", "contact"))
             appendError(hData)
             setupResponse(Me.context, StatusCodes.TOO_MANY_REQUESTS)
-        ElseIf CType(Me.parms("array"), Object).Length = 0 Then
+        ElseIf Me.parms("array").Length = 0 Then
             'empty array
             hData.Clear()
             hData.Add("error", Me.responseErrors("-901", "contact"))
@@ -379,13 +379,13 @@ Public Class Contacts
         Dim adata As New ASObject
 
         ' POST uses the same 1 to 100 limits as DELETE and PUT.
-        If CType(Me.parms("array"), Object).Length > 100 Then
+        If Me.parms("array").Length > 100 Then
             'Too many objects in array
             adata.Clear()
             adata.Add("error", Me.responseErrors("-900", "contact"))
             appendError(adata)
             setupResponse(Me.context, StatusCodes.TOO_MANY_REQUESTS)
-        ElseIf CType(Me.parms("array"), Object).Length = 0 Then
+        ElseIf Me.parms("array").Length = 0 Then
             'empty array
             adata.Clear()
             adata.Add("error", Me.responseErrors("-901", "contact"))
@@ -443,13 +443,13 @@ Public Class Contacts
         Dim adata As New ASObject
 
         ' PUT uses the same 1 to 100 limits as DELETE and POST.
-        If CType(Me.parms("array"), Object).Length > 100 Then
+        If Me.parms("array").Length > 100 Then
             'Too many objects in array
             adata.Clear()
             adata.Add("error", Me.responseErrors("-900", "contact"))
             appendError(adata)
             setupResponse(Me.context, StatusCodes.TOO_MANY_REQUESTS)
-        ElseIf CType(Me.parms("array"), Object).Length = 0 Then
+        ElseIf Me.parms("array").Length = 0 Then
             'empty array
             adata.Clear()
             adata.Add("error", Me.responseErrors("-901", "contact"))

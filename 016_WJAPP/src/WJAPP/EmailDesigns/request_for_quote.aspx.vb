@@ -35,7 +35,7 @@ Public Class request_for_quote : Inherits EmailBase
     If CDate(dueDate) = Nothing Then dueDate = ""
     If dueDate = "" Then
       ' The fallback is five days after the current UTC time, formatted by the server culture.
-      dueDate = (DateTime.Now.ToUniversalTime).AddDays(5).ToString().ToString()
+      dueDate = (DateTime.Now.ToUniversalTime).AddDays(5).ToString()
     End If
     ' The reply link carries the reply key, contact, company and due date.
     quoteLink = appLink("purchasing.requestforquote.reply", quoteReplyKey, "", contactKey, companyKey, dueDate)

@@ -332,7 +332,7 @@ Inherits MobilePage
         Else
             ' The address is encoded before line breaks become <br>. Reversing the order would
             ' escape the <br> tags into visible text.
-            Return fieldHTML(label, HttpUtility.HtmlEncode(CStr(u.FormatAddress(u.OverrideBlank(dataItem(addr1Field)), u.OverrideBlank(dataItem(addr2Field)), u.OverrideBlank(dataItem(addr3Field)), u.OverrideBlank(dataItem(cityField)), u.OverrideBlank(dataItem(stateField)), u.OverrideBlank(dataItem(zipField)), u.OverrideBlank(dataItem(countryField))))).Replace(vbCrLf, "<br>"))
+            Return fieldHTML(label, HttpUtility.HtmlEncode(u.FormatAddress(u.OverrideBlank(dataItem(addr1Field)), u.OverrideBlank(dataItem(addr2Field)), u.OverrideBlank(dataItem(addr3Field)), u.OverrideBlank(dataItem(cityField)), u.OverrideBlank(dataItem(stateField)), u.OverrideBlank(dataItem(zipField)), u.OverrideBlank(dataItem(countryField)))).Replace(vbCrLf, "<br>"))
         End If
     End Function
 
@@ -402,7 +402,7 @@ Inherits MobilePage
                     Else
                         fieldValue = HttpUtility.HtmlEncode(fieldValue)
                     End If
-                    Dim caption As String = HttpUtility.HtmlEncode(CStr(u.OverrideBlank(io("Caption"))))
+                    Dim caption As String = HttpUtility.HtmlEncode(u.OverrideBlank(io("Caption")))
                     ' Header entries are always printed and ignore supressIfBlank. Only data
                     ' fields can be suppressed.
                     If io("DisplayType") = CFManager.STCFDisplayType.Separator Then

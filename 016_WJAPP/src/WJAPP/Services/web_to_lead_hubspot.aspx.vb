@@ -284,7 +284,7 @@ Public Class web_to_lead_hubspot
             d.AddParameter("@OriginatorUserKey", s.UserKey, 0, 0)
             d.AddParameter("@VisibleToClient", 0, 0, 0)
             d.AddParameter("@Outcome", 1, 0, 0)
-            d.AddParameter("@ActivityDate", SqlDbType.SmallDateTime, CType(Today.Month.ToString & "/" & Today.Day.ToString & "/" & Year(Today), String))
+            d.AddParameter("@ActivityDate", SqlDbType.SmallDateTime, Today.Month.ToString & "/" & Today.Day.ToString & "/" & Year(Today))
             d.AddParameter("@StartTime", DBNull.Value, 0, 0)
             d.AddParameter("@EndTime", DBNull.Value, 0, 0)
             d.AddParameter("@ReminderMinutes", 0, 0, 0)

@@ -781,7 +781,7 @@ Public Class FileBrowser
         If checkAccess(projectKey) = False Then Return setResponseAccessDenied()
         If wd.archiveToggle() = True Then
             If u.OverrideBlank(parms("projectKey"), 0) < 0 Then
-                d.ExecNonQuery(CommandType.Text, "UPDATE tCampaign SET FilesArchived = CASE WHEN ISNULL(FilesArchived, 0) = 0 THEN 1 ELSE 0 END WHERE CampaignKey = " & (CLng(u.OverrideBlank(parms("projectKey"), 0)) * -1), True)
+                d.ExecNonQuery(CommandType.Text, "UPDATE tCampaign SET FilesArchived = CASE WHEN ISNULL(FilesArchived, 0) = 0 THEN 1 ELSE 0 END WHERE CampaignKey = " & (u.OverrideBlank(parms("projectKey"), 0) * -1), True)
             Else
                 d.ExecNonQuery(CommandType.Text, "UPDATE tProject SET FilesArchived = CASE WHEN ISNULL(FilesArchived, 0) = 0 THEN 1 ELSE 0 END WHERE ProjectKey = " & projectKey, True)
             End If

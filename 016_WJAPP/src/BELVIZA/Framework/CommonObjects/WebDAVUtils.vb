@@ -28,7 +28,7 @@ Public Class WebDAVUtils
                 Dim projects As DataRow = func.GetWebDavProjectFolderRow(projectKey)
                 Dim filesArchived As Long
                 If Not projects Is Nothing Then
-                    clientNode = webdavOptions.getClientNode(util.OverrideNull(projects.Item("WebDavClientID"), "None"), CStr(util.OverrideNull(projects.Item("WebDavCompanyName"), "No Client")), True)
+                    clientNode = webdavOptions.getClientNode(util.OverrideNull(projects.Item("WebDavClientID"), "None"), util.OverrideNull(projects.Item("WebDavCompanyName"), "No Client"), True)
                     projectNode = webdavOptions.getProjectNode(projects.Item("WebDavProjectNumber"), projects.Item("WebDavProjectName"), True)
                     filesArchived = util.OverrideBlank(projects.Item("FilesArchived"), 0, "")
                     ' Only a FilesArchived value of 1 selects the archive folder; any other value,

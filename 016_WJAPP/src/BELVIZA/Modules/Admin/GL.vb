@@ -196,7 +196,7 @@ Namespace WJAPP.Modules.Admin
 
             ' A negative return value means failure and is itself sent back as the error text. A
             ' blank return value counts as 0, so it is treated as success and logged.
-            If CType(OverrideBlank(db.ReturnValue, 0, ""), Long) < 0 Then
+            If OverrideBlank(db.ReturnValue, 0, "") < 0 Then
                 appendError(CStr(db.ReturnValue), "row", "", "")
             Else
                 LogEvent(userKey, "GL Company", 0, "GL Company Turned Off", 0, "", "", "", 0)

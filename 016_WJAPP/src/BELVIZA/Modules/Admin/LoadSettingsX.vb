@@ -76,7 +76,7 @@ Partial Public Class LoadSettingsX
         d.AddIdentity("@oIdentity")
         d.ExecNonQuery("sptTimeRateSheetInsert")
         ' Pass this key to InsertTimeRateSheetDetail to fill the sheet with rates.
-        InsertTimeRateSheet = CLng(d.GetIdentity("@oIdentity"))
+        InsertTimeRateSheet = d.GetIdentity("@oIdentity")
 
     End Function
 
@@ -190,7 +190,7 @@ Partial Public Class LoadSettingsX
 
         d.ExecNonQuery("spLoadStandardTask")
         ' Keep the returned key. Predecessor links are stored by task key, not by TaskID.
-        InsertTask = CType(d.GetIdentity("@oIdentity"), Long)
+        InsertTask = d.GetIdentity("@oIdentity")
 
     End Function
 
@@ -206,7 +206,7 @@ Partial Public Class LoadSettingsX
         d.AddParameter("@Lag", SqlDbType.Int, 16, u.DBValue(lLag))
         d.AddIdentity("@oIdentity")
         d.ExecNonQuery("sptTaskPredecessorInsert")
-        InsertTaskPredecessor = CType(d.GetIdentity("@oIdentity"), Long)
+        InsertTaskPredecessor = d.GetIdentity("@oIdentity")
     End Function
 
     Private Function InsertFieldDef(lOwnerEntityKey As Long, sAssociatedEntity As String, sFieldName As String, sDescription As String, iDisplayType As Integer, sCaption As String, sHint As String, lSize As Long, lMinSize As Long, lMaxSize As Long, lTextRows As Long, sValueList As String, iRequired As Integer, iActive As Integer, iOnlyAuthorEdit As Integer) As Long

@@ -120,14 +120,14 @@ Namespace WJAPP.Modules.Billing
                         ' rate are added unconverted too. Only a matched currency is multiplied:
                         ' BillAmount 100 plus ExtraExpensesAmount 20 at rate 1.25 adds 150.
                         If currencyID.Length = 0 Then
-                            unbilledAmount += OverrideNull(row("BillAmount"), CType(0.00, Double), 2) + OverrideNull(row("ExtraExpensesAmount"), CType(0.00, Double), 2)
+                            unbilledAmount += OverrideNull(row("BillAmount"), 0.00, 2) + OverrideNull(row("ExtraExpensesAmount"), 0.00, 2)
                         Else
                             If currencyRateTable.ContainsKey(currencyID) Then
 
                                 Dim currencyExchangeRate As Double = CType(currencyRateTable.Item(currencyID), Double)
-                                unbilledAmount += (OverrideNull(row("BillAmount"), CType(0.00, Double), 2) + OverrideNull(row("ExtraExpensesAmount"), CType(0.00, Double), 2)) * currencyExchangeRate
+                                unbilledAmount += (OverrideNull(row("BillAmount"), 0.00, 2) + OverrideNull(row("ExtraExpensesAmount"), 0.00, 2)) * currencyExchangeRate
                             Else
-                                unbilledAmount += OverrideNull(row("BillAmount"), CType(0.00, Double), 2) + OverrideNull(row("ExtraExpensesAmount"), CType(0.00, Double), 2)
+                                unbilledAmount += OverrideNull(row("BillAmount"), 0.00, 2) + OverrideNull(row("ExtraExpensesAmount"), 0.00, 2)
                             End If
                         End If
                     Next
@@ -187,7 +187,7 @@ Namespace WJAPP.Modules.Billing
                     ' loadRetainerUnbilledAmount, which converts currencies, so the cached value
                     ' depends on which of the two ran last.
                     For Each Row As DataRow In dt.Rows
-                        retainerUnbilled += OverrideNull(Row("RetainerAmount"), CType(0.00, Double), 2) + OverrideNull(Row("UnbilledLaborAmount"), CType(0.00, Double), 2) + OverrideNull(Row("UnbilledExpenseAmount"), CType(0.00, Double), 2)
+                        retainerUnbilled += OverrideNull(Row("RetainerAmount"), 0.00, 2) + OverrideNull(Row("UnbilledLaborAmount"), 0.00, 2) + OverrideNull(Row("UnbilledExpenseAmount"), 0.00, 2)
                     Next
                     Me.command.RemoveParameters(False)
                     Me.command.AddParameter("@Entity", "tUser", 0, 0)
@@ -255,14 +255,14 @@ Namespace WJAPP.Modules.Billing
                             ' currency is added unconverted, and a known one is multiplied by its
                             ' rate.
                             If currencyID.Length = 0 Then
-                                amount += OverrideNull(row("RetainerAmount"), CType(0.00, Double), 2) + OverrideNull(row("UnbilledLaborAmount"), CType(0.00, Double), 2) + OverrideNull(row("UnbilledExpenseAmount"), CType(0.00, Double), 2)
+                                amount += OverrideNull(row("RetainerAmount"), 0.00, 2) + OverrideNull(row("UnbilledLaborAmount"), 0.00, 2) + OverrideNull(row("UnbilledExpenseAmount"), 0.00, 2)
                             Else
                                 If currencyRateTable.ContainsKey(currencyID) Then
 
                                     Dim currencyExchangeRate As Double = CType(currencyRateTable.Item(currencyID), Double)
-                                    amount += (OverrideNull(row("RetainerAmount"), CType(0.00, Double), 2) + OverrideNull(row("UnbilledLaborAmount"), CType(0.00, Double), 2) + OverrideNull(row("UnbilledExpenseAmount"), CType(0.00, Double), 2)) * currencyExchangeRate
+                                    amount += (OverrideNull(row("RetainerAmount"), 0.00, 2) + OverrideNull(row("UnbilledLaborAmount"), 0.00, 2) + OverrideNull(row("UnbilledExpenseAmount"), 0.00, 2)) * currencyExchangeRate
                                 Else
-                                    amount += OverrideNull(row("RetainerAmount"), CType(0.00, Double), 2) + OverrideNull(row("UnbilledLaborAmount"), CType(0.00, Double), 2) + OverrideNull(row("UnbilledExpenseAmount"), CType(0.00, Double), 2)
+                                    amount += OverrideNull(row("RetainerAmount"), 0.00, 2) + OverrideNull(row("UnbilledLaborAmount"), 0.00, 2) + OverrideNull(row("UnbilledExpenseAmount"), 0.00, 2)
                                 End If
                             End If
                         Next

@@ -34,7 +34,7 @@ Partial Public Class Opportunity
       ' parse.
       For Each leadKey In keys.Split(",")
         Dim parsedKey As Long
-        If Long.TryParse(CStr(leadKey).Trim(), parsedKey) = False Then Return setResponseAccessDenied()
+        If Long.TryParse(leadKey.Trim(), parsedKey) = False Then Return setResponseAccessDenied()
         If checkAccess("tLead", leadKey, "", True, False, False, "") = False Then Return setResponseAccessDenied()
         If keyList.Length > 0 Then keyList &= ","
         ' The list is rebuilt from the parsed values, so every IN clause below receives only

@@ -159,8 +159,8 @@ Public Class PostTransactions
         Dim pLocalCompanyKey As Long = Me.companyKey
         Dim selected As ASObject = parms.Item("Selected")
         Dim sEntity As String = OverrideBlank(selected("Entity"))
-        Dim lEntityKey As Long = CType(OverrideBlank(selected.Item("EntityKey"), 0L, ""), Long)
-        Dim lGLCompanyKey As Long = CType(OverrideBlank(selected.Item("GLCompanyKey"), 0L, ""), Long)
+        Dim lEntityKey As Long = OverrideBlank(selected.Item("EntityKey"), 0L, "")
+        Dim lGLCompanyKey As Long = OverrideBlank(selected.Item("GLCompanyKey"), 0L, "")
 
         Dim sClosingDate As String
         ' A blank preference counts as 0, which means the tax commit below never runs.

@@ -941,12 +941,12 @@ Public Class Change
                     If u.OverrideBlank(curSpec("Subject")) <> u.OverrideBlank(parms("Subject")) Then
                         subjectChanged = True
                         msgSummary = "Spec Sheet Revised Updated" & " - ID " & msgDetail & " - Subject changed to: '" & u.OverrideBlank(parms("Subject")) & "' from '" & u.OverrideBlank(curSpec("Subject")) & "'"
-                        f.LogEvent(companyKey, userKey, "Spec Sheets", specSheetKey, "Spec Sheet Updated", 0, msgSummary, CStr(prefix))
+                        f.LogEvent(companyKey, userKey, "Spec Sheets", specSheetKey, "Spec Sheet Updated", 0, msgSummary, prefix)
                     End If
                     If u.OverrideBlank(curSpec("Description")) <> u.OverrideBlank(parms("Description")) Then
                         subjectChanged = True
                         msgSummary = "Spec Sheet Revised Updated" & " - ID " & msgDetail & " - " & u.OverrideBlank(curSpec("Subject")) & " - Description changed to: '" & u.OverrideBlank(parms("Description")) & "' from '" & u.OverrideBlank(curSpec("Description")) & "'"
-                        f.LogEvent(companyKey, userKey, "Spec Sheets", specSheetKey, "Spec Sheet Updated", 0, msgSummary, CStr(prefix))
+                        f.LogEvent(companyKey, userKey, "Spec Sheets", specSheetKey, "Spec Sheet Updated", 0, msgSummary, prefix)
                     End If
                 End If
             End If

@@ -93,7 +93,7 @@ Namespace WJAPP.Modules.Purchasing
 			Dim invoiceEndDate As Date = u.OverrideBlank(parms("InvoiceEndDate"), #1/1/2079#, "")
 			Dim postingStartDate As Date = u.OverrideBlank(parms("PostingStartDate"), #1/1/1900#, "")
 			Dim postingEndDate As Date = u.OverrideBlank(parms("PostingEndDate"), #1/1/2079#, "")
-			Dim checkOpenAP As Boolean = u.OverrideBlank(parms("CheckOpenAP"), CBool(False), "")
+			Dim checkOpenAP As Boolean = u.OverrideBlank(parms("CheckOpenAP"), False, "")
 
 			Dim hideFieldsPreference As String
 			Dim query As String

@@ -73,7 +73,7 @@ Partial Public Class ReportingManager
                 For Each rec In rptGroups.item("children")
                     ' Values are upper-cased and joined with ";", so two rows that differ only in
                     ' letter case count as the same group.
-                    grpValue &= CStr(u.OverrideNull(dr.Item(Replace(rec.item("name"), " ", "_")), "").ToUpper) & ";"
+                    grpValue &= u.OverrideNull(dr.Item(Replace(rec.item("name"), " ", "_")), "").ToUpper & ";"
                 Next rec
 
             End If
@@ -82,7 +82,7 @@ Partial Public Class ReportingManager
             If grpValue <> lastGrp Then
                 For Each rec In rptGroups.item("children")
                     csv.Append(Chr(34))
-                    csv.Append(rec.item("name").ToString.ToUpper & ":  " & CStr(u.OverrideNull(dr.Item(Replace(rec.item("name"), " ", "_")), "").ToUpper))
+                    csv.Append(rec.item("name").ToString.ToUpper & ":  " & u.OverrideNull(dr.Item(Replace(rec.item("name"), " ", "_")), "").ToUpper)
                     csv.Append(Chr(34))
                     csv.Append(vbNewLine)
                     dlmCount += 1
@@ -96,7 +96,7 @@ Partial Public Class ReportingManager
                 ' rptHideFields holds pairs, so only even indexes are read, and they are used as
                 ' column names.
                 For k = 0 To rptHideFields.Length - 1 Step 2
-                    dataValue = CStr(u.OverrideNull(dr.Item(rptHideFields(k))))
+                    dataValue = u.OverrideNull(dr.Item(rptHideFields(k)))
                     ' Doubles embedded quotes, as CSV requires inside a quoted value, e.g. 5" pipe
                     ' becomes 5"" pipe.
                     dataValue = dataValue.Replace(Chr(34), Chr(34) & Chr(34))
@@ -124,7 +124,7 @@ Partial Public Class ReportingManager
                     Else
                         ' Column names in the view use "_" in place of spaces and hyphens, so
                         ' "Due-Date x" is read as Due_Date_x.
-                        dataValue = CStr(u.OverrideNull(dr.Item(Replace(Replace(field.item("name"), " ", "_"), "-", "_"))))
+                        dataValue = u.OverrideNull(dr.Item(Replace(Replace(field.item("name"), " ", "_"), "-", "_")))
                         dataValue = dataValue.Replace(Chr(34), Chr(34) & Chr(34))
                         csv.Append(dataValue)
                     End If

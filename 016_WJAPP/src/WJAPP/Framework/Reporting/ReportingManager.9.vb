@@ -82,7 +82,7 @@ Namespace WJAPP.Framework.Reporting
                 cfEntity3 = u.OverrideBlank(rptView("Entity3"))
                 cfLabel3 = u.OverrideBlank(rptView("CFLabel3"))
 
-                useTimelineFields = CBool(u.OverrideBlank(rptView("TimelineFields"), False, ""))
+                useTimelineFields = u.OverrideBlank(rptView("TimelineFields"), False, "")
 
                 ' Reads the cfEntity, cfLabel and useTimelineFields values set just above, so
                 ' those assignments must stay before this call.

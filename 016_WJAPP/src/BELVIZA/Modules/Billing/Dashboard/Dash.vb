@@ -88,7 +88,7 @@ Namespace WJAPP.Modules.Billing.Dashboard
             tble.Rows.Add(row)
 
             row = tble.NewRow()
-            row("ItemLabel") = CInt(Period1 + 1).ToString() + "-" + Period2.ToString()
+            row("ItemLabel") = (Period1 + 1).ToString() + "-" + Period2.ToString()
             row("Value") = Convert.ToDecimal(sums("Period1"))
             row("FromDays") = Period1.ToString()
             row("ToDays") = Period2.ToString()
@@ -97,7 +97,7 @@ Namespace WJAPP.Modules.Billing.Dashboard
             tble.Rows.Add(row)
 
             row = tble.NewRow()
-            row("ItemLabel") = CInt(Period2 + 1).ToString() + "-" + Period3.ToString()
+            row("ItemLabel") = (Period2 + 1).ToString() + "-" + Period3.ToString()
             row("Value") = Convert.ToDecimal(sums("Period2"))
             row("FromDays") = Period2.ToString()
             row("ToDays") = Period3.ToString()
@@ -106,7 +106,7 @@ Namespace WJAPP.Modules.Billing.Dashboard
             tble.Rows.Add(row)
 
             row = tble.NewRow()
-            row("ItemLabel") = CInt(Period3 + 1).ToString() + "+"
+            row("ItemLabel") = (Period3 + 1).ToString() + "+"
             row("Value") = Convert.ToDecimal(sums("Period3"))
             row("FromDays") = Period3.ToString()
             row("ToDays") = 0
