@@ -121,7 +121,7 @@ Namespace WJAPP.Modules.Admin
             Dim events As String = ""
 
             ' The log text is built from the request value, with a blank treated as False.
-            toggleALL = CBool(OverrideBlank(parms("taggedAll"), False))
+            toggleALL = OverrideBlank(parms("taggedAll"), False)
 
             If toggleALL = True Then
                 arrEvents.Add("The System Notifications have been turned On")

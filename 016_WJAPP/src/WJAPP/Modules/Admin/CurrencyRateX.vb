@@ -51,13 +51,13 @@ Namespace WJAPP.Modules.Admin
 			addTable(dt, "tocurrency", "")	'for currency to selection
 			If dt.Rows.Count > 0 Then
 				currencyID = CStr(dt.Rows(0).Item("CurrencyID"))
-				options.Add("CurrencyID", CStr(currencyID))
+				options.Add("CurrencyID", currencyID)
 			End If
 
 			options.Add("GLCompanyKey", -1)
 			options.Add("GLCompanyName", "All")
-			options.Add("StartDate", CDate((startDate)))
-			options.Add("EndDate", CDate((endDate)))
+			options.Add("StartDate", startDate)
+			options.Add("EndDate", endDate)
 
 			data.Add("options", options)
 

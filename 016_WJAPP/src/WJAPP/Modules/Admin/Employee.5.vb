@@ -56,7 +56,7 @@ Namespace WJAPP.Modules.Admin
                     If options.Item("GLCompanyAccess") = 1 Then
 
                         Dim tempStringArray() As String = Split(userKeys, ",")
-                        Dim glCompanyKey As Long = CLng(u.OverrideBlank(options.Item("GLCompanyKey"), 0, ""))
+                        Dim glCompanyKey As Long = u.OverrideBlank(options.Item("GLCompanyKey"), 0, "")
 
                         For Each uKey In tempStringArray
                             usGLC += " IF NOT EXISTS (SELECT 1 FROM tUserGLCompanyAccess WHERE UserKey = " & uKey & " AND GLCompanyKey = " & glCompanyKey.ToString() & ") INSERT INTO tUserGLCompanyAccess VALUES (" & uKey & "," & glCompanyKey.ToString() & ")"
@@ -153,7 +153,7 @@ Namespace WJAPP.Modules.Admin
                 If CType(options.Item("changeService") And u.OverrideBlank(options.Item("ServiceKey"), 0, "") > 0 And u.OverrideBlank(options.Item("ServiceAction"), 0, "") > 0, Boolean) = True Then
                     If CType(u.SQLValue(options.Item("ServiceAction"), 0), Double) = 1 Then
                         Dim tempStringArray() As String = Split(userKeys, ",")
-                        Dim serviceKey As Long = CLng(u.OverrideBlank(options.Item("ServiceKey"), 0, ""))
+                        Dim serviceKey As Long = u.OverrideBlank(options.Item("ServiceKey"), 0, "")
 
                         For Each uKey In tempStringArray
                             usServices += " IF NOT EXISTS (SELECT 1 FROM tUserService WHERE UserKey = " & uKey & " AND ServiceKey = " & serviceKey.ToString() & ") INSERT INTO tUserService VALUES (" & uKey & "," & serviceKey.ToString() & ")"

@@ -226,7 +226,7 @@ Partial Public Class Employee
     If d.ReturnValue < 0 Then
       appendError("There was an Error Creating Sales Goals")
     Else
-      key = CLng(d.ReturnValue)
+      key = d.ReturnValue
       data.Add("GoalKey", key)
     End If
 

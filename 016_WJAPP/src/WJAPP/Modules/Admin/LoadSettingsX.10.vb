@@ -167,7 +167,7 @@ Namespace WJAPP.Modules.Admin
                     ' e.g. Bob's Terms becomes 'Bob''s Terms'. A missing description falls back to
                     ' "Net 30". If no terms row matches, nothing is updated. If several rows share
                     ' the description, UPDATE ... FROM picks one of them with no defined order.
-                    strSQL &= " and    b.TermsDescription = '" & Replace(CStr(util.OverrideNull(o("TermsDescription"), "Net 30")), "'", "''") & "' "
+                    strSQL &= " and    b.TermsDescription = '" & Replace(util.OverrideNull(o("TermsDescription"), "Net 30"), "'", "''") & "' "
                     db.ExecNonQuery(CommandType.Text, strSQL, True)
                 Next
                 ' This is reached only when every row, including its terms update, succeeded.

@@ -374,7 +374,7 @@ Partial Public Class LoadSettingsX
 	''' FormatException. sDefault goes through the same parse, so it must itself be a valid number.
 	''' </summary>
 	Private Function NumericLiteral(ByVal oValue As Object, ByVal sDefault As String) As String
-		Dim dValue As Decimal = Decimal.Parse(CStr(u.OverrideNull(oValue, sDefault)), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture)
+		Dim dValue As Decimal = Decimal.Parse(u.OverrideNull(oValue, sDefault), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture)
 		Return dValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
 	End Function
 

@@ -124,7 +124,7 @@ Partial Public Class LoadSettingsX
 		d.AddParameter("@ReasonID", SqlDbType.VarChar, 50, u.DBValue(msReasonID))
 		d.AddParameter("@Description", SqlDbType.VarChar, 200, u.DBValue(msDescription))
 		' Every seeded reason is sent as active.
-		d.AddParameter("@Active", SqlDbType.TinyInt, 16, CInt(1))
+		d.AddParameter("@Active", SqlDbType.TinyInt, 16, 1)
 		' The output parameter has to be registered before ExecNonQuery, because the procedure
 		' expects it.
 		d.AddIdentity("@oIdentity")

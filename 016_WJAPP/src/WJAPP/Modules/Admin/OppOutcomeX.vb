@@ -26,7 +26,7 @@ Namespace WJAPP.Modules.Admin
         Public Function getData(ByVal request As ASObject) As ASObject
             If Not initRequest(request) Then Return response
             If Not checkAccess("", , "adminsetup_CM") Then Return setResponseAccessDenied()
-            Dim outcomeKey As Long = CLng(OverrideBlank(parms("opportunityOutcomeKey"), 0L, ""))
+            Dim outcomeKey As Long = OverrideBlank(parms("opportunityOutcomeKey"), 0L, "")
             If outcomeKey <> 0 Then
                 db.RemoveParameters()
                 db.AddParameter("@CompanyKey", companyKey)

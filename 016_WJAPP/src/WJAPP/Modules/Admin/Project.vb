@@ -125,7 +125,7 @@ Public Class Project
 		If d.ReturnValue < 0 Then
 			appendError("-1", "row", OverrideBlank(item("DeliverableStatusKey"), 0))
 		Else
-			key = CType(d.ReturnValue, Long)
+			key = d.ReturnValue
 		End If
 
 		Return key
@@ -224,7 +224,7 @@ Public Class Project
 		If d.ReturnValue < 0 Then
 			appendError("-1", "row", OverrideBlank(item("DeliverableTypeKey"), 0))
 		Else
-			key = CType(d.ReturnValue, Long)
+			key = d.ReturnValue
 		End If
 
 		Return key
@@ -463,7 +463,7 @@ Public Class Project
 		If d.ReturnValue < 0 Then
 			appendError("-1", "row", OverrideBlank(item("ActivityStatusKey"), 0))
 		Else
-			entityKey = CType(d.ReturnValue, Long)
+			entityKey = d.ReturnValue
 		End If
 
 		Return entityKey
@@ -539,7 +539,7 @@ Public Class Project
 		If d.ReturnValue < 0 Then
 			appendError("-1", "row", OverrideBlank(item("ActivityTypeKey"), 0))
 		Else
-			key = CType(d.ReturnValue, Long)
+			key = d.ReturnValue
 		End If
 
 		Return key

@@ -1408,7 +1408,7 @@ Namespace WJAPP.Modules.Admin
                 d.AddParameter("@Entity", SqlDbType.VarChar, 50, DBValue(StepDef("Entity")))
                 d.AddParameter("@EntityKey", SqlDbType.Int, 16, DBValue(StepDef("EntityKey")))
                 d.AddParameter("@Subject", DBValue(StepDef("Subject")))
-                d.AddParameter("@Action", SqlDbType.SmallInt, 16, DBValue(CInt(0)))
+                d.AddParameter("@Action", SqlDbType.SmallInt, 16, DBValue(0))
                 d.AddParameter("@Instructions", DBValue(StepDef("Instructions")))
                 d.AddParameter("@EnableRouting", SqlDbType.TinyInt, 16, OverrideBlank(StepDef("EnableRouting"), 0, ""))
                 d.AddParameter("@AllApprove", SqlDbType.TinyInt, 16, OverrideBlank(StepDef("AllApprove"), 0, ""))

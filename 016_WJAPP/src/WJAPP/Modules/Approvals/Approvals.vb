@@ -706,7 +706,7 @@ Namespace WJAPP.Modules.Approvals
                 Dim assignedUserKey As Long = OverrideBlank(request("AssignedUserKey"), 0, "")
 
                 Dim isBackupApprover As Boolean = False
-                If approvalProcess.GetCurrentStep("ProjectRequest", CType(requestKey, Long)) Then
+                If approvalProcess.GetCurrentStep("ProjectRequest", requestKey) Then
                     Dim approvalStep As DataRow = approvalProcess.CurrentStep
                 End If
                 ' Are we acting as the backup approver?
@@ -821,7 +821,7 @@ Namespace WJAPP.Modules.Approvals
                 Dim emailHashtable As New ASObject
                 If ValidateEMail(drRequest.Item("NotifyEmail")) Then
                     If OverrideBlank(request("Action"), "").ToLower = "approve" Then
-                        If approvalProcess.ProcessComplete("ProjectRequest", CType(requestKey, Long)) Then
+                        If approvalProcess.ProcessComplete("ProjectRequest", requestKey) Then
                             Try
                                 With emailObj
                                     .addTo(drRequest.Item("NotifyEmail"))
@@ -1578,7 +1578,7 @@ Namespace WJAPP.Modules.Approvals
 
                     Dim req As New WJAPP.Modules.Common.ApprovalProcess()
 
-                    If req.GetCurrentStep("ProjectRequest", CType(entityKey, Long)) Then
+                    If req.GetCurrentStep("ProjectRequest", entityKey) Then
                         Dim approvalStep As DataRow = req.CurrentStep
                     End If
 

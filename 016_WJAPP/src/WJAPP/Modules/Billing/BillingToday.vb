@@ -219,7 +219,7 @@ Namespace WJAPP.Modules.Billing
             'Pass in TRUE to load java and css files, and perform data setup
             If Not initRequest(request, True, False) Then Return response
 
-            Dim actionDate As Date = CDate(u.OverrideBlank(parms("actionDate"), Today))
+            Dim actionDate As Date = u.OverrideBlank(parms("actionDate"), Today)
             Dim feedDate As String = u.OverrideBlank(parms("actionDate"), Today.ToShortDateString)
             Dim currentUserOnly As Boolean = u.OverrideBlank(parms("currentUserOnly"), False, "")
             data("dailyFeed") = getDailyFeed(feedDate, u.OverrideBlank(parms("projectOption"), 0, ""), actionDate, currentUserOnly)

@@ -176,15 +176,15 @@ Namespace WJAPP.Modules.Billing
             ' entry that has any. Each entry's own copy is removed so attachments are sent once.
             ' With no attachments at all, dt stays Nothing.
             For Each result As Object In list
-                If Not CType(result, Object).Item("Attachments") Is Nothing Then
-                    Dim dtConversation As DataTable = CType(result, Object).Item("Attachments")
+                If Not result.Item("Attachments") Is Nothing Then
+                    Dim dtConversation As DataTable = result.Item("Attachments")
                     For Each dr As DataRow In dtConversation.Rows
                         If dt Is Nothing Then
                             dt = dtConversation.Clone()
                         End If
                         dt.ImportRow(dr)
                     Next
-                    CType(result, Object).Remove("Attachments")
+                    result.Remove("Attachments")
                 End If
             Next
 

@@ -56,11 +56,11 @@ Partial Public Class ClientInvoice : Inherits RemoteObjectHandler : Implements I
                 Dim bankAccountType As bankAccountTypeEnum
                 ' A blank ACHAccountType matches this first test and becomes checking. Any value
                 ' other than the three names also ends as checking.
-                If u.OverrideBlank(DirectCast(company("ACHAccountType"), Object), "Checking") = "Checking" Then
+                If u.OverrideBlank(company("ACHAccountType"), "Checking") = "Checking" Then
                     bankAccountType = bankAccountTypeEnum.checking
-                ElseIf u.OverrideBlank(DirectCast(company("ACHAccountType"), Object), "Business Checking") = "Business Checking" Then
+                ElseIf u.OverrideBlank(company("ACHAccountType"), "Business Checking") = "Business Checking" Then
                     bankAccountType = bankAccountTypeEnum.businessChecking
-                ElseIf u.OverrideBlank(DirectCast(company("ACHAccountType"), Object), "Savings") = "Savings" Then
+                ElseIf u.OverrideBlank(company("ACHAccountType"), "Savings") = "Savings" Then
                     bankAccountType = bankAccountTypeEnum.savings
                 Else
                     bankAccountType = bankAccountTypeEnum.checking

@@ -28,7 +28,7 @@ Partial Public Class ClientInvoice
         Dim lngNewInvoiceKey As Long = 0
         Dim strACTIONS As New Collections.Hashtable
 
-        invoice = CType(parms("Invoice"), Object)
+        invoice = parms("Invoice")
         invoiceKey = OverrideBlank(invoice("InvoiceKey"), 0, "")
         Dim onApprovedAction As Integer = OverrideBlank(invoice(ACTION_APPROVED), 0, "")
 

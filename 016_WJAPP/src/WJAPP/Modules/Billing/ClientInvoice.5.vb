@@ -138,7 +138,7 @@ Partial Public Class ClientInvoice
             Datacommand.execNonQuery(CommandType.StoredProcedure, "sptInvoiceCleanupCredits", True)
 
             ' The new key is returned both here and in keyMap.
-            Me.Data.Add("InvoiceLineKey", CType(newKey, Long))
+            Me.Data.Add("InvoiceLineKey", newKey)
 
         End If
 
@@ -166,7 +166,7 @@ Partial Public Class ClientInvoice
             ' A key is returned only for a positive result. A zero or negative result adds no key
             ' and records no error, so the caller has to check for NewInvoiceLineKey.
             If Datacommand.returnValue > 0 Then
-                Me.Data.Add("NewInvoiceLineKey", CType(Datacommand.returnValue, Long))
+                Me.Data.Add("NewInvoiceLineKey", Datacommand.returnValue)
             End If
         Catch e As Exception
             MyBase.appendError(e.Message, "row", "", "")

@@ -18,8 +18,8 @@ Namespace WJAPP.Modules.Billing
         Public Function updateLabor(ByVal request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
 
-            Dim invoiceKey As Int64 = CLng(u.OverrideBlank(parms("InvoiceKey"), 0, ""))
-            Dim invoiceLineKey As Int64 = CLng(u.OverrideBlank(parms("InvoiceLineKey"), 0, ""))
+            Dim invoiceKey As Int64 = u.OverrideBlank(parms("InvoiceKey"), 0, "")
+            Dim invoiceLineKey As Int64 = u.OverrideBlank(parms("InvoiceLineKey"), 0, "")
             Dim invoiceNumber As String = ""
 
             Dim laborDetail As ASObject = parms("laborDetail")

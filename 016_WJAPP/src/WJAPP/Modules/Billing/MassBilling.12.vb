@@ -130,7 +130,7 @@ Partial Public Class MassBilling
                 Dim lngRetainerKey As Long
                 ' Rows whose RetainerKey does not parse as a Long are skipped, so only parsed
                 ' integers reach the IN list spliced into the SQL text below.
-                If Not Long.TryParse(CStr(OverrideBlank(row("RetainerKey"), "")), lngRetainerKey) Then Continue For
+                If Not Long.TryParse(OverrideBlank(row("RetainerKey"), ""), lngRetainerKey) Then Continue For
                 If Len(retainerKeys) > 0 Then
                     retainerKeys &= "," & lngRetainerKey
                 Else

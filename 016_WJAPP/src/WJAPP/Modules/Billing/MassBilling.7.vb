@@ -54,12 +54,12 @@ Partial Public Class MassBilling
         companyAddress = f.GetCompanyAddress(glCompanyKey, Me.companyKey)
         ' Address failures (-701, -702) return before anything is written, so unlike -705 and -706
         ' they do not delete the invoice.
-        If CType(companyAddress Is Nothing, Boolean) OrElse CType(companyAddress.Count() = 0, Boolean) Then
+        If companyAddress Is Nothing OrElse companyAddress.Count() = 0 Then
             appendError("-701", "row")
             Return setResponse()
         End If
         clientAddress = f.GetClientAddress(CLng(invoice("ClientKey")))
-        If CType(clientAddress Is Nothing, Boolean) OrElse CType(clientAddress.Count() = 0, Boolean) Then
+        If clientAddress Is Nothing OrElse clientAddress.Count() = 0 Then
             appendError("-702", "row")
             Return setResponse()
         End If
@@ -265,7 +265,7 @@ Partial Public Class MassBilling
                         d.RemoveParameters()
                         d.AddParameter("@ClientKey", invoice("ClientKey"))
                         If criteria("InvoiceType") = "CampaignFF" Then d.AddParameter("@CampaignKey", u.OverrideBlank(dr("CampaignKey"), invoice("CampaignKey"), ""))
-                        d.AddParameter("@ProjectKey", CStr(u.OverrideBlank(dr("ProjectKey"))))
+                        d.AddParameter("@ProjectKey", u.OverrideBlank(dr("ProjectKey")))
                         d.AddParameter("@TaskKey", dr("TaskKey"))
                         d.AddParameter("@Entity", "MN")
                         d.AddParameter("@EntityKey", dr("EntityKey"))
@@ -299,7 +299,7 @@ Partial Public Class MassBilling
                         d.RemoveParameters()
                         d.AddParameter("@ClientKey", invoice("ClientKey"))
                         If criteria("InvoiceType") = "CampaignFF" Then d.AddParameter("@CampaignKey", u.OverrideBlank(dr("CampaignKey"), invoice("CampaignKey"), ""))
-                        d.AddParameter("@ProjectKey", CStr(u.OverrideBlank(dr("ProjectKey"))))
+                        d.AddParameter("@ProjectKey", u.OverrideBlank(dr("ProjectKey")))
                         d.AddParameter("@TaskKey", dr("TaskKey"))
                         d.AddParameter("@Entity", dr("Entity"))
                         d.AddParameter("@EntityKey", u.OverrideBlank(dr("EntityKey"), 0, ""))
@@ -336,7 +336,7 @@ Partial Public Class MassBilling
                         d.RemoveParameters()
                         d.AddParameter("@ClientKey", invoice("ClientKey"))
                         If criteria("InvoiceType") = "CampaignFF" Then d.AddParameter("@CampaignKey", u.OverrideBlank(dr("CampaignKey"), invoice("CampaignKey"), ""))
-                        d.AddParameter("@ProjectKey", CStr(u.OverrideBlank(dr("ProjectKey"))))
+                        d.AddParameter("@ProjectKey", u.OverrideBlank(dr("ProjectKey")))
                         d.AddParameter("@TaskKey", dr("TaskKey"))
                         d.AddParameter("@Entity", dr("Entity"))
                         d.AddParameter("@EntityKey", u.OverrideBlank(dr("EntityKey"), 0, ""))

@@ -144,8 +144,8 @@ Namespace WJAPP.Modules.Billing
 			Dim projectManagerKey As Long
 			Dim billingManagerKey As Long
 			Dim search As ASObject = parms("search")
-			GLCompanyKey = CLng(u.OverrideBlank(search("GLCompanyKey"), 0, ""))
-			ClientKey = CLng(u.OverrideBlank(search("ClientKey"), 0, ""))
+			GLCompanyKey = u.OverrideBlank(search("GLCompanyKey"), 0, "")
+			ClientKey = u.OverrideBlank(search("ClientKey"), 0, "")
 			TimeThru = CShort(u.OverrideBlank(search("Time"), 0, ""))
 			ExpenseThru = CShort(u.OverrideBlank(search("Expense"), 0, ""))
 			' Expense reports always follow the Expense flag. The search has no field of its own
@@ -164,12 +164,12 @@ Namespace WJAPP.Modules.Billing
 			bcED = search("BCEndDate")
 			ioBD = search("IOBeginDate")
 			bcBD = search("BCBeginDate")
-			parentClientKey = CLng(u.OverrideBlank(search("ParentClientKey"), 0, ""))
-			officeKey = CLng(u.OverrideBlank(search("OfficeKey"), 0, ""))
-			campaignKey = CLng(u.OverrideBlank(search("CampaignKey"), 0, ""))
-			accountManagerKey = CLng(u.OverrideBlank(search("AccountManagerKey"), 0, ""))
-			projectManagerKey = CLng(u.OverrideBlank(search("ProjectManagerKey"), 0, ""))
-			billingManagerKey = CLng(u.OverrideBlank(search("BillingManagerKey"), 0, ""))
+			parentClientKey = u.OverrideBlank(search("ParentClientKey"), 0, "")
+			officeKey = u.OverrideBlank(search("OfficeKey"), 0, "")
+			campaignKey = u.OverrideBlank(search("CampaignKey"), 0, "")
+			accountManagerKey = u.OverrideBlank(search("AccountManagerKey"), 0, "")
+			projectManagerKey = u.OverrideBlank(search("ProjectManagerKey"), 0, "")
+			billingManagerKey = u.OverrideBlank(search("BillingManagerKey"), 0, "")
 
 			' Keep one open connection until the cache update is done. The #temp tables below
 			' belong to this connection's session and would be dropped if it closed between calls.

@@ -311,7 +311,7 @@ Namespace WJAPP.Modules.Billing
                 billingData.email = emailAddress
 
                 Dim lineItems As lineItemType() = New lineItemType(2 - 1) {}
-                lineItems(0) = New lineItemType() With {.itemId = "1", .name = "item1", .quantity = 1, .unitPrice = CType(amount, Decimal)}
+                lineItems(0) = New lineItemType() With {.itemId = "1", .name = "item1", .quantity = 1, .unitPrice = amount}
 
 
                 ' authCaptureTransaction authorizes and captures in one call, so success means the

@@ -180,7 +180,7 @@ Namespace WJAPP.Modules.Billing
 
       ' This runs after the fixed-fee rows have been rewritten, so the recalculation below sees
       ' both the new rows and the new display settings.
-      sql = "UPDATE tBilling SET FixedFeeDisplay = " & fixedFeeDisplay.ToString & ", FixedFeeCalcMethod = " & CLng(u.OverrideBlank(billingWorksheet("FixedFeeCalcMethod"), 0L)).ToString
+      sql = "UPDATE tBilling SET FixedFeeDisplay = " & fixedFeeDisplay.ToString & ", FixedFeeCalcMethod = " & u.OverrideBlank(billingWorksheet("FixedFeeCalcMethod"), 0L).ToString
 
       Dim estimateKey As Long = u.OverrideBlank(billingWorksheet("EstimateKey"), 0L)
       ' An estimate key of 0 clears the estimate link to NULL instead of storing 0.

@@ -377,17 +377,17 @@ Partial Public Class Worksheet
             ' is only a fallback for the user lookup; approverKey falls back to 0.
             If (drBilling("Status") = 2) Then
                 drProject = ws.GetProjectRow(OverrideNull(drBilling("ProjectKey"), 0))
-                aData("approverKey") = CLng(OverrideNull(drProject("BillingManagerKey"), 0))
-                drUser = ws.GetUserRow(CLng(OverrideNull(drProject("BillingManagerKey"), OverrideNull(drBilling("Approver"), 0))))
-                email = CStr(OverrideNull(drUser("Email")))
+                aData("approverKey") = OverrideNull(drProject("BillingManagerKey"), 0)
+                drUser = ws.GetUserRow(OverrideNull(drProject("BillingManagerKey"), OverrideNull(drBilling("Approver"), 0)))
+                email = OverrideNull(drUser("Email"))
                 ao("approverName") = drUser("UserFullName")
             Else
                 drUser = ws.GetUserRow(CLng(drBilling("Approver")))
-                email = CStr(OverrideNull(drUser("Email")))
-                aData("approverKey") = CLng(OverrideNull(drBilling("Approver"), 0))
+                email = OverrideNull(drUser("Email"))
+                aData("approverKey") = OverrideNull(drBilling("Approver"), 0)
                 ao("approverName") = drBilling("ApproverName")
             End If
-            aData("projectKey") = CLng(OverrideNull(drBilling("ProjectKey"), 0))
+            aData("projectKey") = OverrideNull(drBilling("ProjectKey"), 0)
             ao("projectFullName") = drBilling("ProjectNumber") & "-" & drBilling("ProjectName")
             ao("billingID") = drBilling("BillingID")
             ao("clientFullName") = drBilling("ClientID") & "-" & drBilling("ClientName")

@@ -1782,7 +1782,7 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
             .validBoolean("Overhead", False)
 
             .validBoolean("ParentCompany", False)
-            If Not CStr(OverrideBlank(.getFieldValue("CompanyName"), "")) = "" And .getFieldValue("CompanyName") = .getFieldValue("ParentCompanyKey") Then
+            If Not OverrideBlank(.getFieldValue("CompanyName"), "") = "" And .getFieldValue("CompanyName") = .getFieldValue("ParentCompanyKey") Then
                 .addRowError("The parent company cannot be the same as the exiting company")
             Else
                 .setEntityKey("ParentCompanyKey", Functions.validCompanyName(.companyKey, .getFieldValue("ParentCompanyKey"), , 0))

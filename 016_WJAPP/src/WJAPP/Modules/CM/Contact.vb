@@ -156,7 +156,7 @@ Public Class Contact
     ''' <remarks></remarks>
     Public Function getProjectsListing(request As ASObject, Optional countOnly As Boolean = False) As ASObject
         If Not initRequest(request, True) Then Return response
-        Dim isAdmin As Boolean = UserIsAdmin(CLng(userKey))
+        Dim isAdmin As Boolean = UserIsAdmin(userKey)
         Dim contactKey As Long = OverrideBlank(parms.Item("contactKey"), 0)
         Dim activeOnly As Integer = CInt(OverrideBlank(parms.Item("active"), 1))
 
@@ -202,7 +202,7 @@ Public Class Contact
     Public Function getContact(request As ASObject) As ASObject
         If Not initRequest(request, True) Then Return response
 
-        Dim contactKey As Long = CLng(OverrideBlank(parms("contactKey"), 0))
+        Dim contactKey As Long = OverrideBlank(parms("contactKey"), 0)
         If Not checkAccess("tUser_Contact", contactKey, "useContacts") Then
             Return setResponseAccessDenied()
         End If
@@ -536,8 +536,8 @@ Public Class Contact
     Public Function getClientProductList(request As ASObject) As ASObject
         If Not initRequest(request, True) Then Return response
 
-        Dim ClientKey As Long = CLng(OverrideBlank(parms.Item("ClientKey"), 0))
-        Dim ClientDivisionKey As Long = CLng(OverrideBlank(parms.Item("ClientDivisionKey"), 0))
+        Dim ClientKey As Long = OverrideBlank(parms.Item("ClientKey"), 0)
+        Dim ClientDivisionKey As Long = OverrideBlank(parms.Item("ClientDivisionKey"), 0)
 
         db.RemoveParameters()
         db.AddParameter("@ClientKey", ClientKey)
@@ -953,7 +953,7 @@ Public Class Contact
 
         For i As Long = 0 To glcompanies.Length - 1
             Dim ao As ASObject = CType(glcompanies(i), ASObject)
-            glCompanyKey = CType(OverrideNull(ao("GLCompanyKey"), 0), Long)
+            glCompanyKey = OverrideNull(ao("GLCompanyKey"), 0)
 
             db.RemoveParameters()
             db.AddParameter("@Entity", entity)

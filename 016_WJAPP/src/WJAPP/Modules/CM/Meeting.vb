@@ -1681,7 +1681,7 @@ Public Class Meeting
         If initRequest(request) Then
             Dim calendarKey As Long = u.OverrideBlank(parms("calendarKey"), 0, "")
             Dim icsObj As New Sync.ICS(db, u.OverrideBlank(fun.GetPreference(companyKey, "SystemEmail"), "support@evrebex.com"), True)
-            icsObj.BuildICS(CLng(calendarKey), , , , , CInt(timeZoneIndex))
+            icsObj.BuildICS(calendarKey, , , , , CInt(timeZoneIndex))
             If icsObj.FileBuilt Then
                 Dim subFolder As String = userKey & "_" & Now.Month & Now.Day & Now.Year & Now.Hour & Now.Minute & Now.Second
                 Dim folderPath As String = u.EndsWith(System.Web.HttpContext.Current.Server.MapPath("report_files"), "\") & subFolder

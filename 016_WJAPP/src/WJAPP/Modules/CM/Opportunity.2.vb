@@ -225,10 +225,10 @@ Partial Public Class Opportunity
             Return Me.response
         End If
         Dim leadOutcomeKey = u.OverrideBlank(parms.Item("leadOutcomeKey"), 0L)
-        If CLng(leadOutcomeKey) <> 0 Then
+        If leadOutcomeKey <> 0 Then
             d.RemoveParameters()
             d.AddParameter("@CompanyKey", companyKey)
-            If d.ExecuteDataTable("sptLeadOutcomeGetList").Select("LeadOutcomeKey = " & CLng(leadOutcomeKey).ToString).Length = 0 Then Return setResponseAccessDenied()
+            If d.ExecuteDataTable("sptLeadOutcomeGetList").Select("LeadOutcomeKey = " & leadOutcomeKey.ToString).Length = 0 Then Return setResponseAccessDenied()
         End If
 
         d.RemoveParameters()

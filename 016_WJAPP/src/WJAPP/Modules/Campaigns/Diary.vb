@@ -548,7 +548,7 @@ Public Class Diary
     Dim campaignKey As Long = u.OverrideBlank(thisActivity("CampaignKey"), 0, "")
     Dim parentRow As DataRow = Nothing
     If Not checkAccess("tCampaign", campaignKey, "", True, False, True, "") Then Return setResponseAccessDenied()
-    If Not checkAccess("tActivity", If(activityKey > 0, activityKey, CLng(u.OverrideBlank(thisActivity("ParentActivityKey"), 0, ""))), "", True, False, True, "") Then Return setResponseAccessDenied()
+    If Not checkAccess("tActivity", If(activityKey > 0, activityKey, u.OverrideBlank(thisActivity("ParentActivityKey"), 0, "")), "", True, False, True, "") Then Return setResponseAccessDenied()
     Dim drCampaign As DataRow = f.GetCampaignRow(campaignKey)
 
 

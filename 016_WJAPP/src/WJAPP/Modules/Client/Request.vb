@@ -642,7 +642,7 @@ Namespace WJAPP.Modules.Client
 
 					Try
 						.RemoveParameters(False)
-						.ExecNonQuery(CommandType.Text, "UPDATE tSpecSheet SET DisplayOrder = " + CLng(OverrideBlank(requestSpec("DisplayOrder"), 0)).ToString + " WHERE SpecSheetKey = " + CLng(OverrideBlank(requestSpec("SpecSheetKey"), 0)).ToString, True)
+						.ExecNonQuery(CommandType.Text, "UPDATE tSpecSheet SET DisplayOrder = " + OverrideBlank(requestSpec("DisplayOrder"), 0).ToString + " WHERE SpecSheetKey = " + OverrideBlank(requestSpec("SpecSheetKey"), 0).ToString, True)
 					Catch ex As Exception
 
 					End Try
@@ -805,7 +805,7 @@ Namespace WJAPP.Modules.Client
 		Private Function canAccessSpecSheet(ByVal specSheet As com.TheSilentGroup.Fluorine.ASObject) As Boolean
 			If specSheet Is Nothing Then Return False
 			If OverrideBlank(specSheet("Entity")) <> "ProjectRequest" Then Return False
-			Return checkAccess("tRequest", CLng(OverrideBlank(specSheet("EntityKey"), 0)))
+			Return checkAccess("tRequest", OverrideBlank(specSheet("EntityKey"), 0))
 		End Function
 
 		Private Function clientKeyAllowed(ByVal clientKey As Int64) As Boolean
@@ -813,9 +813,9 @@ Namespace WJAPP.Modules.Client
 			Dim ownRow As DataRow = fullCacheFuncs.GetCompanyRow(clientCompanyKey)
 			Dim clientRow As DataRow = fullCacheFuncs.GetCompanyRow(clientKey)
 			If ownRow Is Nothing OrElse clientRow Is Nothing Then Return False
-			Dim parentKey As Int64 = CLng(OverrideNull(ownRow("ParentCompanyKey"), 0))
+			Dim parentKey As Int64 = OverrideNull(ownRow("ParentCompanyKey"), 0)
 			If parentKey <= 0 Then parentKey = clientCompanyKey
-			Return clientKey = parentKey OrElse CLng(OverrideNull(clientRow("ParentCompanyKey"), 0)) = parentKey
+			Return clientKey = parentKey OrElse OverrideNull(clientRow("ParentCompanyKey"), 0) = parentKey
 		End Function
 
 		Private Function specSheetComplete(ByVal requestKey As Int64) As Boolean

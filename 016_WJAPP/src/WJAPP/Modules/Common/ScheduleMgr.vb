@@ -3479,11 +3479,11 @@ Public Class ScheduleMgr
     Protected Sub LoadViews(ByVal lProjectKey As Long)
 
         d.RemoveParameters(False)
-        d.AddParameter("@ProjectKey", CLng(lProjectKey), 0, 0)
+        d.AddParameter("@ProjectKey", lProjectKey, 0, 0)
         mdvTasks = d.ExecuteDataView("spScheduleGetTasks")
 
         d.RemoveParameters(False)
-        d.AddParameter("@ProjectKey", CLng(lProjectKey), 0, 0)
+        d.AddParameter("@ProjectKey", lProjectKey, 0, 0)
         mdvPreds = d.ExecuteDataView("sptTaskGetProjectPredecessorList")
 
     End Sub
@@ -3698,7 +3698,7 @@ Public Class ScheduleMgr
 
         ' get scheduling direcion and company key to calc idle days from scheduling
         d.RemoveParameters(False)
-        d.AddParameter("@ProjectKey", CLng(lProjectKey), 0, 0)
+        d.AddParameter("@ProjectKey", lProjectKey, 0, 0)
         drv = d.ExecuteDataRow("sptProjectGet")
         If drv Is Nothing Then
             Return False
@@ -3748,7 +3748,7 @@ Public Class ScheduleMgr
 
         ' get the company preferences
         d.RemoveParameters(False)
-        d.AddParameter("@CompanyKey", CLng(u.OverrideNull(drv("CompanyKey"), 0)), 0, 0)
+        d.AddParameter("@CompanyKey", u.OverrideNull(drv("CompanyKey"), 0), 0, 0)
         drv = d.ExecuteDataRow("sptPreferenceGet")
         If drv Is Nothing Then
             Return False

@@ -195,7 +195,7 @@ Class Widgets
 	'keeps only the numeric keys of a comma separated list
 	Private Function SafeKeyList(ByVal value As Object) As String
 		Dim keys As New List(Of String)
-		For Each item As String In Split(CStr(u.OverrideBlank(value)), ",")
+		For Each item As String In Split(u.OverrideBlank(value), ",")
 			Dim key As Long
 			If Long.TryParse(item, key) Then keys.Add(key.ToString())
 		Next

@@ -137,7 +137,7 @@ Public Class sync
     cleaned = cleaned.Replace(Chr(12), "")
     cleaned = cleaned.Replace(Chr(14), "")
     cleaned = cleaned.Replace(Chr(15), "")
-    cleaned = cleaned.Replace(CChar(Chr(16)), "")
+    cleaned = cleaned.Replace(Chr(16), "")
     cleaned = cleaned.Replace(Chr(17), "")
     cleaned = cleaned.Replace(Chr(18), "")
     cleaned = cleaned.Replace(Chr(19), "")
@@ -956,7 +956,7 @@ Public Class sync
                       MonthOfYear = CStr(u.OverrideBlank(us.GetAttribute("MonthRange"), 1))
                       Dim dayO As String = u.OverrideBlank(us.GetAttribute("WeekRange"), "")
 
-                      DayOfMonth = CStr(dayO)
+                      DayOfMonth = dayO
 
                       If Not u.OverrideBlank(us.GetAttribute("DayRange"), "") = 1 Then
                         DayOfWeekMask = GetMask(Integer.Parse(u.OverrideBlank(us.GetAttribute("DayRange"), 0)))
@@ -1167,10 +1167,10 @@ Public Class sync
     d.AddParameter("@Location", SqlDbType.VarChar, 100, u.DBValue(cLoc))
     d.AddParameter("@EventStart", SqlDbType.SmallDateTime, 16, u.DBValue(dStart))
     d.AddParameter("@EventEnd", SqlDbType.SmallDateTime, 16, u.DBValue(dEnd))
-    d.AddParameter("@AllDayEvent", SqlDbType.TinyInt, 16, CType(AllDay, Int16))
-    d.AddParameter("@Deleted", SqlDbType.TinyInt, 16, CType(Deleted, Int16))
-    d.AddParameter("@ShowTimeAs", SqlDbType.SmallInt, 16, CType(ShowTime, Int16))
-    d.AddParameter("@Recurring", SqlDbType.TinyInt, 16, CType(Recur, Int16))
+    d.AddParameter("@AllDayEvent", SqlDbType.TinyInt, 16, AllDay)
+    d.AddParameter("@Deleted", SqlDbType.TinyInt, 16, Deleted)
+    d.AddParameter("@ShowTimeAs", SqlDbType.SmallInt, 16, ShowTime)
+    d.AddParameter("@Recurring", SqlDbType.TinyInt, 16, Recur)
     d.AddParameter("@ReminderTime", SqlDbType.Int, 16, lReminder)
     d.AddParameter("@RecurringSettings", SqlDbType.Text, u.DBValue(Settings))
     d.AddParameter("@RecurringEndType", SqlDbType.VarChar, 50, u.DBValue(RemEndType))

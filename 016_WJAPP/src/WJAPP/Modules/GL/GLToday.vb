@@ -277,7 +277,7 @@ Public Class GLToday
 
     Public Function getDailyFeed(ByVal request As ASObject) As ASObject
         If initRequest(request, True) Then
-            Dim feedDate As Date = CDate(OverrideBlank(parms("actionDate"), Today))
+            Dim feedDate As Date = OverrideBlank(parms("actionDate"), Today)
             Dim actionDate As String = OverrideBlank(parms("actionDate"), Today.ToShortDateString)
             Dim currentUserOnly As Boolean = OverrideBlank(parms("currentUserOnly"), False)
             data("dailyFeed") = getDailyFeed(actionDate, OverrideBlank(parms("projectOption"), 0), feedDate, currentUserOnly)
@@ -629,7 +629,7 @@ Public Class GLToday
                 d.AddParameter("@TodayPage", 1)
                 Dim dt As DataTable
                 dt = d.ExecuteDataTable("sptGLAccountGetBalanceData")
-                If CInt(dt.Rows.Count) > 0 Then
+                If dt.Rows.Count > 0 Then
                     dtr = dt.Rows(0)
                     Dim NetOpen As Double = OverrideNull(dtr("NetOpenAmount"), 0.0, 2)
                     Dim TrialBal As Double = OverrideNull(dtr("TrialBalance"), 0.0, 2)

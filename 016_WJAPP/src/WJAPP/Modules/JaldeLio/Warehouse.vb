@@ -83,7 +83,7 @@ Namespace WJAPP.Modules.JaldeLio
             End If
 
             'check permission to update user data
-            If Not (hasRight("sys_admin")) And Not (Me.userKey = CLng(u.OverrideBlank(parms("UserKey"), 0))) Then
+            If Not (hasRight("sys_admin")) And Not (Me.userKey = u.OverrideBlank(parms("UserKey"), 0)) Then
                 appendError("-900", "row", "", "NJAdmin")
                 Return setResponseAccessDenied()
             End If

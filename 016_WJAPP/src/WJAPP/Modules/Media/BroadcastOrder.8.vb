@@ -166,7 +166,7 @@ Partial Public Class BroadcastOrder
         d.RemoveParameters()
         Dim r As DataRow = d.ExecuteDataRow(CommandType.Text, sSQL)
         If d.Populated = False Then Return True
-        Return CLng(u.OverrideNull(r("PurchaseOrderKey"), 0)) = poKey
+        Return u.OverrideNull(r("PurchaseOrderKey"), 0) = poKey
     End Function
 
     '**************************************************

@@ -453,7 +453,7 @@ Namespace WJAPP.Modules.Media
         Public Function getDailyFeed(request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
 
-            Dim ActionDate As Date = CDate(OverrideBlank(parms("actionDate"), Today))
+            Dim ActionDate As Date = OverrideBlank(parms("actionDate"), Today)
             Dim ActionDateStr As String = OverrideBlank(parms("actionDate"), Today.ToShortDateString)
             Dim currentUserOnly As Boolean = OverrideBlank(parms("currentUserOnly"), False, "")
             data("dailyFeed") = getDailyFeed(ActionDateStr, OverrideBlank(parms("projectOption"), 0, ""), ActionDate, currentUserOnly)

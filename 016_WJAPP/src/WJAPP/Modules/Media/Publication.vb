@@ -24,7 +24,7 @@ Public Class Publication
             Return response
         End If
 
-        Dim vendorKey As Long = CLng(u.OverrideBlank(parms("VendorKey"), 0))
+        Dim vendorKey As Long = u.OverrideBlank(parms("VendorKey"), 0)
 
         If Not checkAccess("tCompany", vendorKey) Then
             Return setResponseAccessDenied()
@@ -50,8 +50,8 @@ Public Class Publication
             Return response
         End If
 
-        Dim vendorID As String = CStr(u.OverrideBlank(parms("vendorID")))
-        Dim vendorKey As Long = CLng(u.OverrideBlank(parms("vendorKey"), 0))
+        Dim vendorID As String = u.OverrideBlank(parms("vendorID"))
+        Dim vendorKey As Long = u.OverrideBlank(parms("vendorKey"), 0)
 
         If vendorKey = 0 And vendorID.Length = 0 Then
             appendError("A vendor id is required", "row")
@@ -81,7 +81,7 @@ Public Class Publication
             Return response
         End If
 
-        Dim companyMediaKey As Long = CLng(u.OverrideBlank(parms("CompanyMediaKey"), 0))
+        Dim companyMediaKey As Long = u.OverrideBlank(parms("CompanyMediaKey"), 0)
 
         If Not checkAccess("tCompanyMedia", companyMediaKey, "adminsetup_media") Then
             Return setResponseAccessDenied()
@@ -132,7 +132,7 @@ Public Class Publication
             Return response
         End If
 
-        Dim vendorKey As Long = CLng(u.OverrideBlank(parms("VendorKey"), 0))
+        Dim vendorKey As Long = u.OverrideBlank(parms("VendorKey"), 0)
 
         If Not checkAccess("tCompany", vendorKey) Then
             Return setResponseAccessDenied()
@@ -219,7 +219,7 @@ Public Class Publication
 
         'Build Parms--------------------------------------------------------------------------------------------
         Dim row As ASObject = CType(parms("publication"), ASObject)
-        Dim companyMediaKey As Long = CLng(u.OverrideBlank(row("CompanyMediaKey"), 0))
+        Dim companyMediaKey As Long = u.OverrideBlank(row("CompanyMediaKey"), 0)
         If Not checkAccess("tCompanyMedia", companyMediaKey, "adminsetup_media") Then
             Return setResponseAccessDenied()
         End If
@@ -299,7 +299,7 @@ Public Class Publication
             Return response
         End If
 
-        Dim companyMediaKey As Long = CLng(u.OverrideBlank(parms("CompanyMediaKey"), 0))
+        Dim companyMediaKey As Long = u.OverrideBlank(parms("CompanyMediaKey"), 0)
         Dim addedContacts As Array = CType(parms("addedContacts"), Array)
 
         If Not checkAccess("tCompanyMedia", companyMediaKey) Then
@@ -314,7 +314,7 @@ Public Class Publication
             Dim n As Integer
             For n = 0 To addedContacts.Length - 1
                 row = CType(addedContacts(n), ASObject)
-                addedUserKey = CLng(u.OverrideBlank(row("UserKey"), 0))
+                addedUserKey = u.OverrideBlank(row("UserKey"), 0)
 
                 d.RemoveParameters()
                 d.AddParameter("@CompanyMediaKey", SqlDbType.Int, companyMediaKey)
@@ -334,8 +334,8 @@ Public Class Publication
         If Not initRequest(request, True) Then
             Return response
         End If
-        Dim companyMediaKey As Long = CLng(u.OverrideBlank(parms("CompanyMediaKey"), 0))
-        Dim contactKey As Long = CLng(u.OverrideBlank(parms("ContactKey"), 0))
+        Dim companyMediaKey As Long = u.OverrideBlank(parms("CompanyMediaKey"), 0)
+        Dim contactKey As Long = u.OverrideBlank(parms("ContactKey"), 0)
 
         If Not checkAccess("tCompanyMedia", companyMediaKey) Then
             Return setResponseAccessDenied()
@@ -366,8 +366,8 @@ Public Class Publication
         Dim conversationMax As Byte = CByte(u.OverrideBlank(parms("conversationMax"), 0))
         Dim conversationFiltered As Integer = 0
         Dim unreadCount As Integer = 0
-        Dim vendorKey As Long = CLng(u.OverrideBlank(parms("VendorKey"), 0))
-        Dim firstLoad As Boolean = CBool(u.OverrideBlank(parms("firstLoad"), False))
+        Dim vendorKey As Long = u.OverrideBlank(parms("VendorKey"), 0)
+        Dim firstLoad As Boolean = u.OverrideBlank(parms("firstLoad"), False)
         Dim search As Boolean = False
         If u.OverrideBlank(parms("searchText")).Length > 0 Then
             search = True
@@ -410,7 +410,7 @@ Public Class Publication
         If Not initRequest(request, True) Then
             Return response
         End If
-        Dim companyMediaKey As Long = CLng(u.OverrideBlank(parms("CompanyMediaKey"), 0))
+        Dim companyMediaKey As Long = u.OverrideBlank(parms("CompanyMediaKey"), 0)
 
         'check the security level
         If Not checkAccess("tCompanyMedia", companyMediaKey) Then
@@ -428,7 +428,7 @@ Public Class Publication
         If Not initRequest(request, True) Then
             Return response
         End If
-        Dim companyMediaKey As Long = CLng(u.OverrideBlank(parms("CompanyMediaKey"), 0))
+        Dim companyMediaKey As Long = u.OverrideBlank(parms("CompanyMediaKey"), 0)
 
         'check the security level
         If Not checkAccess("tCompanyMedia", companyMediaKey) Then
@@ -444,7 +444,7 @@ Public Class Publication
         Else
             sql = "SELECT VoucherKey, [Invoice Number] as Invoice_Number, [Invoice Amount] as Invoice_Amount, [Invoice Amount Open] as Invoice_Amount_Open, [Invoice Status] as Invoice_Status FROM vListing_Voucher (nolock) "
         End If
-        If CLng(u.OverrideBlank(f.GetPreference(companyKey, "RestrictToGLCompany"), 0)) = 1 Then
+        If u.OverrideBlank(f.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
             sql &= "WHERE CompanyMediaKey = " & companyMediaKey.ToString & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey.ToString & ") "
         Else
             sql &= "WHERE CompanyMediaKey = " & companyMediaKey.ToString
@@ -473,7 +473,7 @@ Public Class Publication
         If Not initRequest(request, True) Then
             Return response
         End If
-        Dim companyMediaKey As Long = CLng(u.OverrideBlank(parms("CompanyMediaKey"), 0))
+        Dim companyMediaKey As Long = u.OverrideBlank(parms("CompanyMediaKey"), 0)
 
         'check the security level
         If Not checkAccess("tCompanyMedia", companyMediaKey) Then
@@ -489,7 +489,7 @@ Public Class Publication
         Else
             sql = "SELECT PurchaseOrderKey, [Order Number] as Order_Number, [Order Date] as Order_Date, [Amount Gross] as Gross_Amount, Status FROM vListing_InsertionOrder (nolock) "
         End If
-        If CLng(u.OverrideBlank(f.GetPreference(companyKey, "RestrictToGLCompany"), 0)) = 1 Then
+        If u.OverrideBlank(f.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
             sql &= "WHERE CompanyMediaKey = " & companyMediaKey.ToString & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey.ToString & ") "
         Else
             sql &= "WHERE CompanyMediaKey = " & companyMediaKey.ToString
@@ -523,7 +523,7 @@ Public Class Publication
             Return response
         End If
 
-        Dim companyMediaKey As Long = CLng(u.OverrideBlank(parms("CompanyMediaKey"), 0))
+        Dim companyMediaKey As Long = u.OverrideBlank(parms("CompanyMediaKey"), 0)
 
         If Not checkAccess("tCompanyMedia", companyMediaKey) Then
             Return setResponseAccessDenied()

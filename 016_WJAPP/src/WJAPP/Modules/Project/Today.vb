@@ -450,7 +450,7 @@ Namespace WJAPP.Modules.Project
                 Return response
             End If
 
-            Dim currentDate As Date = CDate(u.OverrideBlank(parms("actionDate"), MyBase.Today))
+            Dim currentDate As Date = u.OverrideBlank(parms("actionDate"), MyBase.Today)
             ' The same parameter is read twice: as a Date for the time zone lookup, and as a
             ' string that falls back to today's short date when blank.
             Dim ActionDate As String = u.OverrideBlank(parms("actionDate"), MyBase.Today.ToShortDateString)

@@ -1907,7 +1907,7 @@ Public Class Billing
 
                 Dim drTime As DataRow = db.ExecuteDataRow(CommandType.Text, lsWhereClause)
                 If db.Populated Then
-                    newTimeKey = CStr(Utilities.OverrideNull(drTime("TransferToKey"), ""))
+                    newTimeKey = Utilities.OverrideNull(drTime("TransferToKey"), "")
                     data.Add("newTimeKey", newTimeKey)
                 End If
 

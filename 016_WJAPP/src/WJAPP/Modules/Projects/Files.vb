@@ -467,7 +467,7 @@ Public Class Files : Inherits RemoteObjectHandler
 
         For Each r As DataRow In securityTable.Rows
             If u.OverrideBlank(r("ProjectKey"), 0, "") = 0 Then
-                alGroups(CStr(r("EntityKey").ToString)) = u.getASObjectFromDataRow(r)
+                alGroups(r("EntityKey").ToString) = u.getASObjectFromDataRow(r)
             End If
         Next
         If currentPath.Length = 0 Then
@@ -475,10 +475,10 @@ Public Class Files : Inherits RemoteObjectHandler
             For Each r As DataRow In securityTable.Rows
                 If u.OverrideBlank(r("ProjectKey"), 0, "") <> 0 And u.OverrideBlank(r("Path")).ToString.Length = 0 Then
                     Dim itemRow As ASObject = u.getASObjectFromDataRow(r)
-                    If Not alGroups(CStr(r("EntityKey").ToString)) Is Nothing Then
-                        itemRow("ParentKey") = alGroups(CStr(r("EntityKey").ToString))("WebDavSecurityKey")
+                    If Not alGroups(r("EntityKey").ToString) Is Nothing Then
+                        itemRow("ParentKey") = alGroups(r("EntityKey").ToString)("WebDavSecurityKey")
                     End If
-                    alGroups(CStr(r("EntityKey").ToString)) = itemRow
+                    alGroups(r("EntityKey").ToString) = itemRow
                 End If
             Next
         Else
@@ -486,17 +486,17 @@ Public Class Files : Inherits RemoteObjectHandler
                 If u.OverrideBlank(r("ProjectKey"), 0, "") <> 0 Then
                     If u.OverrideBlank(r("Path")).ToString.Length = 0 Then
                         Dim itemRow As ASObject = u.getASObjectFromDataRow(r)
-                        If Not alGroups(CStr(r("EntityKey").ToString)) Is Nothing Then
-                            itemRow("ParentKey") = alGroups(CStr(r("EntityKey").ToString))("WebDavSecurityKey")
+                        If Not alGroups(r("EntityKey").ToString) Is Nothing Then
+                            itemRow("ParentKey") = alGroups(r("EntityKey").ToString)("WebDavSecurityKey")
                         End If
-                        alGroups(CStr(r("EntityKey").ToString)) = itemRow
+                        alGroups(r("EntityKey").ToString) = itemRow
                     Else
                         If u.OverrideBlank(r("Path")) = currentPath.ToUpper Then
                             Dim aso As ASObject = u.getASObjectFromDataRow(r)
-                            If Not alGroups(CStr(r("EntityKey").ToString)) Is Nothing Then
-                                aso("ParentKey") = alGroups(CStr(r("EntityKey").ToString))("WebDavSecurityKey")
+                            If Not alGroups(r("EntityKey").ToString) Is Nothing Then
+                                aso("ParentKey") = alGroups(r("EntityKey").ToString)("WebDavSecurityKey")
                             End If
-                            alGroups(CStr(r("EntityKey").ToString)) = aso
+                            alGroups(r("EntityKey").ToString) = aso
                         End If
                     End If
                 End If

@@ -136,7 +136,7 @@ Namespace WJAPP.Modules.Projects
 
             d.removeParameters()
             d.addParameter("@ActivityKey", activityKey)
-            d.addParameter("@UserKey", CLng(userKey))
+            d.addParameter("@UserKey", userKey)
             d.addParameter("@UserLeadKey", 0)
             d.addParameter("@Action", "delete")
             d.addParameter("@OriginalUser", 0)

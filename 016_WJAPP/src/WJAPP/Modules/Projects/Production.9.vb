@@ -140,7 +140,7 @@ Partial Public Class Production
                 dm.RemoveParameters(False)
                 ' A blank priority falls back to the company default priority, or 0 when the
                 ' company has none.
-                dm.AddParameter("@TaskPriorityKey", OverrideBlank(options("TaskPriorityKey"), CLng(priorityKey), ""))
+                dm.AddParameter("@TaskPriorityKey", OverrideBlank(options("TaskPriorityKey"), priorityKey, ""))
                 dm.ExecNonQuery(CommandType.Text, "Update tTask Set TaskPriorityKey = @TaskPriorityKey Where TaskKey in (" & taskKeyList & ")")
             End If
             ''Update Actuals
@@ -496,8 +496,8 @@ Partial Public Class Production
                         ' One log entry is written for each value the manager reports as changed.
                         ' An unchanged value logs nothing.
                         For Each v As String In cfManager.ChangedValues
-                            LogEvent(companyKey, userKey, "Project", CLng(prKey), _
-                                     "CF_Field Updated", CLng(prKey), _
+                            LogEvent(companyKey, userKey, "Project", prKey, _
+                                     "CF_Field Updated", prKey, _
                                      v, projectRow("ProjectName"))
                         Next
                     End If

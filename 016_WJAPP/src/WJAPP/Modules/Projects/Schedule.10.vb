@@ -47,8 +47,8 @@ Namespace WJAPP.Modules.Projects
                 planStart = CType(task.Item("PlanStart"), Date)
             End If
 
-            Dim recurringOrder As Long = CType(OverrideBlank(task.Item("RecurringOrder"), 1), Long)
-            Dim recurringMax As Long = CType(OverrideBlank(task.Item("RecurringMax"), 0), Long)
+            Dim recurringOrder As Long = OverrideBlank(task.Item("RecurringOrder"), 1)
+            Dim recurringMax As Long = OverrideBlank(task.Item("RecurringMax"), 0)
             Dim recurringSetPos As Integer = CType(OverrideBlank(task.Item("RecurringSetPos"), 0), Integer)
             Dim recurringWeekday As Integer = CType(OverrideBlank(task.Item("RecurringWeekday"), 0), Integer)
 
@@ -83,12 +83,12 @@ Namespace WJAPP.Modules.Projects
             ' numbering of new occurrences continues from it. The list is expected in ascending
             ' RecurringOrder.
             For Each recTask In recurringMatrix
-                recurringCounter = CType(OverrideBlank(recTask.Item("RecurringOrder"), 1), Long)
+                recurringCounter = OverrideBlank(recTask.Item("RecurringOrder"), 1)
                 Dim recurringPlanStart As Date = CType(recTask.Item("PlanStart"), Date)
 
                 If recurringCounter < recurringOrder Then
                     'mark all prior occurrences complete (if not already)
-                    If CType(OverrideBlank(recTask.Item("PercComp"), 0), Long) < 100 Then
+                    If OverrideBlank(recTask.Item("PercComp"), 0) < 100 Then
                         recTask.Item("PercComp") = 100
                         If recTask.Item("ActStart") Is Nothing Then
                             recTask.Item("ActStart") = Today
@@ -181,16 +181,16 @@ Namespace WJAPP.Modules.Projects
             For taskIndex = 0 To recurringMatrix.Count - 1
                 recTask = CType(recurringMatrix(CInt(taskIndex)), ASObject)
 
-                recurringCounter = CType(OverrideBlank(recTask.Item("RecurringOrder"), 0), Long)
+                recurringCounter = OverrideBlank(recTask.Item("RecurringOrder"), 0)
                 If alwaysSetPlanComplete = True Or recurringCounter > recurringOrder Then
                     ' Duration is read once and reused for every later occurrence. It comes from
                     ' the first qualifying occurrence for a modified occurrence, otherwise from
                     ' the parent task; blank means 1.
                     If duration = -1 Then
-                        If CType(OverrideBlank(task.Item("ModifiedOccurrence"), 0), Long) = 1 Then
-                            duration = CType(OverrideBlank(recTask.Item("PlanDuration"), 1), Long)
+                        If OverrideBlank(task.Item("ModifiedOccurrence"), 0) = 1 Then
+                            duration = OverrideBlank(recTask.Item("PlanDuration"), 1)
                         Else
-                            duration = CType(OverrideBlank(task.Item("PlanDuration"), 1), Long)
+                            duration = OverrideBlank(task.Item("PlanDuration"), 1)
                         End If
                     End If
 
@@ -331,7 +331,7 @@ Namespace WJAPP.Modules.Projects
             ' negative keys such as validateRecurringTasks hands out are skipped.
             taskKeys = "0"
             For Each task As ASObject In deletedTasks
-                taskKey = CType(OverrideBlank(task.Item("TaskKey"), 0), Long)
+                taskKey = OverrideBlank(task.Item("TaskKey"), 0)
                 If taskKey > 0 Then
                     taskKeys = taskKeys & ", " & taskKey
 
@@ -512,13 +512,13 @@ Namespace WJAPP.Modules.Projects
             ' if planStart changed based on project schedule direction reset constraint dates and constraint for the other side of the task
             If planStartChanged = True Then
 
-                If CType(OverrideBlank(project.Item("ScheduleDirection"), 1), Long) = 1 Then
+                If OverrideBlank(project.Item("ScheduleDirection"), 1) = 1 Then
                     ' forward
                     ' reset PlanStart constraint to reflect what was just cahaged
                     ' Move/Forward - when task is already constrained make a MSO constraint
                     ' Start Before constraint if not already suppose to be selected
 
-                    Select Case CType(OverrideBlank(task.Item("TaskConstraint"), 0), Long)
+                    Select Case OverrideBlank(task.Item("TaskConstraint"), 0)
                         Case 0
                             ' unconstrained
                             task.Item("TaskConstraint") = CShort(5) 'MSO
@@ -536,7 +536,7 @@ Namespace WJAPP.Modules.Projects
                     ' Move/Backward - when task is already constrained make a MFO constraint
                     ' Start After constraint if not already suppose to be selected
 
-                    Select Case CType(OverrideBlank(task.Item("TaskConstraint"), 0), Long)
+                    Select Case OverrideBlank(task.Item("TaskConstraint"), 0)
                         ' Unconstrained tasks stay unconstrained in this branch.
                         Case 1, 5, 6 ' MSO
                             task.Item("ConstraintDate") = startDate
@@ -549,12 +549,12 @@ Namespace WJAPP.Modules.Projects
                 End If
 
             ElseIf planCompleteChanged = True Then
-                If CType(OverrideBlank(project.Item("ScheduleDirection"), 1), Long) = 1 Then
+                If OverrideBlank(project.Item("ScheduleDirection"), 1) = 1 Then
                     ' forward
                     ' Move/Forward - when task is already constrained make a MFO constraint
                     ' Finsh Before constraint if not already suppose to be selected
 
-                    Select Case CType(OverrideBlank(task.Item("TaskConstraint"), 0), Long)
+                    Select Case OverrideBlank(task.Item("TaskConstraint"), 0)
                         Case 0
                             ' unconstrained
                             task.Item("TaskConstraint") = CShort(2) 'FO
@@ -570,7 +570,7 @@ Namespace WJAPP.Modules.Projects
                     ' constraints when we are backward scheduling
                     ' Move/Forward - when task is already constrained make a SO constaint
                     ' Finsh After constraint if not already suppose to be selected
-                    Select Case CType(OverrideBlank(task.Item("TaskConstraint"), 0), Long)
+                    Select Case OverrideBlank(task.Item("TaskConstraint"), 0)
                         ' Types 1, 5 and 6 keep their existing date in this branch.
                         Case 0 ' unconstrained
                             task.Item("TaskConstraint") = CShort(5)

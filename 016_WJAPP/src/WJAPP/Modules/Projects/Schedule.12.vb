@@ -47,9 +47,9 @@ Namespace WJAPP.Modules.Projects
                         Dim user As ASObject = CType(userList(userCount), ASObject)
 
                         Master.RemoveParameters()
-                        Master.AddParameter("@UserKey", SqlDbType.Int, 16, CType(user("UserKey"), Object))
-                        Master.AddParameter("@TaskKey", SqlDbType.Int, 16, u.OverrideBlank(CType(assignment("TaskKey"), Object), 0, ""))
-                        Master.AddParameterDec("@Hours", u.OverrideNull((CType(user("Hours"), Object)), 0.0, 3))
+                        Master.AddParameter("@UserKey", SqlDbType.Int, 16, user("UserKey"))
+                        Master.AddParameter("@TaskKey", SqlDbType.Int, 16, u.OverrideBlank(assignment("TaskKey"), 0, ""))
+                        Master.AddParameterDec("@Hours", u.OverrideNull(user("Hours"), 0.0, 3))
                         Master.AddParameter("@PercComp", SqlDbType.Int, 16, 0)
                         Master.AddParameter("@ActStart", SqlDbType.SmallDateTime, 16, DBNull.Value)
                         Master.AddParameter("@ActComplete", SqlDbType.SmallDateTime, 16, DBNull.Value)
@@ -61,13 +61,13 @@ Namespace WJAPP.Modules.Projects
 
                     Next
 
-                    If u.OverrideBlank(CType(assignment("sendNotifications"), Object), 0, "") > 0 Then
+                    If u.OverrideBlank(assignment("sendNotifications"), 0, "") > 0 Then
                         For userCount As Long = 0 To userList.Length - 1
                             Dim user As ASObject = CType(userList(userCount), ASObject)
                             ' sendAssignmentNotification takes an array of task keys. Here it
                             ' always holds the one task key, so each user gets one notice.
                             Dim ids As New ArrayList
-                            ids.Add(u.OverrideBlank(CType(assignment("TaskKey"), Object), 0, ""))
+                            ids.Add(u.OverrideBlank(assignment("TaskKey"), 0, ""))
                             Dim taskKeys As Long() = CType(ids.ToArray(GetType(System.Int64)), Long())
                             CommonObjects.Notifications.sendAssignmentNotification(projectKey, CType(user("UserKey"), Long), userKey, userEmail, culture, companyKey, taskKeys)
                         Next
@@ -102,24 +102,24 @@ Namespace WJAPP.Modules.Projects
             End If
 
             Dim assignedUser As ASObject = CType(parms("assignedUser"), ASObject)
-            Dim taskKey As Long = u.OverrideBlank(CType(parms("taskKey"), Object), 0, "")
-            Dim projectKey As Long = u.OverrideBlank(CType(parms("projectKey"), Object), 0, "")
-            Dim percCompSeparate As Integer = u.OverrideBlank(CType(parms("percCompSeparate"), Object), 0, "")
-            Dim hours As Double = u.OverrideNull(CType(assignedUser("Hours"), Object), 0.0, 3)
-            Dim taskUserKey As Long = u.OverrideBlank(CType(assignedUser("TaskUserKey"), Object), 0, "")
+            Dim taskKey As Long = u.OverrideBlank(parms("taskKey"), 0, "")
+            Dim projectKey As Long = u.OverrideBlank(parms("projectKey"), 0, "")
+            Dim percCompSeparate As Integer = u.OverrideBlank(parms("percCompSeparate"), 0, "")
+            Dim hours As Double = u.OverrideNull(assignedUser("Hours"), 0.0, 3)
+            Dim taskUserKey As Long = u.OverrideBlank(assignedUser("TaskUserKey"), 0, "")
             ' This reads TaskUserKey, not UserKey. So previousUserKey > 0 means "existing row",
             ' the same test as taskUserKey > 0.
-            Dim previousUserKey As Long = u.OverrideBlank(CType(assignedUser("TaskUserKey"), Object), 0, "")
-            Dim returnTaskRowFlag As Boolean = u.OverrideBlank(CType(parms("returnTaskRow"), Object), False, "")
-            Dim scheduleProjectFlag As Boolean = u.OverrideBlank(CType(parms("scheduleProject"), Object), True, "")
+            Dim previousUserKey As Long = u.OverrideBlank(assignedUser("TaskUserKey"), 0, "")
+            Dim returnTaskRowFlag As Boolean = u.OverrideBlank(parms("returnTaskRow"), False, "")
+            Dim scheduleProjectFlag As Boolean = u.OverrideBlank(parms("scheduleProject"), True, "")
 
             Dim prevAssignedName As String = String.Empty
 
             'Flag used to send notification email for new assignment
-            Dim sendNotificationsFlag As Boolean = u.OverrideBlank(CType(parms("sendNotifications"), Object), False, "")
+            Dim sendNotificationsFlag As Boolean = u.OverrideBlank(parms("sendNotifications"), False, "")
 
             'Flag used to skip logging event of new assignment
-            Dim logTaskAssignedFlag As Boolean = u.OverrideBlank(CType(parms("logTaskAssigned"), Object), True, "")
+            Dim logTaskAssignedFlag As Boolean = u.OverrideBlank(parms("logTaskAssigned"), True, "")
 
             Dim prevADescription As String = String.Empty
             Dim keyMaps As ArrayList
@@ -129,7 +129,7 @@ Namespace WJAPP.Modules.Projects
             ' WeeklyHours is a "|"-separated list with one value per week. Each value goes to
             ' Offset_0, Offset_1, and so on, and hours becomes their sum. For example, "8|4|0"
             ' gives Offset_0=8, Offset_1=4, Offset_2=0 and hours=12. Blank entries count as 0.
-            If u.OverrideBlank(CType(assignedUser("WeeklyHours"), Object)).Length > 0 Then
+            If u.OverrideBlank(assignedUser("WeeklyHours")).Length > 0 Then
                 hours = 0
                 Dim weekHours As String() = CType(assignedUser("WeeklyHours").Split("|"), String())
                 For c As Long = 0 To weekHours.Length - 1
@@ -166,24 +166,24 @@ Namespace WJAPP.Modules.Projects
             End If
 
             Master.RemoveParameters()
-            Master.AddParameter("@TaskUserKey", SqlDbType.Int, 16, u.OverrideBlank(CType(assignedUser("TaskUserKey"), Object), 0, ""))
+            Master.AddParameter("@TaskUserKey", SqlDbType.Int, 16, u.OverrideBlank(assignedUser("TaskUserKey"), 0, ""))
             Master.AddParameter("@TaskKey", SqlDbType.Int, 16, taskKey)
-            Master.AddParameter("@UserKey", SqlDbType.Int, 16, u.DBValue(CType(assignedUser("UserKey"), Object)))
-            Master.AddParameter("@ServiceKey", SqlDbType.Int, 16, u.DBValue(CType(assignedUser("ServiceKey"), Object)))
+            Master.AddParameter("@UserKey", SqlDbType.Int, 16, u.DBValue(assignedUser("UserKey")))
+            Master.AddParameter("@ServiceKey", SqlDbType.Int, 16, u.DBValue(assignedUser("ServiceKey")))
             Master.AddParameterDec("@Hours", CType(hours, Object))
-            Master.AddParameter("@PercComp", SqlDbType.Int, 16, u.OverrideBlank(CType(assignedUser("PercComp"), Object), 0, ""))
-            Master.AddParameter("@ActStart", SqlDbType.SmallDateTime, 16, u.DBValue(CType(assignedUser("ActStart"), Object)))
-            Master.AddParameter("@ActComplete", SqlDbType.SmallDateTime, 16, u.DBValue(CType(assignedUser("ActComplete"), Object)))
-            Master.AddParameter("@ReviewedByTraffic", SqlDbType.SmallInt, 16, u.OverrideBlank(CType(assignedUser("ReviewedByTraffic"), Object), 0, ""))
+            Master.AddParameter("@PercComp", SqlDbType.Int, 16, u.OverrideBlank(assignedUser("PercComp"), 0, ""))
+            Master.AddParameter("@ActStart", SqlDbType.SmallDateTime, 16, u.DBValue(assignedUser("ActStart")))
+            Master.AddParameter("@ActComplete", SqlDbType.SmallDateTime, 16, u.DBValue(assignedUser("ActComplete")))
+            Master.AddParameter("@ReviewedByTraffic", SqlDbType.SmallInt, 16, u.OverrideBlank(assignedUser("ReviewedByTraffic"), 0, ""))
             Master.AddParameter("@LoggedUserKey", SqlDbType.Int, 16, userKey)
-            Master.AddParameter("@APlanStart", u.DBDateValue(CType(assignedUser("APlanStart"), Object), False))
-            Master.AddParameter("@APlanComplete", u.DBDateValue(CType(assignedUser("APlanComplete"), Object), False))
-            Master.AddParameter("@Comments", u.DBValue(CType(assignedUser("Comments"), Object)))
+            Master.AddParameter("@APlanStart", u.DBDateValue(assignedUser("APlanStart"), False))
+            Master.AddParameter("@APlanComplete", u.DBDateValue(assignedUser("APlanComplete"), False))
+            Master.AddParameter("@Comments", u.DBValue(assignedUser("Comments")))
             ' A blank or non-date value sends 1, so the procedure clears the stored date instead
             ' of keeping it.
             Master.AddParameter("@ForceAPlanStartNull", IIf(Not IsDate(assignedUser.Item("APlanStart")), 1, 0))
             Master.AddParameter("@ForceAPlanCompleteNull", IIf(Not IsDate(assignedUser.Item("APlanComplete")), 1, 0))
-            Master.AddParameter("@ManualAdjustment", u.OverrideBlank(CType(assignedUser.Item("ManualAdjustment"), Object), 0, ""))
+            Master.AddParameter("@ManualAdjustment", u.OverrideBlank(assignedUser.Item("ManualAdjustment"), 0, ""))
             Master.ExecNonQuery("sptTaskUserUpdate")
 
             ' -1 is reported as an error. Any other negative value ends the request with no error
@@ -199,17 +199,17 @@ Namespace WJAPP.Modules.Projects
 
                     ' Runs only on the change to 100. Because prevPercComp is 0 for new rows, a
                     ' new row saved at 100 also triggers it.
-                    If prevPercComp <> 100 AndAlso u.OverrideBlank(CType(assignedUser.Item("PercComp"), Object), 0, "") = 100 Then
+                    If prevPercComp <> 100 AndAlso u.OverrideBlank(assignedUser.Item("PercComp"), 0, "") = 100 Then
                         Dim newTask As New CommonObjects.Task
                         newTask.SetDefaultStatusForCompletedTaskUser(taskUserKey)
                     End If
 
                     If previousUserKey > 0 Then
                         'This chunk of code runs only on a SR update (not insert/assign)
-                        If prevADescription <> u.OverrideBlank(CType(assignedUser.Item("ADescription"), Object)) Then
+                        If prevADescription <> u.OverrideBlank(assignedUser.Item("ADescription")) Then
                             Master.RemoveParameters()
                             Master.AddParameter("@TaskUserKey", taskUserKey)
-                            Master.AddParameter("@ADescription", u.DBValue(CType(assignedUser.Item("ADescription"), Object)))
+                            Master.AddParameter("@ADescription", u.DBValue(assignedUser.Item("ADescription")))
                             Master.ExecNonQuery("sptTaskUserUpdateADescription")
                         End If
                     End If
@@ -221,7 +221,7 @@ Namespace WJAPP.Modules.Projects
                     data.Add("TaskUserKey", taskUserKey)
 
                     Dim newAssignedName As String = ""
-                    Dim userRow As DataRow = f.GetUserRow(u.OverrideBlank(CType(assignedUser.Item("UserKey"), Object), 0, ""))
+                    Dim userRow As DataRow = f.GetUserRow(u.OverrideBlank(assignedUser.Item("UserKey"), 0, ""))
                     If Not userRow Is Nothing Then
                         newAssignedName = CType(userRow.Item("UserName"), String)
                     End If
@@ -230,49 +230,49 @@ Namespace WJAPP.Modules.Projects
 
                     ' Tests the incoming key, since taskUserKey already holds the saved key by
                     ' this point.
-                    If u.OverrideBlank(CType(assignedUser("TaskUserKey"), Object), 0, "") < 1 Then
+                    If u.OverrideBlank(assignedUser("TaskUserKey"), 0, "") < 1 Then
                         ' Notice and "Task Assigned" log happen only when a user is set and the
                         ' row is under 100%. The automation event below is raised for every
                         ' insert.
-                        If u.OverrideBlank(CType(assignedUser("UserKey"), Object), 0, "") > 0 And u.OverrideBlank(CType(assignedUser("PercComp"), Object), 0, "") < 100 Then
+                        If u.OverrideBlank(assignedUser("UserKey"), 0, "") > 0 And u.OverrideBlank(assignedUser("PercComp"), 0, "") < 100 Then
                             If sendNotificationsFlag Then
                                 CommonObjects.Notifications.sendAssignmentNotification(projectKey, CType(assignedUser("UserKey"), Long), userKey, userEmail, culture, companyKey, taskKeys)
                             End If
-                            f.LogEvent(companyKey, userKey, "Task", taskKey, "Task Assigned", u.OverrideBlank(CType(Task.Item("ProjectKey"), Object), 0, ""), "Task " & CType(Task.Item("TaskID"), Object) & " - " & CType(Task.Item("TaskName"), Object) & " was assigned to " & newAssignedName & " for (" & CType(hours, Object) & " hours)", u.OverrideBlank(CType(Task.Item("ProjectNumber"), Object)))
+                            f.LogEvent(companyKey, userKey, "Task", taskKey, "Task Assigned", u.OverrideBlank(Task.Item("ProjectKey"), 0, ""), "Task " & Task.Item("TaskID") & " - " & Task.Item("TaskName") & " was assigned to " & newAssignedName & " for (" & CType(hours, Object) & " hours)", u.OverrideBlank(Task.Item("ProjectNumber")))
                         End If
                         Dim eventData As New ASObject
                         eventData.Item("taskUserKey") = 0
                         eventData.Item("userEvent") = "userAdded"
-                        addAutomationEvent("task", "assignments", taskKey, "", u.OverrideBlank(CType(assignedUser("UserKey"), Object), 0, ""), eventData)
+                        addAutomationEvent("task", "assignments", taskKey, "", u.OverrideBlank(assignedUser("UserKey"), 0, ""), eventData)
                     Else
                         If Not prevAssignedName = newAssignedName Then
-                            f.LogEvent(companyKey, userKey, "Task", taskKey, "Task Assigned", u.OverrideBlank(CType(Task.Item("ProjectKey"), Object), 0, ""), "Task " & CType(Task.Item("TaskID"), Object) & " - " & CType(Task.Item("TaskName"), Object) & " was reassigned to " & newAssignedName & " from " & prevAssignedName & " for (" & CType(hours, Object) & " hours)", u.OverrideBlank(CType(Task.Item("ProjectNumber"), Object)))
+                            f.LogEvent(companyKey, userKey, "Task", taskKey, "Task Assigned", u.OverrideBlank(Task.Item("ProjectKey"), 0, ""), "Task " & Task.Item("TaskID") & " - " & Task.Item("TaskName") & " was reassigned to " & newAssignedName & " from " & prevAssignedName & " for (" & CType(hours, Object) & " hours)", u.OverrideBlank(Task.Item("ProjectNumber")))
                         Else
                             ' logTaskAssigned only suppresses this same-name log. Reassignment
                             ' logs are always written.
                             If logTaskAssignedFlag Then
-                                f.LogEvent(companyKey, userKey, "Task", taskKey, "Task Assigned", u.OverrideBlank(CType(Task.Item("ProjectKey"), Object), 0, ""), "Task " & CType(Task.Item("TaskID"), Object) & " - " & CType(Task.Item("TaskName"), Object) & " was assigned to " & newAssignedName & " for (" & CType(hours, Object) & " hours)", u.OverrideBlank(CType(Task.Item("ProjectNumber"), Object)))
+                                f.LogEvent(companyKey, userKey, "Task", taskKey, "Task Assigned", u.OverrideBlank(Task.Item("ProjectKey"), 0, ""), "Task " & Task.Item("TaskID") & " - " & Task.Item("TaskName") & " was assigned to " & newAssignedName & " for (" & CType(hours, Object) & " hours)", u.OverrideBlank(Task.Item("ProjectNumber")))
                             End If
                         End If
 
                         Dim eventData As New ASObject
-                        eventData.Item("taskUserKey") = u.OverrideBlank(CType(assignedUser.Item("TaskUserKey"), Object), 0, "")
+                        eventData.Item("taskUserKey") = u.OverrideBlank(assignedUser.Item("TaskUserKey"), 0, "")
 
                         ' These checks run in order, and each match overwrites the last, so the
                         ' last changed field wins. If user and hours both changed, the event is
                         ' "hoursUpdate". The third check also matches whenever either of the first
                         ' two does.
-                        If u.OverrideBlank(CType(assignedUser.Item("UserKey"), Object), 0, "") > 0 And prevUserKey = 0 Then eventData.Item("userEvent") = "userAdded"
-                        If u.OverrideBlank(CType(assignedUser.Item("UserKey"), Object), 0, "") = 0 And prevUserKey > 0 Then eventData.Item("userEvent") = "userRemoved"
-                        If u.OverrideBlank(CType(assignedUser.Item("UserKey"), Object), 0, "") <> prevUserKey Then eventData.Item("userEvent") = "userUpdated"
-                        If u.OverrideBlank(CType(assignedUser.Item("ServiceKey"), Object), 0, "") <> prevServiceKey Then eventData.Item("userEvent") = "serviceUpdate"
+                        If u.OverrideBlank(assignedUser.Item("UserKey"), 0, "") > 0 And prevUserKey = 0 Then eventData.Item("userEvent") = "userAdded"
+                        If u.OverrideBlank(assignedUser.Item("UserKey"), 0, "") = 0 And prevUserKey > 0 Then eventData.Item("userEvent") = "userRemoved"
+                        If u.OverrideBlank(assignedUser.Item("UserKey"), 0, "") <> prevUserKey Then eventData.Item("userEvent") = "userUpdated"
+                        If u.OverrideBlank(assignedUser.Item("ServiceKey"), 0, "") <> prevServiceKey Then eventData.Item("userEvent") = "serviceUpdate"
                         ' Compares the raw "Hours" value, not the sum built from WeeklyHours.
-                        If u.OverrideBlank(CType(assignedUser.Item("Hours"), Object), 0, "", 2) <> prevHours Then eventData.Item("userEvent") = "hoursUpdate"
-                        If u.OverrideBlank(CType(assignedUser.Item("PercComp"), Object), 0, "") <> prevPercComp Then eventData.Item("userEvent") = "percCompUpdated"
+                        If u.OverrideBlank(assignedUser.Item("Hours"), 0, "", 2) <> prevHours Then eventData.Item("userEvent") = "hoursUpdate"
+                        If u.OverrideBlank(assignedUser.Item("PercComp"), 0, "") <> prevPercComp Then eventData.Item("userEvent") = "percCompUpdated"
 
                         ' No automation event is raised when none of the tracked fields changed.
                         If eventData.Item("userEvent") IsNot Nothing Then
-                            addAutomationEvent("task", "assignments", taskKey, "", u.OverrideBlank(CType(assignedUser.Item("UserKey"), Object), 0, ""), eventData)
+                            addAutomationEvent("task", "assignments", taskKey, "", u.OverrideBlank(assignedUser.Item("UserKey"), 0, ""), eventData)
                         End If
 
                     End If
@@ -289,13 +289,13 @@ Namespace WJAPP.Modules.Projects
                     End If
 
 
-                    If u.OverrideBlank(CType(assignedUser("LogManualFlagOffComment"), Object)).Length > 0 Then
-                        f.LogEvent(companyKey, userKey, "Task", taskKey, "Manual Buckets cleared", u.OverrideBlank(CType(Task.Item("ProjectKey"), Object), 0, ""), assignedUser("LogManualFlagOffComment"), u.OverrideBlank(CType(Task.Item("ProjectNumber"), Object)))
+                    If u.OverrideBlank(assignedUser("LogManualFlagOffComment")).Length > 0 Then
+                        f.LogEvent(companyKey, userKey, "Task", taskKey, "Manual Buckets cleared", u.OverrideBlank(Task.Item("ProjectKey"), 0, ""), assignedUser("LogManualFlagOffComment"), u.OverrideBlank(Task.Item("ProjectNumber")))
                     End If
 
                     ' Lets the caller swap its temporary key for the saved one. For a new row, an
                     ' OldKey of 0 maps to the new TaskUserKey.
-                    keyMaps.Add(createMapItem(u.OverrideBlank(CType(assignedUser("TaskUserKey"), Object)), taskUserKey))
+                    keyMaps.Add(createMapItem(u.OverrideBlank(assignedUser("TaskUserKey")), taskUserKey))
                     response("keyMap") = keyMaps.ToArray
 
                     ' scheduleProject defaults to True. A reschedule replaces the refresh call.
@@ -348,13 +348,13 @@ Namespace WJAPP.Modules.Projects
                 Return response
             End If
 
-            Dim FromUserKey As Long = u.OverrideBlank(CType(parms.Item("FromUserKey"), Object), 0, "")
-            Dim ToUserKey As Long = u.OverrideBlank(CType(parms.Item("ToUserKey"), Object), 0, "")
-            Dim SendEmail As Integer = u.OverrideBlank(CType(parms.Item("SendEmail"), Object), 0, "")
-            Dim RemoveUser As Integer = u.OverrideBlank(CType(parms.Item("RemoveUser"), Object), 0, "")
+            Dim FromUserKey As Long = u.OverrideBlank(parms.Item("FromUserKey"), 0, "")
+            Dim ToUserKey As Long = u.OverrideBlank(parms.Item("ToUserKey"), 0, "")
+            Dim SendEmail As Integer = u.OverrideBlank(parms.Item("SendEmail"), 0, "")
+            Dim RemoveUser As Integer = u.OverrideBlank(parms.Item("RemoveUser"), 0, "")
             ' Comma-separated list of task keys, passed to sptTaskUserReassign exactly as
             ' received.
-            Dim taskKeys As String = u.OverrideBlank(CType(parms.Item("taskKey"), Object), "")
+            Dim taskKeys As String = u.OverrideBlank(parms.Item("taskKey"), "")
             Dim projectKey As Long
 
             'No tasks selected. Just quit
@@ -393,7 +393,7 @@ Namespace WJAPP.Modules.Projects
                 ' share a project.
                 For Each drv As DataRowView In projects
 
-                    projectKey = u.OverrideNull(CType(drv("ProjectKey"), Object), 0)
+                    projectKey = u.OverrideNull(drv("ProjectKey"), 0)
 
                     'Send notification of assignment if send email is checked
                     If SendEmail = 1 Then

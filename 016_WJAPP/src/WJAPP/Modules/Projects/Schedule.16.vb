@@ -54,7 +54,7 @@ Partial Public Class Schedule
         For Each item As ASObject In items
             ' Appends one UPDATE per item so the whole list runs as a single batch, and the
             ' CompanyKey filter limits each row to the caller's company. Blank values become 0.
-            sql = sql & "  UPDATE tActivity set DisplayOrder = " & CLng(OverrideBlank(item("DisplayOrder"), 0L, "")) & ", ActivityStatusKey = " & CLng(OverrideBlank(item("ActivityStatusKey"), 0L, "")) & ", Completed = " & CLng(OverrideBlank(item("Completed"), 0L, "")) & " WHERE ActivityKey = " & CLng(OverrideBlank(item("ActivityKey"), 0L, "")) & " AND CompanyKey = @CompanyKey" & vbCrLf
+            sql = sql & "  UPDATE tActivity set DisplayOrder = " & OverrideBlank(item("DisplayOrder"), 0L, "") & ", ActivityStatusKey = " & OverrideBlank(item("ActivityStatusKey"), 0L, "") & ", Completed = " & OverrideBlank(item("Completed"), 0L, "") & " WHERE ActivityKey = " & OverrideBlank(item("ActivityKey"), 0L, "") & " AND CompanyKey = @CompanyKey" & vbCrLf
         Next
 
         d.RemoveParameters(False)

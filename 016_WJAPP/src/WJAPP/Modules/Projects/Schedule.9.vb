@@ -225,7 +225,7 @@ Namespace WJAPP.Modules.Projects
 										' start.
 										nTask("ConstraintDate") = recurringTask("PlanStart")
 										nTask("RecurringOrder") = rOrder
-										nTask("OrigRecurringStart") = CObj(DBValue(OverrideBlank(recurringTask("OrigRecurringStart"))))
+										nTask("OrigRecurringStart") = DBValue(OverrideBlank(recurringTask("OrigRecurringStart")))
 
 										'IMT-2436 - not incrementing PercComp in UI if new occurence is being added
 										If nTask("RecurringOrder") > row("RecurringOrder") Then

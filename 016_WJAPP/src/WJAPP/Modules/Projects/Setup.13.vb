@@ -131,7 +131,7 @@ Namespace WJAPP.Modules.Projects
             ' The segment is matched by name among the campaign's segments. Quotes are doubled so
             ' the name stays one RowFilter string literal. No match stores 0; no list leaves the
             ' field untouched.
-            dv.RowFilter = "SegmentName = '" & CStr(.getFieldValue("CampaignSegmentKey")).Replace("'", "''") & "'"
+            dv.RowFilter = "SegmentName = '" & .getFieldValue("CampaignSegmentKey").Replace("'", "''") & "'"
 
             If dv.Count > 0 Then campaignSegmentKey = dv(0)("CampaignSegmentKey")
             .setEntityKey("CampaignSegmentKey", campaignSegmentKey)

@@ -371,7 +371,7 @@ Partial Public Class Setup
         If cols.Length = 0 Or changedCols("ItemMarkup") IsNot Nothing Then
             ' Both sides go through OverrideNull with the same arguments, so null and 0 are equal
             ' here. A new value of 0 or below is reported as the markup being removed.
-            If Not CBool(oldItemMarkup = OverrideNull(project("ItemMarkup"), 0, 2)) Then
+            If Not (oldItemMarkup = OverrideNull(project("ItemMarkup"), 0, 2)) Then
                 If OverrideNull(project("ItemMarkup"), 0, 2) > 0 Then
                     '
                     ' MARKUP CHANGED 
@@ -390,7 +390,7 @@ Partial Public Class Setup
         If cols.Length = 0 Or changedCols("IOCommission") IsNot Nothing Then
             ' Same rule as the purchasing markup: a new value of 0 or below is reported as a
             ' removal.
-            If Not CBool(oldIOCommission = OverrideNull(project("IOCommission"), 0, 2)) Then
+            If Not (oldIOCommission = OverrideNull(project("IOCommission"), 0, 2)) Then
                 If OverrideNull(project("IOCommission"), 0, 2) > 0 Then
                     '
                     ' COMMISION CHANGED
@@ -408,7 +408,7 @@ Partial Public Class Setup
         End If
         If cols.Length = 0 Or changedCols("BCCommission") IsNot Nothing Then
             ' Same rule again for the BO commission, which is stored in BCCommission.
-            If Not CBool(oldBCCommission = OverrideNull(project("BCCommission"), 0, 2)) Then
+            If Not (oldBCCommission = OverrideNull(project("BCCommission"), 0, 2)) Then
                 If OverrideNull(project("BCCommission"), 0, 2) > 0 Then
                     '
                     ' BCCOMMISION CHANGED
@@ -737,7 +737,7 @@ Partial Public Class Setup
         End If
         If cols.Length = 0 Or changedCols("AnyoneChargeTime") IsNot Nothing Then
             ' Compared as numbers with null as 0, then shown as Yes or No.
-            If Not CBool(OverrideNull(project("AnyoneChargeTime"), 0) = OverrideNull(oldProjectRow("AnyoneChargeTime"), 0)) Then
+            If Not (OverrideNull(project("AnyoneChargeTime"), 0) = OverrideNull(oldProjectRow("AnyoneChargeTime"), 0)) Then
                 Dim changeFrom As String = IIf(OverrideNull(project("AnyoneChargeTime"), 0) > 0, "Yes", "No")
                 Dim changeFrom2 As String = IIf(OverrideNull(oldProjectRow("AnyoneChargeTime"), 0) > 0, "Yes", "No")
                 LogEvent(companyKey, userKey, "Project", projectKey, "Project Anyone Allowed to Charge Time Changed", projectKey, "Anyone Allowed to Charge Time was changed from '" & changeFrom2 & "' to '" & changeFrom & "'", projectNumber, "", 0)
@@ -829,7 +829,7 @@ Partial Public Class Setup
         End If
         If cols.Length = 0 Or changedCols("AutoIDTask") IsNot Nothing Then
             ' On and off flags: any value above 0 is on. The entry states only the new state.
-            If Not CBool(oldAutoIDTask = OverrideNull(project("AutoIDTask"), 0)) Then
+            If Not (oldAutoIDTask = OverrideNull(project("AutoIDTask"), 0)) Then
                 If OverrideNull(project("AutoIDTask"), 0) > 0 Then
                     '
                     ' Auto ID Task CHANGED ON
@@ -847,7 +847,7 @@ Partial Public Class Setup
         End If
         If cols.Length = 0 Or changedCols("ForecastForceToFF") IsNot Nothing Then
             ' Same on and off rule; the text records only the new state.
-            If Not CBool(oldForecastForceToFF = OverrideNull(project("ForecastForceToFF"), 0)) Then
+            If Not (oldForecastForceToFF = OverrideNull(project("ForecastForceToFF"), 0)) Then
                 If OverrideNull(project("ForecastForceToFF"), 0) > 0 Then
                     '
                     ' Forecast as Fixed Fee CHANGED ON
@@ -866,7 +866,7 @@ Partial Public Class Setup
         If cols.Length = 0 Or changedCols("SetTaxableOnInvoice") IsNot Nothing Then
             ' Turning this on applies both taxes to every client invoice line. The log only
             ' records whether it was turned on or off.
-            If Not CBool(oldSetTaxableOnInvoice = OverrideNull(project("SetTaxableOnInvoice"), 0)) Then
+            If Not (oldSetTaxableOnInvoice = OverrideNull(project("SetTaxableOnInvoice"), 0)) Then
                 If OverrideNull(project("SetTaxableOnInvoice"), 0) > 0 Then
                     '
                     ' Apply Tax CHANGED ON
@@ -1053,7 +1053,7 @@ Partial Public Class Setup
             End If
         End If
         If cols.Length = 0 Or changedCols("HourlyRate") IsNot Nothing Then
-            If Not CBool(oldHourlyRate = OverrideNull(project("HourlyRate"), 0, 2)) Then
+            If Not (oldHourlyRate = OverrideNull(project("HourlyRate"), 0, 2)) Then
                 If OverrideNull(project("HourlyRate"), 0, 2) > 0 Then
                     descipt = "Project Hourly Rate was changed from '" & OverrideNull(oldProjectRow("HourlyRate"), 0, 2).ToString & "' to '" & OverrideNull(project("HourlyRate"), 0, 2).ToString & "'"
                 Else
@@ -1312,7 +1312,7 @@ Partial Public Class Setup
         End If
         If cols.Length = 0 Or changedCols("OverrideRate") IsNot Nothing Then
             ' Only the new Yes or No state is logged.
-            If Not CBool(OverrideNull(project("OverrideRate"), 0) = OverrideNull(oldProjectRow("OverrideRate"), 0)) Then
+            If Not (OverrideNull(project("OverrideRate"), 0) = OverrideNull(oldProjectRow("OverrideRate"), 0)) Then
                 descipt = IIf(OverrideNull(project("OverrideRate"), 0) > 0, "Override Rate For Non Billable Services was changed to Yes", "Override Rate For Non Billable Services was changed to No")
                 LogEvent(companyKey, userKey, "Project", projectKey, "Override Rate For Non Billable Services Changed", projectKey, descipt, projectNumber, "", 0)
                 addChangeValue(changeValue, "Override Rate For Non Billable Services", GetUserName(userKey), descipt)
@@ -1422,7 +1422,7 @@ Partial Public Class Setup
         ' changes to these options write no entry and do not raise the scheduling flag.
         If OverrideBlank(project("OverrideScheduleOptions"), 0, "") = 1 Then
             If cols.Length = 0 Or changedCols("AutoScheduleProjects") IsNot Nothing Then
-                If Not CBool(oldAutoScheduleProjects = OverrideBlank(project("AutoScheduleProjects"), 0, "")) Then
+                If Not (oldAutoScheduleProjects = OverrideBlank(project("AutoScheduleProjects"), 0, "")) Then
                     If OverrideBlank(project("AutoScheduleProjects"), 0, "") > 0 Then
                         '
                         ' Push Dates on Tasks CHANGED
@@ -1444,7 +1444,7 @@ Partial Public Class Setup
         ' value is 1.
         If OverrideBlank(project("OverrideScheduleOptions"), 0, "") = 1 Then
             If cols.Length = 0 Or changedCols("AutoScheduleTaskEndDate") IsNot Nothing Then
-                If Not CBool(oldAutoScheduleTaskEndDate = OverrideBlank(project("AutoScheduleTaskEndDate"), 0, "")) Then
+                If Not (oldAutoScheduleTaskEndDate = OverrideBlank(project("AutoScheduleTaskEndDate"), 0, "")) Then
                     If OverrideBlank(project("AutoScheduleTaskEndDate"), 0, "") > 0 Then
                         '
                         ' Push End Dates on Started Tasks CHANGED
@@ -1466,7 +1466,7 @@ Partial Public Class Setup
         ' off.
         If OverrideBlank(project("OverrideScheduleOptions"), 0, "") = 1 Then
             If cols.Length = 0 Or changedCols("ActualDateUpdatesPlan") IsNot Nothing Then
-                If Not CBool(oldActualDateUpdatesPlan = OverrideBlank(project("ActualDateUpdatesPlan"), 0, "")) Then
+                If Not (oldActualDateUpdatesPlan = OverrideBlank(project("ActualDateUpdatesPlan"), 0, "")) Then
                     If OverrideBlank(project("ActualDateUpdatesPlan"), 0, "") > 0 Then
                         '
                         ' Actual Dates Change the Plan Date CHANGED

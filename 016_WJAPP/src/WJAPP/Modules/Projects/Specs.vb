@@ -259,7 +259,7 @@ Public Class Specs
 
             data("specCustomFields") = u.getArrayFromDataTable(dtDefs)
         Else
-            If CLng(u.OverrideBlank(parms("withCustomFields"), 0)) > 0 Then
+            If u.OverrideBlank(parms("withCustomFields"), 0) > 0 Then
                 getEntitySpecsWithCF(entity, entityKey, u.OverrideBlank(parms("cfColumns")))
             Else
                 d.RemoveParameters()
@@ -932,8 +932,8 @@ Public Class Specs
         If dr Is Nothing Then Return setResponseAccessDenied()
 
         'Get CustomFields Group Key
-        If CLng(u.OverrideBlank(parms("CustomFieldKey"), 0)) = 0 Then parms("CustomFieldKey") = u.OverrideNull(dr("CustomFieldKey"), 0)
-        If CLng(parms("CustomFieldKey")) <> CLng(u.OverrideNull(dr("CustomFieldKey"), 0)) Then Return setResponseAccessDenied()
+        If u.OverrideBlank(parms("CustomFieldKey"), 0) = 0 Then parms("CustomFieldKey") = u.OverrideNull(dr("CustomFieldKey"), 0)
+        If CLng(parms("CustomFieldKey")) <> u.OverrideNull(dr("CustomFieldKey"), 0) Then Return setResponseAccessDenied()
 
         'Delete the spec
         d.RemoveParameters()
@@ -957,8 +957,8 @@ Public Class Specs
         If dr Is Nothing Then Return setResponseAccessDenied()
 
         'Get CustomFields Group Key
-        If CLng(u.OverrideBlank(parms("CustomFieldKey"), 0)) = 0 Then parms("CustomFieldKey") = u.OverrideNull(dr("CustomFieldKey"), 0)
-        If CLng(parms("CustomFieldKey")) <> CLng(u.OverrideNull(dr("CustomFieldKey"), 0)) Then Return setResponseAccessDenied()
+        If u.OverrideBlank(parms("CustomFieldKey"), 0) = 0 Then parms("CustomFieldKey") = u.OverrideNull(dr("CustomFieldKey"), 0)
+        If CLng(parms("CustomFieldKey")) <> u.OverrideNull(dr("CustomFieldKey"), 0) Then Return setResponseAccessDenied()
 
         'Delete the spec version
         d.RemoveParameters()

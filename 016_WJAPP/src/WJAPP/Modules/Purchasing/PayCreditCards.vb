@@ -204,7 +204,7 @@ Namespace WJAPP.Modules.Purchasing
             Dim finAmount As Double = OverrideBlank(ps("FinanceCharge"), 0, "", 2)
             Dim totalAmount As Double = OverrideBlank(ps("TotalAmountToPay"), 0, "", 2)
             Dim paymentDate As Date = CType(OverrideBlank(ps("PaymentDate"), ""), Date)
-            Dim classKey As Int64 = OverrideBlank(CType(ps("ClassKey"), Object), 0, "")
+            Dim classKey As Int64 = OverrideBlank(ps("ClassKey"), 0, "")
 
 
             'Is a class required
@@ -329,7 +329,7 @@ Namespace WJAPP.Modules.Purchasing
             Dim finAmount As Double = OverrideBlank(ps("FinanceCharge"), 0, "", 2)
             Dim totalAmount As Double = OverrideBlank(ps("TotalAmountToPay"), 0, "", 2)
             Dim paymentDate As Date = CType(OverrideBlank(ps("PaymentDate"), ""), Date)
-            Dim classKey As Int64 = OverrideBlank(CType(ps("ClassKey"), Object), 0, "")
+            Dim classKey As Int64 = OverrideBlank(ps("ClassKey"), 0, "")
 
 
             'Is a class required

@@ -87,15 +87,15 @@ Namespace WJAPP.Modules.Purchasing
 			Dim achNotAcceptedOpt As Long = OverrideBlank(search("ACHNotEnabled"), 0, "")
 			Dim filterCCAccountKey As Long = OverrideBlank(search("FilterCCAccountKey"), 0, "")
 			Dim dueByDate As Date = search("DueByDate")
-			Dim restrictToGLCompany As Int32 = CLng(OverrideBlank(search("RestrictToGLCompany"), 0, ""))
+			Dim restrictToGLCompany As Int32 = OverrideBlank(search("RestrictToGLCompany"), 0, "")
 			Dim paymentDate As Date = OverrideNull(search("PaymentDate"), Me.Today)
 			Dim orderBy1 As String = OverrideBlank(search("OrderBy1"), 0, "").ToString()
 			Dim orderBy2 As String = OverrideBlank(search("OrderBy2"), 0, "").ToString()
 			Dim orderBy3 As String = OverrideBlank(search("OrderBy3"), 0, "").ToString()
-			Dim multiCurrency As Int32 = CLng(OverrideBlank(search("MultiCurrency"), 0, ""))
+			Dim multiCurrency As Int32 = OverrideBlank(search("MultiCurrency"), 0, "")
 			Dim filterCurrencyID As String = OverrideBlank(search("FilterCurrencyID"), "")
 			'expense report
-			Dim expenseReceipt As Int32 = CLng(OverrideBlank(search("ExpenseReport"), 0, ""))
+			Dim expenseReceipt As Int32 = OverrideBlank(search("ExpenseReport"), 0, "")
 
 			Dim clientKey As Long = OverrideBlank(search("ClientKey"), 0, "")
 			Dim postingStartDate As String = OverrideBlank(search("PostingStartDate"), "")

@@ -366,7 +366,7 @@ Namespace WJAPP.Modules.Purchasing
 					' 0. For example, keys 15 and 22 give "0,15,22".
 					Dim estimates As String = "0"
 					For Each row2 As Object In estimatedExpenses
-						estimates &= "," & CStr(CLng(u.OverrideBlank(row2("EstimateTaskExpenseKey"), 0)))
+						estimates &= "," & CStr(u.OverrideBlank(row2("EstimateTaskExpenseKey"), 0))
 					Next
 
 					sqlCreateTempTable = "INSERT #tExpense (EstimateTaskExpenseKey, EstimateKey) "

@@ -451,7 +451,7 @@ Namespace WJAPP.Modules.Purchasing
 
         Public Function getDailyFeed(ByVal request As ASObject) As ASObject
             If Not initRequest(request, True, False) Then Return response
-            Dim ActionDate As DateTime = CDate(OverrideBlank(parms("actionDate"), Today))
+            Dim ActionDate As DateTime = OverrideBlank(parms("actionDate"), Today)
             Dim ActionDateStr As String = OverrideBlank(parms("actionDate"), Today.ToShortDateString)
             Dim currentUserOnly As Boolean = OverrideBlank(parms("currentUserOnly"), False, "")
             data("dailyFeed") = getDailyFeed(ActionDateStr, OverrideBlank(parms("projectOption"), 0, ""), ActionDate, currentUserOnly)

@@ -32,7 +32,7 @@ Namespace WJAPP.Modules.Purchasing
 					If detailKey > 0 Then
 						d.RemoveParameters(False)
 						d.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, detailKey, 0, 0)
-						d.AddParameter("@Closed", CType(0, Integer), 0, 0)
+						d.AddParameter("@Closed", 0, 0, 0)
 						d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
 						d.AddParameter("@ProcessAllSpots", processAllSpots, 0, 0)
 						d.AddParameter("@VoucherKey", SqlDbType.Int, ParameterDirection.Output)
@@ -58,7 +58,7 @@ Namespace WJAPP.Modules.Purchasing
 					If detailKey > 0 Then
 						d.RemoveParameters(False)
 						d.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, detailKey, 0, 0)
-						d.AddParameter("@Closed", CType(1, Integer), 0, 0)
+						d.AddParameter("@Closed", 1, 0, 0)
 						d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
 						d.AddParameter("@PostingDate", SqlDbType.DateTime, postingDate)
 						' Each line close passes 0 here; completing the accrual happens once,
@@ -144,15 +144,15 @@ Namespace WJAPP.Modules.Purchasing
 					If orderKey > 0 Then
 						d.RemoveParameters(False)
 						d.AddParameter("@PurchaseOrderKey", SqlDbType.Int, 16, orderKey, 0, 0)
-						d.AddParameter("@Closed", CType(0, Integer), 0, 0)
+						d.AddParameter("@Closed", 0, 0, 0)
 						d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
 						d.ExecNonQuery("sptPurchaseOrderChangeClose")
 						goc.LogEvent(companyKey, userKey, _
 							goc.getOrderType(CType(poKind, Integer)), _
-							CType(orderKey, Long), _
+							orderKey, _
 							"Reopened", 0, _
 							goc.getOrderType(CType(poKind, Integer)) & " " & poNumber & " was reopened from the Accrued Order Detail report", _
-							CStr(poNumber), "", 0)
+							poNumber, "", 0)
 					End If
 				Next
 			Else 'close
@@ -187,10 +187,10 @@ Namespace WJAPP.Modules.Purchasing
 						d.ExecNonQuery("sptPurchaseOrderClose")
 						goc.LogEvent(companyKey, userKey, _
 							goc.getOrderType(CType(poKind, Integer)), _
-							CType(orderKey, Long), _
+							orderKey, _
 							"Closed", 0, _
 							goc.getOrderType(CType(poKind, Integer)) & " " & poNumber & " was closed from the Accrued Order Detail report", _
-							CStr(poNumber), "", 0)
+							poNumber, "", 0)
 
 						If autoPostReversal = 1 Then
 							Dim voucherKey As Long = OverrideNull(d.GetParameterValue("@VoucherKey"), 0)
@@ -293,7 +293,7 @@ Namespace WJAPP.Modules.Purchasing
 			d.RemoveParameters(False)
 			d.AddParameter("@PurchaseOrderDetailKey", SqlDbType.Int, 16, purchaseOrderDetailKey, 0, 0)
 			d.AddParameter("@UserKey", SqlDbType.Int, 16, userKey, 0, 0)
-			d.AddParameter("@CheckClosed", CType(1, Integer), 0, 0)
+			d.AddParameter("@CheckClosed", 1, 0, 0)
 			d.ExecNonQuery("sptTransactionOrderAccrualFix")
 
 			Return setResponse()
