@@ -137,8 +137,7 @@ Public Class Vouchers
         Dim responseVoucher As ASObject = generateVoucherResponse(voucherAll)
         addConversationCount(responseVoucher, voucher, key)
 
-        Dim detailResult As APIEntityDetailResult = APIEntityDetailResult.AllowedResult("vouchers", key, responseVoucher)
-        Return detailResult
+        Return APIEntityDetailResult.AllowedResult("vouchers", key, responseVoucher)
     End Function
 
     ''' <summary>

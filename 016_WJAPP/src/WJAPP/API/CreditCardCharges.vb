@@ -135,10 +135,8 @@ Namespace WJAPP.API
                 Return APIEntityDetailResult.NotFoundResult("creditcardcharges", key)
             Else
                 Dim chargeDetails As ASObject = response("data")
-                Dim result As APIEntityDetailResult = APIEntityDetailResult.AllowedResult( _
+                Return APIEntityDetailResult.AllowedResult( _
                     "creditcardcharges", key, generateCCChargeResponse(chargeDetails))
-
-                Return result
             End If
         End Function
 

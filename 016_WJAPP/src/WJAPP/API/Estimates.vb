@@ -128,8 +128,7 @@ Namespace WJAPP.API
             ' as not found.
             If result Is Nothing OrElse GALTEVIO.Framework.RemoteObjectRequest.responseErrorsExist(result) OrElse Not result.ContainsKey("data") Then Return APIEntityDetailResult.NotFoundResult("estimates", key)
             Dim qr As ASObject = result("data")
-            Dim response As APIEntityDetailResult = APIEntityDetailResult.AllowedResult("estimates", key, generateEstimateResponse(qr))
-            Return response
+            Return APIEntityDetailResult.AllowedResult("estimates", key, generateEstimateResponse(qr))
         End Function
 
 

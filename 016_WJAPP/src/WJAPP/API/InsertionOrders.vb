@@ -170,8 +170,7 @@ Public Class InsertionOrders : Inherits APIBase
         addOrderEditDetailFields(io_info, respData, 1)
         addConversationCount(io_info, io, key)
 
-        Dim io_res As APIEntityDetailResult = APIEntityDetailResult.AllowedResult("insertionorders", key, io_info)
-        Return io_res
+        Return APIEntityDetailResult.AllowedResult("insertionorders", key, io_info)
     End Function
 
     Private Sub addConversationCount(ByVal record As ASObject, ByVal insertionOrder As InsertionOrder, ByVal key As Long)

@@ -144,8 +144,7 @@ Public Class JournalEntries
             Return APIEntityDetailResult.NotFoundResult("journalentries", key)
         End If
         Dim item As ASObject = CType(result("data"), ASObject)
-        Dim apiResult As APIEntityDetailResult = APIEntityDetailResult.AllowedResult("journalentries", key, generateJournalEntryResponse(item))
-        Return apiResult
+        Return APIEntityDetailResult.AllowedResult("journalentries", key, generateJournalEntryResponse(item))
     End Function
 
     'Note: call this only a maximum of 100 entries at a time.  That is, call it once for every maximum of 100 entries you want to process.

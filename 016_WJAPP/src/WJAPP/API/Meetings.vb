@@ -83,9 +83,7 @@ Namespace WJAPP.API
 				Return APIEntityDetailResult.NotFoundResult("meetings", calendarKey)
 			End If
 
-			Dim result As APIEntityDetailResult = APIEntityDetailResult.AllowedResult("meetings", calendarKey, buildMeeting(meeting, responseData, calendarKey))
-
-			Return result
+			Return APIEntityDetailResult.AllowedResult("meetings", calendarKey, buildMeeting(meeting, responseData, calendarKey))
 		End Function
 
 		Private Function buildMeeting(ByVal meeting As ASObject, ByVal responseData As ASObject, ByVal calendarKey As Long) As ASObject

@@ -1253,8 +1253,7 @@ Public Class Projects : Inherits APIBase
     ''' </summary>
     Private Function getEstimateData(projectKey As Long) As DataTable
         Dim sSQL As String = "SELECT * from vReport_Estimate WHERE ProjectKey = " & projectKey.ToString
-        Dim oData As DataTable = d.ExecuteDataTable(CommandType.Text, sSQL)
-        Return oData
+        Return d.ExecuteDataTable(CommandType.Text, sSQL)
     End Function
 
     ''' <summary>
@@ -1262,8 +1261,7 @@ Public Class Projects : Inherits APIBase
     ''' </summary>
     Private Function getProjectSpectSheetData(projectKey As Long) As DataTable
         Dim sSQL As String = "SELECT * from vReport_Spec_Project WHERE ProjectKey = " & projectKey.ToString
-        Dim oData As DataTable = d.ExecuteDataTable(CommandType.Text, sSQL)
-        Return oData
+        Return d.ExecuteDataTable(CommandType.Text, sSQL)
     End Function
 
     ''' <summary>
@@ -1272,8 +1270,7 @@ Public Class Projects : Inherits APIBase
     Private Function getProjectSplitBillingData(projectKey As Long) As DataTable
         d.RemoveParameters(False)
         d.AddParameter("@ProjectKey", projectKey)
-        Dim oData As DataTable = d.ExecuteDataTable("sptProjectSplitBillingGetByProject")
-        Return oData
+        Return d.ExecuteDataTable("sptProjectSplitBillingGetByProject")
     End Function
 
 End Class

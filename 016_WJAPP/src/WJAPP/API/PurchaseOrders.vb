@@ -147,9 +147,7 @@ Public Class PurchaseOrders
     ' left out of the detail record.
     addConversationCount(detailRecord, purchaseOrders, key)
 
-    Dim detailResult As APIEntityDetailResult = APIEntityDetailResult.AllowedResult("purchaseorders", key, detailRecord)
-
-    Return detailResult
+    Return APIEntityDetailResult.AllowedResult("purchaseorders", key, detailRecord)
   End Function
 
   Private Sub addConversationCount(ByVal record As ASObject, ByVal purchaseOrder As Modules.Purchasing.PurchaseOrder, ByVal key As Long)

@@ -224,8 +224,7 @@ Public Class review_approve
 		d.AddParameter("ReviewRoundKey", u.OverrideBlank(row("ReviewRoundKey"), 0))
 		Dim dr As DataRow = d.ExecuteDataRow("sptReviewRoundGetActiveReviewer")
 		If dr Is Nothing Then Return ""
-		Dim d2Due As String = u.OverrideBlank(dr("DueDate"), "")
-		Return d2Due
+		Return u.OverrideBlank(dr("DueDate"), "")
 	End Function
 End Class
 End Namespace

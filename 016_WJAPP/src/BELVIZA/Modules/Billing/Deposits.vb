@@ -59,8 +59,7 @@ Namespace WJAPP.Modules.Billing
 
             d.RemoveParameters(False)
             d.AddParameter("@DepositKey", DepositKey)
-            Dim dt As DataTable = d.ExecuteDataTable("sptDepositGetSelectedList")
-            Return dt
+            Return d.ExecuteDataTable("sptDepositGetSelectedList")
 
 
         End Function

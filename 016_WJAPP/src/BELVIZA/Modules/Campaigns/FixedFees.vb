@@ -143,8 +143,7 @@ Namespace WJAPP.Modules.Campaigns
                 " left outer join tCompany c (nolock) on ca.ClientKey = c.CompanyKey " & vbCrLf &
                 " where ca.CampaignKey = @campaignKey"
             Dim dr As DataRow = d.ExecuteDataRow(CommandType.Text, sql)
-            Dim hCampaign As ASObject = u.getASObjectFromDataRow(dr)
-            Return hCampaign
+            Return u.getASObjectFromDataRow(dr)
 
         End Function
 

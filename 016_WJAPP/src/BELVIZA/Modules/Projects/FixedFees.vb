@@ -311,8 +311,7 @@ Public Class FixedFees
         sSQL += " left outer join tCurrency cur2 (nolock) On cur2.CurrencyID =  pref.CurrencyID " & vbCrLf
         sSQL += " where p.ProjectKey = " & projectKey
         Dim dr As DataRow = db.ExecuteDataRow(CommandType.Text, sSQL)
-        Dim asProject As ASObject = getASObjectFromDataRow(dr)
-        Return asProject
+        Return getASObjectFromDataRow(dr)
 
     End Function
     Public Function createInvoice(ByVal request As ASObject) As ASObject

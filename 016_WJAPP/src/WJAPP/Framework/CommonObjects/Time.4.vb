@@ -148,8 +148,7 @@ Partial Public Class Time
     Public Function getTimesheet(ByVal TimeSheetKey As Long) As DataTable
         db.RemoveParameters()
         db.AddParameter("@TimeSheetKey", TimeSheetKey)
-        Dim table As DataTable = db.ExecuteDataTable("sptTimeSheetGet")
-        Return table
+        Return db.ExecuteDataTable("sptTimeSheetGet")
     End Function
 
     Public Function getTimesheet(ByVal request As ASObject) As ASObject
@@ -208,8 +207,7 @@ Partial Public Class Time
         If TimeSheetEndDate.Length > 0 Then
             db.AddParameter("@TimeSheetEndDate", TimeSheetEndDate)
         End If
-        Dim table As DataTable = db.ExecuteDataTable("sptTimeSheetGetListSearch")
-        Return table
+        Return db.ExecuteDataTable("sptTimeSheetGetListSearch")
     End Function
 
     Public Function getTimesheets(ByVal request As ASObject) As ASObject
@@ -250,8 +248,7 @@ Partial Public Class Time
     Public Function getTimesheetEntries(ByVal TimeSheetKey As Long) As DataTable
         db.RemoveParameters()
         db.AddParameter("@TimeSheetKey", TimeSheetKey)
-        Dim table As DataTable = db.ExecuteDataTable("sptTimeGetList")
-        Return table
+        Return db.ExecuteDataTable("sptTimeGetList")
     End Function
 
     Public Function getServices(ByVal request As ASObject) As ASObject
@@ -274,16 +271,14 @@ Partial Public Class Time
     Public Function getServiceForCompany(ByVal CompanyKey As Long) As DataTable
         db.RemoveParameters()
         db.AddParameter("@CompanyKey", CompanyKey)
-        Dim table As DataTable = db.ExecuteDataTable("spGetServiceForCompany")
-        Return table
+        Return db.ExecuteDataTable("spGetServiceForCompany")
     End Function
 
     Public Function getServiceForUserTime(ByVal CompanyKey As Long, ByVal UserKey As Long) As DataTable
         db.RemoveParameters()
         db.AddParameter("@CompanyKey", CompanyKey)
         db.AddParameter("@UserKey", UserKey)
-        Dim table As DataTable = db.ExecuteDataTable("spGetServiceForUserTime")
-        Return table
+        Return db.ExecuteDataTable("spGetServiceForUserTime")
     End Function
 
     Public Function insertTimesheet(ByVal request As ASObject) As ASObject

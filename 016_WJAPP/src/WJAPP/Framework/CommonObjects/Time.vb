@@ -31,8 +31,7 @@ Namespace WJAPP.Framework.CommonObjects
 
         Private Function setSource() As String
             ' Lowercase "source" wins over "Source"; if both are blank, a fixed label is used.
-            Dim source As String = u.OverrideBlank(parms("source"), u.OverrideBlank(parms("Source"), "Not Specified - Platinum"))
-            Return source
+            Return u.OverrideBlank(parms("source"), u.OverrideBlank(parms("Source"), "Not Specified - Platinum"))
         End Function
 
         Public Function loadTimeSheet(ByVal request As ASObject) As ASObject

@@ -438,9 +438,7 @@ Namespace WJAPP.Framework.CommonObjects
             d.AddParameter("@CompanyKey", CompanyKey, 0, 0)
             d.AddParameter("@UserKey", UserKey, 0, 0)
 
-            Dim dt As DataTable = d.ExecuteDataTable("spLoadTimePeriods")
-
-            Return dt
+            Return d.ExecuteDataTable("spLoadTimePeriods")
 
         End Function
 

@@ -230,8 +230,7 @@ Namespace WJAPP.Framework.Reporting
             ' Must be set before runListing, which then adds hideFields and apiFields to the data
             ' and skips updateReportStats.
             IsAPI = True
-            Dim result As ASObject = runListing(listingReq)
-            Return result
+            Return runListing(listingReq)
 
         End Function
         Public Function runListing(ByVal request As ASObject) As ASObject

@@ -862,9 +862,7 @@ Public Class Layout
         objData.RemoveParameters()
         objData.AddParameter("@LayoutKey", LayoutKey)
         objData.AddParameter("@Entity", Entity)
-        Dim ds As DataSet = objData.ExecuteDataset("sptLayoutGetDetail")
-
-        Return ds
+        Return objData.ExecuteDataset("sptLayoutGetDetail")
 
     End Function
 

@@ -280,8 +280,7 @@ Partial Public Class Receipts
 
     db.RemoveParameters()
 
-    Dim dt1 As DataTable = db.ExecuteDataTable(CommandType.Text, sb)
-    Return dt1
+    Return db.ExecuteDataTable(CommandType.Text, sb)
   End Function
 
   Public Function getReceipts(ByVal request As ASObject) As ASObject

@@ -204,8 +204,7 @@ Partial Public Class Opportunity
         d.AddParameter("@UserKey", u.OverrideBlank(item.Item("UserKey"), 0))
         d.AddParameter("@Role", u.DBValue(item.Item("UserRole")))
         d.ExecNonQuery("sptLeadUserUpdateApp")
-        Dim key As Long = d.ReturnValue
-        Return key
+        Return d.ReturnValue
     End Function
     Private Sub deleteStakeholder(ByVal item As com.TheSilentGroup.Fluorine.ASObject)
         Dim key As Long = u.OverrideBlank(item.Item("LeadUserKey"), 0)

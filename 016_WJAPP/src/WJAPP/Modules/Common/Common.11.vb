@@ -109,8 +109,7 @@ Partial Public Class Common
         If retAction.Length > 0 Then
             Dim bytesToEncode As Byte() = Text.Encoding.UTF8.GetBytes(Encrypt(hookItem.Item("EntityKey"), True, True, False))
             Dim encodedText As String = HttpServerUtility.UrlTokenEncode(bytesToEncode)
-            Dim getitem As String = httpPostXMLWithHeaders(retAction & encodedText, "", 180000, "GET", "application/json", SZAPInfo)
-            Return getitem
+            Return httpPostXMLWithHeaders(retAction & encodedText, "", 180000, "GET", "application/json", SZAPInfo)
         Else
             Return ""
         End If

@@ -211,8 +211,7 @@ Public Class Common
         db.AddParameter("@WidgetEntityKey", u.DBValue(u.OverrideBlank(item.Item("WidgetEntityKey"), 0, "")))
         db.AddParameter("@WidgetTabKey", u.DBValue(u.OverrideBlank(item.Item("WidgetTabKey"), 0, "")))
         db.ExecNonQuery("sptReportListingUpdateP")
-        Dim reportKey As Long = db.ReturnValue
-        Return reportKey
+        Return db.ReturnValue
     End Function
 
     Public Function createReport(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject

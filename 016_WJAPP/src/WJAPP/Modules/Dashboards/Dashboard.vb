@@ -414,8 +414,7 @@ Public Class Dashboard
 		d.AddParameter("@WidgetEntityKey", DBNull.Value)
 		d.AddParameter("@WidgetTabKey", u.DBValue(u.OverrideBlank(item("WidgetTabKey"), 0)))
 		d.ExecNonQuery("sptReportListingUpdateP")
-		Dim newReportKey As Long = d.ReturnValue
-		Return newReportKey
+		Return d.ReturnValue
 	End Function
 
 

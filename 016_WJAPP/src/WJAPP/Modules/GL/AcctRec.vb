@@ -107,8 +107,7 @@ Namespace WJAPP.Modules.GL
             d.AddParameter("@GLCompanyKey", GLCompanyKey, 0, 0)
 
 
-            Dim dt As DataRow = d.ExecuteDataRow("sptGLAccountGetRecInfo")
-            Return dt
+            Return d.ExecuteDataRow("sptGLAccountGetRecInfo")
         End Function
 
         Public Function getAcctRecDetails(request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
@@ -140,9 +139,7 @@ Namespace WJAPP.Modules.GL
             d.AddParameter("@CompanyKey", companyKey, 0, 0)
             d.AddParameter("@CashAccountKey", cashAccountKey, 0, 0)
             d.AddParameter("@CheckNumberPart", checkNumberPart, 0, 0)
-            Dim dt As DataTable = d.ExecuteDataTable("sptPaymentGetByCheckNumber")
-
-            Return dt
+            Return d.ExecuteDataTable("sptPaymentGetByCheckNumber")
 
         End Function
 
@@ -155,8 +152,7 @@ Namespace WJAPP.Modules.GL
             d.AddParameter("@ShowUnclearedOnCompleted", 1, 0, 0)
             d.AddParameter("@ShowUnclearedForReport", 1, 0, 0)
 
-            Dim dt As DataTable = d.ExecuteDataTable("sptGLAccountRecIncreaseList")
-            Return dt
+            Return d.ExecuteDataTable("sptGLAccountRecIncreaseList")
 
         End Function
 

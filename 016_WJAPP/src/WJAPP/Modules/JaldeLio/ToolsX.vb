@@ -193,9 +193,7 @@ Public Class ToolsX
             data.Add("params", "{sql:""" & sql & """}")
             System.Net.ServicePointManager.SecurityProtocol = (System.Net.SecurityProtocolType.Tls Or System.Net.SecurityProtocolType.Tls12)
             Dim result As Byte() = client.UploadValues(url, "POST", data)
-            Dim response As String = (New UTF8Encoding).GetString(result)
-
-            Return response
+            Return (New UTF8Encoding).GetString(result)
         End Using
     End Function
 

@@ -409,9 +409,7 @@ Public Class MiscCosts
         d.addParameter("@MiscCostKey", miscCostKey)
 
         Dim oRow As DataRow = d.ExecuteDataRow("sptMiscCostGet")
-        Dim miscCostObject As ASObject = getASObjectFromDataRow(oRow, false)
-
-        Return miscCostObject
+        Return getASObjectFromDataRow(oRow, false)
     End Function
 
 End Class

@@ -217,8 +217,7 @@ Partial Public Class Request
     Private Function GetRequestDefInfo(requestDefKey As Long) As DataTable
         dal.RemoveParameters(False)
         dal.AddParameter("@RequestDefKey", requestDefKey, 0, 0)
-        Dim dt = dal.ExecuteDataTable("sptRequestDefGet")
-        Return dt
+        Return dal.ExecuteDataTable("sptRequestDefGet")
     End Function
 
     Public Function getRequestCFInfo(ByVal request As ASObject) As ASObject

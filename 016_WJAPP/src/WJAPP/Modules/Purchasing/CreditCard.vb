@@ -189,8 +189,7 @@ Namespace WJAPP.Modules.Purchasing
             msSQL &= " order by v.VoucherKey desc "
 
             d.RemoveParameters(False)
-            Dim dt As DataTable = d.ExecuteDataTable(CommandType.Text, msSQL)
-            Return dt
+            Return d.ExecuteDataTable(CommandType.Text, msSQL)
         End Function
         Public Function getRecentVoucherList(ByVal request As ASObject) As ASObject
 

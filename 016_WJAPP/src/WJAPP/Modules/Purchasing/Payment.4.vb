@@ -26,8 +26,7 @@ Partial Public Class Payment : Inherits RemoteObjectHandler : Implements IValida
         sql += " where p.PaymentKey In (" & u.KeyList(recentPaymentKeys) & ") AND p.CompanyKey = " & companyKey & vbCrLf
         sql += " order by p.PaymentKey desc "
         db.RemoveParameters()
-        Dim dt As DataTable = db.ExecuteDataTable(CommandType.Text, sql)
-        Return dt
+        Return db.ExecuteDataTable(CommandType.Text, sql)
     End Function
 
     Public Function getPositivePayLayouts(ByVal request As ASObject) As ASObject
