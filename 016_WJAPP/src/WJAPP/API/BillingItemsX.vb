@@ -86,7 +86,7 @@ Public Class BillingItemsX
 
     Public Overrides Sub postHandler()
 
-        Dim processor As New MELVOTRO.Framework.CommonObjects.EDI(10, companyKey, userKey)
+        Dim processor As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.BillingItems, companyKey, userKey)
         Dim lines As New ASObject
         Dim result As New ASObject
         Dim response As New ASObject
@@ -139,7 +139,7 @@ Public Class BillingItemsX
     End Sub
 
     Public Overrides Sub putHandler()
-        Dim processor As New MELVOTRO.Framework.CommonObjects.EDI(10, companyKey, userKey)
+        Dim processor As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.BillingItems, companyKey, userKey)
         Dim lines As New ASObject
         Dim result As New ASObject
         Dim response As New ASObject

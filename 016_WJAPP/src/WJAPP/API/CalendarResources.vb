@@ -127,7 +127,7 @@ Public Class CalendarResources : Inherits APIBase
     ''' </summary>
     Public Overrides Sub postHandler()
         'EDI import class to handle data validation and saves
-        Dim bizObject As New MELVOTRO.Framework.CommonObjects.EDI(46, companyKey, userKey)
+        Dim bizObject As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.CalendarResources, companyKey, userKey)
         'client response for each object we need to update
         Dim response As New ASObject, results As New ASObject, data As New ASObject
         'checking for proper structure and data before making changes
@@ -182,7 +182,7 @@ Public Class CalendarResources : Inherits APIBase
     ''' </summary>
     Public Overrides Sub putHandler()
         'EDI import class to handle data validation and saves
-        Dim bizObject As New MELVOTRO.Framework.CommonObjects.EDI(46, companyKey, userKey)
+        Dim bizObject As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.CalendarResources, companyKey, userKey)
         'client response for each object we need to update
         Dim response As New ASObject, results As New ASObject, data As New ASObject
         'checking for proper structure and data before making changes

@@ -137,7 +137,7 @@ Public Class CalendarTypes : Inherits APIBase
     ''' </summary>
     Public Overrides Sub postHandler()
         'EDI import class to handle data validation and saves
-        Dim bizObject As New MELVOTRO.Framework.CommonObjects.EDI(45, companyKey, userKey)
+        Dim bizObject As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.CalendarTypes, companyKey, userKey)
         'client response for each object we need to update
         Dim response As New ASObject, results As New ASObject, data As New ASObject
         'checking for proper structure and data before making changes
@@ -193,7 +193,7 @@ Public Class CalendarTypes : Inherits APIBase
     ''' </summary>
     Public Overrides Sub putHandler()
         'EDI import class to handle data validation and saves
-        Dim bizObject As New MELVOTRO.Framework.CommonObjects.EDI(45, companyKey, userKey)
+        Dim bizObject As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.CalendarTypes, companyKey, userKey)
         'client response for each object we need to update
         Dim response As New ASObject, results As New ASObject, data As New ASObject
         'checking for proper structure and data before making changes

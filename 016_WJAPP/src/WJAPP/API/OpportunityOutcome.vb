@@ -83,7 +83,7 @@ Public Class OpportunityOutcome : Inherits APIBase
     ''' Otherwise each item is imported on its own, and one failure does not stop the rest.
     ''' </summary>
     Public Overrides Sub postHandler()
-        Dim edi As New MELVOTRO.Framework.CommonObjects.EDI(43, companyKey, userKey)
+        Dim edi As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.OpportunityOutcome, companyKey, userKey)
         Dim res As New ASObject
         Dim tres As New ASObject
         Dim dest As New ASObject
@@ -135,7 +135,7 @@ Public Class OpportunityOutcome : Inherits APIBase
     ''' Same flow, limits and EDI setup as postHandler. Changes to one should be made in both.
     ''' </summary>
     Public Overrides Sub putHandler()
-        Dim edi As New MELVOTRO.Framework.CommonObjects.EDI(43, companyKey, userKey)
+        Dim edi As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.OpportunityOutcome, companyKey, userKey)
         Dim res As New ASObject
         Dim tres As New ASObject
         Dim destObj As New ASObject

@@ -125,7 +125,7 @@ Public Class OpportunityStages : Inherits APIBase
     ''' imported and reported on its own.
     ''' </summary>
     Public Overrides Sub postHandler()
-        Dim edi As New MELVOTRO.Framework.CommonObjects.EDI(41, companyKey, userKey)
+        Dim edi As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.OpportunityStages, companyKey, userKey)
         Dim res As New ASObject
         Dim tres As New ASObject
         Dim dest As New ASObject
@@ -177,7 +177,7 @@ Public Class OpportunityStages : Inherits APIBase
     ''' Same flow, limits and EDI setup as postHandler. Changes to one should be made in both.
     ''' </summary>
     Public Overrides Sub putHandler()
-        Dim edi As New MELVOTRO.Framework.CommonObjects.EDI(41, companyKey, userKey)
+        Dim edi As New MELVOTRO.Framework.CommonObjects.EDI(MELVOTRO.Framework.CommonObjects.EDI.ImportType.OpportunityStages, companyKey, userKey)
         Dim res As New ASObject
         Dim tres As New ASObject
         Dim destObj As New ASObject

@@ -144,7 +144,7 @@ Public Class TitleRateSheetsX
 
     Public Overrides Sub postHandler()
         ' postHandler and putHandler share this import type, so both run the same EDI import.
-        Dim ediType As MELVOTRO.Framework.CommonObjects.EDI.ImportType = 65
+        Dim ediType As MELVOTRO.Framework.CommonObjects.EDI.ImportType = MELVOTRO.Framework.CommonObjects.EDI.ImportType.TitleRateSheets
         Dim oEdi As New MELVOTRO.Framework.CommonObjects.EDI(ediType, companyKey, userKey)
         Dim child As New ASObject
         Dim result As New ASObject
@@ -205,7 +205,7 @@ Public Class TitleRateSheetsX
     ''' Same flow, batch limits and import as postHandler.
     ''' </summary>
     Public Overrides Sub putHandler()
-        Dim ediType As MELVOTRO.Framework.CommonObjects.EDI.ImportType = 65
+        Dim ediType As MELVOTRO.Framework.CommonObjects.EDI.ImportType = MELVOTRO.Framework.CommonObjects.EDI.ImportType.TitleRateSheets
         Dim oEdi As New MELVOTRO.Framework.CommonObjects.EDI(ediType, companyKey, userKey)
         Dim child As New ASObject
         Dim result As New ASObject

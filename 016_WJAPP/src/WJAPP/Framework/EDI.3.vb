@@ -316,7 +316,7 @@ Partial Public Class EDI
             End If
 
             Select Case impType
-                Case 1, 3, 36
+                Case ImportType.Contacts, ImportType.Employees, ImportType.Leads
                     'entities with contact addresses
                     req.addParam("addresses", New ASObject)
                     ' An existing contact updates each of its four address kinds in place. A new
@@ -372,7 +372,7 @@ Partial Public Class EDI
                     ParamsInsDetail("updatedItems") = alUp.ToArray
                     ParamsInsDetail("deletedItems") = New Object() {}
                     req.addParam("lines", ParamsInsDetail)
-                Case 45
+                Case ImportType.CalendarTypes
                     'calendar types
                     Dim alAdd As New ArrayList
                     Dim alUp As New ArrayList
@@ -388,7 +388,7 @@ Partial Public Class EDI
                     ParamsInsDetail("updatedItems") = alUp.ToArray
                     ParamsInsDetail("deletedItems") = New Object() {}
                     req.addParam("lines", ParamsInsDetail)
-                Case 37
+                Case ImportType.Companies
                     'company
                     req.addParam("tAddress", New ASObject())
                     If data("_updateMode") Then
@@ -406,7 +406,7 @@ Partial Public Class EDI
                         Dim addVar As New ASObject
                         updateAddress(req, addVar, parm, "Company")
                     End If
-                Case 44
+                Case ImportType.CompanyTypes
                     'company types
                     Dim alAdd As New ArrayList
                     Dim alUp As New ArrayList
@@ -470,7 +470,7 @@ Partial Public Class EDI
                     ParamsInsDetail("updatedItems") = alUp.ToArray
                     ParamsInsDetail("deletedItems") = New Object() {}
                     req.addParam("lines", ParamsInsDetail)
-                Case 54
+                Case ImportType.GLClasses
                     'classes
                     Dim alAdd As New ArrayList
                     Dim alUp As New ArrayList
@@ -486,7 +486,7 @@ Partial Public Class EDI
                     ParamsInsDetail("updatedItems") = alUp.ToArray
                     ParamsInsDetail("deletedItems") = New Object() {}
                     req.addParam("lines", ParamsInsDetail)
-                Case 11
+                Case ImportType.Invoices
                     'invoices
                     If IsNothing(req("parameters")("lines")) Then
                         Dim alAdd As New ArrayList
@@ -515,7 +515,7 @@ Partial Public Class EDI
                         ParamsInsDetail("deletedItems") = New Object() {}
                         req.addParam("lines", ParamsInsDetail)
                     End If
-                Case 53
+                Case ImportType.MediaMarkets
                     'media markets (shares)
 
                     Dim alAdd As New ArrayList
@@ -580,7 +580,7 @@ Partial Public Class EDI
                     ParamsInsDetail("updatedItems") = alUp.ToArray
                     ParamsInsDetail("deletedItems") = New Object() {}
                     req.addParam("lines", ParamsInsDetail)
-                Case 42
+                Case ImportType.OpportunityStatus
                     'opportunity status
                     Dim alAdd As New ArrayList
                     Dim alUp As New ArrayList
@@ -629,7 +629,7 @@ Partial Public Class EDI
                     ParamsInsDetail("updatedItems") = alUp.ToArray
                     ParamsInsDetail("deletedItems") = New Object() {}
                     req.addParam("lines", ParamsInsDetail)
-                Case 29
+                Case ImportType.ProjectBillingStatus
                     'project - billing status
                     Dim alAdd As New ArrayList
                     Dim alUp As New ArrayList
@@ -645,7 +645,7 @@ Partial Public Class EDI
                     ParamsInsDetail("updatedItems") = alUp.ToArray
                     ParamsInsDetail("deletedItems") = New Object() {}
                     req.addParam("lines", ParamsInsDetail)
-                Case 27
+                Case ImportType.ProjectStatus
                     'project status
                     Dim alAdd As New ArrayList
                     Dim alUp As New ArrayList
@@ -663,7 +663,7 @@ Partial Public Class EDI
                     req.addParam("lines", ParamsInsDetail)
 
 
-                Case 14
+                Case ImportType.ProjectTasks
                     'project staff
                     Dim alAdd As New ArrayList
                     Dim alUp As New ArrayList
@@ -699,7 +699,7 @@ Partial Public Class EDI
                     ParamsInsDetail("deletedItems") = alDel.ToArray
                     req.addParam("assignments", ParamsInsDetail)
 
-                Case 4, 5, 31, 32
+                Case ImportType.ExpenseReportItems, ImportType.PurchaseItems, ImportType.BroadcastItems, ImportType.PrintItems
                     'Item (Products or Services)
                     Dim alAdd As New ArrayList
                     Dim alUp As New ArrayList
@@ -733,7 +733,7 @@ Partial Public Class EDI
                     ParamsInsDetail("deletedItems") = New Object() {}
                     req.addParam("lines", ParamsInsDetail)
 
-                Case 67
+                Case ImportType.RequestRejectReasons
                     'Rejection Reasons
                     Dim alAdd As New ArrayList
                     Dim alUp As New ArrayList
@@ -865,9 +865,9 @@ Partial Public Class EDI
 
             If Not hasErrors Then
                 Select Case impType
-                    Case 12, 24, 36, 80, 81, ImportType.MediaPlanRelease
+                    Case ImportType.Vouchers, ImportType.JournalEntries, ImportType.Leads, ImportType.MediaPlans, ImportType.MediaPlanVouchers, ImportType.MediaPlanRelease
                         resp = entityModule.updateData(req)
-                    Case 54 'classes
+                    Case ImportType.GLClasses 'classes
                         resp = entityModule.updateClass(req)
                     Case ImportType.Titles
                         resp = entityModule.updateTitle(req)
@@ -875,11 +875,11 @@ Partial Public Class EDI
                         resp = entityModule.updateData(req)
                     Case 62 'cost centers
                         resp = entityModule.updateData(req)
-                    Case 67 'rejection reasons
+                    Case ImportType.RequestRejectReasons 'rejection reasons
                         resp = entityModule.updateRequestRejectReasons(req)
-                    Case 53 'media markets
+                    Case ImportType.MediaMarkets 'media markets
                         resp = entityModule.updateMediaMarkets(req)
-                    Case 45 'calendar types
+                    Case ImportType.CalendarTypes 'calendar types
                         resp = entityModule.updateMeetingTypes(req)
                     Case ImportType.Office
                         resp = entityModule.updateOffice(req)
@@ -887,17 +887,17 @@ Partial Public Class EDI
                         resp = entityModule.updateOppOutcomes(req)
                     Case ImportType.OpportunityStage
                         resp = entityModule.updateOppStages(req)
-                    Case 42 'opportunity status
+                    Case ImportType.OpportunityStatus 'opportunity status
                         resp = entityModule.updateOppStatus(req)
-                    Case 44 'company types
+                    Case ImportType.CompanyTypes 'company types
                         resp = entityModule.updateCompanyTypes(req)
                     Case ImportType.PaymentMethods
                         resp = entityModule.updateData(req)
                     Case ImportType.PaymentTerms
                         resp = entityModule.updateData(req)
-                    Case 29 'project billing status
+                    Case ImportType.ProjectBillingStatus 'project billing status
                         resp = entityModule.updateProjectBillingStatus(req)
-                    Case 27 'project status
+                    Case ImportType.ProjectStatus 'project status
                         resp = entityModule.updateProjectStatus(req)
                     Case ImportType.ReportGroups
                         resp = entityModule.updateReportGroup(req)
@@ -943,14 +943,14 @@ Partial Public Class EDI
                             logCFs(resp("data")("ProjectKey"))
                         End If
 
-                    Case 69
+                    Case ImportType.AddMultiple
                         resp = entityModule.updateMultiple(req)
-                    Case 21
+                    Case ImportType.TimeSheets
                         'Time
                         resp = entityModule.updateTimeEntry(req)
-                    Case 5
+                    Case ImportType.PurchaseItems
                         resp = entityModule.updateItem(req)
-                    Case 4, 31, 32
+                    Case ImportType.ExpenseReportItems, ImportType.BroadcastItems, ImportType.PrintItems
                         'items
                         resp = entityModule.updateItem(req)
                     Case Else

@@ -312,7 +312,7 @@ Namespace WJAPP.Framework
 
             Return vrow
         End Function
-        Private Function validateEntity(ByVal ImportType As ImportType, ByRef Row As ASObject, Optional ByVal EntityModule As Object = Nothing, Optional ByVal ValidationScope As GALTEVIO.Framework.Validation.ValidationFieldScope = 0) As Boolean
+        Private Function validateEntity(ByVal ImportType As ImportType, ByRef Row As ASObject, Optional ByVal EntityModule As Object = Nothing, Optional ByVal ValidationScope As GALTEVIO.Framework.Validation.ValidationFieldScope = GALTEVIO.Framework.Validation.ValidationFieldScope.AllFields) As Boolean
             ' This function requires a FunctionObjectName created in the RulesEngine_Audit table UPDATE FunctionObjectName SET FunctionObjectName=SpFunctionName where WhereClause like 'Validate%' or SpFunctionName LIKE 'Data_spValidate%'  
             ' Create validation object and fill it with the data from the import row
 

@@ -237,7 +237,7 @@ Partial Public Class Lookup
             End If
             ' Zero means no recurring filter. Rows without a RecurringParentKey are never removed
             ' here.
-            If recurring <> 0 Then
+            If recurring <> RecurringTasks.AllOccurrences Then
                 Dim rt As Long = u.OverrideBlank(aso.Item("RecurringParentKey"), 0)
                 If rt > 0 Then
                     If recurringHideDate Then

@@ -73,7 +73,7 @@ Partial Public Class Time
         ' The user is first looked up by ID. Only if that returns 0 is the second lookup tried.
         key = func.validUserID(val.companyKey, val.getFieldValue("UserKey"), -1L)
         If key = 0 Then
-            key = func.validUser(val.companyKey, val.getFieldValue("UserKey"), -1, -1L, 0L)
+            key = func.validUser(val.companyKey, val.getFieldValue("UserKey"), UserType.All, -1L, 0L)
         End If
         val.setEntityKey("UserKey", key, False, "")
         ' The resolved user key is copied to every detail row.

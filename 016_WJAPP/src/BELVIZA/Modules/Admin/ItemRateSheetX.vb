@@ -256,7 +256,7 @@ Public Class ItemRateSheetX
           .validBoolean("Active", True)
         Case Else
           Dim f As New Functions
-          .setEntityKey("ItemKey", f.ValidItem(.companyKey, .getFieldValue("ItemKey"), -1, -1))
+          .setEntityKey("ItemKey", f.ValidItem(.companyKey, .getFieldValue("ItemKey"), ItemType.All, -1))
           .validNumber("Markup", 0, False)
           .validNumber("UnitRate", 0, False)
       End Select

@@ -664,7 +664,7 @@ Public Class ApprovalProcess
                                 If msCustomEmailSubject.Length > 0 Then
                                     msSubject = msCustomEmailSubject
                                 Else
-                                    msSubject = .localizeSubject("|36821|A project request (|", 90) & msProjectDispName & ") " & msSubjectSuffix
+                                    msSubject = .localizeSubject("|36821|A project request (|", GALTEVIO.Framework.EmailV2.EmailType.EmailRequest) & msProjectDispName & ") " & msSubjectSuffix
                                 End If
 
                             End If
@@ -677,7 +677,7 @@ Public Class ApprovalProcess
                                 If msCustomEmailSubject.Length > 0 Then
                                     msSubject = msCustomEmailSubject
                                 Else
-                                    msSubject = .localizeSubject("|36821|A project request (|", 90) & msProjectDispName & ") " & msSubjectNotifySuffix
+                                    msSubject = .localizeSubject("|36821|A project request (|", GALTEVIO.Framework.EmailV2.EmailType.EmailRequest) & msProjectDispName & ") " & msSubjectNotifySuffix
                                 End If
 
                             End If

@@ -250,7 +250,7 @@ Public Class ApprovalProcessV2App
 
         Dim ic As New GALTEVIO.Framework.EmailV2(companyKey, userKey)
         With ic
-            If .processEmailPage(240, changeKey, Nothing, False, actionObject) > 0 Then
+            If .processEmailPage(GALTEVIO.Framework.EmailV2.EmailType.ChangeRequest, changeKey, Nothing, False, actionObject) > 0 Then
                 .subject = U.OverrideBlank(subject, "Change Request Review")
                 .from = userEmail
                 .addTo(sendToEmail, "")
@@ -286,13 +286,13 @@ Public Class ApprovalProcessV2App
         ' message in the action object.
         Select Case messageType
             Case "invite"
-                emailMessageType = 130
+                emailMessageType = GALTEVIO.Framework.EmailV2.EmailType.ReviewInviteOthers
             Case "comment"
-                emailMessageType = 131
+                emailMessageType = GALTEVIO.Framework.EmailV2.EmailType.ReviewEachComment
             Case "send", "sendNotify"
-                emailMessageType = 132
+                emailMessageType = GALTEVIO.Framework.EmailV2.EmailType.ReviewInitialInvite
             Case Else
-                emailMessageType = 133
+                emailMessageType = GALTEVIO.Framework.EmailV2.EmailType.ReviewApprove
                 variableObject = Nothing
                 actionObject("message") = Nothing
                 tObject = actionObject
@@ -367,7 +367,7 @@ Public Class ApprovalProcessV2App
 
         Dim prEmail As New GALTEVIO.Framework.EmailV2(companyKey, userKey)
         With prEmail
-            If .processEmailPage(90, requestKey, actionObject, False, vObject) > 0 Then
+            If .processEmailPage(GALTEVIO.Framework.EmailV2.EmailType.EmailRequest, requestKey, actionObject, False, vObject) > 0 Then
                 .subject = U.OverrideBlank(subject, "Project Request Review")
                 .from = userEmail
                 .addTo(sendToEmail, "")

@@ -233,7 +233,7 @@ Public Class BillingX
             .validLength("WorkTypeName", 200)
 
             .validNumber("StandardPrice")
-            .setEntityKey("GLAccountKey", f.ValidGLAccount(.s.CompanyKey, .getFieldValue("GLAccountKey"), 0))
+            .setEntityKey("GLAccountKey", f.ValidGLAccount(.s.CompanyKey, .getFieldValue("GLAccountKey"), GLAccountType.All))
             .setEntityKey("ClassKey", f.ValidClassID(.s.CompanyKey, .getFieldValue("ClassKey")))
             .setEntityKey("DepartmentKey", f.ValidDepartment(.s.CompanyKey, .getFieldValue("DepartmentKey")))
             .validNumber("DisplayOrder")

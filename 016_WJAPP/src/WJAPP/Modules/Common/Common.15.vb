@@ -178,7 +178,7 @@ Namespace WJAPP.Modules.Common
 
                                 ' Status 3 is set after the step is marked completed and before
                                 ' the reject subject is built.
-                                updateEntityStatus(Entity, reviewRoundKey, 3)  'rejected
+                                updateEntityStatus(Entity, reviewRoundKey, entityStatus.Rejected)
 
                                 subject = getSubject(reviewRoundKey, Entity, "reject", app, 1)
 
@@ -240,7 +240,7 @@ Namespace WJAPP.Modules.Common
 
                                     If dvApprovers.Count = 0 Then
 
-                                        updateEntityStatus(Entity, reviewRoundKey, 3)  'rejected
+                                        updateEntityStatus(Entity, reviewRoundKey, entityStatus.Rejected)
 
                                         If (Utilities.OverrideBlank(stepFields("SendConfirmation"), 0) = 1) And
                                             Utilities.ValidateEMail(row("NotifyEmail"), "") Then
@@ -251,7 +251,7 @@ Namespace WJAPP.Modules.Common
                                 End If
                             Else
                                 ' Not All approve
-                                updateEntityStatus(Entity, reviewRoundKey, 3)  'rejected
+                                updateEntityStatus(Entity, reviewRoundKey, entityStatus.Rejected)
 
                                 If (Utilities.OverrideBlank(stepFields("SendConfirmation"), 0) = 1) And
                                     Utilities.ValidateEMail(row("NotifyEmail"), "") Then
@@ -353,7 +353,7 @@ Namespace WJAPP.Modules.Common
                                     db.ExecNonQuery("sptApprovalStepMarkCompleted")
                                 End If
 
-                                updateEntityStatus(Entity, EntityKey, 3)  'rejected
+                                updateEntityStatus(Entity, EntityKey, entityStatus.Rejected)
 
                                 subject = getSubject(EntityKey, Entity, "reject", app, 0, bKapostApprover)
 
@@ -411,7 +411,7 @@ Namespace WJAPP.Modules.Common
 
                                     If dvApprovers.Count = 0 Then
 
-                                        updateEntityStatus(Entity, EntityKey, 3)  'rejected
+                                        updateEntityStatus(Entity, EntityKey, entityStatus.Rejected)
 
                                         If (Utilities.OverrideBlank(row("SendConfirmation"), 0) = 1) And
                                             Utilities.ValidateEMail(row("NotifyEmail"), "") Then
@@ -423,7 +423,7 @@ Namespace WJAPP.Modules.Common
                                 End If
                             Else
                                 ' Not All approve
-                                updateEntityStatus(Entity, EntityKey, 3)  'rejected
+                                updateEntityStatus(Entity, EntityKey, entityStatus.Rejected)
 
                                 If (Utilities.OverrideBlank(row("SendConfirmation"), 0) = 1) And
                                     Utilities.ValidateEMail(row("NotifyEmail"), "") Then

@@ -504,7 +504,7 @@ Public Class FinancialBudgets
                 End If
                 .setEntityKey("GLCompanyKey", lGLCompanyKey)
 
-                .setEntityKey("GLAccountKey", fun.ValidGLAccount(.companyKey, .getFieldValue("GLAccountKey"), 0, False, , .userKey, lGLCompanyKey))
+                .setEntityKey("GLAccountKey", fun.ValidGLAccount(.companyKey, .getFieldValue("GLAccountKey"), GLAccountType.All, False, , .userKey, lGLCompanyKey))
                 .setEntityKey("ClassKey", fun.ValidClassID(.companyKey, .getFieldValue("ClassKey")))
 
                 If restrictByGLCompany And lGLCompanyKey > 0 Then

@@ -397,7 +397,7 @@ Public Class JournalEntry
 
         If jeApprovalEnabled = 1 Then
             If hasRight("gl_approvejournalentry") Then
-                iStatus = 4 'APPROVED
+                iStatus = APPROVED
             Else
                 iStatus = NOT_SUBMITTED
             End If

@@ -113,7 +113,7 @@ Partial Public Class BroadcastOrder
 
                 .setEntityKey("PurchaseOrderTypeKey", f.validPurchaseOrderType(.companyKey, .getFieldValue("PurchaseOrderTypeKey")))
 
-                projectKey = f.ValidProject(.companyKey, .getFieldValue("ProjectKey"), .userKey, 0, -1, 1, 0)
+                projectKey = f.ValidProject(.companyKey, .getFieldValue("ProjectKey"), .userKey, ProjectActiveStatus.All, -1, 1, 0)
                 .setEntityKey("ProjectKey", projectKey)
                 ' Detail rows without their own ProjectKey column fall back to this value.
                 .setValueOnEveryDetailRow("DefaultProjectKey", projectKey)
@@ -188,7 +188,7 @@ Partial Public Class BroadcastOrder
                     ' A TaskKey column then produces the error below.
                     projectKey = .getFieldValue("DefaultProjectKey", -1)
                 Else
-                    projectKey = f.ValidProject(.companyKey, .getFieldValue("ProjectKey"), .userKey, 0, -1, 1, 0)
+                    projectKey = f.ValidProject(.companyKey, .getFieldValue("ProjectKey"), .userKey, ProjectActiveStatus.All, -1, 1, 0)
                 End If
                 .setEntityKey("ProjectKey", projectKey)
 

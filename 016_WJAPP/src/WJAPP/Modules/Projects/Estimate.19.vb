@@ -34,7 +34,7 @@ Partial Public Class Estimate
 
             bRestrict = .s.RestrictToGLCompany
 
-            If .fieldScope = 1 Then ' header level
+            If .fieldScope = GALTEVIO.Framework.Validation.ValidationFieldScope.HeaderFieldsOnly Then ' header level
 
                 .validDate("EstimateDate")
                 .validDate("InternalDate")
@@ -181,7 +181,7 @@ Partial Public Class Estimate
 
         With validation
 
-            If .fieldScope = 1 Then ' header level
+            If .fieldScope = GALTEVIO.Framework.Validation.ValidationFieldScope.HeaderFieldsOnly Then ' header level
                 .required("EstimateNumber")
                 .required("ProjectKey")
                 .required("EstimateName")

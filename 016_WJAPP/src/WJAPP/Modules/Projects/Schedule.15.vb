@@ -188,11 +188,11 @@ Partial Class Schedule
             ElseIf .fieldScope = validation.ValidationFieldScope.Assignments Then
 
                 If .columnExists("UserKey") Then
-                    .setEntityKey("UserKey", fnc.validUser(companyKey, .getFieldValue("UserID"), -1, -1, .getFieldValue("UserKey")))
+                    .setEntityKey("UserKey", fnc.validUser(companyKey, .getFieldValue("UserID"), UserType.All, -1, .getFieldValue("UserKey")))
                 Else
                     ' Without a UserKey column, UserID must belong to a team member on this
                     ' project, and the error is reported against UserID.
-                    .setEntityKey("UserKey", fnc.validTeamMember(companyKey, .getFieldValue("UserID"), .getFieldValue("ProjectKey"), -1, -1), False, "UserID")
+                    .setEntityKey("UserKey", fnc.validTeamMember(companyKey, .getFieldValue("UserID"), .getFieldValue("ProjectKey"), UserType.All, -1), False, "UserID")
                 End If
 
                 .validDate("APlanComplete")

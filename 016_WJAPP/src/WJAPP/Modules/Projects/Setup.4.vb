@@ -122,9 +122,9 @@ Partial Public Class Setup
             If Len(copyFromValue) > 0 Then
                 ' The first lookup finds ordinary projects. The second, with the other flags, also
                 ' accepts templates. If both return 0 the request stops with an error.
-                copyFromKey = ow.ValidProject(companyKey, copyFromValue, userKey, 0, 0, 0, 0)
+                copyFromKey = ow.ValidProject(companyKey, copyFromValue, userKey, ProjectActiveStatus.All, 0, 0, 0)
                 If copyFromKey = 0 Then
-                    copyFromKey = ow.ValidProject(companyKey, copyFromValue, userKey, 5, True, 1, 0) 'This supports template from templates page
+                    copyFromKey = ow.ValidProject(companyKey, copyFromValue, userKey, ProjectActiveStatus.Template, True, 1, 0) 'This supports template from templates page
                     If copyFromKey = 0 Then
                         appendError("The project number to copy Is invalid")
                         Return response

@@ -119,8 +119,8 @@ Partial Public Class Setup
       With email
 
         params.Item("clientLabel") = clientLabel
-        If .processEmailPage(210, projectKey, params) > 0 Then
-          .subject = .localizeSubject("|36869|A new project was added|", 210)
+        If .processEmailPage(GALTEVIO.Framework.EmailV2.EmailType.ProjectAdd, projectKey, params) > 0 Then
+          .subject = .localizeSubject("|36869|A new project was added|", GALTEVIO.Framework.EmailV2.EmailType.ProjectAdd)
           .from = userEmail
           For Each row As DataRowView In userData
             If ValidateEMail(OverrideNull(row("Email"))) Then
@@ -168,8 +168,8 @@ Partial Public Class Setup
         .addTo(OverrideNull(userRow("Email")))
 
         params.Item("clientLabel") = clientLabel
-        If .processEmailPage(210, projectKey, params) > 0 Then
-          .subject = .localizeSubject("|41127|A new project was added from request |", 210) & requestID
+        If .processEmailPage(GALTEVIO.Framework.EmailV2.EmailType.ProjectAdd, projectKey, params) > 0 Then
+          .subject = .localizeSubject("|41127|A new project was added from request |", GALTEVIO.Framework.EmailV2.EmailType.ProjectAdd) & requestID
           .from = userEmail
           .sendMail("newItems", , , , , True)
         End If

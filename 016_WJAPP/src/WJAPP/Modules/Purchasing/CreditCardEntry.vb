@@ -1360,7 +1360,7 @@ Namespace WJAPP.Modules.Purchasing
         .validLength("TransactionType", 50)
         .validLength("Memo", 2000)
 
-        .setEntityKey("ItemKey", cFunctions.ValidItem(.companyKey, .getFieldValue("ItemKey"), -1, -1))
+        .setEntityKey("ItemKey", cFunctions.ValidItem(.companyKey, .getFieldValue("ItemKey"), ItemType.All, -1))
         Dim GLCompanyKey As Long = cFunctions.ValidGLCompany(.companyKey, .getFieldValue("GLCompanyKey"), -1)
         .setEntityKey("GLCompanyKey", GLCompanyKey)
 
@@ -1389,7 +1389,7 @@ Namespace WJAPP.Modules.Purchasing
 
         .setEntityKey("ExpenseAccountKey", expenseAcctKey)
         .setFieldValue("Billable", 1)
-        .setEntityKey("ChargedByKey", cFunctions.validUser(.companyKey, .getFieldValue("ChargedBy"), -1, -1, 0))
+        .setEntityKey("ChargedByKey", cFunctions.validUser(.companyKey, .getFieldValue("ChargedBy"), UserType.All, -1, 0))
 
         If (Not .columnExists("TransactionPostedDate")) Then
           .setFieldValue("TransactionPostedDate", ToSystemDate(getSQLDate(Now, False), "", appSession.Culture))

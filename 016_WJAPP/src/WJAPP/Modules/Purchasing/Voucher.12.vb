@@ -220,9 +220,9 @@ Partial Public Class Voucher
                     .setEntityKey("TaskKey", f.ValidTaskID(projectCheck, .getFieldValue("TaskKey"), -1), False, "")
                 End If
                 If useRestrictByCompany And glCompanyKey > 0 Then
-                    .setEntityKey("ItemKey", f.ValidItemRestrict(.companyKey, .getFieldValue("ItemKey"), -1, -1, glCompanyKey, 0, "transactions"), False, "")
+                    .setEntityKey("ItemKey", f.ValidItemRestrict(.companyKey, .getFieldValue("ItemKey"), ItemType.All, -1, glCompanyKey, 0, "transactions"), False, "")
                 Else
-                    .setEntityKey("ItemKey", f.ValidItem(.companyKey, .getFieldValue("ItemKey"), -1, -1), False, "")
+                    .setEntityKey("ItemKey", f.ValidItem(.companyKey, .getFieldValue("ItemKey"), ItemType.All, -1), False, "")
                 End If
                 .setEntityKey("ExpenseAccountKey", f.ValidGLAccount(.companyKey, .getFieldValue("ExpenseAccountKey"), GALTEVIO.Framework.GLAccountType.both, False, -1, .userKey, glCompanyKey), False, "")
 
