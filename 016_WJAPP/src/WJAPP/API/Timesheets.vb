@@ -20,7 +20,7 @@ Namespace WJAPP.API
 		End Sub
 
 		Public Overrides Sub getHandler()
-			Dim apiPath As Array = CType(u.OverrideBlank(path), String).Split("/")
+			Dim apiPath As Array = u.OverrideBlank(path).Split("/")
 			Select Case apiPath(apiPath.Length - 1).ToLower
 				Case "time"
 					Dim remoteObj As New WJAPP.Framework.CommonObjects.Time
@@ -227,7 +227,7 @@ Namespace WJAPP.API
 				objDetail("EmployeeKey") = Encrypt(Convert.ToString(objDetail("UserKey")))
 			End If
 
-			Dim status As Long = CLng(u.OverrideBlank(objDetail("Status"), 0, ""))
+			Dim status As Long = u.OverrideBlank(objDetail("Status"), 0, "")
 			Select Case status
 				Case Is = STATUS_UNSUBMITTED
 					objDetail("Status") = "unsubmitted"
@@ -346,7 +346,7 @@ Namespace WJAPP.API
 		End Sub
 
 		Public Overrides Sub putHandler()
-			Dim apiPath As Array = CType(u.OverrideBlank(path), String).Split("/")
+			Dim apiPath As Array = u.OverrideBlank(path).Split("/")
 			Dim importFlag As Boolean = False
 
 			If (parms("array").Length > 0) Then
@@ -645,7 +645,7 @@ Namespace WJAPP.API
 			Dim userKey As Long
 			For i = 0 To parmsArray.Length - 1
 				Dim unameKey As String = parms("array")(i)("userID")
-				userKey = ag.validUser(companyKey, unameKey, -1, -1, 0)
+				userKey = ag.validUser(companyKey, unameKey, UserType.All, -1, 0)
 				If userKey = 0 Then
 					Dim errResp As ASObject
 					errResp = New ASObject
@@ -774,7 +774,7 @@ Namespace WJAPP.API
 			Dim remoteObj As New WJAPP.Framework.CommonObjects.Time
 			Dim retObj As New ASObject
 			Dim parms As ASObject = New ASObject
-			Dim apiPath As Array = CType(u.OverrideBlank(path), String).Split("/")
+			Dim apiPath As Array = u.OverrideBlank(path).Split("/")
 
 			Select Case apiPath(apiPath.Length - 1).ToLower
 				Case Is = "time"
@@ -1164,7 +1164,7 @@ Namespace WJAPP.API
 				'			if not succesful, return an error response about an invalid userID
 				APIBase.writeToFileLog("check for userID ")
 				If u.OverrideBlank(item("timesheetUserKey")).Length = 0 And u.OverrideBlank(item("userID")).Length > 0 Then
-					userKey = tLib.validUser(companyKey, u.OverrideBlank(item("userID")), -1, -1, 0)
+					userKey = tLib.validUser(companyKey, u.OverrideBlank(item("userID")), UserType.All, -1, 0)
 					If Not userKey > 0 Then
 						Dim eResponse As New ASObject
 						eResponse.Add("error", responseErrors("-622", "time"))

@@ -532,9 +532,7 @@ Public Class ImportX
     If initialIndexImportExportKey = 6 Then
       sbColumns.Append(" ORDER by DisplayOrder")
     End If
-    Dim sql As String = sbColumns.ToString
-
-    Return sql
+    Return sbColumns.ToString
   End Function
 
   Protected Friend Function generateExportCsv(ByVal dt As DataTable, ByRef sbColumnHeaders As StringBuilder) As String
@@ -828,7 +826,7 @@ Public Class ImportX
         quoteFirst = True
 
         For iLoop = 0 To Len(sLine) - 1
-          curChar = CChar(sLine.Chars(iLoop))
+          curChar = sLine.Chars(iLoop)
 
 
           If curChar.ToString = ksDelimiter Then
@@ -1033,7 +1031,7 @@ Public Class ImportX
           End If
 
           For iLoop = 0 To Len(sLine) - 1
-            curChar = CChar(sLine.Chars(iLoop))
+            curChar = sLine.Chars(iLoop)
 
 
             If curChar.ToString = ksDelimiter Then

@@ -102,9 +102,9 @@ Public Class Calendar
             meetingData("MultiDayEvent") = 0
             If u.OverrideBlank(meetingData("AllDayEvent"), 0) = 0 Then
                 meetingData("DisplayEventStartTime") = calMgr.formatTimeDisplay(meetingData("EventStart"))
-                meetingData("DisplayEventStartAMPM") = calMgr.formatTimeDisplay(meetingData("EventStart"), 1)
+                meetingData("DisplayEventStartAMPM") = calMgr.formatTimeDisplay(meetingData("EventStart"), MobileCalendarManager.timeParts.AMPM)
                 meetingData("DisplayEventEndTime") = calMgr.formatTimeDisplay(meetingData("EventEnd"))
-                meetingData("DisplayEventEndAMPM") = calMgr.formatTimeDisplay(meetingData("EventEnd"), 1)
+                meetingData("DisplayEventEndAMPM") = calMgr.formatTimeDisplay(meetingData("EventEnd"), MobileCalendarManager.timeParts.AMPM)
             Else
                 ' MultiDayEvent is set only for all-day events lasting 24 hours or more.
                 Dim hours As Long = DateDiff(DateInterval.Hour, CDate(meetingData("EventStart")), CDate(meetingData("EventEnd")))
@@ -1387,7 +1387,7 @@ Public Class Calendar
         Dim minFields As Array = Nothing
         If minDataFields.Length > 0 Then
             Dim dao As New GALTEVIO.Framework.Converters.WJsonSerializer()
-            minFields = CType(dao.DeserializeArray(minDataFields), Array)
+            minFields = dao.DeserializeArray(minDataFields)
         End If
         Dim meetingArray As New ArrayList()
         Dim folderKey As Long

@@ -414,7 +414,7 @@ Namespace WJAPP.Framework.Reporting
                     sqlWhere.Append(sqlSub.ToString)
                 End If
             Else
-                If CStr(u.OverrideBlank(sqlSub)).ToString.Trim.Length > 0 Then
+                If u.OverrideBlank(sqlSub).ToString.Trim.Length > 0 Then
                     sqlWhere.Append(" and (")
                     sqlWhere.Append(sqlSub.ToString)
                     sqlWhere.Append(") ")
@@ -512,10 +512,8 @@ Namespace WJAPP.Framework.Reporting
         Private Function buildLastWeekCondition() As String
             Dim lastWeekStart As Date = Today.AddDays(-1 * (7 + Today.DayOfWeek))
             Dim lastWeekEnd As Date = Today.AddDays(-1 * (Today.DayOfWeek))
-            Dim condition As String = " BETWEEN '" & Format(lastWeekStart, "yyyy-MM-dd") & "' AND '" & Format(
+            Return " BETWEEN '" & Format(lastWeekStart, "yyyy-MM-dd") & "' AND '" & Format(
             lastWeekEnd, "yyyy-MM-dd") & "'"
-
-            Return condition
         End Function
 
     End Class

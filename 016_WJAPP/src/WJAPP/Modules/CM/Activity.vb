@@ -1441,12 +1441,12 @@ Public Class Activity
             End If
 
             If CBool(options("changeActivityType")) Then
-                updateSQL &= comma & "a.ActivityTypeKey = " & CLng(Utilities.OverrideBlank(options("ActivityTypeKey"), 0, "")).ToString
+                updateSQL &= comma & "a.ActivityTypeKey = " & Utilities.OverrideBlank(options("ActivityTypeKey"), 0, "").ToString
                 comma = ", "
             End If
 
             If options("changeGLCompany") And Utilities.OverrideBlank(options("GLCompanyKey"), 0, "") > 0 Then
-                updateSQL &= comma & "a.GLCompanyKey = " & CLng(Utilities.OverrideBlank(options("GLCompanyKey"), 0, "")).ToString
+                updateSQL &= comma & "a.GLCompanyKey = " & Utilities.OverrideBlank(options("GLCompanyKey"), 0, "").ToString
                 comma = ", "
             End If
 
@@ -1689,8 +1689,7 @@ Public Class Activity
         dm.RemoveParameters()
         dm.AddParameter("@Entity", entity)
         dm.AddParameter("@EntityKey", entityKey)
-        Dim dt As DataTable = dm.ExecuteDataTable("sptActivityGetAllForEntity")
-        Return dt
+        Return dm.ExecuteDataTable("sptActivityGetAllForEntity")
     End Function
     Public Function loadThread(ByVal request As ASObject) As ASObject
         If initRequest(request) = False Then
@@ -1908,7 +1907,7 @@ Public Class Activity
             End If
 
             .validLength("AssignedUserKey", 200)
-            .setEntityKey("AssignedUserKey", f.validUser(.companyKey, .getFieldValue("AssignedUserKey"), -1, -1, 0))
+            .setEntityKey("AssignedUserKey", f.validUser(.companyKey, .getFieldValue("AssignedUserKey"), UserType.All, -1, 0))
             .validBoolean("Private", False)
 
             If .getFieldValue("CMFolderKey").Length > 0 Then
@@ -1940,7 +1939,7 @@ Public Class Activity
             .setEntityKey("LinkedCompanyKey", companyKey, , "Company")
 
             .validLength("ContactKey", 100)
-            contactKey = f.validUser(.companyKey, .getFieldValue("LinkedContact"), 1, -1, Utilities.OverrideBlank(.getFieldValue("ContactKey"), 0, ""))
+            contactKey = f.validUser(.companyKey, .getFieldValue("LinkedContact"), UserType.Contact, -1, Utilities.OverrideBlank(.getFieldValue("ContactKey"), 0, ""))
             .setEntityKey("ContactKey", contactKey, .companyKey <> 0)
 
 
@@ -1981,7 +1980,7 @@ Public Class Activity
                 End If
             End If
 
-            .setEntityKey("OriginatorUserKey", f.validUser(.companyKey, .getFieldValue("OriginatorUserKey"), -1, -1, 0))
+            .setEntityKey("OriginatorUserKey", f.validUser(.companyKey, .getFieldValue("OriginatorUserKey"), UserType.All, -1, 0))
             'ActivityEntity
             If .columnExists("ActivityEntity") Then
                 Dim ActivityEntity As String = validActivityEntity(.getFieldValue("ActivityEntity"))

@@ -52,7 +52,7 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
         d.RemoveParameters()
         d.AddParameter("@SocialMediaKey", socialMediaKey)
         dt = d.ExecuteDataTable("sptSocialMediaGet")
-        If d.Populated AndAlso CLng(OverrideBlank(dt.Rows(0)("EntityKey"), 0, "")) <> contactKey Then
+        If d.Populated AndAlso OverrideBlank(dt.Rows(0)("EntityKey"), 0, "") <> contactKey Then
             Return setResponseAccessDenied()
         End If
         addTable(dt, "socialMedia")
@@ -97,7 +97,7 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
             d.RemoveParameters()
             d.AddParameter("@SocialMediaKey", socialMediaKey)
             dt = d.ExecuteDataTable("sptSocialMediaGet")
-            If d.Populated AndAlso CLng(OverrideBlank(dt.Rows(0)("EntityKey"), 0, "")) <> contactKey Then
+            If d.Populated AndAlso OverrideBlank(dt.Rows(0)("EntityKey"), 0, "") <> contactKey Then
                 Return setResponseAccessDenied()
             End If
         End If
@@ -157,7 +157,7 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
         d.RemoveParameters()
         d.AddParameter("@SocialMediaKey", socialMediaKey)
         dt = d.ExecuteDataTable("sptSocialMediaGet")
-        If Not d.Populated OrElse CLng(OverrideBlank(dt.Rows(0)("EntityKey"), 0, "")) <> contactKey Then
+        If Not d.Populated OrElse OverrideBlank(dt.Rows(0)("EntityKey"), 0, "") <> contactKey Then
             Return setResponseAccessDenied()
         End If
 
@@ -407,9 +407,7 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
         Dim minutes As Integer = timeParts(1)
         Dim seconds As Integer = timeParts(2)
         Dim utcTime As DateTime = New DateTime(year, convMonth, day, hour, minutes, seconds, 0, DateTimeKind.Utc)
-        Dim localTime As DateTime = ToLocalTime(utcTime.ToLongDateString & " " & utcTime.ToLongTimeString, timeZoneIndex)
-
-        Return localTime
+        Return ToLocalTime(utcTime.ToLongDateString & " " & utcTime.ToLongTimeString, timeZoneIndex)
     End Function
 
     Private Function toMonthAbv(ByVal monthIndex As Integer) As String

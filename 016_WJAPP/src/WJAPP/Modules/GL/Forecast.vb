@@ -320,7 +320,7 @@ Public Class Forecast
 		Dim strKeys As String = "0"
 		For Each item In items
 			Dim detailKey As Long = 0
-			Long.TryParse(CStr(u.OverrideBlank(item("ForecastDetailKey"), "0")), detailKey)
+			Long.TryParse(u.OverrideBlank(item("ForecastDetailKey"), "0"), detailKey)
 			strKeys &= "," & detailKey
 		Next
 
@@ -691,11 +691,11 @@ Public Class Forecast
 				tokens("startMonth") = u.OverrideBlank(header("StartMonth"), 1, "")
 				tokens("startYear") = u.OverrideBlank(header("StartYear"))
 
-				Dim subject As String = header("ForecastName") & .localizeSubject("|36825| - Please Review|", 300)
+				Dim subject As String = header("ForecastName") & .localizeSubject("|36825| - Please Review|", GALTEVIO.Framework.EmailV2.EmailType.Forecast)
 
 				For Each de As DictionaryEntry In recipients
 					tokens("types") = de.Value
-					Dim emailKey As Integer = .processEmailPage(300, CLng(header("ForecastKey")), Nothing, True, tokens)
+					Dim emailKey As Integer = .processEmailPage(GALTEVIO.Framework.EmailV2.EmailType.Forecast, CLng(header("ForecastKey")), Nothing, True, tokens)
 					If emailKey > 0 Then
 						.clearAll(False)
 						.fromAddress = userEmail

@@ -21,13 +21,13 @@ Namespace WJAPP.Modules.Media
             Dim tempitem As New BroadcastOrder
             Dim drTmp As DataRow, lngAppUserKey As Long = 0, decTotalOrderAmount As Decimal = 0.0, decApproverLimit As Decimal = 0.0, lngDefaultApproverKey As Long = 0, strPCurrencyID As String = "", lngApprover As Long = 0
             Dim drRequest As DataRow, drProject As DataRow, dblExchRate As Double = 0.0
-            With CType(validation, Validation)
+            With validation
                 blnRestrictToGLCompany = .s.RestrictToGLCompany
 
                 ' lngGLCompanyKey is reused below as a scratch value for the currency result,
                 ' display mode and bill-at code. After the currency check, read the GL company
                 ' from the GLCompanyKey field, not from this variable.
-                If validation.fieldScope = 1 Then ' header level
+                If validation.fieldScope = GALTEVIO.Framework.Validation.ValidationFieldScope.HeaderFieldsOnly Then ' header level
                     ' Validate Fields
                     intCounter = validPurchaseOrder(validation.companyKey, validation.getFieldValue("PurchaseOrderKey"), 1)
                     ' A count above zero means the order number is already taken for this company.
@@ -351,9 +351,9 @@ Namespace WJAPP.Modules.Media
         ''' are required.
         ''' </summary>
         Public Function validateData(ByRef validation As Validation) As Boolean Implements IValidation.validateData
-            With CType(validation, Validation)
+            With validation
                 Dim drTmp As DataRow = f.GetPreferenceRow(.companyKey)
-                If validation.fieldScope = 1 Then ' header level
+                If validation.fieldScope = GALTEVIO.Framework.Validation.ValidationFieldScope.HeaderFieldsOnly Then ' header level
                     ' Every imported header is stamped as an insertion order.
                     validation.setFieldValue("POKind", OverrideBlank(WJAPP.Modules.Purchasing.PurchaseOrder.POKind.InsertionOrder, 0))
                     ' Validate Fields

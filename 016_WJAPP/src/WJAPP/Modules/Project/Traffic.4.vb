@@ -189,11 +189,11 @@ Partial Public Class Traffic
 			Dim periodEndDate As Date = calcPeriodEndDate(periodStartDate)
 			Dim adjEndDate As Date
 			minDayHoursField = ""
-			adjPeriods = DateDiff(DateInterval.DayOfYear, CDate(startDate), CDate(endDate), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+			adjPeriods = DateDiff(DateInterval.DayOfYear, startDate, endDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
 			adjPeriods += 1
-			If CDate(startDate).DayOfWeek <> DayOfWeek.Monday Then
-				If CDate(startDate).DayOfWeek > DayOfWeek.Monday Then
-					offset = CDate(startDate).DayOfWeek - 1
+			If startDate.DayOfWeek <> DayOfWeek.Monday Then
+				If startDate.DayOfWeek > DayOfWeek.Monday Then
+					offset = startDate.DayOfWeek - 1
 				Else
 					offset = 6
 				End If
@@ -315,8 +315,7 @@ Partial Public Class Traffic
 	End Function
 
 	Private Function getDayDataField(ByVal currentDate As Date) As String
-		Dim df As String = currentDate.Year.ToString() + padZero(currentDate.Month) + padZero(currentDate.Day) + "0000"
-		Return df
+		Return currentDate.Year.ToString() + padZero(currentDate.Month) + padZero(currentDate.Day) + "0000"
 	End Function
 	Private Function padZero(ByVal val As Short) As String
 		If val < 10 Then
@@ -412,7 +411,7 @@ Partial Public Class Traffic
 				db.ExecNonQuery(CommandType.Text, sql, True)
 
 				Dim bucketSlots As Array = CType(obj("buckets"), Array)
-				Dim tuh As New TaskUserHour(app, CType(obj, ASObject), bucketSlots, companyKey, userKey)
+				Dim tuh As New TaskUserHour(app, obj, bucketSlots, companyKey, userKey)
 				tuh.save(Nothing, CType(obj("updatedIndexList"), ASObject))
 				db.RemoveParameters(False)
 				db.AddParameter("@ProjectKey", projKey, 0, 0)

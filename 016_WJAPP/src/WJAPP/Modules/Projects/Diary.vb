@@ -459,7 +459,7 @@ Public Class Diary
 		d.RemoveParameters()
 		d.AddParameter("@CompanyKey", companyKey)
 		d.AddParameter("@Entity", "tProject")
-		d.AddParameter("@EntityKey", CLng(vProjectKey))
+		d.AddParameter("@EntityKey", vProjectKey)
 		d.AddParameter("@StartDate", SqlDbType.SmallDateTime, DBNull.Value)
 		d.AddParameter("@EndDate", SqlDbType.SmallDateTime, DBNull.Value)
 		d.AddParameter("@VisibleToClient", SqlDbType.TinyInt, 0)
@@ -873,8 +873,7 @@ Public Class Diary
 				officeKey = u.OverrideNull(dr("OfficeKey"), CLng(0))
 			End If
 		End If
-		Dim wso As GALTEVIO.Framework.WebDAVServerOptions = f.GetWebDAVServerOptions(companyKey, officeKey)
-		Return wso
+		Return f.GetWebDAVServerOptions(companyKey, officeKey)
 	End Function
 
 	Private Function getWebDAV() As GALTEVIO.Framework.WebDAV
@@ -1012,7 +1011,7 @@ Public Class Diary
 			End If
 
 			.validLength("AssignedUserKey", 200)
-			.setEntityKey("AssignedUserKey", f.validUser(.companyKey, .getFieldValue("AssignedUserKey"), -1, CLng(-1), CLng(0)))
+			.setEntityKey("AssignedUserKey", f.validUser(.companyKey, .getFieldValue("AssignedUserKey"), UserType.All, CLng(-1), CLng(0)))
 			.validBoolean("Private", False)
 
 			'Translate CMFolderPath to CMFolderKey
@@ -1065,7 +1064,7 @@ Public Class Diary
 				End If
 			End If
 
-			.setEntityKey("OriginatorUserKey", f.validUser(.companyKey, .getFieldValue("OriginatorUserKey"), -1, CLng(-1), CLng(0)))
+			.setEntityKey("OriginatorUserKey", f.validUser(.companyKey, .getFieldValue("OriginatorUserKey"), UserType.All, CLng(-1), CLng(0)))
 
 			If .columnExists("ActivityEntity") Then
 				Dim activityEntity As String = validActivityEntity(.getFieldValue("ActivityEntity"))

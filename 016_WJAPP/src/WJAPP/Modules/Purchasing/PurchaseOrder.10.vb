@@ -213,7 +213,7 @@ Partial Public Class PurchaseOrder
                 .setEntityKey("HeaderTextKey", f.validStandardText(.companyKey, .getFieldValue("HeaderTextKey")))
                 .setEntityKey("FooterTextKey", f.validStandardText(.companyKey, .getFieldValue("FooterTextKey")))
 
-                .setEntityKey("ApprovedByKey", f.validUser(.companyKey, .getFieldValue("ApprovedByKey"), -1, , 0))
+                .setEntityKey("ApprovedByKey", f.validUser(.companyKey, .getFieldValue("ApprovedByKey"), UserType.All, , 0))
 
                 'you have to have an approved entity key if this field is specified
 
@@ -302,7 +302,7 @@ Partial Public Class PurchaseOrder
                 .setEntityKey("DepartmentKey", f.ValidDepartment(.companyKey, .getFieldValue("DepartmentKey")))
 
                 If restrictToGLCompany And glCompanyKey > 0 Then
-                    .setEntityKey("ItemKey", f.ValidItemRestrict(.companyKey, .getFieldValue("ItemKey"), 0, , glCompanyKey))
+                    .setEntityKey("ItemKey", f.ValidItemRestrict(.companyKey, .getFieldValue("ItemKey"), ItemType.Purchase, , glCompanyKey))
                 Else
                     .setEntityKey("ItemKey", f.ValidItem(.companyKey, .getFieldValue("ItemKey")))
                 End If
@@ -422,8 +422,7 @@ Partial Public Class PurchaseOrder
         ' Clears parameters left from earlier calls on the shared data object.
         d.RemoveParameters(False)
         d.AddParameter("@AddressKey", addressKey)
-        Dim dataRow As DataRow = d.ExecuteDataRow("sptAddressGet")
-        Return dataRow
+        Return d.ExecuteDataRow("sptAddressGet")
     End Function
 
 

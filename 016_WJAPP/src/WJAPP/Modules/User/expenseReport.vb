@@ -293,7 +293,7 @@ Namespace WJAPP.Modules.User
             End If
           End If
           Dim dm As New DataManager(CType(parms("lines"), ASObject))
-          CType(response, ASObject)("keyMap") = updateDM(dm, "lines", "ExpenseReceiptKey", AddressOf updateLine, AddressOf updateLine, AddressOf deleteLine)
+          response("keyMap") = updateDM(dm, "lines", "ExpenseReceiptKey", AddressOf updateLine, AddressOf updateLine, AddressOf deleteLine)
         End If
       Catch e As Exception
         appendError(e.Message)
@@ -1080,7 +1080,7 @@ Namespace WJAPP.Modules.User
         If .fieldScope = Validation.ValidationFieldScope.Header Then
           .setEntityKey("VendorKey", f.ValidVendor(.companyKey, .getFieldValue("VendorKey")))
           .validLength("EnvelopeNumber", 100)
-          Dim userKey As Long = f.validUser(.companyKey, .getFieldValue("UserKey"), 0, -1, False)
+          Dim userKey As Long = f.validUser(.companyKey, .getFieldValue("UserKey"), UserType.Employee, -1, False)
           .setEntityKey("UserKey", userKey)
           .setEntityKey("Status", f.validExpenseReportApprovalStatus(.getFieldValue("ApprovalStatus")))
 
