@@ -430,14 +430,11 @@ Partial Public Class chargebackbatch_detail
 
 	Public Function ValidateProjectTaskExternal(sURL As String, sProjectNumber As String, sTaskNumber As String, lTaskID As Long, sWoNo As String, sExpenditureType As String, sExpenditureItemDate As DateTime, sPersonNumber As String, sNonLaborResource As String) As gov_privebex_ics_service_client_projectvalidation_domain_ProjectValidation
 		Dim pvs As ProjectValidationService
-		Dim pv As gov_privebex_ics_service_client_projectvalidation_domain_ProjectValidation
 
 		' A new client is created for every code, so a batch with N codes makes N service calls
 		' one after another.
 		pvs = New ProjectValidationService(sURL)
-		pv = pvs.validateProjectTask(sProjectNumber, sTaskNumber, lTaskID, sWoNo, sExpenditureType, sExpenditureItemDate, sPersonNumber, sNonLaborResource)
-
-		Return pv
+		Return pvs.validateProjectTask(sProjectNumber, sTaskNumber, lTaskID, sWoNo, sExpenditureType, sExpenditureItemDate, sPersonNumber, sNonLaborResource)
 
 	End Function
 
@@ -812,7 +809,7 @@ Partial Public Class chargebackbatch_detail
     Dim sPeriodStartDate As String
     Dim sPeriodEndDate As String
 
-    Dim dteLoggedClosingDate As DateTime = CDate(dteAccountingDate)
+    Dim dteLoggedClosingDate As DateTime = dteAccountingDate
     Dim dteLastDateOfMonth As DateTime = dteLoggedClosingDate.AddMonths(1)
     dteLastDateOfMonth = dteLastDateOfMonth.AddDays(-1)
 

@@ -379,7 +379,7 @@ Partial Class invoice_payment
     d.ExecNonQuery("spGLPostInvoice")
     lRet = d.ReturnValue
     If lRet < 0 Then
-      u.ErrorAdd(f.GetPostingErrorMessage("INVOICE", CType(lRet, Integer), s.Session("GL_GLClosedDate")))
+      u.ErrorAdd(f.GetPostingErrorMessage("INVOICE", lRet, s.Session("GL_GLClosedDate")))
       Return False
     Else
       miPosted = 1

@@ -307,7 +307,7 @@ Namespace Billing
 			d.AddParameter("@CompanyKey", s.CompanyKey)
 			d.AddParameter("@ClientKey", lClientKey)
 			d.AddParameter("@RetainerKeys", sRetainerKeys)
-			d.AddParameter("@InvoiceBy", CInt(iBacklight))
+			d.AddParameter("@InvoiceBy", iBacklight)
 			d.AddParameter("@ThruDate", msEndDate)
 			d.AddParameter("@InvoiceDate", SqlDbType.SmallDateTime, msInvoiceDate)
 			d.AddParameter("@PostingDate", SqlDbType.SmallDateTime, msPostingDate)
@@ -328,8 +328,8 @@ Namespace Billing
 
 			d.AddParameter("@CompanyKey", s.CompanyKey)
 			d.AddParameter("@ClientKey", SqlDbType.Int, 16, u.DBValue(mlClientKey, 0))
-			d.AddParameter("@GLCompanyKey", SqlDbType.Int, 16, CLng(mlGLCompanyKey))
-			d.AddParameter("@OfficeKey", SqlDbType.Int, 16, CLng(mlOfficeKey))
+			d.AddParameter("@GLCompanyKey", SqlDbType.Int, 16, mlGLCompanyKey)
+			d.AddParameter("@OfficeKey", SqlDbType.Int, 16, mlOfficeKey)
 			d.AddParameter("@ThruDate", msEndDate)
 			d.AddParameter("@InvoiceDate", SqlDbType.SmallDateTime, msInvoiceDate)
 			d.AddParameter("@UserKey", s.UserKey)
@@ -412,9 +412,7 @@ Namespace Billing
 		Protected Function GLCompanyDD() As String
 		'-----------------------------------------------------------------------------------------------
 		
-			Dim sDD As String
-			sDD = f.GetGLCompanyDD(s, 1, "No Companies", mlGLCompanyKey, True)
-			Return sDD
+			Return f.GetGLCompanyDD(s, 1, "No Companies", mlGLCompanyKey, True)
 			
 		End Function
 

@@ -293,7 +293,7 @@ Namespace Billing
 			d.AddParameter("@BillingKey", SqlDbType.Int, 16, lBillingKey)
 			d.AddParameter("@UserKey", SqlDbType.Int, 16, s.UserKey)
 			d.AddParameter("@MassChangeOption", SqlDbType.Int, 16, 0)
-			d.AddParameter("@NewTotal", SqlDbType.Money, 16, CDbl(dNewTotal))
+			d.AddParameter("@NewTotal", SqlDbType.Money, 16, dNewTotal)
 			d.AddParameter("@WriteOffReasonKey", DBNull.Value)
 			d.AddParameter("@PostingDate", DBNull.Value)
 			d.AddParameter("@EditComments", DBNull.Value)

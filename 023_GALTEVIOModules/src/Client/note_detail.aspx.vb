@@ -150,9 +150,9 @@ Public Class note_detail
     AddField("ParentNoteKey", CStr(mlParentNoteKey))
     AddField("AttachmentKey", CStr(mlAttachmentKey))
     AddField("AddedByKey", CStr(mlAddedByKey))
-    AddField("AddedByName", CStr(msAddedByName))
-    AddField("DateAdded", CStr(mdteDateAdded))
-    AddField("DateUpdated", CStr(mdteDateUpdated))
+    AddField("AddedByName", msAddedByName)
+    AddField("DateAdded", mdteDateAdded)
+    AddField("DateUpdated", mdteDateUpdated)
     AddField("ActivityKey", CStr(mlActivityKey))
 
   End Sub
@@ -263,7 +263,7 @@ Public Class note_detail
       d.AddParameter("@EntityKey", SqlDbType.Int, 16, u.DBValue(glProjectKey), 0S, 0S)
       d.AddParameter("@ProjectKey", SqlDbType.Int, 16, u.DBValue(glProjectKey), 0S, 0S)
       d.AddParameter("@ParentNoteKey", SqlDbType.Int, 16, u.DBValue(mlParentNoteKey), 0S, 0S)
-      d.AddParameter("@Note", SqlDbType.Text, msNote.Length, CStr(msNote), 0S, 0S)
+      d.AddParameter("@Note", SqlDbType.Text, msNote.Length, msNote, 0S, 0S)
       d.AddParameter("@VisibleToClient", SqlDbType.TinyInt, 16, u.DBValue(miVisibleToClient), 0S, 0S)
       d.ExecNonQuery("sptProjectNoteUpdate")
 
@@ -292,7 +292,7 @@ Public Class note_detail
     d.AddParameter("@ProjectKey", SqlDbType.Int, 16, u.DBValue(glProjectKey), 0S, 0S)
     d.AddParameter("@ParentNoteKey", SqlDbType.Int, 16, u.DBValue(mlParentNoteKey), 0S, 0S)
     d.AddParameter("@AddedByKey", SqlDbType.Int, 16, s.UserKey, 0S, 0S)
-    d.AddParameter("@Note", SqlDbType.Text, msNote.Length, CStr(msNote), 0S, 0S)
+    d.AddParameter("@Note", SqlDbType.Text, msNote.Length, msNote, 0S, 0S)
     d.AddParameter("@VisibleToClient", SqlDbType.TinyInt, 16, u.DBValue(miVisibleToClient), 0S, 0S)
     d.AddParameter("@AddedByEmail", SqlDbType.VarChar, 300, System.DBNull.Value, 0S, 0S)
     d.AddIdentity("@oIdentity")
@@ -462,7 +462,7 @@ Public Class note_detail
     oSmtp.SendIndividual = True
     oSmtp.From = u.OverrideBlank(s.UserEmail, s.SystemEmail("system@mailer.example"))
     oSmtp.Subject = "A Project Note has been Updated for " & gsProjectNumber & " - " & gsProjectName
-    oSmtp.SetHTMLBody(CStr(sBody))
+    oSmtp.SetHTMLBody(sBody)
     For Each row In dv
       oSmtp.AddTo(CStr(row("Email")), CStr(row("UserName")))
     Next

@@ -1231,7 +1231,6 @@ Namespace Common
 
 			Dim dv					As DataView
 			Dim dt					As DataTable
-			Dim dv2					As DataView
 			Dim dHours()			As Double = New Double(CInt(NumSlots + 1)) {}
 			Dim row					As DataRowView
 			Dim i					As Short
@@ -1251,9 +1250,7 @@ Namespace Common
 
 			' Slot CurrSlot is day StartDate + CurrSlot - 1.
 			dt = TotalHoursDetail(dv.Table.Copy.DefaultView, DateAdd("d", CurrSlot - 1, StartDate), lUserKey)
-			dv2 = dt.DefaultView
-
-			Return dv2
+			Return dt.DefaultView
 		End Function
 		''' <summary>
 		''' One user's Gantt of assignments over NumSlots days, with a row of daily load bars.
@@ -2132,18 +2129,18 @@ Namespace Common
 				If iBeginMonth <= iEndMonth Then
 					For i = iBeginMonth To iEndMonth
 						dMonthTotal = CDbl(mhMonthAvgAvailableHours.Item(i))
-						dAvgPerMonth = CalcLaborBudgetAvg(dMonthTotal, CInt(i), CInt(iBeginYear))
+						dAvgPerMonth = CalcLaborBudgetAvg(dMonthTotal, i, iBeginYear)
 						mhMonthAvgAvailableHours.Item(i) = dAvgPerMonth
 					Next
 				Else
 					For i = iBeginMonth To 12
 						dMonthTotal = CDbl(mhMonthAvgAvailableHours.Item(i))
-						dAvgPerMonth = CalcLaborBudgetAvg(dMonthTotal, CInt(i), CInt(iBeginYear))
+						dAvgPerMonth = CalcLaborBudgetAvg(dMonthTotal, i, iBeginYear)
 						mhMonthAvgAvailableHours.Item(i) = dAvgPerMonth
 					Next
 					For i = 1 To iEndMonth
 						dMonthTotal = CDbl(mhMonthAvgAvailableHours.Item(i))
-						dAvgPerMonth = CalcLaborBudgetAvg(dMonthTotal, CInt(i), CInt(iBeginYear + 1))
+						dAvgPerMonth = CalcLaborBudgetAvg(dMonthTotal, i, iBeginYear + 1)
 						mhMonthAvgAvailableHours.Item(i) = dAvgPerMonth
 					Next
 				End If

@@ -932,7 +932,7 @@ Public Class googlesync
     Private Function findCheckForDelete(ByVal dataStoreItemID As String) As XmlElement
         For Each node As XmlNode In requestXML.SelectNodes("request/folders/folder/checkForDelete")
             For Each idNode As XmlNode In node.SelectNodes("dataStoreItemID")
-                If idNode.InnerText = CStr(dataStoreItemID) Then
+                If idNode.InnerText = dataStoreItemID Then
                     Return CType(node, XmlElement)
                 End If
             Next

@@ -841,7 +841,7 @@ Namespace Project
             db.AddParameter("@GLCompanyKey", SqlDbType.Int, glCompanyKey)
             db.AddParameter("@ClientDivisionKey", SqlDbType.Int, clientDivisionKey)
             db.AddParameter("@CurrencyID", SqlDbType.VarChar, 10, DBValue(currencyID))
-            db.AddParameter("@CopyEstimates", SqlDbType.Int, CInt(copyEstimates))
+            db.AddParameter("@CopyEstimates", SqlDbType.Int, copyEstimates)
 
             db.ExecNonQuery("sptCampaignCopy")
 

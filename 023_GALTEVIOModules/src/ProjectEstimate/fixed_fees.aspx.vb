@@ -350,11 +350,11 @@ Namespace ProjectEstimate
           u.ErrorAdd("A Class is required")
         End If
       End If
-      If CLng(mlGLCompanyKey) = 0 And s.RequireGLCompanies = True Then
+      If mlGLCompanyKey = 0 And s.RequireGLCompanies = True Then
         u.ErrorAdd("A Company is required in Project Setup")
       End If
 
-      If CLng(mlOfficeKey) = 0 And s.RequireOffices = True Then
+      If mlOfficeKey = 0 And s.RequireOffices = True Then
         u.ErrorAdd("An Office is required in Project Setup")
       End If
 

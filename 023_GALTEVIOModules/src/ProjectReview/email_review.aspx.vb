@@ -157,7 +157,7 @@ Public Class email_review
 				Next r
 
 				If sb.Length > 0 Then
-					OtherComments = "<tr><td class=""formlabel"">" & CType(sb.ToString, String) & "</td></tr>"
+					OtherComments = "<tr><td class=""formlabel"">" & sb.ToString & "</td></tr>"
 				End If
 			Else
 				OtherComments = ""

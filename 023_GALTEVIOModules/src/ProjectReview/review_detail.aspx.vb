@@ -1596,7 +1596,7 @@ Namespace ProjectReview
                 iPosition = 12
             End Try
 
-            Return CInt(iPosition)
+            Return iPosition
 
         End Function
 

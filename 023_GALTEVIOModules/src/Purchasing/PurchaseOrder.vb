@@ -1173,7 +1173,7 @@ Namespace Purchasing
                     Dim sReportFile As String = HttpContext.Current.Server.MapPath("report_files/" & getReportFile(request, purchaseOrderKey, 0, kind, attachmentFileCount, mwk))
                     If sReportFile.Length > 0 Then
                         Dim smtp As New SMTP(dbs)
-                        smtp.AddTo(CStr(emailTo), "")
+                        smtp.AddTo(emailTo, "")
                         smtp.Subject = emailSubject
                         smtp.From = u.OverrideBlank(dbs.Session("LoggedEmail"), dbs.SystemEmail("system@notifications.example"))
                         smtp.Body = emailBody

@@ -300,9 +300,9 @@ Partial Class check_confimprint
 		d.RemoveParameters(False)
 		d.AddParameter("@CompanyKey", SqlDbType.Int, s.CompanyKey)
 		d.AddParameter("@CashAccountKey", SqlDbType.Int, mlCashAccountKey)
-		d.AddParameter("@SessionID", SqlDbType.VarChar, 200, CStr(msSessionID), 0, 0)
-		d.AddParameter("@PostPayment", SqlDbType.TinyInt, 16, CShort(miPostChecks), 0, 0)
-		d.AddParameter("@NewNextCheckNumber", SqlDbType.BigInt, CLng(mlNewNextCheckNumber))
+		d.AddParameter("@SessionID", SqlDbType.VarChar, 200, msSessionID, 0, 0)
+		d.AddParameter("@PostPayment", SqlDbType.TinyInt, 16, miPostChecks, 0, 0)
+		d.AddParameter("@NewNextCheckNumber", SqlDbType.BigInt, mlNewNextCheckNumber)
 
 		d.ExecNonQuery("sptPaymentPrintConfirm")
 

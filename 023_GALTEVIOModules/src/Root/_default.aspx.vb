@@ -107,7 +107,7 @@ Partial Public Class _default
                 msUserID = cookie.Value
 
             End If
-            msFlashVars &= "&loginUserID=" & HttpUtility.UrlEncode(CStr(msUserID)) & "&RequestCompanyKey=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("ck", False), 0, ""))) & "&RequestColor=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("color", False), u.GetAppSetting("BackgroundColor"))))
+            msFlashVars &= "&loginUserID=" & HttpUtility.UrlEncode(msUserID) & "&RequestCompanyKey=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("ck", False), 0, ""))) & "&RequestColor=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("color", False), u.GetAppSetting("BackgroundColor"))))
             msFlashVars &= "&LogoPos=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("logopos", False), u.OverrideBlank(u.GetAppSetting("LogoPosition"), 2, ""), "")))
             msFlashVars &= "&InitObjectParms=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("initobjectparms", False))))
             msFlashVars &= "&InitObjectVals=" & HttpUtility.UrlEncode(CStr(u.OverrideBlank(QS("initobjectvals", False))))
@@ -312,8 +312,6 @@ Partial Public Class _default
 
     Private Function ConvertHexStringToBase64(ByVal hexString As String) As String
 
-        Dim ReturnValue As String = ""
-
         Dim ByteIndex As Long
 
         Dim ByteArray As Byte() = New Byte((hexString.Length / 2) - 1) {}
@@ -324,9 +322,7 @@ Partial Public Class _default
 
         Next
 
-        ReturnValue = System.Convert.ToBase64String(ByteArray)
-
-        Return ReturnValue
+        Return System.Convert.ToBase64String(ByteArray)
 
     End Function
 
