@@ -89,8 +89,7 @@ Public Class Common
 
 #Region "Get SELECT OPTIONS"
     Protected Function GetUserDD() As String
-        Dim s As String = u.DDSetSelected(f.ActiveUserList(Me.s.CompanyKey, "Show All", "0", 0L, 0L), Me.s.UserKey)
-        Return s
+        Return u.DDSetSelected(f.ActiveUserList(Me.s.CompanyKey, "Show All", "0", 0L, 0L), Me.s.UserKey)
 
     End Function
 #End Region

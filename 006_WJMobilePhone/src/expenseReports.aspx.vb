@@ -151,8 +151,7 @@ Public Class expenseReports
     End Function
 
 	Protected Function loadData() As String
-        Dim rv As String = SerializeDataTable(ds.Tables(0), "ExpenseEnvelopeKey|EnvelopeNumber")
-        Return rv
+        Return SerializeDataTable(ds.Tables(0), "ExpenseEnvelopeKey|EnvelopeNumber")
 	End Function 'loadData
 
     Private Sub upload()

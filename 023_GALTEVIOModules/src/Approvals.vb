@@ -143,9 +143,7 @@ Public Class Approvals
         d.RemoveParameters(False)
         d.AddParameter("@UserKey", userKey)
         d.AddParameter("@GetCustomFieldKeys", 0)
-        Dim dt As DataTable = d.ExecuteDataTable("spApprovalGetCFRequests")
-
-        Return dt
+        Return d.ExecuteDataTable("spApprovalGetCFRequests")
     End Function
 
     Function processApproval(ByVal request As ASObject) As ASObject
@@ -798,10 +796,9 @@ Public Class Approvals
         Dim CalEventPhoneEmailLine As String
         Dim mailer As New GALTEVIO.Framework.SMTP(s)
         Dim sMessage As String
-        Dim IDCalenderEvent As Long = CalendarKey
 
         d.RemoveParameters(False)
-        d.AddParameter("@CalendarKey", SqlDbType.Int, 16, IDCalenderEvent)
+        d.AddParameter("@CalendarKey", SqlDbType.Int, 16, CalendarKey)
         Dim rowCalendar As DataRow = d.ExecuteDataRow("sptCalendarGet")
 
         Dim sCalEventSubject As String = u.OverrideNull(rowCalendar("Subject"), "")

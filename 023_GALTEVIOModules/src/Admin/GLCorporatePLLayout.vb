@@ -29,9 +29,7 @@ Public Class GLCorporatePLLayout
         d.RemoveParameters(False)
         d.AddParameter("@ColumnSetKey", columnSetKey)
 
-        Dim ds As DataSet = d.ExecuteDataset("sptColumnSetGet")
-
-        Return ds
+        Return d.ExecuteDataset("sptColumnSetGet")
     End Function
 
     Public Overrides Function updateData(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject

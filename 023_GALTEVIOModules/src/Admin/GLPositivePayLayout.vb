@@ -33,8 +33,7 @@ Public Class GLPositivePayLayout
     Private Overloads Function getData(ByVal flatFileKey As Long) As DataSet
         db.RemoveParameters(False)
         db.AddParameter("@FlatFileKey", flatFileKey)
-        Dim ds As DataSet = db.ExecuteDataset("sptFlatFileGet")
-        Return ds
+        Return db.ExecuteDataset("sptFlatFileGet")
     End Function
 
 

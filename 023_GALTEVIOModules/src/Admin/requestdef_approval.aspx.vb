@@ -381,7 +381,6 @@ Namespace Admin
     Private Function GetNames(ByVal lType As Short) As String
 
       Dim dv As DataView
-      Dim sHTML As String
       'Populate Available
       '
       d.RemoveParameters(False)
@@ -389,8 +388,7 @@ Namespace Admin
       d.AddParameter("@Type", lType, 0, 0)
       dv = d.ExecuteDataView("sptUserGetListByType")
 
-      sHTML = u.DDBuildDropDown(dv, "UserName", "UserKey", False)
-      Return sHTML
+      Return u.DDBuildDropDown(dv, "UserName", "UserKey", False)
     End Function
     Protected Function AvailableDD() As String
 

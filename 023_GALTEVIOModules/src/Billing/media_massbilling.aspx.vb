@@ -879,8 +879,7 @@ Public Class media_massbilling
     End Function
 
     Protected Function GLCompanyDD() As String
-        Dim sOptions As String = f.GetGLCompanyDD(s, 1, "No Companies", mlGLCompanyKey, True)
-        Return sOptions
+        Return f.GetGLCompanyDD(s, 1, "No Companies", mlGLCompanyKey, True)
     End Function
 
     ''' <summary>

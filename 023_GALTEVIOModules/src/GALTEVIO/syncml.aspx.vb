@@ -16,11 +16,10 @@ Public Class SyncML
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim Cntx As System.Web.HttpContext = Context
         Dim oSync As New GALTEVIO.Framework.Sync.SyncML
         ' The engine receives the whole HTTP context, reading the request and writing the reply;
         ' this handler writes nothing itself.
-        oSync.processRequest(Cntx)
+        oSync.processRequest(Context)
 
     End Sub
 

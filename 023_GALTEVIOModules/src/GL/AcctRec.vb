@@ -53,12 +53,10 @@ Namespace GL
     End Function
 
     Private Function getIncreases(ByVal GlAccountRecKey As Long, Optional ByVal GlAccountKey As Long = 0) As DataTable
-      Dim table As DataTable
       d.RemoveParameters(False)
       d.AddParameter("@GLAccountRecKey", GlAccountRecKey, 0, 0)
       d.AddParameter("@GLAccountKey", GlAccountKey, 0, 0)
-      table = d.ExecuteDataTable("sptGLAccountRecIncreaseList")
-      Return table
+      Return d.ExecuteDataTable("sptGLAccountRecIncreaseList")
     End Function
 
     Private Function getDecreases(ByVal GlAccountRecKey As Long, Optional ByVal GlAccountKey As Long = 0) As DataTable

@@ -160,8 +160,7 @@ Namespace Media
                 addSpecialLine(dataItem, item("prem"), item("origPrem"), "prem", True)
                 addSpecialLine(dataItem, item("oc"), item("origOC"), "oc", True)
             End With
-            Dim response As POUpdateResponse = updatePO(dataItem)
-            Return response
+            Return updatePO(dataItem)
         End Function
 
 #End Region

@@ -162,9 +162,7 @@ Partial Public Class Diary
 		strSubSQL = strSubSQL & " and ISNULL(a.VisibleToClient, 0) >= " & visibleToClient
 
 		strSubSQL = strSubSQL & " order by a.DateUpdated"
-		Dim dt As DataTable = dal.ExecuteDataTable(CommandType.Text, strSubSQL)
-
-		Return dt
+		Return dal.ExecuteDataTable(CommandType.Text, strSubSQL)
 	End Function
 
 	Public Function getOtherReplies(ByVal request As ASObject) As ASObject

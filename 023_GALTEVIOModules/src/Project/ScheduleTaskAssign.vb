@@ -434,10 +434,7 @@ Public Class ScheduleTaskAssign
 
         sSQL += " Order By ti.WorkDate "
 
-        Dim dtTime As DataTable
-        dtTime = d.ExecuteDataTable(CommandType.Text, sSQL)
-
-        Return dtTime
+        Return d.ExecuteDataTable(CommandType.Text, sSQL)
 
     End Function
 

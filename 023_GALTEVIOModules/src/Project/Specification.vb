@@ -380,9 +380,7 @@ Public Class Specification
     Public Function DeleteSpecifications(ByVal mlCustomFieldKey, ByVal mlSpecSheetKey) As GALTEVIO.Framework.DAL
         Dim lnCount As Integer
 
-        Dim odal As GALTEVIO.Framework.DAL
-        odal = DeleteSpecs(mlCustomFieldKey, mlSpecSheetKey)
-        Return odal
+        Return DeleteSpecs(mlCustomFieldKey, mlSpecSheetKey)
 
     End Function
 

@@ -119,8 +119,7 @@ Namespace Root
 			' last, because the result sits inside a double-quoted href.
 			sUserName = HttpUtility.JavaScriptStringEncode(sUserName).Replace("%", "%25")
 			sUserName = HttpUtility.HtmlAttributeEncode(sUserName)
-			Dim sAnchor As String = "<a class=ul href=""javascript:Select('" & sUserName & "');"">Select</a>"
-			Return sAnchor
+			Return "<a class=ul href=""javascript:Select('" & sUserName & "');"">Select</a>"
 		End Function
 	End Class
 End Namespace

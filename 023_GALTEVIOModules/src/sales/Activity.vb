@@ -190,9 +190,7 @@ Public Class Activity
         d.AddParameter("@CompanyKey", companyKey)
         d.AddParameter("@ActivityDate", ActivityDate)
         d.AddParameter("@Subject", Subject)
-        Dim dt As DataTable
-        dt = d.ExecuteDataTable("sptActivityFindActivity")
-        Return dt
+        Return d.ExecuteDataTable("sptActivityFindActivity")
 
     End Function
 

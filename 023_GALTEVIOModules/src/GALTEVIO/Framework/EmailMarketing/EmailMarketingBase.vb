@@ -687,9 +687,7 @@ Namespace Global.GALTEVIO.Framework.EmailMarketing
             d.AddParameter("CompanyKey", companyKey)
             d.AddParameter("ExternalMarketingKey", memberId)
             d.AddParameter("Email", email)
-            Dim emailInfo As DataRow = d.ExecuteDataRow("sptMailingListFindUser")
-
-            Return emailInfo
+            Return d.ExecuteDataRow("sptMailingListFindUser")
         End Function
 
     End Class

@@ -168,8 +168,7 @@ Namespace Global.GALTEVIO.Framework.ReportManager
             Dim dv As DataView = mDV.Table.Copy.DefaultView
             dv.RowFilter = "ViewKey = " & ViewKey
             If dv.Count > 0 Then
-                Dim drv As DataRowView = dv(0)
-                Return drv
+                Return dv(0)
             Else
                 Return Nothing
             End If
