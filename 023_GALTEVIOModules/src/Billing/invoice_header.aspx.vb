@@ -1343,8 +1343,7 @@ Public Class invoice_header
     End Function
 
     Protected Function ProjectLocked() As Boolean
-        Dim bLocked As Boolean = False
-        Return bLocked
+        Return False
     End Function
 
     Protected Function GLCompanyLocked() As Boolean
@@ -1358,8 +1357,7 @@ Public Class invoice_header
     End Function
 
     Protected Function OfficeLocked() As Boolean
-        Dim bLocked As Boolean = False
-        Return bLocked
+        Return False
     End Function
 End Class
 End Namespace

@@ -1776,15 +1776,11 @@ Public Class invoice_line
     End Function
 
     Protected Function ProjectVisible() As Boolean
-        Dim bRetVal As Boolean = True
-
-        Return bRetVal
+        Return True
     End Function
 
     Protected Function ProjectLocked() As Boolean
-        Dim bRetVal As Boolean = False
-
-        Return bRetVal
+        Return False
     End Function
 
 End Class

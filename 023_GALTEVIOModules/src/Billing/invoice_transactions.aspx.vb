@@ -406,9 +406,7 @@ Public Class invoice_transactions
     ''' Always returns False.
     ''' </summary>
     Protected Function ProjectLocked() As Boolean
-        Dim bProjectLocked As Boolean = False
-
-        Return bProjectLocked
+        Return False
 
     End Function
 

@@ -611,7 +611,7 @@ Namespace Media
 				oDataRow("InvoiceLineKey") = lInvoiceLineKey
 				oDataRow("Closed") = u.DBValue(Request.Form("Closed_" & i))
 				If bUpdateQty Then
-					If u.ValidateNumber(CStr(sQuantity), "The quantity '" & sQuantity & "' for " & Request.Form("DetailOrderDate_" & i) & " is not a valid number") Then
+					If u.ValidateNumber(sQuantity, "The quantity '" & sQuantity & "' for " & Request.Form("DetailOrderDate_" & i) & " is not a valid number") Then
 						oDataRow("Quantity") = u.DBValue(sQuantity)
 					Else
 						oDataRow("Quantity") = 0
@@ -1421,9 +1421,7 @@ Namespace Media
 
 		Protected Function ProjectLocked() As Boolean
 			'-------------------------------------------------------------------------------------------------
-			Dim bLockFlag As Boolean = False
-
-			Return bLockFlag
+			Return False
 			'-------------------------------------------------------------------------------------------------
 		End Function
 

@@ -1070,9 +1070,7 @@ Public Class bc_header
 
 
   Protected Function ProjectLocked() As Boolean
-    Dim bLocked As Boolean = False
-
-    Return bLocked
+    Return False
   End Function
 
   Protected Function CompanyLocked() As Boolean

@@ -1024,9 +1024,7 @@ Public Class io_detail
   End Sub
 
   Protected Function ProjectLocked() As Boolean
-    Dim bRetVal As Boolean = False
-
-    Return bRetVal
+    Return False
   End Function
 
   Protected Sub GetOverBudgetWarning(ByVal lProjectKey As Long, ByVal lTaskKey As Long, ByVal lItemKey As Long)

@@ -1327,8 +1327,7 @@ Public Class io_header
 
   End Sub
   Protected Function ProjectLocked() As Boolean
-    Dim bLocked As Boolean = False
-    Return bLocked
+    Return False
   End Function
   Protected Function CompanyLocked() As Boolean
     Dim bLocked As Boolean = False

@@ -1049,9 +1049,7 @@ Namespace Purchasing
 
 		Protected Function ProjectLocked() As Boolean
 
-			Dim bResult As Boolean = False
-
-			Return bResult
+			Return False
 
 		End Function
 

@@ -792,8 +792,7 @@ Namespace Purchasing
 		End Sub
 
 		Protected Function ProjectLocked() As Boolean
-			Dim bLock As Boolean = False
-			Return bLock
+			Return False
 		End Function
 
 		Private Sub ProjectValidations()

@@ -448,8 +448,7 @@ Public Class quote_detail
     End Function
 
     Protected Function ProjectLocked() As Boolean
-        Dim bRet As Boolean = False
-        Return bRet
+        Return False
     End Function
 
     Protected Function CompanyLocked() As Boolean

@@ -1235,9 +1235,7 @@ Namespace Purchasing
 
         Protected Function ProjectLocked() As Boolean
 
-            Dim bProjectLocked As Boolean = False
-
-            Return bProjectLocked
+            Return False
 
         End Function
 
@@ -1247,9 +1245,7 @@ Namespace Purchasing
         ''' </summary>
         Protected Function ClientLocked() As Boolean
 
-            Dim bClientLocked As Boolean = False
-
-            Return bClientLocked
+            Return False
 
         End Function
 
