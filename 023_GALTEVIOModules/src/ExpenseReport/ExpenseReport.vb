@@ -613,11 +613,11 @@ Namespace ExpenseReport
 				Return response
 			End If
 
-			Dim smpt As New GALTEVIO.Framework.SMTP(companyKey)
+			Dim smtp As New GALTEVIO.Framework.SMTP(companyKey)
 
 			If ApproverEmail.Length > 0 Then
 				If (ApproverEmail <> UserEmail) Then
-					With smpt
+					With smtp
 						If .GetBodyFromPage(companyKey, "expensereport", BuildLink("email_expensereport.aspx", "UserKey=" & userKey & "&ExpenseEnvelopeKey=" & ExpenseEnvelopeKey & "&CompanyKey=" & companyKey & "&Action=1"), True) Then
 							.Subject = "An expense report has been sent to you for your approval"
 							.AddTo(OverrideNull(ApproverEmail))
@@ -678,10 +678,10 @@ Namespace ExpenseReport
 				fn.LogEvent(session, "Expense Report", ExpenseEnvelopeKey, "Unapproved", 0, Message, EnvelopeNumber)
 			End If
 
-			Dim smpt As New GALTEVIO.Framework.SMTP(companyKey)
+			Dim smtp As New GALTEVIO.Framework.SMTP(companyKey)
 			If UserEmail.Length > 0 Then
 				If (UserEmail <> EmailFromAddress) Then
-					With smpt
+					With smtp
 						Dim MessageBody As String = "Your expense envelope has been unapproved.<br>"
 						MessageBody &= "<b>Envelope:</b> " & EnvelopeNumber & "<br>"
 						MessageBody &= "<b>Comments:</b> " & Replace(OverrideNull(ApprovalComments), vbCrLf, "<br>")
@@ -743,7 +743,7 @@ Namespace ExpenseReport
 			Dim userRow As DataRow = fn.GetUserRow(userKey)
 			If Not IsNothing(userRow) Then UserEmail = OverrideNull(userRow("Email"))
 
-			Dim smpt As New GALTEVIO.Framework.SMTP(companyKey)
+			Dim smtp As New GALTEVIO.Framework.SMTP(companyKey)
 			Dim MessageBody As String
 
 			If OverrideNull(dr("Email")).Length > 0 Then
@@ -752,7 +752,7 @@ Namespace ExpenseReport
 				MessageBody &= "<b>Expense Report:</b> " & OverrideNull(dr("EnvelopeNumber")) & "<br>"
 				MessageBody &= "<b>Comments:</b> " & Replace(OverrideNull(dr("ApprovalComments")), vbCrLf, "<br>")
 
-				With smpt
+				With smtp
 					.Subject = "Your expense report has been approved"
 					.AddTo(OverrideNull(dr("Email")))
 					.From = UserEmail
@@ -762,13 +762,13 @@ Namespace ExpenseReport
 				End With
 			End If
 
-			smpt = New GALTEVIO.Framework.SMTP(companyKey)
+			smtp = New GALTEVIO.Framework.SMTP(companyKey)
 
 			If OverrideNull(dr("NotifyEmail")).Length > 0 Then
 				MessageBody = "The following expense report has been approved.<br>"
 				MessageBody &= "<b>Expense Report:</b> " & OverrideNull(dr("EnvelopeNumber")) & "<br>"
 				MessageBody &= "<b>Comments:</b> " & Replace(OverrideNull(dr("ApprovalComments")), vbCrLf, "<br>")
-				With smpt
+				With smtp
 					.Subject = "An expense report has been approved"
 					.AddTo(OverrideNull(dr("NotifyEmail")))
 					.From = UserEmail
@@ -841,10 +841,10 @@ Namespace ExpenseReport
 				fn.LogEvent(session, "Expense Report", ExpenseEnvelopeKey, "Rejected", 0, Message, EnvelopeNumber)
 			End If
 
-			Dim smpt As New GALTEVIO.Framework.SMTP(companyKey)
+			Dim smtp As New GALTEVIO.Framework.SMTP(companyKey)
 			If UserEmail.Length > 0 Then
 				If (UserEmail <> EmailFromAddress) Then
-					With smpt
+					With smtp
 						Dim MessageBody As String = "Your expense envelope has been rejected.<br>"
 						MessageBody &= "<b>Envelope:</b> " & EnvelopeNumber & "<br>"
 						MessageBody &= "<b>Comments:</b> " & Replace(OverrideNull(ApprovalComments), vbCrLf, "<br>")

@@ -1998,7 +1998,7 @@ Namespace Purchasing
 			Dim dv As DataView
 			Dim sSQL As String
 			Dim restrictedToCompany As Boolean = False
-			Dim dummyKey As Long = 0
+			Dim validKey As Long = 0
 			Dim invoiceNumber As String = ""
 			Dim projectCurrencyID As String = ""
 
@@ -2142,21 +2142,21 @@ Namespace Purchasing
 				End If
 
 				If restrictedToCompany And glCompanyKey > 0 Then
-					dummyKey = f.ValidOfficeRestrict(.companyKey, .getFieldValue("OfficeKey"), -1, glCompanyKey, 0, "transactions")
+					validKey = f.ValidOfficeRestrict(.companyKey, .getFieldValue("OfficeKey"), -1, glCompanyKey, 0, "transactions")
 				Else
-					dummyKey = f.ValidOffice(.companyKey, .getFieldValue("OfficeKey"), -1)
+					validKey = f.ValidOffice(.companyKey, .getFieldValue("OfficeKey"), -1)
 				End If
 
-				If dummyKey > 0 Then
-					officeKey = dummyKey
+				If validKey > 0 Then
+					officeKey = validKey
 				End If
 
 				.setEntityKey("OfficeKey", officeKey)
 
-				dummyKey = f.ValidClassID(.companyKey, .getFieldValue("ClassKey"), -1)
+				validKey = f.ValidClassID(.companyKey, .getFieldValue("ClassKey"), -1)
 
-				If dummyKey > 0 Then
-					classKey = dummyKey
+				If validKey > 0 Then
+					classKey = validKey
 				End If
 
 				.setEntityKey("ClassKey", classKey)
@@ -2165,11 +2165,11 @@ Namespace Purchasing
 				.setEntityKey("ClientKey", f.ValidClient(.companyKey, .getFieldValue("ClientKey"), ClientType.Vendor, -1))
 				.setEntityKey("ExpenseAccountKey", f.ValidGLAccount(.companyKey, .getFieldValue("ExpenseAccountKey"), GLAccountType.None, False, -1, .userKey))
 
-				dummyKey = f.validUser(.companyKey, .getFieldValue("ApprovedByKey"), UserType.None, -1)
+				validKey = f.validUser(.companyKey, .getFieldValue("ApprovedByKey"), UserType.None, -1)
 
-				If Not dummyKey > 0 Then dummyKey = .userKey
+				If Not validKey > 0 Then validKey = .userKey
 
-				.setEntityKey("ApprovedByKey", dummyKey)
+				.setEntityKey("ApprovedByKey", validKey)
 
 				.validBoolean("Approved", False)
 
@@ -2218,14 +2218,14 @@ Namespace Purchasing
 				.validLength("ShortDescription", 2000)
 				.validLength("InvoiceNumber", 50)
 
-				Dim dummy1 As Double
-				Dim dummy2 As Double
+				Dim convertedTotalCost As Double
+				Dim convertedGrossAmount As Double
 
-				dummy1 = .convertLineAmount("TotalCost", "ExchangeRate", "PExchangeRate")
-				dummy2 = .convertLineAmount("GrossAmount", "ExchangeRate", "PExchangeRate")
+				convertedTotalCost = .convertLineAmount("TotalCost", "ExchangeRate", "PExchangeRate")
+				convertedGrossAmount = .convertLineAmount("GrossAmount", "ExchangeRate", "PExchangeRate")
 
-				.setFieldValue("PTotalCost", dummy1)
-				.setFieldValue("BillableCost", dummy2)
+				.setFieldValue("PTotalCost", convertedTotalCost)
+				.setFieldValue("BillableCost", convertedGrossAmount)
 
 				Return Not .rowErrorsExist
 			End With

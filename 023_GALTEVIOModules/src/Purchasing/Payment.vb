@@ -219,7 +219,7 @@ Public Class Payment
 	Public Overrides Function updateData(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 		If Not initRequest(request, True) Then Return response
 		Dim paymentKey As Long = -1
-		Dim spp As Boolean = False
+		Dim postAfterSave As Boolean = False
 		Dim header As com.TheSilentGroup.Fluorine.ASObject
 		Dim invoices As com.TheSilentGroup.Fluorine.ASObject
 		Dim expenses As com.TheSilentGroup.Fluorine.ASObject
@@ -279,7 +279,7 @@ Public Class Payment
 			CCCs("deletedItems") = New Object() {}
 			' In this shape, Posted = 1 asks for the payment to be posted inside the same
 			' transaction, after it is saved.
-			If u.OverrideBlank(header("Posted"), 0) = 1 Then spp = True
+			If u.OverrideBlank(header("Posted"), 0) = 1 Then postAfterSave = True
 		Else
 			header = parms("payment")
 			invoices = parms("invoices")
@@ -317,7 +317,7 @@ Public Class Payment
 		OverApplyCheck(header)
 		' Posting runs only when nothing before it failed. A posting error also rolls back the
 		' save.
-		If Not errorsExist And spp Then
+		If Not errorsExist And postAfterSave Then
 			Dim glCompanyKey As Long = u.OverrideBlank(header("GLCompanyKey"), 0)
 			Dim checkNumber As String = u.OverrideBlank(header("CheckNumber"))
 			Dim vendorID As String = u.OverrideBlank(header("VendorID"))

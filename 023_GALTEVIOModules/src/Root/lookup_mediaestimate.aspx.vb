@@ -121,19 +121,19 @@ Public Class lookup_mediaestimate
     Private Sub GetList()
 
         Dim oActive As DataView
-        Dim strGLComapnyKey As String = ""
+        Dim strRowFilter As String = ""
 
         ' Populate the grid
         If miSearchGLCompany = 1 And s.UseGLCompanies = True Then
-            strGLComapnyKey = "FilterGLCompanyKey = " & mlGLCompanyKey
+            strRowFilter = "FilterGLCompanyKey = " & mlGLCompanyKey
         End If
 
         ' A client key of 0 or less adds no client condition.
         If mlClientKey > 0 Then
-            If Len(strGLComapnyKey) > 0 Then
-                strGLComapnyKey = strGLComapnyKey + " AND "
+            If Len(strRowFilter) > 0 Then
+                strRowFilter = strRowFilter + " AND "
             End If
-            strGLComapnyKey = strGLComapnyKey + "ClientKey = " & mlClientKey
+            strRowFilter = strRowFilter + "ClientKey = " & mlClientKey
         End If
 
         d.RemoveParameters(False)
@@ -146,7 +146,7 @@ Public Class lookup_mediaestimate
         oActive = d.ExecuteDataView("sptMediaEstimateGetActiveList")
         ' Filtering happens on the returned view, not in the procedure. An empty string leaves all
         ' rows.
-        oActive.RowFilter = strGLComapnyKey
+        oActive.RowFilter = strRowFilter
 
         ' The fallbacks below run only on first load.
         If Not IsPostBack Then
@@ -163,7 +163,7 @@ Public Class lookup_mediaestimate
 
                     oActive = d.ExecuteDataView("sptMediaEstimateGetActiveList")
                     ' The new view has no filter, so it must be reapplied here too.
-                    oActive.RowFilter = strGLComapnyKey
+                    oActive.RowFilter = strRowFilter
                 End If
             Else
                 d.RemoveParameters(False)
@@ -174,7 +174,7 @@ Public Class lookup_mediaestimate
                 d.AddParameter("@SearchMode", msSearchMode, 0, 0)
 
                 oActive = d.ExecuteDataView("sptMediaEstimateGetActiveList")
-                oActive.RowFilter = strGLComapnyKey
+                oActive.RowFilter = strRowFilter
             End If
         End If
 

@@ -368,7 +368,7 @@ Public Class WebDAV
   End Sub
 
   Private Sub updateSecurityFromConversion()
-    Dim wes As Long
+    Dim webDavSecurityKey As Long
 
     oCN.RemoveParameters(False)
     oCN.AddParameter("@CompanyKey", companyKey, 0, 0)
@@ -387,10 +387,10 @@ Public Class WebDAV
     oCN.AddParameter("@RenameMoveFile", OverrideBlank(parms("renameMoveFile"), 0, ""), 0, 0)
 
     oCN.ExecNonQuery("sptWebDavSecurityUpdate")
-    wes = oCN.ReturnValue
+    webDavSecurityKey = oCN.ReturnValue
 
     oCN.RemoveParameters(False)
-    oCN.ExecNonQuery(CommandType.Text, "UPDATE tDAFolderRight SET WebDavSecurityKey = " & wes.ToString & " WHERE FolderKey = " & OverrideBlank(parms("folderKey"), 0, "").ToString & " AND Entity = '" & OverrideBlank(parms("oldEntity")).Replace("'", "''") & "' AND EntityKey = " & OverrideBlank(parms("entityKey"), 0, "").ToString, True)
+    oCN.ExecNonQuery(CommandType.Text, "UPDATE tDAFolderRight SET WebDavSecurityKey = " & webDavSecurityKey.ToString & " WHERE FolderKey = " & OverrideBlank(parms("folderKey"), 0, "").ToString & " AND Entity = '" & OverrideBlank(parms("oldEntity")).Replace("'", "''") & "' AND EntityKey = " & OverrideBlank(parms("entityKey"), 0, "").ToString, True)
 
   End Sub
 
@@ -874,13 +874,10 @@ Public Class WebDAV
 
   Private Function getAmazonWD() As AmazonWebDAV
     Dim webDavOptions As WebDAVServerOptions
-    Dim amazonWD As AmazonWebDAV
 
     webDavOptions = f.GetWebDAVServerOptions(companyKey, CInt(OverrideBlank(parms("ProjectKey"), 0, "")))
 
-    amazonWD = AmazonWebDAV.getAmazonWD(userKey, companyKey, Context.Server, webDavOptions)
-
-    Return amazonWD
+    Return AmazonWebDAV.getAmazonWD(userKey, companyKey, Context.Server, webDavOptions)
   End Function
 
 End Class

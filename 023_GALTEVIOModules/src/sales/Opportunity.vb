@@ -651,10 +651,10 @@ Namespace sales
                 Dim leadKey2 As Long
                 If customFields.Count > 0 Then
                     fieldSetKey = customFieldLookup("fieldSetKey")
-                    Dim lddd As String() = LeadKeys.Split(",")
+                    Dim leadKeyList As String() = LeadKeys.Split(",")
                     Dim iii As Long
-                    For iii = 0 To lddd.Length - 1
-                        leadKey2 = lddd.GetValue(iii)
+                    For iii = 0 To leadKeyList.Length - 1
+                        leadKey2 = leadKeyList.GetValue(iii)
                         If customFields.Count > 0 Then
                             For Each fieldDefKey In customFields.Keys
                                 d.RemoveParameters()

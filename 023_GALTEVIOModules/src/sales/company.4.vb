@@ -17,20 +17,20 @@ Namespace sales
 
             If val.ContainsKey("importedItems") Then
                 Dim insert As New ArrayList
-                Dim ckpl As New Hashtable
+                Dim productKeysByName As New Hashtable
                 d.RemoveParameters()
                 d.AddParameter("@ClientKey", key)
                 dt = d.ExecuteDataTable("sptClientProductGetList")
                 If d.Populated Then
                     For Each row As DataRow In dt.Rows
-                        ckpl.Add(row("ProductName"), row("ClientProductKey"))
+                        productKeysByName.Add(row("ProductName"), row("ClientProductKey"))
                     Next
                 End If
 
                 rs = val("importedItems")
                 For i = 0 To rs.Length - 1
                     iObj = CType(rs.GetValue(i), com.TheSilentGroup.Fluorine.ASObject)
-                    If Not ckpl.ContainsKey(iObj("ProductName")) Then
+                    If Not productKeysByName.ContainsKey(iObj("ProductName")) Then
                         iObj("ClientProductKey") = (i + 1) * -1
                         insert.Add(iObj)
                     End If
