@@ -106,8 +106,8 @@ Partial Class project_files
 				msRootPath = u.EndsWith(u.GetAppSetting("FileRoot"), gsSlash) & s.CompanyKey & gsSlash & kFilesFolder
 				msSearchText = u.DBSafe(u.OverrideBlank(Request.Form.Item("SearchText")))
 				mbWholeWords = u.DBBool(Request.Form.Item("WholeWords"))
-				miSearchType = CShort(u.OverrideBlank(Request.Form.Item("SearchType"), 1))
-				miLookIn = CShort(u.OverrideBlank(Request.Form.Item("LookIn"), 1))
+				miSearchType = CShort(u.OverrideBlank(Request.Form.Item("SearchType"), kExactPhrase))
+				miLookIn = CShort(u.OverrideBlank(Request.Form.Item("LookIn"), kCurrentProject))
 				miShowThumbnails = CShort(u.OverrideBlank(Request.Form.Item("ShowThumbnails"), 1))
 				If msFileName.Length = 0 And msSearchText.Length = 0 Then
 					u.ErrorAdd("You must supply at a file name or search text")

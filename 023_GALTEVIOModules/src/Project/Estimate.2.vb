@@ -70,7 +70,7 @@ Partial Public Class Estimate
 		
 		' A blank EstType defaults to 2 and blank keys default to 0. projectKey, campaignKey and
 		' leadKey above 0 later trigger the event log entries.
-		estType = OverrideBlank(estimate("EstType"), 2, "")
+		estType = OverrideBlank(estimate("EstType"), BY_TASK_SERVICE, "")
 		estimateKey = OverrideBlank(estimate("EstimateKey"), 0, "")
 		projectKey = OverrideBlank(estimate("ProjectKey"), 0, "")
 		campaignKey = OverrideBlank(estimate("CampaignKey"), 0, "")

@@ -177,15 +177,15 @@ Partial Public Class Estimate
 			' Case values are the BY_ constants. Types 5 to 8 require no task, service or person
 			' key on labor lines.
 			Select Case EstimateType
-				Case 1
+				Case BY_TASK_ONLY
 					.required("TaskKey")
-				Case 2
+				Case BY_TASK_SERVICE
 					.required("TaskKey")
 					.required("ServiceKey")
-				Case 3
+				Case BY_TASK_PERSON
 					.required("TaskKey")
 					.required("UserKey")
-				Case 4
+				Case BY_SERVICE_ONLY
 					.required("ServiceKey")
 			End Select
 		End If

@@ -233,7 +233,7 @@ Public Class lookup_scheduletask
 				mhHideSelectKeys.Add(newLsTaskKey, "")
 			End If
 
-			If mdr.Item("TaskType") = 1 Then
+			If mdr.Item("TaskType") = kSUMMARY_TASK Then
 				HideSubtasks(newLsTaskKey)
 			End If
 		Next
