@@ -54,12 +54,12 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
 		}
 		public override int GetHashCode()
 		{
-			int num = this.PropertyInfo.GetHashCode();
+			int hash = this.PropertyInfo.GetHashCode();
 			if (AdditionalOperation != null)
 			{
-				num ^= AdditionalOperation.GetHashCode();
+				hash ^= AdditionalOperation.GetHashCode();
 			}
-			return num;
+			return hash;
 		}
 		public object GetValue(object obj)
 		{

@@ -165,11 +165,10 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             {
                 vVector = PropertyPath.MMtoCM(this.m_parentImage.DicomToUser(v, this.m_parentPlan));
                 roundingPrecision = 2.0;
-                string str = PropertyPath.GetRounded(vVector.x, roundingPrecision);
-                string str2 = PropertyPath.GetRounded(vVector.y, roundingPrecision);
-                string str3 = PropertyPath.GetRounded(vVector.z, roundingPrecision);
-                string value = "x: " + str + " y: " + str2 + " z: " + str3;
-                return new PropertyPath.FormattedValue(value, "cm");
+                string x = PropertyPath.GetRounded(vVector.x, roundingPrecision);
+                string y = PropertyPath.GetRounded(vVector.y, roundingPrecision);
+                string z = PropertyPath.GetRounded(vVector.z, roundingPrecision);
+                return new PropertyPath.FormattedValue("x: " + x + " y: " + y + " z: " + z, "cm");
             }
             return new PropertyPath.FormattedValue(string.Empty);
         }
@@ -193,7 +192,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             if (type == typeof(MetersetValue))
             {
                 MetersetValue ms = (MetersetValue)value;
-                int roundPlaces = 1;
+                int roundPlaces = m_defaultMUPrecision;
                 if (this.m_parentBeam.TreatmentUnit.OperatingLimits.MU != null && this.m_parentBeam.TreatmentUnit.OperatingLimits.MU.Precision.HasValue)
                 {
                     roundPlaces = this.m_parentBeam.TreatmentUnit.OperatingLimits.MU.Precision.Value;
@@ -275,7 +274,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             {
                 // The limit's own precision sets the decimals, with 2 used when the limit has
                 // none. With no limit the raw value is shown with unit "?".
-                string format = "F" + ((limit.Precision != null) ? limit.Precision.Value : 2);
+                string format = "F" + ((limit.Precision != null) ? limit.Precision.Value : m_defaultOperatingLimitPrecision);
                 return new PropertyPath.FormattedValue(value.ToString(format), limit.UnitString);
             }
             return new PropertyPath.FormattedValue(value.ToString(), "?");
@@ -284,11 +283,11 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
         {
             // Doubles declared in CYNOTEC.TPS types must have metadata with a real unit to be shown.
             // Doubles from other types fall back to raw text with unit "?".
-            bool flag = (pinfo.PropertyInfo as MemberInfo).DeclaringType.Namespace.Contains("CYNOTEC.TPS");
+            bool declaredInTps = (pinfo.PropertyInfo as MemberInfo).DeclaringType.Namespace.Contains("CYNOTEC.TPS");
             PropertyMetadata propertyMetadata = PropertyMetadata.FindFromPropertyList(pinfo);
             if (propertyMetadata == null)
             {
-                if (flag)
+                if (declaredInTps)
                 {
                     return new PropertyPath.FormattedValue(string.Empty);
                 }
@@ -296,7 +295,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             }
             else
             {
-                if (flag && propertyMetadata.PropertyUnit == PropertyUnit.NonNeeded)
+                if (declaredInTps && propertyMetadata.PropertyUnit == PropertyUnit.NonNeeded)
                 {
                     return new PropertyPath.FormattedValue(string.Empty);
                 }
@@ -322,7 +321,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
                 // reached.
                 if (propertyMetadata.PropertyUnit == PropertyUnit.Mm)
                 {
-                    return new PropertyPath.FormattedValue(GetRounded(PropertyPath.MMtoCM(value), propertyMetadata.Precision).ToString(), "cm");
+                    return new PropertyPath.FormattedValue(GetRounded(PropertyPath.MMtoCM(value), propertyMetadata.Precision), "cm");
                 }
                 string uniString = "?";
                 switch (propertyMetadata.PropertyUnit)
@@ -362,8 +361,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
                     default:
                         throw new ApplicationException("Internal error: unexpected PropertyUnit value");
                 }
-                var x = GetRounded(value, propertyMetadata.Precision);
-                return new PropertyPath.FormattedValue(x.ToString(), uniString);
+                return new PropertyPath.FormattedValue(GetRounded(value, propertyMetadata.Precision), uniString);
             }
         }
 
@@ -510,23 +508,20 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
                 // For a collection root type the element type's members are offered. Indexed
                 // properties are left out because they cannot be read without arguments. Public
                 // fields are included as well.
-                PropertyInfo[] array = PropertyPath.GetGenericTypeIfIEnumerable(this.m_rootType).GetProperties();
-                FieldInfo[] array2 = PropertyPath.GetGenericTypeIfIEnumerable(this.m_rootType).GetFields();
+                PropertyInfo[] properties = PropertyPath.GetGenericTypeIfIEnumerable(this.m_rootType).GetProperties();
+                FieldInfo[] fields = PropertyPath.GetGenericTypeIfIEnumerable(this.m_rootType).GetFields();
                 List<PropertyInfoEx> list = new List<PropertyInfoEx>();
-                PropertyInfo[] array3 = array;
-                for (int i = 0; i < array3.Length; i++)
+                for (int i = 0; i < properties.Length; i++)
                 {
-                    PropertyInfo propertyInfo = array3[i];
-                    bool flag = propertyInfo.GetIndexParameters().Any<ParameterInfo>();
-                    if (!flag)
+                    PropertyInfo propertyInfo = properties[i];
+                    if (!propertyInfo.GetIndexParameters().Any<ParameterInfo>())
                     {
                         list.Add(new PropertyInfoEx(propertyInfo));
                     }
                 }
-                FieldInfo[] array4 = array2;
-                for (int j = 0; j < array4.Length; j++)
+                for (int j = 0; j < fields.Length; j++)
                 {
-                    FieldInfo member = array4[j];
+                    FieldInfo member = fields[j];
                     list.Add(new PropertyInfoEx(member));
                 }
                 PropertyPath.sm_rootTypeProperties.Add(this.m_rootType, list.ToArray());
@@ -541,13 +536,13 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
         /// <returns></returns>
         public static Type GetGenericTypeIfIEnumerable(Type type)
         {
-            Type type2 = type;
+            Type result = type;
             IEnumerable<Type> parameterTypesOfImplementedIEnumerableInterfaces = PropertyPath.GetParameterTypesOfImplementedIEnumerableInterfaces(type);
             if (parameterTypesOfImplementedIEnumerableInterfaces.Any<Type>())
             {
-                type2 = parameterTypesOfImplementedIEnumerableInterfaces.First<Type>();
+                result = parameterTypesOfImplementedIEnumerableInterfaces.First<Type>();
             }
-            return type2;
+            return result;
         }
         /// <summary>
         /// Updates the property dictionary for each of the given properties.
@@ -632,10 +627,9 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             {
                 list.Add(inputType);
             }
-            IEnumerable<Type> result =
+            return
                 from t in list
                 select t.GetGenericArguments().First<Type>();
-            return result;
         }
         /// <summary>
         /// Returns true if the type passed in implements IEnumerable and has one generic type associated with it
