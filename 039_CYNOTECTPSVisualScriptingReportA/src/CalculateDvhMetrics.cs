@@ -228,8 +228,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
             // A cc output gives absolute volume, and any other output gives relative volume.
             VolumePresentation presentation = (metric.OutputUnit == DvhMetrics.Unit.CubicCentimeter) ? VolumePresentation.AbsoluteCm3 : VolumePresentation.Relative;
 
-            double volume = planSetup.GetVolumeAtDose(structure, doseValue, presentation);
-            return volume;
+            return planSetup.GetVolumeAtDose(structure, doseValue, presentation);
         }
 
         private void AddRow(Structure structure, PlanSetup planSetup, ReportTable table, DvhMetricsData.Metric metric)

@@ -347,10 +347,7 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
                 {
                     get
                     {
-                        var dvhObjectiveErrors = GetErrors("DvhObjective");
-                        var valueIsValid = dvhObjectiveErrors == null;
-
-                        return valueIsValid;
+                        return GetErrors("DvhObjective") == null;
                     }
                 }
 
@@ -358,20 +355,14 @@ namespace CYNOTEC.TPS.VisualScripting.ReportActionPack
                 {
                     get
                     {
-                        var goalErrors = GetErrors("Goal");
-                        var valueIsValid = goalErrors == null;
-
-                        return valueIsValid;
+                        return GetErrors("Goal") == null;
                     }
                 }
                 public bool IsMustValid
                 {
                     get
                     {
-                        var mustErrors = GetErrors("Must");
-                        var valueIsValid = mustErrors == null;
-
-                        return valueIsValid;
+                        return GetErrors("Must") == null;
                     }
                 }
 

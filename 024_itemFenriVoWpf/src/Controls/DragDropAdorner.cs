@@ -64,8 +64,7 @@ namespace item.FenriVo.Wpf.Controls
             // GetCursorPos returns screen pixels, and PointFromScreen converts them to layer
             // coordinates.
             GetCursorPos(out var lpMousePoint);
-            var point = fromElement.PointFromScreen(lpMousePoint);
-            return point;
+            return fromElement.PointFromScreen(lpMousePoint);
         }
 
         private Point GetAdornerPosition()

@@ -154,9 +154,7 @@ namespace FieldDRRAP.ViewModels
 
         private string GetTitle(Beam beam)
         {
-            var title = beam.Id;
-
-            return title;
+            return beam.Id;
         }
     }
 }
