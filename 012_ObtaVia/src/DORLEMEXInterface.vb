@@ -596,8 +596,7 @@ Public Class DORLEMEXInterface
                 If requiredVersion <> Common.serverVersion Then
                     writeMessage("About to check for update from server", ITHit.WebDAV.Logger.LogLevel.Warning)
                     Dim UA As New Update
-                    Dim r As Boolean = UA.getUpdate
-                    If Not r Then
+                    If Not UA.getUpdate Then
                         writeMessage("An error occurred during the update", ITHit.WebDAV.Logger.LogLevel.Warning)
                     End If
                 End If

@@ -496,8 +496,7 @@ Public MustInherit Class HierarchyItem
     Friend Function GetFullPath() As String
 
         ' Trimming makes folder and file paths end the same way as repositoryPath.
-        Dim fn = fileSystemInfo.FullName.TrimEnd("\")
-        Return fn
+        Return fileSystemInfo.FullName.TrimEnd("\")
     End Function
 
     Friend Function GetHierarchyPath() As String

@@ -406,8 +406,7 @@ Public Class Resource
     Public ReadOnly Property LastChunkSaved() As Date Implements IUploadProgress.LastChunkSaved
         Get
             If System.IO.File.Exists(fileSystemInfo.FullName) Then
-                Dim objResultFi As System.IO.FileInfo = New System.IO.FileInfo(fileSystemInfo.FullName)
-                Return objResultFi.LastWriteTimeUtc
+                Return New System.IO.FileInfo(fileSystemInfo.FullName).LastWriteTimeUtc
             End If
             ' For a Date, Nothing returns its default value when the file is absent.
             Return Nothing

@@ -1097,8 +1097,7 @@ Public Class Utilities
 
             Using response = request.GetResponse
                 Using sr As New StreamReader(response.GetResponseStream(), System.Text.Encoding.UTF8)
-                    Dim sline As String = sr.ReadToEnd()
-                    Return sline.ToString
+                    Return sr.ReadToEnd()
                 End Using
             End Using
         Catch ex As Exception
