@@ -90,7 +90,7 @@ namespace USBIOCOMLib {
 			// Asks the source for the connection point of the event interface whose IID is built
 			// above; every helper is advised on this one connection point.
 			m_ConnectionPointContainer.FindConnectionPoint(ref tmpGuid, out tempConnectionPoint);
-			m_ConnectionPoint = ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)(tempConnectionPoint));
+			m_ConnectionPoint = tempConnectionPoint;
 			m_aEventSinkHelpers = new System.Collections.ArrayList();
 		}
 		public void add_ReadComplete(USBIOCOMLib._IUSBIOInterfaceEvents_ReadCompleteEventHandler New) {

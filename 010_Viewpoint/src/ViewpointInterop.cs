@@ -156,8 +156,7 @@ namespace Viewpoint
             // A failed lookup surfaces from COM interop as an exception, and then the provider
             // stays uninitialised.
             m_ConnectionPointContainer.FindConnectionPoint(ref guid, out a_ConnectionPoint);
-            m_ConnectionPoint = (System.Runtime.InteropServices.ComTypes.IConnectionPoint)
-        a_ConnectionPoint;
+            m_ConnectionPoint = a_ConnectionPoint;
 
             // A fresh list is created only here, which runs only while m_ConnectionPoint is null,
             // so it holds sinks for the current connection point only.
@@ -643,8 +642,7 @@ namespace Viewpoint
                      45, 255, 189, 174, 186 });
 
             m_ConnectionPointContainer.FindConnectionPoint(ref guid, out a_ConnectionPoint);
-            m_ConnectionPoint = (System.Runtime.InteropServices.ComTypes.IConnectionPoint)
-        a_ConnectionPoint;
+            m_ConnectionPoint = a_ConnectionPoint;
 
             m_aEventSinkHelpers = new System.Collections.ArrayList();
         }
@@ -794,8 +792,7 @@ namespace Viewpoint
                      147, 223, 46, 99, 212 });
 
             m_ConnectionPointContainer.FindConnectionPoint(ref guid, out a_ConnectionPoint);
-            m_ConnectionPoint = (System.Runtime.InteropServices.ComTypes.IConnectionPoint)
-        a_ConnectionPoint;
+            m_ConnectionPoint = a_ConnectionPoint;
 
             m_aEventSinkHelpers = new System.Collections.ArrayList();
         }
