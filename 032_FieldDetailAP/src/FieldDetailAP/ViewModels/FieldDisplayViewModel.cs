@@ -35,7 +35,7 @@ namespace FieldDetailAP.ViewModels
             FieldDetails.Machine = _beam.TreatmentUnit.Id;
             FieldDetails.DoseRate = _beam.DoseRate;
             // The enum value 999 is shown as "-" rather than by its name.
-            FieldDetails.MLCPlanType = (int)_beam.MLCPlanType == 999 ? "-" : _beam.MLCPlanType.ToString();
+            FieldDetails.MLCPlanType = _beam.MLCPlanType == MLCPlanType.NotDefined ? "-" : _beam.MLCPlanType.ToString();
             FieldDetails.ToleranceTable = _beam.ToleranceTableLabel;
             FieldDetails.FieldAttachments = GetFieldAttachments(_beam);
 
