@@ -70,10 +70,10 @@ namespace EndFlowDocumentAP
             PrintDialog printDialog = new PrintDialog();
             
             // Set page orientation as landscape
-            bool convert = ((EndFlowDocumentViewModel.LocalDesignTimeDetails.SimpleDocumentProperties)m_designTimeDetails.Data).bLandscape;
+            bool landscape = ((EndFlowDocumentViewModel.LocalDesignTimeDetails.SimpleDocumentProperties)m_designTimeDetails.Data).bLandscape;
             // Applied before ShowDialog so the dialog opens already in landscape. The user can
             // still change it there.
-            if (convert == true) 
+            if (landscape == true) 
                 printDialog.PrintTicket.PageOrientation = PageOrientation.Landscape;
 
             // Create Paginator object for constructing flow document.
