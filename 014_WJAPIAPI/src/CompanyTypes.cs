@@ -23,9 +23,9 @@ namespace WJAPI.API
         public override void deleteHandler()
         {
             // Force system default for deletes
-            bool currentCompanyKey = Convert.ToBoolean(u.convertBoolean(u.GetAppSetting("AllowAPIDeletes"), false));
+            bool allowDeletes = Convert.ToBoolean(u.convertBoolean(u.GetAppSetting("AllowAPIDeletes"), false));
 
-            if (!currentCompanyKey)
+            if (!allowDeletes)
             {
                 responseInvalid();
                 return;
@@ -131,7 +131,7 @@ namespace WJAPI.API
 
                 // When isZap is 1, the rows are wrapped in one more list, so companyType holds a
                 // single element that is itself the row list.
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0L, "")) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0L, "") == 1)
                 {
                     ArrayList companyTypeData = new ArrayList();
                     companyTypeData.Add(getArrayListFromDataTable(dt));
@@ -157,7 +157,7 @@ namespace WJAPI.API
 
             ASObject tmpHash = new ASObject();
             ASObject resultData = new ASObject();
-            ASObject stuff = new ASObject();
+            ASObject importData = new ASObject();
 
             // Batches are capped at 100 records; a larger batch is rejected whole with code -500
             // before any record is processed, so nothing is saved.
@@ -192,10 +192,10 @@ namespace WJAPI.API
             {
                 tmpHash = new ASObject();
                 resultData = new ASObject();
-                stuff = new ASObject();
-                addCompanyTypeFields(stuff, arrayObject);
+                importData = new ASObject();
+                addCompanyTypeFields(importData, arrayObject);
 
-                resultData = edi.ProcessData(stuff);
+                resultData = edi.ProcessData(importData);
 
                 if (resultData.ContainsKey("errors"))
                 {
@@ -236,7 +236,7 @@ namespace WJAPI.API
 
             ASObject tmpHash = new ASObject();
             ASObject resultData = new ASObject();
-            ASObject stuff = new ASObject();
+            ASObject importData = new ASObject();
 
             // Same 1 to 100 batch rule as the post handler; both handlers send records through the
             // same import path.
@@ -267,10 +267,10 @@ namespace WJAPI.API
             {
                 tmpHash = new ASObject();
                 resultData = new ASObject();
-                stuff = new ASObject();
-                addCompanyTypeFields(stuff, arrayObject);
+                importData = new ASObject();
+                addCompanyTypeFields(importData, arrayObject);
 
-                resultData = edi.ProcessData(stuff);
+                resultData = edi.ProcessData(importData);
 
                 if (resultData.ContainsKey("errors"))
                 {

@@ -138,7 +138,7 @@ namespace WJAPI.API
                 // A missing or blank isZap counts as 0. With isZap=1 the rows are wrapped in one
                 // more array, so paymentMethod becomes a one-element array that holds the row
                 // list.
-                if (Convert.ToInt64(u.OverrideBlank(this.request.QueryString["isZap"], 0,"")) == 1)
+                if (u.OverrideBlank(this.request.QueryString["isZap"], 0,"") == 1)
                 {
                     ArrayList al = new ArrayList();
                     al.Add(getArrayListFromDataTable(rsPaymentMethods));
@@ -168,27 +168,27 @@ namespace WJAPI.API
         {
            
             EDI edi_utilities = new EDI(EDI.ImportType.PaymentMethods, this.companyKey, this.userKey);
-            ASObject rrpc = new ASObject();
+            ASObject result = new ASObject();
             ASObject res = new ASObject();
-            ASObject reda = new ASObject();
+            ASObject importData = new ASObject();
 
 
             // Batches are capped at 100 items: 101 gives -500 with 429, and an empty array gives
             // -501 with 400, before any item is processed.
             if (Convert.ToBoolean(((dynamic)((Hashtable)this.parms)["array"]).Length > 100))
             {
-                rrpc.Clear();
-                rrpc.Add("error", responseErrors(Convert.ToInt32("-500"),"paymentMethods"));
-                appendError(rrpc);
+                result.Clear();
+                result.Add("error", responseErrors(Convert.ToInt32("-500"),"paymentMethods"));
+                appendError(result);
                 setupResponse(this.context, StatusCodes.TOO_MANY_REQUESTS);
                 return;
             }
 
             if (Convert.ToBoolean(((dynamic)((Hashtable)this.parms)["array"]).Length == 0))
             {
-                rrpc.Clear();
-                rrpc.Add("error", responseErrors(Convert.ToInt32("-501"), "paymentMethods"));
-                appendError(rrpc);
+                result.Clear();
+                result.Add("error", responseErrors(Convert.ToInt32("-501"), "paymentMethods"));
+                appendError(result);
                 setupResponse(this.context, StatusCodes.BAD_REQUEST);
                 return;
             }
@@ -197,11 +197,11 @@ namespace WJAPI.API
             {
                 // New objects are created for every item so that no fields carry over from the
                 // previous item's request or result.
-                rrpc= new ASObject();
+                result= new ASObject();
                 res = new ASObject();
-                reda = new ASObject();
-                addPaymentMethodFields(reda, item);
-                 res = edi_utilities.ProcessData(reda);
+                importData = new ASObject();
+                addPaymentMethodFields(importData, item);
+                 res = edi_utilities.ProcessData(importData);
 
                 // Any errors key in the import result means the item failed. The item's gridKey,
                 // when given, is stored on the handler before responseErrors builds the error.
@@ -219,13 +219,13 @@ namespace WJAPI.API
                     // The new or updated key is returned encrypted, the same form that the get and
                     // delete handlers accept.
                     if (((Hashtable)res).ContainsKey("PaymentMethodKey")) {
-                        rrpc.Add("paymentMethodKey", Encrypt(Convert.ToString(((Hashtable)res)["PaymentMethodKey"])));
+                        result.Add("paymentMethodKey", Encrypt(Convert.ToString(((Hashtable)res)["PaymentMethodKey"])));
                     }
 
                     // On success the original request item is echoed back as given, not the stored
                     // record.
-                    rrpc.Add("data", item);
-                    appendSuccess(rrpc);
+                    result.Add("data", item);
+                    appendSuccess(result);
                 }
             }
             
@@ -240,35 +240,35 @@ namespace WJAPI.API
         {
 
             EDI edi_utilities = new EDI(EDI.ImportType.PaymentMethods, this.companyKey, this.userKey);
-            ASObject rrpc = new ASObject();
+            ASObject result = new ASObject();
             ASObject res = new ASObject();
-            ASObject reda = new ASObject();
+            ASObject importData = new ASObject();
 
             if (Convert.ToBoolean(((dynamic)((Hashtable)this.parms)["array"]).Length > 100))
             {
-                rrpc.Clear();
-                rrpc.Add("error", responseErrors(Convert.ToInt32("-500"), "paymentMethods"));
-                appendError(rrpc);
+                result.Clear();
+                result.Add("error", responseErrors(Convert.ToInt32("-500"), "paymentMethods"));
+                appendError(result);
                 setupResponse(this.context, StatusCodes.TOO_MANY_REQUESTS);
                 return;
             }
 
             if (Convert.ToBoolean(((dynamic)((Hashtable)this.parms)["array"]).Length == 0))
             {
-                rrpc.Clear();
-                rrpc.Add("error", responseErrors(Convert.ToInt32("-501"), "paymentMethods"));
-                appendError(rrpc);
+                result.Clear();
+                result.Add("error", responseErrors(Convert.ToInt32("-501"), "paymentMethods"));
+                appendError(result);
                 setupResponse(this.context, StatusCodes.BAD_REQUEST);
                 return;
             }
 
             foreach (ASObject item in (System.Collections.IEnumerable)((Hashtable)this.parms)["array"])
             {
-                rrpc = new ASObject();
+                result = new ASObject();
                 res = new ASObject();
-                reda = new ASObject();
-                addPaymentMethodFields(reda, item);
-                res = edi_utilities.ProcessData(reda);
+                importData = new ASObject();
+                addPaymentMethodFields(importData, item);
+                res = edi_utilities.ProcessData(importData);
 
                 if (((Hashtable)res).ContainsKey("errors")) {
                     ASObject error = new ASObject();
@@ -283,11 +283,11 @@ namespace WJAPI.API
 
                     if (((Hashtable)res).ContainsKey("PaymentMethodKey"))
                     {
-                        rrpc.Add("paymentMethodKey", Encrypt(Convert.ToString(((Hashtable)res)["PaymentMethodKey"])));
+                        result.Add("paymentMethodKey", Encrypt(Convert.ToString(((Hashtable)res)["PaymentMethodKey"])));
                     }
 
-                    rrpc.Add("data", item);
-                    appendSuccess(rrpc);
+                    result.Add("data", item);
+                    appendSuccess(result);
                 }
                 
             }

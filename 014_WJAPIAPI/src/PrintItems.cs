@@ -18,8 +18,8 @@ namespace WJAPI.API
 
 		public override void deleteHandler()
 		{
-			bool flag = Convert.ToBoolean(this.u.convertBoolean(this.u.GetAppSetting("AllowAPIDeletes"), false));
-			if (!flag)
+			bool allowDeletes = Convert.ToBoolean(this.u.convertBoolean(this.u.GetAppSetting("AllowAPIDeletes"), false));
+			if (!allowDeletes)
 			{
 				this.responseInvalid();
 				return;
@@ -31,7 +31,7 @@ namespace WJAPI.API
 			{
 				if (this.request.QueryString.HasKeys())
 				{
-					if (( default(object) == this.request.QueryString["printItemKey"]) || (this.request.QueryString["printItemKey"].Length <= 0))
+					if ((this.request.QueryString["printItemKey"] == null) || (this.request.QueryString["printItemKey"].Length <= 0))
 					{
 						this.errors.Add("-504");
 					}
@@ -39,9 +39,9 @@ namespace WJAPI.API
 					{
 						DataManager dataManager = new DataManager();
 						ArrayList arrayList = new ArrayList();
-						ASObject aSObject2 = new ASObject();
-						aSObject2["ItemKey"] = APIBase.Decrypt(this.request.QueryString["printItemKey"]);
-						arrayList.Add(aSObject2);
+						ASObject deleteParms = new ASObject();
+						deleteParms["ItemKey"] = APIBase.Decrypt(this.request.QueryString["printItemKey"]);
+						arrayList.Add(deleteParms);
 						dataManager.deletedItems = arrayList.ToArray();
 						remoteObjectRequest.clearParams();
 						remoteObjectRequest.addParam("lines", dataManager.toASObject());
@@ -64,7 +64,7 @@ namespace WJAPI.API
 		public override void getHandler()
 		{
 			RemoteObjectRequest remoteObjectRequest = new RemoteObjectRequest(this.companyKey, this.userKey);
-			long num = 0L;
+			long printItemKey = 0L;
 			Item item = new Item();
 			DataTable dataTable = new DataTable();
 			try
@@ -75,11 +75,11 @@ namespace WJAPI.API
 					{
 						if (this.request.QueryString["printItemKey"].Length > 0)
 						{
-							num = Convert.ToInt64(APIBase.Decrypt(this.request.QueryString["printItemKey"]));
+							printItemKey = Convert.ToInt64(APIBase.Decrypt(this.request.QueryString["printItemKey"]));
 							remoteObjectRequest.clearParams();
-							remoteObjectRequest.addParam("ItemKey", num);
-							ASObject aSObject = item.getData(remoteObjectRequest);
-							dataTable = (DataTable)((ASObject)aSObject["data"])["table"];
+							remoteObjectRequest.addParam("ItemKey", printItemKey);
+							ASObject itemData = item.getData(remoteObjectRequest);
+							dataTable = (DataTable)((ASObject)itemData["data"])["table"];
 						}
 						else
 						{
@@ -92,8 +92,8 @@ namespace WJAPI.API
 					remoteObjectRequest.clearParams();
 					remoteObjectRequest.addParam("ItemType", 1);
 					remoteObjectRequest.addParam("CompanyKey", this.companyKey);
-					ASObject aSObject2 = item.loadItems(remoteObjectRequest);
-					dataTable = (DataTable)((ASObject)aSObject2["data"])["list"];
+					ASObject itemList = item.loadItems(remoteObjectRequest);
+					dataTable = (DataTable)((ASObject)itemList["data"])["list"];
 				}
 				if (Convert.ToInt64(this.u.OverrideBlank(this.request.QueryString["isZap"], 0L, "")) == 1L)
 				{
@@ -115,50 +115,50 @@ namespace WJAPI.API
 		public override void postHandler()
 		{
 			EDI edi = new EDI(EDI.ImportType.PrintItems, this.companyKey, this.userKey);
-			ASObject aSObject = new ASObject();
-			ASObject aSObject2 = new ASObject();
-			ASObject aSObject3 = new ASObject();
+			ASObject result = new ASObject();
+			ASObject results = new ASObject();
+			ASObject importData = new ASObject();
 			if (Convert.ToBoolean(((dynamic)this.parms["array"]).Length > 100))
 			{
-				aSObject.Clear();
-				aSObject.Add("error", this.responseErrors(Convert.ToInt32("-500"), "printItems", APIBase.StatusCodes.OK));
-				this.appendError(aSObject);
+				result.Clear();
+				result.Add("error", this.responseErrors(Convert.ToInt32("-500"), "printItems", APIBase.StatusCodes.OK));
+				this.appendError(result);
 				APIBase.setupResponse(this.context, APIBase.StatusCodes.TOO_MANY_REQUESTS, 0, "application/json");
 				return;
 			}
 			if (Convert.ToBoolean(((dynamic)this.parms["array"]).Length == 0))
 			{
-				aSObject.Clear();
-				aSObject.Add("error", this.responseErrors(Convert.ToInt32("-501"), "printItems", APIBase.StatusCodes.OK));
-				this.appendError(aSObject);
+				result.Clear();
+				result.Add("error", this.responseErrors(Convert.ToInt32("-501"), "printItems", APIBase.StatusCodes.OK));
+				this.appendError(result);
 				APIBase.setupResponse(this.context, APIBase.StatusCodes.BAD_REQUEST, 0, "application/json");
 				return;
 			}
-			foreach (ASObject aSObject4 in (IEnumerable)this.parms["array"])
+			foreach (ASObject item in (IEnumerable)this.parms["array"])
 			{
-				aSObject = new ASObject();
-				aSObject2 = new ASObject();
-				aSObject3 = new ASObject();
-				addPrintItemFields(aSObject3, aSObject4);
-				aSObject2 = edi.ProcessData(aSObject3, false);
-				if (aSObject2.ContainsKey("ItemKey"))
+				result = new ASObject();
+				results = new ASObject();
+				importData = new ASObject();
+				addPrintItemFields(importData, item);
+				results = edi.ProcessData(importData, false);
+				if (results.ContainsKey("ItemKey"))
 				{
-					aSObject.Add("printItemKey", APIBase.Encrypt(Convert.ToString((aSObject2["ItemKey"]))));
+					result.Add("printItemKey", APIBase.Encrypt(Convert.ToString((results["ItemKey"]))));
 				}
-				if (aSObject2.Contains("errors"))
+				if (results.Contains("errors"))
 				{
-					ASObject aSObject5 = new ASObject();
-					if (u.OverrideBlank(aSObject4["gridKey"]).Length > 0)
+					ASObject error = new ASObject();
+					if (u.OverrideBlank(item["gridKey"]).Length > 0)
 					{
-						gridKey = Convert.ToString((aSObject4["gridKey"]));
+						gridKey = Convert.ToString((item["gridKey"]));
 					}
-					aSObject5.Add("error", this.responseErrors(aSObject2, "printItems", APIBase.StatusCodes.BAD_REQUEST));
-					this.appendError(aSObject5);
+					error.Add("error", this.responseErrors(results, "printItems", APIBase.StatusCodes.BAD_REQUEST));
+					this.appendError(error);
 				}
 				else
 				{
-					aSObject.Add("data", aSObject4);
-					this.appendSuccess(aSObject);
+					result.Add("data", item);
+					this.appendSuccess(result);
 				}
 			}
 
@@ -167,50 +167,50 @@ namespace WJAPI.API
 		public override void putHandler()
 		{
 			EDI edi = new EDI(EDI.ImportType.PrintItems, this.companyKey, this.userKey);
-			ASObject aSObject = new ASObject();
-			ASObject aSObject2 = new ASObject();
-			ASObject aSObject3 = new ASObject();
+			ASObject result = new ASObject();
+			ASObject results = new ASObject();
+			ASObject importData = new ASObject();
 			if (Convert.ToBoolean(((dynamic)this.parms["array"]).Length > 100))
 			{
-				aSObject.Clear();
-				aSObject.Add("error", this.responseErrors(Convert.ToInt32("-500"), "printItems", APIBase.StatusCodes.OK));
-				this.appendError(aSObject);
+				result.Clear();
+				result.Add("error", this.responseErrors(Convert.ToInt32("-500"), "printItems", APIBase.StatusCodes.OK));
+				this.appendError(result);
 				APIBase.setupResponse(this.context, APIBase.StatusCodes.TOO_MANY_REQUESTS, 0, "application/json");
 				return;
 			}
 			if (Convert.ToBoolean(((dynamic)this.parms["array"]).Length == 0))
 			{
-				aSObject.Clear();
-				aSObject.Add("error", this.responseErrors(Convert.ToInt32("-501"), "printItems", APIBase.StatusCodes.OK));
-				this.appendError(aSObject);
+				result.Clear();
+				result.Add("error", this.responseErrors(Convert.ToInt32("-501"), "printItems", APIBase.StatusCodes.OK));
+				this.appendError(result);
 				APIBase.setupResponse(this.context, APIBase.StatusCodes.BAD_REQUEST, 0, "application/json");
 				return;
 			}
-			foreach (ASObject aSObject4 in (IEnumerable)this.parms["array"])
+			foreach (ASObject item in (IEnumerable)this.parms["array"])
 			{
-				aSObject = new ASObject();
-				aSObject2 = new ASObject();
-				aSObject3 = new ASObject();
-				addPrintItemFields(aSObject3, aSObject4);
-				aSObject2 = edi.ProcessData(aSObject3, true);
-				if (aSObject2.ContainsKey("ItemKey"))
+				result = new ASObject();
+				results = new ASObject();
+				importData = new ASObject();
+				addPrintItemFields(importData, item);
+				results = edi.ProcessData(importData, true);
+				if (results.ContainsKey("ItemKey"))
 				{
-					aSObject.Add("printItemKey", APIBase.Encrypt(Convert.ToString ((aSObject2["ItemKey"]))));
+					result.Add("printItemKey", APIBase.Encrypt(Convert.ToString ((results["ItemKey"]))));
 				}
-				if (aSObject2.Contains("errors"))
+				if (results.Contains("errors"))
 				{
-					ASObject aSObject5 = new ASObject();
-					if (u.OverrideBlank(aSObject4["gridKey"]).Length > 0)
+					ASObject error = new ASObject();
+					if (u.OverrideBlank(item["gridKey"]).Length > 0)
 					{
-						gridKey = Convert.ToString((aSObject4["gridKey"]));
+						gridKey = Convert.ToString((item["gridKey"]));
 					}
-					aSObject5.Add("error", this.responseErrors(aSObject2, "printItems", APIBase.StatusCodes.BAD_REQUEST));
-					this.appendError(aSObject5);
+					error.Add("error", this.responseErrors(results, "printItems", APIBase.StatusCodes.BAD_REQUEST));
+					this.appendError(error);
 				}
 				else
 				{
-					aSObject.Add("data", aSObject4);
-					this.appendSuccess(aSObject);
+					result.Add("data", item);
+					this.appendSuccess(result);
 				}
 			}
 		}

@@ -117,9 +117,9 @@ namespace WJAPI.API
                 // holds a single element that is itself the list of rows.
                 if (u.OverrideBlank(request.QueryString["isZap"], 0, "") == 1)
                 {
-                    ArrayList ZA = new ArrayList();
-                    ZA.Add(getArrayListFromDataTable(queryResults));
-                    data.Add("title", ZA);
+                    ArrayList zapList = new ArrayList();
+                    zapList.Add(getArrayListFromDataTable(queryResults));
+                    data.Add("title", zapList);
                 }
                 else
                     data.Add("title", getArrayListFromDataTable(queryResults));
