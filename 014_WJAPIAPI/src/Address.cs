@@ -52,7 +52,7 @@ namespace WJAPI.API
                         if (addr.accessDenied)
                         {
                             returnData.Clear();
-                            returnData.Add("error", responseErrors(-905, "billingGroup", default(StatusCodes)));
+                            returnData.Add("error", responseErrors(-905, "billingGroup", StatusCodes.UNKNOWN));
                             appendError(returnData);
                         }
                         else
@@ -90,7 +90,7 @@ namespace WJAPI.API
             {
                 responseObj = new ASObject();
                 responseObj.Clear();
-                responseObj.Add("error", responseErrors(-900, "billingItems", default(StatusCodes)));
+                responseObj.Add("error", responseErrors(-900, "billingItems", StatusCodes.UNKNOWN));
                 appendError(responseObj);
                 setupResponse(context, APIBase.StatusCodes.TOO_MANY_REQUESTS);
                 return;
@@ -101,7 +101,7 @@ namespace WJAPI.API
             {
                 responseObj = new ASObject();
                 responseObj.Clear();
-                responseObj.Add("error", responseErrors(-901, "billingItems", default(StatusCodes)));
+                responseObj.Add("error", responseErrors(-901, "billingItems", StatusCodes.UNKNOWN));
                 appendError(responseObj);
                 setupResponse(context, APIBase.StatusCodes.BAD_REQUEST);
                 return;
@@ -167,7 +167,7 @@ namespace WJAPI.API
             {
                 responseObj = new ASObject();
                 responseObj.Clear();
-                responseObj.Add("error", responseErrors(-900, "billingItems", default(StatusCodes)));
+                responseObj.Add("error", responseErrors(-900, "billingItems", StatusCodes.UNKNOWN));
                 appendError(responseObj);
                 setupResponse(context, APIBase.StatusCodes.TOO_MANY_REQUESTS);
                 return;
@@ -178,7 +178,7 @@ namespace WJAPI.API
             {
                 responseObj = new ASObject();
                 responseObj.Clear();
-                responseObj.Add("error", responseErrors(-901, "billingItems", default(StatusCodes)));
+                responseObj.Add("error", responseErrors(-901, "billingItems", StatusCodes.UNKNOWN));
                 appendError(responseObj);
                 setupResponse(context, APIBase.StatusCodes.BAD_REQUEST);
                 return;

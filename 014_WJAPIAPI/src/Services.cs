@@ -110,7 +110,7 @@ namespace WJAPI.API
                     values = eDI.ProcessData(data, false);
                     // A positive serviceKey in the engine result means success; any other result
                     // is read as an error list.
-                    if (Convert.ToBoolean(u.OverrideBlank(values["serviceKey"], 0L, "") > 0L))
+                    if (u.OverrideBlank(values["serviceKey"], 0L, "") > 0L)
                     {
                         ASObject item = new ASObject();
                         // Keys in responses are always encrypted, matching what getHandler
@@ -160,12 +160,12 @@ namespace WJAPI.API
                 data.Clear();
                 // With no key given, the service code is looked up to find an existing key; if the
                 // lookup gives a positive key it is added to the update data.
-                if (Convert.ToBoolean(u.OverrideBlank(asobject["serviceKey"], 0L, "") == 0L))
+                if (u.OverrideBlank(asobject["serviceKey"], 0L, "") == 0L)
                 {
-                    if (Convert.ToString(u.OverrideBlank(asobject["serviceCode"], "")) != "")
+                    if (u.OverrideBlank(asobject["serviceCode"], "") != "")
                     {
                         asobject["serviceKey"] = dw.validService(companyKey, Convert.ToString(asobject["serviceCode"]));
-                        if (Convert.ToBoolean(Convert.ToInt64(asobject["serviceKey"]) > 0L))
+                        if (Convert.ToInt64(asobject["serviceKey"]) > 0L)
                         {
                             addField(data, asobject, "ServiceKey", "serviceKey");
                         }
@@ -181,7 +181,7 @@ namespace WJAPI.API
                 // is known, together with the rest of the item.
                 addFields(data, asobject);
                 values = eDI.ProcessData(data, true);
-                if (Convert.ToBoolean(u.OverrideBlank(values["serviceKey"], 0L, "") > 0L))
+                if (u.OverrideBlank(values["serviceKey"], 0L, "") > 0L)
                 {
                     ASObject item = new ASObject();
                     item.Add("serviceKey", Encrypt(Convert.ToString(values["serviceKey"])));

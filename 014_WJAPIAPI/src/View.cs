@@ -113,7 +113,7 @@ namespace WJAPI.API
 					}
 					if(Convert.ToBoolean(err.ContainsKey("errors")))
 					{
-						if(Convert.ToBoolean(u.OverrideBlank(asReport["gridKey"]).Length > 0))
+						if(u.OverrideBlank(asReport["gridKey"]).Length > 0)
 						{
 							gridKey = Convert.ToString(asReport["gridKey"]);
 						}
@@ -136,7 +136,7 @@ namespace WJAPI.API
 			// Deletion works only when the AllowAPIDeletes setting converts to true. Otherwise the
 			// request is answered as invalid.
 			bool ad = Convert.ToBoolean(u.convertBoolean(u.GetAppSetting("AllowAPIDeletes")));
-			if(Convert.ToBoolean(ad == false))
+			if(ad == false)
 			{
 				responseInvalid();
 			}

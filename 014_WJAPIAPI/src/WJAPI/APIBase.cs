@@ -217,7 +217,7 @@ namespace WJAPI
                 d.ExecuteDataRow("sptApiLogRateLimit");
                 if (!(this is Reports))
                 {
-                    if (Convert.ToInt64(u.OverrideNull(d.GetParameterValue("CurrentRate"), 0L)) > noDatasetRateLimit)
+                    if (u.OverrideNull(d.GetParameterValue("CurrentRate"), 0L) > noDatasetRateLimit)
                     {
                         exceededRateLimit = true;
                         myEvent = "You are allowed " + noDatasetRateLimit + " calls per minute.";
@@ -342,7 +342,7 @@ namespace WJAPI
                 }
             }
 
-            protected Array responseErrors(int errNumber, string entity, StatusCodes status = 0)
+            protected Array responseErrors(int errNumber, string entity, StatusCodes status = StatusCodes.UNKNOWN)
             {
                 // formatted as : number|abbreviation|default error message|additional information
                 // 45001|None|Your region has been locked by your system administrator.|
@@ -480,12 +480,12 @@ namespace WJAPI
                 appendError(errObj);
             }
 
-            protected void appendError(string message, string entity = "", long code = 0L, StatusCodes status = 0)
+            protected void appendError(string message, string entity = "", long code = 0L, StatusCodes status = StatusCodes.UNKNOWN)
             {
                 appendError(createErrorObj(message, status));
             }
 
-            private ASObject createErrorObj(string message, StatusCodes status = 0)
+            private ASObject createErrorObj(string message, StatusCodes status = StatusCodes.UNKNOWN)
             {
                 var errObj = new ASObject();
                 if ((int)status > 0)
@@ -605,13 +605,13 @@ namespace WJAPI
                     foreach (Hashtable f in fm)
                     {
                         hv = f;
-                        if (Convert.ToBoolean(hv["apiValue"].ToString() == srcField))
+                        if (hv["apiValue"].ToString() == srcField)
                         {
                             if (!validationFieldMap.ContainsKey(destField))     //  If validationFieldMap doesn't already have this field, add it
                             {
                                 validationFieldMap.Add(destField, hv);
                             }
-                            else if (Convert.ToBoolean(hv["section"].ToString() == "detail" && validationFieldMap.ContainsKey(destField)))
+                            else if (hv["section"].ToString() == "detail" && validationFieldMap.ContainsKey(destField))
                             {
                                 // need to check this key exists in the detail nodes
                                 if (!validationFieldMapDetail.ContainsKey(destField))
@@ -621,7 +621,7 @@ namespace WJAPI
                                 }
                             }
 
-                            else if (Convert.ToBoolean(hv["section"].ToString() == "header" && validationFieldMap.ContainsKey(destField)))
+                            else if (hv["section"].ToString() == "header" && validationFieldMap.ContainsKey(destField))
                             {
                                 itemAlreadyInMap = true;
                             }
@@ -719,7 +719,7 @@ namespace WJAPI
                         if (Convert.ToBoolean(isAllowed))
                         {
                             theFields.Add(f);
-                            if (Convert.ToBoolean(Convert.ToInt32(f["DisplayType"]) == 3))
+                            if (Convert.ToInt32(f["DisplayType"]) == 3)
                             {
                                 if (src[string.Concat(cfPrefix, f["FieldName"])] is object)
                                 {
@@ -737,7 +737,7 @@ namespace WJAPI
                                     }
                                 }
                             }
-                            else if (Convert.ToBoolean(Convert.ToInt32(f["DisplayType"]) == 10))
+                            else if (Convert.ToInt32(f["DisplayType"]) == 10)
                             {
                                 // multi-select type is a boolean type but valErr OTB formats these values as 'key|key|key'
                                 // we need to convert the value to something a api caller will understand
@@ -764,7 +764,7 @@ namespace WJAPI
 
                                 theVals.Add("f" + f["FieldDefKey"], sb); // cache key
                             }
-                            else if (Convert.ToBoolean(Convert.ToInt32(f["DisplayType"]) == 13))
+                            else if (Convert.ToInt32(f["DisplayType"]) == 13)
                             {
                                 // selectize type is a boolean type but valErr OTB formats these values as 'key|key|key'
                                 // we need to convert the value to something a api caller will understand

@@ -86,7 +86,7 @@ namespace WJAPI
 			       // falls back to 0 and is reported with the same -502 as a missing key.
 			       Int64 lRequestKey = u.OverrideBlank(Decrypt(Convert.ToString(item["entityKey"])), 0L, "");
 
-			       if(Convert.ToBoolean(lRequestKey <= 0) == true) {
+			       if(lRequestKey <= 0) {
 
 					       asError.Clear();
 					       asError.Add("error",responseErrors(Convert.ToInt32("-502"), "attachments"));
@@ -195,7 +195,7 @@ namespace WJAPI
 
 		// Only project request attachments are logged; the request row supplies the RequestID
 		// shown in the event.
-		if(Convert.ToString(u.OverrideBlank(aRow["AssociatedEntity"])) == "ProjectRequest") {
+		if(u.OverrideBlank(aRow["AssociatedEntity"]) == "ProjectRequest") {
 
 			DataRow tempRow = dw.GetProjectRequestRow(Convert.ToInt64(u.OverrideBlank(aRow["EntityKey"])));
 
@@ -205,7 +205,7 @@ namespace WJAPI
 				companyKey,
 				userKey,
 				"Project Request",
-				Convert.ToInt64(u.OverrideBlank(aRow["EntityKey"], 0L, "")),
+				u.OverrideBlank(aRow["EntityKey"], 0L, ""),
 				"File Uploaded",
 				0,
 				"Attachment '" + u.OverrideBlank(aRow["FileName"]) + "' was added.",
@@ -225,7 +225,7 @@ namespace WJAPI
 
 		string valid = "";
 
-		if(Convert.ToBoolean(entity == "") == true) {
+		if(entity == "") {
 			return valid;
 		}
 
