@@ -108,7 +108,7 @@ namespace WJAPI.API
                     dt = (DataTable)((ASObject)(robjResult["data"]))["list"];
                 } 
 
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0, "")) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0, "") == 1)
                 {
                     ArrayList tmp = new ArrayList();
                     tmp.Add(this.getArrayListFromDataTable(dt, null, null));

@@ -73,7 +73,7 @@ namespace WJAPI.API
             RemoteObjectRequest ror = new GALTEVIO.Framework.RemoteObjectRequest(companyKey, userKey);
             // The path is split here but the segments are not used below; the resource is chosen
             // by the query string only.
-            Array paths = Convert.ToString(u.OverrideBlank(path)).Split('/');
+            Array paths = u.OverrideBlank(path).Split('/');
 
             long calendarResourceKey = 0;
             CalendarResource conn = new CalendarResource();
@@ -109,7 +109,7 @@ namespace WJAPI.API
                 }
                 // isZap=1 wraps the row list in an extra one-element array, e.g. [[row1,row2]]
                 // instead of [row1,row2]; a missing or blank isZap counts as 0.
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0, "")) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0, "") == 1)
                 {
                     ArrayList pl = new ArrayList();
                     pl.Add(getArrayListFromDataTable(dt));

@@ -93,7 +93,7 @@ namespace WJAPI.API
         public override void getHandler()
         {
             RemoteObjectRequest req = new RemoteObjectRequest(companyKey,userKey);
-            Array urlPath = Convert.ToString(u.OverrideBlank(path)).Split('/');
+            Array urlPath = u.OverrideBlank(path).Split('/');
             ASObject error = new ASObject();
             DataTable dt = new DataTable();
             Int64 calendarTypeKey = 0;
@@ -147,7 +147,7 @@ namespace WJAPI.API
 
                 // With isZap=1 the rows are wrapped in an extra single-element array, for example
                 // [[row1,row2]] instead of [row1,row2].
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0)) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0) == 1)
                 {
                     ArrayList zapData = new ArrayList();
                     zapData.Add(getArrayListFromDataTable(dt));

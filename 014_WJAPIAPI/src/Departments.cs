@@ -60,7 +60,7 @@ namespace WJAPI.API {
         // When isZap=1 the row list is wrapped in one more array, so "department" holds a single
         // element that is itself the full list of rows. Any other value, or none, returns the list
         // directly.
-        if (Convert.ToInt64(u.OverrideBlank(this.request.QueryString["isZap"], 0, "")) == 1) {
+        if (u.OverrideBlank(this.request.QueryString["isZap"], 0, "") == 1) {
           ArrayList isZapArray = new ArrayList();
           isZapArray.Add(getArrayListFromDataTable(dt));
           ((Hashtable)this.data).Add("department", isZapArray);

@@ -95,7 +95,7 @@ namespace WJAPI.API
                     items = (DataTable)((ASObject)list["data"])["list"];
                 }
 
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0, "")) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0, "") == 1)
                 {
                     System.Collections.ArrayList aListExpReportItems = new System.Collections.ArrayList();
                     aListExpReportItems.Add(getArrayListFromDataTable(items, null, null));

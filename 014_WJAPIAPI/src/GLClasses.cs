@@ -144,7 +144,7 @@ namespace WJAPI.API
 
                 // With isZap set to 1 the rows are wrapped in one more list; a missing isZap
                 // counts as 0.
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0)) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0) == 1)
                 {
                     ArrayList wrapper = new ArrayList();
                     wrapper.Add(getArrayListFromDataTable(dt));

@@ -126,7 +126,7 @@ namespace WJAPI.API
                dt = (DataTable)((ASObject)(((ASObject)r1)["data"]))["glcompanies"];
                // With isZap=1 the row list is wrapped in one more array, so the client gets a
                // single element holding every row. A missing isZap counts as 0.
-               if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0L)) == 1)
+               if (u.OverrideBlank(request.QueryString["isZap"], 0L) == 1)
                {
                   ArrayList a = new System.Collections.ArrayList();
                   a.Add(getArrayListFromDataTable(dt));

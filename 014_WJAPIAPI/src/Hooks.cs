@@ -495,7 +495,7 @@ namespace WJAPI.API
 
                 // If the supplied key decrypts to a number above 0, the existing hook is updated.
                 // A blank or missing key becomes 0, and a new hook is inserted.
-                if (Convert.ToInt64(u.OverrideBlank(Decrypt(u.OverrideBlank(item["apiHookKey"])), 0, "")) > 0)
+                if (u.OverrideBlank(Decrypt(u.OverrideBlank(item["apiHookKey"])), 0, "") > 0)
                 {
                     d.RemoveParameters();
                     d.AddParameter("ApiHookKey", Decrypt(Convert.ToString(item["apiHookKey"])));

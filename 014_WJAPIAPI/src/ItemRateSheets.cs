@@ -160,7 +160,7 @@ namespace WJAPI.API
 						result = append.ProcessData(header, false);
 
 						if (result["data"] != null)
-							itemRateSheetKey = Convert.ToInt64(u.OverrideBlank(((ASObject)result["data"])["itemRateSheetKey"], 0, ""));
+							itemRateSheetKey = u.OverrideBlank(((ASObject)result["data"])["itemRateSheetKey"], 0, "");
 
 						if (itemRateSheetKey > 0)
 							results.Add("itemRateSheetKey", Encrypt(Convert.ToString(itemRateSheetKey)));
@@ -227,7 +227,7 @@ namespace WJAPI.API
 						result = append.ProcessData(header, true);
 						
 						if (result["data"] != null)
-							itemRateSheetKey = Convert.ToInt64(u.OverrideBlank(((ASObject)result["data"])["itemRateSheetKey"], 0, ""));
+							itemRateSheetKey = u.OverrideBlank(((ASObject)result["data"])["itemRateSheetKey"], 0, "");
 
 						if (itemRateSheetKey > 0)
 							results.Add("itemRateSheetKey", Encrypt(Convert.ToString(itemRateSheetKey)));

@@ -204,7 +204,7 @@ namespace WJAPI.API
 
                 DataRow drSuccess   = dsAPI.Tables[1].Rows[0];
                 // A null or blank key in the success row becomes 0 rather than throwing.
-                long    newJournalKey = (long)u.OverrideBlank(drSuccess["journalEntryKey"], 0L, "");
+                long    newJournalKey = u.OverrideBlank(drSuccess["journalEntryKey"], 0L, "");
                 string  createdJNum   = u.OverrideBlank(drSuccess["journalNumber"]);
                 string  statusLabel   = u.OverrideBlank(drSuccess["statusLabel"]);
                 int     lineCount     = (int)u.OverrideBlank(drSuccess["lineCount"], 0L, "");

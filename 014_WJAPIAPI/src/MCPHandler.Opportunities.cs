@@ -92,9 +92,9 @@ namespace WJAPI.API
 				// Missing or blank values fall back to the default given here (0 for
 				// includeUnowned, 25 for topN, 0 for cursor). The (int) cast truncates a long that
 				// is out of the Int32 range instead of rejecting it.
-				int    includeUnowned  = (int)u.OverrideBlank(args["includeUnowned"], (long)0L, "");
-				int    topN            = (int)u.OverrideBlank(args["topN"], (long)25L, "");
-				int    cursor          = (int)u.OverrideBlank(args["cursor"], (long)0L, "");
+				int    includeUnowned  = (int)u.OverrideBlank(args["includeUnowned"], 0L, "");
+				int    topN            = (int)u.OverrideBlank(args["topN"], 25L, "");
+				int    cursor          = (int)u.OverrideBlank(args["cursor"], 0L, "");
 				string minSaleAmountStr = u.OverrideBlank(args["minSaleAmount"]);
 				string maxIdleDaysStr   = u.OverrideBlank(args["maxIdleDays"]);
 
@@ -519,7 +519,7 @@ namespace WJAPI.API
 				// Only the first saved row is returned. A missing or blank opportunityKey is
 				// logged as 0.
 				ASObject opp = (ASObject)McpGetRows(results.Tables[1], null)[0];
-				long opportunityKey = u.OverrideBlank(opp["opportunityKey"], (long)0L, "");
+				long opportunityKey = u.OverrideBlank(opp["opportunityKey"], 0L, "");
 
 				ASObject addOppOutput = new ASObject();
 				addOppOutput.Add("opportunity", opp);

@@ -231,7 +231,7 @@ namespace WJAPI.API {
 					// Roots are found by ParentActivityKey being 0, with blank treated as 0.
 					// flatRows[i] and tableData.Rows[i] must stay index-aligned, because the keys
 					// are read from the DataTable while the output rows come from flatRows.
-					long parentKey = Convert.ToInt64(u.OverrideBlank(tableData.Rows[i]["ParentActivityKey"], (long)0, ""));
+					long parentKey = u.OverrideBlank(tableData.Rows[i]["ParentActivityKey"], (long)0, "");
 					if (parentKey != (long)0) continue; //replies get attached below
 					ASObject convo = (ASObject)flatRows[i];
 					((Hashtable)convo).Add("replies", new ArrayList());
@@ -242,10 +242,10 @@ namespace WJAPI.API {
 				}
 				//Walk in reverse so replies keep chronological order
 				for (int i = flatRows.Count - 1; i >= 0; i--) {
-					long parentKey = Convert.ToInt64(u.OverrideBlank(tableData.Rows[i]["ParentActivityKey"], (long)0, ""));
+					long parentKey = u.OverrideBlank(tableData.Rows[i]["ParentActivityKey"], (long)0, "");
 					if (parentKey == (long)0) continue; //roots already placed above
 					ASObject row = (ASObject)flatRows[i];
-					long rootKey = Convert.ToInt64(u.OverrideBlank(tableData.Rows[i]["RootActivityKey"], (long)0, ""));
+					long rootKey = u.OverrideBlank(tableData.Rows[i]["RootActivityKey"], (long)0, "");
 					ASObject parent;
 					// The root key is tried before the direct parent, so a reply to a reply
 					// attaches to the top-level conversation rather than nesting. The parent is

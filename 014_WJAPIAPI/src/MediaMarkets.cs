@@ -137,7 +137,7 @@ namespace WJAPI.API
 
                 // When isZap is 1, the rows are wrapped in one more list, so the caller gets a
                 // single element holding all rows. A blank or missing isZap counts as 0.
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0, "")) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0, "") == 1)
                 {
                     ArrayList a = new ArrayList();
                     a.Add(getArrayListFromDataTable(dt));

@@ -66,7 +66,7 @@ namespace WJAPI.API
                 }
 
                 // return singular or plural
-                if(Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0, "")) == 1)
+                if(u.OverrideBlank(request.QueryString["isZap"], 0, "") == 1)
                 {
                     ArrayList ws = new ArrayList();
                     ws.Add(getArrayListFromDataTable(tbOppOutcomes));

@@ -118,7 +118,7 @@ namespace WJAPI.API
 
                 // With isZap=1 the stage list is wrapped in a one-element array, so the response
                 // holds a list containing the list.
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0L, "")) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0L, "") == 1)
                 {
                     var dataArray = new ArrayList();
                     dataArray.Add(getArrayListFromDataTable(dt));

@@ -100,7 +100,7 @@ namespace WJAPI.API
                 }
                 // Only an isZap value of exactly 1 wraps the row list in an extra one-element
                 // array. A missing or blank value becomes 0 and returns the rows directly.
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0L, "")) == 1) {
+                if (u.OverrideBlank(request.QueryString["isZap"], 0L, "") == 1) {
                     //send it back
                     ArrayList returnList = new ArrayList();
                     returnList.Add(getArrayListFromDataTable(dt));

@@ -138,7 +138,7 @@ namespace WJAPI.API
 
                 // A missing or blank isZap counts as 0; only 1 wraps the row list in a one-element
                 // ArrayList, so the rows come back one level deeper.
-                if (Convert.ToInt64(u.OverrideBlank(this.request.QueryString["isZap"], 0, "")) == 1)
+                if (u.OverrideBlank(this.request.QueryString["isZap"], 0, "") == 1)
                 {
                     ArrayList al = new ArrayList();
 

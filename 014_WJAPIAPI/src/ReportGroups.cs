@@ -115,7 +115,7 @@ namespace WJAPI.API
 
                 // A missing or blank isZap counts as 0. When it is 1, the rows are wrapped in one
                 // more array, so the client gets [[rows]] instead of [rows].
-                if (Convert.ToInt64(u.OverrideBlank(this.request.QueryString["isZap"], 0, "")) == 1)
+                if (u.OverrideBlank(this.request.QueryString["isZap"], 0, "") == 1)
                 {
                     ArrayList tmpArr = new ArrayList();
                     tmpArr.Add(getArrayListFromDataTable(dt, null, null));

@@ -1475,7 +1475,7 @@ namespace WJAPI.API
                                 }
                             }
                             accounts[n["AccountNumber"]] += ", " + u.OverrideBlank(n["Amount"], Convert.ToDouble(0), "", 2);
-                            totals[n["AccountNumber"]] = Convert.ToDouble(totals[n["AccountNumber"]]) + Convert.ToDouble(u.OverrideBlank(n["Amount"], Convert.ToDouble(0), "", 2));
+                            totals[n["AccountNumber"]] = Convert.ToDouble(totals[n["AccountNumber"]]) + u.OverrideBlank(n["Amount"], Convert.ToDouble(0), "", 2);
                         }
                     }
                     foreach (System.Collections.DictionaryEntry n in accounts)
@@ -2813,7 +2813,7 @@ namespace WJAPI.API
                                 // Every campaign project must belong to the campaign resolved
                                 // above. Otherwise it is rejected with a message naming the
                                 // campaign.
-                                if (Convert.ToInt64(u.OverrideBlank(u.getASObjectFromDataRow(dw.GetProjectRow(projectKeyOut))["CampaignKey"], 0)) == campaignKeyOut)
+                                if (u.OverrideBlank(u.getASObjectFromDataRow(dw.GetProjectRow(projectKeyOut))["CampaignKey"], 0) == campaignKeyOut)
                                 {
 
                                     projectKeys.Add(projectKeyOut);

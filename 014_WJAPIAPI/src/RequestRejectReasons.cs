@@ -94,7 +94,7 @@ namespace WJAPI.API
 				// isZap=1 wraps the whole list as the single element of an outer array, so the
 				// caller gets [[...rows...]] instead of [...rows...]. Any other value, or a
 				// missing parameter (treated as 0), returns the plain list.
-				if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0, "")) == 1)
+				if (u.OverrideBlank(request.QueryString["isZap"], 0, "") == 1)
 				{
 					ArrayList theObject = new ArrayList();
 					theObject.Add(getArrayListFromDataTable(theData));

@@ -122,7 +122,7 @@ namespace WJAPI.API
 
 							// With isZap=1, the row list is wrapped in another list, giving
 							// [[rows]] instead of [rows]. A missing or blank isZap counts as 0.
-							if (Convert.ToInt64(u.OverrideBlank(this.request.QueryString["isZap"], 0, "")) == 1)
+							if (u.OverrideBlank(this.request.QueryString["isZap"], 0, "") == 1)
 							{
 								ArrayList zapData = new ArrayList();
 								zapData.Add(getArrayListFromDataTable(dt));
@@ -147,7 +147,7 @@ namespace WJAPI.API
 					aResponse = iSalesTaxRates.loadSalesTaxRates(iRequest);
 					dt = (DataTable)((ASObject)((ASObject)aResponse)["data"])["list"];
 
-					if (Convert.ToInt64(u.OverrideBlank(this.request.QueryString["isZap"], 0, "")) == 1)
+					if (u.OverrideBlank(this.request.QueryString["isZap"], 0, "") == 1)
 					{
 						ArrayList zapData = new ArrayList();
 						zapData.Add(getArrayListFromDataTable(dt));

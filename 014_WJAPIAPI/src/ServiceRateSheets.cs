@@ -190,7 +190,7 @@ namespace WJAPI.API
 
                 // A blank or missing key becomes 0, so the encrypted key is only returned when the
                 // EDI call produced a positive key.
-                newKey = Convert.ToInt64(u.OverrideBlank(retData["serviceRateSheetKey"], 0, ""));
+                newKey = u.OverrideBlank(retData["serviceRateSheetKey"], 0, "");
 
                 if (newKey > 0)
                 {
@@ -268,7 +268,7 @@ namespace WJAPI.API
                 // as in postHandler.
                 retData = edi.ProcessData(edi_oData, true);
 
-                key = Convert.ToInt64(u.OverrideBlank(retData["serviceRateSheetKey"], 0, ""));
+                key = u.OverrideBlank(retData["serviceRateSheetKey"], 0, "");
 
                 if (key > 0)
                 {

@@ -136,7 +136,7 @@ namespace WJAPI.API
                 }
 
                 //it's a zap call
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0, "")) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0, "") == 1)
                 {
                     ArrayList output = new ArrayList();
                     output.Add(getArrayListFromDataTable(table));

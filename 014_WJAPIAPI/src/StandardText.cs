@@ -115,7 +115,7 @@ namespace WJAPI.API
                 }
 
                 // if zapier, wrap in array
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0L, "")) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0L, "") == 1)
                 {
                     ArrayList tmp = new ArrayList();
                     tmp.Add(getArrayListFromDataTable(pData));

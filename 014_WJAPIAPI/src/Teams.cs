@@ -176,7 +176,7 @@ namespace WJAPI.API
                 // When isZap is absent or blank it is treated as 0. Only exactly 1 wraps the rows
                 // in an extra outer list, so the "team" entry becomes a one-element list
                 // containing the row list.
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0L, "")) == 1)
+                if (u.OverrideBlank(request.QueryString["isZap"], 0L, "") == 1)
                 {
                     ArrayList AZllist = new ArrayList();
                     AZllist.Add(getArrayListFromDataTable(dt));

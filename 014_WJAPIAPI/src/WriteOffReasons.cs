@@ -124,7 +124,7 @@ namespace WJAPI.API {
                 // the full list alike. With isZap=1 the table's row list is wrapped in a
                 // one-element list, so the reply holds [[rows]] rather than [rows]. A missing or
                 // blank isZap counts as 0, and any other value sends back the flat list.
-                if (Convert.ToInt64(u.OverrideBlank(request.QueryString["isZap"], 0, "")) == 1) {
+                if (u.OverrideBlank(request.QueryString["isZap"], 0, "") == 1) {
 
                     ArrayList a = new ArrayList();
                     a.Add(getArrayListFromDataTable(dt));
