@@ -26,7 +26,7 @@ namespace MELVOTRO.Framework.CommonObjects
             {
                 // A blank keyName value counts as 0, and a key of 0 is already turned away above,
                 // so details without a key can never match.
-                if (System.Convert.ToInt64(u.OverrideBlank(od[keyName], 0L)) == key)
+                if (u.OverrideBlank(od[keyName], 0L) == key)
                 {
                     return od;
                 }

@@ -39,7 +39,7 @@ public static Array packageLookupList(Array arr,
   bool test_active = (activeField.Length == 0);
   bool is_active;
   var u = new GALTEVIO.Framework.Utilities();
-  long maxLookups = Convert.ToInt64(u.OverrideBlank(u.GetAppSetting("MaxLookups"), 500, ""));
+  long maxLookups = u.OverrideBlank(u.GetAppSetting("MaxLookups"), 500, "");
   long lookupCounter = 0;
 
   setComboDefaults(itemList, promptEmpty, promptAll, promptAllValue, promptAllText);
@@ -124,7 +124,7 @@ public static Array packageLookupList(DataTable tbl,
         itm["l"] = r[labelField];
       }
       else {
-        if(Convert.ToString(u.OverrideBlank(r[altLabel],"")).Length > 0) {
+        if(u.OverrideBlank(r[altLabel],"").Length > 0) {
           itm["l"] = r[altLabel];
         }
         else {

@@ -102,8 +102,8 @@ namespace MELVOTRO.Framework.Utility {
       else {
         var data = new ASObject();
         data = (ASObject)parms["data"];
-        if(Convert.ToBoolean(Convert.ToInt32(data["FolderKey"]) == 0)
-        && Convert.ToBoolean(((String)data["ActionID"]) == "")) {
+        if(Convert.ToInt32(data["FolderKey"]) == 0
+        && ((String)data["ActionID"]) == "") {
           data["CopyAppMenuKey"] = 0;
         }
         else {

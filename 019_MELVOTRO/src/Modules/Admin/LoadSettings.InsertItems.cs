@@ -121,7 +121,7 @@ namespace MELVOTRO.Modules.Admin
                     // ends the loop. The error is then logged.
                     InsertPaymentType((long)item["PaymentType"],
                         u.OverrideNull(item["Prefix"], ""),
-                        (bool)u.OverrideNull(item["Active"], (object)true),
+                        (bool)u.OverrideNull(item["Active"], true),
                         (string)item["PaymentTypeName"]);
                 }
                 this.msbStatus.Append("<br>Loaded Payment Types");

@@ -25,7 +25,7 @@ namespace MELVOTRO.Modules.Admin
             // Looks for a stage with the same name in this company. A stage is inserted only when
             // none is found, so running the load twice does not duplicate stages.
             d.AddParameter("@CompanyKey", companyKey);
-            d.AddParameter("@LeadStageName", u.OverrideBlank(sLeadStageName, (string)""));
+            d.AddParameter("@LeadStageName", u.OverrideBlank(sLeadStageName, ""));
             DataTable dt = d.ExecuteDataTable("sptLeadStageGetByName");
 
             if (dt.Rows.Count == 0)
@@ -51,7 +51,7 @@ namespace MELVOTRO.Modules.Admin
             // Same duplicate check by name as for lead stages. An existing status is left as it
             // is, even if its display order or active flag differ.
             d.AddParameter("@CompanyKey", companyKey);
-            d.AddParameter("@LeadStatusName", u.OverrideBlank(sLeadStatusName, (string)""));
+            d.AddParameter("@LeadStatusName", u.OverrideBlank(sLeadStatusName, ""));
             DataTable dt = d.ExecuteDataTable("[sptLeadStatusGetByName]");
 
             if (dt.Rows.Count == 0)
@@ -137,7 +137,7 @@ namespace MELVOTRO.Modules.Admin
             // Rate sheet names are checked per company before inserting, matching the checks for
             // stages and statuses.
             d.AddParameter("@CompanyKey", companyKey);
-            d.AddParameter("@RateSheetName", u.OverrideBlank(sTimeRateSheetName, (string)""));
+            d.AddParameter("@RateSheetName", u.OverrideBlank(sTimeRateSheetName, ""));
             DataTable dt = d.ExecuteDataTable("sptTimeRateSheetGetByRateSheetName");
 
             if (dt.Rows.Count > 0)

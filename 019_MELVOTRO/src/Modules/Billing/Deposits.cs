@@ -104,8 +104,7 @@ namespace MELVOTRO.Modules.Billing
         {
             d.RemoveParameters(false);
             d.AddParameter("@DepositKey", DepositKey);
-            DataTable dt = d.ExecuteDataTable("sptDepositGetSelectedList");
-            return dt;
+            return d.ExecuteDataTable("sptDepositGetSelectedList");
         }
 
         public ASObject updateData(ASObject request)

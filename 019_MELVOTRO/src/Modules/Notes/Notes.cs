@@ -67,7 +67,7 @@ namespace MELVOTRO.Modules.Notes
                 return this.setResponseAccessDenied();
 
             ASObject note = (ASObject)parms["note"];
-            long noteKey = Convert.ToInt64(u.OverrideBlank(note["NoteKey"], 0L, ""));
+            long noteKey = u.OverrideBlank(note["NoteKey"], 0L, "");
             string field = u.FormatHTML(u.OverrideBlank(note["NoteField"]));
 
 

@@ -37,7 +37,7 @@ namespace MELVOTRO.Modules.Admin.Company
 			DataRow drCo = d.ExecuteDataRow("sptCompanyGet");
 			if(drCo != null)
 			{
-				defaultTimeZone = Convert.ToInt64(u.OverrideNull(drCo["TimeZoneIndex"], (long)35));
+				defaultTimeZone = u.OverrideNull(drCo["TimeZoneIndex"], (long)35);
 			}
 
 			d.RemoveParameters();
@@ -53,7 +53,7 @@ namespace MELVOTRO.Modules.Admin.Company
 					dr["CultureName"] = u.ci(culture).EnglishName;
 				}
 
-				u.RowToLocalTime(dr, "RescheduleProjects", Convert.ToInt64(u.OverrideBlank(dr["TimeZoneIndex"], defaultTimeZone,"")));
+				u.RowToLocalTime(dr, "RescheduleProjects", u.OverrideBlank(dr["TimeZoneIndex"], defaultTimeZone,""));
 			}
 
 			data["defaultTimeZone"] = defaultTimeZone;
@@ -105,7 +105,7 @@ namespace MELVOTRO.Modules.Admin.Company
 			DataRow drCo = d.ExecuteDataRow("sptCompanyGet");
 			if(drCo != null)
 			{
-				defaultTimeZone = Convert.ToInt64(u.OverrideNull(drCo["TimeZoneIndex"], (long)35));
+				defaultTimeZone = u.OverrideNull(drCo["TimeZoneIndex"], (long)35);
 			}
 
 			d.RemoveParameters();
@@ -119,7 +119,7 @@ namespace MELVOTRO.Modules.Admin.Company
 			d.AddParameter("@AddressKey", u.OverrideBlank(item["AddressKey"], ((long)0), ""), ParameterDir.Input, ParameterType.Long);
 			d.AddParameter("@WebDavServerKey", u.OverrideBlank(item["WebDavServerKey"], ((long)0), ""), ParameterDir.Input);
 			d.AddParameter("@OfficeCulture", u.DBValue(u.OverrideBlank(item["OfficeCulture"], ((long)0) , ""),((long)0)), ParameterDir.Input);
-			d.AddParameter("@RescheduleProjects", u.DBDateValue(Convert.ToString(u.OverrideBlank(item["RescheduleProjects"]))=="" ? DBNull.Value : u.ToUTCTime(Convert.ToDateTime(u.OverrideBlank(item["RescheduleProjects"], DateTime.MinValue, "")), Convert.ToInt32(u.OverrideBlank(item["TimeZoneIndex"], defaultTimeZone, ""))), false), ParameterDir.Input);			
+			d.AddParameter("@RescheduleProjects", u.DBDateValue(u.OverrideBlank(item["RescheduleProjects"])=="" ? DBNull.Value : u.ToUTCTime(Convert.ToDateTime(u.OverrideBlank(item["RescheduleProjects"], DateTime.MinValue, "")), Convert.ToInt32(u.OverrideBlank(item["TimeZoneIndex"], defaultTimeZone, ""))), false), ParameterDir.Input);			
 			d.AddParameter("@WJApp", 1, ParameterDir.Input, ParameterType.Long);
 			d.AddParameter("@TimeZoneIndex", u.OverrideBlank(item["TimeZoneIndex"], ((long)35), ""), ParameterDir.Input, ParameterType.Long);
 			d.AddParameter("@OfficeColor", u.OverrideBlank(item["OfficeColor"], ""), ParameterDir.Input);

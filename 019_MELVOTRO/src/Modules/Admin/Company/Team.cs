@@ -219,7 +219,7 @@ namespace MELVOTRO.Modules.Admin.Company
 			name = Convert.ToString(team["TeamName"]);
 
 			//  if we are not updating the team, get the team key for working with teamUsers and insert the new team if it doesnt exist
-			if(Convert.ToInt64(u.OverrideBlank(parms["teamKey"], ((long)0), "")) <= 0) {
+			if(u.OverrideBlank(parms["teamKey"], ((long)0), "") <= 0) {
 				tk = Convert.ToInt64(team["teamKey"]);
 				active = Convert.ToInt32(team["Active"]);
 				

@@ -73,7 +73,7 @@ namespace MELVOTRO.Modules.Admin.GL
             if (!initRequest(request)) return response;
 
             //get data
-            long GLCompanyKey = Convert.ToInt64(u.OverrideBlank(parms["GLCompanyKey"], 0, ""));
+            long GLCompanyKey = u.OverrideBlank(parms["GLCompanyKey"], 0, "");
             if (GLCompanyKey != 0 && !isOwnGLCompany(GLCompanyKey))
             {
                 return setResponseAccessDenied();
@@ -100,7 +100,7 @@ namespace MELVOTRO.Modules.Admin.GL
 
             //set up parameters
             string entity = u.OverrideBlank((parms["Entity"]));
-            long entityKey = Convert.ToInt64(u.OverrideBlank(parms["EntityKey"], 0, ""));
+            long entityKey = u.OverrideBlank(parms["EntityKey"], 0, "");
 
             //init
             packageSetup(data, "", "", "", "", "");
@@ -362,7 +362,7 @@ namespace MELVOTRO.Modules.Admin.GL
             #region Set Parameters
             string logoPath = u.GetAppSetting("CommonFilePath") + @"logos\";
             string logoName = u.OverrideBlank((parms["fileName"]));
-            long glCompanyKey = Convert.ToInt64(u.OverrideBlank(parms["glCompanyKey"], 0, ""));
+            long glCompanyKey = u.OverrideBlank(parms["glCompanyKey"], 0, "");
             #endregion
             //remove the file
             try

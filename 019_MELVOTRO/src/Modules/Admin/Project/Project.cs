@@ -711,7 +711,7 @@ namespace MELVOTRO.Modules.Admin.Project
 				sql += " AND UPPER(t.TaskName)";
 			}
 
-			string searchString = Convert.ToString(u.OverrideBlank(findParams["Criteria"])).ToUpper();
+			string searchString = u.OverrideBlank(findParams["Criteria"]).ToUpper();
 
 			d.AddParameter("@criteria", searchString);
 

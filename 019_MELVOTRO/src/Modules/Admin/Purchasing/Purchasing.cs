@@ -93,7 +93,7 @@ namespace MELVOTRO.Modules.Admin.Purchasing
 
         private long updatePurchaseOrderTypeLine(ASObject dataItem)
         {
-            var pk = Convert.ToInt64(u.OverrideBlank(dataItem["PurchaseOrderTypeKey"], 0, ""));
+            var pk = u.OverrideBlank(dataItem["PurchaseOrderTypeKey"], 0, "");
             try
             {
                 d.RemoveParameters();
@@ -141,7 +141,7 @@ namespace MELVOTRO.Modules.Admin.Purchasing
 
         private void deletePurchaseOrderTypeLine(ASObject dataItem)
         {
-            var pk = Convert.ToInt64(u.OverrideBlank(dataItem["PurchaseOrderTypeKey"], 0, ""));
+            var pk = u.OverrideBlank(dataItem["PurchaseOrderTypeKey"], 0, "");
             d.RemoveParameters();
             d.AddParameter("@PurchaseOrderTypeKey", pk, 0, 0);
             d.ExecNonQuery("sptPurchaseOrderTypeDelete");
@@ -225,7 +225,7 @@ namespace MELVOTRO.Modules.Admin.Purchasing
 
         private long updatePaymentTypeLine(ASObject dataItem)
         {
-            var pk = Convert.ToInt64(u.OverrideBlank(dataItem["PaymentTypeKey"], 0, ""));
+            var pk = u.OverrideBlank(dataItem["PaymentTypeKey"], 0, "");
             try
             {
                 d.RemoveParameters();
@@ -257,7 +257,7 @@ namespace MELVOTRO.Modules.Admin.Purchasing
 
         private void deletePaymentTypeLine(ASObject dataItem)
         {
-            var pk = Convert.ToInt64(u.OverrideBlank(dataItem["PaymentTypeKey"], 0, ""));
+            var pk = u.OverrideBlank(dataItem["PaymentTypeKey"], 0, "");
             d.RemoveParameters();
             d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey);
             d.AddParameter("@PaymentTypeKey", pk, 0, 0);
