@@ -1302,8 +1302,7 @@ Public Class AvalaraAvaTax
     Dim byt As Byte() = Encoding.ASCII.GetBytes(userPass)
     encUserPass = Convert.ToBase64String(byt)
 
-    Dim authHeader As String = "Authorization:Basic " & encUserPass
-    Return authHeader
+    Return "Authorization:Basic " & encUserPass
   End Function
 
   Private Function getClientHeader() As String

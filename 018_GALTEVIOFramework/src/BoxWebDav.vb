@@ -1636,8 +1636,7 @@ Public Class BoxWebDav
                 filteredArray.Add(result)
             End If
         Next
-        Dim returnArray As Array = filterSearchResults(filteredArray.ToArray)
-        Return returnArray
+        Return filterSearchResults(filteredArray.ToArray)
     End Function
 
     Public Overrides Function getAttachmentURL(ByVal path As String, ByVal fileName As String, ByVal fileID As String) As String
@@ -1804,8 +1803,7 @@ Public Class BoxWebDav
     End Function
 
     Public Shared Function refreshAccessCode(ByVal refreshToken As String) As ASObject
-        Dim json As ASObject = callServer(TOKEN_URL, "grant_type=refresh_token&refresh_token=" & refreshToken & "&client_id=" & CLIENT_ID & "&client_secret=" & CLIENT_SECRET, HTTPService.HTTPMethod.HTTP_POST).resp
-        Return json
+        Return callServer(TOKEN_URL, "grant_type=refresh_token&refresh_token=" & refreshToken & "&client_id=" & CLIENT_ID & "&client_secret=" & CLIENT_SECRET, HTTPService.HTTPMethod.HTTP_POST).resp
     End Function
 
     Public Overrides Function getFolderCounts(path As String, folderNames() As String) As ASObject

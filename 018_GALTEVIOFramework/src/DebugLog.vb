@@ -42,8 +42,7 @@ Public Class DebugLog
     Private Function elapsedSec() As Integer
         ' A tick is 100 ns, so there are 10,000,000 per second. Conversion to Integer rounds, so
         ' 126,000,000 ticks gives 13.
-        Dim seconds As Integer = (Now.Ticks - debugStart.Ticks) / 10000000
-        Return seconds
+        Return (Now.Ticks - debugStart.Ticks) / 10000000
     End Function
 
     'this shows elapsed time from starting the debug log or the last Milestone

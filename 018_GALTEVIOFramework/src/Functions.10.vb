@@ -561,8 +561,7 @@ Partial Public Class Functions
         d.AddParameter("@FolderName", Left(folderName.Trim, 200))
         d.AddParameter("@Entity", entity)
         d.ExecNonQuery("sptCMFolderAddValid")
-        Dim retvalue As Long = d.ReturnValue
-        Return retvalue
+        Return d.ReturnValue
     End Function
     ''' <summary>
     ''' Returns the value if it's valid for a Approval Status, 0 if not
@@ -754,8 +753,7 @@ Partial Public Class Functions
         d.AddParameter("@CompanyKey", companyKey)
         d.AddParameter("@MediaKind", mediaKind)
         d.AddParameter("@StationID", id)
-        Dim dr As DataRow = d.ExecuteDataRow("sptCompanyMediaGetByStationID")
-        Return dr
+        Return d.ExecuteDataRow("sptCompanyMediaGetByStationID")
     End Function
     ''' <summary>
     ''' Returns a validated and fixed JournalEntryKey given a journal number and a CompanyKey

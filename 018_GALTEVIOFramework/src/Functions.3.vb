@@ -112,8 +112,7 @@ Partial Public Class Functions
         End Try
         ' This runs outside the Try, so errors from the lookup reach the caller. Only a failure
         ' while reading attributes or building parameters returns Nothing.
-        Dim result As DataRow = d.ExecuteDataRow("sptUserGetBySSO")
-        Return result
+        Return d.ExecuteDataRow("sptUserGetBySSO")
     End Function
     ''' <summary>
     ''' Returns the text before the first dot, e.g. "abc.def.ghi" gives "abc". A value with no dot

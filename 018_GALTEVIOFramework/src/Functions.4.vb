@@ -45,8 +45,7 @@ Partial Public Class Functions
                 d.RemoveParameters(False)
                 d.AddParameter("@CompanyKey", drProject("ClientKey"), 0, 0)
                 drCompany = d.ExecuteDataRow("sptCompanyGet")
-                Dim value As Double = u.OverrideNull(drCompany("IOCommission"), 0.0, 4)
-                Return value
+                Return u.OverrideNull(drCompany("IOCommission"), 0.0, 4)
 
             Case 2 'Project
                 Return u.OverrideNull(drProject("IOCommission"), 0.0, 4)
@@ -60,8 +59,7 @@ Partial Public Class Functions
                 d.RemoveParameters(False)
                 d.AddParameter("@ItemKey", lItemKey, 0, 0)
                 Dim drItem As DataRow = d.ExecuteDataRow("sptItemGet")
-                Dim value As Double = u.OverrideNull(drItem("Markup"), 0.0, 4)
-                Return value
+                Return u.OverrideNull(drItem("Markup"), 0.0, 4)
 
             Case 4 'Item Rate Sheet
                 If ItemID.Length = 0 Then Exit Function
@@ -75,8 +73,7 @@ Partial Public Class Functions
                     d.AddParameter("@ItemKey", SqlDbType.Int, lItemKey)
                     Dim drItemRateSheet As DataRow = d.ExecuteDataRow("sptItemRateSheetDetailGetRate")
                     If drItemRateSheet Is Nothing Then Return 0
-                    Dim value As Double = u.OverrideNull(drItemRateSheet("Markup"), 0.0, 4)
-                    Return value
+                    Return u.OverrideNull(drItemRateSheet("Markup"), 0.0, 4)
                 End If
                 Return 0
 
@@ -89,8 +86,7 @@ Partial Public Class Functions
                 d.RemoveParameters(False)
                 d.AddParameter("@TaskKey", tKey, 0, 0)
                 Dim drTask As DataRow = d.ExecuteDataRow("sptTaskGet")
-                Dim value As Double = u.OverrideNull(drTask("IOCommission"), 0.0, 4)
-                Return value
+                Return u.OverrideNull(drTask("IOCommission"), 0.0, 4)
 
         End Select
 
@@ -124,8 +120,7 @@ Partial Public Class Functions
                 d.RemoveParameters(False)
                 d.AddParameter("@CompanyKey", drProject("ClientKey"), 0, 0)
                 drCompany = d.ExecuteDataRow("sptCompanyGet")
-                Dim value As Double = u.OverrideNull(drCompany("BCCommission"), 0.0, 4)
-                Return value
+                Return u.OverrideNull(drCompany("BCCommission"), 0.0, 4)
 
             Case 2 'Project
                 Return u.OverrideNull(drProject("BCCommission"), 0.0, 4)
@@ -137,8 +132,7 @@ Partial Public Class Functions
                 d.RemoveParameters(False)
                 d.AddParameter("@ItemKey", lItemKey, 0, 0)
                 Dim drItem As DataRow = d.ExecuteDataRow("sptItemGet")
-                Dim value As Double = u.OverrideNull(drItem("Markup"), 0.0, 4)
-                Return value
+                Return u.OverrideNull(drItem("Markup"), 0.0, 4)
 
             Case 4 'Item Rate Sheet
                 If ItemID.Length = 0 Then Exit Function
@@ -150,8 +144,7 @@ Partial Public Class Functions
                     d.AddParameter("@ItemKey", SqlDbType.Int, lItemKey)
                     Dim drItemRateSheet As DataRow = d.ExecuteDataRow("sptItemRateSheetDetailGetRate")
                     If drItemRateSheet Is Nothing Then Return 0
-                    Dim value As Double = u.OverrideNull(drItemRateSheet("Markup"), 0.0, 4)
-                    Return value
+                    Return u.OverrideNull(drItemRateSheet("Markup"), 0.0, 4)
                 End If
                 Return 0
 
@@ -162,8 +155,7 @@ Partial Public Class Functions
                 d.RemoveParameters(False)
                 d.AddParameter("@TaskKey", tKey, 0, 0)
                 Dim drTask As DataRow = d.ExecuteDataRow("sptTaskGet")
-                Dim value As Double = u.OverrideNull(drTask("BCCommission"), 0.0, 4)
-                Return value
+                Return u.OverrideNull(drTask("BCCommission"), 0.0, 4)
 
         End Select
 

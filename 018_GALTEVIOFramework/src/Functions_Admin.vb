@@ -295,8 +295,7 @@ Partial Public Class Functions
       .RemoveParameters(False)
       .AddParameter("@CampaignKey", SqlDbType.Int, CampaignKey)
 
-      Dim row As DataRow = .ExecuteDataRow("sptCampaignGet")
-      Return row
+      Return .ExecuteDataRow("sptCampaignGet")
 
     End With
 

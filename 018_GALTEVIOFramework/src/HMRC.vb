@@ -1074,8 +1074,7 @@ Public Class HMRC
 
     Public ReadOnly Property PostBackURI As String
         Get
-            Dim uri As String = getAppSetting("PublicSiteAddress") & "/services/HMRC.aspx"
-            Return uri
+            Return getAppSetting("PublicSiteAddress") & "/services/HMRC.aspx"
         End Get
     End Property
 

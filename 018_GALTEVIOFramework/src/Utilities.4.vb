@@ -268,8 +268,7 @@ Partial Public Class Utilities
         ' The delta is the offset of zone 2 minus the offset of zone 1, each checked for daylight
         ' saving at dte. For example, -5h and -8h give -3h. An unknown index on either side gives
         ' zero.
-        Dim delta As TimeSpan = tz2off - tz1off
-        Return delta
+        Return tz2off - tz1off
     End Function
     Public Function calOriginalDaylightOffset(ByVal value As DateTime, ByVal originalEventStart As DateTime, ByVal originalTimeZoneIndex As Integer, Optional ByVal toUTC As Boolean = False) As DateTime
         ' #12:00:00 AM# is the default DateTime, so an unset original start means no adjustment.
@@ -367,8 +366,7 @@ Partial Public Class Utilities
                 CultureIndex = s.Culture
             End If
         End If
-        Dim CalendarFormat As String = ci(CultureIndex).DateTimeFormat.ShortDatePattern
-        Return CalendarFormat
+        Return ci(CultureIndex).DateTimeFormat.ShortDatePattern
     End Function
     Public Function ShowCal(ByVal lCalIndex As Long, ByVal sCalName As String, Optional ByVal sCalInit As String = "CAL_INIT") As String
         Dim sTextBuild As New StringBuilder()

@@ -432,8 +432,7 @@ Public MustInherit Class WebDAVBase
 			Me.writeToLog("Beginning copyProjectFolderDialogInit")
 			destWebDAV.getFolderItems("", "", True, False)
 			Me.writeToLog("copyProjectFolderDialogInit after destWebDAV.getFolderItems")
-			Dim srcItems As Array = Me.getFolderItems("", True, False)
-			Return srcItems
+			Return Me.getFolderItems("", True, False)
 		Catch ex As Exception
 			Me.writeToLog("Error in copyProjectFolderDialogInit: " & ex.Message)
 		End Try
@@ -568,7 +567,7 @@ Public MustInherit Class WebDAVBase
 		For Each row As ASObject In arrResults
 			projNum = ""
 			path = ""
-			projPath = CStr(u.OverrideBlank(row("Path")))
+			projPath = u.OverrideBlank(row("Path"))
 			With Me.serverOptions
 				If Not .clientFolder = WebDAVServerOptions.ClientOption.NOT_USED Then
 					' With client folders in use, the first path segment is the client, so it

@@ -35,8 +35,7 @@ Public Class WebDAVFileSync
         "WHERE ISNULL(c.Active, 0) = 1  ORDER BY f.ProjectKey "
 
         d.RemoveParameters(False)
-        Dim result As DataTable = d.ExecuteDataTable(CommandType.Text, sql)
-        Return result
+        Return d.ExecuteDataTable(CommandType.Text, sql)
     End Function
 
 

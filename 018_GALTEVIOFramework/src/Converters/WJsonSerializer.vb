@@ -272,8 +272,7 @@ Public Class WJsonSerializer
         jsonWriter.WriteEndArray()
         ' The writer buffers its output, so it must be flushed before the builder is read.
         jsonWriter.Flush()
-        Dim val2 As String = strWriter.GetStringBuilder().ToString()
-        Return val2
+        Return strWriter.GetStringBuilder().ToString()
     End Function
 
     Public Function SerializeDataRow(row As DataRow, Optional timeFormat As String = "yyyy'-'MM'-'dd'T'HH':'mm':'ss") As String
@@ -301,8 +300,7 @@ Public Class WJsonSerializer
         Next
         jsonWriter.WriteEndObject()
         jsonWriter.Flush()
-        Dim val As String = strWriter.GetStringBuilder().ToString()
-        Return val
+        Return strWriter.GetStringBuilder().ToString()
     End Function
 
     Public Function getASObjectFromDataRow(row As DataRow, Optional fields As String = "") As ASObject
@@ -355,8 +353,7 @@ Public Class WJsonSerializer
         Next
         jsonWriter.WriteEndArray()
         jsonWriter.Flush()
-        Dim val2 As String = strWriter.GetStringBuilder().ToString()
-        Return val2
+        Return strWriter.GetStringBuilder().ToString()
     End Function
 
     Public Function SerializeField(row As DataRow, fld As String, Optional separator As String = "=") As String
@@ -414,8 +411,7 @@ Public Class WJsonSerializer
     End Function
 
     Public Function SerializeXML(val As XmlNode) As String
-        Dim _val As String = JsonConvert.SerializeXmlNode(val)
-        Return _val
+        Return JsonConvert.SerializeXmlNode(val)
     End Function
 
     Public Function SerializeXML(val As String) As String
@@ -423,8 +419,7 @@ Public Class WJsonSerializer
         _xmlDoc.LoadXml(val)
         ' Only the root element is converted, so the JSON has that element's name as its single
         ' top-level key.
-        Dim _val As String = JsonConvert.SerializeXmlNode(_xmlDoc.DocumentElement)
-        Return _val
+        Return JsonConvert.SerializeXmlNode(_xmlDoc.DocumentElement)
     End Function
 
     Public Function DeserializeXML(val As String) As XmlNode

@@ -37,8 +37,7 @@ Public Class ExcelBuilder
         Return c
     End Function
     Public Function getCell(row As Integer, column As Integer) As DataDynamics.SpreadBuilder.Cells.DDCell
-        Dim c As DataDynamics.SpreadBuilder.Cells.DDCell = sheet.Cell(row, column)
-        Return c
+        Return sheet.Cell(row, column)
     End Function
     Public Sub mergeCells(row As Integer, column As Integer, numberOfRowsToMerge As Int16, numberOfColumnsToMerge As Int16,
                           Optional center As Boolean = False)

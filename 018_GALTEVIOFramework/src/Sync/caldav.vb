@@ -1038,8 +1038,7 @@ Namespace Sync
         End Sub
         Private Function getCalendarKeyFromSubjectDate(ByVal events As Array, ByRef folderKey As Int64) As Int64
             Dim csync As New CalendarSync(userKey, companyKey, "CalDAV-" & userAgent, 35)
-            Dim key As Int64 = csync.getCalendarKeyFromSubjectDate(events, folderKey)
-            Return key
+            Return csync.getCalendarKeyFromSubjectDate(events, folderKey)
         End Function
         ''' <summary>
         ''' Returns 0 when the path has no UID or no event matches, since a VB Function that reaches

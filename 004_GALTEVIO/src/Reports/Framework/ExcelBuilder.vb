@@ -52,8 +52,7 @@ Namespace Reports.Framework
         End Function
 
         Public Function getCell(ByVal row As Integer, ByVal column As Integer) As GrapeCity.SpreadBuilder.Cells.DDCell
-            Dim cell As GrapeCity.SpreadBuilder.Cells.DDCell = sheet.Cell(row, column)
-            Return cell
+            Return sheet.Cell(row, column)
         End Function
 
         Public Sub mergeCells(ByVal row As Integer,

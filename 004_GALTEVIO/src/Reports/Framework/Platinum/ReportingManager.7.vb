@@ -113,8 +113,7 @@ Partial Public Class ReportingManager
         Dim prefVals As ASObject = secur.loadPreferences(companyKey, "CustomReportAssignedProjectOnly,Customizations")
         rrList.addParam("customizations", OverrideBlank(prefVals("Customizations")))
         rrList.addParam("customReportAssignedProjectOnly", OverrideBlank(prefVals("CustomReportAssignedProjectOnly")))
-        Dim listingResponse As ASObject = runListing(rrList)
-        Return listingResponse
+        Return runListing(rrList)
     End Function
 
     Public Function runListing(ByVal request As ASObject) As ASObject
