@@ -639,7 +639,7 @@ Public Class CFManager
             If field("DisplayType") = STCFDisplayType.Numeric And newFieldValue <> "" Then
                 ' Only Numeric values are reformatted, using DecimalPlaces or 2 when that is
                 ' blank. Currency values are saved as entered.
-                newFieldValue = CStr(CDbl(u.OverrideBlank(newFieldValue, 0.0, "", CShort(u.OverrideBlank(field("DecimalPlaces"), 2, "")))))
+                newFieldValue = CStr(u.OverrideBlank(newFieldValue, 0.0, "", CShort(u.OverrideBlank(field("DecimalPlaces"), 2, ""))))
             End If
 
             'don't save anything for display only fields

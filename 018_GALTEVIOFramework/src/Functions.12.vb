@@ -403,7 +403,7 @@ Partial Public Class Functions
         If d.Populated = False Then Exit Sub
         ' User-supplied text is HTML-encoded because the body is sent as HTML. The subject is
         ' plain text and is not encoded.
-        sMsg = "The following " & System.Net.WebUtility.HtmlEncode(LCase(ClientLabel)) & " was added by " & System.Net.WebUtility.HtmlEncode(UserName) & " on " & System.Net.WebUtility.HtmlEncode(CStr(u.ToLocalDate(Now.ToShortDateString, CultureIndex))) & "<br />"
+        sMsg = "The following " & System.Net.WebUtility.HtmlEncode(LCase(ClientLabel)) & " was added by " & System.Net.WebUtility.HtmlEncode(UserName) & " on " & System.Net.WebUtility.HtmlEncode(u.ToLocalDate(Now.ToShortDateString, CultureIndex)) & "<br />"
         sMsg = sMsg & "Name         : " & System.Net.WebUtility.HtmlEncode(ClientName) & "<br />"
         sMsg = sMsg & System.Net.WebUtility.HtmlEncode(LCase(ClientLabel)) & " ID    : " & System.Net.WebUtility.HtmlEncode(ClientID) & "<br />"
         smtpX = New SMTP(CompanyKey)
@@ -438,7 +438,7 @@ Partial Public Class Functions
         d.AddParameter("@EntityKey", VendorKey, 0, 0)
         dv = d.ExecuteDataView("sptNotificationIDCompanyList")
         If d.Populated = False Then Exit Sub
-        sMsg = "The following vendor was added by " & System.Net.WebUtility.HtmlEncode(UserName) & " on " & System.Net.WebUtility.HtmlEncode(CStr(u.ToLocalDate(Now.ToShortDateString, CultureIndex))) & "<br />"
+        sMsg = "The following vendor was added by " & System.Net.WebUtility.HtmlEncode(UserName) & " on " & System.Net.WebUtility.HtmlEncode(u.ToLocalDate(Now.ToShortDateString, CultureIndex)) & "<br />"
         sMsg = sMsg & "Name         : " & System.Net.WebUtility.HtmlEncode(VendorName) & "<br />"
         sMsg = sMsg & "Vendor ID    : " & System.Net.WebUtility.HtmlEncode(VendorID) & "<br />"
         smtpX = New SMTP(CompanyKey)

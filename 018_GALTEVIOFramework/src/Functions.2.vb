@@ -66,7 +66,7 @@ Partial Public Class Functions
         Dim objLDAP As Object
         Dim bolLDAP As Boolean = False
         'LDAP Authentication Code:
-        If CStr(u.OverrideBlank(u.GetAppSetting("LDAPServer"))).Length > 0 Then
+        If u.OverrideBlank(u.GetAppSetting("LDAPServer")).Length > 0 Then
             bolLDAP = True
         End If
 
@@ -89,19 +89,19 @@ Partial Public Class Functions
         Dim ldapRes As LDAP.AuthenticateResult = LDAP.AuthenticateResult.LDAPUserNotFound
         If bolLDAP Then
             Try
-                If CBool(u.OverrideBlank(u.GetAppSetting("LDAPUseSSL"), False, "")) Then
-                    objLDAP = New LDAPS(CStr(u.OverrideBlank(u.GetAppSetting("LDAPServer"))), CStr(u.OverrideBlank(u.GetAppSetting("LDAPRootDN"))),
+                If u.OverrideBlank(u.GetAppSetting("LDAPUseSSL"), False, "") Then
+                    objLDAP = New LDAPS(u.OverrideBlank(u.GetAppSetting("LDAPServer")), u.OverrideBlank(u.GetAppSetting("LDAPRootDN")),
                                    CInt(u.OverrideBlank(u.GetAppSetting("LDAPTimeout"), 10, "")), CInt(u.OverrideBlank(u.GetAppSetting("LDAPServerPort"), 389, "")),
-                                   CStr(u.OverrideBlank(u.GetAppSetting("LDAPUserID"))), CStr(u.OverrideBlank(u.GetAppSetting("LDAPPassword"))),
-                                   CBool(u.OverrideBlank(u.GetAppSetting("LDAPUseAD"), False, "")), CStr(u.OverrideBlank(u.GetAppSetting("LDAPSearchAttr"))),
-                                   CStr(u.OverrideBlank(u.GetAppSetting("LDAPSSLMode"))),
+                                   u.OverrideBlank(u.GetAppSetting("LDAPUserID")), u.OverrideBlank(u.GetAppSetting("LDAPPassword")),
+                                   u.OverrideBlank(u.GetAppSetting("LDAPUseAD"), False, ""), u.OverrideBlank(u.GetAppSetting("LDAPSearchAttr")),
+                                   u.OverrideBlank(u.GetAppSetting("LDAPSSLMode")),
                                    CInt(u.OverrideBlank(u.GetAppSetting("LDAPVersion"), 2, "")),
                                    CShort(u.OverrideBlank(u.GetAppSetting("LDAPSearchScope"), 2, "")))
                 Else
-                    objLDAP = New LDAP(CStr(u.OverrideBlank(u.GetAppSetting("LDAPServer"))), CStr(u.OverrideBlank(u.GetAppSetting("LDAPRootDN"))),
+                    objLDAP = New LDAP(u.OverrideBlank(u.GetAppSetting("LDAPServer")), u.OverrideBlank(u.GetAppSetting("LDAPRootDN")),
                                    CInt(u.OverrideBlank(u.GetAppSetting("LDAPTimeout"), 10, "")), CInt(u.OverrideBlank(u.GetAppSetting("LDAPServerPort"), 389, "")),
-                                   CStr(u.OverrideBlank(u.GetAppSetting("LDAPUserID"))), CStr(u.OverrideBlank(u.GetAppSetting("LDAPPassword"))),
-                                   CBool(u.OverrideBlank(u.GetAppSetting("LDAPUseAD"), False, "")), CStr(u.OverrideBlank(u.GetAppSetting("LDAPSearchAttr"))),
+                                   u.OverrideBlank(u.GetAppSetting("LDAPUserID")), u.OverrideBlank(u.GetAppSetting("LDAPPassword")),
+                                   u.OverrideBlank(u.GetAppSetting("LDAPUseAD"), False, ""), u.OverrideBlank(u.GetAppSetting("LDAPSearchAttr")),
                                    CInt(u.OverrideBlank(u.GetAppSetting("LDAPVersion"), 2, "")),
                                    CShort(u.OverrideBlank(u.GetAppSetting("LDAPSearchScope"), 2, "")))
                 End If
@@ -110,20 +110,20 @@ Partial Public Class Functions
                 If ldapRes <> LDAP.AuthenticateResult.Validated Then u.logToFile("LDAP Authentication Error (1) for " & u.OverrideBlank(userID.ToString) & ": " & ldapRes.ToString, 1, "LDAPErrors.wjlog")
 
                 'If the initial LDAP Server did not work, try the 2nd one if it exists
-                If ldapRes <> LDAP.AuthenticateResult.Validated And CStr(u.OverrideBlank(u.GetAppSetting("2LDAPServer"))).Length > 0 Then
-                    If CBool(u.OverrideBlank(u.GetAppSetting("2LDAPUseSSL"), False, "")) Then
-                        objLDAP = New LDAPS(CStr(u.OverrideBlank(u.GetAppSetting("2LDAPServer"))), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPRootDN"))),
+                If ldapRes <> LDAP.AuthenticateResult.Validated And u.OverrideBlank(u.GetAppSetting("2LDAPServer")).Length > 0 Then
+                    If u.OverrideBlank(u.GetAppSetting("2LDAPUseSSL"), False, "") Then
+                        objLDAP = New LDAPS(u.OverrideBlank(u.GetAppSetting("2LDAPServer")), u.OverrideBlank(u.GetAppSetting("2LDAPRootDN")),
                                        CInt(u.OverrideBlank(u.GetAppSetting("2LDAPTimeout"), 10, "")), CInt(u.OverrideBlank(u.GetAppSetting("2LDAPServerPort"), 389, "")),
-                                       CStr(u.OverrideBlank(u.GetAppSetting("2LDAPUserID"))), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPPassword"))),
-                                       CBool(u.OverrideBlank(u.GetAppSetting("2LDAPUseAD"), False, "")), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPSearchAttr"))),
-                                       CStr(u.OverrideBlank(u.GetAppSetting("2LDAPSSLMode"))),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPUserID")), u.OverrideBlank(u.GetAppSetting("2LDAPPassword")),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPUseAD"), False, ""), u.OverrideBlank(u.GetAppSetting("2LDAPSearchAttr")),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPSSLMode")),
                                        CInt(u.OverrideBlank(u.GetAppSetting("2LDAPVersion"), 2, "")),
                                        CShort(u.OverrideBlank(u.GetAppSetting("2LDAPSearchScope"), 2, "")))
                     Else
-                        objLDAP = New LDAP(CStr(u.OverrideBlank(u.GetAppSetting("2LDAPServer"))), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPRootDN"))),
+                        objLDAP = New LDAP(u.OverrideBlank(u.GetAppSetting("2LDAPServer")), u.OverrideBlank(u.GetAppSetting("2LDAPRootDN")),
                                        CInt(u.OverrideBlank(u.GetAppSetting("2LDAPTimeout"), 10, "")), CInt(u.OverrideBlank(u.GetAppSetting("2LDAPServerPort"), 389, "")),
-                                       CStr(u.OverrideBlank(u.GetAppSetting("2LDAPUserID"))), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPPassword"))),
-                                       CBool(u.OverrideBlank(u.GetAppSetting("2LDAPUseAD"), False, "")), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPSearchAttr"))),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPUserID")), u.OverrideBlank(u.GetAppSetting("2LDAPPassword")),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPUseAD"), False, ""), u.OverrideBlank(u.GetAppSetting("2LDAPSearchAttr")),
                                        CInt(u.OverrideBlank(u.GetAppSetting("2LDAPVersion"), 2, "")),
                                        CShort(u.OverrideBlank(u.GetAppSetting("2LDAPSearchScope"), 2, "")))
                     End If
@@ -133,20 +133,20 @@ Partial Public Class Functions
                 u.logToFile("LDAP Authentication Error (2) for " & u.OverrideBlank(userID.ToString) & ": " & ldapRes.ToString & " - " & ex.Message, 1, "LDAPErrors.wjlog")
 
                 'If the initial LDAP Server did not work, try the 2nd one if it exists
-                If CStr(u.OverrideBlank(u.GetAppSetting("2LDAPServer"))).Length > 0 Then
-                    If CBool(u.OverrideBlank(u.GetAppSetting("2LDAPUseSSL"), False, "")) Then
-                        objLDAP = New LDAPS(CStr(u.OverrideBlank(u.GetAppSetting("2LDAPServer"))), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPRootDN"))),
+                If u.OverrideBlank(u.GetAppSetting("2LDAPServer")).Length > 0 Then
+                    If u.OverrideBlank(u.GetAppSetting("2LDAPUseSSL"), False, "") Then
+                        objLDAP = New LDAPS(u.OverrideBlank(u.GetAppSetting("2LDAPServer")), u.OverrideBlank(u.GetAppSetting("2LDAPRootDN")),
                                        CInt(u.OverrideBlank(u.GetAppSetting("2LDAPTimeout"), 10, "")), CInt(u.OverrideBlank(u.GetAppSetting("2LDAPServerPort"), 389, "")),
-                                       CStr(u.OverrideBlank(u.GetAppSetting("2LDAPUserID"))), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPPassword"))),
-                                       CBool(u.OverrideBlank(u.GetAppSetting("2LDAPUseAD"), False, "")), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPSearchAttr"))),
-                                       CStr(u.OverrideBlank(u.GetAppSetting("2LDAPSSLMode"))),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPUserID")), u.OverrideBlank(u.GetAppSetting("2LDAPPassword")),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPUseAD"), False, ""), u.OverrideBlank(u.GetAppSetting("2LDAPSearchAttr")),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPSSLMode")),
                                        CInt(u.OverrideBlank(u.GetAppSetting("2LDAPVersion"), 2, "")),
                                        CShort(u.OverrideBlank(u.GetAppSetting("2LDAPSearchScope"), 2, "")))
                     Else
-                        objLDAP = New LDAP(CStr(u.OverrideBlank(u.GetAppSetting("2LDAPServer"))), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPRootDN"))),
+                        objLDAP = New LDAP(u.OverrideBlank(u.GetAppSetting("2LDAPServer")), u.OverrideBlank(u.GetAppSetting("2LDAPRootDN")),
                                        CInt(u.OverrideBlank(u.GetAppSetting("2LDAPTimeout"), 10, "")), CInt(u.OverrideBlank(u.GetAppSetting("2LDAPServerPort"), 389, "")),
-                                       CStr(u.OverrideBlank(u.GetAppSetting("2LDAPUserID"))), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPPassword"))),
-                                       CBool(u.OverrideBlank(u.GetAppSetting("2LDAPUseAD"), False, "")), CStr(u.OverrideBlank(u.GetAppSetting("2LDAPSearchAttr"))),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPUserID")), u.OverrideBlank(u.GetAppSetting("2LDAPPassword")),
+                                       u.OverrideBlank(u.GetAppSetting("2LDAPUseAD"), False, ""), u.OverrideBlank(u.GetAppSetting("2LDAPSearchAttr")),
                                        CInt(u.OverrideBlank(u.GetAppSetting("2LDAPVersion"), 2, "")),
                                        CShort(u.OverrideBlank(u.GetAppSetting("2LDAPSearchScope"), 2, "")))
                     End If
@@ -288,7 +288,7 @@ Partial Public Class Functions
 
                         ssoURLPrefix = getSSOURLPrefix(url)
 
-                        If CStr(u.OverrideBlank(ssoURLPrefix)).Length = 0 Then
+                        If u.OverrideBlank(ssoURLPrefix).Length = 0 Then
                             asoResult("ErrorString") = "Invalid login information"
                             u.logDebug("Invalid login information - 004 Invalid User ID")
                             asoResult("ErrorCode") = 3

@@ -2162,7 +2162,7 @@ Public Class ScheduleMgr
           strMinute = dEventStart.Minute.ToString
 
           ' Date.Parse uses the thread culture, which must match the ToShortDateString output.
-          dEventStart = Date.Parse(CStr(dPlanStart.ToShortDateString) & " " & strHour & ":" & strMinute)
+          dEventStart = Date.Parse(dPlanStart.ToShortDateString & " " & strHour & ":" & strMinute)
           dEventEnd = dEventStart
           dEventEnd = dEventEnd.AddMinutes(tempEventDifference)
 

@@ -235,7 +235,7 @@ Namespace CommonFunctions
 				Case 5
 					sql &= " And Template = 1 And ISNULL(TemplateActive, 1) = 1" & ControlChars.NewLine
 					If hasCustomization("limittemplates") And u.OverrideBlank(parms("projectTypeKey"), 0L, "") > 0 Then
-						sql &= " And ISNULL(p.ProjectTypeKey, 0) = " & CLng(u.OverrideBlank(parms("projectTypeKey"), 0L, ""))
+						sql &= " And ISNULL(p.ProjectTypeKey, 0) = " & u.OverrideBlank(parms("projectTypeKey"), 0L, "")
 					End If
 				Case 6
 					sql &= " And ps.TimeActive = 1 And ps.ExpenseActive = 1 And p.Closed = 0" & ControlChars.NewLine

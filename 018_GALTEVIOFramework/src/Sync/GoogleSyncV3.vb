@@ -726,7 +726,7 @@ Public Class GoogleSyncV3
         End If
         'get calendar id
         getToken()
-        auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
+        auth = "Authorization: Bearer " & msGoogleAccessToken
         calendarID = Uri.EscapeDataString(folder.SelectSingleNode("folderID").InnerText)
 
         response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & calendarID & "/events" & query, "", HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", auth, False, "", "", False, True, True, True, False, "")
@@ -968,7 +968,7 @@ Public Class GoogleSyncV3
         data = generateEventDetails(eventElement)
 
         getToken()
-        auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
+        auth = "Authorization: Bearer " & msGoogleAccessToken
         response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & calendarID & "/events", serializer.SerializeASObject(data, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_POST, "application/json", auth, False, "", "", False, True, True, True, False, "")
 
         Return serializer.DeserializeObject(response)
@@ -995,7 +995,7 @@ Public Class GoogleSyncV3
                 End If
             End If
             getToken()
-            auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
+            auth = "Authorization: Bearer " & msGoogleAccessToken
             existingEventsResponse = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & calendarID & "/events/" & googleParentID & "/instances", "", HTTPService.HTTPMethod.HTTP_GET, "application/json", auth, False, "", "", False, True, True, True, False, "")
 
             existingEventsResult = serializer.DeserializeObject(existingEventsResponse)
@@ -1044,7 +1044,7 @@ Public Class GoogleSyncV3
                 eventID = eventElement.SelectSingleNode("dataStoreItemID").InnerText
                 'Get Existing Event
                 getToken()
-                auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
+                auth = "Authorization: Bearer " & msGoogleAccessToken
                 existingEventsResponse = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & calendarID & "/events/" & eventID, "", HTTPService.HTTPMethod.HTTP_GET, "application/json", auth, False, "", "", False, True, True, True, False, "")
                 existingEvent = serializer.DeserializeObject(existingEventsResponse)
 
@@ -1067,7 +1067,7 @@ Public Class GoogleSyncV3
         data = generateEventDetails(eventElement, oExistingEvent)
 
         getToken()
-        auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
+        auth = "Authorization: Bearer " & msGoogleAccessToken
         response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & calendarID & "/events/" & eventID, serializer.SerializeASObject(data, "yyyy'-'MM'-'dd'T'HH':'mm':'ss"), HTTPService.HTTPMethod.HTTP_PUT, "application/json", auth, False, "", "", False, True, True, True, False, "")
 
         Return serializer.DeserializeObject(response)
@@ -1090,7 +1090,7 @@ Public Class GoogleSyncV3
                         serializer = New Converters.WJsonSerializer
                     End If
                     getToken()
-                    auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
+                    auth = "Authorization: Bearer " & msGoogleAccessToken
                     response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & Uri.EscapeDataString(responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText) & "/events/" & eventUri, "", HTTPService.HTTPMethod.HTTP_DELETE, "application/json", auth, False, "", "", False, True, True, True, False, "")
                     eventResult = serializer.DeserializeObject(response)
 
@@ -1120,7 +1120,7 @@ Public Class GoogleSyncV3
                                     serializer = New Converters.WJsonSerializer
                                 End If
                                 getToken()
-                                auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
+                                auth = "Authorization: Bearer " & msGoogleAccessToken
                                 response = HTTPService.Send("https://www.googleapis.com/calendar/v3/calendars/" & Uri.EscapeDataString(responseItemsXML.SelectSingleNode("response/folder/details/folderID").InnerText) & "/events/" & eventElement.SelectSingleNode("dataStoreItemID").InnerText, "", HTTPService.HTTPMethod.HTTP_DELETE, "application/json", auth, False, "", "", False, True, True, True, False, "")
                                 eventResult = serializer.DeserializeObject(response)
 
@@ -1418,7 +1418,7 @@ Public Class GoogleSyncV3
 
         getToken()
         query = "access_token=" & msGoogleAccessToken
-        Dim authHeader As String = CStr("Authorization: Bearer " & msGoogleAccessToken & ",Host: googleapis.com,GData-Version:3")
+        Dim authHeader As String = "Authorization: Bearer " & msGoogleAccessToken & ",Host: googleapis.com,GData-Version:3"
         response = HTTPService.Send("https://www.google.com/m8/feeds/groups/default/full?" & query, "", HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", authHeader, False, "", "", False, True, True, True, False, "")
 
         Dim oData As New XmlDocument
@@ -1447,7 +1447,7 @@ Public Class GoogleSyncV3
         Try
             getToken()
             'Get Changes
-            auth = CStr("Authorization: Bearer " & msGoogleAccessToken & ", GData-Version: 3.0")
+            auth = "Authorization: Bearer " & msGoogleAccessToken & ", GData-Version: 3.0"
             If folder.SelectSingleNode("lastSync").InnerText = "" Then
                 cStartDate = Now.Date.AddYears(-10)
             Else
@@ -1611,7 +1611,7 @@ Public Class GoogleSyncV3
                 Else
                     'ReadContact
                     getToken()
-                    auth = CStr("Authorization: Bearer " & msGoogleAccessToken & ", GData-Version: 3.0 ")
+                    auth = "Authorization: Bearer " & msGoogleAccessToken & ", GData-Version: 3.0 "
                     response = HTTPService.Send("https://www.google.com/m8/feeds/contacts/default/full/" & contactID & "?v=3.0", "", HTTPService.HTTPMethod.HTTP_GET, "application/x-www-form-urlencoded", auth, False, "", "", False, True, True, True, False, "")
                     tempDOM.LoadXml(response)
                 End If
@@ -1693,7 +1693,7 @@ Public Class GoogleSyncV3
 
                 'assemble the Atom file
                 getToken()
-                auth = CStr("Authorization: Bearer " & msGoogleAccessToken)
+                auth = "Authorization: Bearer " & msGoogleAccessToken
                 response = HTTPService.Send("https://www.google.com/m8/feeds/contacts/default/full/" & contactID & "?v=3.0", tempDOM.OuterXml, HTTPService.HTTPMethod.HTTP_PUT, "application/atom+xml", auth, False, "", "", False, True, True, True, False, "")
                 System.Diagnostics.Debug.Print(response)
             Next
@@ -2029,7 +2029,7 @@ Public Class GoogleSyncV3
 
                         getToken()
 
-                        Dim auth As String = CStr("Authorization: Bearer " & msGoogleAccessToken & "^If-Match: " & contactElement.SelectSingleNode("etag").InnerText)
+                        Dim auth As String = "Authorization: Bearer " & msGoogleAccessToken & "^If-Match: " & contactElement.SelectSingleNode("etag").InnerText
                         response = HTTPService.Send("https://www.google.com/m8/feeds/contacts/default/full/" & googleContactsUrl & "?v=3.0", "", HTTPService.HTTPMethod.HTTP_DELETE, "application/atom+xml", auth, True, "", "", False, True, True, True, False, "")
 
                     End If
@@ -2170,7 +2170,7 @@ Public Class GoogleSyncV3
                 batchXML &= "</feed>"
 
                 getToken()
-                auth = CStr("Authorization: Bearer " & msGoogleAccessToken & ", GData-Version: 3.0")
+                auth = "Authorization: Bearer " & msGoogleAccessToken & ", GData-Version: 3.0"
                 query = "?v=3.0"
                 Dim response As String = HTTPService.Send("https://www.google.com/m8/feeds/contacts/default/full/batch" & query, batchXML, HTTPService.HTTPMethod.HTTP_POST, "application/x-www-form-urlencoded", auth, False, "", "", False, True, True, True, False, "")
                 logMessage("    COMPLETED - batchContactsSend" & vbCrLf, 2)

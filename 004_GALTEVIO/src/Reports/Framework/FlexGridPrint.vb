@@ -105,7 +105,7 @@ Public Class FlexGridPrint
             Dim sql As String = "Select ReportLogo"
             sql &= " from tGLCompany (NOLOCK) "
             sql &= " where CompanyKey = " & companyKey
-            Dim glCompanyKey As Long = CLng(u.OverrideBlank(parms("glCompanyKey"), 0, ""))
+            Dim glCompanyKey As Long = u.OverrideBlank(parms("glCompanyKey"), 0, "")
             sql &= " and  GLCompanyKey = " & glCompanyKey.ToString(Globalization.CultureInfo.InvariantCulture)
             d.RemoveParameters(False)
             Dim dr As System.Data.DataRow = d.ExecuteDataRow(CommandType.Text, sql)
