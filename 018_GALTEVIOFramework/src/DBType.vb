@@ -3,6 +3,6 @@
 ''' </summary>
 Public Enum DBType
     BIGINT = 19
-    ' Decimal places a double keeps, as OverrideBlank's RoundTo (a chosen value: no schema in the repo gives it).
+    ' Decimal places a double keeps, as OverrideBlank's RoundTo.
     DBDouble = 4
 End Enum

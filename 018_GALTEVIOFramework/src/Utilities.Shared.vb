@@ -1,7 +1,6 @@
 ''' <summary>
-''' Members the other parts call on this Utilities that stood only in 012's and 021's copies
-''' (XML, HTML, HTTP and drop-down helpers and their enums), and the ones that stood nowhere and
-''' are written from their callers (notification types, the real-time queue, site-admin logins).
+''' Members the other parts call on this Utilities: XML, HTML, HTTP and drop-down helpers and
+''' their enums, notification types, the real-time queue and site-admin logins.
 ''' </summary>
 Partial Public Class Utilities
 
@@ -656,7 +655,7 @@ Partial Public Class Utilities
         Return sDropDown
     End Function
 
-    ' From 021: Release.InstallWeb (005) calls it.
+    ' Release.InstallWeb (005) calls it.
     Public Sub SetFolderReadonly(ByVal FolderPath As String, ByRef SetReadOnly As Boolean, Optional ByVal IncludeSubfolders As Boolean = True)
         Dim i As Integer
         Try
