@@ -178,7 +178,7 @@ Partial Public Class Invoice
 				' unchanged.
 				dvAllTaxes = dvOtherTaxes.Table.Copy.DefaultView
 
-				dt = rollupData(ds.Tables(0), CType(u.OverrideNull(invoiceRow("ProjectKey"), 0L), Long))
+				dt = rollupData(ds.Tables(0), u.OverrideNull(invoiceRow("ProjectKey"), 0L))
 
 				'Set DataSource for subreports
 				If serivceItemBalanceForward IsNot Nothing Then

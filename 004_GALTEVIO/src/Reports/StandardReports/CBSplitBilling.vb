@@ -20,7 +20,7 @@ Namespace Reports.StandardReports
 
       ' A blank invoice number selects the date-range query; otherwise one invoice is fetched by
       ' its number.
-      If CStr(u.OverrideBlank(parms("InvoiceNumber"), "")) = "" Then
+      If u.OverrideBlank(parms("InvoiceNumber"), "") = "" Then
         d.AddParameter("@CompanyKey", SqlDbType.Int, companyKey)
         d.AddParameter("@StartingInvoiceDate", SqlDbType.DateTime, u.DBDateValue(parms("StartingInvoiceDate"), False))
         d.AddParameter("@ThroughInvoiceDate", SqlDbType.DateTime, u.DBDateValue(parms("ThroughInvoiceDate"), False))

@@ -255,7 +255,7 @@ Namespace Reports.StandardReports
             Dim CompareWithBalanceDate As Boolean = CBool(OverrideBlank(parms("ShowComparative"), 0, ""))
             Dim revalueRates As Array = parms("RevalueRates")
             Dim comparativeRevalueRates As Array = parms("ComparativeRevalueRates")
-            Dim runInGLCHomeCurrency As Long = CLng(OverrideBlank(parms("RunInGLCHomeCurrency"), 0, ""))
+            Dim runInGLCHomeCurrency As Long = OverrideBlank(parms("RunInGLCHomeCurrency"), 0, "")
             ' Local temp tables live only as long as the session. The connection has to stay open
             ' across the CREATE and INSERT statements and the stored procedure call that reads
             ' #ClassKeys, #GLCompanyKeys and #revaluerate.
@@ -267,7 +267,7 @@ Namespace Reports.StandardReports
                 Dim arrClassKeys() As String = strClassKeys.Split("|")
                 Dim lngClassKey As Long
                 For i As Integer = 0 To arrClassKeys.Length - 1
-                    lngClassKey = CLng(OverrideBlank(arrClassKeys(i), 0, ""))
+                    lngClassKey = OverrideBlank(arrClassKeys(i), 0, "")
                     If lngClassKey >= 0 Then
                         d.ExecNonQuery(CommandType.Text, "INSERT #ClassKeys (ClassKey) VALUES (" & lngClassKey.ToString & ")", True)
                     End If
@@ -281,7 +281,7 @@ Namespace Reports.StandardReports
                 Dim arrGLCompanyKeys() As String = strGLCompanyKeys.Split("|")
                 Dim lngGLCompany As Long
                 For i As Integer = 0 To arrGLCompanyKeys.Length - 1
-                    lngGLCompany = CLng(OverrideBlank(arrGLCompanyKeys(i), 0, ""))
+                    lngGLCompany = OverrideBlank(arrGLCompanyKeys(i), 0, "")
                     If lngGLCompany >= 0 Then
                         d.ExecNonQuery(CommandType.Text, "INSERT #GLCompanyKeys (GLCompanyKey) VALUES (" & lngGLCompany.ToString & ")", True)
                     End If
@@ -366,7 +366,7 @@ Namespace Reports.StandardReports
             Dim strClassKeys As String = OverrideBlank(parms("ClassKeys"), "")
             Dim intCashBasis As Int16 = CInt(OverrideBlank(parms("CashBasis"), 0, ""))
             Dim revalueRates As Array = parms("RevalueRates")
-            Dim runInGLCHomeCurrency As Long = CLng(OverrideBlank(parms("RunInGLCHomeCurrency"), 0, ""))
+            Dim runInGLCHomeCurrency As Long = OverrideBlank(parms("RunInGLCHomeCurrency"), 0, "")
 
             d.AutoCloseConnection = False
             d.RemoveParameters(False)
@@ -376,7 +376,7 @@ Namespace Reports.StandardReports
                 Dim arrClassKeys() As String = strClassKeys.Split("|")
                 Dim lngClassKey As Long
                 For i As Integer = 0 To arrClassKeys.Length - 1
-                    lngClassKey = CLng(OverrideBlank(arrClassKeys(i), 0, ""))
+                    lngClassKey = OverrideBlank(arrClassKeys(i), 0, "")
                     If lngClassKey >= 0 Then
                         d.ExecNonQuery(CommandType.Text, "INSERT #ClassKeys (ClassKey) VALUES (" & lngClassKey.ToString & ")", True)
                     End If
@@ -390,7 +390,7 @@ Namespace Reports.StandardReports
                 Dim arrGLCompanyKeys() As String = strGLCompanyKeys.Split("|")
                 Dim lngGLCompany As Long
                 For i As Integer = 0 To arrGLCompanyKeys.Length - 1
-                    lngGLCompany = CLng(OverrideBlank(arrGLCompanyKeys(i), 0, ""))
+                    lngGLCompany = OverrideBlank(arrGLCompanyKeys(i), 0, "")
                     If lngGLCompany >= 0 Then
                         d.ExecNonQuery(CommandType.Text, "INSERT #GLCompanyKeys (GLCompanyKey) VALUES (" & lngGLCompany.ToString & ")", True)
                     End If
@@ -1139,9 +1139,9 @@ Namespace Reports.StandardReports
             Dim BalanceDate As String = OverrideBlank(parms("BalanceDate"))
             Dim ComparativeBalanceDate As String = OverrideBlank(parms("ComparativeBalanceDate"))
             Dim intCashBasis As Int16 = CInt(OverrideBlank(parms("CashBasis"), 0, ""))
-            Dim CompareWithBalanceDate As Boolean = CBool(OverrideBlank(parms("RunMode"), 1, "") = 2)
+            Dim CompareWithBalanceDate As Boolean = OverrideBlank(parms("RunMode"), 1, "") = 2
             Dim IsGoogleLink As Boolean = CBool(OverrideBlank(parms("isGoogleLink"), 0, ""))
-            Dim runInGLCHomeCurrency As Long = CLng(OverrideBlank(parms("RunInGLCHomeCurrency"), 0, ""))
+            Dim runInGLCHomeCurrency As Long = OverrideBlank(parms("RunInGLCHomeCurrency"), 0, "")
             Dim revalueRates As Array = parms("RevalueRates")
             Dim comparativeRevalueRates As Array = parms("ComparativeRevalueRates")
             d.AutoCloseConnection = False
@@ -1152,7 +1152,7 @@ Namespace Reports.StandardReports
                 Dim arrClassKeys() As String = strClassKeys.Split("|")
                 Dim lngClassKey As Long
                 For i As Integer = 0 To arrClassKeys.Length - 1
-                    lngClassKey = CLng(OverrideBlank(arrClassKeys(i), 0, ""))
+                    lngClassKey = OverrideBlank(arrClassKeys(i), 0, "")
                     If lngClassKey >= 0 Then
                         d.ExecNonQuery(CommandType.Text, "INSERT #ClassKeys (ClassKey) VALUES (" & lngClassKey.ToString & ")", True)
                     End If
@@ -1166,7 +1166,7 @@ Namespace Reports.StandardReports
                 Dim arrGLCompanyKeys() As String = strGLCompanyKeys.Split("|")
                 Dim lngGLCompany As Long
                 For i As Integer = 0 To arrGLCompanyKeys.Length - 1
-                    lngGLCompany = CLng(OverrideBlank(arrGLCompanyKeys(i), 0, ""))
+                    lngGLCompany = OverrideBlank(arrGLCompanyKeys(i), 0, "")
                     If lngGLCompany >= 0 Then
                         d.ExecNonQuery(CommandType.Text, "INSERT #GLCompanyKeys (GLCompanyKey) VALUES (" & lngGLCompany.ToString & ")", True)
                     End If
@@ -1229,7 +1229,7 @@ Namespace Reports.StandardReports
             Dim intCashBasis As Int16 = CInt(OverrideBlank(parms("CashBasis"), 0, ""))
             Dim revalueRates As Array = parms("RevalueRates")
             Dim yearlyRevalueRates As Array = parms("YearlyRevalueRates")
-            Dim runInGLCHomeCurrency As Long = CLng(OverrideBlank(parms("RunInGLCHomeCurrency"), 0, ""))
+            Dim runInGLCHomeCurrency As Long = OverrideBlank(parms("RunInGLCHomeCurrency"), 0, "")
 
             Dim transactions As New ASObject()
             Dim IsGoogleLink As Boolean = CBool(OverrideBlank(parms("isGoogleLink"), 0, ""))
@@ -1243,7 +1243,7 @@ Namespace Reports.StandardReports
                 Dim arrClassKeys() As String = strClassKeys.Split(",")
                 Dim lngClassKey As Long
                 For i As Integer = 0 To arrClassKeys.Length - 1
-                    lngClassKey = CLng(OverrideBlank(arrClassKeys(i), 0, ""))
+                    lngClassKey = OverrideBlank(arrClassKeys(i), 0, "")
                     If lngClassKey < 0 Then lngClassKey = 0
                     d.ExecNonQuery(CommandType.Text, "INSERT #ClassKeys (ClassKey) VALUES (" & lngClassKey.ToString & ")", True)
                 Next
@@ -1256,7 +1256,7 @@ Namespace Reports.StandardReports
                 Dim arrGLCompanyKeys() As String = strGLCompanyKeys.Split(",")
                 Dim lngGLCompany As Long
                 For i As Integer = 0 To arrGLCompanyKeys.Length - 1
-                    lngGLCompany = CLng(OverrideBlank(arrGLCompanyKeys(i), 0, ""))
+                    lngGLCompany = OverrideBlank(arrGLCompanyKeys(i), 0, "")
                     If lngGLCompany < 0 Then lngGLCompany = 0
                     d.ExecNonQuery(CommandType.Text, "INSERT #GLCompanyKeys (GLCompanyKey) VALUES (" & lngGLCompany.ToString & ")", True)
                 Next

@@ -24,7 +24,7 @@ Public Class FinancialBudget
 
         ' CInt(True) is -1 in Visual Basic, so Math.Abs yields 1 when ExpenseOnly is set and 0
         ' when it is false or blank.
-        Dim intExpenseOnly As Short = Math.Abs(CInt(CBool(Trap.OverrideBlank(Me.parms("ExpenseOnly"), False, ""))))
+        Dim intExpenseOnly As Short = Math.Abs(CInt(Trap.OverrideBlank(Me.parms("ExpenseOnly"), False, "")))
         db.AddParameter("@CompanyKey", SqlDbType.Int, DBValue(Me.parms("CompanyKey")))
         db.AddParameter("@GLBudgetKey", SqlDbType.Int, DBValue(Me.parms("GLBudgetKey")))
         db.AddParameter("@ClassKey", SqlDbType.Int, DBValue(Me.parms("ClassKey")))

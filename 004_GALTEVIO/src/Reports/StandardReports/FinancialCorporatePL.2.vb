@@ -621,7 +621,7 @@ Namespace Reports.StandardReports
                 Case 5
                     ' ColumnSetKey defaults to 0, CustomMonthKey to 1 and CustomYear to the
                     ' current year.
-                    Dim columnSetKey As Long = CType(OverrideBlank(parms("ColumnSetKey"), 0, ""), Long)
+                    Dim columnSetKey As Long = OverrideBlank(parms("ColumnSetKey"), 0, "")
                     Dim customMonthKey As Integer = CType(OverrideBlank(parms("CustomMonthKey"), 1, ""), Integer)
                     Dim customYear As Integer = CType(OverrideBlank(parms("CustomYear"), Today.Year, ""), Integer)
                     Dim budgetMonths As Array = CType(parms("Months"), Array)

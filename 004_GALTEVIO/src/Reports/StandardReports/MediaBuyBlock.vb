@@ -163,7 +163,7 @@ Namespace Reports.StandardReports
 				If blockSpan = 1 Then
 					' blocks and columnHeaders are instance Hashtables, and Add throws on a
 					' repeated key. Because of that, getData can fill them only once per instance.
-					blocks.Add(BlockIndex, CStr(CDate(startDate).Month.ToString) & "/1/" & CDate(startDate).Year.ToString)
+					blocks.Add(BlockIndex, CDate(startDate).Month.ToString & "/1/" & CDate(startDate).Year.ToString)
 					columnHeaders.Add(BlockIndex, GetMonthAbv(CDate(blocks(BlockIndex)).Month) & "-" & CDate(blocks(BlockIndex)).Year.ToString)
 					' startDate and endDate now describe the next block. Example: a start of 3/15
 					' gives block 1 = 3/1, then startDate 4/1 and endDate 4/30.
@@ -214,7 +214,7 @@ Namespace Reports.StandardReports
 					' those rows are inserted under this new index on the next pass.
 					BlockIndex += 1
 					If blockSpan = 1 Then
-						blocks.Add(BlockIndex, CStr(CDate(startDate).Month.ToString) & "/1/" & CDate(startDate).Year.ToString)
+						blocks.Add(BlockIndex, CDate(startDate).Month.ToString & "/1/" & CDate(startDate).Year.ToString)
 						columnHeaders.Add(BlockIndex, GetMonthAbv(CDate(blocks(BlockIndex)).Month) & "-" & CDate(blocks(BlockIndex)).Year.ToString)
 						startDate = CStr(CDate(startDate).AddMonths(1).Month) & "/1/" & CStr(CDate(startDate).AddMonths(1).Year)
 						endDate = CDate(CDate(startDate).AddMonths(1).Month & "/1/" & CDate(startDate).AddMonths(1).Year).AddDays(-1)

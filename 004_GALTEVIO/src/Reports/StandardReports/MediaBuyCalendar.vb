@@ -62,7 +62,7 @@ Public Class MediaBuyCalendar
                 If thisDate > CDate(endDate) Then
                     Exit For
                 End If
-                month = CStr(CStr(thisDate.Month) & "-" & CStr(thisDate.Year))
+                month = CStr(thisDate.Month) & "-" & CStr(thisDate.Year)
                 dates.Add(i, month)
                 thisDate = thisDate.AddMonths(1)
             Next
@@ -295,7 +295,7 @@ Public Class MediaBuyCalendar
 
                 CostTotals(row("GroupKey")) += u.OverrideBlank(row("Cost"), 0.0, "", 2)
                 orderDate = CDate(row("DetailOrderDate"))
-                orderMonth = CStr(CStr(orderDate.Month) & "-" & CStr(orderDate.Year))
+                orderMonth = CStr(orderDate.Month) & "-" & CStr(orderDate.Year)
                 Months = GroupByLookup1(row("GroupKey"))
                 Months!TotalCount += 1
                 ' An order whose month has no column still adds to TotalCount but to no month
@@ -441,10 +441,10 @@ Public Class MediaBuyCalendar
 
         If cardinalNum = 0 Then
             Return ""
-        ElseIf digits = 2 And CStr(cardinalNum.ToString).Substring(0, 1) = "1" Then
+        ElseIf digits = 2 And cardinalNum.ToString.Substring(0, 1) = "1" Then
             returnVal = "th"
         Else
-            Select Case CStr(cardinalNum.ToString).Substring(digits - 1, 1)
+            Select Case cardinalNum.ToString.Substring(digits - 1, 1)
                 Case "1" : returnVal = "st"
                 Case "2" : returnVal = "nd"
                 Case "3" : returnVal = "rd"

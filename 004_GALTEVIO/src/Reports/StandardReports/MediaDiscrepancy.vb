@@ -286,13 +286,13 @@ Public Class MediaDiscrepancy
 							' A null TransactionType is stored as "Purchase Order", and single
 							' quotes are doubled so the value stays inside the SQL string literal.
 							' A null detail key is stored as 0.
-							sql &= " VALUES (" & CStr(u.OverrideNull(drv("PurchaseOrderDetailKey"), 0)) & ", 0, '" & CStr(u.OverrideNull(drv("TransactionType"), "Purchase Order")).Replace("'", "''") & "', 0)"
+							sql &= " VALUES (" & CStr(u.OverrideNull(drv("PurchaseOrderDetailKey"), 0)) & ", 0, '" & u.OverrideNull(drv("TransactionType"), "Purchase Order").Replace("'", "''") & "', 0)"
 							d.ExecNonQuery(CommandType.Text, sql, True)
 						Next
 					Else
 						For Each drv In dvLines
 							sql = "INSERT #tDiscrepancyInvoice(PurchaseOrderDetailKey, InvoiceType, TransactionType, Paid) "
-							sql &= " VALUES (" & CStr(u.OverrideNull(drv("PurchaseOrderDetailKey"), 0)) & ", 0, '" & CStr(u.OverrideNull(drv("TransactionType"), "Purchase Order")).Replace("'", "''") & "', 0)"
+							sql &= " VALUES (" & CStr(u.OverrideNull(drv("PurchaseOrderDetailKey"), 0)) & ", 0, '" & u.OverrideNull(drv("TransactionType"), "Purchase Order").Replace("'", "''") & "', 0)"
 							d.ExecNonQuery(CommandType.Text, sql, True)
 						Next
 					End If

@@ -31,7 +31,7 @@ Namespace Reports.StandardReports
 			'This block is to remove the currency format from the amounts on the estimate, if necessary
 			Dim nPrintCulture As Long = u.OverrideBlank(permissions.printCulture, 1033, "")
 			Dim nUsesCurrencySymbol As Short
-			Dim sCurrencySymbolSQL As String = "Select isnull(ShowCurrencySymbols, 1) as ShowCurrencySymbols from tPreference (nolock) where CompanyKey = " & CLng(companyKey)
+			Dim sCurrencySymbolSQL As String = "Select isnull(ShowCurrencySymbols, 1) as ShowCurrencySymbols from tPreference (nolock) where CompanyKey = " & companyKey
 			Dim bRemoveCurrencyFormats As Boolean
 			d.RemoveParameters()
 			nUsesCurrencySymbol = If(d.ExecScalar(CommandType.Text, sCurrencySymbolSQL), 1)

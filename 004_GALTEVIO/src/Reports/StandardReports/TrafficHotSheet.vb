@@ -123,8 +123,8 @@ Public Class TrafficHotSheet
 					' Hashtable.Add throws on a repeated key, so each TaskKey may appear only once
 					' in dt. The DISTINCT in buildRestrict keeps a team join from repeating tasks.
 					tasks.Add(CType(row("TaskKey"), Long), 0)
-					If Not timelines.ContainsKey(CLng(u.OverrideNull(row("SummaryTaskKey"), 0))) Then
-						timelines.Add(CLng(u.OverrideNull(row("SummaryTaskKey"), 0)), 0)
+					If Not timelines.ContainsKey(u.OverrideNull(row("SummaryTaskKey"), 0)) Then
+						timelines.Add(u.OverrideNull(row("SummaryTaskKey"), 0), 0)
 					End If
 				Next
 				timelines.Remove(0L)
@@ -190,7 +190,7 @@ Public Class TrafficHotSheet
 			If showOnKey = 2 Then
 				' Holds the number of days between the criteria dates, not months, and drives one
 				' loop step per day.
-				Dim months As Integer = DateDiff(DateInterval.Day, CDate(u.OverrideBlank(criteria("TaskStartDate"), #1/2/1900#, "")), CDate(u.OverrideBlank(criteria("TaskEndDate"), #1/1/2079#, "")))
+				Dim months As Integer = DateDiff(DateInterval.Day, u.OverrideBlank(criteria("TaskStartDate"), #1/2/1900#, ""), u.OverrideBlank(criteria("TaskEndDate"), #1/1/2079#, ""))
 				Dim dtTemp As New DataTable
 				' Only the columns added here reach the report in this mode. TaskType and
 				' TimelineSegmentKey must stay, because the RowFilter below reads them, and
@@ -212,7 +212,7 @@ Public Class TrafficHotSheet
 				Dim drow As DataRow
 
 				For Each row In dt.Rows
-					Dim elseDate As Date = DateAdd(DateInterval.Day, -1, CDate(u.OverrideBlank(criteria("TaskStartDate"), #1/2/1900#, "")))
+					Dim elseDate As Date = DateAdd(DateInterval.Day, -1, u.OverrideBlank(criteria("TaskStartDate"), #1/2/1900#, ""))
 					Dim start As Date = row("PlanStart")
 					Dim finish As Date = row("PlanComplete")
 					For dayIndex As Integer = 0 To months

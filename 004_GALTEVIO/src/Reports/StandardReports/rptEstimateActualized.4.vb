@@ -41,7 +41,7 @@ Partial Public Class rptEstimateActualized
         txtProjectNumber.Text = m.OverrideNull(Fields("ProjectNumber").Value, "")
         txtProjectShortName.Text = m.OverrideNull(Fields("ProjectName").Value, "")
         ' Builds text like "E-100 Rev: 2". The estimate number is trimmed, the revision is not.
-        txtRevision.Text = CStr(m.OverrideNull(Fields("EstimateNumber").Value, "")).Trim + " Rev: " + CStr(m.OverrideNull(Fields("Revision").Value, ""))
+        txtRevision.Text = m.OverrideNull(Fields("EstimateNumber").Value, "").Trim + " Rev: " + m.OverrideNull(Fields("Revision").Value, "")
         mlEstimateTemplateKey = m.OverrideNull(Fields("EstimateTemplateKey").Value, CType(0, Long))
         mdContingencyAmount = m.OverrideNull(Fields("ContingencyAmount").Value, CType(0, Double), 2)
         mdLaborGross = m.OverrideNull(Fields("LaborGross").Value, CType(0, Double), 2)

@@ -945,20 +945,20 @@ Public Class rptInvoiceDetailBC
 
       ' miGroupMax is the count of groups chosen. FormatGroup packs
       ' the chosen groups into GroupHeader1 upward, skipping empty slots.
-      If CType(OverrideNull(moFlds.Item("BCGroup1"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
-      If CType(OverrideNull(moFlds.Item("BCGroup2"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
-      If CType(OverrideNull(moFlds.Item("BCGroup3"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
-      If CType(OverrideNull(moFlds.Item("BCGroup4"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
-      If CType(OverrideNull(moFlds.Item("BCGroup5"), 0), Long) > 0 Then miGroupMax = miGroupMax + 1
+      If OverrideNull(moFlds.Item("BCGroup1"), 0) > 0 Then miGroupMax = miGroupMax + 1
+      If OverrideNull(moFlds.Item("BCGroup2"), 0) > 0 Then miGroupMax = miGroupMax + 1
+      If OverrideNull(moFlds.Item("BCGroup3"), 0) > 0 Then miGroupMax = miGroupMax + 1
+      If OverrideNull(moFlds.Item("BCGroup4"), 0) > 0 Then miGroupMax = miGroupMax + 1
+      If OverrideNull(moFlds.Item("BCGroup5"), 0) > 0 Then miGroupMax = miGroupMax + 1
       ' The month columns must exist in the table before FormatGroup adds them to msSort and
       ' before moDV.Sort is set below. Setting a DataView sort on a column the table lacks throws.
       If UsesMonthGrouping() Then EnsureDetailOrderMonthGroupingFields()
 
-      If CType(OverrideNull(moFlds.Item("BCGroup1"), 0), Long) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup1")), OverrideNull(moFlds.Item("BCTotal1"), 0), "aRollup1")
-      If CType(OverrideNull(moFlds.Item("BCGroup2"), 0), Long) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup2")), OverrideNull(moFlds.Item("BCTotal2"), 0), "aRollup2")
-      If CType(OverrideNull(moFlds.Item("BCGroup3"), 0), Long) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup3")), OverrideNull(moFlds.Item("BCTotal3"), 0), "aRollup3")
-      If CType(OverrideNull(moFlds.Item("BCGroup4"), 0), Long) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup4")), OverrideNull(moFlds.Item("BCTotal4"), 0), "aRollup4")
-      If CType(OverrideNull(moFlds.Item("BCGroup5"), 0), Long) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup5")), OverrideNull(moFlds.Item("BCTotal5"), 0), "aRollup5")
+      If OverrideNull(moFlds.Item("BCGroup1"), 0) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup1")), OverrideNull(moFlds.Item("BCTotal1"), 0), "aRollup1")
+      If OverrideNull(moFlds.Item("BCGroup2"), 0) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup2")), OverrideNull(moFlds.Item("BCTotal2"), 0), "aRollup2")
+      If OverrideNull(moFlds.Item("BCGroup3"), 0) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup3")), OverrideNull(moFlds.Item("BCTotal3"), 0), "aRollup3")
+      If OverrideNull(moFlds.Item("BCGroup4"), 0) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup4")), OverrideNull(moFlds.Item("BCTotal4"), 0), "aRollup4")
+      If OverrideNull(moFlds.Item("BCGroup5"), 0) > 0 Then FormatGroup(Convert.ToInt32(moFlds.Item("BCGroup5")), OverrideNull(moFlds.Item("BCTotal5"), 0), "aRollup5")
 
       ' DetailOrderDate is appended only after at least one group has been added. With no groups,
       ' the default sort already ends with it.
@@ -1124,16 +1124,16 @@ Public Class rptInvoiceDetailBC
 
   Private Function UsesMonthGrouping() As Boolean
     ' Choices 8 and 9 are the month and month-and-year groupings defined in GetGroupByInfo.
-    Return CType(OverrideNull(moFlds.Item("BCGroup1"), 0), Long) = 8 OrElse _
-           CType(OverrideNull(moFlds.Item("BCGroup1"), 0), Long) = 9 OrElse _
-           CType(OverrideNull(moFlds.Item("BCGroup2"), 0), Long) = 8 OrElse _
-           CType(OverrideNull(moFlds.Item("BCGroup2"), 0), Long) = 9 OrElse _
-           CType(OverrideNull(moFlds.Item("BCGroup3"), 0), Long) = 8 OrElse _
-           CType(OverrideNull(moFlds.Item("BCGroup3"), 0), Long) = 9 OrElse _
-           CType(OverrideNull(moFlds.Item("BCGroup4"), 0), Long) = 8 OrElse _
-           CType(OverrideNull(moFlds.Item("BCGroup4"), 0), Long) = 9 OrElse _
-           CType(OverrideNull(moFlds.Item("BCGroup5"), 0), Long) = 8 OrElse _
-           CType(OverrideNull(moFlds.Item("BCGroup5"), 0), Long) = 9
+    Return OverrideNull(moFlds.Item("BCGroup1"), 0) = 8 OrElse _
+           OverrideNull(moFlds.Item("BCGroup1"), 0) = 9 OrElse _
+           OverrideNull(moFlds.Item("BCGroup2"), 0) = 8 OrElse _
+           OverrideNull(moFlds.Item("BCGroup2"), 0) = 9 OrElse _
+           OverrideNull(moFlds.Item("BCGroup3"), 0) = 8 OrElse _
+           OverrideNull(moFlds.Item("BCGroup3"), 0) = 9 OrElse _
+           OverrideNull(moFlds.Item("BCGroup4"), 0) = 8 OrElse _
+           OverrideNull(moFlds.Item("BCGroup4"), 0) = 9 OrElse _
+           OverrideNull(moFlds.Item("BCGroup5"), 0) = 8 OrElse _
+           OverrideNull(moFlds.Item("BCGroup5"), 0) = 9
   End Function
 
   Private Function GetGroupBySortColumn(ByVal groupByIdx As Integer, ByVal groupByColumn As String, ByVal groupByDisplayColumn As String) As String

@@ -1653,7 +1653,7 @@ Public Class rptLGJobJacket
         d.RemoveParameters(False)
         ' CLng forces the project key to a number before it is concatenated into the SQL. A null
         ' key becomes 0. Rows come in ProjectOrder so the schedule prints in project sequence.
-        Dim dv As DataView = d.ExecuteDataView(CommandType.Text, "Select * from vTaskSummary (nolock) Where ScheduleTask = 1 and ProjectKey = " & CLng(m.OverrideNull(Fields("ProjectKey").Value, 0)) & " order by ProjectOrder")
+        Dim dv As DataView = d.ExecuteDataView(CommandType.Text, "Select * from vTaskSummary (nolock) Where ScheduleTask = 1 and ProjectKey = " & m.OverrideNull(Fields("ProjectKey").Value, 0) & " order by ProjectOrder")
         m.RollupValues(dv, "TaskKey", "SummaryTaskKey", "EstHours", "EstHours", "MoneyTask = 1")
         ' In summary-only mode, the view keeps rows with TaskType 1 and rows whose SummaryTaskKey
         ' is 0.

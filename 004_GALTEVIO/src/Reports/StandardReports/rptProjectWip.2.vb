@@ -27,7 +27,7 @@ Namespace Reports.StandardReports
 
       ' This must be set before the first Detail_Format, because that handler reads
       ' Fields(msInvoiceField) to build the total billable amount.
-      If miIncludeAdvBill = CInt(1) Then
+      If miIncludeAdvBill = 1 Then
         msInvoiceField = "InvoiceAmountWithAdvBill"
       Else
         msInvoiceField = "InvoiceAmount"

@@ -258,7 +258,7 @@ Module Common
     Public Function GetSectionHeight(Section As Object, Optional UseLabelsOnly As Boolean = False) As Single
         Dim ctl As Object
         Dim sngHeight As Single = 0
-        For Each ctl In CType(Section, Object).Controls
+        For Each ctl In Section.Controls
             If UseLabelsOnly Then
                 If ctl.GetType = GetType(GrapeCity.ActiveReports.SectionReportModel.Label) Then
                     If ctl.Visible Then
@@ -290,7 +290,7 @@ Module Common
 
     Public Sub HideSectionControls(ByRef Section As Object)
         Dim ctl As Object
-        For Each ctl In CType(Section, Object).Controls
+        For Each ctl In Section.Controls
             ' Each control is hidden on its own, so one failure does not leave the rest visible.
             Try
                 ctl.Visible = False

@@ -242,7 +242,7 @@ Namespace Reports.Framework.Platinum
 
                         Finally
                         ' Now, after the report is run switch back to US English for the rest of the system
-                        Dim ci2 As New CultureInfo(CInt(1033))
+                        Dim ci2 As New CultureInfo(1033)
                         System.Threading.Thread.CurrentThread.CurrentCulture = ci2
                         System.Threading.Thread.CurrentThread.CurrentUICulture = ci2
                         End Try

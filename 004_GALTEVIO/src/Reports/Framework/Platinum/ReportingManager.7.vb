@@ -31,13 +31,13 @@ Partial Public Class ReportingManager
             ApiObject = currentApiObject
         End If
 
-        UseCalcCaption = CBool(OverrideBlank(parms("useCalcCaption"), False, ""))
+        UseCalcCaption = OverrideBlank(parms("useCalcCaption"), False, "")
 
         searchText = OverrideBlank(parms("searchText"))
         Dim rrReport As New RemoteObjectRequest(companyKey, userKey)
         rrReport.addParam("reportKey", parms("reportKey"))
         rrReport.addParam("prompts", parms("prompts"))
-        Dim isLinkKey As Boolean = CBool(OverrideBlank(parms("isLinkKey"), False, ""))
+        Dim isLinkKey As Boolean = OverrideBlank(parms("isLinkKey"), False, "")
         ' Defaults to 0 when the caller omits it.
         apiReportCFMaximum = OverrideBlank(parms("apiReportCFMaximum"), 0, "")
         ' runListing reads this to choose updateAPIReportStats and to return hideFields and
