@@ -172,7 +172,7 @@ Partial Public Class Services
                             Case Else
                                 ' Word always gets the fixed "M/d/yyyy" pattern for plain dates,
                                 ' whatever DATE_OUTPUT_FORMAT holds.
-                                If exportType = 4 Then
+                                If exportType = ReportRunManager.exportType.EXCEL Then
                                     'Format from word.vb's thisDocument_MailMerge event up front.
                                     oColumn.OutputFormat = "M/d/yyyy"
                                 Else
@@ -196,7 +196,7 @@ Partial Public Class Services
                 oColumn.CanGrow = True
                 oColumn.CanShrink = False
 
-                If (exportType = 4) Then
+                If (exportType = ReportRunManager.exportType.EXCEL) Then
                     oColumn.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.WordWrap
                 End If
 
@@ -257,7 +257,7 @@ Partial Public Class Services
                     .CanGrow = True
                     .CanShrink = False
 
-                    If (exportType = 4) Then
+                    If (exportType = ReportRunManager.exportType.EXCEL) Then
                         .WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.WordWrap
                     End If
                     .MultiLine = True
@@ -283,7 +283,7 @@ Partial Public Class Services
                             ' fields get no output format here.
                             .OutputFormat = NUMERIC_RATE_2
                         Case "date"
-                            If exportType = 4 Then
+                            If exportType = ReportRunManager.exportType.EXCEL Then
                                 'Format from word.vb's thisDocument_MailMerge event up front.
                                 .OutputFormat = "M/d/yyyy"
                             Else
@@ -305,7 +305,7 @@ Partial Public Class Services
                 lbl.Width = Convert.ToDecimal(XMLGetAttrValue(rptFieldColumn, "printWidth")) - 0.01
                 lbl.Height = 0.2
                 lbl.Text = ""
-                If (exportType = 4) Then
+                If (exportType = ReportRunManager.exportType.EXCEL) Then
                     lbl.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.WordWrap
                 End If
 

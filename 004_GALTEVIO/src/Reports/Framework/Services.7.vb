@@ -377,7 +377,7 @@ Partial Public Class Services
 			End If
 		End If
 
-		If exportType = 8 Then
+		If exportType = ReportRunManager.exportType.CSV_DATA_ONLY Then
 
 			'	for <8.0 viewer needs to know how many fields to display otherwise only the few rendered at grid creation time are sort/filterable
 			If OverrideBlank(parms("includeHiddenFieldsInCSV"), False, "") Then
@@ -389,7 +389,7 @@ Partial Public Class Services
 			response("rptFields") = rptFields
 			addTable(dt, "rawData", "")
 
-		ElseIf exportType = 9 Then
+		ElseIf exportType = ReportRunManager.exportType.CSV Then
 
 			If FolderExists(EndsWith(rr.reportPath, "\") & rr.folderName, True) Then
 				response("fileName") = rr.folderName & "/report.csv"
@@ -402,7 +402,7 @@ Partial Public Class Services
 				sw.Close()
 			End If
 
-		ElseIf exportType = 4 Then
+		ElseIf exportType = ReportRunManager.exportType.EXCEL Then
 
 			reportFont = rr.reportFont
 			reportTitleFontSize = rr.reportTitleFontSize

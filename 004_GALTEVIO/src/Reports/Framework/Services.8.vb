@@ -443,7 +443,7 @@ Partial Public Class Services
         If MyBase.errorsExist Then Exit Sub
         setupRptFooter()
         If MyBase.errorsExist Then Exit Sub
-        If exportType = 4 Then
+        If exportType = ReportRunManager.exportType.EXCEL Then
             setupExcelDatePrinted()
         End If
         ' Only a showConditions value of 1 prints the condition text, and a missing option counts
@@ -453,7 +453,7 @@ Partial Public Class Services
         End If
         ' rpt is late-bound, and a report without exportTypeExcel throws here, which is ignored.
         Try
-            If exportType = 4 Then
+            If exportType = ReportRunManager.exportType.EXCEL Then
                 isExcel = True
             Else
                 isExcel = False

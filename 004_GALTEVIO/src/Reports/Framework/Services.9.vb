@@ -48,10 +48,10 @@ Private Sub setupRptGrouping()
     If Not rptAdvancedOptions Is Nothing Then
         ' Export type 4 always gets the 10-inch width, whatever the orientation. This width only
         ' sizes the group text boxes below and does not set rpt.PrintWidth.
-        If CInt(exportType) = 4 Then
+        If exportType = ReportRunManager.exportType.EXCEL Then
             maxPrintWidth = 10
         Else
-            If CLng(OverrideNull(rptAdvancedOptions.Item("orientation"), 0)) = 0 Then
+            If OverrideNull(rptAdvancedOptions.Item("orientation"), 0) = 0 Then
                 'Default to portrait orientation
                 maxPrintWidth = 7.5
             Else
@@ -157,7 +157,7 @@ Private Sub setupRptGrouping()
             ' The value box fills the rest of the line up to maxPrintWidth after a 0.005 gap.
             txtGroup.Width = maxPrintWidth - txtGroup.Left
             txtGroup.VerticalAlignment = GrapeCity.ActiveReports.Document.Section.VerticalTextAlignment.Bottom
-            If CInt(exportType) = 4 Then
+            If exportType = ReportRunManager.exportType.EXCEL Then
                 txtGroup.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
             End If
             ' Data types not listed here get no OutputFormat and show the raw value.
@@ -193,7 +193,7 @@ Private Sub setupRptGrouping()
                         Case Else
                             ' Export type 4 uses a fixed M/d/yyyy date instead of
                             ' DATE_OUTPUT_FORMAT.
-                            If CInt(exportType) = 4 Then
+                            If exportType = ReportRunManager.exportType.EXCEL Then
                                 txtGroup.OutputFormat = "M/d/yyyy"
                             Else
                                 txtGroup.OutputFormat = DATE_OUTPUT_FORMAT
@@ -235,7 +235,7 @@ Private Sub setupRptGrouping()
                     txtGroup.DataField = strGroupName
                     txtGroup.Alignment = CRG.Document.Section.TextAlignment.Left
                     txtGroup.VerticalAlignment = GrapeCity.ActiveReports.Document.Section.VerticalTextAlignment.Top
-                    If CInt(exportType) = 4 Then txtGroup.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
+                    If exportType = ReportRunManager.exportType.EXCEL Then txtGroup.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
                     ' The footer format is chosen from schemaObj's type for the group field, not
                     ' from the group's dataType attribute, and only "numeric", "money", "number"
                     ' and "date" are handled.
@@ -243,7 +243,7 @@ Private Sub setupRptGrouping()
                         Case "numeric", "money", "number"
                             txtGroup.OutputFormat = NUMERIC_RATE_2
                         Case "date"
-                            If CInt(exportType) = 4 Then
+                            If exportType = ReportRunManager.exportType.EXCEL Then
                                 txtGroup.OutputFormat = "M/d/yyyy"
                             Else
                                 txtGroup.OutputFormat = DATE_OUTPUT_FORMAT
@@ -289,7 +289,7 @@ Private Sub setupRptGrouping()
                             txtGroup.SummaryGroup = "GroupHeader" & counter
                             txtGroup.SummaryRunning = CRG.SectionReportModel.SummaryRunning.Group
                             txtGroup.SummaryType = CRG.SectionReportModel.SummaryType.SubTotal
-                            If CInt(exportType) = 4 Then txtGroup.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
+                            If exportType = ReportRunManager.exportType.EXCEL Then txtGroup.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
                             .Controls.Add(txtGroup)
                         Else
                             ' Non-subtotal columns still get a label carrying the top border, so
@@ -299,7 +299,7 @@ Private Sub setupRptGrouping()
                             lblGroup.Left = intReportNamePrintWidth
                             lblGroup.Width = CDbl(XMLGetAttrValue(CType(xmlSubTotalNode, XmlElement), "printWidth")) - 0.01
                             lblGroup.Height = 0.15
-                            If CInt(exportType) = 4 Then
+                            If exportType = ReportRunManager.exportType.EXCEL Then
                                 lblGroup.Text = "PlaceHolder"
                                 lblGroup.Visible = False
                             Else
@@ -309,7 +309,7 @@ Private Sub setupRptGrouping()
                             lblGroup.Border.TopStyle = GrapeCity.ActiveReports.BorderLineStyle.Solid
                             'this is needed for CSV export (csvExport component builds the column headers based on the first section's collection of fields).  
                             'this will hide the "PlaceHolder."
-                            If CInt(exportType) = 4 Then lblGroup.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
+                            If exportType = ReportRunManager.exportType.EXCEL Then lblGroup.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
                             .Controls.Add(lblGroup)
                         End If
                         ' This advances by the full printWidth (cell width plus the 0.01 trimmed
@@ -346,7 +346,7 @@ Private Sub setupRptPageHeader()
     If Not rptAdvancedOptions Is Nothing Then
         ' This sets the real page orientation and print width. The print width can be enlarged
         ' below to fit the column headings.
-        If CLng(OverrideNull(rptAdvancedOptions.Item("orientation"), 0)) = 0 Then
+        If OverrideNull(rptAdvancedOptions.Item("orientation"), 0) = 0 Then
             'Default to portrait orientation
             rpt.PageSettings.Orientation = CRG.Document.Section.PageOrientation.Portrait
             rpt.PrintWidth = 7.5
@@ -399,7 +399,7 @@ Private Sub setupRptPageHeader()
 
         ' For export type 4, this exact heading text is replaced with "Client Name"; every other
         ' heading is used as written.
-        If exportType = 4 And XMLGetAttrValue(CType(xmlFieldNode, XmlElement), "displayHeading") = "*[client] Name" Then
+        If exportType = ReportRunManager.exportType.EXCEL And XMLGetAttrValue(CType(xmlFieldNode, XmlElement), "displayHeading") = "*[client] Name" Then
             rptLabel.Text = "Client Name"
         Else
             rptLabel.Text = XMLGetAttrValue(CType(xmlFieldNode, XmlElement), "displayHeading")
@@ -412,7 +412,7 @@ Private Sub setupRptPageHeader()
         ' and 2 put the second heading at 1.5.
         intReportNameRight = intReportNameRight + rptLabel.Width + 0.01
         rptLabel.Tag = "heading"
-        If exportType = 4 Then rptLabel.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
+        If exportType = ReportRunManager.exportType.EXCEL Then rptLabel.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
         rpt.PageHeader1.Controls.Add(rptLabel)
 
     Next xmlFieldNode

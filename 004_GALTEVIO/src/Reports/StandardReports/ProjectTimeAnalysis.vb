@@ -61,7 +61,7 @@ Namespace Reports.StandardReports
             Dim bStaticReport As Boolean = False
 
             'Check for exportType=4 ... that means Excel
-            If OverrideBlank(parms("exportType"), 2, "") = 4 Then
+            If OverrideBlank(parms("exportType"), 2, "") = ReportRunManager.exportType.EXCEL Then
                 bNoLimit = True
             End If
             If OverrideBlank(parms("exportType"), 2, "") = 8 Or OverrideBlank(parms("exportType"), 2, "") = 9 Then

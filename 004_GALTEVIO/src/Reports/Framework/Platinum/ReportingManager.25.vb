@@ -336,7 +336,7 @@ Partial Public Class ReportingManager
 
 		Try
 			Dim exportTypeExcel As Boolean
-			If exportType = 4 Then exportTypeExcel = True Else exportTypeExcel = False
+			If exportType = ReportRunManager.exportType.EXCEL Then exportTypeExcel = True Else exportTypeExcel = False
 			rpt.exportTypeExcel = exportTypeExcel
 		Catch ex As Exception
 

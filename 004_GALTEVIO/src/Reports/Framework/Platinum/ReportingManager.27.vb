@@ -79,7 +79,7 @@ Namespace Reports.Framework.Platinum
                     lbl.Left = currentLeft
                     lbl.Width = CDec(OverrideBlank(rptField("printWidth"), 1.0, "", 2)) - 0.01
                     'code added to avoid conflict between different accounts
-                    If exportType = 4 And rptField("displayHeading") = "*[client] Name" Then
+                    If exportType = ReportRunManager.exportType.EXCEL And rptField("displayHeading") = "*[client] Name" Then
                         lbl.Text = "Client Name"
                     Else
                         lbl.Text = rptField("displayHeading")
@@ -90,7 +90,7 @@ Namespace Reports.Framework.Platinum
                     currentLeft = currentLeft + lbl.Width + 0.01
                     lbl.Tag = "heading"
                     'allowing CLaim/Order No. to shrink on CSV export
-                    If exportType = 4 Then
+                    If exportType = ReportRunManager.exportType.EXCEL Then
                         lbl.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
                     End If
                     rpt.PageHeader1.Controls.Add(lbl)
@@ -234,7 +234,7 @@ Namespace Reports.Framework.Platinum
                         txt.CanGrow = True
                         txt.CanShrink = False
                         'allowing Claim/Order No. to shrink on CSV export
-                        If exportType = 4 Then
+                        If exportType = ReportRunManager.exportType.EXCEL Then
                             txt.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.NoWrap
                         End If
                         txt.MultiLine = True

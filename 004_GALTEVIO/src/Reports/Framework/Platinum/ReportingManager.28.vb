@@ -67,7 +67,7 @@ Namespace Reports.Framework.Platinum
                         ' underscores so the name matches the data column, e.g. "Net (Total)"
                         ' becomes "Net__Total_". convertUTCTimes applies the same replacements, so
                         ' change both together.
-                        strFtrField = CStr(DirectCast(DirectCast(DirectCast(DirectCast(DirectCast(DirectCast(objField("name"), System.String).Replace("-", "_"), System.String).Replace(" ", "_"), System.String).Replace("(", "_"), System.String).Replace(")", "_"), System.String).Replace("&", "_"), System.String).replace(".", "_"))
+                        strFtrField = DirectCast(objField("name"), System.String).Replace("-", "_").Replace(" ", "_").Replace("(", "_").Replace(")", "_").Replace("&", "_").replace(".", "_")
 
 
                         txtFtr = New GrapeCity.ActiveReports.SectionReportModel.TextBox
@@ -82,7 +82,7 @@ Namespace Reports.Framework.Platinum
                         txtFtr.Height = 0.2
                         txtFtr.CanGrow = True
                         txtFtr.CanShrink = False
-                        If exportType = 4 Then txtFtr.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.WordWrap
+                        If exportType = ReportRunManager.exportType.EXCEL Then txtFtr.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.WordWrap
                         txtFtr.MultiLine = True
 
                         txtFtr.Border.TopColor = Color.Black
@@ -132,7 +132,7 @@ Namespace Reports.Framework.Platinum
                         lblFtr.Width = CType(u.OverrideBlank(objField("printWidth"), CDbl(1), "", CShort(2)), System.Decimal) - 0.01
                         lblFtr.Height = 0.2
                         lblFtr.Text = ""
-                        If exportType = 4 Then lblFtr.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.WordWrap
+                        If exportType = ReportRunManager.exportType.EXCEL Then lblFtr.WrapMode = GrapeCity.ActiveReports.Document.Section.WrapMode.WordWrap
                         lblFtr.Border.TopColor = Color.Black
                         lblFtr.Border.TopStyle = BorderLineStyle.Solid
                         lblFtr.Border.BottomColor = Color.Black
@@ -196,7 +196,7 @@ Namespace Reports.Framework.Platinum
                         formatString = objField("formatString")
                     Else
                         viewname = objField("name")
-                        strFieldName = DirectCast(DirectCast(DirectCast(DirectCast(DirectCast(DirectCast(viewname, System.String).Replace("-", "_"), System.String).Replace(" ", "_"), System.String).Replace("(", "_"), System.String).Replace(")", "_"), System.String).Replace("&", "_"), System.String).replace(".", "_")
+                        strFieldName = viewname.Replace("-", "_").Replace(" ", "_").Replace("(", "_").Replace(")", "_").Replace("&", "_").replace(".", "_")
                         objFieldToFormat = columnInfo(strFieldName)
                         If Not IsNothing(objFieldToFormat) Then
                             formatString = u.OverrideBlank(objFieldToFormat("formatString"))
