@@ -31,12 +31,9 @@ Namespace Reports.StandardReports
         ''' </summary>
         Private Function GetSegments() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateReportSegments")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateReportSegments")
 
         End Function
 
@@ -45,8 +42,6 @@ Namespace Reports.StandardReports
         ''' </summary>
         Private Function GetProjects() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
             mDataAccess.AddParameter("@CampaignKey", mlCampaignKey, 0, 0)
@@ -54,94 +49,69 @@ Namespace Reports.StandardReports
             ' projects that are not used.
             mDataAccess.AddParameter("@RemoveUnusedSegments", 1L, 0, 0)
             mDataAccess.AddParameter("@RemoveUnusedProjects", 1L, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateGetCampaignProjects")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateGetCampaignProjects")
         End Function
 
         Private Function GetTasks() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateReportTasks")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateReportTasks")
 
         End Function
 
         Private Function GetServices() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateGetServiceDetail")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateGetServiceDetail")
 
         End Function
 
         Private Function GetDetailServices() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateGetTaskServiceDetail")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateGetTaskServiceDetail")
 
         End Function
 
         Private Function GetPeople() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateUserGetList")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateUserGetList")
 
         End Function
 
         Private Function GetDetailPeople() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateGetTaskUserDetail")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateGetTaskUserDetail")
         End Function
 
         Private Function GetExpenses() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateTaskExpenseGetReport")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateTaskExpenseGetReport")
 
         End Function
 
         Private Function GetBillingItems() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateGetBillingItemDetail")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateGetBillingItemDetail")
 
         End Function
 
         Private Function GetBillingItemItems() As DataView
 
-            Dim dv As DataView
-
             mDataAccess.RemoveParameters(False)
             mDataAccess.AddParameter("@EstimateKey", EstimateKey, 0, 0)
-            dv = mDataAccess.ExecuteDataView("sptEstimateGetBillingItemAndItem")
-            Return dv
+            Return mDataAccess.ExecuteDataView("sptEstimateGetBillingItemAndItem")
 
         End Function
 

@@ -225,7 +225,6 @@ Namespace Reports.Framework.Platinum
 
       'Called from exportView, used to remove all custom fields out of field/condition/groupby definitions
       Private Function removeCustomFields(value As String, nodeName As String, headerName As String) As String
-         Dim ret As String = String.Empty
          'remove custom nodes from xml
          Dim xmlToModify As New System.Xml.XmlDocument
          ' Throws if the value is not well-formed XML; an empty string counts as not well-formed.
@@ -259,13 +258,11 @@ Namespace Reports.Framework.Platinum
          fieldStr.Append("</" & headerName & ">")
          fieldStr.Append(qs)
          'return the xml string
-         ret = fieldStr.ToString
-         Return ret
+         Return fieldStr.ToString
       End Function
 
       'Called from exportView, used to format json for pivot settings
       Private Function formatJSONForImport(value As String) As String
-         Dim ret As String = String.Empty
 
          Dim pivotString As New StringBuilder
          Dim folderName = """"
@@ -277,8 +274,7 @@ Namespace Reports.Framework.Platinum
          ' "{""a"":1}".
          pivotString.Append(value.Replace((folderName), folderNameWithDoubleQs))
          pivotString.Append(folderName)
-         ret = pivotString.ToString
-         Return ret
+         Return pivotString.ToString
 
       End Function
 
