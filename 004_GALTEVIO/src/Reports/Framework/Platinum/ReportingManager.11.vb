@@ -58,12 +58,12 @@ Partial Public Class ReportingManager
         Dim totalStr As New StringBuilder
 
         Dim prefix As String
-        Dim dirtydirty As Boolean = False
+        Dim isCalculated As Boolean = False
         Dim isCalculatedCF As Boolean = False
-        Dim asbJUst As ASObject = Nothing
+        Dim fldInfo As ASObject = Nothing
 
         first = True
-        dirtydirty = False
+        isCalculated = False
         isCalculatedCF = False
 
         val = u.DBSafe(u.OverrideBlank(cond("parameter1")).Trim())
@@ -76,7 +76,7 @@ Partial Public Class ReportingManager
         End If
 
         If u.OverrideBlank(cond("calculated"), 0, "") = 1 Then
-            dirtydirty = True
+            isCalculated = True
 
             isCalculatedCF = checkCalculatedForCF(cond("name"))
             If isCalculatedCF = True Then
@@ -126,15 +126,15 @@ Partial Public Class ReportingManager
 
             If columnInfo.ContainsKey(normalizedSTr) Then
 
-                asbJUst = columnInfo(normalizedSTr)
-                If asbJUst("columnType") = "datetimeUTC" Or asbJUst("columnType") = "dateUTC" Or
-                    asbJUst("columnType") = "timeUTC" Then
+                fldInfo = columnInfo(normalizedSTr)
+                If fldInfo("columnType") = "datetimeUTC" Or fldInfo("columnType") = "dateUTC" Or
+                    fldInfo("columnType") = "timeUTC" Then
                     'WJBUG-8883-Need to render literals with UTC conversions properly
 
                     If IsDate(val) Then
                         val = u.ToUTCTime(CDate(val), timeZoneIndex)
 
-                        If (asbJUst("columnType") = "datetimeUTC" Or asbJUst("columnType") = "dateUTC") Then
+                        If (fldInfo("columnType") = "datetimeUTC" Or fldInfo("columnType") = "dateUTC") Then
                             isDTUTC = True
                             val = u.getSQLDate(CDate(val), False)
                         End If
@@ -143,7 +143,7 @@ Partial Public Class ReportingManager
                     If IsDate(val2) Then
                         val2 = u.ToUTCTime(CDate(val2), timeZoneIndex)
 
-                        If (asbJUst("columnType") = "datetimeUTC" Or asbJUst("columnType") = "dateUTC") Then
+                        If (fldInfo("columnType") = "datetimeUTC" Or fldInfo("columnType") = "dateUTC") Then
                             isDTUTC = True
                             val2 = u.getSQLDate(CDate(val2), False)
                         End If
@@ -154,7 +154,7 @@ Partial Public Class ReportingManager
                     If Not IsNothing(kv.value("columnType")) Then
                         If kv.value("columnType") = "datetimeUTC" Or kv.value("columnType") = "dateUTC" Then
                             If InStr(normalizedSTr, "[" & kv.key & "]") > 0 Then
-                                asbJUst = kv.value
+                                fldInfo = kv.value
                                 isDTUTC = True
                                 Exit For
                             End If
@@ -260,7 +260,7 @@ Partial Public Class ReportingManager
                         criteriaDisplay &= "= " & valueSpec
 
                         If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                            ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "=")
+                            ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "=")
                             criteriaDisplay &= "= '" & valueSpec & "'"
                         End If
 
@@ -284,7 +284,7 @@ Partial Public Class ReportingManager
                         criteriaDisplay &= "<> " & valueSpec
 
                         If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                            ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<>")
+                            ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<>")
                             criteriaDisplay &= "<> '" & valueSpec & "'"
                         End If
                     End If
@@ -297,7 +297,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= "between " & valueSpec & " and " & valueSpec2
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val2.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val2.Replace("'", "#")), True, "")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val2.Replace("'", "#")), True, "")
                         criteriaDisplay &= "between '" & valueSpec & "' and '" & valueSpec2 & "'"
                     End If
 
@@ -309,7 +309,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= "not between " & valueSpec & " and " & valueSpec2
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val2.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val2.Replace("'", "#")), True, "NOT")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val2.Replace("'", "#")), True, "NOT")
                         criteriaDisplay &= "not between '" & valueSpec & "' and '" & valueSpec2 & "'"
                     End If
 
@@ -321,7 +321,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= "> " & valueSpec
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, ">")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, ">")
                         criteriaDisplay &= "> '" & valueSpec & "'"
                     End If
                 End If
@@ -332,7 +332,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= "< " & valueSpec
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<")
                         criteriaDisplay &= "< '" & valueSpec & "'"
                     End If
                 End If
@@ -343,7 +343,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= ">= " & valueSpec
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, ">=")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, ">=")
                         criteriaDisplay &= ">= '" & valueSpec & "'"
                     End If
 
@@ -355,7 +355,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= "<= " & valueSpec
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<=")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<=")
                         criteriaDisplay &= "<= '" & valueSpec & "'"
                     End If
                 End If
@@ -408,7 +408,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= "is after " & valueSpec
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, ">")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, ">")
                         criteriaDisplay &= "is after '" & valueSpec & "'"
                     End If
                 End If
@@ -419,7 +419,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= "is before " & valueSpec
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<")
                         criteriaDisplay &= "is before '" & valueSpec & "'"
                     End If
                 End If
@@ -430,7 +430,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= "is on or after " & valueSpec
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, ">=")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, ">=")
                         criteriaDisplay &= "is on or after '" & valueSpec & "'"
                     End If
                 End If
@@ -441,7 +441,7 @@ Partial Public Class ReportingManager
                     criteriaDisplay &= "is on or before " & valueSpec
 
                     If chkDteEligible(dateStr, val.Replace("'", "#"), val.Replace("'", "#")) Then
-                        ret = setDteCondition(asbJUst, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<=")
+                        ret = setDteCondition(fldInfo, CDate(val.Replace("'", "#")), CDate(val.Replace("'", "#")), False, "<=")
                         criteriaDisplay &= "is on or before  '" & valueSpec & "'"
                     End If
                 End If
@@ -451,7 +451,7 @@ Partial Public Class ReportingManager
 
                 Dim dateValue As String = ON_OR_AFTER_TODAY_CONDITION.Replace(">=", "").Replace(" ", "").Replace("'", "")
                 If chkDteEligible(dateStr, dateValue, dateValue) Then
-                    ret = setDteCondition(asbJUst, CDate(dateValue), CDate(dateValue), False, ">=")
+                    ret = setDteCondition(fldInfo, CDate(dateValue), CDate(dateValue), False, ">=")
                 End If
 
                 criteriaDisplay &= "On or after today"
@@ -461,7 +461,7 @@ Partial Public Class ReportingManager
 
                 Dim dateValue As String = ON_OR_BEFORE_TODAY_CONDITION.Replace("<", "").Replace(" ", "").Replace("'", "")
                 If chkDteEligible(dateStr, dateValue, dateValue) Then
-                    ret = setDteCondition(asbJUst, CDate(dateValue), CDate(dateValue), False, "<")
+                    ret = setDteCondition(fldInfo, CDate(dateValue), CDate(dateValue), False, "<")
                 End If
 
                 criteriaDisplay &= "On or before today"
@@ -471,7 +471,7 @@ Partial Public Class ReportingManager
 
                 Dim dateValues() As String = MONTH_TO_DATE_CONDITION.Replace("'", "").Replace(" ", "").Replace("BETWEEN", "").Replace("AND", "&").Split("&"c)
                 If chkDteEligible(dateStr, dateValues(0), dateValues(1)) Then
-                    ret = setDteCondition(asbJUst, CDate(dateValues(0)), CDate(dateValues(1)), True, "")
+                    ret = setDteCondition(fldInfo, CDate(dateValues(0)), CDate(dateValues(1)), True, "")
                 End If
 
                 criteriaDisplay &= "Month to date"
@@ -481,7 +481,7 @@ Partial Public Class ReportingManager
 
                 Dim dateValues() As String = YEAR_TO_DATE_CONDITION.Replace("'", "").Replace(" ", "").Replace("BETWEEN", "").Replace("AND", "&").Split("&"c)
                 If chkDteEligible(dateStr, dateValues(0), dateValues(1)) Then
-                    ret = setDteCondition(asbJUst, CDate(dateValues(0)), CDate(dateValues(1)), True, "")
+                    ret = setDteCondition(fldInfo, CDate(dateValues(0)), CDate(dateValues(1)), True, "")
                 End If
 
                 criteriaDisplay &= "Year to date"
@@ -491,7 +491,7 @@ Partial Public Class ReportingManager
 
                 Dim dateValue As String = TODAY_CONDITION.Replace("=", "").Replace(" ", "").Replace("'", "")
                 If chkDteEligible(dateStr, dateValue, dateValue) Then
-                    ret = setDteCondition(asbJUst, CDate(dateValue), CDate(dateValue), True, "")
+                    ret = setDteCondition(fldInfo, CDate(dateValue), CDate(dateValue), True, "")
                 End If
 
                 criteriaDisplay &= "Today"
@@ -501,13 +501,13 @@ Partial Public Class ReportingManager
 
                 Dim dateValue As String = YESTERDAY_CONDITION.Replace("=", "").Replace(" ", "").Replace("'", "")
                 If chkDteEligible(dateStr, dateValue, dateValue) Then
-                    ret = setDteCondition(asbJUst, CDate(dateValue), CDate(dateValue), True, "")
+                    ret = setDteCondition(fldInfo, CDate(dateValue), CDate(dateValue), True, "")
                 End If
 
                 criteriaDisplay &= "Yesterday"
 
             Case 23
-                ret = buildLastWeekCondition(asbJUst, dateStr)
+                ret = buildLastWeekCondition(fldInfo, dateStr)
                 criteriaDisplay &= "Last Week"
 
                 'WJBUG-4082 - We need to be able to filter data based on blank CF date field 
@@ -617,19 +617,19 @@ Partial Public Class ReportingManager
                 End If
 
             Case 30
-                ret = buildThisWeekCondition(asbJUst, dateStr)
+                ret = buildThisWeekCondition(fldInfo, dateStr)
                 criteriaDisplay &= "This Week"
 
             Case 31
-                ret = buildThisMonthCondition(asbJUst, dateStr)
+                ret = buildThisMonthCondition(fldInfo, dateStr)
                 criteriaDisplay &= "This Month"
 
             Case 32
-                ret &= buildNextWeekCondition(asbJUst, dateStr)
+                ret &= buildNextWeekCondition(fldInfo, dateStr)
                 criteriaDisplay &= "Next Week"
 
             Case 33
-                ret = buildNextMonthCondition(asbJUst, dateStr)
+                ret = buildNextMonthCondition(fldInfo, dateStr)
                 criteriaDisplay &= "Next Month"
 
             Case 34
@@ -637,25 +637,25 @@ Partial Public Class ReportingManager
 
                 Dim dateValue As String = TOMORROW_CONDITION.Replace("=", "").Replace(" ", "").Replace("'", "")
                 If chkDteEligible(dateStr, dateValue, dateValue) Then
-                    ret = setDteCondition(asbJUst, CDate(dateValue), CDate(dateValue), True, "")
+                    ret = setDteCondition(fldInfo, CDate(dateValue), CDate(dateValue), True, "")
                 End If
 
                 criteriaDisplay &= "Tomorrow"
 
             Case 35
-                ret &= buildFiscalYearToDateCondition(asbJUst, dateStr)
+                ret &= buildFiscalYearToDateCondition(fldInfo, dateStr)
                 criteriaDisplay &= "Fiscal Year to Date"
 
             Case 36
-                ret &= buildLastFiscalYearCondition(asbJUst, dateStr)
+                ret &= buildLastFiscalYearCondition(fldInfo, dateStr)
                 criteriaDisplay &= "Last Fiscal Year"
 
             Case 37
-                ret = buildLastMonthCondition(asbJUst, dateStr)
+                ret = buildLastMonthCondition(fldInfo, dateStr)
                 criteriaDisplay &= "Last Month"
 
             Case 44
-                ret = buildLastMonthYearToDateCondition(asbJUst, dateStr)
+                ret = buildLastMonthYearToDateCondition(fldInfo, dateStr)
                 criteriaDisplay &= "Last Month Year To Date"
 
                 'WJBUG-2098: Before Today is simply less than today's date.
@@ -664,7 +664,7 @@ Partial Public Class ReportingManager
 
                 Dim dateValue As String = BEFORE_TODAY_CONDITION.Replace("<", "").Replace(" ", "").Replace("'", "")
                 If chkDteEligible(dateStr, dateValue, dateValue) Then
-                    ret = setDteCondition(asbJUst, CDate(dateValue), CDate(dateValue), False, "<")
+                    ret = setDteCondition(fldInfo, CDate(dateValue), CDate(dateValue), False, "<")
                 End If
 
                 criteriaDisplay &= "Before Today"
@@ -674,17 +674,17 @@ Partial Public Class ReportingManager
 
                 Dim dateValue As String = AFTER_TODAY_CONDITION.Replace(">", "").Replace(" ", "").Replace("'", "")
                 If chkDteEligible(dateStr, dateValue, dateValue) Then
-                    ret = setDteCondition(asbJUst, CDate(dateValue), CDate(dateValue), False, ">")
+                    ret = setDteCondition(fldInfo, CDate(dateValue), CDate(dateValue), False, ">")
                 End If
 
                 criteriaDisplay &= "After Today"
 
             Case 40
-                ret &= buildFiscalQuarterToDateCondition(asbJUst, dateStr)
+                ret &= buildFiscalQuarterToDateCondition(fldInfo, dateStr)
                 criteriaDisplay &= "Fiscal Quarter to Date"
 
             Case 41
-                ret &= buildLastFiscalQuarterCondition(asbJUst, dateStr)
+                ret &= buildLastFiscalQuarterCondition(fldInfo, dateStr)
                 criteriaDisplay &= "Last Fiscal Quarter"
         End Select
 
@@ -707,7 +707,7 @@ Partial Public Class ReportingManager
                 End If
             Else
 
-                If dirtydirty And isCalculatedCF Then
+                If isCalculated And isCalculatedCF Then
                     strField = fieldName
                 ElseIf isCF(fieldName) Then  'WJBUG-1687
                     strField = fieldNameWithBrackets(fieldName, False, False, True, False)
@@ -716,7 +716,7 @@ Partial Public Class ReportingManager
                 End If
 
                 'WJBUG-4082 - We need to be able to filter data based on blank CF date field 
-                If (dateStr <> "string" And isCF(fieldName)) Or (dateStr <> "string" And isCalculatedCF And dirtydirty) Then
+                If (dateStr <> "string" And isCF(fieldName)) Or (dateStr <> "string" And isCalculatedCF And isCalculated) Then
                     Dim dateDatatype As String = dateStr.ToLower()
 
                     If dateDatatype = "numeric" OrElse dateDatatype = "number" Then
