@@ -3,27 +3,27 @@ using PaymentGateway;
 using Xunit;
 
 namespace PaymentGateway.Tests {
-  // Cardvalidator.ValidateCard runs PaymentSession.Execute -> ProtocolEngine.nx() once the licence
+  // Cardvalidator.ValidateCard runs PaymentSession.Execute -> ProtocolEngine.ValidateCard() once the licence
   // check passes (it never does here), so the engine is driven directly.
   public class CardCheckTests {
     static ProtocolEngine Engine(string number, int month, int year, string track) {
       var engine = new ProtocolEngine();
-      engine.E();
-      engine.F(number);
-      engine.b(month);
-      engine.d(year);
-      engine.K(track);
+      engine.Reset();
+      engine.SetCardNumber(number);
+      engine.SetExpMonth(month);
+      engine.SetExpYear(year);
+      engine.SetTrackData(track);
       return engine;
     }
 
     [Fact]
     public void ValidCardPassesAndIsTyped() {
       var engine = Engine("4111 1111 1111 1111", 12, DateTime.Now.Year + 1, "");
-      engine.nx();
-      Assert.True(engine.W());
-      Assert.True(engine.K());
-      Assert.Equal(1, engine.u());
-      Assert.Equal("Visa", engine.i());
+      engine.ValidateCard();
+      Assert.True(engine.IsDigitCheckPassed());
+      Assert.True(engine.IsDateCheckPassed());
+      Assert.Equal(1, engine.GetCardType());
+      Assert.Equal("Visa", engine.GetCardTypeDescription());
     }
 
     // Longest fitting prefix: Visa Electron before Visa, Amex by prefix and length 15.
@@ -41,13 +41,13 @@ namespace PaymentGateway.Tests {
     [Fact]
     public void BadDigitAndExpiredCardsRefuseAfterSettingResults() {
       var engine = Engine("4111111111111112", 1, 2001, "");
-      var ex = Assert.Throws<CodedException>(() => engine.nx());
+      var ex = Assert.Throws<CodedException>(() => engine.ValidateCard());
       Assert.Equal(531, ex.ErrorCode());
-      Assert.False(engine.W());
-      Assert.False(engine.K());
-      Assert.Equal(1, engine.u());
+      Assert.False(engine.IsDigitCheckPassed());
+      Assert.False(engine.IsDateCheckPassed());
+      Assert.Equal(1, engine.GetCardType());
       engine = Engine("4111111111111111", 13, 2099, "");
-      Assert.Equal(532, Assert.Throws<CodedException>(() => engine.nx()).ErrorCode());
+      Assert.Equal(532, Assert.Throws<CodedException>(() => engine.ValidateCard()).ErrorCode());
     }
 
     [Fact]
@@ -60,18 +60,18 @@ namespace PaymentGateway.Tests {
     [Fact]
     public void TrackDataSuppliesNumberExpiryAndName() {
       var engine = Engine("", 1, 0, "%B4111111111111111^DOE/JOHN^9912101?");
-      engine.nx();
-      Assert.Equal(1, engine.Q());
-      Assert.Equal("4111111111111111", engine.M());
-      Assert.Equal(12, engine.d());
-      Assert.Equal(2099, engine.G());
-      Assert.Equal("DOE/JOHN", engine.y());
+      engine.ValidateCard();
+      Assert.Equal(1, engine.GetTrackType());
+      Assert.Equal("4111111111111111", engine.GetCardNumber());
+      Assert.Equal(12, engine.GetExpMonth());
+      Assert.Equal(2099, engine.GetExpYear());
+      Assert.Equal("DOE/JOHN", engine.GetNameOnCard());
       engine = Engine("", 1, 0, ";378282246310005=9901?");
-      engine.nx();
-      Assert.Equal(2, engine.Q());
-      Assert.Equal(3, engine.u());
+      engine.ValidateCard();
+      Assert.Equal(2, engine.GetTrackType());
+      Assert.Equal(3, engine.GetCardType());
       engine = Engine("", 1, 0, "garbage");
-      Assert.Equal(530, Assert.Throws<CodedException>(() => engine.nx()).ErrorCode());
+      Assert.Equal(530, Assert.Throws<CodedException>(() => engine.ValidateCard()).ErrorCode());
     }
   }
 }

@@ -13,7 +13,7 @@ namespace PaymentGateway.Tests {
       public TagRecorder() : base(null, new object()) {}
       public override void OnStartElement(string name, string localName, string rawString, bool empty) {
         Seen.Add(rawString + (empty ? "/" : "") + ":" + string.Join(",",
-          Enumerable.Range(0, attributes.Size()).Select(i => ((XmlAttribute)attributes.ElementAt(i)).localName)));
+          Enumerable.Range(0, attributes.Size()).Select(i => ((XmlAttribute)attributes.ItemAt(i)).localName)));
       }
     }
 

@@ -32,10 +32,10 @@ namespace PaymentGateway.Tests {
       var data = new Level3Data(null, new object());
       for (int i = 0; i < 2; i++) {
         var item = new BillToAddress();
-        item.SetState("Item " + i);
-        item.SetIndex(i + 2);
-        item.SetIsActive(i == 1);
-        item.SetFax("9.99");
+        item.SetName("Item " + i);
+        item.SetQuantity(i + 2);
+        item.SetTaxable(i == 1);
+        item.SetTotal("9.99");
         data.GetLineItems().Add(item);
       }
       data.AddLineItemField("1:Color", "Red");

@@ -53,16 +53,16 @@ namespace PaymentGateway.Tests {
         request = form;
         form.AddFormVariable("AMT", "1.00 & up");
         form.AddFormVariable("TENDER", "C");
-        form.xS(prefix + "pay");
+        form.SetUrl(prefix + "pay");
         form.SendMultipart();
       });
       Assert.Equal("POST application/x-www-form-urlencoded\nAMT=1.00+%26+up&TENDER=C", seen);
-      Assert.Equal("RESULT=0&RESPMSG=Approved", Encoding.UTF8.GetString(request.mB()));
-      Assert.StartsWith("HTTP/1.1 200", request.mj());
+      Assert.Equal("RESULT=0&RESPMSG=Approved", Encoding.UTF8.GetString(request.GetResponseBody()));
+      Assert.StartsWith("HTTP/1.1 200", request.GetStatusLine());
       prefix = "http://127.0.0.1:" + FreePort() + "/";
       seen = Serve(prefix, 200, "", form => {
         form.AddFormVariable("name", "value");
-        form.xS(prefix);
+        form.SetUrl(prefix);
         form.SetEncodingMode(1);
         form.SendMultipart();
       });
@@ -74,9 +74,9 @@ namespace PaymentGateway.Tests {
     public void ErrorStatusEndsTheRequest() {
       string prefix = "http://127.0.0.1:" + FreePort() + "/";
       var error = Assert.Throws<CodedException>(() => Serve(prefix, 500, "down", form => {
-        form.xS(prefix);
-        form.xU("x=1");
-        form.xc(2);
+        form.SetUrl(prefix);
+        form.SetRequestBody("x=1");
+        form.RunRequest(2);
       }));
       Assert.Contains("500", error.Message);
     }
@@ -99,15 +99,15 @@ namespace PaymentGateway.Tests {
       });
       server.Start();
       var form = new FormRequest(null, new object());
-      form.xU("REQ");
-      form.Lh(ChannelState.O);
-      form.C("127.0.0.1", port);
-      form.F(form.nL());
+      form.SetRequestBody("REQ");
+      form.SetLineEnd(ChannelState.EmptyBytes);
+      form.Connect("127.0.0.1", port);
+      form.SendAll(form.GetPostData());
       form.ReceiveAll();
       server.Join(5000);
       listener.Stop();
-      Assert.Equal("ACK REQ", Encoding.ASCII.GetString(form.mB()));
-      Assert.False(form.Je());
+      Assert.Equal("ACK REQ", Encoding.ASCII.GetString(form.GetResponseBody()));
+      Assert.False(form.IsConnected());
     }
   }
 }

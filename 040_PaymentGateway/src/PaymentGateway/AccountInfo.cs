@@ -11,18 +11,18 @@ using System;
 			public  System.Object Clone()
 			{
 				AccountInfo copy = (AccountInfo) MemberwiseClone();
-				copy.nameText = new TextBuffer(nameText.N());
-				copy.codeText = new TextBuffer(codeText.N());
-				copy.referenceText = new TextBuffer(referenceText.N());
-				copy.labelText = new TextBuffer(labelText.N());
+				copy.accountHolderName = new TextBuffer(accountHolderName.GetText());
+				copy.accountNumber = new TextBuffer(accountNumber.GetText());
+				copy.bankName = new TextBuffer(bankName.GetText());
+				copy.routingNumber = new TextBuffer(routingNumber.GetText());
 				return copy;
 			}
 			private int accountClass;
 			private int accountType;
-			private TextBuffer nameText = new TextBuffer();
-			private TextBuffer codeText = new TextBuffer();
-			private TextBuffer referenceText = new TextBuffer();
-			private TextBuffer labelText = new TextBuffer();
+			private TextBuffer accountHolderName = new TextBuffer();
+			private TextBuffer accountNumber = new TextBuffer();
+			private TextBuffer bankName = new TextBuffer();
+			private TextBuffer routingNumber = new TextBuffer();
 			
 			public AccountInfo() : this("", "", 0, 0, "", "")
 			{
@@ -38,26 +38,26 @@ using System;
 			/// </summary>
 			public AccountInfo(string RoutingNumber, string AccountNumber, int AccountClass, int AccountType, string CheckNumber, string CompanyName) : base(new System.Object())
 			{
-				this.SetLabel(RoutingNumber);
-				this.SetCode(AccountNumber);
-				SetClass(AccountClass);
-				this.SetType(AccountType) ;
-				SetReference(CheckNumber);
-				SetName(CompanyName);
+				this.SetRoutingNumber(RoutingNumber);
+				this.SetAccountNumber(AccountNumber);
+				SetAccountClass(AccountClass);
+				this.SetAccountType(AccountType) ;
+				SetBankName(CheckNumber);
+				SetAccountHolderName(CompanyName);
 			}
 			
 			
-			public int SetName(string bstrCompanyName)
+			public int SetAccountHolderName(string bstrCompanyName)
 			{
-				return this.nameText.w(bstrCompanyName) ;
+				return this.accountHolderName.Set(bstrCompanyName) ;
 			}
 			
-			public int SetCode(string bstrAccountNumber)
+			public int SetAccountNumber(string bstrAccountNumber)
 			{
-				return this.codeText.w(bstrAccountNumber) ;
+				return this.accountNumber.Set(bstrAccountNumber) ;
 			}
 			
-			public int SetClass(int iAccountClass)
+			public int SetAccountClass(int iAccountClass)
 			{
 				// Only 0 and 1 are accepted; any other value throws code 503 and leaves the
 				// previous value in place.
@@ -69,7 +69,7 @@ using System;
 				return 0;
 			}
 			
-			public int SetType(int iAccountType)
+			public int SetAccountType(int iAccountType)
 			{
 				// Only 0 and 1 are accepted; any other value throws code 503 and leaves the
 				// previous value in place.
@@ -81,44 +81,44 @@ using System;
 				return 0;
 			}
 			
-			public int SetReference(string bstrCheckNumber)
+			public int SetBankName(string bstrCheckNumber)
 			{
-				return this.referenceText.w(bstrCheckNumber) ;
+				return this.bankName.Set(bstrCheckNumber) ;
 			}
 			
-			public int SetLabel(string bstrRoutingNumber)
+			public int SetRoutingNumber(string bstrRoutingNumber)
 			{
-				return this.labelText.w(bstrRoutingNumber) ;
+				return this.routingNumber.Set(bstrRoutingNumber) ;
 			}
 			
-			public  string GetName()
+			public  string GetAccountHolderName()
 			{
-				return nameText.N() ;
+				return accountHolderName.GetText() ;
 			}
 			
-			public  string GetCode()
+			public  string GetAccountNumber()
 			{
-				return codeText.N() ;
+				return accountNumber.GetText() ;
 			}
 			
-			public  int GetClass()
+			public  int GetAccountClass()
 			{
 				return  this.accountClass;
 			}
 			
-			public  int GetType()
+			public  int GetAccountType()
 			{
 				return  this.accountType;
 			}
 			
-			public  string GetReference()
+			public  string GetBankName()
 			{
-				return referenceText.N() ;
+				return bankName.GetText() ;
 			}
 			
-			public  string GetLabel()
+			public  string GetRoutingNumber()
 			{
-				return this.labelText.N() ;
+				return this.routingNumber.GetText() ;
 			}
 			
 			/// <summary>
@@ -128,12 +128,12 @@ using System;
 			public  int Reset()
 			{
 				int ret_code = 0;
-				SetName("");
-				this.SetCode("");
-				SetClass(0);
-				this.SetType(0) ;
-				SetReference("");
-				this.SetLabel("");
+				SetAccountHolderName("");
+				this.SetAccountNumber("");
+				SetAccountClass(0);
+				this.SetAccountType(0) ;
+				SetBankName("");
+				this.SetRoutingNumber("");
 				return ret_code;
 			}
 		}

@@ -52,21 +52,21 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
       // When parameter.i() is true, the current value is returned as text. Otherwise the value is
       // applied and an empty string is returned.
       if (parameter.i()) {
-        return ("" + base.s());
+        return ("" + base.GetIgnoreMerchantFormat());
       }
-      b(parameter.t());
+      SetIgnoreMerchantFormat(parameter.t());
     }
     else if (parameter.V("IgnoreRoutingNumberFormatRestrictions")) {
       if (parameter.i()) {
-        return ("" + base.o());
+        return ("" + base.GetIgnoreRoutingFormat());
       }
-      l(parameter.t());
+      SetIgnoreRoutingFormat(parameter.t());
     }
     else if (parameter.V("CloseStreamAfterConversion")) {
       if (parameter.i()) {
-        return ("" + base.K());
+        return ("" + base.GetCloseStreams());
       }
-      x(parameter.t());
+      SetCloseStreams(parameter.t());
     }
     else if (parameter.V("SchemaType")) {
       if (parameter.i()) {
@@ -1249,11 +1249,11 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
 
   public string GetMemoryOutput() {
     // Returns an empty string when no conversion has written to memory yet.
-    return (memoryOutput == null) ? "" : BufferUtil.nn(memoryOutput.ToArray());
+    return (memoryOutput == null) ? "" : BufferUtil.GetString(memoryOutput.ToArray());
   }
 
   private void SetRecordType(int recordType) {
-    currentRecordType = J(recordType, 8, "Record Type");
+    currentRecordType = CheckRange(recordType, 8, "Record Type");
   }
 
   private int GetRecordType() {
@@ -1322,7 +1322,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
       }
       else {
         // Used when neither an input stream nor an input file name is set.
-        reader = new System.IO.StreamReader(new System.IO.MemoryStream(BufferUtil.nw(inputData), false));
+        reader = new System.IO.StreamReader(new System.IO.MemoryStream(BufferUtil.ToBytes(inputData), false));
       }
       return reader;
     }
@@ -1339,7 +1339,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         writer = new System.IO.StreamWriter(outputStream);
         // For a caller's stream, base.K() decides whether the stream is closed afterward. A file
         // this object opened is always closed.
-        closeWriter = base.K();
+        closeWriter = base.GetCloseStreams();
       }
       else if (outputFile.Length > 0) {
         System.IO.Stream fileStream = new FileWriteStream(outputFile);
@@ -1363,7 +1363,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
 
   private void CloseStreams(System.IO.StreamReader reader, System.IO.StreamWriter writer) {
     // Clean up
-    if (base.V()) {
+    if (base.GetCloseStreams()) {
       try {
         reader.Close();
       }
@@ -1393,27 +1393,27 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
     switch (line[0]) {
       // File Header Record
       case '1':
-        i(line);
+        ReadFileHeader(line);
         SetRecordType(1);
         break;
       // Batch Header Record
       case '5':
-        CF(line);
+        ReadBatchHeader(line);
         SetRecordType(2);
         break;
       // Detail Entry Record
       case '6':
-        CZ(line);
+        ReadEntryDetail(line);
         SetRecordType(3);
         break;
       // Addenda Record
       case '7':
-        xd(line);
+        ReadAddenda(line);
         SetRecordType(4);
         break;
       // Batch Control Record
       case '8':
-        xa(line);
+        ReadBatchControl(line);
         SetRecordType(5);
         break;
       // File Control Record
@@ -1428,7 +1428,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           SetRecordType(7);
         }
         else {
-          tC(line);
+          ReadFileControl(line);
           SetRecordType(6);
         }
         break;
@@ -1440,17 +1440,17 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
   private string FormatRecord(int recordType) {
     switch (recordType) {
       case 1:
-        return sm();
+        return WriteFileHeader();
       case 2:
-        return si();
+        return WriteBatchHeader();
       case 3:
-        return or();
+        return WriteEntryDetail();
       case 4:
-        return CX();
+        return WriteAddenda();
       case 5:
-        return Km();
+        return WriteBatchControl();
       case 6:
-        return KK();
+        return WriteFileControl();
       case 7:
         // This must stay identical to the filler string in ParseLine and to the padding line
         // written in OnRequest. Otherwise written filler would be read back as a File Control
@@ -1464,17 +1464,17 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
   private string GetCurrentRecordXml() {
     switch (GetRecordType()) {
       case 1:
-        return ss();
+        return GetFileHeaderXml();
       case 2:
-        return sF();
+        return GetBatchHeaderXml();
       case 3:
-        return on();
+        return GetDetailRecordXml();
       case 4:
-        return Ci();
+        return GetAddendaXml();
       case 5:
-        return Ks();
+        return GetBatchControlXml();
       case 6:
-        return Kt();
+        return GetFileControlXml();
       case 7:
         // Filler records produce no XML.
         return "";
@@ -1534,8 +1534,8 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           // Set to 1 rather than 0 because the File Header itself is the first record of the new
           // file. The increment above may already have counted lines from a previous file.
           lineCount = 1;
-          aoc = 0;
-          aog = 0;
+          remittanceIndex = 0;
+          correspondentIndex = 0;
           writer.Write("<" + GetRootElementName() + " xmlns=\"" + GetNamespaceUri() + "\">\n");
           writer.Write(GetCurrentRecordXml() + "\n");
           writer.Write("<Batches>\n");
@@ -1568,12 +1568,12 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           batchEntryCount++;
           // The value from oo() is the number of Addenda Records that must follow before the next
           // Detail or Batch Control Record.
-          remainingAddenda = oo();
+          remainingAddenda = GetAddendaCount();
           AddToTotals();
           // The first eight characters of sU() are parsed as a number and added to the batch hash.
           // Non-digit characters there make long.Parse throw a FormatException rather than a
           // CodedException.
-          batchEntryHash += long.Parse(BufferUtil.V(sU(), 0, 8));
+          batchEntryHash += long.Parse(BufferUtil.Substring(GetRecipientRoutingNumber(), 0, 8));
           // Keeps only the low ten digits of the running hash, which matches the ten-digit
           // EntryHash field in the schema. Example: 9999999990 + 12345678 = 10012345668, which is
           // stored as 0012345668.
@@ -1581,7 +1581,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           writer.Write(GetCurrentRecordXml());
           // A Detail Record with addenda is left open so its AddendaRecords can nest inside it.
           // Case 4 closes it when remainingAddenda reaches zero.
-          if (oo() > 0)
+          if (GetAddendaCount() > 0)
             writer.Write("\n<AddendaRecords>\n");
           else
             writer.Write("</DetailRecord>\n");
@@ -1601,62 +1601,62 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           batchEntryCount++;
           remainingAddenda--;
           // Check for proper trace number
-          if (oW() == 99 || oW() == 98) {
-            if (!oC().Equals(oa())) {
+          if (GetAddendaType() == 99 || GetAddendaType() == 98) {
+            if (!GetTraceNumber().Equals(GetAddendaTrace())) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
-          else if (oW() == 10) {
+          else if (GetAddendaType() == 10) {
             // The comparison uses the last seven characters of oC(). If oC() is shorter than seven
             // characters, the start index goes negative.
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(og()))) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetAddendaTrace()))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
-          else if (oW() == 11) {
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(oz()))) {
+          else if (GetAddendaType() == 11) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetAddendaTrace()))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
-          else if (oW() == 12) {
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(Co()))) {
+          else if (GetAddendaType() == 12) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetAddendaTrace()))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
-          else if (oW() == 13) {
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(Ch()))) {
+          else if (GetAddendaType() == 13) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetAddendaTrace()))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
-          else if (oW() == 14) {
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(Ce()))) {
+          else if (GetAddendaType() == 14) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetAddendaTrace()))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
-          else if (oW() == 15) {
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(Cq()))) {
+          else if (GetAddendaType() == 15) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetAddendaTrace()))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
-          else if (oW() == 16) {
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(CB()))) {
+          else if (GetAddendaType() == 16) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetAddendaTrace()))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
-          else if (oW() == 17) {
-            // Types 17 and 18 compare against values built from aoc and aog. Both are reset to 0
+          else if (GetAddendaType() == 17) {
+            // Types 17 and 18 compare against values built from remittanceIndex and correspondentIndex. Both are reset to 0
             // at each File Header, both here and in OnRequest.
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(ll(aoc)))) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetRemittanceTrace(remittanceIndex)))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
-          else if (oW() == 18) {
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(ls(aog)))) {
+          else if (GetAddendaType() == 18) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetCorrespondentTrace(correspondentIndex)))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
           else {
-            if (!(BufferUtil.V(oC(), oC().Length - 7, oC().Length).Equals(oa()))) {
+            if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetAddendaTrace()))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
             }
           }
@@ -1685,18 +1685,18 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           // 5000000000 sum to 11000000000, which is stored as 1000000000.
           fileEntryHash %= 10000000000L;
           // Perform batch checks
-          if (batchEntryCount != CF()) {
+          if (batchEntryCount != GetEntryCount()) {
             throw new CodedException(-1, "Batch Entry Count mismatch.");
           }
-          if (batchCreditTotal != Cj()) {
+          if (batchCreditTotal != GetCreditTotal()) {
             throw new CodedException(-1, "Batch Credit Total mismatch.");
           }
-          if (batchDebitTotal != CU()) {
+          if (batchDebitTotal != GetDebitTotal()) {
             throw new CodedException(-1, "Batch Debit Total mismatch.");
           }
           // Cg() is parsed as a long, so leading zeros in the record's hash text do not affect the
           // comparison. Text that is not numeric throws a FormatException.
-          if (batchEntryHash != long.Parse(Cg())) {
+          if (batchEntryHash != long.Parse(GetEntryHash())) {
             throw new CodedException(-1, "Batch Entry Hash mismatch.");
           }
           // Write record
@@ -1712,16 +1712,16 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
             throw new CodedException(-1, "File Control Record out of sequence.");
           }
           // Compared against the sum of the batch entry counts, which include addenda.
-          if (fileEntryCount != CF()) {
+          if (fileEntryCount != GetEntryCount()) {
             throw new CodedException(-1, "File Entry Count mismatch.");
           }
-          if (fileCreditTotal != Cj()) {
+          if (fileCreditTotal != GetCreditTotal()) {
             throw new CodedException(-1, "File Credit Total mismatch.");
           }
-          if (fileDebitTotal != CU()) {
+          if (fileDebitTotal != GetDebitTotal()) {
             throw new CodedException(-1, "File Debit Total mismatch.");
           }
-          if (fileEntryHash != long.Parse(Cg())) {
+          if (fileEntryHash != long.Parse(GetEntryHash())) {
             throw new CodedException(-1, "File Entry Hash mismatch.");
           }
           // A block is ten records, and lineCount includes the File Header and this File Control
@@ -1731,7 +1731,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           // Round up if we have a remainder.
           if (lineCount % 10 > 0)
             blockCount++;
-          if (blockCount != KC()) {
+          if (blockCount != GetBlockCount()) {
             throw new CodedException(-1, "File Block Count mismatch.");
           }
           writer.Write("</Batches>\n");
@@ -1766,7 +1766,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
     // Only the transaction types listed here are supported. The first group adds sz() to the debit
     // total, the second adds it to the credit total, and any other type throws, on both the
     // reading and the writing side.
-    switch (sg()) {
+    switch (GetTransactionType()) {
       case 26:
       case 27:
       case 28:
@@ -1775,7 +1775,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
       case 37:
       case 38:
       case 39:
-        batchDebitTotal += sz();
+        batchDebitTotal += GetTransactionAmount();
         break;
       case 21:
       case 22:
@@ -1785,7 +1785,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
       case 32:
       case 33:
       case 34:
-        batchCreditTotal += sz();
+        batchCreditTotal += GetTransactionAmount();
         break;
       default:
         throw new CodedException(-1, "Unsupported Detail Record Transaction Type.");
@@ -1802,7 +1802,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
 
     // The shared lock on ChannelState.v keeps one conversion at a time on this object's reader,
     // writer and counters.
-    lock (((ChannelState)this).v) {
+    lock (((ChannelState)this).SyncObject) {
       reader = OpenReader(reader);
       // Parse out Standard Class Entry
       batchHeader = "";
@@ -1813,10 +1813,10 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         reader.ReadLine();
         // Read Batch Header Record
         batchHeader = reader.ReadLine();
-        entryClass = BufferUtil.V(batchHeader, 50, 53);
+        entryClass = BufferUtil.Substring(batchHeader, 50, 53);
         // A match with tx(10) selects the international layout (schema 1). Anything else selects
         // the standard one. SetSchemaType also switches the namespace and root element name.
-        if (b(entryClass, tx(10)) == 0) {
+        if (CompareOrdinal(entryClass, GetEntryClassCode(10)) == 0) {
           SetSchemaType(1);
         }
         else {
@@ -1866,10 +1866,10 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
     System.IO.StreamReader reader = null;
     string line;
 
-    lock (((ChannelState)this).v) {
+    lock (((ChannelState)this).SyncObject) {
       reader = OpenReader(reader);
       achWriter = OpenWriter(achWriter);
-      parser = new MarkupParser(this, ((ChannelState)this).v);
+      parser = new MarkupParser(this, ((ChannelState)this).SyncObject);
       // No tree is built. Records are written as the parser reports elements, so memory use does
       // not grow with file size.
       parser.SetBuildTree(false);
@@ -1919,7 +1919,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
   private void WriteDetailRecord() {
     lineCount++;
     batchEntryCount++;
-    batchEntryHash += long.Parse(BufferUtil.V(sU(), 0, 8));
+    batchEntryHash += long.Parse(BufferUtil.Substring(GetRecipientRoutingNumber(), 0, 8));
     batchEntryHash %= 10000000000L;
     AddToTotals();
     achWriter.Write(FormatRecord(3) + "\r\n");
@@ -1961,7 +1961,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         string classAttribute = parser.GetAttribute("class");
         int classIndex = 0;
         for (classIndex = 0; classIndex < 11; classIndex++) {
-          if (tx(classIndex).Equals(classAttribute)) {
+          if (GetEntryClassCode(classIndex).Equals(classAttribute)) {
             break;
           }
         }
@@ -1970,7 +1970,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         if (classIndex == 11) {
           throw new CodedException(-1, "Missing \"class\" attribute in " + elementName + " element.");
         }
-        if (classIndex != sK()) {
+        if (classIndex != GetEntryClass()) {
           throw new CodedException(-1, "The \"class\" attribute in the " + elementName + " element must match the Standard entry class specified in the Batch header record.");
         }
       }
@@ -2000,8 +2000,8 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         // Starts at 1 because the File Header is written just below and counts as the first record
         // for the block count.
         lineCount = 1;
-        aoc = 0;
-        aog = 0;
+        remittanceIndex = 0;
+        correspondentIndex = 0;
         elementKind = 0;
         // Record lines end in CR LF, the same as the filler padding below.
         achWriter.Write(FormatRecord(1) + "\r\n");
@@ -2047,25 +2047,25 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         // overwrites them with the computed values. Mode 2 writes the XML values without checking.
         if (verifyMode == 0) {
           // Do value verification
-          if (batchEntryCount != CF()) {
+          if (batchEntryCount != GetEntryCount()) {
             throw new CodedException(-1, "Batch Entry Count mismatch.");
           }
-          if (batchCreditTotal != Cj()) {
+          if (batchCreditTotal != GetCreditTotal()) {
             throw new CodedException(-1, "Batch Credit Total mismatch.");
           }
-          if (batchDebitTotal != CU()) {
+          if (batchDebitTotal != GetDebitTotal()) {
             throw new CodedException(-1, "Batch Debit Total mismatch.");
           }
-          if (batchEntryHash != long.Parse(Cg())) {
+          if (batchEntryHash != long.Parse(GetEntryHash())) {
             throw new CodedException(-1, "Batch Entry Hash mismatch.");
           }
         }
         else if (verifyMode == 1) {
           // Write values to batch control record
-          xH(batchEntryCount);
-          xr(batchCreditTotal);
-          xo(batchDebitTotal);
-          xM("" + batchEntryHash);
+          SetEntryCount(batchEntryCount);
+          SetCreditTotal(batchCreditTotal);
+          SetDebitTotal(batchDebitTotal);
+          SetEntryHash("" + batchEntryHash);
         }
         achWriter.Write(FormatRecord(5) + "\r\n");
       }
@@ -2081,30 +2081,30 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           blockCount++;
         if (verifyMode == 0) {
           // Do value verification
-          if (fileEntryCount != CF()) {
+          if (fileEntryCount != GetEntryCount()) {
             throw new CodedException(-1, "File Entry Count mismatch.");
           }
-          if (fileCreditTotal != Cj()) {
+          if (fileCreditTotal != GetCreditTotal()) {
             throw new CodedException(-1, "File Credit Total mismatch.");
           }
-          if (fileDebitTotal != CU()) {
+          if (fileDebitTotal != GetDebitTotal()) {
             throw new CodedException(-1, "File Debit Total mismatch.");
           }
-          if (fileEntryHash != long.Parse(Cg())) {
+          if (fileEntryHash != long.Parse(GetEntryHash())) {
             throw new CodedException(-1, "File Entry Hash mismatch.");
           }
-          if (blockCount != KC()) {
+          if (blockCount != GetBlockCount()) {
             throw new CodedException(-1, "File Block Count mismatch.");
           }
         }
         else if (verifyMode == 1) {
           // Write values to file control record
-          xH(fileEntryCount);
-          xr(fileCreditTotal);
-          xo(fileDebitTotal);
-          xM("" + fileEntryHash);
+          SetEntryCount(fileEntryCount);
+          SetCreditTotal(fileCreditTotal);
+          SetDebitTotal(fileDebitTotal);
+          SetEntryHash("" + fileEntryHash);
           // In fill mode the block count is filled in as well.
-          tb(blockCount);
+          SetBlockCount(blockCount);
         }
         achWriter.Write(FormatRecord(6) + "\r\n");
         // Pad blocks
@@ -2119,7 +2119,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         achWriter.Flush();
       }
       // Figure out directive to use
-      value = BufferUtil.U(9, recordBuffer.ToText());
+      value = BufferUtil.Convert(9, recordBuffer.ToText());
       recordBuffer.Truncate(0);
       // elementKind is set when a record element starts and set back to 0 once that record is
       // written. This keeps record-level names from being read as fields.
@@ -2127,21 +2127,21 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         // 1 File Header Record
         case 1:
           if (elementName.Equals("BankRoutingNumber"))
-            J(value);
+            SetBankRoutingNumber(value);
           if (elementName.Equals("MerchantNumber"))
-            W(value);
+            SetMerchantNumber(value);
           if (elementName.Equals("FileCreationDate"))
-            s(value);
+            SetFileCreationDate(value);
           if (elementName.Equals("FileCreationTime"))
-            K(value);
+            SetFileCreationTime(value);
           if (elementName.Equals("FileIdModifier"))
-            F(value);
+            SetFileIdModifier(value);
           if (elementName.Equals("BankName"))
-            base.N(value);
+            base.SetBankName(value);
           if (elementName.Equals("MerchantName"))
-            base.Q(value);
+            base.SetMerchantName(value);
           if (elementName.Equals("ReferenceCode"))
-            base.V(value);
+            base.SetReferenceCode(value);
           break;
 
         // 2 Batch Header Record
@@ -2149,34 +2149,34 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           // int.Parse and long.Parse throw a FormatException on empty or non-numeric element text.
           // That exception is rethrown to the caller unchanged.
           if (elementName.Equals("ServiceClass"))
-            d(int.Parse(value));
+            SetServiceClass(int.Parse(value));
           if (elementName.Equals("MerchantName"))
-            base.Q(value);
+            base.SetMerchantName(value);
           if (elementName.Equals("DiscretionaryData"))
-            base.M(value);
+            base.SetBatchDiscretionaryData(value);
           if (elementName.Equals("MerchantNumber"))
-            W(value);
+            SetMerchantNumber(value);
           if (elementName.Equals("TransactionDesc"))
-            o(value);
+            SetTransactionDesc(value);
           if (elementName.Equals("TransactionDate"))
-            r(value);
+            SetTransactionDate(value);
           if (elementName.Equals("EffectiveEntryDate"))
-            Z(value);
+            SetEffectiveEntryDate(value);
           if (elementName.Equals("SettlementDate"))
-            CC(value);
+            SetSettlementDate(value);
           if (elementName.Equals("OriginatorStatusCode"))
-            Cb(value);
+            SetOriginatorStatusCode(value);
           if (elementName.Equals("BankRoutingNumber"))
-            J(value);
+            SetBankRoutingNumber(value);
           if (elementName.Equals("BatchNumber"))
-            H(int.Parse(value));
+            SetBatchNumber(int.Parse(value));
           if (elementName.Equals("StandardEntryClass")) {
             entryClass = value;
             // The loop exits with index 11 only when the class is not one of the eleven entries of
             // tx(). Any other value is stored as the class index through base.G.
             for (index = 0; index < 11; index++) {
-              if (tx(index).Equals(entryClass)) {
-                base.G(index);
+              if (GetEntryClassCode(index).Equals(entryClass)) {
+                base.SetEntryClass(index);
                 break;
               }
             }
@@ -2189,85 +2189,85 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         // 3 Detail Record
         case 3:
           if (elementName.Equals("TransactionType"))
-            CY(int.Parse(value));
+            SetTransactionType(int.Parse(value));
           if (elementName.Equals("RecipientRoutingNumber"))
-            CN(value);
+            SetRecipientRoutingNumber(value);
           if (elementName.Equals("RecipientAccountNumber"))
-            CQ(value);
+            SetRecipientAccountNumber(value);
           if (elementName.Equals("TransactionAmount"))
-            CV(long.Parse(value));
+            SetTransactionAmount(long.Parse(value));
           if (elementName.Equals("RecipientId"))
-            CE(value);
+            SetRecipientId(value);
           if (elementName.Equals("RecipientName"))
-            Ci(value);
+            SetRecipientName(value);
           // RecurringTrans is true only when the text compares equal to "true" through
-          // BufferUtil.h.
+          // BufferUtil.EqualsIgnoreCase.
           if (elementName.Equals("RecurringTrans"))
-            Cd(BufferUtil.h(value, "true"));
+            SetRecurringTrans(BufferUtil.EqualsIgnoreCase(value, "true"));
           if (elementName.Equals("DiscretionaryData"))
-            CM(value);
+            SetDiscretionaryData(value);
           if (elementName.Equals("AddendaCount"))
-            CG(int.Parse(value));
+            SetAddendaCount(int.Parse(value));
           if (elementName.Equals("TraceNumber"))
-            CH(value);
+            SetTraceNumber(value);
           break;
 
         // 4 Addenda Record
         case 4:
           if (elementName.Equals("AddendaType"))
-            lK(int.Parse(value));
+            SetAddendaType(int.Parse(value));
           if (elementName.Equals("ReturnCode"))
-            lN(value);
+            SetReturnCode(value);
           if (elementName.Equals("OriginalTrace"))
-            lQ(value);
+            SetOriginalTrace(value);
           if (elementName.Equals("OriginalRoutingNumber"))
-            lE(value);
+            SetOriginalRoutingNumber(value);
           if (elementName.Equals("DateOfDeath"))
-            lV(value);
+            SetDateOfDeath(value);
           if (elementName.Equals("SequenceNumber"))
-            lF(int.Parse(value));
+            SetSequenceNumber(int.Parse(value));
           if (elementName.Equals("PaymentRelatedInfo"))
-            lP(value);
+            SetPaymentRelatedInfo(value);
           if (elementName.Equals("AddendaTrace"))
-            lY(value);
+            SetAddendaTrace(value);
           break;
 
         // 5 Batch Control Record
         case 5:
           if (elementName.Equals("ServiceClass"))
-            d(int.Parse(value));
+            SetServiceClass(int.Parse(value));
           if (elementName.Equals("EntryCount"))
-            xH(int.Parse(value));
+            SetEntryCount(int.Parse(value));
           if (elementName.Equals("EntryHash"))
-            xM(value);
+            SetEntryHash(value);
           if (elementName.Equals("DebitTotal"))
-            xo(long.Parse(value));
+            SetDebitTotal(long.Parse(value));
           if (elementName.Equals("CreditTotal"))
-            xr(long.Parse(value));
+            SetCreditTotal(long.Parse(value));
           if (elementName.Equals("MerchantNumber"))
-            W(value);
+            SetMerchantNumber(value);
           if (elementName.Equals("MessageAuthCode"))
-            xG(value);
+            SetMessageAuthCode(value);
           if (elementName.Equals("BankRoutingNumber"))
-            J(value);
+            SetBankRoutingNumber(value);
           if (elementName.Equals("BatchNumber"))
-            H(int.Parse(value));
+            SetBatchNumber(int.Parse(value));
           break;
 
         // 6 File Control Record
         case 6:
           if (elementName.Equals("BatchCount"))
-            xZ(int.Parse(value));
+            SetBatchCount(int.Parse(value));
           if (elementName.Equals("BlockCount"))
-            tb(int.Parse(value));
+            SetBlockCount(int.Parse(value));
           if (elementName.Equals("EntryCount"))
-            xH(int.Parse(value));
+            SetEntryCount(int.Parse(value));
           if (elementName.Equals("EntryHash"))
-            xM(value);
+            SetEntryHash(value);
           if (elementName.Equals("DebitTotal"))
-            xo(long.Parse(value));
+            SetDebitTotal(long.Parse(value));
           if (elementName.Equals("CreditTotal"))
-            xr(long.Parse(value));
+            SetCreditTotal(long.Parse(value));
           break;
       } // Switch
     }
@@ -2279,7 +2279,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
   public void OnData(byte[] data) {
     // Text can arrive in several chunks for one element, so it is appended until OnRequest takes
     // it.
-    recordBuffer.AppendString(BufferUtil.nn(data));
+    recordBuffer.AppendString(BufferUtil.GetString(data));
   }
 
   public void OnHeader(string text) {

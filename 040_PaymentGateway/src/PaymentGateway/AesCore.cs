@@ -2,8 +2,8 @@ using System;
 
 namespace PaymentGateway {
   /// <summary>
-  /// The AES block cipher (FIPS 197), encryption direction: h expands a 16, 24 or 32 byte key
-  /// into the round-key words and gives the number of rounds; x encrypts one 16-byte block in
+  /// The AES block cipher (FIPS 197), encryption direction: ExpandKey expands a 16, 24 or 32 byte key
+  /// into the round-key words and gives the number of rounds; EncryptBlock encrypts one 16-byte block in
   /// place with them.
   /// </summary>
   internal static class AesCore {
@@ -44,7 +44,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Expands key into schedule (4 * (rounds + 1) words); returns the rounds.</summary>
-    public static int h(byte[] key, UInt32[] schedule, UInt32[] work) {
+    public static int ExpandKey(byte[] key, UInt32[] schedule, UInt32[] work) {
       int nk = key.Length / 4;
       if (key.Length != 16 && key.Length != 24 && key.Length != 32) {
         throw new System.Security.Cryptography.CryptographicException("Invalid key size.");
@@ -69,7 +69,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Encrypts the 16-byte block in place.</summary>
-    public static void x(byte[] block, UInt32[] schedule, int rounds) {
+    public static void EncryptBlock(byte[] block, UInt32[] schedule, int rounds) {
       byte[] state = new byte[16];
       for (int c = 0; c < 4; c++) {
         uint w = schedule[c];

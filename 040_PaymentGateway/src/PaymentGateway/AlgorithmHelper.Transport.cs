@@ -4,14 +4,9 @@ using System.Security.Cryptography;
 
 namespace PaymentGateway {
   internal static partial class AlgorithmHelper {
-    /// <summary>A hash algorithm by name (TLS handshake hash).</summary>
-    public static HashAlgorithm G(string name) {
-      return L(name);
-    }
-
     /// <summary>A hash algorithm by name; "MD5SHA1" is MD5 and SHA-1 side by side (36 bytes,
     /// the TLS 1.0/1.1 handshake hash).</summary>
-    public static HashAlgorithm L(string name) {
+    public static HashAlgorithm CreateHash(string name) {
       if (name == "MD5SHA1") return new Md5Sha1();
       HashAlgorithm hash = HashAlgorithm.Create(name);
       if (hash == null) throw new CryptographicException("Hash algorithm \"" + name + "\" is not supported.");
@@ -19,24 +14,19 @@ namespace PaymentGateway {
     }
 
     /// <summary>Sets the key size of an asymmetric algorithm (bits).</summary>
-    public static void L(AsymmetricAlgorithm algorithm, int bits) {
+    public static void SetAsymmetricKeySize(AsymmetricAlgorithm algorithm, int bits) {
       algorithm.KeySize = bits;
     }
 
     /// <summary>An asymmetric algorithm by name ("RSA", "DSA").</summary>
-    public static AsymmetricAlgorithm F(string name) {
+    public static AsymmetricAlgorithm CreateAsymmetric(string name) {
       AsymmetricAlgorithm algorithm = AsymmetricAlgorithm.Create(name);
       if (algorithm == null) throw new CryptographicException("Algorithm \"" + name + "\" is not supported.");
       return algorithm;
     }
 
-    /// <summary>The digest of a finished hash.</summary>
-    public static byte[] t(HashAlgorithm hash) {
-      return GetHashValue(hash);
-    }
-
     /// <summary>RSA-decrypts data with a private key (PKCS#1 v1.5, or OAEP).</summary>
-    public static byte[] F(RSAParameters key, byte[] data, bool oaep) {
+    public static byte[] RsaDecrypt(RSAParameters key, byte[] data, bool oaep) {
       using (RSACryptoServiceProvider rsa = new RSACryptoServiceProvider()) {
         rsa.ImportParameters(key);
         return rsa.Decrypt(data, oaep);
@@ -44,7 +34,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>RSA-encrypts data with a public key (PKCS#1 v1.5, or OAEP).</summary>
-    public static byte[] N(RSAParameters key, byte[] data, bool oaep) {
+    public static byte[] RsaEncrypt(RSAParameters key, byte[] data, bool oaep) {
       using (RSACryptoServiceProvider rsa = new RSACryptoServiceProvider()) {
         rsa.ImportParameters(key);
         return rsa.Encrypt(data, oaep);
@@ -53,8 +43,8 @@ namespace PaymentGateway {
 
     /// <summary>Signs the hash of data (PKCS#1 v1.5; for "MD5SHA1" the 36-byte hash goes in
     /// without a DigestInfo, as TLS 1.0/1.1 do).</summary>
-    public static byte[] b(RSAParameters key, byte[] data, string hashName) {
-      byte[] hash = L(hashName).ComputeHash(data);
+    public static byte[] RsaSign(RSAParameters key, byte[] data, string hashName) {
+      byte[] hash = CreateHash(hashName).ComputeHash(data);
       if (hashName != "MD5SHA1") {
         using (RSACryptoServiceProvider rsa = new RSACryptoServiceProvider()) {
           rsa.ImportParameters(key);
@@ -69,9 +59,9 @@ namespace PaymentGateway {
       return ToBytes(BigInteger.ModPow(ToInteger(block), ToInteger(key.D), ToInteger(key.Modulus)), length);
     }
 
-    /// <summary>Checks an RSA signature over the hash of data (see b).</summary>
-    public static bool d(RSAParameters key, byte[] signature, byte[] data, string hashName) {
-      byte[] hash = L(hashName).ComputeHash(data);
+    /// <summary>Checks an RSA signature over the hash of data (see RsaSign).</summary>
+    public static bool RsaVerify(RSAParameters key, byte[] signature, byte[] data, string hashName) {
+      byte[] hash = CreateHash(hashName).ComputeHash(data);
       if (hashName != "MD5SHA1") {
         using (RSACryptoServiceProvider rsa = new RSACryptoServiceProvider()) {
           rsa.ImportParameters(key);
@@ -91,18 +81,18 @@ namespace PaymentGateway {
     }
 
     /// <summary>DSA-signs the hash of data (r and s side by side).</summary>
-    public static byte[] b(DSAParameters key, byte[] data, string hashName) {
+    public static byte[] DsaSign(DSAParameters key, byte[] data, string hashName) {
       using (DSACryptoServiceProvider dsa = new DSACryptoServiceProvider()) {
         dsa.ImportParameters(key);
-        return dsa.CreateSignature(L(hashName).ComputeHash(data));
+        return dsa.CreateSignature(CreateHash(hashName).ComputeHash(data));
       }
     }
 
     /// <summary>Checks a DSA signature (r and s side by side) over the hash of data.</summary>
-    public static bool d(DSAParameters key, byte[] signature, byte[] data, string hashName) {
+    public static bool DsaVerify(DSAParameters key, byte[] signature, byte[] data, string hashName) {
       using (DSACryptoServiceProvider dsa = new DSACryptoServiceProvider()) {
         dsa.ImportParameters(key);
-        return dsa.VerifySignature(L(hashName).ComputeHash(data), signature);
+        return dsa.VerifySignature(CreateHash(hashName).ComputeHash(data), signature);
       }
     }
 
@@ -139,8 +129,8 @@ namespace PaymentGateway {
       }
 
       protected override byte[] HashFinal() {
-        md5.TransformFinalBlock(ChannelState.O, 0, 0);
-        sha1.TransformFinalBlock(ChannelState.O, 0, 0);
+        md5.TransformFinalBlock(ChannelState.EmptyBytes, 0, 0);
+        sha1.TransformFinalBlock(ChannelState.EmptyBytes, 0, 0);
         byte[] result = new byte[36];
         Array.Copy(md5.Hash, 0, result, 0, 16);
         Array.Copy(sha1.Hash, 0, result, 16, 20);

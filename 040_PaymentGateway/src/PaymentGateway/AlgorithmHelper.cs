@@ -9,7 +9,7 @@ namespace PaymentGateway {
     private static readonly RandomNumberGenerator random = RandomNumberGenerator.Create();
 
     /// <summary>count cryptographically random bytes.</summary>
-    public static byte[] i(int count) {
+    public static byte[] CreateRandomBytes(int count) {
       byte[] data = CreateBuffer(count);
       FillRandom(data);
       return data;
@@ -49,27 +49,23 @@ namespace PaymentGateway {
       }
     }
 
-    public static SymmetricAlgorithm d(string name) {
-      return CreateCipher(name);
-    }
-
     private static void NotFips(string name) {
-      if (ChannelState.js) {
+      if (ChannelState.useFipsCompliantApi) {
         throw new CryptographicException("Symmetric algorithm \"" + name + "\" is not supported in FIPS compliance mode.");
       }
     }
 
     /// <summary>The block size in bits.</summary>
-    public static int x(SymmetricAlgorithm algorithm) {
+    public static int GetBlockSize(SymmetricAlgorithm algorithm) {
       return algorithm.BlockSize;
     }
 
     /// <summary>The key size in bits.</summary>
-    public static int O(SymmetricAlgorithm algorithm) {
+    public static int GetKeySize(SymmetricAlgorithm algorithm) {
       return algorithm.KeySize;
     }
 
-    public static void o(SymmetricAlgorithm algorithm, int size) {
+    public static void SetKeySize(SymmetricAlgorithm algorithm, int size) {
       algorithm.KeySize = size;
     }
 
@@ -77,16 +73,9 @@ namespace PaymentGateway {
       algorithm.Mode = mode;
     }
 
-    public static void S(SymmetricAlgorithm algorithm, CipherMode mode) {
-      SetMode(algorithm, mode);
-    }
-
     public static void SetPadding(SymmetricAlgorithm algorithm, PaddingMode padding) {
       algorithm.Padding = padding;
     }
 
-    public static void t(SymmetricAlgorithm algorithm, PaddingMode padding) {
-      SetPadding(algorithm, padding);
-    }
   }
 }

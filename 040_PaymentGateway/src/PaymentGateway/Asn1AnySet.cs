@@ -7,8 +7,8 @@ namespace PaymentGateway {
 
     public override void WriteContents(Asn1Reader output) {
       Asn1Reader encoder = new Asn1Reader();
-      for (int index = 0; index < children.p(); index++) {
-        ((Asn1Object)children.jS(index)).WriteContents(encoder);
+      for (int index = 0; index < children.Size(); index++) {
+        ((Asn1Object)children.ItemAt(index)).WriteContents(encoder);
       }
       encoder.SetTagNumber(tag);
       output.WriteEncoded(encoder.BuildEncodedBlock());

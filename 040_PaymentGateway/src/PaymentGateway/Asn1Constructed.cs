@@ -21,7 +21,7 @@ namespace PaymentGateway {
     }
 
     public Asn1Object GetChild(Int32 index) {
-      return (Asn1Object)children.ElementAt(index);
+      return (Asn1Object)children.ItemAt(index);
     }
 
     public abstract override void WriteContents(Asn1Reader writer);

@@ -5,13 +5,13 @@ using PaymentGateway;
 
 /// <summary>
 /// Asn1Integer as the key code's arbitrary-size number (RSA/DSA key parts): the value is held as
-/// a BigInteger; Q()/ToByteArray() give its big-endian two's complement bytes.
+/// a BigInteger; ToByteArray() gives its big-endian two's complement bytes.
 /// </summary>
 internal partial class Asn1Integer {
   private BigInteger number;
 
   /// <summary>The number 1.</summary>
-  internal static readonly Asn1Integer ho = new Asn1Integer(BigInteger.One);
+  internal static readonly Asn1Integer One = new Asn1Integer(BigInteger.One);
 
   private Asn1Integer(BigInteger value) : this() {
     number = value;
@@ -49,28 +49,24 @@ internal partial class Asn1Integer {
     return little;
   }
 
-  public byte[] Q() {
-    return ToByteArray();
-  }
-
   /// <summary>this to the power exponent, modulo modulus.</summary>
-  public Asn1Integer l(Asn1Integer exponent, Asn1Integer modulus) {
+  public Asn1Integer ModPow(Asn1Integer exponent, Asn1Integer modulus) {
     return new Asn1Integer(BigInteger.ModPow(number, exponent.number, modulus.number));
   }
 
   /// <summary>this modulo m, never negative.</summary>
-  public Asn1Integer x(Asn1Integer m) {
+  public Asn1Integer Mod(Asn1Integer m) {
     BigInteger result = BigInteger.Remainder(number, m.number);
     return new Asn1Integer(result.Sign < 0 ? result + m.number : result);
   }
 
   /// <summary>this minus value.</summary>
-  public Asn1Integer o(Asn1Integer value) {
+  public Asn1Integer Subtract(Asn1Integer value) {
     return new Asn1Integer(number - value.number);
   }
 
   /// <summary>The inverse of this modulo m.</summary>
-  public Asn1Integer G(Asn1Integer m) {
+  public Asn1Integer ModInverse(Asn1Integer m) {
     BigInteger a = BigInteger.Remainder(number, m.number), b = m.number, x0 = BigInteger.One, x1 = BigInteger.Zero;
     if (a.Sign < 0) a += m.number;
     while (b != 0) {
@@ -82,10 +78,6 @@ internal partial class Asn1Integer {
     return new Asn1Integer(x0.Sign < 0 ? x0 + m.number : x0);
   }
 
-  public int BitLength() {
-    return P();
-  }
-
   /// <summary>The number written in the radix (16: upper-case hex digits, no leading zeros; else decimal).</summary>
   public string ToRadixString(int radix) {
     if (radix != 16) return number.ToString(CultureInfo.InvariantCulture);
@@ -94,7 +86,7 @@ internal partial class Asn1Integer {
   }
 
   /// <summary>The number of bits in the number (without sign).</summary>
-  public int P() {
+  public int BitLength() {
     BigInteger value = BigInteger.Abs(number);
     int bits = 0;
     while (value > 0) { value >>= 1; bits++; }

@@ -103,7 +103,7 @@ namespace PaymentGateway {
       // a later call can retry.
       check = !headerRead || offset + contentLength > data.Length;
       if (!check) {
-        content = BufferUtil.E(data, offset, contentLength);
+        content = BufferUtil.CopyRange(data, offset, contentLength);
         offset += contentLength;
         this.complete = true;
       }

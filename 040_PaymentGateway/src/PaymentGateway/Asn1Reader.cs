@@ -3,7 +3,7 @@ using System;
 namespace PaymentGateway {
 // ASN.1 BER reader and writer
 internal sealed class Asn1Reader {
-    protected internal byte[] Data = ChannelState.O;
+    protected internal byte[] Data = ChannelState.EmptyBytes;
 protected internal int Position = 0;
     private int seekPosition = 0;
     private int seekIndex = 0;
@@ -353,7 +353,7 @@ seekPosition = Position;
                 end++;
             }
             if (start != end) {
-                arcs[count++] = (int)Int64.Parse(BufferUtil.V(text, start, end));
+                arcs[count++] = (int)Int64.Parse(BufferUtil.Substring(text, start, end));
             }
         }
         int[] result = new int[count];

@@ -15,11 +15,11 @@ namespace PaymentGateway {
     }
 
     public override void WriteContents(Asn1Reader writer) {
-      writer.WriteTaggedBytes(BufferUtil.nw(text), tag);
+      writer.WriteTaggedBytes(BufferUtil.ToBytes(text), tag);
     }
 
     protected internal override void OnDecoded() {
-      text = BufferUtil.nn(content);
+      text = BufferUtil.GetString(content);
       tag = rawTag;
     }
   }

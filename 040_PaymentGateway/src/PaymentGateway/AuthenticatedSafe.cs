@@ -144,13 +144,13 @@ namespace PaymentGateway
             Asn1Reader inner = new Asn1Reader();
             int index = 0;
 
-            while (index < this.children.p())
+            while (index < this.children.Size())
             {
                 // Any child that is not a SafeBag stops the whole write with code 222. Entries
                 // written before it are already in the temporary buffer, which is then discarded.
-                if (!(this.children.jS(index) is SafeBag))
+                if (!(this.children.ItemAt(index) is SafeBag))
                     throw new CodedException(222, "Type validation error in OtherPrimeInfos.");
-                ((SafeBag)this.children.jS(index)).WriteContents(inner);
+                ((SafeBag)this.children.ItemAt(index)).WriteContents(inner);
                 index++;
             }
 
@@ -552,11 +552,11 @@ namespace PaymentGateway
             Asn1Reader inner = new Asn1Reader();
             int index = 0;
 
-            while (index < this.children.p())
+            while (index < this.children.Size())
             {
-                if (!(this.children.jS(index) is ContentInfo))
+                if (!(this.children.ItemAt(index) is ContentInfo))
                     throw new CodedException(222, "Type validation error in ContentInfos.");
-                ((ContentInfo)this.children.jS(index)).WriteContents(inner);
+                ((ContentInfo)this.children.ItemAt(index)).WriteContents(inner);
                 index++;
             }
 
@@ -585,11 +585,11 @@ namespace PaymentGateway
             Asn1Reader inner = new Asn1Reader();
             int index = 0;
 
-            while (index < this.children.p())
+            while (index < this.children.Size())
             {
-                if (!(this.children.jS(index) is SafeContentsEntry))
+                if (!(this.children.ItemAt(index) is SafeContentsEntry))
                     throw new CodedException(222, "Type validation error in SafeContents.");
-                ((SafeContentsEntry)this.children.jS(index)).WriteContents(inner);
+                ((SafeContentsEntry)this.children.ItemAt(index)).WriteContents(inner);
                 index++;
             }
 
@@ -646,13 +646,13 @@ namespace PaymentGateway
             // not decoded here, and the attribute check then runs at the current offset.
             if (ContentTypeOid.oidText.Equals("1.2.840.113549.1.12.10.1.2"))
             {
-                offset = ContentValue.J(data, offset, new Pkcs7DataContent());
+                offset = ContentValue.DecodeWith(data, offset, new Pkcs7DataContent());
                 if (!ContentValue.complete)
                     return offset;
             }
             else if (ContentTypeOid.oidText.Equals("1.2.840.113549.1.12.10.1.3"))
             {
-                offset = ContentValue.J(data, offset, new SecretBagInfo());
+                offset = ContentValue.DecodeWith(data, offset, new SecretBagInfo());
                 if (!ContentValue.complete)
                     return offset;
             }

@@ -4,41 +4,41 @@ using System;
    {
 		
 		/// <summary>
-		/// Billing address with an index and an active flag.
+		/// One Level 3 line item (engine of EPLineItem).
 		/// </summary>
 		internal sealed class BillToAddress : System.ICloneable
 		{
 			public  System.Object Clone()
 			{
 				BillToAddress copy = (BillToAddress) MemberwiseClone();
-				copy.company = new TextBuffer(company.N());
-				copy.street = new TextBuffer(street.N());
-				copy.street2 = new TextBuffer(street2.N());
-				copy.city = new TextBuffer(city.N());
-				copy.state = new TextBuffer(state.N());
-				copy.zip = new TextBuffer(zip.N());
-				copy.country = new TextBuffer(country.N());
-				copy.phone = new TextBuffer(phone.N());
-				copy.email = new TextBuffer(email.N());
-				copy.fax = new TextBuffer(fax.N());
-				copy.website = new TextBuffer(website.N());
-				copy.notes = new TextBuffer(notes.N());
+				copy.commodityCode = new TextBuffer(commodityCode.GetText());
+				copy.description = new TextBuffer(description.GetText());
+				copy.discountAmount = new TextBuffer(discountAmount.GetText());
+				copy.discountRate = new TextBuffer(discountRate.GetText());
+				copy.name = new TextBuffer(name.GetText());
+				copy.productCode = new TextBuffer(productCode.GetText());
+				copy.taxAmount = new TextBuffer(taxAmount.GetText());
+				copy.taxRate = new TextBuffer(taxRate.GetText());
+				copy.taxType = new TextBuffer(taxType.GetText());
+				copy.total = new TextBuffer(total.GetText());
+				copy.unitCost = new TextBuffer(unitCost.GetText());
+				copy.units = new TextBuffer(units.GetText());
 				return copy;
 			}
-			private int index;
-			private bool isActive;
-			private TextBuffer company = new TextBuffer();
-			private TextBuffer street = new TextBuffer();
-			private TextBuffer street2 = new TextBuffer();
-			private TextBuffer city = new TextBuffer();
-			private TextBuffer state = new TextBuffer();
-			private TextBuffer zip = new TextBuffer();
-			private TextBuffer country = new TextBuffer();
-			private TextBuffer phone = new TextBuffer();
-			private TextBuffer email = new TextBuffer();
-			private TextBuffer fax = new TextBuffer();
-			private TextBuffer website = new TextBuffer();
-			private TextBuffer notes = new TextBuffer();
+			private int quantity;
+			private bool taxable;
+			private TextBuffer commodityCode = new TextBuffer();
+			private TextBuffer description = new TextBuffer();
+			private TextBuffer discountAmount = new TextBuffer();
+			private TextBuffer discountRate = new TextBuffer();
+			private TextBuffer name = new TextBuffer();
+			private TextBuffer productCode = new TextBuffer();
+			private TextBuffer taxAmount = new TextBuffer();
+			private TextBuffer taxRate = new TextBuffer();
+			private TextBuffer taxType = new TextBuffer();
+			private TextBuffer total = new TextBuffer();
+			private TextBuffer unitCost = new TextBuffer();
+			private TextBuffer units = new TextBuffer();
 			
 			public BillToAddress()
 			{
@@ -46,186 +46,186 @@ using System;
 			}
 			
 			
-			public  string GetCompany()
+			public  string GetCommodityCode()
 			{
-				return company.N() ;
+				return commodityCode.GetText() ;
 			}
 			
 			
-			public  string GetStreet()
+			public  string GetDescription()
 			{
-				return street.N() ;
+				return description.GetText() ;
 			}
 			
 			
-			public  string GetStreet2()
+			public  string GetDiscountAmount()
 			{
-				return street2.N() ;
+				return discountAmount.GetText() ;
 			}
 			
 			
-			public  string GetCity()
+			public  string GetDiscountRate()
 			{
-				return city.N() ;
+				return discountRate.GetText() ;
 			}
 			
 			
-			public  string GetState()
+			public  string GetName()
 			{
-				return this.state.N() ;
+				return this.name.GetText() ;
 			}
 			
 			
-			public  string GetZip()
+			public  string GetProductCode()
 			{
-				return zip.N() ;
+				return productCode.GetText() ;
 			}
 			
 			
-			public  int GetIndex()
+			public  int GetQuantity()
 			{
-				return  this.index;
+				return  this.quantity;
 			}
 			
 			
-			public  bool GetIsActive()
+			public  bool IsTaxable()
 			{
-				return  this.isActive;
+				return  this.taxable;
 			}
 			
 			
-			public  string GetCountry()
+			public  string GetTaxAmount()
 			{
-				return this.country.N() ;
+				return this.taxAmount.GetText() ;
 			}
 			
 			
-			public  string GetPhone()
+			public  string GetTaxRate()
 			{
-				return phone.N() ;
+				return taxRate.GetText() ;
 			}
 			
 			
-			public  string GetEmail()
+			public  string GetTaxType()
 			{
-				return email.N() ;
+				return taxType.GetText() ;
 			}
 			
 			
-			public  string GetFax()
+			public  string GetTotal()
 			{
-				return this.fax.N() ;
+				return this.total.GetText() ;
 			}
 			
 			
-			public  string GetWebsite()
+			public  string GetUnitCost()
 			{
-				return website.N() ;
+				return unitCost.GetText() ;
 			}
 			
 			
-			public  string GetNotes()
+			public  string GetUnits()
 			{
-				return notes.N() ;
+				return units.GetText() ;
 			}
 			
 			/// <summary>
 			/// Several parameter names here do not match the field they set; the method name is
 			/// what decides which field is written.
 			/// </summary>
-			public int SetCompany(string bstrFirstName)
+			public int SetCommodityCode(string bstrFirstName)
 			{
-				return company.w(bstrFirstName);
+				return commodityCode.Set(bstrFirstName);
 			}
 			
-			public int SetStreet(string bstrLastName)
+			public int SetDescription(string bstrLastName)
 			{
-				return street.w(bstrLastName);
+				return description.Set(bstrLastName);
 			}
 			
-			public int SetStreet2(string bstrPStreet)
+			public int SetDiscountAmount(string bstrPStreet)
 			{
-				return street2.w(bstrPStreet);
+				return discountAmount.Set(bstrPStreet);
 			}
 			
-			public int SetCity(string bstrPCity)
+			public int SetDiscountRate(string bstrPCity)
 			{
-				return city.w(bstrPCity);
+				return discountRate.Set(bstrPCity);
 			}
 			
-			public int SetState(string bstrPState)
+			public int SetName(string bstrPState)
 			{
-				return this.state.w(bstrPState);
+				return this.name.Set(bstrPState);
 			}
 			
-			public int SetZip(string bstrPCountry)
+			public int SetProductCode(string bstrPCountry)
 			{
-				return zip.w(bstrPCountry);
+				return productCode.Set(bstrPCountry);
 			}
 
-			public int SetIndex(int iCardType)
+			public int SetQuantity(int iCardType)
 			{
-				this.index = iCardType;
+				this.quantity = iCardType;
 				return 0;
 			}
 			
-			public int SetIsActive(bool bUseSSL)
+			public int SetTaxable(bool bUseSSL)
 			{
-				this.isActive = bUseSSL;
+				this.taxable = bUseSSL;
 				return 0;
 			}
 			
-			public int SetCountry(string bstrCardNumber)
+			public int SetTaxAmount(string bstrCardNumber)
 			{
-				return this.country.w(bstrCardNumber);
+				return this.taxAmount.Set(bstrCardNumber);
 			}
 			
-			public int SetPhone(string bstrSecurityCode)
+			public int SetTaxRate(string bstrSecurityCode)
 			{
-				return phone.w(bstrSecurityCode);
+				return taxRate.Set(bstrSecurityCode);
 			}
 			
-			public int SetEmail(string bstrExMonth)
+			public int SetTaxType(string bstrExMonth)
 			{
-				return email.w(bstrExMonth);
+				return taxType.Set(bstrExMonth);
 			}
 			
-			public int SetFax(string bstrExYear)
+			public int SetTotal(string bstrExYear)
 			{
-				return this.fax.w(bstrExYear);
+				return this.total.Set(bstrExYear);
 			}
 			
-			public int SetWebsite(string bstrUserId)
+			public int SetUnitCost(string bstrUserId)
 			{
-				return website.w(bstrUserId);
+				return unitCost.Set(bstrUserId);
 			}
 			
-			public int SetNotes(string bstrPassword)
+			public int SetUnits(string bstrPassword)
 			{
-				return notes.w(bstrPassword);
+				return units.Set(bstrPassword);
 			}
 
 			/// <summary>
-			/// Clears all text fields and sets index to 0 and the active flag to false; it is also
+			/// Clears all text fields and sets quantity to 0 and the taxable flag to false; it is also
 			/// what the constructor runs.
 			/// </summary>
 			public int Reset()
 			{
 				int ret_code = 0;
-				company.s();
-				street.s();
-				street2.s();
-				city.s();
-				this.state.s();
-				zip.s();
-				this.country.s();
-				phone.s();
-				email.s();
-				this.fax.s();
-				website.s();
-				notes.s();
-				index = 0;
-				isActive = false;
+				commodityCode.Clear();
+				description.Clear();
+				discountAmount.Clear();
+				discountRate.Clear();
+				this.name.Clear();
+				productCode.Clear();
+				this.taxAmount.Clear();
+				taxRate.Clear();
+				taxType.Clear();
+				this.total.Clear();
+				unitCost.Clear();
+				units.Clear();
+				quantity = 0;
+				taxable = false;
 				return ret_code;
 			}
 		}

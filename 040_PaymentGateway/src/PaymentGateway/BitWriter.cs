@@ -12,7 +12,7 @@ namespace PaymentGateway {
     private int bitCount = 0;
 
     /// <summary>Writes the low count bits of value.</summary>
-    public void P(int value, int count) {
+    public void WriteBits(int value, int count) {
       bits |= (uint)(value & ((1 << count) - 1)) << bitCount;
       bitCount += count;
       while (bitCount >= 8) {
@@ -23,7 +23,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Pads the last partial byte with zero bits so it can be copied out.</summary>
-    public void b() {
+    public void FlushBits() {
       if (bitCount > 0) {
         pending.WriteByte((byte)bits);
         bits = 0;
@@ -32,7 +32,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Whether every whole byte has been copied out.</summary>
-    public bool V() {
+    public bool IsEmpty() {
       return readPosition >= pending.Length;
     }
 

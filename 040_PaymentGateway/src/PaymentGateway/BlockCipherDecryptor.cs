@@ -3,17 +3,17 @@ using System.Security.Cryptography;
 
 namespace PaymentGateway {
   /// <summary>
-  /// Decrypting transform of the engine's block ciphers (see BlockCipherEncryptor): ProcessBlock decrypts ei in
+  /// Decrypting transform of the engine's block ciphers (see BlockCipherEncryptor): ProcessBlock decrypts block in
   /// place, except in CFB and OFB, where the block cipher makes key stream and so runs forward.
   /// With padding, the last block is held back until TransformFinalBlock removes the padding.
   /// </summary>
   internal abstract class BlockCipherDecryptor : ICryptoTransform {
-    protected byte[] ei;
-    protected CipherMode ek;
+    protected byte[] block;
+    protected CipherMode mode;
     protected PaddingMode padding;
-    protected bool B = true;
-    protected bool ef = true;
-    protected bool Y = false;
+    protected bool canTransformMultipleBlocks = true;
+    protected bool canReuseTransform = true;
+    protected bool streamMode = false;
     protected int blockSize;
     protected byte[] register;
     private readonly byte[] initialVector;
@@ -21,7 +21,7 @@ namespace PaymentGateway {
 
     protected BlockCipherDecryptor(byte[] iv, int inputBlockSize, int outputBlockSize, CipherMode mode, PaddingMode paddingMode) {
       blockSize = inputBlockSize;
-      ek = mode;
+      this.mode = mode;
       padding = paddingMode;
       initialVector = new byte[blockSize];
       if (iv != null) Array.Copy(iv, initialVector, Math.Min(iv.Length, blockSize));
@@ -32,29 +32,29 @@ namespace PaymentGateway {
 
     public int InputBlockSize { get { return blockSize; } }
     public int OutputBlockSize { get { return blockSize; } }
-    public bool CanTransformMultipleBlocks { get { return B; } }
-    public bool CanReuseTransform { get { return ef; } }
+    public bool CanTransformMultipleBlocks { get { return canTransformMultipleBlocks; } }
+    public bool CanReuseTransform { get { return canReuseTransform; } }
 
     private void DecryptBlock(byte[] input, int offset, byte[] output, int outputOffset) {
-      switch (ek) {
+      switch (mode) {
         case CipherMode.ECB:
-          ei = BufferUtil.E(input, offset, blockSize);
+          this.block = BufferUtil.CopyRange(input, offset, blockSize);
           ProcessBlock();
-          Array.Copy(ei, 0, output, outputOffset, blockSize);
+                    Array.Copy(this.block, 0, output, outputOffset, blockSize);
           break;
         case CipherMode.CFB:
         case CipherMode.OFB:
-          byte[] cipherText = BufferUtil.E(input, offset, blockSize);
-          ei = (byte[])register.Clone();
+          byte[] cipherText = BufferUtil.CopyRange(input, offset, blockSize);
+          this.block = (byte[])register.Clone();
           ProcessBlock();
-          for (int k = 0; k < blockSize; k++) output[outputOffset + k] = (byte)(cipherText[k] ^ ei[k]);
-          register = ek == CipherMode.OFB ? (byte[])ei.Clone() : cipherText;
+          for (int k = 0; k < blockSize; k++) output[outputOffset + k] = (byte)(cipherText[k] ^ this.block[k]);
+                    register = mode == CipherMode.OFB ? (byte[])this.block.Clone() : cipherText;
           break;
         default:
-          byte[] block = BufferUtil.E(input, offset, blockSize);
-          ei = (byte[])block.Clone();
+          byte[] block = BufferUtil.CopyRange(input, offset, blockSize);
+          this.block = (byte[])block.Clone();
           ProcessBlock();
-          for (int k = 0; k < blockSize; k++) output[outputOffset + k] = (byte)(ei[k] ^ register[k]);
+          for (int k = 0; k < blockSize; k++) output[outputOffset + k] = (byte)(this.block[k] ^ register[k]);
           register = block;
           break;
       }
@@ -70,11 +70,11 @@ namespace PaymentGateway {
     }
 
     public int TransformBlock(byte[] inputBuffer, int inputOffset, int inputCount, byte[] outputBuffer, int outputOffset) {
-      if (Y) {
-        ei = BufferUtil.E(inputBuffer, inputOffset, inputCount);
+      if (streamMode) {
+        block = BufferUtil.CopyRange(inputBuffer, inputOffset, inputCount);
         ProcessBlock();
-        Array.Copy(ei, 0, outputBuffer, outputOffset, ei.Length);
-        return ei.Length;
+        Array.Copy(block, 0, outputBuffer, outputOffset, block.Length);
+        return block.Length;
       }
       if (padding == PaddingMode.None || padding == PaddingMode.Zeros) {
         return DecryptBlocks(inputBuffer, inputOffset, inputCount, outputBuffer, outputOffset);
@@ -86,18 +86,18 @@ namespace PaymentGateway {
       }
       int whole = inputCount - inputCount % blockSize;
       if (whole == 0) return written;
-      heldBack = BufferUtil.E(inputBuffer, inputOffset + whole - blockSize, blockSize);
+      heldBack = BufferUtil.CopyRange(inputBuffer, inputOffset + whole - blockSize, blockSize);
       written += DecryptBlocks(inputBuffer, inputOffset, whole - blockSize, outputBuffer, outputOffset + written);
       return written;
     }
 
     public virtual byte[] TransformFinalBlock(byte[] inputBuffer, int inputOffset, int inputCount) {
-      if (Y) {
+      if (streamMode) {
         byte[] result = new byte[inputCount];
         TransformBlock(inputBuffer, inputOffset, inputCount, result, 0);
         return result;
       }
-      byte[] data = BufferUtil.E(inputBuffer, inputOffset, inputCount);
+      byte[] data = BufferUtil.CopyRange(inputBuffer, inputOffset, inputCount);
       if (heldBack != null) {
         byte[] joined = new byte[heldBack.Length + data.Length];
         heldBack.CopyTo(joined, 0);
@@ -108,7 +108,7 @@ namespace PaymentGateway {
       if (data.Length % blockSize != 0) throw new CryptographicException("Length of the data to decrypt is invalid.");
       byte[] output = new byte[data.Length];
       DecryptBlocks(data, 0, data.Length, output, 0);
-      if (ef) register = (byte[])initialVector.Clone();
+      if (canReuseTransform) register = (byte[])initialVector.Clone();
       if (padding == PaddingMode.None || padding == PaddingMode.Zeros || output.Length == 0) return output;
       int padLength = output[output.Length - 1];
       if (padLength < 1 || padLength > blockSize) throw new CryptographicException("Padding is invalid and cannot be removed.");
@@ -117,7 +117,7 @@ namespace PaymentGateway {
           if (output[k] != padLength) throw new CryptographicException("Padding is invalid and cannot be removed.");
         }
       }
-      return BufferUtil.E(output, 0, output.Length - padLength);
+      return BufferUtil.CopyRange(output, 0, output.Length - padLength);
     }
 
     public void Dispose() {

@@ -4,24 +4,24 @@ using System.Security.Cryptography;
 namespace PaymentGateway {
   /// <summary>
   /// Encrypting transform of the engine's block ciphers: the subclass's ProcessBlock encrypts
-  /// the block in ei in place, and this class runs the chaining mode (ek: ECB, CBC, CFB, OFB)
-  /// and the padding around it. With Y set the cipher is a stream mode of its own (GCM) and
+  /// the block in block in place, and this class runs the chaining mode (mode: ECB, CBC, CFB, OFB)
+  /// and the padding around it. With streamMode set the cipher is a stream mode of its own (GCM) and
   /// ProcessBlock takes the data as it comes.
   /// </summary>
   internal abstract class BlockCipherEncryptor : ICryptoTransform {
-    protected byte[] ei;
-    protected CipherMode ek;
+    protected byte[] block;
+    protected CipherMode mode;
     protected PaddingMode padding;
-    protected bool B = true;
-    protected bool ef = true;
-    protected bool Y = false;
+    protected bool canTransformMultipleBlocks = true;
+    protected bool canReuseTransform = true;
+    protected bool streamMode = false;
     protected int blockSize;
     protected byte[] register;
     private readonly byte[] initialVector;
 
     protected BlockCipherEncryptor(byte[] iv, int inputBlockSize, int outputBlockSize, CipherMode mode, PaddingMode paddingMode) {
       blockSize = inputBlockSize;
-      ek = mode;
+      this.mode = mode;
       padding = paddingMode;
       initialVector = new byte[blockSize];
       if (iv != null) Array.Copy(iv, initialVector, Math.Min(iv.Length, blockSize));
@@ -32,15 +32,15 @@ namespace PaymentGateway {
 
     public int InputBlockSize { get { return blockSize; } }
     public int OutputBlockSize { get { return blockSize; } }
-    public bool CanTransformMultipleBlocks { get { return B; } }
-    public bool CanReuseTransform { get { return ef; } }
+    public bool CanTransformMultipleBlocks { get { return canTransformMultipleBlocks; } }
+    public bool CanReuseTransform { get { return canReuseTransform; } }
 
     public int TransformBlock(byte[] inputBuffer, int inputOffset, int inputCount, byte[] outputBuffer, int outputOffset) {
-      if (Y) {
-        ei = BufferUtil.E(inputBuffer, inputOffset, inputCount);
+      if (streamMode) {
+        block = BufferUtil.CopyRange(inputBuffer, inputOffset, inputCount);
         ProcessBlock();
-        Array.Copy(ei, 0, outputBuffer, outputOffset, ei.Length);
-        return ei.Length;
+        Array.Copy(block, 0, outputBuffer, outputOffset, block.Length);
+        return block.Length;
       }
       int done = 0;
       while (done + blockSize <= inputCount) {
@@ -51,31 +51,31 @@ namespace PaymentGateway {
     }
 
     private void EncryptBlock(byte[] input, int offset, byte[] output, int outputOffset) {
-      switch (ek) {
+      switch (mode) {
         case CipherMode.ECB:
-          ei = BufferUtil.E(input, offset, blockSize);
+          block = BufferUtil.CopyRange(input, offset, blockSize);
           ProcessBlock();
-          Array.Copy(ei, 0, output, outputOffset, blockSize);
+          Array.Copy(block, 0, output, outputOffset, blockSize);
           break;
         case CipherMode.CFB:
         case CipherMode.OFB:
-          ei = (byte[])register.Clone();
+          block = (byte[])register.Clone();
           ProcessBlock();
-          for (int k = 0; k < blockSize; k++) output[outputOffset + k] = (byte)(input[offset + k] ^ ei[k]);
-          register = ek == CipherMode.OFB ? (byte[])ei.Clone() : BufferUtil.E(output, outputOffset, blockSize);
+          for (int k = 0; k < blockSize; k++) output[outputOffset + k] = (byte)(input[offset + k] ^ block[k]);
+          register = mode == CipherMode.OFB ? (byte[])block.Clone() : BufferUtil.CopyRange(output, outputOffset, blockSize);
           break;
         default:
-          ei = new byte[blockSize];
-          for (int k = 0; k < blockSize; k++) ei[k] = (byte)(input[offset + k] ^ register[k]);
+          block = new byte[blockSize];
+          for (int k = 0; k < blockSize; k++) block[k] = (byte)(input[offset + k] ^ register[k]);
           ProcessBlock();
-          Array.Copy(ei, 0, output, outputOffset, blockSize);
-          register = (byte[])ei.Clone();
+          Array.Copy(block, 0, output, outputOffset, blockSize);
+          register = (byte[])block.Clone();
           break;
       }
     }
 
     public virtual byte[] TransformFinalBlock(byte[] inputBuffer, int inputOffset, int inputCount) {
-      if (Y) {
+      if (streamMode) {
         byte[] result = new byte[inputCount];
         TransformBlock(inputBuffer, inputOffset, inputCount, result, 0);
         return result;
@@ -84,19 +84,19 @@ namespace PaymentGateway {
       byte[] data;
       if (padding == PaddingMode.None || (padding == PaddingMode.Zeros && inputCount % blockSize == 0)) {
         if (inputCount % blockSize != 0) throw new CryptographicException("Length of the data to encrypt is invalid.");
-        data = BufferUtil.E(inputBuffer, inputOffset, inputCount);
+        data = BufferUtil.CopyRange(inputBuffer, inputOffset, inputCount);
       } else {
         data = new byte[inputCount + padLength];
         Array.Copy(inputBuffer, inputOffset, data, 0, inputCount);
         for (int k = inputCount; k < data.Length; k++) {
           if (padding == PaddingMode.PKCS7) data[k] = (byte)padLength;
-          else if (padding == PaddingMode.ISO10126 && k < data.Length - 1) data[k] = AlgorithmHelper.i(1)[0];
+          else if (padding == PaddingMode.ISO10126 && k < data.Length - 1) data[k] = AlgorithmHelper.CreateRandomBytes(1)[0];
           else if (padding == PaddingMode.ANSIX923 || padding == PaddingMode.ISO10126) data[k] = k == data.Length - 1 ? (byte)padLength : (byte)0;
         }
       }
       byte[] output = new byte[data.Length];
       TransformBlock(data, 0, data.Length, output, 0);
-      if (ef) register = (byte[])initialVector.Clone();
+      if (canReuseTransform) register = (byte[])initialVector.Clone();
       return output;
     }
 

@@ -33,12 +33,12 @@ namespace PaymentGateway
 
         public override void GenerateKey()
         {
-            this.SetKey(AlgorithmHelper.i(KeySizeValue / 8));
+            this.SetKey(AlgorithmHelper.CreateRandomBytes(KeySizeValue / 8));
         }
 
         public override void GenerateIV()
         {
-            j(AlgorithmHelper.i(FeedbackSizeValue / 8));
+            SetIV(AlgorithmHelper.CreateRandomBytes(FeedbackSizeValue / 8));
         }
 
         public override void SetKey(byte[] key)
@@ -64,16 +64,16 @@ namespace PaymentGateway
         {
             // The schedule must be filled before any block is processed, because ProcessBlock
             // reads these arrays directly.
-            BlowfishCore.H(key, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
-            B = true;
-            ef = true;
+            BlowfishCore.ExpandKey(key, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+            canTransformMultipleBlocks = true;
+            canReuseTransform = true;
         }
 
         // Symmetric algorithm encryption transform
 
         protected override void ProcessBlock()
         {
-            BlowfishCore.F(this.ei, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+            BlowfishCore.EncryptBlock(this.block, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
         }
     }
 
@@ -88,9 +88,9 @@ namespace PaymentGateway
         internal BlowfishDecryptor(byte[] key, byte[] iv, CipherMode mode, PaddingMode padding)
             : base(iv, 8, 8, mode, padding)
         {
-            BlowfishCore.H(key, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
-            B = true;
-            ef = true;
+            BlowfishCore.ExpandKey(key, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+            canTransformMultipleBlocks = true;
+            canReuseTransform = true;
         }
 
         // Symmetric algorithm decryption transform
@@ -99,13 +99,13 @@ namespace PaymentGateway
         {
             // In CFB and OFB the block cipher only creates keystream, so decryption also runs the
             // forward function BlowfishCore.F. Only the other modes use the inverse BlowfishCore.e.
-            if (!(ek != CipherMode.CFB && ek != CipherMode.OFB))
+            if (!(mode != CipherMode.CFB && mode != CipherMode.OFB))
             {
-                BlowfishCore.F(this.ei, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+                BlowfishCore.EncryptBlock(this.block, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
             }
             else
             {
-                BlowfishCore.e(this.ei, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
+                BlowfishCore.DecryptBlock(this.block, this.pArray, this.sBox0, this.sBox1, this.sBox2, this.sBox3);
             }
         }
     }

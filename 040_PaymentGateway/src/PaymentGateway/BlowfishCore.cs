@@ -3,8 +3,8 @@ using System.Numerics;
 
 namespace PaymentGateway {
   /// <summary>
-  /// The Blowfish block cipher: H runs the key schedule into the P-array and the four S-boxes,
-  /// F encrypts and e decrypts one 8-byte block in place. The initial P-array and S-boxes are
+  /// The Blowfish block cipher: ExpandKey runs the key schedule into the P-array and the four S-boxes,
+  /// EncryptBlock encrypts and DecryptBlock decrypts one 8-byte block in place. The initial P-array and S-boxes are
   /// the hexadecimal digits of pi's fraction, computed here once (Machin's formula).
   /// </summary>
   internal static class BlowfishCore {
@@ -62,7 +62,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>The key schedule.</summary>
-    public static void H(byte[] key, UInt32[] p, UInt32[] s0, UInt32[] s1, UInt32[] s2, UInt32[] s3) {
+    public static void ExpandKey(byte[] key, UInt32[] p, UInt32[] s0, UInt32[] s1, UInt32[] s2, UInt32[] s3) {
       UInt32[] pi = PiWords();
       Array.Copy(pi, 0, p, 0, 18);
       Array.Copy(pi, 18, s0, 0, 256);
@@ -101,7 +101,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Encrypts the 8-byte block in place.</summary>
-    public static void F(byte[] block, UInt32[] p, UInt32[] s0, UInt32[] s1, UInt32[] s2, UInt32[] s3) {
+    public static void EncryptBlock(byte[] block, UInt32[] p, UInt32[] s0, UInt32[] s1, UInt32[] s2, UInt32[] s3) {
       UInt32 left = Read(block, 0), right = Read(block, 4);
       Encrypt(ref left, ref right, p, s0, s1, s2, s3);
       Write(left, block, 0);
@@ -109,7 +109,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Decrypts the 8-byte block in place.</summary>
-    public static void e(byte[] block, UInt32[] p, UInt32[] s0, UInt32[] s1, UInt32[] s2, UInt32[] s3) {
+    public static void DecryptBlock(byte[] block, UInt32[] p, UInt32[] s0, UInt32[] s1, UInt32[] s2, UInt32[] s3) {
       UInt32 left = Read(block, 0), right = Read(block, 4);
       for (int k = 17; k > 1; k--) {
         left ^= p[k];

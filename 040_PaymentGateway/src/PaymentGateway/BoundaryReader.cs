@@ -233,7 +233,7 @@ namespace PaymentGateway {
 					builder.AppendRange(chunk, 0, read);
 				} //while
 
-				return decoder.H(builder.ToArray());
+				return decoder.DecodeBytes(builder.ToArray());
 			} catch (System.IO.IOException ex) {
 				throw new CodedException(ex);
 			} //try

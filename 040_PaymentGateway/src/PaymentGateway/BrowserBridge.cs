@@ -10,7 +10,7 @@ namespace PaymentGateway
 		private IServerErrorEvents serverEvents = null;
 		public BrowserBridge(System.Object owner, System.Object target):base(owner, target)
 		{
-			qt = true;
+			sslEnabled = true;
 			if (owner is IServerErrorEvents)
 			{
 				serverEvents = (IServerErrorEvents) owner;
@@ -28,7 +28,7 @@ namespace PaymentGateway
 		}
 		public override void ProcessOptions(string value, bool[] flags)
 		{
-			arr.w(value);
+			statusLine.Set(value);
 		}
 		public override void FireError(int code, string description)
 		{
@@ -39,7 +39,7 @@ namespace PaymentGateway
 		{
 			try
 			{
-				G(action, formData);
+				SetCookie(action, formData);
 			}
 			catch (CodedException)
 			{

@@ -9,54 +9,59 @@ namespace PaymentGateway {
       return data == null ? new byte[0] : (byte[])data.Clone();
     }
 
+    /// <summary>A copy of length bytes of data from offset.</summary>
     public static byte[] CopyRange(byte[] data, int offset, int length) {
-      return E(data, offset, length);
+      byte[] result = new byte[length];
+      Array.Copy(data, offset, result, 0, length);
+      return result;
     }
 
     /// <summary>The first count bytes of data (all of it when shorter).</summary>
     public static byte[] Take(int count, byte[] data) {
-      return E(data, 0, Math.Min(count, data.Length));
+      return CopyRange(data, 0, Math.Min(count, data.Length));
     }
 
+    /// <summary>Text to bytes in the default encoding.</summary>
     public static byte[] ToBytes(string text) {
-      return nw(text);
+      return DefaultEncoding.GetBytes(text ?? "");
     }
 
     public static byte[] ToUtf8Bytes(string text) {
       return Encoding.UTF8.GetBytes(text ?? "");
     }
 
+    /// <summary>Text to bytes in the named encoding.</summary>
     public static byte[] GetEncodedBytes(string text, string encodingName) {
-      return nE(text, encodingName);
+      return Encoding.GetEncoding(encodingName).GetBytes(text ?? "");
     }
 
     /// <summary>Password bytes for key derivation: the text in the default encoding.</summary>
     public static byte[] ToPasswordBytes(string text) {
-      return nw(text);
+      return ToBytes(text);
     }
 
-    public static string ToText(byte[] data) {
-      return GetString(data);
-    }
-
+    /// <summary>Bytes to text in the default encoding.</summary>
     public static string GetString(byte[] data) {
-      return nn(data);
+      return data == null ? "" : DefaultEncoding.GetString(data);
     }
 
+    /// <summary>Bytes to text in the named encoding.</summary>
     public static string Decode(byte[] data, string encodingName) {
-      return z(data, encodingName);
+      return Encoding.GetEncoding(encodingName).GetString(data);
     }
 
     public static string ToAsciiString(byte[] data) {
       return data == null ? "" : Encoding.ASCII.GetString(data);
     }
 
+    /// <summary>Whether the text is null or empty.</summary>
     public static bool IsEmpty(string text) {
       return string.IsNullOrEmpty(text);
     }
 
+    /// <summary>Whether the two strings are equal, ignoring case.</summary>
     public static bool EqualsIgnoreCase(string first, string second) {
-      return h(first, second);
+      return string.Equals(first, second, StringComparison.OrdinalIgnoreCase);
     }
 
     public static int ParseInt(string text) {
@@ -65,11 +70,12 @@ namespace PaymentGateway {
 
     /// <summary>The text from start up to (not including) end.</summary>
     public static string Substring(string text, int start, int end) {
-      return V(text, start, end);
+      return text.Substring(start, end - start);
     }
 
+    /// <summary>The text from start to its end.</summary>
     public static string SubstringFrom(string text, int start) {
-      return d(text, start);
+      return text.Substring(start);
     }
 
     /// <summary>The text cut at each separator; with trim, each part loses surrounding spaces.</summary>
@@ -81,29 +87,14 @@ namespace PaymentGateway {
       return parts;
     }
 
-    /// <summary>The text cut at each separator (as Split).</summary>
-    public static string[] G(string text, string separator) {
-      return Split(text, separator);
-    }
-
-    /// <summary>The text cut at each separator; with trim, each part loses surrounding spaces.</summary>
-    public static string[] r(string text, string separator, bool trim) {
-      return Split(text, separator, trim);
-    }
-
     /// <summary>The parts joined with the separator between them.</summary>
-    public static string nU(string[] parts, string separator) {
+    public static string Join(string[] parts, string separator) {
       return string.Join(separator, parts);
-    }
-
-    /// <summary>The text, or "" for null.</summary>
-    public static string z(string text) {
-      return T(text);
     }
 
     /// <summary>The four bytes of value, most significant first.</summary>
     public static byte[] IntToBytes(int value) {
-      return G(value);
+      return new byte[] { (byte)(value >> 24), (byte)(value >> 16), (byte)(value >> 8), (byte)value };
     }
 
     /// <summary>The low length bytes of value, most significant first.</summary>
@@ -150,7 +141,7 @@ namespace PaymentGateway {
       return false;
     }
 
-    /// <summary>data decoded from the given scheme: 1 is Base64 (as w encodes it).</summary>
+    /// <summary>data decoded from the given scheme: 1 is Base64 (as EncodeText encodes it).</summary>
     public static byte[] AddSignPrefix(int scheme, byte[] data) {
       if (scheme == 1) return System.Convert.FromBase64String(Encoding.ASCII.GetString(data));
       throw new CodedException(101, "Unsupported encoding: " + scheme);
@@ -170,7 +161,7 @@ namespace PaymentGateway {
 
     /// <summary>Text of bytes (the form GetPfxData hands out) back to the bytes.</summary>
     public static byte[] ParseBytes(string text) {
-      return nw(text);
+      return ToBytes(text);
     }
 
     public static byte[] Base64Encode(byte[] data, bool wrap) {
@@ -193,7 +184,7 @@ namespace PaymentGateway {
 
     /// <summary>DER bytes as a PEM block with the given label.</summary>
     public static byte[] ToPem(byte[] der, string label) {
-      return nw("-----BEGIN " + label + "-----\r\n" + GetString(Base64Encode(der, 0, der.Length, true, 64)) + "\r\n-----END " + label + "-----\r\n");
+      return ToBytes("-----BEGIN " + label + "-----\r\n" + GetString(Base64Encode(der, 0, der.Length, true, 64)) + "\r\n-----END " + label + "-----\r\n");
     }
 
     /// <summary>Transform 6 is the MD5 digest, 7 the SHA-1 digest, 8 lower-case hex text.</summary>

@@ -4,22 +4,22 @@ using System.Globalization;
 namespace PaymentGateway {
   internal static partial class BufferUtil {
     /// <summary>The buffer's text from start up to (not including) end.</summary>
-    public static string K(TextBuffer2 buffer, int start, int end) {
+    public static string BufferSubstring(TextBuffer2 buffer, int start, int end) {
       return buffer.Substring(start, end - start);
     }
 
     /// <summary>The buffer's text from start to its end.</summary>
-    public static string l(TextBuffer2 buffer, int start) {
+    public static string BufferSubstringFrom(TextBuffer2 buffer, int start) {
       return buffer.Substring(start, buffer.GetLength() - start);
     }
 
     /// <summary>The character at index.</summary>
-    public static char s(TextBuffer2 buffer, int index) {
+    public static char BufferCharAt(TextBuffer2 buffer, int index) {
       return buffer.CharAt(index);
     }
 
     /// <summary>Parses hexadecimal digits (a numeric character reference such as &amp;#x41;).</summary>
-    public static int nO(string hex) {
+    public static int ParseHexInt(string hex) {
       return int.Parse(hex.Trim(), NumberStyles.HexNumber, CultureInfo.InvariantCulture);
     }
 
@@ -30,10 +30,6 @@ namespace PaymentGateway {
     /// </summary>
     public static string Convert(int mode, string text) {
       return System.Net.WebUtility.HtmlDecode(text);
-    }
-
-    public static string U(int mode, string text) {
-      return Convert(mode, text);
     }
   }
 }

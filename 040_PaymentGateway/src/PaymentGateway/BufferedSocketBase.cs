@@ -75,7 +75,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
 
     private bool isDispatching = false;
 
-    private byte[] pattern = ChannelState.O;             // A delimiter to look for if we're waiting for data
+    private byte[] pattern = ChannelState.EmptyBytes;             // A delimiter to look for if we're waiting for data
 
     private bool isSecure = false;
 
@@ -108,7 +108,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     }
 
     public void SetFlushOnChange(bool b) {
-        lock (base.v) {
+        lock (base.SyncObject) {
             flushOnChange = b;
 
             if (b)
@@ -137,7 +137,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     }
 
     public void SetHalted(bool b) {
-        lock (base.v) {
+        lock (base.SyncObject) {
             isHalted = b;
 
             if (flushOnChange)
@@ -146,13 +146,13 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     }
 
     public byte[] GetPattern() {
-        lock (base.v) {
+        lock (base.SyncObject) {
             return pattern;
         }
     }
 
     public void SetPattern(byte[] value) {
-        lock (base.v) {
+        lock (base.SyncObject) {
             pattern = value;
 
             if (flushOnChange)
@@ -161,13 +161,13 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     }
 
     public int GetMaxChunkSize() {
-        lock (base.v) {
+        lock (base.SyncObject) {
             return maxChunkSize;
         }
     }
 
     public void SetMaxChunkSize(int value) {
-        lock (base.v) {
+        lock (base.SyncObject) {
             // The ring holds at most buffer.Length - 1 bytes, so a larger chunk could never fill
             // up and would never be delivered.
             if (value >= buffer.Length)
@@ -181,13 +181,13 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     }
 
     public int GetLimitBytes() {
-        lock (base.v) {
+        lock (base.SyncObject) {
             return limitBytes;
         }
     }
 
     public void SetLimitBytes(int value) {
-        lock (base.v) {
+        lock (base.SyncObject) {
             limitBytes = value;
 
             if (flushOnChange)
@@ -271,7 +271,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
                         if (socket == null)
                             throw new CodedException(1120, "Connection dropped by remote host.");
 
-                        owner.iU();
+                        owner.WaitStep();
                     }
                 }
             }
@@ -303,7 +303,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
 
     public void SendBytes(byte[] b, int o, int l) {
 
-        lock (base.v) {
+        lock (base.SyncObject) {
             if (socket == null)
                 throw new CodedException(1117, "Action impossible while not connected.");
         }
@@ -321,14 +321,14 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     /// </summary>
     public void DispatchWrite(byte[] b, int o, int l, int f, bool blocking) {
 
-        lock (base.v) {
+        lock (base.SyncObject) {
             if (!skipWriteCheck && !blocking)
                 throw new CodedException(135, "Operation would block.");
 
             skipWriteCheck = false;
         }
 
-        owner.V(0, b, o, l);
+        owner.OnSocketData(0, b, o, l);
 
         if (activeStream != null)
             activeStream.WriteStreamAt(b, o, l, f);
@@ -525,14 +525,14 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     }
 
     protected bool IsConnectedState() {
-        lock (base.v) {
+        lock (base.SyncObject) {
             return connState == wstConnected;
         }
     }
 
     protected void ResetState() {
 
-        lock (base.v) {
+        lock (base.SyncObject) {
             if (activeStream != null) {
                 if (connState != wstIdle && connState != wstClosing)
                     activeStream.Flush();
@@ -548,9 +548,9 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
 
     protected void Finish() {
         if (disconnectMode == 0)
-            RuntimeHelper.PulseAll(base.v);
+            RuntimeHelper.PulseAll(base.SyncObject);
 
-        owner.jn(0);
+        owner.OnDataDelivered(0);
         OnFailure(null);
         if (socket != null)
             OnDisconnected();
@@ -559,16 +559,16 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
 
     protected void FinishWithError(CodedException ex) {
         if (disconnectMode == 0) {
-            if (owner.S == null)
-                owner.S = ex;
+            if (owner.currentError == null)
+                owner.currentError = ex;
         }
 
         OnFailure(ex);
-        RuntimeHelper.PulseAll(base.v);
+        RuntimeHelper.PulseAll(base.SyncObject);
     }
 
     /// <summary>
-    /// Blocks through owner.iU until the measured rate drops to rateLimit or below. It returns at
+    /// Blocks through owner.WaitStep until the measured rate drops to rateLimit or below. It returns at
     /// once when throttling is off.
     /// </summary>
     protected void WaitForRate() {
@@ -578,7 +578,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
             return;
 
         while (n > rateLimit) {
-            owner.iU();
+            owner.WaitStep();
             n = GetCurrentRate();
         }
 
@@ -616,7 +616,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
                 }
 
                 if (activeStream == null)
-                    owner.V(1, buffer, writePos, r);
+                    owner.OnSocketData(1, buffer, writePos, r);
 
                 writePos = WrapIndex(writePos, r);
 
@@ -632,15 +632,15 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
 
     /// <summary>
     /// Delivers buffered data until nothing more can be delivered. Only one dispatch runs at a
-    /// time, and only on the owner's thread kn (or on any thread if kn is null). Any other caller
+    /// time, and only on the owner's thread eventThread (or on any thread if eventThread is null). Any other caller
     /// just wakes the waiters on base.v and returns.
     /// </summary>
     private void ProcessBuffer(bool onClose) {
         if (onClose && connState == wstIdle)
             return;
 
-        if (isDispatching || !((owner.kn ==  null) || (Thread.CurrentThread == owner.kn))) {
-            RuntimeHelper.PulseAll(base.v);
+        if (isDispatching || !((owner.eventThread ==  null) || (Thread.CurrentThread == owner.eventThread))) {
+            RuntimeHelper.PulseAll(base.SyncObject);
             return;
         }
 
@@ -677,7 +677,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
                         if (vptr != null)
                         {
                             readPos = scanPos;
-                            owner.jn(vptr.Length);
+                            owner.OnDataDelivered(vptr.Length);
                             SendChunk(vptr, true);
                             continue;
                         }
@@ -690,7 +690,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
                         if (vptr != null)
                         {
                             readPos = scanPos;
-                            owner.jn(vptr.Length);
+                            owner.OnDataDelivered(vptr.Length);
                             SendChunk(vptr, local);
                             continue;
                         }
@@ -699,7 +699,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
                     vptr = ReadAvailable();
                     if (vptr != null) {
                         readPos = scanPos;
-                        owner.jn(vptr.Length);
+                        owner.OnDataDelivered(vptr.Length);
                         SendChunk(vptr, false);
                         continue;
                     }
@@ -741,7 +741,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     /// </summary>
     private long GetCurrentRate() {
         long n;
-        lock (base.v) {
+        lock (base.SyncObject) {
             n = TimeHelper.UnixTimeMillis();
 
             if (n - windowStart > 60 * 1000)
@@ -808,7 +808,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
         // returns current consumed length
         int f = Math.Min(l, GetFreeSpace());
         Array.Copy(b, o, buffer, writePos, f);
-        owner.V(1, b, o, f);
+        owner.OnSocketData(1, b, o, f);
         writePos = WrapIndex(writePos, f);
         Process();
         return f;
@@ -834,11 +834,11 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     /// the ring.
     /// </summary>
     public void SetEof(bool e) {
-        lock (base.v) {
+        lock (base.SyncObject) {
             needsFlush = true;
             hasRawCopy = false;
             activeStream = null;
-            RuntimeHelper.PulseAll(base.v);
+            RuntimeHelper.PulseAll(base.SyncObject);
         }
 
         if (e && isSecure) {
@@ -847,7 +847,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     }
 
     public void Reset() {
-        owner.iU();
+        owner.WaitStep();
     }
 
     public IStreamSink GetActiveStream() {
@@ -893,7 +893,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
     /// waits until activeStream is cleared, then restores the blocking mode.
     /// </summary>
     public void DetachStream() {
-        lock (base.v) {
+        lock (base.SyncObject) {
             if (activeStream != null) {
                 if (keepAlive) {
                     activeStream.Flush();
@@ -906,7 +906,7 @@ internal abstract class BufferedSocketBase : ChannelState, IStreamReader {
             }
 
             while (activeStream != null)
-                owner.iU();
+                owner.WaitStep();
         }
 
         if (socket != null)

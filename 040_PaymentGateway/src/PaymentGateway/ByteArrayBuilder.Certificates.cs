@@ -1,7 +1,7 @@
 namespace PaymentGateway {
   internal sealed partial class ByteArrayBuilder {
     /// <summary>Whether the two arrays hold the same bytes.</summary>
-    internal static bool P(byte[] first, byte[] second) {
+    internal static bool ArrayEquals(byte[] first, byte[] second) {
       return BufferUtil.ArrayEquals(first, second);
     }
   }

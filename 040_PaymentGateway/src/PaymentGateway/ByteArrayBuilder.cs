@@ -10,7 +10,7 @@ namespace PaymentGateway {
         private int length;
         private int resetCapacity;
 
-        private string encodingName = BufferUtil.E().WebName;
+        private string encodingName = BufferUtil.GetDefaultEncoding().WebName;
         private bool collectOnGrow = false;
 
         internal ByteArrayBuilder() {
@@ -44,7 +44,7 @@ namespace PaymentGateway {
             if (buffer.Length > count) {
                 TimeHelper.SafeCopy(data, offset, buffer, 0, count);
             } else {
-                buffer = BufferUtil.E(data, offset, count);
+                buffer = BufferUtil.CopyRange(data, offset, count);
             }
             length = count;
             return this;
@@ -59,7 +59,7 @@ namespace PaymentGateway {
         }
 
         internal ByteArrayBuilder AssignText(string text) {
-            return AssignAll(BufferUtil.nE(text, encodingName));
+            return AssignAll(BufferUtil.GetEncodedBytes(text, encodingName));
         }
 
         internal ByteArrayBuilder SetOrAppend(byte[] data) {
@@ -71,7 +71,7 @@ namespace PaymentGateway {
         }
 
         internal ByteArrayBuilder AppendText(string text) {
-            return Append(BufferUtil.nE(text, encodingName));
+            return Append(BufferUtil.GetEncodedBytes(text, encodingName));
         }
 
         internal ByteArrayBuilder Append(byte[] data) {
@@ -93,7 +93,7 @@ namespace PaymentGateway {
         }
 
         internal ByteArrayBuilder AppendInt32(int value) {
-            return Append(BufferUtil.G(value));
+            return Append(BufferUtil.IntToBytes(value));
         }
 
         internal ByteArrayBuilder AppendByte(byte value) {
@@ -284,11 +284,11 @@ namespace PaymentGateway {
         }
 
         public string ToText() {
-            return BufferUtil.Y(buffer, 0, length);
+            return BufferUtil.GetStringRange(buffer, 0, length);
         }
 
         public string ToEncodedText() {
-            return BufferUtil.F(buffer, 0, length, encodingName);
+            return BufferUtil.DecodeRange(buffer, 0, length, encodingName);
         }
     }
 }

@@ -19,14 +19,14 @@ namespace PaymentGateway {
     }
 
     public CardCore(string number, int expMonth, int expYear) {
-      u(number);
-      b(expMonth);
-      F(expYear);
+      SetNumber(number);
+      SetExpMonth(expMonth);
+      SetExpYear(expYear);
     }
 
     public CardCore(string magneticStripe, int entryDataSource) {
-      p(magneticStripe);
-      A(entryDataSource);
+      SetMagneticStripe(magneticStripe);
+      SetEntryDataSource(entryDataSource);
     }
 
     public virtual object Clone() {
@@ -34,36 +34,33 @@ namespace PaymentGateway {
     }
 
     /// <summary>The card number.</summary>
-    public string b() { return number; }
-    public void u(string value) { number = value ?? ""; }
+    public string GetNumber() { return number; }
+    public void SetNumber(string value) { number = value ?? ""; }
 
     /// <summary>Expiry month and year (-1 when not given).</summary>
-    public int s() { return expMonth; }
-    public void b(int value) { expMonth = value; }
-    public int y() { return expYear; }
-    public void F(int value) { expYear = value; }
+    public int GetExpMonth() { return expMonth; }
+    public void SetExpMonth(int value) { expMonth = value; }
+    public int GetExpYear() { return expYear; }
+    public void SetExpYear(int value) { expYear = value; }
 
     /// <summary>CVV data and whether it is present (CCCVVPresences).</summary>
-    public string E() { return cvvData; }
-    public void x(string value) { cvvData = value ?? ""; }
-    public int l() { return cvvPresence; }
-    public void c(int value) { cvvPresence = value; }
+    public string GetCvvData() { return cvvData; }
+    public void SetCvvData(string value) { cvvData = value ?? ""; }
+    public int GetCvvPresence() { return cvvPresence; }
+    public void SetCvvPresence(int value) { cvvPresence = value; }
 
     /// <summary>Which track the magnetic stripe data holds (EntryDataSources).</summary>
-    public int W() { return entryDataSource; }
-    public void A(int value) { entryDataSource = value; }
+    public int GetEntryDataSource() { return entryDataSource; }
+    public void SetEntryDataSource(int value) { entryDataSource = value; }
 
     /// <summary>The swiped track data.</summary>
-    public string p() { return magneticStripe; }
-    public void p(string value) { magneticStripe = value ?? ""; }
+    public string GetMagneticStripe() { return magneticStripe; }
+    public void SetMagneticStripe(string value) { magneticStripe = value ?? ""; }
 
     /// <summary>Whether the card was typed in (it has a number) rather than swiped.</summary>
-    public bool J() { return number.Length > 0; }
-    public bool IsKeyed() { return J(); }
-    public bool IsTrackParsed() { return J(); }
+    public bool IsKeyed() { return number.Length > 0; }
 
     /// <summary>Whether the card data is encrypted (reader-encrypted track or number).</summary>
-    public bool r() { return encrypted; }
-    public bool IsEncrypted() { return r(); }
+    public bool IsEncrypted() { return encrypted; }
   }
 }

@@ -10,7 +10,7 @@ namespace PaymentGateway {
     private string aggregate = "";
 
     /// <summary>Set when the track data has been hashed into the request.</summary>
-    public bool O;
+    public bool TrackHashed;
 
     public CardData() {
     }
@@ -20,44 +20,36 @@ namespace PaymentGateway {
 
     /// <summary>A new CardData holding a copy of the card's fields.</summary>
     public CardData(CardCore card) {
-      number = card.b(); expMonth = card.s(); expYear = card.y(); cvvData = card.E(); cvvPresence = card.l();
-      entryDataSource = card.W(); magneticStripe = card.p(); encrypted = card.r();
+      number = card.GetNumber(); expMonth = card.GetExpMonth(); expYear = card.GetExpYear(); cvvData = card.GetCvvData(); cvvPresence = card.GetCvvPresence();
+      entryDataSource = card.GetEntryDataSource(); magneticStripe = card.GetMagneticStripe(); encrypted = card.IsEncrypted();
     }
 
     public CardData(string number, int expMonth, int expYear, string cvvData) : base(number, expMonth, expYear) {
-      x(cvvData);
+      SetCvvData(cvvData);
     }
 
     /// <summary>Clears every field back to its default.</summary>
-    public new int J() {
+    public int Clear() {
       number = ""; expMonth = 1; expYear = 2000; cvvData = ""; cvvPresence = 0;
-      entryDataSource = 0; magneticStripe = ""; encrypted = false; cardType = 0; aggregate = ""; O = false;
+      entryDataSource = 0; magneticStripe = ""; encrypted = false; cardType = 0; aggregate = ""; TrackHashed = false;
       return 0;
     }
-    public int Clear() { return J(); }
-    public int Reset() { return J(); }
-
-    public object Duplicate() { return Clone(); }
 
     /// <summary>Whether the swiped data is track 1 or track 2.</summary>
-    public bool lE() { return magneticStripe.Length > 0 && W() == 0; }
-    public bool ll() { return magneticStripe.Length > 0 && W() == 1; }
-    public bool HasTrack1() { return lE(); }
-    public bool HasTrack2() { return ll(); }
+    public bool HasTrack1() { return magneticStripe.Length > 0 && GetEntryDataSource() == 0; }
+    public bool HasTrack2() { return magneticStripe.Length > 0 && GetEntryDataSource() == 1; }
 
     /// <summary>The card type set by the host (CardvalidatorCardTypes numbering, 0 unknown).</summary>
-    public int i() { return cardType; }
-    public void r(int value) { cardType = value; }
     public int GetCardType() { return cardType; }
     public void SetCardType(int value) { cardType = value; }
 
-    public void N(bool value) { encrypted = value; }
+    public void SetEncrypted(bool value) { encrypted = value; }
 
     /// <summary>
     /// Takes the number and expiry out of the swiped track: track 1 "%B number ^ name ^ YYMM...",
     /// track 2 ";number=YYMM...".
     /// </summary>
-    public void lD() {
+    public void ParseTrack() {
       string track = magneticStripe.Trim().TrimStart('%', ';');
       if (track.StartsWith("B") || track.StartsWith("b")) track = track.Substring(1);
       int end = track.IndexOfAny(new char[] { '^', '=', 'D' });
@@ -74,30 +66,10 @@ namespace PaymentGateway {
         expMonth = mm;
       }
     }
-    public void ParseTrack() { lD(); }
 
     /// <summary>The expiry date as MMYY.</summary>
-    public string lX() { return s().ToString("00") + (y() % 100).ToString("00"); }
-    public string GetExpDate() { return lX(); }
+    public string GetExpDate() { return GetExpMonth().ToString("00") + (GetExpYear() % 100).ToString("00"); }
 
-    public string GetNumber() { return b(); }
-    public void SetNumber(string value) { u(value); }
-    public int GetExpMonth() { return s(); }
-    public void SetExpMonth(int value) { b(value); }
-    public int GetExpYear() { return y(); }
-    public void SetExpYear(int value) { F(value); }
-    public string GetCvvData() { return E(); }
-    public string GetCvv() { return E(); }
-    public void SetCvvData(string value) { x(value); }
-    public int GetCvvPresence() { return l(); }
-    public int GetPresence() { return l(); }
-    public void SetCvvPresence(int value) { c(value); }
-    public int GetEntryType() { return W(); }
-    public int GetEntryMode() { return W(); }
-    public string GetMagData() { return p(); }
-    public string GetSwipeData() { return p(); }
-    public string GetTrackData() { return p(); }
-    public bool IsPresent() { return ((CardCore)this).J(); }
     public string GetAggregate() { return aggregate; }
     public void SetAggregate(string value) { aggregate = value ?? ""; }
   }

@@ -4,49 +4,49 @@ namespace PaymentGateway
 	{
 		private IAuthErrorEvents errorEvents = null;
 
-		public CardPaymentGateway(object A, object B) : base(A, B)
+		public CardPaymentGateway(object owner, object target) : base(owner, target)
 		{
-			qt = true;
+			sslEnabled = true;
 			//only keep the owner when it can raise events
-			if (A is IAuthErrorEvents)
+			if (owner is IAuthErrorEvents)
 			{
-				this.errorEvents = (IAuthErrorEvents)A;
+				this.errorEvents = (IAuthErrorEvents)owner;
 			}
 			try {
-				ResetState2();
+				ResetRetailState();
 			} catch (CodedException) {}
 		}
 
-		public override void ProcessOptions(string A, bool[] B)
+		public override void ProcessOptions(string options, bool[] flags)
 		{
-			this.arr.w(A);
+			this.statusLine.Set(options);
 		}
 
-		public override void FireError(int A, string B)
+		public override void FireError(int code, string description)
 		{
-			if (this.errorEvents != null) this.errorEvents.FireError(A, B);
+			if (this.errorEvents != null) this.errorEvents.FireError(code, description);
 		}
 
-		public override void ProcessForm(string A, string B, string C, string D, string E, bool F)
+		public override void ProcessForm(string name, string value, string arg3, string arg4, string arg5, bool flag)
 		{
 			try
 			{
-				base.G(A, B);
+				base.SetCookie(name, value);
 			}
 			catch (CodedException)
 			{}
 		}
 
-		public override int SetGatewayNumber(int A)
+		public override int SetGatewayNumber(int value)
 		{
 			int result = 0;
-			base.ExecuteStep(A, true);
-			((PaymentMessage)this).SetMerchantId(this.Primary.N());
-			if (b(this.Backlog.GetItemText(4), "NULL") != 0)
+			base.ExecuteStep(value, true);
+			((PaymentMessage)this).SetMerchantId(this.Endpoint.GetText());
+			if (CompareOrdinal(this.FieldFormats.GetItemText(4), "NULL") != 0)
 			{
-				((PaymentMessage)this).SetCurrencyCode(this.Backlog.GetItemText(4));
+				((PaymentMessage)this).SetCurrencyCode(this.FieldFormats.GetItemText(4));
 			}
-			if ((A > 0) && (b(this.Backlog.GetItemText(1), "True") != 0))
+			if ((value > 0) && (CompareOrdinal(this.FieldFormats.GetItemText(1), "True") != 0))
 			{
 				base.SetGatewayNumber(0);
 				throw new CodedException(0x251, "Retail is not supported by this gateway.");
@@ -54,134 +54,134 @@ namespace PaymentGateway
 			return result;
 		}
 
-		public void SetCardReader(CardCore A)
+		public void SetCardReader(CardCore card)
 		{
-			this.CardData = new CardData(A);
+			this.CardData = new CardData(card);
 		}
 
-		public void ResetState2()
+		public void ResetRetailState()
 		{
 			base.ResetState();
 
-			this.cardPresent = true;
+			this.isRetail = true;
 
-			this.sR.s();
+			this.debitKSN.Clear();
 
-			this.DebitCardData.s();
+			this.debitPIN.Clear();
 
-			this.arn.s();
+			this.litleCardholderID.Clear();
 
-			this.sd.s();
+			this.terminalCapability.Clear();
 
 			this.CardPresent = true;
-			this.sT.s();
+			this.terminalType.Clear();
 
 		}
 
-		protected internal override string ResolveField(IParameterSource A)
+		protected internal override string ResolveField(IParameterSource setting)
 		{
-			if (A.V("CardEncrypted"))
+			if (setting.V("CardEncrypted"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
-					return (((CardCore)this.CardData).r() ? "True" : "False");
+					return (this.CardData.IsEncrypted() ? "True" : "False");
 				}
-				this.CardData.N(A.t());
+				this.CardData.SetEncrypted(setting.t());
 				return "";
 			}
 
-			if (A.V("CardPresent"))
+			if (setting.V("CardPresent"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
 					return (this.CardPresent ? "True" : "False");
 				}
-				this.CardPresent = A.t(); 
+				this.CardPresent = setting.t(); 
 				return "";
 			}
 
-			if (A.V("CardType"))
+			if (setting.V("CardType"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
 					return this.GetFieldValue(8);
 				}
-				this.CardData.r(A.W());
+				this.CardData.SetCardType(setting.W());
 				return "";
 			}
 
-			if (A.V("DebitKSN"))
+			if (setting.V("DebitKSN"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
-					return this.NI();
+					return this.GetDebitKSN();
 				}
-				this.Cx(A.E());
+				this.SetDebitKSN(setting.E());
 				return "";
 			}
 
-			if (A.V("DebitPIN"))
+			if (setting.V("DebitPIN"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
-					return this.NQ();
+					return this.GetDebitPIN();
 				}
-				this.Ct(A.E());
+				this.SetDebitPIN(setting.E());
 				return "";
 			}
 
-			if (A.V("TerminalType"))
+			if (setting.V("TerminalType"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
-					return this.aO();
+					return this.GetTerminalType();
 				}
-				this.tP(A.E());
+				this.SetTerminalType(setting.E());
 				return "";
 			}
 
-			if (A.V("TerminalCapability"))
+			if (setting.V("TerminalCapability"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
-					return this.aC();
+					return this.GetTerminalCapability();
 				}
-				this.tF(A.E());
+				this.SetTerminalCapability(setting.E());
 				return "";
 			}
 
 
-			if (A.V("BluePayKSN"))
+			if (setting.V("BluePayKSN"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
-					return this.ar();
+					return this.GetBluePayKSN();
 				}
-				this.tY(A.E());
+				this.SetBluePayKSN(setting.E());
 				return "";
 			}
 
-			if (A.V("BluePayPreEncryptedTrackLength"))
+			if (setting.V("BluePayPreEncryptedTrackLength"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
-					return this.aD();
+					return this.GetBluePayPreEncryptedTrackLength();
 				}
-				this.tN(A.E());
+				this.SetBluePayPreEncryptedTrackLength(setting.E());
 				return "";
 			}
 
-			if (A.V("LitleCardholderID"))
+			if (setting.V("LitleCardholderID"))
 			{
-				if (A.i())
+				if (setting.i())
 				{
-					return this.aU();
+					return this.GetLitleCardholderID();
 				}
-				this.tQ(A.E());
+				this.SetLitleCardholderID(setting.E());
 				return "";
 			}
 
-			return base.ResolveField(A);
+			return base.ResolveField(setting);
 		}
 
 

@@ -284,7 +284,7 @@ IDescriptiveProps, IDisposable {
             }
         } else {
             str = "<X509Data><X509Certificate>";
-            str = str + BufferUtil.ToText(BufferUtil.Base64Encode(bArr, 0, bArr.Length, true, 72));
+            str = str + BufferUtil.GetString(BufferUtil.Base64Encode(bArr, 0, bArr.Length, true, 72));
             str = str + "</X509Certificate></X509Data>";
         }
         return BufferUtil.ToBytes(str);
@@ -720,7 +720,7 @@ IDescriptiveProps, IDisposable {
 
     /// <summary>The charset the component's text properties are read and written in.</summary>
     public string GetCharset() {
-        return BufferUtil.E().WebName;
+        return BufferUtil.GetDefaultEncoding().WebName;
     }
 
     public bool HasAnyPrivateKey() {

@@ -34,7 +34,6 @@ namespace PaymentGateway {
 
     public void SetEncoded(byte[] value) { encoded = value; }
     public byte[] GetEncoded() { return encoded; }
-    public byte[] V() { return encoded; }
     public void SetPublicKeyAlgorithm(string value) { publicKeyAlgorithm = value; }
     public string GetPublicKeyAlgorithm() { return publicKeyAlgorithm; }
     public string GetKeyAlgorithm() { return publicKeyAlgorithm; }
@@ -59,7 +58,6 @@ namespace PaymentGateway {
     public string GetSignatureAlgorithmName() { return signatureAlgorithm; }
     public void SetSubject(string value) { subject = value; }
     public string GetSubject() { return subject; }
-    public string YB() { return subject; }
     public void SetVersion(string value) { version = value; }
 
     public int GetVersion() { return keyLength; }

@@ -920,7 +920,7 @@ namespace PaymentGateway {
 						case 2:
 							// For PFX entries the store bytes hold the file path and the store
 							// name holds the password, which matches how OpenStore stored them.
-							PfxLocationTextBox.Text = BufferUtil.nn(certificate.GetStoreBytes());
+							PfxLocationTextBox.Text = BufferUtil.GetString(certificate.GetStoreBytes());
 							PfxPasswordTextBox.Text = certificate.GetStoreName();
 							OpenStore(2, PfxLocationTextBox.Text, PfxPasswordTextBox.Text);
 							ListCertificates(PfxCertificatesList);
@@ -991,7 +991,7 @@ namespace PaymentGateway {
 		private void OpenStore(int storeType, string store, string password) {
 			storeSettings.SetStoreType(storeType);
 			storeSettings.SetStoreName(password);
-			storeSettings.SetStoreData(BufferUtil.nw(store));
+			storeSettings.SetStoreData(BufferUtil.ToBytes(store));
 		}
 		private void UserStoreCombo_SelectedIndexChanged(object sender, System.EventArgs args) {
 			OpenStore(0, (string) ((ComboBox) sender).SelectedItem, "");
@@ -1043,7 +1043,7 @@ namespace PaymentGateway {
 				Certificate2 candidate = (Certificate2) item.Tag;
 				// Rows are matched by identifier. If several rows match, all of them are selected
 				// and the last one becomes selectedCertificate.
-				if(BufferUtil.h(certificate.GetIdentifier(), candidate.GetIdentifier())) {
+				if(BufferUtil.EqualsIgnoreCase(certificate.GetIdentifier(), candidate.GetIdentifier())) {
 					item.Selected = true;
 					item.Focused = true;
 					selectedCertificate = candidate;
@@ -1106,10 +1106,10 @@ namespace PaymentGateway {
 			return false;
 		}
 		private void ShowPemKey(Certificate2 certificate) {
-			PemPathTextBox.Text = BufferUtil.nn(certificate.GetStoreBytes());
+			PemPathTextBox.Text = BufferUtil.GetString(certificate.GetStoreBytes());
 			PemPasswordTextBox.Text = certificate.GetStoreName();
 			PemKeyTextBox.Text = certificate.GetKeyXml();
-			string encoded = BufferUtil.nn(certificate.GetCertificateBytes());
+			string encoded = BufferUtil.GetString(certificate.GetCertificateBytes());
 			if(encoded.Length > 0) {
 				PemKeyTextBox.Text += "\r\n" + encoded;
 			}
@@ -1117,10 +1117,10 @@ namespace PaymentGateway {
 			ClearButton.Enabled = OkButton.Enabled = true;
 		}
 		private void ShowPpkKey(Certificate2 certificate) {
-			PpkPathTextBox.Text = BufferUtil.nn(certificate.GetStoreBytes());
+			PpkPathTextBox.Text = BufferUtil.GetString(certificate.GetStoreBytes());
 			PpkPasswordTextBox.Text = certificate.GetStoreName();
 			PpkKeyTextBox.Text = certificate.GetKeyXml();
-			string encoded = BufferUtil.nn(certificate.GetCertificateBytes());
+			string encoded = BufferUtil.GetString(certificate.GetCertificateBytes());
 			if(encoded.Length > 0) {
 				PpkKeyTextBox.Text += "\r\n" + encoded;
 			}
@@ -1140,7 +1140,7 @@ namespace PaymentGateway {
 					if(text.Length == 0) {
 						ShowPublicKey(null);
 					} else {
-						ShowPublicKey(new Certificate2(BufferUtil.nw(text)));
+						ShowPublicKey(new Certificate2(BufferUtil.ToBytes(text)));
 					}
 				}
 				catch(Exception ex) {
@@ -1154,11 +1154,11 @@ namespace PaymentGateway {
 				// certificate. For other types the pasted data in the store bytes is shown and the
 				// path is blanked.
 				if(certificate.GetStoreType() == 8) {
-					PublicKeyPathTextBox.Text = BufferUtil.nn(certificate.GetStoreBytes());
-					PublicKeyDataTextBox.Text = BufferUtil.nn(certificate.GetCertificateBytes());
+					PublicKeyPathTextBox.Text = BufferUtil.GetString(certificate.GetStoreBytes());
+					PublicKeyDataTextBox.Text = BufferUtil.GetString(certificate.GetCertificateBytes());
 				} else {
 					PublicKeyPathTextBox.Text = "";
-					PublicKeyDataTextBox.Text = BufferUtil.nn(certificate.GetStoreBytes());
+					PublicKeyDataTextBox.Text = BufferUtil.GetString(certificate.GetStoreBytes());
 				}
 				ClearButton.Enabled = OkButton.Enabled = true;
 			} else {
@@ -1177,7 +1177,7 @@ namespace PaymentGateway {
 					} else {
 						// Pasted SSH data uses type 10 with the key text as data. Type 13 in
 						// OpenButton_Click is the file-based form.
-						ShowSshKey(new Certificate2(10, BufferUtil.nw(text), "", "*"));
+						ShowSshKey(new Certificate2(10, BufferUtil.ToBytes(text), "", "*"));
 					}
 				}
 				catch(Exception ex) {
@@ -1187,7 +1187,7 @@ namespace PaymentGateway {
 		}
 		private void ShowSshKey(Certificate2 certificate) {
 			if(certificate != null) {
-				SshKeyTextBox.Text = BufferUtil.nn(certificate.GetCertificateBytes());
+				SshKeyTextBox.Text = BufferUtil.GetString(certificate.GetCertificateBytes());
 				ClearButton.Enabled = OkButton.Enabled = true;
 			} else {
 				ClearButton.Enabled = OkButton.Enabled = false;
@@ -1217,13 +1217,13 @@ namespace PaymentGateway {
 				UserChangeForm changeForm = new UserChangeForm();
 				changeForm.i(GetResources());
 				if(changeForm.ShowDialog(this) == DialogResult.OK) {
-					userAccounts.i(changeForm.N(), changeForm.K());
+					userAccounts.Impersonate(changeForm.N(), changeForm.K());
 					ShowUserStore();
 				}
 			}
 			catch(Exception ex) {
 				// Called when the user switch fails, before the error is reported.
-				userAccounts.x();
+				userAccounts.Revert();
 				MessageBox.Show(this, ex.Message, "Failed User Change", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 			}
 		}

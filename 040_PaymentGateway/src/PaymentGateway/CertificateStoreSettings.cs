@@ -28,7 +28,7 @@ namespace PaymentGateway
 		private string keyContainer = "";
 		private string cryptoProvider = "Microsoft Base Cryptographic Provider v1.0";
 		private bool replaceKey = false;
-		private byte[] storeData = BufferUtil.nw("MY");
+		private byte[] storeData = BufferUtil.ToBytes("MY");
 		private string[] outputFormats = {""};
 		private System.IO.StringWriter output = null;
 		private IOutputEvents events = null;
@@ -64,7 +64,7 @@ namespace PaymentGateway
 		}
 		internal void SetStoreDataRange(byte[] value, int offset, int length)
 		{
-			storeData = BufferUtil.E(value, offset, length);
+			storeData = BufferUtil.CopyRange(value, offset, length);
 		}
 		internal byte[] GetStoreBytes()
 		{
@@ -123,7 +123,7 @@ namespace PaymentGateway
 				value = "";
 			}
 			// A null password is stored as the encoding of the empty string, never as null.
-			encodedPassword = BufferUtil.w(8, value);
+			encodedPassword = BufferUtil.EncodeText(8, value);
 		}
 		internal void SetSignatureAlgorithm(string value)
 		{
@@ -185,9 +185,9 @@ namespace PaymentGateway
 			{
 				if (parameter.i())
 				{
-					return BufferUtil.nU(this.outputFormats, "|");
+					return BufferUtil.Join(this.outputFormats, "|");
 				}
-				this.outputFormats = BufferUtil.r(parameter.E(), "|", true);
+				this.outputFormats = BufferUtil.Split(parameter.E(), "|", true);
 			}
 			else if (parameter.V("CertComment"))
 			{
@@ -328,7 +328,7 @@ namespace PaymentGateway
 			keyType = 1;
 			SetCertificate(null);
 			storeType = 0;
-			storeData = BufferUtil.nw("MY");
+			storeData = BufferUtil.ToBytes("MY");
 			storeName = "";
 			requestIssuer = "";
 			this.requestSubject = "";
@@ -337,13 +337,13 @@ namespace PaymentGateway
 		internal string ListCurrentUserStores()
 		{
 			output = new System.IO.StringWriter();
-			if (ChannelState.jo)
+			if (ChannelState.UseNativeStore)
 			{
 				// 65536 asks for current-user stores. Each store name arrives through
 				// OnStoreEnumerated, and a false return throws code 279.
 				if (!(WinSSL.CertEnumSystemStore(65536, System.IntPtr.Zero, System.IntPtr.Zero, this.storeEnumCallback)))
 				{
-					this.h();
+					this.ThrowPendingError();
 					string formatErrorString = string.Format("Error enumerating certificate stores: {0}", NSSystem.FormatLastError());
 					throw new CodedException(279, formatErrorString);
 				}
@@ -357,13 +357,13 @@ namespace PaymentGateway
 		internal string ListLocalMachineStores()
 		{
 			output = new System.IO.StringWriter();
-			if (ChannelState.jo)
+			if (ChannelState.UseNativeStore)
 			{
 				// 131072 asks for local-machine stores. The path is otherwise the same as
 				// ListCurrentUserStores.
 				if (!(WinSSL.CertEnumSystemStore(131072, System.IntPtr.Zero, System.IntPtr.Zero, this.storeEnumCallback)))
 				{
-					this.h();
+					this.ThrowPendingError();
 					string formatErrorString = string.Format("Error enumerating certificate stores: {0}", NSSystem.FormatLastError());
 					throw new CodedException(279, formatErrorString);
 				}
@@ -386,7 +386,7 @@ namespace PaymentGateway
 			string[] subKeyNames = certificatesKey.GetSubKeyNames();
 			for (int index = 0; index < subKeyNames.Length; index++)
 			{
-				string name = BufferUtil.z(subKeyNames[index]);
+				string name = BufferUtil.NullToEmpty(subKeyNames[index]);
 				AppendLine(name);
 			}
 		}
@@ -407,7 +407,7 @@ namespace PaymentGateway
 		}
 		private IClientSession CreateStoreProvider()
 		{
-			// The order of checks matters. Types 11 and 12 always use the PKCS provider. On the jo
+			// The order of checks matters. Types 11 and 12 always use the PKCS provider. On the UseNativeStore
 			// path every other type uses the Windows provider. Otherwise 0 and 1 select PEM, 6 and
 			// above select SSH, 2 and 3 select Java, and only the remaining values throw code 271.
 			IClientSession provider = null;
@@ -415,7 +415,7 @@ namespace PaymentGateway
 			{
 				provider = new PkcsStoreProvider();
 			}
-			else if (ChannelState.jo)
+			else if (ChannelState.UseNativeStore)
 			{
 				provider = new WindowsStoreProvider();
 			}
@@ -451,7 +451,7 @@ namespace PaymentGateway
 			// The chain is fetched before branching because every branch writes one output line
 			// per chain element.
 			Certificate2[] certs = certificate.GetChain();
-			if (ChannelState.jo)
+			if (ChannelState.UseNativeStore)
 			{
 				IntPtr chain = IntPtr.Zero, cert = certificate.GetHandle();
 				if (cert != IntPtr.Zero)
@@ -483,7 +483,7 @@ namespace PaymentGateway
 			{
 				// The status starts as 32 and drops to 0 only when a trust check below succeeds.
 				errorStatus = 32;
-				if (ChannelState.N && CFLib.IsCFAvailable())
+				if (ChannelState.IsMacOS && CFLib.IsCFAvailable())
 				{
 					// validate all certs in the certs array
 					byte[][] rawCerts = new byte[certs.Length][];
@@ -507,21 +507,21 @@ namespace PaymentGateway
 					// looked up and the bytes are verified.
 					for (int i=0; i < 2; ++i)
 					{
-						store.Write(0, BufferUtil.nw(storeNames[i]), String.Empty);
+						store.Write(0, BufferUtil.ToBytes(storeNames[i]), String.Empty);
 						try
 						{
-							CertificateInfo prevCert = store.OpenText(rootCert.GetIdentifier(), ChannelState.O);
+							CertificateInfo prevCert = store.OpenText(rootCert.GetIdentifier(), ChannelState.EmptyBytes);
 							if (prevCert != null &&
-								!String.IsNullOrEmpty(prevCert.YB()) &&
-								ByteArrayBuilder.P(rootCert.GetNativeBytes(), prevCert.V()))
+								!String.IsNullOrEmpty(prevCert.GetSubject()) &&
+								ByteArrayBuilder.ArrayEquals(rootCert.GetNativeBytes(), prevCert.GetEncoded()))
 							{
 								errorStatus = 0;
 								break;
 							}
-							CertificateInfo nextCert = store.OpenText(rootCert.GetThumbprint(), ChannelState.O);
+							CertificateInfo nextCert = store.OpenText(rootCert.GetThumbprint(), ChannelState.EmptyBytes);
 							if (nextCert != null &&
-								!String.IsNullOrEmpty(nextCert.YB()) &&
-								KeyFormatUtil.VerifyCertificateBytes(rootCert.GetNativeBytes(), nextCert.V()))
+								!String.IsNullOrEmpty(nextCert.GetSubject()) &&
+								KeyFormatUtil.VerifyCertificateBytes(rootCert.GetNativeBytes(), nextCert.GetEncoded()))
 							{
 								errorStatus = 0;
 								break;
@@ -547,8 +547,8 @@ namespace PaymentGateway
 		private bool OnStoreEnumerated(IntPtr storeName, uint flags, IntPtr storeInfo, IntPtr reserved, IntPtr arg)
 		{
 			AppendLine(Marshal.PtrToStringUni(storeName));
-			// Returning false stops enumeration once base.S is set.
-			return base.S == null;
+			// Returning false stops enumeration once base.currentError is set.
+			return base.currentError == null;
 		}
 		internal void WriteChainInfo(byte[] certData, string subject, string issuer, string validTo, int errorStatus, int infoStatus)
 		{

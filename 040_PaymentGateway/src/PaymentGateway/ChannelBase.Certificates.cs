@@ -11,23 +11,23 @@ namespace PaymentGateway {
     private Certificate2 sslAcceptServerCert = null;
     private Certificate2 sslServerCert = null;
 
-    public Certificate2 jC() {
+    public Certificate2 GetSslCertificate() {
       return sslCert;
     }
 
-    public void ja(Certificate2 value) {
+    public void SetSslCertificate(Certificate2 value) {
       sslCert = value;
     }
 
-    public Certificate2 JM() {
+    public Certificate2 GetSslAcceptServerCertificate() {
       return sslAcceptServerCert;
     }
 
-    public void Lj(Certificate2 value) {
+    public void SetSslAcceptServerCertificate(Certificate2 value) {
       sslAcceptServerCert = value;
     }
 
-    public Certificate2 Jx() {
+    public Certificate2 GetSslServerCertificate() {
       return sslServerCert;
     }
 

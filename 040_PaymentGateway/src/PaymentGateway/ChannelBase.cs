@@ -6,7 +6,7 @@ using System.Net.Sockets;
 namespace PaymentGateway {
   /// <summary>
   /// A client connection over TCP, with TLS through the platform's SslStream. Data read from the
-  /// connection is handed to HandleData: split at the end-of-line delimiter (Lh) when one is set,
+  /// connection is handed to HandleData: split at the end-of-line delimiter (SetLineEnd) when one is set,
   /// otherwise in the chunks that arrive; the end of the connection is reported as a complete
   /// empty chunk.
   /// </summary>
@@ -14,8 +14,8 @@ namespace PaymentGateway {
     private TcpClient client;
     private Stream stream;
     private int sslStartMode = 0;
-    private byte[] lineEnd = ChannelState.O;
-    private byte[] pending = ChannelState.O;
+    private byte[] lineEnd = ChannelState.EmptyBytes;
+    private byte[] pending = ChannelState.EmptyBytes;
     private bool waiting = false;
     private bool closeStreams = true;
     private bool lingering = true;
@@ -25,10 +25,10 @@ namespace PaymentGateway {
     private int localPort = 0;
 
     /// <summary>Whether this channel may use TLS at all.</summary>
-    protected internal bool qt = false;
+    protected internal bool sslEnabled = false;
 
-    /// <summary>The TLS start mode in effect for the connection (jI resolves automatic).</summary>
-    protected internal int qj = 0;
+    /// <summary>The TLS start mode in effect for the connection (ResolveSslStartMode resolves automatic).</summary>
+    protected internal int effectiveSslStartMode = 0;
 
     /// <summary>Set once the transfer has completed.</summary>
     protected internal int qh = 0;
@@ -44,30 +44,25 @@ namespace PaymentGateway {
     public ChannelBase(object eventSink, object owner) : this(eventSink, null, owner) {
     }
 
-    /// <summary>Sets the owner's sync object (SyncRoot).</summary>
-    public void N(object value) {
-      p(value);
-    }
-
     /// <summary>Whether the connection is closed gracefully (linger) on disconnect.</summary>
-    public void J(bool value) {
+    public void SetLingering(bool value) {
       lingering = value;
     }
 
     /// <summary>Ends the connection and forgets what was read but not handled.</summary>
-    public void J(bool graceful, bool clearPending) {
-      LO(graceful);
-      if (clearPending) pending = ChannelState.O;
+    public void DisconnectAndClear(bool graceful, bool clearPending) {
+      Disconnect(graceful);
+      if (clearPending) pending = ChannelState.EmptyBytes;
     }
 
     /// <summary>Whether local streams are closed when a transfer ends.</summary>
-    public bool W() {
+    public bool GetCloseStreams() {
       return closeStreams;
     }
 
-    /// <summary>The TLS start mode: 0 automatic (see jI), 1 implicit, 2 explicit (started later
+    /// <summary>The TLS start mode: 0 automatic (see ResolveSslStartMode), 1 implicit, 2 explicit (started later
     /// by the protocol), 3 none.</summary>
-    public void T(int mode) {
+    public void SetSslStartMode(int mode) {
       sslStartMode = mode;
     }
 
@@ -75,27 +70,22 @@ namespace PaymentGateway {
       return sslStartMode;
     }
 
-    /// <summary>The TLS start mode as set.</summary>
-    public virtual int Z() {
-      return sslStartMode;
-    }
-
     /// <summary>The end-of-line delimiter incoming data is split at (empty: not split).</summary>
-    public void Lh(byte[] delimiter) {
-      lineEnd = delimiter ?? ChannelState.O;
+    public void SetLineEnd(byte[] delimiter) {
+      lineEnd = delimiter ?? ChannelState.EmptyBytes;
     }
 
-    public byte[] Jl() {
+    public byte[] GetLineEnd() {
       return lineEnd;
     }
 
     /// <summary>Whether the caller is waiting for incoming data.</summary>
-    public void Lm(bool value) {
+    public void SetWaiting(bool value) {
       waiting = value;
     }
 
     /// <summary>Whether the connection is open.</summary>
-    public bool Je() {
+    public bool IsConnected() {
       return client != null && stream != null;
     }
 
@@ -105,7 +95,7 @@ namespace PaymentGateway {
     }
 
     public virtual void SetLocalHost(string value) {
-      localHost = BufferUtil.T(value);
+      localHost = BufferUtil.NullToEmpty(value);
     }
 
     public virtual int GetLocalPort() {
@@ -118,11 +108,11 @@ namespace PaymentGateway {
     }
 
     /// <summary>Connects to host:port, with TLS at once when the start mode asks for it.</summary>
-    public virtual void C(string host, int port) {
-      if (Je()) LO(false);
+    public virtual void Connect(string host, int port) {
+      if (IsConnected()) Disconnect(false);
       remoteHost = host;
       remotePort = port;
-      jI();
+      ResolveSslStartMode();
       try {
         client = localHost.Length > 0 || localPort > 0
           ? new TcpClient(new System.Net.IPEndPoint(localHost.Length > 0 ? System.Net.IPAddress.Parse(localHost) : System.Net.IPAddress.Any, localPort))
@@ -131,7 +121,7 @@ namespace PaymentGateway {
         client.SendTimeout = GetTimeout() * 1000;
         client.Connect(host, port);
         stream = client.GetStream();
-        if (qt && qj == 1) {
+        if (sslEnabled && effectiveSslStartMode == 1) {
           SslStream tls = new SslStream(stream, false, delegate (object sender, System.Security.Cryptography.X509Certificates.X509Certificate certificate, System.Security.Cryptography.X509Certificates.X509Chain chain, SslPolicyErrors errors) {
             return AcceptServerCertificate(certificate, errors);
           });
@@ -149,7 +139,7 @@ namespace PaymentGateway {
         CloseSocket();
         throw new CodedException(301, ex.Message);
       }
-      m(0, "Connected to " + host + ":" + port + ".");
+      FireConnected(0, "Connected to " + host + ":" + port + ".");
     }
 
     /// <summary>Records the server certificate and may accept one the platform rejects
@@ -175,13 +165,13 @@ namespace PaymentGateway {
     }
 
     /// <summary>Sends all of data.</summary>
-    public void F(byte[] data) {
-      h(data, 0, data.Length, 1);
+    public void SendAll(byte[] data) {
+      SendRange(data, 0, data.Length, 1);
     }
 
     /// <summary>Sends count bytes of data from offset.</summary>
-    public virtual void h(byte[] data, int offset, int count, int mode) {
-      if (!Je()) throw new CodedException(107, "Not connected.");
+    public virtual void SendRange(byte[] data, int offset, int count, int mode) {
+      if (!IsConnected()) throw new CodedException(107, "Not connected.");
       try {
         stream.Write(data, offset, count);
         stream.Flush();
@@ -192,14 +182,14 @@ namespace PaymentGateway {
     }
 
     /// <summary>Restarts the idle timer of the connection.</summary>
-    public override void jm(int seconds) {
+    public override void RestartIdleTimer(int seconds) {
       if (client != null) client.ReceiveTimeout = (seconds > 0 ? seconds : GetTimeout()) * 1000;
     }
 
     /// <summary>Reads what arrives next (waiting up to the timeout) and hands it on.</summary>
-    public override void iU() {
-      if (!Je()) {
-        base.iU();
+    public override void WaitStep() {
+      if (!IsConnected()) {
+        base.WaitStep();
         return;
       }
       byte[] chunk = new byte[16384];
@@ -214,14 +204,14 @@ namespace PaymentGateway {
         CloseSocket();
         if (pending.Length > 0) {
           byte[] rest = pending;
-          pending = ChannelState.O;
+          pending = ChannelState.EmptyBytes;
           HandleData(rest, false);
         }
-        HandleData(ChannelState.O, true);
-        B(0, "Disconnected.");
+        HandleData(ChannelState.EmptyBytes, true);
+        FireDisconnected(0, "Disconnected.");
         return;
       }
-      byte[] data = BufferUtil.E(chunk, 0, count);
+      byte[] data = BufferUtil.CopyRange(chunk, 0, count);
       OnReceived(count, data);
       if (lineEnd.Length == 0) {
         HandleData(data, false);
@@ -233,22 +223,22 @@ namespace PaymentGateway {
       int start = 0;
       int index;
       while ((index = ByteArrayBuilder.FindFirst(all, lineEnd, start, all.Length)) >= 0) {
-        HandleData(BufferUtil.E(all, start, index - start), true);
+        HandleData(BufferUtil.CopyRange(all, start, index - start), true);
         start = index + lineEnd.Length;
       }
-      pending = BufferUtil.E(all, start, all.Length - start);
+      pending = BufferUtil.CopyRange(all, start, all.Length - start);
     }
 
     /// <summary>Ends the connection.</summary>
-    public virtual void LO(bool graceful) {
-      if (!Je()) return;
+    public virtual void Disconnect(bool graceful) {
+      if (!IsConnected()) return;
       CloseSocket();
-      B(0, "Disconnected.");
+      FireDisconnected(0, "Disconnected.");
     }
 
     /// <summary>Interrupts the current action by closing the connection.</summary>
-    public void jX() {
-      LO(false);
+    public void InterruptConnection() {
+      Disconnect(false);
     }
 
     private void CloseSocket() {
@@ -265,20 +255,20 @@ namespace PaymentGateway {
     }
 
     /// <summary>The remote port.</summary>
-    public int Jh() {
+    public int GetRemotePort() {
       return remotePort;
     }
 
     /// <summary>Ends the transfer.</summary>
-    public void Jg() {
+    public void EndTransfer() {
       waiting = false;
     }
 
     /// <summary>Resolves the automatic TLS start mode: implicit TLS on port 443, none
     /// elsewhere (protocols with their own default port override this).</summary>
-    internal virtual void jI() {
-      qj = Z();
-      if (qj == 0) qj = Jh() == 443 ? 1 : 3;
+    internal virtual void ResolveSslStartMode() {
+      effectiveSslStartMode = GetSslStartMode();
+      if (effectiveSslStartMode == 0) effectiveSslStartMode = GetRemotePort() == 443 ? 1 : 3;
     }
 
     public virtual void HandleData(byte[] data, bool complete) {
@@ -289,55 +279,45 @@ namespace PaymentGateway {
 
     // What a TcpConnection (EventRelayConnection) reports to the channel that owns it.
 
-    /// <summary>A chunk of received data (complete: a whole line / the end).</summary>
-    public void E(byte[] data, bool complete) {
-      HandleData(data, complete);
-    }
-
-    /// <summary>Data arrived on the socket.</summary>
-    public void v(int count, byte[] data) {
-      OnReceived(count, data);
-    }
-
     /// <summary>The connection failed: the error is kept and thrown by the next wait step.</summary>
-    public void Nj(CodedException error) {
-      if (error != null) S = error;
+    public void OnConnectFailed(CodedException error) {
+      if (error != null) currentError = error;
     }
 
     /// <summary>A socket error while connected: kept like a failure.</summary>
-    public void NK(CodedException error) {
-      Nj(error);
+    public void OnSocketError(CodedException error) {
+      OnConnectFailed(error);
     }
 
     /// <summary>The connection was closed (error: why, or null).</summary>
-    public void Ng(CodedException error) {
-      if (error != null) B(error.ErrorCode(), error.Message);
-      else B(0, "Disconnected.");
+    public void OnConnectionClosed(CodedException error) {
+      if (error != null) FireDisconnected(error.ErrorCode(), error.Message);
+      else FireDisconnected(0, "Disconnected.");
     }
 
     /// <summary>The remote host ended the connection.</summary>
-    public void Ny() {
-      B(0, "Disconnected.");
+    public void OnRemoteClosed() {
+      FireDisconnected(0, "Disconnected.");
     }
 
     // What a SecureChannel (TLS layer) reports to the channel it runs on.
 
     /// <summary>The secure channel failed: the error is kept like a connection failure.</summary>
-    public void Ni(CodedException error) {
-      Nj(error);
+    public void OnSecureChannelError(CodedException error) {
+      OnConnectFailed(error);
     }
 
     /// <summary>The secure channel was closed: the connection ends.</summary>
-    public void JR() {
-      LO(true);
+    public void OnSecureChannelClosed() {
+      Disconnect(true);
     }
 
     /// <summary>Connected / status notice.</summary>
-    public virtual void m(int code, string text) {
+    public virtual void FireConnected(int code, string text) {
     }
 
     /// <summary>Disconnected notice.</summary>
-    public virtual void B(int code, string text) {
+    public virtual void FireDisconnected(int code, string text) {
     }
 
     public override void Dispose() {

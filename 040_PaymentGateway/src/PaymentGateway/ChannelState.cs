@@ -9,7 +9,7 @@ namespace PaymentGateway {
   /// </summary>
   internal partial class ChannelState : IDisposable {
     /// <summary>The empty byte array engine fields start from.</summary>
-    public static readonly byte[] O = new byte[0];
+    public static readonly byte[] EmptyBytes = new byte[0];
 
     private object syncRoot;
 
@@ -26,29 +26,29 @@ namespace PaymentGateway {
     }
 
     /// <summary>The object callers lock on (the component's SyncRoot).</summary>
-    public object l() {
+    public object GetSyncRoot() {
       return syncRoot;
     }
 
-    public void p(object value) {
+    public void SetSyncRoot(object value) {
       syncRoot = value;
     }
 
     /// <summary>The charset the engine decodes text with; event args copy it.</summary>
-    public string g() {
-      return charsetName ?? BufferUtil.E().WebName;
+    public string GetCharset() {
+      return charsetName ?? BufferUtil.GetDefaultEncoding().WebName;
     }
 
     /// <summary>
     /// An error raised by a host event handler: it ends the current action. The parsers' resets
     /// pass null (no pending error), which does nothing.
     /// </summary>
-    public void w(CodedException error) {
+    public void ReportError(CodedException error) {
       if (error != null) throw error;
     }
 
     /// <summary>Reports an error through the error event instead of throwing it.</summary>
-    protected void T(CodedException error) {
+    protected void RaiseError(CodedException error) {
       FireError(error.ErrorCode(), error.GetDescription());
     }
 

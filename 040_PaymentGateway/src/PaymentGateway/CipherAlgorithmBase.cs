@@ -23,7 +23,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Sets the IV.</summary>
-    public void j(byte[] iv) {
+    public void SetIV(byte[] iv) {
       IVValue = (byte[])iv.Clone();
     }
   }

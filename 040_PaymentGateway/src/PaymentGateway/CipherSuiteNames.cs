@@ -5,9 +5,9 @@ using System.Security.Cryptography;
 namespace PaymentGateway {
   /// <summary>
   /// TLS cipher suites by their two-byte code (the IANA names, as SecureChannel lists the suites
-  /// of a hello), and the bulk cipher of a suite for a session (SessionCipher): A(code) makes
-  /// it, A(key, iv) keys it, T(iv) sets a new IV, sd() copies it; J(version) gives the PRF of
-  /// the handshake, sn() whether it is an export suite (512-bit ephemeral RSA key).
+  /// of a hello), and the bulk cipher of a suite for a session (SessionCipher): Create(code) makes
+  /// it, SetKey(key, iv) keys it, SetIV(iv) sets a new IV, Copy() copies it; GetPrfAlgorithm(version) gives the PRF of
+  /// the handshake, IsExport() whether it is an export suite (512-bit ephemeral RSA key).
   /// </summary>
   internal sealed class CipherSuiteNames {
     private static readonly Dictionary<int, string> names = new Dictionary<int, string> {
@@ -62,14 +62,14 @@ namespace PaymentGateway {
     }
 
     /// <summary>The name of a cipher suite; unknown codes as "Unknown (0xNNNN)".</summary>
-    public static string E(int code) {
+    public static string GetName(int code) {
       string name;
       return names.TryGetValue(code, out name) ? name : "Unknown (0x" + code.ToString("X4") + ")";
     }
 
     /// <summary>The bulk cipher of a suite (AES, 3DES or DES in CBC mode; others, GCM among them, are not supported).</summary>
-    public static CipherSuiteNames A(int code) {
-      string name = E(code);
+    public static CipherSuiteNames Create(int code) {
+      string name = GetName(code);
       SymmetricAlgorithm algorithm;
       if (name.Contains("_AES_128_CBC_") || name.Contains("_AES_256_CBC_")) {
         algorithm = AlgorithmHelper.CreateCipher("aes");
@@ -87,33 +87,33 @@ namespace PaymentGateway {
     }
 
     /// <summary>A copy of this cipher with the same key and IV.</summary>
-    public CipherSuiteNames sd() {
-      CipherSuiteNames copy = A(code);
+    public CipherSuiteNames Copy() {
+      CipherSuiteNames copy = Create(code);
       copy.algorithm.Key = algorithm.Key;
       copy.algorithm.IV = algorithm.IV;
       return copy;
     }
 
     /// <summary>Keys the cipher with the start of keyMaterial and sets the IV.</summary>
-    public void A(byte[] keyMaterial, byte[] iv) {
-      algorithm.Key = BufferUtil.E(keyMaterial, 0, algorithm.KeySize / 8);
-      T(iv);
+    public void SetKey(byte[] keyMaterial, byte[] iv) {
+      algorithm.Key = BufferUtil.CopyRange(keyMaterial, 0, algorithm.KeySize / 8);
+      SetIV(iv);
     }
 
     /// <summary>Sets the IV (its first block).</summary>
-    public void T(byte[] iv) {
-      algorithm.IV = BufferUtil.E(iv, 0, algorithm.BlockSize / 8);
+    public void SetIV(byte[] iv) {
+      algorithm.IV = BufferUtil.CopyRange(iv, 0, algorithm.BlockSize / 8);
     }
 
 
     /// <summary>The PRF for a protocol version: 1 = SHA-256 (TLS 1.2), 0 = MD5/SHA-1.</summary>
-    public int J(short version) {
+    public int GetPrfAlgorithm(short version) {
       return version >= 771 ? 1 : 0;
     }
 
     /// <summary>Whether this is an export suite.</summary>
-    public bool sn() {
-      return E(code).Contains("_EXPORT_");
+    public bool IsExport() {
+      return GetName(code).Contains("_EXPORT_");
     }
   }
 }

@@ -6,7 +6,7 @@ namespace PaymentGateway
 	{
 		public static void FillRandom(TextBuffer buffer, int length)
 		{        
-			buffer.A(AlgorithmHelper.i(length));
+			buffer.SetDefaultEncodingBytes(AlgorithmHelper.CreateRandomBytes(length));
 		}
 		public static bool IsValidCardNumber(string path)
 		{
@@ -14,7 +14,7 @@ namespace PaymentGateway
 		}
 		public static void EncodeToBuffer(byte[] data, int length, TextBuffer buffer)
 		{   
-			buffer.E(BufferUtil.nn(BufferUtil.Encode(8, data, 0, length)));
+			buffer.Append(BufferUtil.GetString(BufferUtil.Encode(8, data, 0, length)));
 		}
 		public static bool IsAlphanumeric(char c)
 		{
@@ -28,7 +28,7 @@ namespace PaymentGateway
 		}
 		public static void SetBufferFromString(string text, TextBuffer buffer)
 		{       
-			buffer.A(BufferUtil.Transform(8, BufferUtil.nw(text)));
+			buffer.SetDefaultEncodingBytes(BufferUtil.Transform(8, BufferUtil.ToBytes(text)));
 		}
 
 		public static bool IsHexString(String text)
@@ -49,7 +49,7 @@ namespace PaymentGateway
 
 		public static void SetBufferFromBytes(byte[] data, int offset, int length, TextBuffer buffer)
 		{	
-			buffer.A(BufferUtil.Encode(8, data, offset, length));
+			buffer.SetDefaultEncodingBytes(BufferUtil.Encode(8, data, offset, length));
 		}
 	}
 }

@@ -11,11 +11,7 @@ namespace PaymentGateway {
     private bool writeEmpty;
 
     /// <summary>Whether elements with empty values are written too.</summary>
-    public void o(bool value) {
-      writeEmpty = value;
-    }
-
-    public void M(bool value) {
+    public void SetWriteEmpty(bool value) {
       writeEmpty = value;
     }
 
@@ -23,50 +19,30 @@ namespace PaymentGateway {
       return System.Security.SecurityElement.Escape(value ?? "");
     }
 
-    public int s(TextBuffer output, string name, string value) {
-      return V(output, name, value, false);
-    }
-
-    /// <summary>Writes the element; required elements are written even when empty.</summary>
-    public int V(TextBuffer output, string name, string value, bool required) {
-      if (!required && !writeEmpty && string.IsNullOrEmpty(value)) return 0;
-      output.E("<" + name + ">").E(Escape(value)).E("</" + name + ">");
-      return 0;
-    }
-
     /// <summary>Writes the element with the attribute text in its start tag.</summary>
-    public int s(TextBuffer output, string name, string value, bool required, string attributes) {
+    public int WriteElementWithAttributes(TextBuffer output, string name, string value, bool required, string attributes) {
       if (!required && !writeEmpty && string.IsNullOrEmpty(value)) return 0;
-      output.E("<" + name + (string.IsNullOrEmpty(attributes) ? "" : " " + attributes) + ">").E(Escape(value)).E("</" + name + ">");
+      output.Append("<" + name + (string.IsNullOrEmpty(attributes) ? "" : " " + attributes) + ">").Append(Escape(value)).Append("</" + name + ">");
       return 0;
-    }
-
-    public int V(TextBuffer output, string name, int value) {
-      return V(output, name, value.ToString(), true);
-    }
-
-    public int s(TextBuffer output, string name, int value) {
-      return V(output, name, value);
     }
 
     public int WriteIntElement(TextBuffer output, string name, int value) {
-      return V(output, name, value);
-    }
-
-    public int AddElement(TextBuffer output, string name, string value) {
-      return s(output, name, value);
+      return WriteElement(output, name, value.ToString(), true);
     }
 
     public int WriteElement(TextBuffer output, string name, string value) {
-      return s(output, name, value);
+      return WriteElement(output, name, value, false);
     }
 
+    /// <summary>Writes the element; required elements are written even when empty.</summary>
     public int WriteElement(TextBuffer output, string name, string value, bool required) {
-      return V(output, name, value, required);
+      if (!required && !writeEmpty && string.IsNullOrEmpty(value)) return 0;
+      output.Append("<" + name + ">").Append(Escape(value)).Append("</" + name + ">");
+      return 0;
     }
 
     /// <summary>Sets item index of the column to value (at most maxLength characters).</summary>
-    public int T(ValueList column, int index, string value, int maxLength) {
+    public int SetColumnItem(ValueList column, int index, string value, int maxLength) {
       if (index < 0) throw new CodedException(201, "Index out of range.");
       if (value != null && value.Length > maxLength) throw new CodedException(202, "Value too long (maximum " + maxLength + " characters).");
       while (column.GetCount() <= index) column.AddString("");
@@ -74,24 +50,8 @@ namespace PaymentGateway {
     }
 
     /// <summary>Decodes the XML/HTML entities of the text in place.</summary>
-    public void af(TextBuffer text) {
-      text.w(System.Net.WebUtility.HtmlDecode(text.N()));
-    }
-
-    public void H(TextBuffer text) {
-      af(text);
-    }
-
-    public void Decode(TextBuffer text) {
-      af(text);
-    }
-
     public void DecodeEntities(TextBuffer text) {
-      af(text);
-    }
-
-    public bool E(string value) {
-      return IsNumeric(value);
+      text.Set(System.Net.WebUtility.HtmlDecode(text.GetText()));
     }
 
     public bool IsNumeric(string value) {
@@ -101,16 +61,12 @@ namespace PaymentGateway {
     }
 
     /// <summary>Sets target to value fitted to length characters (last ones kept, zero-padded on the left).</summary>
-    public void h(FieldBag target, string value, int length) {
+    public void SetZeroPadded(FieldBag target, string value, int length) {
       value = value ?? "";
-      target.r(value.Length > length ? value.Substring(value.Length - length) : value.PadLeft(length, '0'));
+      target.SetText(value.Length > length ? value.Substring(value.Length - length) : value.PadLeft(length, '0'));
     }
 
     /// <summary>The card type (CardvalidatorCardTypes numbering, 0 unknown) from the card number.</summary>
-    public int d(CardData card) {
-      return DetectCardType(card);
-    }
-
     public int DetectCardType(CardData card) {
       string n = card.GetNumber() ?? "";
       Func<string, bool> p = n.StartsWith;

@@ -62,7 +62,6 @@ namespace PaymentGateway {
     public void SetReturnRoutingNumber(string value) { returnRoutingNumber = value; }
     public string GetSettlementDate() { return settlementDate; }
     public void SetSettlementDate(string value) { settlementDate = value; }
-    public void SetSslStartMode(int value) { T(value); }
     public byte[] GetFileData() { return fileData; }
     public ObjectList GetChecks() { return checks; }
     public TimeoutSettings GetFtp() { return ftp; }
@@ -107,40 +106,40 @@ namespace PaymentGateway {
       long total = 0;
       int imageCount = 0;
 
-      Record(file, "01" + "03" + "P" + N(destinationRoutingNumber, 9) + N(originRouting, 9) + now.Substring(0, 8)
-        + now.Substring(8, 4) + "N" + A(destinationName, 18) + A(origin.GetFirst(), 18) + "A" + "US" + A("", 4) + " ");
-      Record(file, "10" + N("" + collectionType, 2) + N(destinationRoutingNumber, 9) + N(originRouting, 9) + N(date, 8)
+      Record(file, "01" + "03" + "P" + Numeric(destinationRoutingNumber, 9) + Numeric(originRouting, 9) + now.Substring(0, 8)
+        + now.Substring(8, 4) + "N" + Alphanumeric(destinationName, 18) + Alphanumeric(origin.GetFirst(), 18) + "A" + "US" + Alphanumeric("", 4) + " ");
+      Record(file, "10" + Numeric("" + collectionType, 2) + Numeric(destinationRoutingNumber, 9) + Numeric(originRouting, 9) + Numeric(date, 8)
         + now.Substring(0, 8) + now.Substring(8, 4) + "NEIF"[Math.Max(0, Math.Min(recordType, 3))]
-        + A(documentationType.Length > 0 ? documentationType : "G", 1) + A(cashLetterId, 8) + A(contactName, 14)
-        + A(contactPhone, 10) + " " + A("", 2) + " ");
-      Record(file, "20" + N("" + collectionType, 2) + N(destinationRoutingNumber, 9) + N(originRouting, 9) + N(date, 8)
-        + now.Substring(0, 8) + A(cashLetterId, 10) + N("1", 4) + N(cycleNumber, 2) + N(returnRoutingNumber, 9)
-        + A("", 5) + A("", 12));
+        + Alphanumeric(documentationType.Length > 0 ? documentationType : "G", 1) + Alphanumeric(cashLetterId, 8) + Alphanumeric(contactName, 14)
+        + Alphanumeric(contactPhone, 10) + " " + Alphanumeric("", 2) + " ");
+      Record(file, "20" + Numeric("" + collectionType, 2) + Numeric(destinationRoutingNumber, 9) + Numeric(originRouting, 9) + Numeric(date, 8)
+        + now.Substring(0, 8) + Alphanumeric(cashLetterId, 10) + Numeric("1", 4) + Numeric(cycleNumber, 2) + Numeric(returnRoutingNumber, 9)
+        + Alphanumeric("", 5) + Alphanumeric("", 12));
       for (int i = 0; i < checks.Count; i++) {
         SymbolTable check = (SymbolTable)checks[i];
         long amount = ParseAmount(check.ReadTag());
         total += amount;
         string sequence = check.ReadSource().Length > 0 ? check.ReadSource() : "" + (i + 1);
         string routing = check.ReadTarget();
-        Record(file, "25" + A(check.ReadRange(), 15) + A(check.ReadMapping(), 1) + N(Left(routing, 8), 8)
-          + N(routing.Length > 8 ? routing.Substring(8, 1) : "", 1) + A(check.ReadOption(), 20) + N("" + amount, 10)
-          + N(sequence, 15) + A(documentationType.Length > 0 ? documentationType : "G", 1) + " " + "1" + "Y"
+        Record(file, "25" + Alphanumeric(check.ReadRange(), 15) + Alphanumeric(check.ReadMapping(), 1) + Numeric(Left(routing, 8), 8)
+          + Numeric(routing.Length > 8 ? routing.Substring(8, 1) : "", 1) + Alphanumeric(check.ReadOption(), 20) + Numeric("" + amount, 10)
+          + Numeric(sequence, 15) + Alphanumeric(documentationType.Length > 0 ? documentationType : "G", 1) + " " + "1" + "Y"
           + "01" + "0" + "B");
-        Record(file, "26" + "1" + N(check.ReadSuffix(), 9) + N(date, 8) + N(sequence, 15) + A(check.ReadAlias(), 18)
-          + A(check.ReadNote(), 5) + A(check.ReadFormat(), 15) + (check.ReadFlagOne() ? "Y" : "N")
-          + A(check.ReadFilter(), 1) + "0" + " " + A("", 3));
+        Record(file, "26" + "1" + Numeric(check.ReadSuffix(), 9) + Numeric(date, 8) + Numeric(sequence, 15) + Alphanumeric(check.ReadAlias(), 18)
+          + Alphanumeric(check.ReadNote(), 5) + Alphanumeric(check.ReadFormat(), 15) + (check.ReadFlagOne() ? "Y" : "N")
+          + Alphanumeric(check.ReadFilter(), 1) + "0" + " " + Alphanumeric("", 3));
         if (images) {
           imageCount += ImageView(file, check, 0, check.ReadBinary(), check.ReadKey(), check.ReadHint(), check.ReadComment(), originRouting, date, sequence);
           imageCount += ImageView(file, check, 1, check.ReadBlob(), check.ReadLabel(), check.ReadTitle(), check.ReadCode(), originRouting, date, sequence);
         }
       }
-      Record(file, "70" + N("" + checks.Count, 4) + N("" + total, 12) + N("" + total, 12) + N("" + imageCount, 5)
-        + A("", 20) + A("", 25));
-      Record(file, "90" + N("1", 6) + N("" + checks.Count, 8) + N("" + total, 14) + N("" + imageCount, 9)
-        + A(origin.GetFirst(), 18) + N(settlementDate, 8) + A("", 15));
+      Record(file, "70" + Numeric("" + checks.Count, 4) + Numeric("" + total, 12) + Numeric("" + total, 12) + Numeric("" + imageCount, 5)
+        + Alphanumeric("", 20) + Alphanumeric("", 25));
+      Record(file, "90" + Numeric("1", 6) + Numeric("" + checks.Count, 8) + Numeric("" + total, 14) + Numeric("" + imageCount, 9)
+        + Alphanumeric(origin.GetFirst(), 18) + Numeric(settlementDate, 8) + Alphanumeric("", 15));
       int records = 6 + checks.Count * 2 + imageCount * 2;
-      Record(file, "99" + N("1", 6) + N("" + records, 8) + N("" + checks.Count, 8) + N("" + total, 16)
-        + A(contactName, 14) + A(contactPhone, 10) + A("", 16));
+      Record(file, "99" + Numeric("1", 6) + Numeric("" + records, 8) + Numeric("" + checks.Count, 8) + Numeric("" + total, 16)
+        + Alphanumeric(contactName, 14) + Alphanumeric(contactPhone, 10) + Alphanumeric("", 16));
 
       fileData = file.ToArray();
       if (filename.Length > 0) {
@@ -191,12 +190,12 @@ namespace PaymentGateway {
         return 0;
       }
       string creator = check.ReadValue().Length > 0 ? check.ReadValue() : originRouting;
-      Record(file, "50" + "1" + N(creator, 9) + N(created.Length > 0 ? created : date, 8) + N("" + check.ReadFlags(), 2)
-        + N("" + check.ReadVersion(), 2) + N("" + image.Length, 7) + side + "00" + "0" + A("", 2) + A("", 5) + A("", 7)
-        + A("", 7) + (check.ReadFlagTwo() ? "1" : "0") + A("", 8) + A("", 15));
-      byte[] head = Ebcdic.GetBytes("52" + N(originRouting, 9) + N(date, 8) + N(cycleNumber, 2) + N(sequence, 15)
-        + A("", 16) + A("", 16) + A("", 16) + "0" + A("", 16) + N("" + referenceKey.Length, 4) + referenceKey
-        + N("0", 5) + N("" + image.Length, 7));
+      Record(file, "50" + "1" + Numeric(creator, 9) + Numeric(created.Length > 0 ? created : date, 8) + Numeric("" + check.ReadFlags(), 2)
+        + Numeric("" + check.ReadVersion(), 2) + Numeric("" + image.Length, 7) + side + "00" + "0" + Alphanumeric("", 2) + Alphanumeric("", 5) + Alphanumeric("", 7)
+        + Alphanumeric("", 7) + (check.ReadFlagTwo() ? "1" : "0") + Alphanumeric("", 8) + Alphanumeric("", 15));
+      byte[] head = Ebcdic.GetBytes("52" + Numeric(originRouting, 9) + Numeric(date, 8) + Numeric(cycleNumber, 2) + Numeric(sequence, 15)
+        + Alphanumeric("", 16) + Alphanumeric("", 16) + Alphanumeric("", 16) + "0" + Alphanumeric("", 16) + Numeric("" + referenceKey.Length, 4) + referenceKey
+        + Numeric("0", 5) + Numeric("" + image.Length, 7));
       byte[] record = new byte[head.Length + image.Length];
       Array.Copy(head, record, head.Length);
       Array.Copy(image, 0, record, head.Length, image.Length);
@@ -230,12 +229,12 @@ namespace PaymentGateway {
       return text.Length > length ? text.Substring(0, length) : text;
     }
 
-    private static string A(string text, int length) {
+    private static string Alphanumeric(string text, int length) {
       text = text ?? "";
       return text.Length >= length ? text.Substring(0, length) : text.PadRight(length);
     }
 
-    private static string N(string text, int length) {
+    private static string Numeric(string text, int length) {
       text = (text ?? "").Trim();
       if (text.Length > length) {
         throw new CodedException(-1, "Value " + text + " does not fit in " + length + " digits.");

@@ -4,12 +4,12 @@ namespace PaymentGateway {
   /// <summary>
   /// A write-only stream that deflates what is written into the output u, with the engine's own
   /// deflater (LzCompressor). Subclasses frame the deflate data: WriteHeader runs before the
-  /// first compressed byte, WriteFooter after the last (J(false) leaves the frame out).
-  /// F(level) sets the level, R() ends a block and byte-aligns it (sync flush) so everything
-  /// written so far can be inflated at the other end, g() ends the data.
+  /// first compressed byte, WriteFooter after the last (SetFramed(false) leaves the frame out).
+  /// SetLevel(level) sets the level, SyncFlush() ends a block and byte-aligns it (sync flush) so everything
+  /// written so far can be inflated at the other end, Finish() ends the data.
   /// </summary>
   internal abstract class CompressionStreamBase : Stream {
-    protected internal StreamBuffer u;
+    protected internal StreamBuffer output;
     private LzCompressor deflater = new LzCompressor();
     private byte[] chunk = new byte[16384];
     private bool started = false;
@@ -17,7 +17,7 @@ namespace PaymentGateway {
     private bool framed = true;
 
     protected CompressionStreamBase(StreamBuffer output) {
-      u = output;
+      this.output = output;
       deflater.SetLevel(6);
     }
 
@@ -28,30 +28,30 @@ namespace PaymentGateway {
     }
 
     /// <summary>Whether the header and footer frame the deflate data.</summary>
-    public void J(bool value) {
+    public void SetFramed(bool value) {
       framed = value;
     }
 
     /// <summary>The compression level (1 to 6; lower and higher values are clamped).</summary>
-    public void F(int level) {
+    public void SetLevel(int level) {
       deflater.SetLevel(level);
     }
 
     /// <summary>Writes out all data compressed so far, ending on a byte boundary.</summary>
-    public void R() {
+    public void SyncFlush() {
       Start();
-      deflater.I = 3;
+      deflater.FinishState = 3;
       Drain();
       // An empty stored block aligns the output to a byte (the zlib sync flush marker).
-      deflater.E.P(0, 3);
-      deflater.E.b();
-      deflater.E.P(0, 16);
-      deflater.E.P(0xFFFF, 16);
+      deflater.Output.WriteBits(0, 3);
+      deflater.Output.FlushBits();
+      deflater.Output.WriteBits(0, 16);
+      deflater.Output.WriteBits(0xFFFF, 16);
       Drain();
     }
 
     /// <summary>Ends the deflate data (writes the footer).</summary>
-    public void g() {
+    public void Finish() {
       Close();
     }
 
@@ -65,7 +65,7 @@ namespace PaymentGateway {
     private void Drain() {
       int count;
       while ((count = deflater.Deflate(chunk, 0, chunk.Length)) > 0) {
-        u.WriteRange(chunk, 0, count);
+        output.WriteRange(chunk, 0, count);
       }
     }
 
@@ -75,12 +75,12 @@ namespace PaymentGateway {
       Start();
       for (int done = 0; done < count; done += chunk.Length) {
         int piece = System.Math.Min(chunk.Length, count - done);
-        deflater.d = BufferUtil.E(buffer, offset + done, piece);
-        deflater.L = piece;
-        deflater.aeb = 0;
+        deflater.Input = BufferUtil.CopyRange(buffer, offset + done, piece);
+        deflater.InputEnd = piece;
+        deflater.InputPosition = 0;
         do {
           Drain();
-        } while (deflater.aeb < deflater.L);
+        } while (deflater.InputPosition < deflater.InputEnd);
       }
     }
 
@@ -89,8 +89,8 @@ namespace PaymentGateway {
       if (disposing && !finished) {
         finished = true;
         Start();
-        deflater.I = 1;
-        while (deflater.I != 2 || !deflater.E.V()) {
+        deflater.FinishState = 1;
+        while (deflater.FinishState != 2 || !deflater.Output.IsEmpty()) {
           Drain();
         }
         if (framed) WriteFooter();

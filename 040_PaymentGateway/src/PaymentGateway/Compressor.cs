@@ -21,11 +21,11 @@ namespace PaymentGateway
 				{
 					memoryStream = new System.IO.MemoryStream();
 					deflater = new ZlibStream(memoryStream);
-					deflater.J(true);
-					deflater.F(compressionLevel);
+					deflater.SetFramed(true);
+					deflater.SetLevel(compressionLevel);
 				}
 				deflater.Write(data, offset, length);
-				deflater.R();
+				deflater.SyncFlush();
 				byte[] result = memoryStream.ToArray();
 				memoryStream.SetLength(0);
 				return result;
@@ -42,8 +42,8 @@ namespace PaymentGateway
 			byte[] buffer = new byte[2000];
 			ByteArrayBuilder result = new ByteArrayBuilder();
 			for(int count; (count = ReadInflated(buffer, 0, buffer.Length)) > 0;)
-				result.o(buffer, 0, count);
-			return result.D();
+				result.AppendBytes(buffer, 0, count);
+			return result.ToArray();
 		}		
 
 		public void BeginInflate(byte[] data, int offset, int length)
@@ -52,10 +52,10 @@ namespace PaymentGateway
 			{
 				if(input == null)
 				{
-					input = new ByteBufferStream(BufferUtil.E(data, offset, length));
+					input = new ByteBufferStream(BufferUtil.CopyRange(data, offset, length));
 					inflater = new InflateReader(input);
-					inflater.M(true);
-					inflater.x(true);
+					inflater.SetZlibHeader(true);
+					inflater.SetPartialInput(true);
 				}
 				else
 				{
@@ -72,7 +72,7 @@ namespace PaymentGateway
 		{
 			try
 			{
-				return inflater.m(buffer, offset, length);
+				return inflater.Read(buffer, offset, length);
 			}
 			catch(System.IO.IOException ex)
 			{
@@ -85,11 +85,11 @@ namespace PaymentGateway
 			{
 				if(deflater != null)
 				{
-					deflater.g();
+					deflater.Finish();
 				}
 				if(inflater != null)
 				{
-					inflater.g();
+					inflater.Finish();
 				}
 			}
 			catch(System.IO.IOException ex)

@@ -1,41 +1,41 @@
 namespace PaymentGateway {
   /// <summary>
-  /// State of a deflate compressor: the input (d up to L, read position aeb), the window N
-  /// (y the next byte to compress, aea its end), the output bits E and the finish state I
+  /// State of a deflate compressor: the input (Input up to InputEnd, read position InputPosition), the window Window
+  /// (WindowPosition the next byte to compress, WindowEnd its end), the output bits Output and the finish state FinishState
   /// (0 running, 1 finish asked, 2 finished, 3 flush asked).
   /// </summary>
   internal abstract class CompressorBase {
     /// <summary>The empty hash-chain link.</summary>
-    public const short C = -1;
+    public const short NoLink = -1;
 
-    protected internal BitWriter E;
-    protected internal int I;
+    protected internal BitWriter Output;
+    protected internal int FinishState;
     protected internal int aec;
-    protected internal byte[] N;
-    protected internal int y;
-    protected internal int aea;
-    protected internal int aeb;
-    protected internal byte[] d = ChannelState.O;
-    protected internal int L;
+    protected internal byte[] Window;
+    protected internal int WindowPosition;
+    protected internal int WindowEnd;
+    protected internal int InputPosition;
+    protected internal byte[] Input = ChannelState.EmptyBytes;
+    protected internal int InputEnd;
 
     /// <summary>Starts over: no input, an empty window and no output.</summary>
     public virtual void Reset() {
-      E = new BitWriter();
-      I = 0;
+      Output = new BitWriter();
+      FinishState = 0;
       aec = 0;
-      y = 0;
-      aea = 0;
-      aeb = 0;
-      L = 0;
-      d = ChannelState.O;
+      WindowPosition = 0;
+      WindowEnd = 0;
+      InputPosition = 0;
+      InputEnd = 0;
+      Input = ChannelState.EmptyBytes;
     }
 
     /// <summary>Compresses into output; returns the number of bytes written.</summary>
     public abstract int Deflate(byte[] output, int offset, int length);
 
     /// <summary>Copies waiting compressed bytes into output.</summary>
-    protected int J(byte[] output, int offset, int length) {
-      return E.Read(output, offset, length);
+    protected int CopyOutput(byte[] output, int offset, int length) {
+      return Output.Read(output, offset, length);
     }
   }
 }

@@ -64,7 +64,7 @@ namespace PaymentGateway {
 			}
 			
 			for (int i = 0; i < arr.Size(); i++) {
-				RuntimeHelper.SetValue(tickets, (String)arr.ElementAt(i), null);
+				RuntimeHelper.SetValue(tickets, (String)arr.ItemAt(i), null);
 			}
 		}
 	}

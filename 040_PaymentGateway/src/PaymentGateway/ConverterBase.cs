@@ -7,8 +7,11 @@ namespace PaymentGateway {
   /// <summary>
   /// The NACHA record model under AchFileConverter: the fields of the current File Header (1),
   /// Batch Header (5), Entry Detail (6), Addenda (7), Batch Control (8) and File Control (9)
-  /// records, read from a 94-character line (i, CF, CZ, xd, xa, tC), written back to one (sm, si,
-  /// or, CX, Km, KK) and shown as XML elements (ss, sF, on, Ci, Ks, Kt) under the names
+  /// records, read from a 94-character line (ReadFileHeader, ReadBatchHeader, ReadEntryDetail,
+  /// ReadAddenda, ReadBatchControl, ReadFileControl), written back to one (WriteFileHeader,
+  /// WriteBatchHeader, WriteEntryDetail, WriteAddenda, WriteBatchControl, WriteFileControl) and
+  /// shown as XML elements (GetFileHeaderXml, GetBatchHeaderXml, GetDetailRecordXml,
+  /// GetAddendaXml, GetBatchControlXml, GetFileControlXml) under the names
   /// AchFileConverter.OnRequest reads. Entry/Batch Control and File Control share the count,
   /// hash and total fields.
   /// </summary>
@@ -62,8 +65,8 @@ namespace PaymentGateway {
     // IAT remittance (17) and correspondent bank (18) addenda of the current entry.
     private List<string> remittanceTraces = new List<string>();
     private List<string> correspondentTraces = new List<string>();
-    protected internal int aoc = 0;
-    protected internal int aog = 0;
+    protected internal int remittanceIndex = 0;
+    protected internal int correspondentIndex = 0;
     // Batch / File Control
     private int entryCount = 0;
     private string entryHash = "0";
@@ -91,23 +94,21 @@ namespace PaymentGateway {
       closeStreams = true;
       remittanceTraces.Clear();
       correspondentTraces.Clear();
-      aoc = 0;
-      aog = 0;
+      remittanceIndex = 0;
+      correspondentIndex = 0;
     }
 
     // -- settings --
-    public bool s() { return ignoreMerchantFormat; }
-    public void b(bool value) { ignoreMerchantFormat = value; }
-    public bool o() { return ignoreRoutingFormat; }
-    public void l(bool value) { ignoreRoutingFormat = value; }
-    /// <summary>CloseStreamAfterConversion: whether a caller's output stream is closed.</summary>
-    public bool K() { return closeStreams; }
-    public void x(bool value) { closeStreams = value; }
-    /// <summary>Whether the input reader is closed after a conversion.</summary>
-    public bool V() { return closeStreams; }
+    public bool GetIgnoreMerchantFormat() { return ignoreMerchantFormat; }
+    public void SetIgnoreMerchantFormat(bool value) { ignoreMerchantFormat = value; }
+    public bool GetIgnoreRoutingFormat() { return ignoreRoutingFormat; }
+    public void SetIgnoreRoutingFormat(bool value) { ignoreRoutingFormat = value; }
+    /// <summary>CloseStreamAfterConversion: whether a caller's output stream (and the input reader) is closed.</summary>
+    public bool GetCloseStreams() { return closeStreams; }
+    public void SetCloseStreams(bool value) { closeStreams = value; }
 
     /// <summary>Checks 0 &lt;= value &lt; limit for the named property.</summary>
-    public int J(int value, int limit, string name) {
+    public int CheckRange(int value, int limit, string name) {
       if (value < 0 || value >= limit) {
         throw new CodedException(-1, "Invalid " + name + ".");
       }
@@ -115,96 +116,88 @@ namespace PaymentGateway {
     }
 
     /// <summary>The Standard Entry Class code with this index.</summary>
-    public string tx(int index) {
+    public string GetEntryClassCode(int index) {
       return EntryClasses[index];
     }
 
     // -- File Header --
-    public void J(string value) { bankRoutingNumber = CheckRouting(value, 8, 9); }
-    public void W(string value) {
+    public void SetBankRoutingNumber(string value) { bankRoutingNumber = CheckRouting(value, 8, 9); }
+    public void SetMerchantNumber(string value) {
       if (!ignoreMerchantFormat && value.Length != 10) {
         throw new CodedException(-1, "Invalid Merchant Number: must be 10 characters.");
       }
       merchantNumber = value;
     }
-    public void s(string value) { fileCreationDate = value; }
-    public void K(string value) { fileCreationTime = value; }
-    public void F(string value) { fileIdModifier = value; }
-    public void N(string value) { bankName = value; }
-    public new void Q(string value) { merchantName = value; }
-    public void V(string value) { referenceCode = value; }
+    public void SetFileCreationDate(string value) { fileCreationDate = value; }
+    public void SetFileCreationTime(string value) { fileCreationTime = value; }
+    public void SetFileIdModifier(string value) { fileIdModifier = value; }
+    public void SetBankName(string value) { bankName = value; }
+    public void SetMerchantName(string value) { merchantName = value; }
+    public void SetReferenceCode(string value) { referenceCode = value; }
 
     // -- Batch Header --
-    public void d(int value) { serviceClass = value; }
-    public void M(string value) { batchDiscretionaryData = value; }
-    public void G(int index) { entryClass = J(index, EntryClasses.Length, "Standard Entry Class"); }
-    public int sK() { return entryClass; }
-    public void o(string value) { transactionDesc = value; }
-    public void r(string value) { transactionDate = value; }
-    public void Z(string value) { effectiveEntryDate = value; }
-    public void CC(string value) { settlementDate = value; }
-    public void Cb(string value) { originatorStatusCode = value; }
-    public void H(int value) { batchNumber = value; }
+    public void SetServiceClass(int value) { serviceClass = value; }
+    public void SetBatchDiscretionaryData(string value) { batchDiscretionaryData = value; }
+    public void SetEntryClass(int index) { entryClass = CheckRange(index, EntryClasses.Length, "Standard Entry Class"); }
+    public int GetEntryClass() { return entryClass; }
+    public void SetTransactionDesc(string value) { transactionDesc = value; }
+    public void SetTransactionDate(string value) { transactionDate = value; }
+    public void SetEffectiveEntryDate(string value) { effectiveEntryDate = value; }
+    public void SetSettlementDate(string value) { settlementDate = value; }
+    public void SetOriginatorStatusCode(string value) { originatorStatusCode = value; }
+    public void SetBatchNumber(int value) { batchNumber = value; }
 
     // -- Entry Detail --
-    public void CY(int value) { transactionType = J(value, 100, "Transaction Type"); }
-    public int sg() { return transactionType; }
-    public void CN(string value) { recipientRoutingNumber = CheckRouting(value, 9, 9); }
-    public string sU() { return recipientRoutingNumber; }
-    public void CQ(string value) { recipientAccountNumber = value; }
-    public void CV(long value) { transactionAmount = value; }
-    public long sz() { return transactionAmount; }
-    public void CE(string value) { recipientId = value; }
-    public void Ci(string value) { recipientName = value; }
-    public void Cd(bool value) { recurringTrans = value; }
-    public void CM(string value) { discretionaryData = value; }
-    public void CG(int value) { addendaCount = value; }
-    public int oo() { return addendaCount; }
-    public void CH(string value) { traceNumber = value; }
-    public string oC() { return traceNumber; }
+    public void SetTransactionType(int value) { transactionType = CheckRange(value, 100, "Transaction Type"); }
+    public int GetTransactionType() { return transactionType; }
+    public void SetRecipientRoutingNumber(string value) { recipientRoutingNumber = CheckRouting(value, 9, 9); }
+    public string GetRecipientRoutingNumber() { return recipientRoutingNumber; }
+    public void SetRecipientAccountNumber(string value) { recipientAccountNumber = value; }
+    public void SetTransactionAmount(long value) { transactionAmount = value; }
+    public long GetTransactionAmount() { return transactionAmount; }
+    public void SetRecipientId(string value) { recipientId = value; }
+    public void SetRecipientName(string value) { recipientName = value; }
+    public void SetRecurringTrans(bool value) { recurringTrans = value; }
+    public void SetDiscretionaryData(string value) { discretionaryData = value; }
+    public void SetAddendaCount(int value) { addendaCount = value; }
+    public int GetAddendaCount() { return addendaCount; }
+    public void SetTraceNumber(string value) { traceNumber = value; }
+    public string GetTraceNumber() { return traceNumber; }
 
     // -- Addenda --
-    public void lK(int value) { addendaType = J(value, 100, "Addenda Type"); }
-    public int oW() { return addendaType; }
-    public void lN(string value) { returnCode = value; }
-    public void lQ(string value) { originalTrace = value; }
-    public void lE(string value) { originalRoutingNumber = value; }
-    public void lV(string value) { dateOfDeath = value; }
-    public void lF(int value) { sequenceNumber = value; }
-    public void lP(string value) { paymentRelatedInfo = value; }
-    public void lY(string value) { addendaTrace = value; }
-    /// <summary>The addenda's trace: the entry detail sequence number, or the full trace for 98/99.</summary>
-    public string oa() { return addendaTrace; }
-    // IAT addenda 10 to 16 carry the entry detail sequence number where type 05 does.
-    public string og() { return addendaTrace; }
-    public string oz() { return addendaTrace; }
-    public string Co() { return addendaTrace; }
-    public string Ch() { return addendaTrace; }
-    public string Ce() { return addendaTrace; }
-    public string Cq() { return addendaTrace; }
-    public string CB() { return addendaTrace; }
+    public void SetAddendaType(int value) { addendaType = CheckRange(value, 100, "Addenda Type"); }
+    public int GetAddendaType() { return addendaType; }
+    public void SetReturnCode(string value) { returnCode = value; }
+    public void SetOriginalTrace(string value) { originalTrace = value; }
+    public void SetOriginalRoutingNumber(string value) { originalRoutingNumber = value; }
+    public void SetDateOfDeath(string value) { dateOfDeath = value; }
+    public void SetSequenceNumber(int value) { sequenceNumber = value; }
+    public void SetPaymentRelatedInfo(string value) { paymentRelatedInfo = value; }
+    public void SetAddendaTrace(string value) { addendaTrace = value; }
+    /// <summary>The addenda's trace: the entry detail sequence number (IAT addenda 10 to 16 carry it where type 05 does), or the full trace for 98/99.</summary>
+    public string GetAddendaTrace() { return addendaTrace; }
     /// <summary>The sequence number of the entry's index-th remittance (17) addenda.</summary>
-    public string ll(int index) { return index < remittanceTraces.Count ? remittanceTraces[index] : ""; }
+    public string GetRemittanceTrace(int index) { return index < remittanceTraces.Count ? remittanceTraces[index] : ""; }
     /// <summary>The sequence number of the entry's index-th correspondent bank (18) addenda.</summary>
-    public string ls(int index) { return index < correspondentTraces.Count ? correspondentTraces[index] : ""; }
+    public string GetCorrespondentTrace(int index) { return index < correspondentTraces.Count ? correspondentTraces[index] : ""; }
 
     // -- Batch / File Control --
-    public void xH(int value) { entryCount = value; }
-    public int CF() { return entryCount; }
-    public void xM(string value) { entryHash = value; }
-    public string Cg() { return entryHash; }
-    public void xo(long value) { debitTotal = value; }
-    public long CU() { return debitTotal; }
-    public void xr(long value) { creditTotal = value; }
-    public long Cj() { return creditTotal; }
-    public void xG(string value) { messageAuthCode = value; }
-    public void xZ(int value) { batchCount = value; }
-    public void tb(int value) { blockCount = value; }
-    public long KC() { return blockCount; }
+    public void SetEntryCount(int value) { entryCount = value; }
+    public int GetEntryCount() { return entryCount; }
+    public void SetEntryHash(string value) { entryHash = value; }
+    public string GetEntryHash() { return entryHash; }
+    public void SetDebitTotal(long value) { debitTotal = value; }
+    public long GetDebitTotal() { return debitTotal; }
+    public void SetCreditTotal(long value) { creditTotal = value; }
+    public long GetCreditTotal() { return creditTotal; }
+    public void SetMessageAuthCode(string value) { messageAuthCode = value; }
+    public void SetBatchCount(int value) { batchCount = value; }
+    public void SetBlockCount(int value) { blockCount = value; }
+    public long GetBlockCount() { return blockCount; }
 
     // -- reading records --
-    public void i(string line) {
-      J(Field(line, 5, 9));
+    public void ReadFileHeader(string line) {
+      SetBankRoutingNumber(Field(line, 5, 9));
       merchantNumber = Field(line, 14, 10);
       fileCreationDate = Field(line, 24, 6);
       fileCreationTime = Field(line, 30, 4);
@@ -214,7 +207,7 @@ namespace PaymentGateway {
       referenceCode = Field(line, 87, 8);
     }
 
-    public void CF(string line) {
+    public void ReadBatchHeader(string line) {
       serviceClass = Number(line, 2, 3);
       merchantName = Field(line, 5, 16);
       batchDiscretionaryData = Field(line, 21, 20);
@@ -232,7 +225,7 @@ namespace PaymentGateway {
       batchNumber = Number(line, 88, 7);
     }
 
-    public void CZ(string line) {
+    public void ReadEntryDetail(string line) {
       transactionType = Number(line, 2, 2);
       recipientRoutingNumber = Field(line, 4, 9);
       recipientAccountNumber = Field(line, 13, 17);
@@ -255,7 +248,7 @@ namespace PaymentGateway {
       correspondentTraces.Clear();
     }
 
-    public void xd(string line) {
+    public void ReadAddenda(string line) {
       addendaType = Number(line, 2, 2);
       returnCode = "";
       originalTrace = "";
@@ -281,16 +274,16 @@ namespace PaymentGateway {
         addendaTrace = Field(line, 88, 7);
         if (addendaType == 17) {
           remittanceTraces.Add(addendaTrace);
-          aoc = remittanceTraces.Count - 1;
+          remittanceIndex = remittanceTraces.Count - 1;
         }
         else if (addendaType == 18) {
           correspondentTraces.Add(addendaTrace);
-          aog = correspondentTraces.Count - 1;
+          correspondentIndex = correspondentTraces.Count - 1;
         }
       }
     }
 
-    public void xa(string line) {
+    public void ReadBatchControl(string line) {
       serviceClass = Number(line, 2, 3);
       entryCount = Number(line, 5, 6);
       entryHash = Field(line, 11, 10);
@@ -302,7 +295,7 @@ namespace PaymentGateway {
       batchNumber = Number(line, 88, 7);
     }
 
-    public void tC(string line) {
+    public void ReadFileControl(string line) {
       batchCount = Number(line, 2, 6);
       blockCount = Number(line, 8, 6);
       entryCount = Number(line, 14, 8);
@@ -312,20 +305,20 @@ namespace PaymentGateway {
     }
 
     // -- writing records --
-    public string sm() {
+    public string WriteFileHeader() {
       return "101" + Alpha(" " + bankRoutingNumber, 10) + Alpha(merchantNumber, 10) + Alpha(fileCreationDate, 6)
         + Alpha(fileCreationTime, 4) + Alpha(fileIdModifier, 1) + "094101" + Alpha(bankName, 23)
         + Alpha(merchantName, 23) + Alpha(referenceCode, 8);
     }
 
-    public string si() {
+    public string WriteBatchHeader() {
       return "5" + Digits(serviceClass, 3) + Alpha(merchantName, 16) + Alpha(batchDiscretionaryData, 20)
         + Alpha(merchantNumber, 10) + EntryClasses[entryClass] + Alpha(transactionDesc, 10)
         + Alpha(transactionDate, 6) + Alpha(effectiveEntryDate, 6) + Alpha(settlementDate, 3)
         + Alpha(originatorStatusCode, 1) + Alpha(bankRoutingNumber, 8) + Digits(batchNumber, 7);
     }
 
-    public string or() {
+    public string WriteEntryDetail() {
       string data = IsPaymentTypeClass() ? (recurringTrans ? "R" : "S") : discretionaryData;
       string middle = IsCtx()
         ? Digits(addendaCount, 4) + Alpha(recipientName, 16) + "  " + Alpha(data, 2) + (addendaCount > 0 ? "1" : "0")
@@ -334,7 +327,7 @@ namespace PaymentGateway {
         + Digits(transactionAmount, 10) + Alpha(recipientId, 15) + middle + Alpha(traceNumber, 15);
     }
 
-    public string CX() {
+    public string WriteAddenda() {
       string body;
       if (addendaType == 98 || addendaType == 99) {
         body = Alpha(returnCode, 3) + Alpha(originalTrace, 15) + Alpha(dateOfDeath, 6) + Alpha(originalRoutingNumber, 8)
@@ -349,26 +342,26 @@ namespace PaymentGateway {
       return "7" + Digits(addendaType, 2) + body;
     }
 
-    public string Km() {
+    public string WriteBatchControl() {
       return "8" + Digits(serviceClass, 3) + Digits(entryCount, 6) + Digits(long.Parse(entryHash), 10)
         + Digits(debitTotal, 12) + Digits(creditTotal, 12) + Alpha(merchantNumber, 10) + Alpha(messageAuthCode, 19)
         + "      " + Alpha(bankRoutingNumber, 8) + Digits(batchNumber, 7);
     }
 
-    public string KK() {
+    public string WriteFileControl() {
       return "9" + Digits(batchCount, 6) + Digits(blockCount, 6) + Digits(entryCount, 8) + Digits(long.Parse(entryHash), 10)
         + Digits(debitTotal, 12) + Digits(creditTotal, 12) + new string(' ', 39);
     }
 
     // -- records as XML --
-    public string ss() {
+    public string GetFileHeaderXml() {
       return "<FileHeaderRecord>" + Element("BankRoutingNumber", bankRoutingNumber) + Element("MerchantNumber", merchantNumber)
         + Element("FileCreationDate", fileCreationDate) + Element("FileCreationTime", fileCreationTime)
         + Element("FileIdModifier", fileIdModifier) + Element("BankName", bankName) + Element("MerchantName", merchantName)
         + Element("ReferenceCode", referenceCode) + "</FileHeaderRecord>";
     }
 
-    public string sF() {
+    public string GetBatchHeaderXml() {
       return "<BatchHeaderRecord>" + Element("ServiceClass", "" + serviceClass) + Element("MerchantName", merchantName)
         + Element("DiscretionaryData", batchDiscretionaryData) + Element("MerchantNumber", merchantNumber)
         + Element("StandardEntryClass", EntryClasses[entryClass]) + Element("TransactionDesc", transactionDesc)
@@ -378,7 +371,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>The Detail Record's start tag and fields; the converter closes it after any addenda.</summary>
-    public string on() {
+    public string GetDetailRecordXml() {
       return "<DetailRecord class=\"" + EntryClasses[entryClass] + "\">" + Element("TransactionType", "" + transactionType)
         + Element("RecipientRoutingNumber", recipientRoutingNumber) + Element("RecipientAccountNumber", recipientAccountNumber)
         + Element("TransactionAmount", "" + transactionAmount) + Element("RecipientId", recipientId)
@@ -387,7 +380,7 @@ namespace PaymentGateway {
         + Element("AddendaCount", "" + addendaCount) + Element("TraceNumber", traceNumber);
     }
 
-    public string Ci() {
+    public string GetAddendaXml() {
       StringBuilder xml = new StringBuilder("<AddendaRecord class=\"" + EntryClasses[entryClass] + "\">");
       xml.Append(Element("AddendaType", "" + addendaType));
       if (addendaType == 98 || addendaType == 99) {
@@ -402,14 +395,14 @@ namespace PaymentGateway {
       return xml.Append("</AddendaRecord>").ToString();
     }
 
-    public string Ks() {
+    public string GetBatchControlXml() {
       return "<BatchControlRecord>" + Element("ServiceClass", "" + serviceClass) + Element("EntryCount", "" + entryCount)
         + Element("EntryHash", entryHash) + Element("DebitTotal", "" + debitTotal) + Element("CreditTotal", "" + creditTotal)
         + Element("MerchantNumber", merchantNumber) + Element("MessageAuthCode", messageAuthCode)
         + Element("BankRoutingNumber", bankRoutingNumber) + Element("BatchNumber", "" + batchNumber) + "</BatchControlRecord>";
     }
 
-    public string Kt() {
+    public string GetFileControlXml() {
       return "<FileControlRecord>" + Element("BatchCount", "" + batchCount) + Element("BlockCount", "" + blockCount)
         + Element("EntryCount", "" + entryCount) + Element("EntryHash", entryHash) + Element("DebitTotal", "" + debitTotal)
         + Element("CreditTotal", "" + creditTotal) + "</FileControlRecord>";

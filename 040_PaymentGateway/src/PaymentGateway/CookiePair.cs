@@ -18,7 +18,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Splits text at the ';' characters outside double quotes.</summary>
-    public static ObjectList G(string text) {
+    public static ObjectList ParseList(string text) {
       ObjectList list = new ObjectList();
       if (text == null) return list;
       int start = 0;
@@ -44,34 +44,34 @@ namespace PaymentGateway {
     }
 
     /// <summary>The value of the first parameter named key, "" if there is none.</summary>
-    public static string V(ObjectList list, string key) {
+    public static string FindValue(ObjectList list, string key) {
       for (int k = 0; k < list.Size(); k++) {
         CookiePair pair = (CookiePair)list.ItemAt(k);
-        if (pair.b(key)) return pair.value;
+        if (pair.IsNamed(key)) return pair.value;
       }
       return "";
     }
 
     /// <summary>Whether a parameter named key is present.</summary>
-    public static bool m(ObjectList list, string key) {
+    public static bool HasKey(ObjectList list, string key) {
       for (int k = 0; k < list.Size(); k++) {
-        if (((CookiePair)list.ItemAt(k)).b(key)) return true;
+        if (((CookiePair)list.ItemAt(k)).IsNamed(key)) return true;
       }
       return false;
     }
 
     /// <summary>The parameter name.</summary>
-    public string V() {
+    public string GetName() {
       return name;
     }
 
     /// <summary>The parameter value.</summary>
-    public string p() {
+    public string GetValue() {
       return value;
     }
 
     /// <summary>Whether the parameter has this name (ignoring case).</summary>
-    public bool b(string other) {
+    public bool IsNamed(string other) {
       return string.Equals(name, other, StringComparison.OrdinalIgnoreCase);
     }
 

@@ -14,7 +14,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>The running CRC after adding one byte.</summary>
-    public static uint x(uint crc, byte b) {
+    public static uint Update(uint crc, byte b) {
       return table[(crc ^ b) & 0xFF] ^ (crc >> 8);
     }
   }

@@ -11,38 +11,38 @@ namespace PaymentGateway {
 			AddRequestFields(true);
 			AddLevel2Fields(true);
 
-			if (CardData.l() == 2) {
-				u("codeIllegible","true");
-				u("noCodeOnCard","false");
+			if (CardData.GetCvvPresence() == 2) {
+				AddFormField("codeIllegible","true");
+				AddFormField("noCodeOnCard","false");
 			}
-			else if (CardData.l() == 3) {
-				u("codeIllegible","false");
-				u("noCodeOnCard","true");
+			else if (CardData.GetCvvPresence() == 3) {
+				AddFormField("codeIllegible","false");
+				AddFormField("noCodeOnCard","true");
 			}
 			else {
-				u("codeIllegible","false");
-				u("noCodeOnCard","false");
+				AddFormField("codeIllegible","false");
+				AddFormField("noCodeOnCard","false");
 			}
 
 			TextBuffer pc = new TextBuffer();
-			pc.w(GetMerchantId());
-			if (pc.N("gateway.asmx")) pc.E("/");
-			if (pc.N("/")) pc.E(ServiceNames.N(ab()));
-			base.SetMerchantId(pc.N());
+			pc.Set(GetCardIssueNumber());
+			if (pc.EndsWith("gateway.asmx")) pc.Append("/");
+			if (pc.EndsWith("/")) pc.Append(OperationNames.GetItemText(GetTransactionType()));
+			base.SetMerchantId(pc.GetText());
 			ExecuteOrSend();
 			TextBuffer pd = new TextBuffer();
-			pd.w(response.GetData());
-			pd.w(BufferUtil.U(9,pd.N()));
-			int p8 = pd.z("<string");
+			pd.Set(response.GetData());
+			pd.Set(BufferUtil.Convert(9,pd.GetText()));
+			int p8 = pd.IndexOf("<string");
 			if (p8 != -1) { //we have a valid message
 				try {
 					MarkupParser o8 = new MarkupParser(null,new object());
 					o8.Restart();
 					o8.SetBuildTree(true);
-					o8.WriteString(pd.N());
+					o8.WriteString(pd.GetText());
 					o8.ValidatePath("/string/Response/Code");
 					OnFieldParsed(0,o8.GetCurrentValue());
-					if (b(response.GetCardCode(),"856") == 0) response.SetSwiped(true);
+					if (CompareOrdinal(response.GetCode(),"856") == 0) response.SetApproved(true);
 					o8.ValidatePath("/string/Response/Message");
 					OnFieldParsed(1,o8.GetCurrentValue());
 				}
@@ -50,7 +50,7 @@ namespace PaymentGateway {
 
 				}
 			}
-			else AddPathSegment(pd.N());
+			else AddPathSegment(pd.GetText());
 
 			SetApprovedFlag();
 			return r;
@@ -62,116 +62,116 @@ namespace PaymentGateway {
 			TextBuffer p2 = new TextBuffer();
 			TextBuffer p3 = new TextBuffer();
 
-			p2.w("http://payment.services.adyen.com");
-			p3.w("http://common.services.adyen.com");
+			p2.Set("http://payment.services.adyen.com");
+			p3.Set("http://common.services.adyen.com");
 
-			p1.E("<?xml version=\"1.0\"?>\r\n");
-			p1.E("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\" \r\n");
-			p1.E("               xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" \r\n ");
-			p1.E("               xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\">\r\n");
-			p1.E("  <soap:Body>\r\n");
-			p1.E("<"+GetFieldValue(35));
-			p1.E(" "+p2.N());
-			p1.E("\">\r\n");
+			p1.Append("<?xml version=\"1.0\"?>\r\n");
+			p1.Append("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\" \r\n");
+			p1.Append("               xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" \r\n ");
+			p1.Append("               xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\">\r\n");
+			p1.Append("  <soap:Body>\r\n");
+			p1.Append("<"+GetFieldValue(35));
+			p1.Append(" "+p2.GetText());
+			p1.Append("\">\r\n");
 
-			switch (ab()) {
+			switch (GetTransactionType()) {
 				case 0:
 				case 1: 
-					p1.E("    <ns1:paymentRequest>\r\n");
-					if (base.x(this.Q()) > 0){
-						p1.E("      <amount xmlns=\"http://payment.services.adyen.com\">\r\n");
-						AddField(p1,GetFieldName(37),GetFieldValue(37),p3.N());
-						AddField(p1,GetFieldName(36),GetFieldValue(36),p3.N());
-						p1.E("      </amount>\r\n");
+					p1.Append("    <ns1:paymentRequest>\r\n");
+					if (base.LengthOf(this.GetTransactionAmount()) > 0){
+						p1.Append("      <amount xmlns=\"http://payment.services.adyen.com\">\r\n");
+						AddField(p1,GetFieldName(37),GetFieldValue(37),p3.GetText());
+						AddField(p1,GetFieldName(36),GetFieldValue(36),p3.GetText());
+						p1.Append("      </amount>\r\n");
 					}
-					p1.E("      <card xmlns=\"http://payment.services.adyen.com\">\r\n");
-					Encoder.s(p1,GetFieldName(5),GetFieldValue(5));
-					Encoder.s(p1,GetFieldName(2),GetFieldValue(2));
-					Encoder.s(p1,GetFieldName(3),FormatExpirationDate(3));
-					Encoder.s(p1,GetFieldName(7),GetFieldValue(7));
-					Encoder.s(p1,GetFieldName(4),GetFieldValue(4));
-					if (base.x(BillingAddressData.GetAddress()) > 0 || base.x(BillingAddressData.GetCity()) > 0 || base.x(BillingAddressData.GetState()) > 0 || base.x(BillingAddressData.GetZip()) > 0 || base.x(BillingAddressData.GetCountry()) > 0) {
-						p1.E("\r\n<billingAddress xmlns=\""+p2.N()+"\">\r\n");
-						AddField(p1,GetFieldName(18),GetFieldValue(18),p3.N());
-						if (base.x(BillingAddressData.GetAddress2()) > 0) {
-							AddField(p1,GetFieldName(16),GetFieldValue(16),p3.N());
-							AddField(p1,GetFieldName(17),GetFieldValue(17),p3.N());
+					p1.Append("      <card xmlns=\"http://payment.services.adyen.com\">\r\n");
+					Encoder.WriteElement(p1,GetFieldName(5),GetFieldValue(5));
+					Encoder.WriteElement(p1,GetFieldName(2),GetFieldValue(2));
+					Encoder.WriteElement(p1,GetFieldName(3),FormatExpirationDate(3));
+					Encoder.WriteElement(p1,GetFieldName(7),GetFieldValue(7));
+					Encoder.WriteElement(p1,GetFieldName(4),GetFieldValue(4));
+					if (base.LengthOf(BillingAddressData.GetAddress()) > 0 || base.LengthOf(BillingAddressData.GetCity()) > 0 || base.LengthOf(BillingAddressData.GetState()) > 0 || base.LengthOf(BillingAddressData.GetZip()) > 0 || base.LengthOf(BillingAddressData.GetCountry()) > 0) {
+						p1.Append("\r\n<billingAddress xmlns=\""+p2.GetText()+"\">\r\n");
+						AddField(p1,GetFieldName(18),GetFieldValue(18),p3.GetText());
+						if (base.LengthOf(BillingAddressData.GetAddress2()) > 0) {
+							AddField(p1,GetFieldName(16),GetFieldValue(16),p3.GetText());
+							AddField(p1,GetFieldName(17),GetFieldValue(17),p3.GetText());
 						}
 						else{
-							int p0 = H(GetFieldValue(16));
+							int p0 = ParseNumber(GetFieldValue(16));
 							TextBuffer pz = new TextBuffer();
 							TextBuffer py = new TextBuffer();
-							py.w(GetFieldValue(16));
-							int px = py.tE(' ');
+							py.Set(GetFieldValue(16));
+							int px = py.IndexOf(' ');
 							if (px != -1){
-								pz.w(GetFieldValue(16));
-								pz.s(px+1);
+								pz.Set(GetFieldValue(16));
+								pz.RemoveStart(px+1);
 							}
 							if (p0 == 0)
-								AddField(p1,GetFieldName(16),GetFieldValue(16),p3.N());
+								AddField(p1,GetFieldName(16),GetFieldValue(16),p3.GetText());
 							else {
-								py.s();
-								py.p(p0);
-								AddField(p1,GetFieldName(16),pz.N(),p3.N());
-								AddField(p1,GetFieldName(17),py.N(),p3.N());
+								py.Clear();
+								py.Append(p0);
+								AddField(p1,GetFieldName(16),pz.GetText(),p3.GetText());
+								AddField(p1,GetFieldName(17),py.GetText(),p3.GetText());
 							}
 						}
-						AddField(p1,GetFieldName(19),GetFieldValue(19),p3.N());
-						AddField(p1,GetFieldName(20),GetFieldValue(20),p3.N());
-						AddField(p1,GetFieldName(21),GetFieldValue(21),p3.N());
-						p1.E("</billingAddress>\r\n");
+						AddField(p1,GetFieldName(19),GetFieldValue(19),p3.GetText());
+						AddField(p1,GetFieldName(20),GetFieldValue(20),p3.GetText());
+						AddField(p1,GetFieldName(21),GetFieldValue(21),p3.GetText());
+						p1.Append("</billingAddress>\r\n");
 					}
 					//need to put these after the optional billingAddress to conform to the schema
-					p1.E("      </card>\r\n");
-					AddField(p1,"merchantAccount",GetTerminalId(),p2.N());
-					AddField(p1,GetFieldName(40),GetFieldValue(40),p2.N());
-					AddField(p1,GetFieldName(22),GetFieldValue(22),p2.N());
-					AddField(p1,GetFieldName(13),GetFieldValue(13),p2.N());
-					switch (Ms()) {
+					p1.Append("      </card>\r\n");
+					AddField(p1,"merchantAccount",GetTerminalId(),p2.GetText());
+					AddField(p1,GetFieldName(40),GetFieldValue(40),p2.GetText());
+					AddField(p1,GetFieldName(22),GetFieldValue(22),p2.GetText());
+					AddField(p1,GetFieldName(13),GetFieldValue(13),p2.GetText());
+					switch (GetAdyenShopperInteraction()) {
 						case 0:
-						AddField(p1,"shopperInteraction","Ecommerce",p2.N());
+						AddField(p1,"shopperInteraction","Ecommerce",p2.GetText());
 						break;
 						case 1:
-						AddField(p1,"shopperInteraction","ContAuth",p2.N());
+						AddField(p1,"shopperInteraction","ContAuth",p2.GetText());
 						break;
 						case 2:
-						AddField(p1,"shopperInteraction","POS",p2.N());
+						AddField(p1,"shopperInteraction","POS",p2.GetText());
 						break;
 						case 3:
-						AddField(p1,"shopperInteraction","Moto",p2.N());
+						AddField(p1,"shopperInteraction","Moto",p2.GetText());
 						break;
 					}
-					p1.E("</ns1:paymentRequest>\r\n");
+					p1.Append("</ns1:paymentRequest>\r\n");
 					break;
 				case 2:
 				case 3:
 				case 5:
-					if (ab() == 5) this.SetCurrencyCode("");
-					p1.E("<ns1:modificationRequest>\r\n");
-					AddField(p1,"merchantAccount",GetTerminalId(),p2.N());
-					if (base.x(this.Q()) > 0) {
-						p1.E("<modificationAmount xmlns=\"" + p2.N() + "\">\r\n");
-						AddField(p1,GetFieldName(37),GetFieldValue(37),p3.N());
-						AddField(p1,GetFieldName(36),GetFieldValue(36),p3.N());
-						p1.E("</modificationAmount>\r\n");
+					if (GetTransactionType() == 5) this.SetTransactionAmount("");
+					p1.Append("<ns1:modificationRequest>\r\n");
+					AddField(p1,"merchantAccount",GetTerminalId(),p2.GetText());
+					if (base.LengthOf(this.GetTransactionAmount()) > 0) {
+						p1.Append("<modificationAmount xmlns=\"" + p2.GetText() + "\">\r\n");
+						AddField(p1,GetFieldName(37),GetFieldValue(37),p3.GetText());
+						AddField(p1,GetFieldName(36),GetFieldValue(36),p3.GetText());
+						p1.Append("</modificationAmount>\r\n");
 					}
-					AddField(p1,GetFieldName(42),GetFieldValue(42),p2.N());
-					p1.E("</ns1:modificationRequest>\r\n");
+					AddField(p1,GetFieldName(42),GetFieldValue(42),p2.GetText());
+					p1.Append("</ns1:modificationRequest>\r\n");
 					break;
 				default :
 					throw new CodedException(511,"Invalid transaction type for this gateway.");
 			} 
 
   
-			p1.E("    </"+GetFieldValue(35));
-			p1.E(">\r\n");
+			p1.Append("    </"+GetFieldValue(35));
+			p1.Append(">\r\n");
 
-			p1.E("  </soap:Body>\r\n");
-			p1.E("</soap:Envelope>\r\n");
-			xA("application/soap+xml");
-			xU(p1.M());
-			xQ(GetSecretKey());
-			xz(GetTerminalCode());
+			p1.Append("  </soap:Body>\r\n");
+			p1.Append("</soap:Envelope>\r\n");
+			SetRequestContentType("application/soap+xml");
+			SetRequestBody(p1.GetText());
+			SetOrbitalTxRefIdx(GetMerchantLogin());
+			SetAuthUser(GetApplePayData());
 				
 			try {ExecuteRequest();} catch(CodedException mr){}
 
@@ -181,13 +181,13 @@ namespace PaymentGateway {
 
 		private int AddField(TextBuffer p1, String p0, String pz, String py) {
 			int r = 0;			
-			if (base.x(pz) == 0) return 0;
-			p1.E("<"+p0);
-			p1.E(" "+py);
-			p1.E("\">");
-			p1.E(pz);
-			p1.E("</"+p0);
-			p1.E(">\r\n");
+			if (base.LengthOf(pz) == 0) return 0;
+			p1.Append("<"+p0);
+			p1.Append(" "+py);
+			p1.Append("\">");
+			p1.Append(pz);
+			p1.Append("</"+p0);
+			p1.Append(">\r\n");
 			return r;
 		}
 
@@ -196,9 +196,9 @@ namespace PaymentGateway {
 			AddPathSegment(p8);
 			MarkupParser o8;
 			
-			if (base.x(response.GetCardCode()) == 0 && base.x(response.GetBank()) > 0) {
-				response.SetCardCode(response.GetBank());
-				response.SetBank("");
+			if (base.LengthOf(response.GetCode()) == 0 && base.LengthOf(response.GetProcessorCode()) > 0) {
+				response.SetCode(response.GetProcessorCode());
+				response.SetProcessorCode("");
 			}
 			
 			SetApprovedFlag();
@@ -215,14 +215,14 @@ namespace PaymentGateway {
 					TextBuffer pp = new TextBuffer();
 					TextBuffer pn = new TextBuffer();
 					TextBuffer pl = new TextBuffer();
-					pp.w("/Envelope/Body/[1]/[1]/additionalData/["); pp.p(p9); pp.E("]/key");
-					o8.ValidatePath(pp.N());
-					pn.w(o8.GetCurrentValue());
+					pp.Set("/Envelope/Body/[1]/[1]/additionalData/["); pp.Append(p9); pp.Append("]/key");
+					o8.ValidatePath(pp.GetText());
+					pn.Set(o8.GetCurrentValue());
 					o8.ValidatePath("../value");
-					pl.w(o8.GetCurrentValue());
-					if (pn.d("avsResult")) response.SetCardholderName(pl.N());
-					else if (pn.d("cvcResult")) response.SetZipCode(pl.N());
-					else if (pn.d("refusalReasonRaw")) response.SetPin(pl.N());
+					pl.Set(o8.GetCurrentValue());
+					if (pn.EqualsText("avsResult")) response.SetAvsResult(pl.GetText());
+					else if (pn.EqualsText("cvcResult")) response.SetCvvResult(pl.GetText());
+					else if (pn.EqualsText("refusalReasonRaw")) response.SetErrorText(pl.GetText());
 				}
 			}
 			catch (CodedException mr) {
@@ -233,66 +233,66 @@ namespace PaymentGateway {
 		protected internal int PrepareHashedRequest() {
 			int r= 0;
 
-			if (ab() == 5) {
-				this.SetCurrencyCode("");
+			if (GetTransactionType() == 5) {
+				this.SetTransactionAmount("");
 			}
-			else if ((ab() == 1 || ab() == 0) && base.x(Z()) > 0) {
-				CardData.J();		
-				u("x_opaque_data_descriptor", (base.x(Nv()) > 0) ? Nv() : "COMMON.APPLE.INAPP.PAYMENT");
-				u("x_opaque_data_value", Z());
+			else if ((GetTransactionType() == 1 || GetTransactionType() == 0) && base.LengthOf(GetApplePayData()) > 0) {
+				CardData.Clear();		
+				AddFormField("x_opaque_data_descriptor", (base.LengthOf(GetApplePayDescriptor()) > 0) ? GetApplePayDescriptor() : "COMMON.APPLE.INAPP.PAYMENT");
+				AddFormField("x_opaque_data_value", GetApplePayData());
 			}
 
 			AddRequestFields(false);
-			if (cardPresent) {
-				u("x_market_type", "2");
-				u("x_device_type",(base.x(aO()) > 0) ? aO() : "4");
+			if (isRetail) {
+				AddFormField("x_market_type", "2");
+				AddFormField("x_device_type",(base.LengthOf(GetTerminalType()) > 0) ? GetTerminalType() : "4");
 			}
 
 			AddLevel2Fields(false);
 
-			if (itemsBuffer.F() > 0) {
-				lineItems.LoadLevel3Xml(itemsBuffer.N());
+			if (level3Aggregate.GetLength() > 0) {
+				lineItems.LoadLevel3Xml(level3Aggregate.GetText());
 				for (int p9 = 0; p9 < lineItems.GetLineItemCount(); p9++) {
 					TextBuffer pa = new TextBuffer();
 					TextBuffer pf = new TextBuffer();
-					pf.E(lineItems.GetProductCode(p9));	//ID
-					pf.E("<|>");
-					pf.E(lineItems.GetName(p9));		//Name
-					pf.E("<|>");
-					pf.E(lineItems.GetDescription(p9));		//Description
-					pf.E("<|>");
-					pa.s();
-					pa.p(lineItems.GetQuantity(p9));			//Qty
-					pf.E(pa.N());
-					pf.E("<|>");
-					pf.E(lineItems.GetUnitCost(p9));		//UnitPrice
-					pf.E("<|>");
-					pf.E(BuildLevel2Flag(lineItems.IsTaxable(p9)));	//TaxExempt
-					u("x_line_item",pf.N());
+					pf.Append(lineItems.GetProductCode(p9));	//ID
+					pf.Append("<|>");
+					pf.Append(lineItems.GetName(p9));		//Name
+					pf.Append("<|>");
+					pf.Append(lineItems.GetDescription(p9));		//Description
+					pf.Append("<|>");
+					pa.Clear();
+					pa.Append(lineItems.GetQuantity(p9));			//Qty
+					pf.Append(pa.GetText());
+					pf.Append("<|>");
+					pf.Append(lineItems.GetUnitCost(p9));		//UnitPrice
+					pf.Append("<|>");
+					pf.Append(BuildLevel2Flag(lineItems.IsTaxable(p9)));	//TaxExempt
+					AddFormField("x_line_item",pf.GetText());
 				}
 			}
 
 			ExecuteOrSend();
 			char pc = ',';
-			for (int p9 = 0; p9 < ResponseKeys.o(); p9++) {
-				if (b("x_delim_char", ResponseKeys.N(p9)) == 0) {
+			for (int p9 = 0; p9 < ExtraFieldNames.GetCount(); p9++) {
+				if (CompareOrdinal("x_delim_char", ExtraFieldNames.GetItemText(p9)) == 0) {
 					TextBuffer pa = new TextBuffer();
-					pa.w(app.N(p9));
-					pc = pa.ti(0);
+					pa.Set(ExtraFieldValues.GetItemText(p9));
+					pc = pa.CharAt(0);
 				}
 			}
 			if (pc == '\0') pc = ',';
 			AddCharField(response.GetData(), pc, true);
 
-			if (base.x(GetHashSecret()) > 0) {
+			if (base.LengthOf(GetHashSecret()) > 0) {
 				HashBuilder pg = new HashBuilder();
-				pg.w(GetHashSecret());
-				pg.E(GetSecretKey());
-				pg.E(response.GetAccountNumber());
-				pg.E(this.Q());
-				pg.A();
-				pg.T();
-				if (b(pg.N(), FormKeys.N(37)) != 0) throw new CodedException(542, "Hash data returned from server differs from computed hash. (Use Config method to add HASHVALUE).");
+				pg.SetText(GetHashSecret());
+				pg.AppendText(GetMerchantLogin());
+				pg.AppendText(response.GetTransactionId());
+				pg.AppendText(this.GetTransactionAmount());
+				pg.ComputeMd5();
+				pg.EncodeHex();
+				if (CompareOrdinal(pg.GetText(), FormKeys.GetItemText(37)) != 0) throw new CodedException(542, "Hash data returned from server differs from computed hash. (Use Config method to add HASHVALUE).");
 			}
 
 			return r;
@@ -302,115 +302,115 @@ namespace PaymentGateway {
 			int r = 0;
 			TextBuffer p2 = new TextBuffer();
 			TextBuffer p3 = new TextBuffer();
-			Level3Data.Reset();
+			level2Data.Reset();
 
-			if (base.x(this.F()) > 0) {
-				 Level3Data.ReadXml(this.F());
+			if (base.LengthOf(this.GetLevel2Aggregate()) > 0) {
+				 level2Data.ReadXml(this.GetLevel2Aggregate());
 			}
 
 
-			p2.E("<?xml version=\"1.0\" encoding=\"utf-8\"?>\n");
-			p2.E("<createCustomerProfileTransactionRequest xmlns=\"AnetApi/xml/v1/schema/AnetApiSchema.xsd\">\n");
-			p2.E("<merchantAuthentication>\n");
-			Encoder.s(p2,GetFieldName(0),GetFieldValue(0));			//MerchantLogin
-			Encoder.s(p2,GetFieldName(1),GetFieldValue(1));			//MerchantPassword
-			p2.E("\n</merchantAuthentication>\n");
+			p2.Append("<?xml version=\"1.0\" encoding=\"utf-8\"?>\n");
+			p2.Append("<createCustomerProfileTransactionRequest xmlns=\"AnetApi/xml/v1/schema/AnetApiSchema.xsd\">\n");
+			p2.Append("<merchantAuthentication>\n");
+			Encoder.WriteElement(p2,GetFieldName(0),GetFieldValue(0));			//MerchantLogin
+			Encoder.WriteElement(p2,GetFieldName(1),GetFieldValue(1));			//MerchantPassword
+			p2.Append("\n</merchantAuthentication>\n");
 
-			Encoder.s(p2,GetFieldName(38),GetFieldValue(38));			//Session
+			Encoder.WriteElement(p2,GetFieldName(38),GetFieldValue(38));			//Session
 
-			p2.E("\n<transaction>\n");
+			p2.Append("\n<transaction>\n");
 			
-			p2.E("<"+GetFieldValue(35));			//RequestType
-			p2.E(">\n");
+			p2.Append("<"+GetFieldValue(35));			//RequestType
+			p2.Append(">\n");
 
-			if (ab() != 5) {
-				Encoder.s(p2,GetFieldName(36),GetFieldValue(36));			//Amount
+			if (GetTransactionType() != 5) {
+				Encoder.WriteElement(p2,GetFieldName(36),GetFieldValue(36));			//Amount
 
-				p3.s();
-				Encoder.s(p3,GetLevel2FieldName(1),GetLevel2FieldValue(1));			//Amount
-				Encoder.s(p3,"name",Level3Data.FindSpecialValue("tax_name"));			//Name
-				Encoder.s(p3,"description",Level3Data.FindSpecialValue("tax_description"));			//Description
-				Encoder.s(p2,"tax",p3.N());
-				p3.s();
+				p3.Clear();
+				Encoder.WriteElement(p3,GetLevel2FieldName(1),GetLevel2FieldValue(1));			//Amount
+				Encoder.WriteElement(p3,"name",level2Data.FindSpecialValue("tax_name"));			//Name
+				Encoder.WriteElement(p3,"description",level2Data.FindSpecialValue("tax_description"));			//Description
+				Encoder.WriteElement(p2,"tax",p3.GetText());
+				p3.Clear();
 
-				Encoder.s(p3,GetLevel2FieldName(6),GetLevel2FieldValue(6));			//Amount
-				Encoder.s(p3,"name",Level3Data.FindSpecialValue("shipping_name"));			//Name
-				Encoder.s(p3,"description",Level3Data.FindSpecialValue("shipping_description"));			//Description
-				Encoder.s(p2,"shipping",p3.N());
-				p3.s();
+				Encoder.WriteElement(p3,GetLevel2FieldName(6),GetLevel2FieldValue(6));			//Amount
+				Encoder.WriteElement(p3,"name",level2Data.FindSpecialValue("shipping_name"));			//Name
+				Encoder.WriteElement(p3,"description",level2Data.FindSpecialValue("shipping_description"));			//Description
+				Encoder.WriteElement(p2,"shipping",p3.GetText());
+				p3.Clear();
 
-				Encoder.s(p3,GetLevel2FieldName(5),GetLevel2FieldValue(5));			//Amount
-				Encoder.s(p3,"name",Level3Data.FindSpecialValue("duty_name"));			//Name
-				Encoder.s(p3,"description",Level3Data.FindSpecialValue("duty_description"));			//Description
-				Encoder.s(p2,"duty",p3.N());
+				Encoder.WriteElement(p3,GetLevel2FieldName(5),GetLevel2FieldValue(5));			//Amount
+				Encoder.WriteElement(p3,"name",level2Data.FindSpecialValue("duty_name"));			//Name
+				Encoder.WriteElement(p3,"description",level2Data.FindSpecialValue("duty_description"));			//Description
+				Encoder.WriteElement(p2,"duty",p3.GetText());
 
-				if (itemsBuffer.F() > 0) {
-					lineItems.LoadLevel3Xml(itemsBuffer.N());
+				if (level3Aggregate.GetLength() > 0) {
+					lineItems.LoadLevel3Xml(level3Aggregate.GetText());
 					for(int p9 = 0; p9 < lineItems.GetLineItemCount(); p9++) {
-						p2.E("\n<lineItems>\n");
-						Encoder.s(p2,GetLevel3FieldName(6),GetLevel3FieldValue(p9,6));			//ID
-						Encoder.s(p2,GetLevel3FieldName(2),GetLevel3FieldValue(p9,2));			//Name
-						Encoder.s(p2,GetLevel3FieldName(3),GetLevel3FieldValue(p9,3));			//Description
-						Encoder.s(p2,GetLevel3FieldName(0),GetLevel3FieldValue(p9,0));			//Qty
-						Encoder.s(p2,GetLevel3FieldName(5),GetLevel3FieldValue(p9,5));			//UnitPrice
-						Encoder.s(p2,GetLevel3FieldName(10),GetLevel3FieldValue(p9,10));			//Taxable
+						p2.Append("\n<lineItems>\n");
+						Encoder.WriteElement(p2,GetLevel3FieldName(6),GetLevel3FieldValue(p9,6));			//ID
+						Encoder.WriteElement(p2,GetLevel3FieldName(2),GetLevel3FieldValue(p9,2));			//Name
+						Encoder.WriteElement(p2,GetLevel3FieldName(3),GetLevel3FieldValue(p9,3));			//Description
+						Encoder.WriteElement(p2,GetLevel3FieldName(0),GetLevel3FieldValue(p9,0));			//Qty
+						Encoder.WriteElement(p2,GetLevel3FieldName(5),GetLevel3FieldValue(p9,5));			//UnitPrice
+						Encoder.WriteElement(p2,GetLevel3FieldName(10),GetLevel3FieldValue(p9,10));			//Taxable
 
-						p2.E("\n</lineItems>\n");
+						p2.Append("\n</lineItems>\n");
 					}
 				}
 			}
 
 
-			Encoder.s(p2,"customerProfileId",NC());							//CustomerProfileId
-			Encoder.s(p2,"customerPaymentProfileId",Nr());					//CustomerPaymentProfileId
-			Encoder.s(p2,"customerShippingAddressId",ND());					//CustomerShippingAddressId
+			Encoder.WriteElement(p2,"customerProfileId",GetAuthNetCIMProfileId());							//CustomerProfileId
+			Encoder.WriteElement(p2,"customerPaymentProfileId",GetAuthNetCIMPaymentProfileId());					//CustomerPaymentProfileId
+			Encoder.WriteElement(p2,"customerShippingAddressId",GetAuthNetCIMShippingAddressId());					//CustomerShippingAddressId
 
-			if (ab() == 2 || ab() == 5) {
-				Encoder.s(p2,GetFieldName(42),GetFieldValue(42));			//TransId
+			if (GetTransactionType() == 2 || GetTransactionType() == 5) {
+				Encoder.WriteElement(p2,GetFieldName(42),GetFieldValue(42));			//TransId
 			}
 			else {
-				p3.s();
-				Encoder.s(p3,GetFieldName(40),GetFieldValue(40));			//InvoiceNumber
-				Encoder.s(p3,GetFieldName(39),GetFieldValue(39));			//Description
-				Encoder.s(p3,GetLevel2FieldName(0),GetLevel2FieldValue(0));			//PurchaseOrderNumber
-				Encoder.s(p2,"order",p3.N());
+				p3.Clear();
+				Encoder.WriteElement(p3,GetFieldName(40),GetFieldValue(40));			//InvoiceNumber
+				Encoder.WriteElement(p3,GetFieldName(39),GetFieldValue(39));			//Description
+				Encoder.WriteElement(p3,GetLevel2FieldName(0),GetLevel2FieldValue(0));			//PurchaseOrderNumber
+				Encoder.WriteElement(p2,"order",p3.GetText());
 
-				if (ab() == 3) {
-					Encoder.s(p2,GetFieldName(42),GetFieldValue(42));			//TransId
+				if (GetTransactionType() == 3) {
+					Encoder.WriteElement(p2,GetFieldName(42),GetFieldValue(42));			//TransId
 				}
 				else {
-					Encoder.s(p2,GetLevel2FieldName(2),GetLevel2FieldValue(2));			//Installment
-					Encoder.s(p2,"recurringBilling",FindResponseValue("recurringBilling"));			//RecurringBilling
-					Encoder.s(p2,GetFieldName(5),GetFieldValue(5));
+					Encoder.WriteElement(p2,GetLevel2FieldName(2),GetLevel2FieldValue(2));			//Installment
+					Encoder.WriteElement(p2,"recurringBilling",FindExtraFieldValue("recurringBilling"));			//RecurringBilling
+					Encoder.WriteElement(p2,GetFieldName(5),GetFieldValue(5));
 				}
 			}
 
 
-			if (ab() == 6) {
-				Encoder.s(p2,GetFieldName(41),GetFieldValue(41));			//Approval code
+			if (GetTransactionType() == 6) {
+				Encoder.WriteElement(p2,GetFieldName(41),GetFieldValue(41));			//Approval code
 			}
 
-			p2.E("\n</"+GetFieldValue(35));			//RequestType
-			p2.E(">\n");
+			p2.Append("\n</"+GetFieldValue(35));			//RequestType
+			p2.Append(">\n");
 
-			p2.E("</transaction>\n");
-			p2.E("</createCustomerProfileTransactionRequest>");
+			p2.Append("</transaction>\n");
+			p2.Append("</createCustomerProfileTransactionRequest>");
 
-			xA("text/xml");
+			SetRequestContentType("text/xml");
 
-			xU(p2.M());
+			SetRequestBody(p2.GetText());
 
 			MarkupParser o8 = new MarkupParser(null,new object());
-			p3.s();
+			p3.Clear();
 			try {
 				ExecuteRequest();
 				o8.SetBuildTree(true);
 				o8.WriteString(response.GetData());
 
 				o8.ValidatePath("/createCustomerProfileTransactionResponse/directResponse");
-				p3.w(o8.GetCurrentValue());
+				p3.Set(o8.GetCurrentValue());
 
-				AddCharField(p3.N(),',',true);
+				AddCharField(p3.GetText(),',',true);
 			}
 			catch (CodedException p1) {
 				o8.SetBuildTree(true);
@@ -433,240 +433,240 @@ namespace PaymentGateway {
 		protected internal int BuildCreateTransactionRequest() {
 			int r = 0;
 			
-			Encoder.M(true);
+			Encoder.SetWriteEmpty(true);
 
-			if (base.x(GetFieldValue(0)) == 0) throw new CodedException(511,"Authorize.Net requires the MerchantLogin property to be specified.");
-			if (base.x(GetFieldValue(1)) == 0) throw new CodedException(511,"Authorize.Net requires the MerchantPassword property to be specified.");
+			if (base.LengthOf(GetFieldValue(0)) == 0) throw new CodedException(511,"Authorize.Net requires the MerchantLogin property to be specified.");
+			if (base.LengthOf(GetFieldValue(1)) == 0) throw new CodedException(511,"Authorize.Net requires the MerchantPassword property to be specified.");
 
 			TextBuffer p2 = new TextBuffer();
 			TextBuffer p3 = new TextBuffer();
 
-			p2.E("<?xml version=\"1.0\" encoding=\"utf-8\"?>\r\n");
-			p2.E("<createTransactionRequest xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" xmlns=\"AnetApi/xml/v1/schema/AnetApiSchema.xsd\">\n");
-			p2.E("<merchantAuthentication>\n");
-			Encoder.s(p2,GetFieldName(0),GetFieldValue(0));			//MerchantLogin
-			Encoder.s(p2,GetFieldName(1),GetFieldValue(1));			//MerchantPassword
-			p2.E("</merchantAuthentication>\n");
+			p2.Append("<?xml version=\"1.0\" encoding=\"utf-8\"?>\r\n");
+			p2.Append("<createTransactionRequest xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" xmlns=\"AnetApi/xml/v1/schema/AnetApiSchema.xsd\">\n");
+			p2.Append("<merchantAuthentication>\n");
+			Encoder.WriteElement(p2,GetFieldName(0),GetFieldValue(0));			//MerchantLogin
+			Encoder.WriteElement(p2,GetFieldName(1),GetFieldValue(1));			//MerchantPassword
+			p2.Append("</merchantAuthentication>\n");
 
-			Encoder.s(p2,GetFieldName(38),GetFieldValue(38));			//Session
+			Encoder.WriteElement(p2,GetFieldName(38),GetFieldValue(38));			//Session
 
-			p2.E("<transactionRequest>\n");
+			p2.Append("<transactionRequest>\n");
 			
-			Encoder.s(p2,GetFieldName(35),GetFieldValue(35));			//RequestType
+			Encoder.WriteElement(p2,GetFieldName(35),GetFieldValue(35));			//RequestType
 
-			if (ab() != 5) {
-				Encoder.s(p2,GetFieldName(36),GetFieldValue(36));			//Amount
+			if (GetTransactionType() != 5) {
+				Encoder.WriteElement(p2,GetFieldName(36),GetFieldValue(36));			//Amount
 
-				switch (ab()) {
+				switch (GetTransactionType()) {
 					case 7 : 
-						if (cardPresent) throw new CodedException(511,"This method does not apply to Retail (Card Present) transactions.");
-				        if (E(Q(),"0.00") != 0) throw new CodedException(511,"Transaction amount should be set to '0.00' when calling AVSOnly.");	
-						p2.E("<payment>\n");
-						p3.s();
-						Encoder.s(p3,GetFieldName(4),GetFieldValue(4));			//CardNumber
-						Encoder.s(p3,GetFieldName(2),FormatExpirationDate(2));			//ExpDate
-						Encoder.s(p2,"creditCard",p3.N());
-						p2.E("</payment>\n");
+						if (isRetail) throw new CodedException(511,"This method does not apply to Retail (Card Present) transactions.");
+				        if (CompareIgnoreCase(GetTransactionAmount(),"0.00") != 0) throw new CodedException(511,"Transaction amount should be set to '0.00' when calling AVSOnly.");	
+						p2.Append("<payment>\n");
+						p3.Clear();
+						Encoder.WriteElement(p3,GetFieldName(4),GetFieldValue(4));			//CardNumber
+						Encoder.WriteElement(p3,GetFieldName(2),FormatExpirationDate(2));			//ExpDate
+						Encoder.WriteElement(p2,"creditCard",p3.GetText());
+						p2.Append("</payment>\n");
 
-						p2.E("<billTo>\n");
-						Encoder.s(p2,GetFieldName(16),GetFieldValue(16));
-						Encoder.s(p2,GetFieldName(20),GetFieldValue(20));
-						p2.E("</billTo>\n");
+						p2.Append("<billTo>\n");
+						Encoder.WriteElement(p2,GetFieldName(16),GetFieldValue(16));
+						Encoder.WriteElement(p2,GetFieldName(20),GetFieldValue(20));
+						p2.Append("</billTo>\n");
 						break;
 					case 3 :
 					case 4 :
-						p2.E("<payment>\n");
-						if (cardPresent) {
-							p2.E("<trackData>\n");
-							if (CardData.lE())
-								Encoder.s(p2,GetFieldName(9),GetFieldValue(9));			//Track1 Data
-							else if (CardData.ll())
-								Encoder.s(p2,GetFieldName(10),GetFieldValue(10));			//Track2 Data
-							p2.E("</trackData>\n");
+						p2.Append("<payment>\n");
+						if (isRetail) {
+							p2.Append("<trackData>\n");
+							if (CardData.HasTrack1())
+								Encoder.WriteElement(p2,GetFieldName(9),GetFieldValue(9));			//Track1 Data
+							else if (CardData.HasTrack2())
+								Encoder.WriteElement(p2,GetFieldName(10),GetFieldValue(10));			//Track2 Data
+							p2.Append("</trackData>\n");
 						}
 						else {
-							p3.s();
-							Encoder.s(p3,GetFieldName(4),GetFieldValue(4));			//CardNumber
-							Encoder.s(p3,GetFieldName(2),FormatExpirationDate(2));			//ExpDate
-							Encoder.s(p2,"creditCard",p3.N());
+							p3.Clear();
+							Encoder.WriteElement(p3,GetFieldName(4),GetFieldValue(4));			//CardNumber
+							Encoder.WriteElement(p3,GetFieldName(2),FormatExpirationDate(2));			//ExpDate
+							Encoder.WriteElement(p2,"creditCard",p3.GetText());
 						}
-						p2.E("</payment>\n");
-						if (this.ab() == 3)
-							Encoder.s(p2,GetFieldName(42),GetFieldValue(42));			//TransId
+						p2.Append("</payment>\n");
+						if (this.GetTransactionType() == 3)
+							Encoder.WriteElement(p2,GetFieldName(42),GetFieldValue(42));			//TransId
 						break;
 					case 2:
-						if (splitTenderBuffer.F() > 0)
-							Encoder.s(p2,"splitTenderId",NO());			//SplitTenderId
+						if (authNetSplitTenderId.GetLength() > 0)
+							Encoder.WriteElement(p2,"splitTenderId",GetAuthNetSplitTenderId());			//SplitTenderId
 						else
-							Encoder.s(p2,GetFieldName(42),GetFieldValue(42));			//TransId
-						p3.s();
-						Encoder.s(p3,GetFieldName(40),GetFieldValue(40));   //InvoiceNumber	
-						Encoder.s(p3,GetFieldName(39),GetFieldValue(39));   //Description
-						Encoder.s(p2,"order",p3.N());
+							Encoder.WriteElement(p2,GetFieldName(42),GetFieldValue(42));			//TransId
+						p3.Clear();
+						Encoder.WriteElement(p3,GetFieldName(40),GetFieldValue(40));   //InvoiceNumber	
+						Encoder.WriteElement(p3,GetFieldName(39),GetFieldValue(39));   //Description
+						Encoder.WriteElement(p2,"order",p3.GetText());
 						break;
 
 					case 6 :
-						p2.E("<payment>\n");
-						if (cardPresent) {
-							p2.E("<trackData>\n");
-							if (CardData.lE())
-								Encoder.s(p2,GetFieldName(9),GetFieldValue(9));			//Track1 Data
-							else if (CardData.ll())
-								Encoder.s(p2,GetFieldName(10),GetFieldValue(10));			//Track2 Data
-							p2.E("</trackData>\n");
+						p2.Append("<payment>\n");
+						if (isRetail) {
+							p2.Append("<trackData>\n");
+							if (CardData.HasTrack1())
+								Encoder.WriteElement(p2,GetFieldName(9),GetFieldValue(9));			//Track1 Data
+							else if (CardData.HasTrack2())
+								Encoder.WriteElement(p2,GetFieldName(10),GetFieldValue(10));			//Track2 Data
+							p2.Append("</trackData>\n");
 						}
 						else {
-							p3.s();
-							Encoder.s(p3,GetFieldName(4),GetFieldValue(4));			//CardNumber
-							Encoder.s(p3,GetFieldName(2),FormatExpirationDate(2));			//ExpDate
-							Encoder.s(p2,"creditCard",p3.N());
+							p3.Clear();
+							Encoder.WriteElement(p3,GetFieldName(4),GetFieldValue(4));			//CardNumber
+							Encoder.WriteElement(p3,GetFieldName(2),FormatExpirationDate(2));			//ExpDate
+							Encoder.WriteElement(p2,"creditCard",p3.GetText());
 						}
-						p2.E("</payment>\n");
+						p2.Append("</payment>\n");
 
-						Encoder.s(p2,GetFieldName(41),GetFieldValue(41));			//Approval Code	
+						Encoder.WriteElement(p2,GetFieldName(41),GetFieldValue(41));			//Approval Code	
 
-						p3.s();
-						Encoder.s(p3,GetFieldName(40),GetFieldValue(40));			//InvoiceNumber	
-						Encoder.s(p3,GetFieldName(39),GetFieldValue(39));			//Description
-						Encoder.s(p2,"order",p3.N());
+						p3.Clear();
+						Encoder.WriteElement(p3,GetFieldName(40),GetFieldValue(40));			//InvoiceNumber	
+						Encoder.WriteElement(p3,GetFieldName(39),GetFieldValue(39));			//Description
+						Encoder.WriteElement(p2,"order",p3.GetText());
 						break;
 
 					case 0:
 					case 1:
-						p2.E("<payment>\n");
-						if (cardPresent) {
-							p2.E("<trackData>\n");
-							if (CardData.lE())
-								Encoder.s(p2,GetFieldName(9),GetFieldValue(9));			//Track1 Data
-							else if (CardData.ll())
-								Encoder.s(p2,GetFieldName(10),GetFieldValue(10));			//Track2 Data
-							p2.E("</trackData>\n");
+						p2.Append("<payment>\n");
+						if (isRetail) {
+							p2.Append("<trackData>\n");
+							if (CardData.HasTrack1())
+								Encoder.WriteElement(p2,GetFieldName(9),GetFieldValue(9));			//Track1 Data
+							else if (CardData.HasTrack2())
+								Encoder.WriteElement(p2,GetFieldName(10),GetFieldValue(10));			//Track2 Data
+							p2.Append("</trackData>\n");
 						}
 						else {
-							p3.s();
-							Encoder.s(p3,GetFieldName(4),GetFieldValue(4));			//CardNumber
-							Encoder.s(p3,GetFieldName(2),FormatExpirationDate(2));			//ExpDate
-							Encoder.s(p3,GetFieldName(5),GetFieldValue(5));			//CardCode
-							Encoder.s(p2,"creditCard",p3.N());
+							p3.Clear();
+							Encoder.WriteElement(p3,GetFieldName(4),GetFieldValue(4));			//CardNumber
+							Encoder.WriteElement(p3,GetFieldName(2),FormatExpirationDate(2));			//ExpDate
+							Encoder.WriteElement(p3,GetFieldName(5),GetFieldValue(5));			//CardCode
+							Encoder.WriteElement(p2,"creditCard",p3.GetText());
 						}
-						p2.E("</payment>\n");
-						if (splitTenderBuffer.F() > 0)
-							Encoder.s(p2,"splitTenderId",NO());			//SplitTenderId
-						p3.s();
-						Encoder.s(p3,GetFieldName(40),GetFieldValue(40));   //InvoiceNumber	
-						Encoder.s(p3,GetFieldName(39),GetFieldValue(39));   //Description
-						Encoder.s(p2,"order",p3.N());
+						p2.Append("</payment>\n");
+						if (authNetSplitTenderId.GetLength() > 0)
+							Encoder.WriteElement(p2,"splitTenderId",GetAuthNetSplitTenderId());			//SplitTenderId
+						p3.Clear();
+						Encoder.WriteElement(p3,GetFieldName(40),GetFieldValue(40));   //InvoiceNumber	
+						Encoder.WriteElement(p3,GetFieldName(39),GetFieldValue(39));   //Description
+						Encoder.WriteElement(p2,"order",p3.GetText());
 
-						if (base.x(this.K()) > 0) {
-							lineItems.LoadLevel3Xml(this.K());
+						if (base.LengthOf(this.GetLevel3Aggregate()) > 0) {
+							lineItems.LoadLevel3Xml(this.GetLevel3Aggregate());
 							TextBuffer p0;
-							p2.E("<lineItems>\n");
+							p2.Append("<lineItems>\n");
 							for(int p9 = 0; p9 < lineItems.GetLineItemCount(); p9++) {
 								p0 = new TextBuffer();
-								Encoder.s(p0,GetLevel3FieldName(6),GetLevel3FieldValue(p9,6));			//ID
-								Encoder.s(p0,GetLevel3FieldName(2),GetLevel3FieldValue(p9,2));			//Name
-								Encoder.s(p0,GetLevel3FieldName(3),GetLevel3FieldValue(p9,3));			//Description
-								Encoder.s(p0,GetLevel3FieldName(0),GetLevel3FieldValue(p9,0));			//Qty
-								Encoder.s(p0,GetLevel3FieldName(5),GetLevel3FieldValue(p9,5));			//UnitPrice
-								Encoder.s(p2,"lineItem",p0.N());
+								Encoder.WriteElement(p0,GetLevel3FieldName(6),GetLevel3FieldValue(p9,6));			//ID
+								Encoder.WriteElement(p0,GetLevel3FieldName(2),GetLevel3FieldValue(p9,2));			//Name
+								Encoder.WriteElement(p0,GetLevel3FieldName(3),GetLevel3FieldValue(p9,3));			//Description
+								Encoder.WriteElement(p0,GetLevel3FieldName(0),GetLevel3FieldValue(p9,0));			//Qty
+								Encoder.WriteElement(p0,GetLevel3FieldName(5),GetLevel3FieldValue(p9,5));			//UnitPrice
+								Encoder.WriteElement(p2,"lineItem",p0.GetText());
 							}
-							p2.E("</lineItems>\n");
+							p2.Append("</lineItems>\n");
 						}
 
 						TextBuffer p5 = new TextBuffer();
 
-						if (base.x(this.F()) > 0) {
-							Level3Data.ReadXml(this.F());
-							p5.s();
-							Encoder.s(p5,GetLevel2FieldName(1),GetLevel2FieldValue(1));			//Tax
-							Encoder.s(p2,"tax",p5.N());
-							p5.s();
-							Encoder.s(p5,GetLevel2FieldName(5),GetLevel2FieldValue(5));			//Duty
-							Encoder.s(p2,"duty",p5.N());
-							p5.s();
-							Encoder.s(p5,GetLevel2FieldName(6),GetLevel2FieldValue(6));			//Shipping		 
-							Encoder.s(p2,"shipping",p5.N());
-							Encoder.s(p2,GetLevel2FieldName(2),GetLevel2FieldValue(2));			//Installment
-							Encoder.s(p2,GetLevel2FieldName(0),GetLevel2FieldValue(0));			//PurchaseOrderNumber
+						if (base.LengthOf(this.GetLevel2Aggregate()) > 0) {
+							level2Data.ReadXml(this.GetLevel2Aggregate());
+							p5.Clear();
+							Encoder.WriteElement(p5,GetLevel2FieldName(1),GetLevel2FieldValue(1));			//Tax
+							Encoder.WriteElement(p2,"tax",p5.GetText());
+							p5.Clear();
+							Encoder.WriteElement(p5,GetLevel2FieldName(5),GetLevel2FieldValue(5));			//Duty
+							Encoder.WriteElement(p2,"duty",p5.GetText());
+							p5.Clear();
+							Encoder.WriteElement(p5,GetLevel2FieldName(6),GetLevel2FieldValue(6));			//Shipping		 
+							Encoder.WriteElement(p2,"shipping",p5.GetText());
+							Encoder.WriteElement(p2,GetLevel2FieldName(2),GetLevel2FieldValue(2));			//Installment
+							Encoder.WriteElement(p2,GetLevel2FieldName(0),GetLevel2FieldValue(0));			//PurchaseOrderNumber
 						}					
 
-						p3.s();
-						Encoder.s(p3,GetFieldName(13),GetFieldValue(13));			//Email
-						Encoder.s(p3,GetFieldName(22),GetFieldValue(22));			//EmailReceipt
-						Encoder.s(p2,"customer",p3.N());
+						p3.Clear();
+						Encoder.WriteElement(p3,GetFieldName(13),GetFieldValue(13));			//Email
+						Encoder.WriteElement(p3,GetFieldName(22),GetFieldValue(22));			//EmailReceipt
+						Encoder.WriteElement(p2,"customer",p3.GetText());
 
-						p3.s();
-						Encoder.s(p3,GetFieldName(14),GetFieldValue(14));
-						Encoder.s(p3,GetFieldName(15),GetFieldValue(15));
-						Encoder.s(p3,GetFieldName(16),GetFieldValue(16));
-						Encoder.s(p3,GetFieldName(18),GetFieldValue(18));
-						Encoder.s(p3,GetFieldName(19),GetFieldValue(19));
-						Encoder.s(p3,GetFieldName(20),GetFieldValue(20));
-						Encoder.s(p3,GetFieldName(21),GetFieldValue(21));
-						Encoder.s(p3,GetFieldName(23),GetFieldValue(23));
-						Encoder.s(p3,GetFieldName(24),GetFieldValue(24));
-						Encoder.s(p2,"billTo",p3.N());
+						p3.Clear();
+						Encoder.WriteElement(p3,GetFieldName(14),GetFieldValue(14));
+						Encoder.WriteElement(p3,GetFieldName(15),GetFieldValue(15));
+						Encoder.WriteElement(p3,GetFieldName(16),GetFieldValue(16));
+						Encoder.WriteElement(p3,GetFieldName(18),GetFieldValue(18));
+						Encoder.WriteElement(p3,GetFieldName(19),GetFieldValue(19));
+						Encoder.WriteElement(p3,GetFieldName(20),GetFieldValue(20));
+						Encoder.WriteElement(p3,GetFieldName(21),GetFieldValue(21));
+						Encoder.WriteElement(p3,GetFieldName(23),GetFieldValue(23));
+						Encoder.WriteElement(p3,GetFieldName(24),GetFieldValue(24));
+						Encoder.WriteElement(p2,"billTo",p3.GetText());
 
-						p3.s();
-						Encoder.s(p3,GetFieldName(25),GetFieldValue(25));
-						Encoder.s(p3,GetFieldName(26),GetFieldValue(26));
-						Encoder.s(p3,GetFieldName(27),GetFieldValue(27));
-						Encoder.s(p3,GetFieldName(29),GetFieldValue(29));
-						Encoder.s(p3,GetFieldName(30),GetFieldValue(30));
-						Encoder.s(p3,GetFieldName(31),GetFieldValue(31));
-						Encoder.s(p3,GetFieldName(32),GetFieldValue(32));
+						p3.Clear();
+						Encoder.WriteElement(p3,GetFieldName(25),GetFieldValue(25));
+						Encoder.WriteElement(p3,GetFieldName(26),GetFieldValue(26));
+						Encoder.WriteElement(p3,GetFieldName(27),GetFieldValue(27));
+						Encoder.WriteElement(p3,GetFieldName(29),GetFieldValue(29));
+						Encoder.WriteElement(p3,GetFieldName(30),GetFieldValue(30));
+						Encoder.WriteElement(p3,GetFieldName(31),GetFieldValue(31));
+						Encoder.WriteElement(p3,GetFieldName(32),GetFieldValue(32));
 						
-						Encoder.s(p2,"shipTo",p3.N());
+						Encoder.WriteElement(p2,"shipTo",p3.GetText());
 						break;
 				}
 			}
 			else {
-				if (splitTenderBuffer.F() > 0)
-					Encoder.s(p2,"splitTenderId",NO());			//SplitTenderId
+				if (authNetSplitTenderId.GetLength() > 0)
+					Encoder.WriteElement(p2,"splitTenderId",GetAuthNetSplitTenderId());			//SplitTenderId
 				else 
-					Encoder.s(p2,GetFieldName(42),GetFieldValue(42));			//TransId
+					Encoder.WriteElement(p2,GetFieldName(42),GetFieldValue(42));			//TransId
 			}
 
-			if (cardPresent) {
-				p3.s();
-				Encoder.s(p3,"marketType","2");
-				Encoder.s(p3,"deviceType",(base.x(aO()) > 0) ? aO() : "4");
+			if (isRetail) {
+				p3.Clear();
+				Encoder.WriteElement(p3,"marketType","2");
+				Encoder.WriteElement(p3,"deviceType",(base.LengthOf(GetTerminalType()) > 0) ? GetTerminalType() : "4");
 
-				Encoder.s(p2,"retail",p3.N());
+				Encoder.WriteElement(p2,"retail",p3.GetText());
 			}
 
-			p2.E("<transactionSettings>\n");			
+			p2.Append("<transactionSettings>\n");			
 
-			p3.s();
-			Encoder.s(p3,"settingName",GetFieldName(43));
-			Encoder.s(p3,"settingValue",GetFieldValue(43));
-			Encoder.s(p2,"setting",p3.N());
+			p3.Clear();
+			Encoder.WriteElement(p3,"settingName",GetFieldName(43));
+			Encoder.WriteElement(p3,"settingValue",GetFieldValue(43));
+			Encoder.WriteElement(p2,"setting",p3.GetText());
 
-			p3.s();
-			Encoder.s(p3,"settingName",GetFieldName(44));
-			Encoder.s(p3,"settingValue",GetFieldValue(44));
-			Encoder.s(p2,"setting",p3.N());
+			p3.Clear();
+			Encoder.WriteElement(p3,"settingName",GetFieldName(44));
+			Encoder.WriteElement(p3,"settingValue",GetFieldValue(44));
+			Encoder.WriteElement(p2,"setting",p3.GetText());
 
-			p2.E("</transactionSettings>\n");			
-			p2.E("<userFields>\n");			
-			for (int p9 = 0; p9 < ResponseKeys.o(); p9++) {
-				p3.s();
-				Encoder.s(p3,"name",this.GetResponseKey(p9));
-				Encoder.s(p3,"value",this.GetResponseValue(p9));
-				Encoder.s(p2,"userField",p3.N());
+			p2.Append("</transactionSettings>\n");			
+			p2.Append("<userFields>\n");			
+			for (int p9 = 0; p9 < ExtraFieldNames.GetCount(); p9++) {
+				p3.Clear();
+				Encoder.WriteElement(p3,"name",this.GetExtraFieldName(p9));
+				Encoder.WriteElement(p3,"value",this.GetExtraFieldValue(p9));
+				Encoder.WriteElement(p2,"userField",p3.GetText());
 			}
-			p2.E("</userFields>\n");			
+			p2.Append("</userFields>\n");			
 
-			p2.E("</transactionRequest>\n");
-			p2.E("</createTransactionRequest>");
+			p2.Append("</transactionRequest>\n");
+			p2.Append("</createTransactionRequest>");
 			
-			xA("text/xml");		
-			xU(p2.M());
+			SetRequestContentType("text/xml");		
+			SetRequestBody(p2.GetText());
 			ExecuteRequest();
 
 			AddPathSegment(response.GetData());
 
-			try { CF(GetProperty("/createTransactionResponse/transactionResponse/splitTenderId")); } catch (System.Exception p4) {}
+			try { SetAuthNetSplitTenderId(GetProperty("/createTransactionResponse/transactionResponse/splitTenderId")); } catch (System.Exception p4) {}
 
 			return r;
 		}
@@ -679,22 +679,22 @@ namespace PaymentGateway {
 			AddRequestFields(false);
 			AddLevel2Fields(false);
 
-			if (itemsBuffer.F() > 0) {
+			if (level3Aggregate.GetLength() > 0) {
 				TextBuffer p3 = new TextBuffer();
-				p3.s();
-				u((ab() == 4) ? "ccCreditService_purchasingLevel" : "ccCaptureService_purchasingLevel", "3");
-				lineItems.LoadLevel3Xml(itemsBuffer.N());
+				p3.Clear();
+				AddFormField((GetTransactionType() == 4) ? "ccCreditService_purchasingLevel" : "ccCaptureService_purchasingLevel", "3");
+				lineItems.LoadLevel3Xml(level3Aggregate.GetText());
 				for (int p9 = 0; p9 < lineItems.GetLineItemCount(); p9++) {
-					for (int p8 = 0; p8 < base.History.o(); p8++) {
-						if (base.x(GetLevel3FieldValue(p9,p8)) > 0) {
-							p3.w(GetLevel3FieldName(p8));
-							p3.p(p9 + 1);
-							u(p3.N(),GetLevel3FieldValue(p9,p8));
+					for (int p8 = 0; p8 < base.LineItemFieldMap.GetCount(); p8++) {
+						if (base.LengthOf(GetLevel3FieldValue(p9,p8)) > 0) {
+							p3.Set(GetLevel3FieldName(p8));
+							p3.Append(p9 + 1);
+							AddFormField(p3.GetText(),GetLevel3FieldValue(p9,p8));
 						}
 					}
 				}
 				for (int p9 = 0; p9 < lineItems.GetSpecialFieldCount(); p9++) {
-					u(lineItems.GetSpecialFieldName(p9), lineItems.GetSpecialFieldValue(p9));
+					AddFormField(lineItems.GetSpecialFieldName(p9), lineItems.GetSpecialFieldValue(p9));
 				}
 			}
 
@@ -709,7 +709,7 @@ namespace PaymentGateway {
 			int r = 0;
 
 			AddRequestFields(false);
-			u("tender_type","CARD");
+			AddFormField("tender_type","CARD");
 			AddLevel2Fields(false);
 
 			try{ExecuteOrSend();}catch(CodedException mr){}
@@ -722,35 +722,35 @@ namespace PaymentGateway {
 		protected internal int ProcessDebit() {
 			int r = 0;
 			TextBuffer p9 = new TextBuffer();
-			p9.w(FindResponseValue("PAYMENT_TYPE"));
+			p9.Set(FindExtraFieldValue("PAYMENT_TYPE"));
 
-			if (base.x(GetFieldValue(12)) > 0 || base.x(GetFieldValue(11)) > 0) {
-				this.SetParameter("PAYMENT_TYPE","DEBIT");
-				LoadParameters(ParameterList);
+			if (base.LengthOf(GetFieldValue(12)) > 0 || base.LengthOf(GetFieldValue(11)) > 0) {
+				this.AddSpecialField("PAYMENT_TYPE","DEBIT");
+				LoadExtraFields(SpecialFields);
 			}
 
-			if (CardData.lE()) {
-				if (((CardCore)CardData).r()) {
+			if (CardData.HasTrack1()) {
+				if (CardData.IsEncrypted()) {
 					//ENCRYPTED
-					u("TRACK1_ENC",GetFieldValue(9));
-					u("TRACK1_EDL",aD());
-					u("KSN",ar());
+					AddFormField("TRACK1_ENC",GetFieldValue(9));
+					AddFormField("TRACK1_EDL",GetBluePayPreEncryptedTrackLength());
+					AddFormField("KSN",GetBluePayKSN());
 				}
 				else {
 					//UNENCRYPTED
-					u("SWIPE",GetFieldValue(9));
+					AddFormField("SWIPE",GetFieldValue(9));
 				}
 			}
-			else if (CardData.ll()) {
-				if (((CardCore)CardData).r()) {
+			else if (CardData.HasTrack2()) {
+				if (CardData.IsEncrypted()) {
 					//ENCRYPTED
-					u("TRACK2_ENC",GetFieldValue(10));
-					u("TRACK2_EDL",aD());
-					u("KSN",ar());
+					AddFormField("TRACK2_ENC",GetFieldValue(10));
+					AddFormField("TRACK2_EDL",GetBluePayPreEncryptedTrackLength());
+					AddFormField("KSN",GetBluePayKSN());
 				}
 				else {
 					//UNENCRYPTED
-					u("TRACK2",GetFieldValue(10));
+					AddFormField("TRACK2",GetFieldValue(10));
 				}
 			}
 
@@ -758,23 +758,23 @@ namespace PaymentGateway {
 			AddLevel2Fields(false);
 
 			HashBuilder pe = new HashBuilder();
-			pe.E(GetFieldValue(1));
-			pe.E(GetFieldValue(0));
-			pe.E(GetFieldValue(35));
-			pe.E(GetFieldValue(36));
-			pe.E(GetFieldValue(42));
-			pe.E(GetFieldValue(14));
-			pe.E(GetFieldValue(4));
-			pe.A();
-			pe.T();
-			pe.Y();
-			u("TAMPER_PROOF_SEAL",pe.N());
+			pe.AppendText(GetFieldValue(1));
+			pe.AppendText(GetFieldValue(0));
+			pe.AppendText(GetFieldValue(35));
+			pe.AppendText(GetFieldValue(36));
+			pe.AppendText(GetFieldValue(42));
+			pe.AppendText(GetFieldValue(14));
+			pe.AppendText(GetFieldValue(4));
+			pe.ComputeMd5();
+			pe.EncodeHex();
+			pe.MakeUpper();
+			AddFormField("TAMPER_PROOF_SEAL",pe.GetText());
 
-			if (base.x(GetTerminalId()) > 0) {
-				u("USER_ID",GetTerminalId());
+			if (base.LengthOf(GetTerminalId()) > 0) {
+				AddFormField("USER_ID",GetTerminalId());
 			}
 			
-			this.SetParameter("PAYMENT_TYPE",p9.N());
+			this.AddSpecialField("PAYMENT_TYPE",p9.GetText());
 			try{ExecuteOrSend();}catch(CodedException mr){}
 			CompleteDebit(response.GetData());
 			
@@ -787,9 +787,9 @@ namespace PaymentGateway {
 			AddNameValue(response.GetData());
 			response.WriteFields();	
 			
-			if (E(response.GetCardCode(),"1") != 0) {
-				response.SetPin(response.GetRoutingNumber());	
-				response.SetTrack2(response.GetCardCode());
+			if (CompareIgnoreCase(response.GetCode(),"1") != 0) {
+				response.SetErrorText(response.GetText());	
+				response.SetErrorCode(response.GetCode());
 			}
 
 			return r;
@@ -797,18 +797,18 @@ namespace PaymentGateway {
 
 		protected internal int SubmitTaxExemptTransaction() {
 			int r = 0;
-			if (ab() == 3 || ab() == 5 || ab() == 2) {
-				CardData.J();
+			if (GetTransactionType() == 3 || GetTransactionType() == 5 || GetTransactionType() == 2) {
+				CardData.Clear();
 				BillingAddressData.ClearFields();
-				Config.Reset();
-				this.F("");
-				if(ab() != 2) this.x("");
+				shippingInfo.Reset();
+				this.SetTransactionDesc("");
+				if(GetTransactionType() != 2) this.LengthOf("");
 			}
 
 			AddRequestFields(false);
 			AddLevel2Fields(false);
-			if (Level3Data.GetTaxExempt() == 1) {
-				u("taxexempt",BuildLevel2Flag(true));			
+			if (level2Data.GetTaxExempt() == 1) {
+				AddFormField("taxexempt",BuildLevel2Flag(true));			
 			}
 			this.ExecuteOrSend();
 			AddNameValue(response.GetData());

@@ -10,31 +10,31 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer xml = new TextBuffer();
-			xml.E("<?xml version=\"1.0\" encoding=\"UTF-8\" ?> \n");
-			xml.E("<EngineDocList>\n");
-			xml.E("  <DocVersion DataType=\"String\">1.0</DocVersion>\n");
-			xml.E("  <EngineDoc>\n");
-			xml.E("    <ContentType DataType=\"String\">OrderFormDoc</ContentType>\n");
-			xml.E("    <User>");
+			xml.Append("<?xml version=\"1.0\" encoding=\"UTF-8\" ?> \n");
+			xml.Append("<EngineDocList>\n");
+			xml.Append("  <DocVersion DataType=\"String\">1.0</DocVersion>\n");
+			xml.Append("  <EngineDoc>\n");
+			xml.Append("    <ContentType DataType=\"String\">OrderFormDoc</ContentType>\n");
+			xml.Append("    <User>");
 
 			AppendField(xml, "Alias", GetMerchantAlias(), "String");
 			AppendField(xml, "ClientId", GetTerminalId(), "S32");
 			AppendField(xml, GetFieldName(0), GetFieldValue(0), "String");
 			AppendField(xml, GetFieldName(1), GetFieldValue(1), "String");
-			xml.E("    </User>\n");
+			xml.Append("    </User>\n");
 
-			xml.E("    <Instructions>\n");
-			xml.E("      <Pipeline DataType=\"String\">Payment</Pipeline>\n");
-			xml.E("    </Instructions>\n");
+			xml.Append("    <Instructions>\n");
+			xml.Append("      <Pipeline DataType=\"String\">Payment</Pipeline>\n");
+			xml.Append("    </Instructions>\n");
 
-			xml.E("    <OrderFormDoc>\n");
+			xml.Append("    <OrderFormDoc>\n");
 			TextBuffer mode = new TextBuffer();
-			mode.w(GetFieldValue(44));
-			if (base.x(base.FindResponseValue("Mode")) > 0)
-				mode.w(base.FindResponseValue("Mode"));
+			mode.Set(GetFieldValue(44));
+			if (base.LengthOf(base.FindExtraFieldValue("Mode")) > 0)
+				mode.Set(base.FindExtraFieldValue("Mode"));
 
-			AppendField(xml, GetFieldName(44), mode.N(), "String");
-			if (ab() == 2 || ab() == 5 || ab() == 3)
+			AppendField(xml, GetFieldName(44), mode.GetText(), "String");
+			if (GetTransactionType() == 2 || GetTransactionType() == 5 || GetTransactionType() == 3)
 			{
 				AppendField(xml, GetFieldName(42), GetFieldValue(42), "String");
 			}
@@ -42,20 +42,20 @@ namespace PaymentGateway
 			{
 				AppendField(xml, GetFieldName(38), GetFieldValue(38), "String");
 
-				xml.E("      <Consumer>\n");
+				xml.Append("      <Consumer>\n");
 				AppendField(xml, GetFieldName(22), GetFieldValue(22), "String");
-				xml.E("        <PaymentMech>\n");
-				xml.E("          <Type DataType=\"String\">CreditCard</Type>\n");
-				xml.E("          <CreditCard>\n");
+				xml.Append("        <PaymentMech>\n");
+				xml.Append("          <Type DataType=\"String\">CreditCard</Type>\n");
+				xml.Append("          <CreditCard>\n");
 
-				if (((CardCore)CardData).J())
+				if (CardData.IsKeyed())
 				{
 					AppendField(xml, GetFieldName(4), GetFieldValue(4), "String");
 					AppendField(xml, GetFieldName(2), FormatExpirationDate(2), "ExpirationDate");
 					AppendField(xml, GetFieldName(6), GetFieldValue(6), "String");
 					AppendField(xml, GetFieldName(5), GetFieldValue(5), "String");
 					AppendField(xml, GetFieldName(8), GetFieldValue(8), "S32");
-					AppendField(xml, "IssueNum", Ns(), "String");
+					AppendField(xml, "IssueNum", GetCardIssueNumber(), "String");
 				}
 				else
 				{
@@ -63,22 +63,22 @@ namespace PaymentGateway
 					AppendField(xml, GetFieldName(10), GetFieldValue(10), "String");
 				}
 
-				if (base.x(Na()) > 0 && base.x(NF()) > 0)
+				if (base.LengthOf(GetCardStartMonth()) > 0 && base.LengthOf(GetCardStartYear()) > 0)
 				{
 					TextBuffer startDate = new TextBuffer();
-					startDate.w(Na());
-					startDate.E("/");
-					startDate.E(NF());
-					AppendField(xml, "StartDate", startDate.N(), "StartDate");
+					startDate.Set(GetCardStartMonth());
+					startDate.Append("/");
+					startDate.Append(GetCardStartYear());
+					AppendField(xml, "StartDate", startDate.GetText(), "StartDate");
 				}
 
-				xml.E("          </CreditCard>\n");
-				xml.E("        </PaymentMech>\n");
+				xml.Append("          </CreditCard>\n");
+				xml.Append("        </PaymentMech>\n");
 
 				if (!IsBillToEmpty() || !IsAddressEmpty())
 				{
-					xml.E("        <BillTo>\n");
-					xml.E("          <Location>\n");
+					xml.Append("        <BillTo>\n");
+					xml.Append("          <Location>\n");
 					AppendField(xml, GetFieldName(22), GetFieldValue(22), "String");
 					AppendField(xml, GetFieldName(13), GetFieldValue(13), "String");
 					AppendField(xml, GetFieldName(24), GetFieldValue(24), "String");
@@ -86,7 +86,7 @@ namespace PaymentGateway
 
 					if (!IsAddressEmpty())
 					{
-						xml.E("            <Address>\n");
+						xml.Append("            <Address>\n");
 						AppendField(xml, GetFieldName(16), GetFieldValue(16), "String");
 						AppendField(xml, GetFieldName(17), GetFieldValue(17), "String");
 						AppendField(xml, GetFieldName(20), GetFieldValue(20), "String");
@@ -96,23 +96,23 @@ namespace PaymentGateway
 						AppendField(xml, GetFieldName(15), GetFieldValue(15), "String");
 						AppendField(xml, GetFieldName(7), GetFieldValue(7), "String");
 						AppendField(xml, GetFieldName(21), GetFieldValue(21), "String");
-						xml.E("            </Address>\n");
+						xml.Append("            </Address>\n");
 					}
 
-					xml.E("          </Location>\n");
-					xml.E("        </BillTo>\n");
+					xml.Append("          </Location>\n");
+					xml.Append("        </BillTo>\n");
 				}
 
 				if (!IsShipToEmpty() || !IsShipToAddressEmpty())
 				{
-					xml.E("        <ShipTo>\n");
-					xml.E("          <Location>\n");
+					xml.Append("        <ShipTo>\n");
+					xml.Append("          <Location>\n");
 					AppendField(xml, GetFieldName(33), GetFieldValue(33), "String");
 					AppendField(xml, GetFieldName(34), GetFieldValue(34), "String");
 
 					if (!IsShipToAddressEmpty())
 					{
-						xml.E("            <Address>\n");
+						xml.Append("            <Address>\n");
 						AppendField(xml, GetFieldName(27), GetFieldValue(27), "String");
 						AppendField(xml, GetFieldName(28), GetFieldValue(28), "String");
 						AppendField(xml, GetFieldName(31), GetFieldValue(31), "String");
@@ -121,24 +121,24 @@ namespace PaymentGateway
 						AppendField(xml, GetFieldName(25), GetFieldValue(25), "String");
 						AppendField(xml, GetFieldName(26), GetFieldValue(26), "String");
 						AppendField(xml, GetFieldName(32), GetFieldValue(32), "String");
-						xml.E("            </Address>\n");
+						xml.Append("            </Address>\n");
 					}
 
-					xml.E("          </Location>\n");
-					xml.E("        </ShipTo>\n");
+					xml.Append("          </Location>\n");
+					xml.Append("        </ShipTo>\n");
 				}
 
-				xml.E("      </Consumer>\n");
+				xml.Append("      </Consumer>\n");
 			}
 
-			if (base.x(K()) > 0)
+			if (base.LengthOf(GetLevel3Aggregate()) > 0)
 			{
-				xml.E("      <OrderItemList>\n");
-				lineItems.LoadLevel3Xml(K());
+				xml.Append("      <OrderItemList>\n");
+				lineItems.LoadLevel3Xml(GetLevel3Aggregate());
 
 				for (int i = 0; i < lineItems.GetLineItemCount(); i++)
 				{
-					xml.E("        <OrderItem>\n");
+					xml.Append("        <OrderItem>\n");
 					AppendField(xml, GetLevel3FieldName(1), GetLevel3FieldValue(i, 1), "String");
 					AppendField(xml, GetLevel3FieldName(3), GetLevel3FieldValue(i, 3), "String");
 					AppendField(xml, GetLevel3FieldName(7), GetLevel3FieldValue(i, 7), "Money");
@@ -154,30 +154,30 @@ namespace PaymentGateway
 					AppendField(xml, GetLevel3FieldName(9), GetLevel3FieldValue(i, 9), "Money");
 					AppendField(xml, GetLevel3FieldName(5), GetLevel3FieldValue(i, 5), "Money");
 					AppendField(xml, GetLevel3FieldName(4), GetLevel3FieldValue(i, 4), "String");
-					xml.E("        </OrderItem>\n");
+					xml.Append("        </OrderItem>\n");
 				}
 
-				xml.E("      </OrderItemList>\n");
+				xml.Append("      </OrderItemList>\n");
 			}
 
-			xml.E("      <Transaction>\n");
+			xml.Append("      <Transaction>\n");
 			AppendField(xml, GetFieldName(40), GetFieldValue(40), "String");
 			AppendField(xml, GetFieldName(35), GetFieldValue(35), "String");
 			AppendField(xml, GetFieldName(39), GetFieldValue(39), "String");
-			if (ab() == 6)
+			if (GetTransactionType() == 6)
 			{
 				AppendField(xml, GetFieldName(41), GetFieldValue(41), "String");
 			}
 
-			if (cardPresent)
+			if (isRetail)
 			{
-				if (base.x(NM()) > 0)
+				if (base.LengthOf(GetCardholderPresentCode()) > 0)
 				{
-					AppendField(xml, "CardholderPresentCode", NM(), "S32");
+					AppendField(xml, "CardholderPresentCode", GetCardholderPresentCode(), "S32");
 				}
 				else
 				{
-					if (((CardCore)CardData).J())
+					if (CardData.IsKeyed())
 					{
 						AppendField(xml, "CardholderPresentCode", "14", "S32");
 					}
@@ -189,46 +189,46 @@ namespace PaymentGateway
 			}
 			else
 			{
-				AppendField(xml, "CardholderPresentCode", NM(),
+				AppendField(xml, "CardholderPresentCode", GetCardholderPresentCode(),
 					"S32");
 			}
 
-			if (base.x(Q()) > 0)
+			if (base.LengthOf(GetTransactionAmount()) > 0)
 			{
-				xml.E("        <CurrentTotals>\n");
-				xml.E("          <Totals>\n");
+				xml.Append("        <CurrentTotals>\n");
+				xml.Append("          <Totals>\n");
 				AppendField(xml, GetFieldName(36), GetFieldValue(36), "Money");
 
-				if (base.x(F()) > 0)
+				if (base.LengthOf(GetLevel2Aggregate()) > 0)
 				{
-					Level3Data.ReadXml(F());
+					level2Data.ReadXml(GetLevel2Aggregate());
 					AppendField(xml, GetLevel2FieldName(5), GetLevel2FieldValue(5), "Money");
 					AppendField(xml, GetLevel2FieldName(6), GetLevel2FieldValue(6), "Money");
 					AppendField(xml, GetLevel2FieldName(1), GetLevel2FieldValue(1), "Money");
 				}
 
-				xml.E("          </Totals>\n");
-				xml.E("        </CurrentTotals>\n");
+				xml.Append("          </Totals>\n");
+				xml.Append("        </CurrentTotals>\n");
 			}
 
-			if (base.x(F()) > 0)
+			if (base.LengthOf(GetLevel2Aggregate()) > 0)
 			{
 				AppendField(xml, GetLevel2FieldName(0), GetLevel2FieldValue(0), "String");
 				AppendField(xml, GetLevel2FieldName(2), ConvertBoolFlag(GetLevel2FieldValue(2)), "S32");
 			}
 
-			xml.E("      </Transaction>\n");
-			xml.E("    </OrderFormDoc>\n");
-			xml.E("  </EngineDoc>\n");
-			xml.E("</EngineDocList>\n");
+			xml.Append("      </Transaction>\n");
+			xml.Append("    </OrderFormDoc>\n");
+			xml.Append("  </EngineDoc>\n");
+			xml.Append("</EngineDocList>\n");
 
-			xU(xml.M());
+			SetRequestBody(xml.GetText());
 			ExecuteRequest();
 			AddPathSegment(response.GetData());
-			if (response.Track2.K("1") && response.Pin.K("Approved."))
+			if (response.ErrorCode.EqualsText("1") && response.ErrorText.EqualsText("Approved."))
 			{
-				response.SetTrack2("");
-				response.SetPin("");
+				response.SetErrorCode("");
+				response.SetErrorText("");
 			}
 
 			return result;
@@ -237,63 +237,63 @@ namespace PaymentGateway
 		private int AppendField(TextBuffer target, string name, string value, string dataType)
 		{
 			int result = 0;
-			if (base.x(value) == 0)
+			if (base.LengthOf(value) == 0)
 				return 0;
 
 			TextBuffer element = new TextBuffer();
-			element.w("<");
-			element.E(name);
-			element.E(" DataType=\"");
-			element.E(dataType);
-			if (b(dataType, "Money") == 0)
+			element.Set("<");
+			element.Append(name);
+			element.Append(" DataType=\"");
+			element.Append(dataType);
+			if (CompareOrdinal(dataType, "Money") == 0)
 			{
-				element.E("\" Currency=\"");
-				element.E(base.x(GetCurrencyCode()) == 0 ? "840" : GetCurrencyCode());
+				element.Append("\" Currency=\"");
+				element.Append(base.LengthOf(GetCurrencyCode()) == 0 ? "840" : GetCurrencyCode());
 			}
 
-			element.E("\">");
-			element.E(SecurityElement.Escape(value));
-			element.E("</");
-			element.E(name);
-			element.E(">\n");
-			target.E(element.N());
+			element.Append("\">");
+			element.Append(SecurityElement.Escape(value));
+			element.Append("</");
+			element.Append(name);
+			element.Append(">\n");
+			target.Append(element.GetText());
 			return result;
 		}
 
 		private bool IsAddressEmpty()
 		{
-			return base.x(GetFieldValue(16)) == 0 && base.x(GetFieldValue(17)) == 0 &&
-				base.x(GetFieldValue(20)) == 0 && base.x(GetFieldValue(18)) == 0 &&
-				base.x(GetFieldValue(19)) == 0 && base.x(GetFieldValue(14)) == 0 &&
-				base.x(GetFieldValue(15)) == 0 && base.x(GetFieldValue(7)) == 0 &&
-				base.x(GetFieldValue(21)) == 0;
+			return base.LengthOf(GetFieldValue(16)) == 0 && base.LengthOf(GetFieldValue(17)) == 0 &&
+				base.LengthOf(GetFieldValue(20)) == 0 && base.LengthOf(GetFieldValue(18)) == 0 &&
+				base.LengthOf(GetFieldValue(19)) == 0 && base.LengthOf(GetFieldValue(14)) == 0 &&
+				base.LengthOf(GetFieldValue(15)) == 0 && base.LengthOf(GetFieldValue(7)) == 0 &&
+				base.LengthOf(GetFieldValue(21)) == 0;
 		}
 
 		private bool IsBillToEmpty()
 		{
-			return base.x(GetFieldValue(22)) == 0 && base.x(GetFieldValue(13)) == 0 &&
-				base.x(GetFieldValue(24)) == 0 && base.x(GetFieldValue(23)) == 0;
+			return base.LengthOf(GetFieldValue(22)) == 0 && base.LengthOf(GetFieldValue(13)) == 0 &&
+				base.LengthOf(GetFieldValue(24)) == 0 && base.LengthOf(GetFieldValue(23)) == 0;
 		}
 
 		private bool IsShipToAddressEmpty()
 		{
-			return base.x(GetFieldValue(27)) == 0 && base.x(GetFieldValue(28)) == 0 &&
-				base.x(GetFieldValue(31)) == 0 && base.x(GetFieldValue(29)) == 0 &&
-				base.x(GetFieldValue(30)) == 0 && base.x(GetFieldValue(25)) == 0 &&
-				base.x(GetFieldValue(26)) == 0 && base.x(GetFieldValue(32)) == 0;
+			return base.LengthOf(GetFieldValue(27)) == 0 && base.LengthOf(GetFieldValue(28)) == 0 &&
+				base.LengthOf(GetFieldValue(31)) == 0 && base.LengthOf(GetFieldValue(29)) == 0 &&
+				base.LengthOf(GetFieldValue(30)) == 0 && base.LengthOf(GetFieldValue(25)) == 0 &&
+				base.LengthOf(GetFieldValue(26)) == 0 && base.LengthOf(GetFieldValue(32)) == 0;
 		}
 
 		private bool IsShipToEmpty()
 		{
-			return base.x(GetFieldValue(33)) == 0 && base.x(GetFieldValue(34)) == 0;
+			return base.LengthOf(GetFieldValue(33)) == 0 && base.LengthOf(GetFieldValue(34)) == 0;
 		}
 
 		private int ExecuteWithCallback()
 		{
 			int result = 0;
 			AddRequestFields(false);
-			if (base.x(base.FindResponseValue("Callback")) == 0)
-				u("Callback", GetMerchantId());
+			if (base.LengthOf(base.FindExtraFieldValue("Callback")) == 0)
+				AddFormField("Callback", GetCardIssueNumber());
 
 			try
 			{
@@ -313,90 +313,90 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer buffer = new TextBuffer();
-			if (ab() == 0 || ab() == 1 || ab() == 4)
+			if (GetTransactionType() == 0 || GetTransactionType() == 1 || GetTransactionType() == 4)
 			{
-				if (base.x(Ns()) > 0)
-					u("card_issueNumber", Ns());
+				if (base.LengthOf(GetCardIssueNumber()) > 0)
+					AddFormField("card_issueNumber", GetCardIssueNumber());
 
-				if (base.x(Na()) > 0)
-					u("card_startMonth", Na());
+				if (base.LengthOf(GetCardStartMonth()) > 0)
+					AddFormField("card_startMonth", GetCardStartMonth());
 
-				if (base.x(NF()) > 0)
-					u("card_startYear", NF());
+				if (base.LengthOf(GetCardStartYear()) > 0)
+					AddFormField("card_startYear", GetCardStartYear());
 
-				if (base.x(Nt()) > 0)
+				if (base.LengthOf(GetCyberSourceProfileID()) > 0)
 				{
-					CardData.J();
-					u("recurringSubscriptionInfo_subscriptionID", Nt());
+					CardData.Clear();
+					AddFormField("recurringSubscriptionInfo_subscriptionID", GetCyberSourceProfileID());
 				}
 			}
 			else
 			{
-				CardData.J();
-				if (ab() == 5)
+				CardData.Clear();
+				if (GetTransactionType() == 5)
 				{
 					BillingAddressData.ClearFields();
-					Config.Reset();
+					shippingInfo.Reset();
 				}
 			}
 
 			AddTransactionFields();
-			if (cardPresent)
+			if (isRetail)
 			{
-				u("pos_cardPresent", "Y");
-				u("pos_entryMode", !((CardCore)CardData).J() ? "swiped" : "keyed");
-				if (base.x(aC()) > 0)
-					u("pos_terminalCapability", aC());
+				AddFormField("pos_cardPresent", "Y");
+				AddFormField("pos_entryMode", !CardData.IsKeyed() ? "swiped" : "keyed");
+				if (base.LengthOf(GetTerminalCapability()) > 0)
+					AddFormField("pos_terminalCapability", GetTerminalCapability());
 				else
-					u("pos_terminalCapability",
-						CardData.W() == 4 ? "3" : "2");
+					AddFormField("pos_terminalCapability",
+						CardData.GetEntryDataSource() == 4 ? "3" : "2");
 			}
 
-			buffer.s();
-			if (b(ServiceNames.N(ab()), "NULL") != 0)
+			buffer.Clear();
+			if (CompareOrdinal(OperationNames.GetItemText(GetTransactionType()), "NULL") != 0)
 			{
-				if (ab() == 5 && isReversal)
-					buffer.w("ccAuthReversalService");
+				if (GetTransactionType() == 5 && isReversal)
+					buffer.Set("ccAuthReversalService");
 				else
-					buffer.w(ServiceNames.N(ab()));
-				buffer.E("_run");
-				u(buffer.N(), BuildLevel2Flag(true));
+					buffer.Set(OperationNames.GetItemText(GetTransactionType()));
+				buffer.Append("_run");
+				AddFormField(buffer.GetText(), BuildLevel2Flag(true));
 
-				if (ab() == 0)
+				if (GetTransactionType() == 0)
 				{
-					u("ccCaptureService_run", BuildLevel2Flag(true));
+					AddFormField("ccCaptureService_run", BuildLevel2Flag(true));
 				}
-				else if (ab() == 6)
+				else if (GetTransactionType() == 6)
 				{
-					u("ccAuthService_run", BuildLevel2Flag(true));
-					u("ccAuthService_authType", "verbal");
-					u("ccCaptureService_authType", "verbal");
+					AddFormField("ccAuthService_run", BuildLevel2Flag(true));
+					AddFormField("ccAuthService_authType", "verbal");
+					AddFormField("ccCaptureService_authType", "verbal");
 				}
 			}
 
-			if (base.x(Nb()) > 0)
+			if (base.LengthOf(GetCyberSourceAuthToken()) > 0)
 			{
-				if (ab() == 2)
-					u("ccCaptureService_authRequestToken", Nb());
-				else if (ab() == 4)
-					u("ccCreditService_captureRequestToken", Nb());
-				else if (ab() == 5)
+				if (GetTransactionType() == 2)
+					AddFormField("ccCaptureService_authRequestToken", GetCyberSourceAuthToken());
+				else if (GetTransactionType() == 4)
+					AddFormField("ccCreditService_captureRequestToken", GetCyberSourceAuthToken());
+				else if (GetTransactionType() == 5)
 				{
 					if (isReversal)
-						u("ccAuthReversalService_authRequestToken", Nb());
+						AddFormField("ccAuthReversalService_authRequestToken", GetCyberSourceAuthToken());
 					else
-						u("voidService_voidRequestToken", Nb());
+						AddFormField("voidService_voidRequestToken", GetCyberSourceAuthToken());
 				}
 			}
 
-			if (ab() == 0 || ab() == 1 || ab() == 2 || ab() == 4)
+			if (GetTransactionType() == 0 || GetTransactionType() == 1 || GetTransactionType() == 2 || GetTransactionType() == 4)
 			{
-				if (base.x(F()) > 0 && (ab() == 2 || ab() == 4))
+				if (base.LengthOf(GetLevel2Aggregate()) > 0 && (GetTransactionType() == 2 || GetTransactionType() == 4))
 				{
 					AddLevel2Fields(false);
-					if (base.x(F()) > 0)
+					if (base.LengthOf(GetLevel2Aggregate()) > 0)
 					{
-						switch (Level3Data.GetTaxExempt())
+						switch (level2Data.GetTaxExempt())
 						{
 							case 0:
 								{
@@ -405,89 +405,89 @@ namespace PaymentGateway
 
 							case 1:
 								{
-									u("invoiceHeader_taxable", "false");
+									AddFormField("invoiceHeader_taxable", "false");
 									break;
 								}
 
 							case 2:
 								{
-									u("invoiceHeader_taxable", "true");
+									AddFormField("invoiceHeader_taxable", "true");
 									break;
 								}
 						}
 					}
 				}
 
-				if (itemsBuffer.F() > 0)
+				if (level3Aggregate.GetLength() > 0)
 				{
-					if (ab() == 2 || ab() == 4)
+					if (GetTransactionType() == 2 || GetTransactionType() == 4)
 					{
-						u(ab() == 4 ?
+						AddFormField(GetTransactionType() == 4 ?
 							"ccCreditService_purchasingLevel" :
 							"ccCaptureService_purchasingLevel", "3");
 					}
 
-					buffer.s();
-					lineItems.LoadLevel3Xml(itemsBuffer.N());
+					buffer.Clear();
+					lineItems.LoadLevel3Xml(level3Aggregate.GetText());
 
 					for (int item = 0; item < lineItems.GetLineItemCount(); item++)
 					{
-						for (int field = 0; field < base.History.o(); field++)
+						for (int field = 0; field < base.LineItemFieldMap.GetCount(); field++)
 						{
-							if (base.x(GetLevel3FieldValue(item, field)) > 0)
+							if (base.LengthOf(GetLevel3FieldValue(item, field)) > 0)
 							{
-								buffer.w("item_");
-								buffer.p(item);
-								buffer.E("_");
-								buffer.E(GetLevel3FieldName(field));
-								u(buffer.N(), GetLevel3FieldValue(item, field));
+								buffer.Set("item_");
+								buffer.Append(item);
+								buffer.Append("_");
+								buffer.Append(GetLevel3FieldName(field));
+								AddFormField(buffer.GetText(), GetLevel3FieldValue(item, field));
 							}
 						}
 					}
 
 					for (int i = 0; i < lineItems.GetSpecialFieldCount(); i++)
 					{
-						u(lineItems.GetSpecialFieldName(i), lineItems.GetSpecialFieldValue(i));
+						AddFormField(lineItems.GetSpecialFieldName(i), lineItems.GetSpecialFieldValue(i));
 					}
 				}
 			}
 
 			TextBuffer envelope = new TextBuffer();
-			envelope.E("<?xml version=\"1.0\" encoding=\"UTF-8\"?>\n");
-			envelope.E("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\n");
-			envelope.E("  <soap:Header>\n");
-			envelope.E("    <wsse:Security mustUnderstand=\"1\" xmlns:wsse=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd\">\n");
-			envelope.E("");
+			envelope.Append("<?xml version=\"1.0\" encoding=\"UTF-8\"?>\n");
+			envelope.Append("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\n");
+			envelope.Append("  <soap:Header>\n");
+			envelope.Append("    <wsse:Security mustUnderstand=\"1\" xmlns:wsse=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd\">\n");
+			envelope.Append("");
 
-			base.Encoder.s(envelope, "wsse:Username", GetSecretKey());
-			envelope.E("        <wsse:Password Type=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-username-token-profile-1.0#PasswordText\">");
-			envelope.E(GetTerminalCode());
-			envelope.E("</wsse:Password>\n");
-			envelope.E("      </wsse:UsernameToken>\n");
-			envelope.E("    </wsse:Security>\n");
-			envelope.E("  </soap:Header>\n");
-			envelope.E("  <soap:Body Id=\"MsgBody\">\n");
-			envelope.E("    <nvpRequest xmlns=\"urn:schemas-cybersource-com:transaction-data-1.28\">\n");
+			base.Encoder.WriteElement(envelope, "wsse:Username", GetMerchantLogin());
+			envelope.Append("        <wsse:Password Type=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-username-token-profile-1.0#PasswordText\">");
+			envelope.Append(GetApplePayData());
+			envelope.Append("</wsse:Password>\n");
+			envelope.Append("      </wsse:UsernameToken>\n");
+			envelope.Append("    </wsse:Security>\n");
+			envelope.Append("  </soap:Header>\n");
+			envelope.Append("  <soap:Body Id=\"MsgBody\">\n");
+			envelope.Append("    <nvpRequest xmlns=\"urn:schemas-cybersource-com:transaction-data-1.28\">\n");
 
-			for (int i = 0; i < base.M(); i++)
+			for (int i = 0; i < base.GetFormPartCount(); i++)
 			{
-				FormDataPart part = b(i);
-				envelope.E(part.GetDispositionName());
-				envelope.E("=");
-				if (Ne())
-					envelope.tw(part.GetContentId());
+				FormDataPart part = GetFormPart(i);
+				envelope.Append(part.GetDispositionName());
+				envelope.Append("=");
+				if (GetCyberSourceXMLEscape())
+					envelope.AppendXmlEscaped(part.GetContentId());
 				else
-					envelope.E(part.GetContentId());
+					envelope.Append(part.GetContentId());
 
-				if (i < base.M() - 1)
+				if (i < base.GetFormPartCount() - 1)
 				{
-					envelope.E("\n");
+					envelope.Append("\n");
 				}
 			}
 
-			envelope.E("</nvpRequest>");
-			envelope.E("</soap:Body></soap:Envelope>");
-			xU(envelope.M());
+			envelope.Append("</nvpRequest>");
+			envelope.Append("</soap:Body></soap:Envelope>");
+			SetRequestBody(envelope.GetText());
 			try
 			{
 				ExecuteRequest();
@@ -499,18 +499,18 @@ namespace PaymentGateway
 			}
 
 			MarkupParser parser = new MarkupParser(null, new object());
-			buffer.s();
-			if (response.Data.tv("soap:Envelope"))
+			buffer.Clear();
+			if (response.Data.Contains("soap:Envelope"))
 			{
 				try
 				{
 					parser.SetBuildTree(true);
 					parser.WriteString(response.GetData());
 					parser.ValidatePath("/Envelope/Body/nvpReply");
-					if (Ne())
-						buffer.tw(parser.GetCurrentValue());
+					if (GetCyberSourceXMLEscape())
+						buffer.AppendXmlEscaped(parser.GetCurrentValue());
 					else
-						buffer.w(parser.GetCurrentValue());
+						buffer.Set(parser.GetCurrentValue());
 				}
 				catch (CodedException)
 				{
@@ -520,106 +520,106 @@ namespace PaymentGateway
 			}
 			else
 			{
-				if (Ne())
-					buffer.tw(response.GetData());
+				if (GetCyberSourceXMLEscape())
+					buffer.AppendXmlEscaped(response.GetData());
 				else
-					buffer.w(response.GetData());
+					buffer.Set(response.GetData());
 			}
 
-			AddNameValue(buffer.N());
-			SetResponseMessage(response.RoutingNumber.W());
+			AddNameValue(buffer.GetText());
+			SetResponseMessage(response.Text.ToInt());
 			return result;
 		}
 
 		private int AddTransactionFields()
 		{
 			int result = 0;
-			for (int field = 0; field < base.Pending.o(); field++)
+			for (int field = 0; field < base.RequestFieldMap.GetCount(); field++)
 			{
 				if (field == 2 || field == 3)
 				{
 					TextBuffer expiration = new TextBuffer();
-					expiration.w(FormatExpirationDate(field));
+					expiration.Set(FormatExpirationDate(field));
 
-					if (expiration.F() > 0)
+					if (expiration.GetLength() > 0)
 					{
-						u(GetFieldName(field), expiration.N());
+						AddFormField(GetFieldName(field), expiration.GetText());
 					}
 				}
 				else if (field == 47)
 				{
-					if (base.x(GetFieldValue(field)) > 0 || cardPresent)
+					if (base.LengthOf(GetFieldValue(field)) > 0 || isRetail)
 					{
-						if (ab() == 0 || ab() == 1 || ab() == 4)
+						if (GetTransactionType() == 0 || GetTransactionType() == 1 || GetTransactionType() == 4)
 						{
 							TextBuffer indicator = new TextBuffer();
-							indicator.w(ServiceNames.N(ab()));
-							indicator.E("_commerceIndicator");
-							u(indicator.N(), cardPresent ?
+							indicator.Set(OperationNames.GetItemText(GetTransactionType()));
+							indicator.Append("_commerceIndicator");
+							AddFormField(indicator.GetText(), isRetail ?
 								"retail" : GetFieldName(47));
 						}
 					}
 				}
-				else if (field != 8 || base.x(Nt()) <= 0)
+				else if (field != 8 || base.LengthOf(GetCyberSourceProfileID()) <= 0)
 				{
-					if (base.x(GetFieldValue(field)) > 0 && b(GetFieldName(field), "NULL") != 0)
+					if (base.LengthOf(GetFieldValue(field)) > 0 && CompareOrdinal(GetFieldName(field), "NULL") != 0)
 					{
 						if (field == 41)
 						{
-							if (ab() == 6)
+							if (GetTransactionType() == 6)
 							{
-								u("ccAuthService_verbalAuthCode"
+								AddFormField("ccAuthService_verbalAuthCode"
 									, GetFieldValue(field));
-								u("ccCaptureService_verbalAuthCode"
+								AddFormField("ccCaptureService_verbalAuthCode"
 										, GetFieldValue(field));
 							}
 						}
 						else if (field == 42)
 						{
-							if (ab() == 2)
+							if (GetTransactionType() == 2)
 							{
-								u("ccCaptureService_authRequestID",
+								AddFormField("ccCaptureService_authRequestID",
 									GetFieldValue(field));
 							}
-							else if (ab() == 5)
+							else if (GetTransactionType() == 5)
 							{
 								if (isReversal)
 								{
-									u("ccAuthReversalService_authRequestID",
+									AddFormField("ccAuthReversalService_authRequestID",
 										GetFieldValue(field));
 								}
 								else
 								{
-									u("voidService_voidRequestID",
+									AddFormField("voidService_voidRequestID",
 											GetFieldValue(field));
 								}
 							}
-							else if (ab() == 4 || ab() == 3)
+							else if (GetTransactionType() == 4 || GetTransactionType() == 3)
 							{
-								u("ccCreditService_captureRequestID",
+								AddFormField("ccCreditService_captureRequestID",
 										GetFieldValue(field));
 							}
 						}
 						else if (field == 45 || field == 46 || field == 43)
 						{
-							if (ab() == 0 || ab() == 1)
+							if (GetTransactionType() == 0 || GetTransactionType() == 1)
 							{
-								u(GetFieldName(field), GetFieldValue(field));
+								AddFormField(GetFieldName(field), GetFieldValue(field));
 							}
 						}
 						else
 						{
-							u(GetFieldName(field), GetFieldValue(field));
+							AddFormField(GetFieldName(field), GetFieldValue(field));
 						}
 					}
 				}
 			}
 
-			for (int i = 0; i < ResponseKeys.o(); i++)
+			for (int i = 0; i < ExtraFieldNames.GetCount(); i++)
 			{
-				if (base.x(GetResponseValue(i)) > 0)
+				if (base.LengthOf(GetExtraFieldValue(i)) > 0)
 				{
-					u(GetResponseKey(i), GetResponseValue(i));
+					AddFormField(GetExtraFieldName(i), GetExtraFieldValue(i));
 				}
 			}
 
@@ -629,350 +629,350 @@ namespace PaymentGateway
 		private int SetResponseMessage(int code)
 		{
 			TextBuffer message = new TextBuffer();
-			message.p(code);
+			message.Append(code);
 			if (code != 0)
 			{
-				message.E(": ");
+				message.Append(": ");
 				switch (code)
 				{
 					case 100:
 						{
-							message.E("Successful transaction.");
+							message.Append("Successful transaction.");
 							break;
 						}
 
 					case 101:
 						{
-							message.E("The request is missing one or more required fields.");
+							message.Append("The request is missing one or more required fields.");
 							break;
 						}
 
 					case 102:
 						{
-							message.E("One or more fields in the request contains invalid data.");
+							message.Append("One or more fields in the request contains invalid data.");
 							break;
 						}
 
 					case 150:
 						{
-							message.E("Error - General system failure.");
+							message.Append("Error - General system failure.");
 							break;
 						}
 
 					case 151:
 						{
-							message.E("Error - The request was received but there was a server timeout. This error does not include timeouts between the client and the server.");
+							message.Append("Error - The request was received but there was a server timeout. This error does not include timeouts between the client and the server.");
 							break;
 						}
 
 					case 152:
 						{
-							message.E("Error - The request was received, but a service did not finish running in time.");
+							message.Append("Error - The request was received, but a service did not finish running in time.");
 							break;
 						}
 
 					case 200:
 						{
-							message.E("The authorization request was approved by the issuing bank but declined by CyberSource because it did not pass the Address Verification Service (AVS) check.");
+							message.Append("The authorization request was approved by the issuing bank but declined by CyberSource because it did not pass the Address Verification Service (AVS) check.");
 							break;
 						}
 
 					case 201:
 						{
-							message.E("The issuing bank has questions about the request. You do not receive an authorization code programmatically, but you might receive one verbally by calling the processor.");
+							message.Append("The issuing bank has questions about the request. You do not receive an authorization code programmatically, but you might receive one verbally by calling the processor.");
 							break;
 						}
 
 					case 202:
 						{
-							message.E("Expired card. You might also receive this if the expiration date you provided does not match the date the issuing bank has on file.");
+							message.Append("Expired card. You might also receive this if the expiration date you provided does not match the date the issuing bank has on file.");
 							break;
 						}
 
 					case 203:
 						{
-							message.E("General decline of the card. No other information provided by the issuing bank.");
+							message.Append("General decline of the card. No other information provided by the issuing bank.");
 							break;
 						}
 
 					case 204:
 						{
-							message.E("Insufficient funds in the account.");
+							message.Append("Insufficient funds in the account.");
 							break;
 						}
 
 					case 205:
 						{
-							message.E("Stolen or lost card.");
+							message.Append("Stolen or lost card.");
 							break;
 						}
 
 					case 207:
 						{
-							message.E("Issuing bank unavailable.");
+							message.Append("Issuing bank unavailable.");
 							break;
 						}
 
 					case 208:
 						{
-							message.E("Inactive card or card not authorized for card-not-present transactions.");
+							message.Append("Inactive card or card not authorized for card-not-present transactions.");
 							break;
 						}
 
 					case 209:
 						{
-							message.E("American Express Card Identification Digits (CID) did not match.");
+							message.Append("American Express Card Identification Digits (CID) did not match.");
 							break;
 						}
 
 					case 210:
 						{
-							message.E("The card has reached the credit limit.");
+							message.Append("The card has reached the credit limit.");
 							break;
 						}
 
 					case 211:
 						{
-							message.E("Invalid card verification number.");
+							message.Append("Invalid card verification number.");
 							break;
 						}
 
 					case 221:
 						{
-							message.E("The customer matched an entry on the processor's negative file.");
+							message.Append("The customer matched an entry on the processor's negative file.");
 							break;
 						}
 
 					case 230:
 						{
-							message.E("The authorization request was approved by the issuing bank but declined by CyberSource because it did not pass the card verification (CV) check.");
+							message.Append("The authorization request was approved by the issuing bank but declined by CyberSource because it did not pass the card verification (CV) check.");
 							break;
 						}
 
 					case 231:
 						{
-							message.E("Invalid account number.");
+							message.Append("Invalid account number.");
 							break;
 						}
 
 					case 232:
 						{
-							message.E("The card type is not accepted by the payment processor.");
+							message.Append("The card type is not accepted by the payment processor.");
 							break;
 						}
 
 					case 233:
 						{
-							message.E("General decline by the processor.");
+							message.Append("General decline by the processor.");
 							break;
 						}
 
 					case 234:
 						{
-							message.E("There is a problem with your CyberSource merchant configuration.");
+							message.Append("There is a problem with your CyberSource merchant configuration.");
 							break;
 						}
 
 					case 235:
 						{
-							message.E("The requested amount exceeds the originally authorized amount. Occurs, for example, if you try to capture an amount larger than the original authorization amount.");
+							message.Append("The requested amount exceeds the originally authorized amount. Occurs, for example, if you try to capture an amount larger than the original authorization amount.");
 							break;
 						}
 
 					case 236:
 						{
-							message.E("Processor failure.");
+							message.Append("Processor failure.");
 							break;
 						}
 
 					case 237:
 						{
-							message.E("The authorization has already been reversed.");
+							message.Append("The authorization has already been reversed.");
 							break;
 						}
 
 					case 238:
 						{
-							message.E("The authorization has already been captured.");
+							message.Append("The authorization has already been captured.");
 							break;
 						}
 
 					case 239:
 						{
-							message.E("The requested transaction amount must match the previous transaction amount.");
+							message.Append("The requested transaction amount must match the previous transaction amount.");
 							break;
 						}
 
 					case 240:
 						{
-							message.E("The card type sent is invalid or does not correlate with the credit card number.");
+							message.Append("The card type sent is invalid or does not correlate with the credit card number.");
 							break;
 						}
 
 					case 241:
 						{
-							message.E("The request ID is invalid.");
+							message.Append("The request ID is invalid.");
 							break;
 						}
 
 					case 242:
 						{
-							message.E("You requested a capture, but there is no corresponding, unused authorization record. Occurs if there was not a previously successful authorization request or if the previously successful authorization has already been used by another capture request.");
+							message.Append("You requested a capture, but there is no corresponding, unused authorization record. Occurs if there was not a previously successful authorization request or if the previously successful authorization has already been used by another capture request.");
 							break;
 						}
 
 					case 243:
 						{
-							message.E("The transaction has already been settled or reversed.");
+							message.Append("The transaction has already been settled or reversed.");
 							break;
 						}
 
 					case 246:
 						{
-							message.E("The capture or credit is not voidable because the capture or credit information has already been submitted to your processor. Or, you requested a void for a type of transaction that cannot be voided.");
+							message.Append("The capture or credit is not voidable because the capture or credit information has already been submitted to your processor. Or, you requested a void for a type of transaction that cannot be voided.");
 							break;
 						}
 
 					case 247:
 						{
-							message.E("You requested a credit for a capture that was previously voided.");
+							message.Append("You requested a credit for a capture that was previously voided.");
 							break;
 						}
 
 					case 250:
 						{
-							message.E("Error - The request was received, but there was a timeout at the payment processor.");
+							message.Append("Error - The request was received, but there was a timeout at the payment processor.");
 							break;
 						}
 
 					default:
 						{
-							message.E("Unknown Reason Code.");
+							message.Append("Unknown Reason Code.");
 							break;
 						}
 				}
 			}
 
-			response.SetRoutingNumber(message.N());
+			response.SetText(message.GetText());
 			return 0;
 		}
 
 		protected internal int BuildXmlRequest2()
 		{
 			int result = 0;
-			if (base.x(GetFieldValue(40)) < 6 || base.x(GetFieldValue(40)) > 30)
+			if (base.LengthOf(GetFieldValue(40)) < 6 || base.LengthOf(GetFieldValue(40)) > 30)
 				throw new CodedException(593, "InvoiceNumber must be between 6 and 30 digits.");
 
 			TextBuffer xml = new TextBuffer();
-			xml.E("<?xml version=\"1.0\" encoding=\"UTF-8\" ?>");
-			xml.E("<Request>");
-			xml.E("<Authentication>");
-			base.Encoder.s(xml, GetFieldName(0), GetFieldValue(0));
-			base.Encoder.s(xml, GetFieldName(1), GetFieldValue(1));
-			xml.E("</Authentication>");
-			xml.E("<Transaction>");
+			xml.Append("<?xml version=\"1.0\" encoding=\"UTF-8\" ?>");
+			xml.Append("<Request>");
+			xml.Append("<Authentication>");
+			base.Encoder.WriteElement(xml, GetFieldName(0), GetFieldValue(0));
+			base.Encoder.WriteElement(xml, GetFieldName(1), GetFieldValue(1));
+			xml.Append("</Authentication>");
+			xml.Append("<Transaction>");
 
-			if (ab() == 2 || ab() == 5 || ab() == 3)
+			if (GetTransactionType() == 2 || GetTransactionType() == 5 || GetTransactionType() == 3)
 			{
-				xml.E("<HistoricTxn>");
-				base.Encoder.s(xml, GetFieldName(42), GetFieldValue(42));
-				base.Encoder.s(xml, GetFieldName(41), GetFieldValue(41));
-				base.Encoder.s(xml, GetFieldName(35), GetFieldValue(35));
-				xml.E("</HistoricTxn>");
+				xml.Append("<HistoricTxn>");
+				base.Encoder.WriteElement(xml, GetFieldName(42), GetFieldValue(42));
+				base.Encoder.WriteElement(xml, GetFieldName(41), GetFieldValue(41));
+				base.Encoder.WriteElement(xml, GetFieldName(35), GetFieldValue(35));
+				xml.Append("</HistoricTxn>");
 			}
 			else
 			{
-				xml.E("<CardTxn>");
-				xml.E("<Card>");
-				base.Encoder.s(xml, GetFieldName(4), GetFieldValue(4));
-				base.Encoder.s(xml, GetFieldName(2), FormatExpirationDate(2));
-				xml.E("<Cv2Avs>");
-				base.Encoder.s(xml, GetFieldName(16), GetFieldValue(16));
-				base.Encoder.s(xml, GetFieldName(17), GetFieldValue(17));
-				base.Encoder.s(xml, GetFieldName(18), GetFieldValue(18));
-				base.Encoder.s(xml, GetFieldName(19), GetFieldValue(19));
-				base.Encoder.s(xml, GetFieldName(21), GetFieldValue(21));
-				base.Encoder.s(xml, GetFieldName(20), GetFieldValue(20));
-				base.Encoder.s(xml, GetFieldName(5), GetFieldValue(5));
-				if (base.x(MN()) > 0)
+				xml.Append("<CardTxn>");
+				xml.Append("<Card>");
+				base.Encoder.WriteElement(xml, GetFieldName(4), GetFieldValue(4));
+				base.Encoder.WriteElement(xml, GetFieldName(2), FormatExpirationDate(2));
+				xml.Append("<Cv2Avs>");
+				base.Encoder.WriteElement(xml, GetFieldName(16), GetFieldValue(16));
+				base.Encoder.WriteElement(xml, GetFieldName(17), GetFieldValue(17));
+				base.Encoder.WriteElement(xml, GetFieldName(18), GetFieldValue(18));
+				base.Encoder.WriteElement(xml, GetFieldName(19), GetFieldValue(19));
+				base.Encoder.WriteElement(xml, GetFieldName(21), GetFieldValue(21));
+				base.Encoder.WriteElement(xml, GetFieldName(20), GetFieldValue(20));
+				base.Encoder.WriteElement(xml, GetFieldName(5), GetFieldValue(5));
+				if (base.LengthOf(GetDataCashExtendedPolicyAggregate()) > 0)
 				{
-					base.Encoder.s(xml, "ExtendedPolicy", MN());
+					base.Encoder.WriteElement(xml, "ExtendedPolicy", GetDataCashExtendedPolicyAggregate());
 				}
 
-				xml.E("</Cv2Avs>");
-				xml.E("</Card>");
-				base.Encoder.s(xml, GetFieldName(41), GetFieldValue(41));
+				xml.Append("</Cv2Avs>");
+				xml.Append("</Card>");
+				base.Encoder.WriteElement(xml, GetFieldName(41), GetFieldValue(41));
 
-				if (ab() == 1 && base.x(Mv()) > 0)
+				if (GetTransactionType() == 1 && base.LengthOf(GetDataCashAuthOnlyFinality()) > 0)
 				{
 					TextBuffer finalAttribute = new TextBuffer();
-					finalAttribute.w("final=\"");
-					finalAttribute.E(Mv());
-					finalAttribute.E("\"");
-					base.Encoder.s(xml, GetFieldName(35), GetFieldValue(35), false, finalAttribute.N());
+					finalAttribute.Set("final=\"");
+					finalAttribute.Append(GetDataCashAuthOnlyFinality());
+					finalAttribute.Append("\"");
+					base.Encoder.WriteElementWithAttributes(xml, GetFieldName(35), GetFieldValue(35), false, finalAttribute.GetText());
 				}
 				else
 				{
-					base.Encoder.s(xml, GetFieldName(35), GetFieldValue(35));
+					base.Encoder.WriteElement(xml, GetFieldName(35), GetFieldValue(35));
 				}
 
 				TextBuffer secure = new TextBuffer();
-				base.Encoder.s(secure, GetFieldName(45), GetFieldValue(45));
-				base.Encoder.s(secure, "cardholder_registered", NZ());
-				base.Encoder.s(secure, GetFieldName(47), GetFieldValue(47));
-				base.Encoder.s(secure, GetFieldName(46), GetFieldValue(46));
-				base.Encoder.s(xml, "Secure", secure.N());
-				xml.E("</CardTxn>");
+				base.Encoder.WriteElement(secure, GetFieldName(45), GetFieldValue(45));
+				base.Encoder.WriteElement(secure, "cardholder_registered", GetDataCash3DSCardholderRegistered());
+				base.Encoder.WriteElement(secure, GetFieldName(47), GetFieldValue(47));
+				base.Encoder.WriteElement(secure, GetFieldName(46), GetFieldValue(46));
+				base.Encoder.WriteElement(xml, "Secure", secure.GetText());
+				xml.Append("</CardTxn>");
 			}
 
-			xml.E("<TxnDetails>");
-			xml.E("<");
-			xml.E(GetFieldName(36));
-			if (base.x(GetCurrencyCode()) > 0)
+			xml.Append("<TxnDetails>");
+			xml.Append("<");
+			xml.Append(GetFieldName(36));
+			if (base.LengthOf(GetCurrencyCode()) > 0)
 			{
-				xml.E(" currency=\"");
-				xml.E(GetCurrencyCode());
-				xml.E("\"");
+				xml.Append(" currency=\"");
+				xml.Append(GetCurrencyCode());
+				xml.Append("\"");
 			}
 
-			xml.E(">");
-			xml.E(GetFieldValue(36));
-			xml.E("</");
-			xml.E(GetFieldName(36));
-			xml.E(">");
-			if (ab() != 5 || base.x(GetFieldValue(42)) == 0)
+			xml.Append(">");
+			xml.Append(GetFieldValue(36));
+			xml.Append("</");
+			xml.Append(GetFieldName(36));
+			xml.Append(">");
+			if (GetTransactionType() != 5 || base.LengthOf(GetFieldValue(42)) == 0)
 			{
-				base.Encoder.s(xml, GetFieldName(40), GetFieldValue(40));
+				base.Encoder.WriteElement(xml, GetFieldName(40), GetFieldValue(40));
 			}
 
 			TextBuffer details = new TextBuffer();
-			base.Encoder.s(details, GetFieldName(14), GetFieldValue(14));
-			base.Encoder.s(details, GetFieldName(15), GetFieldValue(15));
-			base.Encoder.s(details, GetFieldName(23), GetFieldValue(23));
-			base.Encoder.s(details, GetFieldName(25), GetFieldValue(25));
-			base.Encoder.s(details, GetFieldName(26), GetFieldValue(26));
-			base.Encoder.s(details, GetFieldName(27), GetFieldValue(27));
-			base.Encoder.s(details, GetFieldName(31), GetFieldValue(31));
-			base.Encoder.s(details, GetFieldName(32), GetFieldValue(32));
-			base.Encoder.s(details, GetFieldName(34), GetFieldValue(34));
+			base.Encoder.WriteElement(details, GetFieldName(14), GetFieldValue(14));
+			base.Encoder.WriteElement(details, GetFieldName(15), GetFieldValue(15));
+			base.Encoder.WriteElement(details, GetFieldName(23), GetFieldValue(23));
+			base.Encoder.WriteElement(details, GetFieldName(25), GetFieldValue(25));
+			base.Encoder.WriteElement(details, GetFieldName(26), GetFieldValue(26));
+			base.Encoder.WriteElement(details, GetFieldName(27), GetFieldValue(27));
+			base.Encoder.WriteElement(details, GetFieldName(31), GetFieldValue(31));
+			base.Encoder.WriteElement(details, GetFieldName(32), GetFieldValue(32));
+			base.Encoder.WriteElement(details, GetFieldName(34), GetFieldValue(34));
 
-			if (details.F() > 0)
+			if (details.GetLength() > 0)
 			{
-				xml.E("<AdditionalDetails>");
-				base.Encoder.s(xml, "AAV", details.N());
-				xml.E("</AdditionalDetails>");
+				xml.Append("<AdditionalDetails>");
+				base.Encoder.WriteElement(xml, "AAV", details.GetText());
+				xml.Append("</AdditionalDetails>");
 			}
 
-			if (base.x(F()) > 0 || base.x(K()) > 0)
+			if (base.LengthOf(GetLevel2Aggregate()) > 0 || base.LengthOf(GetLevel3Aggregate()) > 0)
 			{
-				Level3Data.ReadXml(F());
-				lineItems.LoadLevel3Xml(K());
-				xml.E("<LineItemDetail>");
-				base.Encoder.s(xml, GetLevel2FieldName(1), GetLevel2FieldValue(1));
-				base.Encoder.s(xml, "transactionVATstatus", "1");
-				for (int i = 0; i < Level3Data.GetSpecialCount(); i++)
+				level2Data.ReadXml(GetLevel2Aggregate());
+				lineItems.LoadLevel3Xml(GetLevel3Aggregate());
+				xml.Append("<LineItemDetail>");
+				base.Encoder.WriteElement(xml, GetLevel2FieldName(1), GetLevel2FieldValue(1));
+				base.Encoder.WriteElement(xml, "transactionVATstatus", "1");
+				for (int i = 0; i < level2Data.GetSpecialCount(); i++)
 				{
-					base.Encoder.s(xml, Level3Data.GetSpecialName(i), Level3Data.GetSpecialValue(i));
+					base.Encoder.WriteElement(xml, level2Data.GetSpecialName(i), level2Data.GetSpecialValue(i));
 				}
 
 				ValueList names = new ValueList();
@@ -980,34 +980,34 @@ namespace PaymentGateway
 				lineItems.FilterSpecialFields(-1, names, values);
 				for (int i = 0; i < names.GetCount(); i++)
 				{
-					base.Encoder.s(xml, names.GetItemText(i), values.GetItemText(i));
+					base.Encoder.WriteElement(xml, names.GetItemText(i), values.GetItemText(i));
 				}
 
 				if (lineItems.GetLineItemCount() > 0)
 				{
-					xml.E("<Items>");
+					xml.Append("<Items>");
 					for (int item = 0; item < lineItems.GetLineItemCount(); item++)
 					{
-						xml.E("<Item>");
-						for (int field = 0; field < base.History.o(); field++)
+						xml.Append("<Item>");
+						for (int field = 0; field < base.LineItemFieldMap.GetCount(); field++)
 						{
-							base.Encoder.s(xml, GetLevel3FieldName(field), GetLevel3FieldValue(item, field));
+							base.Encoder.WriteElement(xml, GetLevel3FieldName(field), GetLevel3FieldValue(item, field));
 						}
 
-						xml.E("</Item>");
+						xml.Append("</Item>");
 					}
 
-					xml.E("</Items>");
+					xml.Append("</Items>");
 				}
 
-				xml.E("</LineItemDetail>");
+				xml.Append("</LineItemDetail>");
 			}
 
-			xml.E("</TxnDetails>");
-			xml.E("</Transaction>");
-			xml.E("</Request>");
+			xml.Append("</TxnDetails>");
+			xml.Append("</Transaction>");
+			xml.Append("</Request>");
 
-			xU(xml.M());
+			SetRequestBody(xml.GetText());
 			ExecuteRequest();
 			AddPathSegment(response.GetData());
 			return result;
@@ -1019,90 +1019,90 @@ namespace PaymentGateway
 			TextBuffer buffer = new TextBuffer();
 
 			TextBuffer originalService = new TextBuffer();
-			originalService.w(ServiceNames.N(ab()));
-			if (NU())
+			originalService.Set(OperationNames.GetItemText(GetTransactionType()));
+			if (GetBarclayKeepTransactionOpen())
 			{
-				if (ab() == 1)
+				if (GetTransactionType() == 1)
 				{
-					ServiceNames.h(1, "REN");
+					OperationNames.SetItem(1, "REN");
 				}
-				else if (ab() == 2)
+				else if (GetTransactionType() == 2)
 				{
-					ServiceNames.h(2, "SAL");
+					OperationNames.SetItem(2, "SAL");
 				}
-				else if (ab() == 5)
+				else if (GetTransactionType() == 5)
 				{
-					ServiceNames.h(5, "DEL");
+					OperationNames.SetItem(5, "DEL");
 				}
-				else if (ab() == 3)
+				else if (GetTransactionType() == 3)
 				{
-					ServiceNames.h(3, "RFD");
+					OperationNames.SetItem(3, "RFD");
 				}
 				else
 					throw new CodedException(593, "Method does not support BarclayKeepTransactionOpen=True");
 			}
 
 			AddRequestFields(false);
-			u("USERID", NH());
+			AddFormField("USERID", GetUserId());
 
-			if (itemsBuffer.F() > 0)
+			if (level3Aggregate.GetLength() > 0)
 			{
-				lineItems.LoadLevel3Xml(itemsBuffer.N());
+				lineItems.LoadLevel3Xml(level3Aggregate.GetText());
 
 				for (int item = 0; item < lineItems.GetLineItemCount(); item++)
 				{
-					for (int field = 0; field < base.History.o(); field++)
+					for (int field = 0; field < base.LineItemFieldMap.GetCount(); field++)
 					{
-						if (base.x(GetLevel3FieldValue(item, field)) > 0)
+						if (base.LengthOf(GetLevel3FieldValue(item, field)) > 0)
 						{
-							buffer.w(GetLevel3FieldName(field));
-							buffer.p(item + 1);
-							u(buffer.N(), GetLevel3FieldValue(item, field));
+							buffer.Set(GetLevel3FieldName(field));
+							buffer.Append(item + 1);
+							AddFormField(buffer.GetText(), GetLevel3FieldValue(item, field));
 						}
 					}
 				}
 
 				for (int i = 0; i < lineItems.GetSpecialFieldCount(); i++)
 				{
-					u(lineItems.GetSpecialFieldName(i), lineItems.GetSpecialFieldValue(i));
+					AddFormField(lineItems.GetSpecialFieldName(i), lineItems.GetSpecialFieldValue(i));
 				}
 			}
 
-			if (base.x(GetHashSecret()) > 0)
+			if (base.LengthOf(GetHashSecret()) > 0)
 			{
 				ValueList pairs = new ValueList();
 				HashBuilder hash = new HashBuilder();
 				SortNameValues(pairs);
 				for (int i = 0; i < pairs.GetCount(); i++)
 				{
-					hash.E(pairs.GetItemText(i));
-					hash.E(GetHashSecret());
+					hash.AppendText(pairs.GetItemText(i));
+					hash.AppendText(GetHashSecret());
 				}
 
-				hash.b();
-				hash.T();
-				hash.Y();
-				u("SHASIGN", hash.N());
+				hash.ComputeSha1();
+				hash.EncodeHex();
+				hash.MakeUpper();
+				AddFormField("SHASIGN", hash.GetText());
 			}
 
-			buffer.s();
-			buffer.w(GetMerchantId());
+			buffer.Clear();
+			buffer.Set(GetCardIssueNumber());
 
-			if (buffer.N("/") || buffer.N("prod") || buffer.N("test") ||
-				buffer.N("orderdirect.asp") || buffer.N("maintenancedirect.asp"))
+			if (buffer.EndsWith("/") || buffer.EndsWith("prod") || buffer.EndsWith("test") ||
+				buffer.EndsWith("orderdirect.asp") || buffer.EndsWith("maintenancedirect.asp"))
 			{
-				if (!NU() && (ab() == 0 || ab() == 1 || ab() == 4))
+				if (!GetBarclayKeepTransactionOpen() && (GetTransactionType() == 0 || GetTransactionType() == 1 || GetTransactionType() == 4))
 				{
-					buffer.E("orderdirect.asp");
+					buffer.Append("orderdirect.asp");
 				}
 				else
 				{
-					buffer.E("maintenancedirect.asp");
+					buffer.Append("maintenancedirect.asp");
 				}
 			}
 
-			ServiceNames.h(ab(), originalService.N());
-			base.SetMerchantId(buffer.N());
+			OperationNames.SetItem(GetTransactionType(), originalService.GetText());
+			base.SetMerchantId(buffer.GetText());
 			ExecuteOrSend();
 
 			MarkupParser parser = new MarkupParser(null, new object());
@@ -1118,16 +1118,16 @@ namespace PaymentGateway
 					"Unable to parse response: Invalid XML");
 			}
 
-			buffer.s();
+			buffer.Clear();
 			for (int i = 0; i < parser.GetAttributeCount(); i++)
 			{
-				buffer.E(parser.GetAttributeName(i));
-				buffer.r('=');
-				buffer.E(parser.GetAttributeValue(i));
-				buffer.r('\n');
+				buffer.Append(parser.GetAttributeName(i));
+				buffer.Append('=');
+				buffer.Append(parser.GetAttributeValue(i));
+				buffer.Append('\n');
 			}
 
-			AddNameValue(buffer.N());
+			AddNameValue(buffer.GetText());
 			return result;
 		}
 	}

@@ -8,8 +8,8 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer data = new TextBuffer();
-			data.w(text);
-			if (data.F() <= 0 || data.tE('|') < 0 || data.tE('~') < 0)
+			data.Set(text);
+			if (data.GetLength() <= 0 || data.IndexOf('|') < 0 || data.IndexOf('~') < 0)
 			{
 				OnFieldParsed(9, "-1");
 				OnFieldParsed(10, "The response from the PayTrace API was null.");
@@ -21,45 +21,45 @@ namespace PaymentGateway
 			int end = -1;
 			int separator = -1;
 			TextBuffer part = new TextBuffer();
-			while (end < data.F())
+			while (end < data.GetLength())
 			{
 				start = end + 1;
 				if (start == -1)
 				{
 					break;
 				}
-				end = data.R('|', start);
+				end = data.IndexOf('|', start);
 				if (end == -1)
 				{
 					break;
 				}
-				separator = data.R('~', start);
-				part.w(data.N());
-				part.a(start, separator);
-				names.AddString(part.N());
-				part.w(data.N());
-				part.a(separator + 1, end);
-				values.AddString(part.N());
+				separator = data.IndexOf('~', start);
+				part.Set(data.GetText());
+				part.Slice(start, separator);
+				names.AddString(part.GetText());
+				part.Set(data.GetText());
+				part.Slice(separator + 1, end);
+				values.AddString(part.GetText());
 			}
 			int dot = -1;
 			for (int index = 0; index < names.GetCount(); index++)
 			{
-				if (b("ERROR", names.GetItemText(index)) == 0)
+				if (CompareOrdinal("ERROR", names.GetItemText(index)) == 0)
 				{
-					part.w(values.GetItemText(index));
-					dot = part.tE('.');
+					part.Set(values.GetItemText(index));
+					dot = part.IndexOf('.');
 					if (dot > 0)
 					{
-						part.w(values.GetItemText(index));
-						part.a(0, dot);
-						OnFieldParsed(9, part.N());
-						part.w(values.GetItemText(index));
-						part.a(0, dot);
-						OnFieldParsed(0, part.N());
-						part.w(values.GetItemText(index));
-						part.s(dot + 1);
-						part.J();
-						OnFieldParsed(10, part.N());
+						part.Set(values.GetItemText(index));
+						part.Slice(0, dot);
+						OnFieldParsed(9, part.GetText());
+						part.Set(values.GetItemText(index));
+						part.Slice(0, dot);
+						OnFieldParsed(0, part.GetText());
+						part.Set(values.GetItemText(index));
+						part.RemoveStart(dot + 1);
+						part.Trim();
+						OnFieldParsed(10, part.GetText());
 					}
 					else
 					{
@@ -67,43 +67,43 @@ namespace PaymentGateway
 						OnFieldParsed(0, values.GetItemText(index));
 					}
 				}
-				else if (b("RESPONSE", names.GetItemText(index)) == 0)
+				else if (CompareOrdinal("RESPONSE", names.GetItemText(index)) == 0)
 				{
-					part.w(values.GetItemText(index));
-					dot = part.tE('.');
+					part.Set(values.GetItemText(index));
+					dot = part.IndexOf('.');
 					OnFieldParsed(0, "0");
 					if (dot > 0)
 					{
-						part.w(values.GetItemText(index));
-						part.a(0, dot);
-						OnFieldParsed(8, part.N());
-						part.w(values.GetItemText(index));
-						part.s(dot + 1);
-						part.J();
-						OnFieldParsed(1, part.N());
+						part.Set(values.GetItemText(index));
+						part.Slice(0, dot);
+						OnFieldParsed(8, part.GetText());
+						part.Set(values.GetItemText(index));
+						part.RemoveStart(dot + 1);
+						part.Trim();
+						OnFieldParsed(1, part.GetText());
 					}
 					else
 					{
 						OnFieldParsed(8, values.GetItemText(index));
 					}
 				}
-				else if (b(base.Queue.GetItemText(2), names.GetItemText(index)) == 0)
+				else if (CompareOrdinal(base.ResponseFieldMap.GetItemText(2), names.GetItemText(index)) == 0)
 				{
 					OnFieldParsed(2, values.GetItemText(index));
 				}
-				else if (b(base.Queue.GetItemText(5), names.GetItemText(index)) == 0)
+				else if (CompareOrdinal(base.ResponseFieldMap.GetItemText(5), names.GetItemText(index)) == 0)
 				{
 					OnFieldParsed(5, values.GetItemText(index));
 				}
-				else if (b(base.Queue.GetItemText(3), names.GetItemText(index)) == 0)
+				else if (CompareOrdinal(base.ResponseFieldMap.GetItemText(3), names.GetItemText(index)) == 0)
 				{
 					OnFieldParsed(3, values.GetItemText(index));
 				}
-				else if (b(base.Queue.GetItemText(4), names.GetItemText(index)) == 0)
+				else if (CompareOrdinal(base.ResponseFieldMap.GetItemText(4), names.GetItemText(index)) == 0)
 				{
 					OnFieldParsed(4, values.GetItemText(index));
 				}
-				else if (b(base.Queue.GetItemText(7), names.GetItemText(index)) == 0)
+				else if (CompareOrdinal(base.ResponseFieldMap.GetItemText(7), names.GetItemText(index)) == 0)
 				{
 					OnFieldParsed(7, values.GetItemText(index));
 				}
@@ -114,78 +114,78 @@ namespace PaymentGateway
 		protected internal int BuildSoapEnvelope2()
 		{
 			int result = 0;
-			if (x(GetFieldValue(40)) == 0)
+			if (LengthOf(GetFieldValue(40)) == 0)
 			{
 				throw new CodedException(511, "The InvoiceNumber property is required by the Payvision gateway.");
 			}
 			TextBuffer request = new TextBuffer();
-			request.E("<?xml version=\"1.0\" encoding=\"utf-8\"?>\r\n");
-			request.E("<soap:Envelope xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\r\n");
-			request.E("<soap:Body>\r\n");
-			request.r('<');
-			request.E(GetFieldValue(35));
-			request.E(" xmlns=\"http://payvision.com/gatewayV2\">\r\n");
-			Encoder.V(request, GetFieldName(0), GetFieldValue(0), true);
-			Encoder.V(request, GetFieldName(1), GetFieldValue(1), true);
-			if (ab() == 1 || ab() == 0 || ab() == 4)
+			request.Append("<?xml version=\"1.0\" encoding=\"utf-8\"?>\r\n");
+			request.Append("<soap:Envelope xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\r\n");
+			request.Append("<soap:Body>\r\n");
+			request.Append('<');
+			request.Append(GetFieldValue(35));
+			request.Append(" xmlns=\"http://payvision.com/gatewayV2\">\r\n");
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0), true);
+			Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1), true);
+			if (GetTransactionType() == 1 || GetTransactionType() == 0 || GetTransactionType() == 4)
 			{
-				Encoder.s(request, "countryId", FindResponseValue("CountryId"));
-				Encoder.V(request, GetFieldName(36), GetFieldValue(36), true);
-				Encoder.V(request, GetFieldName(37), GetFieldValue(37), true);
-				Encoder.V(request, GetFieldName(40), GetFieldValue(40), true);
-				Encoder.V(request, GetFieldName(4), GetFieldValue(4), true);
-				Encoder.V(request, GetFieldName(7), GetFieldValue(7), true);
-				Encoder.V(request, GetFieldName(2), GetFieldValue(2), true);
-				Encoder.V(request, GetFieldName(3), FormatExpirationDate(3), true);
-				Encoder.V(request, GetFieldName(5), GetFieldValue(5), true);
-				Encoder.V(request, GetFieldName(47), x(GetFieldValue(47)) > 0 ? GetFieldValue(47) : "1", true);
-				Encoder.V(request, "dbaName", FindResponseValue("dbaName"), true);
-				Encoder.V(request, "dbaCity", FindResponseValue("dbaCity"), true);
-				Encoder.V(request, GetFieldName(16), GetFieldValue(16), true);
-				Encoder.V(request, GetFieldName(20), GetFieldValue(20), true);
+				Encoder.WriteElement(request, "countryId", FindExtraFieldValue("CountryId"));
+				Encoder.WriteElement(request, GetFieldName(36), GetFieldValue(36), true);
+				Encoder.WriteElement(request, GetFieldName(37), GetFieldValue(37), true);
+				Encoder.WriteElement(request, GetFieldName(40), GetFieldValue(40), true);
+				Encoder.WriteElement(request, GetFieldName(4), GetFieldValue(4), true);
+				Encoder.WriteElement(request, GetFieldName(7), GetFieldValue(7), true);
+				Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2), true);
+				Encoder.WriteElement(request, GetFieldName(3), FormatExpirationDate(3), true);
+				Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5), true);
+				Encoder.WriteElement(request, GetFieldName(47), LengthOf(GetFieldValue(47)) > 0 ? GetFieldValue(47) : "1", true);
+				Encoder.WriteElement(request, "dbaName", FindExtraFieldValue("dbaName"), true);
+				Encoder.WriteElement(request, "dbaCity", FindExtraFieldValue("dbaCity"), true);
+				Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16), true);
+				Encoder.WriteElement(request, GetFieldName(20), GetFieldValue(20), true);
 			}
 			else
 			{
-				if (x(GetFieldValue(38)) == 0)
+				if (LengthOf(GetFieldValue(38)) == 0)
 				{
 					throw new CodedException(511, "The TransactionId property is required by the Payvision gateway.");
 				}
-				if (x(aK()) == 0)
+				if (LengthOf(GetPayvisionTransactionGuid()) == 0)
 				{
 					throw new CodedException(511, "PayvisionTransactionGuid is required by the Payvision gateway.");
 				}
-				if (ab() == 6)
+				if (GetTransactionType() == 6)
 				{
-					Encoder.V(request, GetFieldName(38), GetFieldValue(38), true);
+					Encoder.WriteElement(request, GetFieldName(38), GetFieldValue(38), true);
 				}
 				else
 				{
-					Encoder.V(request, GetFieldName(42), GetFieldValue(42), true);
+					Encoder.WriteElement(request, GetFieldName(42), GetFieldValue(42), true);
 				}
-				Encoder.V(request, "transactionGuid", aK(), true);
-				if (ab() != 5)
+				Encoder.WriteElement(request, "transactionGuid", GetPayvisionTransactionGuid(), true);
+				if (GetTransactionType() != 5)
 				{
-					Encoder.V(request, GetFieldName(36), GetFieldValue(36), true);
-					Encoder.V(request, GetFieldName(37), GetFieldValue(37), true);
+					Encoder.WriteElement(request, GetFieldName(36), GetFieldValue(36), true);
+					Encoder.WriteElement(request, GetFieldName(37), GetFieldValue(37), true);
 				}
-				Encoder.V(request, GetFieldName(40), GetFieldValue(40), true);
-				if (ab() == 6)
+				Encoder.WriteElement(request, GetFieldName(40), GetFieldValue(40), true);
+				if (GetTransactionType() == 6)
 				{
-					Encoder.V(request, GetFieldName(41), GetFieldValue(41), true);
+					Encoder.WriteElement(request, GetFieldName(41), GetFieldValue(41), true);
 				}
 			}
 			TextBuffer header = new TextBuffer();
-			Encoder.V(request, "additionalInfo", FindResponseValue("additionalInfo"), true);
-			request.E("\r\n</");
-			request.E(GetFieldValue(35));
-			request.E(">\r\n");
-			request.E("</soap:Body>\r\n");
-			request.E("</soap:Envelope>");
-			xU(request.M());
-			xA("text/xml; charset=utf-8");
-			header.w("SOAPAction: http://payvision.com/gatewayV2/BasicOperations/");
-			header.E(GetFieldValue(35));
-			RI(header.N());
+			Encoder.WriteElement(request, "additionalInfo", FindExtraFieldValue("additionalInfo"), true);
+			request.Append("\r\n</");
+			request.Append(GetFieldValue(35));
+			request.Append(">\r\n");
+			request.Append("</soap:Body>\r\n");
+			request.Append("</soap:Envelope>");
+			SetRequestBody(request.GetText());
+			SetRequestContentType("text/xml; charset=utf-8");
+			header.Set("SOAPAction: http://payvision.com/gatewayV2/BasicOperations/");
+			header.Append(GetFieldValue(35));
+			SetExtraHeaders(header.GetText());
 			MarkupParser parser = new MarkupParser(null, new object());
 			try
 			{
@@ -209,7 +209,7 @@ namespace PaymentGateway
 			parser = new MarkupParser(null, new object());
 			parser.SetBuildTree(true);
 			parser.WriteString(response.GetData());
-			xZ(TryGetProperty("/Envelope/Body/[1]/[1]/TransactionGuid"));
+			SetPayvisionTransactionGuid(TryGetProperty("/Envelope/Body/[1]/[1]/TransactionGuid"));
 			try
 			{
 				if (parser.HasNode("/Envelope/Body/[1]/[1]/Cdc"))
@@ -219,34 +219,34 @@ namespace PaymentGateway
 					int cdcCount = parser.GetCurrentLength();
 					for (int cdc = 1; cdc <= cdcCount; cdc++)
 					{
-						path.w("/Envelope/Body/[1]/[1]/Cdc/[");
-						path.p(cdc);
-						path.E("]/Items");
-						if (parser.HasNode(path.N()))
+						path.Set("/Envelope/Body/[1]/[1]/Cdc/[");
+						path.Append(cdc);
+						path.Append("]/Items");
+						if (parser.HasNode(path.GetText()))
 						{
-							parser.ValidatePath(path.N());
+							parser.ValidatePath(path.GetText());
 							TextBuffer itemsPath = new TextBuffer();
-							itemsPath.w(path.N());
+							itemsPath.Set(path.GetText());
 							int itemCount = parser.GetCurrentLength();
 							for (int item = 1; item <= itemCount; item++)
 							{
 								TextBuffer itemPath = new TextBuffer();
-								itemPath.w(itemsPath.N());
-								itemPath.E("/[");
-								itemPath.p(item);
-								itemPath.E("]");
-								path.w(itemPath.N());
-								path.E("/Key");
-								if (parser.HasNode(path.N()))
+								itemPath.Set(itemsPath.GetText());
+								itemPath.Append("/[");
+								itemPath.Append(item);
+								itemPath.Append("]");
+								path.Set(itemPath.GetText());
+								path.Append("/Key");
+								if (parser.HasNode(path.GetText()))
 								{
-									parser.ValidatePath(path.N());
-									for (int field = 0; field < base.Queue.GetCount(); field++)
+									parser.ValidatePath(path.GetText());
+									for (int field = 0; field < base.ResponseFieldMap.GetCount(); field++)
 									{
-										if (b(parser.GetCurrentValue(), base.Queue.GetItemText(field)) == 0)
+										if (CompareOrdinal(parser.GetCurrentValue(), base.ResponseFieldMap.GetItemText(field)) == 0)
 										{
-											path.w(itemPath.N());
-											path.E("/Value");
-											parser.ValidatePath(path.N());
+											path.Set(itemPath.GetText());
+											path.Append("/Value");
+											parser.ValidatePath(path.GetText());
 											OnFieldParsed(field, parser.GetCurrentValue());
 										}
 									}
@@ -266,98 +266,98 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer request = new TextBuffer();
-			request.E("<REQUEST KEY=\"");
-			request.E(GetSecretKey());
-			request.E("\" PROTOCOL=\"1\" FMT=\"1\" ENCODING=\"0\">\r\n");
-			request.E("<TRANSACTION>\r\n");
-			request.E("<FIELDS>\r\n");
-			Encoder.s(request, "TERMINAL_ID", GetTerminalId());
-			Encoder.s(request, "VERBOSE_RESPONSE", "1");
-			Encoder.s(request, "SERVICE_TYPE", (ab() != 3 && ab() != 4) ? "DEBIT" : "CREDIT");
-			Encoder.s(request, "SERVICE_FORMAT", cardPresent ? "1020" : "1010");
-			Encoder.s(request, "SERVICE", "CC");
+			request.Append("<REQUEST KEY=\"");
+			request.Append(GetMerchantLogin());
+			request.Append("\" PROTOCOL=\"1\" FMT=\"1\" ENCODING=\"0\">\r\n");
+			request.Append("<TRANSACTION>\r\n");
+			request.Append("<FIELDS>\r\n");
+			Encoder.WriteElement(request, "TERMINAL_ID", GetTerminalId());
+			Encoder.WriteElement(request, "VERBOSE_RESPONSE", "1");
+			Encoder.WriteElement(request, "SERVICE_TYPE", (GetTransactionType() != 3 && GetTransactionType() != 4) ? "DEBIT" : "CREDIT");
+			Encoder.WriteElement(request, "SERVICE_FORMAT", isRetail ? "1020" : "1010");
+			Encoder.WriteElement(request, "SERVICE", "CC");
 			TextBuffer entryMode = new TextBuffer();
-			if (cardPresent)
+			if (isRetail)
 			{
-				if (((CardCore)CardData).J())
+				if (CardData.IsKeyed())
 				{
-					entryMode.w("2");
+					entryMode.Set("2");
 				}
 				else
 				{
-					entryMode.w("1");
+					entryMode.Set("1");
 				}
 			}
 			else
 			{
-				entryMode.w("3");
+				entryMode.Set("3");
 			}
-			switch (ab())
+			switch (GetTransactionType())
 			{
 			case 0:
 			case 1:
-				Encoder.s(request, "ENTRY_MODE", entryMode.N());
+				Encoder.WriteElement(request, "ENTRY_MODE", entryMode.GetText());
 				break;
 			case 2:
-				CardData.J();
+				CardData.Clear();
 				BillingAddressData.ClearFields();
-				x("");
+				LengthOf("");
 				break;
 			case 4:
-				Encoder.s(request, "ENTRY_MODE", entryMode.N());
+				Encoder.WriteElement(request, "ENTRY_MODE", entryMode.GetText());
 				break;
 			case 3:
 			case 5:
-				CardData.J();
+				CardData.Clear();
 				BillingAddressData.ClearFields();
-				x("");
+				LengthOf("");
 				break;
 			case 6:
-				Encoder.s(request, "AUTH_SOURCE_CODE", "6");
-				Encoder.s(request, "ENTRY_MODE", entryMode.N());
+				Encoder.WriteElement(request, "AUTH_SOURCE_CODE", "6");
+				Encoder.WriteElement(request, "ENTRY_MODE", entryMode.GetText());
 				break;
 			}
-			for (int field = 0; field < base.Pending.GetCount(); field++)
+			for (int field = 0; field < base.RequestFieldMap.GetCount(); field++)
 			{
-				if (x(GetFieldValue(field)) != 0 && field != 0)
+				if (LengthOf(GetFieldValue(field)) != 0 && field != 0)
 				{
 					if (field == 2)
 					{
-						Encoder.s(request, GetFieldName(field), FormatExpirationDate(2));
+						Encoder.WriteElement(request, GetFieldName(field), FormatExpirationDate(2));
 					}
 					else if (field == 9 || field == 10)
 					{
-						if (x(GetFieldValue(field)) > 0)
+						if (LengthOf(GetFieldValue(field)) > 0)
 						{
 							HashBuilder hash = new HashBuilder();
-							CardData.O = true;
-							CardData.p(GetFieldValue(field));
-							hash.w(GetFieldValue(field));
-							hash.d();
-							Encoder.s(request, GetFieldName(field), hash.N());
-							CardData.O = false;
+							CardData.TrackHashed = true;
+							CardData.SetMagneticStripe(GetFieldValue(field));
+							hash.SetText(GetFieldValue(field));
+							hash.EncodeBase64();
+							Encoder.WriteElement(request, GetFieldName(field), hash.GetText());
+							CardData.TrackHashed = false;
 						}
 					}
-					else if (b(GetFieldName(field), "NULL") != 0)
+					else if (CompareOrdinal(GetFieldName(field), "NULL") != 0)
 					{
-						Encoder.s(request, GetFieldName(field), GetFieldValue(field));
+						Encoder.WriteElement(request, GetFieldName(field), GetFieldValue(field));
 					}
 				}
 			}
-			if (ab() != 5)
+			if (GetTransactionType() != 5)
 			{
-				for (int extra = 0; extra < ResponseKeys.GetCount(); extra++)
+				for (int extra = 0; extra < ExtraFieldNames.GetCount(); extra++)
 				{
-					if (!cardPresent || (b(ResponseKeys.GetItemText(extra), "TRANSACTION_INDICATOR") != 0 && b(ResponseKeys.GetItemText(extra), "GOODS_INDICATOR") != 0))
+					if (!isRetail || (CompareOrdinal(ExtraFieldNames.GetItemText(extra), "TRANSACTION_INDICATOR") != 0 && CompareOrdinal(ExtraFieldNames.GetItemText(extra), "GOODS_INDICATOR") != 0))
 					{
-						Encoder.s(request, ResponseKeys.GetItemText(extra), ExtraFieldValues.GetItemText(extra));
+						Encoder.WriteElement(request, ExtraFieldNames.GetItemText(extra), ExtraFieldValues.GetItemText(extra));
 					}
 				}
 			}
-			request.E("</FIELDS>\r\n");
-			request.E("</TRANSACTION>\r\n");
-			request.E("</REQUEST>");
-			xU(request.M());
+			request.Append("</FIELDS>\r\n");
+			request.Append("</TRANSACTION>\r\n");
+			request.Append("</REQUEST>");
+			SetRequestBody(request.GetText());
 			ExecuteRequest();
 			AddPathSegment(response.GetData());
 			return result;
@@ -366,82 +366,82 @@ namespace PaymentGateway
 		protected internal int BuildPlugNPayRequest()
 		{
 			int result = 0;
-			if (ab() == 3)
+			if (GetTransactionType() == 3)
 			{
-				CardData.J();
+				CardData.Clear();
 			}
 			AddRequestFields(false);
 			TextBuffer flags = new TextBuffer();
-			if (cardPresent)
+			if (isRetail)
 			{
-				flags.w("retail");
+				flags.Set("retail");
 			}
-			if (x(Ns()) > 0)
+			if (LengthOf(GetCardIssueNumber()) > 0)
 			{
-				u("cardissuenum", Ns());
+				AddFormField("cardissuenum", GetCardIssueNumber());
 			}
-			if (x(Na()) > 0 && x(NF()) > 0)
+			if (LengthOf(GetCardStartMonth()) > 0 && LengthOf(GetCardStartYear()) > 0)
 			{
 				TextBuffer startDate = new TextBuffer();
-				startDate.w(Na());
-				startDate.E("/");
-				startDate.E(NF());
-				u("cardstartdate", startDate.N());
+				startDate.Set(GetCardStartMonth());
+				startDate.Append("/");
+				startDate.Append(GetCardStartYear());
+				AddFormField("cardstartdate", startDate.GetText());
 			}
-			if (ab() == 0)
+			if (GetTransactionType() == 0)
 			{
-				u("authtype", "authpostauth");
+				AddFormField("authtype", "authpostauth");
 			}
-			else if (ab() == 1)
+			else if (GetTransactionType() == 1)
 			{
-				u("authtype", "authonly");
+				AddFormField("authtype", "authonly");
 			}
-			else if (ab() == 5)
+			else if (GetTransactionType() == 5)
 			{
-				u("txn-type", "auth");
+				AddFormField("txn-type", "auth");
 			}
 			AddLevel2Fields(false);
-			if (itemsBuffer.F() > 0)
+			if (level3Aggregate.GetLength() > 0)
 			{
-				if (level2Data.F() == 0)
+				if (level2Aggregate.GetLength() == 0)
 				{
 					throw new CodedException(593, "Level2 data must be specified when performing a Level3 transaction using the PlugNPay gateway.");
 				}
 				TextBuffer fieldName = new TextBuffer();
-				u("easycart", "1");
-				if (flags.F() > 0)
+				AddFormField("easycart", "1");
+				if (flags.GetLength() > 0)
 				{
-					flags.E(",");
+					flags.Append(",");
 				}
-				flags.E("level3");
-				if (Level3Data.GetTaxExempt() == 1)
+				flags.Append("level3");
+				if (level2Data.GetTaxExempt() == 1)
 				{
-					flags.E(",exempt");
+					flags.Append(",exempt");
 				}
-				u("transflags", flags.N());
-				lineItems.LoadLevel3Xml(itemsBuffer.N());
+				AddFormField("transflags", flags.GetText());
+				lineItems.LoadLevel3Xml(level3Aggregate.GetText());
 				for (int item = 0; item < lineItems.GetLineItemCount(); item++)
 				{
-					for (int field = 0; field < base.History.GetCount(); field++)
+					for (int field = 0; field < base.LineItemFieldMap.GetCount(); field++)
 					{
-						if (x(GetLevel3FieldValue(item, field)) > 0)
+						if (LengthOf(GetLevel3FieldValue(item, field)) > 0)
 						{
-							fieldName.w(GetLevel3FieldName(field));
-							fieldName.p(item + 1);
-							u(fieldName.N(), GetLevel3FieldValue(item, field));
+							fieldName.Set(GetLevel3FieldName(field));
+							fieldName.Append(item + 1);
+							AddFormField(fieldName.GetText(), GetLevel3FieldValue(item, field));
 						}
 					}
 				}
 			}
-			else if (flags.F() > 0)
+			else if (flags.GetLength() > 0)
 			{
-				u("transflags", flags.N());
+				AddFormField("transflags", flags.GetText());
 			}
 			ExecuteOrSend();
 			TextBuffer reply = new TextBuffer();
-			reply.w(response.GetData());
-			Encoder.af(reply);
-			AddNameValue(reply.N());
+			reply.Set(response.GetData());
+			Encoder.DecodeEntities(reply);
+			AddNameValue(reply.GetText());
 			return result;
 		}
 
@@ -451,220 +451,220 @@ namespace PaymentGateway
 			TextBuffer url = new TextBuffer();
 			TextBuffer extData = new TextBuffer();
 			TextBuffer reply = new TextBuffer();
-			url.w(GetMerchantId());
-			if (!url.N("/"))
+			url.Set(GetCardIssueNumber());
+			if (!url.EndsWith("/"))
 			{
-				url.E("/");
+				url.Append("/");
 			}
-			if (x(GetFieldValue(0)) == 0)
+			if (LengthOf(GetFieldValue(0)) == 0)
 			{
 				throw new CodedException(511, "This Gateway requires the MerchantLogin property to be specified.");
 			}
-			if (x(GetFieldValue(1)) == 0)
+			if (LengthOf(GetFieldValue(1)) == 0)
 			{
 				throw new CodedException(511, "This Gateway requires the MerchantPassword property to be specified.");
 			}
-			if (aY() && (ab() == 2 || ab() == 3))
+			if (GetRepayProcessTokenCredit() && (GetTransactionType() == 2 || GetTransactionType() == 3))
 			{
 				throw new CodedException(511, "This transaction type is not available when using a Token.");
 			}
-			if (DebitCardData.F() > 0 && ab() == 5)
+			if (debitPIN.GetLength() > 0 && GetTransactionType() == 5)
 			{
 				throw new CodedException(511, "This transaction type is not available when using a Debit Card.");
 			}
-			if (cardPresent && !((CardCore)CardData).J())
+			if (isRetail && !CardData.IsKeyed())
 			{
-				CardData.lD();
+				CardData.ParseTrack();
 			}
-			u(GetFieldName(0), GetFieldValue(0));
-			u(GetFieldName(1), GetFieldValue(1));
-			u(GetFieldName(36), GetFieldValue(36));
-			u(GetFieldName(40), GetFieldValue(40));
-			if (!aJ())
+			AddFormField(GetFieldName(0), GetFieldValue(0));
+			AddFormField(GetFieldName(1), GetFieldValue(1));
+			AddFormField(GetFieldName(36), GetFieldValue(36));
+			AddFormField(GetFieldName(40), GetFieldValue(40));
+			if (!GetRepayProcessRecurringCredit())
 			{
-				u(GetFieldName(35), GetFieldValue(35));
-				u(GetFieldName(42), GetFieldValue(42));
-				if (!aY())
+				AddFormField(GetFieldName(35), GetFieldValue(35));
+				AddFormField(GetFieldName(42), GetFieldValue(42));
+				if (!GetRepayProcessTokenCredit())
 				{
-					u(GetFieldName(4), CardData.b());
-					u(GetFieldName(2), CardData.lX());
-					u("MagData", CardData.p());
-					u(GetFieldName(7), GetFieldValue(7));
-					Encoder.V(extData, "TimeOut", ((ITimeoutProvider)this).W());
-					Encoder.s(extData, GetFieldName(44), GetFieldValue(44));
-					Encoder.s(extData, "Force", FindResponseValue("Force"));
-					Encoder.s(extData, "ExternalIP", FindResponseValue("ExternalIP"));
-					if (DebitCardData.F() == 0)
+					AddFormField(GetFieldName(4), CardData.GetNumber());
+					AddFormField(GetFieldName(2), CardData.GetExpDate());
+					AddFormField("MagData", CardData.GetMagneticStripe());
+					AddFormField(GetFieldName(7), GetFieldValue(7));
+					Encoder.WriteIntElement(extData, "TimeOut", ((ITimeoutProvider)this).GetTimeout());
+					Encoder.WriteElement(extData, GetFieldName(44), GetFieldValue(44));
+					Encoder.WriteElement(extData, "Force", FindExtraFieldValue("Force"));
+					Encoder.WriteElement(extData, "ExternalIP", FindExtraFieldValue("ExternalIP"));
+					if (debitPIN.GetLength() == 0)
 					{
-						url.E("ws/transact.asmx/ProcessCreditCard?");
-						u(GetFieldName(20), GetFieldValue(20));
-						u(GetFieldName(16), GetFieldValue(16));
-						u(GetFieldName(5), GetFieldValue(5));
-						if (ab() == 6)
+						url.Append("ws/transact.asmx/ProcessCreditCard?");
+						AddFormField(GetFieldName(20), GetFieldValue(20));
+						AddFormField(GetFieldName(16), GetFieldValue(16));
+						AddFormField(GetFieldName(5), GetFieldValue(5));
+						if (GetTransactionType() == 6)
 						{
-							Encoder.s(extData, GetFieldName(41), GetFieldValue(41));
+							Encoder.WriteElement(extData, GetFieldName(41), GetFieldValue(41));
 						}
-						Encoder.s(extData, "CustCode", FindResponseValue("CustCode"));
-						Encoder.s(extData, "ConvenienceAmt", NY());
-						Encoder.s(extData, "TipAmt", FindResponseValue("TipAmt"));
-						if (level2Data.F() > 0)
+						Encoder.WriteElement(extData, "CustCode", FindExtraFieldValue("CustCode"));
+						Encoder.WriteElement(extData, "ConvenienceAmt", GetConvenienceFee());
+						Encoder.WriteElement(extData, "TipAmt", FindExtraFieldValue("TipAmt"));
+						if (level2Aggregate.GetLength() > 0)
 						{
-							Level3Data.ReadXml(F());
-							Encoder.s(extData, GetLevel2FieldName(1), GetLevel2FieldValue(1));
-							Encoder.s(extData, GetLevel2FieldName(0), GetLevel2FieldValue(0));
+							level2Data.ReadXml(GetLevel2Aggregate());
+							Encoder.WriteElement(extData, GetLevel2FieldName(1), GetLevel2FieldValue(1));
+							Encoder.WriteElement(extData, GetLevel2FieldName(0), GetLevel2FieldValue(0));
 						}
-						Encoder.s(extData, GetFieldName(38), GetFieldValue(38));
-						Encoder.s(extData, "Target", FindResponseValue("Target"));
-						Encoder.s(extData, "RegisterNum", GetTerminalId());
-						Encoder.s(extData, GetFieldName(18), GetFieldValue(18));
-						Encoder.s(extData, GetFieldName(19), GetFieldValue(19));
-						Encoder.s(extData, GetFieldName(13), GetFieldValue(13));
-						Encoder.s(extData, "BillPayment", FindResponseValue("BillPayment"));
-						if (cardPresent && ((CardCore)CardData).J() && E(GetFieldValue(6), "1") == 0)
+						Encoder.WriteElement(extData, GetFieldName(38), GetFieldValue(38));
+						Encoder.WriteElement(extData, "Target", FindExtraFieldValue("Target"));
+						Encoder.WriteElement(extData, "RegisterNum", GetTerminalId());
+						Encoder.WriteElement(extData, GetFieldName(18), GetFieldValue(18));
+						Encoder.WriteElement(extData, GetFieldName(19), GetFieldValue(19));
+						Encoder.WriteElement(extData, GetFieldName(13), GetFieldValue(13));
+						Encoder.WriteElement(extData, "BillPayment", FindExtraFieldValue("BillPayment"));
+						if (isRetail && CardData.IsKeyed() && CompareIgnoreCase(GetFieldValue(6), "1") == 0)
 						{
-							Encoder.s(extData, GetFieldName(6), "2");
+							Encoder.WriteElement(extData, GetFieldName(6), "2");
 						}
 						else
 						{
-							Encoder.s(extData, GetFieldName(6), GetFieldValue(6));
+							Encoder.WriteElement(extData, GetFieldName(6), GetFieldValue(6));
 						}
-						if (cardPresent && ((CardCore)CardData).J())
+						if (isRetail && CardData.IsKeyed())
 						{
-							extData.E("<Presentation>");
-							Encoder.s(extData, "CardPresent", CardPresent ? "True" : "False");
-							extData.E("</Presentation>");
+							extData.Append("<Presentation>");
+							Encoder.WriteElement(extData, "CardPresent", CardPresent ? "True" : "False");
+							extData.Append("</Presentation>");
 						}
-						Encoder.s(extData, "EntryMode", FindResponseValue("EntryMode"));
-						Encoder.s(extData, "Phase", FindResponseValue("Phase"));
-						Encoder.s(extData, GetFieldName(43), GetFieldValue(43));
-						if (itemsBuffer.F() > 0)
+						Encoder.WriteElement(extData, "EntryMode", FindExtraFieldValue("EntryMode"));
+						Encoder.WriteElement(extData, "Phase", FindExtraFieldValue("Phase"));
+						Encoder.WriteElement(extData, GetFieldName(43), GetFieldValue(43));
+						if (level3Aggregate.GetLength() > 0)
 						{
-							lineItems.LoadLevel3Xml(itemsBuffer.N());
-							extData.E("<LineItemDetail>");
+							lineItems.LoadLevel3Xml(level3Aggregate.GetText());
+							extData.Append("<LineItemDetail>");
 							for (int item = 0; item < lineItems.GetLineItemCount(); item++)
 							{
-								extData.E("<LineItem>");
-								Encoder.s(extData, GetLevel3FieldName(0), GetLevel3FieldValue(item, 0));
-								Encoder.s(extData, GetLevel3FieldName(5), GetLevel3FieldValue(item, 5));
-								Encoder.s(extData, GetLevel3FieldName(1), GetLevel3FieldValue(item, 1));
-								Encoder.s(extData, GetLevel3FieldName(3), GetLevel3FieldValue(item, 3));
-								Encoder.s(extData, GetLevel3FieldName(7), GetLevel3FieldValue(item, 7));
-								Encoder.s(extData, GetLevel3FieldName(6), GetLevel3FieldValue(item, 6));
-								Encoder.s(extData, GetLevel3FieldName(11), GetLevel3FieldValue(item, 11));
-								Encoder.s(extData, GetLevel3FieldName(12), GetLevel3FieldValue(item, 12));
-								Encoder.s(extData, GetLevel3FieldName(9), GetLevel3FieldValue(item, 9));
-								Encoder.s(extData, GetLevel3FieldName(4), GetLevel3FieldValue(item, 4));
-								Encoder.s(extData, GetLevel3FieldName(13), GetLevel3FieldValue(item, 13));
-								extData.E("</LineItem>");
+								extData.Append("<LineItem>");
+								Encoder.WriteElement(extData, GetLevel3FieldName(0), GetLevel3FieldValue(item, 0));
+								Encoder.WriteElement(extData, GetLevel3FieldName(5), GetLevel3FieldValue(item, 5));
+								Encoder.WriteElement(extData, GetLevel3FieldName(1), GetLevel3FieldValue(item, 1));
+								Encoder.WriteElement(extData, GetLevel3FieldName(3), GetLevel3FieldValue(item, 3));
+								Encoder.WriteElement(extData, GetLevel3FieldName(7), GetLevel3FieldValue(item, 7));
+								Encoder.WriteElement(extData, GetLevel3FieldName(6), GetLevel3FieldValue(item, 6));
+								Encoder.WriteElement(extData, GetLevel3FieldName(11), GetLevel3FieldValue(item, 11));
+								Encoder.WriteElement(extData, GetLevel3FieldName(12), GetLevel3FieldValue(item, 12));
+								Encoder.WriteElement(extData, GetLevel3FieldName(9), GetLevel3FieldValue(item, 9));
+								Encoder.WriteElement(extData, GetLevel3FieldName(4), GetLevel3FieldValue(item, 4));
+								Encoder.WriteElement(extData, GetLevel3FieldName(13), GetLevel3FieldValue(item, 13));
+								extData.Append("</LineItem>");
 							}
-							extData.E("</LineItemDetail>");
+							extData.Append("</LineItemDetail>");
 						}
-						Encoder.s(extData, "AltMerchName", FindResponseValue("AltMerchName"));
-						Encoder.s(extData, "AltMerchAddr", FindResponseValue("AltMerchAddr"));
-						Encoder.s(extData, "AltMerchCity", FindResponseValue("AltMerchCity"));
-						Encoder.s(extData, "AltMerchState", FindResponseValue("AltMerchState"));
-						Encoder.s(extData, "AltMerchZip", FindResponseValue("AltMerchZip"));
+						Encoder.WriteElement(extData, "AltMerchName", FindExtraFieldValue("AltMerchName"));
+						Encoder.WriteElement(extData, "AltMerchAddr", FindExtraFieldValue("AltMerchAddr"));
+						Encoder.WriteElement(extData, "AltMerchCity", FindExtraFieldValue("AltMerchCity"));
+						Encoder.WriteElement(extData, "AltMerchState", FindExtraFieldValue("AltMerchState"));
+						Encoder.WriteElement(extData, "AltMerchZip", FindExtraFieldValue("AltMerchZip"));
 					}
 					else
 					{
-						url.E("ws/transact.asmx/ProcessDebitCard?");
-						u(GetFieldName(11), GetFieldValue(11));
-						u("RegisterNum", GetTerminalId());
-						u("SureChargeAmt", NY());
-						u("CashBackAmt", FindResponseValue("CashBackAmt"));
-						extData.E("<MAC>");
-						Encoder.s(extData, "TID", FindResponseValue("TID"));
-						Encoder.s(extData, "PSN", FindResponseValue("PSN"));
-						Encoder.s(extData, "Value", FindResponseValue("Value"));
-						Encoder.s(extData, "Language", FindResponseValue("Language"));
-						extData.E("</MAC>");
-						Encoder.s(extData, GetFieldName(12), GetFieldValue(12));
-						Encoder.s(extData, "AccountType", FindResponseValue("AccountType"));
+						url.Append("ws/transact.asmx/ProcessDebitCard?");
+						AddFormField(GetFieldName(11), GetFieldValue(11));
+						AddFormField("RegisterNum", GetTerminalId());
+						AddFormField("SureChargeAmt", GetConvenienceFee());
+						AddFormField("CashBackAmt", FindExtraFieldValue("CashBackAmt"));
+						extData.Append("<MAC>");
+						Encoder.WriteElement(extData, "TID", FindExtraFieldValue("TID"));
+						Encoder.WriteElement(extData, "PSN", FindExtraFieldValue("PSN"));
+						Encoder.WriteElement(extData, "Value", FindExtraFieldValue("Value"));
+						Encoder.WriteElement(extData, "Language", FindExtraFieldValue("Language"));
+						extData.Append("</MAC>");
+						Encoder.WriteElement(extData, GetFieldName(12), GetFieldValue(12));
+						Encoder.WriteElement(extData, "AccountType", FindExtraFieldValue("AccountType"));
 					}
 				}
 				else
 				{
-					url.E("ws/cardsafe.asmx/ProcessCreditCard?");
-					u("CardToken", aQ());
-					if (aI() == 0)
+					url.Append("ws/cardsafe.asmx/ProcessCreditCard?");
+					AddFormField("CardToken", GetRepayToken());
+					if (GetPhoenixGateTokenMode() == 0)
 					{
-						u("TokenMode", "DEFAULT");
+						AddFormField("TokenMode", "DEFAULT");
 					}
 					else
 					{
-						u("TokenMode", "CARDFORMAT");
+						AddFormField("TokenMode", "CARDFORMAT");
 					}
 				}
 			}
 			else
 			{
-				if (cardBuffer.F() == 0)
+				if (merchantCode.GetLength() == 0)
 				{
 					throw new CodedException(511, "This Gateway requires the MerchantCode configuration setting to be specified.");
 				}
 				if (GetGatewayNumber() == 98)
 				{
-					url.s();
-					url.w("https://admin.repayonline.com/ws/recurring.asmx/ProcessCreditCard?");
+					url.Clear();
+					url.Set("https://admin.repayonline.com/ws/recurring.asmx/ProcessCreditCard?");
 				}
 				else
 				{
-					url.E("vt/ws/recurring.asmx/ProcessCreditCard?");
+					url.Append("vt/ws/recurring.asmx/ProcessCreditCard?");
 				}
-				u("Vendor", NP());
-				u("CCInfoKey", aW());
+				AddFormField("Vendor", GetMerchantCode());
+				AddFormField("CCInfoKey", GetRepayCardInfoKey());
 			}
-			u("ExtData", extData.N());
-			base.SetMerchantId(url.N());
+			AddFormField("ExtData", extData.GetText());
+			base.SetMerchantId(url.GetText());
 			ExecuteOrSend();
-			reply.w(response.GetData());
-			reply.w(BufferUtil.U(9, reply.N()));
-			AddPathSegment(reply.N());
+			reply.Set(response.GetData());
+			reply.Set(BufferUtil.Convert(9, reply.GetText()));
+			AddPathSegment(reply.GetText());
 			MarkupParser parser = new MarkupParser(null, new object());
 			parser.SetBuildTree(true);
-			parser.WriteString(reply.N());
+			parser.WriteString(reply.GetText());
 			try
 			{
-				if (aJ())
+				if (GetRepayProcessRecurringCredit())
 				{
 					if (parser.HasNode("/RecurringResult/error"))
 					{
-						response.SetPin(GetProperty("/RecurringResult/error"));
+						response.SetErrorText(GetProperty("/RecurringResult/error"));
 					}
 					if (parser.HasNode("/RecurringResult/code"))
 					{
-						response.SetTrack2(GetProperty("/RecurringResult/code"));
+						response.SetErrorCode(GetProperty("/RecurringResult/code"));
 					}
 					if (parser.HasNode("/RecurringResult/code"))
 					{
-						response.SetCardCode(GetProperty("/RecurringResult/code"));
+						response.SetCode(GetProperty("/RecurringResult/code"));
 					}
 					if (parser.HasNode("/RecurringResult/Message"))
 					{
-						response.SetRoutingNumber(GetProperty("/RecurringResult/Message"));
+						response.SetText(GetProperty("/RecurringResult/Message"));
 					}
 					if (parser.HasNode("/RecurringResult/PNRef"))
 					{
-						response.SetAccountNumber(GetProperty("/RecurringResult/PNRef"));
+						response.SetTransactionId(GetProperty("/RecurringResult/PNRef"));
 					}
 					if (parser.HasNode("/RecurringResult/AuthCode"))
 					{
-						response.SetCardNumber(GetProperty("/RecurringResult/AuthCode"));
+						response.SetApprovalCode(GetProperty("/RecurringResult/AuthCode"));
 					}
-					if (E(response.GetCardCode(), "OK") == 0)
+					if (CompareIgnoreCase(response.GetCode(), "OK") == 0)
 					{
-						response.SetSwiped(true);
+						response.SetApproved(true);
 					}
 				}
-				else if (DebitCardData.F() > 0)
+				else if (debitPIN.GetLength() > 0)
 				{
 					if (parser.HasNode("/Response/Message"))
 					{
-						response.SetRoutingNumber(GetProperty("/Response/Message"));
+						response.SetText(GetProperty("/Response/Message"));
 					}
 					if (parser.HasNode("/Response/Message"))
 					{
-						response.SetPin(GetProperty("/Response/Message"));
+						response.SetErrorText(GetProperty("/Response/Message"));
 					}
 				}
 			}
@@ -678,18 +678,18 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer request = new TextBuffer();
-			request.E("<?xml version='1.0'?>\r\n");
-			request.E("<!DOCTYPE Request.dtd>\r\n");
-			request.E("<XMLRequest>\r\n");
-			Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-			request.E("\r\n");
-			Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-			Encoder.s(request, "class", FindResponseValue("class"));
-			request.E("<XMLTrans>\r\n");
-			Encoder.s(request, "accountNum", FindResponseValue("accountNum"));
-			for (int field = 0; field < base.Pending.GetCount(); field++)
+			request.Append("<?xml version='1.0'?>\r\n");
+			request.Append("<!DOCTYPE Request.dtd>\r\n");
+			request.Append("<XMLRequest>\r\n");
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+			request.Append("\r\n");
+			Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+			Encoder.WriteElement(request, "class", FindExtraFieldValue("class"));
+			request.Append("<XMLTrans>\r\n");
+			Encoder.WriteElement(request, "accountNum", FindExtraFieldValue("accountNum"));
+			for (int field = 0; field < base.RequestFieldMap.GetCount(); field++)
 			{
-				if (x(GetFieldValue(field)) > 0 && E(GetFieldName(field), "NULL") != 0)
+				if (LengthOf(GetFieldValue(field)) > 0 && CompareIgnoreCase(GetFieldName(field), "NULL") != 0)
 				{
 					switch (field)
 					{
@@ -697,18 +697,18 @@ namespace PaymentGateway
 					case 1:
 						break;
 					case 2:
-						Encoder.s(request, GetFieldName(field), FormatExpirationDate(field));
+						Encoder.WriteElement(request, GetFieldName(field), FormatExpirationDate(field));
 						break;
 					default:
-						Encoder.s(request, GetFieldName(field), GetFieldValue(field));
+						Encoder.WriteElement(request, GetFieldName(field), GetFieldValue(field));
 						break;
 					}
 				}
 			}
-			request.E("</XMLTrans>\r\n");
-			request.E("</XMLRequest>\r\n");
-			xA("text/xml; charset=\"utf-8\"");
-			xU(request.M());
+			request.Append("</XMLTrans>\r\n");
+			request.Append("</XMLRequest>\r\n");
+			SetRequestContentType("text/xml; charset=\"utf-8\"");
+			SetRequestBody(request.GetText());
 			ExecuteRequest();
 			AddPathSegment(response.GetData());
 			return result;
@@ -717,34 +717,34 @@ namespace PaymentGateway
 		protected internal int ProcessRedirect()
 		{
 			int result = 0;
-			if (ab() == 3 || ab() == 2)
+			if (GetTransactionType() == 3 || GetTransactionType() == 2)
 			{
-				CardData.J();
+				CardData.Clear();
 			}
-			else if (ab() == 5)
+			else if (GetTransactionType() == 5)
 			{
-				CardData.J();
-				SetCurrencyCode("");
+				CardData.Clear();
+				SetTransactionAmount("");
 			}
 			AddRequestFields(false);
 			AddLevel2Fields(false);
-			if (itemsBuffer.F() > 0)
+			if (level3Aggregate.GetLength() > 0)
 			{
 				TextBuffer fieldName = new TextBuffer();
-				lineItems.LoadLevel3Xml(itemsBuffer.N());
+				lineItems.LoadLevel3Xml(level3Aggregate.GetText());
 				for (int item = 0; item < lineItems.GetLineItemCount(); item++)
 				{
-					for (int field = 0; field < base.History.GetCount(); field++)
+					for (int field = 0; field < base.LineItemFieldMap.GetCount(); field++)
 					{
-						if (x(GetLevel3FieldValue(item, field)) > 0)
+						if (LengthOf(GetLevel3FieldValue(item, field)) > 0)
 						{
-							fieldName.w(GetLevel3FieldName(field));
+							fieldName.Set(GetLevel3FieldName(field));
 							if (item + 1 < 10)
 							{
-								fieldName.p(0);
+								fieldName.Append(0);
 							}
-							fieldName.p(item + 1);
-							u(fieldName.N(), GetLevel3FieldValue(item, field));
+							fieldName.Append(item + 1);
+							AddFormField(fieldName.GetText(), GetLevel3FieldValue(item, field));
 						}
 					}
 				}
@@ -756,28 +756,28 @@ namespace PaymentGateway
 			catch (CodedException ex)
 			{
 				TextBuffer location = new TextBuffer();
-				for (int index = 0; index < mv(); index++)
+				for (int index = 0; index < GetResponseHeaderCount(); index++)
 				{
-					HeaderField header = (HeaderField)mO().ItemAt(index);
-					if (header.G("Location"))
+					HeaderField header = (HeaderField)GetResponseHeaderList().ItemAt(index);
+					if (header.IsNamed("Location"))
 					{
-						location.w(header.i());
+						location.Set(header.GetValue());
 					}
 				}
-				if (location.F() > 0)
+				if (location.GetLength() > 0)
 				{
-					int query = location.tE('?');
+					int query = location.IndexOf('?');
 					if (query != -1)
 					{
-						location.tY(query + 1);
+						location.RemoveStart(query + 1);
 					}
-					base.RawRequest.s();
-					response.SetData(location.N());
+					base.RawRequest.Clear();
+					response.SetData(location.GetText());
 					base.QueryKeys.Clear();
 					base.QueryValues.Clear();
 					FormKeys.Clear();
 					XmlParser.Restart();
-					AddNameValue(location.N());
+					AddNameValue(location.GetText());
 					return 0;
 				}
 				throw ex;
@@ -786,12 +786,12 @@ namespace PaymentGateway
 			try
 			{
 				StringTokenizer tokenizer = new StringTokenizer();
-				tokenizer.SetSource(response.GetBank(), ":");
+				tokenizer.SetSource(response.GetProcessorCode(), ":");
 				tokenizer.ReadToken();
-				response.SetCardNumber(tokenizer.NextToken());
-				if (!response.IsSwiped())
+				response.SetApprovalCode(tokenizer.NextToken());
+				if (!response.IsApproved())
 				{
-					response.SetTrack2(response.GetCardNumber());
+					response.SetErrorCode(response.GetApprovalCode());
 				}
 			}
 			catch (Exception)
@@ -804,88 +804,88 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer request = new TextBuffer();
-			request.E("<?xml version=\"1.0\" encoding=\"UTF-8\"?>");
-			request.E("<Order>");
-			Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-			Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-			Encoder.s(request, "TestResult", FindResponseValue("TestResult"));
-			Encoder.s(request, "PaymentType", FindResponseValue("PaymentType"));
-			Encoder.s(request, GetFieldName(35), GetFieldValue(35));
-			Encoder.s(request, GetFieldName(39), GetFieldValue(39));
-			if (ab() == 2 || ab() == 5 || ab() == 3)
+			request.Append("<?xml version=\"1.0\" encoding=\"UTF-8\"?>");
+			request.Append("<Order>");
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+			Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+			Encoder.WriteElement(request, "TestResult", FindExtraFieldValue("TestResult"));
+			Encoder.WriteElement(request, "PaymentType", FindExtraFieldValue("PaymentType"));
+			Encoder.WriteElement(request, GetFieldName(35), GetFieldValue(35));
+			Encoder.WriteElement(request, GetFieldName(39), GetFieldValue(39));
+			if (GetTransactionType() == 2 || GetTransactionType() == 5 || GetTransactionType() == 3)
 			{
-				Encoder.s(request, GetFieldName(42), GetFieldValue(42));
-				Encoder.s(request, GetFieldName(36), GetFieldValue(36));
-				if (ab() == 5)
+				Encoder.WriteElement(request, GetFieldName(42), GetFieldValue(42));
+				Encoder.WriteElement(request, GetFieldName(36), GetFieldValue(36));
+				if (GetTransactionType() == 5)
 				{
-					Encoder.s(request, GetFieldName(40), GetFieldValue(40));
+					Encoder.WriteElement(request, GetFieldName(40), GetFieldValue(40));
 				}
 			}
 			else
 			{
-				Level3Data.ReadXml(F());
-				lineItems.LoadLevel3Xml(K());
-				Encoder.s(request, GetFieldName(13), GetFieldValue(13));
-				Encoder.s(request, GetFieldName(14), GetFieldValue(14));
-				Encoder.s(request, GetFieldName(16), GetFieldValue(16));
-				Encoder.s(request, GetFieldName(17), GetFieldValue(17));
-				Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-				Encoder.s(request, GetFieldName(19), GetFieldValue(19));
-				Encoder.s(request, GetFieldName(20), GetFieldValue(20));
-				Encoder.s(request, GetFieldName(21), GetFieldValue(21));
-				Encoder.s(request, GetFieldName(25), GetFieldValue(25));
-				Encoder.s(request, GetFieldName(27), GetFieldValue(27));
-				Encoder.s(request, GetFieldName(28), GetFieldValue(28));
-				Encoder.s(request, GetFieldName(29), GetFieldValue(29));
-				Encoder.s(request, GetFieldName(30), GetFieldValue(30));
-				Encoder.s(request, GetFieldName(31), GetFieldValue(31));
-				Encoder.s(request, GetFieldName(32), GetFieldValue(32));
-				Encoder.s(request, GetFieldName(23), GetFieldValue(23));
-				Encoder.s(request, GetFieldName(24), GetFieldValue(24));
-				Encoder.s(request, GetFieldName(22), GetFieldValue(22));
-				Encoder.s(request, GetFieldName(38), GetFieldValue(38));
-				Encoder.s(request, GetFieldName(36), GetFieldValue(36));
-				Encoder.s(request, GetFieldName(4), GetFieldValue(4));
-				Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-				Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-				if (ab() != 6)
+				level2Data.ReadXml(GetLevel2Aggregate());
+				lineItems.LoadLevel3Xml(GetLevel3Aggregate());
+				Encoder.WriteElement(request, GetFieldName(13), GetFieldValue(13));
+				Encoder.WriteElement(request, GetFieldName(14), GetFieldValue(14));
+				Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
+				Encoder.WriteElement(request, GetFieldName(17), GetFieldValue(17));
+				Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+				Encoder.WriteElement(request, GetFieldName(19), GetFieldValue(19));
+				Encoder.WriteElement(request, GetFieldName(20), GetFieldValue(20));
+				Encoder.WriteElement(request, GetFieldName(21), GetFieldValue(21));
+				Encoder.WriteElement(request, GetFieldName(25), GetFieldValue(25));
+				Encoder.WriteElement(request, GetFieldName(27), GetFieldValue(27));
+				Encoder.WriteElement(request, GetFieldName(28), GetFieldValue(28));
+				Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29));
+				Encoder.WriteElement(request, GetFieldName(30), GetFieldValue(30));
+				Encoder.WriteElement(request, GetFieldName(31), GetFieldValue(31));
+				Encoder.WriteElement(request, GetFieldName(32), GetFieldValue(32));
+				Encoder.WriteElement(request, GetFieldName(23), GetFieldValue(23));
+				Encoder.WriteElement(request, GetFieldName(24), GetFieldValue(24));
+				Encoder.WriteElement(request, GetFieldName(22), GetFieldValue(22));
+				Encoder.WriteElement(request, GetFieldName(38), GetFieldValue(38));
+				Encoder.WriteElement(request, GetFieldName(36), GetFieldValue(36));
+				Encoder.WriteElement(request, GetFieldName(4), GetFieldValue(4));
+				Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+				Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+				if (GetTransactionType() != 6)
 				{
-					Encoder.s(request, GetFieldName(6), GetFieldValue(6));
-					Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-					Encoder.s(request, GetFieldName(46), GetFieldValue(46));
-					Encoder.s(request, GetFieldName(47), GetFieldValue(47));
-					Encoder.s(request, GetFieldName(45), GetFieldValue(45));
-					Encoder.s(request, "CardLevel2ComCardType", Level3Data.FindSpecialValue("CardLevel2ComCardType"));
-					Encoder.s(request, GetLevel2FieldName(0), GetLevel2FieldValue(0));
-					Encoder.s(request, GetLevel2FieldName(1), GetLevel2FieldValue(1));
+					Encoder.WriteElement(request, GetFieldName(6), GetFieldValue(6));
+					Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+					Encoder.WriteElement(request, GetFieldName(46), GetFieldValue(46));
+					Encoder.WriteElement(request, GetFieldName(47), GetFieldValue(47));
+					Encoder.WriteElement(request, GetFieldName(45), GetFieldValue(45));
+					Encoder.WriteElement(request, "CardLevel2ComCardType", level2Data.FindSpecialValue("CardLevel2ComCardType"));
+					Encoder.WriteElement(request, GetLevel2FieldName(0), GetLevel2FieldValue(0));
+					Encoder.WriteElement(request, GetLevel2FieldName(1), GetLevel2FieldValue(1));
 					for (int item = 0; item < lineItems.GetLineItemCount(); item++)
 					{
-						request.E("<Item>");
-						Encoder.s(request, GetLevel3FieldName(6), GetLevel3FieldValue(item, 6));
-						Encoder.s(request, GetLevel3FieldName(3), GetLevel3FieldValue(item, 3));
-						Encoder.s(request, GetLevel3FieldName(0), GetLevel3FieldValue(item, 0));
-						Encoder.s(request, GetLevel3FieldName(5), GetLevel3FieldValue(item, 5));
+						request.Append("<Item>");
+						Encoder.WriteElement(request, GetLevel3FieldName(6), GetLevel3FieldValue(item, 6));
+						Encoder.WriteElement(request, GetLevel3FieldName(3), GetLevel3FieldValue(item, 3));
+						Encoder.WriteElement(request, GetLevel3FieldName(0), GetLevel3FieldValue(item, 0));
+						Encoder.WriteElement(request, GetLevel3FieldName(5), GetLevel3FieldValue(item, 5));
 						for (int option = 0; option < lineItems.GetSpecialFieldCount(); option++)
 						{
-							request.E("<Option>");
-							Encoder.s(request, lineItems.GetSpecialFieldName(option), lineItems.GetSpecialFieldValue(option));
-							request.E("</Option>");
+							request.Append("<Option>");
+							Encoder.WriteElement(request, lineItems.GetSpecialFieldName(option), lineItems.GetSpecialFieldValue(option));
+							request.Append("</Option>");
 						}
-						request.E("</Item>");
+						request.Append("</Item>");
 					}
-					Encoder.s(request, GetLevel2FieldName(6), GetLevel2FieldValue(6));
-					Encoder.s(request, "Tax1", FindResponseValue("Tax1"));
-					Encoder.s(request, "Tax2", FindResponseValue("Tax2"));
-					Encoder.s(request, "Tax3", FindResponseValue("Tax3"));
+					Encoder.WriteElement(request, GetLevel2FieldName(6), GetLevel2FieldValue(6));
+					Encoder.WriteElement(request, "Tax1", FindExtraFieldValue("Tax1"));
+					Encoder.WriteElement(request, "Tax2", FindExtraFieldValue("Tax2"));
+					Encoder.WriteElement(request, "Tax3", FindExtraFieldValue("Tax3"));
 				}
 				else
 				{
-					Encoder.s(request, GetFieldName(41), GetFieldValue(41));
+					Encoder.WriteElement(request, GetFieldName(41), GetFieldValue(41));
 				}
 			}
-			request.E("</Order>");
-			xA("text/xml; charset=utf-8");
-			xU(request.M());
+			request.Append("</Order>");
+			SetRequestContentType("text/xml; charset=utf-8");
+			SetRequestBody(request.GetText());
 			ExecuteRequest();
 			AddPathSegment(response.GetData());
 			return result;

@@ -8,29 +8,29 @@ namespace PaymentGateway
 		{
 			int result=0;
 			TextBuffer address, customer, billTo, extData;
-			bool skip=((CardCore)CardData).IsTrackParsed();
+			bool skip=CardData.IsKeyed();
 			if (!skip)
 			{
 				CardData.ParseTrack();
 			}
-			AddParameter(this.GetFieldName(0), GetFieldValue(0));
-			AddParameter(this.GetFieldName(1), GetFieldValue(1));
-			AddParameter(this.GetFieldName(35), GetFieldValue(35));
-			AddParameter(this.GetFieldName(4), CardData.GetNumber());
-			AddParameter(this.GetFieldName(2), CardData.GetExpDate());
-			AddParameter("MagData", CardData.GetMagData());
-			skip = base.TextLength(GetFieldValue(11)) <= 0;
+			AddFormField(this.GetFieldName(0), GetFieldValue(0));
+			AddFormField(this.GetFieldName(1), GetFieldValue(1));
+			AddFormField(this.GetFieldName(35), GetFieldValue(35));
+			AddFormField(this.GetFieldName(4), CardData.GetNumber());
+			AddFormField(this.GetFieldName(2), CardData.GetExpDate());
+			AddFormField("MagData", CardData.GetMagneticStripe());
+			skip = base.LengthOf(GetFieldValue(11)) <= 0;
 			if (!skip)
 			{
-				AddParameter(this.GetFieldName(11), GetFieldValue(11));
+				AddFormField(this.GetFieldName(11), GetFieldValue(11));
 			}
-			AddParameter(this.GetFieldName(7), GetFieldValue(7));
-			AddParameter(this.GetFieldName(36), GetFieldValue(36));
-			AddParameter(this.GetFieldName(40), GetFieldValue(40));
-			AddParameter(this.GetFieldName(42), GetFieldValue(42));
-			AddParameter(this.GetFieldName(20), GetFieldValue(20));
-			AddParameter(this.GetFieldName(16), GetFieldValue(16));
-			AddParameter(this.GetFieldName(5), GetFieldValue(5));
+			AddFormField(this.GetFieldName(7), GetFieldValue(7));
+			AddFormField(this.GetFieldName(36), GetFieldValue(36));
+			AddFormField(this.GetFieldName(40), GetFieldValue(40));
+			AddFormField(this.GetFieldName(42), GetFieldValue(42));
+			AddFormField(this.GetFieldName(20), GetFieldValue(20));
+			AddFormField(this.GetFieldName(16), GetFieldValue(16));
+			AddFormField(this.GetFieldName(5), GetFieldValue(5));
 			address = new TextBuffer();
 			base.Encoder.WriteElement(address, this.GetFieldName(16), GetFieldValue(16));
 			base.Encoder.WriteElement(address, this.GetFieldName(18), GetFieldValue(18));
@@ -57,11 +57,11 @@ namespace PaymentGateway
 			base.Encoder.WriteElement(extData, this.GetFieldName(13), GetFieldValue(13));
 			base.Encoder.WriteElement(extData, this.GetFieldName(6), GetFieldValue(6));
 			base.Encoder.WriteElement(extData, this.GetFieldName(12), GetFieldValue(12));
-			Level3Data.ReadXml(this.GetLevel2Xml());
+			level2Data.ReadXml(this.GetLevel2Aggregate());
 			base.Encoder.WriteElement(extData, GetLevel2FieldName(1), GetLevel2FieldValue(1));
 			base.Encoder.WriteElement(extData, GetLevel2FieldName(0), GetLevel2FieldValue(0));
 			base.Encoder.WriteElement(extData, "Invoice", billTo.GetText());
-			AddParameter("ExtData", extData.GetText());
+			AddFormField("ExtData", extData.GetText());
 			ExecuteOrSend();
 			AddPathSegment(response.GetData());
 			return result;
@@ -73,22 +73,22 @@ namespace PaymentGateway
 			TextBuffer startDate, body;
 			int i;
 			FormDataPart part;
-			bool skip = base.TextLength(GetIssueNumber()) <= 0;
-			if (!skip) AddParameter("IssueNumber", GetIssueNumber());
-			skip = base.TextLength(GetStartMonth()) <= 0 && !(base.TextLength(GetStartYear()) > 0);
+			bool skip = base.LengthOf(GetCardIssueNumber()) <= 0;
+			if (!skip) AddFormField("IssueNumber", GetCardIssueNumber());
+			skip = base.LengthOf(GetCardStartMonth()) <= 0 && !(base.LengthOf(GetCardStartYear()) > 0);
 			if (!skip)
 			{
 				startDate = new TextBuffer();
-				startDate.SetText(GetStartMonth());
-				startDate.Append(GetStartYear());
-				AddParameter("DateStart", startDate.GetText());
+				startDate.SetText(GetCardStartMonth());
+				startDate.Append(GetCardStartYear());
+				AddFormField("DateStart", startDate.GetText());
 			}
 			body = new TextBuffer();
 			body.Append("");
 			i = 0;
-			while (i < base.GetPartCount())
+			while (i < base.GetFormPartCount())
 			{
-				part = GetPart(i);
+				part = GetFormPart(i);
 				base.Encoder.WriteElement(body, part.GetDispositionName(), part.GetContentId());
 				i++;
 			}
@@ -111,27 +111,27 @@ namespace PaymentGateway
 			{
 				CardData.Clear();
 				BillingAddressData.ClearFields();
-				this.SetDescription("");
-				this.SetCurrencyCode("");
+				this.SetTransactionDesc("");
+				this.SetTransactionAmount("");
 			}
 			skip = GetTransactionType() != 2 && GetTransactionType() != 6 && !(GetTransactionType() == 5);
 			if (!skip)
 			{
-				index = ResponseKeys.IndexOfItem("pg_avs_method");
+				index = ExtraFieldNames.IndexOfItem("pg_avs_method");
 				skip = index < 0;
 				if (!skip)
 				{
-					ResponseKeys.SetItem(index, "");
-					ResponseValues.SetItem(index, "");
+					ExtraFieldNames.SetItem(index, "");
+					ExtraFieldValues.SetItem(index, "");
 				}
 			}
 			AddRequestFields(false);
 			AddLevel2Fields(false);
 			body = new TextBuffer();
 			i = 0;
-			while (i < base.GetPartCount())
+			while (i < base.GetFormPartCount())
 			{
-				part = GetPart(i);
+				part = GetFormPart(i);
 				skip = !(GetTransactionType() == 2 || GetTransactionType() == 5) || CompareText(part.GetDispositionName(), this.GetFieldName(43)) != 0;
 				if (!skip)
 				{
@@ -139,9 +139,9 @@ namespace PaymentGateway
 				else
 				{
 					body.AppendUrlEncoded(part.GetDispositionName());
-					body.AppendChar('=');
+					body.Append('=');
 					body.AppendUrlEncoded(part.GetContentId());
-					body.AppendChar('&');
+					body.Append('&');
 				}
 				i++;
 			}
@@ -164,7 +164,7 @@ namespace PaymentGateway
 			envelope.Append(GetFieldValue(35));
 			envelope.Append(" xmlns=\"http://3DSI.org/WebServices/CreditCardTransaction\" xmlns:i=\"http://www.w3.org/2001/XMLSchema-instance\">\r\n");
 			envelope.Append("<clientCredentials>");
-			AppendXmlElement(envelope, "ClientCode", SecurityElement.Escape(GetClientCode()), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
+			AppendXmlElement(envelope, "ClientCode", SecurityElement.Escape(GetPaymentWorkSuiteClientCode()), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
 			AppendXmlElement(envelope, this.GetFieldName(1), SecurityElement.Escape(GetFieldValue(1)), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
 			AppendXmlElement(envelope, this.GetFieldName(0), SecurityElement.Escape(GetFieldValue(0)), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
 			envelope.Append("</clientCredentials>");
@@ -173,7 +173,7 @@ namespace PaymentGateway
 				case 1:
 				{
 					soapAction.Append("http://3DSI.org/WebServices/CreditCardTransaction/ICreditCardTransaction/Authorize");
-					AppendXmlElement(envelope, "AddOrUpdateCard", SecurityElement.Escape(base.FindResponseValue("AddOrUpdateCard")), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
+					AppendXmlElement(envelope, "AddOrUpdateCard", SecurityElement.Escape(base.FindExtraFieldValue("AddOrUpdateCard")), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
 					envelope.Append("<authorizeParams>\r\n");
 					AppendCreditCardTransaction(envelope);
 					AppendTerminalIdentifier(envelope);
@@ -183,7 +183,7 @@ namespace PaymentGateway
 				case 7:
 				{
 					soapAction.Append("http://3DSI.org/WebServices/CreditCardTransaction/ICreditCardTransaction/CardVerification");
-					AppendXmlElement(envelope, "AddOrUpdateCard", SecurityElement.Escape(base.FindResponseValue("AddOrUpdateCard")), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
+					AppendXmlElement(envelope, "AddOrUpdateCard", SecurityElement.Escape(base.FindExtraFieldValue("AddOrUpdateCard")), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
 					envelope.Append("<cardVerificationParams>\r\n");
 					AppendCreditCard(envelope);
 					AppendTerminalIdentifier(envelope);
@@ -203,7 +203,7 @@ namespace PaymentGateway
 				case 4:
 				{
 					soapAction.Append("http://3DSI.org/WebServices/CreditCardTransaction/ICreditCardTransaction/Credit");
-					AppendXmlElement(envelope, "AddOrUpdateCard", SecurityElement.Escape(base.FindResponseValue("AddOrUpdateCard")), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
+					AppendXmlElement(envelope, "AddOrUpdateCard", SecurityElement.Escape(base.FindExtraFieldValue("AddOrUpdateCard")), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
 					envelope.Append("<creditParams>\r\n");
 					AppendCreditCardTransaction(envelope);
 					AppendTerminalIdentifier(envelope);
@@ -233,7 +233,7 @@ namespace PaymentGateway
 				case 0:
 				{
 					soapAction.Append("http://3DSI.org/WebServices/CreditCardTransaction/ICreditCardTransaction/AuthorizeAndCapture");
-					AppendXmlElement(envelope, "AddOrUpdateCard", SecurityElement.Escape(base.FindResponseValue("AddOrUpdateCard")), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
+					AppendXmlElement(envelope, "AddOrUpdateCard", SecurityElement.Escape(base.FindExtraFieldValue("AddOrUpdateCard")), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
 					envelope.Append("<authorizeAndCaptureParams>\r\n");
 					AppendCreditCardTransaction(envelope);
 					AppendTerminalIdentifier(envelope);
@@ -265,13 +265,13 @@ namespace PaymentGateway
 			headers.Append("\"");
 			MarkupParser parser;
 			TextBuffer avs;
-			bool skip = base.TextLength(GetOtherHeaders()) <= 0;
+			bool skip = base.LengthOf(GetOtherHeaders()) <= 0;
 			if (!skip)
 			{
 				headers.Append("\r\n");
 				headers.Append(GetOtherHeaders());
 			}
-			SetRequestHeaders(headers.GetText());
+			SetOtherHeaders(headers.GetText());
 			this.SetContentType("text/xml; charset=utf-8");
 			SetPostData(envelope.GetBytes());
 			try
@@ -304,9 +304,9 @@ namespace PaymentGateway
 		int AppendXmlElement(TextBuffer buffer, string name, string value, string ns)
 		{
 			int result=0;
-			bool skip = !(base.TextLength(value) == 0);
+			bool skip = !(base.LengthOf(value) == 0);
 			if (!skip) return 0;
-			skip = !(base.TextLength(ns) == 0);
+			skip = !(base.LengthOf(ns) == 0);
 			if (!skip) return base.Encoder.WriteElement(buffer, name, value);
 			buffer.Append("<");
 			buffer.Append(name);
@@ -327,7 +327,7 @@ namespace PaymentGateway
 			TextBuffer transactionNs = new TextBuffer();
 			definitionsNs.SetText("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
 			transactionNs.SetText("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions.CreditCardTransactionDefinitions");
-			Level3Data.ReadXml(this.GetLevel2Xml());
+			level2Data.ReadXml(this.GetLevel2Aggregate());
 			buffer.Append("<CreditCardTransaction xmlns=\"http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters\">");
 			element.Clear();
 			base.Encoder.WriteElement(element, GetLevel2FieldName(5), GetLevel2FieldValue(5));
@@ -338,12 +338,12 @@ namespace PaymentGateway
 			AppendXmlElement(buffer, this.GetFieldName(37), SecurityElement.Escape(GetFieldValue(37)), transactionNs.GetText());
 			AppendXmlElement(buffer, GetLevel2FieldName(0), SecurityElement.Escape(GetLevel2FieldValue(0)), transactionNs.GetText());
 			AppendXmlElement(buffer, this.GetFieldName(40), SecurityElement.Escape(GetFieldValue(40)), transactionNs.GetText());
-			AppendXmlElement(buffer, "InvoiceDate", SecurityElement.Escape(base.FindResponseValue("InvoiceDate")), transactionNs.GetText());
+			AppendXmlElement(buffer, "InvoiceDate", SecurityElement.Escape(base.FindExtraFieldValue("InvoiceDate")), transactionNs.GetText());
 			int i;
-			bool skip = base.TextLength(this.GetLevel3Xml()) <= 0;
+			bool skip = base.LengthOf(this.GetLevel3Aggregate()) <= 0;
 			if (!skip)
 			{
-				lineItems.LoadLevel3Xml(this.GetLevel3Xml());
+				lineItems.LoadLevel3Xml(this.GetLevel3Aggregate());
 				element.Clear();
 				i = 0;
 				while (i < lineItems.GetLineItemCount())
@@ -401,7 +401,7 @@ namespace PaymentGateway
 			AppendXmlElement(buffer, this.GetFieldName(4), SecurityElement.Escape(GetFieldValue(4)), definitionsNs.GetText());
 			AppendXmlElement(buffer, this.GetFieldName(8), SecurityElement.Escape(GetFieldValue(8)), definitionsNs.GetText());
 			element.Clear();
-			skip = base.TextLength(GetFieldValue(22)) <= 0;
+			skip = base.LengthOf(GetFieldValue(22)) <= 0;
 			if (!skip)
 			{
 				element.Append("<Email>");
@@ -438,8 +438,8 @@ namespace PaymentGateway
 			TextBuffer definitionsNs = new TextBuffer();
 			definitionsNs.SetText("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
 			terminal.Clear();
-			AppendXmlElement(terminal, "LocationCode", SecurityElement.Escape(GetLocationCode()), definitionsNs.GetText());
-			AppendXmlElement(terminal, "MerchantCode", SecurityElement.Escape(GetMerchantCode()), definitionsNs.GetText());
+			AppendXmlElement(terminal, "LocationCode", SecurityElement.Escape(GetPaymentWorkSuiteLocationCode()), definitionsNs.GetText());
+			AppendXmlElement(terminal, "MerchantCode", SecurityElement.Escape(GetPaymentWorkSuiteMerchantCode()), definitionsNs.GetText());
 			AppendXmlElement(terminal, "TerminalCode", SecurityElement.Escape(GetTerminalId()), definitionsNs.GetText());
 			AppendXmlElement(buffer, "TerminalIdentifier", terminal.GetText(), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
 			return result;
@@ -454,8 +454,8 @@ namespace PaymentGateway
 			{
 				CardData.Clear();
 				BillingAddressData.ClearFields();
-				this.SetLevel2Xml("");
-				this.SetCurrencyCode("");
+				this.SetLevel2Aggregate("");
+				this.SetTransactionAmount("");
 			}
 			else
 			{
@@ -464,10 +464,10 @@ namespace PaymentGateway
 				{
 					CardData.Clear();
 					BillingAddressData.ClearFields();
-					this.SetLevel2Xml("");
-					skip = !IsAmountUpdate();
-					if (!skip) Delayed.SetItem(2, "UPDATE-AMOUNT");
-					else this.SetCurrencyCode("");
+					this.SetLevel2Aggregate("");
+					skip = !GetPayJunctionUpdateAmount();
+					if (!skip) OperationNames.SetItem(2, "UPDATE-AMOUNT");
+					else this.SetTransactionAmount("");
 				}
 				else
 				{
@@ -488,12 +488,12 @@ namespace PaymentGateway
 				}
 			}
 			AddRequestFields(false);
-			skip = GetTransactionType() != 5 && (GetTransactionType() != 2 || IsAmountUpdate());
+			skip = GetTransactionType() != 5 && (GetTransactionType() != 2 || GetPayJunctionUpdateAmount());
 			if (!skip)
 			{
-				AddParameter("dc_posture", GetTransactionType() == 5 ? "void" : "capture");
+				AddFormField("dc_posture", GetTransactionType() == 5 ? "void" : "capture");
 			}
-			Delayed.SetItem(2, "UPDATE");
+			OperationNames.SetItem(2, "UPDATE");
 			ExecuteOrSend();
 			reply = new TextBuffer();
 			reply.SetText(response.GetData());
@@ -506,9 +506,9 @@ namespace PaymentGateway
 			{
 				try
 				{
-					skip = CompareText(GetProperty("dc_query_status"), "true") != 0 || response.CardCode.GetLength() != 0;
-					if (!skip) response.SetSwiped(true);
-					else response.SetSwiped(false);
+					skip = CompareText(GetProperty("dc_query_status"), "true") != 0 || response.Code.GetLength() != 0;
+					if (!skip) response.SetApproved(true);
+					else response.SetApproved(false);
 				}
 				catch (CodedException)
 				{
@@ -522,7 +522,7 @@ namespace PaymentGateway
 			TextBuffer request, billing, shipping;
 			int i;
 			TextBuffer startDate;
-			bool skip = !UseXmlRpc();
+			bool skip = !GetPayPointFreedomAPI();
 			if (!skip) return SendXmlRpcRequest();
 			request = new TextBuffer();
 			billing = new TextBuffer();
@@ -570,21 +570,21 @@ namespace PaymentGateway
 				request.Append("</shipping>");
 			}
 			i = 0;
-			while (i < GetResponseCount())
+			while (i < GetExtraFieldCount())
 			{
-				base.Encoder.WriteElement(request, this.GetResponseKey(i), GetResponseValue(i));
+				base.Encoder.WriteElement(request, this.GetExtraFieldName(i), GetExtraFieldValue(i));
 				i++;
 			}
-			skip = base.TextLength(GetIssueNumber()) <= 0;
-			if (!skip) base.Encoder.WriteElement(request, "issue", GetIssueNumber());
-			skip = base.TextLength(GetStartMonth()) <= 0 && !(base.TextLength(GetStartYear()) > 0);
+			skip = base.LengthOf(GetCardIssueNumber()) <= 0;
+			if (!skip) base.Encoder.WriteElement(request, "issue", GetCardIssueNumber());
+			skip = base.LengthOf(GetCardStartMonth()) <= 0 && !(base.LengthOf(GetCardStartYear()) > 0);
 			if (!skip)
 			{
 				startDate = new TextBuffer();
 				startDate.Clear();
-				startDate.SetText(GetStartMonth());
+				startDate.SetText(GetCardStartMonth());
 				startDate.Append("/");
-				startDate.Append(GetStartYear());
+				startDate.Append(GetCardStartYear());
 				base.Encoder.WriteElement(request, "start_date", startDate.GetText());
 			}
 			request.Append("</XMLRequest>");
@@ -612,20 +612,20 @@ namespace PaymentGateway
 			if (!skip)
 			{
 				AppendParam(request, GetFieldValue(38));
-				AppendParam(request, base.FindResponseValue("ip"));
+				AppendParam(request, base.FindExtraFieldValue("ip"));
 				AppendParam(request, GetFieldValue(7));
 				AppendParam(request, GetFieldValue(4));
 				AppendParam(request, GetFieldValue(36));
 				AppendParam(request, FormatExpirationDate(2));
-				AppendParam(request, GetIssueNumber());
-				value.SetText(GetStartMonth());
-				value.Append(GetStartYear());
+				AppendParam(request, GetCardIssueNumber());
+				value.SetText(GetCardStartMonth());
+				value.Append(GetCardStartYear());
 				AppendParam(request, value.GetText());
 				value.Clear();
-				skip = base.TextLength(this.GetLevel3Xml()) <= 0;
+				skip = base.LengthOf(this.GetLevel3Aggregate()) <= 0;
 				if (!skip)
 				{
-					lineItems.LoadLevel3Xml(this.GetLevel3Xml());
+					lineItems.LoadLevel3Xml(this.GetLevel3Aggregate());
 					item = 0;
 					while (item < lineItems.GetLineItemCount())
 					{
@@ -663,8 +663,8 @@ namespace PaymentGateway
 				AppendKeyValue(value, this.GetFieldName(22), GetFieldValue(22));
 				AppendParam(request, value.GetText());
 				value.Clear();
-				AppendKeyValue(value, "test_status", base.FindResponseValue("test_status"));
-				AppendKeyValue(value, "dups", base.FindResponseValue("dups"));
+				AppendKeyValue(value, "test_status", base.FindExtraFieldValue("test_status"));
+				AppendKeyValue(value, "dups", base.FindExtraFieldValue("dups"));
 				AppendKeyValue(value, this.GetFieldName(8), GetFieldValue(8));
 				AppendKeyValue(value, this.GetFieldName(5), GetFieldValue(5));
 				AppendKeyValue(value, this.GetFieldName(37), GetFieldValue(37));
@@ -677,11 +677,11 @@ namespace PaymentGateway
 				skip = GetTransactionType() != 2 && GetTransactionType() != 3 && !(GetTransactionType() == 5);
 				if (!skip)
 				{
-					skip = !(base.TextLength(base.FindResponseValue("remote_pswd")) == 0);
+					skip = !(base.LengthOf(base.FindExtraFieldValue("remote_pswd")) == 0);
 					if (!skip) throw new CodedException(593, "You must set 'remote_pswd' SpecialField for this transaction type.");
 					AppendParam(request, GetFieldValue(42));
 					AppendParam(request, GetTransactionType() == 5 ? "-1" : GetFieldValue(36));
-					AppendParam(request, base.FindResponseValue("remote_pswd"));
+					AppendParam(request, base.FindExtraFieldValue("remote_pswd"));
 					AppendParam(request, GetTransactionType() == 5 ? "" : GetFieldValue(38));
 				}
 			}
@@ -701,7 +701,7 @@ namespace PaymentGateway
 		int AppendKeyValue(TextBuffer buffer, string key, string value)
 		{
 			int result=0;
-			bool skip = !(base.TextLength(value) == 0);
+			bool skip = !(base.LengthOf(value) == 0);
 			if (!skip) return 0;
 			skip = buffer.GetLength() <= 0;
 			if (!skip) buffer.Append(",");
@@ -732,7 +732,7 @@ namespace PaymentGateway
 			TextBuffer lineItem;
 			int field;
 			ValueList names, values;
-			bool skip = !arg;
+			bool skip = !addingPurchaseCardData;
 			if (!skip)
 			{
 				skip = CardData.GetCardType() != 1 && !(CardData.GetCardType() == 7);
@@ -753,32 +753,32 @@ namespace PaymentGateway
 				AppendTildeField(parameters, this.GetFieldName(40), GetFieldValue(40));
 				AppendTildeField(parameters, this.GetFieldName(31), GetFieldValue(31));
 				AppendTildeField(parameters, this.GetFieldName(32), GetFieldValue(32));
-				skip = base.TextLength(this.GetLevel2Xml()) <= 0;
+				skip = base.LengthOf(this.GetLevel2Aggregate()) <= 0;
 				if (!skip)
 				{
-					Level3Data.ReadXml(this.GetLevel2Xml());
+					level2Data.ReadXml(this.GetLevel2Aggregate());
 					AppendTildeField(parameters, GetLevel2FieldName(0), GetLevel2FieldValue(0));
 					AppendTildeField(parameters, GetLevel2FieldName(1), GetLevel2FieldValue(1));
 					AppendTildeField(parameters, GetLevel2FieldName(3), GetLevel2FieldValue(3));
 					AppendTildeField(parameters, GetLevel2FieldName(5), GetLevel2FieldValue(5));
 					AppendTildeField(parameters, GetLevel2FieldName(6), GetLevel2FieldValue(6));
 					i = 0;
-					while (i < Level3Data.GetSpecialCount())
+					while (i < level2Data.GetSpecialCount())
 					{
-						AppendTildeField(parameters, Level3Data.GetSpecialName(i), Level3Data.GetSpecialValue(i));
+						AppendTildeField(parameters, level2Data.GetSpecialName(i), level2Data.GetSpecialValue(i));
 						i++;
 					}
 				}
-				skip = base.TextLength(this.GetLevel3Xml()) <= 0;
+				skip = base.LengthOf(this.GetLevel3Aggregate()) <= 0;
 				if (!skip)
 				{
-					lineItems.LoadLevel3Xml(this.GetLevel3Xml());
+					lineItems.LoadLevel3Xml(this.GetLevel3Aggregate());
 					item = 0;
 					while (item < lineItems.GetLineItemCount())
 					{
 						lineItem = new TextBuffer();
 						field = 0;
-						while (field < base.History.GetCount())
+						while (field < base.LineItemFieldMap.GetCount())
 						{
 							AppendEqualsField(lineItem, GetLevel3FieldName(field), this.GetLevel3FieldValue(item, field));
 							field++;
@@ -846,14 +846,14 @@ namespace PaymentGateway
 					AppendTildeField(parameters, this.GetFieldName(36), GetFieldValue(36));
 				}
 				i = 0;
-				while (i < GetResponseCount())
+				while (i < GetExtraFieldCount())
 				{
-					AppendTildeField(parameters, this.GetResponseKey(i), GetResponseValue(i));
+					AppendTildeField(parameters, this.GetExtraFieldName(i), GetExtraFieldValue(i));
 					i++;
 				}
 			}
-			AppendTildeField(parameters, "INTEGRATORID", GetIntegratorId());
-			AddParameter("PARMLIST", parameters.GetText());
+			AppendTildeField(parameters, "INTEGRATORID", GetDeveloperId());
+			AddFormField("PARMLIST", parameters.GetText());
 			ExecuteOrSend();
 			ParseResponse(response.GetData());
 			this.SetApprovedFlag();
@@ -862,7 +862,7 @@ namespace PaymentGateway
 		int AppendTildeField(TextBuffer buffer, string name, string value)
 		{
 			int result=0;
-			if (base.TextLength(value) == 0) return 0;
+			if (base.LengthOf(value) == 0) return 0;
 			buffer.Append(name);
 			buffer.Append("~");
 			buffer.Append(value);
@@ -872,7 +872,7 @@ namespace PaymentGateway
 		int AppendEqualsField(TextBuffer buffer, string name, string value)
 		{
 			int result=0;
-			if (base.TextLength(value) == 0) return 0;
+			if (base.LengthOf(value) == 0) return 0;
 			buffer.Append(name);
 			buffer.Append("=");
 			buffer.Append(value);

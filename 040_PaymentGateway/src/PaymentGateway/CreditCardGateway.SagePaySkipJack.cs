@@ -12,110 +12,110 @@ namespace PaymentGateway {
 			TextBuffer timestamp;
 			TextBuffer request;
 
-			if (x(G()) == 0) {
+			if (LengthOf(GetTransactionId()) == 0) {
 				throw new CodedException(593, "The TransactionId property is required for this gateway.");
 			}
 
 			dateParts = new ValueList();
 			timestamp = new TextBuffer();
 			WriteFixedFields(dateParts, true, true);
-			timestamp.E(dateParts.GetItemText(0)); timestamp.E("-"); timestamp.E(dateParts.GetItemText(1)); timestamp.E("-"); timestamp.E(dateParts.GetItemText(2));
-			timestamp.E("'T'");
-			timestamp.E(dateParts.GetItemText(3)); timestamp.E(":"); timestamp.E(dateParts.GetItemText(4)); timestamp.E(":"); timestamp.E(dateParts.GetItemText(5));
+			timestamp.Append(dateParts.GetItemText(0)); timestamp.Append("-"); timestamp.Append(dateParts.GetItemText(1)); timestamp.Append("-"); timestamp.Append(dateParts.GetItemText(2));
+			timestamp.Append("'T'");
+			timestamp.Append(dateParts.GetItemText(3)); timestamp.Append(":"); timestamp.Append(dateParts.GetItemText(4)); timestamp.Append(":"); timestamp.Append(dateParts.GetItemText(5));
 
 			request = new TextBuffer();
 
-			request.E("<?xml version=\"1.0\"?>\r\n");
-			request.E("<?qbmsxml version=\"4.5\"?>\r\n");
-			request.E("");
-			request.E("<SignonMsgsRq>\r\n<SignonDesktopRq>\r\n");
-			Encoder.s(request, "ClientDateTime", timestamp.N());
-			Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-			Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-			request.E("");
+			request.Append("<?xml version=\"1.0\"?>\r\n");
+			request.Append("<?qbmsxml version=\"4.5\"?>\r\n");
+			request.Append("");
+			request.Append("<SignonMsgsRq>\r\n<SignonDesktopRq>\r\n");
+			Encoder.WriteElement(request, "ClientDateTime", timestamp.GetText());
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+			Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+			request.Append("");
 
 			//body
-			request.E("<");
-			request.E(Delayed.GetItemText(ab()));
-			request.E(">");
-			Encoder.s(request, GetFieldName(38), GetFieldValue(38));
-			switch (ab()) {
+			request.Append("<");
+			request.Append(OperationNames.GetItemText(GetTransactionType()));
+			request.Append(">");
+			Encoder.WriteElement(request, GetFieldName(38), GetFieldValue(38));
+			switch (GetTransactionType()) {
 				case 5: // VOID
-					Encoder.s(request, GetFieldName(42), GetFieldValue(42));
-					Encoder.s(request, GetFieldName(40), GetFieldValue(40));
-					Encoder.s(request, GetFieldName(39), GetFieldValue(39));
+					Encoder.WriteElement(request, GetFieldName(42), GetFieldValue(42));
+					Encoder.WriteElement(request, GetFieldName(40), GetFieldValue(40));
+					Encoder.WriteElement(request, GetFieldName(39), GetFieldValue(39));
 					break;
 				case 2: // CAPTURE
-					Encoder.s(request, GetFieldName(42), GetFieldValue(42));
-					Encoder.s(request, GetFieldName(36), GetFieldValue(36));
-					Encoder.s(request, GetFieldName(39), GetFieldValue(39));
+					Encoder.WriteElement(request, GetFieldName(42), GetFieldValue(42));
+					Encoder.WriteElement(request, GetFieldName(36), GetFieldValue(36));
+					Encoder.WriteElement(request, GetFieldName(39), GetFieldValue(39));
 					break;
 				case 3: // REFUND
-					Encoder.s(request, GetFieldName(42), GetFieldValue(42));
-					Encoder.s(request, GetFieldName(40), GetFieldValue(40));
-					Encoder.s(request, GetFieldName(36), GetFieldValue(36));
-					Level3Data.ReadXml(F());
-					Encoder.s(request, GetLevel2FieldName(1), GetLevel2FieldValue(1));
-					Encoder.s(request, GetFieldName(39), GetFieldValue(39));
+					Encoder.WriteElement(request, GetFieldName(42), GetFieldValue(42));
+					Encoder.WriteElement(request, GetFieldName(40), GetFieldValue(40));
+					Encoder.WriteElement(request, GetFieldName(36), GetFieldValue(36));
+					level2Data.ReadXml(GetLevel2Aggregate());
+					Encoder.WriteElement(request, GetLevel2FieldName(1), GetLevel2FieldValue(1));
+					Encoder.WriteElement(request, GetFieldName(39), GetFieldValue(39));
 					break;
 
 				case 0 : case 1 : case 4 : // AUTHONLY | AUTHCAPTURE| CREDIT
-					Encoder.s(request, GetFieldName(4), GetFieldValue(4));
-					Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-					Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-					if (cardPresent && ((CardCore)CardData).J()) {
-						Encoder.s(request, "IsCardPresent", BuildLevel2Flag(true));
-					} else if ( ! cardPresent ) {
-						Encoder.s(request, "IsECommerce", BuildLevel2Flag(true));
+					Encoder.WriteElement(request, GetFieldName(4), GetFieldValue(4));
+					Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+					Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+					if (isRetail && CardData.IsKeyed()) {
+						Encoder.WriteElement(request, "IsCardPresent", BuildLevel2Flag(true));
+					} else if ( ! isRetail ) {
+						Encoder.WriteElement(request, "IsECommerce", BuildLevel2Flag(true));
 					}
-					Encoder.s(request, GetFieldName(9), GetFieldValue(9));
-					Encoder.s(request, GetFieldName(10), GetFieldValue(10));
-					Encoder.s(request, GetFieldName(36), GetFieldValue(36));
-					Encoder.s(request, GetFieldName(7), GetFieldValue(7));
-					if (ab() != 4) {
-						Encoder.s(request, GetFieldName(16), GetFieldValue(16));
-						Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-						Encoder.s(request, GetFieldName(19), GetFieldValue(19));
-						Encoder.s(request, GetFieldName(20), GetFieldValue(20));
+					Encoder.WriteElement(request, GetFieldName(9), GetFieldValue(9));
+					Encoder.WriteElement(request, GetFieldName(10), GetFieldValue(10));
+					Encoder.WriteElement(request, GetFieldName(36), GetFieldValue(36));
+					Encoder.WriteElement(request, GetFieldName(7), GetFieldValue(7));
+					if (GetTransactionType() != 4) {
+						Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
+						Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+						Encoder.WriteElement(request, GetFieldName(19), GetFieldValue(19));
+						Encoder.WriteElement(request, GetFieldName(20), GetFieldValue(20));
 					}
-					Level3Data.ReadXml(F());
-					Encoder.s(request, GetLevel2FieldName(1), GetLevel2FieldValue(1));
-					if (ab() != 4) Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-					Encoder.s(request, GetFieldName(39), GetFieldValue(39));
+					level2Data.ReadXml(GetLevel2Aggregate());
+					Encoder.WriteElement(request, GetLevel2FieldName(1), GetLevel2FieldValue(1));
+					if (GetTransactionType() != 4) Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+					Encoder.WriteElement(request, GetFieldName(39), GetFieldValue(39));
 					break;
 				case 6: // FORCECAPTURE
-					if (x(N()) == 0) {
+					if (LengthOf(GetAuthCode()) == 0) {
 						throw new CodedException(593, "Force transactions require an AuthCode.");
 					}
-					Encoder.s(request, GetFieldName(4), GetFieldValue(4));
-					Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-					Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-					Encoder.s(request, "IsECommerce", BuildLevel2Flag(true));
-					Encoder.s(request, GetFieldName(36), GetFieldValue(36));
-					Encoder.s(request, GetFieldName(41), GetFieldValue(41));
-					Encoder.s(request, GetFieldName(39), GetFieldValue(39));
-					Level3Data.ReadXml(F());
-					Encoder.s(request, GetLevel2FieldName(1), GetLevel2FieldValue(1));
+					Encoder.WriteElement(request, GetFieldName(4), GetFieldValue(4));
+					Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+					Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+					Encoder.WriteElement(request, "IsECommerce", BuildLevel2Flag(true));
+					Encoder.WriteElement(request, GetFieldName(36), GetFieldValue(36));
+					Encoder.WriteElement(request, GetFieldName(41), GetFieldValue(41));
+					Encoder.WriteElement(request, GetFieldName(39), GetFieldValue(39));
+					level2Data.ReadXml(GetLevel2Aggregate());
+					Encoder.WriteElement(request, GetLevel2FieldName(1), GetLevel2FieldValue(1));
 					break;
 
 				default:
 					throw new CodedException(511, "Invalid transaction type for this Gateway. Please see help file.");
 			}
-			request.E("</");
-			request.E(Delayed.GetItemText(ab()));
-			request.E(">");
-			request.E("");
+			request.Append("</");
+			request.Append(OperationNames.GetItemText(GetTransactionType()));
+			request.Append(">");
+			request.Append("");
 
-			xA("application/x-qbmsxml");
-			xU(request.M());
+			SetRequestContentType("application/x-qbmsxml");
+			SetRequestBody(request.GetText());
 			ExecuteRequest();
 
 			AddPathSegment(response.GetData());
-			if ( x(response.GetCardholderName()) > 0 ) {
-				response.CardholderName.E(",");
+			if ( LengthOf(response.GetAvsResult()) > 0 ) {
+				response.AvsResult.Append(",");
 			}
 			try {
-				response.CardholderName.E(GetProperty("/QBMSXML/QBMSXMLMsgsRs/[1]/AVSZip"));
+				response.AvsResult.Append(GetProperty("/QBMSXML/QBMSXMLMsgsRs/[1]/AVSZip"));
 			} catch (CodedException) {
 			}
 
@@ -126,45 +126,45 @@ namespace PaymentGateway {
 			int result = 0;
 			TextBuffer url, work;
 
-			if (sagePayTokenMode != 0 && b(base.FindResponseValue("VPSProtocol"), "3", 1) != 0) {
+			if (sagePayTokenMode != 0 && CompareOrdinal(base.FindExtraFieldValue("VPSProtocol"), "3", 1) != 0) {
 				throw new CodedException(593, "'VPSProtocol' must be set to version '3.00' or higher.");
 			}
 
-			if (ab() == 2) {
-				if (ResponseKeys.IndexOfItem("SecurityKey") < 0) throw new CodedException(511, "'SecurityKey' SpecialField must be set.");
-			} else if (ab() == 3) { // REFUND
-				if (x(N()) == 0) throw new CodedException(511, "You must set an ApprovalCode for SagePay Refund transactions.");
-				u("RelatedTXAuthNo", N());
-				u("RelatedVPSTxID", ResetState2());
-				if (ResponseKeys.IndexOfItem("RelatedSecurityKey") == -1) throw new CodedException(511, "'RelatedSecurityKey' SpecialField must be set.");
-				if (ResponseKeys.IndexOfItem("RelatedVendorTXCode") == -1) throw new CodedException(511, "'RelatedVendorTXCode' SpecialField must be set. (InvoiceNumber)");
-				b(""); SetCurrencyExponent(""); l("");
-			} else if ( ab() ==  4 ) {
-				SetCurrencyExponent("");
-			} else if ( ab() ==  5 ) {
-				SetCurrencyCode("");
-				if ( aH() ) {
-					Delayed.SetItem(5, "ABORT");
+			if (GetTransactionType() == 2) {
+				if (ExtraFieldNames.IndexOfItem("SecurityKey") < 0) throw new CodedException(511, "'SecurityKey' SpecialField must be set.");
+			} else if (GetTransactionType() == 3) { // REFUND
+				if (LengthOf(GetAuthCode()) == 0) throw new CodedException(511, "You must set an ApprovalCode for SagePay Refund transactions.");
+				AddFormField("RelatedTXAuthNo", GetAuthCode());
+				AddFormField("RelatedVPSTxID", GetOriginalTransactionId());
+				if (ExtraFieldNames.IndexOfItem("RelatedSecurityKey") == -1) throw new CodedException(511, "'RelatedSecurityKey' SpecialField must be set.");
+				if (ExtraFieldNames.IndexOfItem("RelatedVendorTXCode") == -1) throw new CodedException(511, "'RelatedVendorTXCode' SpecialField must be set. (InvoiceNumber)");
+				SetAuthCode(""); SetTransactionId(""); SetOriginalTransactionId("");
+			} else if ( GetTransactionType() ==  4 ) {
+				SetTransactionId("");
+			} else if ( GetTransactionType() ==  5 ) {
+				SetTransactionAmount("");
+				if ( GetSagePayUseAbort() ) {
+					OperationNames.SetItem(5, "ABORT");
 				}
 			}
 
-			if (b(base.FindResponseValue("VPSProtocol"), "3", 1) == 0) { // 3.00 Token Fields
+			if (CompareOrdinal(base.FindExtraFieldValue("VPSProtocol"), "3", 1) == 0) { // 3.00 Token Fields
 				if ( sagePayTokenMode == 1 ) {
-					Delayed.SetItem(7, "TOKEN");
-					tV(7);
+					OperationNames.SetItem(7, "TOKEN");
+					SetTransactionType(7);
 				} else if ( sagePayTokenMode == 2 ) {
-					Delayed.SetItem(7, "REMOVETOKEN");
-					tV(7);
-				} else if ( x(al()) == 0 && (ab() == 0 || ab() == 1) ) {
-					u("CreateToken", aG()? "1":"0");
+					OperationNames.SetItem(7, "REMOVETOKEN");
+					SetTransactionType(7);
+				} else if ( LengthOf(GetSagePayToken()) == 0 && (GetTransactionType() == 0 || GetTransactionType() == 1) ) {
+					AddFormField("CreateToken", GetSagePayRequestToken()? "1":"0");
 				}
-				u("StoreToken", aP()? "1":"0");
-				if ( x(al()) > 0 ) {
-					if ( x(CardData.E()) > 0 ) {
-						u(GetFieldName(5), CardData.E());
+				AddFormField("StoreToken", GetSagePayStoreToken()? "1":"0");
+				if ( LengthOf(GetSagePayToken()) > 0 ) {
+					if ( LengthOf(CardData.GetCvvData()) > 0 ) {
+						AddFormField(GetFieldName(5), CardData.GetCvvData());
 					}
-					CardData.J();
-					u("Token", al());
+					CardData.Clear();
+					AddFormField("Token", GetSagePayToken());
 				}
 			}
 
@@ -172,32 +172,32 @@ namespace PaymentGateway {
 
 			work = new TextBuffer();
 			url = new TextBuffer();
-			url.w(GetMerchantId());
-			if (url.N("/")) url.tu(url.F() - 1);
-			work.w(GetMerchantId());
-			work.Q();
-			if (work.N("simulator")) {
-				switch (ab()) {
+			url.Set(GetCardIssueNumber());
+			if (url.EndsWith("/")) url.Truncate(url.GetLength() - 1);
+			work.Set(GetCardIssueNumber());
+			work.ToLowerCase();
+			if (work.EndsWith("simulator")) {
+				switch (GetTransactionType()) {
 					case 0: // Authonly
 					case 1: // Authcapture
-						url.E("/VSPDirectGateway.asp");
+						url.Append("/VSPDirectGateway.asp");
 						break;
 					case 2: // Settle 
-						url.E("/VSPServerGateway.asp?service=VendorReleaseTx");
+						url.Append("/VSPServerGateway.asp?service=VendorReleaseTx");
 						break;
 					case 5: // Void or Abort
-						url.E("/VSPServerGateway.asp?service=");
-						if ( aH() ) {
-							url.E("VendorAbortTx");
+						url.Append("/VSPServerGateway.asp?service=");
+						if ( GetSagePayUseAbort() ) {
+							url.Append("VendorAbortTx");
 						} else {
-							url.E("VendorVoidTx");
+							url.Append("VendorVoidTx");
 						}
 						break;
 					case 3: // Refund
-						if (b(Delayed.GetItemText(3), "REPEAT") == 0) {
-							url.E("/VSPServerGateway.asp?service=VendorRepeatTx");
+						if (CompareOrdinal(OperationNames.GetItemText(3), "REPEAT") == 0) {
+							url.Append("/VSPServerGateway.asp?service=VendorRepeatTx");
 						} else {
-							url.E("/VSPServerGateway.asp?service=VendorRefundTx");
+							url.Append("/VSPServerGateway.asp?service=VendorRefundTx");
 						}
 						break;
 					case 4: // Refund(with bankdetails)
@@ -205,69 +205,69 @@ namespace PaymentGateway {
 						throw new CodedException(593, "TransactionType not supported in Simulator.");
 				}
 			} else {
-				if (work.z("simulator") > 0) {
-				} else if (work.z("direct3dcallback.vsp") > 0) {
+				if (work.IndexOf("simulator") > 0) {
+				} else if (work.IndexOf("direct3dcallback.vsp") > 0) {
 				} else {
-					url.E("/gateway/service/");
-					switch (ab()) {
+					url.Append("/gateway/service/");
+					switch (GetTransactionType()) {
 						case 0: // Authonly
 						case 1: // Authcapture
-							url.E("vspdirect-register.vsp");
+							url.Append("vspdirect-register.vsp");
 							break;
 						case 2: // Settle 
-							url.E("release.vsp");
+							url.Append("release.vsp");
 							break;
 						case 5: // Void or Abort
-							if ( aH() ) {
-								url.E("abort.vsp");
+							if ( GetSagePayUseAbort() ) {
+								url.Append("abort.vsp");
 							} else {
-								url.E("void.vsp");
+								url.Append("void.vsp");
 							}
 							break;
 						case 4: // Refund(with bankdetails)
-							url.E("directrefund.vsp");
+							url.Append("directrefund.vsp");
 							break;
 						case 3:
-							if (b(Delayed.GetItemText(3), "REPEAT") == 0) {
-								url.E("repeat.vsp");
+							if (CompareOrdinal(OperationNames.GetItemText(3), "REPEAT") == 0) {
+								url.Append("repeat.vsp");
 							} else {
-								url.E("refund.vsp");
+								url.Append("refund.vsp");
 							}
 							break;
 						case 6: // ForcePayment
-							url.E("manualpayment.vsp");
+							url.Append("manualpayment.vsp");
 							break;
 						case 7: // Token Transaction
 							if ( sagePayTokenMode == 1 ) { // CreateToken
-								url.E("directtoken.vsp");
+								url.Append("directtoken.vsp");
 							} else if ( sagePayTokenMode == 2 ) { // RemoveToken
-								url.E("removetoken.vsp");
+								url.Append("removetoken.vsp");
 							}
 							break;
 					}
 				}
 			}
-			base.SetMerchantId(url.N());
+			base.SetMerchantId(url.GetText());
 
-			if (x(Ns()) > 0) {
-				u("IssueNumber", Ns());
+			if (LengthOf(GetCardIssueNumber()) > 0) {
+				AddFormField("IssueNumber", GetCardIssueNumber());
 			}
-			if (x(Na()) > 0 || x(NF()) > 0) {
-				work.s();
-				work.w(Na());
-				work.E(NF());
-				u("StartDate", work.N());
+			if (LengthOf(GetCardStartMonth()) > 0 || LengthOf(GetCardStartYear()) > 0) {
+				work.Clear();
+				work.Set(GetCardStartMonth());
+				work.Append(GetCardStartYear());
+				AddFormField("StartDate", work.GetText());
 			}
 
 			ExecuteOrSend();
 			AddNameValue(response.GetData());
-			tW(GetProperty("Token"));
+			SetSagePayToken(GetProperty("Token"));
 
-			tokenBuilder.K();
+			sagePayToken.Trim();
 			response.WriteFields();
 
-			Delayed.SetItem(5, "VOID");
-			Delayed.SetItem(7, "NULL");
+			OperationNames.SetItem(5, "VOID");
+			OperationNames.SetItem(7, "NULL");
 
 			return result;
 		}
@@ -279,31 +279,31 @@ namespace PaymentGateway {
 			AddLevel2Fields(false);
 			ExecuteOrSend();
 
-			if ( x(response.GetData()) == 0 ) {
+			if ( LengthOf(response.GetData()) == 0 ) {
 				throw new CodedException(513, "No response received from server.");
 			}
-			if (x(response.GetData()) < 57) {
+			if (LengthOf(response.GetData()) < 57) {
 				throw new CodedException(512, "Server response truncated.");
 			}
 
-			for (int i = 0; i < Queue.GetCount(); i++) {
-				if (b(Queue.GetItemText(i), "NULL") != 0) {
+			for (int i = 0; i < ResponseFieldMap.GetCount(); i++) {
+				if (CompareOrdinal(ResponseFieldMap.GetItemText(i), "NULL") != 0) {
 					TextBuffer field = new TextBuffer();
-					field.w(response.GetData());
+					field.Set(response.GetData());
 					StringTokenizer tokenizer = new StringTokenizer();
-					tokenizer.SetSource(Queue.GetItemText(i), ",");
+					tokenizer.SetSource(ResponseFieldMap.GetItemText(i), ",");
 					TextBuffer token = new TextBuffer();
 					int start = 0;
 					int end = 0;
-					token.w(tokenizer.NextToken());
-					start = token.W();
-					token.w(tokenizer.NextToken());
-					if (token.K("FS")) {
-						end = field.tE('\x001C');
-						if (end == -1) end = field.F();
-					} else end = start + token.W();
-					field.a(start, end);
-					OnFieldParsed(i, field.N());
+					token.Set(tokenizer.NextToken());
+					start = token.ToInt();
+					token.Set(tokenizer.NextToken());
+					if (token.EqualsText("FS")) {
+						end = field.IndexOf('\x001C');
+						if (end == -1) end = field.GetLength();
+					} else end = start + token.ToInt();
+					field.Slice(start, end);
+					OnFieldParsed(i, field.GetText());
 				}
 			}
 
@@ -329,100 +329,100 @@ namespace PaymentGateway {
 			TextBuffer status;
 			int j, m;
 
-			if ( (ab() == 3 || ab() == 5) && x(GetTerminalId()) == 0 ) {
+			if ( (GetTransactionType() == 3 || GetTransactionType() == 5) && LengthOf(GetTerminalId()) == 0 ) {
 				throw new CodedException(593, "SkipJack gateway requires TerminalID to be specified when performing a Refund or Void.");
 			}
 
 			buffer = new TextBuffer();
-			buffer.w(GetMerchantId());
-			buffer.Q();
-			if (buffer.N("evolvcc.dll")) {
-				buffer.w(GetMerchantId());
-				if (ab() == 0) buffer.E("?AuthorizeAPI");
-				else if (ab() == 5 || ab() == 3) buffer.E("?SJAPI_TransactionChangeStatusRequest");
+			buffer.Set(GetCardIssueNumber());
+			buffer.ToLowerCase();
+			if (buffer.EndsWith("evolvcc.dll")) {
+				buffer.Set(GetCardIssueNumber());
+				if (GetTransactionType() == 0) buffer.Append("?AuthorizeAPI");
+				else if (GetTransactionType() == 5 || GetTransactionType() == 3) buffer.Append("?SJAPI_TransactionChangeStatusRequest");
 			}
 			
-			base.SetMerchantId(buffer.N());
+			base.SetMerchantId(buffer.GetText());
 
-			if (ab() == 3) {// REFUND
-				CardData.J();
-			} else if (ab() == 5) {
-				SetCurrencyCode("");
+			if (GetTransactionType() == 3) {// REFUND
+				CardData.Clear();
+			} else if (GetTransactionType() == 5) {
+				SetTransactionAmount("");
 			}
 
 			AddRequestFields(false);
-			if (cardPresent && !((CardCore)CardData).J()) {
-				buffer.s(); buffer.w(CardData.p());
-				if (buffer.G("%")) buffer.tY(1);
-				u("Trackdata", buffer.N());
+			if (isRetail && !CardData.IsKeyed()) {
+				buffer.Clear(); buffer.Set(CardData.GetMagneticStripe());
+				if (buffer.StartsWith("%")) buffer.RemoveStart(1);
+				AddFormField("Trackdata", buffer.GetText());
 			}
-			if (x(GetTerminalId()) > 0) {
-				u("szDeveloperSerialNumber", GetTerminalId());
+			if (LengthOf(GetTerminalId()) > 0) {
+				AddFormField("szDeveloperSerialNumber", GetTerminalId());
 			}
-			if (ab() == 5 || ab() == 3) {
-				u("szSerialNumber", GetFieldValue(0));
-				if (ab() == 5) {
-					u("szDesiredStatus", "DELETE");
-				} else if (ab() == 3) {
-					u("szDesiredStatus", "CREDIT");
-					u("szAmount", Q());
+			if (GetTransactionType() == 5 || GetTransactionType() == 3) {
+				AddFormField("szSerialNumber", GetFieldValue(0));
+				if (GetTransactionType() == 5) {
+					AddFormField("szDesiredStatus", "DELETE");
+				} else if (GetTransactionType() == 3) {
+					AddFormField("szDesiredStatus", "CREDIT");
+					AddFormField("szAmount", GetTransactionAmount());
 				}
 			} else {
-				if (ResponseKeys.IndexOfItem("orderstring") < 0) {
-					buffer.s();
-					buffer.w("TOTAL~Total~"); buffer.E(Q()); buffer.E("~1~N~||");
-					u("orderstring", buffer.N());
+				if (ExtraFieldNames.IndexOfItem("orderstring") < 0) {
+					buffer.Clear();
+					buffer.Set("TOTAL~Total~"); buffer.Append(GetTransactionAmount()); buffer.Append("~1~N~||");
+					AddFormField("orderstring", buffer.GetText());
 				}
 			}
 
 			ExecuteOrSend();
-			buffer.s();
+			buffer.Clear();
 
 			bag = new FieldBag();
 			header = new TextBuffer();
 			values = new TextBuffer();
-			bag.r(response.GetData());
-			buffer.r('\r'); buffer.r('\n');
-			lineBreak = bag.E(buffer.N());
+			bag.SetText(response.GetData());
+			buffer.Append('\r'); buffer.Append('\n');
+			lineBreak = bag.IndexOf(buffer.GetText());
 			if (lineBreak == -1) {
-				buffer.s(); buffer.r('\r');
-				lineBreak = bag.E(buffer.N());
+				buffer.Clear(); buffer.Append('\r');
+				lineBreak = bag.IndexOf(buffer.GetText());
 			}
 			if (lineBreak == -1) {
-				buffer.s(); buffer.r('\n');
-				lineBreak = bag.E(buffer.N());
+				buffer.Clear(); buffer.Append('\n');
+				lineBreak = bag.IndexOf(buffer.GetText());
 			}
 			if (lineBreak == -1) throw new CodedException(519, "Invalid response received which could not be parsed.");
 
-			bag.r(response.GetData());
-			bag.F(0, lineBreak);
-			header.w(bag.V());
-			bag.r(response.GetData());
-			bag.b(lineBreak + 1);
-			values.w(bag.V());
+			bag.SetText(response.GetData());
+			bag.KeepRange(0, lineBreak);
+			header.Set(bag.GetText());
+			bag.SetText(response.GetData());
+			bag.RemoveLeadingChars(lineBreak + 1);
+			values.Set(bag.GetText());
 
 			headerFields = new ValueList();
 			valueFields = new ValueList();
-			ParseQuotedFields(header.N(), headerFields);
-			ParseQuotedFields(values.N(), valueFields);
+			ParseQuotedFields(header.GetText(), headerFields);
+			ParseQuotedFields(values.GetText(), valueFields);
 
-			if (ab() == 5 || ab() == 3) {
+			if (GetTransactionType() == 5 || GetTransactionType() == 3) {
 				status = new TextBuffer();
-				status.w(headerFields.GetItemText(1));
-				if (status.K("0")) {
+				status.Set(headerFields.GetItemText(1));
+				if (status.EqualsText("0")) {
 					this.OnFieldParsed(0, valueFields.GetItemText(3));
 					this.OnFieldParsed(1, valueFields.GetItemText(4));
-					this.OnFieldParsed(2, status.N());
+					this.OnFieldParsed(2, status.GetText());
 					this.OnFieldParsed(3, valueFields.GetItemText(6));
 					this.OnFieldParsed(6, valueFields.GetItemText(5));
 				} else {
-					this.OnFieldParsed(9, status.N());
-					this.OnFieldParsed(10, values.N());
+					this.OnFieldParsed(9, status.GetText());
+					this.OnFieldParsed(10, values.GetText());
 				}
 			} else {
 				for (j = 0; j < headerFields.GetCount(); j++) {
-					for (m = 0; m < Queue.GetCount(); m++) {
-						if (b(Queue.GetItemText(m), headerFields.GetItemText(j)) == 0) {
+					for (m = 0; m < ResponseFieldMap.GetCount(); m++) {
+						if (CompareOrdinal(ResponseFieldMap.GetItemText(m), headerFields.GetItemText(j)) == 0) {
 							OnFieldParsed(m, valueFields.GetItemText(j));
 						}
 					}
@@ -437,15 +437,15 @@ namespace PaymentGateway {
 			TextBuffer text = new TextBuffer();
 			int open = -1;
 			int close = -1;
-			text.w(line);
-			while (close < text.F()) {
-				open = text.R('"', close + 1);
+			text.Set(line);
+			while (close < text.GetLength()) {
+				open = text.IndexOf('"', close + 1);
 				if ( open == -1) break;
-				close = text.R('"', open + 1);
+				close = text.IndexOf('"', open + 1);
 				if ( close == -1) break;
-				text.a(open + 1, close);
-				fields.AddString(text.N());
-				text.w(line);
+				text.Slice(open + 1, close);
+				fields.AddString(text.GetText());
+				text.Set(line);
 			}
 			
 			return result;
@@ -461,161 +461,161 @@ namespace PaymentGateway {
 			int item;
 			MarkupParser parser;
 
-			if (x(GetFieldValue(0)) == 0) {
+			if (LengthOf(GetFieldValue(0)) == 0) {
 				throw new CodedException(593, "You must set the MerchantLogin property (Sterling XML 'SECURENETID') for the Sterling gateway.");
 			}
-			if (x(G()) == 0) {
+			if (LengthOf(GetTransactionId()) == 0) {
 				throw new CodedException(593,"You must set the TransactionId property (Sterling XML 'OrderId') for the Sterling gateway.");
 			}
 
 			xml = new TextBuffer();
-			xml.E("<?xml version=\"1.0\" encoding=\"utf-8\"?>");
-			xml.E("<TRANSACTION xmlns:i=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns=\"http://gateway.securenet.com/API/Contracts\">\n");
-			Encoder.V(xml, GetFieldName(36), GetFieldValue(36), true);
-			Encoder.s(xml, GetFieldName(41), GetFieldValue(41));
+			xml.Append("<?xml version=\"1.0\" encoding=\"utf-8\"?>");
+			xml.Append("<TRANSACTION xmlns:i=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns=\"http://gateway.securenet.com/API/Contracts\">\n");
+			Encoder.WriteElement(xml, GetFieldName(36), GetFieldValue(36), true);
+			Encoder.WriteElement(xml, GetFieldName(41), GetFieldValue(41));
 
-			if (x(GetFieldValue(4)) > 0 || x(GetFieldValue(2)) > 0 || x(CardData.p()) > 0) {
-				xml.E("<CARD>\n");
-				Encoder.s(xml, GetFieldName(5), GetFieldValue(5));
-				Encoder.s(xml, GetFieldName(4), GetFieldValue(4));
-				Encoder.s(xml, GetFieldName(2), FormatExpirationDate(2));
-				Encoder.s(xml, GetFieldName(9), GetFieldValue(9));
-				Encoder.s(xml, GetFieldName(10), GetFieldValue(10));
-				xml.E("</CARD>\n");
+			if (LengthOf(GetFieldValue(4)) > 0 || LengthOf(GetFieldValue(2)) > 0 || LengthOf(CardData.GetMagneticStripe()) > 0) {
+				xml.Append("<CARD>\n");
+				Encoder.WriteElement(xml, GetFieldName(5), GetFieldValue(5));
+				Encoder.WriteElement(xml, GetFieldName(4), GetFieldValue(4));
+				Encoder.WriteElement(xml, GetFieldName(2), FormatExpirationDate(2));
+				Encoder.WriteElement(xml, GetFieldName(9), GetFieldValue(9));
+				Encoder.WriteElement(xml, GetFieldName(10), GetFieldValue(10));
+				xml.Append("</CARD>\n");
 			}
 
-			switch (ab()) {
+			switch (GetTransactionType()) {
 				case 0 :
-					Encoder.s(xml, "CODE", "0100");
+					Encoder.WriteElement(xml, "CODE", "0100");
 					break;
 				case 1 :
-					Encoder.s(xml, "CODE", "0000");
+					Encoder.WriteElement(xml, "CODE", "0000");
 					break;
 				case 2:
-					Encoder.s(xml, "CODE", "0200");
+					Encoder.WriteElement(xml, "CODE", "0200");
 					break;
 				case 4:
-					Encoder.s(xml, "CODE", "0500");
+					Encoder.WriteElement(xml, "CODE", "0500");
 					break;
 				case 6:
-					Encoder.s(xml, "CODE", "0300");
+					Encoder.WriteElement(xml, "CODE", "0300");
 					break;
 				case 3:
-					Encoder.s(xml, "CODE", "0500");
+					Encoder.WriteElement(xml, "CODE", "0500");
 					break;
 				case 7:
-					Encoder.s(xml, "CODE", "0400");
+					Encoder.WriteElement(xml, "CODE", "0400");
 					break;
 				case 5:
-					Encoder.s(xml, "CODE", "0400");
+					Encoder.WriteElement(xml, "CODE", "0400");
 					break;
 			}
 
-			Encoder.s(xml, GetFieldName(13), GetFieldValue(13));
+			Encoder.WriteElement(xml, GetFieldName(13), GetFieldValue(13));
 			billing = new TextBuffer();
 			shipping = new TextBuffer();
 
-			Encoder.s(billing, GetFieldName(16), GetFieldValue(16));
-			Encoder.s(billing, GetFieldName(18), GetFieldValue(18));
-			Encoder.s(billing, GetFieldName(21), GetFieldValue(21));
-			Encoder.s(billing, GetFieldName(22), GetFieldValue(22));
-			Encoder.s(billing, GetFieldName(14), GetFieldValue(14));
-			Encoder.s(billing, GetFieldName(15), GetFieldValue(15));
-			Encoder.s(billing, GetFieldName(23), GetFieldValue(23));
-			Encoder.s(billing, GetFieldName(19), GetFieldValue(19));
-			Encoder.s(billing, GetFieldName(20), GetFieldValue(20));
-			Encoder.s(xml, "CUSTOMER_BILL", billing.N());
-			Encoder.s(shipping, GetFieldName(27), GetFieldValue(27));
-			Encoder.s(shipping, GetFieldName(29), GetFieldValue(29));
-			Encoder.s(shipping, GetFieldName(32), GetFieldValue(32));
-			Encoder.s(shipping, GetFieldName(25), GetFieldValue(25));
-			Encoder.s(shipping, GetFieldName(26), GetFieldValue(26));
-			Encoder.s(shipping, GetFieldName(30), GetFieldValue(30));
-			Encoder.s(shipping, GetFieldName(31), GetFieldValue(31));
-			Encoder.s(xml, "CUSTOMER_SHIP", shipping.N());
-			Encoder.s(xml, "DCI", "0");
-			Encoder.s(xml, "INSTALLMENT_SEQUENCENUM", "0");
-			Encoder.s(xml, GetFieldName(39), GetFieldValue(39));
-			Encoder.s(xml, GetFieldName(40), GetFieldValue(40));
+			Encoder.WriteElement(billing, GetFieldName(16), GetFieldValue(16));
+			Encoder.WriteElement(billing, GetFieldName(18), GetFieldValue(18));
+			Encoder.WriteElement(billing, GetFieldName(21), GetFieldValue(21));
+			Encoder.WriteElement(billing, GetFieldName(22), GetFieldValue(22));
+			Encoder.WriteElement(billing, GetFieldName(14), GetFieldValue(14));
+			Encoder.WriteElement(billing, GetFieldName(15), GetFieldValue(15));
+			Encoder.WriteElement(billing, GetFieldName(23), GetFieldValue(23));
+			Encoder.WriteElement(billing, GetFieldName(19), GetFieldValue(19));
+			Encoder.WriteElement(billing, GetFieldName(20), GetFieldValue(20));
+			Encoder.WriteElement(xml, "CUSTOMER_BILL", billing.GetText());
+			Encoder.WriteElement(shipping, GetFieldName(27), GetFieldValue(27));
+			Encoder.WriteElement(shipping, GetFieldName(29), GetFieldValue(29));
+			Encoder.WriteElement(shipping, GetFieldName(32), GetFieldValue(32));
+			Encoder.WriteElement(shipping, GetFieldName(25), GetFieldValue(25));
+			Encoder.WriteElement(shipping, GetFieldName(26), GetFieldValue(26));
+			Encoder.WriteElement(shipping, GetFieldName(30), GetFieldValue(30));
+			Encoder.WriteElement(shipping, GetFieldName(31), GetFieldValue(31));
+			Encoder.WriteElement(xml, "CUSTOMER_SHIP", shipping.GetText());
+			Encoder.WriteElement(xml, "DCI", "0");
+			Encoder.WriteElement(xml, "INSTALLMENT_SEQUENCENUM", "0");
+			Encoder.WriteElement(xml, GetFieldName(39), GetFieldValue(39));
+			Encoder.WriteElement(xml, GetFieldName(40), GetFieldValue(40));
 
-			if (x(F()) > 0) {
-				Level3Data.ReadXml(F());
-				xml.E("<LEVEL2>");
-				Encoder.s(xml, GetLevel2FieldName(5), GetLevel2FieldValue(5));
-				Encoder.s(xml, GetLevel2FieldName(6), GetLevel2FieldValue(6));
-				Encoder.s(xml, GetLevel2FieldName(0), GetLevel2FieldValue(0));
-				Encoder.s(xml, GetLevel2FieldName(1), GetLevel2FieldValue(1));
-				for (i = 0; i < Level3Data.GetSpecialCount(); i++) {
-					Encoder.s(xml, Level3Data.GetSpecialName(i), Level3Data.GetSpecialValue(i));
+			if (LengthOf(GetLevel2Aggregate()) > 0) {
+				level2Data.ReadXml(GetLevel2Aggregate());
+				xml.Append("<LEVEL2>");
+				Encoder.WriteElement(xml, GetLevel2FieldName(5), GetLevel2FieldValue(5));
+				Encoder.WriteElement(xml, GetLevel2FieldName(6), GetLevel2FieldValue(6));
+				Encoder.WriteElement(xml, GetLevel2FieldName(0), GetLevel2FieldValue(0));
+				Encoder.WriteElement(xml, GetLevel2FieldName(1), GetLevel2FieldValue(1));
+				for (i = 0; i < level2Data.GetSpecialCount(); i++) {
+					Encoder.WriteElement(xml, level2Data.GetSpecialName(i), level2Data.GetSpecialValue(i));
 				}
-				xml.E("</LEVEL2>");
+				xml.Append("</LEVEL2>");
 			}
 
-			if (x(K()) > 0) {
-				lineItems.LoadLevel3Xml(K());
-				xml.E("<LEVEL3>");
+			if (LengthOf(GetLevel3Aggregate()) > 0) {
+				lineItems.LoadLevel3Xml(GetLevel3Aggregate());
+				xml.Append("<LEVEL3>");
 				// products
 				specialNames = new ValueList();
 				specialValues = new ValueList();
 				products = new TextBuffer();
 
 				for (item = 0; item < lineItems.GetLineItemCount(); item++) {
-					products.E("<LEVEL3PRODUCT>");
-					Encoder.s(products, GetLevel3FieldName(1), GetLevel3FieldValue(item, 1));
-					Encoder.s(products, GetLevel3FieldName(7), GetLevel3FieldValue(item, 7));
-					Encoder.s(products, GetLevel3FieldName(8), GetLevel3FieldValue(item, 8));
-					Encoder.s(products, GetLevel3FieldName(6), GetLevel3FieldValue(item, 6));
-					Encoder.s(products, GetLevel3FieldName(2), GetLevel3FieldValue(item, 2));
-					Encoder.s(products, GetLevel3FieldName(9), GetLevel3FieldValue(item, 9));
-					Encoder.s(products, GetLevel3FieldName(0), GetLevel3FieldValue(item, 0));
-					Encoder.s(products, GetLevel3FieldName(11), GetLevel3FieldValue(item, 11));
-					Encoder.s(products, GetLevel3FieldName(12), GetLevel3FieldValue(item, 12));
-					Encoder.s(products, GetLevel3FieldName(13), GetLevel3FieldValue(item, 13));
-					Encoder.s(products, GetLevel3FieldName(4), GetLevel3FieldValue(item, 4));
-					Encoder.s(products, GetLevel3FieldName(5), GetLevel3FieldValue(item, 5));
+					products.Append("<LEVEL3PRODUCT>");
+					Encoder.WriteElement(products, GetLevel3FieldName(1), GetLevel3FieldValue(item, 1));
+					Encoder.WriteElement(products, GetLevel3FieldName(7), GetLevel3FieldValue(item, 7));
+					Encoder.WriteElement(products, GetLevel3FieldName(8), GetLevel3FieldValue(item, 8));
+					Encoder.WriteElement(products, GetLevel3FieldName(6), GetLevel3FieldValue(item, 6));
+					Encoder.WriteElement(products, GetLevel3FieldName(2), GetLevel3FieldValue(item, 2));
+					Encoder.WriteElement(products, GetLevel3FieldName(9), GetLevel3FieldValue(item, 9));
+					Encoder.WriteElement(products, GetLevel3FieldName(0), GetLevel3FieldValue(item, 0));
+					Encoder.WriteElement(products, GetLevel3FieldName(11), GetLevel3FieldValue(item, 11));
+					Encoder.WriteElement(products, GetLevel3FieldName(12), GetLevel3FieldValue(item, 12));
+					Encoder.WriteElement(products, GetLevel3FieldName(13), GetLevel3FieldValue(item, 13));
+					Encoder.WriteElement(products, GetLevel3FieldName(4), GetLevel3FieldValue(item, 4));
+					Encoder.WriteElement(products, GetLevel3FieldName(5), GetLevel3FieldValue(item, 5));
 					specialNames.Clear(); specialValues.Clear();
 					lineItems.FilterSpecialFields(item, specialNames, specialValues);
 					for (i = 0; i < specialNames.GetCount(); i++) {
-						Encoder.s(products, specialNames.GetItemText(i), specialValues.GetItemText(i));
+						Encoder.WriteElement(products, specialNames.GetItemText(i), specialValues.GetItemText(i));
 					}
 					
-					products.E("</LEVEL3PRODUCT>");
+					products.Append("</LEVEL3PRODUCT>");
 				}
-				Encoder.s(xml, "LEVEL3PRODUCTS", products.N());
+				Encoder.WriteElement(xml, "LEVEL3PRODUCTS", products.GetText());
 				
-				Encoder.s(xml, GetLevel2FieldName(3), GetLevel2FieldValue(3));
-				Encoder.s(xml, GetLevel2FieldName(4), GetLevel2FieldValue(4));
+				Encoder.WriteElement(xml, GetLevel2FieldName(3), GetLevel2FieldValue(3));
+				Encoder.WriteElement(xml, GetLevel2FieldName(4), GetLevel2FieldValue(4));
 				specialNames.Clear(); specialValues.Clear();
 				lineItems.FilterSpecialFields(-1, specialNames, specialValues);
 				for (i = 0; i < specialNames.GetCount(); i++) {
-					Encoder.s(xml, specialNames.GetItemText(i), specialValues.GetItemText(i));
+					Encoder.WriteElement(xml, specialNames.GetItemText(i), specialValues.GetItemText(i));
 				}
-				xml.E("</LEVEL3>");
+				xml.Append("</LEVEL3>");
 			}
 
-			xml.E("<MERCHANT_KEY>\n");
-			Encoder.s(xml, "GROUPID", "0");
-			Encoder.s(xml, GetFieldName(1), GetFieldValue(1));
-			Encoder.s(xml, GetFieldName(0), GetFieldValue(0));
-			xml.E("</MERCHANT_KEY>\n");
-			Encoder.s(xml, "METHOD", "CC");
+			xml.Append("<MERCHANT_KEY>\n");
+			Encoder.WriteElement(xml, "GROUPID", "0");
+			Encoder.WriteElement(xml, GetFieldName(1), GetFieldValue(1));
+			Encoder.WriteElement(xml, GetFieldName(0), GetFieldValue(0));
+			xml.Append("</MERCHANT_KEY>\n");
+			Encoder.WriteElement(xml, "METHOD", "CC");
 
 			mpi = new TextBuffer();
-			Encoder.s(mpi, GetFieldName(47), GetFieldValue(47));
-			Encoder.s(mpi, GetFieldName(45), GetFieldValue(45));
-			Encoder.s(xml, "MPI", mpi.N());
+			Encoder.WriteElement(mpi, GetFieldName(47), GetFieldValue(47));
+			Encoder.WriteElement(mpi, GetFieldName(45), GetFieldValue(45));
+			Encoder.WriteElement(xml, "MPI", mpi.GetText());
 
-			Encoder.V(xml, GetFieldName(38), GetFieldValue(38), true);
-			Encoder.s(xml, "OVERRIDE_FROM", "0");
-			Encoder.s(xml, GetFieldName(42), GetFieldValue(42));
-			Encoder.s(xml, "RETAIL_LANENUM", "0");
-			Encoder.s(xml, GetFieldName(44), GetFieldValue(44));
-			Encoder.s(xml, "TOTAL_INSTALLMENTCOUNT", "0");
-			Encoder.s(xml, "TRANSACTION_SERVICE", "0");
-			xml.E("</TRANSACTION>");
+			Encoder.WriteElement(xml, GetFieldName(38), GetFieldValue(38), true);
+			Encoder.WriteElement(xml, "OVERRIDE_FROM", "0");
+			Encoder.WriteElement(xml, GetFieldName(42), GetFieldValue(42));
+			Encoder.WriteElement(xml, "RETAIL_LANENUM", "0");
+			Encoder.WriteElement(xml, GetFieldName(44), GetFieldValue(44));
+			Encoder.WriteElement(xml, "TOTAL_INSTALLMENTCOUNT", "0");
+			Encoder.WriteElement(xml, "TRANSACTION_SERVICE", "0");
+			xml.Append("</TRANSACTION>");
 
-			xA("text/xml");
-			xU(xml.M());
+			SetRequestContentType("text/xml");
+			SetRequestBody(xml.GetText());
 			
 			try {
 				ExecuteRequest();
@@ -626,16 +626,16 @@ namespace PaymentGateway {
 				parser.WriteString(response.GetData());
 				if (parser.HasNode("/HTML/BODY/P")) {
 					parser.ValidatePath("/HTML/BODY/P");
-					response.SetPin(parser.GetCurrentValue()); response.SetCardCode("3");
+					response.SetErrorText(parser.GetCurrentValue()); response.SetCode("3");
 				}
 			}
 
-			if (response.CardCode.K("1")) {
-				response.SetRoutingNumber("Approved"); response.SetPin("");
-			} else if (response.CardCode.K("2")) {
-				response.SetRoutingNumber("Declined");
-			} else if (response.CardCode.K("3")) {
-				response.SetRoutingNumber("Error / Invalid Data");
+			if (response.Code.EqualsText("1")) {
+				response.SetText("Approved"); response.SetErrorText("");
+			} else if (response.Code.EqualsText("2")) {
+				response.SetText("Declined");
+			} else if (response.Code.EqualsText("3")) {
+				response.SetText("Error / Invalid Data");
 			}
 			return result;
 		}
@@ -645,41 +645,41 @@ namespace PaymentGateway {
 			TextBuffer url;
 			int index;
 
-			if ( ab() == 3) { // REFUND
-				CardData.J(); BillingAddressData.ClearFields();
-				F("");
-			} else if (ab() == 5 ) { // VOID
-				CardData.J(); BillingAddressData.SetAddress(""); BillingAddressData.SetFirstName(""); BillingAddressData.SetLastName(""); BillingAddressData.SetFullName(""); BillingAddressData.SetZip("");
-				F("");
+			if ( GetTransactionType() == 3) { // REFUND
+				CardData.Clear(); BillingAddressData.ClearFields();
+				SetTransactionDesc("");
+			} else if (GetTransactionType() == 5 ) { // VOID
+				CardData.Clear(); BillingAddressData.SetAddress(""); BillingAddressData.SetFirstName(""); BillingAddressData.SetLastName(""); BillingAddressData.SetFullName(""); BillingAddressData.SetZip("");
+				SetTransactionDesc("");
 			}
 			AddRequestFields(true);
-			if ( !((CardCore)CardData).J() ) {
-				CardData.lD();
+			if ( !CardData.IsKeyed() ) {
+				CardData.ParseTrack();
 			}
 
-			u("CardNumber", CardData.b());
-			u("Expiration", CardData.lX());
-			u("TrackData", CardData.p());
+			AddFormField("CardNumber", CardData.GetNumber());
+			AddFormField("Expiration", CardData.GetExpDate());
+			AddFormField("TrackData", CardData.GetMagneticStripe());
 			AddLevel2Fields(true);
 			
-			if (x(F()) > 0) {
-				if (Level3Data.GetTaxExempt() == 1) {
-					u("TaxIndicator", "2");
-				} else if (Level3Data.GetTaxExempt() == 2) {
-					u("TaxIndicator", "1");
+			if (LengthOf(GetLevel2Aggregate()) > 0) {
+				if (level2Data.GetTaxExempt() == 1) {
+					AddFormField("TaxIndicator", "2");
+				} else if (level2Data.GetTaxExempt() == 2) {
+					AddFormField("TaxIndicator", "1");
 				}
 			}
 
 			url = new TextBuffer();
-			url.w(GetMerchantId()); url.J();
-			index = url.z("creditcard.asmx");
-			if (index != -1) url.a(0, index);
-			if (!url.N("/")) url.E("/");
-			url.E("creditcard.asmx/");
-			url.E(Delayed.GetItemText(ab()));
-			base.SetMerchantId(url.N());
+			url.Set(GetCardIssueNumber()); url.Trim();
+			index = url.IndexOf("creditcard.asmx");
+			if (index != -1) url.Slice(0, index);
+			if (!url.EndsWith("/")) url.Append("/");
+			url.Append("creditcard.asmx/");
+			url.Append(OperationNames.GetItemText(GetTransactionType()));
+			base.SetMerchantId(url.GetText());
 			ExecuteOrSend();
-			ParseXmlFields(Queue, response.GetData(), "/[1]/");
+			ParseXmlFields(ResponseFieldMap, response.GetData(), "/[1]/");
 
 			this.SetApprovedFlag();
 
@@ -690,17 +690,17 @@ namespace PaymentGateway {
 			int result = 0;
 			ValueList positions;
 
-			if (ab() == 5 || ab() == 2) {
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(1), GetFieldValue(1));
-				u(GetFieldName(42), GetFieldValue(42));
-				u(GetFieldName(44), GetFieldValue(44));
+			if (GetTransactionType() == 5 || GetTransactionType() == 2) {
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				AddFormField(GetFieldName(42), GetFieldValue(42));
+				AddFormField(GetFieldName(44), GetFieldValue(44));
 			} else {
 				AddRequestFields(false);
-				u("eCommerce", "Y");
+				AddFormField("eCommerce", "Y");
 			}
-			if (b("https://web.cert.transfirst.com/elink/AuthPD.asp", GetMerchantId()) == 0) {
-				switch (ab()) {
+			if (CompareOrdinal("https://web.cert.transfirst.com/elink/AuthPD.asp", GetCardIssueNumber()) == 0) {
+				switch (GetTransactionType()) {
 					case 2: // CAPTURE
 						base.SetMerchantId("https://web.cert.transfirst.com/eLink/settlepd.asp");
 						break;
@@ -711,8 +711,8 @@ namespace PaymentGateway {
 						base.SetMerchantId("https://web.cert.transfirst.com/eLink/voidpd.asp");
 						break;
 				}
-			} else if (b(Primary.N(), GetMerchantId()) == 0) {
-				switch (ab()) {
+			} else if (CompareOrdinal(Endpoint.GetText(), GetCardIssueNumber()) == 0) {
+				switch (GetTransactionType()) {
 					case 2: // CAPTURE
 						base.SetMerchantId("https://epaysecure1.transfirst.com/eLink/settlepd.asp");
 						break;
@@ -728,7 +728,7 @@ namespace PaymentGateway {
 			ExecuteOrSend();
 
 			positions = new ValueList();
-			if (ab() == 2 || ab() == 4) {
+			if (GetTransactionType() == 2 || GetTransactionType() == 4) {
 				positions.AddString("8");
 				positions.AddString("-1");
 				positions.AddString("-1");
@@ -742,7 +742,7 @@ namespace PaymentGateway {
 				positions.AddString("-1");
 				positions.AddString("-1");
 				SplitFields(positions, response.GetData(), '|', false);
-			} else if (ab() == 5) {
+			} else if (GetTransactionType() == 5) {
 				positions.AddString("6");
 				positions.AddString("-1");
 				positions.AddString("-1");
@@ -770,80 +770,80 @@ namespace PaymentGateway {
 			TextBuffer pin, purchaseLevel, name;
 			int item, field;
 
-			if (ab() == 5 || ab() == 2 || ab() == 3) {
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(1), GetFieldValue(1));
-				u(GetFieldName(35), GetFieldValue(35));
-				u(GetFieldName(42), GetFieldValue(42));
-				u(GetFieldName(36), GetFieldValue(36));
-				if (ab() == 2) {
-					u(GetFieldName(38), GetFieldValue(38));
+			if (GetTransactionType() == 5 || GetTransactionType() == 2 || GetTransactionType() == 3) {
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				AddFormField(GetFieldName(35), GetFieldValue(35));
+				AddFormField(GetFieldName(42), GetFieldValue(42));
+				AddFormField(GetFieldName(36), GetFieldValue(36));
+				if (GetTransactionType() == 2) {
+					AddFormField(GetFieldName(38), GetFieldValue(38));
 				}
-			} else if (ab() == 4 || ab() == 7) {
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(1), GetFieldValue(1));
-				u(GetFieldName(35), GetFieldValue(35));
-				if (CardData.W() == 0) {
-					u(GetFieldName(9), GetFieldValue(9));
-				} else if (CardData.W() == 1 || CardData.W() == 6) {
-					u(GetFieldName(10), GetFieldValue(10));
+			} else if (GetTransactionType() == 4 || GetTransactionType() == 7) {
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				AddFormField(GetFieldName(35), GetFieldValue(35));
+				if (CardData.GetEntryDataSource() == 0) {
+					AddFormField(GetFieldName(9), GetFieldValue(9));
+				} else if (CardData.GetEntryDataSource() == 1 || CardData.GetEntryDataSource() == 6) {
+					AddFormField(GetFieldName(10), GetFieldValue(10));
 				} else {
-					u(GetFieldName(4), GetFieldValue(4));
-					u(GetFieldName(2), FormatExpirationDate(2));
-					u(GetFieldName(5), GetFieldValue(5));
-					u(GetFieldName(6), GetFieldValue(6));
+					AddFormField(GetFieldName(4), GetFieldValue(4));
+					AddFormField(GetFieldName(2), FormatExpirationDate(2));
+					AddFormField(GetFieldName(5), GetFieldValue(5));
+					AddFormField(GetFieldName(6), GetFieldValue(6));
 				}
-				u(GetFieldName(38), GetFieldValue(38));
-				if (ab() == 7) {
+				AddFormField(GetFieldName(38), GetFieldValue(38));
+				if (GetTransactionType() == 7) {
 					for (i = 13; i <= 24; i++) {
-						if (b(GetFieldName(i), "NULL") != 0 && x(GetFieldValue(i)) > 0) {
-							u(GetFieldName(i), GetFieldValue(i));
+						if (CompareOrdinal(GetFieldName(i), "NULL") != 0 && LengthOf(GetFieldValue(i)) > 0) {
+							AddFormField(GetFieldName(i), GetFieldValue(i));
 						}
 					}
 				} else {
-					u(GetFieldName(36), GetFieldValue(36));
+					AddFormField(GetFieldName(36), GetFieldValue(36));
 				}
 			} else {
 				AddRequestFields(false);
 			}
-			if (ab() == 0 || ab() == 1) {
-				u("partialauth", GetFieldValue(43));
+			if (GetTransactionType() == 0 || GetTransactionType() == 1) {
+				AddFormField("partialauth", GetFieldValue(43));
 			}
-			if (x(GetFieldValue(11)) > 0 && x(GetFieldValue(12)) > 0) {
+			if (LengthOf(GetFieldValue(11)) > 0 && LengthOf(GetFieldValue(12)) > 0) {
 				pin = new TextBuffer();
-				pin.w(GetFieldValue(11)); pin.E(GetFieldValue(12));
-				u("pin", pin.N());
+				pin.Set(GetFieldValue(11)); pin.Append(GetFieldValue(12));
+				AddFormField("pin", pin.GetText());
 			}
 			AddLevel2Fields(false);
 
 			purchaseLevel = new TextBuffer();
-			if (x(F()) > 0) {
-				if (Level3Data.GetTaxExempt() == 1) {
-					u("taxidentifier", "taxexempt");
-				} else if (Level3Data.GetTaxExempt() == 2) {
-					u("taxidentifier", "localsales");
+			if (LengthOf(GetLevel2Aggregate()) > 0) {
+				if (level2Data.GetTaxExempt() == 1) {
+					AddFormField("taxidentifier", "taxexempt");
+				} else if (level2Data.GetTaxExempt() == 2) {
+					AddFormField("taxidentifier", "localsales");
 				}
-				purchaseLevel.w("2");
+				purchaseLevel.Set("2");
 			}
-			if (itemsBuffer.F() > 0) {
-				purchaseLevel.w("3");
+			if (level3Aggregate.GetLength() > 0) {
+				purchaseLevel.Set("3");
 				name = new TextBuffer();
-				lineItems.LoadLevel3Xml(itemsBuffer.N());
+				lineItems.LoadLevel3Xml(level3Aggregate.GetText());
 				for (item = 0; item < lineItems.GetLineItemCount(); item++) {
-					for (field = 0; field < History.GetCount(); field++) {
-						if (x(GetLevel3FieldValue(item, field)) > 0) {
-							name.w(GetLevel3FieldName(field)); name.p(item + 1);
+					for (field = 0; field < LineItemFieldMap.GetCount(); field++) {
+						if (LengthOf(GetLevel3FieldValue(item, field)) > 0) {
+							name.Set(GetLevel3FieldName(field)); name.Append(item + 1);
 							if (field == 10) {
-								u(name.N(), b(GetLevel3FieldValue(item, field), "True") == 0? "localsales":"taxexempt");
+								AddFormField(name.GetText(), CompareOrdinal(GetLevel3FieldValue(item, field), "True") == 0? "localsales":"taxexempt");
 							} else {
-								u(name.N(), GetLevel3FieldValue(item, field));
+								AddFormField(name.GetText(), GetLevel3FieldValue(item, field));
 							}
 						}
 					}
 				}
 			}
-			if (purchaseLevel.F() > 0) {
-				u("purchaselevel", purchaseLevel.N());
+			if (purchaseLevel.GetLength() > 0) {
+				AddFormField("purchaselevel", purchaseLevel.GetText());
 			}
 
 			ExecuteOrSend();

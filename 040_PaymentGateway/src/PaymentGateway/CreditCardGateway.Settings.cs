@@ -15,71 +15,71 @@ namespace PaymentGateway {
                 // the write side takes setting.t() rather than the raw text.
                 if (setting.i()) return GetAllowPartialAuth() ? "True" : "False"; else { SetAllowPartialAuth(setting.t()); return ""; };
             } else if (setting.V("ApplePayData")) {
-                if (setting.i()) return Z(); else { this.SetTerminalCode(setting.E()); return ""; };
+                if (setting.i()) return GetApplePayData(); else { this.SetApplePayData(setting.E()); return ""; };
             } else if (setting.V("ApplePayDescriptor")) {
-                if (setting.i()) return Nv(); else { SetSetting2(setting.E()); return ""; };
+                if (setting.i()) return GetApplePayDescriptor(); else { SetApplePayDescriptor(setting.E()); return ""; };
             } else if (setting.V("AuthenticationStatus")) {
-                if (setting.i()) return NN(); else { SetAuthBuffer(setting.E()); return ""; };
+                if (setting.i()) return GetAuthenticationStatus(); else { SetAuthenticationStatus(setting.E()); return ""; };
             } else if (setting.V("CardholderPresentCode")) {
-                if (setting.i()) return NM(); else { SetSetting1(setting.E()); return ""; };
+                if (setting.i()) return GetCardholderPresentCode(); else { SetCardholderPresentCode(setting.E()); return ""; };
             } else if (setting.V("CardIssueNumber")) {
-                if (setting.i()) return Ns(); else { SetMerchantId(setting.E()); return ""; };
+                if (setting.i()) return GetCardIssueNumber(); else { SetCardIssueNumber(setting.E()); return ""; };
             } else if (setting.V("CardStartMonth")) {
-                if (setting.i()) return Na(); else { SetAmountBuffer(setting.E()); return ""; };
+                if (setting.i()) return GetCardStartMonth(); else { SetCardStartMonth(setting.E()); return ""; };
             } else if (setting.V("CardStartYear")) {
-                if (setting.i()) return NF(); else { SetSetting3(setting.E()); return ""; };
+                if (setting.i()) return GetCardStartYear(); else { SetCardStartYear(setting.E()); return ""; };
             } else if (setting.V("CAVV")) {
-                if (setting.i()) return NK(); else { Cb(setting.E()); return ""; };
+                if (setting.i()) return GetCAVV(); else { SetCAVV(setting.E()); return ""; };
             } else if (setting.V("CAVVResponse")) {
                 // Read-only: a set is accepted and ignored, returning "" without storing anything.
-                if (setting.i()) return NJ(); else return "";
+                if (setting.i()) return GetCAVVResponse(); else return "";
             } else if (setting.V("ConvenienceFee")) {
-                if (setting.i()) return NY(); else { Cl(setting.E()); return ""; };
+                if (setting.i()) return GetConvenienceFee(); else { SetConvenienceFee(setting.E()); return ""; };
             } else if (setting.V("DynamicDescriptor")) {
-                if (setting.i()) return NW(); else { CU(setting.E()); return ""; };
+                if (setting.i()) return GetDynamicDescriptor(); else { SetDynamicDescriptor(setting.E()); return ""; };
             } else if (setting.V("ECI")) {
-                if (setting.i()) return NG(); else { CJ(setting.E()); return ""; };
+                if (setting.i()) return GetECI(); else { SetECI(setting.E()); return ""; };
             } else if (setting.V("MerchantCode")) {
-                if (setting.i()) return NP(); else { CW(setting.E()); return ""; };
+                if (setting.i()) return GetMerchantCode(); else { SetMerchantCode(setting.E()); return ""; };
             } else if (setting.V("OtherHeaders")) {
-                if (setting.i()) return Nl(); else { Cs(setting.E()); return ""; };
+                if (setting.i()) return GetCustomHeaders(); else { SetCustomHeaders(setting.E()); return ""; };
             } else if (setting.V("QBXMLAggregate")) {
                 // Only a read is handled here. A set falls out of the if chain and reaches
                 // base.ResolveField, so the base handler decides what a write of this name does.
                 if (setting.i()) return this.BuildCreditCardXml();
             } else if (setting.V("UserId")) {
-                if (setting.i()) return NH();
-                CK(setting.E());
+                if (setting.i()) return GetUserId();
+                SetUserId(setting.E());
                 return "";
             } else if (setting.V("ValidateCardNumber")) {
-                // The stored flag has the opposite sense of the setting name: r() true reads back
-                // as "False", and setting "True" stores N(false).
-                if (setting.i()) return ((CardCore)CardData).r() ? "False" : "True";
-                if (!setting.t()) CardData.N(true); else CardData.N(false);
+                // The stored flag has the opposite sense of the setting name: IsEncrypted() true reads back
+                // as "False", and setting "True" stores SetEncrypted(false).
+                if (setting.i()) return CardData.IsEncrypted() ? "False" : "True";
+                if (!setting.t()) CardData.SetEncrypted(true); else CardData.SetEncrypted(false);
                 return "";
             } else if (setting.V("XID")) {
-                if (setting.i()) return Nx();
-                CP(setting.E());
+                if (setting.i()) return GetXID();
+                SetXID(setting.E());
                 return "";
             } else if (setting.V("AuthNetSplitTenderId")) {
-                if (setting.i()) return NO();
-                CF(setting.E());
+                if (setting.i()) return GetAuthNetSplitTenderId();
+                SetAuthNetSplitTenderId(setting.E());
                 return "";
             } else if (setting.V("AuthNetCIMProfileId")) {
-                if (setting.i()) return NC();
-                CY(setting.E());
+                if (setting.i()) return GetAuthNetCIMProfileId();
+                SetAuthNetCIMProfileId(setting.E());
                 return "";
             } else if (setting.V("AuthNetCIMPaymentProfileId")) {
-                if (setting.i()) return Nr();
-                CN(setting.E());
+                if (setting.i()) return GetAuthNetCIMPaymentProfileId();
+                SetAuthNetCIMPaymentProfileId(setting.E());
                 return "";
             } else if (setting.V("AuthNetCIMShippingAddressId")) {
-                if (setting.i()) return ND();
-                CQ(setting.E());
+                if (setting.i()) return GetAuthNetCIMShippingAddressId();
+                SetAuthNetCIMShippingAddressId(setting.E());
                 return "";
             } else if (setting.V("BarclayKeepTransactionOpen")) {
-                if (setting.i()) return NU() ? "True" : "False";
-                CV(setting.t());
+                if (setting.i()) return GetBarclayKeepTransactionOpen() ? "True" : "False";
+                SetBarclayKeepTransactionOpen(setting.t());
                 return "";
             } else if (setting.V("BarclayPartialRefund")) {
                 // Gateway numbers 69 and 29 are the only ones accepted; any other selection throws
@@ -88,110 +88,110 @@ namespace PaymentGateway {
                         throw new CodedException(593, "The BarclayPartialRefund configuration setting is only available for the Barclay and Ogone gateways.");
 
                 if (setting.i()) {
-                    // The flag lives in slot 3 of Delayed as an action code: "RFD" means True, and
+                    // The flag lives in slot 3 of OperationNames as an action code: "RFD" means True, and
                     // any other value, including "RFS", reads back as False.
-                    if (b(Delayed.N(3), "RFD") == 0) return "True";
+                    if (CompareOrdinal(OperationNames.GetItemText(3), "RFD") == 0) return "True";
                     return "False";
                 }
 
                 // Writing False stores "RFS" rather than clearing the slot, so slot 3 always holds
                 // one of the two codes after a set.
-                if (setting.t()) Delayed.h(3, "RFD"); else Delayed.h(3, "RFS");
+                if (setting.t()) OperationNames.SetItem(3, "RFD"); else OperationNames.SetItem(3, "RFS");
                 return "";
             } else if (setting.V("CyberSourceAuthToken")) {
-                if (setting.i()) return Nb();
-                CE(setting.E());
+                if (setting.i()) return GetCyberSourceAuthToken();
+                SetCyberSourceAuthToken(setting.E());
                 return "";
             } else if (setting.V("CyberSourceProfileID")) {
-                if (setting.i()) return Nt();
-                Ci(setting.E());
+                if (setting.i()) return GetCyberSourceProfileID();
+                SetCyberSourceProfileID(setting.E());
                 return "";
             } else if (setting.V("CyberSourceVoidMode")) {
                 // isReversal is exposed as one of two words, "Reverse" or "Void". Any other value
                 // throws code 593 and leaves isReversal unchanged.
                 if (setting.i()) return isReversal ? "Reverse": "Void";
-                if (b(setting.E(), "Reverse") == 0) isReversal = true; else
-            if (b(setting.E(), "Void") == 0) isReversal = false; else
+                if (CompareOrdinal(setting.E(), "Reverse") == 0) isReversal = true; else
+            if (CompareOrdinal(setting.E(), "Void") == 0) isReversal = false; else
                     
                         throw new CodedException(593, "Unknown config setting.");
 
                 return "";
             } else if (setting.V("CyberSourceXMLEscape")) {
-                if (setting.i()) return Ne() ? "True" : "False";
-                Cd(setting.t());
+                if (setting.i()) return GetCyberSourceXMLEscape() ? "True" : "False";
+                SetCyberSourceXMLEscape(setting.t());
                 return "";
             } else if (setting.V("DataCash3DSCardholderRegistered")) {
-                if (setting.i()) return NZ();
-                CG(setting.E());
+                if (setting.i()) return GetDataCash3DSCardholderRegistered();
+                SetDataCash3DSCardholderRegistered(setting.E());
                 return "";
             } else if (setting.V("DataCashAuthOnlyFinality")) {
-                if (setting.i()) return Mv();
+                if (setting.i()) return GetDataCashAuthOnlyFinality();
                 // An empty value stores "" so the option is left unsent; any non-empty value is
                 // normalised to lowercase "true" or "false" through setting.t().
-                if (x(setting.E()) == 0) CH(""); else CH(setting.t() ? "true" : "false");
+                if (LengthOf(setting.E()) == 0) SetDataCashAuthOnlyFinality(""); else SetDataCashAuthOnlyFinality(setting.t() ? "true" : "false");
                 return "";
             } else if (setting.V("DataCashExtendedPolicyAggregate")) {
-                if (setting.i()) return this.MN();
-                CM(setting.E());
+                if (setting.i()) return this.GetDataCashExtendedPolicyAggregate();
+                SetDataCashExtendedPolicyAggregate(setting.E());
                 return "";
             } else if (setting.V("ExPayGetMethods")) {
-                // Action setting: both read and write start a request. attemptCount selects the
+                // Action setting: both read and write start a request. exPayRequest selects the
                 // operation for RunTransaction, and the finally block resets it to 0 so a failed
                 // request does not leave later transactions in this mode.
                 try {
-                    attemptCount = 1; // ExPayGetMethods
-                    // operationState is set to -1 before each special request so RunTransaction
+                    exPayRequest = 1; // ExPayGetMethods
+                    // transactionType is set to -1 before each special request so RunTransaction
                     // starts from a fresh state.
-                    operationState = -1;
+                    transactionType = -1;
 
                     RunTransaction();
                 } finally {
-                    attemptCount = 0;
+                    exPayRequest = 0;
                 }
 
                 return "";
             } else if (setting.V("ExPayGetStatus")) {
                 try {
-                    attemptCount = 2; // ExPayGetStatus
-                    operationState = -1;
+                    exPayRequest = 2; // ExPayGetStatus
+                    transactionType = -1;
 
                     RunTransaction();
                 } finally {
-                    attemptCount = 0;
+                    exPayRequest = 0;
                 }
 
                 return "";
             } else if (setting.V("ExPayPaymentId")) {
-                if (setting.i()) return Ma();
-                Co(setting.E());
+                if (setting.i()) return GetExPayPaymentId();
+                SetExPayPaymentId(setting.E());
                 return "";
             } else if (setting.V("ExPayServiceId")) {
-                if (setting.i()) return art();
-                Cr(setting.E());
+                if (setting.i()) return GetExPayServiceId();
+                SetExPayServiceId(setting.E());
                 return "";
             } else if (setting.V("FDMSCurrentBalance")) {
-                if (setting.i()) return this.MK();
+                if (setting.i()) return this.GetFDMSCurrentBalance();
                 // Read-only balance; a set is accepted and ignored.
                 return "";
             } else if (setting.V("FDMSGiftCardTransactionType")) {
-                if (setting.i()) return "" + this.MJ();
-                lb(setting.W());
+                if (setting.i()) return "" + this.GetFDMSGiftCardTransactionType();
+                SetFDMSGiftCardTransactionType(setting.W());
                 return "";
             } else if (setting.V("FDMSKeyID")) {
-                if (setting.i()) return this.MY();
-                lC(setting.E());
+                if (setting.i()) return this.GetFDMSKeyID();
+                SetFDMSKeyID(setting.E());
                 return "";
             } else if (setting.V("FDMSProcessGiftCard")) {
-                if (setting.i()) return this.MI() ? "True" : "False";
-                ll(setting.t());
+                if (setting.i()) return this.GetFDMSProcessGiftCard() ? "True" : "False";
+                SetFDMSProcessGiftCard(setting.t());
                 return "";
             } else if (setting.V("FDMSTransArmorToken")) {
-                if (setting.i()) return this.MQ();
-                lx(setting.E());
+                if (setting.i()) return this.GetFDMSTransArmorToken();
+                SetFDMSTransArmorToken(setting.E());
                 return "";
             } else if (setting.V("GlobalIrisRefundPassword")) {
-                if (setting.i()) return this.MW();
-                lt(setting.E());
+                if (setting.i()) return this.GetGlobalIrisRefundPassword();
+                SetGlobalIrisRefundPassword(setting.E());
                 return "";
             } else if (setting.V("GlobalPayrollCreateToken")) {
                 // Action setting: the flag is raised and a request is sent at once, for a read as
@@ -201,111 +201,111 @@ namespace PaymentGateway {
                 RunTransaction();
                 return "";
             } else if (setting.V("GlobalPayrollToken")) {
-                if (setting.i()) return MG();
-                lU(setting.E());
+                if (setting.i()) return GetGlobalPayrollToken();
+                SetGlobalPayrollToken(setting.E());
                 return "";
             } else if (setting.V("GoEMerchantUseGatewayId")) {
-                if (setting.i()) return MP() ? "True" : "False";
-                lJ(setting.t());
+                if (setting.i()) return GetGoEMerchantUseGatewayId() ? "True" : "False";
+                SetGoEMerchantUseGatewayId(setting.t());
                 return "";
             } else if (setting.V("HeartlandDeveloperId")) {
-                if (setting.i()) return Ml();
-                lW(setting.E());
+                if (setting.i()) return GetHeartlandDeveloperId();
+                SetHeartlandDeveloperId(setting.E());
                 return "";
             } else if (setting.V("HeartlandDeviceId")) {
-                if (setting.i()) return MH();
-                ls(setting.E());
+                if (setting.i()) return GetHeartlandDeviceId();
+                SetHeartlandDeviceId(setting.E());
                 return "";
             } else if (setting.V("HeartlandLicenseId")) {
-                if (setting.i()) return this.Mx();
-                lK(setting.E());
+                if (setting.i()) return this.GetHeartlandLicenseId();
+                SetHeartlandLicenseId(setting.E());
                 return "";
             } else if (setting.V("HeartlandReversalAmount")) {
-                if (setting.i()) return this.MO();
-                lP(setting.E());
+                if (setting.i()) return this.GetHeartlandReversalAmount();
+                SetHeartlandReversalAmount(setting.E());
                 return "";
             } else if (setting.V("HeartlandShipDay")) {
-                if (setting.i()) return "" + MC();
-                lF(setting.W());
+                if (setting.i()) return "" + GetHeartlandShipDay();
+                SetHeartlandShipDay(setting.W());
                 return "";
             } else if (setting.V("HeartlandShipMonth")) {
-                if (setting.i()) return "" + this.Mr();
-                lY(setting.W());
+                if (setting.i()) return "" + this.GetHeartlandShipMonth();
+                SetHeartlandShipMonth(setting.W());
                 return "";
             } else if (setting.V("HeartlandSiteId")) {
-                if (setting.i()) return MD();
-                lN(setting.E());
+                if (setting.i()) return GetHeartlandSiteId();
+                SetHeartlandSiteId(setting.E());
                 return "";
             } else if (setting.V("HeartlandSiteTrace")) {
-                if (setting.i()) return MU();
-                lQ(setting.E());
+                if (setting.i()) return GetHeartlandSiteTrace();
+                SetHeartlandSiteTrace(setting.E());
                 return "";
             } else if (setting.V("HeartlandTokenMapping")) {
-                if (setting.i()) return "" + this.Mb();
-                lV(setting.W());
+                if (setting.i()) return "" + this.GetHeartlandTokenMapping();
+                SetHeartlandTokenMapping(setting.W());
                 return "";
             } else if (setting.V("AdyenShopperInteraction")) {
-                if (setting.i()) return "" + Ms();
-                Ca(setting.W());
+                if (setting.i()) return "" + GetAdyenShopperInteraction();
+                SetAdyenShopperInteraction(setting.W());
                 return "";
             } else if (setting.V("HeartlandTokenValue")) {
-                if (setting.i()) return this.Mt();
-                lE(setting.E());
+                if (setting.i()) return this.GetHeartlandTokenValue();
+                SetHeartlandTokenValue(setting.E());
                 return "";
             } else if (setting.V("HeartlandVersionNumber")) {
-                if (setting.i()) return Me();
-                li(setting.E());
+                if (setting.i()) return GetHeartlandVersionNumber();
+                SetHeartlandVersionNumber(setting.E());
                 return "";
             } else if (setting.V("LitleCustomBillingAggregate")) {
-                if (setting.i()) return MZ();
-                ld(setting.E());
+                if (setting.i()) return GetLitleCustomBillingAggregate();
+                SetLitleCustomBillingAggregate(setting.E());
                 return "";
             } else if (setting.V("MerchantPartnersLast4Digits")) {
-                if (setting.i()) return sv();
-                lG(setting.E());
+                if (setting.i()) return GetMerchantPartnersLast4Digits();
+                SetMerchantPartnersLast4Digits(setting.E());
                 return "";
             } else if (setting.V("MerchantPartnersProfileId")) {
-                if (setting.i()) return sN();
-                lH(setting.E());
+                if (setting.i()) return GetMerchantPartnersProfileId();
+                SetMerchantPartnersProfileId(setting.E());
                 return "";
             } else if (setting.V("MerchantPartnersReaderType")) {
-                if (setting.i()) return "" + sM();
-                lM(setting.W());
+                if (setting.i()) return "" + GetMerchantPartnersReaderType();
+                SetMerchantPartnersReaderType(setting.W());
                 return "";
             } else if (setting.V("MITAESSeedId")) {
-                if (setting.i()) return ss();
-                lo(setting.E());
+                if (setting.i()) return GetMITAESSeedId();
+                SetMITAESSeedId(setting.E());
                 return "";
             } else if (setting.V("MITBranchID")) {
-                if (setting.i()) return sa();
-                lr(setting.E());
+                if (setting.i()) return GetMITBranchID();
+                SetMITBranchID(setting.E());
                 return "";
             } else if (setting.V("MITCompanyID")) {
-                if (setting.i()) return sF();
-                la(setting.E());
+                if (setting.i()) return GetMITCompanyID();
+                SetMITCompanyID(setting.E());
                 return "";
             } else if (setting.V("MITCountry")) {
-                if (setting.i()) return sK();
-                lZ(setting.E());
+                if (setting.i()) return GetMITCountry();
+                SetMITCountry(setting.E());
                 return "";
             } else if (setting.V("MITEncryptionAlgorithm")) {
-                if (setting.i()) return "" + sJ();
-                this.xb(setting.W());
+                if (setting.i()) return "" + GetMitEncryptionAlgorithm();
+                this.SetMitEncryptionAlgorithm(setting.W());
                 return "";
             } else if (setting.V("MITEncryptionKey")) {
-                if (setting.i()) return sY();
-                xC(setting.E());
+                if (setting.i()) return GetMITEncryptionKey();
+                SetMITEncryptionKey(setting.E());
                 return "";
             } else if (setting.V("MITRecurring")) {
-                if (setting.i()) return sI() ? "True" : "False";
-                xl(setting.t());
+                if (setting.i()) return GetMITRecurring() ? "True" : "False";
+                SetMITRecurring(setting.t());
                 return "";
             } else if (setting.V("MITTPOperation")) {
-                if (setting.i()) return sQ();
-                this.xx(setting.E());
+                if (setting.i()) return GetMITTPOperation();
+                this.SetMITTPOperation(setting.E());
                 return "";
             } else if (setting.V("MonerisNVPAPI")) {
-                if (setting.i()) return sW() ? "True" : "False";
+                if (setting.i()) return GetMonerisNVPAPI() ? "True" : "False";
 
                 // Enabling the NVP API moves the gateway number from 25 to 1025 or from 52 to
                 // 1052. A second set throws, because the number is then neither 25 nor 52. Setting
@@ -318,77 +318,77 @@ namespace PaymentGateway {
                     throw new CodedException(593, "MonerisNVPAPI is only available for Moneris and MonerisUSA gateways.");
                 }
 
-                xt(setting.t());
+                SetMonerisNVPAPI(setting.t());
                 return "";
             } else if (setting.V("MonerisParseNVPResponse")) {
-                // There is no read branch: a read of this name still calls UY with setting.E() and
+                // There is no read branch: a read of this name still calls AddNameValue with setting.E() and
                 // returns "".
                 if ((GetGatewayNumber() != 25) && (GetGatewayNumber() != 52))
                     throw new CodedException(593, "MonerisParseNVPResponse is only available for Moneris and MonerisUSA gateways.");
                 
-                UY(setting.E());
+                AddNameValue(setting.E());
                 return "";
             } else if (setting.V("MyVirtualMerchantTransactionType")) {
-                if (setting.i()) return sG();
-                SetSetting36(setting.E());
+                if (setting.i()) return GetMyVirtualMerchantTransactionType();
+                SetMyVirtualMerchantTransactionType(setting.E());
                 return "";
             } else if (setting.V("MyVirtualMerchantUserId")) {
-                if (setting.i()) return sP();
-                xJ(setting.E());
+                if (setting.i()) return GetMyVirtualMerchantUserId();
+                SetMyVirtualMerchantUserId(setting.E());
                 return "";
             } else if (setting.V("NetbanxAccountNumber")) {
-                if (setting.i()) return sl();
-                xW(setting.E());
+                if (setting.i()) return GetNetbanxAccountNumber();
+                SetNetbanxAccountNumber(setting.E());
                 return "";
             } else if (setting.V("NetBillingVersion")) {
-                if (setting.i()) return sH();
-                xs(setting.E());
+                if (setting.i()) return GetNetBillingVersion();
+                SetNetBillingVersion(setting.E());
                 return "";
             } else if (setting.V("OrbitalAuthReversal")) {
-                if (setting.i()) return sx() ? "True" : "False";
-                xK(setting.t());
+                if (setting.i()) return GetOrbitalAuthReversal() ? "True" : "False";
+                SetOrbitalAuthReversal(setting.t());
                 return "";
             } else if (setting.V("OrbitalConnectionPassword")) {
-                if (setting.i()) return sO();
-                xP(setting.E());
+                if (setting.i()) return GetConnectionPassword();
+                SetConnectionPassword(setting.E());
                 return "";
             } else if (setting.V("OrbitalConnectionUsername")) {
-                if (setting.i()) return sC();
-                xF(setting.E());
+                if (setting.i()) return GetConnectionUsername();
+                SetConnectionUsername(setting.E());
                 return "";
             } else if (setting.V("OrbitalCustomerProfileFromOrderInd")) {
-                if (setting.i()) return sr();
-                xY(setting.E());
+                if (setting.i()) return GetOrbitalCustomerProfileFromOrderInd();
+                SetOrbitalCustomerProfileFromOrderInd(setting.E());
                 return "";
             } else if (setting.V("OrbitalCustomerProfileOrderOverrideInd")) {
-                if (setting.i()) return sD();
-                xN(setting.E());
+                if (setting.i()) return GetOrbitalCustomerProfileOrderOverrideInd();
+                SetOrbitalCustomerProfileOrderOverrideInd(setting.E());
                 return "";
             } else if (setting.V("OrbitalTxRefIdx")) {
-                if (setting.i()) return sU();
-                xQ(setting.E());
+                if (setting.i()) return GetOrbitalTxRefIdx();
+                SetOrbitalTxRefIdx(setting.E());
                 return "";
             } else if (setting.V("OrbitalVoidAdjustedAmount")) {
-                if (setting.i()) return sb();
-                xV(setting.E());
+                if (setting.i()) return GetOrbitalVoidAdjustedAmount();
+                SetOrbitalVoidAdjustedAmount(setting.E());
                 return "";
             } else if (setting.V("PayDirectConvenienceFee")) {
                 // Shares storage with ConvenienceFee, so a value set through either name is read
                 // back through both.
-                if (setting.i()) return NY();
-                Cl(setting.E());
+                if (setting.i()) return GetConvenienceFee();
+                SetConvenienceFee(setting.E());
                 return "";
             } else if (setting.V("PayDirectMerchantAmount")) {
-                if (setting.i()) return st();
-                xE(setting.E());
+                if (setting.i()) return GetPayDirectMerchantAmount();
+                SetPayDirectMerchantAmount(setting.E());
                 return "";
             } else if (setting.V("PayDirectSettleMerchantCode")) {
-                if (setting.i()) return se();
-                xi(setting.E());
+                if (setting.i()) return GetPayDirectSettleMerchantCode();
+                SetPayDirectSettleMerchantCode(setting.E());
                 return "";
             } else if (setting.V("PayFlowProToken")) {
-                if (setting.i()) return sZ();
-                xd(setting.E());
+                if (setting.i()) return GetPayFlowProToken();
+                SetPayFlowProToken(setting.E());
                 return "";
             } else if (setting.V("PayFlowProInquiry")) {
                 // Gateway 6 only. Inquiry mode is raised just for the duration of this request and
@@ -399,11 +399,11 @@ namespace PaymentGateway {
                 try {
                     inquiryMode = true;
 
-                    // A non-empty value on a set is stored through l() before the inquiry is sent.
+                    // A non-empty value on a set is stored through SetRawBuffer() before the inquiry is sent.
                     // On a read, or with an empty value, the inquiry uses whatever was stored
                     // before.
-                    if ((!setting.i()) && (x(setting.E()) > 0)) {
-                        l(setting.E());
+                    if ((!setting.i()) && (LengthOf(setting.E()) > 0)) {
+                        SetOriginalTransactionId(setting.E());
                     };
 
                     RunTransaction();
@@ -417,33 +417,33 @@ namespace PaymentGateway {
                     throw new CodedException(593, "The PayFlowProUpload configuration setting is only available for the PayFlowPro gateway.");
 
                 try {
-                    // The upload is sent as an authorization-only request; the flag is reset in
+                    // The upload is sent as a type "L" request; the flag is reset in
                     // finally so later transactions are unaffected.
-                    isAuthorizedOnly = true;
+                    payFlowProUpload = true;
                     RunTransaction();
                 } finally {
-                    isAuthorizedOnly = false;
+                    payFlowProUpload = false;
                 }
 
                 return "";
             } else if (setting.V("PayJunctionUpdateAmount")) {
-                if (setting.i()) return av() ? "True" : "False";
-                xG(setting.t());
+                if (setting.i()) return GetPayJunctionUpdateAmount() ? "True" : "False";
+                SetPayJunctionUpdateAmount(setting.t());
                 return "";
             } else if (setting.V("PaymentWorkSuiteClientCode")) {
-                if (setting.i()) return aN();
-                xH(setting.E());
+                if (setting.i()) return GetPaymentWorkSuiteClientCode();
+                SetPaymentWorkSuiteClientCode(setting.E());
                 return "";
             } else if (setting.V("PaymentWorkSuiteLocationCode")) {
-                if (setting.i()) return aM();
-                xM(setting.E());
+                if (setting.i()) return GetPaymentWorkSuiteLocationCode();
+                SetPaymentWorkSuiteLocationCode(setting.E());
                 return "";
             } else if (setting.V("PaymentWorkSuiteMerchantCode")) {
-                if (setting.i()) return @as();
-                xo(setting.E());
+                if (setting.i()) return GetPaymentWorkSuiteMerchantCode();
+                SetPaymentWorkSuiteMerchantCode(setting.E());
                 return "";
             } else if (setting.V("PayPointFreedomAPI")) {
-                if (setting.i()) return aa() ? "True" : "False";
+                if (setting.i()) return GetPayPointFreedomAPI() ? "True" : "False";
 
                 // Same one-way renumbering as MonerisNVPAPI: 58 becomes 1058 and 47 becomes 1047,
                 // and any other number, including an already renumbered one, throws.
@@ -455,43 +455,43 @@ namespace PaymentGateway {
                     throw new CodedException(593, "PayPointAPI is only available for PayPoint and SECPay gateways.");
                 }
 
-                xr(setting.t());
+                SetPayPointFreedomAPI(setting.t());
                 return "";
             } else if (setting.V("PayTraceAddPurchaseCardData")) {
                 // Gateway 70 only. Unlike PayFlowProInquiry, a read or an empty value throws code
-                // 593 inside the try, so arg is still reset by finally and no request is sent.
+                // 593 inside the try, so addingPurchaseCardData is still reset by finally and no request is sent.
                 if (GetGatewayNumber() != 70)
                     throw new CodedException(593, "The PayTraceAddPurchaseCardData configuration setting is only available for the PayTrace gateway.");
 
                 try {
-                    arg = true;
+                    addingPurchaseCardData = true;
 
-                    if ((!setting.i()) && (x(setting.E()) > 0)) {
-                        l(setting.E());
+                    if ((!setting.i()) && (LengthOf(setting.E()) > 0)) {
+                        SetOriginalTransactionId(setting.E());
                     } else {
                         throw new CodedException(593, "The PayTraceAddPurchaseCardData configuration setting requires that you specify a TransactionID value.");
                     };
 
                     RunTransaction();
                 } finally {
-                    arg = false;
+                    addingPurchaseCardData = false;
                 }
 
                 return "";
             } else if (setting.V("PayTraceIntegratorID")) {
-                if (setting.i()) return aF();
-                xa(setting.E());
+                if (setting.i()) return GetDeveloperId();
+                SetDeveloperId(setting.E());
                 return "";
             } else if (setting.V("PayvisionTransactionGuid")) {
-                if (setting.i()) return aK();
-                xZ(setting.E());
+                if (setting.i()) return GetPayvisionTransactionGuid();
+                SetPayvisionTransactionGuid(setting.E());
                 return "";
             } else if (setting.V("SagePayCreateToken")) {
                 try {
                     // sagePayTokenMode 1 is token creation and 2 is token removal. It is always
                     // reset to 0 in finally so ordinary payments do not carry token mode.
                     sagePayTokenMode = 1;
-                    operationState = -1;
+                    transactionType = -1;
 
                     RunTransaction();
                 } finally {
@@ -502,11 +502,11 @@ namespace PaymentGateway {
             } else if (setting.V("SagePayRemoveToken")) {
                 try {
                     sagePayTokenMode = 2;
-                    operationState = -1;
+                    transactionType = -1;
 
                     // Card data is cleared before the removal request is built, so the request
                     // carries only the token and not a card number.
-                    CardData.J();
+                    CardData.Clear();
                     RunTransaction();
                 } finally {
                     sagePayTokenMode = 0;
@@ -515,40 +515,40 @@ namespace PaymentGateway {
                 return "";
             } else if (setting.V("PhoeniXGateProcessRecurringCredit") ||
                 setting.V("RepayProcessRecurringCredit")) {
-                if (setting.i()) return aJ() ? "True" : "False";
-                tb(setting.t());
+                if (setting.i()) return GetRepayProcessRecurringCredit() ? "True" : "False";
+                SetRepayProcessRecurringCredit(setting.t());
                 return "";
             } else if (setting.V("PhoeniXGateProcessTokenCredit") ||
                 setting.V("RepayProcessTokenCredit")) {
-                if (setting.i()) return aY() ? "True" : "False";
-                tC(setting.t());
+                if (setting.i()) return GetRepayProcessTokenCredit() ? "True" : "False";
+                SetRepayProcessTokenCredit(setting.t());
                 return "";
             } else if (setting.V("PhoeniXGateTokenMode") ||
                 setting.V("RepayTokenMode")) {
-                if (setting.i()) return "" + aI();
-                tl(setting.W());
+                if (setting.i()) return "" + GetPhoenixGateTokenMode();
+                SetPhoenixGateTokenMode(setting.W());
                 return "";
             } else if (setting.V("PhoeniXGateToken") ||
                 setting.V("RepayToken")) {
-                if (setting.i()) return aQ();
-                this.tx(setting.E());
+                if (setting.i()) return GetRepayToken();
+                this.SetRepayToken(setting.E());
                 return "";
             } else if (setting.V("PhoeniXGateCardInfoKey") ||
                 setting.V("RepayCardInfoKey")) {
-                if (setting.i()) return aW();
-                tt(setting.E());
+                if (setting.i()) return GetRepayCardInfoKey();
+                SetRepayCardInfoKey(setting.E());
                 return "";
             } else if (setting.V("SagePayRequestToken")) {
-                if (setting.i()) return aG() ? "True" : "False";
-                tU(setting.t());
+                if (setting.i()) return GetSagePayRequestToken() ? "True" : "False";
+                SetSagePayRequestToken(setting.t());
                 return "";
             } else if (setting.V("SagePayStoreToken")) {
-                if (setting.i()) return aP() ? "True" : "False";
-                tJ(setting.t());
+                if (setting.i()) return GetSagePayStoreToken() ? "True" : "False";
+                SetSagePayStoreToken(setting.t());
                 return "";
             } else if (setting.V("SagePayToken")) {
-                if (setting.i()) return al();
-                tW(setting.E());
+                if (setting.i()) return GetSagePayToken();
+                SetSagePayToken(setting.E());
                 return "";
             } else if (setting.V("SagePayRepeat")) {
                 // Gateway 55 only. A non-empty previous TransactionID is required, and both checks
@@ -556,42 +556,42 @@ namespace PaymentGateway {
                 if (GetGatewayNumber() != 55)
                     throw new CodedException(593, "The SagePayRepeat configuration setting is only available for the SagePay gateway.");
 
-                if (x(setting.E()) == 0)
+                if (LengthOf(setting.E()) == 0)
                     throw new CodedException(593, "SagePayRepeat requires a previous TransactionID value to be specified.");
 
                 // Slot 3 is set to "REPEAT" only for this refund call and is then always set to
                 // "REFUND", whatever it held before. A slot 3 value set earlier, such as "RFD"
                 // from BarclayPartialRefund, is not restored.
-                Delayed.h(3, "REPEAT");
+                OperationNames.SetItem(3, "REPEAT");
 
                 try {
-                    SubmitRefund(setting.E(), Q());
+                    SubmitRefund(setting.E(), GetTransactionAmount());
                 } finally {
-                    Delayed.h(3, "REFUND");
+                    OperationNames.SetItem(3, "REFUND");
                 }
 
                 return "";
             } else if (setting.V("SagePayUseAbort")) {
-                if (setting.i()) return aH() ? "True" : "False";
-                ts(setting.t());
+                if (setting.i()) return GetSagePayUseAbort() ? "True" : "False";
+                SetSagePayUseAbort(setting.t());
                 return "";
             } else if (setting.V("USAEPayPerformVoidRelease")) {
                 if (setting.i()) {
                     // Slot 5 holds the void action: "void:release" means True and "void" means
                     // False.
-                    if (b(Delayed.N(5), "void:release") == 0) return "True"; else return "False";
+                    if (CompareOrdinal(OperationNames.GetItemText(5), "void:release") == 0) return "True"; else return "False";
                 }
 
                 if (setting.t()) {
-                    Delayed.h(5, "void:release");
+                    OperationNames.SetItem(5, "void:release");
                 } else {
-                    Delayed.h(5, "void");
+                    OperationNames.SetItem(5, "void");
                 }
 
                 return "";
             } else if (setting.V("WorldPayXMLSession")) {
-                if (setting.i()) return ax();
-                tK(setting.E());
+                if (setting.i()) return GetWorldPayXMLSession();
+                SetWorldPayXMLSession(setting.E());
                 return "";
             }
 
@@ -605,18 +605,18 @@ namespace PaymentGateway {
         /// runs Execute for the current gateway number.
         /// </summary>
         public int ResetAndProcess () {
-            if (ParameterList == null) ParameterList = new ObjectList(); else ParameterList.Clear();
+            if (SpecialFields == null) SpecialFields = new ObjectList(); else SpecialFields.Clear();
             return Execute(base.GatewayNumber);
         }
 
         /// <summary>
-        /// Selects operation 1 through tV and sends a request. The returned value is always 0; a
+        /// Selects operation 1 through SetTransactionType and sends a request. The returned value is always 0; a
         /// failure surfaces only as an exception from RunTransaction.
         /// </summary>
         public int SubmitAuthOnly() {
             int result = 0;
 
-            tV(1);
+            SetTransactionType(1);
             RunTransaction();
             return result;
         }

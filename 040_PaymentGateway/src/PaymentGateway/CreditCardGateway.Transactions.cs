@@ -13,51 +13,51 @@ namespace PaymentGateway {
     /// </summary>
     public int SubmitAvsOnly() {
       int ret = 0;
-      tV(7);
+      SetTransactionType(7);
       RunTransaction();
       return ret;
     }
     public int SubmitPriorAuthCapture(string transactionId, string amount) {
       int ret = 0;
-      tV(2);
-      l(transactionId);
-      SetCurrencyCode(amount);
+      SetTransactionType(2);
+      SetOriginalTransactionId(transactionId);
+      SetTransactionAmount(amount);
       RunTransaction();
       return ret;
     }
     public int SubmitCredit() {
       int ret = 0;
-      tV(4);
+      SetTransactionType(4);
       RunTransaction();
       return ret;
     }
     public int SubmitForceSale(string authCode) {
       int ret = 0;
       // A force sale without an AuthCode is rejected before any request is built.
-      if (x(authCode) == 0) throw new CodedException(593, "Force transactions require an AuthCode.");
-      tV(6);
-      b(authCode);
+      if (LengthOf(authCode) == 0) throw new CodedException(593, "Force transactions require an AuthCode.");
+      SetTransactionType(6);
+      SetAuthCode(authCode);
       RunTransaction();
       return ret;
     }
     public int SubmitRefund(string transactionId, string amount) {
       int ret = 0;
-      tV(3);
-      l(transactionId);
-      SetCurrencyCode(amount);
+      SetTransactionType(3);
+      SetOriginalTransactionId(transactionId);
+      SetTransactionAmount(amount);
       RunTransaction();
       return ret;
     }
     public int SubmitSale() {
       int ret = 0;
-      tV(0);
+      SetTransactionType(0);
       RunTransaction();
       return ret;
     }
     public int SubmitVoid(string transactionId) {
       int ret = 0;
-      tV(5);
-      l(transactionId);
+      SetTransactionType(5);
+      SetOriginalTransactionId(transactionId);
       RunTransaction();
       return ret;
     }
@@ -69,112 +69,112 @@ namespace PaymentGateway {
       TextBuffer streetResult = new TextBuffer();
       TextBuffer zipResult = new TextBuffer();
       TextBuffer avsCode = new TextBuffer();
-      avsCode.w(response.GetCardholderName());
+      avsCode.Set(response.GetAvsResult());
       // Gateway 43 returns a four-character code. Character 1 is the zip result and character 2
       // the street result. '0' or '1' gives NotAvailable, '2' or '8' gives Pass, anything else
       // stays Fail. A code of any other length leaves both results empty.
       if (GetGatewayNumber() == 43) {
-        if (avsCode.F() == 4) {
-          zipResult.w("Fail"); streetResult.w("Fail");
-          if (avsCode.ti(1) == '0' || avsCode.ti(1) == '1') zipResult.w("NotAvailable");
-          if (avsCode.ti(1) == '2' || avsCode.ti(1) == '8') zipResult.w("Pass");
-          if (avsCode.ti(2) == '0' || avsCode.ti(2) == '1') streetResult.w("NotAvailable");
-          if (avsCode.ti(2) == '2' || avsCode.ti(2) == '8') streetResult.w("Pass");
+        if (avsCode.GetLength() == 4) {
+          zipResult.Set("Fail"); streetResult.Set("Fail");
+          if (avsCode.CharAt(1) == '0' || avsCode.CharAt(1) == '1') zipResult.Set("NotAvailable");
+          if (avsCode.CharAt(1) == '2' || avsCode.CharAt(1) == '8') zipResult.Set("Pass");
+          if (avsCode.CharAt(2) == '0' || avsCode.CharAt(2) == '1') streetResult.Set("NotAvailable");
+          if (avsCode.CharAt(2) == '2' || avsCode.CharAt(2) == '8') streetResult.Set("Pass");
         }
       }
       else {
         // Other gateways use one letter. Any letter not listed, including an empty code, maps to
         // Fail for both.
-        switch (avsCode.ti(0)) {
+        switch (avsCode.CharAt(0)) {
           case 'A' :
-            streetResult.w("Pass");
-            zipResult.w("Fail");
+            streetResult.Set("Pass");
+            zipResult.Set("Fail");
             break;
           case 'E' :
-            streetResult.w("NotAvailable");
-            zipResult.w("NotAvailable");
+            streetResult.Set("NotAvailable");
+            zipResult.Set("NotAvailable");
             break;
           case 'N' :
-            streetResult.w("Fail");
-            zipResult.w("Fail");
+            streetResult.Set("Fail");
+            zipResult.Set("Fail");
             break;
           case 'P' :
-            streetResult.w("NotAvailable");
-            zipResult.w("NotAvailable");
+            streetResult.Set("NotAvailable");
+            zipResult.Set("NotAvailable");
             break;
           case 'R' :
-            streetResult.w("NotAvailable");
-            zipResult.w("NotAvailable");
+            streetResult.Set("NotAvailable");
+            zipResult.Set("NotAvailable");
             break;
           case 'S' :
-            streetResult.w("NotAvailable");
-            zipResult.w("NotAvailable");
+            streetResult.Set("NotAvailable");
+            zipResult.Set("NotAvailable");
             break;
           case 'U' :
-            streetResult.w("NotAvailable");
-            zipResult.w("NotAvailable");
+            streetResult.Set("NotAvailable");
+            zipResult.Set("NotAvailable");
             break;
           case 'W' :
-            streetResult.w("Fail");
-            zipResult.w("Pass");
+            streetResult.Set("Fail");
+            zipResult.Set("Pass");
             break;
           case 'X' :
           case 'Y' :
-            streetResult.w("Pass");
-            zipResult.w("Pass");
+            streetResult.Set("Pass");
+            zipResult.Set("Pass");
             break;
           case 'Z' :
-            streetResult.w("Fail");
-            zipResult.w("Pass");
+            streetResult.Set("Fail");
+            zipResult.Set("Pass");
             break;
           default :
-            streetResult.w("Fail");
-            zipResult.w("Fail");
+            streetResult.Set("Fail");
+            zipResult.Set("Fail");
             break;
         }
       }
-      requestXml.s();
-      requestXml.E("<CreditCardTxnInfo><CreditCardTxnInputInfo>");
-      Encoder.V(requestXml, "CreditCardNumber", CardData.b(), true);
-      Encoder.V(requestXml, "ExpirationMonth", GetFieldValue(2), true);
+      requestXml.Clear();
+      requestXml.Append("<CreditCardTxnInfo><CreditCardTxnInputInfo>");
+      Encoder.WriteElement(requestXml, "CreditCardNumber", CardData.GetNumber(), true);
+      Encoder.WriteElement(requestXml, "ExpirationMonth", GetFieldValue(2), true);
       // The same buffer is reused to build the four-digit year. For example, year "27" becomes
       // "2027".
-      avsCode.s();
-      avsCode.w("20");
-      avsCode.E(GetFieldValue(3));
-      Encoder.V(requestXml, "ExpirationYear", avsCode.N(), true);
-      Encoder.V(requestXml, "NameOnCard", GetFieldValue(7), true);
-      Encoder.V(requestXml, "CreditCardAddress", BillingAddressData.GetAddress(), true);
-      Encoder.V(requestXml, "CreditCardPostalCode", BillingAddressData.GetZip(), true);
-      Encoder.V(requestXml, "CommercialCardCode", "", true);
-      requestXml.E("</CreditCardTxnInputInfo><CreditCardTxnResultInfo>");
-      Encoder.V(requestXml, "ResultCode", response.GetCardCode(), true);
-      Encoder.V(requestXml, "ResultMessage", response.GetRoutingNumber(), true);
-      Encoder.V(requestXml, "CreditCardTransId", response.GetAccountNumber(), true);
-      Encoder.V(requestXml, "MerchantAccountNumber", GetSecretKey(), true);
-      Encoder.V(requestXml, "AuthorizationCode", response.GetCardNumber(), true);
-      Encoder.V(requestXml, "AVSStreet", streetResult.N(), true);
-      Encoder.V(requestXml, "AVSZip", zipResult.N(), true);
-      Encoder.V(requestXml, "ReconBatchId", "", true);
-      Encoder.V(requestXml, "PaymentGroupingCode", "", true);
+      avsCode.Clear();
+      avsCode.Set("20");
+      avsCode.Append(GetFieldValue(3));
+      Encoder.WriteElement(requestXml, "ExpirationYear", avsCode.GetText(), true);
+      Encoder.WriteElement(requestXml, "NameOnCard", GetFieldValue(7), true);
+      Encoder.WriteElement(requestXml, "CreditCardAddress", BillingAddressData.GetAddress(), true);
+      Encoder.WriteElement(requestXml, "CreditCardPostalCode", BillingAddressData.GetZip(), true);
+      Encoder.WriteElement(requestXml, "CommercialCardCode", "", true);
+      requestXml.Append("</CreditCardTxnInputInfo><CreditCardTxnResultInfo>");
+      Encoder.WriteElement(requestXml, "ResultCode", response.GetCode(), true);
+      Encoder.WriteElement(requestXml, "ResultMessage", response.GetText(), true);
+      Encoder.WriteElement(requestXml, "CreditCardTransId", response.GetTransactionId(), true);
+      Encoder.WriteElement(requestXml, "MerchantAccountNumber", GetMerchantLogin(), true);
+      Encoder.WriteElement(requestXml, "AuthorizationCode", response.GetApprovalCode(), true);
+      Encoder.WriteElement(requestXml, "AVSStreet", streetResult.GetText(), true);
+      Encoder.WriteElement(requestXml, "AVSZip", zipResult.GetText(), true);
+      Encoder.WriteElement(requestXml, "ReconBatchId", "", true);
+      Encoder.WriteElement(requestXml, "PaymentGroupingCode", "", true);
       // The swiped flag set by SetApprovedFlag marks an approved reply here.
-      Encoder.V(requestXml, "PaymentStatus", (response.IsSwiped()) ? "Completed" : "Unknown", true);
-      Encoder.V(requestXml, "TxnAuthorizationTime", "", true);
-      Encoder.V(requestXml, "TxnAuthorizationStamp", "", true);
-      requestXml.E("</CreditCardTxnResultInfo></CreditCardTxnInfo>");
-      return requestXml.N();
+      Encoder.WriteElement(requestXml, "PaymentStatus", (response.IsApproved()) ? "Completed" : "Unknown", true);
+      Encoder.WriteElement(requestXml, "TxnAuthorizationTime", "", true);
+      Encoder.WriteElement(requestXml, "TxnAuthorizationStamp", "", true);
+      requestXml.Append("</CreditCardTxnResultInfo></CreditCardTxnInfo>");
+      return requestXml.GetText();
     }
     protected internal void ValidateTransactionType(int TransactionType) {
       TextBuffer message = new TextBuffer();
-      message.w("Invalid transaction type for this gateway.");
+      message.Set("Invalid transaction type for this gateway.");
       // A type is rejected when the gateway's table marks it "NULL". Only gateway 6 outside
       // inquiry and authorized-only mode also checks the range.
-      if (!(TransactionType >= 0 && TransactionType < Delayed.GetCount()) && (GetGatewayNumber() == 6 && ! inquiryMode) && !isAuthorizedOnly) {
-        throw new CodedException(593, message.N());
+      if (!(TransactionType >= 0 && TransactionType < OperationNames.GetCount()) && (GetGatewayNumber() == 6 && ! inquiryMode) && !payFlowProUpload) {
+        throw new CodedException(593, message.GetText());
       }
       // A "NULL" entry for this transaction type means the gateway does not support it.
-      if (b(Delayed.GetItemText(TransactionType), "NULL") == 0) {
-        throw new CodedException(593, message.N());
+      if (CompareOrdinal(OperationNames.GetItemText(TransactionType), "NULL") == 0) {
+        throw new CodedException(593, message.GetText());
       }
     }
     private string GetMonthName(int expirationMonth) {
@@ -213,10 +213,10 @@ namespace PaymentGateway {
     /// Accepts only the exact strings "True" and "False"; anything else throws 508.
     /// </summary>
     private string ConvertBoolFlag(string trueOrFalse) {
-      if (b(trueOrFalse, "True") == 0) {
+      if (CompareOrdinal(trueOrFalse, "True") == 0) {
         return BuildLevel2Flag(true);
       }
-      if (b(trueOrFalse, "False") == 0) {
+      if (CompareOrdinal(trueOrFalse, "False") == 0) {
         return BuildLevel2Flag(false);
       }
       throw new CodedException(508, "Invalid True/False value specified.");
@@ -228,20 +228,20 @@ namespace PaymentGateway {
     private string BuildLevel2Flag(bool trueValue) {
       TextBuffer values = new TextBuffer();
       // With no configured pair, the literal words "True" and "False" are sent.
-      if (b(Backlog.GetItemText(2), "NULL") == 0) {
-        values.w("True/False");
+      if (CompareOrdinal(FieldFormats.GetItemText(2), "NULL") == 0) {
+        values.Set("True/False");
       }
-      else values.w(Backlog.GetItemText(2));
-      int separator = values.z("/");
+      else values.Set(FieldFormats.GetItemText(2));
+      int separator = values.IndexOf("/");
       // A pair without '/' cannot be split, so it is a configuration error.
       if (separator < 0) {
         throw new CodedException(508, "Invalid True/False values specified for Level2 data.");
       }
       if (trueValue) {
-        values.a(0, separator);
+        values.Slice(0, separator);
       }
-      else values.s(separator + 1);
-      return values.N();
+      else values.RemoveStart(separator + 1);
+      return values.GetText();
     }
     /// <summary>
     /// Renders the expiry month (field 2) or year (field 3) using the gateway's format string. For
@@ -255,137 +255,137 @@ namespace PaymentGateway {
       }
       result = new TextBuffer();
       format = new TextBuffer();
-      format.w(Backlog.GetItemText(3));
-      format.Y();
+      format.Set(FieldFormats.GetItemText(3));
+      format.MakeUpper();
       // With no 'M' in the format, field 2 returns the plain two-digit month and the format is
       // emptied so the loop adds nothing.
-      if ((FieldID == 2) && (format.z("M") < 0)) {
-        result.w(GetFieldValue(2));
-        format.s();
+      if ((FieldID == 2) && (format.IndexOf("M") < 0)) {
+        result.Set(GetFieldValue(2));
+        format.Clear();
       }
-      else if ((FieldID == 3) && (format.z("M") >= 0)) {
-        while (format.tE('M') >= 0) format.tY(1);
+      else if ((FieldID == 3) && (format.IndexOf("M") >= 0)) {
+        while (format.IndexOf('M') >= 0) format.RemoveStart(1);
       }
-      for (i = 0; i < format.F(); i++) {
-        if (format.ti(i) == 'M') {
+      for (i = 0; i < format.GetLength(); i++) {
+        if (format.CharAt(i) == 'M') {
           i++;
-          if ((format.ti(i) != 'M') && (FieldID == 2)) { // Month validation is only done on field 2
+          if ((format.CharAt(i) != 'M') && (FieldID == 2)) { // Month validation is only done on field 2
             throw new CodedException(508, "Invalid Expiration Date Format specified.");
           }
           // "MMM" gives the month name and "MM" the two-digit month.
-          if (format.ti(i + 1) == 'M') result.E(GetMonthName(H(GetFieldValue(2)))); else result.E(GetFieldValue(2));
+          if (format.CharAt(i + 1) == 'M') result.Append(GetMonthName(ParseNumber(GetFieldValue(2)))); else result.Append(GetFieldValue(2));
           // When field 3 is mapped, the month field ends at the month, so rendering stops here.
-          if (b(Pending.GetItemText(3), "NULL") != 0) i = format.F();
+          if (CompareOrdinal(RequestFieldMap.GetItemText(3), "NULL") != 0) i = format.GetLength();
         }
-        else if (format.ti(i) == 'Y') {
+        else if (format.CharAt(i) == 'Y') {
           i++;
-          if (format.ti(i) != 'Y') {
+          if (format.CharAt(i) != 'Y') {
             throw new CodedException(508, "Invalid Expiration Date Format specified.");
           }
           // "YYYY" gives "20" plus the two-digit year. If no year is set, the whole result is
           // empty rather than a bare "20".
-          if ((i + 1 < format.F()) && (format.ti(i + 1) == 'Y')) {
+          if ((i + 1 < format.GetLength()) && (format.CharAt(i + 1) == 'Y')) {
             i = i + 2;
-            if ((i > format.F()) || format.ti(i) != 'Y') {
+            if ((i > format.GetLength()) || format.CharAt(i) != 'Y') {
               throw new CodedException(508, "Invalid Expiration Date Format specified.");
             }
-            result.E("20");
-            if (x(GetFieldValue(3)) == 0) return "";
+            result.Append("20");
+            if (LengthOf(GetFieldValue(3)) == 0) return "";
           }
-          result.E(GetFieldValue(3));
+          result.Append(GetFieldValue(3));
         }
         else {
           // Any other format character, such as '/', is copied as is.
-          result.r(format.ti(i));
+          result.Append(format.CharAt(i));
         }
       }
-      return result.N();
+      return result.GetText();
     }
     protected internal string GetFieldName(int DataID) {
-      return Pending.GetItemText(DataID);
+      return RequestFieldMap.GetItemText(DataID);
     }
     /// <summary>
     /// Returns the text value of a request field by ID. Missing card, billing and shipping holders
     /// are created empty first, so every field reads as "" rather than failing.
     /// </summary>
     protected internal string GetFieldValue(int FieldID) {
-      ScratchBuffer.s();
+      ScratchBuffer.Clear();
       int CardTypeID;
       if (CardData == null) CardData = new CardData("", -1, -1);
       if (BillingAddressData == null) BillingAddressData = new CustomerAggregate();
-      if (Config == null) Config = new ShipToAddress();
+      if (shippingInfo == null) shippingInfo = new ShipToAddress();
       switch (FieldID) {
         case 0 :
-          return GetSecretKey();
+          return GetMerchantLogin();
         case 1 :
-          return GetTerminalCode();
+          return GetApplePayData();
         case 2 :
           // -1 means no month is set. Single digits are zero-padded, so 3 becomes "03".
-          if ((CardData.s() == -1) || (! ((CardCore)CardData).J())) return "";
-          ScratchBuffer.s();
-          if (CardData.s() < 10) ScratchBuffer.w("0");
-          ScratchBuffer.p(CardData.s());
-          return ScratchBuffer.N();
+          if ((CardData.GetExpMonth() == -1) || (! CardData.IsKeyed())) return "";
+          ScratchBuffer.Clear();
+          if (CardData.GetExpMonth() < 10) ScratchBuffer.Set("0");
+          ScratchBuffer.Append(CardData.GetExpMonth());
+          return ScratchBuffer.GetText();
         case 3 :
-          if ((CardData.y() == -1) || (! ((CardCore)CardData).J())) return "";
-          ScratchBuffer.s();
-          if (CardData.y() < 10) ScratchBuffer.w("0");
-          ScratchBuffer.p(CardData.y());
-          return ScratchBuffer.N();
+          if ((CardData.GetExpYear() == -1) || (! CardData.IsKeyed())) return "";
+          ScratchBuffer.Clear();
+          if (CardData.GetExpYear() < 10) ScratchBuffer.Set("0");
+          ScratchBuffer.Append(CardData.GetExpYear());
+          return ScratchBuffer.GetText();
         case 4 :
-          if (((CardCore)CardData).J()) return CardData.b();
+          if (CardData.IsKeyed()) return CardData.GetNumber();
           return "";
         case 5 :
-          if (((CardCore)CardData).J()) return CardData.E();
+          if (CardData.IsKeyed()) return CardData.GetCvvData();
           return "";
         case 6 :
-          if (Modified.GetCount() == 0) return "";
-          if (b(Pending.GetItemText(FieldID), "NULL") == 0) return "";
-          if (((CardCore)CardData).J()) return Modified.GetItemText(CardData.l());
+          if (CvvPresenceCodes.GetCount() == 0) return "";
+          if (CompareOrdinal(RequestFieldMap.GetItemText(FieldID), "NULL") == 0) return "";
+          if (CardData.IsKeyed()) return CvvPresenceCodes.GetItemText(CardData.GetCvvPresence());
           return "";
         case 7 :
           // With no full name set, it is built from first and last name, such as "Ann" and "Lee"
           // giving "Ann Lee", and stored back on the billing data.
-          if (x(BillingAddressData.GetFullName()) == 0) {
-            ScratchBuffer.w(BillingAddressData.GetFirstName());
-            if ((ScratchBuffer.F() > 0) && (x(BillingAddressData.GetLastName()) > 0)) ScratchBuffer.E(" ");
-            ScratchBuffer.E(BillingAddressData.GetLastName());
-            BillingAddressData.SetFullName(ScratchBuffer.N());
+          if (LengthOf(BillingAddressData.GetFullName()) == 0) {
+            ScratchBuffer.Set(BillingAddressData.GetFirstName());
+            if ((ScratchBuffer.GetLength() > 0) && (LengthOf(BillingAddressData.GetLastName()) > 0)) ScratchBuffer.Append(" ");
+            ScratchBuffer.Append(BillingAddressData.GetLastName());
+            BillingAddressData.SetFullName(ScratchBuffer.GetText());
           }
           return BillingAddressData.GetFullName();
         case 8 :
-          if (b(Pending.GetItemText(8), "NULL") == 0) return "";
+          if (CompareOrdinal(RequestFieldMap.GetItemText(8), "NULL") == 0) return "";
           // An explicit card type from 1 to 10 is used directly. Otherwise the type is worked out
           // from the card data.
-          if ((CardData.i() > 0) && (CardData.i() < 11)) return Input.GetItemText(CardData.i());
-          CardTypeID = Encoder.d(CardData);
-          if (CardTypeID >= Input.GetCount()) return "";
+          if ((CardData.GetCardType() > 0) && (CardData.GetCardType() < 11)) return CardTypeNames.GetItemText(CardData.GetCardType());
+          CardTypeID = Encoder.DetectCardType(CardData);
+          if (CardTypeID >= CardTypeNames.GetCount()) return "";
           // An unsupported card type throws only for transaction types 0, 1 and 4. For other types
           // the field is simply left empty.
-          if ((b(Input.GetItemText(CardTypeID), "NULL") == 0) && ((ab() == 0) || (ab() == 1) || (ab() == 4))) {
+          if ((CompareOrdinal(CardTypeNames.GetItemText(CardTypeID), "NULL") == 0) && ((GetTransactionType() == 0) || (GetTransactionType() == 1) || (GetTransactionType() == 4))) {
             throw new CodedException(511, "Invalid credit card type for this Gateway. Please see help file.");
           }
-          if (b(Input.GetItemText(CardTypeID), "NULL") == 0) return "";
-          return Input.GetItemText(CardTypeID);
+          if (CompareOrdinal(CardTypeNames.GetItemText(CardTypeID), "NULL") == 0) return "";
+          return CardTypeNames.GetItemText(CardTypeID);
         case 9 :
-          if (CardData.lE()) return CardData.p();
+          if (CardData.HasTrack1()) return CardData.GetMagneticStripe();
           return "";
         case 10 :
-          if (CardData.ll()) return CardData.p();
+          if (CardData.HasTrack2()) return CardData.GetMagneticStripe();
           return "";
         case 11 :
-          return NQ();
+          return GetDebitPIN();
         case 12 :
-          return NI();
+          return GetDebitKSN();
         case 13 :
           return BillingAddressData.GetId();
         case 14 :
           // When the gateway has no last-name field, the full name goes in the first-name field.
-          if (b(Pending.GetItemText(15), "NULL") == 0) {
-            ScratchBuffer.w(BillingAddressData.GetFirstName());
-            if ((ScratchBuffer.F() > 0) && (x(BillingAddressData.GetLastName()) > 0)) ScratchBuffer.E(" ");
-            ScratchBuffer.E(BillingAddressData.GetLastName());
-            return ScratchBuffer.N();
+          if (CompareOrdinal(RequestFieldMap.GetItemText(15), "NULL") == 0) {
+            ScratchBuffer.Set(BillingAddressData.GetFirstName());
+            if ((ScratchBuffer.GetLength() > 0) && (LengthOf(BillingAddressData.GetLastName()) > 0)) ScratchBuffer.Append(" ");
+            ScratchBuffer.Append(BillingAddressData.GetLastName());
+            return ScratchBuffer.GetText();
           }
           return BillingAddressData.GetFirstName();
         case 15 :
@@ -410,98 +410,98 @@ namespace PaymentGateway {
           return BillingAddressData.GetFax();
         case 25 :
           // Same rule for the ship-to name.
-          if (b(Pending.GetItemText(26), "NULL") == 0) {
-            ScratchBuffer.w(Config.GetFirstName());
-            if ((ScratchBuffer.F() > 0) && (x(Config.GetLastName()) > 0)) ScratchBuffer.E(" ");
-            ScratchBuffer.E(Config.GetLastName());
-            return ScratchBuffer.N();
+          if (CompareOrdinal(RequestFieldMap.GetItemText(26), "NULL") == 0) {
+            ScratchBuffer.Set(shippingInfo.GetFirstName());
+            if ((ScratchBuffer.GetLength() > 0) && (LengthOf(shippingInfo.GetLastName()) > 0)) ScratchBuffer.Append(" ");
+            ScratchBuffer.Append(shippingInfo.GetLastName());
+            return ScratchBuffer.GetText();
           }
-          return Config.GetFirstName();
+          return shippingInfo.GetFirstName();
         case 26 :
-          return Config.GetLastName();
+          return shippingInfo.GetLastName();
         case 27 :
-          return Config.GetAddress();
+          return shippingInfo.GetAddress();
         case 28 :
-          return Config.GetCity();
+          return shippingInfo.GetAddress2();
         case 29 :
-          return Config.GetState();
+          return shippingInfo.GetCity();
         case 30 :
-          return Config.GetZip();
+          return shippingInfo.GetState();
         case 31 :
-          return Config.GetCountry();
+          return shippingInfo.GetZip();
         case 32 :
-          return Config.GetPhone();
+          return shippingInfo.GetCountry();
         case 33 :
-          return Config.GetEmail();
+          return shippingInfo.GetEmail();
         case 34 :
-          return Config.GetNotes();
+          return shippingInfo.GetPhone();
         case 35 :
-          if (b(Pending.GetItemText(35), "NULL") == 0) return "";
-          return Delayed.GetItemText(ab());
+          if (CompareOrdinal(RequestFieldMap.GetItemText(35), "NULL") == 0) return "";
+          return OperationNames.GetItemText(GetTransactionType());
         case 36 :
-          return Q();
+          return GetTransactionAmount();
         case 37 :
           return GetCurrencyCode();
         case 38 :
-          return G();
+          return GetTransactionId();
         case 39 :
-          return W();
+          return GetTransactionDesc();
         case 40 :
-          return s();
+          return GetInvoiceNumber();
         case 41 :
-          return OrderStatus.N();
+          return authCode.GetText();
         case 42 :
-          return ResetState2();
+          return GetOriginalTransactionId();
         case 43 :
-          if (b(Pending.GetItemText(43), "NULL") == 0) return "";
+          if (CompareOrdinal(RequestFieldMap.GetItemText(43), "NULL") == 0) return "";
           return BuildLevel2Flag(allowPartialAuth);
         case 44 :
-          if (b(Pending.GetItemText(44), "NULL") == 0) return "";
-          if (Output.GetCount() == 0) return "";
-          // Picks entry 1 when Teardown() is true, otherwise entry 0.
-          return Output.GetItemText(Teardown() ? 1 : 0);
+          if (CompareOrdinal(RequestFieldMap.GetItemText(44), "NULL") == 0) return "";
+          if (TestModeCodes.GetCount() == 0) return "";
+          // Picks entry 1 when GetTestMode() is true, otherwise entry 0.
+          return TestModeCodes.GetItemText(GetTestMode() ? 1 : 0);
         case 45 :
-          return NK();
+          return GetCAVV();
         case 46 :
-          return Nx();
+          return GetXID();
         case 47 :
-          return NG();
+          return GetECI();
         default:
           throw new CodedException(508, "Error Indexing FieldVals.");
       }
     }
     private string GetLevel2FieldName(int DataID) {
-      return Errors.GetItemText(DataID);
+      return Level2Fields.GetItemText(DataID);
     }
     private string GetLevel2FieldValue(int FieldID) {
       string Result;
-      if (FieldID < 0 || FieldID > Errors.GetCount()) {
+      if (FieldID < 0 || FieldID > Level2Fields.GetCount()) {
         throw new CodedException(508, "Error Indexing Level2 FieldVals.");
       }
-      if (b(GetLevel2FieldName(FieldID), "NULL") == 0) Result = ""; else switch (FieldID) {
+      if (CompareOrdinal(GetLevel2FieldName(FieldID), "NULL") == 0) Result = ""; else switch (FieldID) {
         case 0 :
-          Result = Level3Data.GetPoNumber();
+          Result = level2Data.GetPoNumber();
           break;
         case 1 :
-          Result = Level3Data.GetTaxAmount();
+          Result = level2Data.GetTaxAmount();
           break;
         case 2 :
           // Tax-exempt value 1 means true and 2 means false. Any other value sends nothing.
-          if (Level3Data.GetTaxExempt() == 1) Result = BuildLevel2Flag(true);
-          else if (Level3Data.GetTaxExempt() == 2) Result = BuildLevel2Flag(false);
+          if (level2Data.GetTaxExempt() == 1) Result = BuildLevel2Flag(true);
+          else if (level2Data.GetTaxExempt() == 2) Result = BuildLevel2Flag(false);
           else Result = "";
           break;
         case 3 :
-          Result = Level3Data.GetShipFromZip();
+          Result = level2Data.GetShipFromZip();
           break;
         case 4 :
-          Result = Level3Data.GetShipToZip();
+          Result = level2Data.GetShipToZip();
           break;
         case 5 :
-          Result = Level3Data.GetDutyAmount();
+          Result = level2Data.GetDutyAmount();
           break;
         case 6 :
-          Result = Level3Data.GetFreightAmount();
+          Result = level2Data.GetFreightAmount();
           break;
         default:
           throw new CodedException(508, "Error Indexing Level2 FieldVals.");
@@ -509,15 +509,15 @@ namespace PaymentGateway {
       return Result;
     }
     private string GetLevel3FieldName(int DataID) {
-      return History.GetItemText(DataID);
+      return LineItemFieldMap.GetItemText(DataID);
     }
     private string GetLevel3FieldValue(int ItemIndex, int FieldID) {
       string Result;
-      if (ItemIndex < 0 || ItemIndex > lineItems.GetLineItemCount() || FieldID < 0 || FieldID > History.GetCount()) {
+      if (ItemIndex < 0 || ItemIndex > lineItems.GetLineItemCount() || FieldID < 0 || FieldID > LineItemFieldMap.GetCount()) {
         throw new CodedException(508, "Error Indexing Level3 FieldVals.");
       }
-      if (b(GetLevel3FieldName(FieldID), "NULL") == 0) Result = ""; else {
-        ScratchBuffer.s();
+      if (CompareOrdinal(GetLevel3FieldName(FieldID), "NULL") == 0) Result = ""; else {
+        ScratchBuffer.Clear();
         switch (FieldID) {
           case 1 :
             Result = lineItems.GetCommodityCode(ItemIndex);
@@ -538,10 +538,10 @@ namespace PaymentGateway {
             Result = lineItems.GetProductCode(ItemIndex);
             break;
           case 0 :
-            ScratchBuffer.s();
+            ScratchBuffer.Clear();
             // Quantity is numeric, so it is turned into text here.
-            ScratchBuffer.p(lineItems.GetQuantity(ItemIndex));
-            Result = ScratchBuffer.N();
+            ScratchBuffer.Append(lineItems.GetQuantity(ItemIndex));
+            Result = ScratchBuffer.GetText();
             break;
           case 10 :
             Result = BuildLevel2Flag(lineItems.IsTaxable(ItemIndex));
@@ -573,29 +573,29 @@ namespace PaymentGateway {
     protected internal string GetResponseValue2(int FieldID) {
       switch (FieldID) {
         case 2 :
-          return response.GetCardNumber();
+          return response.GetApprovalCode();
         case 7 :
-          return response.GetExpirationDate();
+          return response.GetApprovedAmount();
         case 5 :
-          return response.GetCardholderName();
+          return response.GetAvsResult();
         case 0 :
-          return response.GetCardCode();
+          return response.GetCode();
         case 4 :
-          return response.GetZipCode();
+          return response.GetCvvResult();
         case 9 :
-          return response.GetTrack2();
+          return response.GetErrorCode();
         case 10 :
-          return response.GetPin();
+          return response.GetErrorText();
         case 6 :
-          return response.GetCvv();
+          return response.GetInvoiceNumber();
         case 8 :
-          return response.GetBank();
+          return response.GetProcessorCode();
         case 1 :
-          return response.GetRoutingNumber();
+          return response.GetText();
         case 3 :
-          return response.GetAccountNumber();
+          return response.GetTransactionId();
         case 11 :
-          return NJ();
+          return GetCAVVResponse();
         default:
           throw new CodedException(508, "Error Indexing ResponseVals.");
       }
@@ -607,47 +607,47 @@ namespace PaymentGateway {
     protected internal override int OnFieldParsed(int FieldID, string Value) {
       int Result = 0;
       TextBuffer cleaned = new TextBuffer();
-      cleaned.w(Value);
-      cleaned.tp('\r'); // CR
-      cleaned.tp('\n'); // LF
-      cleaned.tp('"');
-      Encoder.H(cleaned);
+      cleaned.Set(Value);
+      cleaned.RemoveChar('\r'); // CR
+      cleaned.RemoveChar('\n'); // LF
+      cleaned.RemoveChar('"');
+      Encoder.DecodeEntities(cleaned);
       switch (FieldID) {
         case 2 :
-          response.SetCardNumber(cleaned.N());
+          response.SetApprovalCode(cleaned.GetText());
           break;
         case 7 :
-          response.SetExpirationDate(cleaned.N());
+          response.SetApprovedAmount(cleaned.GetText());
           break;
         case 5 :
-          response.SetCardholderName(cleaned.N());
+          response.SetAvsResult(cleaned.GetText());
           break;
         case 0 :
-          response.SetCardCode(cleaned.N());
+          response.SetCode(cleaned.GetText());
           break;
         case 4 :
-          response.SetZipCode(cleaned.N());
+          response.SetCvvResult(cleaned.GetText());
           break;
         case 9 :
-          response.SetTrack2(cleaned.N());
+          response.SetErrorCode(cleaned.GetText());
           break;
         case 10 :
-          response.SetPin(cleaned.N());
+          response.SetErrorText(cleaned.GetText());
           break;
         case 6 :
-          response.SetCvv(cleaned.N());
+          response.SetInvoiceNumber(cleaned.GetText());
           break;
         case 8 :
-          response.SetBank(cleaned.N());
+          response.SetProcessorCode(cleaned.GetText());
           break;
         case 1 :
-          response.SetRoutingNumber(cleaned.N());
+          response.SetText(cleaned.GetText());
           break;
         case 3 :
-          response.SetAccountNumber(cleaned.N());
+          response.SetTransactionId(cleaned.GetText());
           break;
         case 11 :
-          CC(cleaned.N());
+          SetCAVVResponse(cleaned.GetText());
           break;
         default:
           throw new CodedException(508, "Error Indexing ResponseVals.");
@@ -662,24 +662,24 @@ namespace PaymentGateway {
       int Result = 0;
       int i;
       // All fields
-      for (i = 0; i < Pending.GetCount(); i++) {
+      for (i = 0; i < RequestFieldMap.GetCount(); i++) {
         // When the gateway defines an expiry format, month and year are sent formatted instead of
         // raw.
-        if ((i == 2 || i == 3) && (b(Backlog.GetItemText(3), "NULL") != 0)) {
-          if (b(GetFieldName(i), "NULL") == 0 || b(GetFieldName(i), "FILLER") == 0) continue;
+        if ((i == 2 || i == 3) && (CompareOrdinal(FieldFormats.GetItemText(3), "NULL") != 0)) {
+          if (CompareOrdinal(GetFieldName(i), "NULL") == 0 || CompareOrdinal(GetFieldName(i), "FILLER") == 0) continue;
           TextBuffer formatted = new TextBuffer();
-          formatted.w(FormatExpirationDate(i));
-          if (! useDefVal && formatted.F() <= 0) continue;
-          u(GetFieldName(i), formatted.N());
+          formatted.Set(FormatExpirationDate(i));
+          if (! useDefVal && formatted.GetLength() <= 0) continue;
+          AddFormField(GetFieldName(i), formatted.GetText());
         }
-        else if ((useDefVal || x(GetFieldValue(i)) > 0) && b(GetFieldName(i), "NULL") != 0 && b(GetFieldName(i), "FILLER") != 0) {
-          u(GetFieldName(i), GetFieldValue(i));
+        else if ((useDefVal || LengthOf(GetFieldValue(i)) > 0) && CompareOrdinal(GetFieldName(i), "NULL") != 0 && CompareOrdinal(GetFieldName(i), "FILLER") != 0) {
+          AddFormField(GetFieldName(i), GetFieldValue(i));
         }
       }
       // Optional stuff
-      for (i = 0; i < ResponseKeys.GetCount(); i++) {
-        if (useDefVal || x(GetResponseValue(i)) > 0) {
-          u(GetResponseKey(i), GetResponseValue(i));
+      for (i = 0; i < ExtraFieldNames.GetCount(); i++) {
+        if (useDefVal || LengthOf(GetExtraFieldValue(i)) > 0) {
+          AddFormField(GetExtraFieldName(i), GetExtraFieldValue(i));
         }
       }
       return Result;
@@ -687,23 +687,23 @@ namespace PaymentGateway {
     private int AddLevel2Fields(bool useDefVal) {
       int Result = 0;
       int i;
-      if (x(F()) > 0 || useDefVal) {
-        Level3Data.ReadXml(F());
-        for (i = 0; i < Errors.GetCount(); i++) {
+      if (LengthOf(GetLevel2Aggregate()) > 0 || useDefVal) {
+        level2Data.ReadXml(GetLevel2Aggregate());
+        for (i = 0; i < Level2Fields.GetCount(); i++) {
           // Level 2 field 4 can share its parameter name with request field 31. It is then sent
           // only when field 31 is empty, so the name is not added twice.
-          if (i == 4 && (b(GetLevel2FieldName(4), GetFieldName(31)) == 0)) {
-            if ((x(GetFieldValue(31)) == 0) && ((useDefVal || x(GetLevel2FieldValue(4)) > 0) && (b(GetLevel2FieldName(4), "NULL") != 0) && b(GetFieldName(4), "FILLER") != 0)) {
-              u(GetLevel2FieldName(4), GetLevel2FieldValue(4));
+          if (i == 4 && (CompareOrdinal(GetLevel2FieldName(4), GetFieldName(31)) == 0)) {
+            if ((LengthOf(GetFieldValue(31)) == 0) && ((useDefVal || LengthOf(GetLevel2FieldValue(4)) > 0) && (CompareOrdinal(GetLevel2FieldName(4), "NULL") != 0) && CompareOrdinal(GetFieldName(4), "FILLER") != 0)) {
+              AddFormField(GetLevel2FieldName(4), GetLevel2FieldValue(4));
             }
           }
-          else if ((useDefVal || x(GetLevel2FieldValue(i)) > 0) && (b(GetLevel2FieldName(i), "NULL") != 0) && b(GetLevel2FieldName(i), "FILLER") != 0) {
-            u(GetLevel2FieldName(i), GetLevel2FieldValue(i));
+          else if ((useDefVal || LengthOf(GetLevel2FieldValue(i)) > 0) && (CompareOrdinal(GetLevel2FieldName(i), "NULL") != 0) && CompareOrdinal(GetLevel2FieldName(i), "FILLER") != 0) {
+            AddFormField(GetLevel2FieldName(i), GetLevel2FieldValue(i));
           }
         }
         // Extra name/value pairs from the level 2 data are always added as given.
-        for (i = 0; i < Level3Data.GetSpecialCount(); i++) {
-          u(Level3Data.GetSpecialName(i), Level3Data.GetSpecialValue(i));
+        for (i = 0; i < level2Data.GetSpecialCount(); i++) {
+          AddFormField(level2Data.GetSpecialName(i), level2Data.GetSpecialValue(i));
         }
       }
       return Result;
@@ -716,25 +716,25 @@ namespace PaymentGateway {
       int Result = 0;
       TextBuffer entry = new TextBuffer();
       int i = 0;
-      while (i < M()) {
-        FormDataPart part = b(i);
-        entry.w(part.GetDispositionName());
-        entry.Y();
-        t_Info.AddString(entry.N());
+      while (i < GetFormPartCount()) {
+        FormDataPart part = GetFormPart(i);
+        entry.Set(part.GetDispositionName());
+        entry.MakeUpper();
+        t_Info.AddString(entry.GetText());
         t_Info.AppendToLast("=");
         t_Info.AppendToLast(part.GetContentId());
         i++;
       }
-      entry.s();
+      entry.Clear();
       int n = 1;
       while (n < t_Info.GetCount()) {
-        entry.w(t_Info.GetItemText(n));
+        entry.Set(t_Info.GetItemText(n));
         i = n - 1;
-        while (i >= 0 && E(t_Info.GetItemText(i), entry.N()) > 0) {
+        while (i >= 0 && CompareIgnoreCase(t_Info.GetItemText(i), entry.GetText()) > 0) {
           t_Info.SetItem(i + 1, t_Info.GetItemText(i));
           i--;
         }
-        t_Info.SetItem(i + 1, entry.N());
+        t_Info.SetItem(i + 1, entry.GetText());
         n++;
       }
       return Result;
@@ -746,11 +746,11 @@ namespace PaymentGateway {
     private int ExecuteRequest() {
       int ret = 0;
       try {
-        if (RawRequest.F() > 0) {
-          xU(RawRequest.M());
+        if (RawRequest.GetLength() > 0) {
+          SetRequestBody(RawRequest.GetText());
         }
-        xS(GetMerchantId());
-        xP(2);
+        SetUrl(GetCardIssueNumber());
+        Send(2);
       }
       catch (CodedException ex) {
         response.SetData(GetEncodedResponse());
@@ -765,12 +765,12 @@ namespace PaymentGateway {
     private int ExecuteOrSend() {
       int ret = 0;
       try {
-        if (RawRequest.F() > 0) {
+        if (RawRequest.GetLength() > 0) {
           ExecuteRequest();
         }
         else {
-          xS(GetMerchantId());
-          b();
+          SetUrl(GetCardIssueNumber());
+          SubmitForm();
         }
       }
       catch (CodedException ex) {
@@ -782,25 +782,25 @@ namespace PaymentGateway {
     }
     private int AddNameValue(string Method) {
       int Result = 0;
-      ParseFields(Queue, Method);
+      ParseFields(ResponseFieldMap, Method);
       SetApprovedFlag();
       return Result;
     }
     private int AddCharField(string Method, char delimiter, bool ShouldUrlEncode) {
       int Result = 0;
-      SplitFields(Queue, Method, delimiter, ShouldUrlEncode);
+      SplitFields(ResponseFieldMap, Method, delimiter, ShouldUrlEncode);
       SetApprovedFlag();
       return Result;
     }
     private int AddPathSegment(string Action) {
       int Result = 0;
-      ParseXmlFields(Queue, Action, "/");
+      ParseXmlFields(ResponseFieldMap, Action, "/");
       SetApprovedFlag();
       return Result;
     }
     private int AddJsonPath(string Action) {
       int Result = 0;
-      ParseJsonFields(Queue, Action, "/json/");
+      ParseJsonFields(ResponseFieldMap, Action, "/json/");
       SetApprovedFlag();
       return Result;
     }
@@ -808,43 +808,43 @@ namespace PaymentGateway {
     /// A reply counts as approved only when its code is in the gateway's approved-code list.
     /// </summary>
     private int SetApprovedFlag() {
-      if (Retries.IndexOfItem(response.GetCardCode()) >= 0) response.SetSwiped(true); else response.SetSwiped(false);
+      if (SuccessCodes.IndexOfItem(response.GetCode()) >= 0) response.SetApproved(true); else response.SetApproved(false);
       return 0;
     }
     private int ValidateAmount() {
       int Result = 0;
-      ValidateTransactionType(ab());
+      ValidateTransactionType(GetTransactionType());
       // "True" means the amount must contain a decimal point, such as "10.00". "False" means whole
       // pennies with no point, such as "1000". Gateway 6 in inquiry mode is exempt from the first
       // rule.
-      if (b(Backlog.GetItemText(0), "True") == 0 && transactionAmount.F() > 0) {
+      if (CompareOrdinal(FieldFormats.GetItemText(0), "True") == 0 && transactionAmount.GetLength() > 0) {
         if (GetGatewayNumber() == 6 && inquiryMode) {
         }
-        else if (transactionAmount.z(".") == -1) {
+        else if (transactionAmount.IndexOf(".") == -1) {
           throw new CodedException(511, "TransactionAmount must be specified with a decimal point.");
         }
       }
-      else if (b(Backlog.GetItemText(0), "False") == 0 && transactionAmount.F() > 0) {
-        if (transactionAmount.z(".") != -1) {
+      else if (CompareOrdinal(FieldFormats.GetItemText(0), "False") == 0 && transactionAmount.GetLength() > 0) {
+        if (transactionAmount.IndexOf(".") != -1) {
           throw new CodedException(511, "TransactionAmount must be formatted as the number of pennies with no decimal point.");
         }
       }
       return Result;
     }
     /// <summary>
-    /// Saves the value from G() and the merchant ID before the gateway builder runs, and restores
+    /// Saves the value from GetTransactionId() and the merchant ID before the gateway builder runs, and restores
     /// them on both the success and the exception path. Without this, per-call changes would carry
     /// into the next transaction.
     /// </summary>
     private int RunTransaction() {
       int Result = 0;
       TextBuffer savedValue = new TextBuffer();
-      savedValue.w(G());
+      savedValue.Set(GetTransactionId());
       // When fields 42 and 38 map to the same gateway parameter name, the exponent is cleared so
       // that parameter is not sent twice.
-      if (x(ResetState2()) > 0 && GetGatewayNumber() > 0) {
-        if (b(Pending.GetItemText(42), Pending.GetItemText(38)) == 0) {
-          SetCurrencyExponent("");
+      if (LengthOf(GetOriginalTransactionId()) > 0 && GetGatewayNumber() > 0) {
+        if (CompareOrdinal(RequestFieldMap.GetItemText(42), RequestFieldMap.GetItemText(38)) == 0) {
+          SetTransactionId("");
         }
       }
       // Gateway 0 means no gateway was chosen, so nothing can be built.
@@ -852,18 +852,18 @@ namespace PaymentGateway {
       // Runs before any request state is reset, so an invalid type or badly formatted amount fails
       // without touching the previous response.
       ValidateAmount();
-      LoadParameters(ParameterList);
+      LoadExtraFields(SpecialFields);
       TextBuffer requestText = new TextBuffer();
       TextBuffer savedMerchantId = new TextBuffer();
       // Clears the previous reply and all request collections so fields from an earlier
       // transaction cannot leak into this one.
-      response.Reset(); QueryKeys.Clear(); QueryValues.Clear(); FormKeys.Clear(); XmlParser.Restart(); JsonParser.Restart(); s(0);
-      requestText.w(nz());
-      d(2);
-      RI(Nl());
-      A(0);
-      Rn(requestText.N());
-      savedMerchantId.w(GetMerchantId());
+      response.Reset(); QueryKeys.Clear(); QueryValues.Clear(); FormKeys.Clear(); XmlParser.Restart(); JsonParser.Restart(); ClearLastExchange(0);
+      requestText.Set(GetContentType());
+      ResetRequest(2);
+      SetExtraHeaders(GetCustomHeaders());
+      SetTimeoutSeconds(0);
+      SetContentType(requestText.GetText());
+      savedMerchantId.Set(GetCardIssueNumber());
       try {
         switch (GetGatewayNumber()) {
           case 18 :
@@ -912,7 +912,7 @@ namespace PaymentGateway {
             BuildOrderXml2();
             break;
           case 93 :
-            Jv();
+            MissingRequestFormat();
             break;
           case 72 :
             ExecuteWithCallback();
@@ -951,73 +951,73 @@ namespace PaymentGateway {
             ProcessGiftCard();
             break;
           case 90 :
-            KI();
+            MissingRequestFormat();
             break;
           case 79 :
-            KQ();
+            MissingRequestFormat();
             break;
           case 99 :
-            KW();
+            MissingRequestFormat();
             break;
           case 39 :
-            KG();
+            MissingRequestFormat();
             break;
           case 73 :
-            KP();
+            MissingRequestFormat();
             break;
           case 62 :
-            Kl();
+            MissingRequestFormat();
             break;
           case 66 :
             BuildOrderFormXml();
             break;
           case 14 :
-            KH();
+            MissingRequestFormat();
             break;
           case 3 :
-            Kx();
+            MissingRequestFormat();
             break;
           case 17 :
-            KO();
+            MissingRequestFormat();
             break;
           case 4 :
-            KC();
+            MissingRequestFormat();
             break;
           case 65 :
-            Kr();
+            MissingRequestFormat();
             break;
           case 24 :
             BuildOrderXml2();
             break;
           case 63 :
-            KD();
+            MissingRequestFormat();
             break;
           case 15 :
             BuildCreditCardRequest();
             break;
           case 56 :
-            KU();
+            MissingRequestFormat();
             break;
           case 31 :
             BuildInterfaceDriverRequest();
             break;
           case 76 :
-            Kb();
+            MissingRequestFormat();
             break;
           case 25 :
-            Kt();
+            MissingRequestFormat();
             break;
           case 52 :
-            Kt();
+            MissingRequestFormat();
             break;
           case 95 :
-            KZ();
+            MissingRequestFormat();
             break;
           case 10 :
             PrepareHashedRequest();
             break;
           case 49 :
-            Jv();
+            MissingRequestFormat();
             break;
           case 75 :
             BuildNetbanxRequest();
@@ -1029,7 +1029,7 @@ namespace PaymentGateway {
             BuildLevel3Request2();
             break;
           case 42 :
-            KC();
+            MissingRequestFormat();
             break;
           case 29 :
             SendOgoneRequest();
@@ -1164,21 +1164,21 @@ namespace PaymentGateway {
         }
       }
       catch (CodedException ex) {
-        base.SetMerchantId(savedMerchantId.N());
-        SetCurrencyExponent(savedValue.N());
+        base.SetMerchantId(savedMerchantId.GetText());
+        SetTransactionId(savedValue.GetText());
         // The card or transaction value passed to a Submit method applies to one call only. It is
         // cleared here and again after success.
-        l("");
+        SetOriginalTransactionId("");
         // A force sale's AuthCode is also cleared per call, so a later transaction does not send
         // it again.
-        if (ab() == 6) b("");
+        if (GetTransactionType() == 6) SetAuthCode("");
         throw ex;
       }
       // Same restore as the exception path; both paths must stay in step.
-      base.SetMerchantId(savedMerchantId.N());
-      SetCurrencyExponent(savedValue.N());
-      l("");
-      if (ab() == 6) b("");
+      base.SetMerchantId(savedMerchantId.GetText());
+      SetTransactionId(savedValue.GetText());
+      SetOriginalTransactionId("");
+      if (GetTransactionType() == 6) SetAuthCode("");
       return Result;
     }
     protected internal int BuildLevel3Request() {
@@ -1187,30 +1187,30 @@ namespace PaymentGateway {
       int i;
       int n;
       // Type 3 is sent as "C" and every other type as "D".
-      if (ab() == 3) {
-        u("DbCr", "C");
+      if (GetTransactionType() == 3) {
+        AddFormField("DbCr", "C");
       }
       else {
-        u("DbCr", "D");
+        AddFormField("DbCr", "D");
       }
       AddRequestFields(false);
       AddLevel2Fields(false);
-      if (itemsBuffer.F() > 0) {
+      if (level3Aggregate.GetLength() > 0) {
         fieldName = new TextBuffer();
         
-        lineItems.LoadLevel3Xml(itemsBuffer.N());
+        lineItems.LoadLevel3Xml(level3Aggregate.GetText());
         // Level 3 item field names get a 1-based item number, so "Name" for the first item becomes
         // "Name1".
-        fieldName.p(lineItems.GetLineItemCount());
-        u("NumberOfItems", fieldName.N());
+        fieldName.Append(lineItems.GetLineItemCount());
+        AddFormField("NumberOfItems", fieldName.GetText());
         i = 0;
         while (i < lineItems.GetLineItemCount()) {
           n = 0;
-          while (n < History.GetCount()) {
-            if (x(GetLevel3FieldValue(i, n)) > 0) {
-              fieldName.w(GetLevel3FieldName(n));
-              fieldName.p(i + 1);
-              u(fieldName.N(), GetLevel3FieldValue(i, n));
+          while (n < LineItemFieldMap.GetCount()) {
+            if (LengthOf(GetLevel3FieldValue(i, n)) > 0) {
+              fieldName.Set(GetLevel3FieldName(n));
+              fieldName.Append(i + 1);
+              AddFormField(fieldName.GetText(), GetLevel3FieldValue(i, n));
             }
             n++;
           }
@@ -1219,7 +1219,7 @@ namespace PaymentGateway {
       }
       else {
         // The item count is always sent, even when there are no items.
-        u("NumberOfItems", "0");
+        AddFormField("NumberOfItems", "0");
       }
       ExecuteOrSend();
       AddPathSegment(response.GetData());
@@ -1234,36 +1234,36 @@ namespace PaymentGateway {
       int n;
       int j;
       // Types 3 and 5 send no card, billing or shipping data, so those are cleared first.
-      if (ab() == 3 || ab() == 5) {
-        CardData.J();
+      if (GetTransactionType() == 3 || GetTransactionType() == 5) {
+        CardData.Clear();
         BillingAddressData.ClearFields();
-        Config.Reset();
+        shippingInfo.Reset();
       }
       savedValue = new TextBuffer();
       // Field 9 is sent hashed under its own name. The raw value is cleared so AddRequestFields
       // cannot also send it in plain text, then restored after the fields are built.
-      if (x(CardData.p()) > 0) {
-        savedValue.w(CardData.p());
+      if (LengthOf(CardData.GetMagneticStripe()) > 0) {
+        savedValue.Set(CardData.GetMagneticStripe());
         hash = new HashBuilder();
-        hash.w(CardData.p());
-        hash.T();
-        u(GetFieldName(9), hash.N());
-        CardData.p("");
+        hash.SetText(CardData.GetMagneticStripe());
+        hash.EncodeHex();
+        AddFormField(GetFieldName(9), hash.GetText());
+        CardData.SetMagneticStripe("");
       }
       AddRequestFields(false);
       AddLevel2Fields(false);
-      if (itemsBuffer.F() > 0) {
+      if (level3Aggregate.GetLength() > 0) {
         fieldName = new TextBuffer();
         
-        lineItems.LoadLevel3Xml(itemsBuffer.N());
+        lineItems.LoadLevel3Xml(level3Aggregate.GetText());
         i = 0;
         while (i < lineItems.GetLineItemCount()) {
           n = 0;
-          while (n < History.GetCount()) {
-            if (x(GetLevel3FieldValue(i, n)) > 0) {
-              fieldName.w(GetLevel3FieldName(n));
-              fieldName.p(i + 1);
-              u(fieldName.N(), GetLevel3FieldValue(i, n));
+          while (n < LineItemFieldMap.GetCount()) {
+            if (LengthOf(GetLevel3FieldValue(i, n)) > 0) {
+              fieldName.Set(GetLevel3FieldName(n));
+              fieldName.Append(i + 1);
+              AddFormField(fieldName.GetText(), GetLevel3FieldValue(i, n));
             }
             n++;
           }
@@ -1271,11 +1271,11 @@ namespace PaymentGateway {
         }
         j = 0;
         while (j < lineItems.GetSpecialFieldCount()) {
-          u(lineItems.GetSpecialFieldName(j), lineItems.GetSpecialFieldValue(j));
+          AddFormField(lineItems.GetSpecialFieldName(j), lineItems.GetSpecialFieldValue(j));
           j++;
         }
       }
-      CardData.p(savedValue.N());
+      CardData.SetMagneticStripe(savedValue.GetText());
       ExecuteOrSend();
       AddNameValue(response.GetData());
       response.WriteFields();

@@ -8,27 +8,27 @@ namespace PaymentGateway
 
 		private bool allowPartialAuth;
 
-		private bool optionFlag1;
+		private bool barclayKeepTransactionOpen;
 
 		private bool isReversal;
 
-		private bool optionFlag2;
+		private bool cyberSourceXMLEscape;
 
-		private int currentState;
+		private int adyenShopperInteraction;
 
-		private int attemptCount;
+		private int exPayRequest;
 
-		private int lastError;
+		private int fdmsGiftCardTransactionType;
 
-		private bool optionFlag3;
+		private bool fdmsProcessGiftCard;
 
 		private bool payrollCreateTokenPending;
 
-		private bool optionFlag4;
+		private bool goEMerchantUseGatewayId;
 
-		private int optionNumber1;
+		private int heartlandShipDay;
 
-		private int optionNumber2;
+		private int heartlandShipMonth;
 
 		private int heartlandTokenMapping;
 
@@ -36,41 +36,41 @@ namespace PaymentGateway
 
 		private int mitEncryptionAlgorithm;
 
-		private bool optionFlag5;
+		private bool mitRecurring;
 
-		private bool optionFlag6;
+		private bool monerisNVPAPI;
 
-		private bool optionFlag7;
+		private bool orbitalAuthReversal;
 
 		private bool inquiryMode;
 
-		private bool isAuthorizedOnly;
+		private bool payFlowProUpload;
 
-		private bool hasMerchantCode;
+		private bool payJunctionUpdateAmount;
 
-		private bool optionFlag8;
+		private bool payPointFreedomAPI;
 
-		private bool optionFlag9;
+		private bool addingPurchaseCardData;
 
-		private bool optionFlag10;
+		private bool repayProcessRecurringCredit;
 
-		private bool optionFlag11;
+		private bool repayProcessTokenCredit;
 
 		private int phoenixGateTokenMode;
 
-		private bool optionFlag12;
+		private bool sagePayRequestToken;
 
-		private bool optionFlag13;
+		private bool sagePayStoreToken;
 
 		private int sagePayTokenMode;
 
-		private bool isAvailable;
+		private bool sagePayUseAbort;
 
 		protected internal bool CardPresent;
 
-		private int operationState;
+		private int transactionType;
 
-		protected internal bool cardPresent;
+		protected internal bool isRetail;
 
 		private IServerErrorEvents errorEvents = null;
 
@@ -78,185 +78,185 @@ namespace PaymentGateway
 
 		private CustomerAggregate BillingAddressData = new CustomerAggregate();
 
-		private ShipToAddress Config = new ShipToAddress();
+		private ShipToAddress shippingInfo = new ShipToAddress();
 
 		private PaymentData response = new PaymentData();
 
-		private TextBuffer OrderStatus = new TextBuffer();
+		private TextBuffer authCode = new TextBuffer();
 
-		private TextBuffer rawBuffer = new TextBuffer();
+		private TextBuffer originalTransactionId = new TextBuffer();
 
-		private TextBuffer ItemFields = new TextBuffer();
+		private TextBuffer invoiceNumber = new TextBuffer();
 
-		private TextBuffer level2Data = new TextBuffer();
+		private TextBuffer level2Aggregate = new TextBuffer();
 
-		private TextBuffer itemsBuffer = new TextBuffer();
+		private TextBuffer level3Aggregate = new TextBuffer();
 
 		private TextBuffer transactionAmount = new TextBuffer();
 
-		private TextBuffer responseLog = new TextBuffer();
+		private TextBuffer transactionDesc = new TextBuffer();
 
-		private TextBuffer TransactionBuffer = new TextBuffer();
+		private TextBuffer transactionId = new TextBuffer();
 
-		private Level2Data Level3Data = new Level2Data(null, new object());
+		private Level2Data level2Data = new Level2Data(null, new object());
 
 		private Level3Data lineItems = new Level3Data(null, new object());
 
-		private TextBuffer setting1 = new TextBuffer();
+		private TextBuffer cardholderPresentCode = new TextBuffer();
 
-		private TextBuffer terminalCode = new TextBuffer();
+		private TextBuffer applePayData = new TextBuffer();
 
-		private TextBuffer setting2 = new TextBuffer();
+		private TextBuffer applePayDescriptor = new TextBuffer();
 
-		private TextBuffer authBuffer = new TextBuffer();
+		private TextBuffer authenticationStatus = new TextBuffer();
 
-		private TextBuffer merchantId = new TextBuffer();
+		private TextBuffer cardIssueNumber = new TextBuffer();
 
-		private TextBuffer amountBuffer = new TextBuffer();
+		private TextBuffer cardStartMonth = new TextBuffer();
 
-		private TextBuffer setting3 = new TextBuffer();
+		private TextBuffer cardStartYear = new TextBuffer();
 
-		private TextBuffer setting4 = new TextBuffer();
+		private TextBuffer cavv = new TextBuffer();
 
-		private TextBuffer setting5 = new TextBuffer();
+		private TextBuffer cavvResponse = new TextBuffer();
 
-		private TextBuffer bodyBuffer = new TextBuffer();
+		private TextBuffer convenienceFee = new TextBuffer();
 
-		private TextBuffer dateBuffer = new TextBuffer();
+		private TextBuffer dynamicDescriptor = new TextBuffer();
 
-		private TextBuffer requestBuilder = new TextBuffer();
+		private TextBuffer eci = new TextBuffer();
 
-		private TextBuffer cardBuffer = new TextBuffer();
+		private TextBuffer merchantCode = new TextBuffer();
 
-		private TextBuffer level2Names = new TextBuffer();
+		private TextBuffer customHeaders = new TextBuffer();
 
-		private TextBuffer setting6 = new TextBuffer();
+		private TextBuffer userId = new TextBuffer();
 
-		private TextBuffer setting7 = new TextBuffer();
+		private TextBuffer xid = new TextBuffer();
 
-		private TextBuffer splitTenderBuffer = new TextBuffer();
+		private TextBuffer authNetSplitTenderId = new TextBuffer();
 
-		private TextBuffer setting8 = new TextBuffer();
+		private TextBuffer authNetCIMProfileId = new TextBuffer();
 
-		private TextBuffer setting9 = new TextBuffer();
+		private TextBuffer authNetCIMPaymentProfileId = new TextBuffer();
 
-		private TextBuffer responseLogBuilder = new TextBuffer();
+		private TextBuffer authNetCIMShippingAddressId = new TextBuffer();
 
-		private TextBuffer setting10 = new TextBuffer();
+		private TextBuffer cyberSourceAuthToken = new TextBuffer();
 
-		private TextBuffer setting11 = new TextBuffer();
+		private TextBuffer cyberSourceProfileID = new TextBuffer();
 
-		private TextBuffer setting12 = new TextBuffer();
+		private TextBuffer dataCash3DSCardholderRegistered = new TextBuffer();
 
-		private TextBuffer setting13 = new TextBuffer();
+		private TextBuffer dataCashAuthOnlyFinality = new TextBuffer();
 
-		private TextBuffer setting14 = new TextBuffer();
+		private TextBuffer dataCashExtendedPolicyAggregate = new TextBuffer();
 
-		private TextBuffer setting15 = new TextBuffer();
+		private TextBuffer exPayPaymentId = new TextBuffer();
 
-		private TextBuffer setting16 = new TextBuffer();
+		private TextBuffer exPayServiceId = new TextBuffer();
 
-		private TextBuffer setting17 = new TextBuffer();
+		private TextBuffer fdmsCurrentBalance = new TextBuffer();
 
-		private TextBuffer setting18 = new TextBuffer();
+		private TextBuffer fdmsKeyID = new TextBuffer();
 
-		private TextBuffer setting19 = new TextBuffer();
+		private TextBuffer fdmsTransArmorToken = new TextBuffer();
 
-		private TextBuffer setting20 = new TextBuffer();
+		private TextBuffer globalIrisRefundPassword = new TextBuffer();
 
-		private TextBuffer setting21 = new TextBuffer();
+		private TextBuffer globalPayrollToken = new TextBuffer();
 
-		private TextBuffer setting22 = new TextBuffer();
+		private TextBuffer heartlandDeveloperId = new TextBuffer();
 
-		private TextBuffer setting23 = new TextBuffer();
+		private TextBuffer heartlandDeviceId = new TextBuffer();
 
-		private TextBuffer setting24 = new TextBuffer();
+		private TextBuffer heartlandLicenseId = new TextBuffer();
 
-		private TextBuffer requestBuffer = new TextBuffer();
+		private TextBuffer heartlandReversalAmount = new TextBuffer();
 
-		private TextBuffer setting25 = new TextBuffer();
+		private TextBuffer heartlandSiteId = new TextBuffer();
 
-		private TextBuffer setting26 = new TextBuffer();
+		private TextBuffer heartlandSiteTrace = new TextBuffer();
 
-		private TextBuffer verificationBuffer = new TextBuffer();
+		private TextBuffer heartlandTokenValue = new TextBuffer();
 
-		private TextBuffer setting27 = new TextBuffer();
+		private TextBuffer heartlandVersionNumber = new TextBuffer();
 
-		private TextBuffer setting28 = new TextBuffer();
+		private TextBuffer litleCustomBillingAggregate = new TextBuffer();
 
-		private TextBuffer statusBuilder = new TextBuffer();
+		private TextBuffer merchantPartnersLast4Digits = new TextBuffer();
 
-		private TextBuffer setting29 = new TextBuffer();
+		private TextBuffer merchantPartnersProfileId = new TextBuffer();
 
-		private TextBuffer setting30 = new TextBuffer();
+		private TextBuffer mitAESSeedId = new TextBuffer();
 
-		private TextBuffer setting31 = new TextBuffer();
+		private TextBuffer mitBranchID = new TextBuffer();
 
-		private TextBuffer setting32 = new TextBuffer();
+		private TextBuffer mitCompanyID = new TextBuffer();
 
-		private TextBuffer setting33 = new TextBuffer();
+		private TextBuffer mitCountry = new TextBuffer();
 
-		private TextBuffer setting34 = new TextBuffer();
+		private TextBuffer mitEncryptionKey = new TextBuffer();
 
-		private TextBuffer setting35 = new TextBuffer();
+		private TextBuffer mitTPOperation = new TextBuffer();
 
-		private TextBuffer setting36 = new TextBuffer();
+		private TextBuffer myVirtualMerchantTransactionType = new TextBuffer();
 
-		private TextBuffer setting37 = new TextBuffer();
+		private TextBuffer myVirtualMerchantUserId = new TextBuffer();
 
-		private TextBuffer setting38 = new TextBuffer();
+		private TextBuffer netbanxAccountNumber = new TextBuffer();
 
-		private TextBuffer setting39 = new TextBuffer();
+		private TextBuffer netBillingVersion = new TextBuffer();
 
 		private TextBuffer connectionPassword = new TextBuffer();
 
 		private TextBuffer connectionUsername = new TextBuffer();
 
-		private TextBuffer setting40 = new TextBuffer();
+		private TextBuffer orbitalCustomerProfileFromOrderInd = new TextBuffer();
 
-		private TextBuffer setting41 = new TextBuffer();
+		private TextBuffer orbitalCustomerProfileOrderOverrideInd = new TextBuffer();
 
-		private TextBuffer setting42 = new TextBuffer();
+		private TextBuffer orbitalTxRefIdx = new TextBuffer();
 
-		private TextBuffer setting43 = new TextBuffer();
+		private TextBuffer orbitalVoidAdjustedAmount = new TextBuffer();
 
-		private TextBuffer settleAmountFields = new TextBuffer();
+		private TextBuffer payDirectMerchantAmount = new TextBuffer();
 
-		private TextBuffer setting44 = new TextBuffer();
+		private TextBuffer payDirectSettleMerchantCode = new TextBuffer();
 
-		private TextBuffer setting45 = new TextBuffer();
+		private TextBuffer payFlowProToken = new TextBuffer();
 
-		private TextBuffer setting46 = new TextBuffer();
+		private TextBuffer payvisionTransactionGuid = new TextBuffer();
 
-		private TextBuffer setting47 = new TextBuffer();
+		private TextBuffer paymentWorkSuiteClientCode = new TextBuffer();
 
-		private TextBuffer setting48 = new TextBuffer();
+		private TextBuffer paymentWorkSuiteLocationCode = new TextBuffer();
 
-		private TextBuffer setting49 = new TextBuffer();
+		private TextBuffer paymentWorkSuiteMerchantCode = new TextBuffer();
 
 		private TextBuffer developerId = new TextBuffer();
 
-		private TextBuffer setting50 = new TextBuffer();
+		private TextBuffer repayToken = new TextBuffer();
 
-		private TextBuffer setting51 = new TextBuffer();
+		private TextBuffer repayCardInfoKey = new TextBuffer();
 
-		private TextBuffer tokenBuilder = new TextBuffer();
+		private TextBuffer sagePayToken = new TextBuffer();
 
-		private TextBuffer setting52 = new TextBuffer();
+		private TextBuffer worldPayXMLSession = new TextBuffer();
 
-		protected internal TextBuffer setting53 = new TextBuffer();
+		protected internal TextBuffer debitKSN = new TextBuffer();
 
-		protected internal TextBuffer DebitCardData = new TextBuffer();
+		protected internal TextBuffer debitPIN = new TextBuffer();
 
-		protected internal TextBuffer setting54 = new TextBuffer();
+		protected internal TextBuffer litleCardholderID = new TextBuffer();
 
-		protected internal TextBuffer setting55 = new TextBuffer();
+		protected internal TextBuffer terminalCapability = new TextBuffer();
 
-		protected internal TextBuffer setting56 = new TextBuffer();
+		protected internal TextBuffer bluePayKSN = new TextBuffer();
 
-		protected internal TextBuffer setting57 = new TextBuffer();
+		protected internal TextBuffer bluePayPreEncryptedTrackLength = new TextBuffer();
 
-		protected internal TextBuffer setting58 = new TextBuffer();
+		protected internal TextBuffer terminalType = new TextBuffer();
 
 		public TextBuffer lastOptions = new TextBuffer();
 
@@ -269,7 +269,7 @@ namespace PaymentGateway
 		/// </summary>
 		public CreditCardGateway(object owner, object context) : base(owner, context)
 		{
-			this.qt = true;
+			this.sslEnabled = true;
 			if (owner is IServerErrorEvents)
 			{
 				this.errorEvents = (IServerErrorEvents)owner;
@@ -292,7 +292,7 @@ namespace PaymentGateway
 		/// </summary>
 		public override void ProcessOptions(string options, bool[] flags)
 		{
-			this.lastOptions.w(options);
+			this.lastOptions.Set(options);
 		}
 
 		/// <summary>
@@ -308,67 +308,67 @@ namespace PaymentGateway
 		}
 
 		/// <summary>
-		/// Only the name and value reach G. The other arguments and the flag are ignored. A
-		/// CodedException from G is swallowed, so a rejected form value fails silently and the
+		/// Only the name and value reach SetCookie. The other arguments and the flag are ignored. A
+		/// CodedException from SetCookie is swallowed, so a rejected form value fails silently and the
 		/// stored value stays as it was.
 		/// </summary>
 		public override void ProcessForm(string name, string value, string arg3, string arg4, string arg5, bool flag)
 		{
 			try
 			{
-				this.G(name, value);
+				this.SetCookie(name, value);
 			}
 			catch (CodedException)
 			{
 			}
 		}
 
-		public string GetOrderStatus()
+		public string GetAuthCode()
 		{
-			return this.OrderStatus.N();
+			return this.authCode.GetText();
 		}
 
-		public string ResetState2()
+		public string GetOriginalTransactionId()
 		{
-			return this.rawBuffer.N();
+			return this.originalTransactionId.GetText();
 		}
 
-		public string GetItemFields()
+		public string GetInvoiceNumber()
 		{
-			return this.ItemFields.N();
+			return this.invoiceNumber.GetText();
 		}
 
-		public string GetLevel2Data()
+		public string GetLevel2Aggregate()
 		{
-			return this.level2Data.N();
+			return this.level2Aggregate.GetText();
 		}
 
-		public string GetItemsBuffer()
+		public string GetLevel3Aggregate()
 		{
-			return this.itemsBuffer.N();
+			return this.level3Aggregate.GetText();
 		}
 
 		/// <summary>
 		/// Despite its name, this only reads the test mode flag and changes no state.
 		/// </summary>
-		public bool Teardown()
+		public bool GetTestMode()
 		{
 			return this.testMode;
 		}
 
 		public string GetTransactionAmount()
 		{
-			return this.transactionAmount.N();
+			return this.transactionAmount.GetText();
 		}
 
-		public string GetResponseLog()
+		public string GetTransactionDesc()
 		{
-			return this.responseLog.N();
+			return this.transactionDesc.GetText();
 		}
 
-		public string GetTransactionBuffer()
+		public string GetTransactionId()
 		{
-			return this.TransactionBuffer.N();
+			return this.transactionId.GetText();
 		}
 
 		public CardData GetCardData()
@@ -386,9 +386,9 @@ namespace PaymentGateway
 			return this.response;
 		}
 
-		public ShipToAddress GetConfig()
+		public ShipToAddress GetShippingInfo()
 		{
-			return this.Config;
+			return this.shippingInfo;
 		}
 
 		public bool GetAllowPartialAuth()
@@ -396,249 +396,249 @@ namespace PaymentGateway
 			return this.allowPartialAuth;
 		}
 
-		public string GetTerminalCode()
+		public string GetApplePayData()
 		{
-			return this.terminalCode.N();
+			return this.applePayData.GetText();
 		}
 
-		public string GetSetting1()
+		public string GetCardholderPresentCode()
 		{
-			return this.setting1.N();
+			return this.cardholderPresentCode.GetText();
 		}
 
-		public string GetSetting2()
+		public string GetApplePayDescriptor()
 		{
-			return this.setting2.N();
+			return this.applePayDescriptor.GetText();
 		}
 
-		public string GetAuthBuffer()
+		public string GetAuthenticationStatus()
 		{
-			return this.authBuffer.N();
+			return this.authenticationStatus.GetText();
 		}
 
-		public string GetMerchantId()
+		public string GetCardIssueNumber()
 		{
-			return this.merchantId.N();
+			return this.cardIssueNumber.GetText();
 		}
 
-		public string GetAmountBuffer()
+		public string GetCardStartMonth()
 		{
-			return this.amountBuffer.N();
+			return this.cardStartMonth.GetText();
 		}
 
-		public string GetSetting3()
+		public string GetCardStartYear()
 		{
-			return this.setting3.N();
+			return this.cardStartYear.GetText();
 		}
 
-		public string GetSetting4()
+		public string GetCAVV()
 		{
-			return this.setting4.N();
+			return this.cavv.GetText();
 		}
 
-		public string GetSetting5()
+		public string GetCAVVResponse()
 		{
-			return this.setting5.N();
+			return this.cavvResponse.GetText();
 		}
 
-		public string GetBodyBuffer()
+		public string GetConvenienceFee()
 		{
-			return this.bodyBuffer.N();
+			return this.convenienceFee.GetText();
 		}
 
-		public string GetSetting53()
+		public string GetDebitKSN()
 		{
-			return this.setting53.N();
+			return this.debitKSN.GetText();
 		}
 
-		public string GetDebitCardData()
+		public string GetDebitPIN()
 		{
-			return this.DebitCardData.N();
+			return this.debitPIN.GetText();
 		}
 
-		public string GetDateBuffer()
+		public string GetDynamicDescriptor()
 		{
-			return this.dateBuffer.N();
+			return this.dynamicDescriptor.GetText();
 		}
 
-		public string GetRequestBuilder()
+		public string GetECI()
 		{
-			return this.requestBuilder.N();
+			return this.eci.GetText();
 		}
 
-		public string GetCardBuffer()
+		public string GetMerchantCode()
 		{
-			return this.cardBuffer.N();
+			return this.merchantCode.GetText();
 		}
 
-		public string GetLevel2Names()
+		public string GetCustomHeaders()
 		{
-			return this.level2Names.N();
+			return this.customHeaders.GetText();
 		}
 
-		public string GetSetting6()
+		public string GetUserId()
 		{
-			return this.setting6.N();
+			return this.userId.GetText();
 		}
 
-		public string GetSetting7()
+		public string GetXID()
 		{
-			return this.setting7.N();
+			return this.xid.GetText();
 		}
 
-		public string GetSplitTenderBuffer()
+		public string GetAuthNetSplitTenderId()
 		{
-			return this.splitTenderBuffer.N();
+			return this.authNetSplitTenderId.GetText();
 		}
 
-		public string GetSetting8()
+		public string GetAuthNetCIMProfileId()
 		{
-			return this.setting8.N();
+			return this.authNetCIMProfileId.GetText();
 		}
 
-		public string GetSetting9()
+		public string GetAuthNetCIMPaymentProfileId()
 		{
-			return this.setting9.N();
+			return this.authNetCIMPaymentProfileId.GetText();
 		}
 
-		public string GetResponseLogBuilder()
+		public string GetAuthNetCIMShippingAddressId()
 		{
-			return this.responseLogBuilder.N();
+			return this.authNetCIMShippingAddressId.GetText();
 		}
 
-		public bool GetOptionFlag1()
+		public bool GetBarclayKeepTransactionOpen()
 		{
-			return this.optionFlag1;
+			return this.barclayKeepTransactionOpen;
 		}
 
-		public string GetSetting10()
+		public string GetCyberSourceAuthToken()
 		{
-			return this.setting10.N();
+			return this.cyberSourceAuthToken.GetText();
 		}
 
-		public string GetSetting11()
+		public string GetCyberSourceProfileID()
 		{
-			return this.setting11.N();
+			return this.cyberSourceProfileID.GetText();
 		}
 
-		public bool GetOptionFlag2()
+		public bool GetCyberSourceXMLEscape()
 		{
-			return this.optionFlag2;
+			return this.cyberSourceXMLEscape;
 		}
 
-		public string GetSetting12()
+		public string GetDataCash3DSCardholderRegistered()
 		{
-			return this.setting12.N();
+			return this.dataCash3DSCardholderRegistered.GetText();
 		}
 
-		public string GetSetting13()
+		public string GetDataCashAuthOnlyFinality()
 		{
-			return this.setting13.N();
+			return this.dataCashAuthOnlyFinality.GetText();
 		}
 
-		public string GetSetting14()
+		public string GetDataCashExtendedPolicyAggregate()
 		{
-			return this.setting14.N();
+			return this.dataCashExtendedPolicyAggregate.GetText();
 		}
 
-		public int GetAttemptCount()
+		public int GetExPayRequest()
 		{
-			return this.attemptCount;
+			return this.exPayRequest;
 		}
 
-		public int GetCurrentState()
+		public int GetAdyenShopperInteraction()
 		{
-			return this.currentState;
+			return this.adyenShopperInteraction;
 		}
 
-		public string GetSetting15()
+		public string GetExPayPaymentId()
 		{
-			return this.setting15.N();
+			return this.exPayPaymentId.GetText();
 		}
 
-		public string GetSetting16()
+		public string GetExPayServiceId()
 		{
-			return this.setting16.N();
+			return this.exPayServiceId.GetText();
 		}
 
-		public string GetSetting17()
+		public string GetFDMSCurrentBalance()
 		{
-			return this.setting17.N();
+			return this.fdmsCurrentBalance.GetText();
 		}
 
-		public int GetLastError()
+		public int GetFDMSGiftCardTransactionType()
 		{
-			return this.lastError;
+			return this.fdmsGiftCardTransactionType;
 		}
 
-		public string GetSetting18()
+		public string GetFDMSKeyID()
 		{
-			return this.setting18.N();
+			return this.fdmsKeyID.GetText();
 		}
 
-		public bool GetOptionFlag3()
+		public bool GetFDMSProcessGiftCard()
 		{
-			return this.optionFlag3;
+			return this.fdmsProcessGiftCard;
 		}
 
-		public string GetSetting19()
+		public string GetFDMSTransArmorToken()
 		{
-			return this.setting19.N();
+			return this.fdmsTransArmorToken.GetText();
 		}
 
-		public string GetSetting20()
+		public string GetGlobalIrisRefundPassword()
 		{
-			return this.setting20.N();
+			return this.globalIrisRefundPassword.GetText();
 		}
 
-		public string GetSetting21()
+		public string GetGlobalPayrollToken()
 		{
-			return this.setting21.N();
+			return this.globalPayrollToken.GetText();
 		}
 
-		public bool GetOptionFlag4()
+		public bool GetGoEMerchantUseGatewayId()
 		{
-			return this.optionFlag4;
+			return this.goEMerchantUseGatewayId;
 		}
 
-		public string GetSetting22()
+		public string GetHeartlandDeveloperId()
 		{
-			return this.setting22.N();
+			return this.heartlandDeveloperId.GetText();
 		}
 
-		public string GetSetting23()
+		public string GetHeartlandDeviceId()
 		{
-			return this.setting23.N();
+			return this.heartlandDeviceId.GetText();
 		}
 
-		public string GetSetting24()
+		public string GetHeartlandLicenseId()
 		{
-			return this.setting24.N();
+			return this.heartlandLicenseId.GetText();
 		}
 
-		public string GetRequestBuffer()
+		public string GetHeartlandReversalAmount()
 		{
-			return this.requestBuffer.N();
+			return this.heartlandReversalAmount.GetText();
 		}
 
-		public int GetOptionNumber1()
+		public int GetHeartlandShipDay()
 		{
-			return this.optionNumber1;
+			return this.heartlandShipDay;
 		}
 
-		public int GetOptionNumber2()
+		public int GetHeartlandShipMonth()
 		{
-			return this.optionNumber2;
+			return this.heartlandShipMonth;
 		}
 
-		public string GetSetting25()
+		public string GetHeartlandSiteId()
 		{
-			return this.setting25.N();
+			return this.heartlandSiteId.GetText();
 		}
 
-		public string GetSetting26()
+		public string GetHeartlandSiteTrace()
 		{
-			return this.setting26.N();
+			return this.heartlandSiteTrace.GetText();
 		}
 
 		public int GetHeartlandTokenMapping()
@@ -646,29 +646,29 @@ namespace PaymentGateway
 			return this.heartlandTokenMapping;
 		}
 
-		public string GetVerificationBuffer()
+		public string GetHeartlandTokenValue()
 		{
-			return this.verificationBuffer.N();
+			return this.heartlandTokenValue.GetText();
 		}
 
-		public string GetSetting27()
+		public string GetHeartlandVersionNumber()
 		{
-			return this.setting27.N();
+			return this.heartlandVersionNumber.GetText();
 		}
 
-		public string GetSetting28()
+		public string GetLitleCustomBillingAggregate()
 		{
-			return this.setting28.N();
+			return this.litleCustomBillingAggregate.GetText();
 		}
 
-		public string GetStatusBuilder()
+		public string GetMerchantPartnersLast4Digits()
 		{
-			return this.statusBuilder.N();
+			return this.merchantPartnersLast4Digits.GetText();
 		}
 
-		public string GetSetting29()
+		public string GetMerchantPartnersProfileId()
 		{
-			return this.setting29.N();
+			return this.merchantPartnersProfileId.GetText();
 		}
 
 		public int GetMerchantPartnersReaderType()
@@ -676,24 +676,24 @@ namespace PaymentGateway
 			return this.merchantPartnersReaderType;
 		}
 
-		public string GetSetting30()
+		public string GetMITAESSeedId()
 		{
-			return this.setting30.N();
+			return this.mitAESSeedId.GetText();
 		}
 
-		public string GetSetting31()
+		public string GetMITBranchID()
 		{
-			return this.setting31.N();
+			return this.mitBranchID.GetText();
 		}
 
-		public string GetSetting32()
+		public string GetMITCompanyID()
 		{
-			return this.setting32.N();
+			return this.mitCompanyID.GetText();
 		}
 
-		public string GetSetting33()
+		public string GetMITCountry()
 		{
-			return this.setting33.N();
+			return this.mitCountry.GetText();
 		}
 
 		public int GetMitEncryptionAlgorithm()
@@ -701,150 +701,150 @@ namespace PaymentGateway
 			return this.mitEncryptionAlgorithm;
 		}
 
-		public string GetSetting34()
+		public string GetMITEncryptionKey()
 		{
-			return this.setting34.N();
+			return this.mitEncryptionKey.GetText();
 		}
 
-		public bool GetOptionFlag5()
+		public bool GetMITRecurring()
 		{
-			return this.optionFlag5;
+			return this.mitRecurring;
 		}
 
-		public string GetSetting35()
+		public string GetMITTPOperation()
 		{
-			return this.setting35.N();
+			return this.mitTPOperation.GetText();
 		}
 
-		private bool GetOptionFlag6()
+		private bool GetMonerisNVPAPI()
 		{
-			return this.optionFlag6;
+			return this.monerisNVPAPI;
 		}
 
-		public string GetSetting36()
+		public string GetMyVirtualMerchantTransactionType()
 		{
-			return this.setting36.N();
+			return this.myVirtualMerchantTransactionType.GetText();
 		}
 
-		public string GetSetting37()
+		public string GetMyVirtualMerchantUserId()
 		{
-			return this.setting37.N();
+			return this.myVirtualMerchantUserId.GetText();
 		}
 
-		public string GetSetting38()
+		public string GetNetbanxAccountNumber()
 		{
-			return this.setting38.N();
+			return this.netbanxAccountNumber.GetText();
 		}
 
-		public string GetSetting39()
+		public string GetNetBillingVersion()
 		{
-			return this.setting39.N();
+			return this.netBillingVersion.GetText();
 		}
 
-		private bool GetOptionFlag7()
+		private bool GetOrbitalAuthReversal()
 		{
-			return this.optionFlag7;
+			return this.orbitalAuthReversal;
 		}
 
 		public string GetConnectionPassword()
 		{
-			return this.connectionPassword.N();
+			return this.connectionPassword.GetText();
 		}
 
 		public string GetConnectionUsername()
 		{
-			return this.connectionUsername.N();
+			return this.connectionUsername.GetText();
 		}
 
-		public string GetSetting40()
+		public string GetOrbitalCustomerProfileFromOrderInd()
 		{
-			return this.setting40.N();
+			return this.orbitalCustomerProfileFromOrderInd.GetText();
 		}
 
-		public string GetSetting41()
+		public string GetOrbitalCustomerProfileOrderOverrideInd()
 		{
-			return this.setting41.N();
+			return this.orbitalCustomerProfileOrderOverrideInd.GetText();
 		}
 
 		/// <summary>
-		/// An empty setting42 reads back as the literal text "NULL", the same marker ResetState
+		/// An empty orbitalTxRefIdx reads back as the literal text "NULL", the same marker ResetState
 		/// stores. Callers therefore cannot tell an empty value from the default.
 		/// </summary>
-		public string GetSetting42()
+		public string GetOrbitalTxRefIdx()
 		{
-			if (this.setting42.F() == 0)
+			if (this.orbitalTxRefIdx.GetLength() == 0)
 			{
 				return "NULL";
 			}
 			else
 			{
-				return this.setting42.N();
+				return this.orbitalTxRefIdx.GetText();
 			}
 		}
 
-		public string GetSetting43()
+		public string GetOrbitalVoidAdjustedAmount()
 		{
-			return this.setting43.N();
+			return this.orbitalVoidAdjustedAmount.GetText();
 		}
 
-		public string GetSettleAmountFields()
+		public string GetPayDirectMerchantAmount()
 		{
-			return this.settleAmountFields.N();
+			return this.payDirectMerchantAmount.GetText();
 		}
 
-		public string GetSetting44()
+		public string GetPayDirectSettleMerchantCode()
 		{
-			return this.setting44.N();
+			return this.payDirectSettleMerchantCode.GetText();
 		}
 
-		public string GetSetting45()
+		public string GetPayFlowProToken()
 		{
-			return this.setting45.N();
+			return this.payFlowProToken.GetText();
 		}
 
-		private bool GetHasMerchantCode()
+		private bool GetPayJunctionUpdateAmount()
 		{
-			return this.hasMerchantCode;
+			return this.payJunctionUpdateAmount;
 		}
 
-		public string GetSetting47()
+		public string GetPaymentWorkSuiteClientCode()
 		{
-			return this.setting47.N();
+			return this.paymentWorkSuiteClientCode.GetText();
 		}
 
-		public string GetSetting48()
+		public string GetPaymentWorkSuiteLocationCode()
 		{
-			return this.setting48.N();
+			return this.paymentWorkSuiteLocationCode.GetText();
 		}
 
-		public string GetSetting49()
+		public string GetPaymentWorkSuiteMerchantCode()
 		{
-			return this.setting49.N();
+			return this.paymentWorkSuiteMerchantCode.GetText();
 		}
 
-		private bool GetOptionFlag8()
+		private bool GetPayPointFreedomAPI()
 		{
-			return this.optionFlag8;
+			return this.payPointFreedomAPI;
 		}
 
 		public string GetDeveloperId()
 		{
-			return this.developerId.N();
+			return this.developerId.GetText();
 		}
 
-		public string GetSetting46()
+		public string GetPayvisionTransactionGuid()
 		{
-			return this.setting46.N();
+			return this.payvisionTransactionGuid.GetText();
 		}
 
-		public bool GetOptionFlag10()
+		public bool GetRepayProcessRecurringCredit()
 		{
-			return this.optionFlag10;
+			return this.repayProcessRecurringCredit;
 		}
 
-		public bool GetOptionFlag11()
+		public bool GetRepayProcessTokenCredit()
 		{
-			return this.optionFlag11;
+			return this.repayProcessTokenCredit;
 		}
 
 		public int GetPhoenixGateTokenMode()
@@ -852,75 +852,76 @@ namespace PaymentGateway
 			return this.phoenixGateTokenMode;
 		}
 
-		public string GetSetting50()
+		public string GetRepayToken()
 		{
-			return this.setting50.N();
+			return this.repayToken.GetText();
 		}
 
-		public string GetSetting51()
+		public string GetRepayCardInfoKey()
 		{
-			return this.setting51.N();
+			return this.repayCardInfoKey.GetText();
 		}
 
-		public bool GetOptionFlag12()
+		public bool GetSagePayRequestToken()
 		{
-			return this.optionFlag12;
+			return this.sagePayRequestToken;
 		}
 
-		public bool GetOptionFlag13()
+		public bool GetSagePayStoreToken()
 		{
-			return this.optionFlag13;
+			return this.sagePayStoreToken;
 		}
 
-		public string GetTokenBuilder()
+		public string GetSagePayToken()
 		{
-			return this.tokenBuilder.N();
+			return this.sagePayToken.GetText();
 		}
 
-		public bool GetIsAvailable()
+		public bool GetSagePayUseAbort()
 		{
-			return this.isAvailable;
+			return this.sagePayUseAbort;
 		}
 
-		public string GetSetting52()
+		public string GetWorldPayXMLSession()
 		{
-			return this.setting52.N();
+			return this.worldPayXMLSession.GetText();
 		}
 
-		public string GetSetting54()
+		public string GetLitleCardholderID()
 		{
-			return this.setting54.N();
+			return this.litleCardholderID.GetText();
 		}
 
-		public string GetSetting55()
+		public string GetTerminalCapability()
 		{
-			return this.setting55.N();
+			return this.terminalCapability.GetText();
 		}
 
-		public string GetSetting56()
+		public string GetBluePayKSN()
 		{
-			return this.setting56.N();
+			return this.bluePayKSN.GetText();
 		}
 
-		public string GetSetting57()
+		public string GetBluePayPreEncryptedTrackLength()
 		{
-			return this.setting57.N();
+			return this.bluePayPreEncryptedTrackLength.GetText();
 		}
 
-		public string GetSetting58()
+		public string GetTerminalType()
 		{
-			return this.setting58.N();
+			return this.terminalType.GetText();
 		}
 
-		public int GetOperationState()
+		/// <summary>The transaction type (0 sale, 1 auth only, ... 5 void; -1 a special request).</summary>
+		public int GetTransactionType()
 		{
-			return this.operationState;
+			return this.transactionType;
 		}
 
 		/// <summary>
-		/// Runs Execute for the gateway number first, so that Primary and Backlog hold that
-		/// gateway's values before they are copied. The merchant id is always taken from Primary.
-		/// The currency code is copied from Backlog slot 4 only when that slot is not the "NULL"
+		/// Runs Execute for the gateway number first, so that Endpoint and FieldFormats hold that
+		/// gateway's values before they are copied. The merchant id is always taken from Endpoint.
+		/// The currency code is copied from FieldFormats slot 4 only when that slot is not the "NULL"
 		/// marker, so a gateway without a default currency keeps the current one. The return value
 		/// is always 0.
 		/// </summary>
@@ -928,47 +929,47 @@ namespace PaymentGateway
 		{
 			int num = 0;
 			this.Execute(value);
-			base.SetMerchantId(base.Primary.N());
-			if (this.b(base.Backlog.N(4), "NULL") != 0)
+			base.SetMerchantId(base.Endpoint.GetText());
+			if (this.CompareOrdinal(base.FieldFormats.GetItemText(4), "NULL") != 0)
 			{
-				base.SetCurrencyCode(base.Backlog.N(4));
+				base.SetCurrencyCode(base.FieldFormats.GetItemText(4));
 			}
 			return num;
 		}
 
-		public int SetOrderStatus(string value)
+		public int SetAuthCode(string value)
 		{
-			return this.OrderStatus.w(value);
+			return this.authCode.Set(value);
 		}
 
-		public int SetRawBuffer(string value)
+		public int SetOriginalTransactionId(string value)
 		{
-			return this.rawBuffer.w(value);
+			return this.originalTransactionId.Set(value);
 		}
 
-		public int SetItemFields(string value)
+		public int SetInvoiceNumber(string value)
 		{
-			return this.ItemFields.w(value);
+			return this.invoiceNumber.Set(value);
 		}
 
-		public int SetLevel2Data(string value)
+		public int SetLevel2Aggregate(string value)
 		{
-			return this.level2Data.w(value);
+			return this.level2Aggregate.Set(value);
 		}
 
-		public int SetItemsBuffer(string value)
+		public int SetLevel3Aggregate(string value)
 		{
-			return this.itemsBuffer.w(value);
+			return this.level3Aggregate.Set(value);
 		}
 
 		/// <summary>
-		/// Turning test mode off is always accepted. Turning it on requires Pending slot 44 not to
-		/// be "NULL" and Output.o() to be nonzero; otherwise error 511 is thrown and the flag stays
+		/// Turning test mode off is always accepted. Turning it on requires RequestFieldMap slot 44 not to
+		/// be "NULL" and TestModeCodes.GetCount() to be nonzero; otherwise error 511 is thrown and the flag stays
 		/// unchanged.
 		/// </summary>
 		public int SetTestMode(bool value)
 		{
-			if (!(!value || (this.b(base.Pending.N(44), "NULL") != 0 && base.Output.o() != 0)))
+			if (!(!value || (this.CompareOrdinal(base.RequestFieldMap.GetItemText(44), "NULL") != 0 && base.TestModeCodes.GetCount() != 0)))
 			{
 				throw new CodedException(511, "This gateway does not support TestMode.");
 			}
@@ -977,27 +978,27 @@ namespace PaymentGateway
 		}
 
 		/// <summary>
-		/// The currency code is stored in the buffer named transactionAmount, which
+		/// The transaction amount (the components' TransactionAmount), which
 		/// GetTransactionAmount reads. SetGatewayNumber's base.SetCurrencyCode is a separate call
 		/// on the base class.
 		/// </summary>
-		public int SetCurrencyCode(string value)
+		public int SetTransactionAmount(string value)
 		{
-			return this.transactionAmount.w(value);
+			return this.transactionAmount.Set(value);
 		}
 
-		public int SetResponseLog(string value)
+		public int SetTransactionDesc(string value)
 		{
-			return this.responseLog.w(value);
+			return this.transactionDesc.Set(value);
 		}
 
 		/// <summary>
-		/// The currency exponent is stored in TransactionBuffer and read back through
-		/// GetTransactionBuffer.
+		/// The transaction id (the components' TransactionId), read back through
+		/// GetTransactionId.
 		/// </summary>
-		public int SetCurrencyExponent(string value)
+		public int SetTransactionId(string value)
 		{
-			return this.TransactionBuffer.w(value);
+			return this.transactionId.Set(value);
 		}
 
 		/// <summary>
@@ -1020,9 +1021,9 @@ namespace PaymentGateway
 		/// <summary>
 		/// Same reference rule as SetCardData: ResetState clears this object through Reset.
 		/// </summary>
-		public void SetConfig(ShipToAddress value)
+		public void SetShippingInfo(ShipToAddress value)
 		{
-			this.Config = value;
+			this.shippingInfo = value;
 		}
 
 		public int SetAllowPartialAuth(bool value)
@@ -1031,271 +1032,271 @@ namespace PaymentGateway
 			return 0;
 		}
 
-		public int SetTerminalCode(string value)
+		public int SetApplePayData(string value)
 		{
-			return this.terminalCode.w(value);
+			return this.applePayData.Set(value);
 		}
 
-		public int SetSetting1(string value)
+		public int SetCardholderPresentCode(string value)
 		{
-			return this.setting1.w(value);
+			return this.cardholderPresentCode.Set(value);
 		}
 
-		public int SetSetting2(string value)
+		public int SetApplePayDescriptor(string value)
 		{
-			return this.setting2.w(value);
+			return this.applePayDescriptor.Set(value);
 		}
 
-		public int SetAuthBuffer(string value)
+		public int SetAuthenticationStatus(string value)
 		{
-			return this.authBuffer.w(value);
+			return this.authenticationStatus.Set(value);
 		}
 
-		public int SetMerchantId(string value)
+		public int SetCardIssueNumber(string value)
 		{
-			return this.merchantId.w(value);
+			return this.cardIssueNumber.Set(value);
 		}
 
-		public int SetAmountBuffer(string value)
+		public int SetCardStartMonth(string value)
 		{
-			return this.amountBuffer.w(value);
+			return this.cardStartMonth.Set(value);
 		}
 
-		public int SetSetting3(string value)
+		public int SetCardStartYear(string value)
 		{
-			return this.setting3.w(value);
+			return this.cardStartYear.Set(value);
 		}
 
-		public int SetSetting4(string value)
+		public int SetCAVV(string value)
 		{
-			return this.setting4.w(value);
+			return this.cavv.Set(value);
 		}
 
-		public int SetSetting5(string value)
+		public int SetCAVVResponse(string value)
 		{
-			return this.setting5.w(value);
+			return this.cavvResponse.Set(value);
 		}
 
-		public int SetBodyBuffer(string value)
+		public int SetConvenienceFee(string value)
 		{
-			return this.bodyBuffer.w(value);
+			return this.convenienceFee.Set(value);
 		}
 
-		public int SetSetting53(string value)
+		public int SetDebitKSN(string value)
 		{
-			return this.setting53.w(value);
+			return this.debitKSN.Set(value);
 		}
 
-		public int SetDebitCardData(string value)
+		public int SetDebitPIN(string value)
 		{
-			return this.DebitCardData.w(value);
+			return this.debitPIN.Set(value);
 		}
 
-		public int SetDateBuffer(string value)
+		public int SetDynamicDescriptor(string value)
 		{
-			return this.dateBuffer.w(value);
+			return this.dynamicDescriptor.Set(value);
 		}
 
-		public int SetRequestBuilder(string value)
+		public int SetECI(string value)
 		{
-			return this.requestBuilder.w(value);
+			return this.eci.Set(value);
 		}
 
-		public int SetCardBuffer(string value)
+		public int SetMerchantCode(string value)
 		{
-			return this.cardBuffer.w(value);
+			return this.merchantCode.Set(value);
 		}
 
-		public int SetLevel2Names(string value)
+		public int SetCustomHeaders(string value)
 		{
-			return this.level2Names.w(value);
+			return this.customHeaders.Set(value);
 		}
 
-		public int SetSetting6(string value)
+		public int SetUserId(string value)
 		{
-			return this.setting6.w(value);
+			return this.userId.Set(value);
 		}
 
-		public int SetSetting7(string value)
+		public int SetXID(string value)
 		{
-			return this.setting7.w(value);
+			return this.xid.Set(value);
 		}
 
-		public int SetSplitTenderBuffer(string value)
+		public int SetAuthNetSplitTenderId(string value)
 		{
-			return this.splitTenderBuffer.w(value);
+			return this.authNetSplitTenderId.Set(value);
 		}
 
-		public int SetSetting8(string value)
+		public int SetAuthNetCIMProfileId(string value)
 		{
-			return this.setting8.w(value);
+			return this.authNetCIMProfileId.Set(value);
 		}
 
-		public int SetSetting9(string value)
+		public int SetAuthNetCIMPaymentProfileId(string value)
 		{
-			return this.setting9.w(value);
+			return this.authNetCIMPaymentProfileId.Set(value);
 		}
 
-		public int SetResponseLogBuilder(string value)
+		public int SetAuthNetCIMShippingAddressId(string value)
 		{
-			return this.responseLogBuilder.w(value);
+			return this.authNetCIMShippingAddressId.Set(value);
 		}
 
-		public int SetOptionFlag1(bool value)
+		public int SetBarclayKeepTransactionOpen(bool value)
 		{
-			this.optionFlag1 = value;
+			this.barclayKeepTransactionOpen = value;
 			return 0;
 		}
 
 		/// <summary>
-		/// Writes setting10, which GetSetting10 reads back.
+		/// Writes cyberSourceAuthToken, which GetCyberSourceAuthToken reads back.
 		/// </summary>
-		public int ApplySetting57(string value)
+		public int SetCyberSourceAuthToken(string value)
 		{
-			return this.setting10.w(value);
+			return this.cyberSourceAuthToken.Set(value);
 		}
 
-		public int SetSetting11(string value)
+		public int SetCyberSourceProfileID(string value)
 		{
-			return this.setting11.w(value);
+			return this.cyberSourceProfileID.Set(value);
 		}
 
-		public int SetOptionFlag2(bool value)
+		public int SetCyberSourceXMLEscape(bool value)
 		{
-			this.optionFlag2 = value;
+			this.cyberSourceXMLEscape = value;
 			return 0;
 		}
 
-		public int SetSetting12(string value)
+		public int SetDataCash3DSCardholderRegistered(string value)
 		{
-			return this.setting12.w(value);
+			return this.dataCash3DSCardholderRegistered.Set(value);
 		}
 
-		public int SetSetting13(string value)
+		public int SetDataCashAuthOnlyFinality(string value)
 		{
-			return this.setting13.w(value);
+			return this.dataCashAuthOnlyFinality.Set(value);
 		}
 
-		public int SetSetting14(string value)
+		public int SetDataCashExtendedPolicyAggregate(string value)
 		{
-			return this.setting14.w(value);
+			return this.dataCashExtendedPolicyAggregate.Set(value);
 		}
 
-		public int SetSetting15(string value)
+		public int SetExPayPaymentId(string value)
 		{
-			return this.setting15.w(value);
+			return this.exPayPaymentId.Set(value);
 		}
 
-		public int SetSetting16(string value)
+		public int SetExPayServiceId(string value)
 		{
-			return this.setting16.w(value);
+			return this.exPayServiceId.Set(value);
 		}
 
 		/// <summary>
 		/// Accepts 0 to 3 inclusive; anything else throws error 593 and keeps the old value. Reset
 		/// sets 0.
 		/// </summary>
-		public int SetCurrentState(int value)
+		public int SetAdyenShopperInteraction(int value)
 		{
 			if (!(value >= 0 && value <= 3))
 			{
 				throw new CodedException(593, "Invalid Adyen Shopper Interaction");
 			}
-			this.currentState = value;
+			this.adyenShopperInteraction = value;
 			return 0;
 		}
 
-		public int SetSetting17(string value)
+		public int SetFDMSCurrentBalance(string value)
 		{
-			return this.setting17.w(value);
+			return this.fdmsCurrentBalance.Set(value);
 		}
 
 		/// <summary>
 		/// Accepts 0 to 5 inclusive; anything else throws error 593 and keeps the old value. Reset
 		/// sets 0.
 		/// </summary>
-		public int SetLastError(int value)
+		public int SetFDMSGiftCardTransactionType(int value)
 		{
 			if (!(value >= 0 && value <= 5))
 			{
 				throw new CodedException(593, "Invalid FDMSGiftCardTransactionType");
 			}
-			this.lastError = value;
+			this.fdmsGiftCardTransactionType = value;
 			return 0;
 		}
 
-		public int SetSetting18(string value)
+		public int SetFDMSKeyID(string value)
 		{
-			return this.setting18.w(value);
+			return this.fdmsKeyID.Set(value);
 		}
 
-		public int SetOptionFlag3(bool value)
+		public int SetFDMSProcessGiftCard(bool value)
 		{
-			this.optionFlag3 = value;
+			this.fdmsProcessGiftCard = value;
 			return 0;
 		}
 
-		public int SetSetting19(string value)
+		public int SetFDMSTransArmorToken(string value)
 		{
-			return this.setting19.w(value);
+			return this.fdmsTransArmorToken.Set(value);
 		}
 
-		public int SetSetting20(string value)
+		public int SetGlobalIrisRefundPassword(string value)
 		{
-			return this.setting20.w(value);
+			return this.globalIrisRefundPassword.Set(value);
 		}
 
-		public int SetSetting21(string value)
+		public int SetGlobalPayrollToken(string value)
 		{
-			return this.setting21.w(value);
+			return this.globalPayrollToken.Set(value);
 		}
 
-		public int SetOptionFlag4(bool value)
+		public int SetGoEMerchantUseGatewayId(bool value)
 		{
-			this.optionFlag4 = value;
+			this.goEMerchantUseGatewayId = value;
 			return 0;
 		}
 
-		public int SetSetting22(string value)
+		public int SetHeartlandDeveloperId(string value)
 		{
-			return this.setting22.w(value);
+			return this.heartlandDeveloperId.Set(value);
 		}
 
-		public int SetSetting23(string value)
+		public int SetHeartlandDeviceId(string value)
 		{
-			return this.setting23.w(value);
+			return this.heartlandDeviceId.Set(value);
 		}
 
-		public int SetSetting24(string value)
+		public int SetHeartlandLicenseId(string value)
 		{
-			return this.setting24.w(value);
+			return this.heartlandLicenseId.Set(value);
 		}
 
-		public int SetRequestBuffer(string value)
+		public int SetHeartlandReversalAmount(string value)
 		{
-			return this.requestBuffer.w(value);
+			return this.heartlandReversalAmount.Set(value);
 		}
 
-		public int SetOptionNumber1(int value)
+		public int SetHeartlandShipDay(int value)
 		{
-			this.optionNumber1 = value;
+			this.heartlandShipDay = value;
 			return 0;
 		}
 
-		public int SetOptionNumber2(int value)
+		public int SetHeartlandShipMonth(int value)
 		{
-			this.optionNumber2 = value;
+			this.heartlandShipMonth = value;
 			return 0;
 		}
 
-		public int SetSetting25(string value)
+		public int SetHeartlandSiteId(string value)
 		{
-			return this.setting25.w(value);
+			return this.heartlandSiteId.Set(value);
 		}
 
-		public int SetSetting26(string value)
+		public int SetHeartlandSiteTrace(string value)
 		{
-			return this.setting26.w(value);
+			return this.heartlandSiteTrace.Set(value);
 		}
 
 		/// <summary>
@@ -1312,29 +1313,29 @@ namespace PaymentGateway
 			return 0;
 		}
 
-		public int SetVerificationBuffer(string value)
+		public int SetHeartlandTokenValue(string value)
 		{
-			return this.verificationBuffer.w(value);
+			return this.heartlandTokenValue.Set(value);
 		}
 
-		public int SetSetting27(string value)
+		public int SetHeartlandVersionNumber(string value)
 		{
-			return this.setting27.w(value);
+			return this.heartlandVersionNumber.Set(value);
 		}
 
-		public int SetSetting28(string value)
+		public int SetLitleCustomBillingAggregate(string value)
 		{
-			return this.setting28.w(value);
+			return this.litleCustomBillingAggregate.Set(value);
 		}
 
-		public int SetStatusBuilder(string value)
+		public int SetMerchantPartnersLast4Digits(string value)
 		{
-			return this.statusBuilder.w(value);
+			return this.merchantPartnersLast4Digits.Set(value);
 		}
 
-		public int SetSetting29(string value)
+		public int SetMerchantPartnersProfileId(string value)
 		{
-			return this.setting29.w(value);
+			return this.merchantPartnersProfileId.Set(value);
 		}
 
 		/// <summary>
@@ -1351,24 +1352,24 @@ namespace PaymentGateway
 			return 0;
 		}
 
-		public int SetSetting30(string value)
+		public int SetMITAESSeedId(string value)
 		{
-			return this.setting30.w(value);
+			return this.mitAESSeedId.Set(value);
 		}
 
-		public int SetSetting31(string value)
+		public int SetMITBranchID(string value)
 		{
-			return this.setting31.w(value);
+			return this.mitBranchID.Set(value);
 		}
 
-		public int SetSetting32(string value)
+		public int SetMITCompanyID(string value)
 		{
-			return this.setting32.w(value);
+			return this.mitCompanyID.Set(value);
 		}
 
-		public int SetSetting33(string value)
+		public int SetMITCountry(string value)
 		{
-			return this.setting33.w(value);
+			return this.mitCountry.Set(value);
 		}
 
 		/// <summary>
@@ -1384,51 +1385,51 @@ namespace PaymentGateway
 			return 0;
 		}
 
-		public int SetSetting34(string value)
+		public int SetMITEncryptionKey(string value)
 		{
-			return this.setting34.w(value);
+			return this.mitEncryptionKey.Set(value);
 		}
 
-		public int SetOptionFlag5(bool value)
+		public int SetMITRecurring(bool value)
 		{
-			this.optionFlag5 = value;
+			this.mitRecurring = value;
 			return 0;
 		}
 
-		public int SetSetting35(string value)
+		public int SetMITTPOperation(string value)
 		{
-			return this.setting35.w(value);
+			return this.mitTPOperation.Set(value);
 		}
 
-		public int SetOptionFlag6(bool value)
+		public int SetMonerisNVPAPI(bool value)
 		{
-			this.optionFlag6 = value;
+			this.monerisNVPAPI = value;
 			return 0;
 		}
 
-		public int SetSetting36(string value)
+		public int SetMyVirtualMerchantTransactionType(string value)
 		{
-			return this.setting36.w(value);
+			return this.myVirtualMerchantTransactionType.Set(value);
 		}
 
-		public int SetSetting37(string value)
+		public int SetMyVirtualMerchantUserId(string value)
 		{
-			return this.setting37.w(value);
+			return this.myVirtualMerchantUserId.Set(value);
 		}
 
-		public int SetSetting38(string value)
+		public int SetNetbanxAccountNumber(string value)
 		{
-			return this.setting38.w(value);
+			return this.netbanxAccountNumber.Set(value);
 		}
 
-		public int SetSetting39(string value)
+		public int SetNetBillingVersion(string value)
 		{
-			return this.setting39.w(value);
+			return this.netBillingVersion.Set(value);
 		}
 
-		public int SetOptionFlag7(bool value)
+		public int SetOrbitalAuthReversal(bool value)
 		{
-			this.optionFlag7 = value;
+			this.orbitalAuthReversal = value;
 			return 0;
 		}
 
@@ -1438,119 +1439,119 @@ namespace PaymentGateway
 		/// </summary>
 		public int SetConnectionPassword(string value)
 		{
-			return this.connectionPassword.w(value);
+			return this.connectionPassword.Set(value);
 		}
 
 		public int SetConnectionUsername(string value)
 		{
-			return this.connectionUsername.w(value);
+			return this.connectionUsername.Set(value);
 		}
 
 		/// <summary>
-		/// setting41 is changed as a side effect: a non-empty value (x &gt; 0) sets it to "NO", and
-		/// an empty one clears it. Because this happens before setting40 is stored, a later
-		/// SetSetting41 call is needed to override it.
+		/// orbitalCustomerProfileOrderOverrideInd is changed as a side effect: a non-empty value (x &gt; 0) sets it to "NO", and
+		/// an empty one clears it. Because this happens before orbitalCustomerProfileFromOrderInd is stored, a later
+		/// SetOrbitalCustomerProfileOrderOverrideInd call is needed to override it.
 		/// </summary>
-		public int SetSetting40(string value)
+		public int SetOrbitalCustomerProfileFromOrderInd(string value)
 		{
-			if (base.x(value) > 0)
+			if (base.LengthOf(value) > 0)
 			{
-				this.SetSetting41("NO");
+				this.SetOrbitalCustomerProfileOrderOverrideInd("NO");
 			}
 			else
 			{
-				this.SetSetting41("");
+				this.SetOrbitalCustomerProfileOrderOverrideInd("");
 			}
-			return this.setting40.w(value);
+			return this.orbitalCustomerProfileFromOrderInd.Set(value);
 		}
 
-		public int SetSetting41(string value)
+		public int SetOrbitalCustomerProfileOrderOverrideInd(string value)
 		{
-			return this.setting41.w(value);
+			return this.orbitalCustomerProfileOrderOverrideInd.Set(value);
 		}
 
 		/// <summary>
 		/// Both branches store the value unchanged. An empty value is stored as empty and reads
-		/// back as "NULL" through GetSetting42.
+		/// back as "NULL" through GetOrbitalTxRefIdx.
 		/// </summary>
-		public int SetSetting42(string value)
+		public int SetOrbitalTxRefIdx(string value)
 		{
-			if (base.x(value) == 0)
+			if (base.LengthOf(value) == 0)
 			{
-				return this.setting42.w(value);
+				return this.orbitalTxRefIdx.Set(value);
 			}
 			else
 			{
-				return this.setting42.w(value);
+				return this.orbitalTxRefIdx.Set(value);
 			}
 		}
 
-		public int SetSetting43(string value)
+		public int SetOrbitalVoidAdjustedAmount(string value)
 		{
-			return this.setting43.w(value);
+			return this.orbitalVoidAdjustedAmount.Set(value);
 		}
 
-		public int SetSettleAmountFields(string value)
+		public int SetPayDirectMerchantAmount(string value)
 		{
-			return this.settleAmountFields.w(value);
+			return this.payDirectMerchantAmount.Set(value);
 		}
 
-		public int SetSetting44(string value)
+		public int SetPayDirectSettleMerchantCode(string value)
 		{
-			return this.setting44.w(value);
+			return this.payDirectSettleMerchantCode.Set(value);
 		}
 
-		public int SetSetting45(string value)
+		public int SetPayFlowProToken(string value)
 		{
-			return this.setting45.w(value);
+			return this.payFlowProToken.Set(value);
 		}
 
-		public int SetHasMerchantCode(bool value)
+		public int SetPayJunctionUpdateAmount(bool value)
 		{
-			this.hasMerchantCode = value;
+			this.payJunctionUpdateAmount = value;
 			return 0;
 		}
 
-		public int SetSetting47(string value)
+		public int SetPaymentWorkSuiteClientCode(string value)
 		{
-			return this.setting47.w(value);
+			return this.paymentWorkSuiteClientCode.Set(value);
 		}
 
-		public int SetSetting48(string value)
+		public int SetPaymentWorkSuiteLocationCode(string value)
 		{
-			return this.setting48.w(value);
+			return this.paymentWorkSuiteLocationCode.Set(value);
 		}
 
-		public int SetSetting49(string value)
+		public int SetPaymentWorkSuiteMerchantCode(string value)
 		{
-			return this.setting49.w(value);
+			return this.paymentWorkSuiteMerchantCode.Set(value);
 		}
 
-		public int SetOptionFlag8(bool value)
+		public int SetPayPointFreedomAPI(bool value)
 		{
-			this.optionFlag8 = value;
+			this.payPointFreedomAPI = value;
 			return 0;
 		}
 
 		public int SetDeveloperId(string value)
 		{
-			return this.developerId.w(value);
+			return this.developerId.Set(value);
 		}
 
-		public int SetSetting46(string value)
+		public int SetPayvisionTransactionGuid(string value)
 		{
-			return this.setting46.w(value);
+			return this.payvisionTransactionGuid.Set(value);
 		}
 
-		public int SetOptionFlag10(bool value)
+		public int SetRepayProcessRecurringCredit(bool value)
 		{
-			this.optionFlag10 = value;
+			this.repayProcessRecurringCredit = value;
 			return 0;
 		}
 
-		public int SetOptionFlag11(bool value)
+		public int SetRepayProcessTokenCredit(bool value)
 		{
-			this.optionFlag11 = value;
+			this.repayProcessTokenCredit = value;
 			return 0;
 		}
 
@@ -1567,67 +1568,67 @@ namespace PaymentGateway
 			return 0;
 		}
 
-		public int SetSetting50(string value)
+		public int SetRepayToken(string value)
 		{
-			return this.setting50.w(value);
+			return this.repayToken.Set(value);
 		}
 
-		public int SetSetting51(string value)
+		public int SetRepayCardInfoKey(string value)
 		{
-			return this.setting51.w(value);
+			return this.repayCardInfoKey.Set(value);
 		}
 
-		public int SetOptionFlag12(bool value)
+		public int SetSagePayRequestToken(bool value)
 		{
-			this.optionFlag12 = value;
+			this.sagePayRequestToken = value;
 			return 0;
 		}
 
-		public int SetOptionFlag13(bool value)
+		public int SetSagePayStoreToken(bool value)
 		{
-			this.optionFlag13 = value;
+			this.sagePayStoreToken = value;
 			return 0;
 		}
 
-		public int SetTokenBuilder(string value)
+		public int SetSagePayToken(string value)
 		{
-			return this.tokenBuilder.w(value);
+			return this.sagePayToken.Set(value);
 		}
 
-		public int SetIsAvailable(bool value)
+		public int SetSagePayUseAbort(bool value)
 		{
-			this.isAvailable = value;
+			this.sagePayUseAbort = value;
 			return 0;
 		}
 
-		public int SetSetting52(string value)
+		public int SetWorldPayXMLSession(string value)
 		{
-			return this.setting52.w(value);
+			return this.worldPayXMLSession.Set(value);
 		}
 
-		public int SetSetting54(string value)
+		public int SetLitleCardholderID(string value)
 		{
-			return this.setting54.w(value);
+			return this.litleCardholderID.Set(value);
 		}
 
-		public int SetSetting55(string value)
+		public int SetTerminalCapability(string value)
 		{
-			return this.setting55.w(value);
+			return this.terminalCapability.Set(value);
 		}
 
-		public int SetSetting56(string value)
+		public int SetBluePayKSN(string value)
 		{
-			return this.setting56.w(value);
+			return this.bluePayKSN.Set(value);
 		}
 
-		public int SetSetting57(string value)
+		public int SetBluePayPreEncryptedTrackLength(string value)
 		{
-			return this.setting57.w(value);
+			return this.bluePayPreEncryptedTrackLength.Set(value);
 		}
 
-		public int SetSetting58(string value)
+		public int SetTerminalType(string value)
 		{
-			return this.setting58.w(value);
+			return this.terminalType.Set(value);
 		}
 
 		/// <summary>
@@ -1635,157 +1636,156 @@ namespace PaymentGateway
 		/// ResetState sets -1 directly, bypassing this check, so after a reset the state is outside
 		/// the range this setter allows until a value is set.
 		/// </summary>
-		public int SetOperationState(int value)
+		public int SetTransactionType(int value)
 		{
 			if (!(value >= 0 && value < 8))
 			{
 				throw new CodedException(503, "Invalid Transaction Type (Please see help file for valid values).");
 			}
-			this.operationState = value;
+			this.transactionType = value;
 			return 0;
 		}
 
 		/// <summary>
 		/// Returns every setting to its default. The base reset runs first so that the base state
-		/// is in place before SetGatewayNumber(0) reads Primary and Backlog from it. The shared
+		/// is in place before SetGatewayNumber(0) reads Endpoint and FieldFormats from it. The shared
 		/// card, billing and ship-to objects are cleared in place rather than replaced.
 		/// </summary>
 		public override void ResetState()
 		{
 			base.ResetState();
-			this.CardData.J();
+			this.CardData.Clear();
 			this.BillingAddressData.ClearFields();
-			this.Config.Reset();
-			this.OrderStatus.s();
-			this.rawBuffer.s();
-			// Selecting gateway 0 reloads the merchant id and, unless Backlog slot 4 is "NULL",
+			this.shippingInfo.Reset();
+			this.authCode.Clear();
+			this.originalTransactionId.Clear();
+			// Selecting gateway 0 reloads the merchant id and, unless FieldFormats slot 4 is "NULL",
 			// the currency code. transactionAmount is cleared afterwards, which removes the
 			// currency this call may have written.
 			this.SetGatewayNumber(0);
-			this.ItemFields.s();
-			this.level2Data.s();
-			this.itemsBuffer.s();
+			this.invoiceNumber.Clear();
+			this.level2Aggregate.Clear();
+			this.level3Aggregate.Clear();
 			this.testMode = false;
-			this.transactionAmount.s();
-			this.responseLog.s();
-			this.TransactionBuffer.s();
+			this.transactionAmount.Clear();
+			this.transactionDesc.Clear();
+			this.transactionId.Clear();
 			this.response.Reset();
-			this.Level3Data.Reset();
+			this.level2Data.Reset();
 			this.lineItems.Reset();
 			// Partial authorization defaults to allowed. This is the only flag reset to true.
 			this.allowPartialAuth = true;
-			this.terminalCode.s();
-			this.setting1.s();
-			this.authBuffer.s();
-			this.merchantId.s();
-			this.amountBuffer.s();
-			this.setting3.s();
-			this.setting4.s();
-			this.setting5.s();
-			this.bodyBuffer.s();
-			this.dateBuffer.s();
-			this.requestBuilder.s();
-			this.cardBuffer.s();
-			this.level2Names.s();
-			this.setting6.s();
-			this.setting7.s();
-			this.splitTenderBuffer.s();
-			this.setting8.s();
-			this.setting9.s();
-			this.responseLogBuilder.s();
-			this.optionFlag1 = false;
-			this.setting56.s();
-			this.setting57.s();
-			this.setting10.s();
-			this.setting11.s();
+			this.applePayData.Clear();
+			this.cardholderPresentCode.Clear();
+			this.authenticationStatus.Clear();
+			this.cardIssueNumber.Clear();
+			this.cardStartMonth.Clear();
+			this.cardStartYear.Clear();
+			this.cavv.Clear();
+			this.cavvResponse.Clear();
+			this.convenienceFee.Clear();
+			this.dynamicDescriptor.Clear();
+			this.eci.Clear();
+			this.merchantCode.Clear();
+			this.customHeaders.Clear();
+			this.userId.Clear();
+			this.xid.Clear();
+			this.authNetSplitTenderId.Clear();
+			this.authNetCIMProfileId.Clear();
+			this.authNetCIMPaymentProfileId.Clear();
+			this.authNetCIMShippingAddressId.Clear();
+			this.barclayKeepTransactionOpen = false;
+			this.bluePayKSN.Clear();
+			this.bluePayPreEncryptedTrackLength.Clear();
+			this.cyberSourceAuthToken.Clear();
+			this.cyberSourceProfileID.Clear();
 			this.isReversal = false;
-			this.optionFlag2 = false;
-			this.setting12.s();
-			this.setting13.s();
-			this.setting14.s();
-			this.attemptCount = 0;
-			this.currentState = 0;
-			this.setting17.s();
-			this.lastError = 0;
-			this.setting18.s();
-			this.optionFlag3 = false;
-			this.setting19.s();
-			this.setting20.s();
+			this.cyberSourceXMLEscape = false;
+			this.dataCash3DSCardholderRegistered.Clear();
+			this.dataCashAuthOnlyFinality.Clear();
+			this.dataCashExtendedPolicyAggregate.Clear();
+			this.exPayRequest = 0;
+			this.adyenShopperInteraction = 0;
+			this.fdmsCurrentBalance.Clear();
+			this.fdmsGiftCardTransactionType = 0;
+			this.fdmsKeyID.Clear();
+			this.fdmsProcessGiftCard = false;
+			this.fdmsTransArmorToken.Clear();
+			this.globalIrisRefundPassword.Clear();
 			this.payrollCreateTokenPending = false;
-			this.setting21.s();
-			this.optionFlag4 = false;
-			this.setting22.s();
-			this.setting23.s();
-			this.setting24.s();
-			this.requestBuffer.s();
-			this.optionNumber1 = 0;
-			this.optionNumber2 = 0;
-			this.setting25.s();
-			this.setting26.s();
+			this.globalPayrollToken.Clear();
+			this.goEMerchantUseGatewayId = false;
+			this.heartlandDeveloperId.Clear();
+			this.heartlandDeviceId.Clear();
+			this.heartlandLicenseId.Clear();
+			this.heartlandReversalAmount.Clear();
+			this.heartlandShipDay = 0;
+			this.heartlandShipMonth = 0;
+			this.heartlandSiteId.Clear();
+			this.heartlandSiteTrace.Clear();
 			this.heartlandTokenMapping = 0;
-			this.verificationBuffer.s();
-			this.setting27.s();
-			this.setting28.s();
-			this.statusBuilder.s();
-			this.setting29.s();
+			this.heartlandTokenValue.Clear();
+			this.heartlandVersionNumber.Clear();
+			this.litleCustomBillingAggregate.Clear();
+			this.merchantPartnersLast4Digits.Clear();
+			this.merchantPartnersProfileId.Clear();
 			this.merchantPartnersReaderType = 1;
-			this.setting30.s();
-			this.setting31.s();
-			this.setting32.s();
-			this.setting33.s();
+			this.mitAESSeedId.Clear();
+			this.mitBranchID.Clear();
+			this.mitCompanyID.Clear();
+			this.mitCountry.Clear();
 			this.mitEncryptionAlgorithm = 0;
-			this.setting34.s();
-			this.optionFlag5 = false;
-			this.setting35.s();
-			this.optionFlag6 = false;
-			this.setting36.s();
-			this.setting37.s();
-			this.setting38.s();
+			this.mitEncryptionKey.Clear();
+			this.mitRecurring = false;
+			this.mitTPOperation.Clear();
+			this.monerisNVPAPI = false;
+			this.myVirtualMerchantTransactionType.Clear();
+			this.myVirtualMerchantUserId.Clear();
+			this.netbanxAccountNumber.Clear();
 			// This is the only plain setting whose default is non-empty; it resets to "1".
-			this.setting39.w("1");
-			this.optionFlag7 = false;
-			this.connectionPassword.s();
-			this.connectionUsername.s();
-			this.setting40.s();
-			this.setting41.s();
-			// The "NULL" text is the default marker that GetSetting42 also reports for an empty
+			this.netBillingVersion.Set("1");
+			this.orbitalAuthReversal = false;
+			this.connectionPassword.Clear();
+			this.connectionUsername.Clear();
+			this.orbitalCustomerProfileFromOrderInd.Clear();
+			this.orbitalCustomerProfileOrderOverrideInd.Clear();
+			// The "NULL" text is the default marker that GetOrbitalTxRefIdx also reports for an empty
 			// value.
-			this.setting42.w("NULL");
-			this.setting43.s();
-			this.settleAmountFields.s();
-			this.setting44.s();
-			this.setting45.s();
+			this.orbitalTxRefIdx.Set("NULL");
+			this.orbitalVoidAdjustedAmount.Clear();
+			this.payDirectMerchantAmount.Clear();
+			this.payDirectSettleMerchantCode.Clear();
+			this.payFlowProToken.Clear();
 			this.inquiryMode = false;
-			this.isAuthorizedOnly = false;
-			this.hasMerchantCode = false;
-			this.setting47.s();
-			this.setting48.s();
-			this.setting49.s();
-			this.optionFlag8 = false;
-			this.optionFlag9 = false;
+			this.payFlowProUpload = false;
+			this.payJunctionUpdateAmount = false;
+			this.paymentWorkSuiteClientCode.Clear();
+			this.paymentWorkSuiteLocationCode.Clear();
+			this.paymentWorkSuiteMerchantCode.Clear();
+			this.payPointFreedomAPI = false;
+			this.addingPurchaseCardData = false;
 			// The developer id resets to a placeholder text rather than empty, so a value that was
 			// never set still reads back as non-empty.
-			this.developerId.w("YOUR_DEVELOPER_ID");
-			this.setting46.s();
-			this.optionFlag10 = false;
-			this.optionFlag11 = false;
-			this.setting50.s();
-			this.setting51.s();
+			this.developerId.Set("YOUR_DEVELOPER_ID");
+			this.payvisionTransactionGuid.Clear();
+			this.repayProcessRecurringCredit = false;
+			this.repayProcessTokenCredit = false;
+			this.repayToken.Clear();
+			this.repayCardInfoKey.Clear();
 			this.phoenixGateTokenMode = 0;
-			this.optionFlag12 = false;
-			this.optionFlag13 = false;
-			this.tokenBuilder.s();
+			this.sagePayRequestToken = false;
+			this.sagePayStoreToken = false;
+			this.sagePayToken.Clear();
 			this.sagePayTokenMode = 0;
-			this.isAvailable = false;
-			this.setting52.s();
+			this.sagePayUseAbort = false;
+			this.worldPayXMLSession.Clear();
 			this.CardPresent = false;
-			// -1 means no transaction type is chosen. SetOperationState cannot produce it, since
+			// -1 means no transaction type is chosen. SetTransactionType cannot produce it, since
 			// that setter only accepts 0 to 7.
-			this.operationState = -1;
-			// CardPresent and cardPresent are separate fields differing only in case, and both are
-			// reset.
-			this.cardPresent = false;
-			this.ParameterList.Clear();
+			this.transactionType = -1;
+			// CardPresent (the setting) and isRetail (set by the Retail component) are both reset.
+			this.isRetail = false;
+			this.SpecialFields.Clear();
 		}
 	}
 }

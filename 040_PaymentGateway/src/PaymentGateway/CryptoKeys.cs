@@ -21,11 +21,11 @@ namespace PaymentGateway {
 		}
         public void UpdateKeys(byte value)
         {
-			key0 = Crc32.x(key0, value);
+			key0 = Crc32.Update(key0, value);
 			key1 += (key0 & 255);
 			// A linear congruential step on key1 that wraps modulo 2^32.
 			key1 = key1 * 134775813 + 1;
-			key2 = Crc32.x(key2, (System.Byte)(key1 >> 24));
+			key2 = Crc32.Update(key2, (System.Byte)(key1 >> 24));
         }
     }
 }

@@ -9,19 +9,19 @@ namespace PaymentGateway
 		public  System.Object Clone()
 		{
 			CustomerAggregate copy = (CustomerAggregate) MemberwiseClone();
-			copy.fullName = new TextBuffer(fullName.N());
-			copy.firstName = new TextBuffer(firstName.N());
-			copy.lastName = new TextBuffer(lastName.N());
-			copy.address = new TextBuffer(address.N());
-			copy.address2 = new TextBuffer(address2.N());
-			copy.city = new TextBuffer(city.N());
-			copy.state = new TextBuffer(state.N());
-			copy.country = new TextBuffer(country.N());
-			copy.zip = new TextBuffer(zip.N());
-			copy.email = new TextBuffer(email.N());
-			copy.fax = new TextBuffer(fax.N());
-			copy.phone = new TextBuffer(phone.N());
-			copy.id = new TextBuffer(id.N());
+			copy.fullName = new TextBuffer(fullName.GetText());
+			copy.firstName = new TextBuffer(firstName.GetText());
+			copy.lastName = new TextBuffer(lastName.GetText());
+			copy.address = new TextBuffer(address.GetText());
+			copy.address2 = new TextBuffer(address2.GetText());
+			copy.city = new TextBuffer(city.GetText());
+			copy.state = new TextBuffer(state.GetText());
+			copy.country = new TextBuffer(country.GetText());
+			copy.zip = new TextBuffer(zip.GetText());
+			copy.email = new TextBuffer(email.GetText());
+			copy.fax = new TextBuffer(fax.GetText());
+			copy.phone = new TextBuffer(phone.GetText());
+			copy.id = new TextBuffer(id.GetText());
 			return copy;
 		}
 		
@@ -53,144 +53,144 @@ namespace PaymentGateway
 		
 		public int SetFullName(string bstrName)
 		{
-			return fullName.w(bstrName);
+			return fullName.Set(bstrName);
 		}
 		
 		public int SetFirstName(string bstrFirstName)
 		{
-			return firstName.w(bstrFirstName);
+			return firstName.Set(bstrFirstName);
 		}
 		
 		public int SetLastName(string bstrLastName)
 		{
-			return lastName.w(bstrLastName);
+			return lastName.Set(bstrLastName);
 		}
 		
 		public int SetAddress(string bstrAddress)
 		{
-			return address.w(bstrAddress);
+			return address.Set(bstrAddress);
 		}
 		
 		public int SetAddress2(string bstrAddress2)
 		{
-			return this.address2.w(bstrAddress2);
+			return this.address2.Set(bstrAddress2);
 		}
 		
 		public int SetCity(string bstrCity)
 		{
-			return this.city.w(bstrCity);
+			return this.city.Set(bstrCity);
 		}
 		
 		public int SetState(string bstrState)
 		{
-			return this.state.w(bstrState);
+			return this.state.Set(bstrState);
 		}
 		
 		public int SetZip(string bstrZip)
 		{
-			return zip.w(bstrZip);
+			return zip.Set(bstrZip);
 		}
 		
 		public int SetCountry(string bstrCountry)
 		{
-			return country.w(bstrCountry);
+			return country.Set(bstrCountry);
 		}
 		
 		public int SetEmail(string bstrEmail)
 		{
-			return email.w(bstrEmail);
+			return email.Set(bstrEmail);
 		}
 		
 		public int SetFax(string bstrFax)
 		{
-			return fax.w(bstrFax);
+			return fax.Set(bstrFax);
 		}
 		
 		public int SetPhone(string bstrPhone)
 		{
-			return phone.w(bstrPhone);
+			return phone.Set(bstrPhone);
 		}
 		
 		public int SetId(string bstrId)
 		{
-			return id.w(bstrId);
+			return id.Set(bstrId);
 		}
 		
 		public string GetFullName()
 		{
-			return fullName.N() ;
+			return fullName.GetText() ;
 		}
 		
 		
 		public string GetFirstName()
 		{
-			return firstName.N() ;
+			return firstName.GetText() ;
 		}
 		
 		
 		public string GetLastName()
 		{
-			return lastName.N() ;
+			return lastName.GetText() ;
 		}
 		
 		
 		public string GetAddress()
 		{
-			return address.N() ;
+			return address.GetText() ;
 		}
 		
 		
 		public  string GetAddress2()
 		{
-			return this.address2.N() ;
+			return this.address2.GetText() ;
 		}
 		
 		
 		public  string GetCity()
 		{
-			return this.city.N() ;
+			return this.city.GetText() ;
 		}
 		
 		
 		public  string GetState()
 		{
-			return this.state.N() ;
+			return this.state.GetText() ;
 		}
 		
 		
 		public  string GetZip()
 		{
-			return zip.N() ;
+			return zip.GetText() ;
 		}
 		
 		
 		public  string GetCountry()
 		{
-			return country.N() ;
+			return country.GetText() ;
 		}
 		
 		
 		public  string GetEmail()
 		{
-			return email.N() ;
+			return email.GetText() ;
 		}
 		
 		
 		public  string GetFax()
 		{
-			return fax.N() ;
+			return fax.GetText() ;
 		}
 		
 		
 		public  string GetPhone()
 		{
-			return phone.N() ;
+			return phone.GetText() ;
 		}
 		
 		
 		public  string GetId()
 		{
-			return id.N() ;
+			return id.GetText() ;
 		}
 		
 		public int ClearFields()
@@ -218,24 +218,24 @@ namespace PaymentGateway
 		/// </summary>
 		public string ToXml()
 		{
-			XmlBuffer.s();
-			XmlWriter.o(true);
-			XmlBuffer.E("<EPCustomer>");
-			XmlWriter.s(XmlBuffer, "FullName", this.GetFullName());
-			XmlWriter.s(XmlBuffer, "FirstName", this.GetFirstName());
-			XmlWriter.s(XmlBuffer, "LastName", GetLastName());
-			XmlWriter.s(XmlBuffer, "Address", this.GetAddress());
-			XmlWriter.s(XmlBuffer, "Address2", this.GetAddress2());
-			XmlWriter.s(XmlBuffer, "City", GetCity());
-			XmlWriter.s(XmlBuffer, "State", GetState());
-			XmlWriter.s(XmlBuffer, "Zip", this.GetZip());
-			XmlWriter.s(XmlBuffer, "Country", this.GetCountry());
-			XmlWriter.s(XmlBuffer, "Email", GetEmail());
-			XmlWriter.s(XmlBuffer, "Fax", GetFax());
-			XmlWriter.s(XmlBuffer, "Phone", GetPhone());
-			XmlWriter.s(XmlBuffer, "Id", GetId());
-			XmlBuffer.E("</EPCustomer>");
-			return XmlBuffer.N();
+			XmlBuffer.Clear();
+			XmlWriter.SetWriteEmpty(true);
+			XmlBuffer.Append("<EPCustomer>");
+			XmlWriter.WriteElement(XmlBuffer, "FullName", this.GetFullName());
+			XmlWriter.WriteElement(XmlBuffer, "FirstName", this.GetFirstName());
+			XmlWriter.WriteElement(XmlBuffer, "LastName", GetLastName());
+			XmlWriter.WriteElement(XmlBuffer, "Address", this.GetAddress());
+			XmlWriter.WriteElement(XmlBuffer, "Address2", this.GetAddress2());
+			XmlWriter.WriteElement(XmlBuffer, "City", GetCity());
+			XmlWriter.WriteElement(XmlBuffer, "State", GetState());
+			XmlWriter.WriteElement(XmlBuffer, "Zip", this.GetZip());
+			XmlWriter.WriteElement(XmlBuffer, "Country", this.GetCountry());
+			XmlWriter.WriteElement(XmlBuffer, "Email", GetEmail());
+			XmlWriter.WriteElement(XmlBuffer, "Fax", GetFax());
+			XmlWriter.WriteElement(XmlBuffer, "Phone", GetPhone());
+			XmlWriter.WriteElement(XmlBuffer, "Id", GetId());
+			XmlBuffer.Append("</EPCustomer>");
+			return XmlBuffer.GetText();
 		}
 		
 		/// <summary>
@@ -244,7 +244,7 @@ namespace PaymentGateway
 		/// </summary>
 		public int ParseXml(string bstrValue)
 		{
-			if(bstrValue == null || this.x(bstrValue) == 0)
+			if(bstrValue == null || this.LengthOf(bstrValue) == 0)
 			{
 				return 0;
 			}
@@ -257,19 +257,19 @@ namespace PaymentGateway
 			{
 				parser.SetBuildTree(true);
 				parser.WriteString(bstrValue);
-				reader.V(parser, "/EPCustomer/FullName", fullName);
-				reader.V(parser, "/EPCustomer/FirstName", firstName);
-				reader.V(parser, "/EPCustomer/LastName", lastName);
-				reader.V(parser, "/EPCustomer/Address", address);
-				reader.V(parser, "/EPCustomer/Address2", this.address2);
-				reader.V(parser, "/EPCustomer/City", this.city);
-				reader.V(parser, "/EPCustomer/State", this.state);
-				reader.V(parser, "/EPCustomer/Zip", zip);
-				reader.V(parser, "/EPCustomer/Country", country);
-				reader.V(parser, "/EPCustomer/Email", email);
-				reader.V(parser, "/EPCustomer/Fax", fax);
-				reader.V(parser, "/EPCustomer/Phone", phone);
-				reader.V(parser, "/EPCustomer/Id", id);
+				reader.ReadTextInto(parser, "/EPCustomer/FullName", fullName);
+				reader.ReadTextInto(parser, "/EPCustomer/FirstName", firstName);
+				reader.ReadTextInto(parser, "/EPCustomer/LastName", lastName);
+				reader.ReadTextInto(parser, "/EPCustomer/Address", address);
+				reader.ReadTextInto(parser, "/EPCustomer/Address2", this.address2);
+				reader.ReadTextInto(parser, "/EPCustomer/City", this.city);
+				reader.ReadTextInto(parser, "/EPCustomer/State", this.state);
+				reader.ReadTextInto(parser, "/EPCustomer/Zip", zip);
+				reader.ReadTextInto(parser, "/EPCustomer/Country", country);
+				reader.ReadTextInto(parser, "/EPCustomer/Email", email);
+				reader.ReadTextInto(parser, "/EPCustomer/Fax", fax);
+				reader.ReadTextInto(parser, "/EPCustomer/Phone", phone);
+				reader.ReadTextInto(parser, "/EPCustomer/Id", id);
 			}
 			catch (CodedException)
 			{

@@ -20,7 +20,7 @@ namespace PaymentGateway {
 
     /// <summary>Writes the date in format to output.</summary>
     public void Format(TextBuffer output, string format) {
-      output.w(date.ToString(Pattern(format), CultureInfo.InvariantCulture));
+      output.Set(date.ToString(Pattern(format), CultureInfo.InvariantCulture));
     }
   }
 }

@@ -12,7 +12,7 @@ namespace PaymentGateway
 		private bool flag = false;
 		private long longValue = 0;
 		private long offset = 0;
-		private byte[] data = ChannelState.O;
+		private byte[] data = ChannelState.EmptyBytes;
 		private string thirdText = "";
 
 		internal DeferredCall(ObjectPairBase a, object b)
@@ -28,19 +28,19 @@ namespace PaymentGateway
 			switch (num)
 			{
 				case 1:
-					this.target.nm(this.number);
+					this.target.OnStartTransfer(this.number);
 					break;
 
 				case 2:
-					this.target.H(this.firstText, this.secondText, this.flag, this.longValue, this.thirdText);
+					this.target.OnDirList(this.firstText, this.secondText, this.flag, this.longValue, this.thirdText);
 					break;
 
 				case 3:
-					this.target.a(this.number, this.offset, this.data);
+					this.target.OnTransfer(this.number, this.offset, this.data);
 					break;
 
 				case 4:
-					this.target.nO(this.number);
+					this.target.OnEndTransfer(this.number);
 					break;
 			}
 			RuntimeHelper.PulseAll(this.syncRoot);

@@ -7,11 +7,11 @@ namespace PaymentGateway {
 
     public override void WriteContents(Asn1Reader output) {
       Asn1Reader encoder = new Asn1Reader();
-      for (int index = 0; index < children.p(); index++) {
-        if (!(children.jS(index) is NameComponent)) {
+      for (int index = 0; index < children.Size(); index++) {
+        if (!(children.ItemAt(index) is NameComponent)) {
           throw new CodedException(222, "Type validation error in Name.");
         }
-        ((NameComponent)children.jS(index)).WriteContents(encoder);
+        ((NameComponent)children.ItemAt(index)).WriteContents(encoder);
       }
       encoder.SetTagNumber(tag);
       output.WriteEncoded(encoder.BuildEncodedBlock());

@@ -36,7 +36,7 @@ using System;
       // A missing public value is derived from the private one as g^x mod p, so PublicKey is
       // always set here.
       if (PublicValue == null) {
-        PublicValue = Generator.l(PrivateValue, PrimeP);
+        PublicValue = Generator.ModPow(PrivateValue, PrimeP);
       }
       try {
         KeyEncoder encoder = CryptoKeyBase.CreateProvider("DSA", provider);
@@ -59,7 +59,7 @@ using System;
     /// Size is that of prime p, or 0 when unset.
     /// </summary>
     public override int GetKeySize() {
-      return (PrimeP != null) ? PrimeP.P() : 0;
+      return (PrimeP != null) ? PrimeP.BitLength() : 0;
     }
   }
   #pragma warning restore 1591

@@ -89,9 +89,9 @@ namespace PaymentGateway {
         Asn1Reader writer = new Asn1Reader();
         // The three parameters are written without a sequence tag here; they are wrapped as a
         // SEQUENCE by the tag 48 write below.
-        writer.WriteTaggedBytes(parameters.GetNodeA().Q(), 2);
-        writer.WriteTaggedBytes(parameters.GetNodeB().Q(), 2);
-        writer.WriteTaggedBytes(parameters.GetNodeC().Q(), 2);
+        writer.WriteTaggedBytes(parameters.GetNodeA().ToByteArray(), 2);
+        writer.WriteTaggedBytes(parameters.GetNodeB().ToByteArray(), 2);
+        writer.WriteTaggedBytes(parameters.GetNodeC().ToByteArray(), 2);
         Byte[] parameterBytes = writer.GetEncodedBytes();
         writer = new Asn1Reader();
         // Unlike RSA, the DSA OID is followed by a parameter sequence rather than a NULL.
@@ -99,7 +99,7 @@ namespace PaymentGateway {
         writer.WriteTaggedBytes(parameterBytes, 48);
         Byte[] algorithm = writer.GetEncodedBytes();
         writer = new Asn1Reader();
-        writer.WriteTaggedBytes(publicValue.Q(), 2);
+        writer.WriteTaggedBytes(publicValue.ToByteArray(), 2);
         Byte[] key = writer.GetEncodedBytes();
         // bits is one byte longer than key, with a leading unused-bits byte. Example: a 130-byte
         // key gives 131 bytes.
@@ -155,16 +155,16 @@ namespace PaymentGateway {
 
       public Byte[] GetBytes() {
         Asn1Reader writer = new Asn1Reader();
-        writer.WriteTaggedBytes(parameters.GetNodeA().Q(), 2);
-        writer.WriteTaggedBytes(parameters.GetNodeB().Q(), 2);
-        writer.WriteTaggedBytes(parameters.GetNodeC().Q(), 2);
+        writer.WriteTaggedBytes(parameters.GetNodeA().ToByteArray(), 2);
+        writer.WriteTaggedBytes(parameters.GetNodeB().ToByteArray(), 2);
+        writer.WriteTaggedBytes(parameters.GetNodeC().ToByteArray(), 2);
         Byte[] parameterBytes = writer.GetEncodedBytes();
         writer = new Asn1Reader();
         writer.WriteObjectId("1.2.840.10040.4.1");
         writer.WriteTaggedBytes(parameterBytes, 48);
         Byte[] algorithm = writer.GetEncodedBytes();
         writer = new Asn1Reader();
-        writer.WriteTaggedBytes(privateValue.Q(), 2);
+        writer.WriteTaggedBytes(privateValue.ToByteArray(), 2);
         Byte[] key = writer.GetEncodedBytes();
         // Outer layout: version 0, the algorithm sequence, then the key integer inside an OCTET
         // STRING.

@@ -41,7 +41,7 @@ using System;
         // The first bit-string byte counts unused bits and is dropped before parsing.
         if ((reader.GetTagByte() & 3) == 3) {
           int unusedBits = value[0];
-          reader = new Asn1Reader(BufferUtil.E(value, 1, value.Length - 1));
+          reader = new Asn1Reader(BufferUtil.CopyRange(value, 1, value.Length - 1));
           value = reader.ReadValueBytes();
         }
         if ((reader.GetTagByte() & 2) != 2) {

@@ -11,13 +11,13 @@ using System;
     public DsaPrivateKeyBlob(byte[] data, string provider)   {
       TlsReader reader = new TlsReader(data);
       try {
-        reader.J();
-        reader.J();
-        PrimeP = new Asn1Integer(1, reader.M());
-        Generator = new Asn1Integer(1, reader.M());
-        PrimeQ = new Asn1Integer(1, reader.M());
-        PublicValue = new Asn1Integer(1, reader.M());
-        PrivateValue = new Asn1Integer(1, reader.M());
+        reader.SkipBytes();
+        reader.SkipBytes();
+        PrimeP = new Asn1Integer(1, reader.ReadBytes());
+        Generator = new Asn1Integer(1, reader.ReadBytes());
+        PrimeQ = new Asn1Integer(1, reader.ReadBytes());
+        PublicValue = new Asn1Integer(1, reader.ReadBytes());
+        PrivateValue = new Asn1Integer(1, reader.ReadBytes());
       }
       catch (Exception) {
         string message = "Error decoding key: password was incorrect.";

@@ -9,10 +9,10 @@ using System;
     /// </summary>
     public DsaPublicKeyBlob(TlsReader reader, string provider)   {
       try {
-        PrimeP = new Asn1Integer(1, reader.G());
-        PrimeQ = new Asn1Integer(1, reader.G());
-        Generator = new Asn1Integer(1, reader.G());
-        PublicValue = new Asn1Integer(1, reader.G());
+        PrimeP = new Asn1Integer(1, reader.ReadBytes());
+        PrimeQ = new Asn1Integer(1, reader.ReadBytes());
+        Generator = new Asn1Integer(1, reader.ReadBytes());
+        PublicValue = new Asn1Integer(1, reader.ReadBytes());
       }
       catch (Exception) {
         string message = "Error decoding key: password was incorrect.";

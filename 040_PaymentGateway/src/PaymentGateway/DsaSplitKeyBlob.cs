@@ -10,11 +10,11 @@ using System;
     /// </summary>
     public DsaSplitKeyBlob(TlsReader publicPart, TlsReader privatePart, string provider)   {
       try {
-        PrimeP = new Asn1Integer(1, publicPart.G());
-        PrimeQ = new Asn1Integer(1, publicPart.G());
-        Generator = new Asn1Integer(1, publicPart.G());
-        PublicValue = new Asn1Integer(1, publicPart.G());
-        PrivateValue = new Asn1Integer(1, privatePart.G());
+        PrimeP = new Asn1Integer(1, publicPart.ReadBytes());
+        PrimeQ = new Asn1Integer(1, publicPart.ReadBytes());
+        Generator = new Asn1Integer(1, publicPart.ReadBytes());
+        PublicValue = new Asn1Integer(1, publicPart.ReadBytes());
+        PrivateValue = new Asn1Integer(1, privatePart.ReadBytes());
       }
       catch (Exception) {
         string message = "Error decoding key: password was incorrect.";

@@ -6,11 +6,11 @@ namespace PaymentGateway{
         /// Encoding conversion is entirely delegated to BufferUtil.
         /// </summary>
         public static byte[] GetBytes(string text, string encoding) {
-            return BufferUtil.nE(text, encoding);
+            return BufferUtil.GetEncodedBytes(text, encoding);
         }
 
         public static string GetString(byte[] bytes, string encoding){
-                return BufferUtil.z(bytes, encoding);
+                return BufferUtil.Decode(bytes, encoding);
         }
 
     }

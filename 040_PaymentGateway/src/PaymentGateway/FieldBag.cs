@@ -22,98 +22,90 @@ namespace PaymentGateway {
     }
 
     /// <summary>The contents as bytes.</summary>
-    public byte[] p() {
+    public byte[] GetBytes() {
       byte[] copy = new byte[length];
       Buffer.BlockCopy(data, 0, copy, 0, length);
       return copy;
     }
 
-    public byte[] GetBytes() {
-      return p();
-    }
-
     /// <summary>The contents as text.</summary>
-    public string V() {
+    public string GetText() {
       return Encoding.UTF8.GetString(data, 0, length);
     }
 
     /// <summary>The bytes from index to the end.</summary>
-    public byte[] V(int index) {
+    public byte[] GetBytesFrom(int index) {
       byte[] tail = new byte[Math.Max(0, length - index)];
       Buffer.BlockCopy(data, index, tail, 0, tail.Length);
       return tail;
     }
 
     public override string ToString() {
-      return V();
+      return GetText();
     }
 
     /// <summary>The byte count.</summary>
-    public int b() {
+    public int GetLength() {
       return length;
     }
 
-    public void y() {
+    public void Clear() {
       length = 0;
     }
 
     /// <summary>Replaces the contents with the text.</summary>
-    public void r(string text) {
-      y();
-      N(text);
+    public void SetText(string text) {
+      Clear();
+      Append(text);
     }
 
     /// <summary>Replaces the contents with the first count bytes.</summary>
-    public void T(byte[] bytes, int count) {
-      y();
-      d(bytes, count);
+    public void SetBytes(byte[] bytes, int count) {
+      Clear();
+      AppendBytes(bytes, count);
     }
 
-    public void T(string text, int count) {
-      T(Bytes(text), Math.Min(count, Bytes(text).Length));
+    public void SetBytes(string text, int count) {
+      SetBytes(Bytes(text), Math.Min(count, Bytes(text).Length));
     }
 
-    public void N(string text) {
+    public void Append(string text) {
       byte[] bytes = Bytes(text);
       Put(bytes, 0, bytes.Length);
     }
 
-    public void Append(string text) {
-      N(text);
-    }
-
-    public void d(byte[] bytes, int count) {
+    public void AppendBytes(byte[] bytes, int count) {
       Put(bytes, 0, count);
     }
 
-    public void x(byte[] bytes) {
+    public void AppendBytes(byte[] bytes) {
       if (bytes != null) Put(bytes, 0, bytes.Length);
     }
 
     /// <summary>Whether the text ends with the value.</summary>
-    public bool A(string value) {
-      return V().EndsWith(value ?? "", StringComparison.Ordinal);
+    public bool EndsWith(string value) {
+      return GetText().EndsWith(value ?? "", StringComparison.Ordinal);
     }
 
     /// <summary>The index of the value in the text, or -1.</summary>
-    public int E(string value) {
-      return V().IndexOf(value ?? "", StringComparison.Ordinal);
+    public int IndexOf(string value) {
+      return GetText().IndexOf(value ?? "", StringComparison.Ordinal);
     }
 
     /// <summary>Keeps only the text from start to end.</summary>
-    public void F(int start, int end) {
-      string text = V();
-      r(text.Substring(start, Math.Min(end, text.Length) - start));
+    public void KeepRange(int start, int end) {
+      string text = GetText();
+      SetText(text.Substring(start, Math.Min(end, text.Length) - start));
     }
 
     /// <summary>Drops the first count characters of the text.</summary>
-    public void b(int count) {
-      string text = V();
-      r(count >= text.Length ? "" : text.Substring(count));
+    public void RemoveLeadingChars(int count) {
+      string text = GetText();
+      SetText(count >= text.Length ? "" : text.Substring(count));
     }
 
     /// <summary>Drops the first count bytes.</summary>
-    public void M(int count) {
+    public void RemoveLeadingBytes(int count) {
       count = Math.Min(count, length);
       Buffer.BlockCopy(data, count, data, 0, length - count);
       length -= count;

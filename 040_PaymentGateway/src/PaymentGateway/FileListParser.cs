@@ -66,10 +66,10 @@ namespace PaymentGateway {
 			for (int k = 0; k < columns.Length && st.PrepareNext(); k++) {
 				string item = st.NextToken();
 				string p = columns[k];
-				if (BufferUtil.h(p, "filename")) {
+				if (BufferUtil.EqualsIgnoreCase(p, "filename")) {
 					fileName = item;
 				}
-				else if (BufferUtil.h(p, "filetime")) {
+				else if (BufferUtil.EqualsIgnoreCase(p, "filetime")) {
 					// The time may span several columns; for example, "filetime filetime" with
 					// "Jan 5" gives "Jan 5".
 					if (fileTime.Length > 0) {
@@ -77,7 +77,7 @@ namespace PaymentGateway {
 					}
 					fileTime += item;
 				}
-				else if (BufferUtil.h(p, "filesize")) {
+				else if (BufferUtil.EqualsIgnoreCase(p, "filesize")) {
 					// A non-numeric size throws here.
 					fileSize = long.Parse(item);
 				}

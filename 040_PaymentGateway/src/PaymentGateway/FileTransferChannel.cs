@@ -32,7 +32,7 @@ namespace PaymentGateway {
 				i = line.Length;
 			}
 
-			return BufferUtil.V(line, 0, i);
+			return BufferUtil.Substring(line, 0, i);
 		}
 
 		internal static String GetHeaderValue(String line) {
@@ -40,17 +40,17 @@ namespace PaymentGateway {
 			// Otherwise ": " is tried before a bare ':' so that one separating space is skipped.
 			bool flag = line != null && line.Length != 0 && !IsBlank(line[0]);
 			if (!flag) {
-				return BufferUtil.d(line, 0);
+				return BufferUtil.SubstringFrom(line, 0);
 			}
 
 			int i = line.IndexOf(": ");
 			flag = i == -1;
 			if (!flag) {
-				return BufferUtil.d(line, i + 2);
+				return BufferUtil.SubstringFrom(line, i + 2);
 			}
 
 			i = line.IndexOf(':');
-			return i == -1 ? "" : BufferUtil.d(line, i + 1);
+			return i == -1 ? "" : BufferUtil.SubstringFrom(line, i + 1);
 		}
 
 		public static void ParseHeaders(ObjectList list, String data) {
@@ -74,11 +74,11 @@ namespace PaymentGateway {
 					if (flag) {
 						j = pos;
 						pos = data.Length;
-						s += BufferUtil.d(data, j);
+						s += BufferUtil.SubstringFrom(data, j);
 						break;
 					}
 
-					s += BufferUtil.V(data, pos, i);
+					s += BufferUtil.Substring(data, pos, i);
 
 					pos = i + 2;
 					// A CRLF followed by a space or tab is a folded continuation, so reading goes
@@ -121,17 +121,17 @@ namespace PaymentGateway {
 					continue;
 				}
 
-				String name = BufferUtil.V(s, 0, i++).Trim();
+				String name = BufferUtil.Substring(s, 0, i++).Trim();
 				while (i < s.Length && IsBlank(s[i])) {
 					i++;
 				}
 
-				String value = BufferUtil.d(s, i).Trim();
+				String value = BufferUtil.SubstringFrom(s, i).Trim();
 				flag = name.Length == 0;
 				// A line with an empty name is treated as a continuation of the previous header.
 				// If no header has been added yet, Last() is called on an empty list.
 				if (flag) {
-					((HeaderField) list.Last()).F(value);
+					((HeaderField) list.Last()).AppendValue(value);
 				}
 				else {
 					list.AddItem(new HeaderField(name, value));
@@ -146,12 +146,12 @@ namespace PaymentGateway {
 				HeaderField header = (HeaderField) list.ItemAt(i);
 				// A header with an empty name is written as a continuation line with only a
 				// leading space and no "name:".
-				bool flag = header.M().Length <= 0;
+				bool flag = header.GetName().Length <= 0;
 				if (!flag) {
-					s = s + header.M() + ":";
+					s = s + header.GetName() + ":";
 				}
 
-				s = s + " " + header.i() + "\r\n";
+				s = s + " " + header.GetValue() + "\r\n";
 				i++;
 			}
 
@@ -162,7 +162,7 @@ namespace PaymentGateway {
 			int i = 0;
 			while (i < list.Size()) {
 				HeaderField header = (HeaderField) list.ItemAt(i);
-				bool flag = !header.G(name);
+				bool flag = !header.IsNamed(name);
 				if (!flag) {
 					return true;
 				}
@@ -183,7 +183,7 @@ namespace PaymentGateway {
 			int i = 0;
 			while (i < list.Size()) {
 				HeaderField header = (HeaderField) list.ItemAt(i);
-				flag = !header.G(name);
+				flag = !header.IsNamed(name);
 				if (!flag) {
 					return header;
 				}
@@ -201,12 +201,12 @@ namespace PaymentGateway {
 				int end = data.IndexOf("\r\n", i);
 				bool flag = end >= 0;
 				if (!flag) {
-					s += BufferUtil.d(data, i);
+					s += BufferUtil.SubstringFrom(data, i);
 					i = data.Length;
 					continue;
 				}
 
-				s += BufferUtil.V(data, i, end);
+				s += BufferUtil.Substring(data, i, end);
 
 				i = end + 2;
 				// CRLF is removed before a space or tab, and also at the end of the input, which
@@ -293,16 +293,16 @@ namespace PaymentGateway {
 		internal int ExpectedCode = 0;
 
 		internal FileTransferChannel(Object owner, System.Net.Sockets.Socket socket, Object context) : base(owner, socket, context) {
-			jS(60);
-			base.J(true);
+			SetTimeoutSeconds(60);
+			base.SetLingering(true);
 		}
 
-		internal override void jI() {
-			qj = Z();
-			if (qj == 0) {
-				// A result of 0 becomes 2 when Jh() equals ExpectedCode and 1 otherwise. Any other
+		internal override void ResolveSslStartMode() {
+			effectiveSslStartMode = GetSslStartMode();
+			if (effectiveSslStartMode == 0) {
+				// A result of 0 becomes 2 when GetRemotePort() equals ExpectedCode and 1 otherwise. Any other
 				// result is kept as it is.
-				qj = Jh() == ExpectedCode ? 2 : 1;
+				effectiveSslStartMode = GetRemotePort() == ExpectedCode ? 2 : 1;
 			}
 		}
 
@@ -315,7 +315,7 @@ namespace PaymentGateway {
 		}
 
 		public void SetFileName(String name) {
-			FileName = BufferUtil.T(name);
+			FileName = BufferUtil.NullToEmpty(name);
 			// Setting a file name drops any stream set earlier, so the file is used instead of the
 			// stream. An empty name keeps the stream.
 			if (FileName.Length != 0) {
@@ -324,12 +324,12 @@ namespace PaymentGateway {
 		}
 
 		internal void Complete() {
-			Jg();
+			EndTransfer();
 			qh = 1;
 		}
 
 		internal void SendString(String text, int mode) {
-			SendWithMode(BufferUtil.nw(text), mode);
+			SendWithMode(BufferUtil.ToBytes(text), mode);
 		}
 
 		internal void SendString(String text) {
@@ -337,7 +337,7 @@ namespace PaymentGateway {
 		}
 
 		internal void SendTextTo(String text, StreamBuffer target) {
-			this.SendBytesTo(BufferUtil.nw(text), 1, target);
+			this.SendBytesTo(BufferUtil.ToBytes(text), 1, target);
 		}
 
 		internal void SendBytes(byte[] data) {
@@ -368,28 +368,28 @@ namespace PaymentGateway {
 					throw new CodedException(304, ex.Message);
 				}
 			} else {
-				this.h(data, offset, count, mode);
+				this.SendRange(data, offset, count, mode);
 			}
 		}
 
 		internal void Flush() {
-			lock (((ChannelState) this).v) {
-				if (Je()) {
+			lock (((ChannelState) this).SyncObject) {
+				if (IsConnected()) {
 					return;
 				}
 
-				Lm(false);
+				SetWaiting(false);
 				ReadBuffer.Reset();
-				this.J(true, true);
+				this.DisconnectAndClear(true, true);
 			}
 		}
 
 		internal void ReceiveAll() {
-			lock (((ChannelState) this).v) {
-				Lm(true);
+			lock (((ChannelState) this).SyncObject) {
+				SetWaiting(true);
 				do {
-					iU();
-				} while (Je());
+					WaitStep();
+				} while (IsConnected());
 			}
 		}
 
@@ -404,7 +404,7 @@ namespace PaymentGateway {
 			// is at i + 2, which keeps the CRLF of the last header and drops the empty line.
 			int i = padded.IndexOf("\r\n\r\n");
 
-			return BufferUtil.V(padded, 0, (i + 2));
+			return BufferUtil.Substring(padded, 0, (i + 2));
 		}
 
 		protected internal bool HasPendingFile() {
@@ -458,18 +458,18 @@ namespace PaymentGateway {
 
 				fileWriter = new FileWriter(FileName, "w");
 
-				fileWriter.s(offset);
+				fileWriter.SetLength(offset);
 				flag = offset > 0;
-				if (flag) fileWriter.V(offset);
+				if (flag) fileWriter.Seek(offset);
 			} catch (System.IO.IOException) {
 				CodedException error = new CodedException(304, "Cannot open/write file \"" + FileName + "\".");
-				// ErrorMode 0 throws. Mode 1 passes the error to T() and returns with no writer
+				// ErrorMode 0 throws. Mode 1 passes the error to RaiseError() and returns with no writer
 				// open. Other values swallow the error.
 				switch (ErrorMode) {
 				case (0):
 					throw error;
 				case (1):
-					T(error);
+					RaiseError(error);
 					break;
 				}
 			}
@@ -494,11 +494,11 @@ namespace PaymentGateway {
 				flag = fileWriter != null;
 				if (flag) {
 					try {
-						fileWriter.I(data, offset, count);
+						fileWriter.Write(data, offset, count);
 
 						flag = suffix.Length > 0;
 						if (flag) {
-							fileWriter.i(suffix);
+							fileWriter.WriteAll(suffix);
 						}
 					} catch (System.IO.IOException) {
 						this.CloseStreams();
@@ -509,9 +509,9 @@ namespace PaymentGateway {
 		}
 
 		protected internal void CloseStreams() {
-			// The stream is closed only when W() allows it. The reference is still cleared
+			// The stream is closed only when GetCloseStreams() allows it. The reference is still cleared
 			// whenever closing is attempted, even if the close fails.
-			bool flag = OutputStream != null && W();
+			bool flag = OutputStream != null && GetCloseStreams();
 			if (flag) {
 				try {
 					try {
@@ -527,7 +527,7 @@ namespace PaymentGateway {
 			if (flag) {
 				try {
 					try {
-						fileWriter.V();
+						fileWriter.Close();
 					} catch (System.IO.IOException) {
 					}
 				} finally {
@@ -544,7 +544,7 @@ namespace PaymentGateway {
 			int index = -1;
 			int length = 0;
 
-			byte[] delimiter = Jl();
+			byte[] delimiter = GetLineEnd();
 			bool flag = delimiter.Length > 0;
 			if (flag) {
 				index = ReadBuffer.IndexOfInBuffer(delimiter);
@@ -566,7 +566,7 @@ namespace PaymentGateway {
 		}
 
 		internal virtual void ReceiveLine() {
-			this.h();
+			this.ThrowPendingError();
 
 			ResponseText = null;
 
@@ -577,23 +577,23 @@ namespace PaymentGateway {
 				return;
 			}
 
-			Lm(true);
-			jm(0);
+			SetWaiting(true);
+			RestartIdleTimer(0);
 			while (ResponseText == null) {
-				flag = Je();
+				flag = IsConnected();
 				if (!flag) {
 					// Closing before a full response arrives throws the stored channel error if
 					// there is one, otherwise a generic 32000 error.
-					throw ((ChannelState) this).S == null ? new CodedException(32000, "Connection closed.") : ((ChannelState) this).S;
+					throw ((ChannelState) this).currentError == null ? new CodedException(32000, "Connection closed.") : ((ChannelState) this).currentError;
 				}
 
-				iU();
+				WaitStep();
 			}
 		}
 
 		internal virtual void ReceiveData() {
-			lock (((ChannelState) this).v) {
-				this.h();
+			lock (((ChannelState) this).SyncObject) {
+				this.ThrowPendingError();
 
 				ResponseText = null;
 
@@ -605,14 +605,14 @@ namespace PaymentGateway {
 					}
 				}
 
-				Lm(true);
-				iU();
-				Lm(false);
+				SetWaiting(true);
+				WaitStep();
+				SetWaiting(false);
 			}
 		}
 
 		protected internal virtual String DecodeText(byte[] data, int offset, int count) {
-			return BufferUtil.J(data, offset, count);
+			return BufferUtil.GetStringRange(data, offset, count);
 		}
 
 		public override void HandleData(byte[] data, bool complete) {
@@ -628,7 +628,7 @@ namespace PaymentGateway {
 
 				flag = !complete;
 				if (!flag) {
-					ReadBuffer.AppendText(BufferUtil.nn(Jl()));
+					ReadBuffer.AppendText(BufferUtil.GetString(GetLineEnd()));
 				}
 
 				flag = this.ReceiveHeaders();
@@ -637,12 +637,12 @@ namespace PaymentGateway {
 				}
 			}
 
-			Lm(false);
+			SetWaiting(false);
 		}
 
 		public override void OnReceived(int count, byte[] data) {
 			// Progress is not reported once the channel has recorded an error.
-			if (((ChannelState) this).S == null) {
+			if (((ChannelState) this).currentError == null) {
 				BytesReceived += count;
 				OnChunk(0, BytesReceived, data);
 			}
@@ -658,7 +658,7 @@ namespace PaymentGateway {
 		}
 
 		public virtual void OnDataChunk(int direction, long position, byte[] data, int offset, int count) {
-			OnChunk(direction, position, BufferUtil.E(data, offset, count));
+			OnChunk(direction, position, BufferUtil.CopyRange(data, offset, count));
 		}
 
 		public virtual void OnChunk(int direction, long position, byte[] data) {
@@ -667,8 +667,8 @@ namespace PaymentGateway {
 		public virtual void OnStart(int code) {
 		}
 
-		protected internal static byte[] SpaceBytes = BufferUtil.nF(" ");
+		protected internal static byte[] SpaceBytes = BufferUtil.ToLatin1Bytes(" ");
 
-		protected internal static byte[] DashBytes = BufferUtil.nF("-");
+		protected internal static byte[] DashBytes = BufferUtil.ToLatin1Bytes("-");
 	}
 }

@@ -10,25 +10,25 @@ namespace PaymentGateway {
     }
 
     /// <summary>Sets the file length.</summary>
-    public void s(long length) {
+    public void SetLength(long length) {
       stream.SetLength(length);
     }
 
     /// <summary>Moves the write position.</summary>
-    public void V(long position) {
+    public void Seek(long position) {
       stream.Seek(position, SeekOrigin.Begin);
     }
 
-    public void I(byte[] data, int offset, int count) {
+    public void Write(byte[] data, int offset, int count) {
       stream.Write(data, offset, count);
     }
 
-    public void i(byte[] data) {
+    public void WriteAll(byte[] data) {
       stream.Write(data, 0, data.Length);
     }
 
     /// <summary>Closes the file.</summary>
-    public void V() {
+    public void Close() {
       stream.Close();
     }
   }

@@ -54,9 +54,9 @@ namespace PaymentGateway {
 
 			for (int i = 0; i < FormVariableCount(); i++) {
 				// Names and values are both encoded with the same mode.
-				text.AppendString(BufferUtil.F(3, GetFormVariable(i).GetDispositionName()));
+				text.AppendString(BufferUtil.EncodeForUrl(3, GetFormVariable(i).GetDispositionName()));
 				text.AppendChar('=');
-				text.AppendString(BufferUtil.F(3, GetFormVariable(i).GetContentId()));
+				text.AppendString(BufferUtil.EncodeForUrl(3, GetFormVariable(i).GetContentId()));
 				// '&' separates pairs but never trails the last one.
 				if (i < FormVariableCount() - 1) {
 					text.AppendChar('&');
@@ -89,19 +89,19 @@ namespace PaymentGateway {
 
 			// Action 0 bypasses the busy check and the form build.
 			if (action == 0) {
-				jX();
+				InterruptConnection();
 			} else {
-				System.Threading.Monitor.Enter(((ChannelState)this).v);
+				System.Threading.Monitor.Enter(((ChannelState)this).SyncObject);
 
 				try {
 					if (busyAction != 0) {
 						throw new CodedException(143, "Busy performing other action.");
 					} //if
 					
-					nk();
+					ClearReply();
 					busyAction = action;
 				} finally {
-					System.Threading.Monitor.Exit(((ChannelState)this).v);
+					System.Threading.Monitor.Exit(((ChannelState)this).SyncObject);
 				} //try
 
 				try {
@@ -112,15 +112,15 @@ namespace PaymentGateway {
 						// starts from nothing.
 						formVariables.Clear();
 						mimeMessage.Execute(5);
-						this.xc(4);
+						this.RunRequest(4);
 						this.SetEncodingMode(0);
 						return;
 					} //if
 
 					switch (encodingMode) {
 						case 0:
-							xU(BufferUtil.nw(BuildQueryString()));
-							this.xc(2);
+							SetRequestBody(BufferUtil.ToBytes(BuildQueryString()));
+							this.RunRequest(2);
 							break;
 						case 1:
 							// The reset drops the previous parts and boundary, so each send builds
@@ -129,7 +129,7 @@ namespace PaymentGateway {
 							parts = mimeMessage.Parts();
 							for (index = 0; index < FormVariableCount(); index++) {
 								variable = GetFormVariable(index);
-								variable.SetContent(BufferUtil.nw(variable.GetContentId()));
+								variable.SetContent(BufferUtil.ToBytes(variable.GetContentId()));
 								// Form values go out raw, with no transfer encoding.
 								variable.SetEncodingIndex(0);
 								variable.SetHeadersFromText("Content-Disposition: form-data; name=\"" + variable.GetDispositionName() + "\"\r\n");
@@ -139,22 +139,22 @@ namespace PaymentGateway {
 							mimeMessage.Execute(4);
 							// The content type must carry the boundary used in the body, so it is
 							// set only after the message is built.
-							this.xA("multipart/form-data; boundary=\"" + mimeMessage.Boundary() + "\"");
-							xU(mimeMessage.OutputBytes());
-							this.xc(2);
+							this.SetRequestContentType("multipart/form-data; boundary=\"" + mimeMessage.Boundary() + "\"");
+							SetRequestBody(mimeMessage.OutputBytes());
+							this.RunRequest(2);
 							break;
 						case 2:
-							this.xS(nf() + "?" + BuildQueryString());
-							this.xc(1);
+							this.SetUrl(GetUrl() + "?" + BuildQueryString());
+							this.RunRequest(1);
 							break;
 					} //switch
 				} finally {
 					// The busy flag is cleared under the lock even when sending throws.
-					System.Threading.Monitor.Enter(((ChannelState)this).v);
+					System.Threading.Monitor.Enter(((ChannelState)this).SyncObject);
 					try {
 						busyAction = 0;
 					} finally {
-						System.Threading.Monitor.Exit(((ChannelState)this).v);
+						System.Threading.Monitor.Exit(((ChannelState)this).SyncObject);
 					} //try
 				} //try
 			} //if
@@ -164,14 +164,14 @@ namespace PaymentGateway {
 			encodingMode = mode;
 			switch (encodingMode) {
 				case 0:
-					this.xA("application/x-www-form-urlencoded");
+					this.SetRequestContentType("application/x-www-form-urlencoded");
 					break;
 				case 1:
-					this.xA("multipart/form-data");
+					this.SetRequestContentType("multipart/form-data");
 					break;
 				case 2:
 					// Query mode sends no body, so the content type is cleared.
-					this.xA("");
+					this.SetRequestContentType("");
 					break;
 			} //switch
 		} //SetEncodingMode
@@ -205,49 +205,49 @@ namespace PaymentGateway {
 		} //SetFormVariableCount
 ///////////////////////////////////////////////////////////////////////////////
 		//Unified event raiser.
-		public override void m(int code, string text) {
+		public override void FireConnected(int code, string text) {
 			if (statusEvents != null) {
 				statusEvents.OnStatusCode(code, text);
 			} //if
-		} //m
+		} //FireConnected
 ///////////////////////////////////////////////////////////////////////////////
-		public override void n(string name, int index, string value, string extra) {
+		public override void FireStatusPart(string name, int index, string value, string extra) {
 			if (statusEvents != null) {
 				statusEvents.OnStatusPart(name, index, value);
 			} //if
-		} //n
+		} //FireStatusPart
 ///////////////////////////////////////////////////////////////////////////////
-		public override void q(string name, bool[] flags) {
+		public override void FireStatusFlags(string name, bool[] flags) {
 			if (statusEvents != null) statusEvents.OnStatusFlags(name, flags);
-		} //q
+		} //FireStatusFlags
 ///////////////////////////////////////////////////////////////////////////////
-		public override void B(int code, string text) {
-			base.B(code, text);
+		public override void FireDisconnected(int code, string text) {
+			base.FireDisconnected(code, text);
 
 			if (statusEvents != null) {
 				statusEvents.OnStatusReason(code, text);
 			} //if
-		} //B
+		} //FireDisconnected
 ///////////////////////////////////////////////////////////////////////////////
-		public override void f(string name, string value) {
-			if ((statusEvents != null)&&(((ChannelState)this).S == null))statusEvents.OnStatusPair(name, value);
-		} //f
+		public override void FireHeader(string name, string value) {
+			if ((statusEvents != null)&&(((ChannelState)this).currentError == null))statusEvents.OnStatusPair(name, value);
+		} //FireHeader
 ///////////////////////////////////////////////////////////////////////////////
-		public override void j(string first, string second, string third, string fourth, string fifth, bool flag) {
-			if ((statusEvents != null) && (((ChannelState)this).S == null)) statusEvents.OnStatusEntry(first, second, third, fourth, fifth, flag);
-		} //j
+		public override void FireSetCookie(string first, string second, string third, string fourth, string fifth, bool flag) {
+			if ((statusEvents != null) && (((ChannelState)this).currentError == null)) statusEvents.OnStatusEntry(first, second, third, fourth, fifth, flag);
+		} //FireSetCookie
 ///////////////////////////////////////////////////////////////////////////////
-		public override void nm(int count) {
+		public override void FireStatusCount(int count) {
 			if (statusEvents != null) statusEvents.OnStatusCount(count);
-		} //nm
+		} //FireStatusCount
 ///////////////////////////////////////////////////////////////////////////////
-		public override void a(int index, long offset, byte[] data) {
+		public override void FireTransfer(int index, long offset, byte[] data) {
 			if (statusEvents != null)statusEvents.OnStatusBlock(index, offset, Buffers[index].ComputePercent(offset), data);
-		} //a
+		} //FireTransfer
 ///////////////////////////////////////////////////////////////////////////////
-		public override void nO(int limit) {
+		public override void FireStartTransfer(int limit) {
 			if (statusEvents != null) statusEvents.OnStatusLimit(limit);
-		} //nO
+		} //FireStartTransfer
 ///////////////////////////////////////////////////////////////////////////////
 		public override void FireError(int code, string description) {
 			if (statusEvents != null) statusEvents.OnStatusField(code, description);

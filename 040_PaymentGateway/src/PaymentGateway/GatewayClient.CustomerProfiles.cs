@@ -15,145 +15,145 @@ namespace PaymentGateway
             TextBuffer request = new TextBuffer();
             TextBuffer section = new TextBuffer();
             
-            request.E("<?xml version=\"1.0\" encoding=\"utf-8\"?>\n");
+            request.Append("<?xml version=\"1.0\" encoding=\"utf-8\"?>\n");
 
-            request.E("<");
+            request.Append("<");
             // The root element name comes from field 54, and the same value closes the document.
             // Both must read the same value for the XML to be well formed.
-            request.E(GetFieldValue(54));
-            request.E(" xmlns=\"AnetApi/xml/v1/schema/AnetApiSchema.xsd\">\n");
+            request.Append(GetFieldValue(54));
+            request.Append(" xmlns=\"AnetApi/xml/v1/schema/AnetApiSchema.xsd\">\n");
 
-            request.E("<merchantAuthentication>\n");
-            Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-            Encoder.s(request, GetFieldName(1), GetFieldValue(1));
+            request.Append("<merchantAuthentication>\n");
+            Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+            Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
 
-            request.E("\n</merchantAuthentication>\n");
+            request.Append("\n</merchantAuthentication>\n");
 
-            Encoder.s(request, GetFieldName(56), GetFieldValue(56));
-            Encoder.s(request, GetFieldName(60), GetFieldValue(60));
+            Encoder.WriteElement(request, GetFieldName(56), GetFieldValue(56));
+            Encoder.WriteElement(request, GetFieldName(60), GetFieldValue(60));
 
             // Only kinds 0 and 1 send a subscription body. Any other kind sends just the
             // authentication and the two id fields.
-            if (transactionKind() == 0 || transactionKind() == 1)
+            if (GetTransactionKind() == 0 || GetTransactionKind() == 1)
             {
-                request.E("<subscription>\n");
-                Encoder.s(request, GetFieldName(57), GetFieldValue(57));
+                request.Append("<subscription>\n");
+                Encoder.WriteElement(request, GetFieldName(57), GetFieldValue(57));
 
                 // The nested parent element and its children is required
-                request.E("\n<paymentSchedule>\n");
+                request.Append("\n<paymentSchedule>\n");
 
                 // The interval block is left out for kind 1, so that request sends only the
                 // remaining schedule fields.
-                if (transactionKind() != 1)
+                if (GetTransactionKind() != 1)
                 {
-                    request.E("<interval>\n");
-                    Encoder.s(request, GetFieldName(48), GetFieldValue(48));
-                    Encoder.s(request, GetFieldName(47), GetFieldValue(47));
-                    request.E("\n</interval>\n");
+                    request.Append("<interval>\n");
+                    Encoder.WriteElement(request, GetFieldName(48), GetFieldValue(48));
+                    Encoder.WriteElement(request, GetFieldName(47), GetFieldValue(47));
+                    request.Append("\n</interval>\n");
                 }
-                Encoder.s(request, GetFieldName(50), GetFieldValue(50));
-                Encoder.s(request, GetFieldName(49), GetFieldValue(49));
-                Encoder.s(request, GetFieldName(53), GetFieldValue(53));
+                Encoder.WriteElement(request, GetFieldName(50), GetFieldValue(50));
+                Encoder.WriteElement(request, GetFieldName(49), GetFieldValue(49));
+                Encoder.WriteElement(request, GetFieldName(53), GetFieldValue(53));
 
-                request.E("\n</paymentSchedule>\n");
+                request.Append("\n</paymentSchedule>\n");
 
-                Encoder.s(request, GetFieldName(46), GetFieldValue(46));
+                Encoder.WriteElement(request, GetFieldName(46), GetFieldValue(46));
 
-                Encoder.s(request, GetFieldName(52), GetFieldValue(52));
+                Encoder.WriteElement(request, GetFieldName(52), GetFieldValue(52));
 
                 // The nested parent element and its children is required
-                request.E("\n<payment>\n");
+                request.Append("\n<payment>\n");
 
                 // Bank details are chosen when the bank account code is not empty. Otherwise a
                 // credit card block is sent.
-                if (this.x(bankAccount.GetCode()) > 0)
+                if (this.LengthOf(bankAccount.GetAccountNumber()) > 0)
                 {
-                    request.E("<bankAccount>\n");
+                    request.Append("<bankAccount>\n");
                     // A type 0 account of class 1 is sent with the fixed value
                     // "businessChecking"; otherwise the stored type value is used.
-                    if (bankAccount.GetType() == 0 && bankAccount.GetClass() == 1)
-                        this.Encoder.s(request, GetFieldName(16), "businessChecking");
+                    if (bankAccount.GetAccountType() == 0 && bankAccount.GetAccountClass() == 1)
+                        this.Encoder.WriteElement(request, GetFieldName(16), "businessChecking");
                     else
-                        this.Encoder.s(request, GetFieldName(16), GetFieldValue(16));
+                        this.Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
                         
-                    this.Encoder.s(request, GetFieldName(13), GetFieldValue(13));
-                    this.Encoder.s(request, GetFieldName(14), GetFieldValue(14));
-                    this.Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-                    this.Encoder.s(request, GetFieldName(63), GetFieldValue(63));
-                    this.Encoder.s(request, GetFieldName(17), GetFieldValue(17));
-                    request.E("\n</bankAccount>\n");
+                    this.Encoder.WriteElement(request, GetFieldName(13), GetFieldValue(13));
+                    this.Encoder.WriteElement(request, GetFieldName(14), GetFieldValue(14));
+                    this.Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+                    this.Encoder.WriteElement(request, GetFieldName(63), GetFieldValue(63));
+                    this.Encoder.WriteElement(request, GetFieldName(17), GetFieldValue(17));
+                    request.Append("\n</bankAccount>\n");
                 }
                 else
                 {
-                    request.E("<creditCard>\n");
-                    this.Encoder.s(request, GetFieldName(4), GetFieldValue(4));
-                    this.Encoder.s(request, GetFieldName(2), this.FormatExpirationDate(2));
-                    this.Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-                    request.E("\n</creditCard>\n");
+                    request.Append("<creditCard>\n");
+                    this.Encoder.WriteElement(request, GetFieldName(4), GetFieldValue(4));
+                    this.Encoder.WriteElement(request, GetFieldName(2), this.FormatExpirationDate(2));
+                    this.Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+                    request.Append("\n</creditCard>\n");
                 }
 
-                request.E("</payment>\n");
+                request.Append("</payment>\n");
 
                 // The nested parent element and its children is required
-                section.s();
-                this.Encoder.s(section, GetFieldName(59), this.GetFieldValue(59));
-                this.Encoder.s(section, GetFieldName(58), this.GetFieldValue(58));
+                section.Clear();
+                this.Encoder.WriteElement(section, GetFieldName(59), this.GetFieldValue(59));
+                this.Encoder.WriteElement(section, GetFieldName(58), this.GetFieldValue(58));
                 // Each inner section is built in its own buffer and then added under a named
                 // parent element. The buffer is cleared first so fields from the previous section
                 // do not carry over.
-                this.Encoder.s(request, "order", section.N());
+                this.Encoder.WriteElement(request, "order", section.GetText());
 
                 // The nested parent element and its children is required
-                section.s();
-                this.Encoder.s(section, GetFieldName(24), this.GetFieldValue(24));
-                this.Encoder.s(section, GetFieldName(33), this.GetFieldValue(33));
-                this.Encoder.s(section, GetFieldName(34), this.GetFieldValue(34));
-                this.Encoder.s(section, GetFieldName(35), this.GetFieldValue(35));
-                this.Encoder.s(request, "customer", section.N());
+                section.Clear();
+                this.Encoder.WriteElement(section, GetFieldName(24), this.GetFieldValue(24));
+                this.Encoder.WriteElement(section, GetFieldName(33), this.GetFieldValue(33));
+                this.Encoder.WriteElement(section, GetFieldName(34), this.GetFieldValue(34));
+                this.Encoder.WriteElement(section, GetFieldName(35), this.GetFieldValue(35));
+                this.Encoder.WriteElement(request, "customer", section.GetText());
 
                 // The nested parent element and its children is required
-                section.s();
-                this.Encoder.s(section, GetFieldName(25), this.GetFieldValue(25));
-                this.Encoder.s(section, GetFieldName(26), this.GetFieldValue(26));
-                this.Encoder.s(section, GetFieldName(27), this.GetFieldValue(27));
-                this.Encoder.s(section, GetFieldName(29), this.GetFieldValue(29));
-                this.Encoder.s(section, GetFieldName(30), this.GetFieldValue(30));
-                this.Encoder.s(section, GetFieldName(31), this.GetFieldValue(31));
-                this.Encoder.s(section, GetFieldName(32), this.GetFieldValue(32));
-                this.Encoder.s(request, "billTo", section.N());
+                section.Clear();
+                this.Encoder.WriteElement(section, GetFieldName(25), this.GetFieldValue(25));
+                this.Encoder.WriteElement(section, GetFieldName(26), this.GetFieldValue(26));
+                this.Encoder.WriteElement(section, GetFieldName(27), this.GetFieldValue(27));
+                this.Encoder.WriteElement(section, GetFieldName(29), this.GetFieldValue(29));
+                this.Encoder.WriteElement(section, GetFieldName(30), this.GetFieldValue(30));
+                this.Encoder.WriteElement(section, GetFieldName(31), this.GetFieldValue(31));
+                this.Encoder.WriteElement(section, GetFieldName(32), this.GetFieldValue(32));
+                this.Encoder.WriteElement(request, "billTo", section.GetText());
 
                 // The nested parent element and its children is required
-                section.s();
-                Encoder.s(section, GetFieldName(36), GetFieldValue(36));
-                Encoder.s(section, GetFieldName(37), GetFieldValue(37));
-                Encoder.s(section, GetFieldName(38), GetFieldValue(38));
-                Encoder.s(section, GetFieldName(40), GetFieldValue(40));
-                Encoder.s(section, GetFieldName(41), GetFieldValue(41));
-                Encoder.s(section, GetFieldName(42), GetFieldValue(42));
-                Encoder.s(section, GetFieldName(43), GetFieldValue(43));
-                Encoder.s(request, "shipTo", section.N());
+                section.Clear();
+                Encoder.WriteElement(section, GetFieldName(36), GetFieldValue(36));
+                Encoder.WriteElement(section, GetFieldName(37), GetFieldValue(37));
+                Encoder.WriteElement(section, GetFieldName(38), GetFieldValue(38));
+                Encoder.WriteElement(section, GetFieldName(40), GetFieldValue(40));
+                Encoder.WriteElement(section, GetFieldName(41), GetFieldValue(41));
+                Encoder.WriteElement(section, GetFieldName(42), GetFieldValue(42));
+                Encoder.WriteElement(section, GetFieldName(43), GetFieldValue(43));
+                Encoder.WriteElement(request, "shipTo", section.GetText());
 
-                request.E("</subscription>\n");
+                request.Append("</subscription>\n");
             }
 
-            request.E("</");
-            request.E(GetFieldValue(54));
-            request.E(">");
+            request.Append("</");
+            request.Append(GetFieldValue(54));
+            request.Append(">");
 
             // The content type must be set before the body is handed over and the call is made.
-            this.xA("text/xml");
-            xU(request.M());
+            this.SetRequestContentType("text/xml");
+            SetRequestBody(request.GetText());
 
             try
             {
                 RunGatewayCall();
                 // The raw reply is stored on both success and failure, then any exception is
                 // rethrown so the caller still sees it.
-                SetSlashDelimitedField(response.GetQuantity());
+                SetSlashDelimitedField(response.GetData());
             }
             catch (CodedException ex)
             {
-                SetSlashDelimitedField(response.GetQuantity());
+                SetSlashDelimitedField(response.GetData());
                 throw ex;
             }
 
@@ -171,341 +171,341 @@ namespace PaymentGateway
 
             // These counters must be zeroed before each call. ParseCustomerProfileResponse counts
             // upward from them, and stale values would offset the next read.
-            paymentProfileIndex = 0;
-            shipToIndexBase = 1;
+            authNetCIMPaymentProfileCount = 0;
+            authNetCIMPaymentProfileIndex = 1;
 
-            this.shipToIndex = 0;
-            errorNumber = 1;
+            this.authNetCIMShippingAddressCount = 0;
+            authNetCIMShippingAddressIndex = 1;
 
             TextBuffer requestName = new TextBuffer();
-            // transactionKind picks the verb: 0 create, 1 update, 2 delete, 3 read. requestType
+            // transactionKind picks the verb: 0 create, 1 update, 2 delete, 3 read. AuthNetCIMRequestType
             // picks the object: profile, payment profile or shipping address. Any other
             // combination leaves the name empty, which produces an element with no name.
-            if (transactionKind() == 0)
+            if (GetTransactionKind() == 0)
             {
-                if (requestType() == profileRequest)
-                    requestName.w("createCustomerProfileRequest");
-                else if (requestType() == paymentProfileRequest)
-                    requestName.w("createCustomerPaymentProfileRequest");
-                else if (requestType() == shippingAddressRequest)
-                    requestName.w("createCustomerShippingAddressRequest");
+                if (GetAuthNetCIMRequestType() == profileRequest)
+                    requestName.Set("createCustomerProfileRequest");
+                else if (GetAuthNetCIMRequestType() == paymentProfileRequest)
+                    requestName.Set("createCustomerPaymentProfileRequest");
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
+                    requestName.Set("createCustomerShippingAddressRequest");
             }
-            else if (transactionKind() == 1)
+            else if (GetTransactionKind() == 1)
             {
-                if (requestType() == profileRequest)
-                    requestName.w("updateCustomerProfileRequest");
-                else if (requestType() == paymentProfileRequest)
-                    requestName.w("updateCustomerPaymentProfileRequest");
-                else if (requestType() == shippingAddressRequest)
-                    requestName.w("updateCustomerShippingAddressRequest");
+                if (GetAuthNetCIMRequestType() == profileRequest)
+                    requestName.Set("updateCustomerProfileRequest");
+                else if (GetAuthNetCIMRequestType() == paymentProfileRequest)
+                    requestName.Set("updateCustomerPaymentProfileRequest");
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
+                    requestName.Set("updateCustomerShippingAddressRequest");
             }
-            else if (transactionKind() == 2)
+            else if (GetTransactionKind() == 2)
             {
-                if (requestType() == profileRequest)
-                    requestName.w("deleteCustomerProfileRequest");
-                else if (requestType() == paymentProfileRequest)
-                    requestName.w("deleteCustomerPaymentProfileRequest");
-                else if (requestType() == shippingAddressRequest)
-                    requestName.w("deleteCustomerShippingAddressRequest");
+                if (GetAuthNetCIMRequestType() == profileRequest)
+                    requestName.Set("deleteCustomerProfileRequest");
+                else if (GetAuthNetCIMRequestType() == paymentProfileRequest)
+                    requestName.Set("deleteCustomerPaymentProfileRequest");
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
+                    requestName.Set("deleteCustomerShippingAddressRequest");
             }
-            else if (transactionKind() == 3)
+            else if (GetTransactionKind() == 3)
             {
-                if (requestType() == profileRequest)
+                if (GetAuthNetCIMRequestType() == profileRequest)
                 {
                     // With no id set, a read of type 0 asks for the list of all profile ids
                     // instead of one profile.
-                    if (this.x(this.loginId()) == 0)
-                        requestName.w("getCustomerProfileIdsRequest");
+                    if (this.LengthOf(this.GetSubscriptionId()) == 0)
+                        requestName.Set("getCustomerProfileIdsRequest");
                     else
-                        requestName.w("getCustomerProfileRequest");
+                        requestName.Set("getCustomerProfileRequest");
                 }
-                else if (requestType() == paymentProfileRequest)
-                    requestName.w("getCustomerPaymentProfileRequest");
-                else if (requestType() == shippingAddressRequest)
-                    requestName.w("getCustomerShippingAddressRequest");
+                else if (GetAuthNetCIMRequestType() == paymentProfileRequest)
+                    requestName.Set("getCustomerPaymentProfileRequest");
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
+                    requestName.Set("getCustomerShippingAddressRequest");
             }
             TextBuffer request = new TextBuffer();
             TextBuffer section = new TextBuffer();
 
-            request.E("<?xml version=\"1.0\" encoding=\"utf-8\"?>\n");
+            request.Append("<?xml version=\"1.0\" encoding=\"utf-8\"?>\n");
 
-            request.E("<");
-            request.E(requestName.N());
-            request.E(" xmlns=\"AnetApi/xml/v1/schema/AnetApiSchema.xsd\">\n");
+            request.Append("<");
+            request.Append(requestName.GetText());
+            request.Append(" xmlns=\"AnetApi/xml/v1/schema/AnetApiSchema.xsd\">\n");
 
-            request.E("<merchantAuthentication>\n");
-            Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-            Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-            request.E("\n</merchantAuthentication>\n");
+            request.Append("<merchantAuthentication>\n");
+            Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+            Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+            request.Append("\n</merchantAuthentication>\n");
 
-            Encoder.s(request, GetFieldName(56), GetFieldValue(56));
+            Encoder.WriteElement(request, GetFieldName(56), GetFieldValue(56));
 
-            if (transactionKind() == 0)
+            if (GetTransactionKind() == 0)
             {
-                if (requestType() == profileRequest)
+                if (GetAuthNetCIMRequestType() == profileRequest)
                 {
-                    request.E("\n<profile>\n");
-                    Encoder.s(request, GetFieldName(24), GetFieldValue(24));
-                    Encoder.s(request, GetFieldName(58), GetFieldValue(58));
-                    Encoder.s(request, GetFieldName(33), GetFieldValue(33));
-                    request.E("\n<paymentProfiles>\n");
+                    request.Append("\n<profile>\n");
+                    Encoder.WriteElement(request, GetFieldName(24), GetFieldValue(24));
+                    Encoder.WriteElement(request, GetFieldName(58), GetFieldValue(58));
+                    Encoder.WriteElement(request, GetFieldName(33), GetFieldValue(33));
+                    request.Append("\n<paymentProfiles>\n");
                 }
-                else if (requestType() == paymentProfileRequest)
+                else if (GetAuthNetCIMRequestType() == paymentProfileRequest)
                 {
-                    Encoder.s(request, GetFieldName(57), GetFieldValue(57));
-                    request.E("\n<paymentProfile>\n");
+                    Encoder.WriteElement(request, GetFieldName(57), GetFieldValue(57));
+                    request.Append("\n<paymentProfile>\n");
                 }
-                else if (requestType() == shippingAddressRequest)
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
                 {
-                    Encoder.s(request, GetFieldName(57), GetFieldValue(57));
+                    Encoder.WriteElement(request, GetFieldName(57), GetFieldValue(57));
                 }
                 
                 // Both the profile request and the payment-profile request carry billing and
                 // payment details. A shipping-address request carries neither.
-                if (requestType() < shippingAddressRequest)
+                if (GetAuthNetCIMRequestType() < shippingAddressRequest)
                 { 
                     // customerType and validationMode come from the stored response values, not
                     // from the field map. If nothing is stored there, nothing is added.
-                    Encoder.s(request, "customerType", FindResponseValue("customerType"));
-                    section.s();
-                    Encoder.s(section, GetFieldName(25), GetFieldValue(25));
-                    Encoder.s(section, GetFieldName(26), GetFieldValue(26));
-                    Encoder.s(section, GetFieldName(23), GetFieldValue(23));
-                    Encoder.s(section, GetFieldName(27), GetFieldValue(27));
-                    Encoder.s(section, GetFieldName(29), GetFieldValue(29));
-                    Encoder.s(section, GetFieldName(30), GetFieldValue(30));
-                    Encoder.s(section, GetFieldName(31), GetFieldValue(31));
-                    Encoder.s(section, GetFieldName(32), GetFieldValue(32));
-                    Encoder.s(section, GetFieldName(34), GetFieldValue(34));
-                    Encoder.s(section, GetFieldName(35), GetFieldValue(35));
-                    Encoder.s(request, "billTo", section.N());
+                    Encoder.WriteElement(request, "customerType", FindExtraFieldValue("customerType"));
+                    section.Clear();
+                    Encoder.WriteElement(section, GetFieldName(25), GetFieldValue(25));
+                    Encoder.WriteElement(section, GetFieldName(26), GetFieldValue(26));
+                    Encoder.WriteElement(section, GetFieldName(23), GetFieldValue(23));
+                    Encoder.WriteElement(section, GetFieldName(27), GetFieldValue(27));
+                    Encoder.WriteElement(section, GetFieldName(29), GetFieldValue(29));
+                    Encoder.WriteElement(section, GetFieldName(30), GetFieldValue(30));
+                    Encoder.WriteElement(section, GetFieldName(31), GetFieldValue(31));
+                    Encoder.WriteElement(section, GetFieldName(32), GetFieldValue(32));
+                    Encoder.WriteElement(section, GetFieldName(34), GetFieldValue(34));
+                    Encoder.WriteElement(section, GetFieldName(35), GetFieldValue(35));
+                    Encoder.WriteElement(request, "billTo", section.GetText());
 
-                    request.E("\n<payment>\n");
+                    request.Append("\n<payment>\n");
                     // Bank details are sent when HasCardOrBillingData is true. Otherwise a credit
                     // card block is sent, so only one payment type appears.
                     if (HasCardOrBillingData())
                     {
-                        request.E("<bankAccount>\n");
+                        request.Append("<bankAccount>\n");
                         // A type 0 account of class 1 is sent with the fixed value
                         // "businessChecking" in place of the stored type.
-                        if (bankAccount.GetType() == 0 && bankAccount.GetClass() == 1)
-                            this.Encoder.s(request, GetFieldName(16), "businessChecking");
+                        if (bankAccount.GetAccountType() == 0 && bankAccount.GetAccountClass() == 1)
+                            this.Encoder.WriteElement(request, GetFieldName(16), "businessChecking");
                         else
-                            this.Encoder.s(request, GetFieldName(16), GetFieldValue(16));
+                            this.Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
                             
-                        this.Encoder.s(request, GetFieldName(13), GetFieldValue(13));
-                        this.Encoder.s(request, GetFieldName(14), GetFieldValue(14));
-                        this.Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-                        this.Encoder.s(request, GetFieldName(63), GetFieldValue(63));
-                        this.Encoder.s(request, GetFieldName(17), GetFieldValue(17));
-                        request.E("\n</bankAccount>\n");
+                        this.Encoder.WriteElement(request, GetFieldName(13), GetFieldValue(13));
+                        this.Encoder.WriteElement(request, GetFieldName(14), GetFieldValue(14));
+                        this.Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+                        this.Encoder.WriteElement(request, GetFieldName(63), GetFieldValue(63));
+                        this.Encoder.WriteElement(request, GetFieldName(17), GetFieldValue(17));
+                        request.Append("\n</bankAccount>\n");
                     }
                     else
                     {
-                        request.E("<creditCard>\n");
-                        this.Encoder.s(request, GetFieldName(4), GetFieldValue(4));
-                        this.Encoder.s(request, GetFieldName(2), this.FormatExpirationDate(2));
-                        this.Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-                        request.E("\n</creditCard>\n");
+                        request.Append("<creditCard>\n");
+                        this.Encoder.WriteElement(request, GetFieldName(4), GetFieldValue(4));
+                        this.Encoder.WriteElement(request, GetFieldName(2), this.FormatExpirationDate(2));
+                        this.Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+                        request.Append("\n</creditCard>\n");
                     }
-                    request.E("</payment>\n");
+                    request.Append("</payment>\n");
                 }
 
-                if (requestType() == profileRequest)
+                if (GetAuthNetCIMRequestType() == profileRequest)
                 {
-                    request.E("\n</paymentProfiles>\n");
+                    request.Append("\n</paymentProfiles>\n");
                 }
-                else if (requestType() == paymentProfileRequest)
+                else if (GetAuthNetCIMRequestType() == paymentProfileRequest)
                 {
-                    request.E("\n</paymentProfile>\n");
+                    request.Append("\n</paymentProfile>\n");
                 }
 
                 // Shipping data goes into both the full-profile create and the address create,
                 // after paymentProfiles is closed. This places it as a sibling of the payment
                 // profiles within the profile.
-                if (requestType() == profileRequest || requestType() == shippingAddressRequest)
+                if (GetAuthNetCIMRequestType() == profileRequest || GetAuthNetCIMRequestType() == shippingAddressRequest)
                 {
-                    section.s();
-                    Encoder.s(section, GetFieldName(36), this.GetFieldValue(36));
-                    Encoder.s(section, GetFieldName(37), this.GetFieldValue(37));
-                    // company is added only when cardNumber is not empty. The shipping-address
+                    section.Clear();
+                    Encoder.WriteElement(section, GetFieldName(36), this.GetFieldValue(36));
+                    Encoder.WriteElement(section, GetFieldName(37), this.GetFieldValue(37));
+                    // company is added only when authNetShipToCompany is not empty. The shipping-address
                     // update further down never sends it.
-                    if (this.cardNumber.F() > 0)
-                        Encoder.s(section, "company", cardNumber2());
-                    Encoder.s(section, GetFieldName(38), GetFieldValue(38));
-                    Encoder.s(section, GetFieldName(40), GetFieldValue(40));
-                    Encoder.s(section, GetFieldName(41), GetFieldValue(41));
-                    Encoder.s(section, GetFieldName(42), GetFieldValue(42));
-                    Encoder.s(section, GetFieldName(43), GetFieldValue(43));
+                    if (this.authNetShipToCompany.GetLength() > 0)
+                        Encoder.WriteElement(section, "company", GetAuthNetShipToCompany());
+                    Encoder.WriteElement(section, GetFieldName(38), GetFieldValue(38));
+                    Encoder.WriteElement(section, GetFieldName(40), GetFieldValue(40));
+                    Encoder.WriteElement(section, GetFieldName(41), GetFieldValue(41));
+                    Encoder.WriteElement(section, GetFieldName(42), GetFieldValue(42));
+                    Encoder.WriteElement(section, GetFieldName(43), GetFieldValue(43));
                     // A standalone shipping-address request wraps the fields in "address". Inside
                     // a full profile they go in "shipToList".
-                    Encoder.s(request, requestType() == shippingAddressRequest ? "address" : "shipToList", section.N());
+                    Encoder.WriteElement(request, GetAuthNetCIMRequestType() == shippingAddressRequest ? "address" : "shipToList", section.GetText());
                 }
                 
-                if (requestType() == profileRequest)
+                if (GetAuthNetCIMRequestType() == profileRequest)
                 {
-                    request.E("\n</profile>\n");
+                    request.Append("\n</profile>\n");
                 }
 
-                if (requestType() < shippingAddressRequest)
+                if (GetAuthNetCIMRequestType() < shippingAddressRequest)
                 { 
-                    Encoder.s(request, "validationMode", FindResponseValue("validationMode"));
+                    Encoder.WriteElement(request, "validationMode", FindExtraFieldValue("validationMode"));
                 }
             }
-            else if (transactionKind() == 1)
+            else if (GetTransactionKind() == 1)
             {
-                if (requestType() == profileRequest)
+                if (GetAuthNetCIMRequestType() == profileRequest)
                 {
-                    request.E("\n<profile>\n");
+                    request.Append("\n<profile>\n");
 
-                    Encoder.s(request, GetFieldName(24), GetFieldValue(24));
-                    Encoder.s(request, GetFieldName(58), GetFieldValue(58));
-                    Encoder.s(request, GetFieldName(33), GetFieldValue(33));
+                    Encoder.WriteElement(request, GetFieldName(24), GetFieldValue(24));
+                    Encoder.WriteElement(request, GetFieldName(58), GetFieldValue(58));
+                    Encoder.WriteElement(request, GetFieldName(33), GetFieldValue(33));
 
-                    Encoder.s(request, GetFieldName(60), GetFieldValue(60));
+                    Encoder.WriteElement(request, GetFieldName(60), GetFieldValue(60));
 
-                    request.E("\n</profile>\n");
+                    request.Append("\n</profile>\n");
                 }
-                else if (requestType() == paymentProfileRequest)
+                else if (GetAuthNetCIMRequestType() == paymentProfileRequest)
                 {
-                    Encoder.s(request, GetFieldName(60), GetFieldValue(60));
+                    Encoder.WriteElement(request, GetFieldName(60), GetFieldValue(60));
 
-                    request.E("\n<paymentProfile>\n");
-                    Encoder.s(request, "customerType", FindResponseValue("customerType"));
-                    section.s();
-                    Encoder.s(section, GetFieldName(25), GetFieldValue(25));
-                    Encoder.s(section, GetFieldName(26), GetFieldValue(26));
-                    Encoder.s(section, GetFieldName(23), GetFieldValue(23));
-                    Encoder.s(section, GetFieldName(27), GetFieldValue(27));
-                    Encoder.s(section, GetFieldName(29), GetFieldValue(29));
-                    Encoder.s(section, GetFieldName(30), GetFieldValue(30));
-                    Encoder.s(section, GetFieldName(31), GetFieldValue(31));
-                    Encoder.s(section, GetFieldName(32), GetFieldValue(32));
-                    Encoder.s(section, GetFieldName(34), GetFieldValue(34));
-                    Encoder.s(section, GetFieldName(35), GetFieldValue(35));
-                    Encoder.s(request, "billTo", section.N());
+                    request.Append("\n<paymentProfile>\n");
+                    Encoder.WriteElement(request, "customerType", FindExtraFieldValue("customerType"));
+                    section.Clear();
+                    Encoder.WriteElement(section, GetFieldName(25), GetFieldValue(25));
+                    Encoder.WriteElement(section, GetFieldName(26), GetFieldValue(26));
+                    Encoder.WriteElement(section, GetFieldName(23), GetFieldValue(23));
+                    Encoder.WriteElement(section, GetFieldName(27), GetFieldValue(27));
+                    Encoder.WriteElement(section, GetFieldName(29), GetFieldValue(29));
+                    Encoder.WriteElement(section, GetFieldName(30), GetFieldValue(30));
+                    Encoder.WriteElement(section, GetFieldName(31), GetFieldValue(31));
+                    Encoder.WriteElement(section, GetFieldName(32), GetFieldValue(32));
+                    Encoder.WriteElement(section, GetFieldName(34), GetFieldValue(34));
+                    Encoder.WriteElement(section, GetFieldName(35), GetFieldValue(35));
+                    Encoder.WriteElement(request, "billTo", section.GetText());
 
-                    request.E("\n<payment>\n");
+                    request.Append("\n<payment>\n");
                     if (HasCardOrBillingData())
                     {
-                        request.E("<bankAccount>\n");
-                        if (bankAccount.GetType() == 0 && bankAccount.GetClass() == 1)
-                            this.Encoder.s(request, GetFieldName(16), "businessChecking");
+                        request.Append("<bankAccount>\n");
+                        if (bankAccount.GetAccountType() == 0 && bankAccount.GetAccountClass() == 1)
+                            this.Encoder.WriteElement(request, GetFieldName(16), "businessChecking");
                         else
-                            this.Encoder.s(request, GetFieldName(16), GetFieldValue(16));
+                            this.Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
                             
-                        this.Encoder.s(request, GetFieldName(13), GetFieldValue(13));
-                        this.Encoder.s(request, GetFieldName(14), GetFieldValue(14));
-                        this.Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-                        this.Encoder.s(request, GetFieldName(63), GetFieldValue(63));
-                        this.Encoder.s(request, GetFieldName(17), GetFieldValue(17));
-                        request.E("\n</bankAccount>\n");
+                        this.Encoder.WriteElement(request, GetFieldName(13), GetFieldValue(13));
+                        this.Encoder.WriteElement(request, GetFieldName(14), GetFieldValue(14));
+                        this.Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+                        this.Encoder.WriteElement(request, GetFieldName(63), GetFieldValue(63));
+                        this.Encoder.WriteElement(request, GetFieldName(17), GetFieldValue(17));
+                        request.Append("\n</bankAccount>\n");
                     }
                     else
                     {
-                        request.E("<creditCard>\n");
-                        this.Encoder.s(request, GetFieldName(4), GetFieldValue(4));
-                        this.Encoder.s(request, GetFieldName(2), this.FormatExpirationDate(2));
-                        this.Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-                        request.E("\n</creditCard>\n");
+                        request.Append("<creditCard>\n");
+                        this.Encoder.WriteElement(request, GetFieldName(4), GetFieldValue(4));
+                        this.Encoder.WriteElement(request, GetFieldName(2), this.FormatExpirationDate(2));
+                        this.Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+                        request.Append("\n</creditCard>\n");
                     }
-                    request.E("</payment>\n");
+                    request.Append("</payment>\n");
 
                     // The stored payment profile id goes inside paymentProfile, which tells the
                     // gateway which entry to update.
-                    Encoder.s(request, "customerPaymentProfileId", this.phone());
+                    Encoder.WriteElement(request, "customerPaymentProfileId", this.GetAuthNetCIMPaymentProfileId());
 
-                    request.E("\n</paymentProfile>\n");
-                    Encoder.s(request, "validationMode", FindResponseValue("validationMode"));
+                    request.Append("\n</paymentProfile>\n");
+                    Encoder.WriteElement(request, "validationMode", FindExtraFieldValue("validationMode"));
                 }
-                else if (requestType() == shippingAddressRequest)
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
                 {
-                    Encoder.s(request, GetFieldName(60), GetFieldValue(60));
+                    Encoder.WriteElement(request, GetFieldName(60), GetFieldValue(60));
 
-                    section.s();
-                    Encoder.s(section, GetFieldName(36), this.GetFieldValue(36));
-                    Encoder.s(section, GetFieldName(37), this.GetFieldValue(37));
-                    Encoder.s(section, GetFieldName(38), GetFieldValue(38));
-                    Encoder.s(section, GetFieldName(40), GetFieldValue(40));
-                    Encoder.s(section, GetFieldName(41), GetFieldValue(41));
-                    Encoder.s(section, GetFieldName(42), GetFieldValue(42));
-                    Encoder.s(section, GetFieldName(43), GetFieldValue(43));
-                    Encoder.s(section, "customerAddressId", cardExpiry2());
-                    Encoder.s(request, requestType() == shippingAddressRequest ? "address" : "shipTo", section.N());
+                    section.Clear();
+                    Encoder.WriteElement(section, GetFieldName(36), this.GetFieldValue(36));
+                    Encoder.WriteElement(section, GetFieldName(37), this.GetFieldValue(37));
+                    Encoder.WriteElement(section, GetFieldName(38), GetFieldValue(38));
+                    Encoder.WriteElement(section, GetFieldName(40), GetFieldValue(40));
+                    Encoder.WriteElement(section, GetFieldName(41), GetFieldValue(41));
+                    Encoder.WriteElement(section, GetFieldName(42), GetFieldValue(42));
+                    Encoder.WriteElement(section, GetFieldName(43), GetFieldValue(43));
+                    Encoder.WriteElement(section, "customerAddressId", GetAuthNetCIMShippingAddressId());
+                    Encoder.WriteElement(request, GetAuthNetCIMRequestType() == shippingAddressRequest ? "address" : "shipTo", section.GetText());
                 }
             }
-            else if (transactionKind() == 2)
+            else if (GetTransactionKind() == 2)
             {
                 // A delete needs only the customer id, plus the payment profile or address id when
                 // one of those is the target.
-                Encoder.s(request, GetFieldName(60), GetFieldValue(60));
+                Encoder.WriteElement(request, GetFieldName(60), GetFieldValue(60));
 
-                if (requestType() == paymentProfileRequest)
+                if (GetAuthNetCIMRequestType() == paymentProfileRequest)
                 {
-                    Encoder.s(request, "customerPaymentProfileId", this.phone());
+                    Encoder.WriteElement(request, "customerPaymentProfileId", this.GetAuthNetCIMPaymentProfileId());
                 }
-                else if (requestType() == shippingAddressRequest)
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
                 {
-                    Encoder.s(request, "customerAddressId", this.cardExpiry2());
+                    Encoder.WriteElement(request, "customerAddressId", this.GetAuthNetCIMShippingAddressId());
                 }
             }
-            else if (transactionKind() == 3)
+            else if (GetTransactionKind() == 3)
             {
-                Encoder.s(request, GetFieldName(60), GetFieldValue(60));
+                Encoder.WriteElement(request, GetFieldName(60), GetFieldValue(60));
 
-                if (requestType() == paymentProfileRequest)
+                if (GetAuthNetCIMRequestType() == paymentProfileRequest)
                 {
-                    Encoder.s(request, "customerPaymentProfileId", this.phone());
+                    Encoder.WriteElement(request, "customerPaymentProfileId", this.GetAuthNetCIMPaymentProfileId());
                 }
-                else if (requestType() == shippingAddressRequest)
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
                 {
-                    Encoder.s(request, "customerAddressId", this.cardExpiry2());
+                    Encoder.WriteElement(request, "customerAddressId", this.GetAuthNetCIMShippingAddressId());
                 }
             }
 
-            request.E("</");
-            request.E(requestName.N());
-            request.E(">");
+            request.Append("</");
+            request.Append(requestName.GetText());
+            request.Append(">");
 
-            this.xA("text/xml");
-            xU(request.M());
+            this.SetRequestContentType("text/xml");
+            SetRequestBody(request.GetText());
 
             try
             {
                 // The reply text is stored whether the call succeeds or throws. This keeps the raw
                 // reply readable after a gateway error, and the exception is then rethrown.
                 RunGatewayCall();
-                SetSlashDelimitedField(response.GetQuantity());
+                SetSlashDelimitedField(response.GetData());
             }
             catch (CodedException ex)
             {
-                SetSlashDelimitedField(response.GetQuantity());
+                SetSlashDelimitedField(response.GetData());
                 throw ex;
             }
 
             // After a create, the new ids are stored so later update, delete or read calls can
             // address the same entries. For a full profile, only the first id in each list is
             // kept.
-            if (transactionKind() == 0)
+            if (GetTransactionKind() == 0)
             {
-                if (requestType() == profileRequest)
+                if (GetAuthNetCIMRequestType() == profileRequest)
                 {
                     ParseCustomerProfileResponse();
-                    phone(TryGetProperty("/[1]/customerPaymentProfileIdList/[1]"));
-                    cardExpiry2(TryGetProperty("/[1]/customerShippingAddressIdList/[1]"));
+                    SetAuthNetCIMPaymentProfileId(TryGetProperty("/[1]/customerPaymentProfileIdList/[1]"));
+                    SetAuthNetCIMShippingAddressId(TryGetProperty("/[1]/customerShippingAddressIdList/[1]"));
                 }
-                else if (requestType() == paymentProfileRequest)
+                else if (GetAuthNetCIMRequestType() == paymentProfileRequest)
                 {
-                    phone(TryGetProperty("/[1]/customerPaymentProfileId"));
+                    SetAuthNetCIMPaymentProfileId(TryGetProperty("/[1]/customerPaymentProfileId"));
                 }
-                else if (requestType() == shippingAddressRequest)
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
                 {
-                    cardExpiry2(TryGetProperty("/[1]/customerAddressId"));
+                    SetAuthNetCIMShippingAddressId(TryGetProperty("/[1]/customerAddressId"));
                 }
             }
-            else if (transactionKind() == 3)
+            else if (GetTransactionKind() == 3)
             {
-                if (requestType() == profileRequest)
+                if (GetAuthNetCIMRequestType() == profileRequest)
                 {
                 // The list counts have to be read before loading entries, because
                 // LoadPaymentProfile and LoadShippingAddress check their indexes against those
@@ -514,11 +514,11 @@ namespace PaymentGateway
                     LoadPaymentProfile("/getCustomerProfileResponse/profile/paymentProfiles");
                     LoadShippingAddress("/getCustomerProfileResponse/profile/shipToList");
                 }
-                else if (requestType() == paymentProfileRequest)
+                else if (GetAuthNetCIMRequestType() == paymentProfileRequest)
                 {
                     LoadPaymentProfile("/getCustomerPaymentProfileResponse/paymentProfile");
                 }
-                else if (requestType() == shippingAddressRequest)
+                else if (GetAuthNetCIMRequestType() == shippingAddressRequest)
                 {
                     LoadShippingAddress("/getCustomerShippingAddressResponse/address");
                 }
@@ -541,7 +541,7 @@ namespace PaymentGateway
             try
             {
                 parser.SetBuildTree(true);
-                parser.WriteString(response.GetQuantity());
+                parser.WriteString(response.GetData());
 
                 bool isError;
                 TextBuffer paymentPath;
@@ -549,61 +549,61 @@ namespace PaymentGateway
                 // A zero result from E means the reply category matched "Error". In that case the
                 // response code and text are copied into the price and tax-rate fields, and no
                 // counts are read.
-                isError = E(response.GetCategory(), "Error") == 0;
+                isError = CompareIgnoreCase(response.GetCode(), "Error") == 0;
                 if (isError == true)
                 {
                     // On an error reply, the URL value goes into the tax rate and the code goes
                     // into the price. This is the same pair that BuildEngineDocRequest clears on
                     // approval.
-                    response.SetTaxRate(response.GetUrl());
-                    response.SetPrice(response.GetCode());
+                    response.SetErrorText(response.GetText());
+                    response.SetErrorCode(response.GetApprovalCode());
                 }
-                else if (transactionKind() == 0)
+                else if (GetTransactionKind() == 0)
                 {
-                    // After a create, the id-list lengths become the stored counts: recurringCount
-                    // for payment profiles and submitMode for shipping addresses.
+                    // After a create, the id-list lengths become the stored counts: AuthNetCIMPaymentProfileCount
+                    // for payment profiles and AuthNetCIMShippingAddressCount for shipping addresses.
                     // LoadPaymentProfile and LoadShippingAddress later check their indexes against
                     // these counts.
                     parser.ValidatePath("/createCustomerProfileResponse/customerPaymentProfileIdList");
-                    this.recurringCount(parser.GetCurrentLength());
+                    this.SetAuthNetCIMPaymentProfileCount(parser.GetCurrentLength());
 
                     parser.ValidatePath("/createCustomerProfileResponse/customerShippingAddressIdList");
-                    this.submitMode(parser.GetCurrentLength());
+                    this.SetAuthNetCIMShippingAddressCount(parser.GetCurrentLength());
                 }
-                else if (transactionKind() == 3)
+                else if (GetTransactionKind() == 3)
                 {
                     paymentPath = new TextBuffer();
-                    paymentPath.w("/getCustomerProfileResponse/profile/paymentProfiles[");
-                    paymentPath.p(this.paymentProfileIndex + 1);
-                    paymentPath.E("]");
+                    paymentPath.Set("/getCustomerProfileResponse/profile/paymentProfiles[");
+                    paymentPath.Append(this.authNetCIMPaymentProfileCount + 1);
+                    paymentPath.Append("]");
                     // Probes paymentProfiles[1], [2], … until one is missing, so
-                    // paymentProfileIndex ends as the number of consecutive payment profiles in
+                    // authNetCIMPaymentProfileCount ends as the number of consecutive payment profiles in
                     // the reply. It starts from the 0 set in BuildCustomerProfileRequest, so a
                     // profile with no payment profiles leaves it at 0.
-                    while (parser.HasNode(paymentPath.N()))
+                    while (parser.HasNode(paymentPath.GetText()))
                     {
-                        this.paymentProfileIndex++;
+                        this.authNetCIMPaymentProfileCount++;
                         // Drops the last two characters of the path so the next index can go in
                         // their place. With a one-digit index, "…paymentProfiles[1]" becomes
                         // "…paymentProfiles[", and then "2]" is added to probe the next node.
-                        paymentPath.a(0, paymentPath.F() - 2);
-                        paymentPath.p(this.paymentProfileIndex + 1);
-                        paymentPath.E("]");
+                        paymentPath.Slice(0, paymentPath.GetLength() - 2);
+                        paymentPath.Append(this.authNetCIMPaymentProfileCount + 1);
+                        paymentPath.Append("]");
                     }
 
                     shipToPath = new TextBuffer();
-                    shipToPath.w("/getCustomerProfileResponse/profile/shipToList[");
-                    shipToPath.p(this.shipToIndex + 1);
-                    shipToPath.E("]");
+                    shipToPath.Set("/getCustomerProfileResponse/profile/shipToList[");
+                    shipToPath.Append(this.authNetCIMShippingAddressCount + 1);
+                    shipToPath.Append("]");
                     // Counts shipToList entries the same way as the payment profiles, starting
-                    // from the shipToIndex of 0 set before the request. A gap in the numbering
+                    // from the authNetCIMShippingAddressCount of 0 set before the request. A gap in the numbering
                     // stops the count at the first missing index.
-                    while (parser.HasNode(shipToPath.N()))
+                    while (parser.HasNode(shipToPath.GetText()))
                     {
-                        this.shipToIndex++;
-                        shipToPath.a(0, shipToPath.F() - 2);
-                        shipToPath.p(this.shipToIndex + 1);
-                        shipToPath.E("]");
+                        this.authNetCIMShippingAddressCount++;
+                        shipToPath.Slice(0, shipToPath.GetLength() - 2);
+                        shipToPath.Append(this.authNetCIMShippingAddressCount + 1);
+                        shipToPath.Append("]");
                     }
                 }
             }
@@ -618,7 +618,7 @@ namespace PaymentGateway
 
         /// <summary>
         /// Loads one stored payment profile from the last reply into the customer and bank-account
-        /// fields. It also stores the profile id through phone(). It returns 0 whether or not
+        /// fields. It also stores the profile id through SetAuthNetCIMPaymentProfileId(). It returns 0 whether or not
         /// anything was loaded.
         /// </summary>
         private int LoadPaymentProfile( string basePath )
@@ -628,14 +628,14 @@ namespace PaymentGateway
             // Only a whole-profile read (request type 0) returns a list, so only then must an
             // entry be chosen. With a count of 0 this returns quietly and leaves the stored
             // customer fields as they were.
-            if (requestType() == 0)
+            if (GetAuthNetCIMRequestType() == 0)
             {
-                if (recurringCount() <= 0)
+                if (GetAuthNetCIMPaymentProfileCount() <= 0)
                     return 0;
 
                 // The index is 1-based and must lie between 1 and the count inclusive. For
                 // example, with 3 profiles, indexes 1 to 3 pass, and 0 or 4 raise 593.
-                if (version() < 1 || version() > recurringCount())
+                if (GetAuthNetCIMPaymentProfileIndex() < 1 || GetAuthNetCIMPaymentProfileIndex() > GetAuthNetCIMPaymentProfileCount())
                     throw new CodedException(593, "AuthNetCIMPaymentProfileIndex must be greater than 0 and less than or equal to AuthNetCIMPaymentProfileCount.");
             }
             
@@ -647,71 +647,71 @@ namespace PaymentGateway
             // when the new reply omits them.
             this.customer.ClearFields();
 
-            profilePath.w(basePath);
+            profilePath.Set(basePath);
             // A list reply needs an XPath-style position such as "paymentProfiles[2]". A
             // single-profile reply is addressed directly through basePath.
-            if (requestType() == 0)
+            if (GetAuthNetCIMRequestType() == 0)
             {
-                profilePath.E("[");
-                profilePath.p(this.version());
-                profilePath.E("]");
+                profilePath.Append("[");
+                profilePath.Append(this.GetAuthNetCIMPaymentProfileIndex());
+                profilePath.Append("]");
             }
             // The trailing slash lets each child name be appended straight onto the path. For
             // example, "…paymentProfiles[2]/" plus "customerPaymentProfileId".
-            profilePath.E("/");
-            this.ParseXmlFieldsWithOffset(base.RecordFieldPaths, response.GetQuantity(), profilePath.N(), 20);
+            profilePath.Append("/");
+            this.ParseXmlFieldsWithOffset(base.RecordFieldPaths, response.GetData(), profilePath.GetText(), 20);
 
-            path.w(profilePath.N());
-            path.E("customerPaymentProfileId");
-            phone(TryGetProperty(path.N()));
+            path.Set(profilePath.GetText());
+            path.Append("customerPaymentProfileId");
+            SetAuthNetCIMPaymentProfileId(TryGetProperty(path.GetText()));
 
             // The bank account is reset before reading. If the reply is a card profile with no
             // bankAccount node, the bank fields then stay empty.
             bankAccount.Reset();
-            path.w(profilePath.N());
-            path.E("payment/bankAccount/accountType");
-            accountType.w(TryGetProperty(path.N()));
+            path.Set(profilePath.GetText());
+            path.Append("payment/bankAccount/accountType");
+            accountType.Set(TryGetProperty(path.GetText()));
             // The account type is set only when the reply text matches one of the two known
             // entries. Any other value leaves the type as Reset left it.
-            if (accountType.d(base.AccountTypes.N(0)) == true)
-                this.bankAccount.SetType(0);
-            else if (accountType.d(base.AccountTypes.N(1)) == true)
-                this.bankAccount.SetType(1);
+            if (accountType.EqualsText(base.AccountTypes.GetItemText(0)) == true)
+                this.bankAccount.SetAccountType(0);
+            else if (accountType.EqualsText(base.AccountTypes.GetItemText(1)) == true)
+                this.bankAccount.SetAccountType(1);
 
-            path.w(profilePath.N());
-            path.E("payment/bankAccount/routingNumber");
-            bankAccount.SetLabel(TryGetProperty(path.N()));
-            path.w(profilePath.N());
-            path.E("payment/bankAccount/accountNumber");
-            bankAccount.SetCode(TryGetProperty(path.N()));
-            path.w(profilePath.N());
-            path.E("payment/bankAccount/nameOnAccount");
-            bankAccount.SetName(TryGetProperty(path.N()));
-            path.w(profilePath.N());
-            path.E("payment/bankAccount/bankName");
-            bankAccount.SetReference(TryGetProperty(path.N()));
+            path.Set(profilePath.GetText());
+            path.Append("payment/bankAccount/routingNumber");
+            bankAccount.SetRoutingNumber(TryGetProperty(path.GetText()));
+            path.Set(profilePath.GetText());
+            path.Append("payment/bankAccount/accountNumber");
+            bankAccount.SetAccountNumber(TryGetProperty(path.GetText()));
+            path.Set(profilePath.GetText());
+            path.Append("payment/bankAccount/nameOnAccount");
+            bankAccount.SetAccountHolderName(TryGetProperty(path.GetText()));
+            path.Set(profilePath.GetText());
+            path.Append("payment/bankAccount/bankName");
+            bankAccount.SetBankName(TryGetProperty(path.GetText()));
 
             return result;
         }
         
         /// <summary>
-        /// Loads one shipping address from the last reply into addressFields and stores its id
-        /// through cardExpiry2(). It follows the same index rules as LoadPaymentProfile.
+        /// Loads one shipping address from the last reply into shippingInfo and stores its id
+        /// through SetAuthNetCIMShippingAddressId(). It follows the same index rules as LoadPaymentProfile.
         /// </summary>
         private int LoadShippingAddress( string basePath )
         {
             int result = 0;
 
-            if (requestType() == 0)
+            if (GetAuthNetCIMRequestType() == 0)
             {
                 // A zero count means the profile has no addresses. The method returns before
-                // touching addressFields, so they keep their earlier values.
-                if (submitMode() <= 0)
+                // touching shippingInfo, so they keep their earlier values.
+                if (GetAuthNetCIMShippingAddressCount() <= 0)
                     return 0;
 
                 // The index is 1-based and checked against the stored address count. For example,
                 // with 2 addresses, only 1 and 2 are accepted.
-                if (maxAttempts() < 1 || maxAttempts() > submitMode())
+                if (GetAuthNetCIMShippingAddressIndex() < 1 || GetAuthNetCIMShippingAddressIndex() > GetAuthNetCIMShippingAddressCount())
                     throw new CodedException(593, "AuthNetCIMShippingAddressIndex must be greater than 0 and less than or equal to AuthNetCIMShippingAddressCount.");
             }
             
@@ -719,52 +719,52 @@ namespace PaymentGateway
             TextBuffer path = new TextBuffer();
             // Address fields are reset so an address missing from the reply cannot leave old
             // values behind.
-            this.addressFields.Reset();
+            this.shippingInfo.Reset();
 
-            addressPath.w(basePath);
-            if (requestType() == 0)
+            addressPath.Set(basePath);
+            if (GetAuthNetCIMRequestType() == 0)
             {
-                addressPath.E("[");
-                addressPath.p(this.maxAttempts());
-                addressPath.E("]");
+                addressPath.Append("[");
+                addressPath.Append(this.GetAuthNetCIMShippingAddressIndex());
+                addressPath.Append("]");
             }
-            addressPath.E("/");
+            addressPath.Append("/");
 
-            path.w(addressPath.N());
-            path.E("customerShippingAddressId");
-            this.cardExpiry2(TryGetProperty(path.N()));
+            path.Set(addressPath.GetText());
+            path.Append("customerShippingAddressId");
+            this.SetAuthNetCIMShippingAddressId(TryGetProperty(path.GetText()));
 
-            path.w(addressPath.N());
-            path.E("firstName");
-            addressFields.SetFirstName(TryGetProperty(path.N()));
+            path.Set(addressPath.GetText());
+            path.Append("firstName");
+            shippingInfo.SetFirstName(TryGetProperty(path.GetText()));
 
-            path.w(addressPath.N());
-            path.E("lastName");
-            addressFields.SetLastName(TryGetProperty(path.N()));
+            path.Set(addressPath.GetText());
+            path.Append("lastName");
+            shippingInfo.SetLastName(TryGetProperty(path.GetText()));
 
-            path.w(addressPath.N());
-            path.E("address");
-            addressFields.SetAddress(TryGetProperty(path.N()));
+            path.Set(addressPath.GetText());
+            path.Append("address");
+            shippingInfo.SetAddress(TryGetProperty(path.GetText()));
 
-            path.w(addressPath.N());
-            path.E("city");
-            addressFields.SetState(TryGetProperty(path.N()));
+            path.Set(addressPath.GetText());
+            path.Append("city");
+            shippingInfo.SetCity(TryGetProperty(path.GetText()));
 
-            path.w(addressPath.N());
-            path.E("state");
-            addressFields.SetZip(TryGetProperty(path.N()));
+            path.Set(addressPath.GetText());
+            path.Append("state");
+            shippingInfo.SetState(TryGetProperty(path.GetText()));
 
-            path.w(addressPath.N());
-            path.E("zip");
-            addressFields.SetCountry(TryGetProperty(path.N()));
+            path.Set(addressPath.GetText());
+            path.Append("zip");
+            shippingInfo.SetZip(TryGetProperty(path.GetText()));
 
-            path.w(addressPath.N());
-            path.E("country");
-            addressFields.SetPhone(TryGetProperty(path.N()));
+            path.Set(addressPath.GetText());
+            path.Append("country");
+            shippingInfo.SetCountry(TryGetProperty(path.GetText()));
 
-            path.w(addressPath.N());
-            path.E("phoneNumber");
-            addressFields.SetNotes(TryGetProperty(path.N()));
+            path.Set(addressPath.GetText());
+            path.Append("phoneNumber");
+            shippingInfo.SetPhone(TryGetProperty(path.GetText()));
 
             return result;
         }
@@ -775,39 +775,39 @@ namespace PaymentGateway
 
             // Kinds 1 and 2 use the recurring-billing field names. Every other kind sends a
             // purchase with the recurring flag set.
-            if (transactionKind() == 1 || transactionKind() == 2)
+            if (GetTransactionKind() == 1 || GetTransactionKind() == 2)
             {
-                u("merchantId", GetFieldValue(0));
-                u("passCode", GetFieldValue(1));
-                u("Amount", GetFieldValue(46));
-                u("serviceVersion", "1.0");
+                AddFormField("merchantId", GetFieldValue(0));
+                AddFormField("passCode", GetFieldValue(1));
+                AddFormField("Amount", GetFieldValue(46));
+                AddFormField("serviceVersion", "1.0");
                 // The endpoint is switched only when it is still the transaction-processing URL.
                 // Any other configured URL is kept as it is.
-                if (b(GetMerchantId(), "https://www.beanstream.com/scripts/process_transaction.asp") == 0)
+                if (CompareOrdinal(GetMerchantId(), "https://www.beanstream.com/scripts/process_transaction.asp") == 0)
                     base.SetMerchantId("https://www.beanstream.com/scripts/recurring_billing.asp");
             }
             else
             {
-                u("merchant_id", GetFieldValue(0));
-				u("username", cardCode());
-				u("password", GetFieldValue(1));
-                u("trnAmount", GetFieldValue(46));
-                u("trnType", "P");
-                u("trnRecurring", this.FormatBooleanField(true));
+                AddFormField("merchant_id", GetFieldValue(0));
+				AddFormField("username", GetBeanstreamUsername());
+				AddFormField("password", GetFieldValue(1));
+                AddFormField("trnAmount", GetFieldValue(46));
+                AddFormField("trnType", "P");
+                AddFormField("trnRecurring", this.FormatBooleanField(true));
             }
 
             RunFallbackCall();
 
             // The recurring-billing reply is parsed as XML into account id, code and message. Any
             // other reply goes through the primary-field parser.
-            if (transactionKind() == 1 || transactionKind() == 2)
+            if (GetTransactionKind() == 1 || GetTransactionKind() == 2)
             {
                 try
                 {
-                    SetSlashDelimitedField(response.GetQuantity());
-                    response.SetCommodity(GetProperty("/response/accountId"));
-                    response.SetCategory(GetProperty("/response/code"));
-                    response.SetUrl(GetProperty("/response/message"));
+                    SetSlashDelimitedField(response.GetData());
+                    response.SetSubscriptionId(GetProperty("/response/accountId"));
+                    response.SetCode(GetProperty("/response/code"));
+                    response.SetText(GetProperty("/response/message"));
                     UpdateOverrideFlag();
                 }
                 catch (CodedException)
@@ -818,7 +818,7 @@ namespace PaymentGateway
             }
             else
             {
-                this.SetPrimaryField(response.GetQuantity());
+                this.SetPrimaryField(response.GetData());
                 response.WriteFields();
             }
             return result;
@@ -829,33 +829,33 @@ namespace PaymentGateway
             int result = 0;
             TextBuffer request = new TextBuffer();
 
-            request.E("<?xml version=\"1.0\" encoding=\"UTF-8\" ?> \n");
+            request.Append("<?xml version=\"1.0\" encoding=\"UTF-8\" ?> \n");
 
-            request.E("<EngineDocList>\n");
-            request.E("  <DocVersion DataType=\"String\">1.0</DocVersion>\n");
-            request.E("  <EngineDoc>\n");
-            request.E("    <ContentType DataType=\"String\">OrderFormDoc</ContentType>\n");
-            request.E("    <User>");
+            request.Append("<EngineDocList>\n");
+            request.Append("  <DocVersion DataType=\"String\">1.0</DocVersion>\n");
+            request.Append("  <EngineDoc>\n");
+            request.Append("    <ContentType DataType=\"String\">OrderFormDoc</ContentType>\n");
+            request.Append("    <User>");
             this.AppendXmlElement(request, "Alias", GetMerchantAlias(), "String");
             this.AppendXmlElement(request, "ClientId", GetTerminalId(), "S32");
             this.AppendXmlElement(request, GetFieldName(0), GetFieldValue(0), "String");
             this.AppendXmlElement(request, GetFieldName(1), GetFieldValue(1), "String");
-            request.E("    </User>\n");
-            request.E("    <Instructions>\n");
-            request.E("      <Pipeline DataType=\"String\">Payment</Pipeline>\n");
-            request.E("    </Instructions>\n");
-            request.E("    <OrderFormDoc>\n");
+            request.Append("    </User>\n");
+            request.Append("    <Instructions>\n");
+            request.Append("      <Pipeline DataType=\"String\">Payment</Pipeline>\n");
+            request.Append("    </Instructions>\n");
+            request.Append("    <OrderFormDoc>\n");
 
             TextBuffer mode = new TextBuffer();
-            mode.w(this.GetFieldValue(62));
+            mode.Set(this.GetFieldValue(62));
             TextBuffer startDate;
             // A stored "Mode" response value, when not empty, takes precedence over field 62.
-            if (this.x(FindResponseValue("Mode")) > 0)
-                mode.w(this.FindResponseValue("Mode"));
-            this.AppendXmlElement(request, GetFieldName(62), mode.N(), "String");
+            if (this.LengthOf(FindExtraFieldValue("Mode")) > 0)
+                mode.Set(this.FindExtraFieldValue("Mode"));
+            this.AppendXmlElement(request, GetFieldName(62), mode.GetText(), "String");
             // Kind 2 sends only the id from field 60 and no consumer block. Every other kind sends
             // field 56 and the full consumer details.
-            if (transactionKind() == 2)
+            if (GetTransactionKind() == 2)
             {
                 this.AppendXmlElement(request, GetFieldName(60), GetFieldValue(60), "String");
             }
@@ -863,14 +863,14 @@ namespace PaymentGateway
             {
                 this.AppendXmlElement(request, GetFieldName(56), GetFieldValue(56), "String");
 
-                request.E("      <Consumer>\n");
+                request.Append("      <Consumer>\n");
                 this.AppendXmlElement(request, GetFieldName(33), GetFieldValue(33), "String");
-                request.E("        <PaymentMech>\n");
-                request.E("          <Type DataType=\"String\">CreditCard</Type>\n");
-                request.E("          <CreditCard>\n");
-                // When J() is false, fields 9 and 10 are sent in place of the card number, expiry
+                request.Append("        <PaymentMech>\n");
+                request.Append("          <Type DataType=\"String\">CreditCard</Type>\n");
+                request.Append("          <CreditCard>\n");
+                // When IsKeyed() is false, fields 9 and 10 are sent in place of the card number, expiry
                 // and related fields.
-                if (((CardCore)card).J() == false)
+                if (card.IsKeyed() == false)
                 {
                     this.AppendXmlElement(request, GetFieldName(9), GetFieldValue(9), "String");
                     this.AppendXmlElement(request, GetFieldName(10), GetFieldValue(10), "String");
@@ -882,32 +882,32 @@ namespace PaymentGateway
                     this.AppendXmlElement(request, GetFieldName(6), GetFieldValue(6), "String");
                     this.AppendXmlElement(request, GetFieldName(5), GetFieldValue(5), "String");
                     this.AppendXmlElement(request, GetFieldName(8), this.GetFieldValue(8), "S32");
-                    this.AppendXmlElement(request, "IssueNum", this.merchantCode(), "String");
+                    this.AppendXmlElement(request, "IssueNum", this.GetCardIssueNumber(), "String");
                 }
                 // StartDate is sent only when both parts are set, joined as "first/second".
-                if (this.x(this.referenceCode()) > 0 && this.x(this.processorId()) > 0)
+                if (this.LengthOf(this.GetCardStartMonth()) > 0 && this.LengthOf(this.GetCardStartYear()) > 0)
                 {
                     startDate = new TextBuffer();
-                    startDate.w(this.referenceCode());
-                    startDate.E("/");
-                    startDate.E(this.processorId());
-                    this.AppendXmlElement(request, "StartDate", startDate.N(), "StartDate");
+                    startDate.Set(this.GetCardStartMonth());
+                    startDate.Append("/");
+                    startDate.Append(this.GetCardStartYear());
+                    this.AppendXmlElement(request, "StartDate", startDate.GetText(), "StartDate");
                 }
-                request.E("          </CreditCard>\n");
-                request.E("        </PaymentMech>\n");
+                request.Append("          </CreditCard>\n");
+                request.Append("        </PaymentMech>\n");
                 // The bill-to block is written when either its location or its address has data.
                 // Within it, Address is added only when its own fields are not empty.
                 if (!this.IsBillToLocationEmpty() || !this.IsBillToAddressEmpty())
                 {
-                    request.E("        <BillTo>\n");
-                    request.E("          <Location>\n");
+                    request.Append("        <BillTo>\n");
+                    request.Append("          <Location>\n");
                     this.AppendXmlElement(request, GetFieldName(33), GetFieldValue(33), "String");
                     this.AppendXmlElement(request, GetFieldName(24), GetFieldValue(24), "String");
                     this.AppendXmlElement(request, GetFieldName(35), GetFieldValue(35), "String");
                     this.AppendXmlElement(request, GetFieldName(34), GetFieldValue(34), "String");
                     if (!this.IsBillToAddressEmpty())
                     {
-                        request.E("            <Address>\n");
+                        request.Append("            <Address>\n");
                         this.AppendXmlElement(request, GetFieldName(27), GetFieldValue(27), "String");
                         this.AppendXmlElement(request, GetFieldName(28), GetFieldValue(28), "String");
                         this.AppendXmlElement(request, GetFieldName(31), GetFieldValue(31), "String");
@@ -917,22 +917,22 @@ namespace PaymentGateway
                         this.AppendXmlElement(request, GetFieldName(26), GetFieldValue(26), "String");
                         this.AppendXmlElement(request, GetFieldName(7), GetFieldValue(7), "String");
                         this.AppendXmlElement(request, GetFieldName(32), GetFieldValue(32), "String");
-                        request.E("            </Address>\n");
+                        request.Append("            </Address>\n");
                     }
-                    request.E("          </Location>\n");
-                    request.E("        </BillTo>\n");
+                    request.Append("          </Location>\n");
+                    request.Append("        </BillTo>\n");
                 }
                 // Ship-to follows the same rule: an empty location and an empty address leave out
                 // the whole element.
                 if (!this.IsShipToLocationEmpty() || !this.IsShipToAddressEmpty())
                 {
-                    request.E("        <ShipTo>\n");
-                    request.E("          <Location>\n");
+                    request.Append("        <ShipTo>\n");
+                    request.Append("          <Location>\n");
                     this.AppendXmlElement(request, GetFieldName(44), GetFieldValue(44), "String");
                     this.AppendXmlElement(request, GetFieldName(45), GetFieldValue(45), "String");
                     if (!this.IsShipToAddressEmpty())
                     {
-                        request.E("            <Address>\n");
+                        request.Append("            <Address>\n");
                         this.AppendXmlElement(request, GetFieldName(38), GetFieldValue(38), "String");
                         this.AppendXmlElement(request, GetFieldName(39), GetFieldValue(39), "String");
                         this.AppendXmlElement(request, GetFieldName(42), GetFieldValue(42), "String");
@@ -941,33 +941,33 @@ namespace PaymentGateway
                         this.AppendXmlElement(request, GetFieldName(36), GetFieldValue(36), "String");
                         this.AppendXmlElement(request, GetFieldName(37), GetFieldValue(37), "String");
                         this.AppendXmlElement(request, GetFieldName(43), GetFieldValue(43), "String");
-                        request.E("            </Address>\n");
+                        request.Append("            </Address>\n");
                     }
-                    request.E("          </Location>\n");
-                    request.E("        </ShipTo>\n");
+                    request.Append("          </Location>\n");
+                    request.Append("        </ShipTo>\n");
                 }
-                request.E("      </Consumer>\n");
+                request.Append("      </Consumer>\n");
             }
-            request.E("      <PbOrder>\n");
+            request.Append("      <PbOrder>\n");
             this.AppendXmlElement(request, GetFieldName(47), GetFieldValue(47), "String");
             this.AppendXmlElement(request, GetFieldName(48), GetFieldValue(48), "S32");
             this.AppendXmlElement(request, GetFieldName(50), GetFieldValue(50), "DateTime");
             this.AppendXmlElement(request, GetFieldName(49), GetFieldValue(49), "S32");
-            request.E("      </PbOrder>\n");
-            request.E("      <Transaction>\n");
+            request.Append("      </PbOrder>\n");
+            request.Append("      <Transaction>\n");
             this.AppendXmlElement(request, GetFieldName(59), GetFieldValue(59), "String");
             this.AppendXmlElement(request, GetFieldName(54), GetFieldValue(54), "String");
-            // A stored merchantName value, when not empty, is used as CardholderPresentCode.
-            // Otherwise the code is 14 when J() is true, or 1 otherwise. The else branch sends
-            // merchantName whether or not it is empty, and AppendXmlElement then leaves out an
+            // A stored cardholderPresentCode value, when not empty, is used as CardholderPresentCode.
+            // Otherwise the code is 14 when IsKeyed() is true, or 1 otherwise. The else branch sends
+            // cardholderPresentCode whether or not it is empty, and AppendXmlElement then leaves out an
             // empty value.
             if (this.IsNothingToSend())
             {
-                if (this.x(this.merchantName()) > 0)
+                if (this.LengthOf(this.GetCardholderPresentCode()) > 0)
                 {
-                    this.AppendXmlElement(request, "CardholderPresentCode", merchantName(), "S32");
+                    this.AppendXmlElement(request, "CardholderPresentCode", GetCardholderPresentCode(), "S32");
                 }
-                else if (((CardCore)card).J() == true)
+                else if (card.IsKeyed() == true)
                 {
                     this.AppendXmlElement(request, "CardholderPresentCode", "14", "S32");
                 }
@@ -978,33 +978,33 @@ namespace PaymentGateway
             }
             else
             {
-                this.AppendXmlElement(request, "CardholderPresentCode", merchantName(), "S32");
+                this.AppendXmlElement(request, "CardholderPresentCode", GetCardholderPresentCode(), "S32");
             }
 
-            // The amount is sent only when accountNumber is not empty.
-            if (this.x(this.accountNumber()) > 0)
+            // The amount is sent only when transactionAmount is not empty.
+            if (this.LengthOf(this.GetTransactionAmount()) > 0)
             {
-                request.E("        <CurrentTotals>\n");
-                request.E("          <Totals>\n");
+                request.Append("        <CurrentTotals>\n");
+                request.Append("          <Totals>\n");
                 this.AppendXmlElement(request, GetFieldName(46), GetFieldValue(46), "Money");
-                request.E("          </Totals>\n");
-                request.E("        </CurrentTotals>\n");
+                request.Append("          </Totals>\n");
+                request.Append("        </CurrentTotals>\n");
             }
-            request.E("      </Transaction>\n");
-            request.E("    </OrderFormDoc>\n");
-            request.E("  </EngineDoc>\n");
-            request.E("</EngineDocList>\n");
+            request.Append("      </Transaction>\n");
+            request.Append("    </OrderFormDoc>\n");
+            request.Append("  </EngineDoc>\n");
+            request.Append("</EngineDocList>\n");
 
-            this.xU(request.M());
+            this.SetRequestBody(request.GetText());
             this.RunGatewayCall();
-            this.SetSlashDelimitedField(response.GetQuantity());
+            this.SetSlashDelimitedField(response.GetData());
           
             // A reply of code "1" with text "Approved." clears price and tax rate, so a success
             // leaves no error values behind.
-            if (response.Price.K("1") && response.TaxRate.K("Approved."))
+            if (response.ErrorCode.EqualsText("1") && response.ErrorText.EqualsText("Approved."))
             {
-                response.SetPrice("");
-                response.SetTaxRate("");
+                response.SetErrorCode("");
+                response.SetErrorText("");
             }
             
             return result;
@@ -1016,30 +1016,30 @@ namespace PaymentGateway
 
             // An empty value adds nothing at all, not even an empty element, so every optional
             // field can be passed without checking it first.
-            if (this.x(value) == 0)
+            if (this.LengthOf(value) == 0)
                 return result;
             
             TextBuffer element = new TextBuffer();
-            element.w("<");
-            element.E(name);
-            element.E(" DataType=\"");
-            element.E(dataType);
+            element.Set("<");
+            element.Append(name);
+            element.Append(" DataType=\"");
+            element.Append(dataType);
             
             // Only Money elements carry a Currency attribute. It falls back to the fixed code
             // "840" when no currency code is set.
-            if (b(dataType, "Money") == 0)
+            if (CompareOrdinal(dataType, "Money") == 0)
             {
-                element.E("\" Currency=\"");
-                element.E(this.x(this.GetCurrencyCode()) == 0 ? "840" : this.GetCurrencyCode());
+                element.Append("\" Currency=\"");
+                element.Append(this.LengthOf(this.GetCurrencyCode()) == 0 ? "840" : this.GetCurrencyCode());
             }
 
-            element.E("\">");
+            element.Append("\">");
             // The value is added as given, with no escaping.
-            element.E(value);
-            element.E("</");
-            element.E(name);
-            element.E(">\n");
-            target.E(element.N());
+            element.Append(value);
+            element.Append("</");
+            element.Append(name);
+            element.Append(">\n");
+            target.Append(element.GetText());
             return result;
         }
         
@@ -1049,40 +1049,40 @@ namespace PaymentGateway
         /// </summary>
         private bool IsBillToAddressEmpty()
         {
-            return (this.x(GetFieldValue(27)) == 0
-                && this.x(GetFieldValue(28)) == 0
-                && this.x(GetFieldValue(31)) == 0
-                && this.x(GetFieldValue(29)) == 0
-                && this.x(GetFieldValue(30)) == 0
-                && this.x(GetFieldValue(25)) == 0
-                && this.x(GetFieldValue(26)) == 0
-                && this.x(GetFieldValue(7)) == 0
-                && this.x(GetFieldValue(32)) == 0);
+            return (this.LengthOf(GetFieldValue(27)) == 0
+                && this.LengthOf(GetFieldValue(28)) == 0
+                && this.LengthOf(GetFieldValue(31)) == 0
+                && this.LengthOf(GetFieldValue(29)) == 0
+                && this.LengthOf(GetFieldValue(30)) == 0
+                && this.LengthOf(GetFieldValue(25)) == 0
+                && this.LengthOf(GetFieldValue(26)) == 0
+                && this.LengthOf(GetFieldValue(7)) == 0
+                && this.LengthOf(GetFieldValue(32)) == 0);
         }
         
         private bool IsBillToLocationEmpty()
         {
-            return (this.x(GetFieldValue(33)) == 0
-                    && this.x(GetFieldValue(24)) == 0
-                    && this.x(GetFieldValue(35)) == 0
-                    && this.x(GetFieldValue(34)) == 0);
+            return (this.LengthOf(GetFieldValue(33)) == 0
+                    && this.LengthOf(GetFieldValue(24)) == 0
+                    && this.LengthOf(GetFieldValue(35)) == 0
+                    && this.LengthOf(GetFieldValue(34)) == 0);
         }
         
         private bool IsShipToAddressEmpty()
         {
-            return (this.x(GetFieldValue(38)) == 0
-                && this.x(GetFieldValue(39)) == 0
-                && this.x(GetFieldValue(42)) == 0
-                && this.x(GetFieldValue(40)) == 0
-                && this.x(GetFieldValue(41)) == 0
-                && this.x(GetFieldValue(36)) == 0
-                && this.x(GetFieldValue(37)) == 0
-                && this.x(GetFieldValue(43)) == 0);
+            return (this.LengthOf(GetFieldValue(38)) == 0
+                && this.LengthOf(GetFieldValue(39)) == 0
+                && this.LengthOf(GetFieldValue(42)) == 0
+                && this.LengthOf(GetFieldValue(40)) == 0
+                && this.LengthOf(GetFieldValue(41)) == 0
+                && this.LengthOf(GetFieldValue(36)) == 0
+                && this.LengthOf(GetFieldValue(37)) == 0
+                && this.LengthOf(GetFieldValue(43)) == 0);
         }
         
         private bool IsShipToLocationEmpty()
         {
-            return this.x(GetFieldValue(44)) == 0 && this.x(GetFieldValue(45)) == 0;
+            return this.LengthOf(GetFieldValue(44)) == 0 && this.LengthOf(GetFieldValue(45)) == 0;
         }
 	}
 }

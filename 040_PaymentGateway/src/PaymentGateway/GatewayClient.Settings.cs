@@ -20,10 +20,10 @@ namespace PaymentGateway
                 // source and returns an empty string.
                 ae = !ab.i();
                 if (!ae)
-                    return merchantName();
+                    return GetCardholderPresentCode();
                 else
                 {
-                    merchantName(ab.E());
+                    SetCardholderPresentCode(ab.E());
                     return "";
                 }
             }
@@ -46,10 +46,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return merchantCode();
+                    return GetCardIssueNumber();
                 else
                 {
-                    merchantCode(ab.E());
+                    SetCardIssueNumber(ab.E());
                     return "";
                 }
             }
@@ -58,10 +58,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return referenceCode();
+                    return GetCardStartMonth();
                 else
                 {
-                    referenceCode(ab.E());
+                    SetCardStartMonth(ab.E());
                     return "";
                 }
             }
@@ -70,10 +70,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return processorId();
+                    return GetCardStartYear();
                 else
                 {
-                    processorId(ab.E());
+                    SetCardStartYear(ab.E());
                     return "";
                 }
             }
@@ -81,13 +81,13 @@ namespace PaymentGateway
             if (!ae)
             {
                 ae = !ab.i();
-                // The read path goes through GetFieldValue(8) and the write path through card.r. A
+                // The read path goes through GetFieldValue(8) and the write path through card.SetCardType. A
                 // change to one side may therefore not show up on the other in the same way.
                 if (!ae)
                     return GetFieldValue(8);
                 else
                 {
-                    card.r(ab.W());
+                    card.SetCardType(ab.W());
                     return "";
                 }
             }
@@ -96,10 +96,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return allowDuplicates() ? "True" : "False";
+                    return GetCheckRoutingNumber() ? "True" : "False";
                 else
                 {
-                    allowDuplicates(ab.t());
+                    SetCheckRoutingNumber(ab.t());
                     return "";
                 }
             }
@@ -108,10 +108,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return currencyCode();
+                    return GetCompanyName();
                 else
                 {
-                    currencyCode(ab.E());
+                    SetCompanyName(ab.E());
                     return "";
                 }
             }
@@ -120,10 +120,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return channelId();
+                    return GetConvenienceFee();
                 else
                 {
-                    channelId(ab.E());
+                    SetConvenienceFee(ab.E());
                     return "";
                 }
             }
@@ -132,10 +132,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return secretKey();
+                    return GetCustomerPassword();
                 else
                 {
-                    secretKey(ab.E());
+                    SetCustomerPassword(ab.E());
                     return "";
                 }
             }
@@ -144,10 +144,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return terminalId();
+                    return GetCustomerUsername();
                 else
                 {
-                    terminalId(ab.E());
+                    SetCustomerUsername(ab.E());
                     return "";
                 }
             }
@@ -156,10 +156,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return dateFormat();
+                    return GetDateFormat();
                 else
                 {
-                    dateFormat(ab.E());
+                    SetDateFormat(ab.E());
                     return "";
                 }
             }
@@ -168,10 +168,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return serviceUrl();
+                    return GetCheckNumber();
                 else
                 {
-                    serviceUrl(ab.E());
+                    SetCheckNumber(ab.E());
                     return "";
                 }
             }
@@ -180,10 +180,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return proxyHost();
+                    return GetECI();
                 else
                 {
-                    proxyHost(ab.E());
+                    SetECI(ab.E());
                     return "";
                 }
             }
@@ -192,10 +192,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return customerId();
+                    return GetLicenseDOB();
                 else
                 {
-                    customerId(ab.E());
+                    SetLicenseDOB(ab.E());
                     return "";
                 }
             }
@@ -204,10 +204,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return invoiceNumber();
+                    return GetLicenseNumber();
                 else
                 {
-                    invoiceNumber(ab.E());
+                    SetLicenseNumber(ab.E());
                     return "";
                 }
             }
@@ -216,10 +216,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return description();
+                    return GetLicenseState();
                 else
                 {
-                    description(ab.E());
+                    SetLicenseState(ab.E());
                     return "";
                 }
             }
@@ -228,10 +228,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return email();
+                    return GetMerchantCode();
                 else
                 {
-                    email(ab.E());
+                    SetMerchantCode(ab.E());
                     return "";
                 }
             }
@@ -240,10 +240,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return firstName();
+                    return GetConfiguredOtherHeaders();
                 else
                 {
-                    firstName(ab.E());
+                    SetConfiguredOtherHeaders(ab.E());
                     return "";
                 }
             }
@@ -252,10 +252,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return address();
+                    return GetTaxId();
                 else
                 {
-                    address(ab.E());
+                    SetTaxId(ab.E());
                     return "";
                 }
             }
@@ -264,10 +264,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return lastName();
+                    return GetTerminalCapability();
                 else
                 {
-                    lastName(ab.E());
+                    SetTerminalCapability(ab.E());
                     return "";
                 }
             }
@@ -276,10 +276,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return company2();
+                    return GetTerminalType();
                 else
                 {
-                    company2(ab.E());
+                    SetTerminalType(ab.E());
                     return "";
                 }
             }
@@ -288,16 +288,16 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return ((CardCore)card).r() ? "False" : "True";
+                    return card.IsEncrypted() ? "False" : "True";
                 else
                 {
-                    // The stored flag is inverted the same way: assigning true calls N(false), so
+                    // The stored flag is inverted the same way: assigning true calls SetEncrypted(false), so
                     // reading it back after a write still gives the value that was written.
                     ae = ab.t();
                     if (!ae)
-                        card.N(true);
+                        card.SetEncrypted(true);
                     else
-                        card.N(false);
+                        card.SetEncrypted(false);
                     return "";
                 }
             }
@@ -307,10 +307,10 @@ namespace PaymentGateway
                 ae = !ab.i();
                 // Numeric values are turned into text by concatenating them with an empty string.
                 if (!ae)
-                    return "" + requestType();
+                    return "" + GetAuthNetCIMRequestType();
                 else
                 {
-                    requestType(ab.W());
+                    SetAuthNetCIMRequestType(ab.W());
                     return "";
                 }
             }
@@ -319,10 +319,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + phone();
+                    return "" + GetAuthNetCIMPaymentProfileId();
                 else
                 {
-                    phone(ab.E());
+                    SetAuthNetCIMPaymentProfileId(ab.E());
                     return "";
                 }
             }
@@ -333,7 +333,7 @@ namespace PaymentGateway
                 // This count can only be read; an assignment is accepted but ignored and returns
                 // an empty string.
                 if (!ae)
-                    return "" + recurringCount();
+                    return "" + GetAuthNetCIMPaymentProfileCount();
                 else
                     return "";
             }
@@ -342,13 +342,13 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + version();
+                    return "" + GetAuthNetCIMPaymentProfileIndex();
                 else
                 {
                     // The index must be stored before the profile is loaded, because
                     // LoadPaymentProfile reads the entry picked by that index from the customer
                     // profile response.
-                    version(ab.W());
+                    SetAuthNetCIMPaymentProfileIndex(ab.W());
                     // Setting the index reloads the payment profile fields from the response path
                     // straight away. Fields that were set before the index change are therefore
                     // replaced by the selected entry.
@@ -361,10 +361,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + cardNumber2();
+                    return "" + GetAuthNetShipToCompany();
                 else
                 {
-                    cardNumber2(ab.E());
+                    SetAuthNetShipToCompany(ab.E());
                     return "";
                 }
             }
@@ -373,10 +373,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + cardExpiry2();
+                    return "" + GetAuthNetCIMShippingAddressId();
                 else
                 {
-                    cardExpiry2(ab.E());
+                    SetAuthNetCIMShippingAddressId(ab.E());
                     return "";
                 }
             }
@@ -386,7 +386,7 @@ namespace PaymentGateway
                 ae = !ab.i();
                 // This is also read-only; writes are ignored and return an empty string.
                 if (!ae)
-                    return "" + submitMode();
+                    return "" + GetAuthNetCIMShippingAddressCount();
                 else
                     return "";
             }
@@ -395,12 +395,12 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + maxAttempts();
+                    return "" + GetAuthNetCIMShippingAddressIndex();
                 else
                 {
                     // As with the payment profile index, the index is stored first, and then the
                     // shipping address fields are reloaded from the ship-to list in the response.
-                    maxAttempts(ab.W());
+                    SetAuthNetCIMShippingAddressIndex(ab.W());
                     LoadShippingAddress("/getCustomerProfileResponse/profile/shipToList");
                     return "";
                 }
@@ -410,10 +410,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + cardCode();
+                    return "" + GetBeanstreamUsername();
                 else
                 {
-                    cardCode(ab.E());
+                    SetBeanstreamUsername(ab.E());
                     return "";
                 }
             }
@@ -422,10 +422,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return saveCard() ? "True" : "False";
+                    return GetCyberSourceXMLEscape() ? "True" : "False";
                 else
                 {
-                    saveCard(ab.t());
+                    SetCyberSourceXMLEscape(ab.t());
                     return "";
                 }
             }
@@ -434,10 +434,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + billingZip2();
+                    return "" + GetEwayCustomerID();
                 else
                 {
-                    billingZip2(ab.E());
+                    SetEwayCustomerID(ab.E());
                     return "";
                 }
             }
@@ -446,10 +446,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + shippingZip2();
+                    return "" + GetEwayInitialDate();
                 else
                 {
-                    shippingZip2(ab.E());
+                    SetEwayInitialDate(ab.E());
                     return "";
                 }
             }
@@ -458,10 +458,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + ewayTransactionType2();
+                    return "" + GetEwayTransactionType();
                 else
                 {
-                    ewayTransactionType2(ab.W());
+                    SetEwayTransactionType(ab.W());
                     return "";
                 }
             }
@@ -470,10 +470,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return recurring() ? "True" : "False";
+                    return GetFirstDataPayPointAgreedToTerms() ? "True" : "False";
                 else
                 {
-                    recurring(ab.t());
+                    SetFirstDataPayPointAgreedToTerms(ab.t());
                     return "";
                 }
             }
@@ -482,10 +482,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + this.firstDataType();
+                    return "" + this.GetFirstDataPayPointTransactionType();
                 else
                 {
-                    firstDataType(ab.W());
+                    SetFirstDataPayPointTransactionType(ab.W());
                     return "";
                 }
             }
@@ -494,10 +494,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + this.goToBillingType();
+                    return "" + this.GetGoToBillingTransactionType();
                 else
                 {
-                    goToBillingType(ab.W());
+                    SetGoToBillingTransactionType(ab.W());
                     return "";
                 }
             }
@@ -506,10 +506,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return shippingAddress2();
+                    return GetLitleCardholderID();
                 else
                 {
-                    shippingAddress2(ab.E());
+                    SetLitleCardholderID(ab.E());
                     return "";
                 }
             }
@@ -518,10 +518,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return this.shippingCity2();
+                    return this.GetLitleSubscriptionAggregate();
                 else
                 {
-                    this.shippingCity2(ab.E());
+                    this.SetLitleSubscriptionAggregate(ab.E());
                     return "";
                 }
             }
@@ -530,10 +530,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + litleType2();
+                    return "" + GetLitleTransactionType();
                 else
                 {
-                    this.litleType2(ab.W());
+                    this.SetLitleTransactionType(ab.W());
                     return "";
                 }
             }
@@ -542,10 +542,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return shippingState2();
+                    return GetLitleTrialFrequency();
                 else
                 {
-                    shippingState2(ab.E());
+                    SetLitleTrialFrequency(ab.E());
                     return "";
                 }
             }
@@ -554,10 +554,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return shippingCountry2();
+                    return GetMerchantPartnersLast4Digits();
                 else
                 {
-                    this.shippingCountry2(ab.E());
+                    this.SetMerchantPartnersLast4Digits(ab.E());
                     return "";
                 }
             }
@@ -566,10 +566,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + readerType2();
+                    return "" + GetMerchantPartnersReaderType();
                 else
                 {
-                    readerType2(ab.W());
+                    SetMerchantPartnersReaderType(ab.W());
                     return "";
                 }
             }
@@ -578,10 +578,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return bankRoutingNumber2();
+                    return GetMyVirtualMerchantUserId();
                 else
                 {
-                    bankRoutingNumber2(ab.E());
+                    SetMyVirtualMerchantUserId(ab.E());
                     return "";
                 }
             }
@@ -590,10 +590,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return bankAccount3();
+                    return GetNetBillingVersion();
                 else
                 {
-                    bankAccount3(ab.E());
+                    SetNetBillingVersion(ab.E());
                     return "";
                 }
             }
@@ -602,10 +602,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return this.memo();
+                    return this.GetOrbitalConnectionPassword();
                 else
                 {
-                    this.memo(ab.E());
+                    this.SetOrbitalConnectionPassword(ab.E());
                     return "";
                 }
             }
@@ -614,10 +614,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return this.reference();
+                    return this.GetOrbitalConnectionUsername();
                 else
                 {
-                    this.reference(ab.E());
+                    this.SetOrbitalConnectionUsername(ab.E());
                     return "";
                 }
             }
@@ -626,10 +626,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return receiptOption2();
+                    return GetOrbitalCustomerProfileFromOrderInd();
                 else
                 {
-                    this.receiptOption2(ab.E());
+                    this.SetOrbitalCustomerProfileFromOrderInd(ab.E());
                     return "";
                 }
             }
@@ -638,10 +638,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return receiptEmail2();
+                    return GetOrbitalCustomerProfileOrderOverrideInd();
                 else
                 {
-                    receiptEmail2(ab.E());
+                    SetOrbitalCustomerProfileOrderOverrideInd(ab.E());
                     return "";
                 }
             }
@@ -650,10 +650,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return tax2();
+                    return GetPaymentWorkSuiteClientCode();
                 else
                 {
-                    this.tax2(ab.E());
+                    this.SetPaymentWorkSuiteClientCode(ab.E());
                     return "";
                 }
             }
@@ -662,10 +662,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return this.freight2();
+                    return this.GetPaymentWorkSuiteLocationCode();
                 else
                 {
-                    freight2(ab.E());
+                    SetPaymentWorkSuiteLocationCode(ab.E());
                     return "";
                 }
             }
@@ -674,10 +674,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return this.duty2();
+                    return this.GetPaymentWorkSuiteMerchantCode();
                 else
                 {
-                    this.duty2(ab.E());
+                    this.SetPaymentWorkSuiteMerchantCode(ab.E());
                     return "";
                 }
             }
@@ -686,10 +686,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + this.workSuiteType();
+                    return "" + this.GetPaymentWorkSuiteTransactionType();
                 else
                 {
-                    this.workSuiteType(ab.W());
+                    this.SetPaymentWorkSuiteTransactionType(ab.W());
                     return "";
                 }
             }
@@ -698,10 +698,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return this.processorTerminal();
+                    return this.GetPayTraceIntegratorID();
                 else
                 {
-                    this.processorTerminal(ab.E());
+                    this.SetPayTraceIntegratorID(ab.E());
                     return "";
                 }
             }
@@ -710,10 +710,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + payTraceType2();
+                    return "" + GetPayTraceTransactionType();
                 else
                 {
-                    this.payTraceType2(ab.W());
+                    this.SetPayTraceTransactionType(ab.W());
                     return "";
                 }
             }
@@ -724,10 +724,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + customerStatus2();
+                    return "" + GetPhoeniXGateCustomerStatus();
                 else
                 {
-                    this.customerStatus2(ab.W());
+                    this.SetPhoeniXGateCustomerStatus(ab.W());
                     return "";
                 }
             }
@@ -736,10 +736,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + paymentMode2();
+                    return "" + GetPhoeniXGatePaymentType();
                 else
                 {
-                    this.paymentMode2(ab.W());
+                    this.SetPhoeniXGatePaymentType(ab.W());
                     return "";
                 }
             }
@@ -748,10 +748,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + tokenMode();
+                    return "" + GetPhoeniXGateTokenMode();
                 else
                 {
-                    this.tokenMode(ab.W());
+                    this.SetPhoeniXGateTokenMode(ab.W());
                     return "";
                 }
             }
@@ -760,10 +760,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return token();
+                    return GetPhoeniXGateToken();
                 else
                 {
-                    token(ab.E());
+                    SetPhoeniXGateToken(ab.E());
                     return "";
                 }
             }
@@ -772,10 +772,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return expirationDate();
+                    return GetPhoeniXGateCardInfoKey();
                 else
                 {
-                    expirationDate(ab.E());
+                    SetPhoeniXGateCardInfoKey(ab.E());
                     return "";
                 }
             }
@@ -784,10 +784,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + requestKind2();
+                    return "" + GetPhoeniXGateRequestType();
                 else
                 {
-                    requestKind2(ab.W());
+                    SetPhoeniXGateRequestType(ab.W());
                     return "";
                 }
             }
@@ -796,10 +796,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return customerToken();
+                    return GetPhoeniXGateCustomerKey();
                 else
                 {
-                    this.customerToken(ab.E());
+                    this.SetPhoeniXGateCustomerKey(ab.E());
                     return "";
                 }
             }
@@ -808,10 +808,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return orderNumber();
+                    return GetPhoeniXGateCheckInfoKey();
                 else
                 {
-                    orderNumber(ab.E());
+                    SetPhoeniXGateCheckInfoKey(ab.E());
                     return "";
                 }
             }
@@ -820,10 +820,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return purchaseOrder();
+                    return GetPhoeniXGateContractId();
                 else
                 {
-                    purchaseOrder(ab.E());
+                    SetPhoeniXGateContractId(ab.E());
                     return "";
                 }
             }
@@ -832,10 +832,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return clientIp();
+                    return GetPhoeniXGateContractKey();
                 else
                 {
-                    clientIp(ab.E());
+                    SetPhoeniXGateContractKey(ab.E());
                     return "";
                 }
             }
@@ -844,10 +844,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return userAgent();
+                    return GetPhoeniXGateNextBillingDate();
                 else
                 {
-                    userAgent(ab.E());
+                    SetPhoeniXGateNextBillingDate(ab.E());
                     return "";
                 }
             }
@@ -856,10 +856,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return tag2();
+                    return GetPhoeniXGateNumberOfDays();
                 else
                 {
-                    tag2(ab.E());
+                    SetPhoeniXGateNumberOfDays(ab.E());
                     return "";
                 }
             }
@@ -868,10 +868,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return vendor2();
+                    return GetPlanetPaymentFrequencyDate();
                 else
                 {
-                    vendor2(ab.E());
+                    SetPlanetPaymentFrequencyDate(ab.E());
                     return "";
                 }
             }
@@ -880,10 +880,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return location();
+                    return GetPlanetPaymentFrequencyDay();
                 else
                 {
-                    location(ab.E());
+                    SetPlanetPaymentFrequencyDay(ab.E());
                     return "";
                 }
             }
@@ -892,10 +892,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return channel2();
+                    return GetPlanetPaymentFrequencyMonth();
                 else
                 {
-                    channel2(ab.E());
+                    SetPlanetPaymentFrequencyMonth(ab.E());
                     return "";
                 }
             }
@@ -904,10 +904,10 @@ namespace PaymentGateway
             {
                 ae = !ab.i();
                 if (!ae)
-                    return "" + qbmsType();
+                    return "" + GetQBMSTransactionType();
                 else
                 {
-                    qbmsType(ab.W());
+                    SetQBMSTransactionType(ab.W());
                     return "";
                 }
             }
@@ -917,7 +917,7 @@ namespace PaymentGateway
                 // This setting is only valid when the transaction kind is 3; any other kind throws
                 // error 593. Unlike the other blocks, it does not check i, so a read and a write
                 // both run ParseStatusIndex and return an empty string.
-                ae = transactionKind() != 3;
+                ae = GetTransactionKind() != 3;
                 if (!ae)
                 {
                     // The numeric value is passed to ParseStatusIndex, which works from the last
@@ -935,31 +935,31 @@ namespace PaymentGateway
         /// Resets the parameter list and then returns the response key for the current gateway
         /// number.
         /// </summary>
-        public int ReadCode()
+        public int ResetSpecialFields()
         {
             // If the list does not exist yet it is created, otherwise it is cleared. Either way it
             // is empty before the key is looked up, so no parameters left from an earlier call
             // carry over.
-            if (ParameterList == null)
-                ParameterList = new ObjectList();
+            if (SpecialFields == null)
+                SpecialFields = new ObjectList();
             else
-                ParameterList.Clear();
-            return GetResponseKey(base.GatewayNumber);
+                SpecialFields.Clear();
+            return ConfigureGatewayFields(base.GatewayNumber);
         }
         /// <summary>
         /// Runs a transaction of kind 2 using the given input as the merchant id.
         /// </summary>
-        public int ProcessInput(string ab)
+        public int CancelSubscription(string ab)
         {
             // The return value is always 0; the result of the transaction is not reflected in it.
             int ae = 0;
             // The kind must be set before the transaction runs, because ExecuteTransaction depends
             // on it. It also means SkipJackStatusIndex is rejected afterwards, since that setting
             // needs kind 3.
-            transactionKind(2);
+            SetTransactionKind(2);
             // The input is applied as the merchant id before the request is sent, so the request
             // carries this value.
-            SetMerchantId(ab);
+            SetSubscriptionId(ab);
             ExecuteTransaction();
             return ae;
         }

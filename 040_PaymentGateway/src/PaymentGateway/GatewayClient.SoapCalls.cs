@@ -14,14 +14,14 @@ namespace PaymentGateway
       sbPostData.Append("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\r\n");
       sbPostData.Append("<soap:Body>\r\n");
 
-      if (this.workSuiteType() == 1)
+      if (this.GetPaymentWorkSuiteTransactionType() == 1)
       {
-        switch (transactionKind())
+        switch (GetTransactionKind())
         {
           case 0:
             sbEnvelope.Set("CreateCustomer");
             sbSoapAction.Set("http://3DSI.org/WebServices/CreditCardManagement/ICreditCardManagement/CreateCustomer");
-            this.AppendClientCredentials(sbPostData, sbEnvelope.Text());
+            this.AppendClientCredentials(sbPostData, sbEnvelope.GetText());
             sbPostData.Append("<createCustomerParams>\r\n");
             this.AppendCustomer(sbPostData);
             this.AppendLocation(sbPostData);
@@ -32,7 +32,7 @@ namespace PaymentGateway
             sbEnvelope.Set("UpdateCustomer");
             sbSoapAction.Set("http://3DSI.org/WebServices/CreditCardManagement/ICreditCardManagement/UpdateCustomer");
             this.customer.SetId(GetFieldValue(60));
-            this.AppendClientCredentials(sbPostData, sbEnvelope.Text());
+            this.AppendClientCredentials(sbPostData, sbEnvelope.GetText());
             sbPostData.Append("<updateCustomerParams>\r\n");
             this.AppendCustomer(sbPostData);
             this.AppendLocation(sbPostData);
@@ -43,7 +43,7 @@ namespace PaymentGateway
             sbEnvelope.Set("DeleteCustomer");
             sbSoapAction.Set("http://3DSI.org/WebServices/CreditCardManagement/ICreditCardManagement/DeleteCustomer");
             this.customer.SetId(GetFieldValue(60));
-            this.AppendClientCredentials(sbPostData, sbEnvelope.Text());
+            this.AppendClientCredentials(sbPostData, sbEnvelope.GetText());
             sbPostData.Append("<deleteCustomerParams>\r\n");
             this.AppendCustomerIdentifier(sbPostData);
             sbPostData.Append("</deleteCustomerParams>\r\n");
@@ -52,7 +52,7 @@ namespace PaymentGateway
             sbEnvelope.Set("GetCustomer");
             sbSoapAction.Set("http://3DSI.org/WebServices/CreditCardManagement/ICreditCardManagement/GetCustomer");
             this.customer.SetId(GetFieldValue(60));
-            this.AppendClientCredentials(sbPostData, sbEnvelope.Text());
+            this.AppendClientCredentials(sbPostData, sbEnvelope.GetText());
             sbPostData.Append("<getCustomerParams>\r\n");
             this.AppendCustomerIdentifier(sbPostData);
             sbPostData.Append("</getCustomerParams>\r\n");
@@ -61,12 +61,12 @@ namespace PaymentGateway
       }
       else
       {
-        switch (transactionKind())
+        switch (GetTransactionKind())
         {
           case 0:
             sbEnvelope.Set("AddStoredCreditCard");
             sbSoapAction.Set("http://3DSI.org/WebServices/CreditCardManagement/ICreditCardManagement/AddStoredCreditCard");
-            this.AppendClientCredentials(sbPostData, sbEnvelope.Text());
+            this.AppendClientCredentials(sbPostData, sbEnvelope.GetText());
             sbPostData.Append("<addStoredCardParams>\r\n");
             this.AppendCreditCard(sbPostData);
             this.AppendCustomerIdentifier(sbPostData);
@@ -76,7 +76,7 @@ namespace PaymentGateway
           case 1:
             sbEnvelope.Set("UpdateStoredCreditCard");
             sbSoapAction.Set("http://3DSI.org/WebServices/CreditCardManagement/ICreditCardManagement/UpdateStoredCreditCard");
-            this.AppendClientCredentials(sbPostData, sbEnvelope.Text());
+            this.AppendClientCredentials(sbPostData, sbEnvelope.GetText());
             sbPostData.Append("<updateStoredCardParams>\r\n");
             this.AppendCreditCard(sbPostData);
             this.AppendCustomerIdentifier(sbPostData);
@@ -86,7 +86,7 @@ namespace PaymentGateway
           case 2:
             sbEnvelope.Set("DeleteStoredCreditCard");
             sbSoapAction.Set("http://3DSI.org/WebServices/CreditCardManagement/ICreditCardManagement/DeleteStoredCreditCard");
-            this.AppendClientCredentials(sbPostData, sbEnvelope.Text());
+            this.AppendClientCredentials(sbPostData, sbEnvelope.GetText());
             sbPostData.Append("<deleteStoredCardParams>\r\n");
             this.AppendCustomerIdentifier(sbPostData);
             this.AppendElement(sbPostData, "Token", GetFieldValue(60), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardManagement");
@@ -95,47 +95,47 @@ namespace PaymentGateway
           default:
             sbEnvelope.Set("GetStoredCreditCard");
             sbSoapAction.Set("http://3DSI.org/WebServices/CreditCardManagement/ICreditCardManagement/GetStoredCreditCard");
-            this.AppendClientCredentials(sbPostData, sbEnvelope.Text());
+            this.AppendClientCredentials(sbPostData, sbEnvelope.GetText());
             sbPostData.Append("<getStoredCreditCardParams>\r\n");
             this.AppendCustomerIdentifier(sbPostData);
-            this.AppendElement(sbPostData, "RetrieveCardNumber", FindResponseValue("RetrieveCardNumber"), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardManagement");
+            this.AppendElement(sbPostData, "RetrieveCardNumber", FindExtraFieldValue("RetrieveCardNumber"), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardManagement");
             this.AppendElement(sbPostData, "Token", GetFieldValue(60), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardManagement");
             sbPostData.Append("</getStoredCreditCardParams>\r\n");
             break;
         }
       }
 
-      if (transactionKind() == 3)
+      if (GetTransactionKind() == 3)
         this.customer.ClearFields();
       TextBuffer xmlEnvelopeEnd = new TextBuffer();
       sbPostData.Append("</");
-      sbPostData.Append(sbEnvelope.Text());
+      sbPostData.Append(sbEnvelope.GetText());
       sbPostData.Append(">\r\n");
       sbPostData.Append("</soap:Body>\r\n");
       sbPostData.Append("</soap:Envelope>\r\n");
 
       xmlEnvelopeEnd.Set("SoapAction: \"");
-      xmlEnvelopeEnd.Append(sbSoapAction.Text());
+      xmlEnvelopeEnd.Append(sbSoapAction.GetText());
       xmlEnvelopeEnd.Append("\"");
-      if (this.LengthOf(firstName()) > 0)
+      if (this.LengthOf(GetConfiguredOtherHeaders()) > 0)
       {
         xmlEnvelopeEnd.Append("\r\n");
-        xmlEnvelopeEnd.Append(firstName());
+        xmlEnvelopeEnd.Append(GetConfiguredOtherHeaders());
       }
-      this.SetHeaders(xmlEnvelopeEnd.Text());
+      this.SetOtherHeaders(xmlEnvelopeEnd.GetText());
 
       this.SetContentType("text/xml; charset=utf-8");
-      this.SetPostData(sbPostData.GetContent());
+      this.SetPostData(sbPostData.GetText());
       try
       {
         RunGatewayCall();
       }
       catch (CodedException e)
       {
-        this.SetSlashDelimitedField(this.response.GetQuantity());
+        this.SetSlashDelimitedField(this.response.GetData());
         MarkupParser localDom = new MarkupParser(null, new object());
         localDom.SetBuildTree(true);
-        localDom.WriteString(this.response.GetQuantity());
+        localDom.WriteString(this.response.GetData());
         if (localDom.HasNode(""))
         {
           localDom.ValidatePath("");
@@ -144,26 +144,26 @@ namespace PaymentGateway
         else
           throw e;
       }
-      if (this.workSuiteType() == 1)
+      if (this.GetPaymentWorkSuiteTransactionType() == 1)
       {
-        this.SetSlashDelimitedField(this.response.GetQuantity());
+        this.SetSlashDelimitedField(this.response.GetData());
         UpdateOverrideFlag();
 
-        if (transactionKind() == 3)
+        if (GetTransactionKind() == 3)
         {
-          this.ParseXmlFieldsWithOffset(base.RecordFieldPaths, this.response.GetQuantity(), "/Envelope/Body/[1]/[1]/Customer/", 20);
+          this.ParseXmlFieldsWithOffset(base.RecordFieldPaths, this.response.GetData(), "/Envelope/Body/[1]/[1]/Customer/", 20);
 
           this.FillShippingAddress("/Envelope/Body/[1]/[1]/Customer/");
         }
       }
       else
       {
-        this.SetSlashDelimitedField(this.response.GetQuantity());
+        this.SetSlashDelimitedField(this.response.GetData());
         UpdateOverrideFlag();
 
-        if (transactionKind() == 3)
+        if (GetTransactionKind() == 3)
         {
-          this.ParseXmlFieldsWithOffset(base.RecordFieldPaths, this.response.GetQuantity(), "/Envelope/Body/[1]/[1]/CreditCard/", 20);
+          this.ParseXmlFieldsWithOffset(base.RecordFieldPaths, this.response.GetData(), "/Envelope/Body/[1]/[1]/CreditCard/", 20);
 
           this.FillShippingAddress("/Envelope/Body/[1]/[1]/CreditCard/");
         }
@@ -201,7 +201,7 @@ namespace PaymentGateway
       xmlData.Append(" xmlns=\"http://3DSI.org/WebServices/CreditCardManagement\">\r\n");
 
       xmlData.Append("<clientCredentials>");
-      this.AppendElement(xmlData, "ClientCode", tax2(), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
+      this.AppendElement(xmlData, "ClientCode", GetPaymentWorkSuiteClientCode(), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
       this.AppendElement(xmlData, this.GetFieldName(1), GetFieldValue(1), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
       this.AppendElement(xmlData, this.GetFieldName(0), GetFieldValue(0), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
       xmlData.Append("</clientCredentials>");
@@ -224,14 +224,14 @@ namespace PaymentGateway
       base.Encoder.WriteElement(sbAddress, this.GetFieldName(32), GetFieldValue(32));
       base.Encoder.WriteElement(sbAddress, this.GetFieldName(31), GetFieldValue(31));
       base.Encoder.WriteElement(sbAddress, this.GetFieldName(30), GetFieldValue(30));
-      this.AppendElement(xmlData, "BillingAddress", sbAddress.Text(), sbNamespace.Text());
-      this.AppendElement(xmlData, "Code", GetFieldValue(24), sbNamespace.Text());
-      this.AppendElement(xmlData, "DisplayTransactionInfo", FindResponseValue("DisplayTransactionInfo"), sbNamespace.Text());
-      this.AppendElement(xmlData, this.GetFieldName(35), GetFieldValue(35), sbNamespace.Text());
-      this.AppendElement(xmlData, "IsDefault", FindResponseValue("IsDefault"), sbNamespace.Text());
-      this.AppendElement(xmlData, "IsShared", FindResponseValue("IsShared"), sbNamespace.Text());
-      this.AppendElement(xmlData, "Name", GetFieldValue(7), sbNamespace.Text());
-      this.AppendElement(xmlData, this.GetFieldName(34), GetFieldValue(34), sbNamespace.Text());
+      this.AppendElement(xmlData, "BillingAddress", sbAddress.GetText(), sbNamespace.GetText());
+      this.AppendElement(xmlData, "Code", GetFieldValue(24), sbNamespace.GetText());
+      this.AppendElement(xmlData, "DisplayTransactionInfo", FindExtraFieldValue("DisplayTransactionInfo"), sbNamespace.GetText());
+      this.AppendElement(xmlData, this.GetFieldName(35), GetFieldValue(35), sbNamespace.GetText());
+      this.AppendElement(xmlData, "IsDefault", FindExtraFieldValue("IsDefault"), sbNamespace.GetText());
+      this.AppendElement(xmlData, "IsShared", FindExtraFieldValue("IsShared"), sbNamespace.GetText());
+      this.AppendElement(xmlData, "Name", GetFieldValue(7), sbNamespace.GetText());
+      this.AppendElement(xmlData, this.GetFieldName(34), GetFieldValue(34), sbNamespace.GetText());
 
       sbShippingAddress.Clear();
       base.Encoder.WriteElement(sbShippingAddress, this.GetFieldName(38), GetFieldValue(38));
@@ -240,9 +240,9 @@ namespace PaymentGateway
       base.Encoder.WriteElement(sbShippingAddress, this.GetFieldName(43), GetFieldValue(43));
       base.Encoder.WriteElement(sbShippingAddress, this.GetFieldName(42), GetFieldValue(42));
       base.Encoder.WriteElement(sbShippingAddress, this.GetFieldName(41), GetFieldValue(41));
-      this.AppendElement(xmlData, "ShippingAddress", sbShippingAddress.Text(), sbNamespace.Text());
-      this.AppendElement(xmlData, "TransactionInfo", FindResponseValue("TransactionInfo"), sbNamespace.Text());
-      this.AppendElement(xmlData, "Url", FindResponseValue("Url"), sbNamespace.Text());
+      this.AppendElement(xmlData, "ShippingAddress", sbShippingAddress.GetText(), sbNamespace.GetText());
+      this.AppendElement(xmlData, "TransactionInfo", FindExtraFieldValue("TransactionInfo"), sbNamespace.GetText());
+      this.AppendElement(xmlData, "Url", FindExtraFieldValue("Url"), sbNamespace.GetText());
       xmlData.Append("</Customer>");
       return iRetVal;
     }
@@ -263,9 +263,9 @@ namespace PaymentGateway
       base.Encoder.WriteElement(sbAddress, this.GetFieldName(32), GetFieldValue(32));
       base.Encoder.WriteElement(sbAddress, this.GetFieldName(31), GetFieldValue(31));
       base.Encoder.WriteElement(sbAddress, this.GetFieldName(30), GetFieldValue(30));
-      this.AppendElement(xmlData, "BillingAddress", sbAddress.Text(), sbNamespace.Text());
-      this.AppendElement(xmlData, this.GetFieldName(4), GetFieldValue(4), sbNamespace.Text());
-      this.AppendElement(xmlData, this.GetFieldName(8), GetFieldValue(8), sbNamespace.Text());
+      this.AppendElement(xmlData, "BillingAddress", sbAddress.GetText(), sbNamespace.GetText());
+      this.AppendElement(xmlData, this.GetFieldName(4), GetFieldValue(4), sbNamespace.GetText());
+      this.AppendElement(xmlData, this.GetFieldName(8), GetFieldValue(8), sbNamespace.GetText());
       sbAddress.Clear();
       if (this.LengthOf(GetFieldValue(33)) > 0)
       {
@@ -278,10 +278,10 @@ namespace PaymentGateway
       base.Encoder.WriteElement(sbAddress, this.GetFieldName(25), GetFieldValue(25));
       base.Encoder.WriteElement(sbAddress, this.GetFieldName(26), GetFieldValue(26));
       base.Encoder.WriteElement(sbAddress, this.GetFieldName(34), GetFieldValue(34));
-      this.AppendElement(xmlData, "Cardholder", sbAddress.Text(), sbNamespace.Text());
-      this.AppendElement(xmlData, this.GetFieldName(2), GetFieldValue(2), sbNamespace.Text());
-      this.AppendElement(xmlData, this.GetFieldName(3), FormatExpirationDate(3), sbNamespace.Text());
-      this.AppendElement(xmlData, "NameOnCard", GetFieldValue(7), sbNamespace.Text());
+      this.AppendElement(xmlData, "Cardholder", sbAddress.GetText(), sbNamespace.GetText());
+      this.AppendElement(xmlData, this.GetFieldName(2), GetFieldValue(2), sbNamespace.GetText());
+      this.AppendElement(xmlData, this.GetFieldName(3), FormatExpirationDate(3), sbNamespace.GetText());
+      this.AppendElement(xmlData, "NameOnCard", GetFieldValue(7), sbNamespace.GetText());
 
       sbShippingAddress.Clear();
       base.Encoder.WriteElement(sbShippingAddress, this.GetFieldName(38), GetFieldValue(38));
@@ -290,11 +290,11 @@ namespace PaymentGateway
       base.Encoder.WriteElement(sbShippingAddress, this.GetFieldName(43), GetFieldValue(43));
       base.Encoder.WriteElement(sbShippingAddress, this.GetFieldName(42), GetFieldValue(42));
       base.Encoder.WriteElement(sbShippingAddress, this.GetFieldName(41), GetFieldValue(41));
-      this.AppendElement(xmlData, "ShippingAddress", sbShippingAddress.Text(), sbNamespace.Text());
-      this.AppendElement(xmlData, "DisplayNotesDuringTransaction", FindResponseValue("DisplayNotesDuringTransaction"), sbNamespace.Text());
-      this.AppendElement(xmlData, "FriendlyName", FindResponseValue("FriendlyName"), sbNamespace.Text());
-      this.AppendElement(xmlData, this.GetFieldName(58), GetFieldValue(58), sbNamespace.Text());
-      this.AppendElement(xmlData, "Token", GetFieldValue(60), sbNamespace.Text());
+      this.AppendElement(xmlData, "ShippingAddress", sbShippingAddress.GetText(), sbNamespace.GetText());
+      this.AppendElement(xmlData, "DisplayNotesDuringTransaction", FindExtraFieldValue("DisplayNotesDuringTransaction"), sbNamespace.GetText());
+      this.AppendElement(xmlData, "FriendlyName", FindExtraFieldValue("FriendlyName"), sbNamespace.GetText());
+      this.AppendElement(xmlData, this.GetFieldName(58), GetFieldValue(58), sbNamespace.GetText());
+      this.AppendElement(xmlData, "Token", GetFieldValue(60), sbNamespace.GetText());
       xmlData.Append("</CreditCard>");
       return iRetVal;
     }
@@ -306,9 +306,9 @@ namespace PaymentGateway
       TextBuffer sbNamespace = new TextBuffer();
       sbNamespace.Set("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
       sbLocationIdentifier.Clear();
-      this.AppendElement(sbLocationIdentifier, "LocationCode", this.freight2(), sbNamespace.Text());
-      this.AppendElement(sbLocationIdentifier, "MerchantCode", this.duty2(), sbNamespace.Text());
-      this.AppendElement(xmlData, "LocationIdentifier", sbLocationIdentifier.Text(), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardManagement");
+      this.AppendElement(sbLocationIdentifier, "LocationCode", this.GetPaymentWorkSuiteLocationCode(), sbNamespace.GetText());
+      this.AppendElement(sbLocationIdentifier, "MerchantCode", this.GetPaymentWorkSuiteMerchantCode(), sbNamespace.GetText());
+      this.AppendElement(xmlData, "LocationIdentifier", sbLocationIdentifier.GetText(), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardManagement");
 
       return iRetVal;
     }
@@ -321,10 +321,10 @@ namespace PaymentGateway
 
       sbNamespace.Set("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
       sbCustomerIdentifier.Clear();
-      this.AppendElement(sbCustomerIdentifier, "CustomerCode", GetFieldValue(24), sbNamespace.Text());
-      this.AppendElement(sbCustomerIdentifier, "LocationCode", this.freight2(), sbNamespace.Text());
-      this.AppendElement(sbCustomerIdentifier, "MerchantCode", this.duty2(), sbNamespace.Text());
-      this.AppendElement(xmlData, "CustomerIdentifier", sbCustomerIdentifier.Text(), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardManagement");
+      this.AppendElement(sbCustomerIdentifier, "CustomerCode", GetFieldValue(24), sbNamespace.GetText());
+      this.AppendElement(sbCustomerIdentifier, "LocationCode", this.GetPaymentWorkSuiteLocationCode(), sbNamespace.GetText());
+      this.AppendElement(sbCustomerIdentifier, "MerchantCode", this.GetPaymentWorkSuiteMerchantCode(), sbNamespace.GetText());
+      this.AppendElement(xmlData, "CustomerIdentifier", sbCustomerIdentifier.GetText(), "http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardManagement");
       return iRetVal;
     }
 
@@ -333,31 +333,31 @@ namespace PaymentGateway
       int iRetVal = 0;
       TextBuffer sbTemp = new TextBuffer();
 
-      this.addressFields.Reset();
+      this.shippingInfo.Reset();
 
       sbTemp.Set(xpath);
       sbTemp.Append("ShippingAddress/AddressLine1");
-      this.addressFields.SetAddress(this.TryGetProperty(sbTemp.Text()));
+      this.shippingInfo.SetAddress(this.TryGetProperty(sbTemp.GetText()));
 
       sbTemp.Set(xpath);
       sbTemp.Append("ShippingAddress/AddressLine2");
-      this.addressFields.SetCity(this.TryGetProperty(sbTemp.Text()));
+      this.shippingInfo.SetAddress2(this.TryGetProperty(sbTemp.GetText()));
 
       sbTemp.Set(xpath);
       sbTemp.Append("ShippingAddress/City");
-      this.addressFields.SetState(this.TryGetProperty(sbTemp.Text()));
+      this.shippingInfo.SetCity(this.TryGetProperty(sbTemp.GetText()));
 
       sbTemp.Set(xpath);
       sbTemp.Append("ShippingAddress/PostalCode");
-      this.addressFields.SetCountry(this.TryGetProperty(sbTemp.Text()));
+      this.shippingInfo.SetZip(this.TryGetProperty(sbTemp.GetText()));
 
       sbTemp.Set(xpath);
       sbTemp.Append("ShippingAddress/CountryCode");
-      this.addressFields.SetZip(this.TryGetProperty(sbTemp.Text()));
+      this.shippingInfo.SetState(this.TryGetProperty(sbTemp.GetText()));
 
       sbTemp.Set(xpath);
       sbTemp.Append("ShippingAddress/StateProvinceCode");
-      this.addressFields.SetPhone(this.TryGetProperty(sbTemp.Text()));
+      this.shippingInfo.SetCountry(this.TryGetProperty(sbTemp.GetText()));
 
       return iRetVal;
     }
@@ -373,11 +373,11 @@ namespace PaymentGateway
       AppendParameter(sbData, "TERMS", "Y");
       AppendParameter(sbData, GetFieldName(62), GetFieldValue(62));
 
-      if (payTraceType2() == 0)
+      if (GetPayTraceTransactionType() == 0)
       {
-        if (transactionKind() == 0 || transactionKind() == 1)
+        if (GetTransactionKind() == 0 || GetTransactionKind() == 1)
         {
-          if (transactionKind() == 0)
+          if (GetTransactionKind() == 0)
           {
             AppendParameter(sbData, GetFieldName(54), "CreateCustomer");
 
@@ -428,7 +428,7 @@ namespace PaymentGateway
           AppendParameter(sbData, GetFieldName(43), GetFieldValue(43));
 
         }
-        else if (transactionKind() == 2)
+        else if (GetTransactionKind() == 2)
         {
           AppendParameter(sbData, GetFieldName(54), "DeleteCustomer");
 
@@ -437,11 +437,11 @@ namespace PaymentGateway
         else
           throw new CodedException(593, "Invalid Transaction Type for Customer PayTraceTransactionType.");
       }
-      else if (payTraceType2() == 1)
+      else if (GetPayTraceTransactionType() == 1)
       {
-        if (transactionKind() == 0 || transactionKind() == 1)
+        if (GetTransactionKind() == 0 || GetTransactionKind() == 1)
         {
-          if (transactionKind() == 0)
+          if (GetTransactionKind() == 0)
           {
 
             AppendParameter(sbData, GetFieldName(54), "CreateRecur");
@@ -463,10 +463,10 @@ namespace PaymentGateway
           AppendParameter(sbData, GetFieldName(58), GetFieldValue(58));
           
         }
-        else if (transactionKind() == 2)
+        else if (GetTransactionKind() == 2)
         {
           AppendParameter(sbData, GetFieldName(54), "DeleteRecur");
-          if (this.LengthOf(this.loginId()) == 0)
+          if (this.LengthOf(this.GetSubscriptionId()) == 0)
             AppendParameter(sbData, "CUSTID", GetFieldValue(56));
           else
             AppendParameter(sbData, "RECURID", GetFieldValue(60));
@@ -479,17 +479,17 @@ namespace PaymentGateway
         throw new CodedException(593, "Invalid PayTraceTransactionType value specified.");
 
       int index;
-      for (index = 0; index < GetResponseCount(); index++)
+      for (index = 0; index < GetExtraFieldCount(); index++)
       {
-        this.AppendParameter(sbData, ((PaymentMessage)this).GetResponseKey(index), GetResponseValue(index));
+        this.AppendParameter(sbData, GetExtraFieldName(index), GetExtraFieldValue(index));
       }
 
-      AppendParameter(sbData, "INTEGRATORID", this.processorTerminal());
+      AppendParameter(sbData, "INTEGRATORID", this.GetPayTraceIntegratorID());
 
-      SetFormField("PARMLIST", sbData.Text());
+      AddFormField("PARMLIST", sbData.GetText());
 
       RunFallbackCall();
-      ParseResponse(this.response.GetQuantity());
+      ParseResponse(this.response.GetData());
       UpdateOverrideFlag();
       return iRetVal;
     }
@@ -532,12 +532,12 @@ namespace PaymentGateway
       while (index < sbTemp.GetLength() && (start = index + 1) != -1 && (index = sbTemp.IndexOf('|', start)) != -1)
       {
         nDivider = sbTemp.IndexOf('~', start);
-        sbTemp2.Set(sbTemp.Text());
-        sbTemp2.Mid(start, nDivider);
-        names.AddString(sbTemp2.Text());
-        sbTemp2.Set(sbTemp.Text());
-        sbTemp2.Mid(nDivider + 1, index);
-        values.AddString(sbTemp2.Text());
+        sbTemp2.Set(sbTemp.GetText());
+        sbTemp2.Slice(start, nDivider);
+        names.AddString(sbTemp2.GetText());
+        sbTemp2.Set(sbTemp.GetText());
+        sbTemp2.Slice(nDivider + 1, index);
+        values.AddString(sbTemp2.GetText());
       }
 
       nDivider = -1;
@@ -551,15 +551,15 @@ namespace PaymentGateway
           if (nDivider > 0)
           {
             sbTemp2.Set(values.GetItemText(i));
-            sbTemp2.Mid(0, nDivider);
-            this.OnFieldParsed(9, sbTemp2.Text());
+            sbTemp2.Slice(0, nDivider);
+            this.OnFieldParsed(9, sbTemp2.GetText());
             sbTemp2.Set(values.GetItemText(i));
-            sbTemp2.Mid(0, nDivider);
-            this.OnFieldParsed(0, sbTemp2.Text());
+            sbTemp2.Slice(0, nDivider);
+            this.OnFieldParsed(0, sbTemp2.GetText());
             sbTemp2.Set(values.GetItemText(i));
-            sbTemp2.Middle(nDivider + 1);
+            sbTemp2.RemoveStart(nDivider + 1);
             sbTemp2.Trim();
-            this.OnFieldParsed(10, sbTemp2.Text());
+            this.OnFieldParsed(10, sbTemp2.GetText());
           }
           else
           {
@@ -575,12 +575,12 @@ namespace PaymentGateway
           if (nDivider > 0)
           {
             sbTemp2.Set(values.GetItemText(i));
-            sbTemp2.Mid(0, nDivider);
-            this.OnFieldParsed(8, sbTemp2.Text());
+            sbTemp2.Slice(0, nDivider);
+            this.OnFieldParsed(8, sbTemp2.GetText());
             sbTemp2.Set(values.GetItemText(i));
-            sbTemp2.Middle(nDivider + 1);
+            sbTemp2.RemoveStart(nDivider + 1);
             sbTemp2.Trim();
-            this.OnFieldParsed(1, sbTemp2.Text());
+            this.OnFieldParsed(1, sbTemp2.GetText());
           }
           else
           {
@@ -615,7 +615,7 @@ namespace PaymentGateway
       return iRetVal;
     }
 
-    private int BuildRecurringRequest2()
+    private int BuildPhoeniXGateRequest()
     {
       int iRetVal = 0;
 
@@ -625,7 +625,7 @@ namespace PaymentGateway
       sbURL.Set(GetMerchantId());
       if (!sbURL.EndsWith("/"))
         sbURL.Append("/");
-      if (GetGatewayNumber() != 98 && requestKind2() != 5)
+      if (GetGatewayNumber() != 98 && GetPhoeniXGateRequestType() != 5)
         sbURL.Append("vt/");
 
       if (this.LengthOf(GetFieldValue(0)) == 0)
@@ -639,195 +639,195 @@ namespace PaymentGateway
       }
 
 
-      SetFormField(this.GetFieldName(0), GetFieldValue(0));
-      SetFormField(this.GetFieldName(1), GetFieldValue(1));
+      AddFormField(this.GetFieldName(0), GetFieldValue(0));
+      AddFormField(this.GetFieldName(1), GetFieldValue(1));
 
 
-      if (transactionKind() == 2 || transactionKind() == 1)
+      if (GetTransactionKind() == 2 || GetTransactionKind() == 1)
       {
-        SetFormField("CustomerKey", GetFieldValue(60));
+        AddFormField("CustomerKey", GetFieldValue(60));
       }
       else
       {
-        SetFormField("CustomerKey", customerToken());
+        AddFormField("CustomerKey", GetPhoeniXGateCustomerKey());
       }
 
 
-      if (requestKind2() != 5)
+      if (GetPhoeniXGateRequestType() != 5)
       {
-        if (this.email2.GetLength() == 0)
+        if (this.merchantCode.GetLength() == 0)
         {
           throw new CodedException(511, "This Gateway requires the MerchantCode configuration setting to be specified.");
         }
 
-        SetFormField("Vendor", email());
+        AddFormField("Vendor", GetMerchantCode());
 
-        switch (requestKind2())
+        switch (GetPhoeniXGateRequestType())
         {
           case 0:
           case 3:
-            SetFormField(GetFieldName(54), GetFieldValue(54));
-            SetFormField(GetFieldName(24), GetFieldValue(24));
-            SetFormField(GetFieldName(23), GetFieldValue(23));
-            SetFormField(GetFieldName(25), GetFieldValue(25));
-            SetFormField(GetFieldName(26), GetFieldValue(26));
-            SetFormField("Title", FindResponseValue("Title"));
-            SetFormField("Department", FindResponseValue("Department"));
-            SetFormField(GetFieldName(27), GetFieldValue(27));
-            SetFormField(GetFieldName(28), GetFieldValue(28));
-            SetFormField("Street3", FindResponseValue("Street3"));
-            SetFormField(GetFieldName(29), GetFieldValue(29));
-            SetFormField(GetFieldName(30), GetFieldValue(30));
-            SetFormField("Province", FindResponseValue("Province"));
-            SetFormField(GetFieldName(32), GetFieldValue(32));
-            SetFormField("DayPhone", GetFieldValue(34));
-            SetFormField("NightPhone", FindResponseValue("NightPhone"));
-            SetFormField(GetFieldName(33), GetFieldValue(33));
-            SetFormField(GetFieldName(34), GetFieldValue(34));
-            SetFormField(GetFieldName(35), GetFieldValue(35));
-            SetFormField("Zip", GetFieldValue(31));
-            switch (customerStatus2())
+            AddFormField(GetFieldName(54), GetFieldValue(54));
+            AddFormField(GetFieldName(24), GetFieldValue(24));
+            AddFormField(GetFieldName(23), GetFieldValue(23));
+            AddFormField(GetFieldName(25), GetFieldValue(25));
+            AddFormField(GetFieldName(26), GetFieldValue(26));
+            AddFormField("Title", FindExtraFieldValue("Title"));
+            AddFormField("Department", FindExtraFieldValue("Department"));
+            AddFormField(GetFieldName(27), GetFieldValue(27));
+            AddFormField(GetFieldName(28), GetFieldValue(28));
+            AddFormField("Street3", FindExtraFieldValue("Street3"));
+            AddFormField(GetFieldName(29), GetFieldValue(29));
+            AddFormField(GetFieldName(30), GetFieldValue(30));
+            AddFormField("Province", FindExtraFieldValue("Province"));
+            AddFormField(GetFieldName(32), GetFieldValue(32));
+            AddFormField("DayPhone", GetFieldValue(34));
+            AddFormField("NightPhone", FindExtraFieldValue("NightPhone"));
+            AddFormField(GetFieldName(33), GetFieldValue(33));
+            AddFormField(GetFieldName(34), GetFieldValue(34));
+            AddFormField(GetFieldName(35), GetFieldValue(35));
+            AddFormField("Zip", GetFieldValue(31));
+            switch (GetPhoeniXGateCustomerStatus())
             {
               case 0:
-                SetFormField("Status", "ACTIVE");
+                AddFormField("Status", "ACTIVE");
                 break;
               case 1:
-                SetFormField("Status", "INACTIVE");
+                AddFormField("Status", "INACTIVE");
                 break;
               case 2:
-                SetFormField("Status", "PENDING");
+                AddFormField("Status", "PENDING");
                 break;
               case 3:
-                SetFormField("Status", "CLOSED");
+                AddFormField("Status", "CLOSED");
                 break;
             }
-            if (requestKind2() == 0)
+            if (GetPhoeniXGateRequestType() == 0)
             {
               sbURL.Append("ws/recurring.asmx/ManageCustomer?");
             }
             else
             {
               sbURL.Append("ws/recurring.asmx/ManageContract?");
-              SetFormField("ContractKey", clientIp());
-              if (paymentMode2() == 0)
+              AddFormField("ContractKey", GetPhoeniXGateContractKey());
+              if (GetPhoeniXGatePaymentType() == 0)
               {
-                SetFormField("PaymentType", "CC");
-                SetFormField("PaymentInfoKey", expirationDate());
+                AddFormField("PaymentType", "CC");
+                AddFormField("PaymentInfoKey", GetPhoeniXGateCardInfoKey());
               }
               else
               {
-                SetFormField("PaymentType", "CK");
-                SetFormField("PaymentInfoKey", orderNumber());
+                AddFormField("PaymentType", "CK");
+                AddFormField("PaymentInfoKey", GetPhoeniXGateCheckInfoKey());
               }
-              SetFormField("ContractID", purchaseOrder());
-              SetFormField(GetFieldName(57), GetFieldValue(57));
-              SetFormField(GetFieldName(46), GetFieldValue(46));
-              SetFormField("TaxAmt", FindResponseValue("TaxAmt"));
-              SetFormField("TotalAmt", FindResponseValue("TotalAmt"));
-              SetFormField(GetFieldName(50), GetFieldValue(50));
-              SetFormField(GetFieldName(51), GetFieldValue(51));
-              SetFormField("NextBillDt", ConvertDateForRequest(userAgent()));
-              if (CompareIgnoreCase(this.amount.GetDescription(), "Weekly") == 0)
+              AddFormField("ContractID", GetPhoeniXGateContractId());
+              AddFormField(GetFieldName(57), GetFieldValue(57));
+              AddFormField(GetFieldName(46), GetFieldValue(46));
+              AddFormField("TaxAmt", FindExtraFieldValue("TaxAmt"));
+              AddFormField("TotalAmt", FindExtraFieldValue("TotalAmt"));
+              AddFormField(GetFieldName(50), GetFieldValue(50));
+              AddFormField(GetFieldName(51), GetFieldValue(51));
+              AddFormField("NextBillDt", ConvertDateForRequest(GetPhoeniXGateNextBillingDate()));
+              if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "Weekly") == 0)
               {
-                SetFormField("BillingPeriod", "WEEK");
-                SetFormField(GetFieldName(48), "1");
+                AddFormField("BillingPeriod", "WEEK");
+                AddFormField(GetFieldName(48), "1");
               }
-              else if (CompareIgnoreCase(this.amount.GetDescription(), "BiWeekly") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "BiWeekly") == 0)
               {
-                SetFormField("BillingPeriod", "DAY");
-                SetFormField(GetFieldName(48), "14");
+                AddFormField("BillingPeriod", "DAY");
+                AddFormField(GetFieldName(48), "14");
               }
-              else if (CompareIgnoreCase(this.amount.GetDescription(), "FourWeeks") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "FourWeeks") == 0)
               {
-                SetFormField("BillingPeriod", "DAY");
-                SetFormField(GetFieldName(48), "28");
+                AddFormField("BillingPeriod", "DAY");
+                AddFormField(GetFieldName(48), "28");
               }
-              else if (CompareIgnoreCase(this.amount.GetDescription(), "Monthly") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "Monthly") == 0)
               {
-                SetFormField("BillingPeriod", "MONTH");
-                SetFormField(GetFieldName(48), "1");
+                AddFormField("BillingPeriod", "MONTH");
+                AddFormField(GetFieldName(48), "1");
               }
-              else if (CompareIgnoreCase(this.amount.GetDescription(), "Quarterly") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "Quarterly") == 0)
               {
-                SetFormField("BillingPeriod", "YEAR");
-                SetFormField(GetFieldName(48), "4");
+                AddFormField("BillingPeriod", "YEAR");
+                AddFormField(GetFieldName(48), "4");
               }
-              else if (CompareIgnoreCase(this.amount.GetDescription(), "SemiAnnually") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "SemiAnnually") == 0)
               {
-                SetFormField("BillingPeriod", "YEAR");
-                SetFormField(GetFieldName(48), "2");
+                AddFormField("BillingPeriod", "YEAR");
+                AddFormField(GetFieldName(48), "2");
               }
-              else if (CompareIgnoreCase(this.amount.GetDescription(), "Annually") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "Annually") == 0)
               {
-                SetFormField("BillingPeriod", "YEAR");
-                SetFormField(GetFieldName(48), "1");
+                AddFormField("BillingPeriod", "YEAR");
+                AddFormField(GetFieldName(48), "1");
               }
-              else if (CompareIgnoreCase(this.amount.GetDescription(), "") == 0 && transactionKind() == 2)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "") == 0 && GetTransactionKind() == 2)
               {
-                SetFormField("BillingPeriod", "");
-                SetFormField(GetFieldName(48), "");
+                AddFormField("BillingPeriod", "");
+                AddFormField(GetFieldName(48), "");
               }
               else
                 throw new CodedException(593, "Invalid PaymentSchedule Frequency value specified.");
 
-              SetFormField("MaxFailures", FindResponseValue("MaxFailures"));
-              SetFormField("FailureInterval", FindResponseValue("FailureInterval"));
-              SetFormField("EmailCustomer", FindResponseValue("EmailCustomer"));
-              SetFormField("EmailMerchant", FindResponseValue("EmailMerchant"));
-              SetFormField("EmailCustomerFailure", FindResponseValue("EmailCustomerFailure"));
-              SetFormField("EmailMerchantFailure", FindResponseValue("EmailMerchantFailure"));
+              AddFormField("MaxFailures", FindExtraFieldValue("MaxFailures"));
+              AddFormField("FailureInterval", FindExtraFieldValue("FailureInterval"));
+              AddFormField("EmailCustomer", FindExtraFieldValue("EmailCustomer"));
+              AddFormField("EmailMerchant", FindExtraFieldValue("EmailMerchant"));
+              AddFormField("EmailCustomerFailure", FindExtraFieldValue("EmailCustomerFailure"));
+              AddFormField("EmailMerchantFailure", FindExtraFieldValue("EmailMerchantFailure"));
             }
             break;
           case 1:
             sbURL.Append("ws/recurring.asmx/ManageCreditCardInfo?");
-            SetFormField(GetFieldName(54), GetFieldValue(54));
-            SetFormField("CardInfoKey", expirationDate());
-            SetFormField(GetFieldName(4), GetFieldValue(4));
-            SetFormField(GetFieldName(2), FormatExpirationDate(2));
-            SetFormField(GetFieldName(7), GetFieldValue(7));
-            SetFormField("CcStreet", GetFieldValue(27));
-            SetFormField("CCZip", GetFieldValue(31));
+            AddFormField(GetFieldName(54), GetFieldValue(54));
+            AddFormField("CardInfoKey", GetPhoeniXGateCardInfoKey());
+            AddFormField(GetFieldName(4), GetFieldValue(4));
+            AddFormField(GetFieldName(2), FormatExpirationDate(2));
+            AddFormField(GetFieldName(7), GetFieldValue(7));
+            AddFormField("CcStreet", GetFieldValue(27));
+            AddFormField("CCZip", GetFieldValue(31));
             break;
           case 2:
             sbURL.Append("ws/recurring.asmx/ManageCheckInfo?");
-            SetFormField(GetFieldName(54), GetFieldValue(54));
-            SetFormField(GetFieldName(27), GetFieldValue(27));
-            SetFormField(GetFieldName(28), GetFieldValue(28));
-            SetFormField("Street3", FindResponseValue("Street3"));
-            SetFormField(GetFieldName(29), GetFieldValue(29));
-            SetFormField(GetFieldName(30), GetFieldValue(30));
-            SetFormField("Province", FindResponseValue("Province"));
-            SetFormField(GetFieldName(31), GetFieldValue(31));
-            SetFormField(GetFieldName(32), GetFieldValue(32));
-            SetFormField("DayPhone", GetFieldValue(34));
-            SetFormField(GetFieldName(33), GetFieldValue(33));
-            SetFormField("CheckInfoKey", orderNumber());
-            SetFormField(GetFieldName(15), GetFieldValue(15));
-            SetFormField(GetFieldName(16), GetFieldValue(16));
-            SetFormField("CheckNum", serviceUrl());
-            SetFormField("MICR", FindResponseValue("MICR"));
-            SetFormField(GetFieldName(14), GetFieldValue(14));
-            SetFormField(GetFieldName(13), GetFieldValue(13));
-            SetFormField("RawMICR", FindResponseValue("RawMICR"));
-            SetFormField(GetFieldName(22), GetFieldValue(22));
-            SetFormField(GetFieldName(21), GetFieldValue(21));
-            SetFormField("BranchCity", FindResponseValue("BranchCity"));
-            SetFormField(GetFieldName(19), GetFieldValue(19));
-            SetFormField(GetFieldName(20), GetFieldValue(20));
-            SetFormField(GetFieldName(18), GetFieldValue(18));
+            AddFormField(GetFieldName(54), GetFieldValue(54));
+            AddFormField(GetFieldName(27), GetFieldValue(27));
+            AddFormField(GetFieldName(28), GetFieldValue(28));
+            AddFormField("Street3", FindExtraFieldValue("Street3"));
+            AddFormField(GetFieldName(29), GetFieldValue(29));
+            AddFormField(GetFieldName(30), GetFieldValue(30));
+            AddFormField("Province", FindExtraFieldValue("Province"));
+            AddFormField(GetFieldName(31), GetFieldValue(31));
+            AddFormField(GetFieldName(32), GetFieldValue(32));
+            AddFormField("DayPhone", GetFieldValue(34));
+            AddFormField(GetFieldName(33), GetFieldValue(33));
+            AddFormField("CheckInfoKey", GetPhoeniXGateCheckInfoKey());
+            AddFormField(GetFieldName(15), GetFieldValue(15));
+            AddFormField(GetFieldName(16), GetFieldValue(16));
+            AddFormField("CheckNum", GetCheckNumber());
+            AddFormField("MICR", FindExtraFieldValue("MICR"));
+            AddFormField(GetFieldName(14), GetFieldValue(14));
+            AddFormField(GetFieldName(13), GetFieldValue(13));
+            AddFormField("RawMICR", FindExtraFieldValue("RawMICR"));
+            AddFormField(GetFieldName(22), GetFieldValue(22));
+            AddFormField(GetFieldName(21), GetFieldValue(21));
+            AddFormField("BranchCity", FindExtraFieldValue("BranchCity"));
+            AddFormField(GetFieldName(19), GetFieldValue(19));
+            AddFormField(GetFieldName(20), GetFieldValue(20));
+            AddFormField(GetFieldName(18), GetFieldValue(18));
             break;
           case 4:
-            if (transactionKind() == 0 || transactionKind() == 2)
+            if (GetTransactionKind() == 0 || GetTransactionKind() == 2)
               throw new CodedException(511, "This method is not available for this service.");
             sbURL.Append("ws/recurring.asmx/ManageContractAddDaysToNextBillDt?");
-            SetFormField("ContractKey", clientIp());
-            SetFormField("NumOfDays", tag2());
+            AddFormField("ContractKey", GetPhoeniXGateContractKey());
+            AddFormField("NumOfDays", GetPhoeniXGateNumberOfDays());
             break;
         }
       }
       else
       {
-        if (transactionKind() == 1 || transactionKind() == 2)
+        if (GetTransactionKind() == 1 || GetTransactionKind() == 2)
           throw new CodedException(511, "This method is not available for this service.");
 
         if (GetGatewayNumber() == 98)
@@ -837,74 +837,74 @@ namespace PaymentGateway
         }
 
         sbURL.Append("ws/cardsafe.asmx/StoreCard?");
-        SetFormField("Street", GetFieldValue(27));
-        SetFormField("Zip", GetFieldValue(31));
-        SetFormField("CardNum", GetFieldValue(4));
-        SetFormField("ExpDate", FormatExpirationDate(2));
-        SetFormField("NameOnCard", GetFieldValue(7));
+        AddFormField("Street", GetFieldValue(27));
+        AddFormField("Zip", GetFieldValue(31));
+        AddFormField("CardNum", GetFieldValue(4));
+        AddFormField("ExpDate", FormatExpirationDate(2));
+        AddFormField("NameOnCard", GetFieldValue(7));
 
-        if (this.tokenMode() == 0)
+        if (this.GetPhoeniXGateTokenMode() == 0)
         {
-          SetFormField("TokenMode", "DEFAULT");
+          AddFormField("TokenMode", "DEFAULT");
         }
         else
         {
-          SetFormField("TokenMode", "CARDFORMAT");
+          AddFormField("TokenMode", "CARDFORMAT");
         }
       }
 
-      SetFormField("ExtData", sbExtData.Text());
-      base.SetMerchantId(sbURL.Text());
+      AddFormField("ExtData", sbExtData.GetText());
+      base.SetMerchantId(sbURL.GetText());
 
       RunFallbackCall();
 
-      sbResponse.Set(this.response.GetQuantity());
-      sbResponse.Set(PaymentGateway.BufferUtil.Convert(9, sbResponse.Text()));
-      this.SetSlashDelimitedField(sbResponse.Text());
+      sbResponse.Set(this.response.GetData());
+      sbResponse.Set(PaymentGateway.BufferUtil.Convert(9, sbResponse.GetText()));
+      this.SetSlashDelimitedField(sbResponse.GetText());
 
       MarkupParser legacyDom = new MarkupParser(null, new object());
       legacyDom.SetBuildTree(true);
-      legacyDom.WriteString(sbResponse.Text());
+      legacyDom.WriteString(sbResponse.GetText());
 
       try
       {
-        if (requestKind2() == 5)
+        if (GetPhoeniXGateRequestType() == 5)
         {
           if (legacyDom.HasNode("/Response/ExtData/CardSafeToken"))
           {
-            token(GetProperty("/Response/ExtData/CardSafeToken"));
+            SetPhoeniXGateToken(GetProperty("/Response/ExtData/CardSafeToken"));
           }
           if (legacyDom.HasNode("/Response/RespMSG"))
           {
-            this.response.SetUrl(GetProperty("/Response/RespMSG"));
+            this.response.SetText(GetProperty("/Response/RespMSG"));
           }
           if (legacyDom.HasNode("/Response/Result"))
           {
-            this.response.SetCategory(GetProperty("/Response/Result"));
+            this.response.SetCode(GetProperty("/Response/Result"));
           }
 
-          if (CompareText(this.response.GetCategory(), "0") == 0)
-            this.response.SetEnabled(true);
+          if (CompareText(this.response.GetCode(), "0") == 0)
+            this.response.SetApproved(true);
           else
-            this.response.SetTaxRate(GetProperty("/Response/RespMSG"));
+            this.response.SetErrorText(GetProperty("/Response/RespMSG"));
         }
         else
         {
           if (legacyDom.HasNode("/RecurringResult/CustomerKey"))
           {
-            this.customerToken(GetProperty("/RecurringResult/CustomerKey"));
+            this.SetPhoeniXGateCustomerKey(GetProperty("/RecurringResult/CustomerKey"));
           }
           if (legacyDom.HasNode("/RecurringResult/CcInfoKey"))
           {
-            expirationDate(GetProperty("/RecurringResult/CcInfoKey"));
+            SetPhoeniXGateCardInfoKey(GetProperty("/RecurringResult/CcInfoKey"));
           }
           if (legacyDom.HasNode("/RecurringResult/CheckInfoKey"))
           {
-            orderNumber(GetProperty("/RecurringResult/CheckInfoKey"));
+            SetPhoeniXGateCheckInfoKey(GetProperty("/RecurringResult/CheckInfoKey"));
           }
           if (legacyDom.HasNode("/RecurringResult/ContractKey"))
           {
-            clientIp(GetProperty("/RecurringResult/ContractKey"));
+            SetPhoeniXGateContractKey(GetProperty("/RecurringResult/ContractKey"));
           }
         }
 

@@ -2,98 +2,98 @@ namespace PaymentGateway {
   internal sealed partial class GatewayClient : GatewayFieldMap {
     private int SubmitSubscription() {
       int result = 0; TextBuffer buffer = new TextBuffer();
-      if(transactionKind() == 0 || transactionKind() == 1) {
-        if (x(merchantCode()) > 0) AddFormVariable("card_issueNumber", merchantCode());
-        if (x(referenceCode()) > 0) AddFormVariable("card_startMonth", referenceCode());
-        if (x(processorId()) > 0) AddFormVariable("card_startYear", processorId());
-      } else { card.J(); customer.ClearFields(); addressFields.Reset(); }
+      if(GetTransactionKind() == 0 || GetTransactionKind() == 1) {
+        if (LengthOf(GetCardIssueNumber()) > 0) AddFormVariable("card_issueNumber", GetCardIssueNumber());
+        if (LengthOf(GetCardStartMonth()) > 0) AddFormVariable("card_startMonth", GetCardStartMonth());
+        if (LengthOf(GetCardStartYear()) > 0) AddFormVariable("card_startYear", GetCardStartYear());
+      } else { card.Clear(); customer.ClearFields(); shippingInfo.Reset(); }
       if (HasCardOrBillingData()) AddFormVariable("subscription_paymentMethod", "check");
       else AddFormVariable("subscription_paymentMethod", "credit card");
       AddRecurringFields();
-      buffer.s();
-      if (b(base.ActionNames.N(transactionKind()), "NULL") != 0) {
-        buffer.w(base.ActionNames.N(transactionKind())); buffer.E("_run");
-        AddFormVariable(buffer.N(), FormatBooleanField(true));
-        if (transactionKind() == 0 && x(GetFieldValue(52)) > 0) {
+      buffer.Clear();
+      if (CompareOrdinal(base.ActionNames.GetItemText(GetTransactionKind()), "NULL") != 0) {
+        buffer.Set(base.ActionNames.GetItemText(GetTransactionKind())); buffer.Append("_run");
+        AddFormVariable(buffer.GetText(), FormatBooleanField(true));
+        if (GetTransactionKind() == 0 && LengthOf(GetFieldValue(52)) > 0) {
           AddFormVariable("ccAuthService_run", FormatBooleanField(true));
           AddFormVariable("ccCaptureService_run", FormatBooleanField(true));
-        } else if (transactionKind() == 2) {
+        } else if (GetTransactionKind() == 2) {
           AddFormVariable("recurringSubscriptionInfo_status", "cancel");
         }
       }
       TextBuffer request = new TextBuffer();
-      request.E("<?xml version=\"1.0\" encoding=\"UTF-8\"?>\n");
-      request.E("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\n");
-      request.E("  <soap:Header>\n");
-      request.E("    <wsse:Security mustUnderstand=\"1\" xmlns:wsse=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd\">\n"); 
-      request.E("      <wsse:UsernameToken xmlns:wsu=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-utility-1.0.xsd\">\n"); 
-      base.Encoder.s(request, "wsse:Username", GetSecretKey());
-      request.E("        <wsse:Password Type=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-username-token-profile-1.0#PasswordText\">"); 
-      request.E(GetTerminalCode()); 
-      request.E("</wsse:Password>\n");
-      request.E("      </wsse:UsernameToken>\n");
-      request.E("    </wsse:Security>\n");
-      request.E("  </soap:Header>\n");
-      request.E("  <soap:Body Id=\"MsgBody\">\n");
-      request.E("    <nvpRequest xmlns=\"urn:schemas-cybersource-com:transaction-data-1.28\">\n");
+      request.Append("<?xml version=\"1.0\" encoding=\"UTF-8\"?>\n");
+      request.Append("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\n");
+      request.Append("  <soap:Header>\n");
+      request.Append("    <wsse:Security mustUnderstand=\"1\" xmlns:wsse=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd\">\n"); 
+      request.Append("      <wsse:UsernameToken xmlns:wsu=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-utility-1.0.xsd\">\n"); 
+      base.Encoder.WriteElement(request, "wsse:Username", GetMerchantLogin());
+      request.Append("        <wsse:Password Type=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-username-token-profile-1.0#PasswordText\">"); 
+      request.Append(GetMerchantPassword()); 
+      request.Append("</wsse:Password>\n");
+      request.Append("      </wsse:UsernameToken>\n");
+      request.Append("    </wsse:Security>\n");
+      request.Append("  </soap:Header>\n");
+      request.Append("  <soap:Body Id=\"MsgBody\">\n");
+      request.Append("    <nvpRequest xmlns=\"urn:schemas-cybersource-com:transaction-data-1.28\">\n");
       for(int i = 0; i < base.FormVariableCount(); i++) {
         FormDataPart part = GetFormVariable(i);
-        request.E(part.GetDispositionName()); request.E("=");
-        if (saveCard()) request.tw(part.GetContentId()); else request.E(part.GetContentId());
-        if (i < base.FormVariableCount() - 1) { request.E("\n"); }
+        request.Append(part.GetDispositionName()); request.Append("=");
+        if (GetCyberSourceXMLEscape()) request.AppendXmlEscaped(part.GetContentId()); else request.Append(part.GetContentId());
+        if (i < base.FormVariableCount() - 1) { request.Append("\n"); }
       }
-      request.E("</nvpRequest>");
-      request.E("</soap:Body></soap:Envelope>");
-      xU(request.M());
+      request.Append("</nvpRequest>");
+      request.Append("</soap:Body></soap:Envelope>");
+      SetRequestBody(request.GetText());
       try {
         RunGatewayCall();
       } catch (CodedException ex) {
-        SetSlashDelimitedField(response.GetQuantity());
+        SetSlashDelimitedField(response.GetData());
         throw ex;
       }
       MarkupParser parser = new MarkupParser(null, new object());
-      buffer.s();
-      if(response.Quantity.tv("soap:Envelope")) {
+      buffer.Clear();
+      if(response.Data.Contains("soap:Envelope")) {
         try {
           parser.SetBuildTree(true);
-          parser.WriteString(response.GetQuantity());
+          parser.WriteString(response.GetData());
           parser.ValidatePath("/Envelope/Body/nvpReply");
-          buffer.w(parser.GetCurrentValue());
+          buffer.Set(parser.GetCurrentValue());
         } catch(CodedException) {
           throw new CodedException(513, "Unable to parse response: Invalid XML");
         }
       }
-      else buffer.w(response.GetQuantity());
-      SetPrimaryField(buffer.N());
-      if(transactionKind() == 0) {
-        response.SetCommodity(GetProperty("paySubscriptionCreateReply_subscriptionID"));
+      else buffer.Set(response.GetData());
+      SetPrimaryField(buffer.GetText());
+      if(GetTransactionKind() == 0) {
+        response.SetSubscriptionId(GetProperty("paySubscriptionCreateReply_subscriptionID"));
       } else {
-        response.SetCommodity(GetProperty("paySubscriptionUpdateReply_subscriptionID"));
+        response.SetSubscriptionId(GetProperty("paySubscriptionUpdateReply_subscriptionID"));
       }
       return result;
     }
     private int AddRecurringFields() {
       int result = 0;
-      for(int i = 0;i < base.RequestFields.o();i++) {
+      for(int i = 0;i < base.RequestFields.GetCount();i++) {
         if (i == 2 || i == 3) {
           TextBuffer date = new TextBuffer();
-          date.w(FormatExpirationDate(i));
-          if (date.F() > 0) {
-            AddFormVariable(GetFieldName(i),  date.N());
+          date.Set(FormatExpirationDate(i));
+          if (date.GetLength() > 0) {
+            AddFormVariable(GetFieldName(i),  date.GetText());
           }
         } else if (i == 49) {
-          if (transactionKind() == 1) {
+          if (GetTransactionKind() == 1) {
             AddFormVariable("recurringSubscriptionInfo_numberOfPaymentsToAdd", GetFieldValue(i));
           } else {
             AddFormVariable("recurringSubscriptionInfo_numberOfPayments", GetFieldValue(i));
           }
-        } else if (x(GetFieldValue(i)) > 0 && b(GetFieldName(i), "NULL") != 0) {
+        } else if (LengthOf(GetFieldValue(i)) > 0 && CompareOrdinal(GetFieldName(i), "NULL") != 0) {
           AddFormVariable(GetFieldName(i), GetFieldValue(i)); 
         }
       }
-      for(int i = 0;i < ResponseKeys.o();i++) {
-        if(x(GetResponseValue(i)) > 0) {
-          AddFormVariable(((PaymentMessage)this).GetResponseKey(i), GetResponseValue(i)); 
+      for(int i = 0;i < ExtraFieldNames.GetCount();i++) {
+        if(LengthOf(GetExtraFieldValue(i)) > 0) {
+          AddFormVariable(GetExtraFieldName(i), GetExtraFieldValue(i)); 
         }
       }
       return result;
@@ -101,18 +101,18 @@ namespace PaymentGateway {
     private int SubmitTransaction() {
       int result = 0;
       int i;
-      if(transactionKind() == 2) {
+      if(GetTransactionKind() == 2) {
         AddFormVariable(GetFieldName(0), GetFieldValue(0));
         AddFormVariable(GetFieldName(1), GetFieldValue(1));
         AddFormVariable(GetFieldName(54), GetFieldValue(54));
         AddFormVariable(GetFieldName(60), GetFieldValue(60));
-        for (i = 0;i < ResponseKeys.o();i++) {
-          if(x(GetResponseValue(i)) > 0) {
-            AddFormVariable(((PaymentMessage)this).GetResponseKey(i), GetResponseValue(i)); 
+        for (i = 0;i < ExtraFieldNames.GetCount();i++) {
+          if(LengthOf(GetExtraFieldValue(i)) > 0) {
+            AddFormVariable(GetExtraFieldName(i), GetExtraFieldValue(i)); 
           }
         }
       }
-      else if (transactionKind() == 1) {
+      else if (GetTransactionKind() == 1) {
         AddFormVariable(GetFieldName(0), GetFieldValue(0));
         AddFormVariable(GetFieldName(1), GetFieldValue(1));
         AddFormVariable(GetFieldName(54), GetFieldValue(54));
@@ -120,60 +120,60 @@ namespace PaymentGateway {
         AddFormVariable(GetFieldName(4), GetFieldValue(4));
         AddFormVariable(GetFieldName(2), GetFieldValue(2));
         AddFormVariable(GetFieldName(3), GetFieldValue(3));
-        for (i = 0;i < ResponseKeys.o();i++) {
-          if(x(GetResponseValue(i)) > 0) {
-            AddFormVariable(((PaymentMessage)this).GetResponseKey(i), GetResponseValue(i)); 
+        for (i = 0;i < ExtraFieldNames.GetCount();i++) {
+          if(LengthOf(GetExtraFieldValue(i)) > 0) {
+            AddFormVariable(GetExtraFieldName(i), GetExtraFieldValue(i)); 
           }
         }
       }
       else {
         MapRequestFields(false);
-        if(transactionKind() == 0) {
+        if(GetTransactionKind() == 0) {
           AddFormVariable("RecurMethodID", "0");
           AddFormVariable("RCRChargeWhen", "OnDayOfCycle");
         }
-        if(!((CardCore)card).J()) {
+        if(!card.IsKeyed()) {
           AddFormVariable("Swiped", "1");
         } 
       }
       TextBuffer url = new TextBuffer();
-      url.w(GetMerchantId());
-      if(url.N("/") == false) {
-        if(transactionKind() == 0) url.E("transact.pl");
-        else url.E("Recur.pl");
+      url.Set(GetMerchantId());
+      if(url.EndsWith("/") == false) {
+        if(GetTransactionKind() == 0) url.Append("transact.pl");
+        else url.Append("Recur.pl");
       }
-      base.SetMerchantId(url.N());
+      base.SetMerchantId(url.GetText());
       RunFallbackCall();
         
       MarkupParser parser = new MarkupParser(null, new object());
       TextBuffer text = new TextBuffer();
-      if(response.Quantity.tv("html")) {
+      if(response.Data.Contains("html")) {
         try {
           parser.SetBuildTree(true);
-          parser.WriteString(response.GetQuantity());
+          parser.WriteString(response.GetData());
           parser.ValidatePath("/html/body");
-          text.w(parser.GetCurrentValue());
+          text.Set(parser.GetCurrentValue());
         } catch(CodedException) {
           throw new CodedException(513, "Unable to parse response: Invalid XML");
         }
       }
-      else text.w(response.GetQuantity());
+      else text.Set(response.GetData());
         
-      SetDelimitedField(text.N(), ',', true);
+      SetDelimitedField(text.GetText(), ',', true);
 
-      if(transactionKind() == 0) {
-        if(FormKeys.o() == 0 || FormKeys.r(0) < 5) throw new CodedException(512, "Truncated response from Gateway.");
+      if(GetTransactionKind() == 0) {
+        if(FormKeys.GetCount() == 0 || FormKeys.GetLength(0) < 5) throw new CodedException(512, "Truncated response from Gateway.");
         TextBuffer code = new TextBuffer();
-        text.s();
-        text.w(FormKeys.N(0));
-        switch(text.ti(0)) {
+        text.Clear();
+        text.Set(FormKeys.GetItemText(0));
+        switch(text.CharAt(0)) {
         case 'Y':
           OnFieldParsed(0, "0");
-          code.w(FormKeys.N(0));
-          if(code.z(" ") > 0) {
-            text.w(FormKeys.N(0));
-            text.a(FormKeys.r(0) - 6, FormKeys.r(0));
-            OnFieldParsed(2, text.N());
+          code.Set(FormKeys.GetItemText(0));
+          if(code.IndexOf(" ") > 0) {
+            text.Set(FormKeys.GetItemText(0));
+            text.Slice(FormKeys.GetLength(0) - 6, FormKeys.GetLength(0));
+            OnFieldParsed(2, text.GetText());
           }
           break;
 
@@ -186,42 +186,42 @@ namespace PaymentGateway {
           break;
 
         default:
-          OnCharField(0, text.ti(0));
+          OnCharField(0, text.CharAt(0));
           break;
         }
         
         UpdateOverrideFlag();
         
-        text.w(FormKeys.N(0));
-        text.a(1, FormKeys.r(0));
-        OnFieldParsed(1, text.N());
+        text.Set(FormKeys.GetItemText(0));
+        text.Slice(1, FormKeys.GetLength(0));
+        OnFieldParsed(1, text.GetText());
         
-        if(FormKeys.r(1) > 5) {
-          text.w(FormKeys.N(1));
-          OnCharField(5, text.ti(FormKeys.r(1)-2));
+        if(FormKeys.GetLength(1) > 5) {
+          text.Set(FormKeys.GetItemText(1));
+          OnCharField(5, text.CharAt(FormKeys.GetLength(1)-2));
         }
         
-        if(FormKeys.r(2) > 5) {
-          text.w(FormKeys.N(2));
-          OnCharField(4, text.ti(FormKeys.r(2)-2));
+        if(FormKeys.GetLength(2) > 5) {
+          text.Set(FormKeys.GetItemText(2));
+          OnCharField(4, text.CharAt(FormKeys.GetLength(2)-2));
         }
         
-        if(FormKeys.o() == 4) {
-          text.w(FormKeys.N(3));
+        if(FormKeys.GetCount() == 4) {
+          text.Set(FormKeys.GetItemText(3));
         } else {
-          OnFieldParsed(6, FormKeys.N(3));
-          OnFieldParsed(3, FormKeys.N(4));
-          text.w(FormKeys.N(5));
+          OnFieldParsed(6, FormKeys.GetItemText(3));
+          OnFieldParsed(3, FormKeys.GetItemText(4));
+          text.Set(FormKeys.GetItemText(5));
         }
         
-        if(text.z("=") > 0) {
-          text.s(text.z("=") + 1);
-          OnFieldParsed(12, text.N());
+        if(text.IndexOf("=") > 0) {
+          text.RemoveStart(text.IndexOf("=") + 1);
+          OnFieldParsed(12, text.GetText());
         }
       } else {
-        text.s();
-        text.w(FormKeys.N(0));
-        switch(text.ti(0)) {
+        text.Clear();
+        text.Set(FormKeys.GetItemText(0));
+        switch(text.CharAt(0)) {
         case 'Y':
           OnFieldParsed(0, "0");
           break;
@@ -235,116 +235,116 @@ namespace PaymentGateway {
           break;
 
         default:
-          OnCharField(0, text.ti(0));
+          OnCharField(0, text.CharAt(0));
           break;
         }
         
         UpdateOverrideFlag();
         
-        OnFieldParsed(1, FormKeys.N(1));
+        OnFieldParsed(1, FormKeys.GetItemText(1));
       }
       return result;
     }
     private int BuildRebillRequest() {
       int result = 0;
       TextBuffer text = new TextBuffer();
-      text.E("<soap:Envelope xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">");
-      text.E("<soap:Header>\r\n");
-      text.E("  <eWAYHeader xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">\r\n");
-      base.Encoder.s(text, "eWAYCustomerID", billingZip2());
-      base.Encoder.s(text, GetFieldName(0), GetFieldValue(0));
-      base.Encoder.s(text, GetFieldName(1), GetFieldValue(1));
-      text.E("\r\n  </eWAYHeader>\r\n");
-      text.E("</soap:Header>\r\n");
-      text.E("<soap:Body>\r\n");
-      if(ewayTransactionType2() == 0) {
-        if(transactionKind() == 0 || transactionKind() == 1) {
-          if(transactionKind() == 1) {
-            text.E("  <UpdateRebillEvent xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
-            base.Encoder.V(text, "RebillID", GetFieldValue(60), true);
+      text.Append("<soap:Envelope xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">");
+      text.Append("<soap:Header>\r\n");
+      text.Append("  <eWAYHeader xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">\r\n");
+      base.Encoder.WriteElement(text, "eWAYCustomerID", GetEwayCustomerID());
+      base.Encoder.WriteElement(text, GetFieldName(0), GetFieldValue(0));
+      base.Encoder.WriteElement(text, GetFieldName(1), GetFieldValue(1));
+      text.Append("\r\n  </eWAYHeader>\r\n");
+      text.Append("</soap:Header>\r\n");
+      text.Append("<soap:Body>\r\n");
+      if(GetEwayTransactionType() == 0) {
+        if(GetTransactionKind() == 0 || GetTransactionKind() == 1) {
+          if(GetTransactionKind() == 1) {
+            text.Append("  <UpdateRebillEvent xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
+            base.Encoder.WriteElement(text, "RebillID", GetFieldValue(60), true);
           }
           else {
-            text.E("  <CreateRebillEvent xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
+            text.Append("  <CreateRebillEvent xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
           }
-          base.Encoder.V(text, GetFieldName(56), GetFieldValue(56), true);
-          base.Encoder.V(text, GetFieldName(59), GetFieldValue(59), true);
-          base.Encoder.V(text, "RebillInvDes", GetFieldValue(58), true);
-          base.Encoder.V(text, GetFieldName(7), GetFieldValue(7), true);
-          base.Encoder.V(text, GetFieldName(4), GetFieldValue(4), true);
-          base.Encoder.V(text, GetFieldName(2), GetFieldValue(2), true);
-          base.Encoder.V(text, GetFieldName(3), GetFieldValue(3), true);
-          base.Encoder.V(text, GetFieldName(52), x(GetFieldValue(52)) > 0 ? GetFieldValue(52) : "0", true);
-          base.Encoder.V(text, "RebillInitDate", ConvertDateForRequest(shippingZip2()), true);
-          base.Encoder.V(text, GetFieldName(46), GetFieldValue(46), true);
-          base.Encoder.V(text, GetFieldName(50), GetFieldValue(50), true);
-          base.Encoder.V(text, GetFieldName(48), GetFieldValue(48), true);
-          if(x(GetFieldValue(47)) == 0 || base.Encoder.E(GetFieldValue(47))) base.Encoder.V(text, GetFieldName(47), GetFieldValue(47), true);
+          base.Encoder.WriteElement(text, GetFieldName(56), GetFieldValue(56), true);
+          base.Encoder.WriteElement(text, GetFieldName(59), GetFieldValue(59), true);
+          base.Encoder.WriteElement(text, "RebillInvDes", GetFieldValue(58), true);
+          base.Encoder.WriteElement(text, GetFieldName(7), GetFieldValue(7), true);
+          base.Encoder.WriteElement(text, GetFieldName(4), GetFieldValue(4), true);
+          base.Encoder.WriteElement(text, GetFieldName(2), GetFieldValue(2), true);
+          base.Encoder.WriteElement(text, GetFieldName(3), GetFieldValue(3), true);
+          base.Encoder.WriteElement(text, GetFieldName(52), LengthOf(GetFieldValue(52)) > 0 ? GetFieldValue(52) : "0", true);
+          base.Encoder.WriteElement(text, "RebillInitDate", ConvertDateForRequest(GetEwayInitialDate()), true);
+          base.Encoder.WriteElement(text, GetFieldName(46), GetFieldValue(46), true);
+          base.Encoder.WriteElement(text, GetFieldName(50), GetFieldValue(50), true);
+          base.Encoder.WriteElement(text, GetFieldName(48), GetFieldValue(48), true);
+          if(LengthOf(GetFieldValue(47)) == 0 || base.Encoder.IsNumeric(GetFieldValue(47))) base.Encoder.WriteElement(text, GetFieldName(47), GetFieldValue(47), true);
           else {
-            if(b("Days", GetFieldValue(47)) == 0) base.Encoder.s(text, GetFieldName(47), "1");
-            else if(b("Weeks", GetFieldValue(47)) == 0) base.Encoder.s(text, GetFieldName(47), "2");
-            else if(b("Months", GetFieldValue(47)) == 0) base.Encoder.s(text, GetFieldName(47), "3");
-            else if(b("Years", GetFieldValue(47)) == 0) base.Encoder.s(text, GetFieldName(47), "4");
+            if(CompareOrdinal("Days", GetFieldValue(47)) == 0) base.Encoder.WriteElement(text, GetFieldName(47), "1");
+            else if(CompareOrdinal("Weeks", GetFieldValue(47)) == 0) base.Encoder.WriteElement(text, GetFieldName(47), "2");
+            else if(CompareOrdinal("Months", GetFieldValue(47)) == 0) base.Encoder.WriteElement(text, GetFieldName(47), "3");
+            else if(CompareOrdinal("Years", GetFieldValue(47)) == 0) base.Encoder.WriteElement(text, GetFieldName(47), "4");
             else throw new CodedException(593, "Invalid FrequencyUnit value specified.");
           }
-          base.Encoder.V(text, GetFieldName(51), GetFieldValue(51), true);
-          if(transactionKind() == 1) {
-            text.E("\r\n  </UpdateRebillEvent>\r\n");
+          base.Encoder.WriteElement(text, GetFieldName(51), GetFieldValue(51), true);
+          if(GetTransactionKind() == 1) {
+            text.Append("\r\n  </UpdateRebillEvent>\r\n");
           } else {
-            text.E("\r\n  </CreateRebillEvent>\r\n");
+            text.Append("\r\n  </CreateRebillEvent>\r\n");
           }
-        } else if(transactionKind() == 2) {
-          text.E("\r\n  <DeleteRebillEvent xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
-          base.Encoder.s(text, GetFieldName(56), GetFieldValue(56));
-          base.Encoder.s(text, "RebillID", GetFieldValue(60));
-          text.E("\r\n  </DeleteRebillEvent>\r\n");
-        } else if(transactionKind() == 3) {
-          text.E("\r\n  <QueryRebillEvent xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
-          base.Encoder.s(text, GetFieldName(56), GetFieldValue(56));
-          base.Encoder.s(text, "RebillID", GetFieldValue(60));
-          text.E("\r\n  </QueryRebillEvent>\r\n");
+        } else if(GetTransactionKind() == 2) {
+          text.Append("\r\n  <DeleteRebillEvent xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
+          base.Encoder.WriteElement(text, GetFieldName(56), GetFieldValue(56));
+          base.Encoder.WriteElement(text, "RebillID", GetFieldValue(60));
+          text.Append("\r\n  </DeleteRebillEvent>\r\n");
+        } else if(GetTransactionKind() == 3) {
+          text.Append("\r\n  <QueryRebillEvent xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
+          base.Encoder.WriteElement(text, GetFieldName(56), GetFieldValue(56));
+          base.Encoder.WriteElement(text, "RebillID", GetFieldValue(60));
+          text.Append("\r\n  </QueryRebillEvent>\r\n");
         } else {
           throw new CodedException(593, "TransactionType Not Supported By Eway Gateway 'Rebill Event' Transaction Type.");
         }
       }
-      else if(ewayTransactionType2() == 1) {
-        if(transactionKind() == 0 || transactionKind() == 1) { 
-          if(transactionKind() == 1) {
-            text.E("  <UpdateRebillCustomer xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
-            base.Encoder.s(text, "RebillCustomerID", GetFieldValue(60));
+      else if(GetEwayTransactionType() == 1) {
+        if(GetTransactionKind() == 0 || GetTransactionKind() == 1) { 
+          if(GetTransactionKind() == 1) {
+            text.Append("  <UpdateRebillCustomer xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
+            base.Encoder.WriteElement(text, "RebillCustomerID", GetFieldValue(60));
           }
           else {
-            text.E("  <CreateRebillCustomer xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
+            text.Append("  <CreateRebillCustomer xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
           }
-          base.Encoder.V(text, "customerTitle", FindResponseValue("customerTitle"), true);
-          base.Encoder.V(text, GetFieldName(25), GetFieldValue(25), true);
-          base.Encoder.V(text, GetFieldName(26), GetFieldValue(26), true);
-          base.Encoder.V(text, GetFieldName(27), GetFieldValue(27), true);
-          base.Encoder.V(text, GetFieldName(29), GetFieldValue(29), true);
-          base.Encoder.V(text, GetFieldName(30), GetFieldValue(30), true);
-          base.Encoder.V(text, GetFieldName(23), GetFieldValue(23), true);
-          base.Encoder.V(text, GetFieldName(31), GetFieldValue(31), true);
-          base.Encoder.V(text, GetFieldName(32), GetFieldValue(32), true);
-          base.Encoder.V(text, GetFieldName(33), GetFieldValue(33), true);
-          base.Encoder.V(text, GetFieldName(35), GetFieldValue(35), true);
-          base.Encoder.V(text, GetFieldName(34), GetFieldValue(34), true);
-          base.Encoder.V(text, "customerPhone2", FindResponseValue("customerPhone2"), true);
-          base.Encoder.V(text, GetFieldName(24), GetFieldValue(24), true);
-          base.Encoder.V(text, "customerJobDesc", FindResponseValue("customerJobDesc"), true);
-          base.Encoder.V(text, "customerComments", GetFieldValue(58), true);
-          base.Encoder.V(text, "customerURL", FindResponseValue("customerURL"), true);
-          if(transactionKind() == 1) {
-            text.E("\r\n  </UpdateRebillCustomer>\r\n");
+          base.Encoder.WriteElement(text, "customerTitle", FindExtraFieldValue("customerTitle"), true);
+          base.Encoder.WriteElement(text, GetFieldName(25), GetFieldValue(25), true);
+          base.Encoder.WriteElement(text, GetFieldName(26), GetFieldValue(26), true);
+          base.Encoder.WriteElement(text, GetFieldName(27), GetFieldValue(27), true);
+          base.Encoder.WriteElement(text, GetFieldName(29), GetFieldValue(29), true);
+          base.Encoder.WriteElement(text, GetFieldName(30), GetFieldValue(30), true);
+          base.Encoder.WriteElement(text, GetFieldName(23), GetFieldValue(23), true);
+          base.Encoder.WriteElement(text, GetFieldName(31), GetFieldValue(31), true);
+          base.Encoder.WriteElement(text, GetFieldName(32), GetFieldValue(32), true);
+          base.Encoder.WriteElement(text, GetFieldName(33), GetFieldValue(33), true);
+          base.Encoder.WriteElement(text, GetFieldName(35), GetFieldValue(35), true);
+          base.Encoder.WriteElement(text, GetFieldName(34), GetFieldValue(34), true);
+          base.Encoder.WriteElement(text, "customerPhone2", FindExtraFieldValue("customerPhone2"), true);
+          base.Encoder.WriteElement(text, GetFieldName(24), GetFieldValue(24), true);
+          base.Encoder.WriteElement(text, "customerJobDesc", FindExtraFieldValue("customerJobDesc"), true);
+          base.Encoder.WriteElement(text, "customerComments", GetFieldValue(58), true);
+          base.Encoder.WriteElement(text, "customerURL", FindExtraFieldValue("customerURL"), true);
+          if(GetTransactionKind() == 1) {
+            text.Append("\r\n  </UpdateRebillCustomer>\r\n");
           } else {
-            text.E("\r\n  </CreateRebillCustomer>\r\n");
+            text.Append("\r\n  </CreateRebillCustomer>\r\n");
           }
-        } else if(transactionKind() == 2) {
-          text.E("\r\n  <DeleteRebillCustomer xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
-          base.Encoder.s(text, "RebillCustomerID", GetFieldValue(60));
-          text.E("\r\n  </DeleteRebillCustomer>\n");
-        } else if(transactionKind() == 3) {
-          text.E("\r\n  <QueryRebillCustomer xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
-          base.Encoder.s(text, "RebillCustomerID", GetFieldValue(60));
-          text.E("\r\n  </QueryRebillCustomer>\r\n");
+        } else if(GetTransactionKind() == 2) {
+          text.Append("\r\n  <DeleteRebillCustomer xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
+          base.Encoder.WriteElement(text, "RebillCustomerID", GetFieldValue(60));
+          text.Append("\r\n  </DeleteRebillCustomer>\n");
+        } else if(GetTransactionKind() == 3) {
+          text.Append("\r\n  <QueryRebillCustomer xmlns=\"http://www.eway.com.au/gateway/rebill/manageRebill\">");
+          base.Encoder.WriteElement(text, "RebillCustomerID", GetFieldValue(60));
+          text.Append("\r\n  </QueryRebillCustomer>\r\n");
         } else {
           throw new CodedException(593, "TransactionType Not Supported By Eway Gateway 'Rebill Customer' Transaction Type.");
 
@@ -353,23 +353,23 @@ namespace PaymentGateway {
         throw new CodedException(593, "Invalid EwayTransactionType.");
 
       }
-      text.E("</soap:Body>\r\n");
-      text.E("</soap:Envelope>\r\n");
+      text.Append("</soap:Body>\r\n");
+      text.Append("</soap:Envelope>\r\n");
 
-      xA("text/xml; charset=utf-8");
-      xU(text.M());
+      SetRequestContentType("text/xml; charset=utf-8");
+      SetRequestBody(text.GetText());
 
       RunGatewayCall();
 
-      SetSlashDelimitedField(response.GetQuantity());
+      SetSlashDelimitedField(response.GetData());
       
       
-      if (transactionKind() == 3 && ewayTransactionType2() == 1){
+      if (GetTransactionKind() == 3 && GetEwayTransactionType() == 1){
         customer.ClearFields();
         customer.SetId(GetProperty("/Envelope/Body/[1]/[1]/CustomerRef"));
         customer.SetFirstName(GetProperty("/Envelope/Body/[1]/[1]/CustomerFirstName"));
         customer.SetLastName(GetProperty("/Envelope/Body/[1]/[1]/CustomerLastName"));
-        company.w(GetProperty("/Envelope/Body/[1]/[1]/CustomerCompany"));
+        companyName.Set(GetProperty("/Envelope/Body/[1]/[1]/CustomerCompany"));
         customer.SetEmail(GetProperty("/Envelope/Body/[1]/[1]/CustomerEmail"));
         customer.SetAddress(GetProperty("/Envelope/Body/[1]/[1]/CustomerAddress"));
         customer.SetCity(GetProperty("/Envelope/Body/[1]/[1]/CustomerSuburb"));
@@ -385,142 +385,142 @@ namespace PaymentGateway {
       int result = 0;
       TextBuffer text = new TextBuffer();
       TextBuffer temp = new TextBuffer();
-      text.E("<order>\n");
-      text.E("  <merchantinfo>\n");
-      base.Encoder.V(text, GetFieldName(0), GetFieldValue(0), true);
-      text.E("\n  </merchantinfo>\n");
-      text.E("  <orderoptions>\n");
-      base.Encoder.V(text, "ordertype", "SALE", true);
-      if(testMode()) {
-        base.Encoder.s(text, GetFieldName(62), GetFieldValue(62));
+      text.Append("<order>\n");
+      text.Append("  <merchantinfo>\n");
+      base.Encoder.WriteElement(text, GetFieldName(0), GetFieldValue(0), true);
+      text.Append("\n  </merchantinfo>\n");
+      text.Append("  <orderoptions>\n");
+      base.Encoder.WriteElement(text, "ordertype", "SALE", true);
+      if(GetTestMode()) {
+        base.Encoder.WriteElement(text, GetFieldName(62), GetFieldValue(62));
       }
-      text.E("\n  </orderoptions>\n");
-      text.E("  <payment>\n");
-      base.Encoder.V(text, GetFieldName(46), GetFieldValue(46), true);
-      text.E("\n  </payment>\n");
-      if(x(card.p()) != 0 || x(card.b()) != 0) {
-        text.E("  <creditcard>\n");
-        if(IsNothingToSend() && !((CardCore)card).J()) {
-          base.Encoder.s(text, GetFieldName(9), GetFieldValue(9));
-          base.Encoder.s(text, GetFieldName(10), GetFieldValue(10));
+      text.Append("\n  </orderoptions>\n");
+      text.Append("  <payment>\n");
+      base.Encoder.WriteElement(text, GetFieldName(46), GetFieldValue(46), true);
+      text.Append("\n  </payment>\n");
+      if(LengthOf(card.GetMagneticStripe()) != 0 || LengthOf(card.GetNumber()) != 0) {
+        text.Append("  <creditcard>\n");
+        if(IsNothingToSend() && !card.IsKeyed()) {
+          base.Encoder.WriteElement(text, GetFieldName(9), GetFieldValue(9));
+          base.Encoder.WriteElement(text, GetFieldName(10), GetFieldValue(10));
         } else { 
-          base.Encoder.s(text, GetFieldName(4), GetFieldValue(4));
-          base.Encoder.s(text, GetFieldName(2), GetFieldValue(2));
-          base.Encoder.s(text, GetFieldName(3), GetFieldValue(3));
-          if(x(card.E()) > 0) {
-            if(card.l() == 0) card.c(1);
-            base.Encoder.s(text, GetFieldName(5), GetFieldValue(5));
-            base.Encoder.s(text, GetFieldName(6), GetFieldValue(6));
+          base.Encoder.WriteElement(text, GetFieldName(4), GetFieldValue(4));
+          base.Encoder.WriteElement(text, GetFieldName(2), GetFieldValue(2));
+          base.Encoder.WriteElement(text, GetFieldName(3), GetFieldValue(3));
+          if(LengthOf(card.GetCvvData()) > 0) {
+            if(card.GetCvvPresence() == 0) card.SetCvvPresence(1);
+            base.Encoder.WriteElement(text, GetFieldName(5), GetFieldValue(5));
+            base.Encoder.WriteElement(text, GetFieldName(6), GetFieldValue(6));
           }
         }
-        text.E("\n  </creditcard>\n");
+        text.Append("\n  </creditcard>\n");
       }
-      text.E("  <billing>\n");
-      int addrnum = H(customer.GetAddress());
+      text.Append("  <billing>\n");
+      int addrnum = ParseNumber(customer.GetAddress());
       if(addrnum != 0) {
-        temp.s();
-        temp.p(addrnum);
-        base.Encoder.s(text, "addrnum", temp.N());
+        temp.Clear();
+        temp.Append(addrnum);
+        base.Encoder.WriteElement(text, "addrnum", temp.GetText());
       }
-      base.Encoder.s(text, GetFieldName(31), GetFieldValue(31));
-      base.Encoder.s(text, GetFieldName(7), GetFieldValue(7));
-      base.Encoder.s(text, GetFieldName(27), GetFieldValue(27));
-      base.Encoder.s(text, GetFieldName(28), GetFieldValue(28));
-      base.Encoder.s(text, GetFieldName(29), GetFieldValue(29));
-      base.Encoder.s(text, GetFieldName(30), GetFieldValue(30));
-      base.Encoder.s(text, GetFieldName(32), GetFieldValue(32));
-      base.Encoder.s(text, GetFieldName(34), GetFieldValue(34));
-      base.Encoder.s(text, GetFieldName(35), GetFieldValue(35));
-      base.Encoder.s(text, GetFieldName(33), GetFieldValue(33));
-      base.Encoder.s(text, GetFieldName(24), GetFieldValue(24));
-      text.E("\n  </billing>\n");
-      temp.s();
-      base.Encoder.s(text, GetFieldName(36), GetFieldValue(36));
-      base.Encoder.s(text, GetFieldName(38), GetFieldValue(38));
-      base.Encoder.s(text, GetFieldName(39), GetFieldValue(39));
-      base.Encoder.s(text, GetFieldName(40), GetFieldValue(40));
-      base.Encoder.s(text, GetFieldName(41), GetFieldValue(41));
-      base.Encoder.s(text, GetFieldName(42), GetFieldValue(42));
-      base.Encoder.s(text, GetFieldName(43), GetFieldValue(43));
-      base.Encoder.s(text, GetFieldName(45), GetFieldValue(45));
-      base.Encoder.s(text, GetFieldName(44), GetFieldValue(44));
-      base.Encoder.s(text, "shipping", temp.N());
+      base.Encoder.WriteElement(text, GetFieldName(31), GetFieldValue(31));
+      base.Encoder.WriteElement(text, GetFieldName(7), GetFieldValue(7));
+      base.Encoder.WriteElement(text, GetFieldName(27), GetFieldValue(27));
+      base.Encoder.WriteElement(text, GetFieldName(28), GetFieldValue(28));
+      base.Encoder.WriteElement(text, GetFieldName(29), GetFieldValue(29));
+      base.Encoder.WriteElement(text, GetFieldName(30), GetFieldValue(30));
+      base.Encoder.WriteElement(text, GetFieldName(32), GetFieldValue(32));
+      base.Encoder.WriteElement(text, GetFieldName(34), GetFieldValue(34));
+      base.Encoder.WriteElement(text, GetFieldName(35), GetFieldValue(35));
+      base.Encoder.WriteElement(text, GetFieldName(33), GetFieldValue(33));
+      base.Encoder.WriteElement(text, GetFieldName(24), GetFieldValue(24));
+      text.Append("\n  </billing>\n");
+      temp.Clear();
+      base.Encoder.WriteElement(text, GetFieldName(36), GetFieldValue(36));
+      base.Encoder.WriteElement(text, GetFieldName(38), GetFieldValue(38));
+      base.Encoder.WriteElement(text, GetFieldName(39), GetFieldValue(39));
+      base.Encoder.WriteElement(text, GetFieldName(40), GetFieldValue(40));
+      base.Encoder.WriteElement(text, GetFieldName(41), GetFieldValue(41));
+      base.Encoder.WriteElement(text, GetFieldName(42), GetFieldValue(42));
+      base.Encoder.WriteElement(text, GetFieldName(43), GetFieldValue(43));
+      base.Encoder.WriteElement(text, GetFieldName(45), GetFieldValue(45));
+      base.Encoder.WriteElement(text, GetFieldName(44), GetFieldValue(44));
+      base.Encoder.WriteElement(text, "shipping", temp.GetText());
 
-      text.E("  <transactiondetails>\n");
-      if(transactionKind() == 0) {
-        base.Encoder.s(text, GetFieldName(56), GetFieldValue(56));
+      text.Append("  <transactiondetails>\n");
+      if(GetTransactionKind() == 0) {
+        base.Encoder.WriteElement(text, GetFieldName(56), GetFieldValue(56));
       } else {
-        base.Encoder.s(text, GetFieldName(60), GetFieldValue(60));
+        base.Encoder.WriteElement(text, GetFieldName(60), GetFieldValue(60));
       }
-      base.Encoder.s(text, GetFieldName(59), GetFieldValue(59));
+      base.Encoder.WriteElement(text, GetFieldName(59), GetFieldValue(59));
       if(IsNothingToSend()) {
-        base.Encoder.s(text, "transactionorigin", "RETAIL");
-        base.Encoder.s(text, "terminaltype", company2());
+        base.Encoder.WriteElement(text, "transactionorigin", "RETAIL");
+        base.Encoder.WriteElement(text, "terminaltype", GetTerminalType());
       }
-      text.E("\n  </transactiondetails>\n");
-      temp.s();
-      temp.E(GetFieldValue(47)); temp.E(GetFieldValue(48));
-      text.E("  <periodic>\n");
-      base.Encoder.s(text, GetFieldName(54), GetFieldValue(54));
-      base.Encoder.s(text, GetFieldName(49), GetFieldValue(49));
-      base.Encoder.s(text, "threshold", FindResponseValue("threshold"));
-      base.Encoder.s(text, "periodicity", temp.N());
-      base.Encoder.s(text, GetFieldName(50), GetFieldValue(50));
-      base.Encoder.s(text, GetFieldName(58), GetFieldValue(58));
-      text.E("\n  </periodic>\n");
+      text.Append("\n  </transactiondetails>\n");
+      temp.Clear();
+      temp.Append(GetFieldValue(47)); temp.Append(GetFieldValue(48));
+      text.Append("  <periodic>\n");
+      base.Encoder.WriteElement(text, GetFieldName(54), GetFieldValue(54));
+      base.Encoder.WriteElement(text, GetFieldName(49), GetFieldValue(49));
+      base.Encoder.WriteElement(text, "threshold", FindExtraFieldValue("threshold"));
+      base.Encoder.WriteElement(text, "periodicity", temp.GetText());
+      base.Encoder.WriteElement(text, GetFieldName(50), GetFieldValue(50));
+      base.Encoder.WriteElement(text, GetFieldName(58), GetFieldValue(58));
+      text.Append("\n  </periodic>\n");
 
-      text.E("</order>");
+      text.Append("</order>");
 
-      xA("application/url-encoded");
-      xU(text.M());
+      SetRequestContentType("application/url-encoded");
+      SetRequestBody(text.GetText());
         
       TextBuffer host = new TextBuffer();
       int start = 0;
       int colon = 0;
-      host.w(GetMerchantId());
-      start = host.z("://");
+      host.Set(GetMerchantId());
+      start = host.IndexOf("://");
       start = start < 0 ? 0 : start + 3;
-      host.s(start);
-      colon = host.tt(":");
+      host.RemoveStart(start);
+      colon = host.LastIndexOf(":");
       int port = 0;
 
       if(colon == -1) {
         port = 1129;
       } else {
-        temp.s();
-        temp.w(host.N());
-        temp.s(colon + 1);
-        port = temp.W();
+        temp.Clear();
+        temp.Set(host.GetText());
+        temp.RemoveStart(colon + 1);
+        port = temp.ToInt();
       }
-      host.a(0, colon == -1 ? host.F() : colon);
+      host.Slice(0, colon == -1 ? host.GetLength() : colon);
       ((HttpRequestBase)this).i = 2; zn = 1;
-      ((ChannelBase)this).T(1);
-      this.Lh(ChannelState.O);
-      C(host.N(), port);
+      ((ChannelBase)this).SetSslStartMode(1);
+      this.SetLineEnd(ChannelState.EmptyBytes);
+      Connect(host.GetText(), port);
       try {
-        this.F(nL());
+        this.SendAll(GetPostData());
       } catch (CodedException e) {
-        this.LO(false);
+        this.Disconnect(false);
         throw e;
       }
       ((FileTransferChannel)this).ReceiveAll();
       TextBuffer wrapped = new TextBuffer();
-      temp.s();
-      temp.w(this.GetEncodedResponse());
-      temp.K();
-      wrapped.w("<root>");
-      wrapped.E(temp.N());
-      wrapped.E("</root>");
-      response.SetCommodity(wrapped.N());
-      ParseXmlFields(ResponseFieldPaths, wrapped.N(), "/root/");
+      temp.Clear();
+      temp.Set(this.GetEncodedResponse());
+      temp.Trim();
+      wrapped.Set("<root>");
+      wrapped.Append(temp.GetText());
+      wrapped.Append("</root>");
+      response.SetSubscriptionId(wrapped.GetText());
+      ParseXmlFields(ResponseFieldPaths, wrapped.GetText(), "/root/");
 
       UpdateOverrideFlag();
-      if(x(response.GetUnit()) >= 4) {
-        temp.w(response.GetUnit());
-        temp.a(3, 4);
-        response.SetUnit(temp.N());
+      if(LengthOf(response.GetCvvResult()) >= 4) {
+        temp.Set(response.GetCvvResult());
+        temp.Slice(3, 4);
+        response.SetCvvResult(temp.GetText());
       } else {
-        response.SetUnit("");
+        response.SetCvvResult("");
       }
 
       return result;

@@ -1,37 +1,37 @@
 using System;
 namespace PaymentGateway {
 	internal sealed partial class GatewayClient: GatewayFieldMap {
-		public int ProcessSale() {
+		public int CreateSubscription() {
 			int result = 0;
-			this.transactionKind(0);
+			this.SetTransactionKind(0);
 			this.ExecuteTransaction();
 			return result;
 		}
-		public int ProcessVoid(String value) {
+		public int GetSubscriptionStatus(String value) {
 			int result = 0;
-			this.transactionKind(3);
-			this.SetMerchantId(value);
+			this.SetTransactionKind(3);
+			this.SetSubscriptionId(value);
 			this.ExecuteTransaction();
 			return result;
 		}
-		public int ProcessAuthorize(String value) {
+		public int UpdateSubscription(String value) {
 			int result = 0;
-			this.transactionKind(1);
-			this.SetMerchantId(value);
+			this.SetTransactionKind(1);
+			this.SetSubscriptionId(value);
 			this.ExecuteTransaction();
 			return result;
 		}
 		protected internal void ValidateTransactionType(int type) {
 	TextBuffer message = new TextBuffer();
 	message.Set("Invalid transaction type for this gateway.");
-	if (CompareText(this.ActionNames.Get(type), "NULL")== 0) throw new CodedException(593, message.GetText());
+	if (CompareText(this.ActionNames.GetItemText(type), "NULL")== 0) throw new CodedException(593, message.GetText());
 			}
 		private bool IsNothingToSend() {
-			if (!(this.HasCardOrBillingData() || (this.card.IsPresent() && !this.cardPresent))) return true;
+			if (!(this.HasCardOrBillingData() || (this.card.IsKeyed() && !this.cardPresent))) return true;
 			else return false;
 			}
 		private bool HasCardOrBillingData() {
-			if (!(!(LengthOf(this.card.GetNumber())== 0 && LengthOf(this.card.GetTrackData())== 0) || LengthOf(this.bankAccount.GetCode())<= 0)) return true;
+			if (!(!(LengthOf(this.card.GetNumber())== 0 && LengthOf(this.card.GetMagneticStripe())== 0) || LengthOf(this.bankAccount.GetAccountNumber())<= 0)) return true;
 			else return false;
 			}
 		private string GetMonthName(int month) {
@@ -57,12 +57,12 @@ namespace PaymentGateway {
 			int separator;
 			// DateFormats entry 2 holds the "true/false" text pair; when it is "NULL" the default
 			// "True/False" is used.
-			bool flag= !(CompareText(this.DateFormats.Get(2),"NULL")== 0);
+			bool flag= !(CompareText(this.DateFormats.GetItemText(2),"NULL")== 0);
 			if (!flag) {
 				values.Set("True/False");
 				}
 			else {
-				values.Set(this.DateFormats.Get(2));
+				values.Set(this.DateFormats.GetItemText(2));
 				}
 			// The pair must contain a '/', so "Y/N" yields "Y" for true and "N" for false; without
 			// a slash it throws.
@@ -76,7 +76,7 @@ namespace PaymentGateway {
 				values.Slice(0, separator);
 				}
 			else {
-				values.SubstringFrom(separator + 1);
+				values.RemoveStart(separator + 1);
 				}
 			return values.GetText();
 			}
@@ -92,7 +92,7 @@ namespace PaymentGateway {
 		}
 		result = new TextBuffer();
 	format = new TextBuffer();
-	format.Set(this.DateFormats.Get(3));
+	format.Set(this.DateFormats.GetItemText(3));
 	format.MakeUpper();
 	// When field 2 is requested but the expiration format has no 'M', the month is returned as it
 	// stands and the format is cleared so the loop below does nothing.
@@ -107,7 +107,7 @@ namespace PaymentGateway {
 		flag = fieldId != 3 || format.IndexOf("M")< 0;
 		if (!flag) {
 			while (format.IndexOf('M')>= 0) {
-				format.RemoveFirst(1);
+				format.RemoveStart(1);
 				}
 			}
 		}
@@ -127,7 +127,7 @@ namespace PaymentGateway {
 			// two keep the zero-padded number.
 			flag = !(format.CharAt(index + 1)== 'M');
 			if (!flag) result.Append(this.GetMonthName(this.ParseNumber(this.GetFieldValue(2)))); else result.Append(this.GetFieldValue(2));
-			flag = CompareText(this.RequestFields.Get(3), "NULL")== 0;
+			flag = CompareText(this.RequestFields.GetItemText(3), "NULL")== 0;
 			// When field 3 has its own request field, formatting stops after the month, since the
 			// year is sent separately.
 			if (!flag) index = format.GetLength();
@@ -160,7 +160,7 @@ namespace PaymentGateway {
 				result.Append(this.GetFieldValue(3));
 				}
 			else {
-				result.AppendChar(format.CharAt(index));
+				result.Append(format.CharAt(index));
 				}
 			}
 		}
@@ -169,15 +169,15 @@ namespace PaymentGateway {
 	private string ConvertDateForRequest(String date) {
 		// Dates are converted only when DateFormats entry 6 names a gateway format and the date is
 		// not empty; otherwise they pass through unchanged.
-		if (!(CompareText(this.DateFormats.Get(6), "NULL")!= 0 && !(LengthOf(date)== 0))) return date;
+		if (!(CompareText(this.DateFormats.GetItemText(6), "NULL")!= 0 && !(LengthOf(date)== 0))) return date;
 		else {
 			try {
 				this.ScratchBuffer.Clear();
 				DateConverter converter = new DateConverter();
 				// The caller's date is parsed with the configured DateFormat and written in the
 				// gateway's format, so a parse failure means the input did not match DateFormat.
-				converter.Parse(date, this.dateFormat());
-				converter.Format(this.ScratchBuffer, this.DateFormats.Get(6));
+				converter.Parse(date, this.GetDateFormat());
+				converter.Format(this.ScratchBuffer, this.DateFormats.GetItemText(6));
 				}
 			catch (Exception) {
 				throw new CodedException(676, "The date specified could not be converted.  Please verify the format is correct based on the DateFormat configuration setting.");
@@ -188,13 +188,13 @@ namespace PaymentGateway {
 	private string ConvertDateFromResponse(String date) {
 		// This is the reverse of the request conversion: it reads the gateway's format and writes
 		// the configured DateFormat.
-		if (!(CompareText(this.DateFormats.Get(6), "NULL")!= 0 && !(LengthOf(date)== 0))) return date;
+		if (!(CompareText(this.DateFormats.GetItemText(6), "NULL")!= 0 && !(LengthOf(date)== 0))) return date;
 		else {
 			try {
 				this.ScratchBuffer.Clear();
 				DateConverter converter = new DateConverter();
-				converter.Parse(date, this.DateFormats.Get(6));
-				converter.Format(this.ScratchBuffer, this.dateFormat());
+				converter.Parse(date, this.DateFormats.GetItemText(6));
+				converter.Format(this.ScratchBuffer, this.GetDateFormat());
 				}
 			catch (Exception) {
 				throw new CodedException(676, "The date in the response could not be converted.");
@@ -203,7 +203,7 @@ namespace PaymentGateway {
 			}
 			}
 		protected internal string GetFieldName(int fieldId) {
-			return RequestFields.Get(fieldId);
+			return RequestFields.GetItemText(fieldId);
 			}
 		protected internal string GetFieldValue(int fieldId) {
 			// ScratchBuffer is shared, so any text returned from it is valid only until the next
@@ -216,44 +216,44 @@ namespace PaymentGateway {
 			if (!flag) card = new CardData("", -1, -1);
 			flag = !(customer == null);
 			if (!flag) customer = new CustomerAggregate();
-			flag = !(addressFields == null);
-			if (!flag) addressFields = new ShipToAddress();
+			flag = !(shippingInfo == null);
+			if (!flag) shippingInfo = new ShipToAddress();
 			switch (fieldId) {
-				case 0: return this.GetSecretKey();
-				case 1: return this.GetTerminalCode();
+				case 0: return this.GetMerchantLogin();
+				case 1: return this.GetMerchantPassword();
 				case 2: 
 					// Expiration month and year are sent only for a present card with a number,
 					// and are zero-padded to two digits, so 3 becomes "03".
-					flag = card.GetExpMonth()!= -1 && card.IsPresent() && LengthOf(card.GetNumber())!= 0;
+					flag = card.GetExpMonth()!= -1 && card.IsKeyed() && LengthOf(card.GetNumber())!= 0;
 					if (!flag) return ""; else {
 						this.ScratchBuffer.Clear();
 						flag = card.GetExpMonth()>= 10;
 						if (!flag) this.ScratchBuffer.Set("0");
-						this.ScratchBuffer.AppendNumber(card.GetExpMonth());
+						this.ScratchBuffer.Append(card.GetExpMonth());
 						return this.ScratchBuffer.GetText();
 						}
 				case 3: 
-					flag = card.GetExpYear()!= -1 && card.IsPresent() && LengthOf(card.GetNumber())!= 0;
+					flag = card.GetExpYear()!= -1 && card.IsKeyed() && LengthOf(card.GetNumber())!= 0;
 					if (!flag) return ""; else {
 						this.ScratchBuffer.Clear();
 						flag = card.GetExpYear()>= 10;
 						if (!flag) this.ScratchBuffer.Set("0");
-						this.ScratchBuffer.AppendNumber(card.GetExpYear());
+						this.ScratchBuffer.Append(card.GetExpYear());
 						return this.ScratchBuffer.GetText();
 						};
 				case 4: 
-					flag = !card.IsPresent();
+					flag = !card.IsKeyed();
 					if (!flag) return card.GetNumber(); else return "";
 				case 5: 
-					flag = !card.IsPresent();
-					if (!flag) return card.GetCvv(); else return "";
+					flag = !card.IsKeyed();
+					if (!flag) return card.GetCvvData(); else return "";
 				case 6: 
-					flag = !(this.CardPresentCodes.Count()== 0);
+					flag = !(this.CvvPresenceValues.GetCount()== 0);
 					if (!flag) return ""; else {
-						flag = !(CompareText(RequestFields.Get(fieldId), "NULL")== 0);
+						flag = !(CompareText(RequestFields.GetItemText(fieldId), "NULL")== 0);
 						if (!flag) return ""; else {
-							flag = !card.IsPresent();
-							if (!flag) return CardPresentCodes.Get(card.GetPresence()); else return "";
+							flag = !card.IsKeyed();
+							if (!flag) return CvvPresenceValues.GetItemText(card.GetCvvPresence()); else return "";
 							}
 						}
 				case 7: 
@@ -269,68 +269,68 @@ namespace PaymentGateway {
 						}
 					return customer.GetFullName();
 				case 8: 
-					flag = !(CompareText(RequestFields.Get(8), "NULL")== 0);
+					flag = !(CompareText(RequestFields.GetItemText(8), "NULL")== 0);
 					if (!flag) return ""; else {
 						// An explicit card type from 1 to 10 is used directly; anything else falls
 						// back to detecting the type from the card.
 						flag = card.GetCardType()<= 0 || !(card.GetCardType()< 11);
-						if (!flag) return CardTypeCodes.Get(card.GetCardType()); else {
+						if (!flag) return CardTypeCodes.GetItemText(card.GetCardType()); else {
 							cardTypeIndex = Encoder.DetectCardType(card);
-							flag = cardTypeIndex < CardTypeCodes.Count();
+							flag = cardTypeIndex < CardTypeCodes.GetCount();
 							if (!flag) return ""; else {
 								// An unsupported detected type is an error only for sale (0) and
 								// authorization (1); other transactions just send an empty value.
-								flag = CompareText(CardTypeCodes.Get(cardTypeIndex), "NULL")!= 0 || transactionKind()!= 0 && !(transactionKind()== 1);
+								flag = CompareText(CardTypeCodes.GetItemText(cardTypeIndex), "NULL")!= 0 || GetTransactionKind()!= 0 && !(GetTransactionKind()== 1);
 								if (!flag) {
 									throw new CodedException(511, "Invalid credit card type for this Gateway. Please see help file.");
 									}
-								flag = !(CompareText(CardTypeCodes.Get(cardTypeIndex), "NULL")== 0);
-								if (!flag) return ""; else return CardTypeCodes.Get(cardTypeIndex);
+								flag = !(CompareText(CardTypeCodes.GetItemText(cardTypeIndex), "NULL")== 0);
+								if (!flag) return ""; else return CardTypeCodes.GetItemText(cardTypeIndex);
 								}
 							}
 						}
 				case 9: 
-					flag = !(card.GetEntryType()== 0);
-					if (!flag) return card.GetTrackData(); else return "";
+					flag = !(card.GetEntryDataSource()== 0);
+					if (!flag) return card.GetMagneticStripe(); else return "";
 				case 10: 
-					flag = card.GetEntryType()!= 1 && !(card.GetEntryType()== 6);
-					if (!flag) return card.GetTrackData(); else return "";
+					flag = card.GetEntryDataSource()!= 1 && !(card.GetEntryDataSource()== 6);
+					if (!flag) return card.GetMagneticStripe(); else return "";
 				case 11: return "";
 				case 12: return "";
 				case 13: 
 					flag = !HasCardOrBillingData();
-					if (!flag) return bankAccount.GetLabel(); else return "";
+					if (!flag) return bankAccount.GetRoutingNumber(); else return "";
 				case 14: 
 					flag = !HasCardOrBillingData();
-					if (!flag) return bankAccount.GetCode(); else return "";
+					if (!flag) return bankAccount.GetAccountNumber(); else return "";
 				case 15: 
 					flag = !HasCardOrBillingData();
 					if (!flag) {
-						flag = !(this.OwnershipTypes.Count()== 0);
+						flag = !(this.OwnershipTypes.GetCount()== 0);
 						if (!flag) return ""; else {
-							flag = !(CompareText(this.OwnershipTypes.Get(bankAccount.GetClass()), "NULL")== 0);
-							if (!flag) return ""; else return OwnershipTypes.Get(bankAccount.GetClass());
+							flag = !(CompareText(this.OwnershipTypes.GetItemText(bankAccount.GetAccountClass()), "NULL")== 0);
+							if (!flag) return ""; else return OwnershipTypes.GetItemText(bankAccount.GetAccountClass());
 							}
 						}
 					else return "";
 				case 16: 
 					flag = !HasCardOrBillingData();
 					if (!flag) {
-						flag = !(this.AccountTypes.Count()== 0);
+						flag = !(this.AccountTypes.GetCount()== 0);
 						if (!flag) return ""; else {
-							flag = !(CompareText(this.AccountTypes.Get(bankAccount.GetType()), "NULL")== 0);
-							if (!flag) return ""; else return AccountTypes.Get(bankAccount.GetType());
+							flag = !(CompareText(this.AccountTypes.GetItemText(bankAccount.GetAccountType()), "NULL")== 0);
+							if (!flag) return ""; else return AccountTypes.GetItemText(bankAccount.GetAccountType());
 							}
 						}
 					else return "";
 				case 17: 
 					flag = !HasCardOrBillingData();
-					if (!flag) return bankAccount.GetReference(); else return "";
+					if (!flag) return bankAccount.GetBankName(); else return "";
 				case 18: 
 					flag = !HasCardOrBillingData();
 					if (!flag) {
-						flag = LengthOf(bankAccount.GetName())<= 0;
-						if (!flag) return bankAccount.GetName(); else {
+						flag = LengthOf(bankAccount.GetAccountHolderName())<= 0;
+						if (!flag) return bankAccount.GetAccountHolderName(); else {
 							// The account holder name falls back to the customer's full name, then
 							// to first and last name, and is empty only when all of these are
 							// blank.
@@ -350,16 +350,16 @@ namespace PaymentGateway {
 							}
 						}
 					else return "";
-				case 19: return this.invoiceNumber();
-				case 20: return this.description();
-				case 21: return this.customerId();
-				case 22: return this.address();
-				case 23: return this.currencyCode();
+				case 19: return this.GetLicenseNumber();
+				case 20: return this.GetLicenseState();
+				case 21: return this.GetLicenseDOB();
+				case 22: return this.GetTaxId();
+				case 23: return this.GetCompanyName();
 				case 24: return customer.GetId();
 				case 25: 
 					// When the gateway has no last-name field, first and last name are joined into
 					// the first-name field.
-					flag = !(CompareText(RequestFields.Get(26), "NULL")== 0);
+					flag = !(CompareText(RequestFields.GetItemText(26), "NULL")== 0);
 					if (!flag) {
 						this.ScratchBuffer.Set(customer.GetFirstName());
 						flag = this.ScratchBuffer.GetLength()<= 0 || !(LengthOf(customer.GetLastName())> 0);
@@ -381,39 +381,39 @@ namespace PaymentGateway {
 				case 36: 
 					// The ship-to name follows the same rule: with no ship-to last-name field, the
 					// two are joined.
-					flag = !(CompareText(RequestFields.Get(37), "NULL")== 0);
+					flag = !(CompareText(RequestFields.GetItemText(37), "NULL")== 0);
 					if (!flag) {
-						this.ScratchBuffer.Set(addressFields.GetFirstName());
-						flag = this.ScratchBuffer.GetLength()<= 0 || !(LengthOf(addressFields.GetLastName())> 0);
+						this.ScratchBuffer.Set(shippingInfo.GetFirstName());
+						flag = this.ScratchBuffer.GetLength()<= 0 || !(LengthOf(shippingInfo.GetLastName())> 0);
 						if (!flag) this.ScratchBuffer.Append(" ");
-						this.ScratchBuffer.Append(addressFields.GetLastName());
+						this.ScratchBuffer.Append(shippingInfo.GetLastName());
 						return this.ScratchBuffer.GetText();
 						}
-					else return addressFields.GetFirstName();
-				case 37: return addressFields.GetLastName();
-				case 38: return addressFields.GetAddress();
-				case 39: return addressFields.GetCity();
-				case 40: return addressFields.GetState();
-				case 41: return addressFields.GetZip();
-				case 42: return addressFields.GetCountry();
-				case 43: return addressFields.GetPhone();
-				case 44: return addressFields.GetEmail();
-				case 45: return addressFields.GetNotes();
-				case 51: return this.ConvertDateForRequest(amount.GetApiLogin());
+					else return shippingInfo.GetFirstName();
+				case 37: return shippingInfo.GetLastName();
+				case 38: return shippingInfo.GetAddress();
+				case 39: return shippingInfo.GetAddress2();
+				case 40: return shippingInfo.GetCity();
+				case 41: return shippingInfo.GetState();
+				case 42: return shippingInfo.GetZip();
+				case 43: return shippingInfo.GetCountry();
+				case 44: return shippingInfo.GetEmail();
+				case 45: return shippingInfo.GetPhone();
+				case 51: return this.ConvertDateForRequest(paymentSchedule.GetApiLogin());
 				case 47: 
-					flag = !(FrequencyUnits.Count()== 0);
-					if (!flag) return amount.GetTransactionKey(); else {
+					flag = !(FrequencyUnits.GetCount()== 0);
+					if (!flag) return paymentSchedule.GetTransactionKey(); else {
 						// The schedule unit accepts "D", "Day" or "Days" and the like, and maps
 						// them to the gateway's own words; a "NULL" mapping means this gateway
 						// does not support that unit.
-						flag = CompareText(amount.GetTransactionKey(), "D")!= 0 && CompareText(amount.GetTransactionKey(), "Day")!= 0 && CompareText(amount.GetTransactionKey(), "Days")!= 0;
-						if (!flag) ScratchBuffer.Set(FrequencyUnits.Get(0)); else {
-							flag = CompareText(amount.GetTransactionKey(), "W")!= 0 && CompareText(amount.GetTransactionKey(), "Week")!= 0 && CompareText(amount.GetTransactionKey(), "Weeks")!= 0;
-							if (!flag) ScratchBuffer.Set(FrequencyUnits.Get(1)); else {
-								flag = CompareText(amount.GetTransactionKey(), "M")!= 0 && CompareText(amount.GetTransactionKey(), "Month")!= 0 && CompareText(amount.GetTransactionKey(), "Months")!= 0;
-								if (!flag) ScratchBuffer.Set(FrequencyUnits.Get(2)); else {
-									flag = CompareText(amount.GetTransactionKey(), "Y")!= 0 && CompareText(amount.GetTransactionKey(), "Year")!= 0 && CompareText(amount.GetTransactionKey(), "Years")!= 0;
-									if (!flag) ScratchBuffer.Set(FrequencyUnits.Get(3)); else ScratchBuffer.Set(amount.GetTransactionKey());
+						flag = CompareText(paymentSchedule.GetTransactionKey(), "D")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Day")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Days")!= 0;
+						if (!flag) ScratchBuffer.Set(FrequencyUnits.GetItemText(0)); else {
+							flag = CompareText(paymentSchedule.GetTransactionKey(), "W")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Week")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Weeks")!= 0;
+							if (!flag) ScratchBuffer.Set(FrequencyUnits.GetItemText(1)); else {
+								flag = CompareText(paymentSchedule.GetTransactionKey(), "M")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Month")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Months")!= 0;
+								if (!flag) ScratchBuffer.Set(FrequencyUnits.GetItemText(2)); else {
+									flag = CompareText(paymentSchedule.GetTransactionKey(), "Y")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Year")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Years")!= 0;
+									if (!flag) ScratchBuffer.Set(FrequencyUnits.GetItemText(3)); else ScratchBuffer.Set(paymentSchedule.GetTransactionKey());
 									}
 								}
 							}
@@ -424,33 +424,33 @@ namespace PaymentGateway {
 						return ScratchBuffer.GetText();
 						}
 				case 48: 
-					flag = !(FrequencyNames.Count()== 0);
-					if (!flag) return amount.GetDescription(); else {
+					flag = !(FrequencyNames.GetCount()== 0);
+					if (!flag) return paymentSchedule.GetDescription(); else {
 						// Frequency names are mapped by position in FrequencyNames; a name that is
 						// not listed is sent as given.
-						flag = !(CompareText(amount.GetDescription(), "None")== 0);
-						if (!flag) ScratchBuffer.Set(FrequencyNames.Get(0)); else {
-							flag = !(CompareText(amount.GetDescription(), "Daily")== 0);
-							if (!flag) ScratchBuffer.Set(FrequencyNames.Get(1)); else {
-								flag = !(CompareText(amount.GetDescription(), "Weekly")== 0);
-								if (!flag) ScratchBuffer.Set(FrequencyNames.Get(2)); else {
-									flag = !(CompareText(amount.GetDescription(), "BiWeekly")== 0);
-									if (!flag) ScratchBuffer.Set(FrequencyNames.Get(3)); else {
-										flag = !(CompareText(amount.GetDescription(), "FourWeeks")== 0);
-										if (!flag) ScratchBuffer.Set(FrequencyNames.Get(4)); else {
-											flag = !(CompareText(amount.GetDescription(), "SemiMonthly")== 0);
-											if (!flag) ScratchBuffer.Set(FrequencyNames.Get(5)); else {
-												flag = !(CompareText(amount.GetDescription(), "Monthly")== 0);
-												if (!flag) ScratchBuffer.Set(FrequencyNames.Get(6)); else {
-													flag = !(CompareText(amount.GetDescription(), "BiMonthly")== 0);
-													if (!flag) ScratchBuffer.Set(FrequencyNames.Get(7)); else {
-														flag = !(CompareText(amount.GetDescription(), "Quarterly")== 0);
-														if (!flag) ScratchBuffer.Set(FrequencyNames.Get(8)); else {
-															flag = !(CompareText(amount.GetDescription(), "SemiAnnually")== 0);
-															if (!flag) ScratchBuffer.Set(FrequencyNames.Get(9)); else {
-																flag = !(CompareText(amount.GetDescription(), "Annually")== 0);
-																if (!flag) ScratchBuffer.Set(FrequencyNames.Get(10));
-																	else ScratchBuffer.Set(amount.GetDescription());
+						flag = !(CompareText(paymentSchedule.GetDescription(), "None")== 0);
+						if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(0)); else {
+							flag = !(CompareText(paymentSchedule.GetDescription(), "Daily")== 0);
+							if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(1)); else {
+								flag = !(CompareText(paymentSchedule.GetDescription(), "Weekly")== 0);
+								if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(2)); else {
+									flag = !(CompareText(paymentSchedule.GetDescription(), "BiWeekly")== 0);
+									if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(3)); else {
+										flag = !(CompareText(paymentSchedule.GetDescription(), "FourWeeks")== 0);
+										if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(4)); else {
+											flag = !(CompareText(paymentSchedule.GetDescription(), "SemiMonthly")== 0);
+											if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(5)); else {
+												flag = !(CompareText(paymentSchedule.GetDescription(), "Monthly")== 0);
+												if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(6)); else {
+													flag = !(CompareText(paymentSchedule.GetDescription(), "BiMonthly")== 0);
+													if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(7)); else {
+														flag = !(CompareText(paymentSchedule.GetDescription(), "Quarterly")== 0);
+														if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(8)); else {
+															flag = !(CompareText(paymentSchedule.GetDescription(), "SemiAnnually")== 0);
+															if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(9)); else {
+																flag = !(CompareText(paymentSchedule.GetDescription(), "Annually")== 0);
+																if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(10));
+																	else ScratchBuffer.Set(paymentSchedule.GetDescription());
 																}
 															}
 														}
@@ -467,79 +467,79 @@ namespace PaymentGateway {
 							}
 						return ScratchBuffer.GetText();
 						}
-				case 46: return amount.GetReference();
-				case 50: return this.ConvertDateForRequest(amount.GetComment());
+				case 46: return paymentSchedule.GetReference();
+				case 50: return this.ConvertDateForRequest(paymentSchedule.GetComment());
 				case 49: 
 					// Zero means not set, so an empty value is sent instead of "0".
-					flag = !(amount.GetMode()== 0);
+					flag = !(paymentSchedule.GetMode()== 0);
 					if (!flag) return ""; else {
 						this.ScratchBuffer.Clear();
-						this.ScratchBuffer.AppendNumber(amount.GetMode());
+						this.ScratchBuffer.Append(paymentSchedule.GetMode());
 						return this.ScratchBuffer.GetText();
 						}
-				case 52: return amount.GetInvoiceNumber();
+				case 52: return paymentSchedule.GetInvoiceNumber();
 				case 53: 
-					flag = !(amount.GetRetries()== 0);
+					flag = !(paymentSchedule.GetRetries()== 0);
 					if (!flag) return ""; else {
 						this.ScratchBuffer.Clear();
-						this.ScratchBuffer.AppendNumber(amount.GetRetries());
+						this.ScratchBuffer.Append(paymentSchedule.GetRetries());
 						return this.ScratchBuffer.GetText();
 						}
 				case 54: 
-					flag = !(CompareText(RequestFields.Get(54), "NULL")== 0);
-					if (!flag) return ""; else return ActionNames.Get(this.transactionKind());
+					flag = !(CompareText(RequestFields.GetItemText(54), "NULL")== 0);
+					if (!flag) return ""; else return ActionNames.GetItemText(this.GetTransactionKind());
 				case 55: return this.GetCurrencyCode();
-				case 56: return this.apiToken2();
-				case 57: return this.signature();
-				case 58: return this.transactionKey();
-				case 59: return this.password();
-				case 60: return this.loginId();
+				case 56: return this.GetTransactionId();
+				case 57: return this.GetSubscriptionName();
+				case 58: return this.GetSubscriptionDesc();
+				case 59: return this.GetInvoiceNumber();
+				case 60: return this.GetSubscriptionId();
 				case 61: return this.FormatBooleanField(false);
 				case 62: 
-					flag = !(CompareText(RequestFields.Get(62), "NULL")== 0);
+					flag = !(CompareText(RequestFields.GetItemText(62), "NULL")== 0);
 					if (!flag) return ""; else {
-						flag = !(ValidationFlags.Count()== 0);
+						flag = !(TestModeValues.GetCount()== 0);
 						// Entry 1 of ValidationFlags is sent in test mode and entry 0 otherwise.
-						if (!flag) return ""; else return ValidationFlags.Get(testMode() ? 1 : 0);
+						if (!flag) return ""; else return TestModeValues.GetItemText(GetTestMode() ? 1 : 0);
 						}
 				case 63: 
-					flag = !(EntryClasses.Count()== 0);
+					flag = !(EntryClasses.GetCount()== 0);
 					if (!flag) return ""; else {
-						flag = !(CompareText(EntryClasses.Get(eCheckPaymentType()), "NULL")== 0);
-						if (!flag) return ""; else return EntryClasses.Get(eCheckPaymentType());
+						flag = !(CompareText(EntryClasses.GetItemText(GetECheckPaymentType()), "NULL")== 0);
+						if (!flag) return ""; else return EntryClasses.GetItemText(GetECheckPaymentType());
 						}
-				case 64: return terminalId();
-				case 65: return secretKey();
+				case 64: return GetCustomerUsername();
+				case 65: return GetCustomerPassword();
 				default: throw new CodedException(508, "Error Indexing FieldVals.");
 				}
 			
 			}
-		protected internal string GetResponseValue3(int fieldId) {
+		protected internal string GetResponseFieldValue(int fieldId) {
 			switch (fieldId) {
-				case 2: return response.GetCode();
+				case 2: return response.GetApprovalCode();
 				case 7: return "";
-				case 5: return response.GetName();
-				case 0: return response.GetCategory();
-				case 4: return response.GetUnit();
-				case 9: return response.GetPrice();
-				case 10: return response.GetTaxRate();
-				case 6: return response.GetDiscount();
-				case 8: return response.GetWeight();
-				case 1: return response.GetUrl();
-				case 3: return response.GetVendor();
-				case 12: return response.GetCommodity();
+				case 5: return response.GetAvsResult();
+				case 0: return response.GetCode();
+				case 4: return response.GetCvvResult();
+				case 9: return response.GetErrorCode();
+				case 10: return response.GetErrorText();
+				case 6: return response.GetInvoiceNumber();
+				case 8: return response.GetProcessorCode();
+				case 1: return response.GetText();
+				case 3: return response.GetTransactionId();
+				case 12: return response.GetSubscriptionId();
 				case 11: return "";
 
-				case 27: return customerInfo2.GetLanguage();
-				case 23: return customerInfo2.GetLocale();
-				case 24: return customerInfo2.GetRegion();
-				case 22: return customerInfo2.GetToken();
-				case 26: return customerInfo2.GetSession();
-				case 20: return customerInfo2.GetHeader();
-				case 21: return customerInfo2.GetFooter();
+				case 27: return subscriptionDetails.GetLanguage();
+				case 23: return subscriptionDetails.GetLocale();
+				case 24: return subscriptionDetails.GetRegion();
+				case 22: return subscriptionDetails.GetToken();
+				case 26: return subscriptionDetails.GetSession();
+				case 20: return subscriptionDetails.GetHeader();
+				case 21: return subscriptionDetails.GetFooter();
 				case 25: 
 					ScratchBuffer.Clear();
-					ScratchBuffer.AppendNumber(customerInfo2.GetMask());
+					ScratchBuffer.Append(subscriptionDetails.GetMask());
 					return ScratchBuffer.GetText();
 				default: throw new CodedException(508, "Error Indexing ResponseVals.");
 				}
@@ -554,54 +554,54 @@ namespace PaymentGateway {
 			text.RemoveChar('\n');
 			text.RemoveChar('"');
 			
-			Encoder.Decode(text);
+			Encoder.DecodeEntities(text);
 			switch (fieldId) {
-				case 2: response.SetCode(text.GetText());
+				case 2: response.SetApprovalCode(text.GetText());
 					break;
 				case 7: break;
-				case 5: response.SetName(text.GetText());
+				case 5: response.SetAvsResult(text.GetText());
 					break;
-				case 0: response.SetCategory(text.GetText());
+				case 0: response.SetCode(text.GetText());
 					break;
-				case 4: response.SetUnit(text.GetText());
+				case 4: response.SetCvvResult(text.GetText());
 					break;
-				case 9: response.SetPrice(text.GetText());
+				case 9: response.SetErrorCode(text.GetText());
 					break;
-				case 10: response.SetTaxRate(text.GetText());
+				case 10: response.SetErrorText(text.GetText());
 					break;
-				case 6: response.SetDiscount(text.GetText());
+				case 6: response.SetInvoiceNumber(text.GetText());
 					break;
-				case 8: response.SetWeight(text.GetText());
+				case 8: response.SetProcessorCode(text.GetText());
 					break;
-				case 1: response.SetUrl(text.GetText());
+				case 1: response.SetText(text.GetText());
 					break;
-				case 3: response.SetVendor(text.GetText());
+				case 3: response.SetTransactionId(text.GetText());
 					break;
-				case 12: response.SetCommodity(text.GetText());
+				case 12: response.SetSubscriptionId(text.GetText());
 					break;
 				case 11: break;
-				case 29: customerInfo2.SetMode(text.GetText());
+				case 29: subscriptionDetails.SetMode(text.GetText());
 					break;
-				case 30: customerInfo2.SetStatus(text.GetText());
+				case 30: subscriptionDetails.SetStatus(text.GetText());
 					break;
-				case 28: customerInfo2.SetCurrency(text.GetText());
+				case 28: subscriptionDetails.SetCurrency(text.GetText());
 					break;
-				case 27: customerInfo2.SetLanguage(ConvertDateFromResponse(text.GetText()));
+				case 27: subscriptionDetails.SetLanguage(ConvertDateFromResponse(text.GetText()));
 					break;
 				case 23: 
 					{
 						// Gateway unit words are mapped back to "Days", "Weeks", "Months" or
 						// "Years"; unknown values are kept as received.
-						bool flag = !(FrequencyUnits.Count() == 0);
-						if (!flag) customerInfo2.SetLocale(text.GetText()); else {
-							flag = !(CompareText(FrequencyUnits.Get(0), text.GetText()) == 0);
-							if (!flag) customerInfo2.SetLocale("Days"); else {
-								flag = !(CompareText(FrequencyUnits.Get(1), text.GetText()) == 0);
-								if (!flag) customerInfo2.SetLocale("Weeks"); else {
-									flag = !(CompareText(FrequencyUnits.Get(2), text.GetText()) == 0);
-									if (!flag) customerInfo2.SetLocale("Months"); else {
-										flag = !(CompareText(FrequencyUnits.Get(3), text.GetText()) == 0);
-										if (!flag) customerInfo2.SetLocale("Years"); else customerInfo2.SetLocale(text.GetText());
+						bool flag = !(FrequencyUnits.GetCount() == 0);
+						if (!flag) subscriptionDetails.SetLocale(text.GetText()); else {
+							flag = !(CompareText(FrequencyUnits.GetItemText(0), text.GetText()) == 0);
+							if (!flag) subscriptionDetails.SetLocale("Days"); else {
+								flag = !(CompareText(FrequencyUnits.GetItemText(1), text.GetText()) == 0);
+								if (!flag) subscriptionDetails.SetLocale("Weeks"); else {
+									flag = !(CompareText(FrequencyUnits.GetItemText(2), text.GetText()) == 0);
+									if (!flag) subscriptionDetails.SetLocale("Months"); else {
+										flag = !(CompareText(FrequencyUnits.GetItemText(3), text.GetText()) == 0);
+										if (!flag) subscriptionDetails.SetLocale("Years"); else subscriptionDetails.SetLocale(text.GetText());
 										}
 									}
 								}
@@ -612,30 +612,30 @@ namespace PaymentGateway {
 					{
 						// Gateway frequency words are mapped back to the schedule names by the
 						// same positions used on the request side.
-						bool flag = !(FrequencyNames.Count() == 0);
-						if (!flag) customerInfo2.SetRegion(text.GetText()); else {
-							flag = !(CompareText(FrequencyNames.Get(0), text.GetText()) == 0);
-							if (!flag) customerInfo2.SetRegion("None"); else {
-								flag = !(CompareText(FrequencyNames.Get(1), text.GetText()) == 0);
-								if (!flag) customerInfo2.SetRegion("Daily"); else {
-									flag = !(CompareText(FrequencyNames.Get(2), text.GetText()) == 0);
-									if (!flag) customerInfo2.SetRegion("Weekly"); else {
-										flag = !(CompareText(FrequencyNames.Get(3), text.GetText()) == 0);
-										if (!flag) customerInfo2.SetRegion("BiWeekly"); else {
-											flag = !(CompareText(FrequencyNames.Get(4), text.GetText()) == 0);
-											if (!flag) customerInfo2.SetRegion("FourWeeks"); else {
-												flag = !(CompareText(FrequencyNames.Get(5), text.GetText()) == 0);
-												if (!flag) customerInfo2.SetRegion("SemiMonthly"); else {
-													flag = !(CompareText(FrequencyNames.Get(6), text.GetText()) == 0);
-													if (!flag) customerInfo2.SetRegion("Monthly"); else {
-														flag = !(CompareText(FrequencyNames.Get(7), text.GetText()) == 0);
-														if (!flag) customerInfo2.SetRegion("BiMonthly"); else {
-															flag = !(CompareText(FrequencyNames.Get(8), text.GetText()) == 0);
-															if (!flag) customerInfo2.SetRegion("Quarterly"); else {
-																flag = !(CompareText(FrequencyNames.Get(9), text.GetText()) == 0);
-																if (!flag) customerInfo2.SetRegion("SemiAnnually"); else {
-																	flag = !(CompareText(FrequencyNames.Get(10), text.GetText()) == 0);
-																	if (!flag) customerInfo2.SetRegion("Annually"); else customerInfo2.SetRegion(text.GetText());
+						bool flag = !(FrequencyNames.GetCount() == 0);
+						if (!flag) subscriptionDetails.SetRegion(text.GetText()); else {
+							flag = !(CompareText(FrequencyNames.GetItemText(0), text.GetText()) == 0);
+							if (!flag) subscriptionDetails.SetRegion("None"); else {
+								flag = !(CompareText(FrequencyNames.GetItemText(1), text.GetText()) == 0);
+								if (!flag) subscriptionDetails.SetRegion("Daily"); else {
+									flag = !(CompareText(FrequencyNames.GetItemText(2), text.GetText()) == 0);
+									if (!flag) subscriptionDetails.SetRegion("Weekly"); else {
+										flag = !(CompareText(FrequencyNames.GetItemText(3), text.GetText()) == 0);
+										if (!flag) subscriptionDetails.SetRegion("BiWeekly"); else {
+											flag = !(CompareText(FrequencyNames.GetItemText(4), text.GetText()) == 0);
+											if (!flag) subscriptionDetails.SetRegion("FourWeeks"); else {
+												flag = !(CompareText(FrequencyNames.GetItemText(5), text.GetText()) == 0);
+												if (!flag) subscriptionDetails.SetRegion("SemiMonthly"); else {
+													flag = !(CompareText(FrequencyNames.GetItemText(6), text.GetText()) == 0);
+													if (!flag) subscriptionDetails.SetRegion("Monthly"); else {
+														flag = !(CompareText(FrequencyNames.GetItemText(7), text.GetText()) == 0);
+														if (!flag) subscriptionDetails.SetRegion("BiMonthly"); else {
+															flag = !(CompareText(FrequencyNames.GetItemText(8), text.GetText()) == 0);
+															if (!flag) subscriptionDetails.SetRegion("Quarterly"); else {
+																flag = !(CompareText(FrequencyNames.GetItemText(9), text.GetText()) == 0);
+																if (!flag) subscriptionDetails.SetRegion("SemiAnnually"); else {
+																	flag = !(CompareText(FrequencyNames.GetItemText(10), text.GetText()) == 0);
+																	if (!flag) subscriptionDetails.SetRegion("Annually"); else subscriptionDetails.SetRegion(text.GetText());
 																	}
 																}
 															}
@@ -649,23 +649,23 @@ namespace PaymentGateway {
 							}
 						}
 					break;
-				case 33: customerInfo2.SetHost(ConvertDateFromResponse(text.GetText()));
+				case 33: subscriptionDetails.SetHost(ConvertDateFromResponse(text.GetText()));
 					break;
-				case 34: customerInfo2.SetPath(ConvertDateFromResponse(text.GetText()));
+				case 34: subscriptionDetails.SetPath(ConvertDateFromResponse(text.GetText()));
 					break;
-				case 22: customerInfo2.SetToken(text.GetText());
+				case 22: subscriptionDetails.SetToken(text.GetText());
 					break;
-				case 32: customerInfo2.SetIndex(text.GetText());
+				case 32: subscriptionDetails.SetIndex(text.GetText());
 					break;
-				case 26: customerInfo2.SetSession(ConvertDateFromResponse(text.GetText()));
+				case 26: subscriptionDetails.SetSession(ConvertDateFromResponse(text.GetText()));
 					break;
-				case 20: customerInfo2.SetHeader(text.GetText());
+				case 20: subscriptionDetails.SetHeader(text.GetText());
 					break;
-				case 21: customerInfo2.SetFooter(text.GetText());
+				case 21: subscriptionDetails.SetFooter(text.GetText());
 					break;
-				case 31: customerInfo2.SetBody(text.GetText());
+				case 31: subscriptionDetails.SetBody(text.GetText());
 					break;
-				case 25: customerInfo2.SetMask(text.GetText());
+				case 25: subscriptionDetails.SetMask(text.GetText());
 					break;
 				case 35: customer.SetId(text.GetText());
 					break;
@@ -700,10 +700,10 @@ namespace PaymentGateway {
 		private int MapRequestFields(bool includeEmpty) {
 			int result = 0;
 			int index = 0;
-			while (index < RequestFields.Count()) {
+			while (index < RequestFields.GetCount()) {
 				// Fields 2 and 3 go through the expiration formatter only when an expiration
 				// format is configured; otherwise they are sent as plain values.
-				bool flag= !(index == 2 || index == 3) || CompareText(this.DateFormats.Get(3), "NULL")== 0;
+				bool flag= !(index == 2 || index == 3) || CompareText(this.DateFormats.GetItemText(3), "NULL")== 0;
 				if (!flag) {
 					// "NULL" and "FILLER" names mark positions this gateway does not send.
 					flag = CompareText(this.GetFieldName(index), "NULL")!= 0 && CompareText(GetFieldName(index), "FILLER")!= 0;
@@ -718,13 +718,13 @@ namespace PaymentGateway {
 					// every named field.
 					flag = !includeEmpty && !(date.GetLength() > 0);
 					if (!flag) {
-					this.AddField(GetFieldName(index), date.GetText());
+					this.AddFormField(GetFieldName(index), date.GetText());
 					}
 					} else {
 				
 					flag = !((includeEmpty || LengthOf(this.GetFieldValue(index))> 0) && CompareText(this.GetFieldName(index), "NULL")!= 0) || CompareText(GetFieldName(index), "FILLER")== 0;
 					if (!flag) {
-					this.AddField(this.GetFieldName(index), this.GetFieldValue(index));
+					this.AddFormField(this.GetFieldName(index), this.GetFieldValue(index));
 					}
 					
 					}
@@ -733,10 +733,10 @@ namespace PaymentGateway {
 			
 			Int32 keyIndex = 0;
 			// Extra response-key pairs are added after the mapped request fields.
-			while (keyIndex < this.ResponseKeys.Count()) {
-				bool flag = !includeEmpty && !(LengthOf(this.GetResponseValue(keyIndex))> 0);
+			while (keyIndex < this.ExtraFieldNames.GetCount()) {
+				bool flag = !includeEmpty && !(LengthOf(this.GetExtraFieldValue(keyIndex))> 0);
 				if (!flag) {
-				this.AddField(((PaymentMessage)this).GetResponseKey(keyIndex), GetResponseValue(keyIndex));
+				this.AddFormField(GetExtraFieldName(keyIndex), GetExtraFieldValue(keyIndex));
 			
 				}
 			keyIndex++;
@@ -755,10 +755,10 @@ namespace PaymentGateway {
 		catch (CodedException ex) {
 			// The raw response is saved even when the send fails, so it stays available after the
 			// exception.
-			response.SetQuantity(this.GetEncodedResponse());
+			response.SetData(this.GetEncodedResponse());
 			throw ex;
 			}
-		response.SetQuantity(this.GetEncodedResponse());
+		response.SetData(this.GetEncodedResponse());
 		return result;
 		}
 		
@@ -770,14 +770,14 @@ namespace PaymentGateway {
 				}
 			else {
 				this.SetTarget(this.GetMerchantId());
-				this.Fetch();
+				this.SubmitForm();
 				}
 			}
 		catch (CodedException ex) {
-			response.SetQuantity(this.GetEncodedResponse());
+			response.SetData(this.GetEncodedResponse());
 			throw ex;
 			}
-		response.SetQuantity(this.GetEncodedResponse());
+		response.SetData(this.GetEncodedResponse());
 		return result;
 		}
 		private int SetPrimaryField(String value) {
@@ -786,7 +786,7 @@ namespace PaymentGateway {
 			this.UpdateOverrideFlag();
 			// Transaction kind 3 also parses record fields from offset 20, after the query lists
 			// are cleared, so earlier rows do not carry over.
-			if (transactionKind() == 3) {
+			if (GetTransactionKind() == 3) {
 				this.QueryKeys.Clear();
 				QueryValues.Clear();
 				this.ParseFieldsWithOffset(this.RecordFieldPaths, value, 20);
@@ -797,7 +797,7 @@ namespace PaymentGateway {
 			int result = 0;
 			this.SplitFields(ResponseFieldPaths, value, delimiter, quoted);
 			this.UpdateOverrideFlag();
-			if (transactionKind() == 3) {
+			if (GetTransactionKind() == 3) {
 				
 				this.SplitFields(RecordFieldPaths, value, delimiter, quoted);
 				}
@@ -807,7 +807,7 @@ namespace PaymentGateway {
 			int result = 0;
 			this.ParseXmlFields(ResponseFieldPaths, value, "/");
 			this.UpdateOverrideFlag();
-			if (transactionKind() == 3) {
+			if (GetTransactionKind() == 3) {
 				
 				ParseXmlFieldsWithOffset(RecordFieldPaths, value, "/", 20);
 				}
@@ -815,45 +815,45 @@ namespace PaymentGateway {
 			}
 		private int UpdateOverrideFlag() {
 			// The response is marked successful only when its category appears in SuccessValues.
-			if (!(this.SuccessValues.IndexOf(response.GetCategory()) < 0)) this.response.SetEnabled(true); else this.response.SetEnabled(false);
+			if (!(this.SuccessValues.IndexOfItem(response.GetCode()) < 0)) this.response.SetApproved(true); else this.response.SetApproved(false);
 			return 0;
 			}
 		private int ValidateAmounts() {
 	int result = 0;
-	ValidateTransactionType(transactionKind());
+	ValidateTransactionType(GetTransactionKind());
 	TextBuffer recurAmount;
-	bool flag= !this.allowDuplicates();
+	bool flag= !this.GetCheckRoutingNumber();
 	if (!flag) {
-		this.HasValidCheckDigit(this.bankAccount.GetLabel());
+		this.HasValidCheckDigit(this.bankAccount.GetRoutingNumber());
 		}
-	flag = CompareText(this.RequestFields.Get(47), "NULL")== 0;
+	flag = CompareText(this.RequestFields.GetItemText(47), "NULL")== 0;
 	if (!flag) {
-		flag = this.Encoder.IsNumeric(amount.GetDescription());
+		flag = this.Encoder.IsNumeric(paymentSchedule.GetDescription());
 		if (!flag) throw new CodedException(593, "PaymentScheduleFrequency must be an integer value for this gateway.");
 		}
 	// DateFormats entry 0 set to "True" requires amounts with a decimal point; "False" requires
 	// whole pennies with none; any other value skips the check.
-	flag = CompareText(this.DateFormats.Get(0), "True")!= 0 || !(accountNumber2.GetLength() > 0);
+	flag = CompareText(this.DateFormats.GetItemText(0), "True")!= 0 || !(transactionAmount.GetLength() > 0);
 	if (!flag) {
-		flag = !(accountNumber2.IndexOf(".") == -1);
+		flag = !(transactionAmount.IndexOf(".") == -1);
 		if (!flag) throw new CodedException(511, "TransactionAmount must be specified with a decimal point.");
 		}
 	else {
-		flag = CompareText(this.DateFormats.Get(0), "False")!= 0 || !(accountNumber2.GetLength() > 0);
+		flag = CompareText(this.DateFormats.GetItemText(0), "False")!= 0 || !(transactionAmount.GetLength() > 0);
 		if (!flag) {
-			flag = accountNumber2.IndexOf(".") == -1;
+			flag = transactionAmount.IndexOf(".") == -1;
 			if (!flag) throw new CodedException(511, "TransactionAmount must be formatted as the number of pennies with no decimal point.");
 			}
 		}
 	recurAmount = new TextBuffer();
-	recurAmount.Set(amount.GetReference());
-	flag = CompareText(this.DateFormats.Get(0), "True")!= 0 || !(recurAmount.GetLength() > 0);
+	recurAmount.Set(paymentSchedule.GetReference());
+	flag = CompareText(this.DateFormats.GetItemText(0), "True")!= 0 || !(recurAmount.GetLength() > 0);
 	if (!flag) {
 		flag = !(recurAmount.IndexOf(".") == -1);
 		if (!flag) throw new CodedException(511, "RecurAmount must be specified with a decimal point.");
 		}
 	else {
-		flag = CompareText(this.DateFormats.Get(0), "False")!= 0 || !(recurAmount.GetLength() > 0);
+		flag = CompareText(this.DateFormats.GetItemText(0), "False")!= 0 || !(recurAmount.GetLength() > 0);
 		if (!flag) {
 			flag = recurAmount.IndexOf(".") == -1;
 			if (!flag) throw new CodedException(511, "RecurAmount must be formatted as the number of pennies with no decimal point.");
@@ -864,37 +864,37 @@ namespace PaymentGateway {
 		private int ExecuteTransaction() {
 			int result = 0;
 			TextBuffer savedToken = new TextBuffer();
-			savedToken.Set(this.apiToken2());
+			savedToken.Set(this.GetTransactionId());
 			TextBuffer savedOption;
 			TextBuffer merchantId;
 			// When the login and API-token request fields share a name, the token is blanked so
 			// the field is not sent twice; it is restored after the call.
-			bool flag= LengthOf(this.loginId())<= 0 || !(this.GetGatewayNumber()> 0);
+			bool flag= LengthOf(this.GetSubscriptionId())<= 0 || !(this.GetGatewayNumber()> 0);
 			if (!flag) {
-				flag = !(CompareText(RequestFields.Get(60), RequestFields.Get(56))== 0);
+				flag = !(CompareText(RequestFields.GetItemText(60), RequestFields.GetItemText(56))== 0);
 				if (!flag) {
-					apiToken2("");
+					SetTransactionId("");
 					}
 				}
 			flag = !(GatewayNumber == 0);
 			if (!flag) throw new CodedException(510, "Must specify gateway");
 			// The card is cleared when bank-account data is used.
 			flag = !HasCardOrBillingData();
-			if (!flag) card.Reset();
+			if (!flag) card.Clear();
 			
 			// Validation runs before any state is reset, so an invalid request leaves the previous
 			// response untouched.
 			this.ValidateAmounts();
-			LoadParameters(this.ParameterList);
+			LoadExtraFields(this.SpecialFields);
 			savedOption = new TextBuffer();
 			merchantId = new TextBuffer();
 			this.response.Reset();
-			customerInfo2.Reset();
+			subscriptionDetails.Reset();
 			this.QueryKeys.Clear();
 			this.QueryValues.Clear();
 			this.FormKeys.Clear();
 			// A void clears the customer fields before parsing, except for gateways 61 and 88.
-			flag = !(transactionKind() == 3 && this.GetGatewayNumber() != 61) || this.GetGatewayNumber() == 88;
+			flag = !(GetTransactionKind() == 3 && this.GetGatewayNumber() != 61) || this.GetGatewayNumber() == 88;
 			if (!flag) customer.ClearFields();
 			XmlParser.Restart();
 			this.SetState(0);
@@ -902,7 +902,7 @@ namespace PaymentGateway {
 			// The content type is saved around the reset of format, user and timeout, then
 			// restored.
 			this.SetRequestFormat(2);
-			this.SetUser(this.firstName());
+			this.SetOtherHeaders(this.GetConfiguredOtherHeaders());
 			SetTimeout(0);
 			SetContentType(savedOption.GetText());
 			merchantId.Set(this.GetMerchantId());
@@ -982,9 +982,9 @@ namespace PaymentGateway {
 					break;
 				case 70: BuildPayloadParameters();
 					break;
-				case 97: BuildRecurringRequest2();
+				case 97: BuildPhoeniXGateRequest();
 					break;
-				case 98: BuildRecurringRequest2();
+				case 98: BuildPhoeniXGateRequest();
 					break;
 				case 74: ResetConnection();
 					break;
@@ -1000,13 +1000,13 @@ namespace PaymentGateway {
 				// On every path the merchant id and token are restored and the per-call merchant
 				// id is cleared, so the next transaction starts from the caller's settings.
 				base.SetMerchantId(merchantId.GetText());
-				apiToken2(savedToken.GetText());
-				SetMerchantId("");
+				SetTransactionId(savedToken.GetText());
+				SetSubscriptionId("");
 				throw ex;
 				}
 			base.SetMerchantId(merchantId.GetText());
-			apiToken2(savedToken.GetText());
-			SetMerchantId("");
+			SetTransactionId(savedToken.GetText());
+			SetSubscriptionId("");
 			return result;
 		}
 	}

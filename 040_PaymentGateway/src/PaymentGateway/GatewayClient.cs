@@ -14,7 +14,7 @@ internal sealed partial class GatewayClient : GatewayFieldMap {
 	private IProxyErrorEvents errorSink = null;
 
 
-	private int eCheckPaymentType2;
+	private int eCheckPaymentType;
 
 
 
@@ -31,216 +31,216 @@ internal sealed partial class GatewayClient : GatewayFieldMap {
 
 	private CustomerAggregate customer = new CustomerAggregate();
 
-	private TextBuffer serviceUrl2 = new TextBuffer();
+	private TextBuffer checkNumber = new TextBuffer();
 
-	private TextBuffer proxyHost2 = new TextBuffer();
+	private TextBuffer eci = new TextBuffer();
 
-	private TextBuffer loginId2 = new TextBuffer();
+	private TextBuffer subscriptionId = new TextBuffer();
 
-	private TextBuffer firstBuffer = new TextBuffer();
-
-
+	private TextBuffer invoiceNumber = new TextBuffer();
 
 
-	private RequestOptions amount = new RequestOptions();
+
+
+	private RequestOptions paymentSchedule = new RequestOptions();
 
 
 	private ItemDetails response = new ItemDetails();
 
 
-	private ShipToAddress addressFields = new ShipToAddress();
+	private ShipToAddress shippingInfo = new ShipToAddress();
 
 
-	private TextBuffer transactionKey2 = new TextBuffer();
+	private TextBuffer subscriptionDesc = new TextBuffer();
 
-	private TextBuffer signature2 = new TextBuffer();
-
-
-	private OrderContext customerInfo2 = new OrderContext();
+	private TextBuffer subscriptionName = new TextBuffer();
 
 
-	private TextBuffer accountNumber2 = new TextBuffer();
-
-	private TextBuffer apiToken = new TextBuffer();
+	private OrderContext subscriptionDetails = new OrderContext();
 
 
+	private TextBuffer transactionAmount = new TextBuffer();
+
+	private TextBuffer transactionId = new TextBuffer();
 
 
-	private TextBuffer merchantName2 = new TextBuffer();
-
-	private TextBuffer merchantCode2 = new TextBuffer();
-
-	private TextBuffer nameBuffer = new TextBuffer();
-
-	private TextBuffer processorId2 = new TextBuffer();
 
 
-	private bool isRetry;
+	private TextBuffer cardholderPresentCode = new TextBuffer();
+
+	private TextBuffer cardIssueNumber = new TextBuffer();
+
+	private TextBuffer cardStartMonth = new TextBuffer();
+
+	private TextBuffer cardStartYear = new TextBuffer();
 
 
-	private TextBuffer company = new TextBuffer();
-
-	private TextBuffer auditWriter = new TextBuffer();
-
-	private TextBuffer secretKey2 = new TextBuffer();
-
-	private TextBuffer terminalId2 = new TextBuffer();
+	private bool testMode;
 
 
-	private TextBuffer dateFormat2 = new TextBuffer();
+	private TextBuffer companyName = new TextBuffer();
 
-	private TextBuffer invoiceNumber2 = new TextBuffer();
+	private TextBuffer convenienceFee = new TextBuffer();
 
-	private TextBuffer description2 = new TextBuffer();
+	private TextBuffer customerPassword = new TextBuffer();
+
+	private TextBuffer customerUsername = new TextBuffer();
 
 
-	private TextBuffer customerId2 = new TextBuffer();
+	private TextBuffer dateFormat = new TextBuffer();
 
-	private TextBuffer email2 = new TextBuffer();
+	private TextBuffer licenseNumber = new TextBuffer();
+
+	private TextBuffer licenseState = new TextBuffer();
+
+
+	private TextBuffer licenseDOB = new TextBuffer();
+
+	private TextBuffer merchantCode = new TextBuffer();
 
 
 	private bool cardPresent;
 
 
-	private TextBuffer outputBuffer = new TextBuffer();
+	private TextBuffer configuredOtherHeaders = new TextBuffer();
 
-	private TextBuffer footerBuilder = new TextBuffer();
+	private TextBuffer terminalCapability = new TextBuffer();
 
-	private TextBuffer company3 = new TextBuffer();
+	private TextBuffer terminalType = new TextBuffer();
 
-	private TextBuffer address2 = new TextBuffer();
-
-
-	private int lastResultCode;
+	private TextBuffer taxId = new TextBuffer();
 
 
-	private TextBuffer phone2 = new TextBuffer();
+	private int authNetCIMRequestType;
 
 
-	private int paymentProfileIndex;
+	private TextBuffer authNetCIMPaymentProfileId = new TextBuffer();
 
 
-	private int shipToIndexBase;
+	private int authNetCIMPaymentProfileCount;
 
 
-	private bool allowDuplicates2;
+	private int authNetCIMPaymentProfileIndex;
 
 
-
-
-	private TextBuffer cardExpiry = new TextBuffer();
-
-	private TextBuffer addressBuilder = new TextBuffer();
-
-	private TextBuffer billingZip = new TextBuffer();
-
-	private TextBuffer shippingZip = new TextBuffer();
-
-	private TextBuffer shippingAddress = new TextBuffer();
-
-	private TextBuffer shippingCity = new TextBuffer();
-
-	private TextBuffer shippingState = new TextBuffer();
-
-	private TextBuffer shippingCountry = new TextBuffer();
-
-	private TextBuffer bankRoutingNumber = new TextBuffer();
-
-	private TextBuffer bankAccount2 = new TextBuffer();
-
-	private TextBuffer connectionPasswordBuilder = new TextBuffer();
-
-	private TextBuffer connectionUsernameBuilder = new TextBuffer();
-
-	private TextBuffer receiptOption = new TextBuffer();
-
-	private TextBuffer receiptEmail = new TextBuffer();
-
-	private TextBuffer tax = new TextBuffer();
-
-	private TextBuffer freight = new TextBuffer();
-
-	private TextBuffer duty = new TextBuffer();
-
-	private TextBuffer logBuffer = new TextBuffer();
-
-
-	private int shipToIndex;
-
-
-	private int errorNumber;
-
-	private TextBuffer cardNumber = new TextBuffer();
-
-
-	private bool saveCard2;
+	private bool checkRoutingNumber;
 
 
 
 
-	private TextBuffer token2 = new TextBuffer();
+	private TextBuffer authNetCIMShippingAddressId = new TextBuffer();
 
-	private TextBuffer expirationDate2 = new TextBuffer();
+	private TextBuffer beanstreamUsername = new TextBuffer();
 
-	private TextBuffer customerToken2 = new TextBuffer();
+	private TextBuffer ewayCustomerID = new TextBuffer();
 
-	private TextBuffer orderNumber2 = new TextBuffer();
+	private TextBuffer ewayInitialDate = new TextBuffer();
 
-	private TextBuffer purchaseOrder2 = new TextBuffer();
+	private TextBuffer litleCardholderID = new TextBuffer();
 
-	private TextBuffer clientIp2 = new TextBuffer();
+	private TextBuffer litleSubscriptionAggregate = new TextBuffer();
 
-	private TextBuffer userAgent2 = new TextBuffer();
+	private TextBuffer litleTrialFrequency = new TextBuffer();
 
-	private TextBuffer tag = new TextBuffer();
+	private TextBuffer merchantPartnersLast4Digits = new TextBuffer();
 
-	private TextBuffer vendor = new TextBuffer();
+	private TextBuffer myVirtualMerchantUserId = new TextBuffer();
 
-	private TextBuffer frequencyText = new TextBuffer();
+	private TextBuffer netBillingVersion = new TextBuffer();
 
-	private TextBuffer channel = new TextBuffer();
+	private TextBuffer orbitalConnectionPassword = new TextBuffer();
+
+	private TextBuffer orbitalConnectionUsername = new TextBuffer();
+
+	private TextBuffer orbitalCustomerProfileFromOrderInd = new TextBuffer();
+
+	private TextBuffer orbitalCustomerProfileOrderOverrideInd = new TextBuffer();
+
+	private TextBuffer paymentWorkSuiteClientCode = new TextBuffer();
+
+	private TextBuffer paymentWorkSuiteLocationCode = new TextBuffer();
+
+	private TextBuffer paymentWorkSuiteMerchantCode = new TextBuffer();
+
+	private TextBuffer payTraceIntegratorID = new TextBuffer();
+
+
+	private int authNetCIMShippingAddressCount;
+
+
+	private int authNetCIMShippingAddressIndex;
+
+	private TextBuffer authNetShipToCompany = new TextBuffer();
+
+
+	private bool cyberSourceXMLEscape;
+
+
+
+
+	private TextBuffer phoeniXGateToken = new TextBuffer();
+
+	private TextBuffer phoeniXGateCardInfoKey = new TextBuffer();
+
+	private TextBuffer phoeniXGateCustomerKey = new TextBuffer();
+
+	private TextBuffer phoeniXGateCheckInfoKey = new TextBuffer();
+
+	private TextBuffer phoeniXGateContractId = new TextBuffer();
+
+	private TextBuffer phoeniXGateContractKey = new TextBuffer();
+
+	private TextBuffer phoeniXGateNextBillingDate = new TextBuffer();
+
+	private TextBuffer phoeniXGateNumberOfDays = new TextBuffer();
+
+	private TextBuffer planetPaymentFrequencyDate = new TextBuffer();
+
+	private TextBuffer planetPaymentFrequencyDay = new TextBuffer();
+
+	private TextBuffer planetPaymentFrequencyMonth = new TextBuffer();
 
 
 	private int ewayTransactionType;
 
 
-	private bool recurring2;
+	private bool firstDataPayPointAgreedToTerms;
 
 
-	private int firstDataType2;
+	private int firstDataPayPointTransactionType;
 
 
 
 
-	private int fieldCount;
+	private int goToBillingTransactionType;
 
-	private int litleType;
+	private int litleTransactionType;
 
-	private int readerType;
+	private int merchantPartnersReaderType;
 
-	private int gatewayId;
+	private int paymentWorkSuiteTransactionType;
 
-	private int payTraceType;
+	private int payTraceTransactionType;
 
-	private int requestKind;
+	private int phoeniXGateRequestType;
 
-	private int customerStatus;
+	private int phoeniXGateCustomerStatus;
 
-	private int paymentMode;
+	private int phoeniXGatePaymentType;
 
 
-	private int lastStatus;
+	private int phoeniXGateTokenMode;
 
-	private int qbmsType2;
+	private int qbmsTransactionType;
 
-	private int transactionKind2;
+	private int transactionKind;
 
-	public TextBuffer log = new TextBuffer();
+	public TextBuffer lastStatusText = new TextBuffer();
 
 
 	public GatewayClient(object ab,object ae):base(ab,ae)
 	{
-		qt = true;
+		sslEnabled = true;
 		// An error sink is kept only when the owner implements IProxyErrorEvents. Otherwise
 		// FireError drops errors silently.
 		if (ab is IProxyErrorEvents) {
@@ -256,7 +256,7 @@ internal sealed partial class GatewayClient : GatewayFieldMap {
 	}
 	public override void ProcessOptions(string ab,  bool[]ae)
 	{
-		log.w(ab);
+		lastStatusText.Set(ab);
 	}
 	public override void FireError(int ab,  string ae)
 	{
@@ -267,974 +267,971 @@ internal sealed partial class GatewayClient : GatewayFieldMap {
 	public override void ProcessForm(string ab,  string ae,  string al,  string ar,  string @as,  bool av) {
 		// Only the first two arguments reach G; the rest are ignored. Any CodedException from G is
 		// swallowed, so the caller gets no failure signal from this call.
-		try { G(ab,ae); } catch(CodedException) {}
+		try { SetCookie(ab,ae); } catch(CodedException) {}
 	}
 
 
-	public int eCheckPaymentType()
+	public int GetECheckPaymentType()
 	{
-		return eCheckPaymentType2;
+		return eCheckPaymentType;
 	}
 
-	public string loginId()
+	public string GetSubscriptionId()
 	{
-		return loginId2.N();
+		return subscriptionId.GetText();
 	}
 
-	public string password()
+	public string GetInvoiceNumber()
 	{
-		// The getter/setter pairs read and write fields whose names differ from the member name.
-		// For example, password maps to firstBuffer, testMode to isRetry, and requestType to
-		// lastResultCode. Keep each pair pointing at the same field.
-		return this.firstBuffer.N();
+		return this.invoiceNumber.GetText();
 	}
 
-	public string transactionKey()
+	public string GetSubscriptionDesc()
 	{
-		return transactionKey2.N();
+		return subscriptionDesc.GetText();
 	}
 
-	public string signature()
+	public string GetSubscriptionName()
 	{
-		return signature2.N();
+		return subscriptionName.GetText();
 	}
 
-	public bool testMode()
+	public bool GetTestMode()
 	{
-		// This is the flag guarded by the check in the testMode setter.
-		return this.isRetry;
+		// This is the flag guarded by the check in SetTestMode.
+		return this.testMode;
 	}
 
-	public string accountNumber()
+	public string GetTransactionAmount()
 	{
-		return accountNumber2.N();
+		return transactionAmount.GetText();
 	}
 
-	public string apiToken2()
+	public string GetTransactionId()
 	{
-		return this.apiToken.N();
+		return this.transactionId.GetText();
 	}
 
-	public CardCore gatewayConfig()
+	public CardCore GetCard()
 	{
 		return card;
 	}
 
-	public CustomerAggregate cardData()
+	public CustomerAggregate GetCustomer()
 	{
 		return customer;
 	}
 
-	public AccountInfo requestOptions()
+	public AccountInfo GetBankAccount()
 	{
 		return bankAccount;
 	}
 
-	public RequestOptions shippingInfo()
+	public RequestOptions GetPaymentSchedule()
 	{
-		return amount;
+		return paymentSchedule;
 	}
 
-	public OrderContext customerInfo()
+	public OrderContext GetSubscriptionDetails()
 	{
-		return customerInfo2;
+		return subscriptionDetails;
 	}
 
-	public ItemDetails profileSettings()
+	public ItemDetails GetResponse()
 	{
 		return response;
 	}
 
-	public ShipToAddress reportSettings()
+	public ShipToAddress GetShippingInfo()
 	{
-		return addressFields;
+		return shippingInfo;
 	}
 
-	public string merchantName()
+	public string GetCardholderPresentCode()
 	{
-		return merchantName2.N();
+		return cardholderPresentCode.GetText();
 	}
 
-	public string merchantCode()
+	public string GetCardIssueNumber()
 	{
-		return merchantCode2.N();
+		return cardIssueNumber.GetText();
 	}
 
-	public string referenceCode()
+	public string GetCardStartMonth()
 	{
-		return nameBuffer.N();
+		return cardStartMonth.GetText();
 	}
 
-	public string processorId()
+	public string GetCardStartYear()
 	{
-		return processorId2.N();
+		return cardStartYear.GetText();
 	}
 
-	public bool allowDuplicates()
+	public bool GetCheckRoutingNumber()
 	{
-		return allowDuplicates2;
+		return checkRoutingNumber;
 	}
 
-	public string currencyCode()
+	public string GetCompanyName()
 	{
-		return company.N();
+		return companyName.GetText();
 	}
 
-	public string channelId()
+	public string GetConvenienceFee()
 	{
-		return auditWriter.N();
+		return convenienceFee.GetText();
 	}
 
-	public string secretKey()
+	public string GetCustomerPassword()
 	{
-		return secretKey2.N();
+		return customerPassword.GetText();
 	}
 
-	public string terminalId()
+	public string GetCustomerUsername()
 	{
-		return terminalId2.N();
+		return customerUsername.GetText();
 	}
 
-	public string dateFormat()
+	public string GetDateFormat()
 	{
-		return dateFormat2.N();
+		return dateFormat.GetText();
 	}
 
-	public string serviceUrl()
+	public string GetCheckNumber()
 	{
-		return serviceUrl2.N();
+		return checkNumber.GetText();
 	}
 
-	public string proxyHost()
+	public string GetECI()
 	{
-		return proxyHost2.N();
+		return eci.GetText();
 	}
 
-	public string customerId()
+	public string GetLicenseDOB()
 	{
-		return this.customerId2.N();
+		return this.licenseDOB.GetText();
 	}
 
-	public string invoiceNumber()
+	public string GetLicenseNumber()
 	{
-		return invoiceNumber2.N();
+		return licenseNumber.GetText();
 	}
 
-	public string description()
+	public string GetLicenseState()
 	{
-		return description2.N();
+		return licenseState.GetText();
 	}
 
-	public string email()
+	public string GetMerchantCode()
 	{
-		return email2.N();
+		return merchantCode.GetText();
 	}
 
-	public string firstName()
+	public string GetConfiguredOtherHeaders()
 	{
-		return outputBuffer.N();
+		return configuredOtherHeaders.GetText();
 	}
 
-	public string lastName()
+	public string GetTerminalCapability()
 	{
-		return footerBuilder.N();
+		return terminalCapability.GetText();
 	}
 
-	public string company2()
+	public string GetTerminalType()
 	{
-		return company3.N();
+		return terminalType.GetText();
 	}
 
-	public string address()
+	public string GetTaxId()
 	{
-		return address2.N();
+		return taxId.GetText();
 	}
 
-	public int requestType()
+	public int GetAuthNetCIMRequestType()
 	{
-		return lastResultCode;
+		return authNetCIMRequestType;
 	}
 
-	public string phone()
+	public string GetAuthNetCIMPaymentProfileId()
 	{
-		return phone2.N();
+		return authNetCIMPaymentProfileId.GetText();
 	}
 
-	public int recurringCount()
+	public int GetAuthNetCIMPaymentProfileCount()
 	{
-		return paymentProfileIndex;
+		return authNetCIMPaymentProfileCount;
 	}
 
-	public int version()
+	public int GetAuthNetCIMPaymentProfileIndex()
 	{
-		return shipToIndexBase;
+		return authNetCIMPaymentProfileIndex;
 	}
 
-	public string cardNumber2()
+	public string GetAuthNetShipToCompany()
 	{
-		return this.cardNumber.N();
+		return this.authNetShipToCompany.GetText();
 	}
 
-	public string cardExpiry2()
+	public string GetAuthNetCIMShippingAddressId()
 	{
-		return this.cardExpiry.N();
+		return this.authNetCIMShippingAddressId.GetText();
 	}
 
-	public int submitMode()
+	public int GetAuthNetCIMShippingAddressCount()
 	{
-		return this.shipToIndex;
+		return this.authNetCIMShippingAddressCount;
 	}
 
-	public int maxAttempts()
+	public int GetAuthNetCIMShippingAddressIndex()
 	{
-		return errorNumber;
+		return authNetCIMShippingAddressIndex;
 	}
 
-	public string cardCode()
+	public string GetBeanstreamUsername()
 	{
-		return this.addressBuilder.N();
+		return this.beanstreamUsername.GetText();
 	}
 
-	public bool saveCard()
+	public bool GetCyberSourceXMLEscape()
 	{
-		return saveCard2;
+		return cyberSourceXMLEscape;
 	}
 
-	public string billingZip2()
+	public string GetEwayCustomerID()
 	{
-		return this.billingZip.N();
+		return this.ewayCustomerID.GetText();
 	}
 
-	public string shippingZip2()
+	public string GetEwayInitialDate()
 	{
-		return shippingZip.N();
+		return ewayInitialDate.GetText();
 	}
 
-	public int ewayTransactionType2()
+	public int GetEwayTransactionType()
 	{
 		return this.ewayTransactionType;
 	}
 
-	public bool recurring()
+	public bool GetFirstDataPayPointAgreedToTerms()
 	{
-		return recurring2;
+		return firstDataPayPointAgreedToTerms;
 	}
 
-	public int firstDataType()
+	public int GetFirstDataPayPointTransactionType()
 	{
-		return firstDataType2;
+		return firstDataPayPointTransactionType;
 	}
 
-	public int goToBillingType()
+	public int GetGoToBillingTransactionType()
 	{
-		return fieldCount;
+		return goToBillingTransactionType;
 	}
 
-	public string shippingAddress2()
+	public string GetLitleCardholderID()
 	{
-		return this.shippingAddress.N();
+		return this.litleCardholderID.GetText();
 	}
 
-	public string shippingCity2()
+	public string GetLitleSubscriptionAggregate()
 	{
-		return shippingCity.N();
+		return litleSubscriptionAggregate.GetText();
 	}
 
-	public int litleType2()
+	public int GetLitleTransactionType()
 	{
-		return litleType;
+		return litleTransactionType;
 	}
 
-	public string shippingState2()
+	public string GetLitleTrialFrequency()
 	{
-		return this.shippingState.N();
+		return this.litleTrialFrequency.GetText();
 	}
 
-	public string shippingCountry2()
+	public string GetMerchantPartnersLast4Digits()
 	{
-		return this.shippingCountry.N();
+		return this.merchantPartnersLast4Digits.GetText();
 	}
 
-	public int readerType2()
+	public int GetMerchantPartnersReaderType()
 	{
-		return readerType;
+		return merchantPartnersReaderType;
 	}
 
-	public string bankRoutingNumber2()
+	public string GetMyVirtualMerchantUserId()
 	{
-		return this.bankRoutingNumber.N();
+		return this.myVirtualMerchantUserId.GetText();
 	}
 
-	public string bankAccount3()
+	public string GetNetBillingVersion()
 	{
-		return bankAccount2.N();
+		return netBillingVersion.GetText();
 	}
 
-	public string memo()
+	public string GetOrbitalConnectionPassword()
 	{
-		return this.connectionPasswordBuilder.N();
+		return this.orbitalConnectionPassword.GetText();
 	}
 
-	public string reference()
+	public string GetOrbitalConnectionUsername()
 	{
-		return connectionUsernameBuilder.N();
+		return orbitalConnectionUsername.GetText();
 	}
 
-	public string receiptOption2()
+	public string GetOrbitalCustomerProfileFromOrderInd()
 	{
-		return receiptOption.N();
+		return orbitalCustomerProfileFromOrderInd.GetText();
 	}
 
-	public string receiptEmail2()
+	public string GetOrbitalCustomerProfileOrderOverrideInd()
 	{
-		return receiptEmail.N();
+		return orbitalCustomerProfileOrderOverrideInd.GetText();
 	}
 
-	public string tax2()
+	public string GetPaymentWorkSuiteClientCode()
 	{
-		return this.tax.N();
+		return this.paymentWorkSuiteClientCode.GetText();
 	}
 
-	public string freight2()
+	public string GetPaymentWorkSuiteLocationCode()
 	{
-		return freight.N();
+		return paymentWorkSuiteLocationCode.GetText();
 	}
 
-	public string duty2()
+	public string GetPaymentWorkSuiteMerchantCode()
 	{
-		return duty.N();
+		return paymentWorkSuiteMerchantCode.GetText();
 	}
 
-	public int workSuiteType()
+	public int GetPaymentWorkSuiteTransactionType()
 	{
-		return gatewayId;
+		return paymentWorkSuiteTransactionType;
 	}
 
-	public string processorTerminal()
+	public string GetPayTraceIntegratorID()
 	{
-		return this.logBuffer.N();
+		return this.payTraceIntegratorID.GetText();
 	}
 
-	public int payTraceType2()
+	public int GetPayTraceTransactionType()
 	{
-		return payTraceType;
+		return payTraceTransactionType;
 	}
 
-	public int requestKind2()
+	public int GetPhoeniXGateRequestType()
 	{
-		return requestKind;
+		return phoeniXGateRequestType;
 	}
 
-	public int customerStatus2()
+	public int GetPhoeniXGateCustomerStatus()
 	{
-		return customerStatus;
+		return phoeniXGateCustomerStatus;
 	}
 
-	public int paymentMode2()
+	public int GetPhoeniXGatePaymentType()
 	{
-		return paymentMode;
+		return phoeniXGatePaymentType;
 	}
 
-	public int tokenMode()
+	public int GetPhoeniXGateTokenMode()
 	{
-		return lastStatus;
+		return phoeniXGateTokenMode;
 	}
 
-	public string token()
+	public string GetPhoeniXGateToken()
 	{
-		return this.token2.N();
+		return this.phoeniXGateToken.GetText();
 	}
 
-	public string expirationDate()
+	public string GetPhoeniXGateCardInfoKey()
 	{
-		return expirationDate2.N();
+		return phoeniXGateCardInfoKey.GetText();
 	}
 
-	public string customerToken()
+	public string GetPhoeniXGateCustomerKey()
 	{
-		return customerToken2.N();
+		return phoeniXGateCustomerKey.GetText();
 	}
 
-	public string orderNumber()
+	public string GetPhoeniXGateCheckInfoKey()
 	{
-		return orderNumber2.N();
+		return phoeniXGateCheckInfoKey.GetText();
 	}
 
-	public string purchaseOrder()
+	public string GetPhoeniXGateContractId()
 	{
-		return purchaseOrder2.N();
+		return phoeniXGateContractId.GetText();
 	}
 
-	public string clientIp()
+	public string GetPhoeniXGateContractKey()
 	{
-		return this.clientIp2.N();
+		return this.phoeniXGateContractKey.GetText();
 	}
 
-	public string userAgent()
+	public string GetPhoeniXGateNextBillingDate()
 	{
-		return this.userAgent2.N();
+		return this.phoeniXGateNextBillingDate.GetText();
 	}
 
-	public string tag2()
+	public string GetPhoeniXGateNumberOfDays()
 	{
-		return this.tag.N();
+		return this.phoeniXGateNumberOfDays.GetText();
 	}
 
-	public string vendor2()
+	public string GetPlanetPaymentFrequencyDate()
 	{
-		return this.vendor.N();
+		return this.planetPaymentFrequencyDate.GetText();
 	}
 
-	public string location()
+	public string GetPlanetPaymentFrequencyDay()
 	{
-		return this.frequencyText.N();
+		return this.planetPaymentFrequencyDay.GetText();
 	}
 
-	public string channel2()
+	public string GetPlanetPaymentFrequencyMonth()
 	{
-		return this.channel.N();
+		return this.planetPaymentFrequencyMonth.GetText();
 	}
 
-	public int qbmsType()
+	public int GetQBMSTransactionType()
 	{
-		return qbmsType2;
+		return qbmsTransactionType;
 	}
 
-	public int transactionKind()
+	public int GetTransactionKind()
 	{
-		return transactionKind2;
+		return transactionKind;
 	}
 
 	public override int SetGatewayNumber(int ab) {
 		int ae = 0;
-		GetResponseKey(ab);
-		// After GetResponseKey, item 4 of DateFormats is passed to the base SetCurrencyCode,
-		// unless it compares equal to "NULL". This goes through base because this class has its
-		// own SetCurrencyCode, which writes signature2 instead.
-		if (b(DateFormats.GetItemText(4),"NULL") != 0) base.SetCurrencyCode(DateFormats.GetItemText(4));
+		ConfigureGatewayFields(ab);
+		// After ConfigureGatewayFields, item 4 of DateFormats is passed to the base SetCurrencyCode,
+		// unless it compares equal to "NULL".
+		if (CompareOrdinal(DateFormats.GetItemText(4),"NULL") != 0) base.SetCurrencyCode(DateFormats.GetItemText(4));
 		// ae is never changed, so this always returns 0.
 		return ae;
 	}
 
-	public int eCheckPaymentType(int ab) {
+	public int SetECheckPaymentType(int ab) {
 		// Valid codes are 0 to 7; the upper bound is exclusive. Invalid input throws error 503 and
 		// leaves the stored value unchanged.
 		if(!(ab >= 0 && ab < 8)) throw new CodedException(503, "Invalid ECheck Payment Type (Please see help file for valid values).");
-		eCheckPaymentType2 = ab;
+		eCheckPaymentType = ab;
 		return 0;
 	}
 
 	/// <summary>
-	/// Fills the same buffer that loginId returns.
+	/// Fills the same buffer that GetSubscriptionId returns.
 	/// </summary>
-	public int SetMerchantId(string ab) {
-		return loginId2.w(ab);
+	public int SetSubscriptionId(string ab) {
+		return subscriptionId.Set(ab);
 	}
 
 	/// <summary>
-	/// Fills the same buffer that password returns.
+	/// Fills the same buffer that GetInvoiceNumber returns.
 	/// </summary>
-	public int SetTerminalCode(string ab) {
-		return this.firstBuffer.w(ab);
+	public int SetInvoiceNumber(string ab) {
+		return this.invoiceNumber.Set(ab);
 	}
 
-	public int transactionKey(string ab) {
-		return transactionKey2.w(ab);
+	public int SetSubscriptionDesc(string ab) {
+		return subscriptionDesc.Set(ab);
 	}
 
 	/// <summary>
-	/// Writes signature2, which is the value the signature getter returns, not currencyCode.
+	/// Writes subscriptionName, which is the value GetSubscriptionName returns.
 	/// </summary>
-	public int SetCurrencyCode(string ab) {
-		return signature2.w(ab);
+	public int SetSubscriptionName(string ab) {
+		return subscriptionName.Set(ab);
 	}
 
-	public int testMode(bool ab) {
+	public int SetTestMode(bool ab) {
 		// Turning test mode off is always accepted. Turning it on needs item 62 of RequestFields
-		// to differ from "NULL" and ValidationFlags.GetCount() to be nonzero; otherwise error 511
+		// to differ from "NULL" and TestModeValues.GetCount() to be nonzero; otherwise error 511
 		// is thrown and the flag is left unchanged.
-		if(!(!ab || b(RequestFields.GetItemText(62),"NULL") != 0 && ValidationFlags.GetCount() != 0)) throw new CodedException(511, "This gateway does not support TestMode.");
-		isRetry = ab;
+		if(!(!ab || CompareOrdinal(RequestFields.GetItemText(62),"NULL") != 0 && TestModeValues.GetCount() != 0)) throw new CodedException(511, "This gateway does not support TestMode.");
+		testMode = ab;
 		return 0;
 	}
 
-	public int accountNumber(string ab) {
-		return accountNumber2.w(ab);
+	public int SetTransactionAmount(string ab) {
+		return transactionAmount.Set(ab);
 	}
 
-	public int apiToken2(string ab) {
-		return this.apiToken.w(ab);
+	public int SetTransactionId(string ab) {
+		return this.transactionId.Set(ab);
 	}
 
-	public void gatewayConfig(CardCore ab) {
+	public void SetCard(CardCore ab) {
 		// The passed CardCore is wrapped in a new CardData rather than stored as given. The other
 		// aggregate setters below keep the caller's reference, so later changes the caller makes
 		// to those objects show up here.
 		card = new CardData(ab);
 	}
 
-	public void cardData(CustomerAggregate ab) {
+	public void SetCustomer(CustomerAggregate ab) {
 		customer = ab;
 	}
 
-	public void requestOptions(AccountInfo ab) {
+	public void SetBankAccount(AccountInfo ab) {
 		bankAccount = ab;
 	}
 
-	public void shippingInfo(RequestOptions ab) {
-		amount = ab;
+	public void SetPaymentSchedule(RequestOptions ab) {
+		paymentSchedule = ab;
 	}
 
-	public void reportSettings(ShipToAddress ab) {
-		addressFields = ab;
+	public void SetShippingInfo(ShipToAddress ab) {
+		shippingInfo = ab;
 	}
 
-	public int merchantName(string ab) {
-		return merchantName2.w(ab);
+	public int SetCardholderPresentCode(string ab) {
+		return cardholderPresentCode.Set(ab);
 	}
 
-	public int merchantCode(string ab) {
-		return merchantCode2.w(ab);
+	public int SetCardIssueNumber(string ab) {
+		return cardIssueNumber.Set(ab);
 	}
 
-	public int referenceCode(string ab) {
-		return nameBuffer.w(ab);
+	public int SetCardStartMonth(string ab) {
+		return cardStartMonth.Set(ab);
 	}
 
-	public int processorId(string ab) {
-		return processorId2.w(ab);
+	public int SetCardStartYear(string ab) {
+		return cardStartYear.Set(ab);
 	}
 
-	public int allowDuplicates(bool ab) {
-		allowDuplicates2 = ab;
+	public int SetCheckRoutingNumber(bool ab) {
+		checkRoutingNumber = ab;
 		return 0;
 	}
 
-	public int currencyCode(string ab) {
-		return company.w(ab);
+	public int SetCompanyName(string ab) {
+		return companyName.Set(ab);
 	}
 
-	public int channelId(string ab) {
-		return auditWriter.w(ab);
+	public int SetConvenienceFee(string ab) {
+		return convenienceFee.Set(ab);
 	}
 
-	public int secretKey(string ab) {
-		return secretKey2.w(ab);
+	public int SetCustomerPassword(string ab) {
+		return customerPassword.Set(ab);
 	}
 
-	public int terminalId(string ab) {
-		return terminalId2.w(ab);
+	public int SetCustomerUsername(string ab) {
+		return customerUsername.Set(ab);
 	}
 
-	public int dateFormat(string ab) {
-		return dateFormat2.w(ab);
+	public int SetDateFormat(string ab) {
+		return dateFormat.Set(ab);
 	}
 
-	public int serviceUrl(string ab) {
-		return serviceUrl2.w(ab);
+	public int SetCheckNumber(string ab) {
+		return checkNumber.Set(ab);
 	}
 
-	public int proxyHost(string ab) {
-		return proxyHost2.w(ab);
+	public int SetECI(string ab) {
+		return eci.Set(ab);
 	}
 
-	public int customerId(string ab) {
-		return this.customerId2.w(ab);
+	public int SetLicenseDOB(string ab) {
+		return this.licenseDOB.Set(ab);
 	}
 
-	public int invoiceNumber(string ab) {
-		return invoiceNumber2.w(ab);
+	public int SetLicenseNumber(string ab) {
+		return licenseNumber.Set(ab);
 	}
 
-	public int description(string ab) {
-		return description2.w(ab);
+	public int SetLicenseState(string ab) {
+		return licenseState.Set(ab);
 	}
 
-	public int email(string ab) {
-		return email2.w(ab);
+	public int SetMerchantCode(string ab) {
+		return merchantCode.Set(ab);
 	}
 
-	public int firstName(string ab) {
-		return outputBuffer.w(ab);
+	public int SetConfiguredOtherHeaders(string ab) {
+		return configuredOtherHeaders.Set(ab);
 	}
 
-	public int lastName(string ab) {
-		return footerBuilder.w(ab);
+	public int SetTerminalCapability(string ab) {
+		return terminalCapability.Set(ab);
 	}
 
-	public int company2(string ab) {
-		return company3.w(ab);
+	public int SetTerminalType(string ab) {
+		return terminalType.Set(ab);
 	}
 
-	public int address(string ab) {
-		return address2.w(ab);
+	public int SetTaxId(string ab) {
+		return taxId.Set(ab);
 	}
 
-	public int requestType(int ab) {
+	public int SetAuthNetCIMRequestType(int ab) {
 		// Range 0 to 2 inclusive. Every range setter throws before assigning, so a rejected value
 		// never overwrites the current one.
 		if(!(ab >= 0 && ab <= 2)) throw new CodedException(593, "AuthNetCIMRequestType must be either 0, 1, or 2.");
-		lastResultCode = ab;
+		authNetCIMRequestType = ab;
 		return 0;
 	}
 
-	public int phone(string ab) {
-		return phone2.w(ab);
+	public int SetAuthNetCIMPaymentProfileId(string ab) {
+		return authNetCIMPaymentProfileId.Set(ab);
 	}
 
 	/// <summary>
 	/// Stored with no range check; any int is accepted, including negatives.
 	/// </summary>
-	public int recurringCount(int ab) {
-		paymentProfileIndex = ab;
+	public int SetAuthNetCIMPaymentProfileCount(int ab) {
+		authNetCIMPaymentProfileCount = ab;
 		return 0;
 	}
 
 	/// <summary>
 	/// No range check. Reset sets it to 1.
 	/// </summary>
-	public int version(int ab) {
-		shipToIndexBase = ab;
+	public int SetAuthNetCIMPaymentProfileIndex(int ab) {
+		authNetCIMPaymentProfileIndex = ab;
 		return 0;
 	}
 
-	public int cardNumber2(string ab) {
-		return this.cardNumber.w(ab);
+	public int SetAuthNetShipToCompany(string ab) {
+		return this.authNetShipToCompany.Set(ab);
 	}
 
-	public int cardExpiry2(string ab) {
-		return this.cardExpiry.w(ab);
+	public int SetAuthNetCIMShippingAddressId(string ab) {
+		return this.authNetCIMShippingAddressId.Set(ab);
 	}
 
 	/// <summary>
 	/// No range check is applied here.
 	/// </summary>
-	public int submitMode(int ab) {
-		shipToIndex = ab;
+	public int SetAuthNetCIMShippingAddressCount(int ab) {
+		authNetCIMShippingAddressCount = ab;
 		return 0;
 	}
 
 	/// <summary>
 	/// No range check. Reset sets it to 1, so zero or negative values only come from callers.
 	/// </summary>
-	public int maxAttempts(int ab) {
-		errorNumber = ab;
+	public int SetAuthNetCIMShippingAddressIndex(int ab) {
+		authNetCIMShippingAddressIndex = ab;
 		return 0;
 	}
 
-	public int cardCode(string ab) {
-		return this.addressBuilder.w(ab);
+	public int SetBeanstreamUsername(string ab) {
+		return this.beanstreamUsername.Set(ab);
 	}
 
-	public int saveCard(bool ab) {
-		saveCard2 = ab;
+	public int SetCyberSourceXMLEscape(bool ab) {
+		cyberSourceXMLEscape = ab;
 		return 0;
 	}
 
-	public int billingZip2(string ab) {
-		return this.billingZip.w(ab);
+	public int SetEwayCustomerID(string ab) {
+		return this.ewayCustomerID.Set(ab);
 	}
 
-	public int shippingZip2(string ab) {
-		return shippingZip.w(ab);
+	public int SetEwayInitialDate(string ab) {
+		return ewayInitialDate.Set(ab);
 	}
 
-	public int ewayTransactionType2(int ab) {
+	public int SetEwayTransactionType(int ab) {
 		if(!(ab >= 0 && ab <= 1)) throw new CodedException(593, "EwayTransactionType must be either 0 or 1.");
 		ewayTransactionType = ab;
 		return 0;
 	}
 
-	public int recurring(bool ab) {
-		recurring2 = ab;
+	public int SetFirstDataPayPointAgreedToTerms(bool ab) {
+		firstDataPayPointAgreedToTerms = ab;
 		return 0;
 	}
 
-	public int firstDataType(int ab) {
+	public int SetFirstDataPayPointTransactionType(int ab) {
 		if(!(ab >= 0 && ab <= 1)) throw new CodedException(593, "FirstDataPayPointTransactionType must be either 0 or 1.");
-		firstDataType2 = ab;
+		firstDataPayPointTransactionType = ab;
 		return 0;
 	}
 
-	public int goToBillingType(int ab) {
+	public int SetGoToBillingTransactionType(int ab) {
 		if(!(ab >= 0 && ab <= 2)) throw new CodedException(593, "GoToBillingTransactionType must be either 0, 1 or 2.");
-		fieldCount = ab;
+		goToBillingTransactionType = ab;
 		return 0;
 	}
 
-	public int shippingAddress2(string ab) {
-		return this.shippingAddress.w(ab);
+	public int SetLitleCardholderID(string ab) {
+		return this.litleCardholderID.Set(ab);
 	}
 
-	public int shippingCity2(string ab) {
-		return shippingCity.w(ab);
+	public int SetLitleSubscriptionAggregate(string ab) {
+		return litleSubscriptionAggregate.Set(ab);
 	}
 
-	public int litleType2(int ab) {
+	public int SetLitleTransactionType(int ab) {
 		if(!(ab >= 0 && ab <= 1)) throw new CodedException(593, "LitleTransactionType must be either 0 or 1.");
-		litleType = ab;
+		litleTransactionType = ab;
 		return 0;
 	}
 
-	public int shippingState2(string ab) {
-		return this.shippingState.w(ab);
+	public int SetLitleTrialFrequency(string ab) {
+		return this.litleTrialFrequency.Set(ab);
 	}
 
-	public int shippingCountry2(string ab) {
-		return this.shippingCountry.w(ab);
+	public int SetMerchantPartnersLast4Digits(string ab) {
+		return this.merchantPartnersLast4Digits.Set(ab);
 	}
 
-	public int readerType2(int ab) {
+	public int SetMerchantPartnersReaderType(int ab) {
 		// The only range setter whose lowest valid value is 1.
 		if(!(ab >= 1 && ab <= 4)) throw new CodedException(593, "MerchantPartnersReaderType must be either 1, 2, 3, or 4.");
-		readerType = ab;
+		merchantPartnersReaderType = ab;
 		return 0;
 	}
 
-	public int bankRoutingNumber2(string ab) {
-		return this.bankRoutingNumber.w(ab);
+	public int SetMyVirtualMerchantUserId(string ab) {
+		return this.myVirtualMerchantUserId.Set(ab);
 	}
 
-	public int bankAccount3(string ab) {
-		return bankAccount2.w(ab);
+	public int SetNetBillingVersion(string ab) {
+		return netBillingVersion.Set(ab);
 	}
 
-	public int memo(string ab) {
-		return this.connectionPasswordBuilder.w(ab);
+	public int SetOrbitalConnectionPassword(string ab) {
+		return this.orbitalConnectionPassword.Set(ab);
 	}
 
-	public int reference(string ab) {
-		return connectionUsernameBuilder.w(ab);
+	public int SetOrbitalConnectionUsername(string ab) {
+		return orbitalConnectionUsername.Set(ab);
 	}
 
-	public int receiptOption2(string ab) {
-		// The receipt email is rewritten before the option is stored. When x(ab) is positive it
-		// becomes "NO", otherwise it is emptied, so setting the option replaces any receipt email
-		// set earlier.
-		if (x(ab) > 0) receiptEmail2("NO"); else receiptEmail2("");
-		return receiptOption.w(ab);
+	public int SetOrbitalCustomerProfileFromOrderInd(string ab) {
+		// The OrbitalCustomerProfileOrderOverrideInd is rewritten before the option is stored. When
+		// LengthOf(ab) is positive it becomes "NO", otherwise it is emptied, so setting the option
+		// replaces any OrbitalCustomerProfileOrderOverrideInd set earlier.
+		if (LengthOf(ab) > 0) SetOrbitalCustomerProfileOrderOverrideInd("NO"); else SetOrbitalCustomerProfileOrderOverrideInd("");
+		return orbitalCustomerProfileFromOrderInd.Set(ab);
 	}
 
-	public int receiptEmail2(string ab) {
-		return receiptEmail.w(ab);
+	public int SetOrbitalCustomerProfileOrderOverrideInd(string ab) {
+		return orbitalCustomerProfileOrderOverrideInd.Set(ab);
 	}
 
-	public int tax2(string ab) {
-		return this.tax.w(ab);
+	public int SetPaymentWorkSuiteClientCode(string ab) {
+		return this.paymentWorkSuiteClientCode.Set(ab);
 	}
 
-	public int freight2(string ab) {
-		return freight.w(ab);
+	public int SetPaymentWorkSuiteLocationCode(string ab) {
+		return paymentWorkSuiteLocationCode.Set(ab);
 	}
 
-	public int duty2(string ab) {
-		return duty.w(ab);
+	public int SetPaymentWorkSuiteMerchantCode(string ab) {
+		return paymentWorkSuiteMerchantCode.Set(ab);
 	}
 
-	public int workSuiteType(int ab) {
+	public int SetPaymentWorkSuiteTransactionType(int ab) {
 		if(!(ab >= 0 && ab <= 1)) throw new CodedException(593, "PaymentWorkSuiteTransactionType must be either 0 or 1.");
-		gatewayId = ab;
+		paymentWorkSuiteTransactionType = ab;
 		return 0;
 	}
 
-	public int processorTerminal(string ab) {
-		return this.logBuffer.w(ab);
+	public int SetPayTraceIntegratorID(string ab) {
+		return this.payTraceIntegratorID.Set(ab);
 	}
 
-	public int payTraceType2(int ab) {
+	public int SetPayTraceTransactionType(int ab) {
 		if(!(ab >= 0 && ab <= 1)) throw new CodedException(593, "PayTraceTransactionType must be either 0 or 1.");
-		payTraceType = ab;
+		payTraceTransactionType = ab;
 		return 0;
 	}
 
-	public int customerStatus2(int ab) {
+	public int SetPhoeniXGateCustomerStatus(int ab) {
 		// Accepts 0 to 5 inclusive, as the check is written.
 		if(!(ab >= 0 && ab <= 5)) throw new CodedException(593, "PhoeniXGateCustomerStatus must be either 0, 1, 2, or 3.");
-		customerStatus = ab;
+		phoeniXGateCustomerStatus = ab;
 		return 0;
 	}
 
-	public int paymentMode2(int ab) {
+	public int SetPhoeniXGatePaymentType(int ab) {
 		if(!(ab >= 0 && ab <= 1)) throw new CodedException(593, "PhoeniXGatePaymentType must be either 0, or 1.");
-		paymentMode = ab;
+		phoeniXGatePaymentType = ab;
 		return 0;
 	}
 
-	public int requestKind2(int ab) {
+	public int SetPhoeniXGateRequestType(int ab) {
 		if(!(ab >= 0 && ab <= 5)) throw new CodedException(593, "PhoeniXGateRequestType must be either 0, 1, 2, 3, 4, or 5.");
-		requestKind = ab;
+		phoeniXGateRequestType = ab;
 		return 0;
 	}
 
-	public int tokenMode(int ab) {
+	public int SetPhoeniXGateTokenMode(int ab) {
 		if(!(ab >= 0 && ab <= 1)) throw new CodedException(593, "PhoeniXGateTokenMode must be either 0, or 1.");
-		lastStatus = ab;
+		phoeniXGateTokenMode = ab;
 		return 0;
 	}
 
-	public int token(string ab) {
-		return this.token2.w(ab);
+	public int SetPhoeniXGateToken(string ab) {
+		return this.phoeniXGateToken.Set(ab);
 	}
 
-	public int expirationDate(string ab) {
-		return expirationDate2.w(ab);
+	public int SetPhoeniXGateCardInfoKey(string ab) {
+		return phoeniXGateCardInfoKey.Set(ab);
 	}
 
-	public int customerToken(string ab) {
-		return customerToken2.w(ab);
+	public int SetPhoeniXGateCustomerKey(string ab) {
+		return phoeniXGateCustomerKey.Set(ab);
 	}
 
-	public int orderNumber(string ab) {
-		return orderNumber2.w(ab);
+	public int SetPhoeniXGateCheckInfoKey(string ab) {
+		return phoeniXGateCheckInfoKey.Set(ab);
 	}
 
-	public int purchaseOrder(string ab) {
-		return purchaseOrder2.w(ab);
+	public int SetPhoeniXGateContractId(string ab) {
+		return phoeniXGateContractId.Set(ab);
 	}
 
-	public int clientIp(string ab) {
-		return this.clientIp2.w(ab);
+	public int SetPhoeniXGateContractKey(string ab) {
+		return this.phoeniXGateContractKey.Set(ab);
 	}
 
-	public int userAgent(string ab) {
-		return this.userAgent2.w(ab);
+	public int SetPhoeniXGateNextBillingDate(string ab) {
+		return this.phoeniXGateNextBillingDate.Set(ab);
 	}
 
-	public int tag2(string ab) {
-		return this.tag.w(ab);
+	public int SetPhoeniXGateNumberOfDays(string ab) {
+		return this.phoeniXGateNumberOfDays.Set(ab);
 	}
 
-	public int vendor2(string ab) {
-		return this.vendor.w(ab);
+	public int SetPlanetPaymentFrequencyDate(string ab) {
+		return this.planetPaymentFrequencyDate.Set(ab);
 	}
 
-	public int location(string ab) {
-		return this.frequencyText.w(ab);
+	public int SetPlanetPaymentFrequencyDay(string ab) {
+		return this.planetPaymentFrequencyDay.Set(ab);
 	}
 
-	public int channel2(string ab) {
-		return this.channel.w(ab);
+	public int SetPlanetPaymentFrequencyMonth(string ab) {
+		return this.planetPaymentFrequencyMonth.Set(ab);
 	}
 
-	public int qbmsType(int ab) {
+	public int SetQBMSTransactionType(int ab) {
 		if(!(ab >= 0 && ab <= 1)) throw new CodedException(593, "QBMSTransactionType must be either 0 or 1.");
-		qbmsType2 = ab;
+		qbmsTransactionType = ab;
 		return 0;
 	}
 
-	public int transactionKind(int ab) {
+	public int SetTransactionKind(int ab) {
 		// Valid codes are 0 to 3, with an exclusive upper bound. Invalid input throws 503 and
 		// leaves the stored value unchanged.
 		if(!(ab >= 0 && ab < 4)) throw new CodedException(503, "Invalid Transaction Type (Please see help file for valid values).");
-		transactionKind2 = ab;
+		transactionKind = ab;
 		return 0;
 	}
 
 	/// <summary>
 	/// The base state is reset first, then the aggregates, then each field. Nonzero defaults
-	/// include date format "MM/dd/yyyy", version 1, maxAttempts 1, reader type 1, bank account text
-	/// "1", receipt option "A" with receipt email "NO", and transaction kind -1.
+	/// include date format "MM/dd/yyyy", AuthNetCIMPaymentProfileIndex 1, AuthNetCIMShippingAddressIndex 1,
+	/// MerchantPartnersReaderType 1, NetBillingVersion "1", OrbitalCustomerProfileFromOrderInd "A" with
+	/// OrbitalCustomerProfileOrderOverrideInd "NO", and transaction kind -1.
 	/// </summary>
 	public override void ResetState() {
 		base.ResetState();
-		card.J();
+		card.Clear();
 		customer.ClearFields();
-		addressFields.Reset();
+		shippingInfo.Reset();
 		bankAccount.Reset();
 		// This also runs the currency-code step in SetGatewayNumber. Changing gateway 0's item 4
 		// changes the currency code left after a reset.
 		SetGatewayNumber(0);
-		eCheckPaymentType2 = 0;
-		loginId2.s();
-		firstBuffer.s();
-		amount.Reset();
-		isRetry = false;
-		accountNumber2.s();
-		transactionKey2.s();
-		apiToken.s();
+		eCheckPaymentType = 0;
+		subscriptionId.Clear();
+		invoiceNumber.Clear();
+		paymentSchedule.Reset();
+		testMode = false;
+		transactionAmount.Clear();
+		subscriptionDesc.Clear();
+		transactionId.Clear();
 		response.Reset();
-		customerInfo2.Reset();
-		merchantName2.s();
-		merchantCode2.s();
-		nameBuffer.s();
-		processorId2.s();
-		allowDuplicates2 = false;
-		company.s();
-		auditWriter.s();
-		secretKey2.s();
-		terminalId2.s();
+		subscriptionDetails.Reset();
+		cardholderPresentCode.Clear();
+		cardIssueNumber.Clear();
+		cardStartMonth.Clear();
+		cardStartYear.Clear();
+		checkRoutingNumber = false;
+		companyName.Clear();
+		convenienceFee.Clear();
+		customerPassword.Clear();
+		customerUsername.Clear();
 		// The date format is the only text field that reset fills with a format pattern instead of
 		// clearing it.
-		dateFormat2.w("MM/dd/yyyy");
-		serviceUrl2.s();
-		proxyHost2.s();
-		customerId2.s();
-		invoiceNumber2.s();
-		description2.s();
-		email2.s();
-		outputBuffer.s();
-		footerBuilder.s();
-		company3.s();
-		address2.s();
-		lastResultCode = 0;
-		phone2.s();
-		paymentProfileIndex = 0;
-		shipToIndexBase = 1;
-		cardNumber.s();
-		cardExpiry.s();
-		shipToIndex = 0;
-		errorNumber = 1;
-		addressBuilder.s();
-		saveCard2 = false;
-		billingZip.s();
-		shippingZip.s();
+		dateFormat.Set("MM/dd/yyyy");
+		checkNumber.Clear();
+		eci.Clear();
+		licenseDOB.Clear();
+		licenseNumber.Clear();
+		licenseState.Clear();
+		merchantCode.Clear();
+		configuredOtherHeaders.Clear();
+		terminalCapability.Clear();
+		terminalType.Clear();
+		taxId.Clear();
+		authNetCIMRequestType = 0;
+		authNetCIMPaymentProfileId.Clear();
+		authNetCIMPaymentProfileCount = 0;
+		authNetCIMPaymentProfileIndex = 1;
+		authNetShipToCompany.Clear();
+		authNetCIMShippingAddressId.Clear();
+		authNetCIMShippingAddressCount = 0;
+		authNetCIMShippingAddressIndex = 1;
+		beanstreamUsername.Clear();
+		cyberSourceXMLEscape = false;
+		ewayCustomerID.Clear();
+		ewayInitialDate.Clear();
 		ewayTransactionType = 0;
-		firstDataType2 = 0;
-		recurring2 = false;
-		fieldCount = 0;
-		shippingAddress.s();
-		shippingCity.s();
-		litleType = 0;
-		shippingState.s();
-		shippingCountry.s();
-		// The default is 1, not 0, because readerType2 accepts only 1 to 4.
-		readerType = 1;
-		bankRoutingNumber.s();
-		// The default bank account text is "1", not empty.
-		bankAccount2.w("1");
-		connectionPasswordBuilder.s();
-		connectionUsernameBuilder.s();
-		receiptOption.w("A");
-		// "A" and "NO" together match what receiptOption2 produces when it is given a non-empty
+		firstDataPayPointTransactionType = 0;
+		firstDataPayPointAgreedToTerms = false;
+		goToBillingTransactionType = 0;
+		litleCardholderID.Clear();
+		litleSubscriptionAggregate.Clear();
+		litleTransactionType = 0;
+		litleTrialFrequency.Clear();
+		merchantPartnersLast4Digits.Clear();
+		// The default is 1, not 0, because SetMerchantPartnersReaderType accepts only 1 to 4.
+		merchantPartnersReaderType = 1;
+		myVirtualMerchantUserId.Clear();
+		// The default NetBillingVersion is "1", not empty.
+		netBillingVersion.Set("1");
+		orbitalConnectionPassword.Clear();
+		orbitalConnectionUsername.Clear();
+		orbitalCustomerProfileFromOrderInd.Set("A");
+		// "A" and "NO" together match what SetOrbitalCustomerProfileFromOrderInd produces when it is given a non-empty
 		// option.
-		receiptEmail.w("NO");
-		tax.s();
-		freight.s();
-		duty.s();
-		gatewayId = 0;
-		logBuffer.w("90000035NSFT");
-		payTraceType = 0;
-		paymentMode = 0;
-		customerStatus = 0;
-		requestKind = 0;
-		token2.s();
-		expirationDate2.s();
-		lastStatus = 0;
-		customerToken2.s();
-		orderNumber2.s();
-		purchaseOrder2.s();
-		clientIp2.s();
-		userAgent2.s();
-		tag.s();
-		vendor.s();
-		frequencyText.s();
-		channel.s();
-		qbmsType2 = 0;
+		orbitalCustomerProfileOrderOverrideInd.Set("NO");
+		paymentWorkSuiteClientCode.Clear();
+		paymentWorkSuiteLocationCode.Clear();
+		paymentWorkSuiteMerchantCode.Clear();
+		paymentWorkSuiteTransactionType = 0;
+		payTraceIntegratorID.Set("90000035NSFT");
+		payTraceTransactionType = 0;
+		phoeniXGatePaymentType = 0;
+		phoeniXGateCustomerStatus = 0;
+		phoeniXGateRequestType = 0;
+		phoeniXGateToken.Clear();
+		phoeniXGateCardInfoKey.Clear();
+		phoeniXGateTokenMode = 0;
+		phoeniXGateCustomerKey.Clear();
+		phoeniXGateCheckInfoKey.Clear();
+		phoeniXGateContractId.Clear();
+		phoeniXGateContractKey.Clear();
+		phoeniXGateNextBillingDate.Clear();
+		phoeniXGateNumberOfDays.Clear();
+		planetPaymentFrequencyDate.Clear();
+		planetPaymentFrequencyDay.Clear();
+		planetPaymentFrequencyMonth.Clear();
+		qbmsTransactionType = 0;
 		// -1 is outside the 0 to 3 range the transactionKind setter accepts, so after a reset no
 		// kind is selected. It can only be reached through reset.
-		transactionKind2 = -1;
+		transactionKind = -1;
 		// Cleared last, so no step above leaves entries behind.
-		ParameterList.Clear();
+		SpecialFields.Clear();
 	}
 
 }

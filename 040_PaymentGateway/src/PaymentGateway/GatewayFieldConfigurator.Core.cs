@@ -5,25 +5,10 @@ namespace PaymentGateway
 {
   /// <summary>
   /// Message type for gateway fields, built to be reused: Teardown empties every buffer and list,
-  /// including ResponseKeys and app from the base type, so no values carry over.
+  /// including ExtraFieldNames and ExtraFieldValues from the base type, so no values carry over.
   /// </summary>
   internal partial class GatewayFieldConfigurator : PaymentMessage
   {
-
-    // ConfigureGateway (GatewayFieldConfigurator.OtherGateways.cs) names the same lists after what they hold.
-    protected internal TextBuffer Endpoint { get { return Primary; } }
-    protected internal ValueList RequestFieldMap { get { return Pending; } }
-    protected internal ValueList Level2Fields { get { return Errors; } }
-    protected internal ValueList LineItemFieldMap { get { return History; } }
-    protected internal ValueList ResponseFieldMap { get { return Queue; } }
-    protected internal ValueList ExtraFieldNames { get { return ResponseKeys; } }
-    protected internal ValueList OperationNames { get { return Delayed; } }
-    protected internal ValueList ServiceNames { get { return Delayed; } }
-    protected internal ValueList SuccessCodeMap { get { return Retries; } }
-    protected internal ValueList ResponseCodeMap { get { return Modified; } }
-    protected internal ValueList CardTypeCodes { get { return Input; } }
-    protected internal ValueList FlagValues { get { return Output; } }
-    protected internal ValueList FieldFormats { get { return Backlog; } }
 
     public GatewayFieldConfigurator(object owner, object context) : base(owner, context)
     {
@@ -50,20 +35,19 @@ namespace PaymentGateway
     {
       // Always returns zero; the clears report no failure.
       int num = 0;
-      // Primary is a TextBuffer, so it is emptied through s() rather than Clear().
-      this.Primary.s();
-      this.Pending.Clear();
-      this.Errors.Clear();
-      this.History.Clear();
-      this.Queue.Clear();
-      this.ResponseKeys.Clear();
-      this.app.Clear();
-      this.Delayed.Clear();
-      this.Retries.Clear();
-      this.Modified.Clear();
-      this.Input.Clear();
-      this.Output.Clear();
-      this.Backlog.Clear();
+      this.Endpoint.Clear();
+      this.RequestFieldMap.Clear();
+      this.Level2Fields.Clear();
+      this.LineItemFieldMap.Clear();
+      this.ResponseFieldMap.Clear();
+      this.ExtraFieldNames.Clear();
+      this.ExtraFieldValues.Clear();
+      this.OperationNames.Clear();
+      this.SuccessCodes.Clear();
+      this.CvvPresenceCodes.Clear();
+      this.CardTypeNames.Clear();
+      this.TestModeCodes.Clear();
+      this.FieldFormats.Clear();
       return num;
     }
   }

@@ -9,18 +9,18 @@ namespace PaymentGateway
         public GcmCipher()
         {
             // Blocks are always 128 bits; keys may be 128 to 256 bits in 8-bit steps, and the
-            // sizes kept in u run from 96 to 128 bits.
+            // sizes kept in legalTagSizes run from 96 to 128 bits.
             this.LegalBlockSizesValue = new KeySizes[] { new KeySizes(128, 128, 0) };
             this.LegalKeySizesValue = new KeySizes[] { new KeySizes(128, 256, 8) };
-            this.u = new KeySizes[] { new KeySizes(96, 128, 8) };
+            this.legalTagSizes = new KeySizes[] { new KeySizes(96, 128, 8) };
             KeySizeValue = 128;
             BlockSizeValue = 128;
             FeedbackSizeValue = 128;
-            // A CryptographicException from d(96) is swallowed, so the object is still built even
+            // A CryptographicException from SetTagSize(96) is swallowed, so the object is still built even
             // when that call rejects the value.
             try
             {
-                this.d(96);
+                this.SetTagSize(96);
             }
             catch (CryptographicException)
             {
@@ -31,20 +31,20 @@ namespace PaymentGateway
 
         public override void GenerateKey()
         {
-            this.SetKey(AlgorithmHelper.i(KeySizeValue / 8));
+            this.SetKey(AlgorithmHelper.CreateRandomBytes(KeySizeValue / 8));
         }
 
         public override void GenerateIV()
         {
             // The IV is 12 bytes because the counter setup in GcmCore takes a shortcut only when
             // exactly 12 bytes are absorbed.
-            j(AlgorithmHelper.i(12));
+            SetIV(AlgorithmHelper.CreateRandomBytes(12));
         }
 
         public override ISecureTransform CreateEncryptor(byte[] key, byte[] iv, byte[] associatedData)
         {
             // int : Length of authentication tag
-            return new GcmEncryptor(key, iv, associatedData, this.M());
+            return new GcmEncryptor(key, iv, associatedData, this.GetTagSize());
         }
 
         public override ISecureTransform CreateDecryptor(byte[] key, byte[] iv, byte[] associatedData, byte[] tag)
@@ -71,28 +71,28 @@ namespace PaymentGateway
             internal GcmEncryptor(byte[] key, byte[] iv, byte[] associatedData, int tagSizeBits)
                 : base(iv, 16, 16, CipherMode.CBC, PaddingMode.None)
             {
-                B = true;
-                ef = true;
-                this.Y = true;
-                this.state.gb = new UInt32[64];
+                canTransformMultipleBlocks = true;
+                canReuseTransform = true;
+                this.streamMode = true;
+                this.state.keySchedule = new UInt32[64];
                 this.iv = iv;
                 this.associatedData = associatedData;
                 this.tagSizeBits = tagSizeBits;
-                // Expands the key once into state.gb. The round count or schedule result is kept
-                // in state.p, and both are passed to every AesCore.x block encryption.
-                this.state.p = AesCore.h(key, this.state.gb, new UInt32[64]);
+                // Expands the key once into state.keySchedule. The round count or schedule result is kept
+                // in state.rounds, and both are passed to every AesCore.EncryptBlock block encryption.
+                this.state.rounds = AesCore.ExpandKey(key, this.state.keySchedule, new UInt32[64]);
             }
 
             protected override void ProcessBlock()
             {
-                ei = this.EncryptBuffer(ei);
+                block = this.EncryptBuffer(block);
             }
 
             private byte[] EncryptBuffer(byte[] input)
             {
                 // The setup runs only until the state reaches phase 2 (data). Later buffers
                 // continue the same counter and hash rather than starting over.
-                if (this.state.V != 2)
+                if (this.state.phase != 2)
                 {
                     GcmCore.Initialize(this.state);
                     // The IV is fed first. AbsorbCiphertext then turns it into the initial counter
@@ -124,7 +124,7 @@ namespace PaymentGateway
                 // The tag is tagSizeBits / 8 bytes long. ComputeTag fills at most 16 of them.
                 byte[] tag = new byte[this.tagSizeBits / 8];
                 GcmCore.ComputeTag(this.state, tag);
-                this.state.E = tag;
+                this.state.tag = tag;
                 return result;
             }
 
@@ -135,7 +135,7 @@ namespace PaymentGateway
 
             public byte[] GetOutput()
             {
-                return this.state.E;
+                return this.state.tag;
             }
 
             /// <summary>
@@ -162,24 +162,24 @@ namespace PaymentGateway
             internal GcmDecryptor(byte[] key, byte[] iv, byte[] associatedData, byte[] tag)
                 : base(iv, 16, 16, CipherMode.CBC, PaddingMode.None)
             {
-                B = true;
-                ef = true;
-                this.Y = true;
-                this.state.gb = new UInt32[64];
+                canTransformMultipleBlocks = true;
+                canReuseTransform = true;
+                this.streamMode = true;
+                this.state.keySchedule = new UInt32[64];
                 this.iv = iv;
                 this.associatedData = associatedData;
                 this.tag = tag;
-                this.state.p = AesCore.h(key, this.state.gb, new UInt32[64]);
+                this.state.rounds = AesCore.ExpandKey(key, this.state.keySchedule, new UInt32[64]);
             }
 
             protected override void ProcessBlock()
             {
-                this.ei = this.DecryptBuffer(this.ei);
+                this.block = this.DecryptBuffer(this.block);
             }
 
             private byte[] DecryptBuffer(byte[] input)
             {
-                if (this.state.V != 2)
+                if (this.state.phase != 2)
                 {
                     GcmCore.Initialize(this.state);
                     GcmCore.AbsorbAad(this.state, this.iv);

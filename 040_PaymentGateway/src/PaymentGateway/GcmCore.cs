@@ -19,22 +19,22 @@ namespace PaymentGateway
 
         internal static void Initialize(GcmState state)
         {
-            state.S = new byte[16];
-            state.i = new byte[16];
-            state.R = new byte[16];
-            state.U = new byte[16];
-            state.q = 0;
-            state.V = 0;
-            // v stays true only while the IV is at most 12 bytes. A 12-byte IV is then used
+            state.hash = new byte[16];
+            state.counter = new byte[16];
+            state.firstCounter = new byte[16];
+            state.pending = new byte[16];
+            state.pendingCount = 0;
+            state.phase = 0;
+            // shortIv stays true only while the IV is at most 12 bytes. A 12-byte IV is then used
             // directly as the counter prefix.
-            state.v = true;
-            state.m = 0;
-            state.s = 0;
-            state.G = new UInt64[16];
-            state.j = new UInt64[16];
-            state.E = null;
+            state.shortIv = true;
+            state.headerBits = 0;
+            state.dataBits = 0;
+            state.hTableLow = new UInt64[16];
+            state.hTableHigh = new UInt64[16];
+            state.tag = null;
             // The table depends only on the key, but it is rebuilt for every message because
-            // Initialize replaces G and j.
+            // Initialize replaces hTableLow and hTableHigh.
             ComputeHashTable(state);
         }
 
@@ -49,7 +49,7 @@ namespace PaymentGateway
         {
             byte[] hashKey = new byte[16];
             // H is the encryption of the all-zero block under the key.
-            AesCore.x(hashKey, state.gb, state.p);
+            AesCore.EncryptBlock(hashKey, state.keySchedule, state.rounds);
             ulong upper = ReadUInt32(hashKey, 0);
             ulong lower = ReadUInt32(hashKey, 4);
             ulong reduction;
@@ -57,8 +57,8 @@ namespace PaymentGateway
             upper = ReadUInt32(hashKey, 8);
             lower = ReadUInt32(hashKey, 12);
             ulong low = upper << 32 | lower;
-            state.G[8] = low;
-            state.j[8] = high;
+            state.hTableLow[8] = low;
+            state.hTableHigh[8] = high;
             int index = 4;
             while (index > 0)
             {
@@ -67,20 +67,20 @@ namespace PaymentGateway
                 reduction = (low & 0x1UL) * 0xE1000000UL;
                 low = high << 63 | low >> 1;
                 high = high >> 1 ^ reduction << 32;
-                state.G[index] = low;
-                state.j[index] = high;
+                state.hTableLow[index] = low;
+                state.hTableHigh[index] = high;
                 index >>= 1;
             }
             index = 2;
             while (index <= 8)
             {
-                low = state.G[index];
-                high = state.j[index];
+                low = state.hTableLow[index];
+                high = state.hTableHigh[index];
                 int offset = 0;
                 while (offset < index)
                 {
-                    state.G[index + offset] = low ^ state.G[offset];
-                    state.j[index + offset] = high ^ state.j[offset];
+                    state.hTableLow[index + offset] = low ^ state.hTableLow[offset];
+                    state.hTableHigh[index + offset] = high ^ state.hTableHigh[offset];
                     offset++;
                 }
                 index <<= 1;
@@ -89,15 +89,15 @@ namespace PaymentGateway
 
         /// <summary>
         /// This absorbs the IV in phase 0. Whole 16-byte blocks are hashed directly when nothing is
-        /// pending; leftover bytes wait in U for the next call or for AbsorbCiphertext.
+        /// pending; leftover bytes wait in pending for the next call or for AbsorbCiphertext.
         /// </summary>
         public static void AbsorbAad(GcmState state, byte[] data)
         {
-            if (!(state.V == 0))
+            if (!(state.phase == 0))
             {
                 throw new CryptographicException("Invalid call.");
             }
-            if (!(state.q >= 0 && state.q < 16))
+            if (!(state.pendingCount >= 0 && state.pendingCount < 16))
             {
                 throw new CryptographicException("Invalid arguments.");
             }
@@ -107,13 +107,13 @@ namespace PaymentGateway
             }
             // Any IV longer than 12 bytes, counting bytes already pending, disables the direct
             // 12-byte counter shortcut.
-            if (data.Length + (long)state.q > 12)
+            if (data.Length + (long)state.pendingCount > 12)
             {
-                state.v = false;
+                state.shortIv = false;
             }
             int position = 0;
             int source = 0;
-            if (state.q == 0)
+            if (state.pendingCount == 0)
             {
                 position = 0;
                 // Masking with 0x7ffffff0 rounds the length down to a multiple of 16; for example,
@@ -123,31 +123,31 @@ namespace PaymentGateway
                     int k = 0;
                     while (k < 16)
                     {
-                        state.S[k] ^= data[position + k];
+                        state.hash[k] ^= data[position + k];
                         k++;
                     }
-                    GaloisMultiply(state, state.S);
-                    state.m += 128;
+                    GaloisMultiply(state, state.hash);
+                    state.headerBits += 128;
                     position += 16;
                 }
                 source += position;
             }
             while (position < data.Length)
             {
-                state.U[state.q] = data[source];
+                state.pending[state.pendingCount] = data[source];
                 source++;
-                state.q++;
-                if (state.q == 16)
+                state.pendingCount++;
+                if (state.pendingCount == 16)
                 {
                     int k = 0;
                     while (k < 16)
                     {
-                        state.S[k] ^= state.U[k];
+                        state.hash[k] ^= state.pending[k];
                         k++;
                     }
-                    GaloisMultiply(state, state.S);
-                    state.q = 0;
-                    state.m += 128;
+                    GaloisMultiply(state, state.hash);
+                    state.pendingCount = 0;
+                    state.headerBits += 128;
                 }
                 position++;
             }
@@ -155,70 +155,70 @@ namespace PaymentGateway
 
         /// <summary>
         /// The first call in phase 0 ends the IV step and derives the initial counter J0. After
-        /// that, data is hashed as header bytes in phase 1, and partial blocks build up in S
+        /// that, data is hashed as header bytes in phase 1, and partial blocks build up in hash
         /// itself.
         /// </summary>
         public static void AbsorbCiphertext(GcmState state, byte[] data)
         {
-            if (state.q > 16 || state.q < 0)
+            if (state.pendingCount > 16 || state.pendingCount < 0)
             {
                 throw new CryptographicException("Invalid arguments.");
             }
-            if (state.V == 0)
+            if (state.phase == 0)
             {
                 // A 12-byte IV becomes IV || 00 00 00 01. Any other length is hashed with its
                 // 64-bit bit length to give J0.
-                if (state.v && state.q == 12)
+                if (state.shortIv && state.pendingCount == 12)
                 {
-                    Buffer.BlockCopy(state.U, 0, state.i, 0, 12);
-                    state.i[12] = 0;
-                    state.i[13] = 0;
-                    state.i[14] = 0;
-                    state.i[15] = 1;
+                    Buffer.BlockCopy(state.pending, 0, state.counter, 0, 12);
+                    state.counter[12] = 0;
+                    state.counter[13] = 0;
+                    state.counter[14] = 0;
+                    state.counter[15] = 1;
                 }
                 else
                 {
                     int g = 0;
-                    while (g < state.q)
+                    while (g < state.pendingCount)
                     {
-                        state.S[g] ^= state.U[g];
+                        state.hash[g] ^= state.pending[g];
                         g++;
                     }
-                    if (state.q != 0)
+                    if (state.pendingCount != 0)
                     {
                         // The bit count grows by the partial bytes; for example, 5 pending bytes
                         // add 40 bits.
-                        state.m += state.q * 8;
-                        GaloisMultiply(state, state.S);
+                        state.headerBits += state.pendingCount * 8;
+                        GaloisMultiply(state, state.hash);
                     }
                     g = 0;
                     while (g < 8)
                     {
-                        state.U[g] = 0;
+                        state.pending[g] = 0;
                         g++;
                     }
-                    WriteUInt32((uint)(state.m >> 32), state.U, 8);
-                    WriteUInt32((uint)state.m, state.U, 12);
+                    WriteUInt32((uint)(state.headerBits >> 32), state.pending, 8);
+                    WriteUInt32((uint)state.headerBits, state.pending, 12);
                     g = 0;
                     while (g < 16)
                     {
-                        state.S[g] ^= state.U[g];
+                        state.hash[g] ^= state.pending[g];
                         g++;
                     }
-                    GaloisMultiply(state, state.S);
-                    Buffer.BlockCopy(state.S, 0, state.i, 0, 16);
-                    state.S = new byte[16];
+                    GaloisMultiply(state, state.hash);
+                    Buffer.BlockCopy(state.hash, 0, state.counter, 0, 16);
+                    state.hash = new byte[16];
                 }
-                // J0 is kept in R because it encrypts the final hash in ComputeTag. Data counters
+                // J0 is kept in firstCounter because it encrypts the final hash in ComputeTag. Data counters
                 // start from J0 + 1.
-                Buffer.BlockCopy(state.i, 0, state.R, 0, 16);
-                state.U = new byte[16];
-                state.q = 0;
-                // m is reset here so that from now on it counts header bits only, not IV bits.
-                state.m = 0;
-                state.V = 1;
+                Buffer.BlockCopy(state.counter, 0, state.firstCounter, 0, 16);
+                state.pending = new byte[16];
+                state.pendingCount = 0;
+                // headerBits is reset here so that from now on it counts header bits only, not IV bits.
+                state.headerBits = 0;
+                state.phase = 1;
             }
-            if (!(state.V == 1 && state.q < 16))
+            if (!(state.phase == 1 && state.pendingCount < 16))
             {
                 throw new CryptographicException("Invalid arguments.");
             }
@@ -228,7 +228,7 @@ namespace PaymentGateway
             }
             int position = 0;
             int source = 0;
-            if (state.q == 0)
+            if (state.pendingCount == 0)
             {
                 position = 0;
                 while (position < (data.Length & 0x7ffffff0))
@@ -236,27 +236,27 @@ namespace PaymentGateway
                     int l = 0;
                     while (l < 16)
                     {
-                        state.S[l] ^= data[position + l];
+                        state.hash[l] ^= data[position + l];
                         l++;
                     }
-                    GaloisMultiply(state, state.S);
-                    state.m += 128;
+                    GaloisMultiply(state, state.hash);
+                    state.headerBits += 128;
                     position += 16;
                 }
                 source += position;
             }
             while (position < data.Length)
             {
-                // Partial header bytes are XORed straight into S, so nothing is buffered in U in
+                // Partial header bytes are XORed straight into hash, so nothing is buffered in pending in
                 // this phase.
-                state.S[state.q] ^= data[source];
+                state.hash[state.pendingCount] ^= data[source];
                 source++;
-                state.q++;
-                if (state.q == 16)
+                state.pendingCount++;
+                if (state.pendingCount == 16)
                 {
-                    GaloisMultiply(state, state.S);
-                    state.q = 0;
-                    state.m += 128;
+                    GaloisMultiply(state, state.hash);
+                    state.pendingCount = 0;
+                    state.headerBits += 128;
                 }
                 position++;
             }
@@ -269,26 +269,26 @@ namespace PaymentGateway
 
         public static void ProcessData(GcmState state, byte[] plainText, byte[] cipherText, bool encrypt)
         {
-            if (state.q > 16 || state.q < 0)
+            if (state.pendingCount > 16 || state.pendingCount < 0)
             {
                 throw new CryptographicException("Invalid arguments.");
             }
-            if (state.V == 1)
+            if (state.phase == 1)
             {
-                if (state.q != 0)
+                if (state.pendingCount != 0)
                 {
-                    // A partial header block is padded with zeros: the remaining bytes of S are
+                    // A partial header block is padded with zeros: the remaining bytes of hash are
                     // left unchanged before the multiply.
-                    state.m += state.q * 8;
-                    GaloisMultiply(state, state.S);
+                    state.headerBits += state.pendingCount * 8;
+                    GaloisMultiply(state, state.hash);
                 }
-                IncrementCounter(state.i);
-                Buffer.BlockCopy(state.i, 0, state.U, 0, 16);
-                AesCore.x(state.U, state.gb, state.p);
-                state.q = 0;
-                state.V = 2;
+                IncrementCounter(state.counter);
+                Buffer.BlockCopy(state.counter, 0, state.pending, 0, 16);
+                AesCore.EncryptBlock(state.pending, state.keySchedule, state.rounds);
+                state.pendingCount = 0;
+                state.phase = 2;
             }
-            if (!(state.V == 2))
+            if (!(state.phase == 2))
             {
                 throw new CryptographicException("Invalid arguments.");
             }
@@ -297,7 +297,7 @@ namespace PaymentGateway
                 plainText = new byte[0];
             }
             int position = 0;
-            if (state.q == 0)
+            if (state.pendingCount == 0)
             {
                 if (encrypt)
                 {
@@ -310,15 +310,15 @@ namespace PaymentGateway
                             // On encryption the output byte is hashed. On decryption the input
                             // byte is hashed before it is decrypted, so both directions hash the
                             // ciphertext.
-                            cipherText[position + l] = (byte)(plainText[position + l] ^ state.U[l]);
-                            state.S[l] ^= cipherText[position + l];
+                            cipherText[position + l] = (byte)(plainText[position + l] ^ state.pending[l]);
+                            state.hash[l] ^= cipherText[position + l];
                             l++;
                         }
-                        state.s += 128;
-                        GaloisMultiply(state, state.S);
-                        IncrementCounter(state.i);
-                        Buffer.BlockCopy(state.i, 0, state.U, 0, 16);
-                        AesCore.x(state.U, state.gb, state.p);
+                        state.dataBits += 128;
+                        GaloisMultiply(state, state.hash);
+                        IncrementCounter(state.counter);
+                        Buffer.BlockCopy(state.counter, 0, state.pending, 0, 16);
+                        AesCore.EncryptBlock(state.pending, state.keySchedule, state.rounds);
                         position += 16;
                     }
                 }
@@ -330,15 +330,15 @@ namespace PaymentGateway
                         int l = 0;
                         while (l < 16)
                         {
-                            state.S[l] ^= cipherText[position + l];
-                            plainText[position + l] = (byte)(cipherText[position + l] ^ state.U[l]);
+                            state.hash[l] ^= cipherText[position + l];
+                            plainText[position + l] = (byte)(cipherText[position + l] ^ state.pending[l]);
                             l++;
                         }
-                        state.s += 128;
-                        GaloisMultiply(state, state.S);
-                        IncrementCounter(state.i);
-                        Buffer.BlockCopy(state.i, 0, state.U, 0, 16);
-                        AesCore.x(state.U, state.gb, state.p);
+                        state.dataBits += 128;
+                        GaloisMultiply(state, state.hash);
+                        IncrementCounter(state.counter);
+                        Buffer.BlockCopy(state.counter, 0, state.pending, 0, 16);
+                        AesCore.EncryptBlock(state.pending, state.keySchedule, state.rounds);
                         position += 16;
                     }
                 }
@@ -347,27 +347,27 @@ namespace PaymentGateway
             while (position < plainText.Length)
             {
                 // A new keystream block is generated only when the next byte is needed, so a call
-                // that ends on a block boundary leaves q at 16 for the next call.
-                if (state.q == 16)
+                // that ends on a block boundary leaves pendingCount at 16 for the next call.
+                if (state.pendingCount == 16)
                 {
-                    state.s += 128;
-                    GaloisMultiply(state, state.S);
-                    IncrementCounter(state.i);
-                    Buffer.BlockCopy(state.i, 0, state.U, 0, 16);
-                    AesCore.x(state.U, state.gb, state.p);
-                    state.q = 0;
+                    state.dataBits += 128;
+                    GaloisMultiply(state, state.hash);
+                    IncrementCounter(state.counter);
+                    Buffer.BlockCopy(state.counter, 0, state.pending, 0, 16);
+                    AesCore.EncryptBlock(state.pending, state.keySchedule, state.rounds);
+                    state.pendingCount = 0;
                 }
                 if (encrypt)
                 {
-                    cipherText[position] = (byte)(plainText[position] ^ state.U[state.q]);
+                    cipherText[position] = (byte)(plainText[position] ^ state.pending[state.pendingCount]);
                     hashed = cipherText[position];
                 }
                 else
                 {
                     hashed = cipherText[position];
-                    plainText[position] = (byte)(cipherText[position] ^ state.U[state.q]);
+                    plainText[position] = (byte)(cipherText[position] ^ state.pending[state.pendingCount]);
                 }
-                state.S[state.q++] ^= hashed;
+                state.hash[state.pendingCount++] ^= hashed;
                 position++;
             }
         }
@@ -379,36 +379,36 @@ namespace PaymentGateway
 
         public static void ComputeTag(GcmState state, byte[] tag)
         {
-            if (state.q > 16 || state.q < 0)
+            if (state.pendingCount > 16 || state.pendingCount < 0)
             {
                 throw new CryptographicException("Invalid arguments.");
             }
-            if (!(state.V == 2))
+            if (!(state.phase == 2))
             {
                 throw new CryptographicException("Invalid arguments.");
             }
-            if (state.q != 0)
+            if (state.pendingCount != 0)
             {
-                state.s += state.q * 8;
-                GaloisMultiply(state, state.S);
+                state.dataBits += state.pendingCount * 8;
+                GaloisMultiply(state, state.hash);
             }
-            WriteUInt32((uint)(state.m >> 32), state.U, 0);
-            WriteUInt32((uint)state.m, state.U, 4);
-            WriteUInt32((uint)(state.s >> 32), state.U, 8);
-            WriteUInt32((uint)state.s, state.U, 12);
+            WriteUInt32((uint)(state.headerBits >> 32), state.pending, 0);
+            WriteUInt32((uint)state.headerBits, state.pending, 4);
+            WriteUInt32((uint)(state.dataBits >> 32), state.pending, 8);
+            WriteUInt32((uint)state.dataBits, state.pending, 12);
             int i = 0;
             while (i < 16)
             {
-                state.S[i] ^= state.U[i];
+                state.hash[i] ^= state.pending[i];
                 i++;
             }
-            GaloisMultiply(state, state.S);
-            Buffer.BlockCopy(state.R, 0, state.U, 0, 16);
-            AesCore.x(state.U, state.gb, state.p);
+            GaloisMultiply(state, state.hash);
+            Buffer.BlockCopy(state.firstCounter, 0, state.pending, 0, 16);
+            AesCore.EncryptBlock(state.pending, state.keySchedule, state.rounds);
             int k = 0;
             while (k < 16 && k < tag.Length)
             {
-                tag[k] = (byte)(state.U[k] ^ state.S[k]);
+                tag[k] = (byte)(state.pending[k] ^ state.hash[k]);
                 k++;
             }
         }
@@ -443,8 +443,8 @@ namespace PaymentGateway
             byte lowNibble = (byte)(block[15] & 15);
             byte highNibble;
             ulong high;
-            ulong low = state.G[lowNibble];
-            high = state.j[lowNibble];
+            ulong low = state.hTableLow[lowNibble];
+            high = state.hTableHigh[lowNibble];
             uint remainder;
             int index = 15;
             while (index >= 0)
@@ -457,15 +457,15 @@ namespace PaymentGateway
                     low = high << 60 | low >> 4;
                     high >>= 4;
                     high ^= ReductionTable[remainder] << 48;
-                    low ^= state.G[lowNibble];
-                    high ^= state.j[lowNibble];
+                    low ^= state.hTableLow[lowNibble];
+                    high ^= state.hTableHigh[lowNibble];
                 }
                 remainder = (uint)(low & 0xFUL);
                 low = high << 60 | low >> 4;
                 high >>= 4;
                 high ^= ReductionTable[remainder] << 48;
-                low ^= state.G[highNibble];
-                high ^= state.j[highNibble];
+                low ^= state.hTableLow[highNibble];
+                high ^= state.hTableHigh[highNibble];
                 index--;
             }
             WriteUInt32((uint)(high >> 32), block, 0);

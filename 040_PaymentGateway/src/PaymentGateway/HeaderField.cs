@@ -12,26 +12,26 @@ namespace PaymentGateway {
     }
 
     /// <summary>The header name.</summary>
-    public string M() {
+    public string GetName() {
       return name;
     }
 
     /// <summary>The header value.</summary>
-    public string i() {
+    public string GetValue() {
       return value;
     }
 
-    public void H(string newValue) {
+    public void SetValue(string newValue) {
       value = newValue ?? "";
     }
 
     /// <summary>Adds a folded continuation line to the value.</summary>
-    public void F(string more) {
+    public void AppendValue(string more) {
       value = value.Length == 0 ? more : value + " " + more;
     }
 
     /// <summary>Whether the header has this name (header names ignore case).</summary>
-    public bool G(string other) {
+    public bool IsNamed(string other) {
       return string.Equals(name, other, StringComparison.OrdinalIgnoreCase);
     }
   }

@@ -26,7 +26,7 @@ using System;
 			{
 				names.Clear();
 				values.Clear();
-				textBuffer.s();
+				textBuffer.Clear();
 				
 				capturingText = true;
 				
@@ -65,7 +65,7 @@ using System;
 			
 			internal string GetOutput()
 			{
-				return textBuffer.N();
+				return textBuffer.GetText();
 			}
 			
 			
@@ -76,19 +76,19 @@ using System;
 			{
 				if (capturingText)
 				{
-					textBuffer.E(buffer);
-					textBuffer.E(" ");
+					textBuffer.Append(buffer);
+					textBuffer.Append(" ");
 				}
 			}
 			
 			public override void OnStartElement(string tag, string attr,string val, bool empty)
 			{
-				if (BufferUtil.h(attr, "script") == true)
+				if (BufferUtil.EqualsIgnoreCase(attr, "script") == true)
 				{
 					capturingText = false;
 					return ;
 				}
-				if(BufferUtil.h(attr, "input") == true)
+				if(BufferUtil.EqualsIgnoreCase(attr, "input") == true)
 				{
 					// Attribute lookup is tried in lower case and then in upper case only, so a
 					// mixed-case "Name" is not matched.
@@ -103,12 +103,12 @@ using System;
 					// value so the two lists stay aligned.
 					if(nameIdx != - 1)
 					{
-						names.AddString(((XmlAttribute) GetNodes().ElementAt(nameIdx)).Value());
+						names.AddString(((XmlAttribute) GetNodes().ItemAt(nameIdx)).Value());
 						
 						if(valueIdx == - 1)
 							values.AddString("");
 						else
-							values.AddString(((XmlAttribute) GetNodes().ElementAt(valueIdx)).Value());
+							values.AddString(((XmlAttribute) GetNodes().ItemAt(valueIdx)).Value());
 					}
 				}
 			}
@@ -117,7 +117,7 @@ using System;
 			/// </summary>
 			public override void OnEndElement(string tag, string attr,string val, bool empty)
 			{
-				if (BufferUtil.h(attr, "script") == true)
+				if (BufferUtil.EqualsIgnoreCase(attr, "script") == true)
 					capturingText = true;
 			}
 		}

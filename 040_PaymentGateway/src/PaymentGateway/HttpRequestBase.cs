@@ -4,29 +4,29 @@ using System.Net;
 
 namespace PaymentGateway {
   /// <summary>
-  /// An HTTP client: sends a request to the URL (xS) with the body (xU), content type (xA) and
-  /// extra header lines (RI), and keeps the status line, headers and body of the reply. The
+  /// An HTTP client: sends a request to the URL (SetUrl) with the body (SetRequestBody), content type (SetRequestContentType) and
+  /// extra header lines (SetExtraHeaders), and keeps the status line, headers and body of the reply. The
   /// transfer itself (TCP, TLS, proxies, chunked bodies) goes through the platform's
   /// HttpWebRequest.
   /// </summary>
   internal class HttpRequestBase : FileTransferChannel {
     private string url = "";
     private string contentType = "";
-    private byte[] postData = ChannelState.O;
+    private byte[] postData = ChannelState.EmptyBytes;
     private string otherHeaders = "";
-    private byte[] responseBody = ChannelState.O;
+    private byte[] responseBody = ChannelState.EmptyBytes;
     private ObjectList responseHeaders = new ObjectList();
     private int statusCode = 0;
     private ProxySettings proxy = new ProxySettings();
 
     /// <summary>The status line of the last reply ("HTTP/1.1 200 OK").</summary>
-    protected internal TextBuffer arr = new TextBuffer();
+    protected internal TextBuffer statusLine = new TextBuffer();
 
     /// <summary>The transfer state the raw-socket gateways set before their own exchange.</summary>
     protected internal int i = 0;
 
     /// <summary>The request body of the last request as sent.</summary>
-    protected internal byte[] abf = ChannelState.O;
+    protected internal byte[] sentRequestBody = ChannelState.EmptyBytes;
 
     /// <summary>The exchange state the raw-socket gateways set with i.</summary>
     protected internal int zn = 0;
@@ -44,17 +44,17 @@ namespace PaymentGateway {
     }
 
     /// <summary>The request URL.</summary>
-    public void xS(string value) {
-      url = BufferUtil.T(value);
+    public void SetUrl(string value) {
+      url = BufferUtil.NullToEmpty(value);
     }
 
-    public string nf() {
+    public string GetUrl() {
       return url;
     }
 
     /// <summary>The content type of the request body.</summary>
-    public void xA(string value) {
-      contentType = BufferUtil.T(value);
+    public void SetRequestContentType(string value) {
+      contentType = BufferUtil.NullToEmpty(value);
     }
 
     public string GetContentType() {
@@ -62,21 +62,21 @@ namespace PaymentGateway {
     }
 
     /// <summary>The request body.</summary>
-    public void xU(byte[] value) {
-      postData = value ?? ChannelState.O;
+    public void SetRequestBody(byte[] value) {
+      postData = value ?? ChannelState.EmptyBytes;
     }
 
-    public void xU(string value) {
-      xU(BufferUtil.nw(value));
+    public void SetRequestBody(string value) {
+      SetRequestBody(BufferUtil.ToBytes(value));
     }
 
-    public byte[] nL() {
+    public byte[] GetPostData() {
       return postData;
     }
 
     /// <summary>Extra request header lines ("Name: value", CRLF separated).</summary>
-    public void RI(string value) {
-      otherHeaders = BufferUtil.T(value);
+    public void SetExtraHeaders(string value) {
+      otherHeaders = BufferUtil.NullToEmpty(value);
     }
 
     public string GetOtherHeaders() {
@@ -84,23 +84,23 @@ namespace PaymentGateway {
     }
 
     /// <summary>The proxy requests go through (used when it has a host).</summary>
-    public ProxySettings nY() {
+    public ProxySettings GetProxy() {
       return proxy;
     }
 
-    public void xY(ProxySettings value) {
+    public void SetProxy(ProxySettings value) {
       proxy = value ?? new ProxySettings();
     }
 
     /// <summary>The body of the last reply.</summary>
-    public byte[] mB() {
+    public byte[] GetResponseBody() {
       return responseBody;
     }
 
     /// <summary>Sends a cookie with the next requests (replacing one of the same name).</summary>
-    public void G(string name, string value) {
+    public void SetCookie(string name, string value) {
       for (int k = 0; k < cookies.Size(); k++) {
-        if (((HeaderField)cookies.ItemAt(k)).M() == name) {
+        if (((HeaderField)cookies.ItemAt(k)).GetName() == name) {
           cookies.SetAt(new HeaderField(name, value), k);
           return;
         }
@@ -110,34 +110,34 @@ namespace PaymentGateway {
 
     /// <summary>Whether redirects (3xx with Location) are followed; otherwise they end the
     /// request with an error and the Location header is left in the reply headers.</summary>
-    public void xM(bool value) {
+    public void SetFollowRedirects(bool value) {
       followRedirects = value;
     }
 
     /// <summary>Whether the connection is kept open between requests.</summary>
-    public void xB(bool value) {
+    public void SetKeepAlive(bool value) {
       keepAlive = value;
     }
 
     /// <summary>The user and password sent with Basic authentication.</summary>
-    public void xz(string value) {
-      user = BufferUtil.T(value);
+    public void SetAuthUser(string value) {
+      user = BufferUtil.NullToEmpty(value);
     }
 
-    public void xQ(string value) {
-      password = BufferUtil.T(value);
+    public void SetPassword(string value) {
+      password = BufferUtil.NullToEmpty(value);
     }
 
     /// <summary>An Authorization header value sent as it is (instead of user/password).</summary>
-    public void Rh(string value) {
-      authorization = BufferUtil.T(value);
+    public void SetAuthorization(string value) {
+      authorization = BufferUtil.NullToEmpty(value);
     }
 
     /// <summary>Resets the request settings (mode 2: URL, body, content type, extra headers,
     /// cookies and credentials).</summary>
-    public void d(int mode) {
+    public void ResetRequest(int mode) {
       url = "";
-      postData = ChannelState.O;
+      postData = ChannelState.EmptyBytes;
       contentType = "";
       otherHeaders = "";
       cookies.Clear();
@@ -147,53 +147,53 @@ namespace PaymentGateway {
     }
 
     /// <summary>Clears the last reply and what was sent (state 0).</summary>
-    public void s(int state) {
-      nk();
-      abf = ChannelState.O;
+    public void ClearLastExchange(int state) {
+      ClearReply();
+      sentRequestBody = ChannelState.EmptyBytes;
       requestHeaders = "";
       zn = state;
     }
 
     /// <summary>The request headers of the last request, as sent.</summary>
-    public string nh() {
+    public string GetRequestHeaders() {
       return requestHeaders;
     }
 
     /// <summary>The status line of the last reply.</summary>
-    public string mj() {
-      return arr.N();
+    public string GetStatusLine() {
+      return statusLine.GetText();
     }
 
     /// <summary>The headers of the last reply as text lines.</summary>
-    public string mC() {
+    public string GetResponseHeaders() {
       return HeaderParser.FormatHeaders(responseHeaders);
     }
 
     /// <summary>The number of reply headers, and the list (HeaderField items).</summary>
-    public int mv() {
+    public int GetResponseHeaderCount() {
       return responseHeaders.Size();
     }
 
-    public ObjectList mO() {
+    public ObjectList GetResponseHeaderList() {
       return responseHeaders;
     }
 
     /// <summary>Clears the reply of the last request.</summary>
-    public void nk() {
-      responseBody = ChannelState.O;
+    public void ClearReply() {
+      responseBody = ChannelState.EmptyBytes;
       responseHeaders.Clear();
       statusCode = 0;
-      arr.s();
+      statusLine.Clear();
     }
 
     /// <summary>
     /// Runs a request: 1 GET, 2 POST, 3 PUT, 5 DELETE; 4 resets the request settings (URL, body,
     /// content type, headers).
     /// </summary>
-    public void xc(int method) {
+    public void RunRequest(int method) {
       if (method == 4) {
-        d(2);
-        nk();
+        ResetRequest(2);
+        ClearReply();
         return;
       }
       string verb = method == 1 ? "GET" : method == 3 ? "PUT" : method == 5 ? "DELETE" : "POST";
@@ -204,12 +204,12 @@ namespace PaymentGateway {
     public void Interrupt() {
       HttpWebRequest running = currentRequest;
       if (running != null) running.Abort();
-      jX();
+      InterruptConnection();
     }
 
     private void PerformRequest(string verb) {
       if (url.Length == 0) throw new CodedException(101, "No URL specified.");
-      nk();
+      ClearReply();
       HttpWebRequest request;
       try {
         request = (HttpWebRequest)WebRequest.Create(url);
@@ -250,13 +250,13 @@ namespace PaymentGateway {
       if (authorization.Length > 0) {
         request.Headers["Authorization"] = authorization;
       } else if (user.Length > 0) {
-        request.Headers["Authorization"] = "Basic " + Convert.ToBase64String(BufferUtil.nw(user + ":" + password));
+        request.Headers["Authorization"] = "Basic " + Convert.ToBase64String(BufferUtil.ToBytes(user + ":" + password));
       }
       if (cookies.Size() > 0) {
         string cookieText = "";
         for (int k = 0; k < cookies.Size(); k++) {
           HeaderField cookie = (HeaderField)cookies.ItemAt(k);
-          cookieText += (k > 0 ? "; " : "") + cookie.M() + "=" + cookie.i();
+          cookieText += (k > 0 ? "; " : "") + cookie.GetName() + "=" + cookie.GetValue();
         }
         request.Headers["Cookie"] = cookieText;
       }
@@ -264,11 +264,11 @@ namespace PaymentGateway {
       try {
         if (verb != "GET" && verb != "DELETE") {
           request.ContentLength = postData.Length;
-          nO(0);
+          FireStartTransfer(0);
           using (Stream body = request.GetRequestStream()) {
             body.Write(postData, 0, postData.Length);
           }
-          a(0, postData.Length, postData);
+          FireTransfer(0, postData.Length, postData);
         }
         try {
           response = (HttpWebResponse)request.GetResponse();
@@ -277,7 +277,7 @@ namespace PaymentGateway {
           if (response == null) throw new CodedException(ex, 301, ex.Message);
         }
         requestHeaders = request.Headers.ToString();
-        abf = postData;
+        sentRequestBody = postData;
         ReadResponse(response);
       } catch (IOException ex) {
         throw new CodedException(ex, 301, ex.Message);
@@ -292,42 +292,42 @@ namespace PaymentGateway {
 
     private void ReadResponse(HttpWebResponse response) {
       statusCode = (int)response.StatusCode;
-      arr.w("HTTP/" + response.ProtocolVersion + " " + statusCode + " " + response.StatusDescription);
-      m(statusCode, arr.N());
+      statusLine.Set("HTTP/" + response.ProtocolVersion + " " + statusCode + " " + response.StatusDescription);
+      FireConnected(statusCode, statusLine.GetText());
       foreach (string name in response.Headers.AllKeys) {
         string value = response.Headers[name];
         responseHeaders.AddItem(new HeaderField(name, value));
-        f(name, value);
+        FireHeader(name, value);
         if (name.Equals("Set-Cookie", StringComparison.OrdinalIgnoreCase)) {
-          ObjectList parts = CookiePair.G(value);
+          ObjectList parts = CookiePair.ParseList(value);
           if (parts.Size() > 0) {
             CookiePair cookie = (CookiePair)parts.ItemAt(0);
-            j(cookie.V(), cookie.p(), CookiePair.V(parts, "expires"), CookiePair.V(parts, "domain"), CookiePair.V(parts, "path"), CookiePair.m(parts, "secure"));
+            FireSetCookie(cookie.GetName(), cookie.GetValue(), CookiePair.FindValue(parts, "expires"), CookiePair.FindValue(parts, "domain"), CookiePair.FindValue(parts, "path"), CookiePair.HasKey(parts, "secure"));
           }
         }
       }
-      nO(1);
+      FireStartTransfer(1);
       MemoryStream body = new MemoryStream();
       using (Stream input = response.GetResponseStream()) {
         byte[] chunk = new byte[16384];
         int count;
         while ((count = input.Read(chunk, 0, chunk.Length)) > 0) {
           body.Write(chunk, 0, count);
-          a(1, body.Length, BufferUtil.E(chunk, 0, count));
+          FireTransfer(1, body.Length, BufferUtil.CopyRange(chunk, 0, count));
         }
       }
       responseBody = body.ToArray();
-      B(statusCode, response.StatusDescription);
+      FireDisconnected(statusCode, response.StatusDescription);
     }
 
-    /// <summary>Data of a raw socket exchange (C, F, ReceiveAll) becomes the reply body.</summary>
+    /// <summary>Data of a raw socket exchange (Connect, SendAll, ReceiveAll) becomes the reply body.</summary>
     public override void HandleData(byte[] data, bool complete) {
       if (data.Length == 0) return;
       byte[] joined = new byte[responseBody.Length + data.Length];
       responseBody.CopyTo(joined, 0);
       data.CopyTo(joined, responseBody.Length);
       responseBody = joined;
-      a(1, responseBody.Length, data);
+      FireTransfer(1, responseBody.Length, data);
     }
 
     public virtual void U(bool disposing) {
@@ -338,22 +338,22 @@ namespace PaymentGateway {
       U(true);
     }
 
-    public virtual void n(string name, int index, string value, string extra) { }
+    public virtual void FireStatusPart(string name, int index, string value, string extra) { }
 
-    public virtual void q(string name, bool[] flags) { }
+    public virtual void FireStatusFlags(string name, bool[] flags) { }
 
     /// <summary>A header of the reply.</summary>
-    public virtual void f(string name, string value) { }
+    public virtual void FireHeader(string name, string value) { }
 
     /// <summary>A cookie the server set (name, value, expires, domain, path, secure).</summary>
-    public virtual void j(string first, string second, string third, string fourth, string fifth, bool flag) { }
+    public virtual void FireSetCookie(string first, string second, string third, string fourth, string fifth, bool flag) { }
 
-    public virtual void nm(int count) { }
+    public virtual void FireStatusCount(int count) { }
 
     /// <summary>Bytes sent (direction 0) or received (1) so far, with the latest chunk.</summary>
-    public virtual void a(int index, long offset, byte[] data) { }
+    public virtual void FireTransfer(int index, long offset, byte[] data) { }
 
     /// <summary>A transfer starts: 0 sending, 1 receiving.</summary>
-    public virtual void nO(int limit) { }
+    public virtual void FireStartTransfer(int limit) { }
   }
 }

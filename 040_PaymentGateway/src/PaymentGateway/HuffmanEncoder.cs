@@ -146,14 +146,14 @@ namespace PaymentGateway {
 				if (this.CodeLengthTree.Lengths[this.CodeLengthOrder[j]] != 0)
 					h = j + 1;
 			}
-			writer.P(last ? 1 : 0, 1);
+			writer.WriteBits(last ? 1 : 0, 1);
 			// Block type 2 marks dynamic Huffman codes.
-			writer.P(2, 2);
-			writer.P(this.LiteralTree.CountUsedCodes() - 257, 5);
-			writer.P(this.DistanceTree.CountUsedCodes() - 1, 5);
-			writer.P(h - 4, 4);
+			writer.WriteBits(2, 2);
+			writer.WriteBits(this.LiteralTree.CountUsedCodes() - 257, 5);
+			writer.WriteBits(this.DistanceTree.CountUsedCodes() - 1, 5);
+			writer.WriteBits(h - 4, 4);
 			for (int d = 0; d < h; d++)
-				writer.P(this.CodeLengthTree.Lengths[this.CodeLengthOrder[d]], 3);
+				writer.WriteBits(this.CodeLengthTree.Lengths[this.CodeLengthOrder[d]], 3);
 
 			this.LiteralTree.WriteTree(writer, this.CodeLengthTree);
 			this.DistanceTree.WriteTree(writer, this.CodeLengthTree);
@@ -180,7 +180,7 @@ namespace PaymentGateway {
 					// Codes 261 to 284 carry (code-261)/4 extra bits; for example, code 265
 					// carries 1 bit.
 					int x = (lengthCode - 261) / 4;
-					writer.P(lengthValue & (1 << x) - 1, x);
+					writer.WriteBits(lengthValue & (1 << x) - 1, x);
 				}
 
 				this.DistanceTree.WriteSymbol(distanceCode);
@@ -189,7 +189,7 @@ namespace PaymentGateway {
 					// Distance codes 4 and above carry (code-2)/2 extra bits taken from distance
 					// minus 1.
 					int x = (distanceCode - 2) / 2;
-					writer.P(distance - 1 & (1 << x) - 1, x);
+					writer.WriteBits(distance - 1 & (1 << x) - 1, x);
 				}
 			}
 			this.LiteralTree.WriteSymbol(256);

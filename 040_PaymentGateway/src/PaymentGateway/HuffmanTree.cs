@@ -41,7 +41,7 @@ namespace PaymentGateway {
 
         public void WriteSymbol(int symbol)
         {
-            writer.P(Codes[symbol], Lengths[symbol]);
+            writer.WriteBits(Codes[symbol], Lengths[symbol]);
         }
 
         public HuffmanTree(int symbolCount, int maxLength)

@@ -101,7 +101,7 @@ namespace PaymentGateway {
 			{
 				codeLengthTree.WriteSymbol(Symbols[h]);
 				if (Symbols[h] > 15)
-					writer.P(ExtraBits[h], ExtraCodes[h]);
+					writer.WriteBits(ExtraBits[h], ExtraCodes[h]);
 			}
 		}
 	

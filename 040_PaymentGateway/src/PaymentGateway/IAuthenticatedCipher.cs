@@ -2,27 +2,27 @@ using System.Security.Cryptography;
 
 namespace PaymentGateway {
   /// <summary>
-  /// An AES cipher that also authenticates (AEAD, GCM in GcmCipher): O sets the additional
-  /// authenticated data, P the tag expected when decrypting, d the tag size (legal sizes in u).
+  /// An AES cipher that also authenticates (AEAD, GCM in GcmCipher): SetAssociatedData sets the additional
+  /// authenticated data, SetExpectedTag the tag expected when decrypting, SetTagSize the tag size (legal sizes in legalTagSizes).
   /// Seen as an IAuthenticatedCipher, CreateEncryptor/CreateDecryptor give the authenticated
   /// transforms; seen as a SymmetricAlgorithm, the key and IV give plain AES in Mode/Padding.
   /// </summary>
   internal abstract class IAuthenticatedCipher : CipherAlgorithmBase {
     /// <summary>The default authenticated cipher (AES-GCM).</summary>
-    public static IAuthenticatedCipher s() {
+    public static IAuthenticatedCipher CreateDefault() {
       return new GcmCipher();
     }
 
     /// <summary>The legal tag sizes in bits.</summary>
-    protected KeySizes[] u;
+    protected KeySizes[] legalTagSizes;
     private int tagSizeBits = 128;
     private byte[] associatedData = new byte[0];
     private byte[] tag = new byte[0];
 
     /// <summary>Sets the tag size in bits.</summary>
-    public void d(int bits) {
+    public void SetTagSize(int bits) {
       bool legal = false;
-      foreach (KeySizes sizes in u) {
+      foreach (KeySizes sizes in legalTagSizes) {
         if (bits >= sizes.MinSize && bits <= sizes.MaxSize && (sizes.SkipSize == 0 ? bits == sizes.MinSize : (bits - sizes.MinSize) % sizes.SkipSize == 0)) legal = true;
       }
       if (!legal) throw new CryptographicException("Specified tag size is not valid for this algorithm.");
@@ -30,17 +30,17 @@ namespace PaymentGateway {
     }
 
     /// <summary>The tag size in bits.</summary>
-    public int M() {
+    public int GetTagSize() {
       return tagSizeBits;
     }
 
     /// <summary>The additional authenticated data.</summary>
-    public void O(byte[] data) {
+    public void SetAssociatedData(byte[] data) {
       associatedData = data ?? new byte[0];
     }
 
     /// <summary>The tag a decryption must match.</summary>
-    public void P(byte[] expectedTag) {
+    public void SetExpectedTag(byte[] expectedTag) {
       tag = expectedTag ?? new byte[0];
     }
 

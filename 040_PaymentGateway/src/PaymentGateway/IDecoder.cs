@@ -4,32 +4,32 @@ using System.Text.RegularExpressions;
 
 namespace PaymentGateway {
   /// <summary>
-  /// The header codec of an engine object (ChannelState.ju): turns header bytes into text in the
+  /// The header codec of an engine object (ChannelState.headerCodec): turns header bytes into text in the
   /// header charset, decodes RFC 2047 encoded words and folds long header lines.
   /// </summary>
   internal sealed class IDecoder {
     private string charset = "";
 
     /// <summary>The charset header text is written in; "" means the engine default.</summary>
-    public string t() {
+    public string GetCharset() {
       return charset;
     }
 
-    public void t(string value) {
+    public void SetCharset(string value) {
       charset = value ?? "";
     }
 
     private Encoding HeaderEncoding() {
-      return charset.Length > 0 ? Encoding.GetEncoding(charset) : BufferUtil.E();
+      return charset.Length > 0 ? Encoding.GetEncoding(charset) : BufferUtil.GetDefaultEncoding();
     }
 
     /// <summary>Decodes header bytes into text.</summary>
-    public string H(byte[] data) {
+    public string DecodeBytes(byte[] data) {
       return HeaderEncoding().GetString(data);
     }
 
     /// <summary>Replaces each RFC 2047 encoded word (=?charset?B|Q?text?=) with its text.</summary>
-    public string i(string value) {
+    public string DecodeWords(string value) {
       if (value == null || value.IndexOf("=?", StringComparison.Ordinal) < 0) return value;
       // White space between two adjacent encoded words is not part of the text.
       value = Regex.Replace(value, @"(=\?[^?]+\?[BbQq]\?[^?]*\?=)\s+(?==\?[^?]+\?[BbQq]\?[^?]*\?=)", "$1");
@@ -57,7 +57,7 @@ namespace PaymentGateway {
     /// The header "name" + value, folded at spaces so no line is longer than width where the
     /// text allows it; continuation lines start with a space.
     /// </summary>
-    public string N(string name, string value, int width) {
+    public string FoldHeader(string name, string value, int width) {
       StringBuilder result = new StringBuilder(name);
       int lineLength = name.Length;
       string[] words = (value ?? "").Split(' ');

@@ -28,16 +28,16 @@ namespace PaymentGateway
         {
             // Only the first pair supplies the cookie name and value. The attributes are looked up
             // by key across the whole list, so their order does not matter.
-            ObjectList cookies = CookiePair.G(strValue);
+            ObjectList cookies = CookiePair.ParseList(strValue);
             if (cookies.Size() > 0)
             {
                 CookiePair cookie = (CookiePair)cookies.ItemAt(0);
-                string name = cookie.V();
-                string value = cookie.p();
-                string expires = CookiePair.V(cookies, "expires");
-                string domain = CookiePair.V(cookies, "domain");
-                string path = CookiePair.V(cookies, "path");
-                bool secure = CookiePair.m(cookies, "secure");
+                string name = cookie.GetName();
+                string value = cookie.GetValue();
+                string expires = CookiePair.FindValue(cookies, "expires");
+                string domain = CookiePair.FindValue(cookies, "domain");
+                string path = CookiePair.FindValue(cookies, "path");
+                bool secure = CookiePair.HasKey(cookies, "secure");
                 // A parsed cookie always has its last flag false, so IsSession() returns false for
                 // it. Only the parameterless constructor sets that flag to true.
                 return new Cookie(name, value, expires, domain, path, secure, false);

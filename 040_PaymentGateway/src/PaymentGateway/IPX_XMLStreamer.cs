@@ -120,8 +120,8 @@ namespace PaymentGateway
                 if ((open = step.IndexOf("[")) > -1)
                 {
                     close = step.IndexOf("]", open);
-                    predicate = BufferUtil.V(step, open + 1, close).Trim();
-                    step = BufferUtil.V(step, 0, open).Trim();
+                    predicate = BufferUtil.Substring(step, open + 1, close).Trim();
+                    step = BufferUtil.Substring(step, 0, open).Trim();
                 }
                 if (predicate.Length > 0 && firstChild != null)
                 {
@@ -161,7 +161,7 @@ namespace PaymentGateway
                         // match.
                         if ((open = predicate.IndexOf("-")) > -1)
                         {
-                            rest = BufferUtil.d(predicate, open + 1).Trim();
+                            rest = BufferUtil.SubstringFrom(predicate, open + 1).Trim();
                             if (IsNumeric(rest))
                                 offset = ParseNumber(rest);
                             else
@@ -213,7 +213,7 @@ namespace PaymentGateway
             // An empty name or "*" acts as a wildcard.
             if (value.Length == 0 || value.Equals("*"))
                 return true;
-            return BufferUtil.h(name, value);
+            return BufferUtil.EqualsIgnoreCase(name, value);
         }
 
         private static bool IsNumeric(string value)
@@ -360,7 +360,7 @@ namespace PaymentGateway
             token = new CharBuffer();
             CurrentNode = null;
             SelectedNode = null;
-            b("utf-8");
+            SetCharset("utf-8");
         }
 
         public void Restart()
@@ -368,7 +368,7 @@ namespace PaymentGateway
             Initialize();
             resultPath = "";
             // Restart also clears resultPath, which Initialize leaves as it is.
-            w(null);
+            ReportError(null);
         }
 
         protected internal override string ResolveField(IParameterSource props)
@@ -841,9 +841,9 @@ namespace PaymentGateway
                     if (WhitespaceChar(value) || NextEndChar(value))
                     {
                         tmp = token.ToString();
-                        // Words are compared through BufferUtil.h against true, false and null.
+                        // Words are compared through BufferUtil.EqualsIgnoreCase against true, false and null.
                         // The length limit below stops at five characters, the length of "false".
-                        if (!BufferUtil.h(tmp, "true") && !BufferUtil.h(tmp, "false") && !BufferUtil.h(tmp, "null"))
+                        if (!BufferUtil.EqualsIgnoreCase(tmp, "true") && !BufferUtil.EqualsIgnoreCase(tmp, "false") && !BufferUtil.EqualsIgnoreCase(tmp, "null"))
                         {
                             throw new CodedException(10232, "Invalid JSON markup.");
                         }
@@ -955,8 +955,8 @@ namespace PaymentGateway
                             if (i < value.Length - 4)
                             {
                                 buffer = new byte[2];
-                                buffer[0] = (byte)(int.Parse(BufferUtil.V(value, i + 1, i + 3), System.Globalization.NumberStyles.HexNumber) & 0xFF);
-                                buffer[1] = (byte)(int.Parse(BufferUtil.V(value, i + 3, i + 5), System.Globalization.NumberStyles.HexNumber) & 0xFF);
+                                buffer[0] = (byte)(int.Parse(BufferUtil.Substring(value, i + 1, i + 3), System.Globalization.NumberStyles.HexNumber) & 0xFF);
+                                buffer[1] = (byte)(int.Parse(BufferUtil.Substring(value, i + 3, i + 5), System.Globalization.NumberStyles.HexNumber) & 0xFF);
                                 sb.Append((char)(((buffer[0] & 0xFF) << 8) | (buffer[1] & 0xFF)));
                                 i = i + 4;
                             }
@@ -1164,12 +1164,12 @@ namespace PaymentGateway
                     currentValue = value;
                     // In value mode the value is exposed through GetSelectedText only during this
                     // callback, and is cleared afterwards.
-                    handler.HandleBytes(ChannelState.O);
+                    handler.HandleBytes(ChannelState.EmptyBytes);
                     currentValue = "";
                 }
                 else
                 {
-                    handler.HandleBytes(BufferUtil.nE(value, g()));
+                    handler.HandleBytes(BufferUtil.GetEncodedBytes(value, GetCharset()));
                 }
             }
         }

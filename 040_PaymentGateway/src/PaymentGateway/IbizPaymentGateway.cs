@@ -8,7 +8,7 @@ namespace PaymentGateway
 		public IbizPaymentGateway(object owner, object context) : base( owner, context)
 		{
 			
-			qt = true;
+			sslEnabled = true;
 			if (owner is IClientErrorEvents)
 			{
 				errorHandler = (IClientErrorEvents)owner;
@@ -40,7 +40,7 @@ namespace PaymentGateway
 		private TextBuffer invoiceNumber = new TextBuffer();
 		private TextBuffer driverLicenseNumber = new TextBuffer();
 		private TextBuffer driverLicenseState = new TextBuffer();
-		private TextBuffer email = new TextBuffer();
+		private TextBuffer licenseDOB = new TextBuffer();
 		private TextBuffer taxId = new TextBuffer();
 		private bool testMode = false;
 		private bool checkRoutingNumber = false;
@@ -72,17 +72,17 @@ namespace PaymentGateway
 		
 		public string CheckNumber()
 		{
-			return checkNumber.N();
+			return checkNumber.GetText();
 		} // public string CheckNumber()
 		
 		public string CompanyName()
 		{
-			return companyName.N();
+			return companyName.GetText();
 		} // public string CompanyName()
 		
 		public string OriginalTransactionId()
 		{
-			return originalTransactionId.N();
+			return originalTransactionId.GetText();
 		} // public string OriginalTransactionId()
 		
 		public int GatewayType()
@@ -92,23 +92,23 @@ namespace PaymentGateway
 		
 		public string InvoiceNumber()
 		{
-			return invoiceNumber.N();
+			return invoiceNumber.GetText();
 		} // public string InvoiceNumber()
 		
 		public string DriverLicenseNumber()
 		{
-			return driverLicenseNumber.N();
+			return driverLicenseNumber.GetText();
 		} // public string DriverLicenseNumber()
 		
 		public string DriverLicenseState()
 		{
-			return driverLicenseState.N();
+			return driverLicenseState.GetText();
 		} // public string DriverLicenseState()
 		
-		public string Email()
+		public string LicenseDOB()
 		{
-			return email.N();
-		} // public string Email()
+			return licenseDOB.GetText();
+		} // public string LicenseDOB()
 		
 		public int PaymentType()
 		{
@@ -117,7 +117,7 @@ namespace PaymentGateway
 		
 		public string TaxId()
 		{
-			return taxId.N();
+			return taxId.GetText();
 		} // public string TaxId()
 		
 		public bool TestMode()
@@ -127,22 +127,22 @@ namespace PaymentGateway
 		
 		public string TransactionAmount()
 		{
-			return transactionAmount.N();
+			return transactionAmount.GetText();
 		} // public string TransactionAmount()
 		
 		public string TransactionDescription()
 		{
-			return transactionDescription.N();
+			return transactionDescription.GetText();
 		} // public string TransactionDescription()
 		
 		public string TransactionId()
 		{
-			return transactionId.N();
+			return transactionId.GetText();
 		} // public string TransactionId()
 		
 		public string AuthCode()
 		{
-			return authCode.N();
+			return authCode.GetText();
 		} // public string AuthCode()
 		
 		public bool CheckRoutingNumber()
@@ -152,17 +152,17 @@ namespace PaymentGateway
 		
 		public string ConvenienceFee()
 		{
-			return convenienceFee.N();
+			return convenienceFee.GetText();
 		} // public string ConvenienceFee()
 		
 		public string MerchantCode()
 		{
-			return merchantCode.N();
+			return merchantCode.GetText();
 		} // public string MerchantCode()
 		
 		public string OtherHeaders()
 		{
-			return otherHeaders.N();
+			return otherHeaders.GetText();
 		} // public string OtherHeaders()
 		
 		public bool CyberSourceXMLEscape()
@@ -172,7 +172,7 @@ namespace PaymentGateway
 		
 		public string HeartlandStoreId()
 		{
-			return heartlandStoreId.N();
+			return heartlandStoreId.GetText();
 		} // public string HeartlandStoreId()
 		
 		public bool GoEMerchantUseGatewayId()
@@ -182,57 +182,57 @@ namespace PaymentGateway
 		
 		public string MerchantPartnersLast4Digits()
 		{
-			return merchantPartnersLast4Digits.N();
+			return merchantPartnersLast4Digits.GetText();
 		} // public string MerchantPartnersLast4Digits()
 		
 		public string MerchantPartnersProfileId()
 		{
-			return merchantPartnersProfileId.N();
+			return merchantPartnersProfileId.GetText();
 		} // public string MerchantPartnersProfileId()
 		
 		public string NetbanxAccountNumber()
 		{
-			return netbanxAccountNumber.N();
+			return netbanxAccountNumber.GetText();
 		} // public string NetbanxAccountNumber()
 		
 		public string NetBillingVersion()
 		{
-			return netBillingVersion.N();
+			return netBillingVersion.GetText();
 		} // public string NetBillingVersion()
 		
 		public string OrbitalConnectionPassword()
 		{
-			return orbitalConnectionPassword.N();
+			return orbitalConnectionPassword.GetText();
 		} // public string OrbitalConnectionPassword()
 		
 		public string OrbitalConnectionUsername()
 		{
-			return orbitalConnectionUsername.N();
+			return orbitalConnectionUsername.GetText();
 		} // public string OrbitalConnectionUsername()
 		
 		public string OrbitalCustomerProfileFromOrderInd()
 		{
-			return orbitalCustomerProfileFromOrderInd.N();
+			return orbitalCustomerProfileFromOrderInd.GetText();
 		} // public string OrbitalCustomerProfileFromOrderInd()
 		
 		public string OrbitalCustomerProfileOrderOverrideInd()
 		{
-			return orbitalCustomerProfileOrderOverrideInd.N();
+			return orbitalCustomerProfileOrderOverrideInd.GetText();
 		} // public string OrbitalCustomerProfileOrderOverrideInd()
 		
 		public string PayDirectConvenienceFee()
 		{
-			return payDirectConvenienceFee.N();
+			return payDirectConvenienceFee.GetText();
 		} // public string PayDirectConvenienceFee()
 		
 		public string PayDirectMerchantAmount()
 		{
-			return payDirectMerchantAmount.N();
+			return payDirectMerchantAmount.GetText();
 		} // public string PayDirectMerchantAmount()
 		
 		public string PayDirectSettleMerchantCode()
 		{
-			return payDirectSettleMerchantCode.N();
+			return payDirectSettleMerchantCode.GetText();
 		} // public string PayDirectSettleMerchantCode()
 		
 		public bool PhoeniXGateProcessRecurringCheck()
@@ -247,7 +247,7 @@ namespace PaymentGateway
 		
 		public string PhoeniXGateCheckInfoKey()
 		{
-			return phoeniXGateCheckInfoKey.N();
+			return phoeniXGateCheckInfoKey.GetText();
 		} // public string PhoeniXGateCheckInfoKey()
 		
 		public AccountInfo BankAccount()
@@ -272,43 +272,43 @@ namespace PaymentGateway
 		
 		public override int SetGatewayNumber(int value)
 		{
-			return GetResponseKey(value);
+			return ConfigureGatewayFields(value);
 		} // public override int SetGatewayNumber(int value)
 		
-		public int SetSecretKey(string value)
+		public int SetCheckNumber(string value)
 		{
-			return checkNumber.w(value);
-		} // public int SetSecretKey(string value)
+			return checkNumber.Set(value);
+		} // public int SetCheckNumber(string value)
 		
 		public int SetCompanyName(string value)
 		{
-			return companyName.w(value);
+			return companyName.Set(value);
 		} // public int SetCompanyName(string value)
 		
-		public int FindResponseValue(string value)
+		public int SetOriginalTransactionId(string value)
 		{
-			return originalTransactionId.w(value);
-		} // public int FindResponseValue(string value)
+			return originalTransactionId.Set(value);
+		} // public int SetOriginalTransactionId(string value)
 		
-		public int SetCurrencyCode(string value)
+		public int SetInvoiceNumber(string value)
 		{
-			return invoiceNumber.w(value);
-		} // public int SetCurrencyCode(string value)
+			return invoiceNumber.Set(value);
+		} // public int SetInvoiceNumber(string value)
 		
 		public int SetDriverLicenseNumber(string value)
 		{
-			return driverLicenseNumber.w(value);
+			return driverLicenseNumber.Set(value);
 		} // public int SetDriverLicenseNumber(string value)
 		
 		public int SetDriverLicenseState(string value)
 		{
-			return driverLicenseState.w(value);
+			return driverLicenseState.Set(value);
 		} // public int SetDriverLicenseState(string value)
 		
-		public int SetEmail(string value)
+		public int SetLicenseDOB(string value)
 		{
-			return email.w(value);
-		} // public int SetEmail(string value)
+			return licenseDOB.Set(value);
+		} // public int SetLicenseDOB(string value)
 		
 		public int SetPaymentType(int value)
 		{
@@ -320,12 +320,12 @@ namespace PaymentGateway
 		
 		public int SetTaxId(string value)
 		{
-			return taxId.w(value);
+			return taxId.Set(value);
 		} // public int SetTaxId(string value)
 		
 		public int SetTestMode(bool value)
 		{
-			if (value && (b(RequestFields.GetItemText(33), "NULL") == 0 || TestModeValues.GetCount() == 0))
+			if (value && (CompareOrdinal(RequestFields.GetItemText(33), "NULL") == 0 || TestModeValues.GetCount() == 0))
 				throw new CodedException(511, "This gateway does not support TestMode.");
 			testMode = value;
 			return 0;
@@ -333,22 +333,22 @@ namespace PaymentGateway
 		
 		public int SetTransactionAmount(string value)
 		{
-			return transactionAmount.w(value);
+			return transactionAmount.Set(value);
 		} // public int SetTransactionAmount(string value)
 		
-		public int SetMerchantId(string value)
+		public int SetTransactionDescription(string value)
 		{
-			return transactionDescription.w(value);
-		} // public int SetMerchantId(string value)
+			return transactionDescription.Set(value);
+		} // public int SetTransactionDescription(string value)
 		
 		public int SetTransactionId(string value)
 		{
-			return transactionId.w(value);
+			return transactionId.Set(value);
 		} // public int SetTransactionId(string value)
 		
 		public int SetAuthCode(string value)
 		{
-			return authCode.w(value);
+			return authCode.Set(value);
 		} // public int SetAuthCode(string value)
 		
 		public int SetCheckRoutingNumber(bool value)
@@ -359,17 +359,17 @@ namespace PaymentGateway
 		
 		public int SetConvenienceFee(string value)
 		{
-			return convenienceFee.w(value);
+			return convenienceFee.Set(value);
 		} // public int SetConvenienceFee(string value)
 		
 		public int SetMerchantCode(string value)
 		{
-			return merchantCode.w(value);
+			return merchantCode.Set(value);
 		} // public int SetMerchantCode(string value)
 		
 		public int SetOtherHeaders(string value)
 		{
-			return otherHeaders.w(value);
+			return otherHeaders.Set(value);
 		} // public int SetOtherHeaders(string value)
 		
 		public int SetCyberSourceXMLEscape(bool value)
@@ -380,7 +380,7 @@ namespace PaymentGateway
 		
 		public int SetHeartlandStoreId(string value)
 		{
-			return heartlandStoreId.w(value);
+			return heartlandStoreId.Set(value);
 		} // public int SetHeartlandStoreId(string value)
 		
 		public int SetGoEMerchantUseGatewayId(bool value)
@@ -403,66 +403,66 @@ namespace PaymentGateway
 		
 		public int SetPhoeniXGateCheckInfoKey(string value)
 		{
-			return phoeniXGateCheckInfoKey.w(value);
+			return phoeniXGateCheckInfoKey.Set(value);
 		} // public int SetPhoeniXGateCheckInfoKey(string value)
 		
 		public int SetMerchantPartnersLast4Digits(string value)
 		{
-			return merchantPartnersLast4Digits.w(value);
+			return merchantPartnersLast4Digits.Set(value);
 		} // public int SetMerchantPartnersLast4Digits(string value)
 		
 		public int SetMerchantPartnersProfileId(string value)
 		{
-			return merchantPartnersProfileId.w(value);
+			return merchantPartnersProfileId.Set(value);
 		} // public int SetMerchantPartnersProfileId(string value)
 		
 		public int SetNetbanxAccountNumber(string value)
 		{
-			return netbanxAccountNumber.w(value);
+			return netbanxAccountNumber.Set(value);
 		} // public int SetNetbanxAccountNumber(string value)
 		
 		public int SetNetBillingVersion(string value)
 		{
-			return netBillingVersion.w(value);
+			return netBillingVersion.Set(value);
 		} // public int SetNetBillingVersion(string value)
 		
 		public int SetOrbitalConnectionPassword(string value)
 		{
-			return orbitalConnectionPassword.w(value);
+			return orbitalConnectionPassword.Set(value);
 		} // public int SetOrbitalConnectionPassword(string value)
 		
 		public int SetOrbitalConnectionUsername(string value)
 		{
-			return orbitalConnectionUsername.w(value);
+			return orbitalConnectionUsername.Set(value);
 		} // public int SetOrbitalConnectionUsername(string value)
 		
 		public int SetOrbitalCustomerProfileFromOrderInd(string value)
 		{
-			if (x(value) > 0)
+			if (LengthOf(value) > 0)
 				SetOrbitalCustomerProfileOrderOverrideInd("NO");
 			else
 				SetOrbitalCustomerProfileOrderOverrideInd("");
-			return orbitalCustomerProfileFromOrderInd.w(value);
+			return orbitalCustomerProfileFromOrderInd.Set(value);
 		} // public int SetOrbitalCustomerProfileFromOrderInd(string value)
 		
 		public int SetOrbitalCustomerProfileOrderOverrideInd(string value)
 		{
-			return orbitalCustomerProfileOrderOverrideInd.w(value);
+			return orbitalCustomerProfileOrderOverrideInd.Set(value);
 		} // public int SetOrbitalCustomerProfileOrderOverrideInd(string value)
 		
 		public int SetPayDirectConvenienceFee(string value)
 		{
-			return payDirectConvenienceFee.w(value);
+			return payDirectConvenienceFee.Set(value);
 		} // public int SetPayDirectConvenienceFee(string value)
 		
 		public int SetPayDirectMerchantAmount(string value)
 		{
-			return payDirectMerchantAmount.w(value);
+			return payDirectMerchantAmount.Set(value);
 		} // public int SetPayDirectMerchantAmount(string value)
 		
 		public int SetPayDirectSettleMerchantCode(string value)
 		{
-			return payDirectSettleMerchantCode.w(value);
+			return payDirectSettleMerchantCode.Set(value);
 		} // public int SetPayDirectSettleMerchantCode(string value)
 		
 		public void SetBankAccount(AccountInfo value)
@@ -489,42 +489,42 @@ namespace PaymentGateway
 			bankAccount.Reset();
 			billingAddress.ClearFields();
 			response.Reset();
-			checkNumber.s();
-			companyName.s();
-			originalTransactionId.s();
+			checkNumber.Clear();
+			companyName.Clear();
+			originalTransactionId.Clear();
 			SetGatewayNumber(0);
-			invoiceNumber.s();
-			driverLicenseNumber.s();
-			driverLicenseState.s();
-			email.s();
+			invoiceNumber.Clear();
+			driverLicenseNumber.Clear();
+			driverLicenseState.Clear();
+			licenseDOB.Clear();
 			paymentType = 0;
-			taxId.s();
+			taxId.Clear();
 			testMode = false;
-			transactionAmount.s();
-			transactionDescription.s();
-			transactionId.s();
-			authCode.s();
+			transactionAmount.Clear();
+			transactionDescription.Clear();
+			transactionId.Clear();
+			authCode.Clear();
 			checkRoutingNumber = false;
-			convenienceFee.s();
-			merchantCode.s();
-			otherHeaders.s();
+			convenienceFee.Clear();
+			merchantCode.Clear();
+			otherHeaders.Clear();
 			cyberSourceXmlEscape = false;
-			heartlandStoreId.s();
+			heartlandStoreId.Clear();
 			goEMerchantUseGatewayId = false;
 			phoeniXGateProcessRecurringCheck = false;
 			phoeniXGateGovernmentCheck = false;
-			phoeniXGateCheckInfoKey.s();
-			merchantPartnersLast4Digits.s();
-			merchantPartnersProfileId.s();
-			netbanxAccountNumber.s();
-			netBillingVersion.w("1");
-			orbitalConnectionPassword.s();
-			orbitalConnectionUsername.s();
-			orbitalCustomerProfileFromOrderInd.w("EMPTY");
-			orbitalCustomerProfileOrderOverrideInd.s();
-			payDirectConvenienceFee.s();
-			payDirectMerchantAmount.s();
-			payDirectSettleMerchantCode.s();
+			phoeniXGateCheckInfoKey.Clear();
+			merchantPartnersLast4Digits.Clear();
+			merchantPartnersProfileId.Clear();
+			netbanxAccountNumber.Clear();
+			netBillingVersion.Set("1");
+			orbitalConnectionPassword.Clear();
+			orbitalConnectionUsername.Clear();
+			orbitalCustomerProfileFromOrderInd.Set("EMPTY");
+			orbitalCustomerProfileOrderOverrideInd.Clear();
+			payDirectConvenienceFee.Clear();
+			payDirectMerchantAmount.Clear();
+			payDirectSettleMerchantCode.Clear();
 			payFlowProInquiry = false;
 		} // public override void ResetState()
 		
@@ -779,7 +779,7 @@ namespace PaymentGateway
 				payFlowProInquiry = true;
 				try
 				{
-					if (!parameter.i() && x(parameter.E()) > 0)
+					if (!parameter.i() && LengthOf(parameter.E()) > 0)
 					{
 						SetTransactionId(parameter.E());
 					}
@@ -795,14 +795,14 @@ namespace PaymentGateway
 			return base.ResolveField(parameter);
 		} // L protected internal override string ResolveField(IParameterSource parameter)
 		
-		public int ProcessDefault()
+		public int ResetSpecialFields()
 		{
-			if (ParameterList == null)
-				ParameterList = new ObjectList();
+			if (SpecialFields == null)
+				SpecialFields = new ObjectList();
 			else
-				ParameterList.Clear();
-			return GetResponseKey(GatewayNumber);
-		} // public int ProcessDefault()
+				SpecialFields.Clear();
+			return ConfigureGatewayFields(GatewayNumber);
+		} // public int ResetSpecialFields()
 		
 		public int Authorize()
 		{
@@ -816,7 +816,7 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			SetTransactionType(1);
-			FindResponseValue(originalId);
+			SetOriginalTransactionId(originalId);
 			SetTransactionAmount(amount);
 			RunTransaction();
 			return result;
@@ -826,7 +826,7 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			SetTransactionType(2);
-			FindResponseValue(originalId);
+			SetOriginalTransactionId(originalId);
 			RunTransaction();
 			return result;
 		} // public int VoidTransaction(string originalId)
@@ -834,11 +834,11 @@ namespace PaymentGateway
 		protected internal void ValidateTransactionType(int type)
 		{
 			TextBuffer message = new TextBuffer();
-			message.w("Invalid transaction type for this gateway.");
+			message.Set("Invalid transaction type for this gateway.");
 			if (!(type >= 0 && type < TransactionTypes.GetCount()))
-				throw new CodedException(593, message.N());
-			if (b(TransactionTypes.GetItemText(type), "NULL") == 0)
-				throw new CodedException(593, message.N());
+				throw new CodedException(593, message.GetText());
+			if (CompareOrdinal(TransactionTypes.GetItemText(type), "NULL") == 0)
+				throw new CodedException(593, message.GetText());
 		} // L protected internal void ValidateTransactionType(int type)
 		
 		private string GetBooleanValue(bool value)
@@ -846,28 +846,28 @@ namespace PaymentGateway
 			TextBuffer formats = new TextBuffer();
 			int slash;
 			
-			if (b(BooleanFormats.GetItemText(1), "NULL") == 0)
+			if (CompareOrdinal(BooleanFormats.GetItemText(1), "NULL") == 0)
 			{
-				formats.w("True/False");
+				formats.Set("True/False");
 			}
 			else
 			{
-				formats.w(BooleanFormats.GetItemText(1));
+				formats.Set(BooleanFormats.GetItemText(1));
 			}
-			slash = formats.z("/");
+			slash = formats.IndexOf("/");
 			if (slash < 0)
 			{
 				throw new CodedException(508, "Invalid True/False values specified for Level2 data.");
 			}
 			if (value)
 			{
-				formats.a(0, slash);
+				formats.Slice(0, slash);
 			}
 			else
 			{
-				formats.s(slash + 1);
+				formats.RemoveStart(slash + 1);
 			}
-			return formats.N();
+			return formats.GetText();
 		} // L private string GetBooleanValue(bool value)
 		
 		private string GetFieldName(int index)
@@ -886,47 +886,47 @@ namespace PaymentGateway
 			switch (index)
 			{
 				case 0:
-					return GetSecretKey();
+					return GetMerchantLogin();
 				case 1:
-					return GetTerminalCode();
+					return GetMerchantPassword();
 				case 2:
-					return bankAccount.GetLabel();
+					return bankAccount.GetRoutingNumber();
 				case 3:
-					return bankAccount.GetCode();
+					return bankAccount.GetAccountNumber();
 				case 4:
 					if (AccountHolderTypes.GetCount() == 0)
 						return "";
-					if (b(AccountHolderTypes.GetItemText(bankAccount.GetClass()), "NULL") == 0)
+					if (CompareOrdinal(AccountHolderTypes.GetItemText(bankAccount.GetAccountClass()), "NULL") == 0)
 						return "";
 					else
-						return AccountHolderTypes.GetItemText(bankAccount.GetClass());
+						return AccountHolderTypes.GetItemText(bankAccount.GetAccountClass());
 				case 5:
 					if (BankAccountTypes.GetCount() == 0)
 						return "";
-					if (b(BankAccountTypes.GetItemText(bankAccount.GetType()), "NULL") == 0)
+					if (CompareOrdinal(BankAccountTypes.GetItemText(bankAccount.GetAccountType()), "NULL") == 0)
 						return "";
 					else
-						return BankAccountTypes.GetItemText(bankAccount.GetType());
+						return BankAccountTypes.GetItemText(bankAccount.GetAccountType());
 				case 6:
-					return bankAccount.GetReference();
+					return bankAccount.GetBankName();
 				case 7:
-					if (x(bankAccount.GetName()) > 0)
-						return bankAccount.GetName();
+					if (LengthOf(bankAccount.GetAccountHolderName()) > 0)
+						return bankAccount.GetAccountHolderName();
 					else
-					if (x(billingAddress.GetFullName()) > 0 || x(billingAddress.GetFirstName()) > 0 || x(billingAddress.GetLastName()) > 0)
+					if (LengthOf(billingAddress.GetFullName()) > 0 || LengthOf(billingAddress.GetFirstName()) > 0 || LengthOf(billingAddress.GetLastName()) > 0)
 					{
-						if (x(billingAddress.GetFullName()) > 0)
+						if (LengthOf(billingAddress.GetFullName()) > 0)
 						{
 							return billingAddress.GetFullName();
 						}
 						else
 						{
-							ScratchBuffer.s();
-							ScratchBuffer.w(billingAddress.GetFirstName());
-							if (ScratchBuffer.F() > 0 && x(billingAddress.GetLastName()) > 0)
-							ScratchBuffer.E(" ");
-							ScratchBuffer.E(billingAddress.GetLastName());
-							return ScratchBuffer.N();
+							ScratchBuffer.Clear();
+							ScratchBuffer.Set(billingAddress.GetFirstName());
+							if (ScratchBuffer.GetLength() > 0 && LengthOf(billingAddress.GetLastName()) > 0)
+							ScratchBuffer.Append(" ");
+							ScratchBuffer.Append(billingAddress.GetLastName());
+							return ScratchBuffer.GetText();
 						}
 					}
 					else
@@ -936,7 +936,7 @@ namespace PaymentGateway
 				case 9:
 					return DriverLicenseState();
 				case 10:
-					return Email();
+					return LicenseDOB();
 				case 11:
 					return TaxId();
 				case 12:
@@ -944,14 +944,14 @@ namespace PaymentGateway
 				case 13:
 					return billingAddress.GetId();
 				case 14:
-					if (b(RequestFields.GetItemText(15), "NULL") == 0)
+					if (CompareOrdinal(RequestFields.GetItemText(15), "NULL") == 0)
 					{
-						ScratchBuffer.s();
-						ScratchBuffer.w(billingAddress.GetFirstName());
-						if (ScratchBuffer.F() > 0 && x(billingAddress.GetLastName()) > 0)
-						ScratchBuffer.E(" ");
-						ScratchBuffer.E(billingAddress.GetLastName());
-						return ScratchBuffer.N();
+						ScratchBuffer.Clear();
+						ScratchBuffer.Set(billingAddress.GetFirstName());
+						if (ScratchBuffer.GetLength() > 0 && LengthOf(billingAddress.GetLastName()) > 0)
+						ScratchBuffer.Append(" ");
+						ScratchBuffer.Append(billingAddress.GetLastName());
+						return ScratchBuffer.GetText();
 					}
 					else
 						return billingAddress.GetFirstName();
@@ -976,7 +976,7 @@ namespace PaymentGateway
 				case 24:
 					return billingAddress.GetFax();
 				case 25:
-					if (b(RequestFields.GetItemText(25), "NULL") == 0)
+					if (CompareOrdinal(RequestFields.GetItemText(25), "NULL") == 0)
 						return "";
 					else
 						return TransactionTypes.GetItemText(TransactionType());
@@ -993,14 +993,14 @@ namespace PaymentGateway
 				case 31:
 					if (SecCodes.GetCount() == 0)
 						return "";
-					if (b(SecCodes.GetItemText(PaymentType()), "NULL") == 0)
+					if (CompareOrdinal(SecCodes.GetItemText(PaymentType()), "NULL") == 0)
 						return "";
 					else
 						return SecCodes.GetItemText(PaymentType());
 				case 32:
 					return CheckNumber();
 				case 33:
-					if (b(RequestFields.GetItemText(33), "NULL") == 0)
+					if (CompareOrdinal(RequestFields.GetItemText(33), "NULL") == 0)
 						return "";
 					if (TestModeValues.GetCount() == 0)
 						return "";
@@ -1016,35 +1016,35 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer text = new TextBuffer();
 			
-			text.w(value);
-			text.tp('\r');
-			text.tp('\n');
-			text.tp('"');
-			Encoder.H(text);
+			text.Set(value);
+			text.RemoveChar('\r');
+			text.RemoveChar('\n');
+			text.RemoveChar('"');
+			Encoder.DecodeEntities(text);
 			switch (index)
 			{
 				case 2:
-					response.SetCardNumber(text.N()); break;
+					response.SetApprovalCode(text.GetText()); break;
 				case 7:
-					response.SetExpirationDate(text.N()); break;
+					response.SetApprovedAmount(text.GetText()); break;
 				case 5:
-					response.SetCardholderName(text.N()); break;
+					response.SetAvsResult(text.GetText()); break;
 				case 0:
-					response.SetCardCode(text.N()); break;
+					response.SetCode(text.GetText()); break;
 				case 4:
-					response.SetZipCode(text.N()); break;
+					response.SetCvvResult(text.GetText()); break;
 				case 9:
-					response.SetTrack2(text.N()); break;
+					response.SetErrorCode(text.GetText()); break;
 				case 10:
-					response.SetPin(text.N()); break;
+					response.SetErrorText(text.GetText()); break;
 				case 6:
-					response.SetCvv(text.N()); break;
+					response.SetInvoiceNumber(text.GetText()); break;
 				case 8:
-					response.SetBank(text.N()); break;
+					response.SetProcessorCode(text.GetText()); break;
 				case 1:
-					response.SetRoutingNumber(text.N()); break;
+					response.SetText(text.GetText()); break;
 				case 3:
-					response.SetAccountNumber(text.N()); break;
+					response.SetTransactionId(text.GetText()); break;
 				default:
 					throw new CodedException(508, "Error Indexing ResponseVals.");
 			} // switch (index)
@@ -1058,18 +1058,18 @@ namespace PaymentGateway
 			int j;
 			while (i < RequestFields.GetCount())
 			{
-				if ((includeEmpty || x(GetFieldValue(i)) > 0) && b(GetFieldName(i), "NULL") != 0 && b(GetFieldName(i), "FILLER") != 0)
+				if ((includeEmpty || LengthOf(GetFieldValue(i)) > 0) && CompareOrdinal(GetFieldName(i), "NULL") != 0 && CompareOrdinal(GetFieldName(i), "FILLER") != 0)
 				{
-					u(GetFieldName(i), GetFieldValue(i));
+					AddFormField(GetFieldName(i), GetFieldValue(i));
 				}
 				i++;
 			}
 			j = 0;
-			while (j < ResponseKeys.GetCount())
+			while (j < ExtraFieldNames.GetCount())
 			{
-				if (includeEmpty || x(GetResponseValue(j)) > 0)
+				if (includeEmpty || LengthOf(GetExtraFieldValue(j)) > 0)
 				{
-					u(((PaymentMessage)this).GetResponseKey(j), GetResponseValue(j));
+					AddFormField(GetExtraFieldName(j), GetExtraFieldValue(j));
 				}
 				j++;
 			}
@@ -1082,12 +1082,12 @@ namespace PaymentGateway
 			
 			try
 			{
-				if (RawRequest.F() > 0)
+				if (RawRequest.GetLength() > 0)
 				{
-					xU(RawRequest.M());
+					SetRequestBody(RawRequest.GetText());
 				}
-				xS(GetMerchantId());
-				xP(2);
+				SetUrl(GetMerchantId());
+				Send(2);
 			}
 			catch (CodedException ex)
 			{
@@ -1104,14 +1104,14 @@ namespace PaymentGateway
 			
 			try
 			{
-				if (RawRequest.F() > 0)
+				if (RawRequest.GetLength() > 0)
 				{
 					PostRequest();
 				}
 				else
 				{
-					xS(GetMerchantId());
-					b();
+					SetUrl(GetMerchantId());
+					SubmitForm();
 				}
 			}
 			catch (CodedException ex)
@@ -1152,10 +1152,10 @@ namespace PaymentGateway
 		
 		private int UpdateApproval()
 		{
-			if (SuccessValues.IndexOfItem(response.GetCardCode()) >= 0)
-				response.SetSwiped(true);
+			if (SuccessValues.IndexOfItem(response.GetCode()) >= 0)
+				response.SetApproved(true);
 			else
-				response.SetSwiped(false);
+				response.SetApproved(false);
 			return 0;
 		} // L private int UpdateApproval()
 		
@@ -1165,17 +1165,17 @@ namespace PaymentGateway
 			ValidateTransactionType(TransactionType());
 			if (CheckRoutingNumber())
 			{
-				HasValidCheckDigit(bankAccount.GetLabel());
+				HasValidCheckDigit(bankAccount.GetRoutingNumber());
 			}
-			if (b(BooleanFormats.GetItemText(0), "True") == 0 && transactionAmount.F() > 0)
+			if (CompareOrdinal(BooleanFormats.GetItemText(0), "True") == 0 && transactionAmount.GetLength() > 0)
 			{
-				if (transactionAmount.z(".") == -1)
+				if (transactionAmount.IndexOf(".") == -1)
 					throw new CodedException(511, "TransactionAmount must be specified with a decimal point.");
 			}
 			else
-			if (b(BooleanFormats.GetItemText(0), "False") == 0 && transactionAmount.F() > 0)
+			if (CompareOrdinal(BooleanFormats.GetItemText(0), "False") == 0 && transactionAmount.GetLength() > 0)
 			{
-				if (transactionAmount.z(".") != -1)
+				if (transactionAmount.IndexOf(".") != -1)
 					throw new CodedException(511, "TransactionAmount must be formatted as the number of pennies with no decimal point.");
 			}
 			return result;
@@ -1185,9 +1185,9 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			
-			if (x(OriginalTransactionId()) > 0 && GatewayType() > 0)
+			if (LengthOf(OriginalTransactionId()) > 0 && GatewayType() > 0)
 			{
-				if (b(RequestFields.GetItemText(30), RequestFields.GetItemText(27)) == 0)
+				if (CompareOrdinal(RequestFields.GetItemText(30), RequestFields.GetItemText(27)) == 0)
 				{
 					SetTransactionId("");
 				}
@@ -1195,11 +1195,11 @@ namespace PaymentGateway
 			if (GatewayType() == 0)
 				throw new CodedException(510, "Must specify gateway");
 			ValidateRequest();
-			LoadParameters(ParameterList);
+			LoadExtraFields(SpecialFields);
 			int savedPaymentType = 0;
 			TextBuffer savedUrl = new TextBuffer();
 			
-			s(0);
+			ClearLastExchange(0);
 			response.Reset();
 			QueryKeys.Clear();
 			QueryValues.Clear();
@@ -1208,17 +1208,17 @@ namespace PaymentGateway
 			
 			TextBuffer savedValue = new TextBuffer();
 			
-			savedValue.w(nz());
-			d(2);
-			RI(OtherHeaders());
-			A(0);
-			Rn(savedValue.N());
-			savedUrl.w(GetMerchantId());
+			savedValue.Set(GetContentType());
+			ResetRequest(2);
+			SetExtraHeaders(OtherHeaders());
+			SetTimeoutSeconds(0);
+			SetContentType(savedValue.GetText());
+			savedUrl.Set(GetMerchantId());
 			
 			savedPaymentType = PaymentType();
 			if (TransactionType() == 1)
 			{
-				if (bankAccount.GetClass() == 1)
+				if (bankAccount.GetAccountClass() == 1)
 					SetPaymentType(3);
 				else
 					SetPaymentType(1);
@@ -1340,13 +1340,13 @@ namespace PaymentGateway
 			}
 			catch (CodedException ex)
 			{
-				base.SetMerchantId(savedUrl.N());
-				FindResponseValue("");
+				base.SetMerchantId(savedUrl.GetText());
+				SetOriginalTransactionId("");
 				SetPaymentType(savedPaymentType);
 				throw ex;
 			}
-			base.SetMerchantId(savedUrl.N());
-			FindResponseValue("");
+			base.SetMerchantId(savedUrl.GetText());
+			SetOriginalTransactionId("");
 			SetPaymentType(savedPaymentType);
 			return result;
 		} // L private int RunTransaction()
@@ -1357,7 +1357,7 @@ namespace PaymentGateway
 			
 			if (TransactionType() == 0 || TransactionType() == 1)
 			{
-				u("paytype","check");
+				AddFormField("paytype","check");
 			}
 			AddRequestFields(false);
 			SubmitRequest();
@@ -1376,50 +1376,50 @@ namespace PaymentGateway
 			
 			if (TransactionType() == 2)
 			{
-				u(GetFieldName(1), GetFieldValue(1));
-				u(GetFieldName(30), GetFieldValue(30));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				AddFormField(GetFieldName(30), GetFieldValue(30));
 			}
 			else
 			{
 				AddRequestFields(true);
-				text.E(GetFieldValue(5));
-				text.E(GetFieldValue(25));
-				u("transactioncode", text.N());
+				text.Append(GetFieldValue(5));
+				text.Append(GetFieldValue(25));
+				AddFormField("transactioncode", text.GetText());
 			}
 			TextBuffer url = new TextBuffer();
 			
-			url.w(GetMerchantId());
-			if (url.N("gateway.asmx"))
+			url.Set(GetMerchantId());
+			if (url.EndsWith("gateway.asmx"))
 			{
-				url.E("/");
+				url.Append("/");
 			}
-			if (url.N("/"))
+			if (url.EndsWith("/"))
 			{
 				if (TransactionType() == 2)
-					url.E("VoidTransaction");
+					url.Append("VoidTransaction");
 				else
-					url.E("SaveSingleTransaction");
+					url.Append("SaveSingleTransaction");
 			}
-			if (url.N("SaveSingleTransaction") || url.N("SaveRecurringTransaction"))
+			if (url.EndsWith("SaveSingleTransaction") || url.EndsWith("SaveRecurringTransaction"))
 			{
-				if (ResponseKeys.IndexOfItem("eed") == -1)
+				if (ExtraFieldNames.IndexOfItem("eed") == -1)
 				{
 					ValueList dateParts = new ValueList();
 					TextBuffer date = new TextBuffer();
 					
 					WriteFixedFields(dateParts,true,true);
-					date.E(dateParts.GetItemText(0));
-					date.E(dateParts.GetItemText(1));
-					date.E(dateParts.GetItemText(2));
-					u("eed", date.N());
+					date.Append(dateParts.GetItemText(0));
+					date.Append(dateParts.GetItemText(1));
+					date.Append(dateParts.GetItemText(2));
+					AddFormField("eed", date.GetText());
 				}
 			}
-			base.SetMerchantId(url.N());
+			base.SetMerchantId(url.GetText());
 			SubmitRequest();
-			text.s();
-			text.w(response.GetData());
-			text.w(BufferUtil.U(9, text.N()));
-			int stringPos = text.z("<string");
+			text.Clear();
+			text.Set(response.GetData());
+			text.Set(BufferUtil.Convert(9, text.GetText()));
+			int stringPos = text.IndexOf("<string");
 			if (stringPos != -1)
 			{
 				try
@@ -1428,11 +1428,11 @@ namespace PaymentGateway
 					
 					parser.Restart();
 					parser.SetBuildTree(true);
-					parser.WriteString(text.N());
+					parser.WriteString(text.GetText());
 					parser.ValidatePath("/string/Response/Code");
 					OnFieldParsed(0, parser.GetCurrentValue());
-					if (b(response.GetCardCode(), "856") == 0)
-						response.SetSwiped(true);
+					if (CompareOrdinal(response.GetCode(), "856") == 0)
+						response.SetApproved(true);
 					parser.ValidatePath("/string/Response/Message");
 					OnFieldParsed(1, parser.GetCurrentValue());
 					parser.ValidatePath("/string/Response/Value");
@@ -1444,7 +1444,7 @@ namespace PaymentGateway
 			}
 			else
 			{
-				ParseXmlResponse(text.N());
+				ParseXmlResponse(text.GetText());
 			}
 			UpdateApproval();
 			return result;
@@ -1454,82 +1454,82 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			
-			if (x(base.FindResponseValue("shopperIP")) == 0)
+			if (LengthOf(base.FindExtraFieldValue("shopperIP")) == 0)
 				throw new CodedException(593, "You must specify the 'shopperIP' SpecialField for this gateway.");
 			
 			TextBuffer request = new TextBuffer();
 			TextBuffer paymentNs = new TextBuffer();
 			TextBuffer commonNs = new TextBuffer();
 			
-			paymentNs.w("http://payment.services.adyen.com");
-			commonNs.w("http://common.services.adyen.com");
+			paymentNs.Set("http://payment.services.adyen.com");
+			commonNs.Set("http://common.services.adyen.com");
 			
-			request.E("<?xml version=\"1.0\"?>\r\n");
-			request.E("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\" \r\n");
-			request.E("               xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" \r\n ");
-			request.E("               xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\">\r\n");
-			request.E("  <soap:Body>\r\n");
-			request.E("<");
-			request.E(GetFieldValue(25));
-			request.E("");
-			request.E(paymentNs.N());
-			request.E("\">\r\n");
+			request.Append("<?xml version=\"1.0\"?>\r\n");
+			request.Append("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\" \r\n");
+			request.Append("               xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" \r\n ");
+			request.Append("               xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\">\r\n");
+			request.Append("  <soap:Body>\r\n");
+			request.Append("<");
+			request.Append(GetFieldValue(25));
+			request.Append("");
+			request.Append(paymentNs.GetText());
+			request.Append("\">\r\n");
 			switch (TransactionType())
 			{
 				case 0:
-					request.E("    <ns1:paymentRequest>\r\n");
-					if (x(TransactionAmount()) > 0)
+					request.Append("    <ns1:paymentRequest>\r\n");
+					if (LengthOf(TransactionAmount()) > 0)
 					{
-						request.E("      <amount xmlns=\"http://payment.services.adyen.com\">\r\n");
-						AppendNamespacedElement(request,"currency", x(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "USD",commonNs.N());
-						AppendNamespacedElement(request,GetFieldName(26), GetFieldValue(26),commonNs.N());
-						request.E("      </amount>\r\n");
+						request.Append("      <amount xmlns=\"http://payment.services.adyen.com\">\r\n");
+						AppendNamespacedElement(request,"currency", LengthOf(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "USD",commonNs.GetText());
+						AppendNamespacedElement(request,GetFieldName(26), GetFieldValue(26),commonNs.GetText());
+						request.Append("      </amount>\r\n");
 					}
-					request.E("      <bankAccount xmlns=\"http://payment.services.adyen.com\">\r\n");
-					Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-					Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-					Encoder.s(request, "countryCode", base.FindResponseValue("countryCode"));
-					Encoder.s(request, GetFieldName(7), GetFieldValue(7));
-					Encoder.s(request, GetFieldName(6), GetFieldValue(6));
-					Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-					request.E("      </bankAccount>\r\n");
-					AppendNamespacedElement(request,"merchantAccount",GetTerminalId(),paymentNs.N());
-					AppendNamespacedElement(request,GetFieldName(29), GetFieldValue(29),paymentNs.N());
-					AppendNamespacedElement(request,GetFieldName(22), GetFieldValue(22),paymentNs.N());
-					AppendNamespacedElement(request,"shopperIP", base.FindResponseValue("shopperIP"),paymentNs.N());
-					AppendNamespacedElement(request,GetFieldName(13), GetFieldValue(13),paymentNs.N());
-					request.E("</ns1:paymentRequest>\r\n");
+					request.Append("      <bankAccount xmlns=\"http://payment.services.adyen.com\">\r\n");
+					Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+					Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+					Encoder.WriteElement(request, "countryCode", base.FindExtraFieldValue("countryCode"));
+					Encoder.WriteElement(request, GetFieldName(7), GetFieldValue(7));
+					Encoder.WriteElement(request, GetFieldName(6), GetFieldValue(6));
+					Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+					request.Append("      </bankAccount>\r\n");
+					AppendNamespacedElement(request,"merchantAccount",GetTerminalId(),paymentNs.GetText());
+					AppendNamespacedElement(request,GetFieldName(29), GetFieldValue(29),paymentNs.GetText());
+					AppendNamespacedElement(request,GetFieldName(22), GetFieldValue(22),paymentNs.GetText());
+					AppendNamespacedElement(request,"shopperIP", base.FindExtraFieldValue("shopperIP"),paymentNs.GetText());
+					AppendNamespacedElement(request,GetFieldName(13), GetFieldValue(13),paymentNs.GetText());
+					request.Append("</ns1:paymentRequest>\r\n");
 					break;
 				case 1:
 				case 2:
 					if (TransactionType() == 2)
 						SetTransactionAmount("");
-					request.E("<ns1:modificationRequest>\r\n");
-					AppendNamespacedElement(request,"merchantAccount",GetTerminalId(),paymentNs.N());
-					if (x(TransactionAmount()) > 0)
+					request.Append("<ns1:modificationRequest>\r\n");
+					AppendNamespacedElement(request,"merchantAccount",GetTerminalId(),paymentNs.GetText());
+					if (LengthOf(TransactionAmount()) > 0)
 					{
-						request.E("<modificationAmount xmlns=\"");
-						request.E(paymentNs.N());
-						request.E("\">\r\n");
-						AppendNamespacedElement(request,"currency", x(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "USD",commonNs.N());
-						AppendNamespacedElement(request, GetFieldName(26), GetFieldValue(26),commonNs.N());
-						request.E("</modificationAmount>\r\n");
+						request.Append("<modificationAmount xmlns=\"");
+						request.Append(paymentNs.GetText());
+						request.Append("\">\r\n");
+						AppendNamespacedElement(request,"currency", LengthOf(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "USD",commonNs.GetText());
+						AppendNamespacedElement(request, GetFieldName(26), GetFieldValue(26),commonNs.GetText());
+						request.Append("</modificationAmount>\r\n");
 					}
-					AppendNamespacedElement(request, GetFieldName(30), GetFieldValue(30),paymentNs.N());
-					request.E("</ns1:modificationRequest>\r\n");
+					AppendNamespacedElement(request, GetFieldName(30), GetFieldValue(30),paymentNs.GetText());
+					request.Append("</ns1:modificationRequest>\r\n");
 					break;
 				default:
 					throw new CodedException(511, "Invalid transaction type for this gateway.");
 			} // switch (TransactionType())
-			request.E("    </");
-			request.E(GetFieldValue(25));
-			request.E(">\r\n");
-			request.E("  </soap:Body>\r\n");
-			request.E("</soap:Envelope>\r\n");
-			xA("application/soap+xml");
-			xU(request.M());
-			xQ(GetSecretKey());
-			xz(GetTerminalCode());
+			request.Append("    </");
+			request.Append(GetFieldValue(25));
+			request.Append(">\r\n");
+			request.Append("  </soap:Body>\r\n");
+			request.Append("</soap:Envelope>\r\n");
+			SetRequestContentType("application/soap+xml");
+			SetRequestBody(request.GetText());
+			SetPassword(GetMerchantLogin());
+			SetAuthUser(GetMerchantPassword());
 			try
 			{
 				PostRequest();
@@ -1544,17 +1544,17 @@ namespace PaymentGateway
 		private int AppendNamespacedElement(TextBuffer target, string name, string value, string ns)
 		{
 			int result = 0;
-			if (x(value) == 0)
+			if (LengthOf(value) == 0)
 				return 0;
-			target.E("<");
-			target.E(name);
-			target.E("");
-			target.E(ns);
-			target.E("\">");
-			target.E(value);
-			target.E("</");
-			target.E(name);
-			target.E(">\r\n");
+			target.Append("<");
+			target.Append(name);
+			target.Append("");
+			target.Append(ns);
+			target.Append("\">");
+			target.Append(value);
+			target.Append("</");
+			target.Append(name);
+			target.Append(">\r\n");
 			return result;
 		} // L private int AppendNamespacedElement(TextBuffer target, string name, string value, string ns)
 		
@@ -1563,10 +1563,10 @@ namespace PaymentGateway
 			int result = 0;
 			
 			ParseXmlResponse(data);
-			if (x(response.GetCardCode()) == 0 && x(response.GetBank()) > 0)
+			if (LengthOf(response.GetCode()) == 0 && LengthOf(response.GetProcessorCode()) > 0)
 			{
-				response.SetCardCode(response.GetBank());
-				response.SetBank("");
+				response.SetCode(response.GetProcessorCode());
+				response.SetProcessorCode("");
 			}
 			UpdateApproval();
 			
@@ -1585,18 +1585,18 @@ namespace PaymentGateway
 					TextBuffer key = new TextBuffer();
 					TextBuffer value = new TextBuffer();
 					
-					path.w("/Envelope/Body/[1]/[1]/additionalData/[");
-					path.p(i);
-					path.E("]/key");
-					parser.ValidatePath(path.N());
-					key.w(parser.GetCurrentValue());
+					path.Set("/Envelope/Body/[1]/[1]/additionalData/[");
+					path.Append(i);
+					path.Append("]/key");
+					parser.ValidatePath(path.GetText());
+					key.Set(parser.GetCurrentValue());
 					parser.ValidatePath("../value");
-					value.w(parser.GetCurrentValue());
-					if (key.d("avsResult"))
-						response.SetCardholderName(value.N());
+					value.Set(parser.GetCurrentValue());
+					if (key.EqualsText("avsResult"))
+						response.SetAvsResult(value.GetText());
 					else
-					if (key.d("cvcResult"))
-						response.SetZipCode(value.N());
+					if (key.EqualsText("cvcResult"))
+						response.SetCvvResult(value.GetText());
 				}
 			}
 			catch (CodedException )
@@ -1610,19 +1610,19 @@ namespace PaymentGateway
 			int result = 0;
 			
 			AddRequestFields(false);
-			if (bankAccount.GetType() == 0 && bankAccount.GetClass() == 0)
+			if (bankAccount.GetAccountType() == 0 && bankAccount.GetAccountClass() == 0)
 			{
-				u("x_bank_acct_type", "CHECKING");
+				AddFormField("x_bank_acct_type", "CHECKING");
 			}
 			else
-			if (bankAccount.GetType() == 0 && bankAccount.GetClass() == 1)
+			if (bankAccount.GetAccountType() == 0 && bankAccount.GetAccountClass() == 1)
 			{
-				u("x_bank_acct_type", "BUSINESSCHECKING");
+				AddFormField("x_bank_acct_type", "BUSINESSCHECKING");
 			}
 			else
-			if (bankAccount.GetType() == 1 && bankAccount.GetClass() == 0)
+			if (bankAccount.GetAccountType() == 1 && bankAccount.GetAccountClass() == 0)
 			{
-				u("x_bank_acct_type", "SAVINGS");
+				AddFormField("x_bank_acct_type", "SAVINGS");
 			}
 			else
 			{
@@ -1632,31 +1632,31 @@ namespace PaymentGateway
 			SubmitRequest();
 			char delimiter = ',';
 			int i = 0;
-			while (i < ResponseKeys.GetCount())
+			while (i < ExtraFieldNames.GetCount())
 			{
-				if (b("x_delim_char", ResponseKeys.GetItemText(i)) == 0)
+				if (CompareOrdinal("x_delim_char", ExtraFieldNames.GetItemText(i)) == 0)
 				{
 					TextBuffer value = new TextBuffer();
 					
-					value.w(ExtraFieldValues.GetItemText(i));
-					delimiter = value.ti(0);
+					value.Set(ExtraFieldValues.GetItemText(i));
+					delimiter = value.CharAt(0);
 				}
 				i++;
 			}
 			if (delimiter == '\0')
 				delimiter = ',';
 			ParseDelimitedResponse(response.GetData(), delimiter, true);
-			if (x(GetHashSecret()) > 0)
+			if (LengthOf(GetHashSecret()) > 0)
 			{
 				HashBuilder hash = new HashBuilder();
 				
-				hash.w(GetHashSecret());
-				hash.E(GetSecretKey());
-				hash.E(response.GetAccountNumber());
-				hash.E(TransactionAmount());
-				hash.A();
-				hash.T();
-				if (b(hash.N(), FormKeys.GetItemText(37)) != 0)
+				hash.SetText(GetHashSecret());
+				hash.AppendText(GetMerchantLogin());
+				hash.AppendText(response.GetTransactionId());
+				hash.AppendText(TransactionAmount());
+				hash.ComputeMd5();
+				hash.EncodeHex();
+				if (CompareOrdinal(hash.GetText(), FormKeys.GetItemText(37)) != 0)
 				throw new CodedException(542, "Hash data returned from server differs from computed hash. (Use Config method to add HASHVALUE).");
 			}
 			return result;
@@ -1667,7 +1667,7 @@ namespace PaymentGateway
 			int result = 0;
 			
 			AddRequestFields(false);
-			u("tender_type", "ACH");
+			AddFormField("tender_type", "ACH");
 			try
 			{
 				SubmitRequest();
@@ -1686,28 +1686,28 @@ namespace PaymentGateway
 			TextBuffer account = new TextBuffer();
 			
 			AddRequestFields(false);
-			account.E(GetFieldValue(5));
-			account.E(":");
-			account.E(GetFieldValue(2));
-			account.E(":");
-			account.E(GetFieldValue(3));
-			u("PAYMENT_ACCOUNT", account.N());
+			account.Append(GetFieldValue(5));
+			account.Append(":");
+			account.Append(GetFieldValue(2));
+			account.Append(":");
+			account.Append(GetFieldValue(3));
+			AddFormField("PAYMENT_ACCOUNT", account.GetText());
 			HashBuilder seal = new HashBuilder();
 			
-			seal.E(GetFieldValue(1));
-			seal.E(GetFieldValue(0));
-			seal.E(GetFieldValue(25));
-			seal.E(GetFieldValue(26));
-			seal.E(GetFieldValue(30));
-			seal.E(GetFieldValue(14));
-			seal.E(account.N());
-			seal.A();
-			seal.T();
-			seal.Y();
-			u("TAMPER_PROOF_SEAL", seal.N());
-			if (x(GetTerminalId()) > 0)
+			seal.AppendText(GetFieldValue(1));
+			seal.AppendText(GetFieldValue(0));
+			seal.AppendText(GetFieldValue(25));
+			seal.AppendText(GetFieldValue(26));
+			seal.AppendText(GetFieldValue(30));
+			seal.AppendText(GetFieldValue(14));
+			seal.AppendText(account.GetText());
+			seal.ComputeMd5();
+			seal.EncodeHex();
+			seal.MakeUpper();
+			AddFormField("TAMPER_PROOF_SEAL", seal.GetText());
+			if (LengthOf(GetTerminalId()) > 0)
 			{
-				u("USER_ID", GetTerminalId());
+				AddFormField("USER_ID", GetTerminalId());
 			}
 			try
 			{
@@ -1726,10 +1726,10 @@ namespace PaymentGateway
 			
 			ParseResponse(response.GetData());
 			response.WriteFields();
-			if (E(response.GetCardCode(), "1") != 0)
+			if (CompareIgnoreCase(response.GetCode(), "1") != 0)
 			{
-				response.SetPin(response.GetRoutingNumber());
-				response.SetTrack2(response.GetCardCode());
+				response.SetErrorText(response.GetText());
+				response.SetErrorCode(response.GetCode());
 			}
 			return result;
 		} // L private int ParseBluePayResponse(string data)
@@ -1738,22 +1738,22 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			
-			if (TransactionType() == 1 && x(OriginalTransactionId()) > 0)
+			if (TransactionType() == 1 && LengthOf(OriginalTransactionId()) > 0)
 			{
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(1), GetFieldValue(1));
-				u("type", "refund");
-				u(GetFieldName(26), GetFieldValue(26));
-				u(GetFieldName(30), GetFieldValue(30));
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				AddFormField("type", "refund");
+				AddFormField(GetFieldName(26), GetFieldValue(26));
+				AddFormField(GetFieldName(30), GetFieldValue(30));
 			}
 			else
 			if (TransactionType() == 2)
 			{
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(1), GetFieldValue(1));
-				u(GetFieldName(25), GetFieldValue(25));
-				u(GetFieldName(30), GetFieldValue(30));
-				u("payment", base.FindResponseValue("payment"));
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				AddFormField(GetFieldName(25), GetFieldValue(25));
+				AddFormField(GetFieldName(30), GetFieldValue(30));
+				AddFormField("payment", base.FindExtraFieldValue("payment"));
 			}
 			else
 			{
@@ -1770,26 +1770,26 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer request = new TextBuffer();
 			
-			request.E("<?xml version=\"1.0\" encoding=\"UTF-8\" ?> \n");
-			request.E("<EngineDocList>\n");
-			request.E("  <DocVersion DataType=\"String\">1.0</DocVersion>\n");
-			request.E("  <EngineDoc>\n");
-			request.E("    <ContentType DataType=\"String\">OrderFormDoc</ContentType>\n");
-			request.E("    <User>");
+			request.Append("<?xml version=\"1.0\" encoding=\"UTF-8\" ?> \n");
+			request.Append("<EngineDocList>\n");
+			request.Append("  <DocVersion DataType=\"String\">1.0</DocVersion>\n");
+			request.Append("  <EngineDoc>\n");
+			request.Append("    <ContentType DataType=\"String\">OrderFormDoc</ContentType>\n");
+			request.Append("    <User>");
 			AppendDataTypeElement(request,"Alias", GetMerchantAlias(),"String");
 			AppendDataTypeElement(request,"ClientId", GetTerminalId(),"S32");
 			AppendDataTypeElement(request, GetFieldName(0), GetFieldValue(0),"String");
 			AppendDataTypeElement(request, GetFieldName(1), GetFieldValue(1),"String");
-			request.E("    </User>\n");
-			request.E("    <Instructions>\n");
-			request.E("      <Pipeline DataType=\"String\">Payment</Pipeline>\n");
-			request.E("    </Instructions>\n");
-			request.E("    <OrderFormDoc>\n");
+			request.Append("    </User>\n");
+			request.Append("    <Instructions>\n");
+			request.Append("      <Pipeline DataType=\"String\">Payment</Pipeline>\n");
+			request.Append("    </Instructions>\n");
+			request.Append("    <OrderFormDoc>\n");
 			TextBuffer mode = new TextBuffer();
-			mode.w(GetFieldValue(33));
-			if (x(base.FindResponseValue("Mode")) > 0)
-				mode.w(base.FindResponseValue("Mode"));
-			AppendDataTypeElement(request, GetFieldName(33), mode.N(),"String");
+			mode.Set(GetFieldValue(33));
+			if (LengthOf(base.FindExtraFieldValue("Mode")) > 0)
+				mode.Set(base.FindExtraFieldValue("Mode"));
+			AppendDataTypeElement(request, GetFieldName(33), mode.GetText(),"String");
 			if (TransactionType() == 1 || TransactionType() == 2)
 			{
 				AppendDataTypeElement(request, GetFieldName(30), GetFieldValue(30),"String");
@@ -1797,29 +1797,29 @@ namespace PaymentGateway
 			else
 			{
 				AppendDataTypeElement(request, GetFieldName(27), GetFieldValue(27),"String");
-				request.E("      <Consumer>\n");
+				request.Append("      <Consumer>\n");
 				AppendDataTypeElement(request, GetFieldName(22), GetFieldValue(22),"String");
-				request.E("        <PaymentMech>\n");
-				request.E("          <Type DataType=\"String\">Check</Type>\n");
-				request.E("          <Check>\n");
-				AppendDataTypeElement(request, "AuthType", base.FindResponseValue("AuthType"),"S32");
+				request.Append("        <PaymentMech>\n");
+				request.Append("          <Type DataType=\"String\">Check</Type>\n");
+				request.Append("          <Check>\n");
+				AppendDataTypeElement(request, "AuthType", base.FindExtraFieldValue("AuthType"),"S32");
 				AppendDataTypeElement(request, GetFieldName(2), GetFieldValue(2),"String");
 				AppendDataTypeElement(request, GetFieldName(3), GetFieldValue(3),"String");
 				AppendDataTypeElement(request, GetFieldName(5), GetFieldValue(5),"S32");
 				AppendDataTypeElement(request, GetFieldName(32), GetFieldValue(32),"String");
 				AppendDataTypeElement(request, GetFieldName(4), GetFieldValue(4),"S32");
 				AppendDataTypeElement(request, GetFieldName(31), GetFieldValue(31),"String");
-				request.E("          </Check>\n");
-				request.E("        </PaymentMech>\n");
+				request.Append("          </Check>\n");
+				request.Append("        </PaymentMech>\n");
 				if (!IsBillingAddressEmpty())
 				{
-					request.E("        <BillTo>\n");
-					request.E("          <Location>\n");
+					request.Append("        <BillTo>\n");
+					request.Append("          <Location>\n");
 					AppendDataTypeElement(request, GetFieldName(22), GetFieldValue(22),"String");
 					AppendDataTypeElement(request, GetFieldName(13), GetFieldValue(13),"String");
 					AppendDataTypeElement(request, GetFieldName(24), GetFieldValue(24),"String");
 					AppendDataTypeElement(request, GetFieldName(23), GetFieldValue(23),"String");
-					request.E("            <Address>\n");
+					request.Append("            <Address>\n");
 					AppendDataTypeElement(request, GetFieldName(16), GetFieldValue(16),"String");
 					AppendDataTypeElement(request, GetFieldName(17), GetFieldValue(17),"String");
 					AppendDataTypeElement(request, GetFieldName(20), GetFieldValue(20),"String");
@@ -1829,34 +1829,34 @@ namespace PaymentGateway
 					AppendDataTypeElement(request, GetFieldName(15), GetFieldValue(15),"String");
 					AppendDataTypeElement(request, GetFieldName(12), GetFieldValue(12),"String");
 					AppendDataTypeElement(request, GetFieldName(21), GetFieldValue(21),"String");
-					request.E("            </Address>\n");
-					request.E("          </Location>\n");
-					request.E("        </BillTo>\n");
+					request.Append("            </Address>\n");
+					request.Append("          </Location>\n");
+					request.Append("        </BillTo>\n");
 				}
-				request.E("      </Consumer>\n");
+				request.Append("      </Consumer>\n");
 			}
-			request.E("      <Transaction>\n");
+			request.Append("      <Transaction>\n");
 			AppendDataTypeElement(request, GetFieldName(29), GetFieldValue(29),"String");
 			AppendDataTypeElement(request, GetFieldName(25), GetFieldValue(25),"String");
-			if (x(TransactionAmount()) > 0)
+			if (LengthOf(TransactionAmount()) > 0)
 			{
-				request.E("        <CurrentTotals>\n");
-				request.E("          <Totals>\n");
+				request.Append("        <CurrentTotals>\n");
+				request.Append("          <Totals>\n");
 				AppendDataTypeElement(request, GetFieldName(26), GetFieldValue(26),"Money");
-				request.E("          </Totals>\n");
-				request.E("        </CurrentTotals>\n");
+				request.Append("          </Totals>\n");
+				request.Append("        </CurrentTotals>\n");
 			}
-			request.E("      </Transaction>\n");
-			request.E("    </OrderFormDoc>\n");
-			request.E("  </EngineDoc>\n");
-			request.E("</EngineDocList>\n");
-			xU(request.M());
+			request.Append("      </Transaction>\n");
+			request.Append("    </OrderFormDoc>\n");
+			request.Append("  </EngineDoc>\n");
+			request.Append("</EngineDocList>\n");
+			SetRequestBody(request.GetText());
 			PostRequest();
 			ParseXmlResponse(response.GetData());
-			if (response.Track2.K("1") && response.Pin.K("Approved."))
+			if (response.ErrorCode.EqualsText("1") && response.ErrorText.EqualsText("Approved."))
 			{
-				response.SetTrack2("");
-				response.SetPin("");
+				response.SetErrorCode("");
+				response.SetErrorText("");
 			}
 			return result;
 		} // L private int ProcessClearCommerce()
@@ -1865,31 +1865,31 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer element;
-			if (x(value) == 0)
+			if (LengthOf(value) == 0)
 				return 0;
 			element = new TextBuffer();
-			element.w("<");
-			element.E(name);
-			element.E(" DataType=\"");
-			element.E(dataType);
-			if (b(dataType, "Money") == 0)
+			element.Set("<");
+			element.Append(name);
+			element.Append(" DataType=\"");
+			element.Append(dataType);
+			if (CompareOrdinal(dataType, "Money") == 0)
 			{
-				element.E("\" Currency=\"");
-				element.E(x(GetCurrencyCode()) == 0 ? "840" : GetCurrencyCode());
+				element.Append("\" Currency=\"");
+				element.Append(LengthOf(GetCurrencyCode()) == 0 ? "840" : GetCurrencyCode());
 			}
-			element.E("\">");
-			element.E(value);
-			element.E("</");
-			element.E(name);
-			element.E(">\n");
-			target.E(element.N());
+			element.Append("\">");
+			element.Append(value);
+			element.Append("</");
+			element.Append(name);
+			element.Append(">\n");
+			target.Append(element.GetText());
 			return result;
 		} // L private int AppendDataTypeElement(TextBuffer target, string name, string value, string dataType)
 		
 		private bool IsBillingAddressEmpty()
 		{
-			return x(GetFieldValue(16)) == 0 && x(GetFieldValue(17)) == 0 && x(GetFieldValue(20)) == 0 && x(GetFieldValue(18)) == 0 && x(GetFieldValue(19)) == 0 && 
-				x(GetFieldValue(14)) == 0 && x(GetFieldValue(15)) == 0 && x(GetFieldValue(21)) == 0;
+			return LengthOf(GetFieldValue(16)) == 0 && LengthOf(GetFieldValue(17)) == 0 && LengthOf(GetFieldValue(20)) == 0 && LengthOf(GetFieldValue(18)) == 0 && LengthOf(GetFieldValue(19)) == 0 && 
+				LengthOf(GetFieldValue(14)) == 0 && LengthOf(GetFieldValue(15)) == 0 && LengthOf(GetFieldValue(21)) == 0;
 		} // L private bool IsBillingAddressEmpty()
 		
 		private int ProcessCyberSource()
@@ -1901,81 +1901,81 @@ namespace PaymentGateway
 			
 			if (TransactionType() == 2)
 			{
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(29), GetFieldValue(29));
-				u("voidService_run", GetBooleanValue(true));
-				u("voidService_debitRequestID", GetFieldValue(30));
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(29), GetFieldValue(29));
+				AddFormField("voidService_run", GetBooleanValue(true));
+				AddFormField("voidService_debitRequestID", GetFieldValue(30));
 			}
 			else
 			{
 				AddRequestFields(false);
-				if (x(GetFieldValue(11)) > 0)
+				if (LengthOf(GetFieldValue(11)) > 0)
 				{
-					u(bankAccount.GetClass() == 1 ? "billTo_companyTaxID" : "customer_ssn", GetFieldValue(11));
+					AddFormField(bankAccount.GetAccountClass() == 1 ? "billTo_companyTaxID" : "customer_ssn", GetFieldValue(11));
 				}
-				if (bankAccount.GetClass() == 0)
+				if (bankAccount.GetAccountClass() == 0)
 				{
-					if (bankAccount.GetType() == 1)
+					if (bankAccount.GetAccountType() == 1)
 					{
-						u("check_accountType", "S");
+						AddFormField("check_accountType", "S");
 					}
 					else
 					{
-						u("check_accountType", "C");
+						AddFormField("check_accountType", "C");
 					}
 				}
 				else
-				if (bankAccount.GetType() == 0)
+				if (bankAccount.GetAccountType() == 0)
 				{
-					u("check_accountType", "X");
+					AddFormField("check_accountType", "X");
 				}
 				else
 					throw new CodedException(593, "Business Savings accounts are not supported by this gateway.");
 				if (TransactionType() == 0)
 				{
-					u("ecDebitService_run", GetBooleanValue(true));
+					AddFormField("ecDebitService_run", GetBooleanValue(true));
 				}
 				else
 				{
-					u("ecCreditService_run", GetBooleanValue(true));
-					u("ecCreditService_debitRequestID", GetFieldValue(30));
+					AddFormField("ecCreditService_run", GetBooleanValue(true));
+					AddFormField("ecCreditService_debitRequestID", GetFieldValue(30));
 				}
 			}
 			
 			request = new TextBuffer();
-			request.E("<?xml version=\"1.0\" encoding=\"UTF-8\"?>\n");
-			request.E("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\n");
-			request.E("  <soap:Header>\n");
-			request.E("    <wsse:Security mustUnderstand=\"1\" xmlns:wsse=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd\">\n");
-			request.E("");
-			Encoder.s(request,"wsse:Username", GetSecretKey());
-			request.E("        <wsse:Password Type=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-username-token-profile-1.0#PasswordText\">");
-			request.E(GetTerminalCode());
-			request.E("</wsse:Password>\n");
-			request.E("      </wsse:UsernameToken>\n");
-			request.E("    </wsse:Security>\n");
-			request.E("  </soap:Header>\n");
-			request.E("  <soap:Body Id=\"MsgBody\">\n");
-			request.E("    <nvpRequest xmlns=\"urn:schemas-cybersource-com:transaction-data-1.28\">\n");
+			request.Append("<?xml version=\"1.0\" encoding=\"UTF-8\"?>\n");
+			request.Append("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\n");
+			request.Append("  <soap:Header>\n");
+			request.Append("    <wsse:Security mustUnderstand=\"1\" xmlns:wsse=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd\">\n");
+			request.Append("");
+			Encoder.WriteElement(request,"wsse:Username", GetMerchantLogin());
+			request.Append("        <wsse:Password Type=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-username-token-profile-1.0#PasswordText\">");
+			request.Append(GetMerchantPassword());
+			request.Append("</wsse:Password>\n");
+			request.Append("      </wsse:UsernameToken>\n");
+			request.Append("    </wsse:Security>\n");
+			request.Append("  </soap:Header>\n");
+			request.Append("  <soap:Body Id=\"MsgBody\">\n");
+			request.Append("    <nvpRequest xmlns=\"urn:schemas-cybersource-com:transaction-data-1.28\">\n");
 			i = 0;
-			while (i < base.M())
+			while (i < base.GetFormPartCount())
 			{
-				part = b(i);
-				request.E(part.GetDispositionName());
-				request.E("=");
+				part = GetFormPart(i);
+				request.Append(part.GetDispositionName());
+				request.Append("=");
 				if (CyberSourceXMLEscape())
-					request.tw(part.GetContentId());
+					request.AppendXmlEscaped(part.GetContentId());
 				else
-					request.E(part.GetContentId());
-				if (i < base.M() - 1)
+					request.Append(part.GetContentId());
+				if (i < base.GetFormPartCount() - 1)
 				{
-					request.E("\n");
+					request.Append("\n");
 				}
 				i++;
 			}
-			request.E("</nvpRequest>");
-			request.E("</soap:Body></soap:Envelope>");
-			xU(request.M());
+			request.Append("</nvpRequest>");
+			request.Append("</soap:Body></soap:Envelope>");
+			SetRequestBody(request.GetText());
 			try
 			{
 				PostRequest();
@@ -1986,7 +1986,7 @@ namespace PaymentGateway
 				throw ex;
 			}
 			ParseResponse(response.GetData());
-			SetCyberSourceReasonText(response.RoutingNumber.W());
+			SetCyberSourceReasonText(response.Text.ToInt());
 			return result;
 		} // L private int ProcessCyberSource()
 		
@@ -1994,87 +1994,87 @@ namespace PaymentGateway
 		{
 			TextBuffer text = new TextBuffer();
 			
-			text.p(reasonCode);
+			text.Append(reasonCode);
 			if (reasonCode != 0)
 			{
-				text.E(": ");
+				text.Append(": ");
 				switch (reasonCode)
 				{
 					case 100:
-						text.E("Successful transaction."); break;
+						text.Append("Successful transaction."); break;
 					case 101:
-						text.E("The request is missing one or more required fields."); break;
+						text.Append("The request is missing one or more required fields."); break;
 					case 102:
-						text.E("One or more fields in the request contains invalid data."); break;
+						text.Append("One or more fields in the request contains invalid data."); break;
 					case 150:
-						text.E("Error - General system failure."); break;
+						text.Append("Error - General system failure."); break;
 					case 151:
-						text.E("Error - The request was received but there was a server timeout. This error does not include timeouts between the client and the server."); break;
+						text.Append("Error - The request was received but there was a server timeout. This error does not include timeouts between the client and the server."); break;
 					case 152:
-						text.E("Error - The request was received, but a service did not finish running in time."); break;
+						text.Append("Error - The request was received, but a service did not finish running in time."); break;
 					case 200:
-						text.E("The authorization request was approved by the issuing bank but declined by CyberSource because it did not pass the Address Verification Service (AVS) check."); break;
+						text.Append("The authorization request was approved by the issuing bank but declined by CyberSource because it did not pass the Address Verification Service (AVS) check."); break;
 					case 201:
-						text.E("The issuing bank has questions about the request. You do not receive an authorization code programmatically, but you might receive one verbally by calling the processor."); break;
+						text.Append("The issuing bank has questions about the request. You do not receive an authorization code programmatically, but you might receive one verbally by calling the processor."); break;
 					case 202:
-						text.E("Expired card. You might also receive this if the expiration date you provided does not match the date the issuing bank has on file."); break;
+						text.Append("Expired card. You might also receive this if the expiration date you provided does not match the date the issuing bank has on file."); break;
 					case 203:
-						text.E("General decline of the card. No other information provided by the issuing bank."); break;
+						text.Append("General decline of the card. No other information provided by the issuing bank."); break;
 					case 204:
-						text.E("Insufficient funds in the account."); break;
+						text.Append("Insufficient funds in the account."); break;
 					case 205:
-						text.E("Stolen or lost card."); break;
+						text.Append("Stolen or lost card."); break;
 					case 207:
-						text.E("Issuing bank unavailable."); break;
+						text.Append("Issuing bank unavailable."); break;
 					case 208:
-						text.E("Inactive card or card not authorized for card-not-present transactions."); break;
+						text.Append("Inactive card or card not authorized for card-not-present transactions."); break;
 					case 209:
-						text.E("American Express Card Identification Digits (CID) did not match."); break;
+						text.Append("American Express Card Identification Digits (CID) did not match."); break;
 					case 210:
-						text.E("The card has reached the credit limit."); break;
+						text.Append("The card has reached the credit limit."); break;
 					case 211:
-						text.E("Invalid card verification number."); break;
+						text.Append("Invalid card verification number."); break;
 					case 221:
-						text.E("The customer matched an entry on the processor's negative file."); break;
+						text.Append("The customer matched an entry on the processor's negative file."); break;
 					case 230:
-						text.E("The authorization request was approved by the issuing bank but declined by CyberSource because it did not pass the card verification (CV) check."); break;
+						text.Append("The authorization request was approved by the issuing bank but declined by CyberSource because it did not pass the card verification (CV) check."); break;
 					case 231:
-						text.E("Invalid account number."); break;
+						text.Append("Invalid account number."); break;
 					case 232:
-						text.E("The card type is not accepted by the payment processor."); break;
+						text.Append("The card type is not accepted by the payment processor."); break;
 					case 233:
-						text.E("General decline by the processor."); break;
+						text.Append("General decline by the processor."); break;
 					case 234:
-						text.E("There is a problem with your CyberSource merchant configuration."); break;
+						text.Append("There is a problem with your CyberSource merchant configuration."); break;
 					case 235:
-						text.E("The requested amount exceeds the originally authorized amount. Occurs, for example, if you try to capture an amount larger than the original authorization amount."); break;
+						text.Append("The requested amount exceeds the originally authorized amount. Occurs, for example, if you try to capture an amount larger than the original authorization amount."); break;
 					case 236:
-						text.E("Processor failure."); break;
+						text.Append("Processor failure."); break;
 					case 237:
-						text.E("The authorization has already been reversed."); break;
+						text.Append("The authorization has already been reversed."); break;
 					case 238:
-						text.E("The authorization has already been captured."); break;
+						text.Append("The authorization has already been captured."); break;
 					case 239:
-						text.E("The requested transaction amount must match the previous transaction amount."); break;
+						text.Append("The requested transaction amount must match the previous transaction amount."); break;
 					case 240:
-						text.E("The card type sent is invalid or does not correlate with the credit card number."); break;
+						text.Append("The card type sent is invalid or does not correlate with the credit card number."); break;
 					case 241:
-						text.E("The request ID is invalid."); break;
+						text.Append("The request ID is invalid."); break;
 					case 242:
-						text.E("You requested a capture, but there is no corresponding, unused authorization record. Occurs if there was not a previously successful authorization request or if the previously successful authorization has already been used by another capture request."); break;
+						text.Append("You requested a capture, but there is no corresponding, unused authorization record. Occurs if there was not a previously successful authorization request or if the previously successful authorization has already been used by another capture request."); break;
 					case 243:
-						text.E("The transaction has already been settled or reversed."); break;
+						text.Append("The transaction has already been settled or reversed."); break;
 					case 246:
-						text.E("The capture or credit is not voidable because the capture or credit information has already been submitted to your processor. Or, you requested a void for a type of transaction that cannot be voided."); break;
+						text.Append("The capture or credit is not voidable because the capture or credit information has already been submitted to your processor. Or, you requested a void for a type of transaction that cannot be voided."); break;
 					case 247:
-						text.E("You requested a credit for a capture that was previously voided."); break;
+						text.Append("You requested a credit for a capture that was previously voided."); break;
 					case 250:
-						text.E("Error - The request was received, but there was a timeout at the payment processor."); break;
+						text.Append("Error - The request was received, but there was a timeout at the payment processor."); break;
 					default:
-						text.E("Unknown Reason Code."); break;
+						text.Append("Unknown Reason Code."); break;
 				}
 			}
-			response.SetRoutingNumber(text.N());
+			response.SetText(text.GetText());
 			return 0;
 		} // L private int SetCyberSourceReasonText(int reasonCode)
 		
@@ -2082,17 +2082,17 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			
-			u("PaymentType", "Check");
+			AddFormField("PaymentType", "Check");
 			AddRequestFields(false);
 			TextBuffer text = new TextBuffer();
-			text.w(GetFieldValue(4));
-			text.E(" ");
-			text.E(GetFieldValue(5));
-			u("NCNAccountType", text.N());
-			text.s();
-			text.w(GetFieldValue(31));
-			text.E(GetFieldValue(25));
-			u("NCNTran", text.N());
+			text.Set(GetFieldValue(4));
+			text.Append(" ");
+			text.Append(GetFieldValue(5));
+			AddFormField("NCNAccountType", text.GetText());
+			text.Clear();
+			text.Set(GetFieldValue(31));
+			text.Append(GetFieldValue(25));
+			AddFormField("NCNTran", text.GetText());
 			SubmitRequest();
 			ParseDelimitedResponse(response.GetData(), ',', true);
 			if (FormKeys.GetCount() == 0 || FormKeys.GetLength(0) < 5)
@@ -2101,18 +2101,18 @@ namespace PaymentGateway
 			}
 			TextBuffer first = new TextBuffer();
 			
-			text.s();
-			text.w(FormKeys.GetItemText(0));
-			switch (text.ti(0))
+			text.Clear();
+			text.Set(FormKeys.GetItemText(0));
+			switch (text.CharAt(0))
 			{
 				case 'Y':
 					OnFieldParsed(0, "0");
-					first.w(FormKeys.GetItemText(0));
-					if (first.z(" ") > 0)
+					first.Set(FormKeys.GetItemText(0));
+					if (first.IndexOf(" ") > 0)
 					{
-						text.w(FormKeys.GetItemText(0));
-						text.a(FormKeys.GetLength(0) - 6, FormKeys.GetLength(0));
-						OnFieldParsed(2, text.N());
+						text.Set(FormKeys.GetItemText(0));
+						text.Slice(FormKeys.GetLength(0) - 6, FormKeys.GetLength(0));
+						OnFieldParsed(2, text.GetText());
 					}
 					break;
 				case 'N':
@@ -2122,30 +2122,30 @@ namespace PaymentGateway
 					OnFieldParsed(0, "2");
 					break;
 				default:
-					OnCharField(0, text.ti(0));
+					OnCharField(0, text.CharAt(0));
 					break;
 			} // switch (text.ti(0))
 			UpdateApproval();
-			text.w(FormKeys.GetItemText(0));
-			text.a(1, FormKeys.GetLength(0));
-			OnFieldParsed(1, text.N());
+			text.Set(FormKeys.GetItemText(0));
+			text.Slice(1, FormKeys.GetLength(0));
+			OnFieldParsed(1, text.GetText());
 			if (FormKeys.GetLength(1) > 5)
 			{
-				text.w(FormKeys.GetItemText(1));
-				OnCharField(5, text.ti(FormKeys.GetLength(1) - 2));
+				text.Set(FormKeys.GetItemText(1));
+				OnCharField(5, text.CharAt(FormKeys.GetLength(1) - 2));
 			}
 			if (FormKeys.GetLength(2) > 5)
 			{
-				text.w(FormKeys.GetItemText(2));
-				OnCharField(4, text.ti(FormKeys.GetLength(2) - 2));
+				text.Set(FormKeys.GetItemText(2));
+				OnCharField(4, text.CharAt(FormKeys.GetLength(2) - 2));
 			}
 			OnFieldParsed(6, FormKeys.GetItemText(3));
 			OnFieldParsed(3, FormKeys.GetItemText(4));
-			text.w(FormKeys.GetItemText(5));
-			if (text.z("=") > 0)
+			text.Set(FormKeys.GetItemText(5));
+			if (text.IndexOf("=") > 0)
 			{
-				text.s(text.z("=") + 1);
-				OnFieldParsed(7, text.N());
+				text.RemoveStart(text.IndexOf("=") + 1);
+				OnFieldParsed(7, text.GetText());
 			}
 			return result;
 		} // L private int ProcessNcn()
@@ -2157,78 +2157,78 @@ namespace PaymentGateway
 			TextBuffer request = new TextBuffer();
 			TextBuffer work = new TextBuffer();
 			
-			request.E("<order>\n");
-			request.E("  <merchantinfo>\n");
-			Encoder.V(request, GetFieldName(0), GetFieldValue(0), true);
-			request.E("\n  </merchantinfo>\n");
-			request.E("  <orderoptions>\n");
-			Encoder.V(request, GetFieldName(25), GetFieldValue(25), true);
-			Encoder.s(request, GetFieldName(33), GetFieldValue(33));
-			request.E("\n  </orderoptions>\n");
-			request.E("  <payment>\n");
-			Encoder.V(request, GetFieldName(26), GetFieldValue(26), true);
-			request.E("\n  </payment>\n");
-			request.E("  <telecheck>\n");
-			Encoder.V(request, GetFieldName(3), GetFieldValue(3), true);
-			Encoder.V(request, GetFieldName(2), GetFieldValue(2), true);
-			Encoder.s(request, GetFieldName(32), GetFieldValue(32));
-			Encoder.V(request, GetFieldName(6), GetFieldValue(6), true);
-			work.s();
-			work.w(base.FindResponseValue("bankstate"));
-			if (work.F() == 0)
-				work.w(GetFieldValue(9));
-			Encoder.V(request,"bankstate", work.N(), true);
-			Encoder.V(request, GetFieldName(8), GetFieldValue(8), true);
-			Encoder.V(request, GetFieldName(9), GetFieldValue(9), true);
-			work.s();
-			work.w(GetFieldValue(4));
-			work.E(GetFieldValue(5));
-			Encoder.V(request,"accounttype", work.N(), true);
-			Encoder.s(request, GetFieldName(11), GetFieldValue(11));
-			request.E("\n  </telecheck>\n");
-			request.E("  <billing>\n");
-			int addressNumber = ((ChannelState)this).H(billingAddress.GetAddress());
+			request.Append("<order>\n");
+			request.Append("  <merchantinfo>\n");
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0), true);
+			request.Append("\n  </merchantinfo>\n");
+			request.Append("  <orderoptions>\n");
+			Encoder.WriteElement(request, GetFieldName(25), GetFieldValue(25), true);
+			Encoder.WriteElement(request, GetFieldName(33), GetFieldValue(33));
+			request.Append("\n  </orderoptions>\n");
+			request.Append("  <payment>\n");
+			Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26), true);
+			request.Append("\n  </payment>\n");
+			request.Append("  <telecheck>\n");
+			Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3), true);
+			Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2), true);
+			Encoder.WriteElement(request, GetFieldName(32), GetFieldValue(32));
+			Encoder.WriteElement(request, GetFieldName(6), GetFieldValue(6), true);
+			work.Clear();
+			work.Set(base.FindExtraFieldValue("bankstate"));
+			if (work.GetLength() == 0)
+				work.Set(GetFieldValue(9));
+			Encoder.WriteElement(request,"bankstate", work.GetText(), true);
+			Encoder.WriteElement(request, GetFieldName(8), GetFieldValue(8), true);
+			Encoder.WriteElement(request, GetFieldName(9), GetFieldValue(9), true);
+			work.Clear();
+			work.Set(GetFieldValue(4));
+			work.Append(GetFieldValue(5));
+			Encoder.WriteElement(request,"accounttype", work.GetText(), true);
+			Encoder.WriteElement(request, GetFieldName(11), GetFieldValue(11));
+			request.Append("\n  </telecheck>\n");
+			request.Append("  <billing>\n");
+			int addressNumber = ((ChannelState)this).ParseNumber(billingAddress.GetAddress());
 			if (addressNumber != 0)
 			{
-				work.s();
-				work.p(addressNumber);
-				Encoder.s(request,"addrnum", work.N());
+				work.Clear();
+				work.Append(addressNumber);
+				Encoder.WriteElement(request,"addrnum", work.GetText());
 			}
-			Encoder.s(request, GetFieldName(20), GetFieldValue(20));
-			Encoder.s(request, GetFieldName(7), GetFieldValue(7));
-			Encoder.s(request, GetFieldName(12), GetFieldValue(12));
-			Encoder.s(request, GetFieldName(16), GetFieldValue(16));
-			Encoder.s(request, GetFieldName(17), GetFieldValue(17));
-			Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-			Encoder.s(request, GetFieldName(19), GetFieldValue(19));
-			Encoder.s(request, GetFieldName(21), GetFieldValue(21));
-			Encoder.s(request, GetFieldName(23), GetFieldValue(23));
-			Encoder.s(request, GetFieldName(24), GetFieldValue(24));
-			Encoder.s(request, GetFieldName(22), GetFieldValue(22));
-			Encoder.s(request, GetFieldName(13), GetFieldValue(13));
-			request.E("\n  </billing>\n");
-			request.E("  <transactiondetails>\n");
-			Encoder.s(request, GetFieldName(29), GetFieldValue(29));
-			Encoder.s(request,"transactionorigin", base.FindResponseValue("transactionorigin"));
-			request.E("\n  </transactiondetails>\n");
-			if (x(GetFieldValue(28)) > 0)
+			Encoder.WriteElement(request, GetFieldName(20), GetFieldValue(20));
+			Encoder.WriteElement(request, GetFieldName(7), GetFieldValue(7));
+			Encoder.WriteElement(request, GetFieldName(12), GetFieldValue(12));
+			Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
+			Encoder.WriteElement(request, GetFieldName(17), GetFieldValue(17));
+			Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+			Encoder.WriteElement(request, GetFieldName(19), GetFieldValue(19));
+			Encoder.WriteElement(request, GetFieldName(21), GetFieldValue(21));
+			Encoder.WriteElement(request, GetFieldName(23), GetFieldValue(23));
+			Encoder.WriteElement(request, GetFieldName(24), GetFieldValue(24));
+			Encoder.WriteElement(request, GetFieldName(22), GetFieldValue(22));
+			Encoder.WriteElement(request, GetFieldName(13), GetFieldValue(13));
+			request.Append("\n  </billing>\n");
+			request.Append("  <transactiondetails>\n");
+			Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29));
+			Encoder.WriteElement(request,"transactionorigin", base.FindExtraFieldValue("transactionorigin"));
+			request.Append("\n  </transactiondetails>\n");
+			if (LengthOf(GetFieldValue(28)) > 0)
 			{
-				request.E("  <notes>\n");
-				Encoder.s(request, GetFieldName(28), GetFieldValue(28));
-				request.E("\n  </notes>\n");
+				request.Append("  <notes>\n");
+				Encoder.WriteElement(request, GetFieldName(28), GetFieldValue(28));
+				request.Append("\n  </notes>\n");
 			}
-			request.E("</order>");
-			xA("application/url-encoded");
-			xU(request.M());
+			request.Append("</order>");
+			SetRequestContentType("application/url-encoded");
+			SetRequestBody(request.GetText());
 			
 			TextBuffer host = new TextBuffer();
 			int hostStart = 0;
 			int portSeparator = 0;
-			host.w(GetMerchantId());
-			hostStart = host.z("://");
+			host.Set(GetMerchantId());
+			hostStart = host.IndexOf("://");
 			hostStart = hostStart < 0 ? 0 : hostStart + 3;
-			host.s(hostStart);
-			portSeparator = host.tt(":");
+			host.RemoveStart(hostStart);
+			portSeparator = host.LastIndexOf(":");
 			int port = 0;
 			if (portSeparator == -1)
 			{
@@ -2236,45 +2236,45 @@ namespace PaymentGateway
 			}
 			else
 			{
-				work.s();
-				work.w(host.N());
-				work.s(portSeparator + 1);
-				port = work.W();
+				work.Clear();
+				work.Set(host.GetText());
+				work.RemoveStart(portSeparator + 1);
+				port = work.ToInt();
 			}
-			host.a(0, portSeparator == -1 ? host.F() : portSeparator);
+			host.Slice(0, portSeparator == -1 ? host.GetLength() : portSeparator);
 			((HttpRequestBase)this).i = 2;
 			zn = 1;
-			((ChannelBase)this).T(1);
-			Lh(ChannelState.O);
+			((ChannelBase)this).SetSslStartMode(1);
+			SetLineEnd(ChannelState.EmptyBytes);
 			
-			C(host.N(), port);
+			Connect(host.GetText(), port);
 			try
 			{
-				F(nL());
+				SendAll(GetPostData());
 			}
 			catch (CodedException ex)
 			{
-				LO(false);
+				Disconnect(false);
 				throw ex;
 			}
 			ReceiveAll();
 			
 			response.SetData(GetEncodedResponse());
 			
-			work.w("<root>");
-			work.E(response.GetData());
-			work.E("</root>");
-			ParseXmlFields(ResponseFields, work.N(), "/root/");
+			work.Set("<root>");
+			work.Append(response.GetData());
+			work.Append("</root>");
+			ParseXmlFields(ResponseFields, work.GetText(), "/root/");
 			UpdateApproval();
-			if (x(response.GetZipCode()) >= 4)
+			if (LengthOf(response.GetCvvResult()) >= 4)
 			{
-				work.w(response.GetZipCode());
-				work.a(3, 4);
-				response.SetZipCode(work.N());
+				work.Set(response.GetCvvResult());
+				work.Slice(3, 4);
+				response.SetCvvResult(work.GetText());
 			}
 			else
 			{
-				response.SetZipCode("");
+				response.SetCvvResult("");
 			}
 			return result;
 		} // L private int ProcessLinkPoint()
@@ -2285,81 +2285,81 @@ namespace PaymentGateway
 			TextBuffer request = new TextBuffer();
 			TextBuffer address = new TextBuffer();
 			
-			request.E("<?xml version=\"1.0\" encoding=\"utf-8\" ?>\r\n");
-			request.E("<soap:Envelope xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\r\n");
-			request.E("<soap:Body>\r\n");
-			request.E("<");
-			request.E(TransactionTypes.GetItemText(TransactionType()));
-			request.E(" xmlns=\"http://govconnect.com/epay\">\r\n");
-			request.E("<request>\r\n");
-			request.E("<Header>\r\n");
-			Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-			Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-			Encoder.s(request,"PaymentChannel", base.FindResponseValue("PaymentChannel"));
-			Encoder.s(request,"SourceIP", base.FindResponseValue("SourceIP"));
-			request.E("\r\n</Header>\r\n");
+			request.Append("<?xml version=\"1.0\" encoding=\"utf-8\" ?>\r\n");
+			request.Append("<soap:Envelope xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:xsd=\"http://www.w3.org/2001/XMLSchema\" xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\r\n");
+			request.Append("<soap:Body>\r\n");
+			request.Append("<");
+			request.Append(TransactionTypes.GetItemText(TransactionType()));
+			request.Append(" xmlns=\"http://govconnect.com/epay\">\r\n");
+			request.Append("<request>\r\n");
+			request.Append("<Header>\r\n");
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+			Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+			Encoder.WriteElement(request,"PaymentChannel", base.FindExtraFieldValue("PaymentChannel"));
+			Encoder.WriteElement(request,"SourceIP", base.FindExtraFieldValue("SourceIP"));
+			request.Append("\r\n</Header>\r\n");
 			switch (TransactionType())
 			{
 				case 0:
-					Encoder.s(request, GetFieldName(29), GetFieldValue(29));
-					Encoder.s(request, GetFieldName(13), GetFieldValue(13));
-					Encoder.V(request,"PaymentAmount", GetFieldValue(26), true);
-					Encoder.s(request,"ConvenienceFee", ConvenienceFee());
-					request.E("\r\n<PaymentInfo>\r\n");
-					if (bankAccount.GetClass() == 1 && b(base.FindResponseValue("PaymentMedium"), "eCheck") == 0)
-						Encoder.s(request,"PaymentMedium", "BusinessCheck");
+					Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29));
+					Encoder.WriteElement(request, GetFieldName(13), GetFieldValue(13));
+					Encoder.WriteElement(request,"PaymentAmount", GetFieldValue(26), true);
+					Encoder.WriteElement(request,"ConvenienceFee", ConvenienceFee());
+					request.Append("\r\n<PaymentInfo>\r\n");
+					if (bankAccount.GetAccountClass() == 1 && CompareOrdinal(base.FindExtraFieldValue("PaymentMedium"), "eCheck") == 0)
+						Encoder.WriteElement(request,"PaymentMedium", "BusinessCheck");
 					else
-						Encoder.s(request,"PaymentMedium", base.FindResponseValue("PaymentMedium"));
-					request.E("\r\n<PaymentInfoEFT>\r\n");
-					Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-					Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-					Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-					Encoder.s(request,"BankState", base.FindResponseValue("BankState"));
-					Encoder.s(request, GetFieldName(6), GetFieldValue(6));
-					Encoder.s(request, GetFieldName(8), GetFieldValue(8));
-					Encoder.s(request, GetFieldName(9), GetFieldValue(9));
-					if (bankAccount.GetClass() == 0)
+						Encoder.WriteElement(request,"PaymentMedium", base.FindExtraFieldValue("PaymentMedium"));
+					request.Append("\r\n<PaymentInfoEFT>\r\n");
+					Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+					Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+					Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+					Encoder.WriteElement(request,"BankState", base.FindExtraFieldValue("BankState"));
+					Encoder.WriteElement(request, GetFieldName(6), GetFieldValue(6));
+					Encoder.WriteElement(request, GetFieldName(8), GetFieldValue(8));
+					Encoder.WriteElement(request, GetFieldName(9), GetFieldValue(9));
+					if (bankAccount.GetAccountClass() == 0)
 					{
-						Encoder.s(request,"SSN", GetFieldValue(11));
+						Encoder.WriteElement(request,"SSN", GetFieldValue(11));
 					}
 					else
 					{
-						Encoder.s(request, GetFieldName(12), GetFieldValue(12));
-						Encoder.s(request,"FederalTaxID", GetFieldValue(11));
+						Encoder.WriteElement(request, GetFieldName(12), GetFieldValue(12));
+						Encoder.WriteElement(request,"FederalTaxID", GetFieldValue(11));
 					}
-					Encoder.s(request,"AuthorizationMedium", base.FindResponseValue("AuthorizationMedium"));
-					Encoder.s(request,"PreNoteStatus", base.FindResponseValue("PreNoteStatus"));
-					address.s();
-					Encoder.s(address, GetFieldName(14), GetFieldValue(14));
-					Encoder.s(address, GetFieldName(15), GetFieldValue(15));
-					Encoder.s(address, GetFieldName(23), GetFieldValue(23));
-					Encoder.s(address, GetFieldName(22), GetFieldValue(22));
-					Encoder.s(address, GetFieldName(16), GetFieldValue(16));
-					Encoder.s(address, GetFieldName(17), GetFieldValue(17));
-					Encoder.s(address, GetFieldName(18), GetFieldValue(18));
-					Encoder.s(address, GetFieldName(19), GetFieldValue(19));
-					Encoder.s(address, GetFieldName(20), GetFieldValue(20));
-					Encoder.s(address, GetFieldName(21), GetFieldValue(21));
-					Encoder.s(request,"AddressBilling", address.N());
-					request.E("\r\n</PaymentInfoEFT>\r\n");
-					request.E("</PaymentInfo>\r\n");
+					Encoder.WriteElement(request,"AuthorizationMedium", base.FindExtraFieldValue("AuthorizationMedium"));
+					Encoder.WriteElement(request,"PreNoteStatus", base.FindExtraFieldValue("PreNoteStatus"));
+					address.Clear();
+					Encoder.WriteElement(address, GetFieldName(14), GetFieldValue(14));
+					Encoder.WriteElement(address, GetFieldName(15), GetFieldValue(15));
+					Encoder.WriteElement(address, GetFieldName(23), GetFieldValue(23));
+					Encoder.WriteElement(address, GetFieldName(22), GetFieldValue(22));
+					Encoder.WriteElement(address, GetFieldName(16), GetFieldValue(16));
+					Encoder.WriteElement(address, GetFieldName(17), GetFieldValue(17));
+					Encoder.WriteElement(address, GetFieldName(18), GetFieldValue(18));
+					Encoder.WriteElement(address, GetFieldName(19), GetFieldValue(19));
+					Encoder.WriteElement(address, GetFieldName(20), GetFieldValue(20));
+					Encoder.WriteElement(address, GetFieldName(21), GetFieldValue(21));
+					Encoder.WriteElement(request,"AddressBilling", address.GetText());
+					request.Append("\r\n</PaymentInfoEFT>\r\n");
+					request.Append("</PaymentInfo>\r\n");
 					break;
 				case 1:
-					Encoder.s(request, GetFieldName(30), GetFieldValue(30));
-					Encoder.V(request,"RefundAmount", GetFieldValue(26), true);
-					Encoder.s(request,"ConvenienceFeeRefundAmount", ConvenienceFee());
+					Encoder.WriteElement(request, GetFieldName(30), GetFieldValue(30));
+					Encoder.WriteElement(request,"RefundAmount", GetFieldValue(26), true);
+					Encoder.WriteElement(request,"ConvenienceFeeRefundAmount", ConvenienceFee());
 					break;
 				default:
 					throw new CodedException(593, "Transaction Type not supported.");
 			} // switch (TransactionType())
-			request.E("</request>\r\n");
-			request.E("</");
-			request.E(TransactionTypes.GetItemText(TransactionType()));
-			request.E(">\r\n");
-			request.E("</soap:Body>\r\n");
-			request.E("</soap:Envelope>\r\n");
-			xA("text/xml; charset=utf-8");
-			xU(request.M());
+			request.Append("</request>\r\n");
+			request.Append("</");
+			request.Append(TransactionTypes.GetItemText(TransactionType()));
+			request.Append(">\r\n");
+			request.Append("</soap:Body>\r\n");
+			request.Append("</soap:Envelope>\r\n");
+			SetRequestContentType("text/xml; charset=utf-8");
+			SetRequestBody(request.GetText());
 			try
 			{
 				PostRequest();
@@ -2382,7 +2382,7 @@ namespace PaymentGateway
 			ParseXmlResponse(response.GetData());
 			if (TransactionType() == 2)
 			{
-				response.SetExpirationDate(TryGetProperty("/Envelope/Body/[1]/[1]/RefundAmount"));
+				response.SetApprovedAmount(TryGetProperty("/Envelope/Body/[1]/[1]/RefundAmount"));
 			}
 			return result;
 		} // L private int ProcessGovConnect()
@@ -2392,9 +2392,9 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer request = new TextBuffer();
 			
-			request.E("<?xml version=\"1.0\" encoding=\"UTF-8\"?>\n");
-			request.E("<TRANSACTION>\n");
-			request.E("  <FIELDS>\n");
+			request.Append("<?xml version=\"1.0\" encoding=\"UTF-8\"?>\n");
+			request.Append("<TRANSACTION>\n");
+			request.Append("  <FIELDS>\n");
 			AppendFieldElement(request, GetFieldName(0), GetFieldValue(0));
 			AppendFieldElement(request, GoEMerchantUseGatewayId() ? "gateway_id" : GetFieldName(1), GetFieldValue(1));
 			AppendFieldElement(request, GetFieldName(25), GetFieldValue(25));
@@ -2416,15 +2416,15 @@ namespace PaymentGateway
 			AppendFieldElement(request, GetFieldName(23), GetFieldValue(23));
 			AppendFieldElement(request, GetFieldName(13), GetFieldValue(13));
 			int i = 0;
-			while (i < GetResponseCount())
+			while (i < GetExtraFieldCount())
 			{
-				AppendFieldElement(request, ((PaymentMessage)this).GetResponseKey(i), GetResponseValue(i));
+				AppendFieldElement(request, GetExtraFieldName(i), GetExtraFieldValue(i));
 				i++;
 			}
-			request.E("  </FIELDS>\n");
-			request.E("</TRANSACTION>");
-			xA("text/xml");
-			xU(request.M());
+			request.Append("  </FIELDS>\n");
+			request.Append("</TRANSACTION>");
+			SetRequestContentType("text/xml");
+			SetRequestBody(request.GetText());
 			PostRequest();
 			
 			
@@ -2441,21 +2441,21 @@ namespace PaymentGateway
 				{
 					TextBuffer path = new TextBuffer();
 					
-					path.w("/RESPONSE/FIELDS/[");
-					path.p(i);
-					path.E("]");
-					parser.ValidatePath(path.N());
-					fields.E(parser.GetAttributeValue(0));
-					fields.E("=");
-					fields.E(parser.GetCurrentValue());
-					fields.E("\n");
+					path.Set("/RESPONSE/FIELDS/[");
+					path.Append(i);
+					path.Append("]");
+					parser.ValidatePath(path.GetText());
+					fields.Append(parser.GetAttributeValue(0));
+					fields.Append("=");
+					fields.Append(parser.GetCurrentValue());
+					fields.Append("\n");
 				}
 			}
 			catch (CodedException )
 			{
 				throw new CodedException(513, "Unable to parse response: Invalid XML");
 			}
-			ParseResponse(fields.N());
+			ParseResponse(fields.GetText());
 			UpdateApproval();
 			return result;
 		} // L private int ProcessGoEMerchant()
@@ -2465,26 +2465,26 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer element = new TextBuffer();
 			
-			element.E("<FIELD KEY=\"");
-			element.E(key);
-			element.E("\">");
-			element.E(value);
-			element.E("</FIELD>\n");
-			target.E(element.N());
+			element.Append("<FIELD KEY=\"");
+			element.Append(key);
+			element.Append("\">");
+			element.Append(value);
+			element.Append("</FIELD>\n");
+			target.Append(element.GetText());
 			return result;
 		} // L private int AppendFieldElement(TextBuffer target, string key, string value)
 		
 		private int ProcessAchAccountTypeGateway()
 		{
 			int result = 0;
-			if (x(GetFieldValue(14)) == 0 && x(GetFieldValue(12)) == 0)
+			if (LengthOf(GetFieldValue(14)) == 0 && LengthOf(GetFieldValue(12)) == 0)
 				throw new CodedException(593, "You must set either the Customer's Name or the CompanyName.");
 			TextBuffer accountType = new TextBuffer();
 			
 			AddRequestFields(false);
-			accountType.E(GetFieldValue(4));
-			accountType.E(GetFieldValue(5));
-			u("x_ach_account_type", accountType.N());
+			accountType.Append(GetFieldValue(4));
+			accountType.Append(GetFieldValue(5));
+			AddFormField("x_ach_account_type", accountType.GetText());
 			SubmitRequest();
 			ParseXmlResponse(response.GetData());
 			return result;
@@ -2495,75 +2495,75 @@ namespace PaymentGateway
 			int result = 0;
 			if (TransactionType() == 1 && PaymentType() != 1 && PaymentType() != 3)
 				throw new CodedException(593, "PaymentType must be set to 'CCD' or 'PPD' when performing a credit.");
-			if (PaymentType() == 1 && bankAccount.GetClass() != 0)
+			if (PaymentType() == 1 && bankAccount.GetAccountClass() != 0)
 				throw new CodedException(593, "Bank AccountClass must be set to 'Personal' when the 'PPD' PaymentType is specified.");
-			if (PaymentType() == 3 && bankAccount.GetClass() != 1)
+			if (PaymentType() == 3 && bankAccount.GetAccountClass() != 1)
 				throw new CodedException(593, "Bank AccountClass must be set to 'Business' when the 'CCD' PaymentType is specified.");
 			
 			TextBuffer request = new TextBuffer();
 			ValueList dateParts = new ValueList();
 			TextBuffer date = new TextBuffer();
 			
-			request.E("<soapenv:Envelope xmlns:soapenv=\"http://schemas.xmlsoap.org/soap/envelope/\" xmlns:ach=\"http://ach.services.web.jcx.com\">\n");
-			request.E(" <soapenv:Header/>\n");
-			request.E(" <soapenv:Body>\n");
-			request.E("   <ach:submitAchRequest>\n");
-			request.E("     <auth>\n");
-			Encoder.s(request,"authenticationType", "0");
-			Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-			Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-			Encoder.s(request,"storeId", HeartlandStoreId());
-			request.E("     </auth>\n");
-			request.E("     <achFullRequest>\n");
-			Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-			Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-			Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-			Encoder.s(request, GetFieldName(4), GetFieldValue(4));
-			Encoder.s(request, GetFieldName(31), GetFieldValue(31));
-			Encoder.s(request, GetFieldName(7), GetFieldValue(7));
-			Encoder.s(request, GetFieldName(12), GetFieldValue(12));
-			Encoder.s(request, GetFieldName(16), GetFieldValue(16));
-			Encoder.s(request, GetFieldName(17), GetFieldValue(17));
-			Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-			Encoder.s(request, GetFieldName(22), GetFieldValue(22));
-			Encoder.s(request, GetFieldName(23), GetFieldValue(23));
-			Encoder.s(request, GetFieldName(19), GetFieldValue(19));
-			Encoder.s(request, GetFieldName(20), GetFieldValue(20));
-			Encoder.s(request, GetFieldName(25), GetFieldValue(25));
-			Encoder.s(request, GetFieldName(26), GetFieldValue(26));
-			Encoder.s(request, GetFieldName(29), GetFieldValue(29));
+			request.Append("<soapenv:Envelope xmlns:soapenv=\"http://schemas.xmlsoap.org/soap/envelope/\" xmlns:ach=\"http://ach.services.web.jcx.com\">\n");
+			request.Append(" <soapenv:Header/>\n");
+			request.Append(" <soapenv:Body>\n");
+			request.Append("   <ach:submitAchRequest>\n");
+			request.Append("     <auth>\n");
+			Encoder.WriteElement(request,"authenticationType", "0");
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+			Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+			Encoder.WriteElement(request,"storeId", HeartlandStoreId());
+			request.Append("     </auth>\n");
+			request.Append("     <achFullRequest>\n");
+			Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+			Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+			Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+			Encoder.WriteElement(request, GetFieldName(4), GetFieldValue(4));
+			Encoder.WriteElement(request, GetFieldName(31), GetFieldValue(31));
+			Encoder.WriteElement(request, GetFieldName(7), GetFieldValue(7));
+			Encoder.WriteElement(request, GetFieldName(12), GetFieldValue(12));
+			Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
+			Encoder.WriteElement(request, GetFieldName(17), GetFieldValue(17));
+			Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+			Encoder.WriteElement(request, GetFieldName(22), GetFieldValue(22));
+			Encoder.WriteElement(request, GetFieldName(23), GetFieldValue(23));
+			Encoder.WriteElement(request, GetFieldName(19), GetFieldValue(19));
+			Encoder.WriteElement(request, GetFieldName(20), GetFieldValue(20));
+			Encoder.WriteElement(request, GetFieldName(25), GetFieldValue(25));
+			Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26));
+			Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29));
 			WriteFixedFields(dateParts,true,true);
-			date.w(dateParts.GetItemText(1));
-			date.E("/");
-			date.E(dateParts.GetItemText(2));
-			date.E("/");
-			date.E(dateParts.GetItemText(0));
-			Encoder.s(request,"submit_date", date.N());
-			Encoder.s(request,"authorization_date_on_file", date.N());
+			date.Set(dateParts.GetItemText(1));
+			date.Append("/");
+			date.Append(dateParts.GetItemText(2));
+			date.Append("/");
+			date.Append(dateParts.GetItemText(0));
+			Encoder.WriteElement(request,"submit_date", date.GetText());
+			Encoder.WriteElement(request,"authorization_date_on_file", date.GetText());
 			int i = 0;
-			while (i < GetResponseCount())
+			while (i < GetExtraFieldCount())
 			{
-				Encoder.V(request, ((PaymentMessage)this).GetResponseKey(i), GetResponseValue(i), true);
+				Encoder.WriteElement(request, GetExtraFieldName(i), GetExtraFieldValue(i), true);
 				i++;
 			}
-			request.E("     </achFullRequest>\n");
-			request.E("   </ach:submitAchRequest>\n");
-			request.E(" </soapenv:Body>\n");
-			request.E("</soapenv:Envelope>\n");
-			xU(request.M());
-			xA("text/xml;charset=UTF-8");
+			request.Append("     </achFullRequest>\n");
+			request.Append("   </ach:submitAchRequest>\n");
+			request.Append(" </soapenv:Body>\n");
+			request.Append("</soapenv:Envelope>\n");
+			SetRequestBody(request.GetText());
+			SetRequestContentType("text/xml;charset=UTF-8");
 			TextBuffer headers = new TextBuffer();
-			headers.w("SOAPAction: \"submitAchRequest\"");
-			if (x(OtherHeaders()) > 0)
+			headers.Set("SOAPAction: \"submitAchRequest\"");
+			if (LengthOf(OtherHeaders()) > 0)
 			{
-				headers.E("\r\n");
-				headers.E(OtherHeaders());
+				headers.Append("\r\n");
+				headers.Append(OtherHeaders());
 			}
-			RI(headers.N());
+			SetExtraHeaders(headers.GetText());
 			PostRequest();
 			ParseXmlResponse(response.GetData());
 			
-			SetJcxResultText(((ChannelState)this).H(response.GetCardCode()));
+			SetJcxResultText(((ChannelState)this).ParseNumber(response.GetCode()));
 			return result;
 		} // L private int ProcessJcxAch()
 		
@@ -2573,26 +2573,26 @@ namespace PaymentGateway
 			switch (code)
 			{
 				case 0:
-					response.SetRoutingNumber("ACH OK."); break;
+					response.SetText("ACH OK."); break;
 				case 1:
-					response.SetRoutingNumber("Validation error."); break;
+					response.SetText("Validation error."); break;
 				case 4:
-					response.SetRoutingNumber("Data base error."); break;
+					response.SetText("Data base error."); break;
 				case 8:
-					response.SetRoutingNumber("System error."); break;
+					response.SetText("System error."); break;
 				case 16:
-					response.SetRoutingNumber("System error."); break;
+					response.SetText("System error."); break;
 				case 32:
-					response.SetRoutingNumber("Authentication error: wrong login/password."); break;
+					response.SetText("Authentication error: wrong login/password."); break;
 				case 128:
-					response.SetRoutingNumber("Authentication error: Unknown store."); break;
+					response.SetText("Authentication error: Unknown store."); break;
 				case 256:
-					response.SetRoutingNumber("Authentication error: wrong authentication type."); break;
+					response.SetText("Authentication error: wrong authentication type."); break;
 				default:
-					response.SetRoutingNumber("Unknown Reason Code."); break;
+					response.SetText("Unknown Reason Code."); break;
 			}
 			if (code != 0)
-				response.SetPin(response.GetRoutingNumber());
+				response.SetErrorText(response.GetText());
 			return result;
 		} // L private int SetJcxResultText(int code)
 		
@@ -2603,37 +2603,37 @@ namespace PaymentGateway
 			ValueList dateParts = new ValueList();
 			
 			AddRequestFields(false);
-			text.E(GetFieldValue(4));
-			text.E(GetFieldValue(5));
-			u("ec_account_type", text.N());
-			text.s();
+			text.Append(GetFieldValue(4));
+			text.Append(GetFieldValue(5));
+			AddFormField("ec_account_type", text.GetText());
+			text.Clear();
 			WriteFixedFields(dateParts,true,true);
-			text.E(dateParts.GetItemText(0));
-			text.E(dateParts.GetItemText(1));
-			text.E(dateParts.GetItemText(2));
-			text.E(dateParts.GetItemText(3));
-			text.E(dateParts.GetItemText(4));
-			text.E(dateParts.GetItemText(5));
-			u("ec_transaction_dt", text.N());
+			text.Append(dateParts.GetItemText(0));
+			text.Append(dateParts.GetItemText(1));
+			text.Append(dateParts.GetItemText(2));
+			text.Append(dateParts.GetItemText(3));
+			text.Append(dateParts.GetItemText(4));
+			text.Append(dateParts.GetItemText(5));
+			AddFormField("ec_transaction_dt", text.GetText());
 			SubmitRequest();
 			TextBuffer data = new TextBuffer();
-			data.w(response.GetData());
-			int start = data.z("<ECHOTYPE1>");
-			int end = data.z("</ECHOTYPE1>");
+			data.Set(response.GetData());
+			int start = data.IndexOf("<ECHOTYPE1>");
+			int end = data.IndexOf("</ECHOTYPE1>");
 			if (start != -1 && end != -1)
 			{
-				data.a(start + 11, end);
-				response.SetRoutingNumber(data.N());
+				data.Slice(start + 11, end);
+				response.SetText(data.GetText());
 			}
-			data.w(response.GetData());
-			start = data.z("<ECHOTYPE3>");
+			data.Set(response.GetData());
+			start = data.IndexOf("<ECHOTYPE3>");
 			if (start == -1)
 				return result;
-			end = data.z("</ECHOTYPE3>");
+			end = data.IndexOf("</ECHOTYPE3>");
 			if (end == -1)
 				return result;
-			data.a(start, end + 12);
-			ParseXmlResponse(data.N());
+			data.Slice(start, end + 12);
+			ParseXmlResponse(data.GetText());
 			return result;
 		} // L private int ProcessEcho()
 		
@@ -2643,7 +2643,7 @@ namespace PaymentGateway
 			AddRequestFields(false);
 			SubmitRequest();
 			ParseResponse(response.GetData());
-			if (x(response.GetCardNumber()) == 0)
+			if (LengthOf(response.GetApprovalCode()) == 0)
 			{
 				OnFieldParsed(0, "1");
 			}
@@ -2661,61 +2661,61 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer request;
 			int i, field;
-			if (x(InvoiceNumber()) == 0)
+			if (LengthOf(InvoiceNumber()) == 0)
 				throw new CodedException(593, "The Invoice property is required for this gateway.");
-			if (x(GetFieldValue(0)) == 0)
+			if (LengthOf(GetFieldValue(0)) == 0)
 				throw new CodedException(593, "You must set the MerchantLogin property (JetPay 'TerminalId') for the JetPay gateway.");
 			request = new TextBuffer();
-			request.E("<JetPay>");
+			request.Append("<JetPay>");
 			i = 0;
-			while (i < GetResponseCount())
+			while (i < GetExtraFieldCount())
 			{
-				Encoder.s(request, ((PaymentMessage)this).GetResponseKey(i), GetResponseValue(i));
+				Encoder.WriteElement(request, GetExtraFieldName(i), GetExtraFieldValue(i));
 				i++;
 			}
 			field = 0;
 			while (field < RequestFields.GetCount())
 			{
-				if (b(GetFieldName(field), "NULL") != 0 && b(GetFieldName(field), "FILLER") != 0)
+				if (CompareOrdinal(GetFieldName(field), "NULL") != 0 && CompareOrdinal(GetFieldName(field), "FILLER") != 0)
 				{
 					if (!((field >= 2 && field <= 5) || field == 32))
 					{
-						Encoder.s(request, GetFieldName(field), GetFieldValue(field));
+						Encoder.WriteElement(request, GetFieldName(field), GetFieldValue(field));
 					}
 				}
 				field++;
 			}
-			request.E("<ACH Type=\"");
-			if (bankAccount.GetClass() == 0)
+			request.Append("<ACH Type=\"");
+			if (bankAccount.GetAccountClass() == 0)
 			{
-				if (bankAccount.GetType() == 1)
+				if (bankAccount.GetAccountType() == 1)
 				{
-					request.E("SAVINGS\" ");
+					request.Append("SAVINGS\" ");
 				}
 				else
 				{
-					request.E("CHECKING\" ");
+					request.Append("CHECKING\" ");
 				}
 			}
 			else
-			if (bankAccount.GetType() == 0)
+			if (bankAccount.GetAccountType() == 0)
 			{
-				request.E("BUSINESSCK\" ");
+				request.Append("BUSINESSCK\" ");
 			}
 			else
 			{
 				throw new CodedException(593, "Business Savings accounts are not supported by this gateway.");
 			}
-			request.E("SEC=\"");
-			request.E(GetFieldValue(31));
-			request.E("\">");
-			Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-			Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-			Encoder.s(request, GetFieldName(32), GetFieldValue(32));
-			request.E("</ACH>");
-			request.E("</JetPay>");
-			xA("text/xml; charset=\"utf-8\"");
-			xU(request.M());
+			request.Append("SEC=\"");
+			request.Append(GetFieldValue(31));
+			request.Append("\">");
+			Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+			Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+			Encoder.WriteElement(request, GetFieldName(32), GetFieldValue(32));
+			request.Append("</ACH>");
+			request.Append("</JetPay>");
+			SetRequestContentType("text/xml; charset=\"utf-8\"");
+			SetRequestBody(request.GetText());
 			PostRequest();
 			ParseXmlResponse(response.GetData());
 			return result;
@@ -2724,105 +2724,105 @@ namespace PaymentGateway
 		private int ProcessLitle()
 		{
 			int result = 0;
-			if (x(MerchantCode()) == 0)
+			if (LengthOf(MerchantCode()) == 0)
 				throw new CodedException(593, "This gateway requires the MerchantCode config be set with the merchant id supplied to you by Litle.");
-			if (x(TransactionDescription()) == 0)
+			if (LengthOf(TransactionDescription()) == 0)
 				throw new CodedException(593, "This gateway requires the TransactionDesc property for all transactions.");
 			
 			ValueList dateParts = new ValueList();
 			TextBuffer date = new TextBuffer();
 			
 			WriteFixedFields(dateParts,true,true);
-			date.E(dateParts.GetItemText(0));
-			date.E("-");
-			date.E(dateParts.GetItemText(1));
-			date.E("-");
-			date.E(dateParts.GetItemText(2));
+			date.Append(dateParts.GetItemText(0));
+			date.Append("-");
+			date.Append(dateParts.GetItemText(1));
+			date.Append("-");
+			date.Append(dateParts.GetItemText(2));
 			
 			
 			TextBuffer request = new TextBuffer();
 			
-			request.E("<litleOnlineRequest version=\"8.13\" xmlns=\"http://www.litle.com/schema\" merchantId=\"");
-			request.E(MerchantCode());
-			request.E("\">\r\n");
-			request.E("<authentication>\r\n");
-			Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-			Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-			request.E("\r\n</authentication>\r\n");
-			request.E("<");
-			request.E(TransactionTypes.GetItemText(TransactionType()));
-			if (x(GetFieldValue(27)) > 0)
+			request.Append("<litleOnlineRequest version=\"8.13\" xmlns=\"http://www.litle.com/schema\" merchantId=\"");
+			request.Append(MerchantCode());
+			request.Append("\">\r\n");
+			request.Append("<authentication>\r\n");
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+			Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+			request.Append("\r\n</authentication>\r\n");
+			request.Append("<");
+			request.Append(TransactionTypes.GetItemText(TransactionType()));
+			if (LengthOf(GetFieldValue(27)) > 0)
 			{
-				request.E(" id=\"");
-				request.E(GetFieldValue(27));
-				request.E("\"");
+				request.Append(" id=\"");
+				request.Append(GetFieldValue(27));
+				request.Append("\"");
 			}
-			if (x(GetFieldValue(28)) > 0)
+			if (LengthOf(GetFieldValue(28)) > 0)
 			{
-				request.E(" reportGroup=\"");
-				request.E(GetFieldValue(28));
-				request.E("\"");
+				request.Append(" reportGroup=\"");
+				request.Append(GetFieldValue(28));
+				request.Append("\"");
 			}
-			if (x(GetFieldValue(13)) > 0)
+			if (LengthOf(GetFieldValue(13)) > 0)
 			{
-				request.E(" customerId=\"");
-				request.E(GetFieldValue(13));
-				request.E("\"");
+				request.Append(" customerId=\"");
+				request.Append(GetFieldValue(13));
+				request.Append("\"");
 			}
-			request.E(">\r\n  ");
+			request.Append(">\r\n  ");
 			switch (TransactionType())
 			{
 				case 0:
-					if (x(GetFieldValue(29)) == 0)
+					if (LengthOf(GetFieldValue(29)) == 0)
 						throw new CodedException(593, "Litle requires the InvoiceNumber property for this type of transaction.");
-					Encoder.s(request, GetFieldName(29), GetFieldValue(29));
-					Encoder.s(request, GetFieldName(26), GetFieldValue(26));
-					Encoder.s(request,"orderSource", base.FindResponseValue("orderSource"));
-					request.E("\r\n");
-					request.E("<billToAddress>\r\n");
-					Encoder.s(request, GetFieldName(7), GetFieldValue(7));
-					Encoder.s(request, GetFieldName(14), GetFieldValue(14));
-					Encoder.s(request, GetFieldName(15), GetFieldValue(15));
-					Encoder.s(request, GetFieldName(16), GetFieldValue(16));
-					Encoder.s(request, GetFieldName(17), GetFieldValue(17));
-					Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-					Encoder.s(request, GetFieldName(19), GetFieldValue(19));
-					Encoder.s(request, GetFieldName(20), GetFieldValue(20));
-					Encoder.s(request, GetFieldName(21), GetFieldValue(21));
-					Encoder.s(request, GetFieldName(22), GetFieldValue(22));
-					Encoder.s(request, GetFieldName(23), GetFieldValue(23));
-					request.E("\r\n</billToAddress>\r\n");
-					request.E("<echeck>\r\n");
-					if (bankAccount.GetClass() == 1)
+					Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29));
+					Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26));
+					Encoder.WriteElement(request,"orderSource", base.FindExtraFieldValue("orderSource"));
+					request.Append("\r\n");
+					request.Append("<billToAddress>\r\n");
+					Encoder.WriteElement(request, GetFieldName(7), GetFieldValue(7));
+					Encoder.WriteElement(request, GetFieldName(14), GetFieldValue(14));
+					Encoder.WriteElement(request, GetFieldName(15), GetFieldValue(15));
+					Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
+					Encoder.WriteElement(request, GetFieldName(17), GetFieldValue(17));
+					Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+					Encoder.WriteElement(request, GetFieldName(19), GetFieldValue(19));
+					Encoder.WriteElement(request, GetFieldName(20), GetFieldValue(20));
+					Encoder.WriteElement(request, GetFieldName(21), GetFieldValue(21));
+					Encoder.WriteElement(request, GetFieldName(22), GetFieldValue(22));
+					Encoder.WriteElement(request, GetFieldName(23), GetFieldValue(23));
+					request.Append("\r\n</billToAddress>\r\n");
+					request.Append("<echeck>\r\n");
+					if (bankAccount.GetAccountClass() == 1)
 					{
-						Encoder.s(request,"accType", bankAccount.GetType() == 1 ? "Corp Savings" : "Corporate");
+						Encoder.WriteElement(request,"accType", bankAccount.GetAccountType() == 1 ? "Corp Savings" : "Corporate");
 					}
 					else
 					{
-						Encoder.s(request,"accType", bankAccount.GetType() == 1 ? "Savings" : "Checking");
+						Encoder.WriteElement(request,"accType", bankAccount.GetAccountType() == 1 ? "Savings" : "Checking");
 					}
-					Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-					Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-					Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-					Encoder.s(request, GetFieldName(32), GetFieldValue(32));
-					request.E("\r\n</echeck>");
+					Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+					Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+					Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+					Encoder.WriteElement(request, GetFieldName(32), GetFieldValue(32));
+					request.Append("\r\n</echeck>");
 					break;
 				case 1:
-					Encoder.s(request, GetFieldName(30), GetFieldValue(30));
-					Encoder.s(request, GetFieldName(26), GetFieldValue(26));
+					Encoder.WriteElement(request, GetFieldName(30), GetFieldValue(30));
+					Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26));
 					break;
 				case 2:
-					Encoder.s(request, GetFieldName(30), GetFieldValue(30));
+					Encoder.WriteElement(request, GetFieldName(30), GetFieldValue(30));
 					break;
 				default:
 					throw new CodedException(511, "Invalid transaction type for this Gateway. Please see help file.");
 			} // switch (TransactionType())
-			request.E("\r\n</");
-			request.E(TransactionTypes.GetItemText(TransactionType()));
-			request.E(">\r\n");
-			request.E("</litleOnlineRequest>");
-			xA("text/xml; charset=utf-8");
-			xU(request.M());
+			request.Append("\r\n</");
+			request.Append(TransactionTypes.GetItemText(TransactionType()));
+			request.Append(">\r\n");
+			request.Append("</litleOnlineRequest>");
+			SetRequestContentType("text/xml; charset=utf-8");
+			SetRequestBody(request.GetText());
 			PostRequest();
 			ParseXmlResponse(response.GetData());
 			return result;
@@ -2831,15 +2831,15 @@ namespace PaymentGateway
 		private int ProcessNetbanx()
 		{
 			int result = 0;
-			if (x(NetbanxAccountNumber()) == 0)
+			if (LengthOf(NetbanxAccountNumber()) == 0)
 				throw new CodedException(511, "Netbanx requires the NetBanxAccountNumber configuration setting to be specified.");
-			if (x(GetFieldValue(0)) == 0)
+			if (LengthOf(GetFieldValue(0)) == 0)
 				throw new CodedException(511, "Netbanx requires the MerchantLogin property to be specified.");
-			if (x(GetFieldValue(1)) == 0)
+			if (LengthOf(GetFieldValue(1)) == 0)
 				throw new CodedException(511, "Netbanx requires the MerchantPassword property to be specified.");
-			if (x(GetFieldValue(6)) == 0)
+			if (LengthOf(GetFieldValue(6)) == 0)
 				throw new CodedException(511, "Netbanx requires the BankName property to be specified.");
-			if (x(GetFieldValue(32)) == 0)
+			if (LengthOf(GetFieldValue(32)) == 0)
 				throw new CodedException(511, "Netbanx requires the CheckNumber property to be specified.");
 			if (TransactionType() == 1 && PaymentType() == 0)
 				SetPaymentType(1);
@@ -2847,50 +2847,50 @@ namespace PaymentGateway
 			TextBuffer request = new TextBuffer();
 			TextBuffer accountType = new TextBuffer();
 			
-			request.E("txnMode=");
-			request.E(GetFieldValue(25));
-			request.E("&txnRequest=");
-			request.E("<ddCheckRequestV1 xmlns=\"http://www.optimalpayments.com/directdebit/xmlschema/v1\">");
-			request.E("<merchantAccount>");
-			Encoder.s(request,"accountNum", NetbanxAccountNumber());
-			Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-			Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-			request.E("</merchantAccount>");
-			Encoder.s(request, GetFieldName(29), GetFieldValue(29));
-			Encoder.s(request, GetFieldName(26), GetFieldValue(26));
-			accountType.E(GetFieldValue(4));
-			accountType.E(GetFieldValue(5));
-			request.E("<check>");
-			Encoder.s(request,"accountType", accountType.N());
-			Encoder.s(request, GetFieldName(6), GetFieldValue(6));
-			Encoder.s(request, GetFieldName(32), GetFieldValue(32));
-			Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-			Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-			request.E("</check>");
-			request.E("<billingDetails>");
-			Encoder.s(request, GetFieldName(31), GetFieldValue(31));
-			Encoder.s(request, GetFieldName(14), GetFieldValue(14));
-			Encoder.s(request, GetFieldName(15), GetFieldValue(15));
-			Encoder.s(request, GetFieldName(12), GetFieldValue(12));
-			Encoder.s(request, GetFieldName(16), GetFieldValue(16));
-			Encoder.s(request, GetFieldName(17), GetFieldValue(17));
-			Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-			Encoder.s(request, GetFieldName(19), GetFieldValue(19));
-			Encoder.s(request, GetFieldName(21), GetFieldValue(21));
-			Encoder.s(request, GetFieldName(20), GetFieldValue(20));
-			Encoder.s(request, GetFieldName(23), GetFieldValue(23));
-			Encoder.s(request, GetFieldName(22), GetFieldValue(22));
-			request.E("</billingDetails>");
-			if (x(GetFieldValue(8)) > 0)
+			request.Append("txnMode=");
+			request.Append(GetFieldValue(25));
+			request.Append("&txnRequest=");
+			request.Append("<ddCheckRequestV1 xmlns=\"http://www.optimalpayments.com/directdebit/xmlschema/v1\">");
+			request.Append("<merchantAccount>");
+			Encoder.WriteElement(request,"accountNum", NetbanxAccountNumber());
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+			Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+			request.Append("</merchantAccount>");
+			Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29));
+			Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26));
+			accountType.Append(GetFieldValue(4));
+			accountType.Append(GetFieldValue(5));
+			request.Append("<check>");
+			Encoder.WriteElement(request,"accountType", accountType.GetText());
+			Encoder.WriteElement(request, GetFieldName(6), GetFieldValue(6));
+			Encoder.WriteElement(request, GetFieldName(32), GetFieldValue(32));
+			Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+			Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+			request.Append("</check>");
+			request.Append("<billingDetails>");
+			Encoder.WriteElement(request, GetFieldName(31), GetFieldValue(31));
+			Encoder.WriteElement(request, GetFieldName(14), GetFieldValue(14));
+			Encoder.WriteElement(request, GetFieldName(15), GetFieldValue(15));
+			Encoder.WriteElement(request, GetFieldName(12), GetFieldValue(12));
+			Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
+			Encoder.WriteElement(request, GetFieldName(17), GetFieldValue(17));
+			Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+			Encoder.WriteElement(request, GetFieldName(19), GetFieldValue(19));
+			Encoder.WriteElement(request, GetFieldName(21), GetFieldValue(21));
+			Encoder.WriteElement(request, GetFieldName(20), GetFieldValue(20));
+			Encoder.WriteElement(request, GetFieldName(23), GetFieldValue(23));
+			Encoder.WriteElement(request, GetFieldName(22), GetFieldValue(22));
+			request.Append("</billingDetails>");
+			if (LengthOf(GetFieldValue(8)) > 0)
 			{
-				request.E("<personalID>");
-				Encoder.s(request, GetFieldName(8), GetFieldValue(8));
-				Encoder.s(request,"idType", "DL");
-				Encoder.s(request, GetFieldName(9), GetFieldValue(9));
-				request.E("</personalID>");
+				request.Append("<personalID>");
+				Encoder.WriteElement(request, GetFieldName(8), GetFieldValue(8));
+				Encoder.WriteElement(request,"idType", "DL");
+				Encoder.WriteElement(request, GetFieldName(9), GetFieldValue(9));
+				request.Append("</personalID>");
 			}
-			request.E("</ddCheckRequestV1>");
-			xU(request.M());
+			request.Append("</ddCheckRequestV1>");
+			SetRequestBody(request.GetText());
 			PostRequest();
 			ParseXmlResponse(response.GetData());
 			return result;
@@ -2901,22 +2901,22 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer agent = new TextBuffer();
 			
-			agent.w(GetMerchantId());
-			agent.Q();
-			if (agent.z("version:") < 0)
+			agent.Set(GetMerchantId());
+			agent.ToLowerCase();
+			if (agent.IndexOf("version:") < 0)
 			{
-				agent.w(GetMerchantId());
-				agent.E("/Version:");
-				agent.E(NetBillingVersion());
-				((PaymentMessage)this).SetMerchantId(agent.N());
+				agent.Set(GetMerchantId());
+				agent.Append("/Version:");
+				agent.Append(NetBillingVersion());
+				SetMerchantId(agent.GetText());
 			}
 			TextBuffer account = new TextBuffer();
 			
-			u("pay_type", "K");
-			account.w(GetFieldValue(2));
-			account.E(":");
-			account.E(GetFieldValue(3));
-			u("account_number", account.N());
+			AddFormField("pay_type", "K");
+			account.Set(GetFieldValue(2));
+			account.Append(":");
+			account.Append(GetFieldValue(3));
+			AddFormField("account_number", account.GetText());
 			AddRequestFields(false);
 			SubmitRequest();
 			ParseResponse(response.GetData());
@@ -2927,7 +2927,7 @@ namespace PaymentGateway
 		private int ProcessPaymentCheck()
 		{
 			int result = 0;
-			u("payment","check");
+			AddFormField("payment","check");
 			AddRequestFields(false);
 			SubmitRequest();
 			ParseResponse(response.GetData());
@@ -2940,49 +2940,49 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer request = new TextBuffer();
 			
-			request.E("<?xml version=\"1.0\"?>"); 
-			request.E("<interface_driver>");
-			request.E("<trans_catalog>");
-			request.E("<transaction name=\"ach\">");
-			request.E("<inputs>");
+			request.Append("<?xml version=\"1.0\"?>"); 
+			request.Append("<interface_driver>");
+			request.Append("<trans_catalog>");
+			request.Append("<transaction name=\"ach\">");
+			request.Append("<inputs>");
 			if (TransactionType() == 1 || TransactionType() == 2)
 			{
-				Encoder.s(request, GetFieldName(25), GetFieldValue(25));
-				Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-				Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-				Encoder.s(request, GetFieldName(30), GetFieldValue(30));
+				Encoder.WriteElement(request, GetFieldName(25), GetFieldValue(25));
+				Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+				Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+				Encoder.WriteElement(request, GetFieldName(30), GetFieldValue(30));
 				if (TransactionType() == 1)
-					Encoder.s(request, GetFieldName(26), GetFieldValue(26));
+					Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26));
 			}
 			else
 			{
 				int field = 0;
 				while (field < RequestFields.GetCount())
 				{
-					if (field == 25 && x(MerchantPartnersProfileId()) > 0 && (TransactionType() == 0 || TransactionType() == 1))
+					if (field == 25 && LengthOf(MerchantPartnersProfileId()) > 0 && (TransactionType() == 0 || TransactionType() == 1))
 					{
-						Encoder.V(request, GetFieldName(field), (TransactionType() == 1 ? "13" : "8"), false);
-						Encoder.V(request, "userprofileid", MerchantPartnersProfileId(), false);
-						Encoder.V(request, "last4digits", MerchantPartnersLast4Digits(), false);
+						Encoder.WriteElement(request, GetFieldName(field), (TransactionType() == 1 ? "13" : "8"), false);
+						Encoder.WriteElement(request, "userprofileid", MerchantPartnersProfileId(), false);
+						Encoder.WriteElement(request, "last4digits", MerchantPartnersLast4Digits(), false);
 					}
 					else
 					{
-						Encoder.V(request, GetFieldName(field), GetFieldValue(field), false);
+						Encoder.WriteElement(request, GetFieldName(field), GetFieldValue(field), false);
 					}
 					field++;
 				}
 			}
 			int i = 0;
-			while (i < GetResponseCount())
+			while (i < GetExtraFieldCount())
 			{
-				Encoder.s(request, ((PaymentMessage)this).GetResponseKey(i), GetResponseValue(i));
+				Encoder.WriteElement(request, GetExtraFieldName(i), GetExtraFieldValue(i));
 				i++;
 			}
-			request.E("</inputs>");
-			request.E("</transaction>");
-			request.E("</trans_catalog>");
-			request.E("</interface_driver>");
-			xU(request.M());
+			request.Append("</inputs>");
+			request.Append("</transaction>");
+			request.Append("</trans_catalog>");
+			request.Append("</interface_driver>");
+			SetRequestBody(request.GetText());
 			PostRequest();
 			ParseXmlResponse(response.GetData());
 			return result;
@@ -2993,119 +2993,119 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer request = new TextBuffer();
 			
-			if (x(GetTerminalId()) == 0)
+			if (LengthOf(GetTerminalId()) == 0)
 				SetTerminalId("001");
-			request.E("<?xml version=\"1.0\" encoding=\"UTF-8\" ?>");
-			request.E("<Request>");
+			request.Append("<?xml version=\"1.0\" encoding=\"UTF-8\" ?>");
+			request.Append("<Request>");
 			if (TransactionType() == 1)
 			{
-				request.E("<NewOrder>");
-				Encoder.V(request,"OrbitalConnectionUsername", orbitalConnectionUsername.N(), false);
-				Encoder.V(request,"OrbitalConnectionPassword", orbitalConnectionPassword.N(), false);
-				Encoder.s(request,"IndustryType", base.FindResponseValue("IndustryType"));
-				Encoder.s(request, GetFieldName(25), GetFieldValue(25));
-				Encoder.V(request, GetFieldName(1), GetFieldValue(1), true);
-				Encoder.V(request, GetFieldName(0), GetFieldValue(0), true);
-				Encoder.V(request,"TerminalID", GetTerminalId(), true);
-				Encoder.V(request,"CardBrand", "EC", true);
-				Encoder.s(request,"CurrencyCode", x(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "840");
-				Encoder.V(request,"CurrencyExponent", GetCurrencyExponent(), true);
-				Encoder.V(request, GetFieldName(2), GetFieldValue(2), true);
-				Encoder.V(request, GetFieldName(3), GetFieldValue(3), true);
+				request.Append("<NewOrder>");
+				Encoder.WriteElement(request,"OrbitalConnectionUsername", orbitalConnectionUsername.GetText(), false);
+				Encoder.WriteElement(request,"OrbitalConnectionPassword", orbitalConnectionPassword.GetText(), false);
+				Encoder.WriteElement(request,"IndustryType", base.FindExtraFieldValue("IndustryType"));
+				Encoder.WriteElement(request, GetFieldName(25), GetFieldValue(25));
+				Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1), true);
+				Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0), true);
+				Encoder.WriteElement(request,"TerminalID", GetTerminalId(), true);
+				Encoder.WriteElement(request,"CardBrand", "EC", true);
+				Encoder.WriteElement(request,"CurrencyCode", LengthOf(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "840");
+				Encoder.WriteElement(request,"CurrencyExponent", GetCurrencyExponent(), true);
+				Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2), true);
+				Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3), true);
 				
-				if (bankAccount.GetClass() == 0)
+				if (bankAccount.GetAccountClass() == 0)
 				{
-					if (bankAccount.GetType() == 1)
+					if (bankAccount.GetAccountType() == 1)
 					{
-						Encoder.s(request,"BankAccountType", "S");
+						Encoder.WriteElement(request,"BankAccountType", "S");
 					}
 					else
 					{
-						Encoder.s(request,"BankAccountType", "C");
+						Encoder.WriteElement(request,"BankAccountType", "C");
 					}
 				}
 				else
-				if (bankAccount.GetType() == 0)
+				if (bankAccount.GetAccountType() == 0)
 				{
-					Encoder.s(request,"BankAccountType", "X");
+					Encoder.WriteElement(request,"BankAccountType", "X");
 				}
 				else
 					throw new CodedException(593, "Business Savings accounts are not supported by this gateway.");
-				Encoder.V(request,"BankPmtDelv", base.FindResponseValue("BankPmtDelv"), true);
-				Encoder.s(request,"CustomerProfileFromOrderInd", OrbitalCustomerProfileFromOrderInd());
-				Encoder.s(request, GetFieldName(13), GetFieldValue(13));
-				Encoder.s(request,"CustomerProfileOrderOverrideInd", OrbitalCustomerProfileOrderOverrideInd());
-				Encoder.V(request, GetFieldName(29), GetFieldValue(29), true);
-				Encoder.V(request, GetFieldName(26), GetFieldValue(26), true);
-				Encoder.s(request, GetFieldName(28), GetFieldValue(28));
-				Encoder.V(request, GetFieldName(30), GetFieldValue(30), true);
-				request.E("</NewOrder>");
+				Encoder.WriteElement(request,"BankPmtDelv", base.FindExtraFieldValue("BankPmtDelv"), true);
+				Encoder.WriteElement(request,"CustomerProfileFromOrderInd", OrbitalCustomerProfileFromOrderInd());
+				Encoder.WriteElement(request, GetFieldName(13), GetFieldValue(13));
+				Encoder.WriteElement(request,"CustomerProfileOrderOverrideInd", OrbitalCustomerProfileOrderOverrideInd());
+				Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29), true);
+				Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26), true);
+				Encoder.WriteElement(request, GetFieldName(28), GetFieldValue(28));
+				Encoder.WriteElement(request, GetFieldName(30), GetFieldValue(30), true);
+				request.Append("</NewOrder>");
 			}
 			else
 			{
-				request.E("<NewOrder>");
-				Encoder.V(request,"OrbitalConnectionUsername", orbitalConnectionUsername.N(), false);
-				Encoder.V(request,"OrbitalConnectionPassword", orbitalConnectionPassword.N(), false);
-				Encoder.s(request,"IndustryType", base.FindResponseValue("IndustryType"));
-				Encoder.s(request, GetFieldName(25), GetFieldValue(25));
-				Encoder.V(request, GetFieldName(1), GetFieldValue(1), true);
-				Encoder.V(request, GetFieldName(0), GetFieldValue(0), true);
-				Encoder.V(request,"TerminalID", GetTerminalId(), true);
-				Encoder.V(request,"CardBrand", "EC", true);
-				Encoder.s(request,"CurrencyCode", x(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "840");
-				Encoder.s(request,"CurrencyExponent", GetCurrencyExponent());
-				Encoder.V(request, GetFieldName(2), GetFieldValue(2), true);
-				Encoder.V(request, GetFieldName(3), GetFieldValue(3), true);
-				if (bankAccount.GetClass() == 0)
+				request.Append("<NewOrder>");
+				Encoder.WriteElement(request,"OrbitalConnectionUsername", orbitalConnectionUsername.GetText(), false);
+				Encoder.WriteElement(request,"OrbitalConnectionPassword", orbitalConnectionPassword.GetText(), false);
+				Encoder.WriteElement(request,"IndustryType", base.FindExtraFieldValue("IndustryType"));
+				Encoder.WriteElement(request, GetFieldName(25), GetFieldValue(25));
+				Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1), true);
+				Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0), true);
+				Encoder.WriteElement(request,"TerminalID", GetTerminalId(), true);
+				Encoder.WriteElement(request,"CardBrand", "EC", true);
+				Encoder.WriteElement(request,"CurrencyCode", LengthOf(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "840");
+				Encoder.WriteElement(request,"CurrencyExponent", GetCurrencyExponent());
+				Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2), true);
+				Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3), true);
+				if (bankAccount.GetAccountClass() == 0)
 				{
-					if (bankAccount.GetType() == 1)
+					if (bankAccount.GetAccountType() == 1)
 					{
-						Encoder.s(request,"BankAccountType", "S");
+						Encoder.WriteElement(request,"BankAccountType", "S");
 					}
 					else
 					{
-						Encoder.s(request,"BankAccountType", "C");
+						Encoder.WriteElement(request,"BankAccountType", "C");
 					}
 				}
 				else
-				if (bankAccount.GetType() == 0)
+				if (bankAccount.GetAccountType() == 0)
 				{
-					Encoder.s(request,"BankAccountType", "X");
+					Encoder.WriteElement(request,"BankAccountType", "X");
 				}
 				else
 					throw new CodedException(593, "Business Savings accounts are not supported by this gateway.");
-				Encoder.V(request,"BankPmtDelv", base.FindResponseValue("BankPmtDelv"), true);
-				Encoder.s(request, GetFieldName(20), GetFieldValue(20));
-				Encoder.s(request, GetFieldName(16), GetFieldValue(16));
-				Encoder.s(request, GetFieldName(17), GetFieldValue(17));
-				Encoder.s(request, GetFieldName(18), GetFieldValue(18));
-				Encoder.s(request, GetFieldName(19), GetFieldValue(19));
-				Encoder.s(request, GetFieldName(23), GetFieldValue(23));
-				Encoder.s(request, GetFieldName(7), GetFieldValue(7));
-				Encoder.s(request, GetFieldName(21), GetFieldValue(21));
-				Encoder.s(request,"CustomerProfileFromOrderInd", OrbitalCustomerProfileFromOrderInd());
-				Encoder.s(request, GetFieldName(13), GetFieldValue(13));
-				Encoder.s(request,"CustomerProfileOrderOverrideInd", OrbitalCustomerProfileOrderOverrideInd());
-				Encoder.V(request, GetFieldName(29), GetFieldValue(29), true);
-				Encoder.s(request, GetFieldName(26), GetFieldValue(26));
-				Encoder.s(request, GetFieldName(28), GetFieldValue(28));
-				request.E("</NewOrder>");
+				Encoder.WriteElement(request,"BankPmtDelv", base.FindExtraFieldValue("BankPmtDelv"), true);
+				Encoder.WriteElement(request, GetFieldName(20), GetFieldValue(20));
+				Encoder.WriteElement(request, GetFieldName(16), GetFieldValue(16));
+				Encoder.WriteElement(request, GetFieldName(17), GetFieldValue(17));
+				Encoder.WriteElement(request, GetFieldName(18), GetFieldValue(18));
+				Encoder.WriteElement(request, GetFieldName(19), GetFieldValue(19));
+				Encoder.WriteElement(request, GetFieldName(23), GetFieldValue(23));
+				Encoder.WriteElement(request, GetFieldName(7), GetFieldValue(7));
+				Encoder.WriteElement(request, GetFieldName(21), GetFieldValue(21));
+				Encoder.WriteElement(request,"CustomerProfileFromOrderInd", OrbitalCustomerProfileFromOrderInd());
+				Encoder.WriteElement(request, GetFieldName(13), GetFieldValue(13));
+				Encoder.WriteElement(request,"CustomerProfileOrderOverrideInd", OrbitalCustomerProfileOrderOverrideInd());
+				Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29), true);
+				Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26));
+				Encoder.WriteElement(request, GetFieldName(28), GetFieldValue(28));
+				request.Append("</NewOrder>");
 			}
-			request.E("</Request>");
+			request.Append("</Request>");
 			TextBuffer headers = new TextBuffer();
-			headers.E("Content-Transfer-Encoding: text\r\n");
-			headers.E("MIME-Version: 1.0\r\n");
-			headers.E("Request-Number: 1\r\n");
-			headers.E("Document-Type: Request\r\n");
-			headers.E("Interface-Version: IBiz E-Payment Integrator V6");
-			if (x(OtherHeaders()) > 0)
+			headers.Append("Content-Transfer-Encoding: text\r\n");
+			headers.Append("MIME-Version: 1.0\r\n");
+			headers.Append("Request-Number: 1\r\n");
+			headers.Append("Document-Type: Request\r\n");
+			headers.Append("Interface-Version: IBiz E-Payment Integrator V6");
+			if (LengthOf(OtherHeaders()) > 0)
 			{
-				headers.E("\r\n");
-				headers.E(OtherHeaders());
+				headers.Append("\r\n");
+				headers.Append(OtherHeaders());
 			}
-			RI(headers.N());
-			xA("application/PTI60");
-			xU(request.M());
+			SetExtraHeaders(headers.GetText());
+			SetRequestContentType("application/PTI60");
+			SetRequestBody(request.GetText());
 			try
 			{
 			PostRequest();
@@ -3121,36 +3121,36 @@ namespace PaymentGateway
 		private int ProcessPayDirect()
 		{
 			int result = 0;
-			if (payDirectConvenienceFee.F() == 0 && payDirectMerchantAmount.F() == 0)
+			if (payDirectConvenienceFee.GetLength() == 0 && payDirectMerchantAmount.GetLength() == 0)
 			{
 				SetPayDirectMerchantAmount(TransactionAmount());
 				SetPayDirectConvenienceFee("0.00");
 			}
 			AddRequestFields(false);
-			u("SettleMerchantCode", PayDirectSettleMerchantCode());
-			u("ConvenienceFee", PayDirectConvenienceFee());
-			u("MerchantAmount", PayDirectMerchantAmount());
+			AddFormField("SettleMerchantCode", PayDirectSettleMerchantCode());
+			AddFormField("ConvenienceFee", PayDirectConvenienceFee());
+			AddFormField("MerchantAmount", PayDirectMerchantAmount());
 			
 			TextBuffer url = new TextBuffer();
 			
-			url.w(GetMerchantId());
-			if (url.N(".com"))
-				url.E("/");
-			if (url.N("/"))
+			url.Set(GetMerchantId());
+			if (url.EndsWith(".com"))
+				url.Append("/");
+			if (url.EndsWith("/"))
 			{
 				switch (TransactionType())
 				{
 					case 0:
-						url.E("ProcessTransactionEcheck"); break;
+						url.Append("ProcessTransactionEcheck"); break;
 				} // switch (TransactionType())
 			}
 			TextBuffer data = new TextBuffer();
 			
-			base.SetMerchantId(url.N());
+			base.SetMerchantId(url.GetText());
 			SubmitRequest();
-			data.w(response.GetData());
-			Encoder.af(data);
-			ParseResponse(data.N());
+			data.Set(response.GetData());
+			Encoder.DecodeEntities(data);
+			ParseResponse(data.GetText());
 			UpdateApproval();
 			return result;
 		} // L private int ProcessPayDirect()
@@ -3158,53 +3158,53 @@ namespace PaymentGateway
 		private int ProcessMicrHtmlGateway()
 		{
 			int result = 0;
-			RO(1);
+			SetPostMode(1);
 			AddRequestFields(false);
 			TextBuffer micr = new TextBuffer();
-			micr.E(GetFieldValue(2));
-			micr.E(GetFieldValue(3));
-			micr.E(GetFieldValue(32));
-			u("MICR", micr.N());
+			micr.Append(GetFieldValue(2));
+			micr.Append(GetFieldValue(3));
+			micr.Append(GetFieldValue(32));
+			AddFormField("MICR", micr.GetText());
 			SubmitRequest();
-			HtmlFormScanner scanner = new HtmlFormScanner(((ChannelState)this).v);
+			HtmlFormScanner scanner = new HtmlFormScanner(((ChannelState)this).SyncObject);
 			scanner.SetCheckBalance(false);
 			TextBuffer page = new TextBuffer();
-			page.w(response.GetData());
-			int start = page.z("<!-- Fields from the user request -->");
+			page.Set(response.GetData());
+			int start = page.IndexOf("<!-- Fields from the user request -->");
 			if (start == -1)
 			{
 				TextBuffer text = new TextBuffer();
-				int errorPos = page.z("Error:");
+				int errorPos = page.IndexOf("Error:");
 				if (errorPos >= 0)
 				{
-					int errorEnd = page.E("<br>",errorPos);
+					int errorEnd = page.IndexOf("<br>",errorPos);
 					if (errorEnd == -1)
 					{
-						errorEnd = page.E("</li>",errorPos);
+						errorEnd = page.IndexOf("</li>",errorPos);
 					}
 					if (errorEnd > 0)
 					{
-						text.w(page.tX(errorPos));
-						text.tu(errorEnd - errorPos);
-						text.J();
-						OnFieldParsed(1, text.N());
-						OnFieldParsed(10, text.N());
+						text.Set(page.Substring(errorPos));
+						text.Truncate(errorEnd - errorPos);
+						text.Trim();
+						OnFieldParsed(1, text.GetText());
+						OnFieldParsed(10, text.GetText());
 						return 0;
 					}
 				}
 				
-				int pos = page.z("<table id=\"order-information\"");
+				int pos = page.IndexOf("<table id=\"order-information\"");
 				if (pos >= 0)
 				{
-					pos = page.E("<tr>",pos);
+					pos = page.IndexOf("<tr>",pos);
 				}
 				if (pos >= 0)
 				{
-					pos = page.E("<th",pos);
+					pos = page.IndexOf("<th",pos);
 				}
 				if (pos >= 0)
 				{
-					pos = page.E(">",pos);
+					pos = page.IndexOf(">",pos);
 				}
 				if (pos >= 0)
 				{
@@ -3212,29 +3212,29 @@ namespace PaymentGateway
 				}
 				if (pos >= 0)
 				{
-					int headerEnd = page.E("</th>",pos);
+					int headerEnd = page.IndexOf("</th>",pos);
 					if (headerEnd > 0)
 					{
-						text.w(page.tX(pos));
-						text.tu(headerEnd - pos);
-						text.J();
-						OnFieldParsed(10, text.N());
+						text.Set(page.Substring(pos));
+						text.Truncate(headerEnd - pos);
+						text.Trim();
+						OnFieldParsed(10, text.GetText());
 					}
 				}
 				if (pos >= 0)
 				{
-					int next = page.E("<tbody>",pos);
+					int next = page.IndexOf("<tbody>",pos);
 					if (next < 0)
-						next = page.E("<tr",pos);
+						next = page.IndexOf("<tr",pos);
 					pos = next;
 				}
 				if (pos >= 0)
 				{
-					pos = page.E("<td",pos);
+					pos = page.IndexOf("<td",pos);
 				}
 				if (pos >= 0)
 				{
-					pos = page.E(">",pos);
+					pos = page.IndexOf(">",pos);
 				}
 				if (pos >= 0)
 				{
@@ -3242,35 +3242,35 @@ namespace PaymentGateway
 				}
 				if (pos >= 0)
 				{
-					int cellEnd = page.E("<br",pos);
+					int cellEnd = page.IndexOf("<br",pos);
 					if (cellEnd > 0)
 					{
-						text.w(page.tX(pos));
-						text.tu(cellEnd - pos);
-						text.J();
-						OnFieldParsed(1, text.N());
+						text.Set(page.Substring(pos));
+						text.Truncate(cellEnd - pos);
+						text.Trim();
+						OnFieldParsed(1, text.GetText());
 					}
 				}
 				return 0;
 			}
 			start += 37;
-			page.tY(start);
-			int commentPos = page.z("<!--");
+			page.RemoveStart(start);
+			int commentPos = page.IndexOf("<!--");
 			if (commentPos != -1)
-				page.tu(commentPos);
-			scanner.WriteString(page.N());
+				page.Truncate(commentPos);
+			scanner.WriteString(page.GetText());
 			
 			for (int i = 0; i < scanner.IgnoresBadAttributePrefixes(); i++)
 			{
 				for (int j = 0; j < ResponseFields.GetCount(); j++)
 				{
-					if (b(scanner.GetName(i),ResponseFields.GetItemText(j)) == 0)
+					if (CompareOrdinal(scanner.GetName(i),ResponseFields.GetItemText(j)) == 0)
 					{
 						OnFieldParsed(j, scanner.GetValue(i));
 					}
 				}
 			}
-			if (x(response.GetRoutingNumber()) == 0 && x(scanner.GetOutput()) > 0)
+			if (LengthOf(response.GetText()) == 0 && LengthOf(scanner.GetOutput()) > 0)
 			{
 				OnFieldParsed(1, scanner.GetOutput());
 			}
@@ -3282,76 +3282,76 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer headers = new TextBuffer();
-			xA("text/namevalue");
-			headers.w("X-VPS-VIT-CLIENT-CERTIFICATION-ID: CLIENT_CERTIFICATION_ID\n");
-			headers.E("X-VPS-CLIENT-TIMEOUT: ");
-			headers.p(((ITimeoutProvider)this).W());
-			headers.E("\n");
-			headers.E("X-VPS-VIT-Integration-Product: InPay\n");
-			headers.E("X-VPS-VIT-Integration-Version: 6.0");
-			if (x(TransactionId()) > 0)
+			SetRequestContentType("text/namevalue");
+			headers.Set("X-VPS-VIT-CLIENT-CERTIFICATION-ID: CLIENT_CERTIFICATION_ID\n");
+			headers.Append("X-VPS-CLIENT-TIMEOUT: ");
+			headers.Append(((ITimeoutProvider)this).GetTimeout());
+			headers.Append("\n");
+			headers.Append("X-VPS-VIT-Integration-Product: InPay\n");
+			headers.Append("X-VPS-VIT-Integration-Version: 6.0");
+			if (LengthOf(TransactionId()) > 0)
 			{
-				headers.E("\nX-VPS-REQUEST-ID: ");
-				headers.E(TransactionId());
+				headers.Append("\nX-VPS-REQUEST-ID: ");
+				headers.Append(TransactionId());
 			}
-			if (x(OtherHeaders()) > 0)
+			if (LengthOf(OtherHeaders()) > 0)
 			{
-				headers.E("\r\n");
-				headers.E(OtherHeaders());
+				headers.Append("\r\n");
+				headers.Append(OtherHeaders());
 			}
-			RI(headers.N());
+			SetExtraHeaders(headers.GetText());
 			if (payFlowProInquiry)
 			{
-				u("TRXTYPE", "I");
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(1), GetFieldValue(1));
-				if (x(GetFieldValue(25)) > 0)
+				AddFormField("TRXTYPE", "I");
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				if (LengthOf(GetFieldValue(25)) > 0)
 				{
-					u(GetFieldName(25), GetFieldValue(25));
+					AddFormField(GetFieldName(25), GetFieldValue(25));
 				}
 				int i = 0;
-				while (i < ResponseKeys.GetCount())
+				while (i < ExtraFieldNames.GetCount())
 				{
-					u(ResponseKeys.GetItemText(i), ExtraFieldValues.GetItemText(i));
+					AddFormField(ExtraFieldNames.GetItemText(i), ExtraFieldValues.GetItemText(i));
 					i++;
 				}
 			}
 			else
 			{
-				u("TENDER", "K");
+				AddFormField("TENDER", "K");
 				TextBuffer micr = new TextBuffer();
-				micr.E(GetFieldValue(2));
-				micr.E(GetFieldValue(3));
-				micr.E(GetFieldValue(32));
-				u("MICR", micr.N());
+				micr.Append(GetFieldValue(2));
+				micr.Append(GetFieldValue(3));
+				micr.Append(GetFieldValue(32));
+				AddFormField("MICR", micr.GetText());
 				AddRequestFields(false);
 			}
-			if (ResponseKeys.IndexOfItem("USER") < 0)
+			if (ExtraFieldNames.IndexOfItem("USER") < 0)
 			{
-				u("USER", GetSecretKey());
+				AddFormField("USER", GetMerchantLogin());
 			}
 			FieldBag body = new FieldBag();
 			int index = 0;
-			while (index < M())
+			while (index < GetFormPartCount())
 			{
-				FormDataPart part = b(index);
-				body.N(part.GetDispositionName());
-				body.N("=");
-				body.N(part.GetContentId());
-				if (index < M() - 1)
+				FormDataPart part = GetFormPart(index);
+				body.Append(part.GetDispositionName());
+				body.Append("=");
+				body.Append(part.GetContentId());
+				if (index < GetFormPartCount() - 1)
 				{
-					body.N("&");
+					body.Append("&");
 				}
 				index++;
 			}
-			s(0);
-			xU(body.p());
+			ClearLastExchange(0);
+			SetRequestBody(body.GetBytes());
 			PostRequest();
 			ParseResponse(response.GetData());
 			TextBuffer avs = new TextBuffer();
-			avs.w(response.GetCardholderName());
-			avs.E(GetProperty("AVSZIP"));
-			response.SetCardholderName(avs.N());
+			avs.Set(response.GetAvsResult());
+			avs.Append(GetProperty("AVSZIP"));
+			response.SetAvsResult(avs.GetText());
 			return result;
 		} // L private int ProcessPayFlowPro()
 		
@@ -3360,13 +3360,13 @@ namespace PaymentGateway
 			int result = 0;
 			if (TransactionType() == 2)
 			{
-				if (x(AuthCode()) == 0)
+				if (LengthOf(AuthCode()) == 0)
 					throw new CodedException(593, "You must set AuthCode when performing a VoidTransaction.");
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(1), GetFieldValue(1));
-				u(GetFieldName(25), GetFieldValue(25));
-				u("pg_original_authorization_code", AuthCode());
-				u(GetFieldName(30), GetFieldValue(30));
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				AddFormField(GetFieldName(25), GetFieldValue(25));
+				AddFormField("pg_original_authorization_code", AuthCode());
+				AddFormField(GetFieldName(30), GetFieldValue(30));
 			}
 			else
 			{
@@ -3374,17 +3374,17 @@ namespace PaymentGateway
 			}
 			TextBuffer body = new TextBuffer();
 			int i = 0;
-			while (i < M())
+			while (i < GetFormPartCount())
 			{
-				FormDataPart part = b(i);
-				body.tH(part.GetDispositionName());
-				body.r('=');
-				body.tH(part.GetContentId());
-				body.r('&');
+				FormDataPart part = GetFormPart(i);
+				body.AppendUrlEncoded(part.GetDispositionName());
+				body.Append('=');
+				body.AppendUrlEncoded(part.GetContentId());
+				body.Append('&');
 				i++;
 			}
-			body.E("endofdata&");
-			xU(body.M());
+			body.Append("endofdata&");
+			SetRequestBody(body.GetText());
 			PostRequest();
 			ParseResponse(response.GetData());
 			response.WriteFields();
@@ -3424,13 +3424,13 @@ namespace PaymentGateway
 				AppendPayTraceField(parameters, GetFieldName(22), GetFieldValue(22));
 				AppendPayTraceField(parameters, GetFieldName(30), GetFieldValue(30));
 				int i = 0;
-				while (i < GetResponseCount())
+				while (i < GetExtraFieldCount())
 				{
-					AppendPayTraceField(parameters, ((PaymentMessage)this).GetResponseKey(i), GetResponseValue(i));
+					AppendPayTraceField(parameters, GetExtraFieldName(i), GetExtraFieldValue(i));
 					i++;
 				}
 			}
-			u("PARMLIST", parameters.N());
+			AddFormField("PARMLIST", parameters.GetText());
 			SubmitRequest();
 			ParsePayTraceResponse(response.GetData());
 			UpdateApproval();
@@ -3440,12 +3440,12 @@ namespace PaymentGateway
 		private int AppendPayTraceField(TextBuffer target, string name, string value)
 		{
 			int result = 0;
-			if (x(value) == 0)
+			if (LengthOf(value) == 0)
 				return 0;
-			target.E(name);
-			target.E("~");
-			target.E(value);
-			target.E("|");
+			target.Append(name);
+			target.Append("~");
+			target.Append(value);
+			target.Append("|");
 			return result;
 		} // L private int AppendPayTraceField(TextBuffer target, string name, string value)
 		
@@ -3455,8 +3455,8 @@ namespace PaymentGateway
 			
 			TextBuffer text = new TextBuffer();
 			
-			text.w(data);
-			if (text.F() <= 0 || text.tE('|') < 0 || text.tE('~') < 0)
+			text.Set(data);
+			if (text.GetLength() <= 0 || text.IndexOf('|') < 0 || text.IndexOf('~') < 0)
 			{
 				OnFieldParsed(9, "-1");
 				OnFieldParsed(10, "The response from the PayTrace API was null.");
@@ -3469,42 +3469,42 @@ namespace PaymentGateway
 			int separator = -1;
 			TextBuffer item = new TextBuffer();
 			
-			while (end < text.F())
+			while (end < text.GetLength())
 			{
 				start = end + 1;
 				if (start == -1)
 					break;
-				end = text.R('|', start);
+				end = text.IndexOf('|', start);
 				if (end == -1)
 					break;
-				separator = text.R('~', start);
-				item.w(text.N());
-				item.a(start, separator);
-				names.AddString(item.N());
-				item.w(text.N());
-				item.a(separator + 1, end);
-				values.AddString(item.N());
+				separator = text.IndexOf('~', start);
+				item.Set(text.GetText());
+				item.Slice(start, separator);
+				names.AddString(item.GetText());
+				item.Set(text.GetText());
+				item.Slice(separator + 1, end);
+				values.AddString(item.GetText());
 			}
 			int dot = -1;
 			int i = 0;
 			while (i < names.GetCount())
 			{
-				if (b("ERROR", names.GetItemText(i)) == 0)
+				if (CompareOrdinal("ERROR", names.GetItemText(i)) == 0)
 				{
-					item.w(values.GetItemText(i));
-					dot = item.tE('.');
+					item.Set(values.GetItemText(i));
+					dot = item.IndexOf('.');
 					if (dot > 0)
 					{
-						item.w(values.GetItemText(i));
-						item.a(0, dot);
-						OnFieldParsed(9, item.N());
-						item.w(values.GetItemText(i));
-						item.a(0, dot);
-						OnFieldParsed(0, item.N());
-						item.w(values.GetItemText(i));
-						item.s(dot + 1);
-						item.J();
-						OnFieldParsed(10, item.N());
+						item.Set(values.GetItemText(i));
+						item.Slice(0, dot);
+						OnFieldParsed(9, item.GetText());
+						item.Set(values.GetItemText(i));
+						item.Slice(0, dot);
+						OnFieldParsed(0, item.GetText());
+						item.Set(values.GetItemText(i));
+						item.RemoveStart(dot + 1);
+						item.Trim();
+						OnFieldParsed(10, item.GetText());
 					}
 					else
 					{
@@ -3513,20 +3513,20 @@ namespace PaymentGateway
 					}
 				}
 				else
-				if (b("RESPONSE", names.GetItemText(i)) == 0)
+				if (CompareOrdinal("RESPONSE", names.GetItemText(i)) == 0)
 				{
-					item.w(values.GetItemText(i));
-					dot = item.tE('.');
+					item.Set(values.GetItemText(i));
+					dot = item.IndexOf('.');
 					OnFieldParsed(0, "0");
 					if (dot > 0)
 					{
-						item.w(values.GetItemText(i));
-						item.a(0, dot);
-						OnFieldParsed(8, item.N());
-						item.w(values.GetItemText(i));
-						item.s(dot + 1);
-						item.J();
-						OnFieldParsed(1, item.N());
+						item.Set(values.GetItemText(i));
+						item.Slice(0, dot);
+						OnFieldParsed(8, item.GetText());
+						item.Set(values.GetItemText(i));
+						item.RemoveStart(dot + 1);
+						item.Trim();
+						OnFieldParsed(1, item.GetText());
 					}
 					else
 					{
@@ -3534,27 +3534,27 @@ namespace PaymentGateway
 					}
 				}
 				else
-				if (b(ResponseFields.GetItemText(2), names.GetItemText(i)) == 0)
+				if (CompareOrdinal(ResponseFields.GetItemText(2), names.GetItemText(i)) == 0)
 				{
 					OnFieldParsed(2, values.GetItemText(i));
 				}
 				else
-				if (b(ResponseFields.GetItemText(5), names.GetItemText(i)) == 0)
+				if (CompareOrdinal(ResponseFields.GetItemText(5), names.GetItemText(i)) == 0)
 				{
 					OnFieldParsed(5, values.GetItemText(i));
 				}
 				else
-				if (b(ResponseFields.GetItemText(3), names.GetItemText(i)) == 0)
+				if (CompareOrdinal(ResponseFields.GetItemText(3), names.GetItemText(i)) == 0)
 				{
 					OnFieldParsed(3, values.GetItemText(i));
 				}
 				else
-				if (b(ResponseFields.GetItemText(4), names.GetItemText(i)) == 0)
+				if (CompareOrdinal(ResponseFields.GetItemText(4), names.GetItemText(i)) == 0)
 				{
 					OnFieldParsed(4, values.GetItemText(i));
 				}
 				else
-				if (b(ResponseFields.GetItemText(7), names.GetItemText(i)) == 0)
+				if (CompareOrdinal(ResponseFields.GetItemText(7), names.GetItemText(i)) == 0)
 				{
 					OnFieldParsed(7, values.GetItemText(i));
 				}
@@ -3570,95 +3570,95 @@ namespace PaymentGateway
 			TextBuffer url = new TextBuffer();
 			TextBuffer data = new TextBuffer();
 			
-			url.w(GetMerchantId());
-			if (!url.N("/"))
-				url.E("/");
-			if (x(GetFieldValue(0)) == 0)
+			url.Set(GetMerchantId());
+			if (!url.EndsWith("/"))
+				url.Append("/");
+			if (LengthOf(GetFieldValue(0)) == 0)
 				throw new CodedException(511, "This Gateway requires the MerchantLogin property to be specified.");
-			if (x(GetFieldValue(1)) == 0)
+			if (LengthOf(GetFieldValue(1)) == 0)
 				throw new CodedException(511, "This Gateway requires the MerchantPassword property to be specified.");
-			u(GetFieldName(0), GetFieldValue(0));
-			u(GetFieldName(1), GetFieldValue(1));
-			u(GetFieldName(26), GetFieldValue(26));
+			AddFormField(GetFieldName(0), GetFieldValue(0));
+			AddFormField(GetFieldName(1), GetFieldValue(1));
+			AddFormField(GetFieldName(26), GetFieldValue(26));
 			if (!PhoeniXGateProcessRecurringCheck())
 			{
-				url.E("ws/transact.asmx/ProcessCheck?");
-				u(GetFieldName(25), GetFieldValue(25));
-				u(GetFieldName(32), GetFieldValue(32));
-				u(GetFieldName(2), GetFieldValue(2));
-				u(GetFieldName(3), GetFieldValue(3));
-				u("MICR", base.FindResponseValue("MICR"));
-				u(GetFieldName(7), GetFieldValue(7));
-				u(GetFieldName(8), GetFieldValue(8));
-				u(GetFieldName(11), GetFieldValue(11));
-				u(GetFieldName(10), GetFieldValue(10));
-				u(GetFieldName(9), GetFieldValue(9));
+				url.Append("ws/transact.asmx/ProcessCheck?");
+				AddFormField(GetFieldName(25), GetFieldValue(25));
+				AddFormField(GetFieldName(32), GetFieldValue(32));
+				AddFormField(GetFieldName(2), GetFieldValue(2));
+				AddFormField(GetFieldName(3), GetFieldValue(3));
+				AddFormField("MICR", base.FindExtraFieldValue("MICR"));
+				AddFormField(GetFieldName(7), GetFieldValue(7));
+				AddFormField(GetFieldName(8), GetFieldValue(8));
+				AddFormField(GetFieldName(11), GetFieldValue(11));
+				AddFormField(GetFieldName(10), GetFieldValue(10));
+				AddFormField(GetFieldName(9), GetFieldValue(9));
 				if (PhoeniXGateGovernmentCheck())
-					u(GetFieldName(4), "Government");
+					AddFormField(GetFieldName(4), "Government");
 				else
-					u(GetFieldName(4), GetFieldValue(4));
-				Encoder.V(extData,"Timeout", ((ITimeoutProvider)this).W());
-				Encoder.s(extData, GetFieldName(30), GetFieldValue(30));
-				Encoder.s(extData, GetFieldName(33), GetFieldValue(33));
-				Encoder.s(extData, GetFieldName(23), GetFieldValue(23));
-				Encoder.s(extData, GetFieldName(22), GetFieldValue(22));
-				Encoder.s(extData,"RawMICR", base.FindResponseValue("RawMICR"));
-				Encoder.s(extData, GetFieldName(29), GetFieldValue(29));
-				Encoder.s(extData,"AllianceNum", base.FindResponseValue("AllianceNum"));
-				Encoder.s(extData, GetFieldName(5), GetFieldValue(5));
-				Encoder.s(extData,"CityOfAccount", base.FindResponseValue("CityOfAccount"));
-				Encoder.s(extData, GetFieldName(16), GetFieldValue(16));
-				Encoder.s(extData, GetFieldName(18), GetFieldValue(18));
-				Encoder.s(extData, GetFieldName(19), GetFieldValue(19));
-				Encoder.s(extData, GetFieldName(20), GetFieldValue(20));
-				Encoder.s(extData, GetFieldName(21), GetFieldValue(21));
-				Encoder.s(extData, GetFieldName(13), GetFieldValue(13));
-				Encoder.s(extData,"CardType", base.FindResponseValue("CardType"));
-				Encoder.s(extData,"ExternalIP", base.FindResponseValue("ExternalIP"));
+					AddFormField(GetFieldName(4), GetFieldValue(4));
+				Encoder.WriteIntElement(extData,"Timeout", ((ITimeoutProvider)this).GetTimeout());
+				Encoder.WriteElement(extData, GetFieldName(30), GetFieldValue(30));
+				Encoder.WriteElement(extData, GetFieldName(33), GetFieldValue(33));
+				Encoder.WriteElement(extData, GetFieldName(23), GetFieldValue(23));
+				Encoder.WriteElement(extData, GetFieldName(22), GetFieldValue(22));
+				Encoder.WriteElement(extData,"RawMICR", base.FindExtraFieldValue("RawMICR"));
+				Encoder.WriteElement(extData, GetFieldName(29), GetFieldValue(29));
+				Encoder.WriteElement(extData,"AllianceNum", base.FindExtraFieldValue("AllianceNum"));
+				Encoder.WriteElement(extData, GetFieldName(5), GetFieldValue(5));
+				Encoder.WriteElement(extData,"CityOfAccount", base.FindExtraFieldValue("CityOfAccount"));
+				Encoder.WriteElement(extData, GetFieldName(16), GetFieldValue(16));
+				Encoder.WriteElement(extData, GetFieldName(18), GetFieldValue(18));
+				Encoder.WriteElement(extData, GetFieldName(19), GetFieldValue(19));
+				Encoder.WriteElement(extData, GetFieldName(20), GetFieldValue(20));
+				Encoder.WriteElement(extData, GetFieldName(21), GetFieldValue(21));
+				Encoder.WriteElement(extData, GetFieldName(13), GetFieldValue(13));
+				Encoder.WriteElement(extData,"CardType", base.FindExtraFieldValue("CardType"));
+				Encoder.WriteElement(extData,"ExternalIP", base.FindExtraFieldValue("ExternalIP"));
 			}
 			else
 			{
-				if (merchantCode.F() == 0)
+				if (merchantCode.GetLength() == 0)
 					throw new CodedException(511, "This Gateway requires the MerchantCode configuration setting to be specified.");
 				if (GatewayType() == 98)
 				{
-					url.s();
-					url.w("https://admin.repayonline.com/ws/recurring.asmx/ProcessCheck?");
+					url.Clear();
+					url.Set("https://admin.repayonline.com/ws/recurring.asmx/ProcessCheck?");
 				}
 				else
-					url.E("vt/ws/recurring.asmx/ProcessCheck?");
-				u("Vendor", MerchantCode());
-				u("CheckInfoKey", PhoeniXGateCheckInfoKey());
-				u(GetFieldName(29), GetFieldValue(29));
+					url.Append("vt/ws/recurring.asmx/ProcessCheck?");
+				AddFormField("Vendor", MerchantCode());
+				AddFormField("CheckInfoKey", PhoeniXGateCheckInfoKey());
+				AddFormField(GetFieldName(29), GetFieldValue(29));
 			}
 			
-			u("ExtData", extData.N());
-			base.SetMerchantId(url.N());
+			AddFormField("ExtData", extData.GetText());
+			base.SetMerchantId(url.GetText());
 			SubmitRequest();
-			data.w(response.GetData());
-			data.w(BufferUtil.U(9, data.N()));
-			ParseXmlResponse(data.N());
+			data.Set(response.GetData());
+			data.Set(BufferUtil.Convert(9, data.GetText()));
+			ParseXmlResponse(data.GetText());
 			MarkupParser parser = new MarkupParser(null, new object());
 			parser.SetBuildTree(true);
-			parser.WriteString(data.N());
+			parser.WriteString(data.GetText());
 			try
 			{
 				if (PhoeniXGateProcessRecurringCheck())
 				{
 					if (parser.HasNode("/RecurringResult/error"))
-						response.SetPin(GetProperty("/RecurringResult/error"));
+						response.SetErrorText(GetProperty("/RecurringResult/error"));
 					if (parser.HasNode("/RecurringResult/code"))
-						response.SetTrack2(GetProperty("/RecurringResult/code"));
+						response.SetErrorCode(GetProperty("/RecurringResult/code"));
 					if (parser.HasNode("/RecurringResult/code"))
-						response.SetCardCode(GetProperty("/RecurringResult/code"));
+						response.SetCode(GetProperty("/RecurringResult/code"));
 					if (parser.HasNode("/RecurringResult/Result"))
-						response.SetRoutingNumber(GetProperty("/RecurringResult/Result"));
+						response.SetText(GetProperty("/RecurringResult/Result"));
 					if (parser.HasNode("/RecurringResult/AuthCode"))
-						response.SetCardNumber(GetProperty("/RecurringResult/AuthCode"));
+						response.SetApprovalCode(GetProperty("/RecurringResult/AuthCode"));
 					if (parser.HasNode("/RecurringResult/PNRef"))
-						response.SetAccountNumber(GetProperty("/RecurringResult/PNRef"));
-					if (E(response.GetCardCode(), "OK") == 0 && E(response.GetPin(), "DECLINED") != 0)
-						response.SetSwiped(true);
+						response.SetTransactionId(GetProperty("/RecurringResult/PNRef"));
+					if (CompareIgnoreCase(response.GetCode(), "OK") == 0 && CompareIgnoreCase(response.GetErrorText(), "DECLINED") != 0)
+						response.SetApproved(true);
 				}
 			}
 			catch (Exception )
@@ -3672,42 +3672,42 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer request = new TextBuffer();
 			
-			request.E("<REQUEST KEY=\"");
-			request.E(GetSecretKey());
-			request.E("\" PROTOCOL=\"1\" FMT=\"1\" ENCODING=\"0\">\r\n");
-			request.E("<TRANSACTION>\r\n");
-			request.E("<FIELDS>\r\n");
-			Encoder.s(request,"TERMINAL_ID", GetTerminalId());
-			Encoder.s(request,"VERBOSE_RESPONSE", "1");
-			Encoder.s(request,"SERVICE_TYPE", TransactionType() == 1 ? "CREDIT" : "DEBIT");
-			Encoder.s(request,"SERVICE_FORMAT", "1010");
-			Encoder.s(request,"SERVICE", "ACH");
-			Encoder.s(request,"ENTRY_MODE", "3");
+			request.Append("<REQUEST KEY=\"");
+			request.Append(GetMerchantLogin());
+			request.Append("\" PROTOCOL=\"1\" FMT=\"1\" ENCODING=\"0\">\r\n");
+			request.Append("<TRANSACTION>\r\n");
+			request.Append("<FIELDS>\r\n");
+			Encoder.WriteElement(request,"TERMINAL_ID", GetTerminalId());
+			Encoder.WriteElement(request,"VERBOSE_RESPONSE", "1");
+			Encoder.WriteElement(request,"SERVICE_TYPE", TransactionType() == 1 ? "CREDIT" : "DEBIT");
+			Encoder.WriteElement(request,"SERVICE_FORMAT", "1010");
+			Encoder.WriteElement(request,"SERVICE", "ACH");
+			Encoder.WriteElement(request,"ENTRY_MODE", "3");
 			int i = 0;
 			while (i < RequestFields.GetCount())
 			{
-				if (x(GetFieldValue(i)) == 0 || i == 0)
+				if (LengthOf(GetFieldValue(i)) == 0 || i == 0)
 				{
 					//do nothing
 				}
 				else
 				{
-					if (b(GetFieldName(i), "NULL") != 0)
-						Encoder.s(request, GetFieldName(i), GetFieldValue(i));
+					if (CompareOrdinal(GetFieldName(i), "NULL") != 0)
+						Encoder.WriteElement(request, GetFieldName(i), GetFieldValue(i));
 				}
 				i++;
 			}
-			Encoder.s(request,"CURRENCY_CODE", x(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "840");
+			Encoder.WriteElement(request,"CURRENCY_CODE", LengthOf(GetCurrencyCode()) > 0 ? GetCurrencyCode() : "840");
 			i = 0;
-			while (i < ResponseKeys.GetCount())
+			while (i < ExtraFieldNames.GetCount())
 			{
-				Encoder.s(request, ResponseKeys.GetItemText(i), ExtraFieldValues.GetItemText(i));
+				Encoder.WriteElement(request, ExtraFieldNames.GetItemText(i), ExtraFieldValues.GetItemText(i));
 				i++;
 			}
-			request.E("</FIELDS>\r\n");
-			request.E("</TRANSACTION>\r\n");
-			request.E("</REQUEST>");
-			xU(request.M());
+			request.Append("</FIELDS>\r\n");
+			request.Append("</TRANSACTION>\r\n");
+			request.Append("</REQUEST>");
+			SetRequestBody(request.GetText());
 			PostRequest();
 			ParseXmlResponse(response.GetData());
 			return result;
@@ -3716,102 +3716,102 @@ namespace PaymentGateway
 		private int ProcessOnlineCheck()
 		{
 			int result = 0;
-			u("paymethod", "onlinecheck");
+			AddFormField("paymethod", "onlinecheck");
 			AddRequestFields(false);
 			if (TransactionType() == 0)
-				u("authtype","authpostauth");
+				AddFormField("authtype","authpostauth");
 			SubmitRequest();
 			TextBuffer data = new TextBuffer();
-			data.w(response.GetData());
-			Encoder.af(data);
-			ParseResponse(data.N());
+			data.Set(response.GetData());
+			Encoder.DecodeEntities(data);
+			ParseResponse(data.GetText());
 			return result;
 		} // L private int ProcessOnlineCheck()
 		
 		private int ProcessQbms()
 		{
 			int result = 0;
-			if (x(TransactionId()) == 0)
+			if (LengthOf(TransactionId()) == 0)
 				throw new CodedException(593, "The TransactionId property is required for this gateway.");
 			
 			ValueList dateParts = new ValueList();
 			TextBuffer dateTime = new TextBuffer();
 			
 			WriteFixedFields(dateParts,true,true);
-			dateTime.E(dateParts.GetItemText(0));
-			dateTime.E("-");
-			dateTime.E(dateParts.GetItemText(1));
-			dateTime.E("-");
-			dateTime.E(dateParts.GetItemText(2));
-			dateTime.E("'T'");
-			dateTime.E(dateParts.GetItemText(3));
-			dateTime.E(":");
-			dateTime.E(dateParts.GetItemText(4));
-			dateTime.E(":");
-			dateTime.E(dateParts.GetItemText(5));
+			dateTime.Append(dateParts.GetItemText(0));
+			dateTime.Append("-");
+			dateTime.Append(dateParts.GetItemText(1));
+			dateTime.Append("-");
+			dateTime.Append(dateParts.GetItemText(2));
+			dateTime.Append("'T'");
+			dateTime.Append(dateParts.GetItemText(3));
+			dateTime.Append(":");
+			dateTime.Append(dateParts.GetItemText(4));
+			dateTime.Append(":");
+			dateTime.Append(dateParts.GetItemText(5));
 			
 			
 			TextBuffer request = new TextBuffer();
 			
-			request.E("<?xml version=\"1.0\"?>\r\n");
-			request.E("<?qbmsxml version=\"4.5\"?>\r\n");
-			request.E("");
-			request.E("<SignonMsgsRq>\r\n<SignonDesktopRq>\r\n");
-			Encoder.s(request,"ClientDateTime" , dateTime.N());
-			Encoder.s(request,"ApplicationLogin", GetSecretKey());
-			Encoder.s(request,"ConnectionTicket", GetTerminalCode());
-			request.E("");
-			request.E("<");
-			request.E(TransactionTypes.GetItemText(TransactionType()));
-			request.E(">");
-			Encoder.s(request, GetFieldName(27), GetFieldValue(27));
+			request.Append("<?xml version=\"1.0\"?>\r\n");
+			request.Append("<?qbmsxml version=\"4.5\"?>\r\n");
+			request.Append("");
+			request.Append("<SignonMsgsRq>\r\n<SignonDesktopRq>\r\n");
+			Encoder.WriteElement(request,"ClientDateTime" , dateTime.GetText());
+			Encoder.WriteElement(request,"ApplicationLogin", GetMerchantLogin());
+			Encoder.WriteElement(request,"ConnectionTicket", GetMerchantPassword());
+			request.Append("");
+			request.Append("<");
+			request.Append(TransactionTypes.GetItemText(TransactionType()));
+			request.Append(">");
+			Encoder.WriteElement(request, GetFieldName(27), GetFieldValue(27));
 			if (TransactionType() == 2)
 			{
-				Encoder.s(request, GetFieldName(30), GetFieldValue(30));
-				Encoder.s(request, GetFieldName(8), GetFieldValue(8));
-				Encoder.s(request, GetFieldName(9), GetFieldValue(9));
-				Encoder.s(request, GetFieldName(29), GetFieldValue(29));
-				Encoder.s(request, GetFieldName(28), GetFieldValue(28));
+				Encoder.WriteElement(request, GetFieldName(30), GetFieldValue(30));
+				Encoder.WriteElement(request, GetFieldName(8), GetFieldValue(8));
+				Encoder.WriteElement(request, GetFieldName(9), GetFieldValue(9));
+				Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29));
+				Encoder.WriteElement(request, GetFieldName(28), GetFieldValue(28));
 			}
 			else
 			{
 				
-				request.E("<KeyEnteredCheckInfo>");
-				Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-				Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-				Encoder.s(request, GetFieldName(32), GetFieldValue(32));
-				if (bankAccount.GetClass() == 1)
+				request.Append("<KeyEnteredCheckInfo>");
+				Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+				Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+				Encoder.WriteElement(request, GetFieldName(32), GetFieldValue(32));
+				if (bankAccount.GetAccountClass() == 1)
 				{
-					request.E("<BusinessPaymentInfo>");
-					Encoder.s(request,"BusinessDebitAccountType", GetFieldValue(5));
-					Encoder.s(request, GetFieldName(14), GetFieldValue(14));
-					Encoder.s(request, GetFieldName(15), GetFieldValue(15));
-					request.E("</BusinessPaymentInfo>");
+					request.Append("<BusinessPaymentInfo>");
+					Encoder.WriteElement(request,"BusinessDebitAccountType", GetFieldValue(5));
+					Encoder.WriteElement(request, GetFieldName(14), GetFieldValue(14));
+					Encoder.WriteElement(request, GetFieldName(15), GetFieldValue(15));
+					request.Append("</BusinessPaymentInfo>");
 				}
 				else
 				{
-					request.E("<PersonalPaymentInfo>");
-					Encoder.s(request,"PersonalDebitAccountType", GetFieldValue(5));
-					Encoder.s(request, GetFieldName(14), GetFieldValue(14));
-					Encoder.s(request, GetFieldName(15), GetFieldValue(15));
-					request.E("</PersonalPaymentInfo>");
+					request.Append("<PersonalPaymentInfo>");
+					Encoder.WriteElement(request,"PersonalDebitAccountType", GetFieldValue(5));
+					Encoder.WriteElement(request, GetFieldName(14), GetFieldValue(14));
+					Encoder.WriteElement(request, GetFieldName(15), GetFieldValue(15));
+					request.Append("</PersonalPaymentInfo>");
 				}
-				request.E("</KeyEnteredCheckInfo>");
-				Encoder.s(request, GetFieldName(23), GetFieldValue(23));
-				Encoder.s(request, GetFieldName(8), GetFieldValue(8));
-				Encoder.s(request, GetFieldName(9), GetFieldValue(9));
-				Encoder.s(request, GetFieldName(26), GetFieldValue(26));
-				Encoder.s(request,"PaymentMode", base.FindResponseValue("PaymentMode"));
-				Encoder.s(request, GetFieldName(29), GetFieldValue(29));
-				Encoder.s(request, GetFieldName(28), GetFieldValue(28));
+				request.Append("</KeyEnteredCheckInfo>");
+				Encoder.WriteElement(request, GetFieldName(23), GetFieldValue(23));
+				Encoder.WriteElement(request, GetFieldName(8), GetFieldValue(8));
+				Encoder.WriteElement(request, GetFieldName(9), GetFieldValue(9));
+				Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26));
+				Encoder.WriteElement(request,"PaymentMode", base.FindExtraFieldValue("PaymentMode"));
+				Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29));
+				Encoder.WriteElement(request, GetFieldName(28), GetFieldValue(28));
 			}
 			
-			request.E("</");
-			request.E(TransactionTypes.GetItemText(TransactionType()));
-			request.E(">");
-			request.E("");
-			xA("application/x-qbmsxml");
-			xU(request.M());
+			request.Append("</");
+			request.Append(TransactionTypes.GetItemText(TransactionType()));
+			request.Append(">");
+			request.Append("");
+			SetRequestContentType("application/x-qbmsxml");
+			SetRequestBody(request.GetText());
 			PostRequest();
 			ParseXmlResponse(response.GetData());
 			return result;
@@ -3821,43 +3821,43 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			AddRequestFields(false);
-			u(PaymentType() == 3 ? "C_ein" : "C_ssn", GetFieldValue(11));
+			AddFormField(PaymentType() == 3 ? "C_ein" : "C_ssn", GetFieldValue(11));
 			SubmitRequest();
 			
-			if (x(response.GetData()) == 0)
+			if (LengthOf(response.GetData()) == 0)
 				throw new CodedException(513, "No response received from server.");
-			if (x(response.GetData()) < 57)
+			if (LengthOf(response.GetData()) < 57)
 				throw new CodedException(512, "Server response truncated.");
 			
 			int field = 0;
 			while (field < ResponseFields.GetCount())
 			{
-				if (b(ResponseFields.GetItemText(field),"NULL") != 0)
+				if (CompareOrdinal(ResponseFields.GetItemText(field),"NULL") != 0)
 				{
 					TextBuffer data = new TextBuffer();
-					data.w(response.GetData());
+					data.Set(response.GetData());
 					StringTokenizer tokenizer = new StringTokenizer();
 					tokenizer.SetSource(ResponseFields.GetItemText(field),",");
 					TextBuffer token = new TextBuffer();
 					int start = 0;
 					int end = 0;
 					
-					token.w(tokenizer.NextToken());
-					start = token.W();
-					token.w(tokenizer.NextToken());
-					if (token.K("FS"))
+					token.Set(tokenizer.NextToken());
+					start = token.ToInt();
+					token.Set(tokenizer.NextToken());
+					if (token.EqualsText("FS"))
 					{
-						end = data.R('\u001C', start);
+						end = data.IndexOf('\u001C', start);
 						if (end == -1)
-							end = data.F();
+							end = data.GetLength();
 					}
 					else
-						end = start + token.W();
+						end = start + token.ToInt();
 					
-					if (start < data.F())
+					if (start < data.GetLength())
 					{
-						data.a(start, end);
-						OnFieldParsed(field, data.N());
+						data.Slice(start, end);
+						OnFieldParsed(field, data.GetText());
 					}
 				}
 				field++;
@@ -3869,71 +3869,71 @@ namespace PaymentGateway
 		private int ProcessSterling()
 		{
 			int result = 0;
-			if (x(GetFieldValue(0)) == 0)
+			if (LengthOf(GetFieldValue(0)) == 0)
 				throw new CodedException(593, "You must set the MerchantLogin property (Sterling XML 'SECURENETID') for the Sterling gateway.");
-			if (x(TransactionId()) == 0)
+			if (LengthOf(TransactionId()) == 0)
 				throw new CodedException(593, "You must set the TransactionId property (Sterling XML 'OrderId') for the Sterling gateway.");
 			TextBuffer request = new TextBuffer();
 			
-			request.E("<?xml version=\"1.0\" encoding=\"utf-8\"?>");
-			request.E("<TRANSACTION xmlns:i=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns=\"http://gateway.securenet.com/API/Contracts\">\n");
-			Encoder.V(request, GetFieldName(26), GetFieldValue(26), true);
-			request.E("<CHECK>\n");
-			Encoder.s(request, GetFieldName(2), GetFieldValue(2));
-			Encoder.s(request, GetFieldName(7), GetFieldValue(7));
-			Encoder.s(request, GetFieldName(3), GetFieldValue(3));
-			Encoder.s(request, GetFieldName(5), GetFieldValue(5));
-			Encoder.s(request, GetFieldName(6), GetFieldValue(6));
-			Encoder.s(request, GetFieldName(32), GetFieldValue(32));
-			Encoder.s(request, GetFieldName(31), GetFieldValue(31));
-			request.E("</CHECK>\n");
+			request.Append("<?xml version=\"1.0\" encoding=\"utf-8\"?>");
+			request.Append("<TRANSACTION xmlns:i=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns=\"http://gateway.securenet.com/API/Contracts\">\n");
+			Encoder.WriteElement(request, GetFieldName(26), GetFieldValue(26), true);
+			request.Append("<CHECK>\n");
+			Encoder.WriteElement(request, GetFieldName(2), GetFieldValue(2));
+			Encoder.WriteElement(request, GetFieldName(7), GetFieldValue(7));
+			Encoder.WriteElement(request, GetFieldName(3), GetFieldValue(3));
+			Encoder.WriteElement(request, GetFieldName(5), GetFieldValue(5));
+			Encoder.WriteElement(request, GetFieldName(6), GetFieldValue(6));
+			Encoder.WriteElement(request, GetFieldName(32), GetFieldValue(32));
+			Encoder.WriteElement(request, GetFieldName(31), GetFieldValue(31));
+			request.Append("</CHECK>\n");
 			switch (TransactionType())
 			{
 				case 0:
-					Encoder.s(request,"CODE", "0100");
+					Encoder.WriteElement(request,"CODE", "0100");
 					break;
 				case 1:
-					Encoder.s(request,"CODE", "0500");
+					Encoder.WriteElement(request,"CODE", "0500");
 					break;
 				case 2:
-					Encoder.s(request,"CODE", "0400");
+					Encoder.WriteElement(request,"CODE", "0400");
 					break;
 				default:
 					throw new CodedException(593, "Invalid transaction type for this gateway.");
 			} // switch (TransactionType())
-			Encoder.s(request, GetFieldName(13), GetFieldValue(13));
+			Encoder.WriteElement(request, GetFieldName(13), GetFieldValue(13));
 			TextBuffer bill = new TextBuffer();
-			Encoder.s(bill, GetFieldName(16), GetFieldValue(16));
-			Encoder.s(bill, GetFieldName(18), GetFieldValue(18));
-			Encoder.s(bill, GetFieldName(21), GetFieldValue(21));
-			Encoder.s(bill, GetFieldName(22), GetFieldValue(22));
-			Encoder.s(bill, GetFieldName(12), GetFieldValue(12));
-			Encoder.s(bill, GetFieldName(14), GetFieldValue(14));
-			Encoder.s(bill, GetFieldName(15), GetFieldValue(15));
-			Encoder.s(bill, GetFieldName(23), GetFieldValue(23));
-			Encoder.s(bill, GetFieldName(19), GetFieldValue(19));
-			Encoder.s(bill, GetFieldName(20), GetFieldValue(20));
-			Encoder.s(request,"CUSTOMER_BILL", bill.N());
-			Encoder.s(request,"DCI", "0");
-			Encoder.s(request,"INSTALLMENT_SEQUENCENUM", "0");
-			Encoder.s(request, GetFieldName(28), GetFieldValue(28));
-			Encoder.s(request, GetFieldName(29), GetFieldValue(29));
-			request.E("<MERCHANT_KEY>\n");
-			Encoder.s(request,"GROUPID", "0");
-			Encoder.s(request, GetFieldName(1), GetFieldValue(1));
-			Encoder.s(request, GetFieldName(0), GetFieldValue(0));
-			request.E("</MERCHANT_KEY>\n");
-			Encoder.s(request,"METHOD", "ECHECK");
-			Encoder.V(request, GetFieldName(27), GetFieldValue(27), true);
-			Encoder.s(request,"OVERRIDE_FROM", "0");
-			Encoder.s(request, GetFieldName(30), GetFieldValue(30));
-			Encoder.s(request,"RETAIL_LANENUM", "0");
-			Encoder.s(request, GetFieldName(33), GetFieldValue(33));
-			Encoder.s(request,"TOTAL_INSTALLMENTCOUNT", "0");
-			Encoder.s(request,"TRANSACTION_SERVICE", "0");
-			request.E("</TRANSACTION>");
-			xA("text/xml");
-			xU(request.M());
+			Encoder.WriteElement(bill, GetFieldName(16), GetFieldValue(16));
+			Encoder.WriteElement(bill, GetFieldName(18), GetFieldValue(18));
+			Encoder.WriteElement(bill, GetFieldName(21), GetFieldValue(21));
+			Encoder.WriteElement(bill, GetFieldName(22), GetFieldValue(22));
+			Encoder.WriteElement(bill, GetFieldName(12), GetFieldValue(12));
+			Encoder.WriteElement(bill, GetFieldName(14), GetFieldValue(14));
+			Encoder.WriteElement(bill, GetFieldName(15), GetFieldValue(15));
+			Encoder.WriteElement(bill, GetFieldName(23), GetFieldValue(23));
+			Encoder.WriteElement(bill, GetFieldName(19), GetFieldValue(19));
+			Encoder.WriteElement(bill, GetFieldName(20), GetFieldValue(20));
+			Encoder.WriteElement(request,"CUSTOMER_BILL", bill.GetText());
+			Encoder.WriteElement(request,"DCI", "0");
+			Encoder.WriteElement(request,"INSTALLMENT_SEQUENCENUM", "0");
+			Encoder.WriteElement(request, GetFieldName(28), GetFieldValue(28));
+			Encoder.WriteElement(request, GetFieldName(29), GetFieldValue(29));
+			request.Append("<MERCHANT_KEY>\n");
+			Encoder.WriteElement(request,"GROUPID", "0");
+			Encoder.WriteElement(request, GetFieldName(1), GetFieldValue(1));
+			Encoder.WriteElement(request, GetFieldName(0), GetFieldValue(0));
+			request.Append("</MERCHANT_KEY>\n");
+			Encoder.WriteElement(request,"METHOD", "ECHECK");
+			Encoder.WriteElement(request, GetFieldName(27), GetFieldValue(27), true);
+			Encoder.WriteElement(request,"OVERRIDE_FROM", "0");
+			Encoder.WriteElement(request, GetFieldName(30), GetFieldValue(30));
+			Encoder.WriteElement(request,"RETAIL_LANENUM", "0");
+			Encoder.WriteElement(request, GetFieldName(33), GetFieldValue(33));
+			Encoder.WriteElement(request,"TOTAL_INSTALLMENTCOUNT", "0");
+			Encoder.WriteElement(request,"TRANSACTION_SERVICE", "0");
+			request.Append("</TRANSACTION>");
+			SetRequestContentType("text/xml");
+			SetRequestBody(request.GetText());
 			try
 			{
 				PostRequest();
@@ -3948,24 +3948,24 @@ namespace PaymentGateway
 				if (parser.HasNode("/HTML/BODY/P"))
 				{
 					parser.ValidatePath("/HTML/BODY/P");
-					response.SetPin(parser.GetCurrentValue());
-					response.SetCardCode("3");
+					response.SetErrorText(parser.GetCurrentValue());
+					response.SetCode("3");
 				}
 			}
-			if (response.CardCode.K("1"))
+			if (response.Code.EqualsText("1"))
 			{
-				response.SetRoutingNumber("Approved");
-				response.SetPin("");
+				response.SetText("Approved");
+				response.SetErrorText("");
 			}
 			else
-			if (response.CardCode.K("2"))
+			if (response.Code.EqualsText("2"))
 			{
-				response.SetRoutingNumber("Declined");
+				response.SetText("Declined");
 			}
 			else
-			if (response.CardCode.K("3"))
+			if (response.Code.EqualsText("3"))
 			{
-				response.SetRoutingNumber("Error / Invalid Data");
+				response.SetText("Error / Invalid Data");
 			}
 			return result;
 		} // L private int ProcessSterling()
@@ -3978,54 +3978,54 @@ namespace PaymentGateway
 			TextBuffer year = new TextBuffer();
 			if (TransactionType() == 2)
 			{
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(1), GetFieldValue(1));
-				u(GetFieldName(30), GetFieldValue(30));
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				AddFormField(GetFieldName(30), GetFieldValue(30));
 			}
 			else
 			{
 				AddRequestFields(true);
 				WriteFixedFields(dateParts,true,true);
-				year.w(dateParts.GetItemText(0));
-				year.s(2);
-				processDate.E(dateParts.GetItemText(1));
-				processDate.E(dateParts.GetItemText(2));
-				processDate.E(year.N());
-				u("ProcessDate", processDate.N());
+				year.Set(dateParts.GetItemText(0));
+				year.RemoveStart(2);
+				processDate.Append(dateParts.GetItemText(1));
+				processDate.Append(dateParts.GetItemText(2));
+				processDate.Append(year.GetText());
+				AddFormField("ProcessDate", processDate.GetText());
 			}
 			TextBuffer url = new TextBuffer();
-			url.w(GetMerchantId());
-			url.J();
-			int hostStart = url.z("://");
+			url.Set(GetMerchantId());
+			url.Trim();
+			int hostStart = url.IndexOf("://");
 			if (hostStart == -1)
 				hostStart = 0;
 			else
 				hostStart += 3;
-			int pathStart = url.R('/', hostStart);
+			int pathStart = url.IndexOf('/', hostStart);
 			if (pathStart != -1)
-				url.a(0, pathStart);
-			url.E("/CheckVerifyWS/CheckVerifyWS.asmx/");
-			if (x(base.FindResponseValue("NctID")) == 0)
+				url.Slice(0, pathStart);
+			url.Append("/CheckVerifyWS/CheckVerifyWS.asmx/");
+			if (LengthOf(base.FindExtraFieldValue("NctID")) == 0)
 			{
 				if (TransactionType() == 0)
-					url.E("ACHDebit?");
+					url.Append("ACHDebit?");
 				else
 				if (TransactionType() == 1)
-					url.E("ACHCredit?");
+					url.Append("ACHCredit?");
 				else
-					url.E("ACHVoidTransaction?");
+					url.Append("ACHVoidTransaction?");
 			}
 			else
 			{
 				if (TransactionType() == 0)
-					url.E("ACHVerifyDebit?");
+					url.Append("ACHVerifyDebit?");
 				else
 				if (TransactionType() == 1)
-					url.E("ACHVerifyCredit?");
+					url.Append("ACHVerifyCredit?");
 				else
-					url.E("ACHVoidTransaction?");
+					url.Append("ACHVoidTransaction?");
 			}
-			base.SetMerchantId(url.N());
+			base.SetMerchantId(url.GetText());
 			SubmitRequest();
 			ParseXmlResponse(response.GetData());
 			return result;
@@ -4036,7 +4036,7 @@ namespace PaymentGateway
 			int result = 0;
 			
 			AddRequestFields(false);
-			if (b("https://epaysecure.transfirst.com/eLink/checkPD.asp", GetMerchantId()) == 0)
+			if (CompareOrdinal("https://epaysecure.transfirst.com/eLink/checkPD.asp", GetMerchantId()) == 0)
 			{
 				switch (TransactionType())
 				{
@@ -4056,18 +4056,18 @@ namespace PaymentGateway
 			int result = 0;
 			if (TransactionType() == 1 || TransactionType() == 2)
 			{
-				u(GetFieldName(0), GetFieldValue(0));
-				u(GetFieldName(1), GetFieldValue(1));
-				u(GetFieldName(25), GetFieldValue(25));
-				u(GetFieldName(30), GetFieldValue(30));
-				u(GetFieldName(26), GetFieldValue(26));
+				AddFormField(GetFieldName(0), GetFieldValue(0));
+				AddFormField(GetFieldName(1), GetFieldValue(1));
+				AddFormField(GetFieldName(25), GetFieldValue(25));
+				AddFormField(GetFieldName(30), GetFieldValue(30));
+				AddFormField(GetFieldName(26), GetFieldValue(26));
 			}
 			else
 			{
 				AddRequestFields(false);
-				if (bankAccount.GetType() == 1)
+				if (bankAccount.GetAccountType() == 1)
 				{
-					u("savings","y");
+					AddFormField("savings","y");
 				}
 			}
 			SubmitRequest();
@@ -4080,38 +4080,38 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			AddRequestFields(false);
-			if (x(GetHashSecret()) > 0)
+			if (LengthOf(GetHashSecret()) > 0)
 			{
 				HashBuilder hash = new HashBuilder();
 				ValueList dateParts = new ValueList();
 				TextBuffer seed = new TextBuffer();
 				
 				WriteFixedFields(dateParts, true, false);
-				seed.E(dateParts.GetItemText(0));
-				seed.E(dateParts.GetItemText(1));
-				seed.E(dateParts.GetItemText(2));
-				seed.E(dateParts.GetItemText(3));
-				seed.E(dateParts.GetItemText(4));
-				seed.E(dateParts.GetItemText(5));
-				hash.w(GetFieldValue(25));
-				hash.E(":");
-				hash.E(GetHashSecret());
-				hash.E(":");
-				hash.E(GetFieldValue(26));
-				hash.E(":");
-				hash.E(GetFieldValue(29));
-				hash.E(":");
-				hash.E(seed.N());
-				hash.A();
-				hash.T();
+				seed.Append(dateParts.GetItemText(0));
+				seed.Append(dateParts.GetItemText(1));
+				seed.Append(dateParts.GetItemText(2));
+				seed.Append(dateParts.GetItemText(3));
+				seed.Append(dateParts.GetItemText(4));
+				seed.Append(dateParts.GetItemText(5));
+				hash.SetText(GetFieldValue(25));
+				hash.AppendText(":");
+				hash.AppendText(GetHashSecret());
+				hash.AppendText(":");
+				hash.AppendText(GetFieldValue(26));
+				hash.AppendText(":");
+				hash.AppendText(GetFieldValue(29));
+				hash.AppendText(":");
+				hash.AppendText(seed.GetText());
+				hash.ComputeMd5();
+				hash.EncodeHex();
 				TextBuffer value = new TextBuffer();
 				
-				value.w("m/");
-				value.E(seed.N());
-				value.E("/");
-				value.E(hash.N());
-				value.E("/y");
-				u("UMhash", value.N());
+				value.Set("m/");
+				value.Append(seed.GetText());
+				value.Append("/");
+				value.Append(hash.GetText());
+				value.Append("/y");
+				AddFormField("UMhash", value.GetText());
 			}
 			SubmitRequest();
 			ParseResponse(response.GetData());

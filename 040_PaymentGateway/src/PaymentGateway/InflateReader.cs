@@ -5,8 +5,8 @@ using System.IO.Compression;
 namespace PaymentGateway {
   /// <summary>
   /// Reads the inflated form of the deflate data held in a StreamBuffer (Compressor's receive
-  /// side). M(true): the data starts with a two-byte zlib header, skipped before inflating.
-  /// x(true): running out of input within the header ends a read instead of being an error, so
+  /// side). SetZlibHeader(true): the data starts with a two-byte zlib header, skipped before inflating.
+  /// SetPartialInput(true): running out of input within the header ends a read instead of being an error, so
   /// more input may follow; a cut-off body always just ends the read with what was inflated.
   /// </summary>
   internal sealed class InflateReader {
@@ -21,17 +21,17 @@ namespace PaymentGateway {
     }
 
     /// <summary>Whether the data starts with a zlib header.</summary>
-    public void M(bool value) {
+    public void SetZlibHeader(bool value) {
       zlibHeader = value;
     }
 
     /// <summary>Whether input may arrive in parts.</summary>
-    public void x(bool value) {
+    public void SetPartialInput(bool value) {
       partialInput = value;
     }
 
     /// <summary>Reads up to count inflated bytes into buffer at offset; 0 when none are ready.</summary>
-    public int m(byte[] buffer, int offset, int count) {
+    public int Read(byte[] buffer, int offset, int count) {
       if (zlibHeader && !headerSkipped) {
         if (input.ReadByte() < 0 || input.ReadByte() < 0) {
           if (partialInput) return 0;
@@ -48,7 +48,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Ends inflating.</summary>
-    public void g() {
+    public void Finish() {
       if (inflate != null) inflate.Dispose();
       inflate = null;
     }

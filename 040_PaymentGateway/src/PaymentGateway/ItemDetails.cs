@@ -3,40 +3,40 @@ using System;
 namespace PaymentGateway
 {
 	/// <summary>
-	/// Line-item fields kept as text buffers.
+	/// A recurring-billing response (engine of EPRecurringResponse) kept as text buffers.
 	/// </summary>
 	internal sealed class ItemDetails : System.ICloneable
 	{
 		public  System.Object Clone()
 		{
 			ItemDetails copy = (ItemDetails) MemberwiseClone();
-			copy.Code = new TextBuffer(Code.N());
-			copy.Name = new TextBuffer(Name.N());
-			copy.Category = new TextBuffer(Category.N());
-			copy.Unit = new TextBuffer(Unit.N());
-			copy.Quantity = new TextBuffer(Quantity.N());
-			copy.Price = new TextBuffer(Price.N());
-			copy.TaxRate = new TextBuffer(TaxRate.N());
-			copy.Discount = new TextBuffer(Discount.N());
-			copy.Weight = new TextBuffer(Weight.N());
-			copy.Url = new TextBuffer(Url.N());
-			copy.Vendor = new TextBuffer(Vendor.N());
-			copy.Commodity = new TextBuffer(Commodity.N());
+			copy.ApprovalCode = new TextBuffer(ApprovalCode.GetText());
+			copy.AvsResult = new TextBuffer(AvsResult.GetText());
+			copy.Code = new TextBuffer(Code.GetText());
+			copy.CvvResult = new TextBuffer(CvvResult.GetText());
+			copy.Data = new TextBuffer(Data.GetText());
+			copy.ErrorCode = new TextBuffer(ErrorCode.GetText());
+			copy.ErrorText = new TextBuffer(ErrorText.GetText());
+			copy.InvoiceNumber = new TextBuffer(InvoiceNumber.GetText());
+			copy.ProcessorCode = new TextBuffer(ProcessorCode.GetText());
+			copy.Text = new TextBuffer(Text.GetText());
+			copy.TransactionId = new TextBuffer(TransactionId.GetText());
+			copy.SubscriptionId = new TextBuffer(SubscriptionId.GetText());
 			return copy;
 		}
-		protected internal bool Enabled;
+		protected internal bool Approved;
+		protected internal TextBuffer ApprovalCode = new TextBuffer();
+		protected internal TextBuffer AvsResult = new TextBuffer();
 		protected internal TextBuffer Code = new TextBuffer();
-		protected internal TextBuffer Name = new TextBuffer();
-		protected internal TextBuffer Category = new TextBuffer();
-		protected internal TextBuffer Unit = new TextBuffer();
-		protected internal TextBuffer Quantity = new TextBuffer();
-		protected internal TextBuffer Price = new TextBuffer();
-		protected internal TextBuffer TaxRate = new TextBuffer();
-		protected internal TextBuffer Discount = new TextBuffer();
-		protected internal TextBuffer Weight = new TextBuffer();
-		protected internal TextBuffer Url = new TextBuffer();
-		protected internal TextBuffer Vendor = new TextBuffer();
-		protected internal TextBuffer Commodity = new TextBuffer();
+		protected internal TextBuffer CvvResult = new TextBuffer();
+		protected internal TextBuffer Data = new TextBuffer();
+		protected internal TextBuffer ErrorCode = new TextBuffer();
+		protected internal TextBuffer ErrorText = new TextBuffer();
+		protected internal TextBuffer InvoiceNumber = new TextBuffer();
+		protected internal TextBuffer ProcessorCode = new TextBuffer();
+		protected internal TextBuffer Text = new TextBuffer();
+		protected internal TextBuffer TransactionId = new TextBuffer();
+		protected internal TextBuffer SubscriptionId = new TextBuffer();
 		
 		public ItemDetails()
 		{
@@ -44,9 +44,9 @@ namespace PaymentGateway
 		}
 
 		
-		public int SetEnabled(bool bPasswordAuth)
+		public int SetApproved(bool bPasswordAuth)
 		{
-			Enabled = bPasswordAuth;
+			Approved = bPasswordAuth;
 			return 0;
 		}
 		
@@ -54,193 +54,193 @@ namespace PaymentGateway
 		/// Unlike the other classes, these setters always return 0 and ignore the result of the
 		/// buffer write.
 		/// </summary>
-		public int SetCode(string bstrLogin)
+		public int SetApprovalCode(string bstrLogin)
 		{
-			Code.w(bstrLogin);
+			ApprovalCode.Set(bstrLogin);
 			return 0;
 		}
 		
-		public int SetName(string bstrPassword)
+		public int SetAvsResult(string bstrPassword)
 		{
-			Name.w(bstrPassword);
+			AvsResult.Set(bstrPassword);
 			return 0;
 		}
 		
-		public int SetCategory(string bstrMerchantId)
+		public int SetCode(string bstrMerchantId)
 		{
-			Category.w(bstrMerchantId);
+			Code.Set(bstrMerchantId);
 			return 0;
 		}
 		
-		public int SetUnit(string bstrMerchantKey)
+		public int SetCvvResult(string bstrMerchantKey)
 		{
-			Unit.w(bstrMerchantKey);
+			CvvResult.Set(bstrMerchantKey);
 			return 0;
 		}
 		
-		public int SetQuantity(string bstrMode)
+		public int SetData(string bstrMode)
 		{
-			Quantity.w(bstrMode);
+			Data.Set(bstrMode);
 			return 0;
 		}
 		
-		public int SetPrice(string bstrAuthAction)
+		public int SetErrorCode(string bstrAuthAction)
 		{
-			Price.w(bstrAuthAction);
+			ErrorCode.Set(bstrAuthAction);
 			return 0;
 		}
 		
-		public int SetTaxRate(string bstrTxnResultResponse)
+		public int SetErrorText(string bstrTxnResultResponse)
 		{
-			TaxRate.w(bstrTxnResultResponse);
+			ErrorText.Set(bstrTxnResultResponse);
 			return 0;
 		}
 		
-		public int SetDiscount(string bstrAuthCode)
+		public int SetInvoiceNumber(string bstrAuthCode)
 		{
-			this.Discount.w(bstrAuthCode);
+			this.InvoiceNumber.Set(bstrAuthCode);
 			return 0;
 		}
 		
-		public int SetWeight(string bstrTxnId)
+		public int SetProcessorCode(string bstrTxnId)
 		{
-			Weight.w(bstrTxnId);
+			ProcessorCode.Set(bstrTxnId);
 			return 0;
 		}
 		
-		public int SetUrl(string bstrError)
+		public int SetText(string bstrError)
 		{
-			Url.w(bstrError);
+			Text.Set(bstrError);
 			return 0;
 		}
 		
-		public int SetVendor(string bstrExceptionInfo)
+		public int SetTransactionId(string bstrExceptionInfo)
 		{
-			this.Vendor.w(bstrExceptionInfo);
+			this.TransactionId.Set(bstrExceptionInfo);
 			return 0;
 		}
 		
-		public int SetCommodity(string bstrXmlPayload)
+		public int SetSubscriptionId(string bstrXmlPayload)
 		{
-			Commodity.w(bstrXmlPayload);
+			SubscriptionId.Set(bstrXmlPayload);
 			return 0;
 		}
 		
-		public  bool IsEnabled()
+		public  bool IsApproved()
 		{
-			return  this.Enabled;
+			return  this.Approved;
 		}
+		
+		public  string GetApprovalCode()
+		{
+			return ApprovalCode.GetText() ;
+		}
+		
+		
+		public  string GetAvsResult()
+		{
+			return AvsResult.GetText() ;
+		}
+		
 		
 		public  string GetCode()
 		{
-			return Code.N() ;
+			return Code.GetText() ;
 		}
 		
 		
-		public  string GetName()
+		public  string GetCvvResult()
 		{
-			return Name.N() ;
+			return CvvResult.GetText() ;
 		}
 		
 		
-		public  string GetCategory()
+		public  string GetData()
 		{
-			return Category.N() ;
+			return Data.GetText() ;
 		}
 		
 		
-		public  string GetUnit()
+		public  string GetErrorCode()
 		{
-			return Unit.N() ;
+			return ErrorCode.GetText() ;
 		}
 		
 		
-		public  string GetQuantity()
+		public  string GetErrorText()
 		{
-			return Quantity.N() ;
+			return ErrorText.GetText() ;
 		}
 		
 		
-		public  string GetPrice()
+		public  string GetInvoiceNumber()
 		{
-			return Price.N() ;
+			return this.InvoiceNumber.GetText() ;
 		}
 		
 		
-		public  string GetTaxRate()
+		public  string GetProcessorCode()
 		{
-			return TaxRate.N() ;
+			return ProcessorCode.GetText() ;
 		}
 		
 		
-		public  string GetDiscount()
+		public  string GetText()
 		{
-			return this.Discount.N() ;
+			return Text.GetText() ;
 		}
 		
 		
-		public  string GetWeight()
+		public  string GetTransactionId()
 		{
-			return Weight.N() ;
+			return this.TransactionId.GetText() ;
 		}
 		
 		
-		public  string GetUrl()
+		public  string GetSubscriptionId()
 		{
-			return Url.N() ;
-		}
-		
-		
-		public  string GetVendor()
-		{
-			return this.Vendor.N() ;
-		}
-		
-		
-		public  string GetCommodity()
-		{
-			return Commodity.N() ;
+			return SubscriptionId.GetText() ;
 		}
 		/// <summary>
-		/// Sets Enabled to false and empties every field; the constructor relies on this to start
+		/// Sets Approved to false and empties every field; the constructor relies on this to start
 		/// from a known state.
 		/// </summary>
 		protected internal int Reset()
 		{
-			Enabled = false;
-			Code.s();
-			Name.s();
-			Category.s();
-			Unit.s();
-			Quantity.s();
-			Price.s();
-			TaxRate.s();
-			this.Discount.s();
-			Weight.s();
-			Url.s();
-			this.Vendor.s();
-			Commodity.s() ;
+			Approved = false;
+			ApprovalCode.Clear();
+			AvsResult.Clear();
+			Code.Clear();
+			CvvResult.Clear();
+			Data.Clear();
+			ErrorCode.Clear();
+			ErrorText.Clear();
+			this.InvoiceNumber.Clear();
+			ProcessorCode.Clear();
+			Text.Clear();
+			this.TransactionId.Clear();
+			SubscriptionId.Clear() ;
 			return 0;
 		}
 		/// <summary>
-		/// Quantity is not passed to the writer. The writer is local and its output is never
+		/// Data is not passed to the writer. The writer is local and its output is never
 		/// returned, so the result is always 0.
 		/// </summary>
 		protected internal int WriteFields()
 		{
 			int ret_code = 0;
 			ColumnWriter out1 = new ColumnWriter();
-			out1.af(Code);
-			out1.af(Name);
-			out1.af(Category);
-			out1.af(Unit);
-			out1.af(Price);
-			out1.af(TaxRate);
-			out1.af(this.Discount);
-			out1.af(Weight);
-			out1.af(Url);
-			out1.af(this.Vendor);
-			out1.af(Commodity);
+			out1.DecodeEntities(ApprovalCode);
+			out1.DecodeEntities(AvsResult);
+			out1.DecodeEntities(Code);
+			out1.DecodeEntities(CvvResult);
+			out1.DecodeEntities(ErrorCode);
+			out1.DecodeEntities(ErrorText);
+			out1.DecodeEntities(this.InvoiceNumber);
+			out1.DecodeEntities(ProcessorCode);
+			out1.DecodeEntities(Text);
+			out1.DecodeEntities(this.TransactionId);
+			out1.DecodeEntities(SubscriptionId);
 			return ret_code;
 		}
 	}

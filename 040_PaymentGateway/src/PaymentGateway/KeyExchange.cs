@@ -23,7 +23,7 @@ namespace PaymentGateway {
 		public abstract void ComputeSharedSecret();
 
 		public byte[] GetGenerator() {
-			return generator.Q();
+			return generator.ToByteArray();
 		}
 		
 		public void SetGenerator(byte[] value) {
@@ -31,7 +31,7 @@ namespace PaymentGateway {
 		}
 
 		public byte[] GetPrime() {
-			return prime.Q();
+			return prime.ToByteArray();
 		}
 
 		private int keySize;
@@ -57,12 +57,12 @@ namespace PaymentGateway {
 		};
 
 		public void GeneratePrivateKey(int nBits) {
-			SetPrivateKey(new Asn1Integer(AlgorithmHelper.i(nBits / 8)));
+			SetPrivateKey(new Asn1Integer(AlgorithmHelper.CreateRandomBytes(nBits / 8)));
 		}
 
 		public void SetPrivateKey(Asn1Integer value) {
 			privateKey = value;
-			SetPeerPublic(generator.l(privateKey, prime));
+			SetPeerPublic(generator.ModPow(privateKey, prime));
 		}
 		
 		public void ReceivePeerPublic(byte[] value) {
@@ -93,7 +93,7 @@ namespace PaymentGateway {
 		public byte[] GetSharedSecret() {
 			if (sharedSecret == null)
 				ComputeSharedSecret();
-			return sharedSecret.Q();
+			return sharedSecret.ToByteArray();
 		}
 		public int GetKeySize() {
 			return keySize;
@@ -113,7 +113,7 @@ namespace PaymentGateway {
 
 			/* Overrided Hooks */
 			public override byte[] GetPeerPublic() {
-				return peerPublic.Q();
+				return peerPublic.ToByteArray();
 			}
 			public override void SetPeerPublic(Asn1Integer value) {
 				peerPublic = value;
@@ -122,7 +122,7 @@ namespace PaymentGateway {
 				localPublic = value;
 			}
 			public override void ComputeSharedSecret() {
-				sharedSecret = localPublic.l(privateKey, prime);
+				sharedSecret = localPublic.ModPow(privateKey, prime);
 			}
 		}
 
@@ -130,7 +130,7 @@ namespace PaymentGateway {
 
 			/* Overrided Hooks */
 			public override byte[] GetPeerPublic() {
-				return localPublic.Q();
+				return localPublic.ToByteArray();
 			}
 			public override void SetPeerPublic(Asn1Integer value) {
 				localPublic = value;
@@ -139,7 +139,7 @@ namespace PaymentGateway {
 				peerPublic = value;
 			}
 			public override void ComputeSharedSecret() {
-				sharedSecret = peerPublic.l(privateKey, prime);
+				sharedSecret = peerPublic.ModPow(privateKey, prime);
 			}
 		}
 

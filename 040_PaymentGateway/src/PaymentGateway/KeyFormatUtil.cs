@@ -524,7 +524,7 @@ namespace PaymentGateway
 				if (!empty)
 				{
 					buffer.AppendString("<" + name + ">");
-					buffer.AppendString(BufferUtil.ToText(BufferUtil.Base64Encode(value, false)));
+					buffer.AppendString(BufferUtil.GetString(BufferUtil.Base64Encode(value, false)));
 					buffer.AppendString("</" + name + ">");
 				}
 			}
@@ -629,7 +629,7 @@ namespace PaymentGateway
 		/// </summary>
 		protected internal static byte[] ExtractPemData(byte[] data)
 		{
-			MatchReplacer match = KeyFormatUtil.PemBlockRegex.Match(BufferUtil.ToText(data));
+			MatchReplacer match = KeyFormatUtil.PemBlockRegex.Match(BufferUtil.GetString(data));
 			bool noMatch = !match.HasMatch();
 			if (noMatch)
 			{
@@ -1093,7 +1093,7 @@ namespace PaymentGateway
 				int index = 0;
 				while (index < extensions.Size())
 				{
-                    NamedBinaryValue item = (NamedBinaryValue) extensions.ElementAt(index);
+                    NamedBinaryValue item = (NamedBinaryValue) extensions.ItemAt(index);
                     String extensionOid = item.GetName();
 					Extension extension = new Extension();
 					extension.ExtensionId.Id = extensionOid;

@@ -2,7 +2,7 @@ using System;
 namespace PaymentGateway
 {
 	/// <summary>
-	/// Level-2 purchase fields plus named special fields. Fields is the list callers edit;
+	/// Level-2 purchase fields plus named special fields. SpecialFields is the list callers edit;
 	/// SpecialNames and SpecialValues are rebuilt from it on write or filled by ReadXml.
 	/// </summary>
 	internal sealed class Level2Data:ITimeoutProvider
@@ -17,7 +17,7 @@ namespace PaymentGateway
 		internal TextBuffer TaxAmount = new TextBuffer();
 		internal ValueList SpecialNames = new ValueList();
 		internal ValueList SpecialValues = new ValueList();
-		protected internal ObjectList Fields = new ObjectList();
+		protected internal ObjectList SpecialFields = new ObjectList();
 		internal ColumnWriter XmlWriter = new ColumnWriter();
 		
 		public Level2Data(System.Object owner, System.Object target):base(target)
@@ -44,7 +44,7 @@ namespace PaymentGateway
 		*/
 		public  string GetDutyAmount()
 		{
-			return DutyAmount.N() ;
+			return DutyAmount.GetText() ;
 		}
 		
 		/*
@@ -54,7 +54,7 @@ namespace PaymentGateway
 		*/
 		public  string GetFreightAmount()
 		{
-			return FreightAmount.N() ;
+			return FreightAmount.GetText() ;
 		}
 		
 		/*
@@ -74,7 +74,7 @@ namespace PaymentGateway
 		*/
 		public  string GetPoNumber()
 		{
-			return PoNumber.N() ;
+			return PoNumber.GetText() ;
 		}
 		
 		/*
@@ -84,7 +84,7 @@ namespace PaymentGateway
 		*/
 		public  string GetShipFromZip()
 		{
-			return ShipFromZip.N() ;
+			return ShipFromZip.GetText() ;
 		}
 		
 		/*
@@ -94,7 +94,7 @@ namespace PaymentGateway
 		*/
 		public  string GetShipToZip()
 		{
-			return ShipToZip.N() ;
+			return ShipToZip.GetText() ;
 		}
 		
 		/*
@@ -104,7 +104,7 @@ namespace PaymentGateway
 		*/
 		public  string GetTaxAmount()
 		{
-			return TaxAmount.N() ;
+			return TaxAmount.GetText() ;
 		}
 		
 		/*
@@ -145,10 +145,10 @@ namespace PaymentGateway
 		public  string FindSpecialValue(string name)
 		{
 			// Returns the first match in the name list, or an empty string when no name matches.
-			// The list reflects the last write or read, not the current Fields list.
+			// The list reflects the last write or read, not the current SpecialFields list.
 			for (int i = 0; i < SpecialNames.GetCount(); i++)
 			{
-				if (b(SpecialNames.GetItemText(i), name) == 0)
+				if (CompareOrdinal(SpecialNames.GetItemText(i), name) == 0)
 				{
 					return SpecialValues.GetItemText(i);
 				}
@@ -160,9 +160,9 @@ namespace PaymentGateway
 		* Returns the SpecialField collection that contains both the special field
 		* name and value.
 		*/
-		public  ObjectList GetFields()
+		public  ObjectList GetSpecialFields()
 		{
-			return Fields;
+			return SpecialFields;
 		}
 		
 		/*
@@ -171,7 +171,7 @@ namespace PaymentGateway
 		*/
 		public  int SetDutyAmount(string bstrDutyAmount)
 		{
-			return DutyAmount.w(bstrDutyAmount);
+			return DutyAmount.Set(bstrDutyAmount);
 		}
 		
 		/*
@@ -180,7 +180,7 @@ namespace PaymentGateway
 		*/
 		public  int SetFreightAmount(string bstrFreightAmount)
 		{
-			return FreightAmount.w(bstrFreightAmount);
+			return FreightAmount.Set(bstrFreightAmount);
 		}
 		
 		/*
@@ -205,7 +205,7 @@ namespace PaymentGateway
 		*/
 		public  int SetPoNumber(string bstrPONumber)
 		{
-			return PoNumber.w(bstrPONumber);
+			return PoNumber.Set(bstrPONumber);
 		}
 		
 		/*
@@ -214,7 +214,7 @@ namespace PaymentGateway
 		*/
 		public  int SetShipFromZip(string bstrShipFromZip)
 		{
-			return ShipFromZip.w(bstrShipFromZip);
+			return ShipFromZip.Set(bstrShipFromZip);
 		}
 		
 		/*
@@ -223,7 +223,7 @@ namespace PaymentGateway
 		*/
 		public  int SetShipToZip(string bstrShipToZip)
 		{
-			return ShipToZip.w(bstrShipToZip);
+			return ShipToZip.Set(bstrShipToZip);
 		}
 		
 		/*
@@ -232,7 +232,7 @@ namespace PaymentGateway
 		*/
 		public  int SetTaxAmount(string bstrTaxAmount)
 		{
-			return TaxAmount.w(bstrTaxAmount);
+			return TaxAmount.Set(bstrTaxAmount);
 		}
 		
 		/*
@@ -242,19 +242,19 @@ namespace PaymentGateway
 		*/
 		public  int Reset()
 		{
-			// Clears both the special-field lists and Fields, so a later write produces no
+			// Clears both the special-field lists and SpecialFields, so a later write produces no
 			// SpecialFields element.
 			int ret_code = 0;
-			DutyAmount.s();
-			FreightAmount.s();
-			PoNumber.s();
+			DutyAmount.Clear();
+			FreightAmount.Clear();
+			PoNumber.Clear();
 			this.SetTaxExempt(0);
-			ShipFromZip.s();
-			ShipToZip.s();
-			TaxAmount.s();
+			ShipFromZip.Clear();
+			ShipToZip.Clear();
+			TaxAmount.Clear();
 			SpecialNames.Clear();
 			SpecialValues.Clear();
-			Fields.Clear();
+			SpecialFields.Clear();
 			return ret_code;
 		}
 		
@@ -268,22 +268,22 @@ namespace PaymentGateway
 		{
 			int ret_code = 0;
 			int pos;
-			// Recreates the list if it was set to null, because Fields is reachable from outside
+			// Recreates the list if it was set to null, because SpecialFields is reachable from outside
 			// the class.
-			if (Fields == null)
+			if (SpecialFields == null)
 			{
-				Fields = new ObjectList();
+				SpecialFields = new ObjectList();
 			}
 			// The search matches on name only, through NameValuePair.Equals, so setting "A" twice
 			// replaces the first value instead of adding a second pair.
-			pos = Fields.IndexOf((Object) new NameValuePair(bstrName, ""));
+			pos = SpecialFields.IndexOf((Object) new NameValuePair(bstrName, ""));
 			if (pos >= 0)
 			{
-				Fields.SetAt(new NameValuePair(bstrName, bstrValue), pos);
+				SpecialFields.SetAt(new NameValuePair(bstrName, bstrValue), pos);
 			}
 			else
 			{
-				Fields.AddItem(new NameValuePair(bstrName, bstrValue));
+				SpecialFields.AddItem(new NameValuePair(bstrName, bstrValue));
 			}
 			return ret_code;
 		}
@@ -298,7 +298,7 @@ namespace PaymentGateway
 		{
 			TextBuffer xmlResult = new TextBuffer();
 			WriteXml(xmlResult);
-			return xmlResult.N();
+			return xmlResult.GetText();
 		}
 		
 		/*
@@ -308,31 +308,31 @@ namespace PaymentGateway
 		*/
 		public  int WriteXml(TextBuffer xmlResult)
 		{
-			// Copies Fields into the name and value lists before writing, so whatever ReadXml had
+			// Copies SpecialFields into the name and value lists before writing, so whatever ReadXml had
 			// loaded into them is overwritten.
 			int ret_code = 0;
-			XmlWriter.M(false);
-			LoadSpecialFields(Fields);
-			xmlResult.E("<Level2Aggregate>");
-			XmlWriter.s(xmlResult, "DutyAmount", GetDutyAmount());
-			XmlWriter.s(xmlResult, "FreightAmount", GetFreightAmount());
-			XmlWriter.V(xmlResult, "TaxExempt", this.GetTaxExempt());
-			XmlWriter.s(xmlResult, "PONumber", this.GetPoNumber());
-			XmlWriter.s(xmlResult, "ShipFromZip", this.GetShipFromZip());
-			XmlWriter.s(xmlResult, "ShipToZip", GetShipToZip());
-			XmlWriter.s(xmlResult, "TaxAmount", this.GetTaxAmount());
+			XmlWriter.SetWriteEmpty(false);
+			LoadSpecialFields(SpecialFields);
+			xmlResult.Append("<Level2Aggregate>");
+			XmlWriter.WriteElement(xmlResult, "DutyAmount", GetDutyAmount());
+			XmlWriter.WriteElement(xmlResult, "FreightAmount", GetFreightAmount());
+			XmlWriter.WriteIntElement(xmlResult, "TaxExempt", this.GetTaxExempt());
+			XmlWriter.WriteElement(xmlResult, "PONumber", this.GetPoNumber());
+			XmlWriter.WriteElement(xmlResult, "ShipFromZip", this.GetShipFromZip());
+			XmlWriter.WriteElement(xmlResult, "ShipToZip", GetShipToZip());
+			XmlWriter.WriteElement(xmlResult, "TaxAmount", this.GetTaxAmount());
 			// The SpecialFields element is left out entirely when there are no fields; each field
 			// becomes an element named after the field.
 			if (SpecialNames.GetCount() > 0)
 			{
-				xmlResult.E("<SpecialFields>");
+				xmlResult.Append("<SpecialFields>");
 				for (int i = 0; i < SpecialNames.GetCount(); i++)
 				{
-					XmlWriter.s(xmlResult, SpecialNames.GetItemText(i), SpecialValues.GetItemText(i));
+					XmlWriter.WriteElement(xmlResult, SpecialNames.GetItemText(i), SpecialValues.GetItemText(i));
 				}
-				xmlResult.E("</SpecialFields>");
+				xmlResult.Append("</SpecialFields>");
 			}
-			xmlResult.E("</Level2Aggregate>");
+			xmlResult.Append("</Level2Aggregate>");
 			
 			return ret_code;
 		}
@@ -344,8 +344,8 @@ namespace PaymentGateway
 		*/
 		public  int ReadXml(string bstrValue)
 		{
-			// Reads into SpecialNames and SpecialValues only, not into Fields, so a later WriteXml
-			// replaces what was read with the contents of Fields.
+			// Reads into SpecialNames and SpecialValues only, not into SpecialFields, so a later WriteXml
+			// replaces what was read with the contents of SpecialFields.
 			int ret_code = 0;
 			MarkupParser readerProperty = new MarkupParser(this, new System.Object());
 			readerProperty.SetBuildTree(true);
@@ -353,15 +353,15 @@ namespace PaymentGateway
 			XPathValueReader readerXmlHelper = new XPathValueReader();
 			SpecialNames.Clear();
 			SpecialValues.Clear();
-			SetDutyAmount(readerXmlHelper.J(readerProperty, "/Level2Aggregate/DutyAmount"));
-			SetFreightAmount(readerXmlHelper.J(readerProperty, "/Level2Aggregate/FreightAmount"));
+			SetDutyAmount(readerXmlHelper.ReadText(readerProperty, "/Level2Aggregate/DutyAmount"));
+			SetFreightAmount(readerXmlHelper.ReadText(readerProperty, "/Level2Aggregate/FreightAmount"));
 			// The text is converted to an int before validation, so a value outside 0 to 2 throws
 			// partway through; the fields already set stay changed.
-			this.SetTaxExempt(base.H(readerXmlHelper.J(readerProperty, "/Level2Aggregate/TaxExempt")));
-			SetPoNumber(readerXmlHelper.J(readerProperty, "/Level2Aggregate/PONumber"));
-			this.SetShipFromZip(readerXmlHelper.J(readerProperty, "/Level2Aggregate/ShipFromZip"));
-			SetShipToZip(readerXmlHelper.J(readerProperty, "/Level2Aggregate/ShipToZip"));
-			SetTaxAmount(readerXmlHelper.J(readerProperty, "/Level2Aggregate/TaxAmount"));
+			this.SetTaxExempt(base.ParseNumber(readerXmlHelper.ReadText(readerProperty, "/Level2Aggregate/TaxExempt")));
+			SetPoNumber(readerXmlHelper.ReadText(readerProperty, "/Level2Aggregate/PONumber"));
+			this.SetShipFromZip(readerXmlHelper.ReadText(readerProperty, "/Level2Aggregate/ShipFromZip"));
+			SetShipToZip(readerXmlHelper.ReadText(readerProperty, "/Level2Aggregate/ShipToZip"));
+			SetTaxAmount(readerXmlHelper.ReadText(readerProperty, "/Level2Aggregate/TaxAmount"));
 			if (readerProperty.HasNode("/Level2Aggregate/SpecialFields"))
 			{
 				readerProperty.ValidatePath("/Level2Aggregate/SpecialFields/");
@@ -373,10 +373,10 @@ namespace PaymentGateway
 				{
 					// The path is rebuilt from the start on each pass, because w replaces the
 					// buffer contents while E and p append.
-					tmp.w("/Level2Aggregate/SpecialFields/[");
-					tmp.p(i);
-					tmp.E("]");
-					readerProperty.ValidatePath(tmp.N());
+					tmp.Set("/Level2Aggregate/SpecialFields/[");
+					tmp.Append(i);
+					tmp.Append("]");
+					readerProperty.ValidatePath(tmp.GetText());
 					SpecialNames.AddString(readerProperty.GetCurrentName());
 					SpecialValues.AddString(readerProperty.GetCurrentValue());
 				}

@@ -28,11 +28,11 @@ namespace PaymentGateway
         private ValueList quantities = new ValueList();
         private ValueList taxableFlags = new ValueList();
         /// <summary>
-        /// lineItems holds BillToAddress objects, one per line item. lineItemStore holds
+        /// lineItems holds BillToAddress objects, one per line item. specialFields holds
         /// NameValuePair entries that become the special fields when the XML is written.
         /// </summary>
         private ObjectList lineItems = new ObjectList();
-        protected internal ObjectList lineItemStore = new ObjectList();
+        protected internal ObjectList specialFields = new ObjectList();
         internal ColumnWriter columnWriter = new ColumnWriter();
 
         /// <summary>
@@ -111,7 +111,7 @@ namespace PaymentGateway
 
         public bool IsTaxable(int index)
         {
-            if (E(taxableFlags.GetItemText(index), "true") == 0)
+            if (CompareIgnoreCase(taxableFlags.GetItemText(index), "true") == 0)
             {
                 return true;
             }
@@ -176,9 +176,9 @@ namespace PaymentGateway
             return lineItems;
         }
 
-        public ObjectList GetLineItemStore()
+        public ObjectList GetSpecialFields()
         {
-            return lineItemStore;
+            return specialFields;
         }
 
         /// <summary>
@@ -213,32 +213,32 @@ namespace PaymentGateway
         /// </summary>
         public int SetCommodityCode(int index, string value)
         {
-            return columnWriter.T(commodityCodes, index, value, 1000);
+            return columnWriter.SetColumnItem(commodityCodes, index, value, 1000);
         }
 
         public int SetDescription(int index, string value)
         {
-            return columnWriter.T(descriptions, index, value, 1000);
+            return columnWriter.SetColumnItem(descriptions, index, value, 1000);
         }
 
         public int SetDiscountAmount(int index, string value)
         {
-            return columnWriter.T(discountAmounts, index, value, 1000);
+            return columnWriter.SetColumnItem(discountAmounts, index, value, 1000);
         }
 
         public int SetDiscountRate(int index, string value)
         {
-            return columnWriter.T(discountRates, index, value, 1000);
+            return columnWriter.SetColumnItem(discountRates, index, value, 1000);
         }
 
         public int SetName(int index, string value)
         {
-            return columnWriter.T(names, index, value, 1000);
+            return columnWriter.SetColumnItem(names, index, value, 1000);
         }
 
         public int SetProductCode(int index, string value)
         {
-            return columnWriter.T(productCodes, index, value, 1000);
+            return columnWriter.SetColumnItem(productCodes, index, value, 1000);
         }
 
         public int SetQuantity(int index, int value)
@@ -264,32 +264,32 @@ namespace PaymentGateway
 
         public int SetTaxAmount(int index, string value)
         {
-            return columnWriter.T(taxAmounts, index, value, 1000);
+            return columnWriter.SetColumnItem(taxAmounts, index, value, 1000);
         }
 
         public int SetTaxRate(int index, string value)
         {
-            return columnWriter.T(taxRates, index, value, 1000);
+            return columnWriter.SetColumnItem(taxRates, index, value, 1000);
         }
 
         public int SetTaxType(int index, string value)
         {
-            return columnWriter.T(this.taxTypes, index, value, 1000);
+            return columnWriter.SetColumnItem(this.taxTypes, index, value, 1000);
         }
 
         public int SetTotal(int index, string value)
         {
-            return columnWriter.T(totals, index, value, 1000);
+            return columnWriter.SetColumnItem(totals, index, value, 1000);
         }
 
         public int SetUnits(int index, string value)
         {
-            return columnWriter.T(this.units, index, value, 1000);
+            return columnWriter.SetColumnItem(this.units, index, value, 1000);
         }
 
         public int SetUnitCost(int index, string value)
         {
-            return columnWriter.T(unitCosts, index, value, 1000);
+            return columnWriter.SetColumnItem(unitCosts, index, value, 1000);
         }
 
         /// <summary>
@@ -314,7 +314,7 @@ namespace PaymentGateway
             specialFieldNames.Clear();
             specialFieldValues.Clear();
             lineItems.Clear();
-            lineItemStore.Clear();
+            specialFields.Clear();
             return result;
         }
 
@@ -345,21 +345,21 @@ namespace PaymentGateway
         public int AddLineItemField(string name, string value)
         {
             int result = 0;
-            if (lineItemStore == null) lineItemStore = new ObjectList();
+            if (specialFields == null) specialFields = new ObjectList();
             TextBuffer key = new TextBuffer();
-            key.w(name);
-            int colon = key.z(":");
+            key.Set(name);
+            int colon = key.IndexOf(":");
             if (colon >= 0)
             {
-                key.a(0, colon);
-                int index = key.W();
+                key.Slice(0, colon);
+                int index = key.ToInt();
                 if (!(index >= 0 && index < lineItems.Size()))
                 {
                     throw new CodedException(593, "Invalid LineItem Index specified.");
                 }
             }
-            int position = lineItemStore.IndexOf(new NameValuePair(name, ""));
-            if (position >= 0) lineItemStore.SetAt(new NameValuePair(name, value), position); else lineItemStore.AddItem(new NameValuePair(name, value));
+            int position = specialFields.IndexOf(new NameValuePair(name, ""));
+            if (position >= 0) specialFields.SetAt(new NameValuePair(name, value), position); else specialFields.AddItem(new NameValuePair(name, value));
             return result;
         }
 
@@ -370,42 +370,42 @@ namespace PaymentGateway
         {
             TextBuffer output = new TextBuffer();
             WriteLevel3Xml(output);
-            return output.N();
+            return output.GetText();
         }
 
         /// <summary>
         /// The line-item columns are rebuilt from lineItems and the special fields from
-        /// lineItemStore on every call. Values set directly through the column setters are
+        /// specialFields on every call. Values set directly through the column setters are
         /// overwritten before anything is written.
         /// </summary>
         public int WriteLevel3Xml(TextBuffer output)
         {
             int result = 0;
-            columnWriter.M(false);
+            columnWriter.SetWriteEmpty(false);
             LoadFromLineItems();
-            LoadSpecialFields(lineItemStore);
-            output.E("<Level3Aggregate>");
+            LoadSpecialFields(specialFields);
+            output.Append("<Level3Aggregate>");
             // Each row becomes one LineItem element, with fields written in a fixed order.
             // Quantity goes through the integer writer and Taxable is written as "True" or
             // "False".
             for (int i = 0; i < GetLineItemCount(); i++)
             {
-                output.E("<LineItem>");
-                columnWriter.s(output, "CommodityCode", GetCommodityCode(i));
-                columnWriter.s(output, "Description", GetDescription(i));
-                columnWriter.s(output, "DiscountAmount", GetDiscountAmount(i));
-                columnWriter.s(output, "DiscountRate", GetDiscountRate(i));
-                columnWriter.s(output, "Name", GetName(i));
-                columnWriter.s(output, "ProductCode", GetProductCode(i));
-                columnWriter.V(output, "Quantity", GetQuantity(i));
-                columnWriter.s(output, "Taxable", IsTaxable(i) ? "True" : "False");
-                columnWriter.s(output, "TaxAmount", GetTaxAmount(i));
-                columnWriter.s(output, "TaxRate", GetTaxRate(i));
-                columnWriter.s(output, "TaxType", GetTaxType(i));
-                columnWriter.s(output, "Total", GetTotal(i));
-                columnWriter.s(output, "UnitCost", GetUnitCost(i));
-                columnWriter.s(output, "Units", GetUnits(i));
-                output.E("</LineItem>");
+                output.Append("<LineItem>");
+                columnWriter.WriteElement(output, "CommodityCode", GetCommodityCode(i));
+                columnWriter.WriteElement(output, "Description", GetDescription(i));
+                columnWriter.WriteElement(output, "DiscountAmount", GetDiscountAmount(i));
+                columnWriter.WriteElement(output, "DiscountRate", GetDiscountRate(i));
+                columnWriter.WriteElement(output, "Name", GetName(i));
+                columnWriter.WriteElement(output, "ProductCode", GetProductCode(i));
+                columnWriter.WriteIntElement(output, "Quantity", GetQuantity(i));
+                columnWriter.WriteElement(output, "Taxable", IsTaxable(i) ? "True" : "False");
+                columnWriter.WriteElement(output, "TaxAmount", GetTaxAmount(i));
+                columnWriter.WriteElement(output, "TaxRate", GetTaxRate(i));
+                columnWriter.WriteElement(output, "TaxType", GetTaxType(i));
+                columnWriter.WriteElement(output, "Total", GetTotal(i));
+                columnWriter.WriteElement(output, "UnitCost", GetUnitCost(i));
+                columnWriter.WriteElement(output, "Units", GetUnits(i));
+                output.Append("</LineItem>");
             }
             // The SpecialFields element is written only when at least one special field exists.
             // Each field name is given a leading "_" before it is used as the tag, so a name such
@@ -413,16 +413,16 @@ namespace PaymentGateway
             if (specialFieldNames.GetCount() > 0)
             {
                 TextBuffer tag = new TextBuffer();
-                output.E("<SpecialFields>");
+                output.Append("<SpecialFields>");
                 for (int i = 0; i < specialFieldNames.GetCount(); i++)
                 {
-                    tag.w("_");
-                    tag.E(specialFieldNames.GetItemText(i));
-                    columnWriter.s(output, tag.N(), specialFieldValues.GetItemText(i));
+                    tag.Set("_");
+                    tag.Append(specialFieldNames.GetItemText(i));
+                    columnWriter.WriteElement(output, tag.GetText(), specialFieldValues.GetItemText(i));
                 }
-                output.E("</SpecialFields>");
+                output.Append("</SpecialFields>");
             }
-            output.E("</Level3Aggregate>");
+            output.Append("</Level3Aggregate>");
             return result;
         }
 
@@ -433,7 +433,7 @@ namespace PaymentGateway
         public int LoadLevel3Xml(string xml)
         {
             int result = 0;
-            if (this.x(xml) == 0) return 0;
+            if (this.LengthOf(xml) == 0) return 0;
             MarkupParser parser = new MarkupParser(this, new object());
             ResizeLineItems(0);
             lineItems.Clear();
@@ -460,9 +460,9 @@ namespace PaymentGateway
                 SetDiscountRate(i, ReadLineItemValue(parser, reader, path, i, "DiscountRate"));
                 SetName(i, ReadLineItemValue(parser, reader, path, i, "Name"));
                 SetProductCode(i, ReadLineItemValue(parser, reader, path, i, "ProductCode"));
-                SetQuantity(i, ((ChannelState)this).H(ReadLineItemValue(parser, reader, path, i, "Quantity")));
+                SetQuantity(i, ((ChannelState)this).ParseNumber(ReadLineItemValue(parser, reader, path, i, "Quantity")));
                 // The field counts as taxable when the comparison against "True" returns 0.
-                SetTaxable(i, b(ReadLineItemValue(parser, reader, path, i, "Taxable"), "True") == 0);
+                SetTaxable(i, CompareOrdinal(ReadLineItemValue(parser, reader, path, i, "Taxable"), "True") == 0);
                 SetTaxAmount(i, ReadLineItemValue(parser, reader, path, i, "TaxAmount"));
                 SetTaxRate(i, ReadLineItemValue(parser, reader, path, i, "TaxRate"));
                 SetTaxType(i, ReadLineItemValue(parser, reader, path, i, "TaxType"));
@@ -480,15 +480,15 @@ namespace PaymentGateway
                 // XPath positions start at 1, hence the loop runs from 1 to fieldCount.
                 for (int i = 1; i <= fieldCount; i++)
                 {
-                    path.w("/Level3Aggregate/SpecialFields/[");
-                    path.p(i);
-                    path.E("]");
-                    parser.ValidatePath(path.N());
-                    fieldName.w(parser.GetCurrentName());
+                    path.Set("/Level3Aggregate/SpecialFields/[");
+                    path.Append(i);
+                    path.Append("]");
+                    parser.ValidatePath(path.GetText());
+                    fieldName.Set(parser.GetCurrentName());
                     // Undoes the "_" added on write. One leading character is removed when the
                     // check on "_" passes.
-                    if (fieldName.G("_")) fieldName.tY(1);
-                    specialFieldNames.AddString(fieldName.N());
+                    if (fieldName.StartsWith("_")) fieldName.RemoveStart(1);
+                    specialFieldNames.AddString(fieldName.GetText());
                     specialFieldValues.AddString(parser.GetCurrentValue());
                 }
             }
@@ -501,10 +501,10 @@ namespace PaymentGateway
         /// </summary>
         private string ReadLineItemValue(MarkupParser parser, XPathValueReader reader, TextBuffer path, int index, string field)
         {
-            path.w("/Level3Aggregate/LineItem[");
-            path.p(index + 1);
-            path.E("]/" + field);
-            return reader.J(parser, path.N());
+            path.Set("/Level3Aggregate/LineItem[");
+            path.Append(index + 1);
+            path.Append("]/" + field);
+            return reader.ReadText(parser, path.GetText());
         }
 
         /// <summary>
@@ -522,23 +522,23 @@ namespace PaymentGateway
             for (int i = 0; i < specialFieldNames.GetCount(); i++)
             {
                 TextBuffer key = new TextBuffer();
-                key.w(specialFieldNames.GetItemText(i));
+                key.Set(specialFieldNames.GetItemText(i));
                 if (lineItem < 0)
                 {
-                    if (key.z(":") < 0)
+                    if (key.IndexOf(":") < 0)
                     {
                         fieldNames.AddString(specialFieldNames.GetItemText(i));
                         fieldValues.AddString(specialFieldValues.GetItemText(i));
                     }
                 }
-                else if (key.z(":") > 0)
+                else if (key.IndexOf(":") > 0)
                 {
-                    key.a(0, key.z(":"));
-                    if (((ChannelState)this).H(key.N()) == lineItem)
+                    key.Slice(0, key.IndexOf(":"));
+                    if (((ChannelState)this).ParseNumber(key.GetText()) == lineItem)
                     {
-                        key.w(specialFieldNames.GetItemText(i));
-                        key.s(key.z(":") + 1);
-                        fieldNames.AddString(key.N());
+                        key.Set(specialFieldNames.GetItemText(i));
+                        key.RemoveStart(key.IndexOf(":") + 1);
+                        fieldNames.AddString(key.GetText());
                         fieldValues.AddString(specialFieldValues.GetItemText(i));
                     }
                 }
@@ -548,8 +548,8 @@ namespace PaymentGateway
 
         /// <summary>
         /// Resizing to zero first empties every column before it is sized to the number of line
-        /// items. Each BillToAddress accessor feeds a fixed column: Company goes to CommodityCode,
-        /// Index to Quantity, IsActive to Taxable, and so on. BuildLineItems must use the same
+        /// items. Each BillToAddress accessor feeds the column of its name: GetCommodityCode goes to
+        /// CommodityCode, GetQuantity to Quantity, IsTaxable to Taxable, and so on. BuildLineItems must use the same
         /// pairing in reverse, or a round trip will move values between fields.
         /// </summary>
         private void LoadFromLineItems()
@@ -558,21 +558,21 @@ namespace PaymentGateway
             ResizeLineItems(lineItems.Size());
             for (int i = 0; i < lineItems.Size(); i++)
             {
-                BillToAddress item = (BillToAddress)lineItems.ElementAt(i);
-                SetCommodityCode(i, item.GetCompany());
-                SetDescription(i, item.GetStreet());
-                SetDiscountAmount(i, item.GetStreet2());
-                SetDiscountRate(i, item.GetCity());
-                SetName(i, item.GetState());
-                SetProductCode(i, item.GetZip());
-                SetQuantity(i, item.GetIndex());
-                SetTaxable(i, item.GetIsActive());
-                SetTaxAmount(i, item.GetCountry());
-                SetTaxRate(i, item.GetPhone());
-                SetTaxType(i, item.GetEmail());
-                SetTotal(i, item.GetFax());
-                SetUnitCost(i, item.GetWebsite());
-                SetUnits(i, item.GetNotes());
+                BillToAddress item = (BillToAddress)lineItems.ItemAt(i);
+                SetCommodityCode(i, item.GetCommodityCode());
+                SetDescription(i, item.GetDescription());
+                SetDiscountAmount(i, item.GetDiscountAmount());
+                SetDiscountRate(i, item.GetDiscountRate());
+                SetName(i, item.GetName());
+                SetProductCode(i, item.GetProductCode());
+                SetQuantity(i, item.GetQuantity());
+                SetTaxable(i, item.IsTaxable());
+                SetTaxAmount(i, item.GetTaxAmount());
+                SetTaxRate(i, item.GetTaxRate());
+                SetTaxType(i, item.GetTaxType());
+                SetTotal(i, item.GetTotal());
+                SetUnitCost(i, item.GetUnitCost());
+                SetUnits(i, item.GetUnits());
             }
         }
 
@@ -586,20 +586,20 @@ namespace PaymentGateway
             for (int i = 0; i < GetLineItemCount(); i++)
             {
                 BillToAddress item = new BillToAddress();
-                item.SetCompany(GetCommodityCode(i));
-                item.SetStreet(GetDescription(i));
-                item.SetStreet2(GetDiscountAmount(i));
-                item.SetCity(GetDiscountRate(i));
-                item.SetState(GetName(i));
-                item.SetZip(GetProductCode(i));
-                item.SetIndex(GetQuantity(i));
-                item.SetIsActive(IsTaxable(i));
-                item.SetCountry(GetTaxAmount(i));
-                item.SetPhone(GetTaxRate(i));
-                item.SetEmail(GetTaxType(i));
-                item.SetFax(GetTotal(i));
-                item.SetWebsite(GetUnitCost(i));
-                item.SetNotes(GetUnits(i));
+                item.SetCommodityCode(GetCommodityCode(i));
+                item.SetDescription(GetDescription(i));
+                item.SetDiscountAmount(GetDiscountAmount(i));
+                item.SetDiscountRate(GetDiscountRate(i));
+                item.SetName(GetName(i));
+                item.SetProductCode(GetProductCode(i));
+                item.SetQuantity(GetQuantity(i));
+                item.SetTaxable(IsTaxable(i));
+                item.SetTaxAmount(GetTaxAmount(i));
+                item.SetTaxRate(GetTaxRate(i));
+                item.SetTaxType(GetTaxType(i));
+                item.SetTotal(GetTotal(i));
+                item.SetUnitCost(GetUnitCost(i));
+                item.SetUnits(GetUnits(i));
                 lineItems.Add(item);
             }
         }
@@ -640,13 +640,13 @@ namespace PaymentGateway
                     return 0;
                 }
             }
-            output.r('<');
-            output.E(name);
-            output.r('>');
-            output.E(value);
-            output.E("</");
-            output.E(name);
-            output.E(">");
+            output.Append('<');
+            output.Append(name);
+            output.Append('>');
+            output.Append(value);
+            output.Append("</");
+            output.Append(name);
+            output.Append(">");
             return 0;
         }
 
@@ -719,13 +719,13 @@ namespace PaymentGateway
                     return 0;
                 }
             }
-            output.r('<');
-            output.E(name);
-            output.r('>');
-            output.tw(value);
-            output.E("</");
-            output.E(name);
-            output.E(">");
+            output.Append('<');
+            output.Append(name);
+            output.Append('>');
+            output.AppendXmlEscaped(value);
+            output.Append("</");
+            output.Append(name);
+            output.Append(">");
             return 0;
         }
     }
@@ -734,10 +734,10 @@ namespace PaymentGateway
         public object Clone()
         {
             FourPartBuffer copy = (FourPartBuffer) MemberwiseClone();
-            copy.first = new TextBuffer(first.N());
-            copy.second = new TextBuffer(second.N());
-            copy.third = new TextBuffer(third.N());
-            copy.fourth = new TextBuffer(fourth.N());
+            copy.first = new TextBuffer(first.GetText());
+            copy.second = new TextBuffer(second.GetText());
+            copy.third = new TextBuffer(third.GetText());
+            copy.fourth = new TextBuffer(fourth.GetText());
             return copy;
         }
 
@@ -770,42 +770,42 @@ namespace PaymentGateway
 
         public int AppendFirst(string value)
         {
-            return first.w(value);
+            return first.Set(value);
         }
 
         public int AppendSecond(string value)
         {
-            return second.w(value);
+            return second.Set(value);
         }
 
         public int AppendFourth(string value)
         {
-            return fourth.w(value);
+            return fourth.Set(value);
         }
 
         public int AppendThird(string value)
         {
-            return third.w(value);
+            return third.Set(value);
         }
 
         public string GetFirst()
         {
-            return first.N();
+            return first.GetText();
         }
 
         public string GetSecond()
         {
-            return second.N();
+            return second.GetText();
         }
 
         public string GetFourth()
         {
-            return fourth.N();
+            return fourth.GetText();
         }
 
         public string GetThird()
         {
-            return third.N();
+            return third.GetText();
         }
 
         /// <summary>
@@ -813,10 +813,10 @@ namespace PaymentGateway
         /// </summary>
         public int Clear()
         {
-            first.s();
-            second.s();
-            third.s();
-            fourth.s();
+            first.Clear();
+            second.Clear();
+            third.Clear();
+            fourth.Clear();
             return 0;
         }
     }

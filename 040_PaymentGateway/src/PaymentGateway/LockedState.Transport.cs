@@ -3,12 +3,12 @@ using System.IO;
 
 namespace PaymentGateway {
   /// <summary>
-  /// The stream side of the codec: vm is read and vn written, decoding (pb quoted-printable, dU
-  /// Base64) or encoding (dV quoted-printable, dd Base64) on the way.
+  /// The stream side of the codec: input is read and output written, decoding (DecodeQuotedPrintable,
+  /// DecodeBase64) or encoding (EncodeQuotedPrintable, EncodeBase64) on the way.
   /// </summary>
   internal partial class LockedState {
-    internal StreamBuffer vm;
-    internal StreamBuffer vn;
+    internal StreamBuffer input;
+    internal StreamBuffer output;
 
     public LockedState(object eventSink, object owner) {
     }
@@ -17,13 +17,13 @@ namespace PaymentGateway {
       MemoryStream all = new MemoryStream();
       byte[] chunk = new byte[20000];
       int count;
-      while ((count = vm.ReadInto(chunk)) > 0) all.Write(chunk, 0, count);
+      while ((count = input.ReadInto(chunk)) > 0) all.Write(chunk, 0, count);
       return all.ToArray();
     }
 
     /// <summary>Decodes quoted-printable; with ignoreInvalid a bad "=XX" is copied as it is,
     /// otherwise it fails.</summary>
-    public void pb(bool ignoreInvalid) {
+    public void DecodeQuotedPrintable(bool ignoreInvalid) {
       byte[] data = ReadAll();
       MemoryStream output = new MemoryStream();
       for (int k = 0; k < data.Length; k++) {
@@ -40,7 +40,7 @@ namespace PaymentGateway {
         output.WriteByte((byte)(high * 16 + low));
         k += 2;
       }
-      vn.WriteBytes(output.ToArray());
+      this.output.WriteBytes(output.ToArray());
     }
 
     private static int HexValue(byte b) {
@@ -51,7 +51,7 @@ namespace PaymentGateway {
     }
 
     /// <summary>Decodes Base64 (line breaks and other non-alphabet bytes are skipped).</summary>
-    public void dU() {
+    public void DecodeBase64() {
       byte[] data = ReadAll();
       System.Text.StringBuilder text = new System.Text.StringBuilder(data.Length);
       foreach (byte b in data) {
@@ -59,14 +59,14 @@ namespace PaymentGateway {
         if ((c >= 'A' && c <= 'Z') || (c >= 'a' && c <= 'z') || (c >= '0' && c <= '9') || c == '+' || c == '/' || c == '=') text.Append(c);
       }
       try {
-        vn.WriteBytes(Convert.FromBase64String(text.ToString()));
+        output.WriteBytes(Convert.FromBase64String(text.ToString()));
       } catch (FormatException) {
         throw new CodedException(282, "Invalid base64 encoding.");
       }
     }
 
     /// <summary>Encodes quoted-printable, lines at most 76 characters (soft breaks "=").</summary>
-    public void dV() {
+    public void EncodeQuotedPrintable() {
       byte[] data = ReadAll();
       System.Text.StringBuilder text = new System.Text.StringBuilder();
       int lineLength = 0;
@@ -87,12 +87,12 @@ namespace PaymentGateway {
         text.Append(piece);
         lineLength += piece.Length;
       }
-      vn.WriteBytes(System.Text.Encoding.ASCII.GetBytes(text.ToString()));
+      output.WriteBytes(System.Text.Encoding.ASCII.GetBytes(text.ToString()));
     }
 
     /// <summary>Encodes Base64 with MIME line breaks.</summary>
-    public void dd() {
-      vn.WriteBytes(L(ReadAll(), false));
+    public void EncodeBase64() {
+      output.WriteBytes(ToBase64Bytes(ReadAll(), false));
     }
   }
 }

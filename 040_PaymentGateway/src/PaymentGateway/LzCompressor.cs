@@ -55,12 +55,12 @@ namespace PaymentGateway {
                 if (head != 65535)
                 {
                     if (head < shift)
-                        HashHead[b] = CompressorBase.C;
+                        HashHead[b] = CompressorBase.NoLink;
                     else
                         HashHead[b] -= (System.Int16)shift;
                 }
             }
-            for (int d = shift; d < y; d++)
+            for (int d = shift; d < WindowPosition; d++)
             {
                 int previous = HashPrev[d] & 65535;
                 if (previous != 65535 && previous >= shift)
@@ -68,7 +68,7 @@ namespace PaymentGateway {
                     HashPrev[d - shift] = (System.Int16)(previous - shift);
                 }
                 else
-                    HashPrev[d - shift] = CompressorBase.C;
+                    HashPrev[d - shift] = CompressorBase.NoLink;
             }
         }
         public LzCompressor()
@@ -80,21 +80,21 @@ namespace PaymentGateway {
             chainLengths[4] = 200;
             chainLengths[5] = 1000;
             Trees = new HuffmanEncoder();
-            this.E = new BitWriter();
-            I = 0;
+            this.Output = new BitWriter();
+            FinishState = 0;
             aec = 0;
-            N = new byte[65535];
-            y = 0;
-            aea = 0;
+            Window = new byte[65535];
+            WindowPosition = 0;
+            WindowEnd = 0;
             HashHead = new System.Int16[HashSize];
             for (int d = 0; d < HashSize; d++)
             {
-                HashHead[d] = CompressorBase.C;
+                HashHead[d] = CompressorBase.NoLink;
             }
             HashPrev = new System.Int16[65535];
             for (int e = 0; e < 65535; e++)
             {
-                HashPrev[e] = CompressorBase.C;
+                HashPrev[e] = CompressorBase.NoLink;
             }
             Reset();
         }
@@ -107,11 +107,11 @@ namespace PaymentGateway {
             int j;
             for (j = 0; j < HashSize; j++)
             {
-                HashHead[j] = CompressorBase.C;
+                HashHead[j] = CompressorBase.NoLink;
             }
             for (j = 0; j < 65535; j++)
             {
-                HashPrev[j] = CompressorBase.C;
+                HashPrev[j] = CompressorBase.NoLink;
             }
 		}
         /// <summary>
@@ -122,15 +122,15 @@ namespace PaymentGateway {
         {
             int chain = MaxChainLength;
             int candidate = HashHead[hash] & 65535;
-            int current = y + offset;
+            int current = WindowPosition + offset;
             while (candidate != 65535 && candidate >= current - 32768 && chain-- > 0)
             {
                 // Checks the byte just past the current best length first, because a candidate
                 // that differs there cannot beat the current best.
-                if (N[candidate + BestMatchLength] == N[current + BestMatchLength])
+                if (Window[candidate + BestMatchLength] == Window[current + BestMatchLength])
                 {
                     int length;
-                    for (length = 0; length < MaxMatchLength && N[candidate + length] == N[current + length]; length++)
+                    for (length = 0; length < MaxMatchLength && Window[candidate + length] == Window[current + length]; length++)
                     {}
                     if (length > BestMatchLength)
                     {
@@ -146,7 +146,7 @@ namespace PaymentGateway {
                 // costs two steps; when the budget runs out, this candidate's link is cut off.
                 if (--chain == 0)
                 {
-                    HashPrev[candidate] = CompressorBase.C;
+                    HashPrev[candidate] = CompressorBase.NoLink;
                     return;
                 }
                 candidate = HashPrev[candidate] & 65535;
@@ -156,14 +156,14 @@ namespace PaymentGateway {
         {
             // Stops while at least 259 bytes are still ahead, so a 258-byte match and the 3-byte
             // hash lookups never read past the filled data.
-            int limit = aea - 257 - 2;
+            int limit = WindowEnd - 257 - 2;
             MaxMatchLength = 258;
             bool full = false;
-            while (y < limit)
+            while (WindowPosition < limit)
             {
-                int hash = Hash(N[y], N[y + 1], N[y + 2]);
+                int hash = Hash(Window[WindowPosition], Window[WindowPosition + 1], Window[WindowPosition + 2]);
                 BestMatchLength = 0;
-                if (CompressorBase.C != HashHead[hash])
+                if (CompressorBase.NoLink != HashHead[hash])
                 {
                     FindLongestMatch(hash, 0);
                 }
@@ -172,49 +172,49 @@ namespace PaymentGateway {
                 if (BestMatchLength > 2)
                 {
                     int previousLength = BestMatchLength;
-                    hash = Hash(N[y + 1], N[y + 2], N[y + 3]);
-                    if (HashHead[hash] != CompressorBase.C)
+                    hash = Hash(Window[WindowPosition + 1], Window[WindowPosition + 2], Window[WindowPosition + 3]);
+                    if (HashHead[hash] != CompressorBase.NoLink)
                     {
                         FindLongestMatch(hash, 1);
                         if (previousLength < BestMatchLength)
                         {
-                            InsertHash(N[y], N[y + 1], N[y + 2], y);
-                            full = Trees.AddLiteral(N[y++] & 255);
+                            InsertHash(Window[WindowPosition], Window[WindowPosition + 1], Window[WindowPosition + 2], WindowPosition);
+                            full = Trees.AddLiteral(Window[WindowPosition++] & 255);
                             if (full)
                             {
                                 return true;
                             }
                         }
                     }
-                    InsertHash(N[y], N[y + 1], N[y + 2], y);
+                    InsertHash(Window[WindowPosition], Window[WindowPosition + 1], Window[WindowPosition + 2], WindowPosition);
                     // A return value of true means the symbol buffer is full and the block has to
                     // be written out.
-                    full = Trees.AddMatch(BestMatchLength, y - BestMatchPosition);
+                    full = Trees.AddMatch(BestMatchLength, WindowPosition - BestMatchPosition);
 
-                    int end = y + BestMatchLength;
-                    y++;
+                    int end = WindowPosition + BestMatchLength;
+                    WindowPosition++;
                     if (full)
                     {
-                        y = end;
+                        WindowPosition = end;
                         return true;
                     }
                     // Every byte inside the match is added to the hash chains so later searches
                     // can find it.
-                    for (; y < end; y++)
+                    for (; WindowPosition < end; WindowPosition++)
                     {
-                        hash = (N[y] << 6 ^ N[y + 1] << 3 ^ N[y + 2]) & 16383;
+                        hash = (Window[WindowPosition] << 6 ^ Window[WindowPosition + 1] << 3 ^ Window[WindowPosition + 2]) & 16383;
                         int previous = HashHead[hash];
-                        HashHead[hash] = (System.Int16)(y);
-                        HashPrev[y] = (System.Int16)(previous);
+                        HashHead[hash] = (System.Int16)(WindowPosition);
+                        HashPrev[WindowPosition] = (System.Int16)(previous);
                     }
                 }
                 else
                 {
-                    hash = (N[y] << 6 ^ N[y + 1] << 3 ^ N[y + 2]) & 16383;
+                    hash = (Window[WindowPosition] << 6 ^ Window[WindowPosition + 1] << 3 ^ Window[WindowPosition + 2]) & 16383;
                     int previous = HashHead[hash];
-                    HashHead[hash] = (System.Int16)(y);
-                    HashPrev[y] = (System.Int16)(previous);
-                    full = Trees.AddLiteral(N[y++] & 255);
+                    HashHead[hash] = (System.Int16)(WindowPosition);
+                    HashPrev[WindowPosition] = (System.Int16)(previous);
+                    full = Trees.AddLiteral(Window[WindowPosition++] & 255);
                 }
                 if (full)
                 {
@@ -235,41 +235,41 @@ namespace PaymentGateway {
         private void CompressRemaining()
         {
             bool full = true;
-            for (; y < aea - 2; )
+            for (; WindowPosition < WindowEnd - 2; )
             {
-                int hash = Hash(N[y], N[y + 1], N[y + 2]);
+                int hash = Hash(Window[WindowPosition], Window[WindowPosition + 1], Window[WindowPosition + 2]);
                 BestMatchLength = 0;
-                if (CompressorBase.C != HashHead[hash])
+                if (CompressorBase.NoLink != HashHead[hash])
                 {
-                    MaxMatchLength = aea - y < 258 ? aea - y : 258;
+                    MaxMatchLength = WindowEnd - WindowPosition < 258 ? WindowEnd - WindowPosition : 258;
                     FindLongestMatch(hash, 0);
                 }
-                InsertHash(N[y], N[y + 1], N[y + 2], y);
+                InsertHash(Window[WindowPosition], Window[WindowPosition + 1], Window[WindowPosition + 2], WindowPosition);
                 if (BestMatchLength >= 3)
                 {
-                    full = Trees.AddMatch(BestMatchLength, y - BestMatchPosition);
-                    int end = y + BestMatchLength;
-                    y++;
-                    for(; y < end; y++)
+                    full = Trees.AddMatch(BestMatchLength, WindowPosition - BestMatchPosition);
+                    int end = WindowPosition + BestMatchLength;
+                    WindowPosition++;
+                    for(; WindowPosition < end; WindowPosition++)
                     {
-                        if (y < aea - 2)
+                        if (WindowPosition < WindowEnd - 2)
                         {
-                            InsertHash(N[y], N[y + 1], N[y + 2], y);
+                            InsertHash(Window[WindowPosition], Window[WindowPosition + 1], Window[WindowPosition + 2], WindowPosition);
                         }
                     }
                 }
                 else
                 {
-                    full = Trees.AddLiteral(N[y++] & 255);
+                    full = Trees.AddLiteral(Window[WindowPosition++] & 255);
                 }
                 if (full)
                 {
                     return;
                 }
             }
-            while (y < aea)
+            while (WindowPosition < WindowEnd)
             {
-                full = Trees.AddLiteral(N[y++] & 255);
+                full = Trees.AddLiteral(Window[WindowPosition++] & 255);
                 if (full)
                 {
                     return;
@@ -280,62 +280,62 @@ namespace PaymentGateway {
         {
             // When the incoming data would overflow the 64K buffer, it is slid so that only the
             // last 32768 bytes before y are kept as match history.
-            if (aea + base.L - aeb >= 65535)
+            if (WindowEnd + base.InputEnd - InputPosition >= 65535)
             {
-                int shift = System.Math.Max(0, y - 32768);
-                TimeHelper.SafeCopy(N, shift, N, 0, aea - shift);
+                int shift = System.Math.Max(0, WindowPosition - 32768);
+                TimeHelper.SafeCopy(Window, shift, Window, 0, WindowEnd - shift);
                 SlideHashes(shift);
-                y -= shift;
-                aea -= shift;
+                WindowPosition -= shift;
+                WindowEnd -= shift;
             }
-            int count = System.Math.Min(65535 - aea, base.L - aeb);
-            TimeHelper.SafeCopy(base.d, aeb, N, aea, count);
-            aea += count;
-            aeb += count;
+            int count = System.Math.Min(65535 - WindowEnd, base.InputEnd - InputPosition);
+            TimeHelper.SafeCopy(base.Input, InputPosition, Window, WindowEnd, count);
+            WindowEnd += count;
+            InputPosition += count;
         }
 
         // Compress a buffer.
         // Return the number of output bytes copied to the buffer.
         public override int Deflate(byte[] output, int offset, int length)
         {
-            if (!this.E.V())
+            if (!this.Output.IsEmpty())
             {
-                return J(output, offset, length);
+                return CopyOutput(output, offset, length);
             }
-            if (aeb < base.L)
+            if (InputPosition < base.InputEnd)
                 FillWindow();
             // Compresses only while a full-length match could fit ahead of y; a full buffer writes
             // a non-final block.
-            if (y + 257 <= aea && CompressBlock(true))
+            if (WindowPosition + 257 <= WindowEnd && CompressBlock(true))
             {
-                Trees.WriteBlock(this.E, false);
+                Trees.WriteBlock(this.Output, false);
                 Trees.Reset();
-                return J(output, offset, length);
+                return CopyOutput(output, offset, length);
             }
-            if (I == 1 || I == 3)
+            if (FinishState == 1 || FinishState == 3)
             {
                 CompressBlock(false);
-                if (y != aea)
+                if (WindowPosition != WindowEnd)
                 {
-                    Trees.WriteBlock(this.E, false);
+                    Trees.WriteBlock(this.Output, false);
                     Trees.Reset();
-                    return J(output, offset, length);
+                    return CopyOutput(output, offset, length);
                 }
                 else
                 {
-                    Trees.WriteBlock(this.E, (I == 1));
+                    Trees.WriteBlock(this.Output, (FinishState == 1));
                     Trees.Reset();
-                    if (I == 1)
+                    if (FinishState == 1)
                     {
-                        this.E.b();
+                        this.Output.FlushBits();
                     }
-                    I = (I == 1) ? 2 : 0;
-                    return J(output, offset, length);
+                    FinishState = (FinishState == 1) ? 2 : 0;
+                    return CopyOutput(output, offset, length);
                 }
             }
-            else if (I == 2)
+            else if (FinishState == 2)
             {
-                return J(output, offset, length);
+                return CopyOutput(output, offset, length);
             }
             return 0;
         }

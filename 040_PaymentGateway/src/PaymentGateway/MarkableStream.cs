@@ -99,9 +99,9 @@ namespace PaymentGateway {
 			// current position is saved first so Reset can return to it.
 			for (int index = this.MarkNames.Size() - 1; index >= 0; index--) 
 			{
-				if (((System.String)this.MarkNames.ElementAt(index)).Equals(name)) 
+				if (((System.String)this.MarkNames.ItemAt(index)).Equals(name)) 
 				{					
-                    output.stream.Seek((long)this.MarkPositions.ElementAt(index), System.IO.SeekOrigin.Begin);
+                    output.stream.Seek((long)this.MarkPositions.ItemAt(index), System.IO.SeekOrigin.Begin);
 					return true;
 				}
 			}

@@ -234,9 +234,9 @@ namespace PaymentGateway
                     {
                         string key = (string)keys.Current;
                         NameFilter preindex = (NameFilter)RuntimeHelper.GetValue(elementNames, key);
-                        if (preindex.adz.Equals(prefix) && preindex.R.Equals(""))
+                        if (preindex.prefix.Equals(prefix) && preindex.namespaceUri.Equals(""))
                         {
-                            preindex.R = nameSpace;
+                            preindex.namespaceUri = nameSpace;
                         }
                     }
                 }
@@ -248,7 +248,7 @@ namespace PaymentGateway
                         NamespaceStack.Add(null);
                     }
                     int prefixOffset = NamespaceStack.Size() - 1;
-                    ObjectList ns = (ObjectList)NamespaceStack.ElementAt(prefixOffset);
+                    ObjectList ns = (ObjectList)NamespaceStack.ItemAt(prefixOffset);
                     if (ns == null)
                     {
                         ns = new ObjectList();
@@ -345,7 +345,7 @@ namespace PaymentGateway
                 capture.Truncate(0);
             }
             // Decoding starts as utf-8 until an encoding pseudo attribute changes it.
-            b("utf-8");
+            SetCharset("utf-8");
         }
 
         //---------------------------------------
@@ -515,7 +515,7 @@ namespace PaymentGateway
             _flush(FLUSH_TEXT);
             Reset();
             currentPath = "";
-            w(null);
+            ReportError(null);
         }
 
         //---------------------------------------
@@ -533,12 +533,12 @@ namespace PaymentGateway
             {
                 return "";
             }
-            return GetCacheSlice(DomRoot.Size, DomRoot.act);
+            return GetCacheSlice(DomRoot.Size, DomRoot.ContentEnd);
         }
 
         public string GetCacheSlice(int startpos, int endpos)
         {
-            return BufferUtil.K(CacheBuffer, startpos, endpos);
+            return BufferUtil.BufferSubstring(CacheBuffer, startpos, endpos);
         }
 
         public string GetCurrentName()
@@ -738,7 +738,7 @@ namespace PaymentGateway
             while (index > 0)
             {
                 index--;
-                if (!IsWhitespace(BufferUtil.s(temp, index)))
+                if (!IsWhitespace(BufferUtil.BufferCharAt(temp, index)))
                 {
                     return index + 1;
                 }
@@ -788,7 +788,7 @@ namespace PaymentGateway
                     }
                     if (index > 0)
                     {
-                        cdata = BufferUtil.K(temp, 0, index);
+                        cdata = BufferUtil.BufferSubstring(temp, 0, index);
                         OnText(cdata);
                         if (build_tree && DomCurrent != null)
                         {
@@ -797,7 +797,7 @@ namespace PaymentGateway
                     }
                     if (index < temp.GetLength())
                     {
-                        OnTextNode(BufferUtil.l(temp, index));
+                        OnTextNode(BufferUtil.BufferSubstringFrom(temp, index));
                     }
                     break;
 
@@ -807,7 +807,7 @@ namespace PaymentGateway
                     index = _trimmedLength();
                     if (index > 0)
                     {
-                        cdata = BufferUtil.K(temp, 0, index);
+                        cdata = BufferUtil.BufferSubstring(temp, 0, index);
                         OnText(cdata);
                         if (build_tree && DomCurrent != null)
                         {
@@ -816,7 +816,7 @@ namespace PaymentGateway
                     }
                     // The buffer is rebuilt from the tail; the remaining whitespace continues into
                     // the next text.
-                    temp = new TextBuffer2(BufferUtil.l(temp, index));
+                    temp = new TextBuffer2(BufferUtil.BufferSubstringFrom(temp, index));
                     return;
             }
             temp.Truncate(0);
@@ -871,7 +871,7 @@ namespace PaymentGateway
                         {
                             // Numeric values beyond the char range are cast to a single UTF-16
                             // unit, not split into a surrogate pair.
-                            ch = (char)BufferUtil.nO(predicate.Substring(2));
+                            ch = (char)BufferUtil.ParseHexInt(predicate.Substring(2));
                         }
                         else
                         {
@@ -988,7 +988,7 @@ namespace PaymentGateway
                     nsDef = new NameFilter(attr_name);
                 }
 
-                AddAttribute(nsDef.S, nsDef.R, nsDef.adz, st_data.ToText());
+                AddAttribute(nsDef.localName, nsDef.namespaceUri, nsDef.prefix, st_data.ToText());
             }
             attr_name = "";
             st_data.Truncate(0);
@@ -1052,11 +1052,11 @@ namespace PaymentGateway
             }
             // A SCRIPT start tag switches text handling so that only end tags count as markup
             // until its end tag.
-            if (st_element_name.Length == 6 && BufferUtil.h(st_element_name, "SCRIPT"))
+            if (st_element_name.Length == 6 && BufferUtil.EqualsIgnoreCase(st_element_name, "SCRIPT"))
             {
                 isScript = true;
             }
-            OnStartElement(nsDef.R, nsDef.S, st_element_name, empty);
+            OnStartElement(nsDef.namespaceUri, nsDef.localName, st_element_name, empty);
             if (build_tree)
             {
                 // The new node takes the attributes and declarations gathered for this tag, so the
@@ -1088,11 +1088,11 @@ namespace PaymentGateway
             {
                 nsDef = new NameFilter(rawName);
             }
-            if (isScript && BufferUtil.h(rawName, "SCRIPT"))
+            if (isScript && BufferUtil.EqualsIgnoreCase(rawName, "SCRIPT"))
             {
                 isScript = false;
             }
-            OnEndElement(nsDef.R, nsDef.S, rawName, empty);
+            OnEndElement(nsDef.namespaceUri, nsDef.localName, rawName, empty);
             if (build_tree && DomCurrent != null)
             {
                 DomCurrent.Index = docOffset;
@@ -1100,11 +1100,11 @@ namespace PaymentGateway
                 // the content ends where the end tag began.
                 if (empty)
                 {
-                    DomCurrent.act = DomCurrent.Size;
+                    DomCurrent.ContentEnd = DomCurrent.Size;
                 }
                 else
                 {
-                    DomCurrent.act = startOffset;
+                    DomCurrent.ContentEnd = startOffset;
                 }
                 // Only nodes with a parent are attached and left; the outermost node remains
                 // current after its end tag.
@@ -1123,13 +1123,13 @@ namespace PaymentGateway
                     throw new CodedException(201, "Unbalanced element tag: " + rawName);
                 }
                 ElementStack.SetCount(ElementStack.Size() - 1);
-                ObjectList prefixes = (ObjectList)NamespaceStack.ElementAt(NamespaceStack.Size() - 1);
+                ObjectList prefixes = (ObjectList)NamespaceStack.ItemAt(NamespaceStack.Size() - 1);
                 if (prefixes != null)
                 {
                     int i = 0;
                     while (i < prefixes.Size())
                     {
-                        NamespaceDeclaration ns = (NamespaceDeclaration)prefixes.ElementAt(i);
+                        NamespaceDeclaration ns = (NamespaceDeclaration)prefixes.ItemAt(i);
                         OnNamespaceEnd(ns.GetValue());
                         i++;
                     }
@@ -1182,9 +1182,9 @@ namespace PaymentGateway
                         string an = bp.GetGroup(1);
                         string av = bp.GetGroup(3);
                         // An encoding pseudo attribute changes how later text is decoded.
-                        if (BufferUtil.h(an, "encoding"))
+                        if (BufferUtil.EqualsIgnoreCase(an, "encoding"))
                         {
-                            b(av);
+                            SetCharset(av);
                         }
                         attributes.Add(new XmlAttribute(an, "", "", av));
                     } while (bp.MoveNext());
@@ -1245,12 +1245,12 @@ namespace PaymentGateway
             NameFilter nsDef = _findDupNS(raw);
             if (nsDef != null)
             {
-                string updatedUri = _lookupElementPrefix(nsDef.adz);
+                string updatedUri = _lookupElementPrefix(nsDef.prefix);
                 // A reference comparison: a changed URI for the same prefix registers a fresh
                 // entry.
-                if (updatedUri != nsDef.R)
+                if (updatedUri != nsDef.namespaceUri)
                 {
-                    nsDef = RegisterName(raw, nsDef.adz, nsDef.S, updatedUri);
+                    nsDef = RegisterName(raw, nsDef.prefix, nsDef.localName, updatedUri);
                 }
             }
             else
@@ -1289,7 +1289,7 @@ namespace PaymentGateway
                     throw exception;
                 }
                 // When bad prefixes are ignored the error is passed to T and an empty URI is used.
-                T(exception);
+                RaiseError(exception);
                 return "";
             }
             return nsdef.GetValue();
@@ -1319,7 +1319,7 @@ namespace PaymentGateway
                 {
                     throw exception;
                 }
-                T(exception);
+                RaiseError(exception);
                 return "";
             }
             return nsdef.GetValue();
@@ -1351,7 +1351,7 @@ namespace PaymentGateway
                 key = key + ":" + uri;
             }
             NameFilter result = (NameFilter)RuntimeHelper.GetValue(elementNames, key);
-            if (result == null || !string.Equals(result.R, uri))
+            if (result == null || !string.Equals(result.namespaceUri, uri))
             {
                 result = new NameFilter(namespace__, localName, uri, rawString);
                 RuntimeHelper.SetValue(elementNames, key, result);
@@ -1382,7 +1382,7 @@ namespace PaymentGateway
         {
             // Requires a slot on the stack; a declaration with no open element would index -1.
             int prefixOffset = NamespaceStack.Size() - 1;
-            ObjectList prefixes = (ObjectList)NamespaceStack.ElementAt(prefixOffset);
+            ObjectList prefixes = (ObjectList)NamespaceStack.ItemAt(prefixOffset);
             if (prefixes == null)
             {
                 prefixes = new ObjectList();
@@ -1406,13 +1406,13 @@ namespace PaymentGateway
             int prefixOffset = NamespaceStack.Size() - 1;
             while (prefixOffset >= 0)
             {
-                ObjectList prefixes = (ObjectList)NamespaceStack.ElementAt(prefixOffset);
+                ObjectList prefixes = (ObjectList)NamespaceStack.ItemAt(prefixOffset);
                 if (prefixes != null)
                 {
                     int i = 0;
                     while (i < prefixes.Size())
                     {
-                        NamespaceDeclaration ns = (NamespaceDeclaration)prefixes.ElementAt(i);
+                        NamespaceDeclaration ns = (NamespaceDeclaration)prefixes.ItemAt(i);
                         if (prefix.Equals(ns.GetPrefix()))
                         {
                             return ns;
@@ -1438,10 +1438,10 @@ namespace PaymentGateway
 
             if (nsdef != null)
             {
-                string updatedUri = _lookupAttributeNamespace(nsdef.adz);
-                if (updatedUri != nsdef.R)
+                string updatedUri = _lookupAttributeNamespace(nsdef.prefix);
+                if (updatedUri != nsdef.namespaceUri)
                 {
-                    nsdef = RegisterName(rawString, nsdef.adz, nsdef.S, updatedUri);
+                    nsdef = RegisterName(rawString, nsdef.prefix, nsdef.localName, updatedUri);
                 }
             }
             else
@@ -2169,7 +2169,7 @@ namespace PaymentGateway
             // Exceptions raised earlier are rethrown after each character when enabled.
             if (checkPendingException)
             {
-                h();
+                ThrowPendingError();
             }
         }
 
@@ -2181,7 +2181,7 @@ namespace PaymentGateway
         {
             if (fReq != null)
             {
-                fReq.OnData(BufferUtil.nE(data, g()));
+                fReq.OnData(BufferUtil.GetEncodedBytes(data, GetCharset()));
             }
         }
 

@@ -58,7 +58,7 @@ namespace PaymentGateway{
             hasMatch = MoveNext();
         }
         public String GetTextBeforeMatch(){
-            return BufferUtil.V(input, previousEnd, matchStart);
+            return BufferUtil.Substring(input, previousEnd, matchStart);
         }
 
         public void AppendReplacement(TextBuffer2 buffer, string replacement){
@@ -66,7 +66,7 @@ namespace PaymentGateway{
         }
 
         public String GetTail(){
-            return BufferUtil.d(input, matchEnd);
+            return BufferUtil.SubstringFrom(input, matchEnd);
         }
 
         /// <summary>

@@ -20,8 +20,8 @@ namespace PaymentGateway {
 		private bool dontQuoteBoundary    = false;						//Whether or not to leave the boundary unquoted
 		private bool includeHeaders  = false;						//Whether or not to include headers when writing
 		private bool allowBlankLineBeforeHeaders  = false;						//Ignore RFC specification. Allow blank line before body headers.
-		private byte[] headerBytes  = ChannelState.O;						//Holder for the header block to parse.
-		private byte[] lastData  = ChannelState.O;						//Holder for last data set.
+		private byte[] headerBytes  = ChannelState.EmptyBytes;						//Holder for the header block to parse.
+		private byte[] lastData  = ChannelState.EmptyBytes;						//Holder for last data set.
 		private long totalSize = 0L;							//Holder for size of data to write
 		private int progress = 0;								//Holder for the progress percentage reached so far.
 		private bool dontFoldHeaders = false;							//Determines if Dont unfold/fold headers. [RFC] foldedheaders = !dontFoldHeaders
@@ -217,7 +217,7 @@ namespace PaymentGateway {
 
 		//Set the tempfile path.
 		public void SetTempFilePath(string value) {
-			tempFilePath = BufferUtil.T(value);
+			tempFilePath = BufferUtil.NullToEmpty(value);
 		} //SetTempFilePath
 
 		//Return the tempfile path.
@@ -248,7 +248,7 @@ namespace PaymentGateway {
 				}
 				catch (CodedException) {
 					// A failed re-extraction yields an empty array instead of throwing.
-					return ChannelState.O;
+					return ChannelState.EmptyBytes;
 				} //try
 			} //if
 		} //OutputBytes
@@ -287,7 +287,7 @@ namespace PaymentGateway {
 				throw new CodedException(202, "MIMEPart index was outside the bounds of the array.");
 			} //if
 			
-			return (MimePart)parts.ElementAt(index);
+			return (MimePart)parts.ItemAt(index);
 		} //GetPart
 
 		/// <summary>
@@ -307,11 +307,11 @@ namespace PaymentGateway {
 				switch (dataMode) {
 					case 1:
 						try {
-							source = new ForwardingStream(new FileByteStream(BufferUtil.nn(lastData)));
+							source = new ForwardingStream(new FileByteStream(BufferUtil.GetString(lastData)));
 						} catch (IOException) {
 							// The message shows the root part's content bytes as text, which in
 							// file mode hold the file path.
-							throw new CodedException(303, "Could not open file \"" + BufferUtil.nn(rootPart.contentBytes) + "\".");
+							throw new CodedException(303, "Could not open file \"" + BufferUtil.GetString(rootPart.contentBytes) + "\".");
 						} //try
 						break;
 					case 2:
@@ -329,30 +329,30 @@ namespace PaymentGateway {
 						break;
 				} //switch
 				// Skips to the part's start offset and limits reading to its byte count.
-				transfer.vm = new LimitedStream(source, part.sourceOffset, part.byteCount, closeSource);
+				transfer.input = new LimitedStream(source, part.sourceOffset, part.byteCount, closeSource);
 				tempFile = null;
 				if(toFile) {
 					try {
 						tempFile = TempFile.CreateTemp(tempFilePath);
-						transfer.vn = new DelegatingStream(new FileWriteStream(tempFile));
+						transfer.output = new DelegatingStream(new FileWriteStream(tempFile));
 					} catch (IOException) {
 						throw new CodedException(306, "Could not create temporary file.");
 					} //try
 				} else {
-					transfer.vn = new MemoryBuffer();
+					transfer.output = new MemoryBuffer();
 				} //if
 				try {
 					switch(part.GetEncodingIndex()) {
 						case 1:
-							transfer.pb(ignoreInvalidQPEncoding);
+							transfer.DecodeQuotedPrintable(ignoreInvalidQPEncoding);
 							break;
 						case 2:
-							transfer.dU();
+							transfer.DecodeBase64();
 							break;
 						default:
 							buffer = new byte[65536];
-							while((count = transfer.vm.ReadInto(buffer)) > 0) {
-								transfer.vn.WriteRange(buffer, 0, count);
+							while((count = transfer.input.ReadInto(buffer)) > 0) {
+								transfer.output.WriteRange(buffer, 0, count);
 							} //while
 							break;
 					} //switch
@@ -362,20 +362,20 @@ namespace PaymentGateway {
 				if(toFile) {
 					part.SetText(tempFile.GetPath());
 				} else {
-					part.contentBytes = ((MemoryBuffer)(transfer.vn)).GetBytes();
+					part.contentBytes = ((MemoryBuffer)(transfer.output)).GetBytes();
 				} //if
 			} finally {
 				// In stream mode the limited reader is not closed, since closing would close the
 				// caller's input stream.
-				if(transfer.vm != null && 6 != dataMode) {
+				if(transfer.input != null && 6 != dataMode) {
 					try {
-						transfer.vm.CloseStream();
+						transfer.input.CloseStream();
 					} catch (IOException) {
 					} //try
 				} //if
-   				if(transfer.vn != null) {
+   				if(transfer.output != null) {
 					try {
-						transfer.vn.CloseStream();
+						transfer.output.CloseStream();
 					} catch (IOException) {
 					} //try
 				} //if
@@ -389,8 +389,8 @@ namespace PaymentGateway {
 						} //try
 					} //if
 				} //if
-				transfer.vm = null;
-				transfer.vn = null;
+				transfer.input = null;
+				transfer.output = null;
 			} //try
 		} //WriteTo
 
@@ -404,8 +404,8 @@ namespace PaymentGateway {
 		/// part's offset and length rather than copying its data.
 		/// </summary>
 		internal void ReadParts(StreamBuffer input, long length) {
-			ProgressStream progressStream = new ProgressStream(input, length, 0, 100, this, ((ChannelState)this).v);
-			BoundaryReader reader = new BoundaryReader(progressStream, ChannelState.t);
+			ProgressStream progressStream = new ProgressStream(input, length, 0, 100, this, ((ChannelState)this).SyncObject);
+			BoundaryReader reader = new BoundaryReader(progressStream, ChannelState.CrLfCrLf);
 			ByteArrayBuilder builder;
 			ObjectList headers;
 			string version;
@@ -422,7 +422,7 @@ namespace PaymentGateway {
 			if(headerBytes.Length == 0) {
 				builder = new ByteArrayBuilder();
 				builder.Append(reader.ReadAllBytes());
-				builder.Append(ChannelState.M);
+				builder.Append(ChannelState.CrLf);
 				this.headerBytes = builder.ToArray();
 			} //if
 			
@@ -433,9 +433,9 @@ namespace PaymentGateway {
 				version = "";
 				for (index = 0; index < headers.Size(); index++) {
 					header = (HeaderField)headers.ItemAt(index);
-					if (header.G("MIME-Version")) {
+					if (header.IsNamed("MIME-Version")) {
 						//Strip parenthesized comments from the version string.
-						version = RegexUtil.Replace(header.i(), "(\\([^\\)]*\\))", "").Trim();
+						version = RegexUtil.Replace(header.GetValue(), "(\\([^\\)]*\\))", "").Trim();
 						break;
 					} //if
 				} //for
@@ -453,8 +453,8 @@ namespace PaymentGateway {
 				parts.Add(rootPart);
 			} else {
 				reader.SetStrictBoundary(true);
-				reader.SetDelimiter(BufferUtil.nw("--" + this.Boundary()));
-				reader.ReadToString(ju);
+				reader.SetDelimiter(BufferUtil.ToBytes("--" + this.Boundary()));
+				reader.ReadToString(headerCodec);
 				// The preamble length excludes the delimiter, which is the boundary plus two for
 				// the leading "--".
 				rootPart.byteCount = (reader.BytesConsumed() - rootPart.sourceOffset - (this.Boundary().Length + 2));
@@ -465,15 +465,15 @@ namespace PaymentGateway {
 				// Stops once maxParts parts are stored; -1 removes the limit.
 				while (maxParts == -1 || parts.Size() < maxParts) {
 					reader.SetStrictBoundary(false);
-					reader.SetDelimiter(ChannelState.t);
+					reader.SetDelimiter(ChannelState.CrLfCrLf);
 					line = reader.ReadAllBytes();
 					// When allowed, one empty line after the delimiter is skipped and the next
 					// line is treated as the first header line.
 					if (line.Length == 0 && (this.AllowBlankLineBeforeHeaders())) {
 						line = reader.ReadAllBytes();
-						if ((line.Length > 0) && !ByteArrayBuilder.StartsWith(line, BufferUtil.nw("--"))) {
-							if (!ByteArrayBuilder.StartsWith(line, ChannelState.M)) {
-								lineBuilder = new ByteArrayBuilder(ChannelState.M);
+						if ((line.Length > 0) && !ByteArrayBuilder.StartsWith(line, BufferUtil.ToBytes("--"))) {
+							if (!ByteArrayBuilder.StartsWith(line, ChannelState.CrLf)) {
+								lineBuilder = new ByteArrayBuilder(ChannelState.CrLf);
 								lineBuilder.Append(line);
 								line = lineBuilder.ToArray();
 							} //if
@@ -482,25 +482,25 @@ namespace PaymentGateway {
 
 					// A line starting with "--" right after a delimiter is the closing delimiter,
 					// which ends parsing.
-					if(ByteArrayBuilder.StartsWith(line, BufferUtil.nw("--"))) {
+					if(ByteArrayBuilder.StartsWith(line, BufferUtil.ToBytes("--"))) {
 						break;
 					} else {
 						part = this.CreateChildPart();
 						// The line begins with the CRLF that ends the delimiter line; those two
 						// bytes are dropped and a blank line appended so the header block is
 						// terminated.
-						if (ByteArrayBuilder.StartsWith(line, ChannelState.M)) {
+						if (ByteArrayBuilder.StartsWith(line, ChannelState.CrLf)) {
 							builder = new ByteArrayBuilder();
 							builder.Assign(line, 2, (line.Length - 2));
-							builder.Append(ChannelState.M);
+							builder.Append(ChannelState.CrLf);
 							this.headerBytes = builder.ToArray();
 						} else {
-							this.headerBytes = ChannelState.O;
+							this.headerBytes = ChannelState.EmptyBytes;
 						} //if
 						this.LoadPartHeaders(part);
 						part.sourceOffset = reader.BytesConsumed();
 						reader.SetStrictBoundary(true);
-						reader.SetDelimiter(BufferUtil.nF(delimiter));
+						reader.SetDelimiter(BufferUtil.ToLatin1Bytes(delimiter));
 						if(!reader.ReadToBoundary()) {
 							if(this.AllowMissingBoundary()) {
 								part.byteCount = (reader.BytesConsumed() - part.sourceOffset);
@@ -546,7 +546,7 @@ namespace PaymentGateway {
 			if(part == rootPart) {
 				if(this.Boundary().Length == 0) {
 					// A random boundary is created only when none has been set.
-					SetBoundary(boundaryPrefix + BufferUtil.nU(BufferUtil.r(1, BufferUtil.nV(random.Next()))));
+					SetBoundary(boundaryPrefix + BufferUtil.GetString(BufferUtil.EncodeBytes(1, BufferUtil.IntToBytes(random.Next()))));
 				} //if
 			} //if
 
@@ -567,12 +567,12 @@ namespace PaymentGateway {
 
 			for(index = 0; index < headers.Size(); index++) {
 				header = (HeaderField)headers.ItemAt(index);
-				name = header.M() + ": ";
+				name = header.GetName() + ": ";
 				if(!dontFoldHeaders) {
 					// Folds long header values at 70 columns unless folding is turned off.
-					text.AppendString(ju.N(name, header.i(), 70));
+					text.AppendString(headerCodec.FoldHeader(name, header.GetValue(), 70));
 				} else {
-					text.AppendString(name + header.i());
+					text.AppendString(name + header.GetValue());
 				} //if
 				text.AppendString("\r\n");
 			} //for
@@ -580,7 +580,7 @@ namespace PaymentGateway {
 		} //BuildPartHeaders
 
 		private void LoadPartHeaders(MimePart part) {
-			string text = ju.H(this.headerBytes);
+			string text = headerCodec.DecodeBytes(this.headerBytes);
 			ObjectList headers = new ObjectList();
 			
 			HeaderParser.ParseHeaders(headers, text);
@@ -590,7 +590,7 @@ namespace PaymentGateway {
 			
 			for(index = 0; index < headers.Size(); index++) {
 				header = (HeaderField)headers.ItemAt(index);
-				header.H(ju.i(header.i()));
+				header.SetValue(headerCodec.DecodeWords(header.GetValue()));
 			} //for
 			
 			// Headers are reported with the index the part takes once stored; the root part is
@@ -603,7 +603,7 @@ namespace PaymentGateway {
 			
 			for(index = 0; index < headers.Size(); index++) {
 				header = (HeaderField)headers.ItemAt(index);
-				NotifyPartData(partIndex, header.M(), BufferUtil.nw(header.i()));
+				NotifyPartData(partIndex, header.GetName(), BufferUtil.ToBytes(header.GetValue()));
 			} //for
 			part.ProcessHeaders(headers, true, (part == rootPart));
 		} //LoadPartHeaders
@@ -639,22 +639,22 @@ namespace PaymentGateway {
 				// Each part's share of the 0 to 100 range is its length over the total. With parts
 				// of 300 and 699 bytes and a total of 1000, the shares are 30 and 69.
 				share = (int)((length * 100L) / totalSize);
-				transfer.vm = new ProgressStream(source, length, progress, progress + share, this, ((ChannelState)this).v);
-				transfer.vn = output;
+				transfer.input = new ProgressStream(source, length, progress, progress + share, this, ((ChannelState)this).SyncObject);
+				transfer.output = output;
 				progress = progress + share;
 				
 				try {
 					switch(part.GetEncodingIndex()) {
 						case 1:
-							transfer.dV();
+							transfer.EncodeQuotedPrintable();
 							break;
 						case 2:
-							transfer.dd();
+							transfer.EncodeBase64();
 							break;
 						default:
 							buffer = new byte[20000];
-							while((count = transfer.vm.ReadInto(buffer)) > 0) {
-								transfer.vn.WriteRange(buffer, 0, count);
+							while((count = transfer.input.ReadInto(buffer)) > 0) {
+								transfer.output.WriteRange(buffer, 0, count);
 							} //while
 							break;
 					} //switch
@@ -662,14 +662,14 @@ namespace PaymentGateway {
 					throw new CodedException(304, "Could not write to file.");
 				} //try
 			} finally {
-				if(transfer.vm != null) {
+				if(transfer.input != null) {
 					try {
-						transfer.vm.CloseStream();
+						transfer.input.CloseStream();
 					} catch (IOException) {
 					} //try
 				} //if
-				transfer.vm = null;
-				transfer.vn = null;
+				transfer.input = null;
+				transfer.output = null;
 			} //try
 		} //WritePartData
 
@@ -692,15 +692,15 @@ namespace PaymentGateway {
 			MimePart part;
 			
 			if(includeHeaders) {
-				WriteBytes(output, BufferUtil.nF(headers));
+				WriteBytes(output, BufferUtil.ToLatin1Bytes(headers));
 			} //if
 
 			if (parts.Size() > 0) {
 				if(leadingNewline) {
-					WriteBytes(output, ChannelState.M);
+					WriteBytes(output, ChannelState.CrLf);
 				} //if
 				
-				delimiter = BufferUtil.nF("--" + this.Boundary());
+				delimiter = BufferUtil.ToLatin1Bytes("--" + this.Boundary());
 				WriteBytes(output, delimiter);
 				progress = 0;
 				// Starts at 1 so the share division never divides by zero when every part is
@@ -713,16 +713,16 @@ namespace PaymentGateway {
 
 				for(partIndex = 0; partIndex < parts.Size(); partIndex++) {
 					part = GetPart(partIndex);
-					WriteBytes(output, ChannelState.M);
-					WriteBytes(output, BufferUtil.nF(BuildPartHeaders(part)));
-					WriteBytes(output, ChannelState.M);
+					WriteBytes(output, ChannelState.CrLf);
+					WriteBytes(output, BufferUtil.ToLatin1Bytes(BuildPartHeaders(part)));
+					WriteBytes(output, ChannelState.CrLf);
 					this.WritePart(output, partIndex);
-					WriteBytes(output, ChannelState.M);
+					WriteBytes(output, ChannelState.CrLf);
 					WriteBytes(output, delimiter);
 				} //for
 
 				// Appended to the last delimiter, this forms the closing "--boundary--" line.
-				WriteBytes(output, BufferUtil.nF("--\r\n"));
+				WriteBytes(output, BufferUtil.ToLatin1Bytes("--\r\n"));
 			} //if
 		} //WriteMessage
 
@@ -740,7 +740,7 @@ namespace PaymentGateway {
 			string path;       	//Argument string holder
 			
 			object syncRoot;
-			System.Threading.Monitor.Enter(syncRoot = ((ChannelState)this).v);
+			System.Threading.Monitor.Enter(syncRoot = ((ChannelState)this).SyncObject);
 			
 			try {
 				if(busyAction != 0) {
@@ -758,15 +758,15 @@ namespace PaymentGateway {
 					case 1:
 						lastData = rootPart.contentBytes;
 
-						if(ju.t().Length > 0) {
+						if(headerCodec.GetCharset().Length > 0) {
 							// The current root headers are re-encoded and become the header block
 							// that parsing reads first.
-							this.headerBytes = BufferUtil.nE(this.ContentString(), ju.t());
+							this.headerBytes = BufferUtil.GetEncodedBytes(this.ContentString(), headerCodec.GetCharset());
 						} else {
-							this.headerBytes = BufferUtil.nw(this.ContentString());
+							this.headerBytes = BufferUtil.ToBytes(this.ContentString());
 						} //if
 
-						path = BufferUtil.nn(lastData);
+						path = BufferUtil.GetString(lastData);
 						source = new ForwardingStream(new FileByteStream(path));
 						Reset();
 						// Reset replaces the root part, so the source bytes are put back to allow
@@ -776,10 +776,10 @@ namespace PaymentGateway {
 						break;
 					case 2:
 						lastData = rootPart.contentBytes;
-						if (ju.t().Length > 0) {
-							this.headerBytes = BufferUtil.nE(this.ContentString(), ju.t());
+						if (headerCodec.GetCharset().Length > 0) {
+							this.headerBytes = BufferUtil.GetEncodedBytes(this.ContentString(), headerCodec.GetCharset());
 						} else {
-							this.headerBytes = BufferUtil.nw(this.ContentString());
+							this.headerBytes = BufferUtil.ToBytes(this.ContentString());
 						} //if
 
 						source = new ByteArrayStream(rootPart.contentBytes);
@@ -790,10 +790,10 @@ namespace PaymentGateway {
 					case 6:
 						lastData = rootPart.contentBytes;
 
-						if(ju.t().Length > 0) {
-							this.headerBytes = BufferUtil.nE(this.ContentString(), ju.t());
+						if(headerCodec.GetCharset().Length > 0) {
+							this.headerBytes = BufferUtil.GetEncodedBytes(this.ContentString(), headerCodec.GetCharset());
 						} else {
-							this.headerBytes = BufferUtil.nw(this.ContentString());
+							this.headerBytes = BufferUtil.ToBytes(this.ContentString());
 						} //if
 
 						source = inputStream;
@@ -803,7 +803,7 @@ namespace PaymentGateway {
 						ReadParts(source, source.RemainingLength());
 						break;
 					case 3:
-						destination = new DelegatingStream(new FileWriteStream(BufferUtil.nn(rootPart.contentBytes)));
+						destination = new DelegatingStream(new FileWriteStream(BufferUtil.GetString(rootPart.contentBytes)));
 						WriteMessage(destination);
 						break;
 					case 4:

@@ -14,17 +14,17 @@ namespace PaymentGateway {
 		/// </summary>
 		public override void Write (byte[] b, int i, int j) {
 			base.Write(b, i, j);
-			_adler.C(b, i, j);
+			_adler.Update(b, i, j);
 		}
 		
 		protected internal override void WriteHeader () {
 			// Writes the two-byte zlib header before any compressed data.
-			u.WriteRange(zlibHeader, 0, 2);
+			output.WriteRange(zlibHeader, 0, 2);
 		}
 		
 		protected internal override void WriteFooter () {
-			byte[] i = _adler.nX();
-			u.WriteRange(i, 0, i.Length);
+			byte[] i = _adler.GetChecksumBytes();
+			output.WriteRange(i, 0, i.Length);
 		}
 		
 		private static byte[] zlibHeader = new byte[] { 120, 156};
@@ -108,6 +108,7 @@ namespace PaymentGateway {
 			return i2;
 		}
 		
+		/// <summary>The length of the item's text.</summary>
 		public int GetLength(int i) {
 			return GetItemText(i).Length;
 		}
@@ -246,9 +247,9 @@ namespace PaymentGateway {
 			_pos = Find(_pos);
 			if (!(_useSep)) {
 				_pos++;
-				return (BufferUtil.V(_val, pos_, _pos - 1));
+				return (BufferUtil.Substring(_val, pos_, _pos - 1));
 			}
-			return (BufferUtil.V(_val, pos_, _pos));
+			return (BufferUtil.Substring(_val, pos_, _pos));
 		}
 		
 		public override bool HasNext() {
@@ -352,7 +353,7 @@ namespace PaymentGateway {
 
         protected internal StreamBuffer backupSource = null;
 
-		public byte[] contentBytes = ChannelState.O;
+		public byte[] contentBytes = ChannelState.EmptyBytes;
 
 		public int encodingIndex = -1;
 
@@ -367,7 +368,7 @@ namespace PaymentGateway {
 			parent = message;
 			if (message != null) {
 				SetUseBoundary(message.AutoJapaneseCharset());
-				charset = message.g();
+				charset = message.GetCharset();
 			}
 		}
 
@@ -395,8 +396,8 @@ namespace PaymentGateway {
 		public void ParseContentType(string s) {
 			int i = s.IndexOf(";");
 			if (i > 0) {
-				dispositionType = BufferUtil.V(s, 0, i);
-				ParseDispositionParams(BufferUtil.d(s, i + 1));
+				dispositionType = BufferUtil.Substring(s, 0, i);
+				ParseDispositionParams(BufferUtil.SubstringFrom(s, i + 1));
 			} else {
 				dispositionType = s;
 			}
@@ -412,16 +413,16 @@ namespace PaymentGateway {
 		/// </summary>
 		public void ParseDispositionParams(string s) {
 			dispositionParams = "";
-			ObjectList vector = CookiePair.G(s);
+			ObjectList vector = CookiePair.ParseList(s);
 			for( int i = 0; i < vector.Size(); i++) {
 				CookiePair parameter = (CookiePair)vector.ItemAt(i);
 				// Sanitizes the file name only when a parent message asks for it; parts without a
 				// parent keep it as sent.
-				if (parameter.b("filename")) {
-					fileName = HeaderParser.UnfoldLines(parameter.p());
+				if (parameter.IsNamed("filename")) {
+					fileName = HeaderParser.UnfoldLines(parameter.GetValue());
 					fileName = FilterFileName(fileName);
-				} else if (parameter.b("name")) {
-					dispositionName = HeaderParser.UnfoldLines(parameter.p());
+				} else if (parameter.IsNamed("name")) {
+					dispositionName = HeaderParser.UnfoldLines(parameter.GetValue());
 				} else {
 					if (dispositionParams.Length > 0) {
 						dispositionParams += "; ";
@@ -480,8 +481,8 @@ namespace PaymentGateway {
 		public void SetContentType(string s) {
 			int i = s.IndexOf(";");
 			if (i > 0) {
-				contentType = BufferUtil.V(s, 0, i);
-				ParseContentTypeParams(BufferUtil.d(s, i + 1));
+				contentType = BufferUtil.Substring(s, 0, i);
+				ParseContentTypeParams(BufferUtil.SubstringFrom(s, i + 1));
 			} else {
 				contentType = s;
 			}
@@ -502,23 +503,23 @@ namespace PaymentGateway {
 		public void ParseContentTypeParams(string s) {
 			contentTypeParams = "";
 			charset = "";
-			ObjectList vector = CookiePair.G(s);
+			ObjectList vector = CookiePair.ParseList(s);
 			for( int i = 0; i < vector.Size(); i++) {
 				CookiePair parameter = (CookiePair)vector.ItemAt(i);
-				if (parameter.b("name")) {
-					dispositionName = HeaderParser.UnfoldLines(parameter.p());
-				} else if (parameter.b("boundary")) {
+				if (parameter.IsNamed("name")) {
+					dispositionName = HeaderParser.UnfoldLines(parameter.GetValue());
+				} else if (parameter.IsNamed("boundary")) {
 					// The boundary is taken out of the params and written back first by
 					// BuildContentType, quoted unless the parent says not to.
-					boundary = parameter.p();
+					boundary = parameter.GetValue();
 				} else {
 					if (contentTypeParams.Length > 0) {
 						contentTypeParams += "; ";
 					}
 
 					contentTypeParams += parameter.ToString();
-					if (parameter.b("charset")) {
-						charset = parameter.p();
+					if (parameter.IsNamed("charset")) {
+						charset = parameter.GetValue();
 					}
 				}
 			}
@@ -541,7 +542,7 @@ namespace PaymentGateway {
 			transferEncodingValue = s;
 			encodingIndex = -1;
 			for( int i = 0; i < encodingStrings.Length; i++) {
-				if (BufferUtil.h(encodingStrings[i], s)) {
+				if (BufferUtil.EqualsIgnoreCase(encodingStrings[i], s)) {
 					encodingIndex = i;
 					return;
 				}
@@ -568,7 +569,7 @@ namespace PaymentGateway {
 				try {
 					// The extension is lower-cased because the table keys are lower case;
 					// "Photo.JPG" maps to image/jpeg with base64.
-					s2 = BufferUtil.d(s, i + 1).ToLower();
+					s2 = BufferUtil.SubstringFrom(s, i + 1).ToLower();
 					string[] strs = (string[])RuntimeHelper.GetValue(m_hashExtensions, s2);
 					if (strs != null) {
 						SetContentType(strs[0]);
@@ -615,23 +616,23 @@ namespace PaymentGateway {
 			for( ; i < list.Size(); i++) {
 				HeaderField header = (HeaderField)list.ItemAt(i);
 				bool flag3 = true;
-				if (header.G("Content-Type")) {
+				if (header.IsNamed("Content-Type")) {
 					if (flag) {
-						this.SetContentType(header.i());
+						this.SetContentType(header.GetValue());
 					}
-				} else if (header.G("Content-ID")) {
+				} else if (header.IsNamed("Content-ID")) {
 					if (flag) {
-						this.SetContentId(header.i());
+						this.SetContentId(header.GetValue());
 					}
-				} else if (header.G("Content-Disposition")) {
+				} else if (header.IsNamed("Content-Disposition")) {
 					if (flag) {
-						this.ParseContentType(header.i());
+						this.ParseContentType(header.GetValue());
 					}
-				} else if (header.G("Content-Transfer-Encoding")) {
+				} else if (header.IsNamed("Content-Transfer-Encoding")) {
 					if (flag) {
-						this.SetTransferEncoding(header.i());
+						this.SetTransferEncoding(header.GetValue());
 					}
-				} else if (!(header.G("MIME-Version") && !flag2)) {
+				} else if (!(header.IsNamed("MIME-Version") && !flag2)) {
 					flag3 = true;
 				}
 				if (flag3) {
@@ -678,7 +679,7 @@ namespace PaymentGateway {
 			}
 			textContent = s;
 			if (contentBytes.Length != 0) {
-				contentBytes = ChannelState.O;
+				contentBytes = ChannelState.EmptyBytes;
 				transferEncodingValue = "";
 				contentType = "";
 			}
@@ -703,7 +704,7 @@ namespace PaymentGateway {
 		/// this call.
 		/// </summary>
 		public void SetContent(byte[] abyte0) {
-			contentBytes = (abyte0 != null) ? abyte0 : ChannelState.O;
+			contentBytes = (abyte0 != null) ? abyte0 : ChannelState.EmptyBytes;
 			// Switching from text to bytes clears the text-derived name, disposition, file name,
 			// encoding and type so they are chosen again below.
 			if (textContent.Length != 0) {
@@ -750,8 +751,8 @@ namespace PaymentGateway {
 				contentLoaded = true;
 				// Keeps a charset already parsed from the part's own header and falls back to the
 				// message charset only when none was set.
-				if (BufferUtil.nJ(charset)) {
-					charset = parent.g();
+				if (BufferUtil.IsEmpty(charset)) {
+					charset = parent.GetCharset();
 				}
 				parent = null;
 				sourceOffset = 0L;
@@ -885,10 +886,10 @@ namespace PaymentGateway {
 		/// otherwise returns the charset string itself.
 		/// </summary>
 		public override string GetDataAsString() {
-			if (BufferUtil.nJ(charset) && GetUseBoundary()) {
+			if (BufferUtil.IsEmpty(charset) && GetUseBoundary()) {
 				byte[] abyte0 = GetContent();
 				if (abyte0 != null && abyte0.Length > 0) {
-					return BufferUtil.E(abyte0);
+					return BufferUtil.GetString(abyte0);
 				}
 			}
 			return charset;

@@ -7,11 +7,11 @@ namespace PaymentGateway {
 
     public override void WriteContents(Asn1Reader output) {
       Asn1Reader encoder = new Asn1Reader();
-      for (int index = 0; index < children.p(); index++) {
-        if (!(children.jS(index) is AttributeTypeValue)) {
+      for (int index = 0; index < children.Size(); index++) {
+        if (!(children.ItemAt(index) is AttributeTypeValue)) {
           throw new CodedException(222, "Type validation error in RelativeDistinguishedName.");
         }
-        ((AttributeTypeValue)children.jS(index)).WriteContents(encoder);
+        ((AttributeTypeValue)children.ItemAt(index)).WriteContents(encoder);
       }
       encoder.SetTagNumber(tag);
       output.WriteEncoded(encoder.BuildEncodedBlock());

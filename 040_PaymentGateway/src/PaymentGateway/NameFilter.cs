@@ -2,13 +2,13 @@ using System;
 
 namespace PaymentGateway {
   /// <summary>
-  /// An element or attribute name as MarkupParser resolved it: prefix (adz), local name (S),
-  /// namespace URI (R) and the raw name. XPathNode matches XPath steps against it with i().
+  /// An element or attribute name as MarkupParser resolved it: prefix (prefix), local name (localName),
+  /// namespace URI (namespaceUri) and the raw name. XPathNode matches XPath steps against it with Matches().
   /// </summary>
   internal sealed class NameFilter {
-    internal string adz = "";
-    internal string S = "";
-    internal string R = "";
+    internal string prefix = "";
+    internal string localName = "";
+    internal string namespaceUri = "";
     private string raw = "";
 
     public NameFilter() {
@@ -17,13 +17,13 @@ namespace PaymentGateway {
     /// <summary>A name read without namespace processing: the raw name is the local name.</summary>
     public NameFilter(string rawName) {
       raw = rawName ?? "";
-      S = raw;
+      localName = raw;
     }
 
     public NameFilter(string prefix, string localName, string uri, string rawName) {
-      adz = prefix ?? "";
-      S = localName ?? "";
-      R = uri ?? "";
+      this.prefix = prefix ?? "";
+      this.localName = localName ?? "";
+      namespaceUri = uri ?? "";
       raw = rawName ?? "";
     }
 
@@ -31,7 +31,7 @@ namespace PaymentGateway {
     /// The name as written, prefix included (node names and paths; Level3 reads its "_1:Color"
     /// field tags back through it).
     /// </summary>
-    internal string U {
+    internal string RawName {
       get { return raw; }
     }
 
@@ -39,14 +39,14 @@ namespace PaymentGateway {
     /// Whether an XPath step names this node: the raw name, the local name, or the namespace URI
     /// (ending in "/") followed by the local name, the form XPathNode.SelectNode gives prefixed steps.
     /// </summary>
-    public bool i(string name) {
-      if (name.Equals(raw) || name.Equals(S)) {
+    public bool Matches(string name) {
+      if (name.Equals(raw) || name.Equals(localName)) {
         return true;
       }
-      if (R.Length == 0) {
+      if (namespaceUri.Length == 0) {
         return false;
       }
-      return name.Equals((R.EndsWith("/") ? R : R + "/") + S);
+      return name.Equals((namespaceUri.EndsWith("/") ? namespaceUri : namespaceUri + "/") + localName);
     }
   }
 }

@@ -28,9 +28,9 @@ internal sealed class NamedBinaryValue : CertificateBase {
 	}
 
 	public void SetData(byte[] newData) {
-		// The new data passes through BufferUtil.Q first; the constructor stores its array as
+		// The new data passes through BufferUtil.CloneOrNull first; the constructor stores its array as
 		// given.
-		data = BufferUtil.Q(newData);
+		data = BufferUtil.CloneOrNull(newData);
 	}
 
 	/// <summary>

@@ -71,14 +71,6 @@ namespace PaymentGateway{
         internal Object ItemAt(int index) {
             return this[index];
         }
-		
-		internal Object ElementAt(int index) { 
-		    return this[index];
-		}
-
-        // The ASN.1 classes ask for the count and items as p and jS.
-        internal int p() { return Count; }
-        internal Object jS(int index) { return this[index]; }
 
         /// <summary>
         /// Removes only the first equal element and reports whether one was found.

@@ -9,19 +9,19 @@ namespace PaymentGateway {
     }
 
     /// <summary>A transfer starts (direction).</summary>
-    public virtual void nm(int direction) {
+    public virtual void OnStartTransfer(int direction) {
     }
 
     /// <summary>A directory entry (name, time, is a directory, size, the raw line).</summary>
-    public virtual void H(string name, string time, bool isDirectory, long size, string line) {
+    public virtual void OnDirList(string name, string time, bool isDirectory, long size, string line) {
     }
 
     /// <summary>Bytes transferred so far in a direction, with the latest chunk.</summary>
-    public virtual void a(int direction, long count, byte[] data) {
+    public virtual void OnTransfer(int direction, long count, byte[] data) {
     }
 
     /// <summary>A transfer ends (direction).</summary>
-    public virtual void nO(int direction) {
+    public virtual void OnEndTransfer(int direction) {
     }
   }
 }

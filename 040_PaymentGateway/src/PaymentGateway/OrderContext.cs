@@ -3,24 +3,24 @@ namespace PaymentGateway
 {	
 	/// <summary>
 	/// Order settings. The int setters each have a string overload that converts the text to an int
-	/// through TextBuffer.W.
+	/// through TextBuffer.ToInt.
 	/// </summary>
 	internal sealed class OrderContext : System.ICloneable
 	{
 		public  System.Object Clone()
 		{
 			OrderContext copy = (OrderContext) MemberwiseClone();
-			copy.currency = new TextBuffer(currency.N());
-			copy.language = new TextBuffer(language.N());
-			copy.locale = new TextBuffer(this.locale.N());
-			copy.region = new TextBuffer(region.N());
-			copy.host = new TextBuffer(this.host.N());
-			copy.path = new TextBuffer(path.N());
-			copy.token = new TextBuffer(token.N());
-			copy.session = new TextBuffer(session.N());
-			copy.Header = new TextBuffer(Header.N());
-			copy.Footer = new TextBuffer(Footer.N());
-			copy.Body = new TextBuffer(Body.N());
+			copy.currency = new TextBuffer(currency.GetText());
+			copy.language = new TextBuffer(language.GetText());
+			copy.locale = new TextBuffer(this.locale.GetText());
+			copy.region = new TextBuffer(region.GetText());
+			copy.host = new TextBuffer(this.host.GetText());
+			copy.path = new TextBuffer(path.GetText());
+			copy.token = new TextBuffer(token.GetText());
+			copy.session = new TextBuffer(session.GetText());
+			copy.Header = new TextBuffer(Header.GetText());
+			copy.Footer = new TextBuffer(Footer.GetText());
+			copy.Body = new TextBuffer(Body.GetText());
 			return copy;
 		}
 		private int mode;
@@ -58,8 +58,8 @@ namespace PaymentGateway
 		public int SetMode(string bstrTransactionType)
 		{
 			TextBuffer ret_code = new TextBuffer();
-			ret_code.w(bstrTransactionType);
-			mode = ret_code.W();
+			ret_code.Set(bstrTransactionType);
+			mode = ret_code.ToInt();
 			return 0;
 		}
 		
@@ -72,44 +72,44 @@ namespace PaymentGateway
 		public int SetStatus(string bstrPaymentSource)
 		{
 			TextBuffer ret_code = new TextBuffer();
-			ret_code.w(bstrPaymentSource);
-			this.status = ret_code.W();
+			ret_code.Set(bstrPaymentSource);
+			this.status = ret_code.ToInt();
 			return 0;
 		}
 		
 		public int SetCurrency(string bstrAccountNumber)
 		{
-			return currency.w(bstrAccountNumber);
+			return currency.Set(bstrAccountNumber);
 		}
 		
 		public int SetLanguage(string bstrCCAccountNumber)
 		{
-			return language.w(bstrCCAccountNumber);
+			return language.Set(bstrCCAccountNumber);
 		}
 		
 		public int SetLocale(string bstrCVV2)
 		{
-			return this.locale.w(bstrCVV2);
+			return this.locale.Set(bstrCVV2);
 		}
 		
 		public int SetRegion(string bstrCard)
 		{
-			return region.w(bstrCard);
+			return region.Set(bstrCard);
 		}
 		
 		public int SetHost(string bstrAddress)
 		{
-			return this.host.w(bstrAddress);
+			return this.host.Set(bstrAddress);
 		}
 		
 		public int SetPath(string bstrSpecialFieldValue)
 		{
-			return path.w(bstrSpecialFieldValue);
+			return path.Set(bstrSpecialFieldValue);
 		}
 		
 		public int SetToken(string bstrPONumber)
 		{
-			return token.w(bstrPONumber);
+			return token.Set(bstrPONumber);
 		}
 		
 		public int SetIndex(int iTransactionBatchType)
@@ -121,29 +121,29 @@ namespace PaymentGateway
 		public int SetIndex(string bstrTransactionBatchType)
 		{
 			TextBuffer ret_code = new TextBuffer();
-			ret_code.w(bstrTransactionBatchType);
-			index = ret_code.W();
+			ret_code.Set(bstrTransactionBatchType);
+			index = ret_code.ToInt();
 			return 0;
 		}
 		
 		public int SetSession(string bstrTransactionAmount)
 		{
-			return session.w(bstrTransactionAmount);
+			return session.Set(bstrTransactionAmount);
 		}
 		
 		public int SetHeader(string bstrULExternalTrackingId)
 		{
-			return Header.w(bstrULExternalTrackingId);
+			return Header.Set(bstrULExternalTrackingId);
 		}
 		
 		public int SetFooter(string bstrULSiteTrackingID)
 		{
-			return Footer.w(bstrULSiteTrackingID);
+			return Footer.Set(bstrULSiteTrackingID);
 		}
 		
 		public int SetBody(string bstrULCustomData)
 		{
-			return Body.w(bstrULCustomData);
+			return Body.Set(bstrULCustomData);
 		}
 		
 		public int SetMask(int iMessageNumber)
@@ -155,8 +155,8 @@ namespace PaymentGateway
 		public int SetMask(string bstrMessageNumber)
 		{
 			TextBuffer ret_code = new TextBuffer();
-			ret_code.w(bstrMessageNumber);
-			mask = ret_code.W();
+			ret_code.Set(bstrMessageNumber);
+			mask = ret_code.ToInt();
 			return 0;
 		}
 		
@@ -172,43 +172,43 @@ namespace PaymentGateway
 		
 		public  string GetCurrency()
 		{
-			return currency.N() ;
+			return currency.GetText() ;
 		}
 		
 		
 		public  string GetLanguage()
 		{
-			return language.N() ;
+			return language.GetText() ;
 		}
 		
 		
 		public  string GetLocale()
 		{
-			return this.locale.N() ;
+			return this.locale.GetText() ;
 		}
 		
 		
 		public  string GetRegion()
 		{
-			return region.N() ;
+			return region.GetText() ;
 		}
 		
 		
 		public  string GetHost()
 		{
-			return this.host.N() ;
+			return this.host.GetText() ;
 		}
 		
 		
 		public  string GetPath()
 		{
-			return path.N() ;
+			return path.GetText() ;
 		}
 		
 		
 		public  string GetToken()
 		{
-			return token.N() ;
+			return token.GetText() ;
 		}
 		
 		public int GetIndex()
@@ -219,22 +219,22 @@ namespace PaymentGateway
 		
 		public  string GetSession()
 		{
-			return session.N() ;
+			return session.GetText() ;
 		}
 		
 		public  string GetHeader()
 		{
-			return Header.N() ;
+			return Header.GetText() ;
 		}
 		
 		public  string GetFooter()
 		{
-			return Footer.N() ;
+			return Footer.GetText() ;
 		}
 		
 		public  string GetBody()
 		{
-			return Body.N() ;
+			return Body.GetText() ;
 		}
 		
 		public int GetMask()
@@ -249,18 +249,18 @@ namespace PaymentGateway
 			int ret_code = 0;
 			this.SetMode(0);
 			this.SetStatus(0);
-			currency.s();
-			language.s();
-			this.locale.s();
-			region.s();
-			this.host.s();
-			path.s();
-			token.s();
+			currency.Clear();
+			language.Clear();
+			this.locale.Clear();
+			region.Clear();
+			this.host.Clear();
+			path.Clear();
+			token.Clear();
 			this.SetIndex(- 1);
-			session.s();
-			Header.s();
-			Footer.s();
-			Body.s();
+			session.Clear();
+			Header.Clear();
+			Footer.Clear();
+			Body.Clear();
 			this.SetMask(0) ;
 			return ret_code;
 		}

@@ -4,7 +4,7 @@ namespace PaymentGateway {
   /// for any run of characters within one label (it never matches a '.').
   /// </summary>
   internal static class PatternMatcher {
-    public static bool p(string host, string pattern, bool ignoreCase) {
+    public static bool IsMatch(string host, string pattern, bool ignoreCase) {
       if (host == null || pattern == null) return false;
       string regex = "^" + System.Text.RegularExpressions.Regex.Escape(pattern).Replace("\\*", "[^.]*") + "$";
       System.Text.RegularExpressions.RegexOptions options = ignoreCase ? System.Text.RegularExpressions.RegexOptions.IgnoreCase : System.Text.RegularExpressions.RegexOptions.None;

@@ -2,40 +2,40 @@ using System;
 namespace PaymentGateway
 {	
 	/// <summary>
-	/// Card, track and bank account data.
+	/// A transaction response (engine of EPResponse).
 	/// </summary>
 	internal sealed class PaymentData : System.ICloneable
 	{
 		public  System.Object Clone()
 		{
 			PaymentData copy = (PaymentData) MemberwiseClone();
-			copy.CardNumber = new TextBuffer(CardNumber.N());
-			copy.ExpirationDate = new TextBuffer(ExpirationDate.N());
-			copy.CardholderName = new TextBuffer(CardholderName.N());
-			copy.CardCode = new TextBuffer(CardCode.N());
-			copy.ZipCode = new TextBuffer(ZipCode.N());
-			copy.Data = new TextBuffer(Data.N());
-			copy.Track2 = new TextBuffer(Track2.N());
-			copy.Pin = new TextBuffer(Pin.N());
-			copy.Cvv = new TextBuffer(Cvv.N());
-			copy.Bank = new TextBuffer(Bank.N());
-			copy.RoutingNumber = new TextBuffer(RoutingNumber.N());
-			copy.AccountNumber = new TextBuffer(AccountNumber.N());
+			copy.ApprovalCode = new TextBuffer(ApprovalCode.GetText());
+			copy.ApprovedAmount = new TextBuffer(ApprovedAmount.GetText());
+			copy.AvsResult = new TextBuffer(AvsResult.GetText());
+			copy.Code = new TextBuffer(Code.GetText());
+			copy.CvvResult = new TextBuffer(CvvResult.GetText());
+			copy.Data = new TextBuffer(Data.GetText());
+			copy.ErrorCode = new TextBuffer(ErrorCode.GetText());
+			copy.ErrorText = new TextBuffer(ErrorText.GetText());
+			copy.InvoiceNumber = new TextBuffer(InvoiceNumber.GetText());
+			copy.ProcessorCode = new TextBuffer(ProcessorCode.GetText());
+			copy.Text = new TextBuffer(Text.GetText());
+			copy.TransactionId = new TextBuffer(TransactionId.GetText());
 			return copy;
 		}
-		protected internal bool Swiped;
-		protected internal TextBuffer CardNumber = new TextBuffer();
-		protected internal TextBuffer ExpirationDate = new TextBuffer();
-		protected internal TextBuffer CardholderName = new TextBuffer();
-		protected internal TextBuffer CardCode = new TextBuffer();
-		protected internal TextBuffer ZipCode = new TextBuffer();
+		protected internal bool Approved;
+		protected internal TextBuffer ApprovalCode = new TextBuffer();
+		protected internal TextBuffer ApprovedAmount = new TextBuffer();
+		protected internal TextBuffer AvsResult = new TextBuffer();
+		protected internal TextBuffer Code = new TextBuffer();
+		protected internal TextBuffer CvvResult = new TextBuffer();
 		protected internal TextBuffer Data = new TextBuffer();
-		protected internal TextBuffer Track2 = new TextBuffer();
-		protected internal TextBuffer Pin = new TextBuffer();
-		protected internal TextBuffer Cvv = new TextBuffer();
-		protected internal TextBuffer Bank = new TextBuffer();
-		protected internal TextBuffer RoutingNumber = new TextBuffer();
-		protected internal TextBuffer AccountNumber = new TextBuffer();
+		protected internal TextBuffer ErrorCode = new TextBuffer();
+		protected internal TextBuffer ErrorText = new TextBuffer();
+		protected internal TextBuffer InvoiceNumber = new TextBuffer();
+		protected internal TextBuffer ProcessorCode = new TextBuffer();
+		protected internal TextBuffer Text = new TextBuffer();
+		protected internal TextBuffer TransactionId = new TextBuffer();
 		
 		public PaymentData()
 		{
@@ -44,39 +44,39 @@ namespace PaymentGateway
 		
 		
 		
-		public int SetSwiped(bool bPasswordAuth)
+		public int SetApproved(bool bPasswordAuth)
 		{
-			this.Swiped = bPasswordAuth;
+			this.Approved = bPasswordAuth;
 			return 0;
 		}
 		
-		public int SetCardNumber(string bstrLogin)
+		public int SetApprovalCode(string bstrLogin)
 		{
-			CardNumber.w(bstrLogin);
+			ApprovalCode.Set(bstrLogin);
 			return 0;
 		}
 		
-		public int SetExpirationDate(string bstrPassword)
+		public int SetApprovedAmount(string bstrPassword)
 		{
-			ExpirationDate.w(bstrPassword);
+			ApprovedAmount.Set(bstrPassword);
 			return 0;
 		}
 		
-		public int SetCardholderName(string bstrMerchantId)
+		public int SetAvsResult(string bstrMerchantId)
 		{
-			CardholderName.w(bstrMerchantId);
+			AvsResult.Set(bstrMerchantId);
 			return 0;
 		}
 		
-		public int SetCardCode(string bstrMerchantKey)
+		public int SetCode(string bstrMerchantKey)
 		{
-			CardCode.w(bstrMerchantKey);
+			Code.Set(bstrMerchantKey);
 			return 0;
 		}
 		
-		public int SetZipCode(string bstrAction)
+		public int SetCvvResult(string bstrAction)
 		{
-			ZipCode.w(bstrAction);
+			CvvResult.Set(bstrAction);
 			return 0;
 		}
 		
@@ -85,147 +85,147 @@ namespace PaymentGateway
 		/// </summary>
 		public int SetData(string bstrPaymentType)
 		{
-			Data.w(bstrPaymentType);
+			Data.Set(bstrPaymentType);
 			return 0;
 		}
 		
 		public int SetData(byte[] bInputData)
 		{
-			Data.H(bInputData);
+			Data.SetUtf8Bytes(bInputData);
 			return 0;
 		}
 		
-		public int SetTrack2(string bstrCheck)
+		public int SetErrorCode(string bstrCheck)
 		{
-			Track2.w(bstrCheck);
+			ErrorCode.Set(bstrCheck);
 			return 0;
 		}
 		
-		public int SetPin(string bstrAccount)
+		public int SetErrorText(string bstrAccount)
 		{
-			Pin.w(bstrAccount);
+			ErrorText.Set(bstrAccount);
 			return 0;
 		}
 		
-		public int SetCvv(string bstrCreditCard)
+		public int SetInvoiceNumber(string bstrCreditCard)
 		{
-			this.Cvv.w(bstrCreditCard);
+			this.InvoiceNumber.Set(bstrCreditCard);
 			return 0;
 		}
 		
-		public int SetBank(string bstrCustomer)
+		public int SetProcessorCode(string bstrCustomer)
 		{
-			Bank.w(bstrCustomer);
+			ProcessorCode.Set(bstrCustomer);
 			return 0;
 		}
 		
-		public int SetRoutingNumber(string bstrSuccessURL)
+		public int SetText(string bstrSuccessURL)
 		{
-			RoutingNumber.w(bstrSuccessURL);
+			Text.Set(bstrSuccessURL);
 			return 0;
 		}
 		
-		public int SetAccountNumber(string bstrCallbackURL)
+		public int SetTransactionId(string bstrCallbackURL)
 		{
-			this.AccountNumber.w(bstrCallbackURL);
+			this.TransactionId.Set(bstrCallbackURL);
 			return 0;
 		}
 		
 		
-		public  bool IsSwiped()
+		public  bool IsApproved()
 		{
-			return  this.Swiped;
+			return  this.Approved;
 		}
 		
-		public  string GetCardNumber()
+		public  string GetApprovalCode()
 		{
-			return CardNumber.N() ;
-		}
-		
-		
-		public  string GetExpirationDate()
-		{
-			return ExpirationDate.N() ;
+			return ApprovalCode.GetText() ;
 		}
 		
 		
-		public  string GetCardholderName()
+		public  string GetApprovedAmount()
 		{
-			return CardholderName.N() ;
+			return ApprovedAmount.GetText() ;
 		}
 		
 		
-		public  string GetCardCode()
+		public  string GetAvsResult()
 		{
-			return CardCode.N() ;
+			return AvsResult.GetText() ;
 		}
 		
 		
-		public  string GetZipCode()
+		public  string GetCode()
 		{
-			return ZipCode.N() ;
+			return Code.GetText() ;
+		}
+		
+		
+		public  string GetCvvResult()
+		{
+			return CvvResult.GetText() ;
 		}
 		
 		
 		public  string GetData()
 		{
-			return Data.N() ;
+			return Data.GetText() ;
 		}
 		
 		
-		public  string GetTrack2()
+		public  string GetErrorCode()
 		{
-			return Track2.N() ;
+			return ErrorCode.GetText() ;
 		}
 		
 		
-		public  string GetPin()
+		public  string GetErrorText()
 		{
-			return Pin.N() ;
+			return ErrorText.GetText() ;
 		}
 		
 		
-		public  string GetCvv()
+		public  string GetInvoiceNumber()
 		{
-			return this.Cvv.N() ;
+			return this.InvoiceNumber.GetText() ;
 		}
 		
 		
-		public  string GetBank()
+		public  string GetProcessorCode()
 		{
-			return Bank.N() ;
+			return ProcessorCode.GetText() ;
 		}
 		
 		
-		public  string GetRoutingNumber()
+		public  string GetText()
 		{
-			return RoutingNumber.N() ;
+			return Text.GetText() ;
 		}
 		
 		
-		public  string GetAccountNumber()
+		public  string GetTransactionId()
 		{
-			return this.AccountNumber.N() ;
+			return this.TransactionId.GetText() ;
 		}
 		/// <summary>
-		/// Clears the swiped flag and every field, including the PIN, CVV and account data; the
+		/// Clears the approved flag and every field; the
 		/// constructor relies on it.
 		/// </summary>
 		protected internal int Reset()
 		{
-			this.Swiped = false;
-			CardNumber.s();
-			ExpirationDate.s();
-			CardholderName.s();
-			CardCode.s();
-			ZipCode.s();
-			Data.s();
-			Track2.s();
-			Pin.s();
-			this.Cvv.s();
-			Bank.s();
-			RoutingNumber.s();
-			this.AccountNumber.s() ;
+			this.Approved = false;
+			ApprovalCode.Clear();
+			ApprovedAmount.Clear();
+			AvsResult.Clear();
+			Code.Clear();
+			CvvResult.Clear();
+			Data.Clear();
+			ErrorCode.Clear();
+			ErrorText.Clear();
+			this.InvoiceNumber.Clear();
+			ProcessorCode.Clear();
+			Text.Clear();
+			this.TransactionId.Clear() ;
 			return 0;
 		}
 		/// <summary>
@@ -236,17 +236,17 @@ namespace PaymentGateway
 		{
 			int ret_code = 0;
 			ColumnWriter out1 = new ColumnWriter();
-			out1.af(CardNumber);
-			out1.af(ExpirationDate);
-			out1.af(CardholderName);
-			out1.af(CardCode);
-			out1.af(ZipCode);
-			out1.af(Track2);
-			out1.af(Pin);
-			out1.af(this.Cvv);
-			out1.af(Bank);
-			out1.af(RoutingNumber);
-			out1.af(this.AccountNumber);
+			out1.DecodeEntities(ApprovalCode);
+			out1.DecodeEntities(ApprovedAmount);
+			out1.DecodeEntities(AvsResult);
+			out1.DecodeEntities(Code);
+			out1.DecodeEntities(CvvResult);
+			out1.DecodeEntities(ErrorCode);
+			out1.DecodeEntities(ErrorText);
+			out1.DecodeEntities(this.InvoiceNumber);
+			out1.DecodeEntities(ProcessorCode);
+			out1.DecodeEntities(Text);
+			out1.DecodeEntities(this.TransactionId);
 			return ret_code;
 		}
 	}

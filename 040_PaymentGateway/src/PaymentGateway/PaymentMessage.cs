@@ -5,13 +5,11 @@ namespace PaymentGateway {
 
         protected internal int GatewayNumber;
         private TextBuffer merchantId = new TextBuffer();
-        private TextBuffer secretKey = new TextBuffer();
-        private TextBuffer terminalCode = new TextBuffer();
-        protected internal ValueList ResponseKeys = new ValueList();
-        protected internal ValueList ResponseValues = new ValueList();
-        protected internal ValueList app { get { return ResponseValues; } }
-        protected internal ValueList ExtraFieldValues { get { return ResponseValues; } }
-        protected internal ObjectList ParameterList = new ObjectList();
+        private TextBuffer merchantLogin = new TextBuffer();
+        private TextBuffer merchantPassword = new TextBuffer();
+        protected internal ValueList ExtraFieldNames = new ValueList();
+        protected internal ValueList ExtraFieldValues = new ValueList();
+        protected internal ObjectList SpecialFields = new ObjectList();
         protected internal TextBuffer RawRequest = new TextBuffer();
         protected internal TextBuffer UnencryptedRequest = new TextBuffer();
         private TextBuffer hashSecret = new TextBuffer();
@@ -27,85 +25,85 @@ namespace PaymentGateway {
         protected internal JsonXmlReader JsonParser = new JsonXmlReader(null, new Object());
         protected internal TextBuffer ScratchBuffer = new TextBuffer();
         // The field lists a gateway's configuration fills (GatewayFieldConfigurator).
-        protected internal TextBuffer Primary = new TextBuffer();
-        protected internal ValueList Pending = new ValueList();
-        protected internal ValueList Errors = new ValueList();
-        protected internal ValueList History = new ValueList();
-        protected internal ValueList Queue = new ValueList();
-        protected internal ValueList Delayed = new ValueList();
-        protected internal ValueList Retries = new ValueList();
-        protected internal ValueList Modified = new ValueList();
-        protected internal ValueList Input = new ValueList();
-        protected internal ValueList Output = new ValueList();
-        protected internal ValueList Backlog = new ValueList();
+        protected internal TextBuffer Endpoint = new TextBuffer();
+        protected internal ValueList RequestFieldMap = new ValueList();
+        protected internal ValueList Level2Fields = new ValueList();
+        protected internal ValueList LineItemFieldMap = new ValueList();
+        protected internal ValueList ResponseFieldMap = new ValueList();
+        protected internal ValueList OperationNames = new ValueList();
+        protected internal ValueList SuccessCodes = new ValueList();
+        protected internal ValueList CvvPresenceCodes = new ValueList();
+        protected internal ValueList CardTypeNames = new ValueList();
+        protected internal ValueList TestModeCodes = new ValueList();
+        protected internal ValueList FieldFormats = new ValueList();
         public PaymentMessage(Object owner, Object context) : base(owner, context) {
-            xM(false);
-            xB(true);
+            SetFollowRedirects(false);
+            SetKeepAlive(true);
         }
         public int GetGatewayNumber() { return GatewayNumber; }
-        public String GetMerchantId() { return merchantId.N(); }
-        public String GetSecretKey() { return secretKey.N(); }
-        public String GetTerminalCode() { return terminalCode.N(); }
-        public int GetResponseCount() { return ResponseKeys.GetCount(); }
-        public String GetResponseKey(int index) { return ResponseKeys.GetItemText(index); }
-        public String GetResponseValue(int index) { return ResponseValues.GetItemText(index); }
-        public String FindResponseValue(String name) {
-            for (int i = 0; i < ResponseKeys.GetCount(); i++) {
-                if (b(ResponseKeys.GetItemText(i), name) == 0) return ResponseValues.GetItemText(i);
+        public String GetMerchantId() { return merchantId.GetText(); }
+        public String GetMerchantLogin() { return merchantLogin.GetText(); }
+        public String GetMerchantPassword() { return merchantPassword.GetText(); }
+        public int GetExtraFieldCount() { return ExtraFieldNames.GetCount(); }
+        public String GetExtraFieldName(int index) { return ExtraFieldNames.GetItemText(index); }
+        public String GetExtraFieldValue(int index) { return ExtraFieldValues.GetItemText(index); }
+        public String FindExtraFieldValue(String name) {
+            for (int i = 0; i < ExtraFieldNames.GetCount(); i++) {
+                if (CompareOrdinal(ExtraFieldNames.GetItemText(i), name) == 0) return ExtraFieldValues.GetItemText(i);
             }
             return "";
         }
-        public String GetCurrencyCode() { return currencyCode.N(); }
-        public String GetCurrencyExponent() { return currencyExponent.N(); }
-        public String GetHashSecret() { return this.hashSecret.N(); }
-        public String GetMerchantAlias() { return this.merchantAlias.N(); }
-        public String GetTerminalId() { return terminalId.N(); }
-        public ObjectList GetParameters() { return ParameterList; }
+        public String GetCurrencyCode() { return currencyCode.GetText(); }
+        public String GetCurrencyExponent() { return currencyExponent.GetText(); }
+        public String GetHashSecret() { return this.hashSecret.GetText(); }
+        public String GetMerchantAlias() { return this.merchantAlias.GetText(); }
+        public String GetTerminalId() { return terminalId.GetText(); }
+        public ObjectList GetSpecialFields() { return SpecialFields; }
         public virtual int SetGatewayNumber(int value) {
             if (value < 0 || value >= 100) throw new CodedException(503, "Invalid Gateway (Please see help file for valid values).");
             GatewayNumber = value;
             return 0;
         }
-        public int SetMerchantId(String value) { return merchantId.w(value); }
-        public int SetSecretKey(String value) { return secretKey.w(value); }
-        public int SetTerminalCode(String value) { return terminalCode.w(value); }
-        public int SetCurrencyCode(String value) { return currencyCode.w(value); }
-        public int SetCurrencyExponent(String value) { return currencyExponent.w(value); }
-        public int SetHashSecret(String value) { return this.hashSecret.w(value); }
-        public int SetMerchantAlias(String value) { return this.merchantAlias.w(value); }
-        public int SetTerminalId(String value) { return terminalId.w(value); }
+        public int SetMerchantId(String value) { return merchantId.Set(value); }
+        public int SetMerchantLogin(String value) { return merchantLogin.Set(value); }
+        public int SetMerchantPassword(String value) { return merchantPassword.Set(value); }
+        public int SetCurrencyCode(String value) { return currencyCode.Set(value); }
+        public int SetCurrencyExponent(String value) { return currencyExponent.Set(value); }
+        public int SetHashSecret(String value) { return this.hashSecret.Set(value); }
+        public int SetMerchantAlias(String value) { return this.merchantAlias.Set(value); }
+        public int SetTerminalId(String value) { return terminalId.Set(value); }
         public virtual void ResetState() {
-            this.d(2);
-            s(0);
+            this.ResetRequest(2);
+            ClearLastExchange(0);
             FormKeys.Clear();
             this.QueryKeys.Clear();
             QueryValues.Clear();
             XmlParser.Restart();
             JsonParser.Restart();
-            RawRequest.s();
-            this.UnencryptedRequest.s();
-            currencyCode.s();
-            currencyExponent.w("2");
-            this.hashSecret.s();
-            this.merchantAlias.s();
-            terminalId.s();
+            RawRequest.Clear();
+            this.UnencryptedRequest.Clear();
+            currencyCode.Clear();
+            currencyExponent.Set("2");
+            this.hashSecret.Clear();
+            this.merchantAlias.Clear();
+            terminalId.Clear();
         }
         protected internal override String ResolveField(IParameterSource field) {
             if (field.V("FullRequest")) {
-                if (field.i()) return BufferUtil.nU(abf == null ? new byte[0] : abf) + nh();
+                if (field.i()) return BufferUtil.GetString(sentRequestBody == null ? new byte[0] : sentRequestBody) + GetRequestHeaders();
             } else if (field.V("FullResponse")) {
-                return mj() + "\r\n" + mC() + "\r\n" + BufferUtil.nU(mB());
+                return GetStatusLine() + "\r\n" + GetResponseHeaders() + "\r\n" + BufferUtil.GetString(GetResponseBody());
             } else if (field.V("RawRequest")) {
-                if (field.i()) return BufferUtil.nU(nL());
-                RawRequest.w(field.E());
+                if (field.i()) return BufferUtil.GetString(GetPostData());
+                RawRequest.Set(field.E());
                 return "";
             } else if (field.V("RawResponse")) {
-                if (field.i()) return BufferUtil.nU(mB());
+                if (field.i()) return BufferUtil.GetString(GetResponseBody());
             } else if (field.V("UnencryptedRequest")) {
-                if (field.i()) return this.UnencryptedRequest.N();
+                if (field.i()) return this.UnencryptedRequest.GetText();
                 return "";
             } else if (field.V("TransferredHeaders")) {
-                if (field.i())  return mC();
+                if (field.i())  return GetResponseHeaders();
             } else if (field.V("CurrencyCode")) {
                 if (field.i())  return GetCurrencyCode();
                 this.SetCurrencyCode(field.E());
@@ -139,52 +137,52 @@ namespace PaymentGateway {
             } else if (field.V("XChildrenName")) {
                 if (field.i()) {
                     int index = field.W();
-                    return JsonParser.HasPath("/") ? ((DomNode)JsonParser.SelectedChildren().ElementAt(index)).Name() : ((XPathNode)XmlParser.GetChildren().ElementAt(index)).GetLocalName();
+                    return JsonParser.HasPath("/") ? ((DomNode)JsonParser.SelectedChildren().ItemAt(index)).Name() : ((XPathNode)XmlParser.GetChildren().ItemAt(index)).GetLocalName();
                 }
             } else if (field.V("XChildrenXText")) {
                 if (field.i()) {
                     int index = field.W();
-                    return JsonParser.HasPath("/") ? ((DomNode)JsonParser.SelectedChildren().ElementAt(index)).GetText() : ((XPathNode)XmlParser.GetChildren().ElementAt(index)).GetValue();
+                    return JsonParser.HasPath("/") ? ((DomNode)JsonParser.SelectedChildren().ItemAt(index)).GetText() : ((XPathNode)XmlParser.GetChildren().ItemAt(index)).GetValue();
                 }
             }
             return base.ResolveField(field);
         }
-        public int SetParameter(String name, String value) {
+        public int AddSpecialField(String name, String value) {
             int result = 0;
-            if (ParameterList == null) ParameterList = new ObjectList();
-            int index = ParameterList.IndexOf(new NameValuePair(name, ""));
-            if (index >= 0) ParameterList.SetAt(new NameValuePair(name, value), index); else ParameterList.AddItem(new NameValuePair(name, value));
+            if (SpecialFields == null) SpecialFields = new ObjectList();
+            int index = SpecialFields.IndexOf(new NameValuePair(name, ""));
+            if (index >= 0) SpecialFields.SetAt(new NameValuePair(name, value), index); else SpecialFields.AddItem(new NameValuePair(name, value));
             return result;
         }
         public String TryGetProperty(String name) { try { return GetProperty(name); }catch(Exception){ return "";} }
         public String GetProperty(String name) {
             if (this.QueryKeys != null && this.QueryKeys.GetCount() > 0) return QueryValues.GetItemText(this.QueryKeys.IndexOfItem(name));
-            if (FormKeys != null && FormKeys.GetCount() > 0) return FormKeys.GetItemText(((ChannelState)this).H(name));
+            if (FormKeys != null && FormKeys.GetCount() > 0) return FormKeys.GetItemText(((ChannelState)this).ParseNumber(name));
             if (!XmlParser.HasNode("/") && !JsonParser.HasPath("/")) throw new CodedException(593, "Empty response or this feature is has not available for this gateway.");
             if (XmlParser.HasNode("/")) {
                 TextBuffer attribute = new TextBuffer();
                 TextBuffer path = new TextBuffer();
-                path.w(name);
-                int at = path.z("@");
+                path.Set(name);
+                int at = path.IndexOf("@");
                 if (at > 0) {
-                    path.s(at+1);
-                    attribute.w(path.N());
-                    path.w(name);
-                    path.a(0, at);
+                    path.RemoveStart(at+1);
+                    attribute.Set(path.GetText());
+                    path.Set(name);
+                    path.Slice(0, at);
                 }
                 try {
-                    XmlParser.ValidatePath(path.N());
-                    if (attribute.F() > 0) return XmlParser.GetAttribute(attribute.N()); else return XmlParser.GetCurrentValue();
+                    XmlParser.ValidatePath(path.GetText());
+                    if (attribute.GetLength() > 0) return XmlParser.GetAttribute(attribute.GetText()); else return XmlParser.GetCurrentValue();
                 } catch (Exception) {
                     throw new CodedException(599, "Invalid property name");
                 }
             } else {
                 try {
                     TextBuffer path = new TextBuffer();
-                    if (b(name, "/json", 5) != 0) path.E("/json");
-                    if (b(name, "/", 1) != 0) path.E("/");
-                    path.E(name);
-                    JsonParser.ValidatePath(path.N());
+                    if (CompareOrdinal(name, "/json", 5) != 0) path.Append("/json");
+                    if (CompareOrdinal(name, "/", 1) != 0) path.Append("/");
+                    path.Append(name);
+                    JsonParser.ValidatePath(path.GetText());
                     return JsonParser.GetSelectedText();
                 } catch (Exception) {
                     throw new CodedException(599, "Invalid property name");
@@ -204,10 +202,10 @@ namespace PaymentGateway {
                 String stamp = now.FormatUtc("");
                 target.Clear();
                 int pos = 0;
-                target.AddString(BufferUtil.V(stamp, pos, pos + 4));
+                target.AddString(BufferUtil.Substring(stamp, pos, pos + 4));
                 pos += 4;
                 for (; pos + 2 <= stamp.Length; pos += 2) {
-                    target.AddString(BufferUtil.V(stamp, pos, pos + 2));
+                    target.AddString(BufferUtil.Substring(stamp, pos, pos + 2));
                 }
                 return 0;
             }
@@ -215,26 +213,26 @@ namespace PaymentGateway {
             if (padded) {
                 TextBuffer digits = new TextBuffer();
                 target.AddInt(year);
-                digits.s();
-                digits.p(month / 10);
-                digits.p(month % 10);
-                target.AddString(digits.N());
-                digits.s();
-                digits.p(day / 10);
-                digits.p(day % 10);
-                target.AddString(digits.N());
-                digits.s();
-                digits.p(hour / 10);
-                digits.p(hour % 10);
-                target.AddString(digits.N());
-                digits.s();
-                digits.p(minute / 10);
-                digits.p(minute % 10);
-                target.AddString(digits.N());
-                digits.s();
-                digits.p(second / 10);
-                digits.p(second % 10);
-                target.AddString(digits.N());
+                digits.Clear();
+                digits.Append(month / 10);
+                digits.Append(month % 10);
+                target.AddString(digits.GetText());
+                digits.Clear();
+                digits.Append(day / 10);
+                digits.Append(day % 10);
+                target.AddString(digits.GetText());
+                digits.Clear();
+                digits.Append(hour / 10);
+                digits.Append(hour % 10);
+                target.AddString(digits.GetText());
+                digits.Clear();
+                digits.Append(minute / 10);
+                digits.Append(minute % 10);
+                target.AddString(digits.GetText());
+                digits.Clear();
+                digits.Append(second / 10);
+                digits.Append(second % 10);
+                target.AddString(digits.GetText());
             } else {
                 target.AddInt(year);
                 target.AddInt(month);
@@ -248,34 +246,34 @@ namespace PaymentGateway {
         public static void SetUnixTimestamp(TextBuffer target) {
             Int64 seconds = 0;
             seconds = (Int64)(DateTime.UtcNow - new DateTime(1970, 1, 1)).TotalMilliseconds / 1000;
-            target.u(seconds);
+            target.SetNumber(seconds);
         }
         protected internal bool HasValidCheckDigit(String number) {
             TextBuffer digit = new TextBuffer();
-            digit.w(number);
-            if (digit.F() != 9) return false;
+            digit.Set(number);
+            if (digit.GetLength() != 9) return false;
             int first = 0, second = 0, third = 0;
             for (int i = 0; i < 9; i++) {
-                digit.w(number);
-                digit.a(i, i + 1);
-                if (i % 3 == 0) first += digit.W(); else if (i % 3 == 1) second += digit.W(); else if (i % 3 == 2) third += digit.W();
+                digit.Set(number);
+                digit.Slice(i, i + 1);
+                if (i % 3 == 0) first += digit.ToInt(); else if (i % 3 == 1) second += digit.ToInt(); else if (i % 3 == 2) third += digit.ToInt();
             }
             int check = (3 * first + 7 * second + third) % 10;
             if (check == 0) return true;
             return false;
         }
-        protected internal String GetEncodedResponse() { return BufferUtil.nn(mB()); }
+        protected internal String GetEncodedResponse() { return BufferUtil.GetString(GetResponseBody()); }
         protected internal int ReplaceTokens(TextBuffer output, String text, String token, String replacement) {
             int result = 0;
             TextBuffer source = new TextBuffer();
-            source.w(text);
-            int tokenLength = x(token);
-            output.s();
-            for (int i = 0; i < source.F(); i++) {
-                if (b(source.tX(i), token, tokenLength) == 0) {
-                    output.L(replacement, x(replacement));
+            source.Set(text);
+            int tokenLength = LengthOf(token);
+            output.Clear();
+            for (int i = 0; i < source.GetLength(); i++) {
+                if (CompareOrdinal(source.Substring(i), token, tokenLength) == 0) {
+                    output.AppendFirst(replacement, LengthOf(replacement));
                     i += (tokenLength - 1);
-                } else output.r(source.ti(i));
+                } else output.Append(source.CharAt(i));
             }
 
             return result;
@@ -284,30 +282,30 @@ namespace PaymentGateway {
         protected internal virtual int OnFieldParsed(int index, String value) { return 0; }
         protected internal int OnCharField(int index, char value) {
             TextBuffer text = new TextBuffer();
-            text.r(value);
-            return this.OnFieldParsed(index, text.N());
+            text.Append(value);
+            return this.OnFieldParsed(index, text.GetText());
         }
         protected internal int ParseFields(ValueList fields, String text) { return ParseFieldsWithOffset(fields, text, 0); }
         protected internal int ParseFieldsWithOffset(ValueList fields, String text, int offset) {
             int result = 0;
             TextBuffer input = new TextBuffer();
-            input.w(text);
+            input.Set(text);
             int start, pos;
             bool inValue = false;
             TextBuffer field = new TextBuffer();
-            for (pos = start = 0; pos < input.F(); pos++) {
-                field.w(input.N());
+            for (pos = start = 0; pos < input.GetLength(); pos++) {
+                field.Set(input.GetText());
                 bool separator = false;
-                switch (input.ti(pos)) {
+                switch (input.CharAt(pos)) {
                     case '=':
                         if (inValue) break;
                         inValue = true;
-                        field.a(start, pos);
-                        this.QueryKeys.AddString(field.N());
+                        field.Slice(start, pos);
+                        this.QueryKeys.AddString(field.GetText());
                         start = pos + 1;
                         break;
                     case '&':
-                        separator = b(field.tX(pos), "&amp;", 5) != 0 && b(field.tX(pos), "&apos;", 6) != 0 && b(field.tX(pos), "&quot;", 6) != 0;
+                        separator = CompareOrdinal(field.Substring(pos), "&amp;", 5) != 0 && CompareOrdinal(field.Substring(pos), "&apos;", 6) != 0 && CompareOrdinal(field.Substring(pos), "&quot;", 6) != 0;
                         break;
                     case '\n':
                     case '\u001C':
@@ -318,29 +316,29 @@ namespace PaymentGateway {
                 }
                 if (separator) {
                     inValue = false;
-                    field.a(start, pos);
-                    this.QueryValues.AddString(field.N());
+                    field.Slice(start, pos);
+                    this.QueryValues.AddString(field.GetText());
                     start = pos + 1;
                 }
             }
             if (start != pos) {
-                field.w(input.N());
+                field.Set(input.GetText());
                 if (this.QueryKeys.GetCount() > this.QueryValues.GetCount()) {
-                    field.a(start, pos);
-                    this.QueryValues.AddString(field.N());
+                    field.Slice(start, pos);
+                    this.QueryValues.AddString(field.GetText());
                 } else {
-                    field.a(start, pos);
-                    this.QueryKeys.AddString(field.N());
+                    field.Slice(start, pos);
+                    this.QueryKeys.AddString(field.GetText());
                 }
             }
             if (this.QueryValues.GetCount() < this.QueryKeys.GetCount()) this.QueryValues.RemoveAt(this.QueryKeys.GetCount());
             else if (this.QueryValues.GetCount() > this.QueryKeys.GetCount()) this.QueryKeys.RemoveAt(this.QueryValues.GetCount());
             for (pos = 0; pos < this.QueryKeys.GetCount(); pos++) {
                 for (int index = 0; index < fields.GetCount(); index++) {
-                    if (b(fields.GetItemText(index), this.QueryKeys.GetItemText(pos)) == 0) {
-                        field.w(this.QueryValues.GetItemText(pos));
-                        this.Encoder.af(field);
-                        OnFieldParsed(index + offset, field.N());
+                    if (CompareOrdinal(fields.GetItemText(index), this.QueryKeys.GetItemText(pos)) == 0) {
+                        field.Set(this.QueryValues.GetItemText(pos));
+                        this.Encoder.DecodeEntities(field);
+                        OnFieldParsed(index + offset, field.GetText());
                     }
                 }
             }
@@ -350,27 +348,27 @@ namespace PaymentGateway {
         protected internal int SplitFieldsWithOffset(ValueList fields, String text, char separator, bool quoted, int offset) {
             int result = 0;
             TextBuffer input = new TextBuffer();
-            input.w(text);
+            input.Set(text);
             int start = 0, pos = start;
             int length = 0;
-            if (quoted && input.ti(start) == '"') { pos++; start++; }
+            if (quoted && input.CharAt(start) == '"') { pos++; start++; }
             TextBuffer field = new TextBuffer();
-            while (pos < input.F()) {
-                if (input.ti(pos) == separator) {
+            while (pos < input.GetLength()) {
+                if (input.CharAt(pos) == separator) {
                     length = pos - start;
-                    if (quoted && pos > 0 && input.ti(pos - 1) == '"' && length > 0) length--;
-                    field.w(input.N());
-                    field.a(start, start + length);
-                    FormKeys.AddString(field.N());
+                    if (quoted && pos > 0 && input.CharAt(pos - 1) == '"' && length > 0) length--;
+                    field.Set(input.GetText());
+                    field.Slice(start, start + length);
+                    FormKeys.AddString(field.GetText());
                     start = pos + 1;
-                    if (quoted && start < input.F() && input.ti(start) == '"') { pos++; start++; }
+                    if (quoted && start < input.GetLength() && input.CharAt(start) == '"') { pos++; start++; }
                 }
                 pos++;
             }
             if (start != pos) {
-                field.w(input.N());
-                field.a(start, pos);
-                FormKeys.AddString(field.N());
+                field.Set(input.GetText());
+                field.Slice(start, pos);
+                FormKeys.AddString(field.GetText());
             }
             for (int i = 0; i < fields.GetCount(); i++) {
                 pos = fields.GetInt(i);
@@ -393,26 +391,26 @@ namespace PaymentGateway {
             for (int i = 0; i < fields.GetCount(); i++) {
                 try {
                     TextBuffer path = new TextBuffer();
-                    if (E("/[1]/", root) == 0) {
+                    if (CompareIgnoreCase("/[1]/", root) == 0) {
                         XmlParser.ValidatePath("/");
-                        path.w("/");
-                        path.E(XmlParser.GetCurrentName());
-                        path.E("/");
-                    } else if (b(fields.GetItemText(i), "/", 1) != 0) path.w(root);
-                    path.E(fields.GetItemText(i));
+                        path.Set("/");
+                        path.Append(XmlParser.GetCurrentName());
+                        path.Append("/");
+                    } else if (CompareOrdinal(fields.GetItemText(i), "/", 1) != 0) path.Set(root);
+                    path.Append(fields.GetItemText(i));
                     TextBuffer attribute = new TextBuffer();
-                    int at = path.z("@");
+                    int at = path.IndexOf("@");
                     if (at != -1) {
                         TextBuffer temp = new TextBuffer();
-                        temp.w(path.N());
-                        temp.s(at+1);
-                        attribute.w(temp.N());
-                        temp.w(path.N());
-                        temp.a(0, at);
-                        path.w(temp.N());
+                        temp.Set(path.GetText());
+                        temp.RemoveStart(at+1);
+                        attribute.Set(temp.GetText());
+                        temp.Set(path.GetText());
+                        temp.Slice(0, at);
+                        path.Set(temp.GetText());
                     }
-                    XmlParser.ValidatePath(path.N());
-                    if (attribute.F() > 0) this.OnFieldParsed(i + offset, XmlParser.GetAttributeValueByName(attribute.N())); else this.OnFieldParsed(i + offset, XmlParser.GetCurrentValue());
+                    XmlParser.ValidatePath(path.GetText());
+                    if (attribute.GetLength() > 0) this.OnFieldParsed(i + offset, XmlParser.GetAttributeValueByName(attribute.GetText())); else this.OnFieldParsed(i + offset, XmlParser.GetCurrentValue());
                 } catch (CodedException) {
                 }
             }
@@ -433,14 +431,14 @@ namespace PaymentGateway {
             for (int i = 0; i < fields.GetCount(); i++) {
                 try {
                     TextBuffer path = new TextBuffer();
-                    if (E("/[1]/", root) == 0) {
+                    if (CompareIgnoreCase("/[1]/", root) == 0) {
                         JsonParser.ValidatePath("/");
-                        path.w("/json/");
-                        path.E(JsonParser.CurrentName());
-                        path.E("/");
-                    } else if (b(fields.GetItemText(i), "/", 1) != 0) path.w(root);
-                    path.E(fields.GetItemText(i));
-                    JsonParser.ValidatePath(path.N());
+                        path.Set("/json/");
+                        path.Append(JsonParser.CurrentName());
+                        path.Append("/");
+                    } else if (CompareOrdinal(fields.GetItemText(i), "/", 1) != 0) path.Set(root);
+                    path.Append(fields.GetItemText(i));
+                    JsonParser.ValidatePath(path.GetText());
                     this.OnFieldParsed(i + offset, JsonParser.GetSelectedText());
                 } catch (CodedException) {
                 }
@@ -448,19 +446,19 @@ namespace PaymentGateway {
             JsonParser.ValidatePath("/");
             return result;
         }
-        protected internal void RebuildParameters() {
-            ParameterList.Clear();
-            for (int i = 0; i < ResponseKeys.GetCount(); i++){
-                ParameterList.AddItem(new NameValuePair(ResponseKeys.GetItemText(i), ResponseValues.GetItemText(i)));
+        protected internal void CopyExtraFieldsToSpecialFields() {
+            SpecialFields.Clear();
+            for (int i = 0; i < ExtraFieldNames.GetCount(); i++){
+                SpecialFields.AddItem(new NameValuePair(ExtraFieldNames.GetItemText(i), ExtraFieldValues.GetItemText(i)));
             }
         }
-        protected internal void LoadParameters(ObjectList parameters) {
-            ResponseKeys.Clear();
-            ResponseValues.Clear();
+        protected internal void LoadExtraFields(ObjectList parameters) {
+            ExtraFieldNames.Clear();
+            ExtraFieldValues.Clear();
             for (int i = 0; i < parameters.Size(); i++) {
                 NameValuePair pair = (NameValuePair)parameters.ItemAt(i);
-                ResponseKeys.AddString(pair.GetName());
-                ResponseValues.AddString(pair.GetValue());
+                ExtraFieldNames.AddString(pair.GetName());
+                ExtraFieldValues.AddString(pair.GetValue());
             }
         }
 

@@ -17,32 +17,32 @@ namespace PaymentGateway {
         public override void FireError(int code, string description) {
             if (listener != null) listener.FireError(code, description);
         }
-        public void Initialize(){ engine.E();
+        public void Initialize(){ engine.Reset();
             exceptionsOnValidate = true;
         }
         public void Execute(){ try {
-                engine.nx();
+                engine.ValidateCard();
             } catch (CodedException ex) {
                 if (exceptionsOnValidate) throw new CodedException((Exception)ex);
-                T(ex);
+                RaiseError(ex);
             }
         }
-        public int ReadCode() { return engine.u(); }
-        public String ReadText() { return engine.i(); }
-        public bool IsReady() { return engine.W(); }
-        public bool CanRetry() { return engine.K(); }
-        public int ReadSize() { return engine.Q(); }
-        public String ReadName() { return engine.M(); }
-        public int ReadCount() { return engine.d(); }
-        public int ReadLength() { return engine.G(); }
-        public String ReadValue() { return engine.F(); }
-        public void WriteText(String value) { engine.F(value); }
-        public void WriteSize(int value) { engine.b(value); }
-        public void WriteOffset(int value) { engine.d(value); }
-        public void WriteName(String value) { engine.K(value); }
+        public int GetCardType() { return engine.GetCardType(); }
+        public String GetCardTypeDescription() { return engine.GetCardTypeDescription(); }
+        public bool IsDigitCheckPassed() { return engine.IsDigitCheckPassed(); }
+        public bool IsDateCheckPassed() { return engine.IsDateCheckPassed(); }
+        public int GetTrackType() { return engine.GetTrackType(); }
+        public String GetCardNumber() { return engine.GetCardNumber(); }
+        public int GetExpMonth() { return engine.GetExpMonth(); }
+        public int GetExpYear() { return engine.GetExpYear(); }
+        public String GetTrackData() { return engine.GetTrackData(); }
+        public void SetCardNumber(String value) { engine.SetCardNumber(value); }
+        public void SetExpMonth(int value) { engine.SetExpMonth(value); }
+        public void SetExpYear(int value) { engine.SetExpYear(value); }
+        public void SetTrackData(String value) { engine.SetTrackData(value); }
         protected internal override String ResolveField(IParameterSource parameter) {
             if (parameter.V("NameOnCard")) {
-                if (parameter.i()) return engine.y();
+                if (parameter.i()) return engine.GetNameOnCard();
             } else if (parameter.V("ExceptionsOnValidate")) {
                 if (parameter.i()) return exceptionsOnValidate ? "True" : "False";
                 exceptionsOnValidate = parameter.t();

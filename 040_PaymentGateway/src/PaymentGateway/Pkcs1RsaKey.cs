@@ -32,7 +32,7 @@ using System;
       // 1.
       if ((reader.GetTagByte() & 3) == 3) {
         int unusedBits = value[0];
-        reader = new Asn1Reader(BufferUtil.E(value, 1, value.Length - 1));
+        reader = new Asn1Reader(BufferUtil.CopyRange(value, 1, value.Length - 1));
         reader.TrimToElement();
         value = reader.ReadValueBytes();
       }

@@ -1,10 +1,10 @@
 namespace PaymentGateway {
   /// <summary>Facts about the running system.</summary>
   internal static class Platform {
-    internal static readonly byte[] EmptyBytes = ChannelState.O;
+    internal static readonly byte[] EmptyBytes = ChannelState.EmptyBytes;
 
     /// <summary>The operating system's major version number.</summary>
-    internal static int H() {
+    internal static int GetOsMajorVersion() {
       return System.Environment.OSVersion.Version.Major;
     }
   }

@@ -33,7 +33,7 @@ namespace PaymentGateway
         }
 
 
-        protected internal int GetResponseKey(int gateway)
+        protected internal int ConfigureGatewayFields(int gateway)
         {
             ClearFieldLists();
             bool otherHost;
@@ -170,21 +170,21 @@ namespace PaymentGateway
                     ResponseFields.AddString("2");
                     ResponseFields.AddString("-1");
                     ResponseFields.AddString("-1");
-                    ResponseKeys.AddString("x_Version");
+                    ExtraFieldNames.AddString("x_Version");
                     ExtraFieldValues.AddString("3.1");
-                    ResponseKeys.AddString("x_ADC_Delim_Data");
+                    ExtraFieldNames.AddString("x_ADC_Delim_Data");
                     ExtraFieldValues.AddString("TRUE");
-                    ResponseKeys.AddString("x_ADC_Delim_Character");
+                    ExtraFieldNames.AddString("x_ADC_Delim_Character");
                     ExtraFieldValues.AddString(",");
-                    ResponseKeys.AddString("x_ADC_Relay_Response");
+                    ExtraFieldNames.AddString("x_ADC_Relay_Response");
                     ExtraFieldValues.AddString("FALSE");
-                    ResponseKeys.AddString("x_ADC_URL");
+                    ExtraFieldNames.AddString("x_ADC_URL");
                     ExtraFieldValues.AddString("FALSE");
-                    ResponseKeys.AddString("x_Email_Customer");
+                    ExtraFieldNames.AddString("x_Email_Customer");
                     ExtraFieldValues.AddString("FALSE");
-                    ResponseKeys.AddString("x_Method");
+                    ExtraFieldNames.AddString("x_Method");
                     ExtraFieldValues.AddString("ECHECK");
-                    ResponseKeys.AddString("x_Encap_Char");
+                    ExtraFieldNames.AddString("x_Encap_Char");
                     ExtraFieldValues.AddString("\"");
                     TransactionTypes.AddString("AUTH_CAPTURE");
                     TransactionTypes.AddString("CREDIT");
@@ -255,7 +255,7 @@ namespace PaymentGateway
                     ResponseFields.AddString("-1");
                     ResponseFields.AddString("-1");
                     ResponseFields.AddString("-1");
-                    ResponseKeys.AddString("HTML");
+                    ExtraFieldNames.AddString("HTML");
                     ExtraFieldValues.AddString("No");
                     TransactionTypes.AddString("CHECK");
                     TransactionTypes.AddString("NULL");
@@ -324,25 +324,25 @@ namespace PaymentGateway
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
-                    ResponseKeys.AddString("home_page");
+                    ExtraFieldNames.AddString("home_page");
                     ExtraFieldValues.AddString("http://www.itransact.com");
-                    ResponseKeys.AddString("ret_addr");
+                    ExtraFieldNames.AddString("ret_addr");
                     ExtraFieldValues.AddString("https://secure.itransact.com/cgi-bin/mas/nvpairs.cgi");
-                    ResponseKeys.AddString("ret_mode");
+                    ExtraFieldNames.AddString("ret_mode");
                     ExtraFieldValues.AddString("post");
-                    ResponseKeys.AddString("post_back_on_error");
+                    ExtraFieldNames.AddString("post_back_on_error");
                     ExtraFieldValues.AddString("1");
-                    ResponseKeys.AddString("1_qty");
+                    ExtraFieldNames.AddString("1_qty");
                     ExtraFieldValues.AddString("1");
-                    ResponseKeys.AddString("lookup");
+                    ExtraFieldNames.AddString("lookup");
                     ExtraFieldValues.AddString("xid");
-                    ResponseKeys.AddString("lookup");
+                    ExtraFieldNames.AddString("lookup");
                     ExtraFieldValues.AddString("authcode");
-                    ResponseKeys.AddString("lookup");
+                    ExtraFieldNames.AddString("lookup");
                     ExtraFieldValues.AddString("avs_response");
-                    ResponseKeys.AddString("lookup");
+                    ExtraFieldNames.AddString("lookup");
                     ExtraFieldValues.AddString("cvv2_response");
-                    ResponseKeys.AddString("1_desc");
+                    ExtraFieldNames.AddString("1_desc");
                     ExtraFieldValues.AddString("Total");
                     TransactionTypes.AddString("");
                     TransactionTypes.AddString("");
@@ -817,9 +817,9 @@ namespace PaymentGateway
                     ResponseFields.AddString("/ECHOTYPE3/term_code");
                     ResponseFields.AddString("/ECHOTYPE3/decline_code");
                     ResponseFields.AddString("NULL");
-                    ResponseKeys.AddString("order_type");
+                    ExtraFieldNames.AddString("order_type");
                     ExtraFieldValues.AddString("S");
-                    ResponseKeys.AddString("counter");
+                    ExtraFieldNames.AddString("counter");
                     ExtraFieldValues.AddString("1");
                     TransactionTypes.AddString("DD");
                     TransactionTypes.AddString("DC");
@@ -889,7 +889,7 @@ namespace PaymentGateway
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("error");
                     ResponseFields.AddString("offenders");
-                    ResponseKeys.AddString("media");
+                    ExtraFieldNames.AddString("media");
                     ExtraFieldValues.AddString("ach");
                     TransactionTypes.AddString("sale");
                     TransactionTypes.AddString("credit");
@@ -962,7 +962,7 @@ namespace PaymentGateway
                     ResponseFields.AddString("/EngineDocList/EngineDoc/OrderFormDoc/Transaction/CardProcResp/ProcReturnCode");
                     ResponseFields.AddString("/EngineDocList/EngineDoc/MessageList/Message/ResourceId");
                     ResponseFields.AddString("/EngineDocList/EngineDoc/MessageList/Message/Text");
-                    ResponseKeys.AddString("AuthType");
+                    ExtraFieldNames.AddString("AuthType");
                     ExtraFieldValues.AddString("0");
                     TransactionTypes.AddString("Auth");
                     TransactionTypes.AddString("Credit");
@@ -1034,17 +1034,17 @@ namespace PaymentGateway
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
-                    ResponseKeys.AddString("MFCIsapiCommand");
+                    ExtraFieldNames.AddString("MFCIsapiCommand");
                     ExtraFieldValues.AddString("Orders");
-                    ResponseKeys.AddString("ECHODATA");
+                    ExtraFieldNames.AddString("ECHODATA");
                     ExtraFieldValues.AddString("True");
-                    ResponseKeys.AddString("ORDERFORM");
+                    ExtraFieldNames.AddString("ORDERFORM");
                     ExtraFieldValues.AddString("False");
-                    ResponseKeys.AddString("SHOWCONFIRM");
+                    ExtraFieldNames.AddString("SHOWCONFIRM");
                     ExtraFieldValues.AddString("False");
-                    ResponseKeys.AddString("METHOD");
+                    ExtraFieldNames.AddString("METHOD");
                     ExtraFieldValues.AddString("ECHECK");
-                    ResponseKeys.AddString("PARTNER");
+                    ExtraFieldNames.AddString("PARTNER");
                     ExtraFieldValues.AddString("PayPal");
                     TransactionTypes.AddString("S");
                     TransactionTypes.AddString("NULL");
@@ -1112,9 +1112,9 @@ namespace PaymentGateway
                     ResponseFields.AddString("/Response/[1]/RespCode");
                     ResponseFields.AddString("/Response/[1]/ProcStatus");
                     ResponseFields.AddString("/Response/[1]/StatusMsg");
-                    ResponseKeys.AddString("BankPmtDelv");
+                    ExtraFieldNames.AddString("BankPmtDelv");
                     ExtraFieldValues.AddString("B");
-                    ResponseKeys.AddString("IndustryType");
+                    ExtraFieldNames.AddString("IndustryType");
                     ExtraFieldValues.AddString("EC");
                     TransactionTypes.AddString("AC");
                     TransactionTypes.AddString("R");
@@ -1185,7 +1185,7 @@ namespace PaymentGateway
                     ResponseFields.AddString("r_score");
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("r_error");
-                    ResponseKeys.AddString("transactionorigin");
+                    ExtraFieldNames.AddString("transactionorigin");
                     ExtraFieldValues.AddString("ECI");
                     TransactionTypes.AddString("SALE");
                     TransactionTypes.AddString("NULL");
@@ -1402,7 +1402,7 @@ namespace PaymentGateway
                     ResponseFields.AddString("pg_response_code");
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
-                    ResponseKeys.AddString("pg_avs_method");
+                    ExtraFieldNames.AddString("pg_avs_method");
                     ExtraFieldValues.AddString("000000");
                     TransactionTypes.AddString("20");
                     TransactionTypes.AddString("23");
@@ -1807,7 +1807,7 @@ namespace PaymentGateway
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("/QBMSXML/QBMSXMLMsgsRs/[1]/StatusDetail");
-                    ResponseKeys.AddString("PaymentMode");
+                    ExtraFieldNames.AddString("PaymentMode");
                     ExtraFieldValues.AddString("Internet");
                     TransactionTypes.AddString("CustomerCheckDebitRq");
                     TransactionTypes.AddString("NULL");
@@ -1875,23 +1875,23 @@ namespace PaymentGateway
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("/Envelope/Body/submitAchRequestResponse/submitAchRequestReturn/errors/ACHError/error_code");
                     ResponseFields.AddString("/Envelope/Body/submitAchRequestResponse/submitAchRequestReturn/errors/ACHError/error_desc");
-                    ResponseKeys.AddString("customer_type");
+                    ExtraFieldNames.AddString("customer_type");
                     ExtraFieldValues.AddString("T");
-                    ResponseKeys.AddString("collection_treatment");
+                    ExtraFieldNames.AddString("collection_treatment");
                     ExtraFieldValues.AddString("O");
-                    ResponseKeys.AddString("fv_flag");
+                    ExtraFieldNames.AddString("fv_flag");
                     ExtraFieldValues.AddString("N");
-                    ResponseKeys.AddString("tel_notification_type");
+                    ExtraFieldNames.AddString("tel_notification_type");
                     ExtraFieldValues.AddString("L");
-                    ResponseKeys.AddString("email_tel_notification_to");
+                    ExtraFieldNames.AddString("email_tel_notification_to");
                     ExtraFieldValues.AddString("");
-                    ResponseKeys.AddString("recurring_flag");
+                    ExtraFieldNames.AddString("recurring_flag");
                     ExtraFieldValues.AddString("N");
-                    ResponseKeys.AddString("convenience_fee_type");
+                    ExtraFieldNames.AddString("convenience_fee_type");
                     ExtraFieldValues.AddString("N");
-                    ResponseKeys.AddString("convenience_fee_amount");
+                    ExtraFieldNames.AddString("convenience_fee_amount");
                     ExtraFieldValues.AddString("");
-                    ResponseKeys.AddString("convenience_fee_authorization_date");
+                    ExtraFieldNames.AddString("convenience_fee_authorization_date");
                     ExtraFieldValues.AddString("");
                     TransactionTypes.AddString("D");
                     TransactionTypes.AddString("C");
@@ -1959,7 +1959,7 @@ namespace PaymentGateway
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("/litleOnlineResponse@response");
                     ResponseFields.AddString("/litleOnlineResponse@message");
-                    ResponseKeys.AddString("orderSource");
+                    ExtraFieldNames.AddString("orderSource");
                     ExtraFieldValues.AddString("ecommerce");
                     TransactionTypes.AddString("echeckSale");
                     TransactionTypes.AddString("echeckCredit");
@@ -2030,7 +2030,7 @@ namespace PaymentGateway
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
-                    ResponseKeys.AddString("payment");
+                    ExtraFieldNames.AddString("payment");
                     ExtraFieldValues.AddString("check");
                     TransactionTypes.AddString("sale");
                     TransactionTypes.AddString("credit");
@@ -2232,7 +2232,7 @@ namespace PaymentGateway
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
-                    ResponseKeys.AddString("PAYMENT_TYPE");
+                    ExtraFieldNames.AddString("PAYMENT_TYPE");
                     ExtraFieldValues.AddString("ACH");
                     TransactionTypes.AddString("SALE");
                     TransactionTypes.AddString("CREDIT");
@@ -2302,9 +2302,9 @@ namespace PaymentGateway
                     ResponseFields.AddString("/Envelope/Body/[1]/[1]/response");
                     ResponseFields.AddString("/Envelope/Body/Fault/faultcode");
                     ResponseFields.AddString("");
-                    ResponseKeys.AddString("countryCode");
+                    ExtraFieldNames.AddString("countryCode");
                     ExtraFieldValues.AddString("US");
-                    ResponseKeys.AddString("shopperIP");
+                    ExtraFieldNames.AddString("shopperIP");
                     ExtraFieldValues.AddString("");
                     TransactionTypes.AddString("ns1:authorise");
                     TransactionTypes.AddString("ns1:refund");
@@ -2766,11 +2766,11 @@ namespace PaymentGateway
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
                     ResponseFields.AddString("NULL");
-                    ResponseKeys.AddString("PaymentChannel");
+                    ExtraFieldNames.AddString("PaymentChannel");
                     ExtraFieldValues.AddString("Web");
-                    ResponseKeys.AddString("AuthorizationMedium");
+                    ExtraFieldNames.AddString("AuthorizationMedium");
                     ExtraFieldValues.AddString("Web");
-                    ResponseKeys.AddString("PaymentMedium");
+                    ExtraFieldNames.AddString("PaymentMedium");
                     ExtraFieldValues.AddString("eCheck");
                     TransactionTypes.AddString("MakePayment");
                     TransactionTypes.AddString("CancelPayment");
@@ -2797,7 +2797,7 @@ namespace PaymentGateway
                 default:
                     throw new CodedException(503, "Invalid Gateway (Please see help file for valid values).");
             }
-            RebuildParameters();
+            CopyExtraFieldsToSpecialFields();
             return base.SetGatewayNumber(gateway);
         }
 
@@ -2807,7 +2807,7 @@ namespace PaymentGateway
             int result = 0;
             RequestFields.Clear();
             ResponseFields.Clear();
-            ResponseKeys.Clear();
+            ExtraFieldNames.Clear();
             ExtraFieldValues.Clear();
             TransactionTypes.Clear();
             BankAccountTypes.Clear();

@@ -4,7 +4,7 @@ namespace PaymentGateway {
     /// <summary>
     /// The offline card check behind Cardvalidator (through PaymentSession): Luhn digit check,
     /// card type from the CardIssuers table, expiry date check and magnetic track 1/2 parsing.
-    /// nx() runs the check; the getters read its results.
+    /// ValidateCard() runs the check; the getters read its results.
     /// </summary>
     internal sealed class ProtocolEngine {
 
@@ -20,7 +20,7 @@ namespace PaymentGateway {
         private bool dateCheckPassed = false;
 
         /// <summary>Resets the inputs to their defaults and clears the results.</summary>
-        public void E() {
+        public void Reset() {
             number = "";
             expMonth = 1;
             expYear = 0;
@@ -41,7 +41,7 @@ namespace PaymentGateway {
         /// Validates the card. Track data, when set, supplies the number, expiry and name. All
         /// results are set before the first failure is thrown.
         /// </summary>
-        public void nx() {
+        public void ValidateCard() {
             ClearResults();
             if (trackData.Length > 0 && !ParseTrack(trackData.Trim())) {
                 throw new CodedException(530, "Invalid track data.");
@@ -143,19 +143,19 @@ namespace PaymentGateway {
             return true;
         }
 
-        public int u() { return cardType; }
-        public string i() { return cardTypeDescription; }
-        public bool W() { return digitCheckPassed; }
-        public bool K() { return dateCheckPassed; }
-        public int Q() { return trackType; }
-        public string M() { return number; }
-        public int d() { return expMonth; }
-        public int G() { return expYear; }
-        public string F() { return trackData; }
-        public string y() { return nameOnCard; }
-        public void F(string value) { number = value ?? ""; }
-        public void b(int value) { expMonth = value; }
-        public void d(int value) { expYear = value; }
-        public void K(string value) { trackData = value ?? ""; }
+        public int GetCardType() { return cardType; }
+        public string GetCardTypeDescription() { return cardTypeDescription; }
+        public bool IsDigitCheckPassed() { return digitCheckPassed; }
+        public bool IsDateCheckPassed() { return dateCheckPassed; }
+        public int GetTrackType() { return trackType; }
+        public string GetCardNumber() { return number; }
+        public int GetExpMonth() { return expMonth; }
+        public int GetExpYear() { return expYear; }
+        public string GetTrackData() { return trackData; }
+        public string GetNameOnCard() { return nameOnCard; }
+        public void SetCardNumber(string value) { number = value ?? ""; }
+        public void SetExpMonth(int value) { expMonth = value; }
+        public void SetExpYear(int value) { expYear = value; }
+        public void SetTrackData(string value) { trackData = value ?? ""; }
     }
 }

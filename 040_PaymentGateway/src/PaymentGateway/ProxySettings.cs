@@ -118,7 +118,7 @@ namespace PaymentGateway
 
         public void SetPassword(String value)
         {
-            password = BufferUtil.T(value);
+            password = BufferUtil.NullToEmpty(value);
             UpdateAuthorization();
         }
 
@@ -139,7 +139,7 @@ namespace PaymentGateway
 
         public void SetUsername(String value)
         {
-            username = BufferUtil.T(value);
+            username = BufferUtil.NullToEmpty(value);
             UpdateAuthorization();
         }
 
@@ -273,7 +273,7 @@ namespace PaymentGateway
                                 {
                                     while (text2.Length > 0 && text2[0] == '*')
                                     {
-                                        text2 = BufferUtil.d(text2, 1);
+                                        text2 = BufferUtil.SubstringFrom(text2, 1);
                                     }
                                     if (text2.Length == 0)
                                     {
@@ -281,7 +281,7 @@ namespace PaymentGateway
                                         break;
                                     }
                                     int num = text2.IndexOf("*");
-                                    String value2 = (num < 0) ? text2 : BufferUtil.V(text2, 0, num);
+                                    String value2 = (num < 0) ? text2 : BufferUtil.Substring(text2, 0, num);
                                     // Only the first occurrence is tried, with no backtracking, so
                                     // a pattern whose literal appears more than once may fail to
                                     // match where a full glob would succeed.
@@ -290,7 +290,7 @@ namespace PaymentGateway
                                     {
                                         break;
                                     }
-                                    text = BufferUtil.d(text, num2);
+                                    text = BufferUtil.SubstringFrom(text, num2);
                                 }
                                 else
                                 {
@@ -306,10 +306,10 @@ namespace PaymentGateway
                                     // V is applied to the host with the entry's offset; a host
                                     // shorter than that offset lands in the outer catch and is
                                     // treated as not bypassed.
-                                    if (BufferUtil.V(text, 0, num).Equals(BufferUtil.V(text2, 0, num)))
+                                    if (BufferUtil.Substring(text, 0, num).Equals(BufferUtil.Substring(text2, 0, num)))
                                     {
-                                        text = BufferUtil.d(text, num);
-                                        text2 = BufferUtil.d(text2, num);
+                                        text = BufferUtil.SubstringFrom(text, num);
+                                        text2 = BufferUtil.SubstringFrom(text2, num);
                                     }
                                     else
                                     {
@@ -346,7 +346,7 @@ namespace PaymentGateway
             switch (state)
             {
                 case 0:
-                    AuthorizationHeader = "Basic " + BufferUtil.w(1, username + ":" + password);
+                    AuthorizationHeader = "Basic " + BufferUtil.EncodeText(1, username + ":" + password);
                     break;
                 case 1:
                     break;

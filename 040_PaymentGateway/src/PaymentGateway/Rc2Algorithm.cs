@@ -22,11 +22,11 @@ namespace PaymentGateway {
     }
 
     public override void GenerateKey() {
-      KeyValue = AlgorithmHelper.i(KeySizeValue / 8);
+      KeyValue = AlgorithmHelper.CreateRandomBytes(KeySizeValue / 8);
     }
 
     public override void GenerateIV() {
-      IVValue = AlgorithmHelper.i(BlockSizeValue / 8);
+      IVValue = AlgorithmHelper.CreateRandomBytes(BlockSizeValue / 8);
     }
   }
 }

@@ -4,7 +4,7 @@ namespace PaymentGateway {
   internal sealed class Rc2Encryptor {
     public static byte[] EncryptRc2(byte[] data, byte[] key, byte[] iv, int keySize)   {
       // RC2 is refused in FIPS mode before any cipher object is created.
-      if (ChannelState.js) {
+      if (ChannelState.useFipsCompliantApi) {
         throw new System.Security.Cryptography.CryptographicException("Symmetric algorithm \"" + "RC2" + "\" is not supported in FIPS compliance mode.");
       }
       System.Security.Cryptography.ICryptoTransform encryptor = null;

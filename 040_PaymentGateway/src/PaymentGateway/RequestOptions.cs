@@ -10,12 +10,12 @@ namespace PaymentGateway
 		public  System.Object Clone()
 		{
 			RequestOptions copy = (RequestOptions) MemberwiseClone();
-			copy.apiLogin = new TextBuffer(apiLogin.N());
-			copy.transactionKey = new TextBuffer(transactionKey.N());
-			copy.description = new TextBuffer(description.N());
-			copy.invoiceNumber = new TextBuffer(invoiceNumber.N());
-			copy.reference = new TextBuffer(reference.N());
-			copy.comment = new TextBuffer(comment.N());
+			copy.apiLogin = new TextBuffer(apiLogin.GetText());
+			copy.transactionKey = new TextBuffer(transactionKey.GetText());
+			copy.description = new TextBuffer(description.GetText());
+			copy.invoiceNumber = new TextBuffer(invoiceNumber.GetText());
+			copy.reference = new TextBuffer(reference.GetText());
+			copy.comment = new TextBuffer(comment.GetText());
 			return copy;
 		}
 		private int mode;
@@ -41,32 +41,32 @@ namespace PaymentGateway
 		/// </summary>
 		public int SetApiLogin(string bstrSeed)
 		{
-			return apiLogin.w(bstrSeed);
+			return apiLogin.Set(bstrSeed);
 		}
 		
 		public int SetTransactionKey(string bstrChecksum)
 		{
-			return transactionKey.w(bstrChecksum);
+			return transactionKey.Set(bstrChecksum);
 		}
 		
 		public int SetDescription(string bstrKey)
 		{
-			return description.w(bstrKey);
+			return description.Set(bstrKey);
 		}
 		
 		public int SetInvoiceNumber(string bstrMd5Hash)
 		{
-			return this.invoiceNumber.w(bstrMd5Hash);
+			return this.invoiceNumber.Set(bstrMd5Hash);
 		}
 		
 		public int SetReference(string bstrResult)
 		{
-			return reference.w(bstrResult);
+			return reference.Set(bstrResult);
 		}
 		
 		public int SetComment(string bstrExceptionInfo)
 		{
-			return comment.w(bstrExceptionInfo);
+			return comment.Set(bstrExceptionInfo);
 		}
 		
 		public int SetMode(int eHashMethod)
@@ -84,37 +84,37 @@ namespace PaymentGateway
 		
 		public  string GetApiLogin()
 		{
-			return apiLogin.N() ;
+			return apiLogin.GetText() ;
 		}
 		
 		
 		public  string GetTransactionKey()
 		{
-			return transactionKey.N() ;
+			return transactionKey.GetText() ;
 		}
 		
 		
 		public  string GetDescription()
 		{
-			return description.N() ;
+			return description.GetText() ;
 		}
 		
 		
 		public  string GetInvoiceNumber()
 		{
-			return this.invoiceNumber.N() ;
+			return this.invoiceNumber.GetText() ;
 		}
 		
 		
 		public  string GetReference()
 		{
-			return reference.N() ;
+			return reference.GetText() ;
 		}
 		
 		
 		public  string GetComment()
 		{
-			return comment.N() ;
+			return comment.GetText() ;
 		}
 		
 		public int GetMode()
@@ -134,13 +134,13 @@ namespace PaymentGateway
 		public int Reset()
 		{
 			int ret_code = 0;
-			apiLogin.s();
-			transactionKey.s();
-			description.s();
-			reference.s();
-			comment.s();
+			apiLogin.Clear();
+			transactionKey.Clear();
+			description.Clear();
+			reference.Clear();
+			comment.Clear();
 			this.SetMode(0);
-			this.invoiceNumber.s();
+			this.invoiceNumber.Clear();
 			this.SetRetries(0) ;
 			return ret_code;
 		}

@@ -56,13 +56,13 @@ using System;
             if (Exponent1 == null) {
               // Missing CRT exponents are derived from d and each prime; the coefficient pairs
               // Prime2 with Prime1.
-              Exponent1 = PrivateExponent.x(Prime1.o(Asn1Integer.ho));
+              Exponent1 = PrivateExponent.Mod(Prime1.Subtract(Asn1Integer.One));
             }
             if (Exponent2 == null) {
-              Exponent2 = PrivateExponent.x(Prime2.o(Asn1Integer.ho));
+              Exponent2 = PrivateExponent.Mod(Prime2.Subtract(Asn1Integer.One));
             }
             if (Coefficient == null) {
-              Coefficient = Prime2.G(Prime1);
+              Coefficient = Prime2.ModInverse(Prime1);
             }
             PrivateKey = encoder.EncodePrivateKey(new ExtendedKeySpec(Modulus, PublicExponent, PrivateExponent, Prime1, Prime2, Exponent1, Exponent2, Coefficient));
           }
@@ -83,7 +83,7 @@ using System;
     /// Returns 0 before a modulus is set, so callers can detect an unloaded key.
     /// </summary>
     public override int GetKeySize() {
-      return (Modulus != null) ? Modulus.P() : 0;
+      return (Modulus != null) ? Modulus.BitLength() : 0;
     }
   }
   #pragma warning restore 1591

@@ -65,8 +65,8 @@ namespace PaymentGateway {
         writer.WriteNull();
         Byte[] algorithm = writer.GetEncodedBytes();
         writer = new Asn1Reader();
-        writer.WriteTaggedBytes(modulus.Q(), 2);
-        writer.WriteTaggedBytes(publicExponent.Q(), 2);
+        writer.WriteTaggedBytes(modulus.ToByteArray(), 2);
+        writer.WriteTaggedBytes(publicExponent.ToByteArray(), 2);
         writer.SetSequenceTag();
         Byte[] key = writer.GetEncodedBytes();
         // Bit string content starts with the count of unused bits. It is zero here because the key
@@ -205,14 +205,14 @@ namespace PaymentGateway {
         // Inner version 0, then eight integers. The field order here fixes the byte layout, so
         // reordering the writes changes the encoding.
         writer.WriteInteger(0);
-        writer.WriteTaggedBytes(node.Q(), 2);
-        writer.WriteTaggedBytes(nodeD.Q(), 2);
-        writer.WriteTaggedBytes(secondValue.Q(), 2);
-        writer.WriteTaggedBytes(nodeE.Q(), 2);
-        writer.WriteTaggedBytes(nodeF.Q(), 2);
-        writer.WriteTaggedBytes(nodeG.Q(), 2);
-        writer.WriteTaggedBytes(nodeH.Q(), 2);
-        writer.WriteTaggedBytes(nodeI.Q(), 2);
+        writer.WriteTaggedBytes(node.ToByteArray(), 2);
+        writer.WriteTaggedBytes(nodeD.ToByteArray(), 2);
+        writer.WriteTaggedBytes(secondValue.ToByteArray(), 2);
+        writer.WriteTaggedBytes(nodeE.ToByteArray(), 2);
+        writer.WriteTaggedBytes(nodeF.ToByteArray(), 2);
+        writer.WriteTaggedBytes(nodeG.ToByteArray(), 2);
+        writer.WriteTaggedBytes(nodeH.ToByteArray(), 2);
+        writer.WriteTaggedBytes(nodeI.ToByteArray(), 2);
         writer.SetSequenceTag();
         Byte[] key = writer.GetEncodedBytes();
         writer = new Asn1Reader();

@@ -12,13 +12,13 @@ using System;
       try {
         TlsReader reader = new TlsReader(data);
         // Skips the leading header field before the key values.
-        reader.J();
-        PublicExponent = new Asn1Integer(1, reader.M());
-        PrivateExponent = new Asn1Integer(1, reader.M());
-        Modulus = new Asn1Integer(1, reader.M());
-        Coefficient = new Asn1Integer(1, reader.M());
-        Prime2 = new Asn1Integer(1, reader.M());
-        Prime1 = new Asn1Integer(1, reader.M());
+        reader.SkipBytes();
+        PublicExponent = new Asn1Integer(1, reader.ReadBytes());
+        PrivateExponent = new Asn1Integer(1, reader.ReadBytes());
+        Modulus = new Asn1Integer(1, reader.ReadBytes());
+        Coefficient = new Asn1Integer(1, reader.ReadBytes());
+        Prime2 = new Asn1Integer(1, reader.ReadBytes());
+        Prime1 = new Asn1Integer(1, reader.ReadBytes());
       }
       catch (Exception) {
         string message = "Error decoding key: password was incorrect.";

@@ -9,8 +9,8 @@ using System;
     
     public RsaPublicKeyBlob(TlsReader reader, string provider)   {
       try {
-        PublicExponent = new Asn1Integer(1, reader.G());
-        Modulus = new Asn1Integer(1, reader.G());
+        PublicExponent = new Asn1Integer(1, reader.ReadBytes());
+        Modulus = new Asn1Integer(1, reader.ReadBytes());
       }
       catch (Exception) {
         string message = "Error decoding key: password was incorrect.";

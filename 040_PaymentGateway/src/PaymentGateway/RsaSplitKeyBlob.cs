@@ -10,12 +10,12 @@ using System;
     
     public RsaSplitKeyBlob(TlsReader publicPart, TlsReader privatePart, string provider)   {
       try {
-        PublicExponent = new Asn1Integer(1, publicPart.G());
-        Modulus = new Asn1Integer(1, publicPart.G());
-        PrivateExponent = new Asn1Integer(1, privatePart.G());
-        Prime1 = new Asn1Integer(1, privatePart.G());
-        Prime2 = new Asn1Integer(1, privatePart.G());
-        Coefficient = new Asn1Integer(1, privatePart.G());
+        PublicExponent = new Asn1Integer(1, publicPart.ReadBytes());
+        Modulus = new Asn1Integer(1, publicPart.ReadBytes());
+        PrivateExponent = new Asn1Integer(1, privatePart.ReadBytes());
+        Prime1 = new Asn1Integer(1, privatePart.ReadBytes());
+        Prime2 = new Asn1Integer(1, privatePart.ReadBytes());
+        Coefficient = new Asn1Integer(1, privatePart.ReadBytes());
       }
       catch (Exception) {
         string message = "Error decoding key: password was incorrect.";

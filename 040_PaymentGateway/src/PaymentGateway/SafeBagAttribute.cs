@@ -34,13 +34,13 @@ namespace PaymentGateway
             Asn1Reader inner = new Asn1Reader();
             int index = 0;
 
-            while (index < this.children.p())
+            while (index < this.children.Size())
             {
                 // A child of any other type aborts the write with code 222 before this set is
                 // encoded.
-                if (!(this.children.jS(index) is SafeBagAttribute))
+                if (!(this.children.ItemAt(index) is SafeBagAttribute))
                     throw new CodedException(222, "Type validation error in PKCS12AttrSet.");
-                ((SafeBagAttribute)this.children.jS(index)).WriteContents(inner);
+                ((SafeBagAttribute)this.children.ItemAt(index)).WriteContents(inner);
                 index++;
             }
 
@@ -134,7 +134,7 @@ namespace PaymentGateway
             // wrapper is left undecoded.
             if (this.SecretOid.oidText.Equals("1.2.840.113549.1.9.22.1"))
             {
-                offset = SecretValueWrapper.J(data, offset, new SecretValue());
+                offset = SecretValueWrapper.DecodeWith(data, offset, new SecretValue());
                 if (!SecretValueWrapper.complete)
                     return offset;
             }

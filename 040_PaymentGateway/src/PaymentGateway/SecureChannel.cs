@@ -340,7 +340,7 @@ namespace PaymentGateway {
         /// </summary>
         public void WriteStreamAt(byte[] data, int offset, int count, int mode) {
             lock (elock) {
-                h();
+                ThrowPendingError();
                 // Writing during a handshake raises a would-block socket error, so the caller
                 // retries later.
                 if (negotiating) {
@@ -535,7 +535,7 @@ namespace PaymentGateway {
                         // the channel becomes secured.
                         bool[] accept = { certResult == 0 };
                         // fire an event (if not overridden, this will check for and abort on any errors)
-                        elementOwner.FireSSLServerAuthentication(BufferUtil.nF(certString), subject, issuerName, status, accept);
+                        elementOwner.FireSSLServerAuthentication(BufferUtil.ToLatin1Bytes(certString), subject, issuerName, status, accept);
 
                         if (!accept[0]) {
                             // the user has specified to not continue with anything not verified
@@ -586,8 +586,8 @@ namespace PaymentGateway {
                 throw new Exception();
 
             // encode a PEM form of the base64 data
-            byte[] pem = BufferUtil.V(BufferUtil.Q(certData), "CERTIFICATE");
-            return BufferUtil.nU(pem);
+            byte[] pem = BufferUtil.ToPem(BufferUtil.CloneOrNull(certData), "CERTIFICATE");
+            return BufferUtil.GetString(pem);
         }
         /// <summary>
         /// Decrypts SSL data received from the socket
@@ -855,7 +855,7 @@ namespace PaymentGateway {
                 handleClose();
             }
             catch (System.Exception e) {
-                w(e);
+                ReportError(e);
             }
         }
         /// <summary>
@@ -866,7 +866,7 @@ namespace PaymentGateway {
             if (elementOwner != null) {
                 ChannelBase channel = elementOwner as ChannelBase;
                 if (channel != null) {
-                    channel.JR();
+                    channel.OnSecureChannelClosed();
                 }
             }
         }
@@ -1017,12 +1017,12 @@ namespace PaymentGateway {
             CodedException error = null;
             if (ex != null) {
                 error = (ex is CodedException) ? (CodedException)ex : new CodedException(ex);
-                w(error);
+                ReportError(error);
             }
             if (elementOwner != null) {
                 ChannelBase channel = elementOwner as ChannelBase;
                 if (channel != null) {
-                    channel.Ni(error);
+                    channel.OnSecureChannelError(error);
                 }
             }
             if (owner != null) {
@@ -1035,29 +1035,29 @@ namespace PaymentGateway {
         private byte[] buildAlpnExtension() {
             // Returns null when no protocols are set. Names longer than 255 bytes are skipped,
             // because each entry carries a one-byte length.
-            if (BufferUtil.nJ(alpnProtos)) {
+            if (BufferUtil.IsEmpty(alpnProtos)) {
                 return null;
             }
             ByteBuilder ext = new ByteBuilder();
-            string[] protos = BufferUtil.G(alpnProtos, ",");
+            string[] protos = BufferUtil.Split(alpnProtos, ",");
             if (protos.Length == 0) {
                 return null;
             }
             ByteBuilder list = new ByteBuilder();
             for (int i = 0; i < protos.Length; i++) {
                 if (protos[i].Length <= 255) {
-                    list.U((byte)(protos[i].Length & 255));
-                    list.b(BufferUtil.nF(protos[i]));
+                    list.AppendByte((byte)(protos[i].Length & 255));
+                    list.AppendBytes(BufferUtil.ToLatin1Bytes(protos[i]));
                 }
             }
-            byte[] listBytes = list.w();
+            byte[] listBytes = list.ToArray();
             // The outer length is the list length plus six, covering the fields written after it.
             // For example, "h2,http/1.1" gives a 12-byte list and a value of 18.
-            ext.s(listBytes.Length + 4 + 2);
-            ext.s(2);
-            ext.K(listBytes.Length);
-            ext.b(listBytes);
-            return ext.w();
+            ext.AppendInt32(listBytes.Length + 4 + 2);
+            ext.AppendInt32(2);
+            ext.AppendInt16(listBytes.Length);
+            ext.AppendBytes(listBytes);
+            return ext.ToArray();
         }
         /// <summary>
         /// Gets the handshake message type of a record
@@ -1067,12 +1067,12 @@ namespace PaymentGateway {
             try {
 
                 TlsReader Ar = new TlsReader();
-                Ar.g(inbuf);
-                Ar.r();
-                Ar.K();
-                Ar.K();
+                Ar.StartRecord(inbuf);
+                Ar.ReadUInt8();
+                Ar.ReadUInt16();
+                Ar.ReadUInt16();
 
-                return Ar.r();
+                return Ar.ReadUInt8();
             }
             catch {
                 return -1;
@@ -1086,28 +1086,28 @@ namespace PaymentGateway {
 
             try {
                 TlsReader Ar = new TlsReader();
-                Ar.g(inbuf);
-                Ar.r(); // content type
-                Ar.K();
-                Ar.K();
-                Ar.r(); // handshake type
-                Ar.V(); // three byte length
-                Ar.K(); // client version
+                Ar.StartRecord(inbuf);
+                Ar.ReadUInt8(); // content type
+                Ar.ReadUInt16();
+                Ar.ReadUInt16();
+                Ar.ReadUInt8(); // handshake type
+                Ar.ReadUInt24(); // three byte length
+                Ar.ReadUInt16(); // client version
 
-                Ar.Li(32); // random.size
+                Ar.Skip(32); // random.size
 
                 // Skips the session id, whose length is given by its leading byte.
-                Ar.Li(Ar.r());
+                Ar.Skip(Ar.ReadUInt8());
 
                 // read in the cipher list
-                int count = Ar.K() / 2;
+                int count = Ar.ReadUInt16() / 2;
 
                 Cin_.AppendString("Cipher Suites:\r\n    ");
                 for (int i = 0; i < count; i++) {
-                    int cipher = (Ar.K() & 0xffff);
+                    int cipher = (Ar.ReadUInt16() & 0xffff);
 
                     if (i > 0) Cin_.AppendString(";\r\n    ");
-                    Cin_.AppendString(CipherSuiteNames.E(cipher));
+                    Cin_.AppendString(CipherSuiteNames.GetName(cipher));
                 }
 
             }
@@ -1125,22 +1125,22 @@ namespace PaymentGateway {
 
             try {
                 TlsReader Ar = new TlsReader();
-                Ar.g(inbuf);
-                Ar.r(); // content type
-                Ar.K();
-                Ar.K();
-                Ar.r(); // handshake type
-                Ar.V(); // three byte length
-                Ar.K(); // server version
+                Ar.StartRecord(inbuf);
+                Ar.ReadUInt8(); // content type
+                Ar.ReadUInt16();
+                Ar.ReadUInt16();
+                Ar.ReadUInt8(); // handshake type
+                Ar.ReadUInt24(); // three byte length
+                Ar.ReadUInt16(); // server version
 
-                Ar.Li(32); // random.size
+                Ar.Skip(32); // random.size
 
-                Ar.Li(Ar.r());
+                Ar.Skip(Ar.ReadUInt8());
 
-                int cipher = (Ar.K() & 0xffff);
+                int cipher = (Ar.ReadUInt16() & 0xffff);
 
                 Cin_.AppendString("Selected Cipher Suite: ");
-                Cin_.AppendString(CipherSuiteNames.E(cipher));
+                Cin_.AppendString(CipherSuiteNames.GetName(cipher));
             }
             catch {
                 Cin_.Truncate(0);
@@ -1156,11 +1156,11 @@ namespace PaymentGateway {
 
             try {
                 TlsReader Ar = new TlsReader();
-                Ar.g(inbuf);
-                Ar.r(); // content type
+                Ar.StartRecord(inbuf);
+                Ar.ReadUInt8(); // content type
 
                 // Reads the version from the record header.
-                int version = Ar.K();
+                int version = Ar.ReadUInt16();
 
                 Cin_.AppendString("Selected TLS Version: ");
                 switch (version) {

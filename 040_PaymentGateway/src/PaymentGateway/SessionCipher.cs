@@ -6,10 +6,10 @@ namespace PaymentGateway {
 		private int keyBits;
 
 		public void CreateCipher(int nKeyAlg) {
-			cipher = CipherSuiteNames.A(nKeyAlg);
+			cipher = CipherSuiteNames.Create(nKeyAlg);
 		}
 		public void SetCipher(CipherSuiteNames dEK) {
-			cipher = dEK.sd();
+			cipher = dEK.Copy();
 		}
 		public int GetKeyBits() {
 			return keyBits;
@@ -28,11 +28,11 @@ namespace PaymentGateway {
 			return counter++;
 		}
 		public void Process(byte[] iv) {
-			cipher.T(iv);
+			cipher.SetIV(iv);
 		}
 
 		public void ProcessPair(byte[] top32, byte[] iv) { 
-			cipher.A(top32, iv);
+			cipher.SetKey(top32, iv);
 		}
 	}
 }

@@ -52,7 +52,7 @@ namespace PaymentGateway {
 		}
 		
 		public static String EncodeId(byte[] test) {
-			return BufferUtil.nU(LockedState.L(test, true));
+			return BufferUtil.GetString(LockedState.ToBase64Bytes(test, true));
 		}
 
 		public bool MatchesId(byte[] sig) {

@@ -9,28 +9,28 @@ namespace PaymentGateway
 		public  System.Object Clone()
 		{
 			ShipToAddress copy = (ShipToAddress) MemberwiseClone();
-			copy.firstName = new TextBuffer(firstName.N());
-			copy.lastName = new TextBuffer(lastName.N());
-			copy.address = new TextBuffer(address.N());
-			copy.city = new TextBuffer(city.N());
-			copy.state = new TextBuffer(state.N());
-			copy.zip = new TextBuffer(zip.N());
-			copy.country = new TextBuffer(country.N());
-			copy.phone = new TextBuffer(phone.N());
-			copy.email = new TextBuffer(email.N());
-			copy.notes = new TextBuffer(notes.N());
+			copy.firstName = new TextBuffer(firstName.GetText());
+			copy.lastName = new TextBuffer(lastName.GetText());
+			copy.address = new TextBuffer(address.GetText());
+			copy.address2 = new TextBuffer(address2.GetText());
+			copy.city = new TextBuffer(city.GetText());
+			copy.state = new TextBuffer(state.GetText());
+			copy.zip = new TextBuffer(zip.GetText());
+			copy.country = new TextBuffer(country.GetText());
+			copy.email = new TextBuffer(email.GetText());
+			copy.phone = new TextBuffer(phone.GetText());
 			return copy;
 		}
 		private TextBuffer firstName = new TextBuffer();
 		private TextBuffer lastName = new TextBuffer();
 		private TextBuffer address = new TextBuffer();
+		private TextBuffer address2 = new TextBuffer();
 		private TextBuffer city = new TextBuffer();
 		private TextBuffer state = new TextBuffer();
 		private TextBuffer zip = new TextBuffer();
 		private TextBuffer country = new TextBuffer();
-		private TextBuffer phone = new TextBuffer();
 		private TextBuffer email = new TextBuffer();
-		private TextBuffer notes = new TextBuffer();
+		private TextBuffer phone = new TextBuffer();
 		
 		public ShipToAddress() : base(new System.Object())
 		{
@@ -43,112 +43,112 @@ namespace PaymentGateway
 		/// </summary>
 		public int SetFirstName(string bstrSellerEmail)
 		{
-			return this.firstName.w(bstrSellerEmail);
+			return this.firstName.Set(bstrSellerEmail);
 		}
 		
 		public int SetLastName(string bstrSellerId)
 		{
-			return lastName.w(bstrSellerId);
+			return lastName.Set(bstrSellerId);
 		}
 		
 		public int SetAddress(string bstrTxnAmount)
 		{
-			return address.w(bstrTxnAmount);
+			return address.Set(bstrTxnAmount);
 		}
 		
-		public int SetCity(string bstrTxnCurrency)
+		public int SetAddress2(string bstrTxnCurrency)
 		{
-			return city.w(bstrTxnCurrency);
+			return address2.Set(bstrTxnCurrency);
 		}
 		
-		public int SetState(string bstrItemName)
+		public int SetCity(string bstrItemName)
 		{
-			return state.w(bstrItemName);
+			return city.Set(bstrItemName);
 		}
 		
-		public int SetZip(string bstrOption1)
+		public int SetState(string bstrOption1)
 		{
-			return this.zip.w(bstrOption1);
+			return this.state.Set(bstrOption1);
 		}
 		
-		public int SetCountry(string bstrOption2)
+		public int SetZip(string bstrOption2)
 		{
-			return country.w(bstrOption2);
+			return zip.Set(bstrOption2);
 		}
 		
-		public int SetPhone(string bstrTokenRequest)
+		public int SetCountry(string bstrTokenRequest)
 		{
-			return phone.w(bstrTokenRequest);
+			return country.Set(bstrTokenRequest);
 		}
 		
 		public int SetEmail(string bstrNotifyUrl)
 		{
-			return email.w(bstrNotifyUrl);
+			return email.Set(bstrNotifyUrl);
 		}
 		
-		public int SetNotes(string bstrTokenResponse)
+		public int SetPhone(string bstrTokenResponse)
 		{
-			return notes.w(bstrTokenResponse);
+			return phone.Set(bstrTokenResponse);
 		}
 		
 		
 		public  string GetFirstName()
 		{
-			return this.firstName.N() ;
+			return this.firstName.GetText() ;
 		}
 		
 		
 		public  string GetLastName()
 		{
-			return lastName.N() ;
+			return lastName.GetText() ;
 		}
 		
 		
 		public  string GetAddress()
 		{
-			return address.N() ;
+			return address.GetText() ;
+		}
+		
+		
+		public  string GetAddress2()
+		{
+			return address2.GetText() ;
 		}
 		
 		
 		public  string GetCity()
 		{
-			return city.N() ;
+			return city.GetText() ;
 		}
 		
 		
 		public  string GetState()
 		{
-			return state.N() ;
+			return this.state.GetText() ;
 		}
 		
 		
 		public  string GetZip()
 		{
-			return this.zip.N() ;
+			return zip.GetText() ;
 		}
 		
 		
 		public  string GetCountry()
 		{
-			return country.N() ;
-		}
-		
-		
-		public  string GetPhone()
-		{
-			return phone.N() ;
+			return country.GetText() ;
 		}
 		
 		
 		public  string GetEmail()
 		{
-			return email.N() ;
+			return email.GetText() ;
 		}
 		
 		
-		public  string GetNotes()
+		public  string GetPhone()
 		{
-			return notes.N() ;
+			return phone.GetText() ;
 		}
 		
 		/// <summary>
@@ -161,13 +161,13 @@ namespace PaymentGateway
 			this.SetFirstName("");
 			SetLastName("");
 			this.SetAddress("");
-			SetCity("");
-			this.SetState("") ;
-			SetZip("");
-			this.SetCountry("");
-			SetPhone("") ;
+			SetAddress2("");
+			this.SetCity("") ;
+			SetState("");
+			this.SetZip("");
+			SetCountry("") ;
 			this.SetEmail("");
-			SetNotes("");
+			SetPhone("");
 			return ret_code;
 		}
 	}

@@ -90,7 +90,7 @@ namespace PaymentGateway {
                 } else {
                   // Each appended segment copies the whole accumulated buffer again. For example,
                   // segments of 3 then 5 bytes give an 8-byte content array.
-                  previous=BufferUtil.Q(content);
+                  previous=BufferUtil.CloneOrNull(content);
                   content=new byte[previous.Length+contentLength];
                   TimeHelper.SafeCopy(previous, 0, content, 0, previous.Length);
                   TimeHelper.SafeCopy(data, contentOffset, content, previous.Length, contentLength);
@@ -124,7 +124,7 @@ namespace PaymentGateway {
                   if (Output!=null) {
                     Output.WriteBuffer(data, contentOffset, contentLength);
                   } else {
-                    previous=BufferUtil.Q(content);
+                    previous=BufferUtil.CloneOrNull(content);
                     content=new byte[previous.Length+contentLength];
                     TimeHelper.SafeCopy(previous, 0, content, 0, previous.Length);
                     TimeHelper.SafeCopy(data, contentOffset, content, previous.Length, contentLength);
@@ -145,7 +145,7 @@ namespace PaymentGateway {
               if (Output!=null) {
                 Output.WriteBuffer(data, offset, contentLength);
               } else {
-                content=BufferUtil.E(data, offset, contentLength);
+                content=BufferUtil.CopyRange(data, offset, contentLength);
               }
               // The primitive value was taken whole and the offset moves past it, for example from
               // 10 to 10+contentLength.
@@ -231,19 +231,19 @@ namespace PaymentGateway {
         
           if (Content.IsFlagged()) {
             if (this.ContentType.oidText.Equals("1.2.840.113549.1.7.3")) {
-              offset=Content.J(data, offset, new Asn1EnvelopedData(bufferWriter));
+              offset=Content.DecodeWith(data, offset, new Asn1EnvelopedData(bufferWriter));
             } else
             if (this.ContentType.oidText.Equals("1.2.840.113549.1.7.2")) {
-              offset=Content.J(data, offset, new SignedDataBody(bufferWriter));
+              offset=Content.DecodeWith(data, offset, new SignedDataBody(bufferWriter));
             } else
             if (this.ContentType.oidText.Equals("1.2.840.113549.1.7.1")) {
-              offset=Content.J(data, offset, new BerOctetStringParser(bufferWriter));
+              offset=Content.DecodeWith(data, offset, new BerOctetStringParser(bufferWriter));
             } else
             if (this.ContentType.oidText.Equals("1.2.840.113549.1.9.16.1.9")) {
-              offset=Content.J(data, offset, new WrappedContentInfo(bufferWriter));
+              offset=Content.DecodeWith(data, offset, new WrappedContentInfo(bufferWriter));
             } else
             if (this.ContentType.oidText.Equals("1.2.840.113549.1.7.6")) {
-              offset=Content.J(data, offset, new ContentEnvelope());
+              offset=Content.DecodeWith(data, offset, new ContentEnvelope());
             } else {
               // Any other type identifier is rejected, so a new content type needs its own branch
               // here.
@@ -367,15 +367,15 @@ namespace PaymentGateway {
           // The inner key is parsed according to the algorithm identifier: a pair of integers, a
           // single integer, or (for the last branch) the raw bit string kept as it is. Any other
           // algorithm throws.
-          if (Algorithm.J.oidText.Equals("1.2.840.113549.1.1.1")) {
+          if (Algorithm.algorithm.oidText.Equals("1.2.840.113549.1.1.1")) {
             PublicKey=new IntegerPair();
             // The inner key decode runs on its own copied buffer, and its return value is not
             // used.
             PublicKey.Decode(keyBytes, 0);
-          } else if (Algorithm.J.oidText.Equals("1.2.840.10040.4.1")) {
+          } else if (Algorithm.algorithm.oidText.Equals("1.2.840.10040.4.1")) {
             PublicKey=new Asn1RawInteger();
             PublicKey.Decode(keyBytes, 0);
-          } else if (Algorithm.J.oidText.Equals("1.2.840.10045.2.1")) {
+          } else if (Algorithm.algorithm.oidText.Equals("1.2.840.10045.2.1")) {
             PublicKey=PublicKeyBits;
           } else {
             throw new CodedException(225, "Unrecognized public key format.");
@@ -428,7 +428,7 @@ namespace PaymentGateway {
           OptionalCertificates.SetFlagged(false);
           OptionalCrls.SetFlagged(false);
           OptionalTail.SetFlagged(false);
-          Version.G=new Asn1Int();
+          Version.wrapped=new Asn1Int();
         }
     
         public override void WriteContents(Asn1Reader output) {
@@ -722,14 +722,14 @@ namespace PaymentGateway {
     
         public override void WriteContents(Asn1Reader output) {
           Asn1Reader encoder=new Asn1Reader();
-          for (int index=0; index < this.children.p(); index++) {
+          for (int index=0; index < this.children.Size(); index++) {
             // The check accepts any Asn1Object, but the cast below needs
             // ExtendedCertificateOrCertificate, so other child types fail at the cast.
-            if (!(this.children.jS(index) is Asn1Object)) {
+            if (!(this.children.ItemAt(index) is Asn1Object)) {
               throw new CodedException(222, "Type validation error in ExtendedCertificatesAndCertificates.");
             }
         
-            ((ExtendedCertificateOrCertificate)this.children.jS(index)).WriteContents(encoder);
+            ((ExtendedCertificateOrCertificate)this.children.ItemAt(index)).WriteContents(encoder);
           }
       
           encoder.SetTagNumber(tag);
@@ -762,12 +762,12 @@ namespace PaymentGateway {
     
         public override void WriteContents(Asn1Reader output) {
           Asn1Reader encoder=new Asn1Reader();
-          for (int index=0; index < this.children.p(); index++) {
-            if (!(this.children.jS(index) is DigestAlgorithmIdentifier)) {
+          for (int index=0; index < this.children.Size(); index++) {
+            if (!(this.children.ItemAt(index) is DigestAlgorithmIdentifier)) {
               throw new CodedException(222, "Type validation error in DigestAlgorithmIdentifiers.");
             }
         
-            ((DigestAlgorithmIdentifier)this.children.jS(index)).WriteContents(encoder);
+            ((DigestAlgorithmIdentifier)this.children.ItemAt(index)).WriteContents(encoder);
           }
       
           encoder.SetTagNumber(tag);
@@ -913,12 +913,12 @@ namespace PaymentGateway {
     
         public override void WriteContents(Asn1Reader output) {
           Asn1Reader encoder=new Asn1Reader();
-          for (int index=0; index < this.children.p(); index++) {
-            if (!(this.children.jS(index) is SignerInfo)) {
+          for (int index=0; index < this.children.Size(); index++) {
+            if (!(this.children.ItemAt(index) is SignerInfo)) {
               throw new CodedException(222, "Type validation error in SignerInfos.");
             }
         
-            ((SignerInfo)this.children.jS(index)).WriteContents(encoder);
+            ((SignerInfo)this.children.ItemAt(index)).WriteContents(encoder);
           }
       
           encoder.SetTagNumber(tag);
@@ -1266,12 +1266,12 @@ namespace PaymentGateway {
     
         public override void WriteContents(Asn1Reader output) {
           Asn1Reader encoder=new Asn1Reader();
-          for (int index=0; index < this.children.p(); index++) {
-            if (!(this.children.jS(index) is Extension)) {
+          for (int index=0; index < this.children.Size(); index++) {
+            if (!(this.children.ItemAt(index) is Extension)) {
               throw new CodedException(222, "Type validation error in Extensions.");
             }
         
-            ((Extension)this.children.jS(index)).WriteContents(encoder);
+            ((Extension)this.children.ItemAt(index)).WriteContents(encoder);
           }
       
           encoder.SetTagNumber(tag);
@@ -1296,12 +1296,12 @@ namespace PaymentGateway {
     
         public override void WriteContents(Asn1Reader output) {
           Asn1Reader encoder=new Asn1Reader();
-          for (int index=0; index < this.children.p(); index++) {
-            if (!(this.children.jS(index) is GeneralName)) {
+          for (int index=0; index < this.children.Size(); index++) {
+            if (!(this.children.ItemAt(index) is GeneralName)) {
               throw new CodedException(222, "Type validation error in Extensions.");
             }
         
-            ((GeneralName)this.children.jS(index)).WriteContents(encoder);
+            ((GeneralName)this.children.ItemAt(index)).WriteContents(encoder);
           }
       
           encoder.SetTagNumber(tag);
@@ -1337,10 +1337,10 @@ namespace PaymentGateway {
             case 6:  // uniformResourceIdentifier [6] IA5String,
             case 2:  // dNSName [2] IA5String,
             case 1:  // rfc822Name [1] IA5String,
-                encoder.WriteRaw(BufferUtil.nw(Value));
+                encoder.WriteRaw(BufferUtil.ToBytes(Value));
                 break;
             case 7:  // iPAddress[7] OCTET STRING,
-                string[] parts=BufferUtil.G(Value, ".");
+                string[] parts=BufferUtil.Split(Value, ".");
                 if (parts.Length!=4) {
                   throw new CodedException(Value + " not supported");
                 }
@@ -1400,11 +1400,11 @@ namespace PaymentGateway {
           // is decoded again on the next call.
           if (!element.complete) return start;
           if ((tagNumber==0) && ((OtherName)element).OtherNameOid.oidText.Equals("1.3.6.1.4.1.311.20.2.3")) {
-            byte[] nameBytes=((OtherName)element).OtherNameValue.G.content;
+            byte[] nameBytes=((OtherName)element).OtherNameValue.wrapped.content;
             int length=0;
             // The value stops at the first zero byte, or at the end of the array if there is none.
             for (length=0; ((length < nameBytes.Length) && (nameBytes[length]!=0)); length++) { }
-            Value=BufferUtil.Y(nameBytes, 0, length);
+            Value=BufferUtil.GetStringRange(nameBytes, 0, length);
         
           } else if (tagNumber==7) {
             // Only 4-byte addresses are accepted. Other lengths throw.
@@ -1414,7 +1414,7 @@ namespace PaymentGateway {
         
             Value=(element.content[0] & 0xff) + "." + (element.content[1] & 0xff) + "." + (element.content[2] & 0xff) + "." + (element.content[3] & 0xff);
           } else {
-            Value=BufferUtil.nn(element.content);
+            Value=BufferUtil.GetString(element.content);
             
           }
       
@@ -1454,7 +1454,7 @@ namespace PaymentGateway {
           offset=OtherNameOid.Decode(data, offset);
           if (!OtherNameOid.complete) return offset;
           if (OtherNameOid.oidText.Equals("1.3.6.1.4.1.311.20.2.3")) {
-            offset=OtherNameValue.J(data, offset, new Asn1Utf8String());
+            offset=OtherNameValue.DecodeWith(data, offset, new Asn1Utf8String());
             if (!OtherNameValue.complete) return offset;
           }
         
@@ -1476,12 +1476,12 @@ namespace PaymentGateway {
     
         public override void WriteContents(Asn1Reader output) {
           Asn1Reader encoder=new Asn1Reader();
-          for (int index=0; index < this.children.p(); index++) {
-            if (!(this.children.jS(index) is Asn1ObjectIdentifier)) {
+          for (int index=0; index < this.children.Size(); index++) {
+            if (!(this.children.ItemAt(index) is Asn1ObjectIdentifier)) {
               throw new CodedException(222, "Type validation error in ExtKeyUsage.");
             }
         
-            ((Asn1ObjectIdentifier)this.children.jS(index)).WriteContents(encoder);
+            ((Asn1ObjectIdentifier)this.children.ItemAt(index)).WriteContents(encoder);
           }
       
           encoder.SetTagNumber(tag);

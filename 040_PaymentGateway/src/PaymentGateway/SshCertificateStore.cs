@@ -222,7 +222,7 @@ namespace PaymentGateway
 					{
 						// Only the first XML key is kept as Key. Certificates found in the XML go
 						// straight into Entries.
-						this.Key = (CryptoKeyBase) keys.ElementAt(0);
+						this.Key = (CryptoKeyBase) keys.ItemAt(0);
 					}
 				}
 				else
@@ -801,7 +801,7 @@ namespace PaymentGateway
 			while (index < Entries.Size())
 			{
 				
-				CertificateEntry entry = (CertificateEntry) Entries.ElementAt(index);
+				CertificateEntry entry = (CertificateEntry) Entries.ItemAt(index);
 				
 				// Issuer and serial are used only when both are non-empty. The last matching entry
 				// wins, the issuer must match exactly, and the serial is compared without regard
@@ -1004,12 +1004,12 @@ namespace PaymentGateway
 			for (int index = 0; index < components.Size(); index++)
 			{
 				
-				NameComponent component = (NameComponent) components.ElementAt(index);
+				NameComponent component = (NameComponent) components.ItemAt(index);
 				ObjectList attributes = component.children;
 				for (int attributeIndex = 0; attributeIndex < attributes.Size(); attributeIndex++)
 				{
 					
-					AttributeTypeValue attribute = (AttributeTypeValue) attributes.ElementAt(attributeIndex);
+					AttributeTypeValue attribute = (AttributeTypeValue) attributes.ItemAt(attributeIndex);
 					string name = attribute.AttributeType.Value;
 					string value = "";
 					
@@ -1050,7 +1050,7 @@ namespace PaymentGateway
 		{
 			
 			byte[] keyBytes = certificate.SignedDataOption.TbsCertificate.SubjectPublicKeyInfo.GetBytes();
-			string algorithmOid = certificate.SignedDataOption.TbsCertificate.SubjectPublicKeyInfo.Algorithm.ObjectId.Value;
+			string algorithmOid = certificate.SignedDataOption.TbsCertificate.SubjectPublicKeyInfo.Algorithm.Algorithm.Value;
 			if (algorithmOid.Equals("1.2.840.113549.1.1.1"))
 			{
 				keyBytes = BufferUtil.ToPem(keyBytes, "RSA PUBLIC KEY");
@@ -1066,7 +1066,7 @@ namespace PaymentGateway
 		protected internal string GetKeyAlgorithm(ExtendedCertificateOrCertificate certificate)
 		{
 			
-			string algorithmOid = certificate.SignedDataOption.TbsCertificate.SubjectPublicKeyInfo.Algorithm.ObjectId.Value;
+			string algorithmOid = certificate.SignedDataOption.TbsCertificate.SubjectPublicKeyInfo.Algorithm.Algorithm.Value;
 			if (algorithmOid.Equals("1.2.840.113549.1.1.1"))
 			{
 				
@@ -1133,7 +1133,7 @@ namespace PaymentGateway
 		protected internal string GetSignatureAlgorithm(ExtendedCertificateOrCertificate certificate)
 		{
 			
-			string algorithmOid = certificate.SignedDataOption.SignatureAlgorithm.ObjectId.Value;
+			string algorithmOid = certificate.SignedDataOption.SignatureAlgorithm.Algorithm.Value;
 			if (algorithmOid.Equals("1.3.14.3.2.29"))
 			{
 				return "sha1RSA";
@@ -1165,12 +1165,12 @@ namespace PaymentGateway
 			for (int index = 0; index < components.Size(); index++)
 			{
 				
-				NameComponent component = (NameComponent) components.ElementAt(index);
+				NameComponent component = (NameComponent) components.ItemAt(index);
 				ObjectList attributes = component.children;
 				for (int attributeIndex = 0; attributeIndex < attributes.Size(); attributeIndex++)
 				{
 					
-					AttributeTypeValue attribute = (AttributeTypeValue) attributes.ElementAt(attributeIndex);
+					AttributeTypeValue attribute = (AttributeTypeValue) attributes.ItemAt(attributeIndex);
 					string name = attribute.AttributeType.Value;
 					string value = "";
 					
@@ -1205,7 +1205,7 @@ namespace PaymentGateway
 		{
 			
 			// X.509 stores the version zero-based: 0 is V1, 1 is V2 and 2 is V3.
-			switch (((Asn1Int) certificate.SignedDataOption.TbsCertificate.Version.Value).Number)
+			switch (((Asn1Int) certificate.SignedDataOption.TbsCertificate.Version.Inner).Number)
 			{
 				
 				case 0: 
@@ -1254,7 +1254,7 @@ namespace PaymentGateway
 				while (index < Entries.Size())
 				{
 					
-					CertificateEntry entry = (CertificateEntry) Entries.ElementAt(index);
+					CertificateEntry entry = (CertificateEntry) Entries.ItemAt(index);
 					
 					// Same rules as Search, except that here matching is case-sensitive, an exact
 					// match doesn't stop the scan, and "*" ends on the last entry.
@@ -1379,7 +1379,7 @@ namespace PaymentGateway
 			while (index < Entries.Size())
 			{
 				
-				CertificateEntry entry = (CertificateEntry) Entries.ElementAt(index);
+				CertificateEntry entry = (CertificateEntry) Entries.ItemAt(index);
 				
 				if (subject.Equals("*"))
 				{
@@ -1559,7 +1559,7 @@ namespace PaymentGateway
 			while (index < Entries.Size())
 			{
 				
-				CertificateEntry entry = (CertificateEntry) Entries.ElementAt(index);
+				CertificateEntry entry = (CertificateEntry) Entries.ItemAt(index);
 				// The last entry with that exact name is chosen. With no match, the first entry is
 				// used.
 				if (entry.Name.Equals(name))
@@ -1571,7 +1571,7 @@ namespace PaymentGateway
 			
 			if (selected == null && Entries.Size() > 0)
 			{
-				selected = ((CertificateEntry) Entries.ElementAt(0)).Certificate;
+				selected = ((CertificateEntry) Entries.ItemAt(0)).Certificate;
 			}
 			
 			if (selected != null)
@@ -1608,7 +1608,7 @@ namespace PaymentGateway
 			while (index < Entries.Size())
 			{
 				
-				CertificateEntry entry = (CertificateEntry) Entries.ElementAt(index);
+				CertificateEntry entry = (CertificateEntry) Entries.ItemAt(index);
 				
 				string entrySubject = GetSubject(entry.Certificate);
 				if (issuer.Equals(entrySubject))
@@ -1641,7 +1641,7 @@ namespace PaymentGateway
 			
 			for (int index = 0; index < Entries.Size(); index++)
 			{
-				ExtendedCertificateOrCertificate certificate = ((CertificateEntry) Entries.ElementAt(index)).Certificate;
+				ExtendedCertificateOrCertificate certificate = ((CertificateEntry) Entries.ItemAt(index)).Certificate;
 				settings.WriteCertificateRecord(BufferUtil.ToPem(this.GetDerBytes(certificate), "CERTIFICATE"), GetSubject(certificate), GetIssuer(certificate), this.GetFingerprint(certificate), false);
 			}
 		}

@@ -89,7 +89,7 @@ namespace PaymentGateway{
         /// Writes the argument string to the stream as bytes.
         /// </summary>
         public virtual void WriteString(String text){
-            WriteBytes(BufferUtil.nw(text));
+            WriteBytes(BufferUtil.ToBytes(text));
         }
 
         /// <summary>

@@ -47,51 +47,51 @@ namespace PaymentGateway
 		}
 		public int AddKey(string value)
 		{
-			return this.key.w(value);
+			return this.key.Set(value);
 		}
 		public int AddLabel(string value)
 		{
-			return this.label.w(value);
+			return this.label.Set(value);
 		}
 		public int AddTag(string value)
 		{
-			return this.tag.w(value);
+			return this.tag.Set(value);
 		}
 		public int AddTitle(string value)
 		{
-			return this.title.w(value);
+			return this.title.Set(value);
 		}
 		public int AddCode(string value)
 		{
-			return this.code.w(value);
+			return this.code.Set(value);
 		}
 		public int AddAlias(string value)
 		{
-			return this.alias.w(value);
+			return this.alias.Set(value);
 		}
 		public int AddNote(string value)
 		{
-			return this.note.w(value);
+			return this.note.Set(value);
 		}
 		public int AddFilter(string value)
 		{
-			return this.filter.w(value);
+			return this.filter.Set(value);
 		}
 		public int AddPrefix(string value)
 		{
-			return this.prefix.w(value);
+			return this.prefix.Set(value);
 		}
 		public int AddSuffix(string value)
 		{
-			return this.suffix.w(value);
+			return this.suffix.Set(value);
 		}
 		public int AddHint(string value)
 		{
-			return this.hint.w(value);
+			return this.hint.Set(value);
 		}
 		public int AddComment(string value)
 		{
-			return this.comment.w(value);
+			return this.comment.Set(value);
 		}
 		/// <summary>
 		/// Always returns 0. The int return only keeps the same shape as the Add methods.
@@ -103,7 +103,7 @@ namespace PaymentGateway
 		}
 		public int AddValue(string value)
 		{
-			return this.valueText.w(value);
+			return this.valueText.Set(value);
 		}
 		/// <summary>
 		/// Always returns 0. The value is stored as given, with no check on its bits or range.
@@ -115,27 +115,27 @@ namespace PaymentGateway
 		}
 		public int AddRange(string value)
 		{
-			return this.range.w(value);
+			return this.range.Set(value);
 		}
 		public int AddOption(string value)
 		{
-			return this.option.w(value);
+			return this.option.Set(value);
 		}
 		public int AddMapping(string value)
 		{
-			return this.mapping.w(value);
+			return this.mapping.Set(value);
 		}
 		public int AddTarget(string value)
 		{
-			return this.target.w(value);
+			return this.target.Set(value);
 		}
 		public int AddFormat(string value)
 		{
-			return this.format.w(value);
+			return this.format.Set(value);
 		}
 		public int AddSource(string value)
 		{
-			return this.source.w(value);
+			return this.source.Set(value);
 		}
 		/// <summary>
 		/// The Set methods for the three flags always return 0.
@@ -157,81 +157,81 @@ namespace PaymentGateway
 		}
 		public int AddBlob(byte[] value)
 		{
-			return this.blobs.H(value);
+			return this.blobs.SetData(value);
 		}
 		/// <summary>
 		/// AddBlob and AddBlobSlice feed the same list, so CountBlobs counts entries from both.
 		/// </summary>
 		public int AddBlobSlice(byte[] value, int offset, int count)
 		{
-			return this.blobs.H(BufferUtil.E(value, offset, count));
+			return this.blobs.SetData(BufferUtil.CopyRange(value, offset, count));
 		}
 		public int AddBinary(byte[] value)
 		{
-			return this.binaries.H(value);
+			return this.binaries.SetData(value);
 		}
 		/// <summary>
 		/// Feeds the same list as AddBinary, so CountBinaries counts entries from both.
 		/// </summary>
 		public int AddBinarySlice(byte[] value, int offset, int count)
 		{
-			return this.binaries.H(BufferUtil.E(value, offset, count));
+			return this.binaries.SetData(BufferUtil.CopyRange(value, offset, count));
 		}
 		public string ReadKey()
 		{
-			return this.key.N();
+			return this.key.GetText();
 		}
 		public string ReadLabel()
 		{
-			return this.label.N();
+			return this.label.GetText();
 		}
 		public string ReadTag()
 		{
-			return this.tag.N();
+			return this.tag.GetText();
 		}
 		public string ReadTitle()
 		{
-			return this.title.N();
+			return this.title.GetText();
 		}
 		public byte[] ReadBlob()
 		{
-			return this.blobs.M();
+			return this.blobs.ToArray();
 		}
 		public string ReadCode()
 		{
-			return this.code.N();
+			return this.code.GetText();
 		}
 		public string ReadAlias()
 		{
-			return this.alias.N();
+			return this.alias.GetText();
 		}
 		public string ReadNote()
 		{
-			return this.note.N();
+			return this.note.GetText();
 		}
 		public string ReadFilter()
 		{
-			return this.filter.N();
+			return this.filter.GetText();
 		}
 		public string ReadPrefix()
 		{
-			return this.prefix.N();
+			return this.prefix.GetText();
 		}
 		public string ReadSuffix()
 		{
-			return this.suffix.N();
+			return this.suffix.GetText();
 		}
 		public string ReadHint()
 		{
-			return this.hint.N();
+			return this.hint.GetText();
 		}
 		public byte[] ReadBinary()
 		{
-			return this.binaries.M();
+			return this.binaries.ToArray();
 		}
 		public string ReadComment()
 		{
-			return this.comment.N();
+			return this.comment.GetText();
 		}
 		public int ReadVersion()
 		{
@@ -239,7 +239,7 @@ namespace PaymentGateway
 		}
 		public string ReadValue()
 		{
-			return this.valueText.N();
+			return this.valueText.GetText();
 		}
 		public int ReadFlags()
 		{
@@ -247,27 +247,27 @@ namespace PaymentGateway
 		}
 		public string ReadRange()
 		{
-			return this.range.N();
+			return this.range.GetText();
 		}
 		public string ReadOption()
 		{
-			return this.option.N();
+			return this.option.GetText();
 		}
 		public string ReadMapping()
 		{
-			return this.mapping.N();
+			return this.mapping.GetText();
 		}
 		public string ReadTarget()
 		{
-			return this.target.N();
+			return this.target.GetText();
 		}
 		public string ReadFormat()
 		{
-			return this.format.N();
+			return this.format.GetText();
 		}
 		public string ReadSource()
 		{
-			return this.source.N();
+			return this.source.GetText();
 		}
 		public bool ReadFlagOne()
 		{
@@ -283,11 +283,11 @@ namespace PaymentGateway
 		}
 		public int CountBlobs()
 		{
-			return this.blobs.F();
+			return this.blobs.GetLength();
 		}
 		public int CountBinaries()
 		{
-			return this.binaries.F();
+			return this.binaries.GetLength();
 		}
 		/// <summary>
 		/// Always returns null and reads no field.
@@ -329,34 +329,34 @@ namespace PaymentGateway
 			this.SetFlagThree(false);
 			// Only the two byte lists are cleared through s(). The text fields go through their
 			// Add methods above.
-			this.blobs.s();
-			this.binaries.s();
+			this.blobs.Reset();
+			this.binaries.Reset();
 			return 0;
 		}
 		public object Clone()
 		{
 			SymbolTable copy = (SymbolTable) this.MemberwiseClone();
-			copy.tag = new TextBuffer(this.tag.N());
-			copy.title = new TextBuffer(this.title.N());
-			copy.code = new TextBuffer(this.code.N());
-			copy.alias = new TextBuffer(this.alias.N());
-			copy.note = new TextBuffer(this.note.N());
-			copy.filter = new TextBuffer(this.filter.N());
-			copy.prefix = new TextBuffer(this.prefix.N());
-			copy.suffix = new TextBuffer(this.suffix.N());
-			copy.hint = new TextBuffer(this.hint.N());
-			copy.comment = new TextBuffer(this.comment.N());
-			copy.valueText = new TextBuffer(this.valueText.N());
-			copy.range = new TextBuffer(this.range.N());
-			copy.option = new TextBuffer(this.option.N());
-			copy.mapping = new TextBuffer(this.mapping.N());
-			copy.target = new TextBuffer(this.target.N());
-			copy.format = new TextBuffer(this.format.N());
-			copy.source = new TextBuffer(this.source.N());
-			copy.key = new TextBuffer(this.key.N());
-			copy.label = new TextBuffer(this.label.N());
-			copy.blobs = new ByteArrayBuilder(this.blobs.M());
-			copy.binaries = new ByteArrayBuilder(this.binaries.M());
+			copy.tag = new TextBuffer(this.tag.GetText());
+			copy.title = new TextBuffer(this.title.GetText());
+			copy.code = new TextBuffer(this.code.GetText());
+			copy.alias = new TextBuffer(this.alias.GetText());
+			copy.note = new TextBuffer(this.note.GetText());
+			copy.filter = new TextBuffer(this.filter.GetText());
+			copy.prefix = new TextBuffer(this.prefix.GetText());
+			copy.suffix = new TextBuffer(this.suffix.GetText());
+			copy.hint = new TextBuffer(this.hint.GetText());
+			copy.comment = new TextBuffer(this.comment.GetText());
+			copy.valueText = new TextBuffer(this.valueText.GetText());
+			copy.range = new TextBuffer(this.range.GetText());
+			copy.option = new TextBuffer(this.option.GetText());
+			copy.mapping = new TextBuffer(this.mapping.GetText());
+			copy.target = new TextBuffer(this.target.GetText());
+			copy.format = new TextBuffer(this.format.GetText());
+			copy.source = new TextBuffer(this.source.GetText());
+			copy.key = new TextBuffer(this.key.GetText());
+			copy.label = new TextBuffer(this.label.GetText());
+			copy.blobs = new ByteArrayBuilder(this.blobs.ToArray());
+			copy.binaries = new ByteArrayBuilder(this.binaries.ToArray());
 			return copy;
 		}
 	}

@@ -23,11 +23,11 @@ namespace PaymentGateway
         private string localHost = "";
         private int localPort = 0;
         /// <summary>
-        /// Set to 64 KB when Platform.H() is below 6, otherwise 0. Zero leaves the OS default,
+        /// Set to 64 KB when Platform.GetOsMajorVersion() is below 6, otherwise 0. Zero leaves the OS default,
         /// because ApplySocketOptions applies only sizes above 2048.
         /// </summary>
-        private int receiveBufferSize = Platform.H() < 6 ? 65536 : 0;
-        private int sendBufferSize = Platform.H() < 6 ? 65536 : 0;
+        private int receiveBufferSize = Platform.GetOsMajorVersion() < 6 ? 65536 : 0;
+        private int sendBufferSize = Platform.GetOsMajorVersion() < 6 ? 65536 : 0;
         private bool lingerEnabled = true;
         private int lingerTime = 0;
         private bool debugEnabled = false;
@@ -90,7 +90,7 @@ namespace PaymentGateway
         public string GetRemoteHost()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -119,7 +119,7 @@ namespace PaymentGateway
         public void SetRemoteHost(string host)
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -146,15 +146,15 @@ namespace PaymentGateway
                 remoteResolveToken = new object();
                 try
                 {
-                    owner.F();
+                    owner.ClearPendingError();
                     ThreadPool.QueueUserWorkItem(resolveRemoteCallback, remoteResolveToken);
 
                     // Waits only for an address, unlike SetLocalHost, which also stops on owner.S.
-                    // A failed remote lookup must therefore be surfaced by owner.iU throwing, or
+                    // A failed remote lookup must therefore be surfaced by owner.WaitStep throwing, or
                     // this loop does not end.
                     while (remoteAddress == null)
                     {
-                        owner.iU();
+                        owner.WaitStep();
                     }
                 }
                 finally
@@ -171,7 +171,7 @@ namespace PaymentGateway
         public int GetRemotePort()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -198,7 +198,7 @@ namespace PaymentGateway
         public string GetLocalHost()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -233,7 +233,7 @@ namespace PaymentGateway
         {
             string message;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -263,13 +263,13 @@ namespace PaymentGateway
                 this.localResolveToken = new object();
                 try
                 {
-                    owner.F();
+                    owner.ClearPendingError();
                     ThreadPool.QueueUserWorkItem(resolveLocalCallback, this.localResolveToken);
                     // Waiting also stops when the resolver stored an error in owner.S, so a failed
                     // local lookup leaves localAddress null.
-                    while (localAddress == null && owner.S == null)
+                    while (localAddress == null && owner.currentError == null)
                     {
-                        owner.iU();
+                        owner.WaitStep();
                     }
                 }
                 finally
@@ -286,7 +286,7 @@ namespace PaymentGateway
         public int GetLocalPort()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -314,7 +314,7 @@ namespace PaymentGateway
         {
             string message;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -338,7 +338,7 @@ namespace PaymentGateway
         {
             string message;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -369,7 +369,7 @@ namespace PaymentGateway
         public int GetReceiveDataLength()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -384,7 +384,7 @@ namespace PaymentGateway
         public void SetReceiveBufferSize(int size)
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -412,7 +412,7 @@ namespace PaymentGateway
         public void ApplyReceiveBufferSize(int size)
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -443,7 +443,7 @@ namespace PaymentGateway
         public int GetReceiveBufferSize()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -458,7 +458,7 @@ namespace PaymentGateway
         public void ApplySendBufferSize(int size)
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -487,7 +487,7 @@ namespace PaymentGateway
         public int GetSendBufferSize()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -503,7 +503,7 @@ namespace PaymentGateway
         {
             string message;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -529,7 +529,7 @@ namespace PaymentGateway
         public bool GetOutOfBandInline()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -552,7 +552,7 @@ namespace PaymentGateway
         {
             LingerOption linger;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -599,7 +599,7 @@ namespace PaymentGateway
         public bool GetLingerEnabled()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -622,7 +622,7 @@ namespace PaymentGateway
         public int GetLingerTime()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -638,7 +638,7 @@ namespace PaymentGateway
         {
             byte[] values;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -679,7 +679,7 @@ namespace PaymentGateway
         public bool GetKeepAliveEnabled()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -694,7 +694,7 @@ namespace PaymentGateway
         public void SetKeepAliveTime(int time)
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -712,7 +712,7 @@ namespace PaymentGateway
         public int GetKeepAliveTime()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -727,7 +727,7 @@ namespace PaymentGateway
         public void SetKeepAliveInterval(int interval)
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -743,7 +743,7 @@ namespace PaymentGateway
         public int GetKeepAliveInterval()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -758,7 +758,7 @@ namespace PaymentGateway
         public void SetDebugEnabled(bool enabled)
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -784,7 +784,7 @@ namespace PaymentGateway
         public bool GetDebugEnabled()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -799,7 +799,7 @@ namespace PaymentGateway
         public void SetBlocking(bool blocking)
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -819,7 +819,7 @@ namespace PaymentGateway
         public bool GetBlocking()
         {
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -867,7 +867,7 @@ namespace PaymentGateway
                     if (activeStream.mI())
                     {
                         decoded = activeStream.Y(target, offset, count);
-                        owner.V(1, target, offset, decoded);
+                        owner.OnSocketData(1, target, offset, decoded);
                         writePos = this.WrapIndex(writePos, decoded);
                         hasNewData = true;
                         Process();
@@ -942,15 +942,15 @@ namespace PaymentGateway
                     CodedException error;
                     TcpConnection.PendingSend pending;
                     object lockObject;
-                    Monitor.Enter(lockObject = v);
+                    Monitor.Enter(lockObject = SyncObject);
                     try
                     {
                         // With wait set, this polls for writability in 1 ms slices and yields
-                        // through owner.iU between polls. It stops on a pending error, when the
+                        // through owner.WaitStep between polls. It stops on a pending error, when the
                         // socket is closed, or when the socket was replaced after the send began.
                         while (pendingError == null && wait != false && socket != null && (object)startSocket == (object)socket && !socket.Poll(1000, SelectMode.SelectWrite))
                         {
-                            owner.iU();
+                            owner.WaitStep();
                         }
 
                         if (pendingError != null)
@@ -975,14 +975,14 @@ namespace PaymentGateway
                     try
                     {
                         sent = socket.Send(data, offset, count, SocketFlags.None);
-                        owner.jn(sent);
+                        owner.OnDataDelivered(sent);
                         if (mode != 1)
                         {
                             // HandleData gets only the bytes that went out. When fewer than the
                             // whole array were sent, a copy of that span is passed.
                             if (sent < data.Length)
                             {
-                                sentData = BufferUtil.E(data, offset, sent);
+                                sentData = BufferUtil.CopyRange(data, offset, sent);
                             }
                             else
                             {
@@ -995,7 +995,7 @@ namespace PaymentGateway
                         extraValue += sent;
                         offset += sent;
                         count -= sent;
-                        Monitor.Enter(lockObject = v);
+                        Monitor.Enter(lockObject = SyncObject);
                         try
                         {
                             // windowStart and byteCount feed WaitForRate, which throttles the next
@@ -1024,7 +1024,7 @@ namespace PaymentGateway
                         if (!(ex is SocketException && ((SocketException)ex).ErrorCode == 10035))
                         {
                             error = new CodedException(ex);
-                            Monitor.Enter(lockObject = v);
+                            Monitor.Enter(lockObject = SyncObject);
                             try
                             {
                                 this.isAborted = false;
@@ -1042,7 +1042,7 @@ namespace PaymentGateway
                             throw error;
                         }
 
-                        Monitor.Enter(lockObject = v);
+                        Monitor.Enter(lockObject = SyncObject);
                         try
                         {
                             pending = new TcpConnection.PendingSend(socket, wait);
@@ -1060,7 +1060,7 @@ namespace PaymentGateway
                             {
                                 try
                                 {
-                                    owner.iU();
+                                    owner.WaitStep();
                                 }
                                 catch (Exception waitError)
                                 {
@@ -1097,7 +1097,7 @@ namespace PaymentGateway
             // Each connect attempt starts with the read, scan and write positions and the stored
             // error cleared. An unresolved remote host fails here with 102 before any socket is
             // created.
-            owner.S = null;
+            owner.currentError = null;
             this.writePos = this.scanPos = this.readPos = 0;
             connState = 0;
             if (remoteAddress == null)
@@ -1144,7 +1144,7 @@ namespace PaymentGateway
             int port;
             Exception error;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
             try
             {
                 // A worker queued for a socket that has since been replaced or closed exits
@@ -1185,7 +1185,7 @@ namespace PaymentGateway
                             }
                             catch (SocketException)
                             {
-                                owner.jn(0);
+                                owner.OnDataDelivered(0);
                             }
 
                             port = port + 1;
@@ -1367,7 +1367,7 @@ namespace PaymentGateway
                     // forever.
                     while (isAborted && connState != 0 && connState != 2 && (object)workerThread != (object)RuntimeHelper.CurrentThread())
                     {
-                        owner.iU();
+                        owner.WaitStep();
                     }
 
                     try
@@ -1405,7 +1405,7 @@ namespace PaymentGateway
             IPHostEntry entry;
             int index;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
             try
             {
                 if (token != localResolveToken)
@@ -1434,11 +1434,11 @@ namespace PaymentGateway
                 }
                 catch (Exception ex)
                 {
-                    owner.S = new CodedException(ex);
+                    owner.currentError = new CodedException(ex);
                 }
 
                 this.localResolveToken = null;
-                RuntimeHelper.PulseAll(v);
+                RuntimeHelper.PulseAll(SyncObject);
             }
             finally
             {
@@ -1451,7 +1451,7 @@ namespace PaymentGateway
             IPHostEntry entry;
             int index;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
             try
             {
                 // A result for a lookup that has been replaced or cancelled is dropped under the
@@ -1479,12 +1479,12 @@ namespace PaymentGateway
                 }
                 catch (Exception ex)
                 {
-                    owner.S = new CodedException(ex);
+                    owner.currentError = new CodedException(ex);
                 }
 
                 // Wakes SetRemoteHost's wait loop. Unlike the local resolver, this leaves clearing
                 // the token to the caller's finally.
-                RuntimeHelper.PulseAll(v);
+                RuntimeHelper.PulseAll(SyncObject);
             }
             finally
             {
@@ -1496,21 +1496,21 @@ namespace PaymentGateway
         {
             int received;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
             try
             {
                 try
                 {
                     // The receive callback runs on a pool thread, so the owner's UI and formatting
                     // cultures are copied onto it. A bad culture name is ignored.
-                    if (!BufferUtil.nJ(owner.x()))
+                    if (!BufferUtil.IsEmpty(owner.GetUICultureName()))
                     {
-                        System.Threading.Thread.CurrentThread.CurrentUICulture = new System.Globalization.CultureInfo(owner.x());
+                        System.Threading.Thread.CurrentThread.CurrentUICulture = new System.Globalization.CultureInfo(owner.GetUICultureName());
                     }
 
-                    if (!BufferUtil.nJ(owner.M()))
+                    if (!BufferUtil.IsEmpty(owner.GetCultureName()))
                     {
-                        System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo(owner.M());
+                        System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo(owner.GetCultureName());
                     }
                 }
                 catch
@@ -1575,7 +1575,7 @@ namespace PaymentGateway
             TcpConnection.PendingSend pending = (TcpConnection.PendingSend)state;
             object target = pending.Socket;
             object lockObject;
-            Monitor.Enter(lockObject = v);
+            Monitor.Enter(lockObject = SyncObject);
 
             try
             {
@@ -1592,10 +1592,10 @@ namespace PaymentGateway
                         // the socket becomes writable or is replaced, and exceptions are swallowed
                         // so polling continues.
                         skipWriteCheck = socket.Poll(1000, SelectMode.SelectWrite);
-                        RuntimeHelper.WaitOn(v, 10);
+                        RuntimeHelper.WaitOn(SyncObject, 10);
                         if (!pending.WaitForWrite)
                         {
-                            owner.jm(1);
+                            owner.RestartIdleTimer(1);
                         }
                     }
                     catch (Exception)
@@ -1616,7 +1616,7 @@ namespace PaymentGateway
                     OnDisconnected();
                 }
 
-                RuntimeHelper.PulseAll(v);
+                RuntimeHelper.PulseAll(SyncObject);
             }
             finally
             {
@@ -1629,7 +1629,7 @@ namespace PaymentGateway
             try
             {
                 object lockObject;
-                Monitor.Enter(lockObject = v);
+                Monitor.Enter(lockObject = SyncObject);
                 try
                 {
                     connecting = false;
@@ -1659,7 +1659,7 @@ namespace PaymentGateway
 
                     // Wakes threads waiting on v, such as SendRaw's write poll, once connect
                     // completes or fails.
-                    RuntimeHelper.PulseAll(v);
+                    RuntimeHelper.PulseAll(SyncObject);
                 }
                 finally
                 {
@@ -1698,32 +1698,32 @@ namespace PaymentGateway
 
         public override void OnFailure(CodedException error)
         {
-            this.channel.Nj(error);
+            this.channel.OnConnectFailed(error);
         }
 
         public override void OnClosed(CodedException error)
         {
-            this.channel.Ng(error);
+            this.channel.OnConnectionClosed(error);
         }
 
         public override void SendChunk(byte[] data, bool last)
         {
-            this.channel.E(data, last);
+            this.channel.HandleData(data, last);
         }
 
         public override void OnFault(CodedException error)
         {
-            this.channel.NK(error);
+            this.channel.OnSocketError(error);
         }
 
         public override void OnDisconnected()
         {
-            this.channel.Ny();
+            this.channel.OnRemoteClosed();
         }
 
         public override void HandleData(int count, byte[] data)
         {
-            this.channel.v(count, data);
+            this.channel.OnReceived(count, data);
         }
 
         #endregion

@@ -1,8 +1,8 @@
 namespace PaymentGateway {
   internal sealed partial class TextBuffer {
     /// <summary>Sets the text to the bytes read in the default encoding.</summary>
-    public void A(byte[] data) {
-      Set(BufferUtil.nn(data));
+    public void SetDefaultEncodingBytes(byte[] data) {
+      Set(BufferUtil.GetString(data));
     }
   }
 }

@@ -42,8 +42,8 @@ namespace PaymentGateway{
         }
 
         public TextBuffer2 AppendBytesRange(byte[] bytes, int offset, int count) {
-            // The bytes are decoded with the encoding from BufferUtil.E.
-            builder.Append(BufferUtil.E().GetChars(bytes, offset, count));
+            // The bytes are decoded with the encoding from BufferUtil.GetDefaultEncoding.
+            builder.Append(BufferUtil.GetDefaultEncoding().GetChars(bytes, offset, count));
             return this;
         }
 
@@ -91,7 +91,7 @@ namespace PaymentGateway{
         }
 
         public byte[] ToBytes() {
-            return BufferUtil.nw(ToText());
+            return BufferUtil.ToBytes(ToText());
         }
 
         public String ToText() {

@@ -10,11 +10,11 @@ namespace PaymentGateway
 		public  System.Object Clone()
 		{
 			TimeoutSettings copy = (TimeoutSettings) MemberwiseClone();
-			copy.host = new TextBuffer(host.N());
-			copy.username = new TextBuffer(username.N());
-			copy.password = new TextBuffer(password.N());
-			copy.path = new TextBuffer(path.N());
-			copy.realm = new TextBuffer(realm.N());
+			copy.host = new TextBuffer(host.GetText());
+			copy.username = new TextBuffer(username.GetText());
+			copy.password = new TextBuffer(password.GetText());
+			copy.path = new TextBuffer(path.GetText());
+			copy.realm = new TextBuffer(realm.GetText());
 			return copy;
 		}
 		private int retryCount;
@@ -33,11 +33,11 @@ namespace PaymentGateway
 		
 		public int Reset()
 		{
-			host.s();
-			username.s();
-			password.s();
-			path.s();
-			realm.s();
+			host.Clear();
+			username.Clear();
+			password.Clear();
+			path.Clear();
+			realm.Clear();
 			retryCount = 21;
 			timeoutSeconds = 60;
 			return 0;
@@ -45,27 +45,27 @@ namespace PaymentGateway
 		
 		public int SetHost(string bstrUseProxy)
 		{
-			return host.w(bstrUseProxy);
+			return host.Set(bstrUseProxy);
 		}
 		
 		public int SetUsername(string bstrPassword)
 		{
-			return username.w(bstrPassword);
+			return username.Set(bstrPassword);
 		}
 		
 		public int SetPassword(string bstrProtocol)
 		{
-			return password.w(bstrProtocol);
+			return password.Set(bstrProtocol);
 		}
 		
 		public int SetPath(string bstrUser)
 		{
-			return path.w(bstrUser);
+			return path.Set(bstrUser);
 		}
 		
 		public int SetRealm(string bstrCharSet)
 		{
-			return realm.w(bstrCharSet);
+			return realm.Set(bstrCharSet);
 		}
 		
 		/// <summary>
@@ -90,31 +90,31 @@ namespace PaymentGateway
 		
 		public  string GetHost()
 		{
-			return host.N() ;
+			return host.GetText() ;
 		}
 		
 		
 		public  string GetUsername()
 		{
-			return username.N() ;
+			return username.GetText() ;
 		}
 		
 		
 		public  string GetPassword()
 		{
-			return password.N() ;
+			return password.GetText() ;
 		}
 		
 		
 		public  string GetPath()
 		{
-			return path.N() ;
+			return path.GetText() ;
 		}
 		
 		
 		public  string GetRealm()
 		{
-			return realm.N() ;
+			return realm.GetText() ;
 		}
 		
 		public int GetRetryCount()

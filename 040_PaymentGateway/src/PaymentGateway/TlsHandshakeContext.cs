@@ -13,15 +13,15 @@ namespace PaymentGateway {
     #endif
 
     internal sealed class TlsUtilities {
-        public static byte[] MasterSecretLabel = BufferUtil.nF("master secret");
-        public static byte[] ClientFinishedLabel = BufferUtil.nF("client finished");
-        public static byte[] ServerFinishedLabel = BufferUtil.nF("server finished");
-        public static byte[] KeyExpansionLabel = BufferUtil.nF("key expansion");
-        public static byte[] ClientWriteKeyLabel = BufferUtil.nF("client write key");
-        public static byte[] ServerWriteKeyLabel = BufferUtil.nF("server write key");
-        public static byte[] IvBlockLabel = BufferUtil.nF("IV block");
-        public static byte[] ClientLabel = BufferUtil.nF("CLNT");
-        public static byte[] ServerLabel = BufferUtil.nF("SRVR");
+        public static byte[] MasterSecretLabel = BufferUtil.ToLatin1Bytes("master secret");
+        public static byte[] ClientFinishedLabel = BufferUtil.ToLatin1Bytes("client finished");
+        public static byte[] ServerFinishedLabel = BufferUtil.ToLatin1Bytes("server finished");
+        public static byte[] KeyExpansionLabel = BufferUtil.ToLatin1Bytes("key expansion");
+        public static byte[] ClientWriteKeyLabel = BufferUtil.ToLatin1Bytes("client write key");
+        public static byte[] ServerWriteKeyLabel = BufferUtil.ToLatin1Bytes("server write key");
+        public static byte[] IvBlockLabel = BufferUtil.ToLatin1Bytes("IV block");
+        public static byte[] ClientLabel = BufferUtil.ToLatin1Bytes("CLNT");
+        public static byte[] ServerLabel = BufferUtil.ToLatin1Bytes("SRVR");
         public static uint NoErrorCode = 0U;
         public static uint FirstErrorCode = 2148204801U;
         public static uint LastErrorCode = 2148204809U;
@@ -176,9 +176,9 @@ namespace PaymentGateway {
             ObjectList parts = TlsUtilities.ParseSubjectList(subject);
             int index;
             for (index = 0; index < parts.Size(); index = index + 1) {
-                string part = ((string)parts.ElementAt(index)).ToLower();
+                string part = ((string)parts.ItemAt(index)).ToLower();
                 if (part.StartsWith("cn=")) {
-                    return PatternMatcher.p(host, BufferUtil.d(part, 3), true);
+                    return PatternMatcher.IsMatch(host, BufferUtil.SubstringFrom(part, 3), true);
                 }
             }
 
@@ -247,11 +247,11 @@ namespace PaymentGateway {
         }
 
         public bool IsWriteReady() {
-            return this.ServerCipherState.mh();
+            return this.ServerCipherState.HasKey();
         }
 
         public bool IsReadReady() {
-            return this.ClientCipherState.mh();
+            return this.ClientCipherState.HasKey();
         }
 
         public void SetRsaParameters(System.Security.Cryptography.RSAParameters parameters) {
@@ -261,7 +261,7 @@ namespace PaymentGateway {
 
         public int GetKeyBits() {
             if (this.Transport != null) {
-                return this.Transport.A();
+                return this.Transport.GetKeyExchangeBits();
             }
             if (this.UsesLargeRsaKey()) {
                 return 512;
@@ -276,7 +276,7 @@ namespace PaymentGateway {
                 }
 
                 Asn1Integer modulus = new Asn1Integer(1, parameters.Modulus);
-                int bits = modulus.P();
+                int bits = modulus.BitLength();
                 return bits;
             }
             catch (Exception) {
@@ -286,43 +286,43 @@ namespace PaymentGateway {
 
         public void SetWriteKeys(byte[] key, byte[] secret) {
             if (this.IsClient) {
-                this.ServerCipherState.G(key, secret);
+                this.ServerCipherState.SetKey(key, secret);
                 return;
             }
 
-            this.ClientCipherState.G(key, secret);
+            this.ClientCipherState.SetKey(key, secret);
         }
 
         public void SetReadKeys(byte[] key, byte[] secret) {
             if (this.IsClient) {
-                this.ClientCipherState.G(key, secret);
+                this.ClientCipherState.SetKey(key, secret);
                 return;
             }
 
-            this.ServerCipherState.G(key, secret);
+            this.ServerCipherState.SetKey(key, secret);
         }
 
         public void InitializeCipherStates(byte[] first, byte[] second) {
             if (this.IsClient) {
-                this.ClientCipherState.N(second);
-                this.ServerCipherState.N(first);
+                this.ClientCipherState.SetIV(second);
+                this.ServerCipherState.SetIV(first);
                 return;
             }
 
-            this.ClientCipherState.N(first);
-            this.ServerCipherState.N(second);
+            this.ClientCipherState.SetIV(first);
+            this.ServerCipherState.SetIV(second);
         }
 
         public void SelectPrfAlgorithm() {
-            this.PrfAlgorithm = this.ClientCipherState.B.J(this.Version);
+            this.PrfAlgorithm = this.ClientCipherState.suite.GetPrfAlgorithm(this.Version);
         }
 
         public byte[] ComputeHandshakeHash(byte[] data) {
             if (this.PrfAlgorithm == 1) {
-                return AlgorithmHelper.G("SHA256").ComputeHash(data);
+                return AlgorithmHelper.CreateHash("SHA256").ComputeHash(data);
             }
             if (this.PrfAlgorithm == 0) {
-                return AlgorithmHelper.L("MD5SHA1").ComputeHash(data);
+                return AlgorithmHelper.CreateHash("MD5SHA1").ComputeHash(data);
             }
             throw new CodedException(276, "Unsupported TLS version.");
         }
@@ -377,7 +377,7 @@ namespace PaymentGateway {
         }
 
         public bool UsesLargeRsaKey() {
-            if (!this.ClientCipherState.B.sn()) {
+            if (!this.ClientCipherState.suite.IsExport()) {
                 return false;
             }
             if (this.LocalCertificate == null) {
@@ -386,7 +386,7 @@ namespace PaymentGateway {
             try {
                 System.Security.Cryptography.RSAParameters parameters = this.GetRsaPrivateParameters(this.LocalCertificate);
                 Asn1Integer modulus = new Asn1Integer(1, parameters.Modulus);
-                if (modulus.P() > 512) {
+                if (modulus.BitLength() > 512) {
                     return true;
                 }
                 return false;
@@ -403,8 +403,8 @@ namespace PaymentGateway {
                 Monitor.Enter(lockObject = ephemeralLock);
                 try {
                     if (!ephemeralGenerated) {
-                        rsa = ((System.Security.Cryptography.RSA)AlgorithmHelper.F("RSA"));
-                        AlgorithmHelper.L(((System.Security.Cryptography.AsymmetricAlgorithm)rsa), 512);
+                        rsa = ((System.Security.Cryptography.RSA)AlgorithmHelper.CreateAsymmetric("RSA"));
+                        AlgorithmHelper.SetAsymmetricKeySize(((System.Security.Cryptography.AsymmetricAlgorithm)rsa), 512);
                         ephemeralRsaParameters = rsa.ExportParameters(true);
                         ephemeralGenerated = true;
                     }
@@ -481,11 +481,11 @@ namespace PaymentGateway {
                 sha1.TransformBlock(prefix, 0, prefixLength, prefix, 0);
                 sha1.TransformBlock(secret, 0, secret.Length, secret, 0);
                 sha1.TransformFinalBlock(seed, 0, seed.Length);
-                byte[] innerHash = AlgorithmHelper.t(sha1);
+                byte[] innerHash = AlgorithmHelper.GetHashValue(sha1);
                 md5.Initialize();
                 md5.TransformBlock(secret, 0, secret.Length, secret, 0);
                 md5.TransformFinalBlock(innerHash, 0, innerHash.Length);
-                byte[] block = AlgorithmHelper.t(md5);
+                byte[] block = AlgorithmHelper.GetHashValue(md5);
                 TimeHelper.SafeCopy(block, 0, output, offset, Math.Min(block.Length, remaining));
                 remaining -= block.Length;
                 offset += block.Length;
@@ -522,13 +522,13 @@ namespace PaymentGateway {
             Certificate2 certificate = this.PeerCertificate;
             byte[] encrypted = null;
             if (certificate.GetKeyType() == 1) {
-                encrypted = AlgorithmHelper.N(this.GetRsaPublicParameters(certificate), preMaster, false);
+                encrypted = AlgorithmHelper.RsaEncrypt(this.GetRsaPublicParameters(certificate), preMaster, false);
                 int length = encrypted.Length;
                 if (this.IsTls10OrLater()) {
-                    writer.K(length);
+                    writer.WriteUInt16(length);
                 }
 
-                writer.t(encrypted, encrypted.Length - length, length);
+                writer.WriteRaw(encrypted, encrypted.Length - length, length);
                 return;
             }
 
@@ -539,7 +539,7 @@ namespace PaymentGateway {
             Certificate2 certificate = this.LocalCertificate;
             if (certificate.GetKeyType() == 1) {
                 System.Security.Cryptography.RSAParameters parameters = this.UsesLargeRsaKey() ? GetEphemeralRsaParameters() : this.GetRsaPrivateParameters(certificate);
-                return TlsHandshakeContext.StripLeadingZero(AlgorithmHelper.F(parameters, data, false));
+                return TlsHandshakeContext.StripLeadingZero(AlgorithmHelper.RsaDecrypt(parameters, data, false));
             }
 
             throw new CodedException(278, "Public Key Encryption only supported with RSA certificates");
@@ -551,22 +551,22 @@ namespace PaymentGateway {
 
         public bool VerifyCertificateSignature(Certificate2 certificate, byte[] data, byte[] signature, string hashName) {
             if (certificate.GetKeyType() == 1) {
-                return AlgorithmHelper.d(this.GetRsaPublicParameters(certificate), signature, data, hashName);
+                return AlgorithmHelper.RsaVerify(this.GetRsaPublicParameters(certificate), signature, data, hashName);
             }
 
             Asn1Reader reader = new Asn1Reader(signature);
             reader.TrimToElement();
             byte[] rawSignature = TlsUtilities.ConcatBytes(TlsHandshakeContext.StripLeadingZero(reader.ReadValueBytes()), TlsHandshakeContext.StripLeadingZero(reader.ReadValueBytes()));
-            return AlgorithmHelper.d(this.GetDsaPublicParameters(certificate), rawSignature, data, hashName);
+            return AlgorithmHelper.DsaVerify(this.GetDsaPublicParameters(certificate), rawSignature, data, hashName);
         }
 
         public byte[] SignHandshakeHash(byte[] data) {
             Certificate2 certificate = this.LocalCertificate;
             if (certificate.GetKeyType() == 1) {
-                return TlsHandshakeContext.StripLeadingZero(AlgorithmHelper.b(this.GetRsaPrivateParameters(certificate), data, this.PrfAlgorithm == 1 ? "SHA256" : "MD5SHA1"));
+                return TlsHandshakeContext.StripLeadingZero(AlgorithmHelper.RsaSign(this.GetRsaPrivateParameters(certificate), data, this.PrfAlgorithm == 1 ? "SHA256" : "MD5SHA1"));
             }
 
-            byte[] signature = AlgorithmHelper.b(this.GetDsaPrivateParameters(certificate), data, "SHA1");
+            byte[] signature = AlgorithmHelper.DsaSign(this.GetDsaPrivateParameters(certificate), data, "SHA1");
             byte[] r = new byte[20];
             byte[] s = new byte[signature.Length - r.Length];
             TimeHelper.SafeCopy(signature, 0, r, 0, r.Length);
@@ -685,7 +685,7 @@ namespace PaymentGateway {
                 return null;
             }
 
-            return TlsHandshakeContext.StripLeadingZero(new Asn1Integer(1, value.Q()).Q());
+            return TlsHandshakeContext.StripLeadingZero(new Asn1Integer(1, value.ToByteArray()).ToByteArray());
         }
 
 		#endregion
@@ -698,7 +698,7 @@ namespace PaymentGateway {
         }
 
         protected override System.Security.Cryptography.HashAlgorithm CreateHashAlgorithm(string name) {
-            return AlgorithmHelper.L(name);
+            return AlgorithmHelper.CreateHash(name);
         }
 
 		#endregion

@@ -4,9 +4,9 @@ using System.IO;
 namespace PaymentGateway {
   /// <summary>
   /// Reads and writes the length-prefixed fields of SSH key blobs (RFC 4251): a uint32 length,
-  /// most significant byte first, followed by that many bytes. Also reads TLS records (g: the
-  /// record, r/K/V: 8/16/24-bit numbers, Li: skip) and writes TLS handshake fields (K: a 16-bit
-  /// length, t: raw bytes).
+  /// most significant byte first, followed by that many bytes. Also reads TLS records (StartRecord: the
+  /// record, ReadUInt8/ReadUInt16/ReadUInt24: 8/16/24-bit numbers, Skip) and writes TLS handshake fields (WriteUInt16: a 16-bit
+  /// length, WriteRaw: raw bytes).
   /// </summary>
   internal sealed class TlsReader {
     private byte[] data;
@@ -15,13 +15,13 @@ namespace PaymentGateway {
 
     /// <summary>An empty blob to write to.</summary>
     public TlsReader() {
-      data = ChannelState.O;
+      data = ChannelState.EmptyBytes;
       output = new MemoryStream();
     }
 
     /// <summary>A blob to read from.</summary>
     public TlsReader(byte[] blob) {
-      data = blob ?? ChannelState.O;
+      data = blob ?? ChannelState.EmptyBytes;
       output = new MemoryStream();
     }
 
@@ -36,7 +36,7 @@ namespace PaymentGateway {
     public byte[] ReadBytes() {
       int length = ReadInt32();
       if (length < 0 || position + length > data.Length) throw new CodedException(113, "Unexpected end of key data.");
-      byte[] field = BufferUtil.E(data, position, length);
+      byte[] field = BufferUtil.CopyRange(data, position, length);
       position += length;
       return field;
     }
@@ -45,54 +45,44 @@ namespace PaymentGateway {
       return System.Text.Encoding.GetEncoding(28591).GetString(ReadBytes());
     }
 
-    /// <summary>The next field (an mpint of a public blob).</summary>
-    public byte[] G() {
-      return ReadBytes();
-    }
-
-    /// <summary>The next field (an mpint of a private blob).</summary>
-    public byte[] M() {
-      return ReadBytes();
-    }
-
     /// <summary>Skips the next field.</summary>
-    public void J() {
+    public void SkipBytes() {
       ReadBytes();
     }
 
     public void WriteBytes(byte[] field) {
-      byte[] length = BufferUtil.G(field.Length);
+      byte[] length = BufferUtil.IntToBytes(field.Length);
       output.Write(length, 0, 4);
       output.Write(field, 0, field.Length);
     }
 
     public void WriteString(string text) {
-      WriteBytes(BufferUtil.nF(text));
+      WriteBytes(BufferUtil.ToLatin1Bytes(text));
     }
 
     /// <summary>Starts reading a TLS record from its first byte.</summary>
-    public void g(byte[] record) {
-      data = record ?? ChannelState.O;
+    public void StartRecord(byte[] record) {
+      data = record ?? ChannelState.EmptyBytes;
       position = 0;
     }
 
     /// <summary>Reads one byte.</summary>
-    public int r() {
+    public int ReadUInt8() {
       return (int)ReadNumber(1);
     }
 
     /// <summary>Reads a 16-bit number, most significant byte first.</summary>
-    public int K() {
+    public int ReadUInt16() {
       return (int)ReadNumber(2);
     }
 
     /// <summary>Reads a 24-bit number (a handshake message length).</summary>
-    public int V() {
+    public int ReadUInt24() {
       return (int)ReadNumber(3);
     }
 
     /// <summary>Skips count bytes.</summary>
-    public void Li(int count) {
+    public void Skip(int count) {
       if (count < 0 || position + count > data.Length) throw new CodedException(113, "Unexpected end of record.");
       position += count;
     }
@@ -105,13 +95,13 @@ namespace PaymentGateway {
     }
 
     /// <summary>Writes a 16-bit length or number, most significant byte first (TLS).</summary>
-    public void K(int value) {
+    public void WriteUInt16(int value) {
       output.WriteByte((byte)(value >> 8));
       output.WriteByte((byte)value);
     }
 
     /// <summary>Writes count bytes of data from offset, with no length prefix.</summary>
-    public void t(byte[] data, int offset, int count) {
+    public void WriteRaw(byte[] data, int offset, int count) {
       output.Write(data, offset, count);
     }
 

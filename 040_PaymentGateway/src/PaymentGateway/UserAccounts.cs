@@ -28,9 +28,6 @@ namespace PaymentGateway
 			impersonationContext = WindowsIdentity.Impersonate(token);
 		}
 
-		internal void i(string domain_username, string password) { Impersonate(domain_username, password); }
-		internal void x() { Revert(); }
-
 		/// <summary>Undo Impersonation.</summary>
 		internal void Revert() {
 			if (impersonationContext != null) {

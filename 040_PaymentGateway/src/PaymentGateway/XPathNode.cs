@@ -13,7 +13,7 @@ namespace PaymentGateway {
 		internal int Index;
 		internal int Size;
 		internal int Offset;
-		internal int act;
+		internal int ContentEnd;
 		private int childCount;
 		private bool isRoot;
 		private NameFilter nameFilter;
@@ -36,7 +36,7 @@ namespace PaymentGateway {
 			Size = size;
 		}
 		public String GetLocalName() {
-			return nameFilter.U;
+			return nameFilter.RawName;
 		}
 		public String GetPath() {
 			String path = "";
@@ -63,7 +63,7 @@ namespace PaymentGateway {
 		public String ResolveNamespace(String prefix) {
 			int i = 0;
 			for (; i < NamespaceDeclarations.Size(); i++) {
-				NamespaceDeclaration declaration = (NamespaceDeclaration) NamespaceDeclarations.ElementAt(i);
+				NamespaceDeclaration declaration = (NamespaceDeclaration) NamespaceDeclarations.ItemAt(i);
 				if (declaration.GetPrefix().Equals(prefix) || declaration.GetValue().Equals(prefix)) return declaration.GetValue();
 			}
 			return parent != null ? parent.ResolveNamespace(prefix) : "";
@@ -83,11 +83,11 @@ namespace PaymentGateway {
 				String predicate = "";
 				if ((pos = token.IndexOf("[")) > -1) {
 					end = token.IndexOf("]", pos);
-					predicate = BufferUtil.V(token, pos + 1, end).Trim();
-					token = BufferUtil.V(token, 0, pos).Trim();
+					predicate = BufferUtil.Substring(token, pos + 1, end).Trim();
+					token = BufferUtil.Substring(token, 0, pos).Trim();
 				}
 				if ((pos = token.IndexOf(":")) != -1) {
-					String namespaceUri = ResolveNamespace(BufferUtil.V(token, 0, pos).Trim());
+					String namespaceUri = ResolveNamespace(BufferUtil.Substring(token, 0, pos).Trim());
 					if (namespaceUri.Length == 0) {
 						return null;
 					}
@@ -96,7 +96,7 @@ namespace PaymentGateway {
 						namespaceUri += "/";
 					}
 
-					token = namespaceUri + BufferUtil.d(token, pos + 1).Trim();
+					token = namespaceUri + BufferUtil.SubstringFrom(token, pos + 1).Trim();
 				}
 				if (token.Length > 0 && matchSelf != false && !MatchesName(token)) {
 					return null;
@@ -130,7 +130,7 @@ namespace PaymentGateway {
 						String attributeName = "";
 						String attributeValue = "";
 						if ((pos = predicate.IndexOf("=", 1)) > 1) {
-							attributeName = BufferUtil.V(predicate, 1, pos).Trim();
+							attributeName = BufferUtil.Substring(predicate, 1, pos).Trim();
 							pos++;
 							end = predicate.Length - 1;
 							char quote = predicate[end];
@@ -143,10 +143,10 @@ namespace PaymentGateway {
 								while (predicate[end] == quote) end--;
 							}
 
-							attributeValue = BufferUtil.V(predicate, pos, end + 1).Trim();
+							attributeValue = BufferUtil.Substring(predicate, pos, end + 1).Trim();
 						}
 						else {
-							attributeName = BufferUtil.d(predicate, 1).Trim();
+							attributeName = BufferUtil.SubstringFrom(predicate, 1).Trim();
 						}
 						if (!matchSelf) {
 							result = firstChild;
@@ -165,7 +165,7 @@ namespace PaymentGateway {
 					else if (predicate.StartsWith("last()")) {
 						end = 0;
 						if ((pos = predicate.IndexOf("-")) > -1) {
-							String offsetText = BufferUtil.d(predicate, pos + 1).Trim();
+							String offsetText = BufferUtil.SubstringFrom(predicate, pos + 1).Trim();
 							if (IsNumeric(offsetText)) {
 								end = ParseNumber(offsetText);
 							}
@@ -212,7 +212,7 @@ namespace PaymentGateway {
 			if (name.Length == 0 || name.Equals("*")) {
 				return true;
 			}
-			else return nameFilter.i(name);
+			else return nameFilter.Matches(name);
 		}
 		private static bool IsNumeric(String text) {
 			int i = 0;
@@ -236,8 +236,8 @@ namespace PaymentGateway {
 			String prefix = "";
 			int colon = name.IndexOf(":");
 			if (colon >= 0) {
-				prefix = BufferUtil.V(name, 0, colon);
-				name = BufferUtil.d(name, colon + 1);
+				prefix = BufferUtil.Substring(name, 0, colon);
+				name = BufferUtil.SubstringFrom(name, colon + 1);
 			}
 
 			int i = 0;

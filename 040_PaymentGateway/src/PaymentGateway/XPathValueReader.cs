@@ -4,7 +4,7 @@ namespace PaymentGateway {
   /// </summary>
   internal class XPathValueReader {
     /// <summary>The text of the element at path, or "" when the document has no such element.</summary>
-    public string J(MarkupParser parser, string path) {
+    public string ReadText(MarkupParser parser, string path) {
       try {
         parser.ValidatePath(path);
         return parser.GetCurrentValue();
@@ -14,8 +14,8 @@ namespace PaymentGateway {
     }
 
     /// <summary>Sets target to the text of the element at path ("" when there is none).</summary>
-    public void V(MarkupParser parser, string path, TextBuffer target) {
-      target.w(J(parser, path));
+    public void ReadTextInto(MarkupParser parser, string path, TextBuffer target) {
+      target.Set(ReadText(parser, path));
     }
   }
 }

@@ -43,14 +43,14 @@ namespace nsoftware.InPay {
 		public string CVVData {
 			get {
 				try {
-					return obj.E();
+					return obj.GetCvvData();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.x(value);
+					obj.SetCvvData(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -64,14 +64,14 @@ namespace nsoftware.InPay {
 		public CCCVVPresences CVVPresence {
 			get {
 				try {
-					return (CCCVVPresences)obj.l();
+					return (CCCVVPresences)obj.GetCvvPresence();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.c((int)value);
+					obj.SetCvvPresence((int)value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -81,14 +81,14 @@ namespace nsoftware.InPay {
 		public EntryDataSources EntryDataSource {
 			get {
 				try {
-					return (EntryDataSources)obj.W();
+					return (EntryDataSources)obj.GetEntryDataSource();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.A((int)value);
+					obj.SetEntryDataSource((int)value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -102,14 +102,14 @@ namespace nsoftware.InPay {
 		public int ExpMonth {
 			get {
 				try {
-					return obj.s();
+					return obj.GetExpMonth();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.b(value);
+					obj.SetExpMonth(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -119,14 +119,14 @@ namespace nsoftware.InPay {
 		public int ExpYear {
 			get {
 				try {
-					return obj.y();
+					return obj.GetExpYear();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.F(value);
+					obj.SetExpYear(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -136,14 +136,14 @@ namespace nsoftware.InPay {
 		public string MagneticStripe {
 			get {
 				try {
-					return obj.p();
+					return obj.GetMagneticStripe();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.p(value);
+					obj.SetMagneticStripe(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -153,14 +153,14 @@ namespace nsoftware.InPay {
 		public string Number {
 			get {
 				try {
-					return obj.b();
+					return obj.GetNumber();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.u(value);
+					obj.SetNumber(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}

@@ -783,7 +783,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetCode();
+				return obj.GetApprovalCode();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -794,7 +794,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.IsEnabled();
+				return obj.IsApproved();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -805,7 +805,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetName();
+				return obj.GetAvsResult();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -817,7 +817,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetCategory();
+				return obj.GetCode();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -829,7 +829,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetUnit();
+				return obj.GetCvvResult();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -840,7 +840,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetQuantity();
+				return obj.GetData();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -851,7 +851,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetPrice();
+				return obj.GetErrorCode();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -862,7 +862,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetTaxRate();
+				return obj.GetErrorText();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -873,7 +873,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetDiscount();
+				return obj.GetInvoiceNumber();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -885,7 +885,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetWeight();
+				return obj.GetProcessorCode();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -896,7 +896,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetUrl();
+				return obj.GetText();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -907,7 +907,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetVendor();
+				return obj.GetTransactionId();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -918,7 +918,7 @@ public class EPPaymentScheduleEnumerator: System.Collections.Generic.IEnumerator
 		get
 		{
 			try{
-				return obj.GetCommodity();}
+				return obj.GetSubscriptionId();}
 			catch(PaymentGateway.CodedException ex){
 				throw new InPayException(ex);
 			}

@@ -20,7 +20,7 @@ public class Cardvalidator
   private System.ComponentModel.License lob;
   private static System.Object GetHttpContextBase() { return System.Web.HttpContext.Current; }
   private static System.Object httpCtx = null;
-  private Cardvalidator.OnErrorHandler baj;
+  private Cardvalidator.OnErrorHandler errorHandler;
   private static System.Object GetHttpContext()
       {
       try {
@@ -50,13 +50,13 @@ public class Cardvalidator
       // defaults (month 1, year 0, empty number and track data).
       obj = new PaymentGateway.PaymentSession(this, syncObj);
       // default for property ExpMonth
-      obj.WriteSize(((int)(1)));
+      obj.SetExpMonth(((int)(1)));
       // default for property ExpYear
-      obj.WriteOffset(((int)(0)));
+      obj.SetExpYear(((int)(0)));
       // default for property Number
-      obj.WriteText("");
+      obj.SetCardNumber("");
       // default for property TrackData
-      obj.WriteName("");
+      obj.SetTrackData("");
     }
     catch (PaymentGateway.CodedException e) {
             }
@@ -159,29 +159,29 @@ public class Cardvalidator
     // Synchronized accessors lock on the instance, so subscribing and unsubscribing from several
     // threads cannot lose a handler.
     [MethodImpl(MethodImplOptions.Synchronized)]
-    add { baj += value; }
+    add { errorHandler += value; }
     [MethodImpl(MethodImplOptions.Synchronized)]
-    remove { baj -= value; }
+    remove { errorHandler -= value; }
   } // OnError
 
   [System.ComponentModel.Browsable(false)]
   [System.ComponentModel.Description("Gets or sets an object that can be used to synchronize access to this component.")]
   [DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)]
   public object SyncRoot {
-    get{ return ((ChannelState)obj).l(); }
-    set{ obj.p(value); }
+    get{ return ((ChannelState)obj).GetSyncRoot(); }
+    set{ obj.SetSyncRoot(value); }
   }
 
   [EditorBrowsable(EditorBrowsableState.Never)]
   public void FireError(int errorCode, string description) {
-    if (baj != null) {
+    if (errorHandler != null) {
       CardvalidatorErrorEventArgs e = new CardvalidatorErrorEventArgs();
       // Charset is copied from the session so handlers decode text the same way the session does.
-      e.Charset=obj.g();
+      e.Charset=obj.GetCharset();
       e._ErrorCode=errorCode;
       e._Description=description;
-      try { baj(this,e); }
-      catch (Exception ex) { PaymentGateway.CodedException es = new PaymentGateway.CodedException(ex,-1,"External application error: " + ex.Message); obj.w(es); }
+      try { errorHandler(this,e); }
+      catch (Exception ex) { PaymentGateway.CodedException es = new PaymentGateway.CodedException(ex,-1,"External application error: " + ex.Message); obj.ReportError(es); }
     }
       } // FireError
 
@@ -193,11 +193,11 @@ public class Cardvalidator
     get {
       // Every property wraps the session's CodedException in InPayCardvalidatorException, so
       // callers only have to catch the component's own exception type.
-      try { return obj.ReadCount(); }
+      try { return obj.GetExpMonth(); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
     set {
-      try { obj.WriteSize(value); }
+      try { obj.SetExpMonth(value); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }
@@ -208,11 +208,11 @@ public class Cardvalidator
   [System.ComponentModel.Description("Expiration month of the credit card specified in CardNumber .")]
   public int CardExpYear {
     get {
-      try { return obj.ReadLength(); }
+      try { return obj.GetExpYear(); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
     set {
-      try { obj.WriteOffset(value); }
+      try { obj.SetExpYear(value); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }
@@ -223,11 +223,11 @@ public class Cardvalidator
   [System.ComponentModel.Description("Credit card number to be validated.")]
   public string CardNumber {
     get {
-      try { return obj.ReadName(); }
+      try { return obj.GetCardNumber(); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
     set {
-      try { obj.WriteText(value); }
+      try { obj.SetCardNumber(value); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }
@@ -240,7 +240,7 @@ public class Cardvalidator
   [DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)]
   public CardvalidatorCardTypes CardType {
     get {
-      try { return (CardvalidatorCardTypes)obj.ReadCode(); }
+      try { return (CardvalidatorCardTypes)obj.GetCardType(); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }
@@ -253,7 +253,7 @@ public class Cardvalidator
   [DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)]
   public string CardTypeDescription {
     get {
-      try { return obj.ReadText(); }
+      try { return obj.GetCardTypeDescription(); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }
@@ -266,7 +266,7 @@ public class Cardvalidator
   [DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)]
   public bool DateCheckPassed {
     get {
-      try { return obj.CanRetry(); }
+      try { return obj.IsDateCheckPassed(); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }
@@ -279,7 +279,7 @@ public class Cardvalidator
   [DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)]
   public bool DigitCheckPassed {
     get {
-      try { return obj.IsReady(); }
+      try { return obj.IsDigitCheckPassed(); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }
@@ -290,11 +290,11 @@ public class Cardvalidator
   [System.ComponentModel.Description("Magnetic stripe data read off the credit card.")]
   public string TrackData {
     get {
-      try { return obj.ReadValue(); }
+      try { return obj.GetTrackData(); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
     set {
-      try { obj.WriteName(value); }
+      try { obj.SetTrackData(value); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }
@@ -307,7 +307,7 @@ public class Cardvalidator
   [DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)]
   public CardvalidatorTrackTypes TrackType {
     get {
-      try { return (CardvalidatorTrackTypes)obj.ReadSize(); }
+      try { return (CardvalidatorTrackTypes)obj.GetTrackType(); }
       catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }

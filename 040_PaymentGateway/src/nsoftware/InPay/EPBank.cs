@@ -39,7 +39,7 @@ namespace nsoftware.InPay {
         try {
           // Casts the stored int back to the enum. Values outside the defined members come back as
           // they are.
-          return (AccountClass) obj.GetClass();
+          return (AccountClass) obj.GetAccountClass();
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -47,7 +47,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetClass((int) value);
+          obj.SetAccountClass((int) value);
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -59,7 +59,7 @@ namespace nsoftware.InPay {
     public string AccountHolderName {
       get {
         try {
-          return obj.GetName();
+          return obj.GetAccountHolderName();
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -67,7 +67,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetName(value);
+          obj.SetAccountHolderName(value);
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -79,7 +79,7 @@ namespace nsoftware.InPay {
     public string AccountNumber {
       get {
         try {
-          return obj.GetCode();
+          return obj.GetAccountNumber();
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -87,7 +87,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetCode(value);
+          obj.SetAccountNumber(value);
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -101,7 +101,7 @@ namespace nsoftware.InPay {
         try {
           // This is the inner object's own GetType method, returning an int that is cast to
           // AccountTypes.
-          return (AccountTypes) obj.GetType();
+          return (AccountTypes) obj.GetAccountType();
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -109,7 +109,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetType((int) value);
+          obj.SetAccountType((int) value);
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -121,7 +121,7 @@ namespace nsoftware.InPay {
     public string Name {
       get {
         try {
-          return obj.GetReference();
+          return obj.GetBankName();
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -129,7 +129,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetReference(value);
+          obj.SetBankName(value);
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -141,7 +141,7 @@ namespace nsoftware.InPay {
     public string RoutingNumber {
       get {
         try {
-          return obj.GetLabel();
+          return obj.GetRoutingNumber();
         }
         catch (CodedException e) {
           throw new InPayException(e);
@@ -149,7 +149,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetLabel(value);
+          obj.SetRoutingNumber(value);
         }
         catch (CodedException e) {
           throw new InPayException(e);

@@ -225,7 +225,7 @@ namespace nsoftware.InPay {
 
         public object Clone() {
             // Duplicates the card data so the clone is independent of the original.
-            return new EPCard((CardData) obj.Duplicate());
+            return new EPCard((CardData) obj.Clone());
         }
         [EditorBrowsable(EditorBrowsableState.Never)] 
         public string[] GetDescriptiveProps() {

@@ -39,14 +39,14 @@ namespace nsoftware.InPay {
 		public string CommodityCode {
 			get {
 				try {
-					return obj.GetCompany();
+					return obj.GetCommodityCode();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetCompany(value);
+					obj.SetCommodityCode(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -56,14 +56,14 @@ namespace nsoftware.InPay {
 		public string Description {
 			get {
 				try {
-					return obj.GetStreet();
+					return obj.GetDescription();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetStreet(value);
+					obj.SetDescription(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -73,14 +73,14 @@ namespace nsoftware.InPay {
 		public string DiscountAmount {
 			get {
 				try {
-					return obj.GetStreet2();
+					return obj.GetDiscountAmount();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetStreet2(value);
+					obj.SetDiscountAmount(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -90,14 +90,14 @@ namespace nsoftware.InPay {
 		public string DiscountRate {
 			get {
 				try {
-					return obj.GetCity();
+					return obj.GetDiscountRate();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetCity(value);
+					obj.SetDiscountRate(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -107,14 +107,14 @@ namespace nsoftware.InPay {
 		public string Name {
 			get {
 				try {
-					return obj.GetState();
+					return obj.GetName();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetState(value);
+					obj.SetName(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -124,14 +124,14 @@ namespace nsoftware.InPay {
 		public string ProductCode {
 			get {
 				try {
-					return obj.GetZip();
+					return obj.GetProductCode();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetZip(value);
+					obj.SetProductCode(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -145,14 +145,14 @@ namespace nsoftware.InPay {
 		public int Quantity {
 			get {
 				try {
-					return obj.GetIndex();
+					return obj.GetQuantity();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetIndex(value);
+					obj.SetQuantity(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -162,14 +162,14 @@ namespace nsoftware.InPay {
 		public bool Taxable {
 			get {
 				try {
-					return obj.GetIsActive();
+					return obj.IsTaxable();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetIsActive(value);
+					obj.SetTaxable(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -179,14 +179,14 @@ namespace nsoftware.InPay {
 		public string TaxAmount {
 			get {
 				try {
-					return obj.GetCountry();
+					return obj.GetTaxAmount();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetCountry(value);
+					obj.SetTaxAmount(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -196,14 +196,14 @@ namespace nsoftware.InPay {
 		public string TaxRate {
 			get {
 				try {
-					return obj.GetPhone();
+					return obj.GetTaxRate();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetPhone(value);
+					obj.SetTaxRate(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -213,14 +213,14 @@ namespace nsoftware.InPay {
 		public string TaxType {
 			get {
 				try {
-					return obj.GetEmail();
+					return obj.GetTaxType();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetEmail(value);
+					obj.SetTaxType(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -230,14 +230,14 @@ namespace nsoftware.InPay {
 		public string Total {
 			get {
 				try {
-					return obj.GetFax();
+					return obj.GetTotal();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetFax(value);
+					obj.SetTotal(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -247,14 +247,14 @@ namespace nsoftware.InPay {
 		public string UnitCost {
 			get {
 				try {
-					return obj.GetWebsite();
+					return obj.GetUnitCost();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetWebsite(value);
+					obj.SetUnitCost(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -264,14 +264,14 @@ namespace nsoftware.InPay {
 		public string Units {
 			get {
 				try {
-					return obj.GetNotes();
+					return obj.GetUnits();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetNotes(value);
+					obj.SetUnits(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}

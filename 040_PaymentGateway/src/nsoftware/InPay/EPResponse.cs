@@ -47,7 +47,7 @@ namespace nsoftware.InPay {
             // through unchanged.
             get {
                 try {
-                    return obj.GetCardNumber();
+                    return obj.GetApprovalCode();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -65,7 +65,7 @@ namespace nsoftware.InPay {
             // property unless it reads true.
             get {
                 try {
-                    return obj.IsSwiped();
+                    return obj.IsApproved();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -81,7 +81,7 @@ namespace nsoftware.InPay {
         public string ApprovedAmount {
             get {
                 try {
-                    return obj.GetExpirationDate();
+                    return obj.GetApprovedAmount();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -97,7 +97,7 @@ namespace nsoftware.InPay {
         public string AVSResult {
             get {
                 try {
-                    return obj.GetCardholderName();
+                    return obj.GetAvsResult();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -113,7 +113,7 @@ namespace nsoftware.InPay {
         public string Code {
             get {
                 try {
-                    return obj.GetCardCode();
+                    return obj.GetCode();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -129,7 +129,7 @@ namespace nsoftware.InPay {
         public string CVVResult {
             get {
                 try {
-                    return obj.GetZipCode();
+                    return obj.GetCvvResult();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -161,7 +161,7 @@ namespace nsoftware.InPay {
         public string ErrorCode {
             get {
                 try {
-                    return obj.GetTrack2();
+                    return obj.GetErrorCode();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -177,7 +177,7 @@ namespace nsoftware.InPay {
         public string ErrorText {
             get {
                 try {
-                    return obj.GetPin();
+                    return obj.GetErrorText();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -193,7 +193,7 @@ namespace nsoftware.InPay {
         public string InvoiceNumber {
             get {
                 try {
-                    return obj.GetCvv();
+                    return obj.GetInvoiceNumber();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -209,7 +209,7 @@ namespace nsoftware.InPay {
         public string ProcessorCode {
             get {
                 try {
-                    return obj.GetBank();
+                    return obj.GetProcessorCode();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -225,7 +225,7 @@ namespace nsoftware.InPay {
         public string Text {
             get {
                 try {
-                    return obj.GetRoutingNumber();
+                    return obj.GetText();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }
@@ -241,7 +241,7 @@ namespace nsoftware.InPay {
         public string TransactionId {
             get {
                 try {
-                    return obj.GetAccountNumber();
+                    return obj.GetTransactionId();
                 } catch(CodedException e) {
                     throw new InPayException(e);
                 }

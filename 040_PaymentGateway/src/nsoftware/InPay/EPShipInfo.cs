@@ -61,6 +61,23 @@ namespace nsoftware.InPay {
 		public string Address2 {
 			get {
 				try {
+					return obj.GetAddress2();
+				} catch (CodedException smExc) {
+					throw new InPayException(smExc);
+				}
+			}
+			set {
+				try {
+					obj.SetAddress2(value);
+				} catch (CodedException smExc) {
+					throw new InPayException(smExc);
+				}
+			}
+		}
+		[DefaultValue("")]
+		public string City {
+			get {
+				try {
 					return obj.GetCity();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
@@ -75,34 +92,17 @@ namespace nsoftware.InPay {
 			}
 		}
 		[DefaultValue("")]
-		public string City {
-			get {
-				try {
-					return obj.GetState();
-				} catch (CodedException smExc) {
-					throw new InPayException(smExc);
-				}
-			}
-			set {
-				try {
-					obj.SetState(value);
-				} catch (CodedException smExc) {
-					throw new InPayException(smExc);
-				}
-			}
-		}
-		[DefaultValue("")]
 		public string Country {
 			get {
 				try {
-					return obj.GetPhone();
+					return obj.GetCountry();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetPhone(value);
+					obj.SetCountry(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -163,14 +163,14 @@ namespace nsoftware.InPay {
 		public string Phone {
 			get {
 				try {
-					return obj.GetNotes();
+					return obj.GetPhone();
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
 			}
 			set {
 				try {
-					obj.SetNotes(value);
+					obj.SetPhone(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}
@@ -178,6 +178,23 @@ namespace nsoftware.InPay {
 		}
 		[DefaultValue("")]
 		public string State {
+			get {
+				try {
+					return obj.GetState();
+				} catch (CodedException smExc) {
+					throw new InPayException(smExc);
+				}
+			}
+			set {
+				try {
+					obj.SetState(value);
+				} catch (CodedException smExc) {
+					throw new InPayException(smExc);
+				}
+			}
+		}
+		[DefaultValue("")]
+		public string Zip {
 			get {
 				try {
 					return obj.GetZip();
@@ -188,23 +205,6 @@ namespace nsoftware.InPay {
 			set {
 				try {
 					obj.SetZip(value);
-				} catch (CodedException smExc) {
-					throw new InPayException(smExc);
-				}
-			}
-		}
-		[DefaultValue("")]
-		public string Zip {
-			get {
-				try {
-					return obj.GetCountry();
-				} catch (CodedException smExc) {
-					throw new InPayException(smExc);
-				}
-			}
-			set {
-				try {
-					obj.SetCountry(value);
 				} catch (CodedException smExc) {
 					throw new InPayException(smExc);
 				}

@@ -27,9 +27,9 @@ namespace nsoftware.InPay
     public delegate void OnSSLStatusHandler(object sender, EcheckSSLStatusEventArgs e);
     static string aspxRenderTemplate = "<div style='display:inline-block;padding:4px;font:messagebox;color:buttontext;background-color:buttonface;border:solid 1px;border-color:buttonhighlight buttonshadow buttonshadow buttonhighlight;white-space:nowrap;'><b>{0}</b> - {1}<br/>{2}</div>";
     System.ComponentModel.License lob;
-    private OnErrorHandler bao;
-    private OnSSLServerAuthenticationHandler bap;
-    private OnSSLStatusHandler baq;
+    private OnErrorHandler errorHandler;
+    private OnSSLServerAuthenticationHandler sslServerAuthenticationHandler;
+    private OnSSLStatusHandler sslStatusHandler;
     
         static object  GetHttpContextBase() 
         {
@@ -75,24 +75,24 @@ namespace nsoftware.InPay
         obj = new IbizPaymentGateway(this, syncObj);
         // Every setting is reset to empty or zero first, so the getters never start from undefined
         // state. A CodedException here is swallowed and construction continues.
-        obj.SetSecretKey("");
+        obj.SetCheckNumber("");
         obj.SetCompanyName("");
         obj.SetGatewayNumber(0);
-        ((PaymentMessage)obj).SetMerchantId("");
-        obj.SetCurrencyCode("");
-        obj.SetEmail("");
+        obj.SetMerchantId("");
+        obj.SetInvoiceNumber("");
+        obj.SetLicenseDOB("");
         obj.SetDriverLicenseNumber("");
         obj.SetDriverLicenseState("");
-        ((PaymentMessage)obj).SetSecretKey("");
-        obj.SetTerminalCode("");
+        obj.SetMerchantLogin("");
+        obj.SetMerchantPassword("");
         obj.SetPaymentType(0);
         obj.SetTaxId("");
         obj.SetTestMode(false);
         // 30 matches the DefaultValue(30) declared on Timeout, so the designer treats a fresh
         // instance as unchanged.
-        obj.jS(30);
+        obj.SetTimeoutSeconds(30);
         obj.SetTransactionAmount("");
-        obj.SetMerchantId("");
+        obj.SetTransactionDescription("");
         obj.SetTransactionId("");
       } catch (CodedException e) {}
 
@@ -227,11 +227,11 @@ namespace nsoftware.InPay
       // updates to the delegate field.
       [MethodImpl(MethodImplOptions.Synchronized)]
       add {
-        bao += value;
+        errorHandler += value;
       }
       [MethodImpl(MethodImplOptions.Synchronized)]
       remove {
-        bao -= value;
+        errorHandler -= value;
       }
     }
 
@@ -242,11 +242,11 @@ namespace nsoftware.InPay
     public event OnSSLServerAuthenticationHandler OnSSLServerAuthentication {
       [MethodImpl(MethodImplOptions.Synchronized)]
       add {
-        bap += value;
+        sslServerAuthenticationHandler += value;
       }
       [MethodImpl(MethodImplOptions.Synchronized)]
       remove {
-        bap -= value;
+        sslServerAuthenticationHandler -= value;
       }
     }
 
@@ -257,11 +257,11 @@ namespace nsoftware.InPay
     public event OnSSLStatusHandler OnSSLStatus {
       [MethodImpl(MethodImplOptions.Synchronized)]
       add {
-        baq += value;
+        sslStatusHandler += value;
       }
       [MethodImpl(MethodImplOptions.Synchronized)]
       remove {
-        baq -= value;
+        sslStatusHandler -= value;
       }
     }
 
@@ -273,10 +273,10 @@ namespace nsoftware.InPay
     [Description("Gets or sets an object that can be used to synchronize access to this component.")]
     public object SyncRoot {
       get {
-        return ((ChannelState)obj).l();
+        return ((ChannelState)obj).GetSyncRoot();
       }
       set {
-        ((ChannelBase)obj).N(value);
+        ((ChannelBase)obj).SetSyncRoot(value);
       }
     }
 
@@ -284,30 +284,30 @@ namespace nsoftware.InPay
     public void FireError(int errorCode, string description)
     {
       // With no subscriber, no event args are built and nothing is reported.
-      if (bao == null) return;
+      if (errorHandler == null) return;
       EcheckErrorEventArgs e = new EcheckErrorEventArgs();
-      e.Charset = obj.g();
+      e.Charset = obj.GetCharset();
       e._ErrorCode = errorCode;
       e._Description = description;
       try 
       {
-        bao(this, e);
+        errorHandler(this, e);
       } 
       catch(Exception ex) 
       {
         // A handler exception is wrapped with code -1 and handed to obj.w instead of raising
         // OnError again. The failing handler is OnError itself, so raising it again could recurse.
         CodedException se = new CodedException(ex, -1, "External application error: " + ex.Message);
-        obj.w(se);
+        obj.ReportError(se);
       }
     }
 
     [EditorBrowsable(EditorBrowsableState.Never)]
     public void FireSSLServerAuthentication(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept)
     {
-      if (bap == null) return;
+      if (sslServerAuthenticationHandler == null) return;
       EcheckSSLServerAuthenticationEventArgs e = new EcheckSSLServerAuthenticationEventArgs();
-      e.Charset = obj.g();
+      e.Charset = obj.GetCharset();
       e._CertEncodedB = certEncoded;
       e._CertSubject = certSubject;
       e._CertIssuer = certIssuer;
@@ -318,7 +318,7 @@ namespace nsoftware.InPay
 
       try 
       {
-        bap(this, e);
+        sslServerAuthenticationHandler(this, e);
       } 
       catch(Exception ex) 
       {
@@ -326,14 +326,14 @@ namespace nsoftware.InPay
         // A failing SSL handler is first reported through OnError, then passed on through obj.w.
         // If the OnError handler itself throws here, that exception leaves this method before
         // obj.w is reached.
-        if (bao != null)
+        if (errorHandler != null)
         {
           EcheckErrorEventArgs errorEvent = new EcheckErrorEventArgs();
           errorEvent._ErrorCode = se.ErrorCode();
           errorEvent._Description = se.GetDescription();
-          bao(this, errorEvent);
+          errorHandler(this, errorEvent);
         }
-        obj.w(se);
+        obj.ReportError(se);
       }
       // The handler's choice is copied back into the caller's array even when the handler threw,
       // so the caller gets whatever Accept held at that moment. That is the value as the handler
@@ -344,26 +344,26 @@ namespace nsoftware.InPay
     [EditorBrowsable(EditorBrowsableState.Never)]
     public void FireSSLStatus(string message)
     {
-      if (baq == null) return;
+      if (sslStatusHandler == null) return;
       EcheckSSLStatusEventArgs e = new EcheckSSLStatusEventArgs();
-      e.Charset = obj.g();
+      e.Charset = obj.GetCharset();
       e._Message = message;
 
       try 
       {
-        baq(this, e);
+        sslStatusHandler(this, e);
       } 
       catch(Exception ex) 
       {
         CodedException se = new CodedException(ex, -1, "External application error: " + ex.Message);
-        if (bao != null)
+        if (errorHandler != null)
         {
           EcheckErrorEventArgs errorEvent = new EcheckErrorEventArgs();
           errorEvent._ErrorCode = se.ErrorCode();
           errorEvent._Description = se.GetDescription();
-          bao(this, errorEvent);
+          errorHandler(this, errorEvent);
         }
-        obj.w(se);
+        obj.ReportError(se);
       }
     }
 
@@ -447,7 +447,7 @@ namespace nsoftware.InPay
       get {
         try
         {
-          ProxySettings retVal = obj.nY();
+          ProxySettings retVal = obj.GetProxy();
           return retVal != null ? new Proxy(retVal) : null;
         } catch (CodedException e) {
           throw new InPayEcheckException(e);
@@ -456,7 +456,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.xY(value != null ? value.Unwrap() : null);
+          obj.SetProxy(value != null ? value.Unwrap() : null);
         } catch (CodedException e) {
           throw new InPayEcheckException(e);
         }
@@ -504,7 +504,7 @@ namespace nsoftware.InPay
         try
         {
           // The list is a fresh view over obj's parameter collection on every read.
-          return new EPSpecialFieldList(obj.GetParameters(), false);
+          return new EPSpecialFieldList(obj.GetSpecialFields(), false);
         } catch (CodedException e) {
           throw new InPayException((CodedException)e);
         }
@@ -523,7 +523,7 @@ namespace nsoftware.InPay
       get {
         try
         {
-          Certificate2 retVal = obj.JM();
+          Certificate2 retVal = obj.GetSslAcceptServerCertificate();
           return retVal != null ? new Certificate(retVal) : null;
         } catch (CodedException e) {
           throw new InPayEcheckException(e);
@@ -532,7 +532,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.Lj(value != null ? value.Unwrap() : null);
+          obj.SetSslAcceptServerCertificate(value != null ? value.Unwrap() : null);
         } catch (CodedException e) {
           throw new InPayEcheckException(e);
         }
@@ -555,7 +555,7 @@ namespace nsoftware.InPay
       get {
         try
         {
-          Certificate2 retVal = obj.jC();
+          Certificate2 retVal = obj.GetSslCertificate();
           return retVal != null ? new Certificate(retVal) : null;
         } catch (CodedException e) {
           throw new InPayEcheckException(e);
@@ -564,7 +564,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.ja(value != null ? value.Unwrap() : null);
+          obj.SetSslCertificate(value != null ? value.Unwrap() : null);
         } catch (CodedException e) {
           throw new InPayEcheckException(e);
         }
@@ -587,7 +587,7 @@ namespace nsoftware.InPay
       get {
         try
         {
-          Certificate2 retVal = obj.Jx();
+          Certificate2 retVal = obj.GetSslServerCertificate();
           return retVal != null ? new Certificate(retVal) : null;
         } catch (CodedException e) {
           throw new InPayEcheckException(e);
@@ -619,7 +619,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.SetSecretKey(value);
+          obj.SetCheckNumber(value);
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -697,7 +697,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          ((PaymentMessage)obj).SetMerchantId(value);
+          obj.SetMerchantId(value);
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -723,7 +723,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.SetCurrencyCode(value);
+          obj.SetInvoiceNumber(value);
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -741,7 +741,7 @@ namespace nsoftware.InPay
       get {
         try
         {
-          return obj.Email();
+          return obj.LicenseDOB();
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -749,7 +749,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.SetEmail(value);
+          obj.SetLicenseDOB(value);
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -819,7 +819,7 @@ namespace nsoftware.InPay
       get {
         try
         {
-          return obj.GetSecretKey();
+          return obj.GetMerchantLogin();
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -827,7 +827,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          ((PaymentMessage)obj).SetSecretKey(value);
+          obj.SetMerchantLogin(value);
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -845,7 +845,7 @@ namespace nsoftware.InPay
       get {
         try
         {
-          return obj.GetTerminalCode();
+          return obj.GetMerchantPassword();
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -853,7 +853,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.SetTerminalCode(value);
+          obj.SetMerchantPassword(value);
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -949,7 +949,7 @@ namespace nsoftware.InPay
       get {
         try
         {
-          return ((ITimeoutProvider)obj).W();
+          return ((ITimeoutProvider)obj).GetTimeout();
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -957,7 +957,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.jS(value);
+          obj.SetTimeoutSeconds(value);
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -1009,7 +1009,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.SetMerchantId(value);
+          obj.SetTransactionDescription(value);
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -1056,7 +1056,7 @@ namespace nsoftware.InPay
       }
       try
       {
-        obj.SetParameter(name, val);
+        obj.AddSpecialField(name, val);
       } catch (CodedException e) {
         throw new InPayEcheckException((CodedException)e);
       }
@@ -1172,7 +1172,7 @@ namespace nsoftware.InPay
       }
       try
       {
-        obj.ProcessDefault();
+        obj.ResetSpecialFields();
       } catch (CodedException e) {
         throw new InPayEcheckException((CodedException)e);
       }

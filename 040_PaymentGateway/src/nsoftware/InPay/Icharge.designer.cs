@@ -86,7 +86,7 @@ namespace nsoftware.InPay {
     public Proxy Proxy {
       get {
         try {
-          PaymentGateway.ProxySettings val = this.obj.nY();
+          PaymentGateway.ProxySettings val = this.obj.GetProxy();
           return val == null ? null : new Proxy(val);
         }
         catch (PaymentGateway.CodedException e) {
@@ -95,7 +95,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          this.obj.xY(value == null ? null : value.Unwrap());
+          this.obj.SetProxy(value == null ? null : value.Unwrap());
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -139,7 +139,7 @@ namespace nsoftware.InPay {
     public EPShipInfo ShippingInfo {
       get {
         try {
-          PaymentGateway.ShipToAddress val = this.obj.GetConfig();
+          PaymentGateway.ShipToAddress val = this.obj.GetShippingInfo();
           return val == null ? null : new EPShipInfo(val);
         }
         catch (PaymentGateway.CodedException e) {
@@ -148,7 +148,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          this.obj.SetConfig(value == null ? null : value.Unwrap());
+          this.obj.SetShippingInfo(value == null ? null : value.Unwrap());
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -169,7 +169,7 @@ namespace nsoftware.InPay {
     public EPSpecialFieldList SpecialFields {
       get {
         try {
-          return new EPSpecialFieldList(this.obj.GetParameters(), false);
+          return new EPSpecialFieldList(this.obj.GetSpecialFields(), false);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayException(e);
@@ -185,7 +185,7 @@ namespace nsoftware.InPay {
     public Certificate SSLAcceptServerCert {
       get {
         try {
-          PaymentGateway.Certificate2 val = ((PaymentGateway.ChannelBase)this.obj).JM();
+          PaymentGateway.Certificate2 val = ((PaymentGateway.ChannelBase)this.obj).GetSslAcceptServerCertificate();
           return val == null ? null : new Certificate(val);
         }
         catch (PaymentGateway.CodedException e) {
@@ -194,7 +194,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          this.obj.Lj(value == null ? null : value.Unwrap());
+          this.obj.SetSslAcceptServerCertificate(value == null ? null : value.Unwrap());
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -216,7 +216,7 @@ namespace nsoftware.InPay {
     public Certificate SSLCert {
       get {
         try {
-          PaymentGateway.Certificate2 val = this.obj.jC();
+          PaymentGateway.Certificate2 val = this.obj.GetSslCertificate();
           return val == null ? null : new Certificate(val);
         }
         catch (PaymentGateway.CodedException e) {
@@ -225,7 +225,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          this.obj.ja(value == null ? null : value.Unwrap());
+          this.obj.SetSslCertificate(value == null ? null : value.Unwrap());
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -247,7 +247,7 @@ namespace nsoftware.InPay {
     public Certificate SSLServerCert {
       get {
         try {
-          PaymentGateway.Certificate2 val = ((PaymentGateway.ChannelBase)this.obj).Jx();
+          PaymentGateway.Certificate2 val = ((PaymentGateway.ChannelBase)this.obj).GetSslServerCertificate();
           return val == null ? null : new Certificate(val);
         }
         catch (PaymentGateway.CodedException e) {
@@ -270,7 +270,7 @@ namespace nsoftware.InPay {
     public string AuthCode {
       get {
         try {
-          return obj.GetOrderStatus();
+          return obj.GetAuthCode();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -278,7 +278,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetOrderStatus(value);
+          obj.SetAuthCode(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -344,7 +344,7 @@ namespace nsoftware.InPay {
     public string InvoiceNumber {
       get {
         try {
-          return obj.GetItemFields();
+          return obj.GetInvoiceNumber();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -352,7 +352,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetItemFields(value);
+          obj.SetInvoiceNumber(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -369,7 +369,7 @@ namespace nsoftware.InPay {
     public string Level2Aggregate {
       get {
         try {
-          return obj.GetLevel2Data();
+          return obj.GetLevel2Aggregate();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -377,7 +377,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetLevel2Data(value);
+          obj.SetLevel2Aggregate(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -395,7 +395,7 @@ namespace nsoftware.InPay {
     public string Level3Aggregate {
       get {
         try {
-          return obj.GetItemsBuffer();
+          return obj.GetLevel3Aggregate();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -403,7 +403,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetItemsBuffer(value);
+          obj.SetLevel3Aggregate(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -420,7 +420,7 @@ namespace nsoftware.InPay {
     public string MerchantLogin {
       get {
         try {
-          return obj.GetSecretKey();
+          return obj.GetMerchantLogin();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -428,7 +428,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetSecretKey(value);
+          obj.SetMerchantLogin(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -446,7 +446,7 @@ namespace nsoftware.InPay {
     public string MerchantPassword {
       get {
         try {
-          return ((PaymentGateway.PaymentMessage)obj).GetTerminalCode();
+          return ((PaymentGateway.PaymentMessage)obj).GetMerchantPassword();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -454,7 +454,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          ((PaymentGateway.PaymentMessage)obj).SetTerminalCode(value);
+          ((PaymentGateway.PaymentMessage)obj).SetMerchantPassword(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -472,7 +472,7 @@ namespace nsoftware.InPay {
     public bool TestMode {
       get {
         try {
-          return obj.Teardown();
+          return obj.GetTestMode();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -497,7 +497,7 @@ namespace nsoftware.InPay {
     public int Timeout {
       get {
         try {
-          return ((PaymentGateway.ITimeoutProvider)obj).W();
+          return ((PaymentGateway.ITimeoutProvider)obj).GetTimeout();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -505,7 +505,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.jS(value);
+          obj.SetTimeoutSeconds(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -530,7 +530,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetCurrencyCode(value);
+          obj.SetTransactionAmount(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -548,7 +548,7 @@ namespace nsoftware.InPay {
     public string TransactionDesc {
       get {
         try {
-          return obj.GetResponseLog();
+          return obj.GetTransactionDesc();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -556,7 +556,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetResponseLog(value);
+          obj.SetTransactionDesc(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -573,7 +573,7 @@ namespace nsoftware.InPay {
     public string TransactionId {
       get {
         try {
-          return obj.GetTransactionBuffer();
+          return obj.GetTransactionId();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -581,7 +581,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          obj.SetCurrencyExponent(value);
+          obj.SetTransactionId(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -601,7 +601,7 @@ namespace nsoftware.InPay {
         rtk_pass = true;
       }
       try {
-        obj.SetParameter(name, val);
+        obj.AddSpecialField(name, val);
       }
       catch (PaymentGateway.CodedException e) {
         throw new InPayIchargeException(e);
@@ -738,7 +738,7 @@ namespace nsoftware.InPay {
         rtk_pass = true;
       }
       try {
-        obj.i();
+        obj.Interrupt();
       }
       catch (PaymentGateway.CodedException e) {
         throw new InPayIchargeException(e);
@@ -879,19 +879,19 @@ namespace nsoftware.InPay {
       try {
         syncObj = new object();
         this.obj = new PaymentGateway.BrowserBridge(this,syncObj);
-      obj.SetOrderStatus("");
+      obj.SetAuthCode("");
       obj.SetGatewayNumber(0);
       ((PaymentGateway.PaymentMessage)obj).SetMerchantId("");
-      obj.SetItemFields("");
-      obj.SetLevel2Data("");
-      obj.SetItemsBuffer("");
-      obj.SetSecretKey("");
-      ((PaymentGateway.PaymentMessage)obj).SetTerminalCode("");
+      obj.SetInvoiceNumber("");
+      obj.SetLevel2Aggregate("");
+      obj.SetLevel3Aggregate("");
+      obj.SetMerchantLogin("");
+      ((PaymentGateway.PaymentMessage)obj).SetMerchantPassword("");
       obj.SetTestMode(false);
-      obj.jS(30);
-      obj.SetCurrencyCode("");
-      obj.SetResponseLog("");
-      obj.SetCurrencyExponent("");
+      obj.SetTimeoutSeconds(30);
+      obj.SetTransactionAmount("");
+      obj.SetTransactionDesc("");
+      obj.SetTransactionId("");
       }
       catch (PaymentGateway.CodedException e) {} // designer in VS.NET will swallow these.
       if (PaymentGateway.ChannelState.E()) {
@@ -989,7 +989,7 @@ namespace nsoftware.InPay {
     public void FireError(int errorCode, string description) {
       if (this.OnError != null) {
         IchargeErrorEventArgs e = new IchargeErrorEventArgs();
-        e.Charset = obj.g();
+        e.Charset = obj.GetCharset();
         e._ErrorCode = errorCode;
         e._Description = description;
         try {
@@ -997,7 +997,7 @@ namespace nsoftware.InPay {
         }
         catch (Exception ex) {
           PaymentGateway.CodedException se = new PaymentGateway.CodedException(ex, -1, "External application error: "+ex.Message);
-          obj.w(se);
+          obj.ReportError(se);
         }
       }
     }
@@ -1011,7 +1011,7 @@ namespace nsoftware.InPay {
     public void FireSSLServerAuthentication(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept) {
       if (this.OnSSLServerAuthentication != null) {
         IchargeSSLServerAuthenticationEventArgs e = new IchargeSSLServerAuthenticationEventArgs();
-        e.Charset = obj.g();
+        e.Charset = obj.GetCharset();
         e._CertEncodedB = certEncoded;
         e._CertSubject = certSubject;
         e._CertIssuer = certIssuer;
@@ -1028,7 +1028,7 @@ namespace nsoftware.InPay {
             ev._Description = se.GetDescription();
             this.OnError(this,ev);
           }
-          obj.w(se);
+          obj.ReportError(se);
         }
         accept[0] = e._Accept;
       }
@@ -1043,7 +1043,7 @@ namespace nsoftware.InPay {
     public void FireSSLStatus(string message) {
       if (this.OnSSLStatus != null) {
         IchargeSSLStatusEventArgs e = new IchargeSSLStatusEventArgs();
-        e.Charset = obj.g();
+        e.Charset = obj.GetCharset();
         e._Message = message;
         try {
           OnSSLStatus(this,e);
@@ -1056,7 +1056,7 @@ namespace nsoftware.InPay {
             ev._Description = se.GetDescription();
             this.OnError(this,ev);
           }
-          obj.w(se);
+          obj.ReportError(se);
         }
       }
     }
@@ -1065,8 +1065,8 @@ namespace nsoftware.InPay {
     [Browsable(false), Description("Gets or sets an object that can be used to synchronize access to this component.")]
     [DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
     public object SyncRoot {
-      get { return ((PaymentGateway.ChannelState)this.obj).l(); }
-      set { ((PaymentGateway.ChannelBase)this.obj).N(value); }
+      get { return ((PaymentGateway.ChannelState)this.obj).GetSyncRoot(); }
+      set { ((PaymentGateway.ChannelBase)this.obj).SetSyncRoot(value); }
     }
   }
 

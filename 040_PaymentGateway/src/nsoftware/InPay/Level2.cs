@@ -341,7 +341,7 @@ public class Level2 : Control, PaymentGateway.IFaultSink {
 		// Each read returns a new wrapper over the current field store rather than a cached list.
 		get {
 			try {
-				return new EPSpecialFieldList(obj.GetFields(), false);
+				return new EPSpecialFieldList(obj.GetSpecialFields(), false);
 			} catch (PaymentGateway.CodedException ex) {
 				throw new InPayException(ex);
 			}

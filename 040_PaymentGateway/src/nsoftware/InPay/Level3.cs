@@ -327,7 +327,7 @@ public class Level3 : Control, PaymentGateway.IFaultListener {
 			try {
 				// Special fields are read from the line-item store of the data object, the same
 				// store AddSpecialField writes to.
-				return new EPSpecialFieldList(obj.GetLineItemStore(), false);
+				return new EPSpecialFieldList(obj.GetSpecialFields(), false);
 			} catch (PaymentGateway.CodedException ex) {
 				throw new InPayException(ex);
 			}

@@ -206,17 +206,17 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       try {
         this.syncObj = new object();
         this.obj = new GatewayClient(this, this.syncObj);
-        this.obj.eCheckPaymentType(0);
+        this.obj.SetECheckPaymentType(0);
         this.obj.SetGatewayNumber(0);
-        ((PaymentMessage) this.obj).SetMerchantId("");
-        this.obj.SetTerminalCode("");
-        this.obj.SetSecretKey("");
-        ((PaymentMessage) this.obj).SetTerminalCode("");
-        this.obj.transactionKey("");
-        this.obj.SetCurrencyCode("");
-        this.obj.testMode(false);
-        this.obj.jS(30);
-        this.obj.apiToken2("");
+        this.obj.SetMerchantId("");
+        this.obj.SetInvoiceNumber("");
+        this.obj.SetMerchantLogin("");
+        this.obj.SetMerchantPassword("");
+        this.obj.SetSubscriptionDesc("");
+        this.obj.SetSubscriptionName("");
+        this.obj.SetTestMode(false);
+        this.obj.SetTimeoutSeconds(30);
+        this.obj.SetTransactionId("");
       } catch (CodedException e) {}
       // Licensing is checked in one of three ways: skipped when ChannelState.E() reports true,
       // checked against an explicit runtime key when one is passed in, or validated through
@@ -356,7 +356,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public Certificate SSLCert {
       get {
         try {
-          Certificate2 val = obj.jC();
+          Certificate2 val = obj.GetSslCertificate();
           return val != null ? new Certificate(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -364,7 +364,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       }
       set {
         try{
-          obj.ja(value != null ? value.Unwrap() : null);
+          obj.SetSslCertificate(value != null ? value.Unwrap() : null);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -393,7 +393,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public Certificate SSLServerCert {
       get {
         try {
-          Certificate2 val = obj.Jx();
+          Certificate2 val = obj.GetSslServerCertificate();
           return val != null ? new Certificate(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -422,7 +422,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public Certificate SSLAcceptServerCert {
       get {
         try {
-          Certificate2 val = ((ChannelBase) obj).JM();
+          Certificate2 val = ((ChannelBase) obj).GetSslAcceptServerCertificate();
           return val != null ? new Certificate(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -430,7 +430,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       }
       set {
         try{
-          obj.Lj(value != null ? value.Unwrap() : null);
+          obj.SetSslAcceptServerCertificate(value != null ? value.Unwrap() : null);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -452,10 +452,10 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     ]
     public object SyncRoot {
       get {
-        return ((ChannelState) this.obj).l();
+        return ((ChannelState) this.obj).GetSyncRoot();
       }
       set {
-        ((ChannelBase) this.obj).N(value);
+        ((ChannelBase) this.obj).SetSyncRoot(value);
       }
     }
 
@@ -463,13 +463,13 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public void FireError(int errorCode, string description) {
       if (errorHandler != null) {
         RecurringbillingErrorEventArgs e = new RecurringbillingErrorEventArgs();
-        e._Charset = this.obj.g();
+        e._Charset = this.obj.GetCharset();
         e._ErrorCode = errorCode;
         e._Description = description;
         try { errorHandler(this, e); }
         catch (Exception ex) {
           CodedException rex = new CodedException(ex, -1, "External application error: " + ex.Message);
-          this.obj.w(rex);
+          this.obj.ReportError(rex);
         }
 
       }
@@ -479,7 +479,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public void FireSSLServerAuthentication(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept) {
       if (sslServerAuthenticationHandler != null) {
         RecurringbillingSSLServerAuthenticationEventArgs e = new RecurringbillingSSLServerAuthenticationEventArgs();
-        e._Charset = this.obj.g();
+        e._Charset = this.obj.GetCharset();
         e._CertEncodedB = certEncoded;
         e._CertSubject = certSubject;
         e._CertIssuer = certIssuer;
@@ -497,7 +497,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
             err._Description = rex.GetDescription();
             errorHandler(this, err);
           }
-          this.obj.w(rex);
+          this.obj.ReportError(rex);
         }
 
         // Copied back even after a handler exception, so any Accept change made before the throw
@@ -510,7 +510,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public void FireSSLStatus(string message) {
       if (sslStatusHandler != null) {
         RecurringbillingSSLStatusEventArgs e = new RecurringbillingSSLStatusEventArgs();
-        e._Charset = this.obj.g();
+        e._Charset = this.obj.GetCharset();
         e._Message = message;
         try { sslStatusHandler(this, e); }
         catch (Exception ex) {
@@ -521,7 +521,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
             err._Description = rex.GetDescription();
             errorHandler(this, err);
           }
-          this.obj.w(rex);
+          this.obj.ReportError(rex);
         }
 
       }
@@ -543,7 +543,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       // wrappers over the same data.
       get {
         try {
-          CardCore val = obj.gatewayConfig();
+          CardCore val = obj.GetCard();
           return val != null ? new CCCard(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -552,7 +552,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       set {
         try {
           // Passing null stores null in the engine, and ShouldSerializeCard then reports false.
-          obj.gatewayConfig(value != null ? value.Unwrap() : null);
+          obj.SetCard(value != null ? value.Unwrap() : null);
         }catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -575,7 +575,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public EPCustomer Customer {
       get {
         try {
-          CustomerAggregate val = obj.cardData();
+          CustomerAggregate val = obj.GetCustomer();
           return val != null ? new EPCustomer(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -583,7 +583,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       }
       set {
         try {
-          obj.cardData(value != null ? value.Unwrap() : null);
+          obj.SetCustomer(value != null ? value.Unwrap() : null);
         }catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -606,7 +606,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public EPBank ECheckBank {
       get {
         try {
-          AccountInfo val = obj.requestOptions();
+          AccountInfo val = obj.GetBankAccount();
           return val != null ? new EPBank(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -614,7 +614,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       }
       set {
         try {
-          obj.requestOptions(value != null ? value.Unwrap() : null);
+          obj.SetBankAccount(value != null ? value.Unwrap() : null);
         }catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -637,7 +637,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public EPPaymentSchedule PaymentSchedule {
       get {
         try {
-          RequestOptions val = obj.shippingInfo();
+          RequestOptions val = obj.GetPaymentSchedule();
           return val != null ? new EPPaymentSchedule(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -645,7 +645,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       }
       set {
         try {
-          obj.shippingInfo(value != null ? value.Unwrap() : null);
+          obj.SetPaymentSchedule(value != null ? value.Unwrap() : null);
         }catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -668,7 +668,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public Proxy Proxy {
       get {
         try {
-          ProxySettings val = obj.nY();
+          ProxySettings val = obj.GetProxy();
           return val != null ? new Proxy(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -676,7 +676,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       }
       set {
         try{
-          obj.xY(value != null ? value.Unwrap() : null);
+          obj.SetProxy(value != null ? value.Unwrap() : null);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -700,7 +700,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public EPRecurringResponse Response {
       get {
         try {
-          ItemDetails val = obj.profileSettings();
+          ItemDetails val = obj.GetResponse();
           return val != null ? new EPRecurringResponse(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -727,7 +727,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public EPShipInfo ShippingInfo {
       get {
         try {
-          ShipToAddress val = obj.reportSettings();
+          ShipToAddress val = obj.GetShippingInfo();
           return val != null ? new EPShipInfo(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -735,7 +735,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       }
       set {
         try {
-          obj.reportSettings(value != null ? value.Unwrap() : null);
+          obj.SetShippingInfo(value != null ? value.Unwrap() : null);
         }catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -759,7 +759,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public EPSubscriptionDetails SubscriptionDetails {
       get {
         try {
-          OrderContext val = obj.customerInfo();
+          OrderContext val = obj.GetSubscriptionDetails();
           return val != null ? new EPSubscriptionDetails(val) : null;
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
@@ -788,14 +788,14 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
         try {
           // The engine's integer is cast without a range check, so a value outside 0 to 2 appears
           // as an unnamed enum value.
-          return (RecurringbillingECheckPaymentTypes) obj.eCheckPaymentType();
+          return (RecurringbillingECheckPaymentTypes) obj.GetECheckPaymentType();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          obj.eCheckPaymentType((int) value);
+          obj.SetECheckPaymentType((int) value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -849,7 +849,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       }
       set {
         try{
-          ((PaymentMessage) obj).SetMerchantId(value);
+          obj.SetMerchantId(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -868,14 +868,14 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public string InvoiceNumber {
       get {
         try {
-          return obj.password();
+          return obj.GetInvoiceNumber();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          obj.SetTerminalCode(value);
+          obj.SetInvoiceNumber(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -894,14 +894,14 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public string MerchantLogin {
       get {
         try {
-          return obj.GetSecretKey();
+          return obj.GetMerchantLogin();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          obj.SetSecretKey(value);
+          obj.SetMerchantLogin(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -920,14 +920,14 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public string MerchantPassword {
       get {
         try {
-          return obj.GetTerminalCode();
+          return obj.GetMerchantPassword();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          ((PaymentMessage) obj).SetTerminalCode(value);
+          obj.SetMerchantPassword(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -946,14 +946,14 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public string SubscriptionDesc {
       get {
         try {
-          return obj.transactionKey();
+          return obj.GetSubscriptionDesc();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          obj.transactionKey(value);
+          obj.SetSubscriptionDesc(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -972,14 +972,14 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public string SubscriptionName {
       get {
         try {
-          return obj.signature();
+          return obj.GetSubscriptionName();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          obj.SetCurrencyCode(value);
+          obj.SetSubscriptionName(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -998,14 +998,14 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public bool TestMode {
       get {
         try {
-          return obj.testMode();
+          return obj.GetTestMode();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          obj.testMode(value);
+          obj.SetTestMode(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -1024,16 +1024,16 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public int Timeout {
       get {
         try {
-          // Reads through ITimeoutProvider but writes through jS; the constructor sets 30,
+          // Reads through ITimeoutProvider but writes through SetTimeoutSeconds; the constructor sets 30,
           // matching DefaultValue(30).
-          return ((ITimeoutProvider) obj).W();
+          return ((ITimeoutProvider) obj).GetTimeout();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          obj.jS(value);
+          obj.SetTimeoutSeconds(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -1052,14 +1052,14 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public string TransactionId {
       get {
         try {
-          return obj.apiToken2();
+          return obj.GetTransactionId();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          obj.apiToken2(value);
+          obj.SetTransactionId(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -1083,7 +1083,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
           // A new list wrapper is built on every read over the engine's parameter collection;
           // errors here raise InPayException, not InPayRecurringbillingException like the rest of
           // the class.
-          return new EPSpecialFieldList(obj.GetParameters(), false);
+          return new EPSpecialFieldList(obj.GetSpecialFields(), false);
         } catch (CodedException ex) {
           throw new InPayException(ex);
         }
@@ -1103,7 +1103,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     }
 
       try {
-        obj.SetParameter(name, val);
+        obj.AddSpecialField(name, val);
       } catch (CodedException ex) {
         throw new InPayRecurringbillingException(ex);
       }
@@ -1120,7 +1120,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     }
 
       try {
-        obj.ProcessInput(subscriptionId);
+        obj.CancelSubscription(subscriptionId);
       } catch (CodedException ex) {
         throw new InPayRecurringbillingException(ex);
       }
@@ -1156,7 +1156,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     }
 
       try {
-        obj.ProcessSale();
+        obj.CreateSubscription();
       } catch (CodedException ex) {
         throw new InPayRecurringbillingException(ex);
       }
@@ -1192,7 +1192,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     }
 
       try {
-        obj.ProcessVoid(subscriptionId);
+        obj.GetSubscriptionStatus(subscriptionId);
       } catch (CodedException ex) {
         throw new InPayRecurringbillingException(ex);
       }
@@ -1226,7 +1226,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     }
 
       try {
-        obj.ReadCode();
+        obj.ResetSpecialFields();
       } catch (CodedException ex) {
         throw new InPayRecurringbillingException(ex);
       }
@@ -1243,7 +1243,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     }
 
       try {
-        obj.ProcessAuthorize(subscriptionId);
+        obj.UpdateSubscription(subscriptionId);
       } catch (CodedException ex) {
         throw new InPayRecurringbillingException(ex);
       }

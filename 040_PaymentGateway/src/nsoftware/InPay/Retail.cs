@@ -24,9 +24,9 @@ namespace nsoftware.InPay {
         private System.ComponentModel.License lob;
         private static Object httpCtx = null;
 
-        private OnErrorHandler baz;
-       private OnSSLServerAuthenticationHandler bba;
-       private OnSSLStatusHandler bbb;
+        private OnErrorHandler errorHandler;
+       private OnSSLServerAuthenticationHandler sslServerAuthenticationHandler;
+       private OnSSLStatusHandler sslStatusHandler;
 
         private static Object GetHttpContextBase()
         {
@@ -79,19 +79,19 @@ namespace nsoftware.InPay {
 
                 obj = new CardPaymentGateway(this, syncObj);
                 // default values
-                obj.SetOrderStatus("");
+                obj.SetAuthCode("");
                 obj.SetGatewayNumber(0);
                 (obj as PaymentGateway.PaymentMessage).SetMerchantId("");
-                obj.SetItemFields("");
-                obj.SetLevel2Data("");
-                obj.SetItemsBuffer("");
-                obj.SetSecretKey("");
-                (obj as PaymentGateway.PaymentMessage).SetTerminalCode("");
+                obj.SetInvoiceNumber("");
+                obj.SetLevel2Aggregate("");
+                obj.SetLevel3Aggregate("");
+                obj.SetMerchantLogin("");
+                (obj as PaymentGateway.PaymentMessage).SetMerchantPassword("");
                 obj.SetTestMode(false);
-                obj.jS((int)30);
-                obj.SetCurrencyCode("");
-                obj.SetResponseLog("");
-                obj.SetCurrencyExponent("");
+                obj.SetTimeoutSeconds((int)30);
+                obj.SetTransactionAmount("");
+                obj.SetTransactionDesc("");
+                obj.SetTransactionId("");
             }
             catch (PaymentGateway.CodedException) {}
 
@@ -266,13 +266,13 @@ namespace nsoftware.InPay {
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                baz += value;
+                errorHandler += value;
             }
 
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                baz -= value;
+                errorHandler -= value;
             }
         }
 
@@ -290,13 +290,13 @@ namespace nsoftware.InPay {
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-               bba += value;
+               sslServerAuthenticationHandler += value;
             }
 
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-               bba -= value;
+               sslServerAuthenticationHandler -= value;
             }
         }
 
@@ -312,13 +312,13 @@ namespace nsoftware.InPay {
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-               bbb += value;
+               sslStatusHandler += value;
             }
 
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-               bbb -= value;
+               sslStatusHandler -= value;
             }
         }
 
@@ -335,9 +335,9 @@ namespace nsoftware.InPay {
         {
             // Reads and writes go straight to the underlying gateway object. Locking on this value
             // coordinates with the gateway's own synchronization.
-            get { return ((PaymentGateway.ChannelState)obj).l(); }
+            get { return ((PaymentGateway.ChannelState)obj).GetSyncRoot(); }
 
-            set { ((PaymentGateway.ChannelBase)obj).N(value); }
+            set { ((PaymentGateway.ChannelBase)obj).SetSyncRoot(value); }
         }
         
         /*
@@ -351,21 +351,21 @@ namespace nsoftware.InPay {
         {
              // Event arguments are built only when a handler is attached. Charset is taken from
              // the gateway so that handlers decode text consistently.
-             if (baz != null) {
+             if (errorHandler != null) {
                 RetailErrorEventArgs e = new RetailErrorEventArgs();
-                e.Charset = obj.g();
+                e.Charset = obj.GetCharset();
                 
                 e._ErrorCode = errorCode;
                 e._Description = description;
 
                 try
                 {
-                    baz.Invoke(this, e);
+                    errorHandler.Invoke(this, e);
                 }
                 catch (System.Exception ex)
                 {
                    PaymentGateway.CodedException smEx = new PaymentGateway.CodedException(ex, -1, "External application error: " + ex.Message);
-                   obj.w(smEx);
+                   obj.ReportError(smEx);
                 }
 
             }
@@ -379,10 +379,10 @@ namespace nsoftware.InPay {
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void FireSSLServerAuthentication(Byte[] certEncoded, String certSubject, String certIssuer, String status, Boolean[] accept)
         {
-            if (bba != null)
+            if (sslServerAuthenticationHandler != null)
             {
                 RetailSSLServerAuthenticationEventArgs e = new RetailSSLServerAuthenticationEventArgs();
-                e.Charset = obj.g();
+                e.Charset = obj.GetCharset();
                 e._CertEncodedB = certEncoded;
                 e._CertSubject = certSubject;
                 e._CertIssuer = certIssuer;
@@ -394,20 +394,20 @@ namespace nsoftware.InPay {
 
                 try
                 {
-                    bba.Invoke(this, e);
+                    sslServerAuthenticationHandler.Invoke(this, e);
                 }
                 catch (System.Exception ex)
                 {
                    PaymentGateway.CodedException smEx = new PaymentGateway.CodedException(ex, -1, "External application error: " + ex.Message);
 
-                   if (baz != null) {
+                   if (errorHandler != null) {
                         RetailErrorEventArgs __ee = new RetailErrorEventArgs();
                         __ee._ErrorCode = smEx.ErrorCode();
                         __ee._Description = smEx.GetDescription();
-                        baz.Invoke(this, __ee);
+                        errorHandler.Invoke(this, __ee);
                    }
 
-                   obj.w(smEx);
+                   obj.ReportError(smEx);
                 }
 
                 // The handler's decision is copied back only on the path where a handler exists.
@@ -424,29 +424,29 @@ namespace nsoftware.InPay {
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void FireSSLStatus(String message)
         {
-            if (bbb != null)
+            if (sslStatusHandler != null)
             {
                 RetailSSLStatusEventArgs e = new RetailSSLStatusEventArgs();
-                e.Charset = obj.g();
+                e.Charset = obj.GetCharset();
                 e._Message = message;
 
 
                 try
                 {
-                    bbb.Invoke(this, e);
+                    sslStatusHandler.Invoke(this, e);
                 }
                 catch (System.Exception ex)
                 {
                    PaymentGateway.CodedException smEx = new PaymentGateway.CodedException(ex, -1, "External application error: " + ex.Message);
 
-                   if (baz != null) {
+                   if (errorHandler != null) {
                         RetailErrorEventArgs __ee = new RetailErrorEventArgs();
                         __ee._ErrorCode = smEx.ErrorCode();
                         __ee._Description = smEx.GetDescription();
-                        baz.Invoke(this, __ee);
+                        errorHandler.Invoke(this, __ee);
                    }
 
-                   obj.w(smEx);
+                   obj.ReportError(smEx);
                 }
 
             }
@@ -523,12 +523,12 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            PaymentGateway.ProxySettings r = obj.nY(); return (r == null) ? null : new Proxy(r); }
+            PaymentGateway.ProxySettings r = obj.GetProxy(); return (r == null) ? null : new Proxy(r); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
 }
-            set { try { obj.xY((value == null) ? null : ((PaymentGateway.ProxySettings)value.Unwrap())); }
+            set { try { obj.SetProxy((value == null) ? null : ((PaymentGateway.ProxySettings)value.Unwrap())); }
                   catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -571,12 +571,12 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            PaymentGateway.ShipToAddress r = obj.GetConfig(); return (r == null) ? null : new EPShipInfo(r); }
+            PaymentGateway.ShipToAddress r = obj.GetShippingInfo(); return (r == null) ? null : new EPShipInfo(r); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
 }
-            set { try { obj.SetConfig((value == null) ? null : ((PaymentGateway.ShipToAddress)value.Unwrap())); }
+            set { try { obj.SetShippingInfo((value == null) ? null : ((PaymentGateway.ShipToAddress)value.Unwrap())); }
                   catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -598,7 +598,7 @@ namespace nsoftware.InPay {
             // Each read builds a new list view over the gateway's parameters.
             get { 
                 try { 
-            return new EPSpecialFieldList(obj.GetParameters(), false); 
+            return new EPSpecialFieldList(obj.GetSpecialFields(), false); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     // Unlike the other members, this one wraps failures in InPayException rather
@@ -617,12 +617,12 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            PaymentGateway.Certificate2 r = ((PaymentGateway.ChannelBase) obj).JM(); return (r == null) ? null : new Certificate(r); }
+            PaymentGateway.Certificate2 r = ((PaymentGateway.ChannelBase) obj).GetSslAcceptServerCertificate(); return (r == null) ? null : new Certificate(r); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
 }
-            set { try { obj.Lj((value == null) ? null : ((PaymentGateway.Certificate2)value.Unwrap())); }
+            set { try { obj.SetSslAcceptServerCertificate((value == null) ? null : ((PaymentGateway.Certificate2)value.Unwrap())); }
                   catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -644,12 +644,12 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            PaymentGateway.Certificate2 r = obj.jC(); return (r == null) ? null : new Certificate(r); }
+            PaymentGateway.Certificate2 r = obj.GetSslCertificate(); return (r == null) ? null : new Certificate(r); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
 }
-            set { try { obj.ja((value == null) ? null : ((PaymentGateway.Certificate2)value.Unwrap())); }
+            set { try { obj.SetSslCertificate((value == null) ? null : ((PaymentGateway.Certificate2)value.Unwrap())); }
                   catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -671,7 +671,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            PaymentGateway.Certificate2 r = ((PaymentGateway.ChannelBase) obj).Jx(); return (r == null) ? null : new Certificate(r); }
+            PaymentGateway.Certificate2 r = ((PaymentGateway.ChannelBase) obj).GetSslServerCertificate(); return (r == null) ? null : new Certificate(r); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -693,7 +693,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.GetOrderStatus(); 
+            return obj.GetAuthCode(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -701,7 +701,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.SetOrderStatus(value); 
+            obj.SetAuthCode(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -761,7 +761,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.GetItemFields(); 
+            return obj.GetInvoiceNumber(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -769,7 +769,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.SetItemFields(value); 
+            obj.SetInvoiceNumber(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -785,7 +785,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.GetLevel2Data(); 
+            return obj.GetLevel2Aggregate(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -793,7 +793,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.SetLevel2Data(value); 
+            obj.SetLevel2Aggregate(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -809,7 +809,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.GetItemsBuffer(); 
+            return obj.GetLevel3Aggregate(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -817,7 +817,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.SetItemsBuffer(value); 
+            obj.SetLevel3Aggregate(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -833,7 +833,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.GetSecretKey(); 
+            return obj.GetMerchantLogin(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -841,7 +841,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.SetSecretKey(value); 
+            obj.SetMerchantLogin(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -857,7 +857,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return (obj as PaymentGateway.PaymentMessage).GetTerminalCode(); 
+            return (obj as PaymentGateway.PaymentMessage).GetMerchantPassword(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -865,7 +865,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            (obj as PaymentGateway.PaymentMessage).SetTerminalCode(value); 
+            (obj as PaymentGateway.PaymentMessage).SetMerchantPassword(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -881,7 +881,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.Teardown(); 
+            return obj.GetTestMode(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -905,7 +905,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return (obj as PaymentGateway.ITimeoutProvider).W(); 
+            return (obj as PaymentGateway.ITimeoutProvider).GetTimeout(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -913,7 +913,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.jS(value); 
+            obj.SetTimeoutSeconds(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -937,7 +937,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.SetCurrencyCode(value); 
+            obj.SetTransactionAmount(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -953,7 +953,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.GetResponseLog(); 
+            return obj.GetTransactionDesc(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -961,7 +961,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.SetResponseLog(value); 
+            obj.SetTransactionDesc(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -977,7 +977,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return obj.GetTransactionBuffer(); 
+            return obj.GetTransactionId(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -985,7 +985,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            obj.SetCurrencyExponent(value); 
+            obj.SetTransactionId(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -1007,7 +1007,7 @@ namespace nsoftware.InPay {
                 LicenseHelper.O(25, typeof(Retail), rtk);
                 rtk_pass = true;
             }
-                try {  obj.SetParameter(name, val); }
+                try {  obj.AddSpecialField(name, val); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
@@ -1116,7 +1116,7 @@ namespace nsoftware.InPay {
                 LicenseHelper.O(25, typeof(Retail), rtk);
                 rtk_pass = true;
             }
-                try {  obj.i(); }
+                try {  obj.Interrupt(); }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
                 }
