@@ -48,31 +48,31 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
 
   // Methods
   protected internal override string RenderOutput(IParameterSource parameter) {
-    if (parameter.V("IgnoreMerchantNumberFormatRestrictions")) {
-      // When parameter.i() is true, the current value is returned as text. Otherwise the value is
+    if (parameter.HasName("IgnoreMerchantNumberFormatRestrictions")) {
+      // When parameter.IsQuery() is true, the current value is returned as text. Otherwise the value is
       // applied and an empty string is returned.
-      if (parameter.i()) {
+      if (parameter.IsQuery()) {
         return ("" + base.GetIgnoreMerchantFormat());
       }
-      SetIgnoreMerchantFormat(parameter.t());
+      SetIgnoreMerchantFormat(parameter.GetBool());
     }
-    else if (parameter.V("IgnoreRoutingNumberFormatRestrictions")) {
-      if (parameter.i()) {
+    else if (parameter.HasName("IgnoreRoutingNumberFormatRestrictions")) {
+      if (parameter.IsQuery()) {
         return ("" + base.GetIgnoreRoutingFormat());
       }
-      SetIgnoreRoutingFormat(parameter.t());
+      SetIgnoreRoutingFormat(parameter.GetBool());
     }
-    else if (parameter.V("CloseStreamAfterConversion")) {
-      if (parameter.i()) {
+    else if (parameter.HasName("CloseStreamAfterConversion")) {
+      if (parameter.IsQuery()) {
         return ("" + base.GetCloseStreams());
       }
-      SetCloseStreams(parameter.t());
+      SetCloseStreams(parameter.GetBool());
     }
-    else if (parameter.V("SchemaType")) {
-      if (parameter.i()) {
+    else if (parameter.HasName("SchemaType")) {
+      if (parameter.IsQuery()) {
         return ("" + GetSchemaType());
       }
-      SetSchemaType(parameter.W());
+      SetSchemaType(parameter.GetInt());
     }
     else {
       // Names not handled here are passed to the base class.

@@ -17,7 +17,7 @@ namespace PaymentGateway
 			}
 			
 			// Failures in ResetState and in form processing are swallowed, so neither the
-			// constructor nor ProcessForm throws a CodedException.
+			// constructor nor OnSetCookie throws a CodedException.
 			try
 			{
 				ResetState();
@@ -26,7 +26,7 @@ namespace PaymentGateway
 			{
 			}
 		}
-		public override void ProcessOptions(string value, bool[] flags)
+		public override void OnStatusLine(string value, bool[] flags)
 		{
 			statusLine.Set(value);
 		}
@@ -35,7 +35,7 @@ namespace PaymentGateway
 			if (serverEvents != null)
 				serverEvents.FireError(code, description);
 		}
-		public override void ProcessForm(string action, string formData,string extra1,string extra2,string extra3,bool flag)
+		public override void OnSetCookie(string action, string formData,string extra1,string extra2,string extra3,bool flag)
 		{
 			try
 			{

@@ -17,7 +17,7 @@ namespace PaymentGateway
 			} catch (CodedException) {}
 		}
 
-		public override void ProcessOptions(string options, bool[] flags)
+		public override void OnStatusLine(string options, bool[] flags)
 		{
 			this.statusLine.Set(options);
 		}
@@ -27,7 +27,7 @@ namespace PaymentGateway
 			if (this.errorEvents != null) this.errorEvents.FireError(code, description);
 		}
 
-		public override void ProcessForm(string name, string value, string arg3, string arg4, string arg5, bool flag)
+		public override void OnSetCookie(string name, string value, string arg3, string arg4, string arg5, bool flag)
 		{
 			try
 			{
@@ -41,7 +41,7 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			base.ExecuteStep(value, true);
-			((PaymentMessage)this).SetMerchantId(this.Endpoint.GetText());
+			((PaymentMessage)this).SetGatewayUrl(this.Endpoint.GetText());
 			if (CompareOrdinal(this.FieldFormats.GetItemText(4), "NULL") != 0)
 			{
 				((PaymentMessage)this).SetCurrencyCode(this.FieldFormats.GetItemText(4));
@@ -80,104 +80,104 @@ namespace PaymentGateway
 
 		protected internal override string ResolveField(IParameterSource setting)
 		{
-			if (setting.V("CardEncrypted"))
+			if (setting.HasName("CardEncrypted"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return (this.CardData.IsEncrypted() ? "True" : "False");
 				}
-				this.CardData.SetEncrypted(setting.t());
+				this.CardData.SetEncrypted(setting.GetBool());
 				return "";
 			}
 
-			if (setting.V("CardPresent"))
+			if (setting.HasName("CardPresent"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return (this.CardPresent ? "True" : "False");
 				}
-				this.CardPresent = setting.t(); 
+				this.CardPresent = setting.GetBool(); 
 				return "";
 			}
 
-			if (setting.V("CardType"))
+			if (setting.HasName("CardType"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return this.GetFieldValue(8);
 				}
-				this.CardData.SetCardType(setting.W());
+				this.CardData.SetCardType(setting.GetInt());
 				return "";
 			}
 
-			if (setting.V("DebitKSN"))
+			if (setting.HasName("DebitKSN"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return this.GetDebitKSN();
 				}
-				this.SetDebitKSN(setting.E());
+				this.SetDebitKSN(setting.GetValue());
 				return "";
 			}
 
-			if (setting.V("DebitPIN"))
+			if (setting.HasName("DebitPIN"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return this.GetDebitPIN();
 				}
-				this.SetDebitPIN(setting.E());
+				this.SetDebitPIN(setting.GetValue());
 				return "";
 			}
 
-			if (setting.V("TerminalType"))
+			if (setting.HasName("TerminalType"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return this.GetTerminalType();
 				}
-				this.SetTerminalType(setting.E());
+				this.SetTerminalType(setting.GetValue());
 				return "";
 			}
 
-			if (setting.V("TerminalCapability"))
+			if (setting.HasName("TerminalCapability"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return this.GetTerminalCapability();
 				}
-				this.SetTerminalCapability(setting.E());
+				this.SetTerminalCapability(setting.GetValue());
 				return "";
 			}
 
 
-			if (setting.V("BluePayKSN"))
+			if (setting.HasName("BluePayKSN"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return this.GetBluePayKSN();
 				}
-				this.SetBluePayKSN(setting.E());
+				this.SetBluePayKSN(setting.GetValue());
 				return "";
 			}
 
-			if (setting.V("BluePayPreEncryptedTrackLength"))
+			if (setting.HasName("BluePayPreEncryptedTrackLength"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return this.GetBluePayPreEncryptedTrackLength();
 				}
-				this.SetBluePayPreEncryptedTrackLength(setting.E());
+				this.SetBluePayPreEncryptedTrackLength(setting.GetValue());
 				return "";
 			}
 
-			if (setting.V("LitleCardholderID"))
+			if (setting.HasName("LitleCardholderID"))
 			{
-				if (setting.i())
+				if (setting.IsQuery())
 				{
 					return this.GetLitleCardholderID();
 				}
-				this.SetLitleCardholderID(setting.E());
+				this.SetLitleCardholderID(setting.GetValue());
 				return "";
 			}
 

@@ -1087,13 +1087,13 @@ namespace PaymentGateway {
 			while(! opened) {
 				try {
 					if(DialogResult.OK == passwordForm.ShowDialog(this)) {
-						OpenStore(2, PfxLocationTextBox.Text, passwordForm.u());
+						OpenStore(2, PfxLocationTextBox.Text, passwordForm.GetPassword());
 						ListCertificates(PfxCertificatesList);
 						opened = true;
 					} else {break;}
 				} catch { opened=false; }
 			}
-			if(opened) PfxPasswordTextBox.Text = passwordForm.u();
+			if(opened) PfxPasswordTextBox.Text = passwordForm.GetPassword();
 			passwordForm.Dispose();
 		}
 		private bool BrowseForFile(TextBox target, string filter) {
@@ -1215,9 +1215,9 @@ namespace PaymentGateway {
 		private void ChangeUserButton_Click(object sender, System.EventArgs args) {
 			try {
 				UserChangeForm changeForm = new UserChangeForm();
-				changeForm.i(GetResources());
+				changeForm.ApplyResources(GetResources());
 				if(changeForm.ShowDialog(this) == DialogResult.OK) {
-					userAccounts.Impersonate(changeForm.N(), changeForm.K());
+					userAccounts.Impersonate(changeForm.GetUsername(), changeForm.GetPassword());
 					ShowUserStore();
 				}
 			}

@@ -134,112 +134,112 @@ namespace PaymentGateway
 			return signatureAlgorithm;
 		}
 		/// <summary>
-		/// Each branch reads when parameter.i() is true and writes otherwise. A write falls through
+		/// Each branch reads when parameter.IsQuery() is true and writes otherwise. A write falls through
 		/// and returns the empty string. Read-only names that are not being read drop to the final
 		/// else and reach the base class.
 		/// </summary>
 		protected internal override string ResolveField(IParameterSource parameter)
 		{
-			if (parameter.V("CertValidityTime"))
+			if (parameter.HasName("CertValidityTime"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return "" + GetValidityDays();
 				}
-				SetValidityDays(parameter.W());
+				SetValidityDays(parameter.GetInt());
 			}
-			else if (parameter.V("CertKeyLength"))
+			else if (parameter.HasName("CertKeyLength"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return "" + GetCertKeyLength();
 				}
-				this.SetCertKeyLength(parameter.W());
+				this.SetCertKeyLength(parameter.GetInt());
 			}
-			else if (parameter.V("CSP"))
+			else if (parameter.HasName("CSP"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return this.GetCryptoProvider();
 				}
-				this.SetCryptoProvider(parameter.E());
+				this.SetCryptoProvider(parameter.GetValue());
 			}
-			else if (parameter.V("CertKeyType"))
+			else if (parameter.HasName("CertKeyType"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return "" + this.GetKeyType();
 				}
-				SetKeyType(parameter.W());
+				SetKeyType(parameter.GetInt());
 			}
-			else if (parameter.V("CertFriendlyName"))
+			else if (parameter.HasName("CertFriendlyName"))
 			{
 				// Returns nothing on a write or when no certificate is set, and falls through to
 				// the empty string.
-				if (parameter.i() && certificate != null)
+				if (parameter.IsQuery() && certificate != null)
 				{
 					return certificate.GetIssuer();
 				}
 			}
-			else if (parameter.V("CertificateOutputFormat"))
+			else if (parameter.HasName("CertificateOutputFormat"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return BufferUtil.Join(this.outputFormats, "|");
 				}
-				this.outputFormats = BufferUtil.Split(parameter.E(), "|", true);
+				this.outputFormats = BufferUtil.Split(parameter.GetValue(), "|", true);
 			}
-			else if (parameter.V("CertComment"))
+			else if (parameter.HasName("CertComment"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return certComment;
 				}
-				certComment = parameter.E();
+				certComment = parameter.GetValue();
 			}
-			else if (parameter.V("ImportCertAction"))
+			else if (parameter.HasName("ImportCertAction"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return "" + importCertAction;
 				}
-				importCertAction = parameter.W();
+				importCertAction = parameter.GetInt();
 			}
-			else if (parameter.V("CertSignatureAlgorithm"))
+			else if (parameter.HasName("CertSignatureAlgorithm"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return GetSignatureAlgorithm();
 				}
-				SetSignatureAlgorithm(parameter.E());
+				SetSignatureAlgorithm(parameter.GetValue());
 			}
-			else if (parameter.V("ReplaceKey"))
+			else if (parameter.HasName("ReplaceKey"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return "" + replaceKey;
 				}
-				replaceKey = parameter.t();
+				replaceKey = parameter.GetBool();
 			}
-			else if (parameter.V("KeyFormat"))
+			else if (parameter.HasName("KeyFormat"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return "" + KeyFormatUtil.OptionFlags;
 				}
-				KeyFormatUtil.OptionFlags = parameter.W();
+				KeyFormatUtil.OptionFlags = parameter.GetInt();
 			}
-			else if (parameter.V("RequestSubjectAltNames"))
+			else if (parameter.HasName("RequestSubjectAltNames"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return requestSubjectAltNames;
 				}
-				requestSubjectAltNames = parameter.D();
+				requestSubjectAltNames = parameter.GetValue();
 			}
-			else if (parameter.V("CertUsageFlags"))
+			else if (parameter.HasName("CertUsageFlags"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return certificate == null ? "0" : "" + certificate.GetKeyUsageFlags();
 				}
@@ -251,7 +251,7 @@ namespace PaymentGateway
 					try
 					{
 						certificate.SetEditable(true);
-						certificate.SetKeyUsageFlags(parameter.W());
+						certificate.SetKeyUsageFlags(parameter.GetInt());
 					}
 					finally
 					{
@@ -259,9 +259,9 @@ namespace PaymentGateway
 					}
 				}
 			}
-			else if (parameter.V("CertUsage"))
+			else if (parameter.HasName("CertUsage"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return certificate == null ? "" : certificate.GetKeyUsageNames();
 				}
@@ -271,7 +271,7 @@ namespace PaymentGateway
 					try
 					{
 						certificate.SetEditable(true);
-						certificate.SetKeyUsageNames(parameter.E());
+						certificate.SetKeyUsageNames(parameter.GetValue());
 					}
 					finally
 					{
@@ -279,9 +279,9 @@ namespace PaymentGateway
 					}
 				}
 			}
-			else if (parameter.V("SubjectAltNames"))
+			else if (parameter.HasName("SubjectAltNames"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 				{
 					return certificate == null ? "" : certificate.GetSubjectAltNameText();
 				}
@@ -291,7 +291,7 @@ namespace PaymentGateway
 					try
 					{
 						certificate.SetEditable(true);
-						certificate.SetSubjectAltNames(parameter.E());
+						certificate.SetSubjectAltNames(parameter.GetValue());
 					}
 					finally
 					{
@@ -299,11 +299,11 @@ namespace PaymentGateway
 					}
 				}
 			}
-			else if (parameter.V("CertThumbprintSHA256") && parameter.i())
+			else if (parameter.HasName("CertThumbprintSHA256") && parameter.IsQuery())
 			{
 				return certificate == null ? "" : certificate.GetProviderName();
 			}
-			else if (parameter.V("CertIsGenerated") && parameter.i())
+			else if (parameter.HasName("CertIsGenerated") && parameter.IsQuery())
 			{
 				return "" + (certificate != null && certificate.HasAnyPrivateKey());
 			}

@@ -31,7 +31,7 @@ namespace PaymentGateway {
     protected internal int effectiveSslStartMode = 0;
 
     /// <summary>Set once the transfer has completed.</summary>
-    protected internal int qh = 0;
+    protected internal int completionState = 0;
 
     public ChannelBase(object eventSink, Socket socket, object owner) : base(owner) {
       if (socket != null) {

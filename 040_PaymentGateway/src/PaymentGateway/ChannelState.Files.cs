@@ -25,7 +25,6 @@ namespace PaymentGateway {
     }
 
     // The names the Level2, Level3, Check21 and Achconverter components call these by.
-    public string Config(string configurationString) { return Q(configurationString); }
     public static bool IsActive() { return E(); }
     public static bool IsLicensed() { return E(); }
     /// <summary>Whether the licence checks run (always: no host is exempt).</summary>

@@ -59,7 +59,7 @@ namespace PaymentGateway {
     /// Runs one configuration string: "name" reads the setting, "name=value" writes it (and
     /// returns ""). Names are matched without regard to case.
     /// </summary>
-    public string Q(string configurationString) {
+    public string Config(string configurationString) {
       if (configurationString == null) configurationString = "";
       int eq = configurationString.IndexOf('=');
       ConfigParameter parameter = eq < 0
@@ -86,28 +86,24 @@ namespace PaymentGateway {
         this.value = value;
       }
 
-      public bool V(string settingName) {
+      public bool HasName(string settingName) {
         return string.Equals(name, settingName, StringComparison.OrdinalIgnoreCase);
       }
 
-      public bool i() {
+      public bool IsQuery() {
         return value == null;
       }
 
-      public bool t() {
+      public bool GetBool() {
         string text = (value ?? "").Trim();
         return text.Equals("True", StringComparison.OrdinalIgnoreCase) || text == "1";
       }
 
-      public string E() {
+      public string GetValue() {
         return value ?? "";
       }
 
-      public string D() {
-        return E();
-      }
-
-      public int W() {
+      public int GetInt() {
         return int.Parse((value ?? "").Trim(), System.Globalization.CultureInfo.InvariantCulture);
       }
     }

@@ -69,12 +69,12 @@ namespace PaymentGateway
 		public void SetIv(byte[] value)
 		{
 			ResetTransformState();
-			DerivedIv.H(value);
+			DerivedIv.SetUtf8Bytes(value);
 		}       
 		public void SetKey(byte[] value)
 		{
 			ResetTransformState();
-			this.key.H(value);
+			this.key.SetUtf8Bytes(value);
 		}                
 		public int GetCipherMode()
 		{
@@ -94,7 +94,7 @@ namespace PaymentGateway
 		}
 		public int GetBlockSize()
 		{
-			return AlgorithmHelper.x(Algorithm);
+			return AlgorithmHelper.GetBlockSize(Algorithm);
 		}
 		public void SetBlockSize(int size)
 		{
@@ -107,8 +107,8 @@ namespace PaymentGateway
 				blockSizeSetting = 0;  //Reset back to default.
 				throw new CodedException(107, "Block size is not valid for this algorithm.");
 			}
-			DerivedIv.tu(size / 8);
-			Iv.tu(size / 8);
+			DerivedIv.Truncate(size / 8);
+			Iv.Truncate(size / 8);
 
 			SetFeedbackSize(size);
 		}                  
@@ -120,7 +120,7 @@ namespace PaymentGateway
 		{
 			try
 			{
-				return AlgorithmHelper.O(Algorithm);
+				return AlgorithmHelper.GetKeySize(Algorithm);
 			}
 			catch(System.Security.Cryptography.CryptographicException)
 			{
@@ -131,7 +131,7 @@ namespace PaymentGateway
 		{
 			try
 			{
-				AlgorithmHelper.o(Algorithm, size);
+				AlgorithmHelper.SetKeySize(Algorithm, size);
 			}
 			catch(System.Security.Cryptography.CryptographicException)
 			{
@@ -141,11 +141,11 @@ namespace PaymentGateway
 		public void SetKeyMaterial(byte[] value)
 		{
 			ResetTransformState();
-			inputData.H(value);
+			inputData.SetUtf8Bytes(value);
 		}	
 		public byte[] GetAuthTag()
 		{
-			return outputData.M();
+			return outputData.GetText();
 		}
 		public bool GetIncludeIv()
 		{
@@ -171,15 +171,15 @@ namespace PaymentGateway
 			{
 				if(algorithmVariant == 0)
 				{
-					Algorithm = AlgorithmHelper.d("xxtea");
+					Algorithm = AlgorithmHelper.CreateCipher("xxtea");
 				}
 				else if(algorithmVariant == 1)
 				{
-					Algorithm = AlgorithmHelper.d("xtea");
+					Algorithm = AlgorithmHelper.CreateCipher("xtea");
 				}
 				else if(algorithmVariant == 2)
 				{
-					Algorithm = AlgorithmHelper.d("tea");
+					Algorithm = AlgorithmHelper.CreateCipher("tea");
 				}
 			}
 			catch(System.Security.Cryptography.CryptographicException ex)
@@ -202,7 +202,7 @@ namespace PaymentGateway
 		}
 		public void SetKeyPasswordAlgorithm(string name)
 		{
-			keyPasswordAlgorithm.w(name);
+			keyPasswordAlgorithm.Set(name);
 		}
 		public void Encrypt()
 		{
@@ -214,106 +214,106 @@ namespace PaymentGateway
 		}
 		protected internal override string ResolveField(IParameterSource setting)
 		{
-			if(setting.V("CloseInputStreamAfterProcessing")) 
+			if(setting.HasName("CloseInputStreamAfterProcessing")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+closeInputAfterProcessing;
-				closeInputAfterProcessing = setting.t();
+				closeInputAfterProcessing = setting.GetBool();
 			} 
-			else if(setting.V("CloseOutputStreamAfterProcessing")) 
+			else if(setting.HasName("CloseOutputStreamAfterProcessing")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+closeOutputAfterProcessing;
-				closeOutputAfterProcessing = setting.t();
+				closeOutputAfterProcessing = setting.GetBool();
 			} 
-			else if(setting.V("BlockSize") && algorithmId != 6) 
+			else if(setting.HasName("BlockSize") && algorithmId != 6) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+GetBlockSize();
-				blockSizeSetting = setting.W();
+				blockSizeSetting = setting.GetInt();
 			} 
-			else if(setting.V("KeySize")) 
+			else if(setting.HasName("KeySize")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+this.GetKeySize();
-				SetKeySize(setting.W());
+				SetKeySize(setting.GetInt());
 			} 
-			else if(setting.V("IncludeIV") && algorithmId != 6) 
+			else if(setting.HasName("IncludeIV") && algorithmId != 6) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+GetIncludeIv();
-				this.SetIncludeIv(setting.t());
+				this.SetIncludeIv(setting.GetBool());
 			} 
-			else if(setting.V("IncludeAuthTag")) 
+			else if(setting.HasName("IncludeAuthTag")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+this.GetIncludeAuthTag();
-				SetIncludeAuthTag(setting.t());
+				SetIncludeAuthTag(setting.GetBool());
 			}
-			else if(setting.V("TeaRounds")) 
+			else if(setting.HasName("TeaRounds")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+teaRounds;
-				SetTeaRounds(setting.W());
+				SetTeaRounds(setting.GetInt());
 			}	
-			else if(setting.V("XTEAAlgorithm")) 
+			else if(setting.HasName("XTEAAlgorithm")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+xteaAlgorithm;
-				xteaAlgorithm = setting.W();
+				xteaAlgorithm = setting.GetInt();
 			}			
-			else if(setting.V("KeyPasswordAlgorithm")) 
+			else if(setting.HasName("KeyPasswordAlgorithm")) 
 			{
-				if(setting.i())
-					return ""+keyPasswordAlgorithm.N();
-				SetKeyPasswordAlgorithm(setting.E());
+				if(setting.IsQuery())
+					return ""+keyPasswordAlgorithm.GetText();
+				SetKeyPasswordAlgorithm(setting.GetValue());
 			}			
-			else if(setting.V("UseFIPSCompliantAPI")) 
+			else if(setting.HasName("UseFIPSCompliantAPI")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return base.ResolveField(setting);
-				if(ChannelState.js != setting.t())
+				if(ChannelState.useFipsCompliantApi != setting.GetBool())
 				{
 					base.ResolveField(setting);
 
 					InitializeAlgorithm();
 				}
 			}			
-			else if(setting.V("CipherMode")) 
+			else if(setting.HasName("CipherMode")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+GetCipherMode();
-				SetCipherMode(setting.W());
+				SetCipherMode(setting.GetInt());
 			}
-			else if(setting.V("KeyPasswordSalt")) 
+			else if(setting.HasName("KeyPasswordSalt")) 
 			{
-				if(setting.i())
-					return ""+keyPasswordSalt.N();
-				keyPasswordSalt.w(setting.E());
+				if(setting.IsQuery())
+					return ""+keyPasswordSalt.GetText();
+				keyPasswordSalt.Set(setting.GetValue());
 			}
-			else if(setting.V("DigestPasswordIterations")) 
+			else if(setting.HasName("DigestPasswordIterations")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+this.passwordIterations;
-				this.passwordIterations = setting.W();
+				this.passwordIterations = setting.GetInt();
 			}
-			else if(setting.V("AdditionalAuthData")) 
+			else if(setting.HasName("AdditionalAuthData")) 
 			{
-				if(setting.i())
-					return ""+additionalAuthData.N();
-				additionalAuthData.w(setting.E());
+				if(setting.IsQuery())
+					return ""+additionalAuthData.GetText();
+				additionalAuthData.Set(setting.GetValue());
 			}
-			else if(setting.V("AuthTag")) 
+			else if(setting.HasName("AuthTag")) 
 			{
-				if(setting.i())
-					return ""+this.authTag.N();
-				this.authTag.w(setting.E());
+				if(setting.IsQuery())
+					return ""+this.authTag.GetText();
+				this.authTag.Set(setting.GetValue());
 			}
-			else if(setting.V("AuthTagLength")) 
+			else if(setting.HasName("AuthTagLength")) 
 			{
-				if(setting.i())
+				if(setting.IsQuery())
 					return ""+this.authTagLength;
-				this.authTagLength = setting.W();
+				this.authTagLength = setting.GetInt();
 			}
 			else 
 			{
@@ -324,19 +324,19 @@ namespace PaymentGateway
 		protected internal virtual void ResetState()
 		{
 			ResetTransformState();
-			inputData.s();
-			outputData.s();
-			inputFile.s();
-			outputFile.s();
-			outputBuffer.y();
-			pendingBuffer.y();
-			key.s();
-			DerivedIv.s();
-			Iv.s();
-			keyPassword.s();
-			keyPasswordSalt.s();
-			additionalAuthData.s();
-			authTag.s();
+			inputData.Clear();
+			outputData.Clear();
+			inputFile.Clear();
+			outputFile.Clear();
+			outputBuffer.Clear();
+			pendingBuffer.Clear();
+			key.Clear();
+			DerivedIv.Clear();
+			Iv.Clear();
+			keyPassword.Clear();
+			keyPasswordSalt.Clear();
+			additionalAuthData.Clear();
+			authTag.Clear();
 
 			CloseStreams();
 
@@ -359,31 +359,31 @@ namespace PaymentGateway
 				switch(algorithmId)
 				{
 					case 0:
-						Algorithm = AlgorithmHelper.d("aes");
+						Algorithm = AlgorithmHelper.CreateCipher("aes");
 						break;
 					case 3:
-						Algorithm = AlgorithmHelper.d("des");
+						Algorithm = AlgorithmHelper.CreateCipher("des");
 						break;
 					case 4:
-						Algorithm = AlgorithmHelper.d("idea");
+						Algorithm = AlgorithmHelper.CreateCipher("idea");
 						break;
 					case 5:
-						Algorithm = AlgorithmHelper.d("rc2");
+						Algorithm = AlgorithmHelper.CreateCipher("rc2");
 						break;
 					case 6:
-						Algorithm = AlgorithmHelper.d("rc4");
+						Algorithm = AlgorithmHelper.CreateCipher("rc4");
 						break;
 					case 8:
-						Algorithm = AlgorithmHelper.d("3des");
+						Algorithm = AlgorithmHelper.CreateCipher("3des");
 						break;
 					case 1:
-						Algorithm = AlgorithmHelper.d("blowfish");
+						Algorithm = AlgorithmHelper.CreateCipher("blowfish");
 						break;
 					case 9:
-						Algorithm = AlgorithmHelper.d("twofish");
+						Algorithm = AlgorithmHelper.CreateCipher("twofish");
 						break;
 					case 2:
-						Algorithm = AlgorithmHelper.d("cast5");
+						Algorithm = AlgorithmHelper.CreateCipher("cast5");
 						break;
 					case 7:
 					{
@@ -425,18 +425,18 @@ namespace PaymentGateway
 		void OpenStreams()
 		{
 			totalBytes = processedBytes = 0;
-			if(outputStream == null && outputFile.F() > 0 && !overwrite && CodecUtil.IsValidCardNumber(outputFile.N()))
+			if(outputStream == null && outputFile.GetLength() > 0 && !overwrite && CodecUtil.IsValidCardNumber(outputFile.GetText()))
 				throw new CodedException(111, "OutputFile already exists and Overwrite is False.");
 
 			closeInput = closeOutput = false;
 			if(inputStream == null) 
 			{
 				closeInput = true;
-				if(inputFile.F() > 0) 
+				if(inputFile.GetLength() > 0) 
 				{
 					try
 					{
-						inputStream = new FileByteStream(inputFile.N());
+						inputStream = new FileByteStream(inputFile.GetText());
 					}
 					catch(System.IO.FileNotFoundException ex)
 					{
@@ -445,7 +445,7 @@ namespace PaymentGateway
 				} 
 				else 
 				{
-					inputStream = new ByteArrayStream(inputData.M());
+					inputStream = new ByteArrayStream(inputData.GetText());
 				}
 			} 
 			else 
@@ -465,11 +465,11 @@ namespace PaymentGateway
 			if(outputStream == null) 
 			{
 				closeOutput = true;
-				if(outputFile.F() > 0) 
+				if(outputFile.GetLength() > 0) 
 				{
 					try
 					{
-						outputStream = new FileWriteStream(outputFile.N());
+						outputStream = new FileWriteStream(outputFile.GetText());
 					}
 					catch(System.IO.FileNotFoundException ex)
 					{
@@ -499,7 +499,7 @@ namespace PaymentGateway
 				{
 					if(outputStream is MemoryBuffer) 
 					{
-						outputData.H(((MemoryBuffer) outputStream).GetBytes());
+						outputData.SetUtf8Bytes(((MemoryBuffer) outputStream).GetBytes());
 					}
 					outputStream.CloseStream();
 					outputStream = null;
@@ -517,7 +517,7 @@ namespace PaymentGateway
 			{
 				try
 				{
-					Algorithm = IAuthenticatedCipher.s();
+					Algorithm = IAuthenticatedCipher.CreateDefault();
 				}
 				catch(System.Security.Cryptography.CryptographicException )
 				{
@@ -537,21 +537,21 @@ namespace PaymentGateway
 				int blockLength = this.GetBlockSize() / 8;
 				int ivLength = this.cipherMode == 6 && algorithmId == 0 ? 12 : blockLength;
 
-				if(keyPassword.F() > 0)
+				if(keyPassword.GetLength() > 0)
 				{
 					byte[] derivedKey = new byte[keyLength];
 					byte[] derivedIv = new byte[ivLength];
 					ValidateKeyPasswordAlgorithm();
 					TextBuffer hashName = new TextBuffer();
-					hashName.w(keyPasswordAlgorithm.N());
-					hashName.f("-", "");
-					hashName.f("_", "");
-					hashName.Y();
+					hashName.Set(keyPasswordAlgorithm.GetText());
+					hashName.Replace("-", "");
+					hashName.Replace("_", "");
+					hashName.MakeUpper();
 					int iterations = 0;
 					if(this.passwordIterations == -1)
 					{
 						iterations = 10;
-						if(hashName.z("HMAC") >= 0)
+						if(hashName.IndexOf("HMAC") >= 0)
 						{
 							iterations = 10000;
 						}
@@ -562,33 +562,33 @@ namespace PaymentGateway
 					}
 
 					TextBuffer salt = new TextBuffer();
-					if(keyPasswordSalt.F() >= 2 && CodecUtil.IsAlphanumeric(keyPasswordSalt.ti(0)) && CodecUtil.IsAlphanumeric(keyPasswordSalt.ti(1)))
+					if(keyPasswordSalt.GetLength() >= 2 && CodecUtil.IsAlphanumeric(keyPasswordSalt.CharAt(0)) && CodecUtil.IsAlphanumeric(keyPasswordSalt.CharAt(1)))
 					{
-						salt.H(BufferUtil.T(8, keyPasswordSalt.M()));
+						salt.SetUtf8Bytes(BufferUtil.T(8, keyPasswordSalt.GetText()));
 					}
 
 					CipherParameters parameters = new CipherParameters();
-					if(salt.F() > 0)
+					if(salt.GetLength() > 0)
 					{
-						parameters.T(salt.M());
+						parameters.T(salt.GetText());
 					}
-					parameters.E(hashName.N());
-					parameters.U(keyPassword.N());
+					parameters.E(hashName.GetText());
+					parameters.U(keyPassword.GetText());
 					parameters.g(iterations, derivedKey, derivedIv);
 					DerivedIv.U(derivedIv, ivLength);
 					key.U(derivedKey, keyLength);
 				}
 				
-				if(key.F() <= 0)
+				if(key.GetLength() <= 0)
 				{
 					throw new CodedException(102, "No Key specified.");
 				}
 
-				Algorithm.Key = key.M();
+				Algorithm.Key = key.GetText();
 				Iv.tA(DerivedIv);
 				if( !(algorithmId == 6 || GetCipherMode() == 1) )
 				{
-					if(Iv.F() <= 0)
+					if(Iv.GetLength() <= 0)
 					{
 						if(!encrypt)
 							throw new CodedException(103, "IV must be specified.");
@@ -596,15 +596,15 @@ namespace PaymentGateway
 						CodecUtil.FillRandom(Iv, ivLength);
 					}
 				}
-				if(Iv.F() > 0)
+				if(Iv.GetLength() > 0)
 				{
 					if(this.cipherMode == 6 && algorithmId == 0)
 					{
-						((IAuthenticatedCipher)Algorithm).j(Iv.M());
+						((IAuthenticatedCipher)Algorithm).SetIV(Iv.GetText());
 					}
 					else
 					{
-						Algorithm.IV = Iv.M();
+						Algorithm.IV = Iv.GetText();
 					}
 				}
 
@@ -612,14 +612,14 @@ namespace PaymentGateway
 				if(this.cipherMode == 6 && algorithmId == 0)
 				{
 					TextBuffer buffer = new TextBuffer();
-					if(additionalAuthData.F() > 0)
+					if(additionalAuthData.GetLength() > 0)
 					{
-						if(!(CodecUtil.IsHexString(additionalAuthData.N())))
+						if(!(CodecUtil.IsHexString(additionalAuthData.GetText())))
 						{
 							throw new CodedException(127, "AdditionalAuthData must be hex encoded.");
 						}
-						CodecUtil.SetBufferFromString(additionalAuthData.N(), buffer);
-						((IAuthenticatedCipher)Algorithm).O(buffer.M());
+						CodecUtil.SetBufferFromString(additionalAuthData.GetText(), buffer);
+						((IAuthenticatedCipher)Algorithm).SetAssociatedData(buffer.GetText());
 					}
 					if(encrypt)
 					{
@@ -627,7 +627,7 @@ namespace PaymentGateway
 						{
 							try
 							{
-								((IAuthenticatedCipher)Algorithm).d(authTagLength);
+								((IAuthenticatedCipher)Algorithm).SetTagSize(authTagLength);
 							}
 							catch(System.Security.Cryptography.CryptographicException ex)
 							{
@@ -637,13 +637,13 @@ namespace PaymentGateway
 					}
 					else
 					{
-						if(this.authTag.F() > 0)
+						if(this.authTag.GetLength() > 0)
 						{
-							buffer.s();
-							CodecUtil.SetBufferFromString(this.authTag.N(), buffer);
+							buffer.Clear();
+							CodecUtil.SetBufferFromString(this.authTag.GetText(), buffer);
 							try
 							{
-								((IAuthenticatedCipher)Algorithm).P(buffer.M());
+								((IAuthenticatedCipher)Algorithm).SetExpectedTag(buffer.GetText());
 							}
 							catch(System.Security.Cryptography.CryptographicException ex)
 							{
@@ -701,7 +701,7 @@ namespace PaymentGateway
 
 			bool gcm = this.cipherMode == 6 && algorithmId == 0;
 
-			outputBuffer.y();
+			outputBuffer.Clear();
 
 			if((state == 2 || state == 3) && state != (encrypt ? 2 : 3))
 			{
@@ -721,17 +721,17 @@ namespace PaymentGateway
 				{
 					if(state == 0)
 					{
-						DerivedIv.s();
+						DerivedIv.Clear();
 						state = 1;
 					}
 					offset = 0;
-					while(DerivedIv.F() < ivLength && offset < length)
+					while(DerivedIv.GetLength() < ivLength && offset < length)
 					{
 						DerivedIv.Q(data[offset++]);
 					}
-					if(DerivedIv.F() < ivLength)
+					if(DerivedIv.GetLength() < ivLength)
 					{
-						return ChannelState.O;
+						return ChannelState.EmptyBytes;
 					}
 					length -= offset;
 					byte[] remaining = new byte[length];
@@ -740,21 +740,21 @@ namespace PaymentGateway
 				}
 
 				PrepareTransform(encrypt);
-				pendingBuffer.y();
+				pendingBuffer.Clear();
 				if(includeIv && encrypt)
 				{
-					outputBuffer.T(Iv.M(), Iv.F());
+					outputBuffer.SetBytes(Iv.GetText(), Iv.GetLength());
 				}
 				state = encrypt ? 2 : 3;
 			}
-			pendingBuffer.d(data, length);
+			pendingBuffer.AppendBytes(data, length);
 			if(gcm && !encrypt && includeAuthTag)
 			{
-				count = ((pendingBuffer.b() - tagLength) / blockLength - 1) * blockLength;
+				count = ((pendingBuffer.GetLength() - tagLength) / blockLength - 1) * blockLength;
 			}
 			else
 			{
-				count = (pendingBuffer.b() / blockLength - 1) * blockLength;
+				count = (pendingBuffer.GetLength() / blockLength - 1) * blockLength;
 			}
 
 			if(count > 0) 
@@ -762,19 +762,19 @@ namespace PaymentGateway
 				try
 				{
 					byte[] block = new byte[count];
-					written = transform.TransformBlock(pendingBuffer.p(), 0, count, block, 0);
-					outputBuffer.d(block, written);
+					written = transform.TransformBlock(pendingBuffer.GetBytes(), 0, count, block, 0);
+					outputBuffer.AppendBytes(block, written);
 				}
 				catch(System.Exception ex)
 				{
 					throw new CodedException(0, CodedException.GetMessage(ex));
 				}
 
-				pendingBuffer.M(count);
+				pendingBuffer.RemoveLeadingBytes(count);
 			}
 			if(final) 
 			{
-				count = pendingBuffer.b();
+				count = pendingBuffer.GetLength();
 				if(gcm && !encrypt && includeAuthTag)
 				{
 					if(count < tagLength)
@@ -783,12 +783,12 @@ namespace PaymentGateway
 					}
 
 					count -= tagLength;
-					((ISecureTransform)transform).SetInput(pendingBuffer.V(count));
+					((ISecureTransform)transform).SetInput(pendingBuffer.GetBytesFrom(count));
 				}
 				try
 				{
-					byte[] block = transform.TransformFinalBlock(pendingBuffer.p(), 0, count);
-					outputBuffer.d(block, block.Length);
+					byte[] block = transform.TransformFinalBlock(pendingBuffer.GetBytes(), 0, count);
+					outputBuffer.AppendBytes(block, block.Length);
 				}
 				catch(System.Exception ex)
 				{
@@ -805,17 +805,17 @@ namespace PaymentGateway
 				if(gcm && encrypt)
 				{
 
-					authTag.s();
+					authTag.Clear();
 					byte[] tag = ((ISecureTransform)transform).GetOutput();
 					if(includeAuthTag)
 					{
-						outputBuffer.x(tag);
+						outputBuffer.AppendBytes(tag);
 					}
 					CodecUtil.EncodeToBuffer(tag, tag.Length, authTag);
 				}
 			}
 
-			return outputBuffer.p();
+			return outputBuffer.GetBytes();
 		}
 		void Process(bool encrypt)
 		{
@@ -831,16 +831,16 @@ namespace PaymentGateway
 					{
 						if(useHex) 
 						{
-							encoded.s();
+							encoded.Clear();
 							if(encrypt) {
 								byte[] result = this.TransformChunk(encrypt, buffer, count, false);
 								CodecUtil.EncodeToBuffer(result, result.Length, encoded);
-								outputStream.WriteRange(encoded.M(), 0, encoded.F());
+								outputStream.WriteRange(encoded.GetText(), 0, encoded.GetLength());
 							} 
 							else 
 							{
 								CodecUtil.SetBufferFromBytes(buffer, 0, count, encoded);
-								outputStream.WriteBytes(this.TransformChunk(encrypt, encoded.M(), encoded.F(), false));
+								outputStream.WriteBytes(this.TransformChunk(encrypt, encoded.GetText(), encoded.GetLength(), false));
 							}
 						} 
 						else 
@@ -857,17 +857,17 @@ namespace PaymentGateway
 					throw new CodedException(112, "Input cannot be empty.");
 				}
 
-				buffer = this.TransformChunk(encrypt, ChannelState.O, 0, true);
+				buffer = this.TransformChunk(encrypt, ChannelState.EmptyBytes, 0, true);
 
 				if(useHex && encrypt) {
-					encoded.s();
+					encoded.Clear();
 					CodecUtil.EncodeToBuffer(buffer, buffer.Length, encoded);
 				} 
 				else 
 				{
-					encoded.H(buffer);
+					encoded.SetUtf8Bytes(buffer);
 				}
-				outputStream.WriteRange(encoded.M(), 0, encoded.F());
+				outputStream.WriteRange(encoded.GetText(), 0, encoded.GetLength());
 			} catch(System.IO.IOException ex) {
 				throw new CodedException(104, "An I/O exception has occurred: "+CodedException.GetMessage(ex));
 			} finally {
@@ -903,7 +903,7 @@ namespace PaymentGateway
 			{
 				padding = PaddingMode.ISO10126;
 			}
-			AlgorithmHelper.t(Algorithm, padding);
+			AlgorithmHelper.SetPadding(Algorithm, padding);
 		}
 		void ApplyCipherMode(int value)
 		{
@@ -933,22 +933,22 @@ namespace PaymentGateway
 				default:
 					throw new CodedException(101, "Invalid CipherMode.");
 			}
-			AlgorithmHelper.S(Algorithm, mode);
+			AlgorithmHelper.SetMode(Algorithm, mode);
 		}
 		void ValidateKeyPasswordAlgorithm()
 		{
 			TextBuffer name = new TextBuffer();
-			name.w(keyPasswordAlgorithm.N());
-			name.Q();
-			if(name.z("hmac") == 0)
+			name.Set(keyPasswordAlgorithm.GetText());
+			name.ToLowerCase();
+			if(name.IndexOf("hmac") == 0)
 			{
-				if(name.z("ripemd160") >= 0 || name.z("sha1") >= 0 || name.z("md5") >= 0 || name.z("sha224") >= 0 || name.z("sha256") >= 0 || name.z("sha384") >= 0 || name.z("sha512") >= 0)
+				if(name.IndexOf("ripemd160") >= 0 || name.IndexOf("sha1") >= 0 || name.IndexOf("md5") >= 0 || name.IndexOf("sha224") >= 0 || name.IndexOf("sha256") >= 0 || name.IndexOf("sha384") >= 0 || name.IndexOf("sha512") >= 0)
 				{
 					return;
 				}
 			}
 
-			if(name.K("sha1") || name.K("md5") || name.K("md2"))
+			if(name.EqualsText("sha1") || name.EqualsText("md5") || name.EqualsText("md2"))
 			{
 				return;
 			}

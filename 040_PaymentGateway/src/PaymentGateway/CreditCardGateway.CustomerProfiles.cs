@@ -28,7 +28,7 @@ namespace PaymentGateway {
 			pc.Set(GetCardIssueNumber());
 			if (pc.EndsWith("gateway.asmx")) pc.Append("/");
 			if (pc.EndsWith("/")) pc.Append(OperationNames.GetItemText(GetTransactionType()));
-			base.SetMerchantId(pc.GetText());
+			base.SetGatewayUrl(pc.GetText());
 			ExecuteOrSend();
 			TextBuffer pd = new TextBuffer();
 			pd.Set(response.GetData());

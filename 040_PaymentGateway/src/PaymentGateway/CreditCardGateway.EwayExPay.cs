@@ -215,7 +215,7 @@ namespace PaymentGateway
 					cURL.Append("/xmlauthvoid.asp");
 				else cURL.Append("/xmlpayment.asp");
 
-				base.SetMerchantId(cURL.GetText());
+				base.SetGatewayUrl(cURL.GetText());
 			}
 
 			SetRequestBody(tXML.GetText());
@@ -315,7 +315,7 @@ namespace PaymentGateway
 
 			AddFormField("hash", base.ScratchBuffer.GetText());
 
-			base.SetMerchantId(uURL.GetText());
+			base.SetGatewayUrl(uURL.GetText());
 			ExecuteOrSend();
 			AddJsonPath(response.GetData());
 
@@ -519,7 +519,7 @@ namespace PaymentGateway
 				else
 					tString.Append("Authorize");
 
-				base.SetMerchantId(tString.GetText());
+				base.SetGatewayUrl(tString.GetText());
 			}
 
 			SetRequestContentType("application/xml");
@@ -767,8 +767,8 @@ namespace PaymentGateway
             // The port has to be read before this cut, since cutting the string removes it.
             tURI.Slice(0, tSec == -1 ? tURI.GetLength() : tSec);
 
-            ((HttpRequestBase)this).i = 2;
-            zn = 1;
+            ((HttpRequestBase)this).transferState = 2;
+            exchangeState = 1;
             ((ChannelBase)this).SetSslStartMode(1);
 			this.SetLineEnd(ChannelState.EmptyBytes);
             Connect(tURI.GetText(), iTemp);

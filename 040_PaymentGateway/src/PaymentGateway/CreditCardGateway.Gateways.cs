@@ -7,10 +7,6 @@ namespace PaymentGateway {
     public string GetEncryptedReaderType() { return "" + GetMerchantPartnersReaderType(); }
     public string GetCustomerNumber() { return BillingAddressData.GetId(); }
 
-    /// <summary>The gateway URL (PaymentMessage keeps it under the name MerchantId).</summary>
-    public string GetGatewayUrl() { return ((PaymentMessage)this).GetMerchantId(); }
-    public int SetGatewayUrl(string value) { return ((PaymentMessage)this).SetMerchantId(value); }
-
     // The request builders of gateways 3, 4/42, 14, 17, 25/52, 39, 49/93, 56, 62, 63, 65, 73, 76,
     // 79, 90, 95 and 99 are not in these files; those gateways report so.
     private int MissingRequestFormat() {

@@ -105,7 +105,7 @@ namespace PaymentGateway{
 			request.Append("</");
 			request.Append(rootName.GetText());
 			request.Append(">");
-			this.SetPostData(request.GetBytes());
+			this.SetRequestBody(request.GetBytes());
 			this.ExecuteRequest();
 			this.AddPathSegment(this.response.GetData());
 			return rt;
@@ -306,7 +306,7 @@ namespace PaymentGateway{
 			request.Append("</transaction>");
 			request.Append("</trans_catalog>");
 			request.Append("</interface_driver>");
-			this.SetPostData(request.GetBytes());
+			this.SetRequestBody(request.GetBytes());
 			this.ExecuteRequest();
 			this.AddPathSegment(this.response.GetData());
 			return rt;
@@ -483,9 +483,9 @@ namespace PaymentGateway{
 				headers.Append("\r\n");
 				headers.Append(this.GetCustomHeaders());
 			}
-			this.SetOtherHeaders(headers.GetText());
-			this.SetContentType("application/PTI60");
-			this.SetPostData(request.GetBytes());
+			this.SetExtraHeaders(headers.GetText());
+			this.SetRequestContentType("application/PTI60");
+			this.SetRequestBody(request.GetBytes());
 			try{
 				this.ExecuteRequest();
 			}catch(CodedException error){
@@ -662,7 +662,7 @@ namespace PaymentGateway{
 				}
 			}
 			reply = new TextBuffer();
-			base.SetMerchantId(url.GetText());
+			base.SetGatewayUrl(url.GetText());
 			this.ExecuteOrSend();
 			reply.Set(this.response.GetData());
 			// Entities are decoded before the reply is split into name/value pairs.
@@ -815,7 +815,7 @@ namespace PaymentGateway{
 			int rt;
 			rt = 0;
 			TextBuffer headers = new TextBuffer();
-			this.SetContentType("text/namevalue");
+			this.SetRequestContentType("text/namevalue");
 			// Headers are separated by "\n", but custom headers are joined with "\r\n".
 			headers.Set("X-VPS-VIT-CLIENT-CERTIFICATION-ID: YOUR_CERTIFICATION_ID\n");
 			headers.Append("X-VPS-CLIENT-TIMEOUT: ");
@@ -839,7 +839,7 @@ namespace PaymentGateway{
 				headers.Append("\r\n");
 				headers.Append(this.GetCustomHeaders());
 			}
-			this.SetOtherHeaders(headers.GetText());
+			this.SetExtraHeaders(headers.GetText());
 			// An inquiry needs either field 42 or a CUSTREF special field. Without either, it
 			// throws code 593.
 			condition = !this.inquiryMode;
@@ -937,7 +937,7 @@ namespace PaymentGateway{
 				}
 			}
 			base.SetPostMode(0);
-			this.SetPostData(body.GetBytes());
+			this.SetRequestBody(body.GetBytes());
 			this.ExecuteRequest();
 			this.AddNameValue(this.response.GetData());
 			avs = new TextBuffer();

@@ -1102,7 +1102,7 @@ namespace PaymentGateway
 			}
 
 			OperationNames.SetItem(GetTransactionType(), originalService.GetText());
-			base.SetMerchantId(buffer.GetText());
+			base.SetGatewayUrl(buffer.GetText());
 			ExecuteOrSend();
 
 			MarkupParser parser = new MarkupParser(null, new object());

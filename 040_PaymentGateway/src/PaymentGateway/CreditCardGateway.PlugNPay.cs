@@ -615,7 +615,7 @@ namespace PaymentGateway
 				AddFormField("CCInfoKey", GetRepayCardInfoKey());
 			}
 			AddFormField("ExtData", extData.GetText());
-			base.SetMerchantId(url.GetText());
+			base.SetGatewayUrl(url.GetText());
 			ExecuteOrSend();
 			reply.Set(response.GetData());
 			reply.Set(BufferUtil.Convert(9, reply.GetText()));

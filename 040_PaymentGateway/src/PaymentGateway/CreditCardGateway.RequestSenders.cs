@@ -94,7 +94,7 @@ namespace PaymentGateway
 			}
 			body.Append("");
 			base.SetPartCount(0);
-			SetPostData(body.GetBytes());
+			SetRequestBody(body.GetBytes());
 			ExecuteRequest();
 			AddPathSegment(response.GetData());
 			return result;
@@ -146,7 +146,7 @@ namespace PaymentGateway
 				i++;
 			}
 			body.Append("endofdata&");
-			SetPostData(body.GetBytes());
+			SetRequestBody(body.GetBytes());
 			ExecuteRequest();
 			AddNameValue(response.GetData());
 			response.WriteFields();
@@ -271,9 +271,9 @@ namespace PaymentGateway
 				headers.Append("\r\n");
 				headers.Append(GetOtherHeaders());
 			}
-			SetOtherHeaders(headers.GetText());
-			this.SetContentType("text/xml; charset=utf-8");
-			SetPostData(envelope.GetBytes());
+			SetExtraHeaders(headers.GetText());
+			this.SetRequestContentType("text/xml; charset=utf-8");
+			SetRequestBody(envelope.GetBytes());
 			try
 			{
 				ExecuteRequest();
@@ -588,7 +588,7 @@ namespace PaymentGateway
 				base.Encoder.WriteElement(request, "start_date", startDate.GetText());
 			}
 			request.Append("</XMLRequest>");
-			SetPostData(request.GetBytes());
+			SetRequestBody(request.GetBytes());
 			ExecuteRequest();
 			AddPathSegment(response.GetData());
 			return result;
@@ -687,7 +687,7 @@ namespace PaymentGateway
 			}
 			request.Append("</params>\r\n");
 			request.Append("</methodCall>");
-			SetPostData(request.GetBytes());
+			SetRequestBody(request.GetBytes());
 			ExecuteRequest();
 			parser = new MarkupParser(null, new object()
 			);

@@ -247,7 +247,7 @@ namespace PaymentGateway {
 					}
 				}
 			}
-			base.SetMerchantId(url.GetText());
+			base.SetGatewayUrl(url.GetText());
 
 			if (LengthOf(GetCardIssueNumber()) > 0) {
 				AddFormField("IssueNumber", GetCardIssueNumber());
@@ -342,7 +342,7 @@ namespace PaymentGateway {
 				else if (GetTransactionType() == 5 || GetTransactionType() == 3) buffer.Append("?SJAPI_TransactionChangeStatusRequest");
 			}
 			
-			base.SetMerchantId(buffer.GetText());
+			base.SetGatewayUrl(buffer.GetText());
 
 			if (GetTransactionType() == 3) {// REFUND
 				CardData.Clear();
@@ -677,7 +677,7 @@ namespace PaymentGateway {
 			if (!url.EndsWith("/")) url.Append("/");
 			url.Append("creditcard.asmx/");
 			url.Append(OperationNames.GetItemText(GetTransactionType()));
-			base.SetMerchantId(url.GetText());
+			base.SetGatewayUrl(url.GetText());
 			ExecuteOrSend();
 			ParseXmlFields(ResponseFieldMap, response.GetData(), "/[1]/");
 
@@ -702,25 +702,25 @@ namespace PaymentGateway {
 			if (CompareOrdinal("https://web.cert.transfirst.com/elink/AuthPD.asp", GetCardIssueNumber()) == 0) {
 				switch (GetTransactionType()) {
 					case 2: // CAPTURE
-						base.SetMerchantId("https://web.cert.transfirst.com/eLink/settlepd.asp");
+						base.SetGatewayUrl("https://web.cert.transfirst.com/eLink/settlepd.asp");
 						break;
 					case 4: // CREDIT
-						base.SetMerchantId("https://web.cert.transfirst.com/eLink/creditpd.asp");
+						base.SetGatewayUrl("https://web.cert.transfirst.com/eLink/creditpd.asp");
 						break;
 					case 5: // VOID
-						base.SetMerchantId("https://web.cert.transfirst.com/eLink/voidpd.asp");
+						base.SetGatewayUrl("https://web.cert.transfirst.com/eLink/voidpd.asp");
 						break;
 				}
 			} else if (CompareOrdinal(Endpoint.GetText(), GetCardIssueNumber()) == 0) {
 				switch (GetTransactionType()) {
 					case 2: // CAPTURE
-						base.SetMerchantId("https://epaysecure1.transfirst.com/eLink/settlepd.asp");
+						base.SetGatewayUrl("https://epaysecure1.transfirst.com/eLink/settlepd.asp");
 						break;
 					case 4: // CREDIT
-						base.SetMerchantId("https://epaysecure1.transfirst.com/eLink/creditpd.asp");
+						base.SetGatewayUrl("https://epaysecure1.transfirst.com/eLink/creditpd.asp");
 						break;
 					case 5: // VOID
-						base.SetMerchantId("https://epaysecure1.transfirst.com/eLink/voidpd.asp");
+						base.SetGatewayUrl("https://epaysecure1.transfirst.com/eLink/voidpd.asp");
 						break;
 				}
 			}

@@ -862,7 +862,7 @@ namespace PaymentGateway {
       ResetRequest(2);
       SetExtraHeaders(GetCustomHeaders());
       SetTimeoutSeconds(0);
-      SetContentType(requestText.GetText());
+      SetRequestContentType(requestText.GetText());
       savedMerchantId.Set(GetCardIssueNumber());
       try {
         switch (GetGatewayNumber()) {
@@ -1164,7 +1164,7 @@ namespace PaymentGateway {
         }
       }
       catch (CodedException ex) {
-        base.SetMerchantId(savedMerchantId.GetText());
+        base.SetGatewayUrl(savedMerchantId.GetText());
         SetTransactionId(savedValue.GetText());
         // The card or transaction value passed to a Submit method applies to one call only. It is
         // cleared here and again after success.
@@ -1175,7 +1175,7 @@ namespace PaymentGateway {
         throw ex;
       }
       // Same restore as the exception path; both paths must stay in step.
-      base.SetMerchantId(savedMerchantId.GetText());
+      base.SetGatewayUrl(savedMerchantId.GetText());
       SetTransactionId(savedValue.GetText());
       SetOriginalTransactionId("");
       if (GetTransactionType() == 6) SetAuthCode("");

@@ -290,7 +290,7 @@ namespace PaymentGateway
 		/// Only the options string is kept. The flags array is ignored, and each call overwrites
 		/// the previous value in lastOptions.
 		/// </summary>
-		public override void ProcessOptions(string options, bool[] flags)
+		public override void OnStatusLine(string options, bool[] flags)
 		{
 			this.lastOptions.Set(options);
 		}
@@ -312,7 +312,7 @@ namespace PaymentGateway
 		/// CodedException from SetCookie is swallowed, so a rejected form value fails silently and the
 		/// stored value stays as it was.
 		/// </summary>
-		public override void ProcessForm(string name, string value, string arg3, string arg4, string arg5, bool flag)
+		public override void OnSetCookie(string name, string value, string arg3, string arg4, string arg5, bool flag)
 		{
 			try
 			{
@@ -929,7 +929,7 @@ namespace PaymentGateway
 		{
 			int num = 0;
 			this.Execute(value);
-			base.SetMerchantId(base.Endpoint.GetText());
+			base.SetGatewayUrl(base.Endpoint.GetText());
 			if (this.CompareOrdinal(base.FieldFormats.GetItemText(4), "NULL") != 0)
 			{
 				base.SetCurrencyCode(base.FieldFormats.GetItemText(4));

@@ -325,7 +325,7 @@ namespace PaymentGateway {
 
 		internal void Complete() {
 			EndTransfer();
-			qh = 1;
+			completionState = 1;
 		}
 
 		internal void SendString(String text, int mode) {

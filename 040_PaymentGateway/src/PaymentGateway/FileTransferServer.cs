@@ -33,25 +33,25 @@ namespace PaymentGateway {
 		public void PrepareTransfer() {
 			A(owner.F());
 			if (owner.T()) {
-				i(((ChannelBase) owner).M());
+				i(((ChannelBase) owner).GetCultureName());
 			}
 			K(owner.J());
-			if (!BufferUtil.nJ(owner.md)) {
+			if (!BufferUtil.IsEmpty(owner.md)) {
 				SetLocalHost(owner.ja());
 			}
-			Lm(false);
+			SetWaiting(false);
 			awaiting = true;
-			J(true, false);
+			DisconnectAndClear(true, false);
 		}
 
 		public override void SetListening(bool b) {
 			A(owner.F());
 			if (owner.T()) {
-				i(((ChannelBase) owner).M());
+				i(((ChannelBase) owner).GetCultureName());
 			}
 			K(owner.J());
 			SetLocalHost(owner.ja());
-			Lm(false);
+			SetWaiting(false);
 			if (b) {
 				awaiting = true;
 			}
@@ -83,7 +83,7 @@ namespace PaymentGateway {
 
 		public override void ForwardError(Exception e) {
 			if (e != null) {
-				owner.w(e);
+				owner.ReportError(e);
 			}
 		}
 
@@ -99,12 +99,12 @@ namespace PaymentGateway {
 				case 3:
 					d(false);
 					// States 1 to 3 carry raw data; states 4 to 6 carry text passed on by line.
-					Lh(ChannelState.O);
+					SetLineEnd(ChannelState.EmptyBytes);
 					break;
 				case 4:
 				case 5:
 				case 6:
-					Lh(ChannelState.M);
+					SetLineEnd(ChannelState.CrLf);
 					d(true);
 					break;
 			}
@@ -117,7 +117,7 @@ namespace PaymentGateway {
 				// since 5 / 9 * 6 is truncated from 3.33.
 				compressor.SetCompressionLevel((int) (a / 9d * 6d));
 				d(false);
-				Lh(ChannelState.O);
+				SetLineEnd(ChannelState.EmptyBytes);
 				pendingLine = null;
 			}
 			else if (compressor != null) {
@@ -143,7 +143,7 @@ namespace PaymentGateway {
 		}
 
 		private void DispatchLines(byte[] b, int v) {
-			string text = owner.ju.H(b);
+			string text = owner.headerCodec.DecodeBytes(b);
 			if (compressor != null) {
 				string[] lines = BufferUtil.G(text, "\r\n");
 				for (int n = 0; n < lines.Length; n++) {
@@ -167,7 +167,7 @@ namespace PaymentGateway {
 		}
 
 		protected internal override bool HasFreeConnectionSlot() {
-			return !Je();
+			return !IsConnected();
 		}
 
 		protected internal override bool AcceptConnection(Socket a) {
@@ -185,54 +185,54 @@ namespace PaymentGateway {
 			// connection is taken.
 			Close(false);
 			LC(a);
-			J(true, false);
+			DisconnectAndClear(true, false);
 			return true;
 		}
 
 		public override void SendLocalFile(int v, string str) {
 			// Waits until the incoming connection has arrived before sending.
-			while (awaiting && Je()) {
-				iU();
+			while (awaiting && IsConnected()) {
+				WaitStep();
 			}
-			if (!Je()) {
+			if (!IsConnected()) {
 				if (v != 0) {
 					transferState = 0;
 				}
 			}
-			else if (Z() == 2 && qh == 0) {
-				qh = 2;
+			else if (GetSslStartMode() == 2 && completionState == 0) {
+				completionState = 2;
 				Lf(0);
 			}
 			else if (owner != null) {
 				switch (transferState) {
 					case 2:
 						try {
-							owner.nm(0);
+							owner.OnStartTransfer(0);
 							byte[] buff = new byte[Np() == 0 ? 65536 : Np()];
 							int bytes_read = 0;
 							DateValue limiter = new DateValue().AddSeconds(transferMode);
 							bool flag;
 							while (true) {
 								while ((bytes_read = inputStream.Read(buff, 0, buff.Length)) > 0) {
-									if (!Je()) {
+									if (!IsConnected()) {
 										break;
 									}
 									if (compressor != null) {
 										byte[] packed = compressor.Compress(buff, 0, bytes_read);
-										h(packed, 0, packed.Length, 3);
+										SendRange(packed, 0, packed.Length, 3);
 									}
 									else {
-										h(buff, 0, bytes_read, 3);
+										SendRange(buff, 0, bytes_read, 3);
 									}
 									transferredBytes += bytes_read;
-									owner.a(0, streamUntilClosed ? -1 : transferredBytes, ChannelState.O);
+									owner.OnTransfer(0, streamUntilClosed ? -1 : transferredBytes, ChannelState.EmptyBytes);
 									limiter = new DateValue().AddSeconds(transferMode);
 								}
 								// When streaming until closed, an empty read keeps waiting while
 								// less than transferMode seconds have passed since the last data.
 								flag = streamUntilClosed && bytes_read <= 0 && limiter.CompareTo2(DateValue.Now()) > 0;
 								if (flag) {
-									owner.iU();
+									owner.WaitStep();
 								}
 								if (!flag) {
 									break;
@@ -241,20 +241,20 @@ namespace PaymentGateway {
 						}
 						catch (IOException ex) {
 							string msg = "Could not read LocalFile: " + CodedException.GetMessage(ex);
-							owner.w(new CodedException(303, msg));
+							owner.ReportError(new CodedException(303, msg));
 						}
 						catch (Exception) {
 						}
 						finally {
 							// The data connection is always closed after a send, even on failure,
 							// so the peer sees the end of the file.
-							owner.nO(0);
-							J(false, false);
+							owner.OnEndTransfer(0);
+							DisconnectAndClear(false, false);
 						}
 						break;
 					default:
-						owner.nm(1);
-						Lm(true);
+						owner.OnStartTransfer(1);
+						SetWaiting(true);
 						break;
 				}
 			}
@@ -264,7 +264,7 @@ namespace PaymentGateway {
 			// Completion was already reported by SendLocalFile in the sending state, so it is
 			// reported here only for other states.
 			if (transferState != 2) {
-				owner.nO(1);
+				owner.OnEndTransfer(1);
 			}
 			if (compressor != null) {
 				compressor.FinishStreams();
@@ -284,7 +284,7 @@ namespace PaymentGateway {
 				case 3:
 					try {
 						outputStream.WriteRange(b, 0, b.Length);
-						owner.a(1, transferredBytes, ChannelState.O);
+						owner.OnTransfer(1, transferredBytes, ChannelState.EmptyBytes);
 					}
 					catch (IOException ex) {
 						string msg = "Can't write to LocalFile: " + CodedException.GetMessage(ex);
@@ -292,7 +292,7 @@ namespace PaymentGateway {
 					}
 					break;
 				case 1:
-					owner.a(1, transferredBytes, b);
+					owner.OnTransfer(1, transferredBytes, b);
 					break;
 				case 4:
 				case 5:
@@ -307,7 +307,7 @@ namespace PaymentGateway {
 		}
 
 		public override void NotifyProgress(int b) {
-			owner.jn(b);
+			owner.OnDataDelivered(b);
 			base.NotifyProgress(b);
 		}
 		public override void FireSSLStatus(string a) {

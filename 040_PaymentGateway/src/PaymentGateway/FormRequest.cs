@@ -28,10 +28,10 @@ namespace PaymentGateway {
 			this.SetEncodingMode(0);
 		} //FormRequest
 ///////////////////////////////////////////////////////////////////////////////
-		public override void U(bool disposing) {
+		public override void Dispose(bool disposing) {
 			if (mimeMessage != null)mimeMessage.Dispose();
-			base.U(disposing);
-		} //U
+			base.Dispose(disposing);
+		} //Dispose
 ///////////////////////////////////////////////////////////////////////////////
 		public void AddFormVariable(string name, string value) {
 			formVariables.Add(new FormDataPart(name, value));
@@ -71,8 +71,8 @@ namespace PaymentGateway {
 		} //StartAction
 ///////////////////////////////////////////////////////////////////////////////
 		protected internal override string ResolveField(IParameterSource setting) {
-			if (setting.V("usePlatformURLEncoder")) {
-				if (setting.i()) {
+			if (setting.HasName("usePlatformURLEncoder")) {
+				if (setting.IsQuery()) {
 					return "false";
 				} //if
 			} else {

@@ -783,8 +783,8 @@ namespace PaymentGateway
                 AddFormField("serviceVersion", "1.0");
                 // The endpoint is switched only when it is still the transaction-processing URL.
                 // Any other configured URL is kept as it is.
-                if (CompareOrdinal(GetMerchantId(), "https://www.beanstream.com/scripts/process_transaction.asp") == 0)
-                    base.SetMerchantId("https://www.beanstream.com/scripts/recurring_billing.asp");
+                if (CompareOrdinal(GetGatewayUrl(), "https://www.beanstream.com/scripts/process_transaction.asp") == 0)
+                    base.SetGatewayUrl("https://www.beanstream.com/scripts/recurring_billing.asp");
             }
             else
             {

@@ -396,11 +396,11 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer sq = new TextBuffer();
-			sq.Set(base.GetMerchantId());
+			sq.Set(base.GetGatewayUrl());
 			sq.ToLowerCase();
 			if (sq.EndsWith("evolvcc.dll"))
 			{
-				sq.Set(base.GetMerchantId());
+				sq.Set(base.GetGatewayUrl());
 				if (this.GetTransactionKind() == 1)
 				{
 					sq.Append("?SJAPI_RecurringPaymentEdit");
@@ -418,7 +418,7 @@ namespace PaymentGateway
 					sq.Append("?SJAPI_RecurringPaymentAdd");
 				}
 			}
-			base.SetMerchantId(sq.GetText());
+			base.SetGatewayUrl(sq.GetText());
 			this.MapRequestFields(false);
 			if (this.IsNothingToSend() && !this.card.IsKeyed())
 			{
@@ -472,7 +472,7 @@ namespace PaymentGateway
 		{
 			int result = 0;
 			TextBuffer sq = new TextBuffer();
-			sq.Set(base.GetMerchantId());
+			sq.Set(base.GetGatewayUrl());
 			sq.Trim();
 			int num;
 			int num3;
@@ -541,7 +541,7 @@ namespace PaymentGateway
 				sq.Append(base.ActionNames.GetItemText(this.GetTransactionKind()));
 
 			}
-			base.SetMerchantId(sq.GetText());
+			base.SetGatewayUrl(sq.GetText());
 			this.RunFallbackCall();
 			if (this.GetTransactionKind() == 3)
 			{

@@ -498,9 +498,9 @@ private int BuildProfileRequest() {
 	base.Encoder.WriteElement(ae, "MBRecurringNoEndDateFlag", FindExtraFieldValue("MBRecurringNoEndDateFlag"));
 	// The sign of the amount mode decides what is sent. A negative mode sends "~" in field 49, a
 	// positive mode sends the real value, and zero leaves the element out.
-	if (paymentSchedule.GetMode() < 0) {
+	if (paymentSchedule.GetTotalPayments() < 0) {
 	  base.Encoder.WriteElement(ae, GetFieldName(49), "~", true);
-	} else if (paymentSchedule.GetMode() > 0) {
+	} else if (paymentSchedule.GetTotalPayments() > 0) {
 	  base.Encoder.WriteElement(ae, GetFieldName(49), GetFieldValue(49));
 	}
 	base.Encoder.WriteElement(ae, GetFieldName(48), GetFieldValue(48));

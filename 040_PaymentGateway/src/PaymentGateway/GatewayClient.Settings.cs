@@ -13,287 +13,287 @@ namespace PaymentGateway
             // Each block follows the same rule: V tests the setting name, i tells an assignment
             // from a read, E reads the value as text, W reads it as a number and t reads it as a
             // boolean.
-            bool ae = !ab.V("CardholderPresentCode");
+            bool ae = !ab.HasName("CardholderPresentCode");
             if (!ae)
             {
                 // Reading returns the stored value; any other call stores the value from the
                 // source and returns an empty string.
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCardholderPresentCode();
                 else
                 {
-                    SetCardholderPresentCode(ab.E());
+                    SetCardholderPresentCode(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("CardPresent");
+            ae = !ab.HasName("CardPresent");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 // Booleans are rendered as the literal strings "True" and "False", so callers
                 // comparing text must match that casing.
                 if (!ae)
                     return cardPresent ? "True" : "False";
                 else
                 {
-                    cardPresent = ab.t();
+                    cardPresent = ab.GetBool();
                     return "";
                 }
             }
-            ae = !ab.V("CardIssueNumber");
+            ae = !ab.HasName("CardIssueNumber");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCardIssueNumber();
                 else
                 {
-                    SetCardIssueNumber(ab.E());
+                    SetCardIssueNumber(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("CardStartMonth");
+            ae = !ab.HasName("CardStartMonth");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCardStartMonth();
                 else
                 {
-                    SetCardStartMonth(ab.E());
+                    SetCardStartMonth(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("CardStartYear");
+            ae = !ab.HasName("CardStartYear");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCardStartYear();
                 else
                 {
-                    SetCardStartYear(ab.E());
+                    SetCardStartYear(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("CardType");
+            ae = !ab.HasName("CardType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 // The read path goes through GetFieldValue(8) and the write path through card.SetCardType. A
                 // change to one side may therefore not show up on the other in the same way.
                 if (!ae)
                     return GetFieldValue(8);
                 else
                 {
-                    card.SetCardType(ab.W());
+                    card.SetCardType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("CheckRoutingNumber");
+            ae = !ab.HasName("CheckRoutingNumber");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCheckRoutingNumber() ? "True" : "False";
                 else
                 {
-                    SetCheckRoutingNumber(ab.t());
+                    SetCheckRoutingNumber(ab.GetBool());
                     return "";
                 }
             }
-            ae = !ab.V("CompanyName");
+            ae = !ab.HasName("CompanyName");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCompanyName();
                 else
                 {
-                    SetCompanyName(ab.E());
+                    SetCompanyName(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("ConvenienceFee");
+            ae = !ab.HasName("ConvenienceFee");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetConvenienceFee();
                 else
                 {
-                    SetConvenienceFee(ab.E());
+                    SetConvenienceFee(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("CustomerPassword");
+            ae = !ab.HasName("CustomerPassword");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCustomerPassword();
                 else
                 {
-                    SetCustomerPassword(ab.E());
+                    SetCustomerPassword(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("CustomerUsername");
+            ae = !ab.HasName("CustomerUsername");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCustomerUsername();
                 else
                 {
-                    SetCustomerUsername(ab.E());
+                    SetCustomerUsername(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("DateFormat");
+            ae = !ab.HasName("DateFormat");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetDateFormat();
                 else
                 {
-                    SetDateFormat(ab.E());
+                    SetDateFormat(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("CheckNumber");
+            ae = !ab.HasName("CheckNumber");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCheckNumber();
                 else
                 {
-                    SetCheckNumber(ab.E());
+                    SetCheckNumber(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("ECI");
+            ae = !ab.HasName("ECI");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetECI();
                 else
                 {
-                    SetECI(ab.E());
+                    SetECI(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("LicenseDOB");
+            ae = !ab.HasName("LicenseDOB");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetLicenseDOB();
                 else
                 {
-                    SetLicenseDOB(ab.E());
+                    SetLicenseDOB(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("LicenseNumber");
+            ae = !ab.HasName("LicenseNumber");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetLicenseNumber();
                 else
                 {
-                    SetLicenseNumber(ab.E());
+                    SetLicenseNumber(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("LicenseState");
+            ae = !ab.HasName("LicenseState");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetLicenseState();
                 else
                 {
-                    SetLicenseState(ab.E());
+                    SetLicenseState(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("MerchantCode");
+            ae = !ab.HasName("MerchantCode");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetMerchantCode();
                 else
                 {
-                    SetMerchantCode(ab.E());
+                    SetMerchantCode(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("OtherHeaders");
+            ae = !ab.HasName("OtherHeaders");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetConfiguredOtherHeaders();
                 else
                 {
-                    SetConfiguredOtherHeaders(ab.E());
+                    SetConfiguredOtherHeaders(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("TaxId");
+            ae = !ab.HasName("TaxId");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetTaxId();
                 else
                 {
-                    SetTaxId(ab.E());
+                    SetTaxId(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("TerminalCapability");
+            ae = !ab.HasName("TerminalCapability");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetTerminalCapability();
                 else
                 {
-                    SetTerminalCapability(ab.E());
+                    SetTerminalCapability(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("TerminalType");
+            ae = !ab.HasName("TerminalType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetTerminalType();
                 else
                 {
-                    SetTerminalType(ab.E());
+                    SetTerminalType(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("ValidateCardNumber");
+            ae = !ab.HasName("ValidateCardNumber");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return card.IsEncrypted() ? "False" : "True";
                 else
                 {
                     // The stored flag is inverted the same way: assigning true calls SetEncrypted(false), so
                     // reading it back after a write still gives the value that was written.
-                    ae = ab.t();
+                    ae = ab.GetBool();
                     if (!ae)
                         card.SetEncrypted(true);
                     else
@@ -301,35 +301,35 @@ namespace PaymentGateway
                     return "";
                 }
             }
-            ae = !ab.V("AuthNetCIMRequestType");
+            ae = !ab.HasName("AuthNetCIMRequestType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 // Numeric values are turned into text by concatenating them with an empty string.
                 if (!ae)
                     return "" + GetAuthNetCIMRequestType();
                 else
                 {
-                    SetAuthNetCIMRequestType(ab.W());
+                    SetAuthNetCIMRequestType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("AuthNetCIMPaymentProfileId");
+            ae = !ab.HasName("AuthNetCIMPaymentProfileId");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetAuthNetCIMPaymentProfileId();
                 else
                 {
-                    SetAuthNetCIMPaymentProfileId(ab.E());
+                    SetAuthNetCIMPaymentProfileId(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("AuthNetCIMPaymentProfileCount");
+            ae = !ab.HasName("AuthNetCIMPaymentProfileCount");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 // This count can only be read; an assignment is accepted but ignored and returns
                 // an empty string.
                 if (!ae)
@@ -337,10 +337,10 @@ namespace PaymentGateway
                 else
                     return "";
             }
-            ae = !ab.V("AuthNetCIMPaymentProfileIndex");
+            ae = !ab.HasName("AuthNetCIMPaymentProfileIndex");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetAuthNetCIMPaymentProfileIndex();
                 else
@@ -348,7 +348,7 @@ namespace PaymentGateway
                     // The index must be stored before the profile is loaded, because
                     // LoadPaymentProfile reads the entry picked by that index from the customer
                     // profile response.
-                    SetAuthNetCIMPaymentProfileIndex(ab.W());
+                    SetAuthNetCIMPaymentProfileIndex(ab.GetInt());
                     // Setting the index reloads the payment profile fields from the response path
                     // straight away. Fields that were set before the index change are therefore
                     // replaced by the selected entry.
@@ -356,562 +356,562 @@ namespace PaymentGateway
                     return "";
                 }
             }
-            ae = !ab.V("AuthNetShipToCompany");
+            ae = !ab.HasName("AuthNetShipToCompany");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetAuthNetShipToCompany();
                 else
                 {
-                    SetAuthNetShipToCompany(ab.E());
+                    SetAuthNetShipToCompany(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("AuthNetCIMShippingAddressId");
+            ae = !ab.HasName("AuthNetCIMShippingAddressId");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetAuthNetCIMShippingAddressId();
                 else
                 {
-                    SetAuthNetCIMShippingAddressId(ab.E());
+                    SetAuthNetCIMShippingAddressId(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("AuthNetCIMShippingAddressCount");
+            ae = !ab.HasName("AuthNetCIMShippingAddressCount");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 // This is also read-only; writes are ignored and return an empty string.
                 if (!ae)
                     return "" + GetAuthNetCIMShippingAddressCount();
                 else
                     return "";
             }
-            ae = !ab.V("AuthNetCIMShippingAddressIndex");
+            ae = !ab.HasName("AuthNetCIMShippingAddressIndex");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetAuthNetCIMShippingAddressIndex();
                 else
                 {
                     // As with the payment profile index, the index is stored first, and then the
                     // shipping address fields are reloaded from the ship-to list in the response.
-                    SetAuthNetCIMShippingAddressIndex(ab.W());
+                    SetAuthNetCIMShippingAddressIndex(ab.GetInt());
                     LoadShippingAddress("/getCustomerProfileResponse/profile/shipToList");
                     return "";
                 }
             }
-            ae = !ab.V("BeanstreamUsername");
+            ae = !ab.HasName("BeanstreamUsername");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetBeanstreamUsername();
                 else
                 {
-                    SetBeanstreamUsername(ab.E());
+                    SetBeanstreamUsername(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("CyberSourceXMLEscape");
+            ae = !ab.HasName("CyberSourceXMLEscape");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetCyberSourceXMLEscape() ? "True" : "False";
                 else
                 {
-                    SetCyberSourceXMLEscape(ab.t());
+                    SetCyberSourceXMLEscape(ab.GetBool());
                     return "";
                 }
             }
-            ae = !ab.V("EwayCustomerID");
+            ae = !ab.HasName("EwayCustomerID");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetEwayCustomerID();
                 else
                 {
-                    SetEwayCustomerID(ab.E());
+                    SetEwayCustomerID(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("EwayInitialDate");
+            ae = !ab.HasName("EwayInitialDate");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetEwayInitialDate();
                 else
                 {
-                    SetEwayInitialDate(ab.E());
+                    SetEwayInitialDate(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("EwayTransactionType");
+            ae = !ab.HasName("EwayTransactionType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetEwayTransactionType();
                 else
                 {
-                    SetEwayTransactionType(ab.W());
+                    SetEwayTransactionType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("FirstDataPayPointAgreedToTerms");
+            ae = !ab.HasName("FirstDataPayPointAgreedToTerms");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetFirstDataPayPointAgreedToTerms() ? "True" : "False";
                 else
                 {
-                    SetFirstDataPayPointAgreedToTerms(ab.t());
+                    SetFirstDataPayPointAgreedToTerms(ab.GetBool());
                     return "";
                 }
             }
-            ae = !ab.V("FirstDataPayPointTransactionType");
+            ae = !ab.HasName("FirstDataPayPointTransactionType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + this.GetFirstDataPayPointTransactionType();
                 else
                 {
-                    SetFirstDataPayPointTransactionType(ab.W());
+                    SetFirstDataPayPointTransactionType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("GoToBillingTransactionType");
+            ae = !ab.HasName("GoToBillingTransactionType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + this.GetGoToBillingTransactionType();
                 else
                 {
-                    SetGoToBillingTransactionType(ab.W());
+                    SetGoToBillingTransactionType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("LitleCardholderID");
+            ae = !ab.HasName("LitleCardholderID");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetLitleCardholderID();
                 else
                 {
-                    SetLitleCardholderID(ab.E());
+                    SetLitleCardholderID(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("LitleSubscriptionAggregate");
+            ae = !ab.HasName("LitleSubscriptionAggregate");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return this.GetLitleSubscriptionAggregate();
                 else
                 {
-                    this.SetLitleSubscriptionAggregate(ab.E());
+                    this.SetLitleSubscriptionAggregate(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("LitleTransactionType");
+            ae = !ab.HasName("LitleTransactionType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetLitleTransactionType();
                 else
                 {
-                    this.SetLitleTransactionType(ab.W());
+                    this.SetLitleTransactionType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("LitleTrialFrequency");
+            ae = !ab.HasName("LitleTrialFrequency");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetLitleTrialFrequency();
                 else
                 {
-                    SetLitleTrialFrequency(ab.E());
+                    SetLitleTrialFrequency(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("MerchantPartnersLast4Digits");
+            ae = !ab.HasName("MerchantPartnersLast4Digits");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetMerchantPartnersLast4Digits();
                 else
                 {
-                    this.SetMerchantPartnersLast4Digits(ab.E());
+                    this.SetMerchantPartnersLast4Digits(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("MerchantPartnersReaderType");
+            ae = !ab.HasName("MerchantPartnersReaderType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetMerchantPartnersReaderType();
                 else
                 {
-                    SetMerchantPartnersReaderType(ab.W());
+                    SetMerchantPartnersReaderType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("MyVirtualMerchantUserId");
+            ae = !ab.HasName("MyVirtualMerchantUserId");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetMyVirtualMerchantUserId();
                 else
                 {
-                    SetMyVirtualMerchantUserId(ab.E());
+                    SetMyVirtualMerchantUserId(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("NetBillingVersion");
+            ae = !ab.HasName("NetBillingVersion");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetNetBillingVersion();
                 else
                 {
-                    SetNetBillingVersion(ab.E());
+                    SetNetBillingVersion(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("OrbitalConnectionPassword");
+            ae = !ab.HasName("OrbitalConnectionPassword");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return this.GetOrbitalConnectionPassword();
                 else
                 {
-                    this.SetOrbitalConnectionPassword(ab.E());
+                    this.SetOrbitalConnectionPassword(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("OrbitalConnectionUsername");
+            ae = !ab.HasName("OrbitalConnectionUsername");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return this.GetOrbitalConnectionUsername();
                 else
                 {
-                    this.SetOrbitalConnectionUsername(ab.E());
+                    this.SetOrbitalConnectionUsername(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("OrbitalCustomerProfileFromOrderInd");
+            ae = !ab.HasName("OrbitalCustomerProfileFromOrderInd");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetOrbitalCustomerProfileFromOrderInd();
                 else
                 {
-                    this.SetOrbitalCustomerProfileFromOrderInd(ab.E());
+                    this.SetOrbitalCustomerProfileFromOrderInd(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("OrbitalCustomerProfileOrderOverrideInd");
+            ae = !ab.HasName("OrbitalCustomerProfileOrderOverrideInd");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetOrbitalCustomerProfileOrderOverrideInd();
                 else
                 {
-                    SetOrbitalCustomerProfileOrderOverrideInd(ab.E());
+                    SetOrbitalCustomerProfileOrderOverrideInd(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PaymentWorkSuiteClientCode");
+            ae = !ab.HasName("PaymentWorkSuiteClientCode");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPaymentWorkSuiteClientCode();
                 else
                 {
-                    this.SetPaymentWorkSuiteClientCode(ab.E());
+                    this.SetPaymentWorkSuiteClientCode(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PaymentWorkSuiteLocationCode");
+            ae = !ab.HasName("PaymentWorkSuiteLocationCode");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return this.GetPaymentWorkSuiteLocationCode();
                 else
                 {
-                    SetPaymentWorkSuiteLocationCode(ab.E());
+                    SetPaymentWorkSuiteLocationCode(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PaymentWorkSuiteMerchantCode");
+            ae = !ab.HasName("PaymentWorkSuiteMerchantCode");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return this.GetPaymentWorkSuiteMerchantCode();
                 else
                 {
-                    this.SetPaymentWorkSuiteMerchantCode(ab.E());
+                    this.SetPaymentWorkSuiteMerchantCode(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PaymentWorkSuiteTransactionType");
+            ae = !ab.HasName("PaymentWorkSuiteTransactionType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + this.GetPaymentWorkSuiteTransactionType();
                 else
                 {
-                    this.SetPaymentWorkSuiteTransactionType(ab.W());
+                    this.SetPaymentWorkSuiteTransactionType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("PayTraceIntegratorID");
+            ae = !ab.HasName("PayTraceIntegratorID");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return this.GetPayTraceIntegratorID();
                 else
                 {
-                    this.SetPayTraceIntegratorID(ab.E());
+                    this.SetPayTraceIntegratorID(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PayTraceTransactionType");
+            ae = !ab.HasName("PayTraceTransactionType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetPayTraceTransactionType();
                 else
                 {
-                    this.SetPayTraceTransactionType(ab.W());
+                    this.SetPayTraceTransactionType(ab.GetInt());
                     return "";
                 }
             }
             // Each of these settings is known by two names, and either name matches the same
             // block. A read or write through either one affects the same stored value.
-            ae = !ab.V("PhoeniXGateCustomerStatus") && !ab.V("RepayCustomerStatus");
+            ae = !ab.HasName("PhoeniXGateCustomerStatus") && !ab.HasName("RepayCustomerStatus");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetPhoeniXGateCustomerStatus();
                 else
                 {
-                    this.SetPhoeniXGateCustomerStatus(ab.W());
+                    this.SetPhoeniXGateCustomerStatus(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGatePaymentType") && !ab.V("RepayPaymentType");
+            ae = !ab.HasName("PhoeniXGatePaymentType") && !ab.HasName("RepayPaymentType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetPhoeniXGatePaymentType();
                 else
                 {
-                    this.SetPhoeniXGatePaymentType(ab.W());
+                    this.SetPhoeniXGatePaymentType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateTokenMode") && !ab.V("RepayTokenMode");
+            ae = !ab.HasName("PhoeniXGateTokenMode") && !ab.HasName("RepayTokenMode");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetPhoeniXGateTokenMode();
                 else
                 {
-                    this.SetPhoeniXGateTokenMode(ab.W());
+                    this.SetPhoeniXGateTokenMode(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateToken") && !ab.V("RepayToken");
+            ae = !ab.HasName("PhoeniXGateToken") && !ab.HasName("RepayToken");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPhoeniXGateToken();
                 else
                 {
-                    SetPhoeniXGateToken(ab.E());
+                    SetPhoeniXGateToken(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateCardInfoKey") && !ab.V("RepayCardInfoKey");
+            ae = !ab.HasName("PhoeniXGateCardInfoKey") && !ab.HasName("RepayCardInfoKey");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPhoeniXGateCardInfoKey();
                 else
                 {
-                    SetPhoeniXGateCardInfoKey(ab.E());
+                    SetPhoeniXGateCardInfoKey(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateRequestType") && !ab.V("RepayRequestType");
+            ae = !ab.HasName("PhoeniXGateRequestType") && !ab.HasName("RepayRequestType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetPhoeniXGateRequestType();
                 else
                 {
-                    SetPhoeniXGateRequestType(ab.W());
+                    SetPhoeniXGateRequestType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateCustomerKey") && !ab.V("RepayCustomerKey");
+            ae = !ab.HasName("PhoeniXGateCustomerKey") && !ab.HasName("RepayCustomerKey");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPhoeniXGateCustomerKey();
                 else
                 {
-                    this.SetPhoeniXGateCustomerKey(ab.E());
+                    this.SetPhoeniXGateCustomerKey(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateCheckInfoKey") && !ab.V("RepayCheckInfoKey");
+            ae = !ab.HasName("PhoeniXGateCheckInfoKey") && !ab.HasName("RepayCheckInfoKey");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPhoeniXGateCheckInfoKey();
                 else
                 {
-                    SetPhoeniXGateCheckInfoKey(ab.E());
+                    SetPhoeniXGateCheckInfoKey(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateContractId") && !ab.V("RepayContractId");
+            ae = !ab.HasName("PhoeniXGateContractId") && !ab.HasName("RepayContractId");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPhoeniXGateContractId();
                 else
                 {
-                    SetPhoeniXGateContractId(ab.E());
+                    SetPhoeniXGateContractId(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateContractKey") && !ab.V("RepayContractKey");
+            ae = !ab.HasName("PhoeniXGateContractKey") && !ab.HasName("RepayContractKey");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPhoeniXGateContractKey();
                 else
                 {
-                    SetPhoeniXGateContractKey(ab.E());
+                    SetPhoeniXGateContractKey(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateNextBillingDate") && !ab.V("RepayNextBillingDate");
+            ae = !ab.HasName("PhoeniXGateNextBillingDate") && !ab.HasName("RepayNextBillingDate");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPhoeniXGateNextBillingDate();
                 else
                 {
-                    SetPhoeniXGateNextBillingDate(ab.E());
+                    SetPhoeniXGateNextBillingDate(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PhoeniXGateNumberOfDays") && !ab.V("RepayNumberOfDays");
+            ae = !ab.HasName("PhoeniXGateNumberOfDays") && !ab.HasName("RepayNumberOfDays");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPhoeniXGateNumberOfDays();
                 else
                 {
-                    SetPhoeniXGateNumberOfDays(ab.E());
+                    SetPhoeniXGateNumberOfDays(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PlanetPaymentFrequencyDate");
+            ae = !ab.HasName("PlanetPaymentFrequencyDate");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPlanetPaymentFrequencyDate();
                 else
                 {
-                    SetPlanetPaymentFrequencyDate(ab.E());
+                    SetPlanetPaymentFrequencyDate(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PlanetPaymentFrequencyDay");
+            ae = !ab.HasName("PlanetPaymentFrequencyDay");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPlanetPaymentFrequencyDay();
                 else
                 {
-                    SetPlanetPaymentFrequencyDay(ab.E());
+                    SetPlanetPaymentFrequencyDay(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("PlanetPaymentFrequencyMonth");
+            ae = !ab.HasName("PlanetPaymentFrequencyMonth");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return GetPlanetPaymentFrequencyMonth();
                 else
                 {
-                    SetPlanetPaymentFrequencyMonth(ab.E());
+                    SetPlanetPaymentFrequencyMonth(ab.GetValue());
                     return "";
                 }
             }
-            ae = !ab.V("QBMSTransactionType");
+            ae = !ab.HasName("QBMSTransactionType");
             if (!ae)
             {
-                ae = !ab.i();
+                ae = !ab.IsQuery();
                 if (!ae)
                     return "" + GetQBMSTransactionType();
                 else
                 {
-                    SetQBMSTransactionType(ab.W());
+                    SetQBMSTransactionType(ab.GetInt());
                     return "";
                 }
             }
-            ae = !ab.V("SkipJackStatusIndex");
+            ae = !ab.HasName("SkipJackStatusIndex");
             if (!ae)
             {
                 // This setting is only valid when the transaction kind is 3; any other kind throws
@@ -922,7 +922,7 @@ namespace PaymentGateway
                 {
                     // The numeric value is passed to ParseStatusIndex, which works from the last
                     // GetStatus result.
-                    this.ParseStatusIndex(ab.W());
+                    this.ParseStatusIndex(ab.GetInt());
                     return "";
                 }
                 else

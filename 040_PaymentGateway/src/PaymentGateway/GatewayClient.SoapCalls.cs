@@ -122,10 +122,10 @@ namespace PaymentGateway
         xmlEnvelopeEnd.Append("\r\n");
         xmlEnvelopeEnd.Append(GetConfiguredOtherHeaders());
       }
-      this.SetOtherHeaders(xmlEnvelopeEnd.GetText());
+      this.SetExtraHeaders(xmlEnvelopeEnd.GetText());
 
-      this.SetContentType("text/xml; charset=utf-8");
-      this.SetPostData(sbPostData.GetText());
+      this.SetRequestContentType("text/xml; charset=utf-8");
+      this.SetRequestBody(sbPostData.GetText());
       try
       {
         RunGatewayCall();
@@ -622,7 +622,7 @@ namespace PaymentGateway
       TextBuffer sbURL = new TextBuffer();
       TextBuffer sbExtData = new TextBuffer();
       TextBuffer sbResponse = new TextBuffer();
-      sbURL.Set(GetMerchantId());
+      sbURL.Set(GetGatewayUrl());
       if (!sbURL.EndsWith("/"))
         sbURL.Append("/");
       if (GetGatewayNumber() != 98 && GetPhoeniXGateRequestType() != 5)
@@ -727,42 +727,42 @@ namespace PaymentGateway
               AddFormField(GetFieldName(50), GetFieldValue(50));
               AddFormField(GetFieldName(51), GetFieldValue(51));
               AddFormField("NextBillDt", ConvertDateForRequest(GetPhoeniXGateNextBillingDate()));
-              if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "Weekly") == 0)
+              if (CompareIgnoreCase(this.paymentSchedule.GetFrequency(), "Weekly") == 0)
               {
                 AddFormField("BillingPeriod", "WEEK");
                 AddFormField(GetFieldName(48), "1");
               }
-              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "BiWeekly") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetFrequency(), "BiWeekly") == 0)
               {
                 AddFormField("BillingPeriod", "DAY");
                 AddFormField(GetFieldName(48), "14");
               }
-              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "FourWeeks") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetFrequency(), "FourWeeks") == 0)
               {
                 AddFormField("BillingPeriod", "DAY");
                 AddFormField(GetFieldName(48), "28");
               }
-              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "Monthly") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetFrequency(), "Monthly") == 0)
               {
                 AddFormField("BillingPeriod", "MONTH");
                 AddFormField(GetFieldName(48), "1");
               }
-              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "Quarterly") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetFrequency(), "Quarterly") == 0)
               {
                 AddFormField("BillingPeriod", "YEAR");
                 AddFormField(GetFieldName(48), "4");
               }
-              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "SemiAnnually") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetFrequency(), "SemiAnnually") == 0)
               {
                 AddFormField("BillingPeriod", "YEAR");
                 AddFormField(GetFieldName(48), "2");
               }
-              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "Annually") == 0)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetFrequency(), "Annually") == 0)
               {
                 AddFormField("BillingPeriod", "YEAR");
                 AddFormField(GetFieldName(48), "1");
               }
-              else if (CompareIgnoreCase(this.paymentSchedule.GetDescription(), "") == 0 && GetTransactionKind() == 2)
+              else if (CompareIgnoreCase(this.paymentSchedule.GetFrequency(), "") == 0 && GetTransactionKind() == 2)
               {
                 AddFormField("BillingPeriod", "");
                 AddFormField(GetFieldName(48), "");
@@ -854,7 +854,7 @@ namespace PaymentGateway
       }
 
       AddFormField("ExtData", sbExtData.GetText());
-      base.SetMerchantId(sbURL.GetText());
+      base.SetGatewayUrl(sbURL.GetText());
 
       RunFallbackCall();
 

@@ -137,12 +137,12 @@ namespace PaymentGateway {
         } 
       }
       TextBuffer url = new TextBuffer();
-      url.Set(GetMerchantId());
+      url.Set(GetGatewayUrl());
       if(url.EndsWith("/") == false) {
         if(GetTransactionKind() == 0) url.Append("transact.pl");
         else url.Append("Recur.pl");
       }
-      base.SetMerchantId(url.GetText());
+      base.SetGatewayUrl(url.GetText());
       RunFallbackCall();
         
       MarkupParser parser = new MarkupParser(null, new object());
@@ -477,7 +477,7 @@ namespace PaymentGateway {
       TextBuffer host = new TextBuffer();
       int start = 0;
       int colon = 0;
-      host.Set(GetMerchantId());
+      host.Set(GetGatewayUrl());
       start = host.IndexOf("://");
       start = start < 0 ? 0 : start + 3;
       host.RemoveStart(start);
@@ -493,7 +493,7 @@ namespace PaymentGateway {
         port = temp.ToInt();
       }
       host.Slice(0, colon == -1 ? host.GetLength() : colon);
-      ((HttpRequestBase)this).i = 2; zn = 1;
+      ((HttpRequestBase)this).transferState = 2; exchangeState = 1;
       ((ChannelBase)this).SetSslStartMode(1);
       this.SetLineEnd(ChannelState.EmptyBytes);
       Connect(host.GetText(), port);

@@ -399,21 +399,21 @@ namespace PaymentGateway {
 				case 43: return shippingInfo.GetCountry();
 				case 44: return shippingInfo.GetEmail();
 				case 45: return shippingInfo.GetPhone();
-				case 51: return this.ConvertDateForRequest(paymentSchedule.GetApiLogin());
+				case 51: return this.ConvertDateForRequest(paymentSchedule.GetEndDate());
 				case 47: 
 					flag = !(FrequencyUnits.GetCount()== 0);
-					if (!flag) return paymentSchedule.GetTransactionKey(); else {
+					if (!flag) return paymentSchedule.GetFrequencyUnit(); else {
 						// The schedule unit accepts "D", "Day" or "Days" and the like, and maps
 						// them to the gateway's own words; a "NULL" mapping means this gateway
 						// does not support that unit.
-						flag = CompareText(paymentSchedule.GetTransactionKey(), "D")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Day")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Days")!= 0;
+						flag = CompareText(paymentSchedule.GetFrequencyUnit(), "D")!= 0 && CompareText(paymentSchedule.GetFrequencyUnit(), "Day")!= 0 && CompareText(paymentSchedule.GetFrequencyUnit(), "Days")!= 0;
 						if (!flag) ScratchBuffer.Set(FrequencyUnits.GetItemText(0)); else {
-							flag = CompareText(paymentSchedule.GetTransactionKey(), "W")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Week")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Weeks")!= 0;
+							flag = CompareText(paymentSchedule.GetFrequencyUnit(), "W")!= 0 && CompareText(paymentSchedule.GetFrequencyUnit(), "Week")!= 0 && CompareText(paymentSchedule.GetFrequencyUnit(), "Weeks")!= 0;
 							if (!flag) ScratchBuffer.Set(FrequencyUnits.GetItemText(1)); else {
-								flag = CompareText(paymentSchedule.GetTransactionKey(), "M")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Month")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Months")!= 0;
+								flag = CompareText(paymentSchedule.GetFrequencyUnit(), "M")!= 0 && CompareText(paymentSchedule.GetFrequencyUnit(), "Month")!= 0 && CompareText(paymentSchedule.GetFrequencyUnit(), "Months")!= 0;
 								if (!flag) ScratchBuffer.Set(FrequencyUnits.GetItemText(2)); else {
-									flag = CompareText(paymentSchedule.GetTransactionKey(), "Y")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Year")!= 0 && CompareText(paymentSchedule.GetTransactionKey(), "Years")!= 0;
-									if (!flag) ScratchBuffer.Set(FrequencyUnits.GetItemText(3)); else ScratchBuffer.Set(paymentSchedule.GetTransactionKey());
+									flag = CompareText(paymentSchedule.GetFrequencyUnit(), "Y")!= 0 && CompareText(paymentSchedule.GetFrequencyUnit(), "Year")!= 0 && CompareText(paymentSchedule.GetFrequencyUnit(), "Years")!= 0;
+									if (!flag) ScratchBuffer.Set(FrequencyUnits.GetItemText(3)); else ScratchBuffer.Set(paymentSchedule.GetFrequencyUnit());
 									}
 								}
 							}
@@ -425,32 +425,32 @@ namespace PaymentGateway {
 						}
 				case 48: 
 					flag = !(FrequencyNames.GetCount()== 0);
-					if (!flag) return paymentSchedule.GetDescription(); else {
+					if (!flag) return paymentSchedule.GetFrequency(); else {
 						// Frequency names are mapped by position in FrequencyNames; a name that is
 						// not listed is sent as given.
-						flag = !(CompareText(paymentSchedule.GetDescription(), "None")== 0);
+						flag = !(CompareText(paymentSchedule.GetFrequency(), "None")== 0);
 						if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(0)); else {
-							flag = !(CompareText(paymentSchedule.GetDescription(), "Daily")== 0);
+							flag = !(CompareText(paymentSchedule.GetFrequency(), "Daily")== 0);
 							if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(1)); else {
-								flag = !(CompareText(paymentSchedule.GetDescription(), "Weekly")== 0);
+								flag = !(CompareText(paymentSchedule.GetFrequency(), "Weekly")== 0);
 								if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(2)); else {
-									flag = !(CompareText(paymentSchedule.GetDescription(), "BiWeekly")== 0);
+									flag = !(CompareText(paymentSchedule.GetFrequency(), "BiWeekly")== 0);
 									if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(3)); else {
-										flag = !(CompareText(paymentSchedule.GetDescription(), "FourWeeks")== 0);
+										flag = !(CompareText(paymentSchedule.GetFrequency(), "FourWeeks")== 0);
 										if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(4)); else {
-											flag = !(CompareText(paymentSchedule.GetDescription(), "SemiMonthly")== 0);
+											flag = !(CompareText(paymentSchedule.GetFrequency(), "SemiMonthly")== 0);
 											if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(5)); else {
-												flag = !(CompareText(paymentSchedule.GetDescription(), "Monthly")== 0);
+												flag = !(CompareText(paymentSchedule.GetFrequency(), "Monthly")== 0);
 												if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(6)); else {
-													flag = !(CompareText(paymentSchedule.GetDescription(), "BiMonthly")== 0);
+													flag = !(CompareText(paymentSchedule.GetFrequency(), "BiMonthly")== 0);
 													if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(7)); else {
-														flag = !(CompareText(paymentSchedule.GetDescription(), "Quarterly")== 0);
+														flag = !(CompareText(paymentSchedule.GetFrequency(), "Quarterly")== 0);
 														if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(8)); else {
-															flag = !(CompareText(paymentSchedule.GetDescription(), "SemiAnnually")== 0);
+															flag = !(CompareText(paymentSchedule.GetFrequency(), "SemiAnnually")== 0);
 															if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(9)); else {
-																flag = !(CompareText(paymentSchedule.GetDescription(), "Annually")== 0);
+																flag = !(CompareText(paymentSchedule.GetFrequency(), "Annually")== 0);
 																if (!flag) ScratchBuffer.Set(FrequencyNames.GetItemText(10));
-																	else ScratchBuffer.Set(paymentSchedule.GetDescription());
+																	else ScratchBuffer.Set(paymentSchedule.GetFrequency());
 																}
 															}
 														}
@@ -467,22 +467,22 @@ namespace PaymentGateway {
 							}
 						return ScratchBuffer.GetText();
 						}
-				case 46: return paymentSchedule.GetReference();
-				case 50: return this.ConvertDateForRequest(paymentSchedule.GetComment());
+				case 46: return paymentSchedule.GetRecurAmount();
+				case 50: return this.ConvertDateForRequest(paymentSchedule.GetStartDate());
 				case 49: 
 					// Zero means not set, so an empty value is sent instead of "0".
-					flag = !(paymentSchedule.GetMode()== 0);
+					flag = !(paymentSchedule.GetTotalPayments()== 0);
 					if (!flag) return ""; else {
 						this.ScratchBuffer.Clear();
-						this.ScratchBuffer.Append(paymentSchedule.GetMode());
+						this.ScratchBuffer.Append(paymentSchedule.GetTotalPayments());
 						return this.ScratchBuffer.GetText();
 						}
-				case 52: return paymentSchedule.GetInvoiceNumber();
+				case 52: return paymentSchedule.GetInitialAmount();
 				case 53: 
-					flag = !(paymentSchedule.GetRetries()== 0);
+					flag = !(paymentSchedule.GetTrialPayments()== 0);
 					if (!flag) return ""; else {
 						this.ScratchBuffer.Clear();
-						this.ScratchBuffer.Append(paymentSchedule.GetRetries());
+						this.ScratchBuffer.Append(paymentSchedule.GetTrialPayments());
 						return this.ScratchBuffer.GetText();
 						}
 				case 54: 
@@ -747,9 +747,9 @@ namespace PaymentGateway {
 		int result = 0;
 		try {
 			if (this.RawRequest.GetLength() > 0) {
-				this.SetPostData(this.RawRequest.GetBytes());
+				this.SetRequestBody(this.RawRequest.GetBytes());
 				}
-			this.SetTarget(this.GetMerchantId());
+			this.SetTarget(this.GetGatewayUrl());
 			this.Send(2);
 			}
 		catch (CodedException ex) {
@@ -769,7 +769,7 @@ namespace PaymentGateway {
 				this.RunGatewayCall();
 				}
 			else {
-				this.SetTarget(this.GetMerchantId());
+				this.SetTarget(this.GetGatewayUrl());
 				this.SubmitForm();
 				}
 			}
@@ -828,7 +828,7 @@ namespace PaymentGateway {
 		}
 	flag = CompareText(this.RequestFields.GetItemText(47), "NULL")== 0;
 	if (!flag) {
-		flag = this.Encoder.IsNumeric(paymentSchedule.GetDescription());
+		flag = this.Encoder.IsNumeric(paymentSchedule.GetFrequency());
 		if (!flag) throw new CodedException(593, "PaymentScheduleFrequency must be an integer value for this gateway.");
 		}
 	// DateFormats entry 0 set to "True" requires amounts with a decimal point; "False" requires
@@ -846,7 +846,7 @@ namespace PaymentGateway {
 			}
 		}
 	recurAmount = new TextBuffer();
-	recurAmount.Set(paymentSchedule.GetReference());
+	recurAmount.Set(paymentSchedule.GetRecurAmount());
 	flag = CompareText(this.DateFormats.GetItemText(0), "True")!= 0 || !(recurAmount.GetLength() > 0);
 	if (!flag) {
 		flag = !(recurAmount.IndexOf(".") == -1);
@@ -902,10 +902,10 @@ namespace PaymentGateway {
 			// The content type is saved around the reset of format, user and timeout, then
 			// restored.
 			this.SetRequestFormat(2);
-			this.SetOtherHeaders(this.GetConfiguredOtherHeaders());
+			this.SetExtraHeaders(this.GetConfiguredOtherHeaders());
 			SetTimeout(0);
-			SetContentType(savedOption.GetText());
-			merchantId.Set(this.GetMerchantId());
+			SetRequestContentType(savedOption.GetText());
+			merchantId.Set(this.GetGatewayUrl());
 			try {
 			switch (this.GetGatewayNumber()) {
 				case 1: this.BuildArbSubscriptionRequest();
@@ -999,12 +999,12 @@ namespace PaymentGateway {
 			catch (CodedException ex) {
 				// On every path the merchant id and token are restored and the per-call merchant
 				// id is cleared, so the next transaction starts from the caller's settings.
-				base.SetMerchantId(merchantId.GetText());
+				base.SetGatewayUrl(merchantId.GetText());
 				SetTransactionId(savedToken.GetText());
 				SetSubscriptionId("");
 				throw ex;
 				}
-			base.SetMerchantId(merchantId.GetText());
+			base.SetGatewayUrl(merchantId.GetText());
 			SetTransactionId(savedToken.GetText());
 			SetSubscriptionId("");
 			return result;

@@ -254,7 +254,7 @@ internal sealed partial class GatewayClient : GatewayFieldMap {
 		try {ResetState();} 
 		catch(CodedException) {}
 	}
-	public override void ProcessOptions(string ab,  bool[]ae)
+	public override void OnStatusLine(string ab,  bool[]ae)
 	{
 		lastStatusText.Set(ab);
 	}
@@ -264,8 +264,8 @@ internal sealed partial class GatewayClient : GatewayFieldMap {
 	}
 
 
-	public override void ProcessForm(string ab,  string ae,  string al,  string ar,  string @as,  bool av) {
-		// Only the first two arguments reach G; the rest are ignored. Any CodedException from G is
+	public override void OnSetCookie(string ab,  string ae,  string al,  string ar,  string @as,  bool av) {
+		// Only the first two arguments reach SetCookie; the rest are ignored. Any CodedException from SetCookie is
 		// swallowed, so the caller gets no failure signal from this call.
 		try { SetCookie(ab,ae); } catch(CodedException) {}
 	}

@@ -33,7 +33,7 @@ namespace PaymentGateway
 			case 0:
 				break;
 			case 1:
-				SetMerchantId("https://api.authorize.net/xml/v1/request.api");
+				SetGatewayUrl("https://api.authorize.net/xml/v1/request.api");
 				RequestFields.AddString("name");
 				RequestFields.AddString("transactionKey");
 				RequestFields.AddString("expirationDate");
@@ -184,7 +184,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyy-MM-dd");
 				break;
 			case 2:
-				SetMerchantId("https://www.eprocessingnetwork.com/cgi-bin/tdbe/");
+				SetGatewayUrl("https://www.eprocessingnetwork.com/cgi-bin/tdbe/");
 				RequestFields.AddString("ePNAccount");
 				RequestFields.AddString("Password");
 				RequestFields.AddString("ExpMonth");
@@ -340,7 +340,7 @@ namespace PaymentGateway
 				break;
 			case 4:
 			case 42:
-				SetMerchantId("https://secure.itransact.com/cgi-bin/rc/ord.cgi");
+				SetGatewayUrl("https://secure.itransact.com/cgi-bin/rc/ord.cgi");
 				RequestFields.AddString("vendor_id");
 				RequestFields.AddString("NULL");
 				RequestFields.AddString("ccmo");
@@ -494,7 +494,7 @@ namespace PaymentGateway
 				DateFormats.AddString("NULL");
 				break;
 			case 6:
-				SetMerchantId("https://payflowpro.paypal.com");
+				SetGatewayUrl("https://payflowpro.paypal.com");
 				RequestFields.AddString("VENDOR");
 				RequestFields.AddString("PWD");
 				RequestFields.AddString("EXPDATE");
@@ -649,7 +649,7 @@ namespace PaymentGateway
 				DateFormats.AddString("MMddyyyy");
 				break;
 			case 7:
-				SetMerchantId("https://www.usaepay.com/gate.php");
+				SetGatewayUrl("https://www.usaepay.com/gate.php");
 				RequestFields.AddString("UMkey");
 				RequestFields.AddString("NULL");
 				RequestFields.AddString("UMexpir");
@@ -806,7 +806,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyyMMdd");
 				break;
 			case 8:
-				SetMerchantId("https://pay1.plugnpay.com/payment/pnpremote.cgi");
+				SetGatewayUrl("https://pay1.plugnpay.com/payment/pnpremote.cgi");
 				RequestFields.AddString("publisher-name");
 				RequestFields.AddString("publisher-password");
 				RequestFields.AddString("card-exp");
@@ -940,7 +940,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyyMMdd");
 				break;
 			case 9:
-				SetMerchantId("");
+				SetGatewayUrl("");
 				RequestFields.AddString("FILLER");
 				RequestFields.AddString("PIN");
 				RequestFields.AddString("EXPIRATION");
@@ -1094,7 +1094,7 @@ namespace PaymentGateway
 			case 15:
 			case 30:
 			case 44:
-				SetMerchantId("https://webservices.primerchants.com");
+				SetGatewayUrl("https://webservices.primerchants.com");
 				RequestFields.AddString("MerchantID");
 				RequestFields.AddString("RegKey");
 				RequestFields.AddString("ABAExpire");
@@ -1245,7 +1245,7 @@ namespace PaymentGateway
 				DateFormats.AddString("MM/dd/yy");
 				break;
 			case 16:
-				SetMerchantId("https://www.skipjackic.com/scripts/evolvCC.dll");
+				SetGatewayUrl("https://www.skipjackic.com/scripts/evolvCC.dll");
 				RequestFields.AddString("szSerialNumber");
 				RequestFields.AddString("NULL");
 				RequestFields.AddString("rtExpMonth");
@@ -1396,8 +1396,8 @@ namespace PaymentGateway
 			case 21:
 			case 66:
 				ab=!((aa==66));
-				if(!ab)SetMerchantId("https://www.secure-epayments.apixml.hsbc.com");
-				else SetMerchantId("https://xmlic.payfuse.com:443");
+				if(!ab)SetGatewayUrl("https://www.secure-epayments.apixml.hsbc.com");
+				else SetGatewayUrl("https://xmlic.payfuse.com:443");
 				RequestFields.AddString("Name");
 				RequestFields.AddString("Password");
 				RequestFields.AddString("Expires");
@@ -1550,7 +1550,7 @@ namespace PaymentGateway
 				DateFormats.AddString("NULL");
 				break;
 			case 23:
-				SetMerchantId("https://orbital1.paymentech.net/authorize");
+				SetGatewayUrl("https://orbital1.paymentech.net/authorize");
 				RequestFields.AddString("CustomerMerchantID");
 				RequestFields.AddString("CustomerBin");
 				RequestFields.AddString("CCExpireDate");
@@ -1712,7 +1712,7 @@ namespace PaymentGateway
 			case 33:
 			case 34:
 			case 41:
-				SetMerchantId("secure.linkpt.net:1129");
+				SetGatewayUrl("secure.linkpt.net:1129");
 				RequestFields.AddString("configfile");
 				RequestFields.AddString("NULL");
 				RequestFields.AddString("cardexpmonth");
@@ -1869,7 +1869,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyyMMdd");
 				break;
 			case 25:
-				SetMerchantId("https://www3.moneris.com/gateway2/servlet/MpgRequest");
+				SetGatewayUrl("https://www3.moneris.com/gateway2/servlet/MpgRequest");
 				RequestFields.AddString("store_id");
 				RequestFields.AddString("api_token");
 				RequestFields.AddString("expdate");
@@ -2028,14 +2028,14 @@ namespace PaymentGateway
 			case 74:
 			case 83:
 				ab=!((aa==54));
-				if(!ab)SetMerchantId("https://secure.verifi.com/gw/api/transact.php");
+				if(!ab)SetGatewayUrl("https://secure.verifi.com/gw/api/transact.php");
 				else {
 				ab=!((aa==83));
-				if(!ab)SetMerchantId("https://secure.payscapegateway.com/api/transact.php");
+				if(!ab)SetGatewayUrl("https://secure.payscapegateway.com/api/transact.php");
 				else {
 				ab=!((aa==74));
-				if(!ab)SetMerchantId("https://secure.tnbcigateway.com/api/transact.php");
-				else SetMerchantId("https://secure.networkmerchants.com/gw/api/transact.php");
+				if(!ab)SetGatewayUrl("https://secure.tnbcigateway.com/api/transact.php");
+				else SetGatewayUrl("https://secure.networkmerchants.com/gw/api/transact.php");
 				}
 				}
 				RequestFields.AddString("username");
@@ -2188,8 +2188,8 @@ namespace PaymentGateway
 			case 31:
 			case 87:
 				ab=!((aa==87));
-				if(!ab)SetMerchantId("https://trans.worldpay.us/cgi-bin/ProcessXML.cgi");
-				else SetMerchantId("https://trans.merchantpartners.com/cgi-bin/ProcessXML.cgi");
+				if(!ab)SetGatewayUrl("https://trans.worldpay.us/cgi-bin/ProcessXML.cgi");
+				else SetGatewayUrl("https://trans.merchantpartners.com/cgi-bin/ProcessXML.cgi");
 				RequestFields.AddString("acctid");
 				RequestFields.AddString("merchantpin");
 				RequestFields.AddString("expmon");
@@ -2339,7 +2339,7 @@ namespace PaymentGateway
 				break;
 			case 35:
 			case 36:
-				SetMerchantId("https://www.paymentsgateway.net/cgi-bin/postauth.pl");
+				SetGatewayUrl("https://www.paymentsgateway.net/cgi-bin/postauth.pl");
 				RequestFields.AddString("pg_merchant_id");
 				RequestFields.AddString("pg_password");
 				RequestFields.AddString("ecom_payment_card_expdate_month");
@@ -2501,7 +2501,7 @@ namespace PaymentGateway
 				DateFormats.AddString("MM/dd/yyyy");
 				break;
 			case 37:
-				SetMerchantId("https://ics2ws.ic3.com/commerce/1.x/transactionProcessor/");
+				SetGatewayUrl("https://ics2ws.ic3.com/commerce/1.x/transactionProcessor/");
 				RequestFields.AddString("merchantID");
 				RequestFields.AddString("NULL");
 				RequestFields.AddString("card_expirationMonth");
@@ -2665,7 +2665,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyyMMdd");
 				break;
 			case 38:
-				SetMerchantId("https://www.eway.com.au/gateway/rebill/managerebill.asmx");
+				SetGatewayUrl("https://www.eway.com.au/gateway/rebill/managerebill.asmx");
 				RequestFields.AddString("Username");
 				RequestFields.AddString("Password");
 				RequestFields.AddString("RebillCCExpMonth");
@@ -2815,7 +2815,7 @@ namespace PaymentGateway
 				break;
 			case 49:
 			case 93:
-				SetMerchantId("https://www.myvirtualmerchant.com/VirtualMerchant/process.do");
+				SetGatewayUrl("https://www.myvirtualmerchant.com/VirtualMerchant/process.do");
 				RequestFields.AddString("ssl_merchant_id");
 				RequestFields.AddString("ssl_pin");
 				RequestFields.AddString("ssl_exp_date");
@@ -2972,7 +2972,7 @@ namespace PaymentGateway
 				DateFormats.AddString("MM/dd/yyyy");
 				break;
 			case 52:
-				SetMerchantId("https://esplus.moneris.com/gateway_us/servlet/MpgRequest");
+				SetGatewayUrl("https://esplus.moneris.com/gateway_us/servlet/MpgRequest");
 				RequestFields.AddString("ssl_merchant_id");
 				RequestFields.AddString("ssl_pin");
 				RequestFields.AddString("expdate");
@@ -3127,7 +3127,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyy/MM/dd");
 				break;
 			case 53:
-				SetMerchantId("https://www.beanstream.com/scripts/process_transaction.asp");
+				SetGatewayUrl("https://www.beanstream.com/scripts/process_transaction.asp");
 				RequestFields.AddString("FILLER");
 				RequestFields.AddString("FILLER");
 				RequestFields.AddString("trnExpMonth");
@@ -3280,7 +3280,7 @@ namespace PaymentGateway
 				DateFormats.AddString("MMddyyyy");
 				break;
 			case 61:
-				SetMerchantId("https://merchantaccount.quickbooks.com/j/AppGateway");
+				SetGatewayUrl("https://merchantaccount.quickbooks.com/j/AppGateway");
 				RequestFields.AddString("ApplicationLogin");
 				RequestFields.AddString("ConnectionTicket");
 				RequestFields.AddString("ExpirationMonth");
@@ -3418,7 +3418,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyy-MM-dd");
 				break;
 			case 63:
-				SetMerchantId("https://payments.litle.com/vap/communicator/online");
+				SetGatewayUrl("https://payments.litle.com/vap/communicator/online");
 				RequestFields.AddString("user");
 				RequestFields.AddString("password");
 				RequestFields.AddString("expDate");
@@ -3585,7 +3585,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyy-MM-dd");
 				break;
 			case 70:
-				SetMerchantId("https://payflowpro.paypal.com");
+				SetGatewayUrl("https://payflowpro.paypal.com");
 				RequestFields.AddString("UN");
 				RequestFields.AddString("PSWD");
 				RequestFields.AddString("");
@@ -3736,7 +3736,7 @@ namespace PaymentGateway
 				DateFormats.AddString("MM/dd/yyyy");
 				break;
 			case 73:
-				SetMerchantId("https://secure.gotobilling.com/gateway/services/soap.php");
+				SetGatewayUrl("https://secure.gotobilling.com/gateway/services/soap.php");
 				RequestFields.AddString("login");
 				RequestFields.AddString("pin");
 				RequestFields.AddString("expiration");
@@ -3890,7 +3890,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyyMMdd");
 				break;
 			case 85:
-				SetMerchantId("https://api.authorize.net/xml/v1/request.api");
+				SetGatewayUrl("https://api.authorize.net/xml/v1/request.api");
 				RequestFields.AddString("name");
 				RequestFields.AddString("transactionKey");
 				RequestFields.AddString("expirationDate");
@@ -4041,7 +4041,7 @@ namespace PaymentGateway
 				DateFormats.AddString("yyyy-MM-dd");
 				break;
 			case 88:
-				SetMerchantId("https://services.paymentworksuite.com/CreditCardManagementService.svc");
+				SetGatewayUrl("https://services.paymentworksuite.com/CreditCardManagementService.svc");
 				RequestFields.AddString("UserName");
 				RequestFields.AddString("Password");
 				RequestFields.AddString("ExpirationMonth");
@@ -4190,7 +4190,7 @@ namespace PaymentGateway
 				DateFormats.AddString("NULL");
 				break;
 			case 90:
-				SetMerchantId("https://api.thepayplace.com/epay/epaywebservice.asmx");
+				SetGatewayUrl("https://api.thepayplace.com/epay/epaywebservice.asmx");
 				RequestFields.AddString("ApplicationID");
 				RequestFields.AddString("SecurityKey");
 				RequestFields.AddString("ExpirationDate");
@@ -4345,8 +4345,8 @@ namespace PaymentGateway
 			case 97:
 			case 98:
 				ab=!((aa==97));
-				if(!ab)SetMerchantId("https://pmn.payment-gate.net/");
-				else SetMerchantId("https://admin.repayonline.com/");
+				if(!ab)SetGatewayUrl("https://pmn.payment-gate.net/");
+				else SetGatewayUrl("https://admin.repayonline.com/");
 				RequestFields.AddString("UserName");
 				RequestFields.AddString("Password");
 				RequestFields.AddString("CcExpDate");

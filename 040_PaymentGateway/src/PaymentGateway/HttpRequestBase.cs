@@ -23,13 +23,13 @@ namespace PaymentGateway {
     protected internal TextBuffer statusLine = new TextBuffer();
 
     /// <summary>The transfer state the raw-socket gateways set before their own exchange.</summary>
-    protected internal int i = 0;
+    protected internal int transferState = 0;
 
     /// <summary>The request body of the last request as sent.</summary>
     protected internal byte[] sentRequestBody = ChannelState.EmptyBytes;
 
-    /// <summary>The exchange state the raw-socket gateways set with i.</summary>
-    protected internal int zn = 0;
+    /// <summary>The exchange state the raw-socket gateways set with transferState.</summary>
+    protected internal int exchangeState = 0;
 
     private ObjectList cookies = new ObjectList();
     private bool followRedirects = false;
@@ -151,7 +151,7 @@ namespace PaymentGateway {
       ClearReply();
       sentRequestBody = ChannelState.EmptyBytes;
       requestHeaders = "";
-      zn = state;
+      exchangeState = state;
     }
 
     /// <summary>The request headers of the last request, as sent.</summary>
@@ -330,12 +330,12 @@ namespace PaymentGateway {
       FireTransfer(1, responseBody.Length, data);
     }
 
-    public virtual void U(bool disposing) {
+    public virtual void Dispose(bool disposing) {
       base.Dispose();
     }
 
     public override void Dispose() {
-      U(true);
+      Dispose(true);
     }
 
     public virtual void FireStatusPart(string name, int index, string value, string extra) { }

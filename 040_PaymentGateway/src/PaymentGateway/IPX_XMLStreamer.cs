@@ -373,9 +373,9 @@ namespace PaymentGateway
 
         protected internal override string ResolveField(IParameterSource props)
         {
-            if (props.V("CacheContent"))
+            if (props.HasName("CacheContent"))
             {
-                if (props.i())
+                if (props.IsQuery())
                 {
                     // When i() is true this reports whether a copy of the text is being kept, as
                     // "True" or "False". Otherwise t() sets that option.
@@ -383,7 +383,7 @@ namespace PaymentGateway
                 }
                 else
                 {
-                    SetOutputEnabled(props.t());
+                    SetOutputEnabled(props.GetBool());
                 }
             }
             else
@@ -1210,37 +1210,37 @@ namespace PaymentGateway
 
     internal sealed class IntStack
     {
-        public void Reset() { n = 0; }
+        public void Reset() { count = 0; }
         public void Push(int value)
         {
             int[] tmp;
             // The array grows as soon as it becomes full, so the next push always has a free slot.
             // Pop and Peek on an empty stack are not checked.
-            this.values[n++] = value;
-            if (n == len)
+            this.values[count++] = value;
+            if (count == len)
             {
                 len *= 2;
                 tmp = new int[len];
-                TimeHelper.SafeCopy(values, 0, tmp, 0, n);
+                TimeHelper.SafeCopy(values, 0, tmp, 0, count);
                 values = tmp;
             }
         }
 
         public int Pop()
         {
-            return values[--n];
+            return values[--count];
         }
         public int Peek()
         {
-            return values[n - 1];
+            return values[count - 1];
         }
         public int Count()
         {
-            return n;
+            return count;
         }
         private int[] values = new int[16];
         private int len = 16;
-        private int n = 0;
+        private int count = 0;
     }
 
     internal sealed class CharBuffer

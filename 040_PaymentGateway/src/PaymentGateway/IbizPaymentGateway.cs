@@ -530,258 +530,258 @@ namespace PaymentGateway
 		
 		protected internal override string ResolveField(IParameterSource parameter)
 		{
-			if (parameter.V("AuthCode"))
+			if (parameter.HasName("AuthCode"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return AuthCode();
 				else
 				{
-					SetAuthCode(parameter.E());
+					SetAuthCode(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("CheckRoutingNumber"))
+			if (parameter.HasName("CheckRoutingNumber"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return CheckRoutingNumber() ? "True" : "False";
 				else
 				{
-					SetCheckRoutingNumber(parameter.t());
+					SetCheckRoutingNumber(parameter.GetBool());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("ConvenienceFee"))
+			if (parameter.HasName("ConvenienceFee"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return ConvenienceFee();
 				else
 				{
-					SetConvenienceFee(parameter.E());
+					SetConvenienceFee(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("MerchantCode"))
+			if (parameter.HasName("MerchantCode"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return MerchantCode();
 				else
 				{
-					SetMerchantCode(parameter.E());
+					SetMerchantCode(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("OtherHeaders"))
+			if (parameter.HasName("OtherHeaders"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return OtherHeaders();
 				else
 				{
-					SetOtherHeaders(parameter.E());
+					SetOtherHeaders(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("CyberSourceXMLEscape"))
+			if (parameter.HasName("CyberSourceXMLEscape"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return CyberSourceXMLEscape() ? "True" : "False";
 				else
 				{
-					SetCyberSourceXMLEscape(parameter.t());
+					SetCyberSourceXMLEscape(parameter.GetBool());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("HeartlandStoreId"))
+			if (parameter.HasName("HeartlandStoreId"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return HeartlandStoreId();
 				else
 				{
-					SetHeartlandStoreId(parameter.E());
+					SetHeartlandStoreId(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("GoEMerchantUseGatewayId"))
+			if (parameter.HasName("GoEMerchantUseGatewayId"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return GoEMerchantUseGatewayId() ? "True" : "False";
 				else
 				{
-					SetGoEMerchantUseGatewayId(parameter.t());
+					SetGoEMerchantUseGatewayId(parameter.GetBool());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("PhoeniXGateProcessRecurringCheck") || parameter.V("RepayProcessRecurringCheck"))
+			if (parameter.HasName("PhoeniXGateProcessRecurringCheck") || parameter.HasName("RepayProcessRecurringCheck"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return PhoeniXGateProcessRecurringCheck() ? "True" : "False";
 				else
 				{
-					SetPhoeniXGateProcessRecurringCheck(parameter.t());
+					SetPhoeniXGateProcessRecurringCheck(parameter.GetBool());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("PhoeniXGateGovernmentCheck") || parameter.V("RepayGovernmentCheck"))
+			if (parameter.HasName("PhoeniXGateGovernmentCheck") || parameter.HasName("RepayGovernmentCheck"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return PhoeniXGateGovernmentCheck() ? "True" : "False";
 				else
 				{
-					SetPhoeniXGateGovernmentCheck(parameter.t());
+					SetPhoeniXGateGovernmentCheck(parameter.GetBool());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("PhoeniXGateCheckInfoKey") || parameter.V("RepayCheckInfoKey"))
+			if (parameter.HasName("PhoeniXGateCheckInfoKey") || parameter.HasName("RepayCheckInfoKey"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return PhoeniXGateCheckInfoKey();
 				else
 				{
-					SetPhoeniXGateCheckInfoKey(parameter.E());
+					SetPhoeniXGateCheckInfoKey(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("MerchantPartnersLast4Digits"))
+			if (parameter.HasName("MerchantPartnersLast4Digits"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return MerchantPartnersLast4Digits();
 				else
 				{
-					SetMerchantPartnersLast4Digits(parameter.E());
+					SetMerchantPartnersLast4Digits(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("MerchantPartnersProfileId"))
+			if (parameter.HasName("MerchantPartnersProfileId"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return MerchantPartnersProfileId();
 				else
 				{
-					SetMerchantPartnersProfileId(parameter.E());
+					SetMerchantPartnersProfileId(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("NetbanxAccountNumber"))
+			if (parameter.HasName("NetbanxAccountNumber"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return NetbanxAccountNumber();
 				else
 				{
-					SetNetbanxAccountNumber(parameter.E());
+					SetNetbanxAccountNumber(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("NetBillingVersion"))
+			if (parameter.HasName("NetBillingVersion"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return NetBillingVersion();
 				else
 				{
-					SetNetBillingVersion(parameter.E());
+					SetNetBillingVersion(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("OrbitalConnectionPassword"))
+			if (parameter.HasName("OrbitalConnectionPassword"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return OrbitalConnectionPassword();
 				else
 				{
-					SetOrbitalConnectionPassword(parameter.E());
+					SetOrbitalConnectionPassword(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("OrbitalConnectionUsername"))
+			if (parameter.HasName("OrbitalConnectionUsername"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return OrbitalConnectionUsername();
 				else
 				{
-					SetOrbitalConnectionUsername(parameter.E());
+					SetOrbitalConnectionUsername(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("OrbitalCustomerProfileFromOrderInd"))
+			if (parameter.HasName("OrbitalCustomerProfileFromOrderInd"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return OrbitalCustomerProfileFromOrderInd();
 				else
 				{
-					SetOrbitalCustomerProfileFromOrderInd(parameter.E());
+					SetOrbitalCustomerProfileFromOrderInd(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("OrbitalCustomerProfileOrderOverrideInd"))
+			if (parameter.HasName("OrbitalCustomerProfileOrderOverrideInd"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return OrbitalCustomerProfileOrderOverrideInd();
 				else
 				{
-					SetOrbitalCustomerProfileOrderOverrideInd(parameter.E());
+					SetOrbitalCustomerProfileOrderOverrideInd(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("PayDirectConvenienceFee"))
+			if (parameter.HasName("PayDirectConvenienceFee"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return PayDirectConvenienceFee();
 				else
 				{
-					SetPayDirectConvenienceFee(parameter.E());
+					SetPayDirectConvenienceFee(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("PayDirectMerchantAmount"))
+			if (parameter.HasName("PayDirectMerchantAmount"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return PayDirectMerchantAmount();
 				else
 				{
-					SetPayDirectMerchantAmount(parameter.E());
+					SetPayDirectMerchantAmount(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("PayDirectSettleMerchantCode"))
+			if (parameter.HasName("PayDirectSettleMerchantCode"))
 			{
-				if (parameter.i())
+				if (parameter.IsQuery())
 					return PayDirectSettleMerchantCode();
 				else
 				{
-					SetPayDirectSettleMerchantCode(parameter.E());
+					SetPayDirectSettleMerchantCode(parameter.GetValue());
 					return "";
 				}
 			}
 			else
-			if (parameter.V("PayFlowProInquiry"))
+			if (parameter.HasName("PayFlowProInquiry"))
 			{
 				if (GatewayType() != 6)
 					throw new CodedException(593, "The PayFlowProInquiry configuration setting is only available for the PayFlowPro gateway.");
 				payFlowProInquiry = true;
 				try
 				{
-					if (!parameter.i() && LengthOf(parameter.E()) > 0)
+					if (!parameter.IsQuery() && LengthOf(parameter.GetValue()) > 0)
 					{
-						SetTransactionId(parameter.E());
+						SetTransactionId(parameter.GetValue());
 					}
 					RunTransaction();
 				}
@@ -1086,7 +1086,7 @@ namespace PaymentGateway
 				{
 					SetRequestBody(RawRequest.GetText());
 				}
-				SetUrl(GetMerchantId());
+				SetUrl(GetGatewayUrl());
 				Send(2);
 			}
 			catch (CodedException ex)
@@ -1110,7 +1110,7 @@ namespace PaymentGateway
 				}
 				else
 				{
-					SetUrl(GetMerchantId());
+					SetUrl(GetGatewayUrl());
 					SubmitForm();
 				}
 			}
@@ -1212,8 +1212,8 @@ namespace PaymentGateway
 			ResetRequest(2);
 			SetExtraHeaders(OtherHeaders());
 			SetTimeoutSeconds(0);
-			SetContentType(savedValue.GetText());
-			savedUrl.Set(GetMerchantId());
+			SetRequestContentType(savedValue.GetText());
+			savedUrl.Set(GetGatewayUrl());
 			
 			savedPaymentType = PaymentType();
 			if (TransactionType() == 1)
@@ -1340,12 +1340,12 @@ namespace PaymentGateway
 			}
 			catch (CodedException ex)
 			{
-				base.SetMerchantId(savedUrl.GetText());
+				base.SetGatewayUrl(savedUrl.GetText());
 				SetOriginalTransactionId("");
 				SetPaymentType(savedPaymentType);
 				throw ex;
 			}
-			base.SetMerchantId(savedUrl.GetText());
+			base.SetGatewayUrl(savedUrl.GetText());
 			SetOriginalTransactionId("");
 			SetPaymentType(savedPaymentType);
 			return result;
@@ -1388,7 +1388,7 @@ namespace PaymentGateway
 			}
 			TextBuffer url = new TextBuffer();
 			
-			url.Set(GetMerchantId());
+			url.Set(GetGatewayUrl());
 			if (url.EndsWith("gateway.asmx"))
 			{
 				url.Append("/");
@@ -1414,7 +1414,7 @@ namespace PaymentGateway
 					AddFormField("eed", date.GetText());
 				}
 			}
-			base.SetMerchantId(url.GetText());
+			base.SetGatewayUrl(url.GetText());
 			SubmitRequest();
 			text.Clear();
 			text.Set(response.GetData());
@@ -2224,7 +2224,7 @@ namespace PaymentGateway
 			TextBuffer host = new TextBuffer();
 			int hostStart = 0;
 			int portSeparator = 0;
-			host.Set(GetMerchantId());
+			host.Set(GetGatewayUrl());
 			hostStart = host.IndexOf("://");
 			hostStart = hostStart < 0 ? 0 : hostStart + 3;
 			host.RemoveStart(hostStart);
@@ -2242,8 +2242,8 @@ namespace PaymentGateway
 				port = work.ToInt();
 			}
 			host.Slice(0, portSeparator == -1 ? host.GetLength() : portSeparator);
-			((HttpRequestBase)this).i = 2;
-			zn = 1;
+			((HttpRequestBase)this).transferState = 2;
+			exchangeState = 1;
 			((ChannelBase)this).SetSslStartMode(1);
 			SetLineEnd(ChannelState.EmptyBytes);
 			
@@ -2901,14 +2901,14 @@ namespace PaymentGateway
 			int result = 0;
 			TextBuffer agent = new TextBuffer();
 			
-			agent.Set(GetMerchantId());
+			agent.Set(GetGatewayUrl());
 			agent.ToLowerCase();
 			if (agent.IndexOf("version:") < 0)
 			{
-				agent.Set(GetMerchantId());
+				agent.Set(GetGatewayUrl());
 				agent.Append("/Version:");
 				agent.Append(NetBillingVersion());
-				SetMerchantId(agent.GetText());
+				SetGatewayUrl(agent.GetText());
 			}
 			TextBuffer account = new TextBuffer();
 			
@@ -3133,7 +3133,7 @@ namespace PaymentGateway
 			
 			TextBuffer url = new TextBuffer();
 			
-			url.Set(GetMerchantId());
+			url.Set(GetGatewayUrl());
 			if (url.EndsWith(".com"))
 				url.Append("/");
 			if (url.EndsWith("/"))
@@ -3146,7 +3146,7 @@ namespace PaymentGateway
 			}
 			TextBuffer data = new TextBuffer();
 			
-			base.SetMerchantId(url.GetText());
+			base.SetGatewayUrl(url.GetText());
 			SubmitRequest();
 			data.Set(response.GetData());
 			Encoder.DecodeEntities(data);
@@ -3570,7 +3570,7 @@ namespace PaymentGateway
 			TextBuffer url = new TextBuffer();
 			TextBuffer data = new TextBuffer();
 			
-			url.Set(GetMerchantId());
+			url.Set(GetGatewayUrl());
 			if (!url.EndsWith("/"))
 				url.Append("/");
 			if (LengthOf(GetFieldValue(0)) == 0)
@@ -3633,7 +3633,7 @@ namespace PaymentGateway
 			}
 			
 			AddFormField("ExtData", extData.GetText());
-			base.SetMerchantId(url.GetText());
+			base.SetGatewayUrl(url.GetText());
 			SubmitRequest();
 			data.Set(response.GetData());
 			data.Set(BufferUtil.Convert(9, data.GetText()));
@@ -3994,7 +3994,7 @@ namespace PaymentGateway
 				AddFormField("ProcessDate", processDate.GetText());
 			}
 			TextBuffer url = new TextBuffer();
-			url.Set(GetMerchantId());
+			url.Set(GetGatewayUrl());
 			url.Trim();
 			int hostStart = url.IndexOf("://");
 			if (hostStart == -1)
@@ -4025,7 +4025,7 @@ namespace PaymentGateway
 				else
 					url.Append("ACHVoidTransaction?");
 			}
-			base.SetMerchantId(url.GetText());
+			base.SetGatewayUrl(url.GetText());
 			SubmitRequest();
 			ParseXmlResponse(response.GetData());
 			return result;
@@ -4036,14 +4036,14 @@ namespace PaymentGateway
 			int result = 0;
 			
 			AddRequestFields(false);
-			if (CompareOrdinal("https://epaysecure.transfirst.com/eLink/checkPD.asp", GetMerchantId()) == 0)
+			if (CompareOrdinal("https://epaysecure.transfirst.com/eLink/checkPD.asp", GetGatewayUrl()) == 0)
 			{
 				switch (TransactionType())
 				{
 					case 0:
-						base.SetMerchantId("https://epaysecure.transfirst.com/eLink/checkPD.asp"); break;
+						base.SetGatewayUrl("https://epaysecure.transfirst.com/eLink/checkPD.asp"); break;
 					case 1:
-						base.SetMerchantId("https://epaysecure.transfirst.com/eLink/checkcreditpd.asp"); break;
+						base.SetGatewayUrl("https://epaysecure.transfirst.com/eLink/checkcreditpd.asp"); break;
 				} // switch (TransactionType())
 			}
 			SubmitRequest();

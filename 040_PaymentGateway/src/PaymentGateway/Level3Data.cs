@@ -325,12 +325,12 @@ namespace PaymentGateway
         /// </summary>
         protected internal override string ResolveField(IParameterSource option)
         {
-            bool notHandled = !option.V("MaxLineItems");
+            bool notHandled = !option.HasName("MaxLineItems");
             if (!notHandled)
             {
-                notHandled = !option.i();
+                notHandled = !option.IsQuery();
                 if (!notHandled) return string.Concat("", GetMaxLineItems());
-                SetMaxLineItems(option.W());
+                SetMaxLineItems(option.GetInt());
                 return "";
             }
             else return "";

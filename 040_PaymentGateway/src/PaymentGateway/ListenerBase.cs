@@ -29,26 +29,26 @@ namespace PaymentGateway {
 		internal ListenerBase(object b) : this(null, b) {}
 
 		protected internal override string ResolveField(IParameterSource a) {
-			if (a.V("BindExclusively")) {
-				if (a.i()) {
+			if (a.HasName("BindExclusively")) {
+				if (a.IsQuery()) {
 					return "" + GetExclusiveBinding();
 				}
 				else {
 					// Only stored here; the value takes effect at the next SetListening(true),
 					// when the socket options are applied.
-					SetExclusiveBinding(a.t());
+					SetExclusiveBinding(a.GetBool());
 					return "";
 				}
 			}
-			if (a.V("ServerSocketHandle") && a.i()) {
+			if (a.HasName("ServerSocketHandle") && a.IsQuery()) {
 				return serverSocket != null && serverSocket.Handle != IntPtr.Zero ? serverSocket.Handle.ToString() : "";
 			}
-			if (a.V("UseBackgroundThread")) {
-				if (a.i()) {
+			if (a.HasName("UseBackgroundThread")) {
+				if (a.IsQuery()) {
 					return "" + useBackgroundThread;
 				}
 				else {
-					useBackgroundThread = a.t();
+					useBackgroundThread = a.GetBool();
 					return "";
 				}
 			}
@@ -62,44 +62,44 @@ namespace PaymentGateway {
 		//
 		public override void SetLocalPort(int b) {
 			try {
-				Monitor.Enter(((ChannelState) this).v);
+				Monitor.Enter(((ChannelState) this).SyncObject);
 				if (IsListening) {
 					throw new CodedException(106, "Cannot change LocalPort when Listening is true.");
 				}
 				base.SetLocalPort(b);
 			}
 			finally {
-				Monitor.Exit(((ChannelState) this).v);
+				Monitor.Exit(((ChannelState) this).SyncObject);
 			}
 		}
 
 		public override void SetLocalHost(string b) {
 			try {
-				Monitor.Enter(((ChannelState) this).v);
+				Monitor.Enter(((ChannelState) this).SyncObject);
 				if (IsListening) {
 					throw new CodedException(107, "Cannot change LocalHost when Listening is true.");
 				}
 				this.md = b;
-				ml.SY(BufferUtil.T(b));
+				ml.SY(BufferUtil.NullToEmpty(b));
 			}
 			finally {
-				Monitor.Exit(((ChannelState) this).v);
+				Monitor.Exit(((ChannelState) this).SyncObject);
 			}
 		}
 
 		public override int GetLocalPort() {
 			try {
-				Monitor.Enter(((ChannelState) this).v);
+				Monitor.Enter(((ChannelState) this).SyncObject);
 				return IsListening ? RuntimeHelper.GetLocalPort(serverSocket) : base.GetLocalPort();
 			}
 			finally {
-				Monitor.Exit(((ChannelState) this).v);
+				Monitor.Exit(((ChannelState) this).SyncObject);
 			}
 		}
 
 		public override string GetLocalHost() {
 			try {
-				Monitor.Enter(((ChannelState) this).v);
+				Monitor.Enter(((ChannelState) this).SyncObject);
 				if (IsListening) {
 					return RuntimeHelper.GetLocalAddress(serverSocket);
 				}
@@ -112,7 +112,7 @@ namespace PaymentGateway {
 				return "";
 			}
 			finally {
-				Monitor.Exit(((ChannelState) this).v);
+				Monitor.Exit(((ChannelState) this).SyncObject);
 			}
 		}
 
@@ -152,8 +152,8 @@ namespace PaymentGateway {
 				}
 				// Any previous listener is stopped first so the old socket and thread are released
 				// before a new bind.
-				jI();
-				if (qt && Z() == 1 && jC() == null) {
+				ResolveSslStartMode();
+				if (sslEnabled && GetSslStartMode() == 1 && GetSslCertificate() == null) {
 					string s = "A valid certificate is required before the server can be activated.";
 					throw new CodedException(282, s);
 				}
@@ -263,7 +263,7 @@ namespace PaymentGateway {
 					// Blocks until AcceptLoop has set IsListening, so callers never see a started
 					// thread that is not yet listening.
 					while (!IsListening) {
-						iU();
+						WaitStep();
 					}
 				}
 				catch (CodedException e) {
@@ -284,12 +284,12 @@ namespace PaymentGateway {
 		/// are skipped.
 		/// </summary>
 		private static int NextPortInRange(string b, int c) {
-			string[] strings = BufferUtil.r(b, ",", true);
+			string[] strings = BufferUtil.Split(b, ",", true);
 			for (int k = 0; k < strings.Length; k++) {
 				if (strings[k].Length == 0) {
 					continue;
 				}
-				string[] range = BufferUtil.r(strings[k], "-", true);
+				string[] range = BufferUtil.Split(strings[k], "-", true);
 				int low = 0;
 				int high = 0;
 				try {
@@ -321,7 +321,7 @@ namespace PaymentGateway {
 
 		protected internal virtual void Close(bool b) {
 			try {
-				Monitor.Enter(((ChannelState) this).v);
+				Monitor.Enter(((ChannelState) this).SyncObject);
 				// Nothing to do when the listener is neither running nor has a thread.
 				if (!(IsListening || ListenerThread != null)) {
 					return;
@@ -340,18 +340,18 @@ namespace PaymentGateway {
 					}
 					catch (IOException) {}
 				}
-				RuntimeHelper.PulseAll(((ChannelState) this).v);
+				RuntimeHelper.PulseAll(((ChannelState) this).SyncObject);
 				if (b) {
 					// With b true, waits for AcceptLoop to clear ListenerThread; with b false the
 					// call returns at once, which lets AcceptConnection close the listener from
 					// inside the accept thread.
 					while (ListenerThread != null) {
-						iU();
+						WaitStep();
 					}
 				}
 			}
 			finally {
-				Monitor.Exit(((ChannelState) this).v);
+				Monitor.Exit(((ChannelState) this).SyncObject);
 			}
 		}
 
@@ -362,14 +362,14 @@ namespace PaymentGateway {
 		protected internal virtual void AcceptLoop() {
 			IsListening = true;
 			while (true) {
-				lock (((ChannelState) this).v) {
+				lock (((ChannelState) this).SyncObject) {
 					if (!IsListening) {
 						break;
 					}
 				}
 				try {
 					Socket client = serverSocket.Accept();
-					lock (((ChannelState) this).v) {
+					lock (((ChannelState) this).SyncObject) {
 						if (!HasFreeConnectionSlot()) {
 							FireError(0, "Out of connection slots.");
 							try {
@@ -429,9 +429,9 @@ namespace PaymentGateway {
 			}
 			// Clears the socket and wakes any thread waiting in Close before the thread marks
 			// itself finished.
-			lock (((ChannelState) this).v) {
+			lock (((ChannelState) this).SyncObject) {
 				serverSocket = null;
-				RuntimeHelper.PulseAll(((ChannelState) this).v);
+				RuntimeHelper.PulseAll(((ChannelState) this).SyncObject);
 			}
 			ListenerThread = null;
 		}

@@ -108,89 +108,89 @@ namespace PaymentGateway
 
         protected internal override string ResolveField(IParameterSource param)
         {
-            if (param.V("IgnoreBadAttributePrefixes"))
+            if (param.HasName("IgnoreBadAttributePrefixes"))
             {
-                if (param.i())
+                if (param.IsQuery())
                 {
                     return "" + IgnoresBadAttributePrefixes();
                 }
-                SetIgnoreBadAttributePrefixes(param.t());
+                SetIgnoreBadAttributePrefixes(param.GetBool());
             }
-            else if (param.V("IgnoreBadElementPrefixes"))
+            else if (param.HasName("IgnoreBadElementPrefixes"))
             {
-                if (param.i())
+                if (param.IsQuery())
                 {
                     return "" + IgnoresBadElementPrefixes();
                 }
-                SetIgnoreBadElementPrefixes(param.t());
+                SetIgnoreBadElementPrefixes(param.GetBool());
             }
-            else if (param.V("CacheContent"))
+            else if (param.HasName("CacheContent"))
             {
-                if (param.i())
+                if (param.IsQuery())
                 {
                     return "" + IsCaching();
                 }
-                SetCache(param.t());
+                SetCache(param.GetBool());
             }
-            else if (param.V("HTMLComments"))
+            else if (param.HasName("HTMLComments"))
             {
-                if (param.i())
+                if (param.IsQuery())
                 {
                     return "" + html_comments;
                 }
-                html_comments = param.t();
+                html_comments = param.GetBool();
             }
-            else if (param.V("ResolveXPathOnSet"))
+            else if (param.HasName("ResolveXPathOnSet"))
             {
-                if (param.i())
+                if (param.IsQuery())
                 {
                     return "" + resolveXPathOnSet;
                 }
-                resolveXPathOnSet = param.t();
+                resolveXPathOnSet = param.GetBool();
             }
-            else if (param.V("CustomNamespace"))
+            else if (param.HasName("CustomNamespace"))
             {
-                if (param.i())
+                if (param.IsQuery())
                     return "";
-                AddNamespace(param.E());
+                AddNamespace(param.GetValue());
             }
-            else if (param.V("PreserveWhitespace"))
+            else if (param.HasName("PreserveWhitespace"))
             {
-                if (param.i())
+                if (param.IsQuery())
                 {
                     return "" + preserveWhitespace;
                 }
-                preserveWhitespace = param.t();
+                preserveWhitespace = param.GetBool();
             }
-            else if (param.V("ErrorOnEmptyAttr"))
+            else if (param.HasName("ErrorOnEmptyAttr"))
             {
-                if (param.i())
+                if (param.IsQuery())
                 {
                     return "" + errorOnEmptyAttr;
                 }
-                errorOnEmptyAttr = param.t();
+                errorOnEmptyAttr = param.GetBool();
             }
-            else if (param.V("HasXPath") && !param.i())
+            else if (param.HasName("HasXPath") && !param.IsQuery())
             {
-                return "" + HasNode(param.E());
+                return "" + HasNode(param.GetValue());
             }
-            else if (param.V("CheckPendingException"))
+            else if (param.HasName("CheckPendingException"))
             {
-                if (param.i())
+                if (param.IsQuery())
                 {
                     return "" + checkPendingException;
                 }
-                checkPendingException = param.t();
+                checkPendingException = param.GetBool();
             }
-            else if (param.V("AllowLeadingDigit"))
+            else if (param.HasName("AllowLeadingDigit"))
             {
-                if (param.i())
+                if (param.IsQuery())
                 {
                     return "" + allowLeadingDigit;
                 }
-                allowLeadingDigit = param.t();
+                allowLeadingDigit = param.GetBool();
             }
-            else if (param.V("XContents") && param.i())
+            else if (param.HasName("XContents") && param.IsQuery())
             {
                 return GetCurrentContent();
             }

@@ -2,40 +2,35 @@ namespace PaymentGateway {
   /// <summary>
   /// Base of the gateway request builders (PaymentMessage): the HTTP form request they post
   /// through, with the two transfer callbacks the gateways override and the names the gateway
-  /// files give the form and body setters.
+  /// files give the form and request setters.
   /// </summary>
   internal class MessageBase : FormRequest {
     public MessageBase(object owner, object context) : base(owner, context) {
     }
 
     /// <summary>A status line of the transfer (the gateways keep the last one).</summary>
-    public virtual void ProcessOptions(string text, bool[] flags) {
+    public virtual void OnStatusLine(string text, bool[] flags) {
       base.FireStatusFlags(text, flags);
     }
 
     /// <summary>A header of the response (name, value).</summary>
-    public virtual void ProcessForm(string name, string value, string arg3, string arg4, string arg5, bool flag) {
+    public virtual void OnSetCookie(string name, string value, string arg3, string arg4, string arg5, bool flag) {
       base.FireSetCookie(name, value, arg3, arg4, arg5, flag);
     }
 
     // The transfer callbacks of the request reach the gateways' overrides.
     public override void FireStatusFlags(string name, bool[] flags) {
-      ProcessOptions(name, flags);
+      OnStatusLine(name, flags);
     }
 
     public override void FireSetCookie(string first, string second, string third, string fourth, string fifth, bool flag) {
-      ProcessForm(first, second, third, fourth, fifth, flag);
+      OnSetCookie(first, second, third, fourth, fifth, flag);
     }
 
     /// <summary>Adds a name/value pair to the form posted to the gateway.</summary>
     public void AddFormField(string name, string value) {
       AddFormVariable(name, value);
     }
-
-    /// <summary>The request body and its content type.</summary>
-    public void SetPostData(string body) { SetRequestBody(body); }
-    public void SetPostData(byte[] body) { SetRequestBody(body); }
-    public void SetContentType(string contentType) { SetRequestContentType(contentType); }
 
     /// <summary>The URL the request goes to.</summary>
     public void SetTarget(string url) { SetUrl(url); }
@@ -59,9 +54,5 @@ namespace PaymentGateway {
 
     /// <summary>Sends the request body with the HTTP method (2 POST).</summary>
     public void Send(int method) { RunRequest(method); }
-
-    /// <summary>Extra request headers. GatewayClient.Transactions hands SetOtherHeaders its GetConfiguredOtherHeaders(), which holds the
-    /// OtherHeaders setting (GatewayClient.Settings), where CreditCardGateway.Transactions calls SetExtraHeaders(Nl()).</summary>
-    public void SetOtherHeaders(string headers) { SetExtraHeaders(headers); }
   }
 }

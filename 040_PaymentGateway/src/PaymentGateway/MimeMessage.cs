@@ -87,90 +87,90 @@ namespace PaymentGateway {
 		internal protected override string ResolveField(IParameterSource setting) {
 			// Each setting is read when the parameter source reports a get, and otherwise written;
 			// unknown names fall through to the base class.
-			if (setting.V("TempFilePath")) {
-				if (setting.i()) {
+			if (setting.HasName("TempFilePath")) {
+				if (setting.IsQuery()) {
 					return this.GetTempFilePath();
 				} else {
-					this.SetTempFilePath(setting.E());
+					this.SetTempFilePath(setting.GetValue());
 				} //if
 			} else {
-				if (setting.V("MaxParts")) {
-					if (setting.i()) {
+				if (setting.HasName("MaxParts")) {
+					if (setting.IsQuery()) {
 						return "" + MaxParts();
 					} else {
-						SetMaxParts(setting.W());
+						SetMaxParts(setting.GetInt());
 					} //if
 				} else {
-					if (setting.V("IncludeHeaders")) {
-						if (setting.i()) {
+					if (setting.HasName("IncludeHeaders")) {
+						if (setting.IsQuery()) {
 							return "" + includeHeaders;
 						} else {
-							includeHeaders = setting.t();
+							includeHeaders = setting.GetBool();
 						} //if
 					} else {
-						if (setting.V("RequireVersionHeader")) {
-							if (setting.i()) {
+						if (setting.HasName("RequireVersionHeader")) {
+							if (setting.IsQuery()) {
 								return "" + requireVersionHeader;
 							} else {
-								requireVersionHeader = setting.t();
+								requireVersionHeader = setting.GetBool();
 							} //if
 						} else {
-							if (setting.V("DontFoldHeaders")) {
-								if (setting.i()) {
+							if (setting.HasName("DontFoldHeaders")) {
+								if (setting.IsQuery()) {
 									return "" + DontFoldHeaders();
 								} else {
-									SetDontFoldHeaders(setting.t());
+									SetDontFoldHeaders(setting.GetBool());
 								} //if
 							} else {
 								// FoldHeaders is the inverse view of DontFoldHeaders and shares
 								// its single field.
-								if (setting.V("FoldHeaders")) {
-									if (setting.i()) {
+								if (setting.HasName("FoldHeaders")) {
+									if (setting.IsQuery()) {
 										return "" + (!DontFoldHeaders());
 									} else {
-										SetDontFoldHeaders(!setting.t());
+										SetDontFoldHeaders(!setting.GetBool());
 									} //if
 								} else {
-									if (setting.V("DontQuoteBoundary"))	{
-										if (setting.i()) {
+									if (setting.HasName("DontQuoteBoundary"))	{
+										if (setting.IsQuery()) {
 											return "" + this.DontQuoteBoundary();
 										} else {
-											this.SetDontQuoteBoundary(setting.t());
+											this.SetDontQuoteBoundary(setting.GetBool());
 										} //if
 									} else {
-										if (setting.V("AllowBlankLineBeforeHeaders")) {
-											if (setting.i()) {
+										if (setting.HasName("AllowBlankLineBeforeHeaders")) {
+											if (setting.IsQuery()) {
 												return "" + this.AllowBlankLineBeforeHeaders();
 											} else {
-												this.SetAllowBlankLineBeforeHeaders(setting.t());
+												this.SetAllowBlankLineBeforeHeaders(setting.GetBool());
 											} //if
 										} else {
-											if (setting.V("IgnoreInvalidQPEncoding")) {
-												if (setting.i()) {
+											if (setting.HasName("IgnoreInvalidQPEncoding")) {
+												if (setting.IsQuery()) {
 													return "" + ignoreInvalidQPEncoding;
 												} else {
-													ignoreInvalidQPEncoding = setting.t();
+													ignoreInvalidQPEncoding = setting.GetBool();
 												} //if
 											} else {
-												if (setting.V("AutoJapaneseCharset")) {
-													if (setting.i()) {
+												if (setting.HasName("AutoJapaneseCharset")) {
+													if (setting.IsQuery()) {
 														return "" + AutoJapaneseCharset();
 													} else {
-														this.SetAutoJapaneseCharset(setting.t());
+														this.SetAutoJapaneseCharset(setting.GetBool());
 													} //if
 												} else {
-													if (setting.V("AllowMissingBoundary")) {
-														if (setting.i()) {
+													if (setting.HasName("AllowMissingBoundary")) {
+														if (setting.IsQuery()) {
 															return "" + this.AllowMissingBoundary();
 														} else {
-															SetAllowMissingBoundary(setting.t());
+															SetAllowMissingBoundary(setting.GetBool());
 														} //if
 													} else {
-													if (setting.V("SanitizeFilename")) {
-															if (setting.i()) {
+													if (setting.HasName("SanitizeFilename")) {
+															if (setting.IsQuery()) {
 																return "" + this.SanitizeFilename();
 															} else {
-																SetSanitizeFilename(setting.t());
+																SetSanitizeFilename(setting.GetBool());
 															} //if
 														} else {
 														return base.ResolveField(setting);

@@ -13,7 +13,6 @@ namespace PaymentGateway
 
 		public PasswordPromptForm() { InitializeComponent(); }
 		public string GetPassword() { return passwordTextBox.Text; }
-		public string u() { return GetPassword(); }
 
 		private void showPasswordCheckBox_CheckedChanged(object sender, EventArgs e) {
 			if (showPasswordCheckBox.Checked)

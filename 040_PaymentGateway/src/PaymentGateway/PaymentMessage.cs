@@ -4,7 +4,7 @@ namespace PaymentGateway {
     internal class PaymentMessage : MessageBase {
 
         protected internal int GatewayNumber;
-        private TextBuffer merchantId = new TextBuffer();
+        private TextBuffer gatewayUrl = new TextBuffer();
         private TextBuffer merchantLogin = new TextBuffer();
         private TextBuffer merchantPassword = new TextBuffer();
         protected internal ValueList ExtraFieldNames = new ValueList();
@@ -41,7 +41,7 @@ namespace PaymentGateway {
             SetKeepAlive(true);
         }
         public int GetGatewayNumber() { return GatewayNumber; }
-        public String GetMerchantId() { return merchantId.GetText(); }
+        public String GetGatewayUrl() { return gatewayUrl.GetText(); }
         public String GetMerchantLogin() { return merchantLogin.GetText(); }
         public String GetMerchantPassword() { return merchantPassword.GetText(); }
         public int GetExtraFieldCount() { return ExtraFieldNames.GetCount(); }
@@ -64,7 +64,7 @@ namespace PaymentGateway {
             GatewayNumber = value;
             return 0;
         }
-        public int SetMerchantId(String value) { return merchantId.Set(value); }
+        public int SetGatewayUrl(String value) { return gatewayUrl.Set(value); }
         public int SetMerchantLogin(String value) { return merchantLogin.Set(value); }
         public int SetMerchantPassword(String value) { return merchantPassword.Set(value); }
         public int SetCurrencyCode(String value) { return currencyCode.Set(value); }
@@ -89,59 +89,59 @@ namespace PaymentGateway {
             terminalId.Clear();
         }
         protected internal override String ResolveField(IParameterSource field) {
-            if (field.V("FullRequest")) {
-                if (field.i()) return BufferUtil.GetString(sentRequestBody == null ? new byte[0] : sentRequestBody) + GetRequestHeaders();
-            } else if (field.V("FullResponse")) {
+            if (field.HasName("FullRequest")) {
+                if (field.IsQuery()) return BufferUtil.GetString(sentRequestBody == null ? new byte[0] : sentRequestBody) + GetRequestHeaders();
+            } else if (field.HasName("FullResponse")) {
                 return GetStatusLine() + "\r\n" + GetResponseHeaders() + "\r\n" + BufferUtil.GetString(GetResponseBody());
-            } else if (field.V("RawRequest")) {
-                if (field.i()) return BufferUtil.GetString(GetPostData());
-                RawRequest.Set(field.E());
+            } else if (field.HasName("RawRequest")) {
+                if (field.IsQuery()) return BufferUtil.GetString(GetPostData());
+                RawRequest.Set(field.GetValue());
                 return "";
-            } else if (field.V("RawResponse")) {
-                if (field.i()) return BufferUtil.GetString(GetResponseBody());
-            } else if (field.V("UnencryptedRequest")) {
-                if (field.i()) return this.UnencryptedRequest.GetText();
+            } else if (field.HasName("RawResponse")) {
+                if (field.IsQuery()) return BufferUtil.GetString(GetResponseBody());
+            } else if (field.HasName("UnencryptedRequest")) {
+                if (field.IsQuery()) return this.UnencryptedRequest.GetText();
                 return "";
-            } else if (field.V("TransferredHeaders")) {
-                if (field.i())  return GetResponseHeaders();
-            } else if (field.V("CurrencyCode")) {
-                if (field.i())  return GetCurrencyCode();
-                this.SetCurrencyCode(field.E());
+            } else if (field.HasName("TransferredHeaders")) {
+                if (field.IsQuery())  return GetResponseHeaders();
+            } else if (field.HasName("CurrencyCode")) {
+                if (field.IsQuery())  return GetCurrencyCode();
+                this.SetCurrencyCode(field.GetValue());
                 return "";
-            } else if (field.V("CurrencyExponent")) {
-                if (field.i()) return GetCurrencyExponent();
-                SetCurrencyExponent(field.E());
+            } else if (field.HasName("CurrencyExponent")) {
+                if (field.IsQuery()) return GetCurrencyExponent();
+                SetCurrencyExponent(field.GetValue());
                 return "";
-            } else if (field.V("HashSecret")) {
-                if (field.i()) return GetHashSecret();
-                this.SetHashSecret(field.E());
+            } else if (field.HasName("HashSecret")) {
+                if (field.IsQuery()) return GetHashSecret();
+                this.SetHashSecret(field.GetValue());
                 return "";
-            } else if (field.V("MerchantAlias")) {
-                if (field.i()) return GetMerchantAlias();
-                this.SetMerchantAlias(field.E());
+            } else if (field.HasName("MerchantAlias")) {
+                if (field.IsQuery()) return GetMerchantAlias();
+                this.SetMerchantAlias(field.GetValue());
                 return "";
-            } else if (field.V("TerminalID")) {
-                if (field.i()) return GetTerminalId();
-                SetTerminalId(field.E());
+            } else if (field.HasName("TerminalID")) {
+                if (field.IsQuery()) return GetTerminalId();
+                SetTerminalId(field.GetValue());
                 return "";
-            } else if (field.V("XPath")) {
-                if (field.i())  return JsonParser.HasPath("/") ? JsonParser.ResultPath() : XmlParser.GetCurrentPath();
-                if (JsonParser.HasPath("/")) JsonParser.ValidatePath(field.E()); else XmlParser.ValidatePath(field.E());
+            } else if (field.HasName("XPath")) {
+                if (field.IsQuery())  return JsonParser.HasPath("/") ? JsonParser.ResultPath() : XmlParser.GetCurrentPath();
+                if (JsonParser.HasPath("/")) JsonParser.ValidatePath(field.GetValue()); else XmlParser.ValidatePath(field.GetValue());
                 return "";
-            } else if (field.V("XText")) {
-                if (field.i())  return JsonParser.HasPath("/") ? JsonParser.GetSelectedText() : XmlParser.GetCurrentValue();
-            } else if (field.V("XElement")) {
-                if (field.i())  return JsonParser.HasPath("/") ? JsonParser.CurrentName() : XmlParser.GetCurrentName();
-            } else if (field.V("XChildrenCount")) {
-                if (field.i())  return JsonParser.HasPath("/") ? "" + JsonParser.SelectedChildCount() : "" + XmlParser.GetCurrentLength();
-            } else if (field.V("XChildrenName")) {
-                if (field.i()) {
-                    int index = field.W();
+            } else if (field.HasName("XText")) {
+                if (field.IsQuery())  return JsonParser.HasPath("/") ? JsonParser.GetSelectedText() : XmlParser.GetCurrentValue();
+            } else if (field.HasName("XElement")) {
+                if (field.IsQuery())  return JsonParser.HasPath("/") ? JsonParser.CurrentName() : XmlParser.GetCurrentName();
+            } else if (field.HasName("XChildrenCount")) {
+                if (field.IsQuery())  return JsonParser.HasPath("/") ? "" + JsonParser.SelectedChildCount() : "" + XmlParser.GetCurrentLength();
+            } else if (field.HasName("XChildrenName")) {
+                if (field.IsQuery()) {
+                    int index = field.GetInt();
                     return JsonParser.HasPath("/") ? ((DomNode)JsonParser.SelectedChildren().ItemAt(index)).Name() : ((XPathNode)XmlParser.GetChildren().ItemAt(index)).GetLocalName();
                 }
-            } else if (field.V("XChildrenXText")) {
-                if (field.i()) {
-                    int index = field.W();
+            } else if (field.HasName("XChildrenXText")) {
+                if (field.IsQuery()) {
+                    int index = field.GetInt();
                     return JsonParser.HasPath("/") ? ((DomNode)JsonParser.SelectedChildren().ItemAt(index)).GetText() : ((XPathNode)XmlParser.GetChildren().ItemAt(index)).GetValue();
                 }
             }

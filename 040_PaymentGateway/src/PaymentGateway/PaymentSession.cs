@@ -41,11 +41,11 @@ namespace PaymentGateway {
         public void SetExpYear(int value) { engine.SetExpYear(value); }
         public void SetTrackData(String value) { engine.SetTrackData(value); }
         protected internal override String ResolveField(IParameterSource parameter) {
-            if (parameter.V("NameOnCard")) {
-                if (parameter.i()) return engine.GetNameOnCard();
-            } else if (parameter.V("ExceptionsOnValidate")) {
-                if (parameter.i()) return exceptionsOnValidate ? "True" : "False";
-                exceptionsOnValidate = parameter.t();
+            if (parameter.HasName("NameOnCard")) {
+                if (parameter.IsQuery()) return engine.GetNameOnCard();
+            } else if (parameter.HasName("ExceptionsOnValidate")) {
+                if (parameter.IsQuery()) return exceptionsOnValidate ? "True" : "False";
+                exceptionsOnValidate = parameter.GetBool();
                 return "";
             }
             return base.ResolveField(parameter);

@@ -42,7 +42,7 @@ namespace PaymentGateway
                 case 0:
                     break;
                 case 86:
-                    SetMerchantId("https://secure.5thdl.com/Payments/Services_api.aspx");
+                    SetGatewayUrl("https://secure.5thdl.com/Payments/Services_api.aspx");
                     RequestFields.AddString("mkey");
                     RequestFields.AddString("NULL");
                     RequestFields.AddString("routing");
@@ -116,13 +116,13 @@ namespace PaymentGateway
                 case 11:
                 case 12:
                     otherHost = !(gateway == 12);
-                    if (!otherHost) SetMerchantId("https://secure.quickcommerce.net/gateway/transact.dll"); else
+                    if (!otherHost) SetGatewayUrl("https://secure.quickcommerce.net/gateway/transact.dll"); else
                     {
                         otherHost = !(gateway == 10);
-                        if (!otherHost) SetMerchantId("https://secure.merchantcommerce.net/gateway/transact.dll"); else
+                        if (!otherHost) SetGatewayUrl("https://secure.merchantcommerce.net/gateway/transact.dll"); else
                         {
                             otherHost = !(gateway == 11);
-                            if (!otherHost) SetMerchantId("https://secure.rtware.net/gateway/transact.dll"); else SetMerchantId("https://secure.authorize.net/gateway/transact.dll");
+                            if (!otherHost) SetGatewayUrl("https://secure.rtware.net/gateway/transact.dll"); else SetGatewayUrl("https://secure.authorize.net/gateway/transact.dll");
                         }
                     }
                     RequestFields.AddString("x_login");
@@ -209,7 +209,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("TRUE/FALSE");
                     break;
                 case 2:
-                    SetMerchantId("https://www.eProcessingNetwork.Com/cgi-bin/tdbe/transact.pl");
+                    SetGatewayUrl("https://www.eProcessingNetwork.Com/cgi-bin/tdbe/transact.pl");
                     RequestFields.AddString("ePNAccount");
                     RequestFields.AddString("Password");
                     RequestFields.AddString("NCNRoutingNum");
@@ -278,7 +278,7 @@ namespace PaymentGateway
                     break;
                 case 4:
                 case 42:
-                    SetMerchantId("https://secure.itransact.com/cgi-bin/rc/ord.cgi");
+                    SetGatewayUrl("https://secure.itransact.com/cgi-bin/rc/ord.cgi");
                     RequestFields.AddString("vendor_id");
                     RequestFields.AddString("NULL");
                     RequestFields.AddString("aba");
@@ -366,7 +366,7 @@ namespace PaymentGateway
                 case 5:
                 case 27:
                     otherHost = !(gateway == 27);
-                    if (!otherHost) SetMerchantId("https://secure.fasttransact.com:1402/gw/sas/direct3.2"); else SetMerchantId("https://secure.netbilling.com:1402/gw/sas/direct3.2");
+                    if (!otherHost) SetGatewayUrl("https://secure.fasttransact.com:1402/gw/sas/direct3.2"); else SetGatewayUrl("https://secure.netbilling.com:1402/gw/sas/direct3.2");
                     RequestFields.AddString("account_id");
                     RequestFields.AddString("assent_key");
                     RequestFields.AddString("FILLER");
@@ -434,7 +434,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("True/False");
                     break;
                 case 6:
-                    SetMerchantId("https://payflowpro.paypal.com");
+                    SetGatewayUrl("https://payflowpro.paypal.com");
                     RequestFields.AddString("VENDOR");
                     RequestFields.AddString("PWD");
                     RequestFields.AddString("FILLER");
@@ -502,7 +502,7 @@ namespace PaymentGateway
                 case 97:
                 case 98:
                     otherHost = !(gateway == 97);
-                    if (!otherHost) SetMerchantId("https://pmn.payment-gate.net/"); else SetMerchantId("https://api.repayonline.com/");
+                    if (!otherHost) SetGatewayUrl("https://pmn.payment-gate.net/"); else SetGatewayUrl("https://api.repayonline.com/");
                     RequestFields.AddString("UserName");
                     RequestFields.AddString("Password");
                     RequestFields.AddString("TransitNum");
@@ -570,7 +570,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("T/F");
                     break;
                 case 7:
-                    SetMerchantId("https://www.usaepay.com/gate.php");
+                    SetGatewayUrl("https://www.usaepay.com/gate.php");
                     RequestFields.AddString("UMkey");
                     RequestFields.AddString("NULL");
                     RequestFields.AddString("UMrouting");
@@ -638,7 +638,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("Y/N");
                     break;
                 case 8:
-                    SetMerchantId("https://pay1.plugnpay.com/payment/pnpremote.cgi");
+                    SetGatewayUrl("https://pay1.plugnpay.com/payment/pnpremote.cgi");
                     RequestFields.AddString("publisher-name");
                     RequestFields.AddString("publisher-password");
                     RequestFields.AddString("routingnum");
@@ -705,7 +705,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("1/0");
                     break;
                 case 9:
-                    SetMerchantId("");
+                    SetGatewayUrl("");
                     RequestFields.AddString("FILLER");
                     RequestFields.AddString("PIN");
                     RequestFields.AddString("ROUTING_NUMBER");
@@ -771,7 +771,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("1/0");
                     break;
                 case 17:
-                    SetMerchantId("https://nvp.echo-inc.com/nvpapi.asp");
+                    SetGatewayUrl("https://nvp.echo-inc.com/nvpapi.asp");
                     RequestFields.AddString("merchant_echo_id");
                     RequestFields.AddString("merchant_pin");
                     RequestFields.AddString("ec_rt");
@@ -843,7 +843,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("Y/N");
                     break;
                 case 19:
-                    SetMerchantId("https://vault.trustcommerce.com/trans/");
+                    SetGatewayUrl("https://vault.trustcommerce.com/trans/");
                     RequestFields.AddString("custid");
                     RequestFields.AddString("password");
                     RequestFields.AddString("routing");
@@ -916,7 +916,7 @@ namespace PaymentGateway
                 case 21:
                 case 66:
                     otherHost = !(gateway == 66);
-                    if (!otherHost) SetMerchantId("https://www.secure-epayments.apixml.hsbc.com"); else SetMerchantId("https://xmlic.payfuse.com:443");
+                    if (!otherHost) SetGatewayUrl("https://www.secure-epayments.apixml.hsbc.com"); else SetGatewayUrl("https://xmlic.payfuse.com:443");
                     RequestFields.AddString("Name");
                     RequestFields.AddString("Password");
                     RequestFields.AddString("RoutingNumber");
@@ -988,7 +988,7 @@ namespace PaymentGateway
                     break;
                 case 22:
                 case 32:
-                    SetMerchantId("https://payflowlink.paypal.com");
+                    SetGatewayUrl("https://payflowlink.paypal.com");
                     RequestFields.AddString("LOGIN");
                     RequestFields.AddString("PWD");
                     RequestFields.AddString("FILLER");
@@ -1066,7 +1066,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("NULL");
                     break;
                 case 23:
-                    SetMerchantId("https://orbital1.paymentech.net/authorize");
+                    SetGatewayUrl("https://orbital1.paymentech.net/authorize");
                     RequestFields.AddString("MerchantID");
                     RequestFields.AddString("BIN");
                     RequestFields.AddString("BCRtNum");
@@ -1139,7 +1139,7 @@ namespace PaymentGateway
                 case 33:
                 case 34:
                 case 41:
-                    SetMerchantId("secure.linkpt.net:1129");
+                    SetGatewayUrl("secure.linkpt.net:1129");
                     RequestFields.AddString("configfile");
                     RequestFields.AddString("NULL");
                     RequestFields.AddString("routing");
@@ -1213,13 +1213,13 @@ namespace PaymentGateway
                 case 74:
                 case 83:
                     otherHost = !(gateway == 54);
-                    if (!otherHost) SetMerchantId("https://secure.verifi.com/gw/api/transact.php"); else
+                    if (!otherHost) SetGatewayUrl("https://secure.verifi.com/gw/api/transact.php"); else
                     {
                         otherHost = !(gateway == 83);
-                        if (!otherHost) SetMerchantId("https://secure.payscapegateway.com/api/transact.php"); else
+                        if (!otherHost) SetGatewayUrl("https://secure.payscapegateway.com/api/transact.php"); else
                         {
                             otherHost = !(gateway == 74);
-                            if (!otherHost) SetMerchantId("https://secure.tnbcigateway.com/api/transact.php"); else SetMerchantId("https://secure.networkmerchants.com/gw/api/transact.php");
+                            if (!otherHost) SetGatewayUrl("https://secure.tnbcigateway.com/api/transact.php"); else SetGatewayUrl("https://secure.networkmerchants.com/gw/api/transact.php");
                         }
                     }
                     RequestFields.AddString("username");
@@ -1289,7 +1289,7 @@ namespace PaymentGateway
                 case 31:
                 case 87:
                     otherHost = !(gateway == 87);
-                    if (!otherHost) SetMerchantId("https://trans.worldpay.us/cgi-bin/ProcessXML.cgi"); else SetMerchantId("https://trans.merchantpartners.com/cgi-bin/ProcessXML.cgi");
+                    if (!otherHost) SetGatewayUrl("https://trans.worldpay.us/cgi-bin/ProcessXML.cgi"); else SetGatewayUrl("https://trans.merchantpartners.com/cgi-bin/ProcessXML.cgi");
                     RequestFields.AddString("acctid");
                     RequestFields.AddString("merchantpin");
                     RequestFields.AddString("ckaba");
@@ -1356,7 +1356,7 @@ namespace PaymentGateway
                     break;
                 case 35:
                 case 36:
-                    SetMerchantId("https://www.paymentsgateway.net/cgi-bin/postauth.pl");
+                    SetGatewayUrl("https://www.paymentsgateway.net/cgi-bin/postauth.pl");
                     RequestFields.AddString("pg_merchant_id");
                     RequestFields.AddString("pg_password");
                     RequestFields.AddString("ecom_payment_check_trn");
@@ -1424,7 +1424,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("TRUE/FALSE");
                     break;
                 case 37:
-                    SetMerchantId("https://ics2ws.ic3.com/commerce/1.x/transactionProcessor/");
+                    SetGatewayUrl("https://ics2ws.ic3.com/commerce/1.x/transactionProcessor/");
                     RequestFields.AddString("merchantID");
                     RequestFields.AddString("NULL");
                     RequestFields.AddString("check_bankTransitNumber");
@@ -1490,7 +1490,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("true/false");
                     break;
                 case 39:
-                    SetMerchantId("https://secure.goemerchant.com/secure/gateway/xmlgateway.aspx");
+                    SetGatewayUrl("https://secure.goemerchant.com/secure/gateway/xmlgateway.aspx");
                     RequestFields.AddString("merchant");
                     RequestFields.AddString("password");
                     RequestFields.AddString("aba");
@@ -1556,7 +1556,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("true/false");
                     break;
                 case 40:
-                    SetMerchantId("https://epaysecure.transfirst.com/eLink/checkPD.asp");
+                    SetGatewayUrl("https://epaysecure.transfirst.com/eLink/checkPD.asp");
                     RequestFields.AddString("ePayAccountNum");
                     RequestFields.AddString("Password");
                     RequestFields.AddString("RoutingNumber");
@@ -1628,7 +1628,7 @@ namespace PaymentGateway
                 case 15:
                 case 30:
                 case 44:
-                    SetMerchantId("https://webservices.primerchants.com");
+                    SetGatewayUrl("https://webservices.primerchants.com");
                     RequestFields.AddString("MerchantID");
                     RequestFields.AddString("RegKey");
                     RequestFields.AddString("TransRoute");
@@ -1695,7 +1695,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("Y/N");
                     break;
                 case 50:
-                    SetMerchantId("https://gateway.sagepayments.net/cgi-bin/eftvirtualcheck.dll?transaction");
+                    SetGatewayUrl("https://gateway.sagepayments.net/cgi-bin/eftvirtualcheck.dll?transaction");
                     RequestFields.AddString("M_id");
                     RequestFields.AddString("M_key");
                     RequestFields.AddString("C_rte");
@@ -1761,7 +1761,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("1/0");
                     break;
                 case 61:
-                    SetMerchantId("https://merchantaccount.quickbooks.com/j/AppGateway");
+                    SetGatewayUrl("https://merchantaccount.quickbooks.com/j/AppGateway");
                     RequestFields.AddString("ApplicationLogin");
                     RequestFields.AddString("ConnectionTicket");
                     RequestFields.AddString("RoutingNumber");
@@ -1829,7 +1829,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("true/false");
                     break;
                 case 62:
-                    SetMerchantId("http://www.transmodus.net/jcx/soa1/services/ACHWebService");
+                    SetGatewayUrl("http://www.transmodus.net/jcx/soa1/services/ACHWebService");
                     RequestFields.AddString("login");
                     RequestFields.AddString("password");
                     RequestFields.AddString("route");
@@ -1913,7 +1913,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("NULL");
                     break;
                 case 63:
-                    SetMerchantId("https://payments.litle.com/vap/communicator/online");
+                    SetGatewayUrl("https://payments.litle.com/vap/communicator/online");
                     RequestFields.AddString("user");
                     RequestFields.AddString("password");
                     RequestFields.AddString("routingNum");
@@ -1983,7 +1983,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("true/false");
                     break;
                 case 64:
-                    SetMerchantId("https://secure.braintreepaymentgateway.com/api/transact.php");
+                    SetGatewayUrl("https://secure.braintreepaymentgateway.com/api/transact.php");
                     RequestFields.AddString("username");
                     RequestFields.AddString("password");
                     RequestFields.AddString("checkaba");
@@ -2052,7 +2052,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("T/F");
                     break;
                 case 65:
-                    SetMerchantId("https://gateway17.jetpay.com/jetpay");
+                    SetGatewayUrl("https://gateway17.jetpay.com/jetpay");
                     RequestFields.AddString("TerminalID");
                     RequestFields.AddString("Password");
                     RequestFields.AddString("ABA");
@@ -2118,7 +2118,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("true/false");
                     break;
                 case 45:
-                    SetMerchantId("https://gateway.securenet.com/api/Gateway.svc/wsHttp");
+                    SetGatewayUrl("https://gateway.securenet.com/api/Gateway.svc/wsHttp");
                     RequestFields.AddString("SECURENETID");
                     RequestFields.AddString("SECUREKEY");
                     RequestFields.AddString("ABACODE");
@@ -2186,7 +2186,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("NULL");
                     break;
                 case 67:
-                    SetMerchantId("https://secure.bluepay.com/interfaces/bp20post");
+                    SetGatewayUrl("https://secure.bluepay.com/interfaces/bp20post");
                     RequestFields.AddString("ACCOUNT_ID");
                     RequestFields.AddString("SECRET_KEY");
                     RequestFields.AddString("FILLER");
@@ -2256,7 +2256,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("1/0");
                     break;
                 case 68:
-                    SetMerchantId("https://pal-live.adyen.com/pal/servlet/soap/Payment");
+                    SetGatewayUrl("https://pal-live.adyen.com/pal/servlet/soap/Payment");
                     RequestFields.AddString("FILLER");
                     RequestFields.AddString("FILLER");
                     RequestFields.AddString("bankLocationId");
@@ -2329,7 +2329,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("NULL");
                     break;
                 case 70:
-                    SetMerchantId("https://paytrace.com/api/default.pay");
+                    SetGatewayUrl("https://paytrace.com/api/default.pay");
                     RequestFields.AddString("UN");
                     RequestFields.AddString("PSWD");
                     RequestFields.AddString("TR");
@@ -2397,7 +2397,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("Y/N");
                     break;
                 case 73:
-                    SetMerchantId("https://secure.gotobilling.com/os/system/gateway/transact.php");
+                    SetGatewayUrl("https://secure.gotobilling.com/os/system/gateway/transact.php");
                     RequestFields.AddString("merchant_id");
                     RequestFields.AddString("merchant_pin");
                     RequestFields.AddString("x_ach_route");
@@ -2466,7 +2466,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("NULL");
                     break;
                 case 75:
-                    SetMerchantId("https://webservices.optimalpayments.com/directdebitWS/DirectDebitServlet/v1");
+                    SetGatewayUrl("https://webservices.optimalpayments.com/directdebitWS/DirectDebitServlet/v1");
                     RequestFields.AddString("storeID");
                     RequestFields.AddString("storePwd");
                     RequestFields.AddString("routingNum");
@@ -2532,7 +2532,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("NULL");
                     break;
                 case 78:
-                    SetMerchantId("https://api.achfederal.com/webservice/v2/gateway.asmx");
+                    SetGatewayUrl("https://api.achfederal.com/webservice/v2/gateway.asmx");
                     RequestFields.AddString("nachaid");
                     RequestFields.AddString("token");
                     RequestFields.AddString("routingnumber");
@@ -2599,7 +2599,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("True/False");
                     break;
                 case 82:
-                    SetMerchantId("https://secure.payconex.net/api/qsapi/3.8");
+                    SetGatewayUrl("https://secure.payconex.net/api/qsapi/3.8");
                     RequestFields.AddString("account_id");
                     RequestFields.AddString("api_accesskey");
                     RequestFields.AddString("bank_routing_number");
@@ -2665,7 +2665,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("1/0");
                     break;
                 case 84:
-                    SetMerchantId("https://paydirectapi.link2gov.com/ProcessTransactionEcheck");
+                    SetGatewayUrl("https://paydirectapi.link2gov.com/ProcessTransactionEcheck");
                     RequestFields.AddString("L2GMerchantCode");
                     RequestFields.AddString("Password");
                     RequestFields.AddString("RoutingNumber");
@@ -2720,7 +2720,7 @@ namespace PaymentGateway
                     BooleanFormats.AddString("True/False");
                     break;
                 case 90:
-                    SetMerchantId("https://api.thepayplace.com/epay/epaywebservice.asmx");
+                    SetGatewayUrl("https://api.thepayplace.com/epay/epaywebservice.asmx");
                     RequestFields.AddString("ApplicationID");
                     RequestFields.AddString("SecurityKey");
                     RequestFields.AddString("BankRoutingNumber");

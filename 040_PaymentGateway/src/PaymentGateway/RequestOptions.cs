@@ -2,7 +2,7 @@ using System;
 namespace PaymentGateway
 {	
 	/// <summary>
-	/// Holds login and request settings; the constructor calls Reset, so a new instance starts with
+	/// Holds a recurring payment schedule (EPPaymentSchedule); the constructor calls Reset, so a new instance starts with
 	/// empty strings and zero values.
 	/// </summary>
 	internal sealed class RequestOptions : ChannelState, System.ICloneable
@@ -10,23 +10,23 @@ namespace PaymentGateway
 		public  System.Object Clone()
 		{
 			RequestOptions copy = (RequestOptions) MemberwiseClone();
-			copy.apiLogin = new TextBuffer(apiLogin.GetText());
-			copy.transactionKey = new TextBuffer(transactionKey.GetText());
-			copy.description = new TextBuffer(description.GetText());
-			copy.invoiceNumber = new TextBuffer(invoiceNumber.GetText());
-			copy.reference = new TextBuffer(reference.GetText());
-			copy.comment = new TextBuffer(comment.GetText());
+			copy.endDate = new TextBuffer(endDate.GetText());
+			copy.frequencyUnit = new TextBuffer(frequencyUnit.GetText());
+			copy.frequency = new TextBuffer(frequency.GetText());
+			copy.initialAmount = new TextBuffer(initialAmount.GetText());
+			copy.recurAmount = new TextBuffer(recurAmount.GetText());
+			copy.startDate = new TextBuffer(startDate.GetText());
 			return copy;
 		}
-		private int mode;
-		private int retries;
+		private int totalPayments;
+		private int trialPayments;
 		
-		private TextBuffer apiLogin = new TextBuffer();
-		private TextBuffer transactionKey = new TextBuffer();
-		private TextBuffer description = new TextBuffer();
-		private TextBuffer invoiceNumber = new TextBuffer();
-		private TextBuffer reference = new TextBuffer();
-		private TextBuffer comment = new TextBuffer();
+		private TextBuffer endDate = new TextBuffer();
+		private TextBuffer frequencyUnit = new TextBuffer();
+		private TextBuffer frequency = new TextBuffer();
+		private TextBuffer initialAmount = new TextBuffer();
+		private TextBuffer recurAmount = new TextBuffer();
+		private TextBuffer startDate = new TextBuffer();
 
 		internal ColumnWriter XmlWriter = new ColumnWriter();
 		
@@ -35,113 +35,109 @@ namespace PaymentGateway
 			this.Reset();
 		}
 		
-		/// <summary>
-		/// Parameter names in this class do not match the fields; each setter writes only the field
-		/// its method name gives.
-		/// </summary>
-		public int SetApiLogin(string bstrSeed)
+		public int SetEndDate(string value)
 		{
-			return apiLogin.Set(bstrSeed);
+			return endDate.Set(value);
 		}
 		
-		public int SetTransactionKey(string bstrChecksum)
+		public int SetFrequencyUnit(string value)
 		{
-			return transactionKey.Set(bstrChecksum);
+			return frequencyUnit.Set(value);
 		}
 		
-		public int SetDescription(string bstrKey)
+		public int SetFrequency(string value)
 		{
-			return description.Set(bstrKey);
+			return frequency.Set(value);
 		}
 		
-		public int SetInvoiceNumber(string bstrMd5Hash)
+		public int SetInitialAmount(string value)
 		{
-			return this.invoiceNumber.Set(bstrMd5Hash);
+			return this.initialAmount.Set(value);
 		}
 		
-		public int SetReference(string bstrResult)
+		public int SetRecurAmount(string value)
 		{
-			return reference.Set(bstrResult);
+			return recurAmount.Set(value);
 		}
 		
-		public int SetComment(string bstrExceptionInfo)
+		public int SetStartDate(string value)
 		{
-			return comment.Set(bstrExceptionInfo);
+			return startDate.Set(value);
 		}
 		
-		public int SetMode(int eHashMethod)
+		public int SetTotalPayments(int value)
 		{
-			this.mode = eHashMethod;
+			this.totalPayments = value;
 			return 0;
 		}
 		
-		public int SetRetries(int eExtendedHash)
+		public int SetTrialPayments(int value)
 		{
-			retries = eExtendedHash;
+			trialPayments = value;
 			return 0;
 		}
 		
 		
-		public  string GetApiLogin()
+		public  string GetEndDate()
 		{
-			return apiLogin.GetText() ;
+			return endDate.GetText() ;
 		}
 		
 		
-		public  string GetTransactionKey()
+		public  string GetFrequencyUnit()
 		{
-			return transactionKey.GetText() ;
+			return frequencyUnit.GetText() ;
 		}
 		
 		
-		public  string GetDescription()
+		public  string GetFrequency()
 		{
-			return description.GetText() ;
+			return frequency.GetText() ;
 		}
 		
 		
-		public  string GetInvoiceNumber()
+		public  string GetInitialAmount()
 		{
-			return this.invoiceNumber.GetText() ;
+			return this.initialAmount.GetText() ;
 		}
 		
 		
-		public  string GetReference()
+		public  string GetRecurAmount()
 		{
-			return reference.GetText() ;
+			return recurAmount.GetText() ;
 		}
 		
 		
-		public  string GetComment()
+		public  string GetStartDate()
 		{
-			return comment.GetText() ;
+			return startDate.GetText() ;
 		}
 		
-		public int GetMode()
+		public int GetTotalPayments()
 		{
-			return  this.mode;
+			return  this.totalPayments;
 		}
 		
-		public int GetRetries()
+		public int GetTrialPayments()
 		{
-			return  this.retries;
+			return  this.trialPayments;
 		}
 
 		/// <summary>
-		/// Mode and retries go back to 0; SetMode and SetRetries do no range checks, so any int is
+		/// Total and trial payments go back to 0; SetTotalPayments and SetTrialPayments do no range checks, so any int is
 		/// stored as given.
 		/// </summary>
 		public int Reset()
 		{
 			int ret_code = 0;
-			apiLogin.Clear();
-			transactionKey.Clear();
-			description.Clear();
-			reference.Clear();
-			comment.Clear();
-			this.SetMode(0);
-			this.invoiceNumber.Clear();
-			this.SetRetries(0) ;
+			endDate.Clear();
+			frequencyUnit.Clear();
+			frequency.Clear();
+			recurAmount.Clear();
+			startDate.Clear();
+			this.SetTotalPayments(0);
+			this.initialAmount.Clear();
+			this.SetTrialPayments(0) ;
 			return ret_code;
 		}
 	}

@@ -966,7 +966,7 @@ namespace PaymentGateway {
         public override void WriteContents(Asn1Reader output) {
           Asn1Reader encoder=new Asn1Reader();
           // The version is forced to 1 on every write, whatever value was decoded.
-          Version.t=1;
+          Version.IntValue=1;
           Version.WriteContents(encoder);
           DigestAlgorithms.WriteContents(encoder);
           ContentInfo.WriteContents(encoder);

@@ -1205,7 +1205,7 @@ namespace PaymentGateway
 		{
 			
 			// X.509 stores the version zero-based: 0 is V1, 1 is V2 and 2 is V3.
-			switch (((Asn1Int) certificate.SignedDataOption.TbsCertificate.Version.Inner).Number)
+			switch (((Asn1Int) certificate.SignedDataOption.TbsCertificate.Version.Inner).IntValue)
 			{
 				
 				case 0: 

@@ -864,9 +864,9 @@ namespace PaymentGateway
                     // When activeStream already holds decoded data, that data is copied into the
                     // ring buffer, hasNewData is kept true, and no socket read is issued, so
                     // buffered input is drained before new bytes are read.
-                    if (activeStream.mI())
+                    if (activeStream.IsWritable())
                     {
-                        decoded = activeStream.Y(target, offset, count);
+                        decoded = activeStream.ReadStream(target, offset, count);
                         owner.OnSocketData(1, target, offset, decoded);
                         writePos = this.WrapIndex(writePos, decoded);
                         hasNewData = true;

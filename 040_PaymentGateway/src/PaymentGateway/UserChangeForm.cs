@@ -24,11 +24,6 @@ namespace PaymentGateway
 			return passwordTextBox.Text;
 		}
 		
-		// The names the certificate selector calls these by.
-		public string N() { return GetUsername(); }
-		public string K() { return GetPassword(); }
-		public void i(System.Resources.ResourceManager rm) { ApplyResources(rm); }
-
 		public void ApplyResources(System.Resources.ResourceManager rm) {
 			if (rm != null) {
 				Text = rm.GetString("Logon_Title");

@@ -302,7 +302,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		get
 		{
 			try{
-				return obj.GetApiLogin();
+				return obj.GetEndDate();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -310,7 +310,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		set
 		{
 			try{
-				obj.SetApiLogin(value);
+				obj.SetEndDate(value);
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -322,7 +322,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		get
 		{
 			try{
-				return obj.GetDescription();
+				return obj.GetFrequency();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -330,7 +330,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		set
 		{
 			try{
-				obj.SetDescription(value);
+				obj.SetFrequency(value);
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -341,7 +341,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		get
 		{
 			try{
-				return obj.GetTransactionKey();
+				return obj.GetFrequencyUnit();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -349,7 +349,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		set
 		{
 			try{
-				obj.SetTransactionKey(value);
+				obj.SetFrequencyUnit(value);
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -361,7 +361,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		get
 		{
 			try{
-				return obj.GetInvoiceNumber();
+				return obj.GetInitialAmount();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -369,7 +369,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		set
 		{
 			try{
-				obj.SetInvoiceNumber(value);
+				obj.SetInitialAmount(value);
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -381,7 +381,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		get
 		{
 			try{
-				return obj.GetReference();}
+				return obj.GetRecurAmount();}
 			catch(PaymentGateway.CodedException ex){
 				throw new InPayException(ex);
 			}
@@ -389,7 +389,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		set
 		{
 			try{
-				obj.SetReference(value);}
+				obj.SetRecurAmount(value);}
 			catch(PaymentGateway.CodedException ex){
 				throw new InPayException(ex);
 			}
@@ -401,7 +401,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		get
 		{
 			try{
-				return obj.GetComment();
+				return obj.GetStartDate();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -409,7 +409,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		set
 		{
 			try{
-				obj.SetComment(value);
+				obj.SetStartDate(value);
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -425,7 +425,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		get
 		{
 			try{
-				return obj.GetMode();
+				return obj.GetTotalPayments();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -433,7 +433,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		set
 		{
 			try{
-				obj.SetMode(value);
+				obj.SetTotalPayments(value);
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -445,7 +445,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		get
 		{
 			try{
-				return obj.GetRetries();
+				return obj.GetTrialPayments();
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}
@@ -453,7 +453,7 @@ public class CCCardEnumerator: System.Collections.Generic.IEnumerator<CCCard>, S
 		set
 		{
 			try{
-				obj.SetRetries(value);
+				obj.SetTrialPayments(value);
 				}catch(PaymentGateway.CodedException ex){
 					throw new InPayException(ex);
 				}

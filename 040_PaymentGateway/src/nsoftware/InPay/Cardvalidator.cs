@@ -318,7 +318,7 @@ public class Cardvalidator
       if (!rtk_pass) { PaymentGateway.LicenseHelper.O(71,typeof(Cardvalidator),rtk); rtk_pass = true; }
       // "NodeID" is answered directly and never reaches the session's configuration handler.
       if (configurationString=="NodeID") { return PaymentGateway.NodeIdentity.D(); } else {        
-    try { return obj.Q( configurationString); }
+    try { return obj.Config( configurationString); }
     catch (PaymentGateway.CodedException e) { throw new InPayCardvalidatorException(e); }
     }
   }

@@ -78,7 +78,7 @@ namespace nsoftware.InPay
         obj.SetCheckNumber("");
         obj.SetCompanyName("");
         obj.SetGatewayNumber(0);
-        obj.SetMerchantId("");
+        obj.SetGatewayUrl("");
         obj.SetInvoiceNumber("");
         obj.SetLicenseDOB("");
         obj.SetDriverLicenseNumber("");
@@ -689,7 +689,7 @@ namespace nsoftware.InPay
       get {
         try
         {
-          return obj.GetMerchantId();
+          return obj.GetGatewayUrl();
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -697,7 +697,7 @@ namespace nsoftware.InPay
       set {
         try
         {
-          obj.SetMerchantId(value);
+          obj.SetGatewayUrl(value);
         } catch (CodedException e) {
           throw new InPayEcheckException((CodedException)e);
         }
@@ -1092,7 +1092,7 @@ namespace nsoftware.InPay
       }
       try
       {
-        return ((ChannelState)obj).Q(configurationString);
+        return ((ChannelState)obj).Config(configurationString);
       } catch (CodedException e) {
         throw new InPayEcheckException((CodedException)e);
       }

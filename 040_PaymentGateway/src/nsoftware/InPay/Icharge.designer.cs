@@ -319,7 +319,7 @@ namespace nsoftware.InPay {
     public string GatewayURL {
       get {
         try {
-          return ((PaymentGateway.PaymentMessage)obj).GetMerchantId();
+          return ((PaymentGateway.PaymentMessage)obj).GetGatewayUrl();
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -327,7 +327,7 @@ namespace nsoftware.InPay {
       }
       set {
         try {
-          ((PaymentGateway.PaymentMessage)obj).SetMerchantId(value);
+          ((PaymentGateway.PaymentMessage)obj).SetGatewayUrl(value);
         }
         catch (PaymentGateway.CodedException e) {
           throw new InPayIchargeException(e);
@@ -672,7 +672,7 @@ namespace nsoftware.InPay {
         return PaymentGateway.NodeIdentity.D();
       }
       try {
-        return ((PaymentGateway.ChannelState)obj).Q(configurationString);
+        return ((PaymentGateway.ChannelState)obj).Config(configurationString);
       }
       catch (PaymentGateway.CodedException e) {
         throw new InPayIchargeException(e);
@@ -881,7 +881,7 @@ namespace nsoftware.InPay {
         this.obj = new PaymentGateway.BrowserBridge(this,syncObj);
       obj.SetAuthCode("");
       obj.SetGatewayNumber(0);
-      ((PaymentGateway.PaymentMessage)obj).SetMerchantId("");
+      ((PaymentGateway.PaymentMessage)obj).SetGatewayUrl("");
       obj.SetInvoiceNumber("");
       obj.SetLevel2Aggregate("");
       obj.SetLevel3Aggregate("");

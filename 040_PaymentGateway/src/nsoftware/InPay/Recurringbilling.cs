@@ -208,7 +208,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
         this.obj = new GatewayClient(this, this.syncObj);
         this.obj.SetECheckPaymentType(0);
         this.obj.SetGatewayNumber(0);
-        this.obj.SetMerchantId("");
+        this.obj.SetGatewayUrl("");
         this.obj.SetInvoiceNumber("");
         this.obj.SetMerchantLogin("");
         this.obj.SetMerchantPassword("");
@@ -842,14 +842,14 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
     public string GatewayURL {
       get {
         try {
-          return obj.GetMerchantId();
+          return obj.GetGatewayUrl();
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
       }
       set {
         try{
-          obj.SetMerchantId(value);
+          obj.SetGatewayUrl(value);
         } catch (CodedException ex) {
           throw new InPayRecurringbillingException(ex);
         }
@@ -1140,7 +1140,7 @@ public class Recurringbilling : System.Web.UI.Control, IProxyErrorEvents, IStatu
       try {
         // Every other configuration string is passed to the engine, and engine errors come back as
         // InPayRecurringbillingException.
-        return ((ChannelState) obj).Q(configurationString);
+        return ((ChannelState) obj).Config(configurationString);
       } catch (CodedException ex) {
         throw new InPayRecurringbillingException(ex);
       }    }

@@ -81,7 +81,7 @@ namespace nsoftware.InPay {
                 // default values
                 obj.SetAuthCode("");
                 obj.SetGatewayNumber(0);
-                (obj as PaymentGateway.PaymentMessage).SetMerchantId("");
+                (obj as PaymentGateway.PaymentMessage).SetGatewayUrl("");
                 obj.SetInvoiceNumber("");
                 obj.SetLevel2Aggregate("");
                 obj.SetLevel3Aggregate("");
@@ -737,7 +737,7 @@ namespace nsoftware.InPay {
         {
             get { 
                 try { 
-            return (obj as PaymentGateway.PaymentMessage).GetMerchantId(); 
+            return (obj as PaymentGateway.PaymentMessage).GetGatewayUrl(); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -745,7 +745,7 @@ namespace nsoftware.InPay {
 }
             set { 
                 try { 
-            (obj as PaymentGateway.PaymentMessage).SetMerchantId(value); 
+            (obj as PaymentGateway.PaymentMessage).SetGatewayUrl(value); 
                 }
                 catch (PaymentGateway.CodedException e) {
                     throw new InPayRetailException(e);
@@ -1064,7 +1064,7 @@ namespace nsoftware.InPay {
             {
                 return NodeIdentity.D();
             }
-            try {  return ((PaymentGateway.ChannelState)obj).Q(configurationString); }
+            try {  return ((PaymentGateway.ChannelState)obj).Config(configurationString); }
             catch (PaymentGateway.CodedException e) {
                 throw new InPayRetailException(e);
             }
