@@ -1,6 +1,7 @@
 namespace PaymentGateway {
   /// <summary>
-  /// The names the gateway pieces call CreditCardGateway's members by.
+  /// Small members the gateway pieces share: the Level 2 test, the reader type and customer number
+  /// they send, and the error of a gateway whose request format is missing.
   /// </summary>
   internal partial class CreditCardGateway {
     public bool IsLevel2() { return LengthOf(GetLevel2Aggregate()) > 0; }
