@@ -568,57 +568,7 @@ Public Class CurrencyRates
                     currencyID = u.OverrideNull(project("CurrencyID"), "")
                 End If
 
-                If currencyID.Length > 0 Then
-                    ' Initialize database parameters and execute the stored procedure
-                    .RemoveParameters(False)
-                    .AddParameter("@CompanyKey", companyKey, 0, 0)
-                    .AddParameter("@GLCompanyKey", glCompanyKey, 0, 0)
-                    .AddParameter("@CurrencyID", currencyID, 0, 0)
-                    .AddParameter("@AsOfDate", asOfDate, 0, 0)
-                    Dim param As New SqlClient.SqlParameter("@ExchangeRate", 1)
-                    param.SqlDbType = SqlDbType.Decimal
-                    param.Precision = 24
-                    param.Scale = 7
-                    param.Direction = ParameterDirection.Output
-                    .Parameters.Add(param)
-                    Dim param2 As New SqlClient.SqlParameter("@RateHistory", 1)
-                    param2.SqlDbType = SqlDbType.Int
-                    param2.Direction = ParameterDirection.Output
-                    .Parameters.Add(param2)
-                    .ExecNonQuery(CommandType.StoredProcedure, "sptCurrencyGetRate", True)
-                    exchangeRate = .GetParameterValue("@ExchangeRate")
-                    rateHistory = .GetParameterValue("@RateHistory")
-
-                    ' If there is no daily rate history
-                    ' then get the daily rate from getRateFeed and retry
-                    Dim blockCurrencyDailyRates As Long = 0
-                    Dim preferences As DataRow = f.GetPreferenceRow(companyKey)
-                    If preferences IsNot Nothing Then
-                        blockCurrencyDailyRates = u.OverrideNull(preferences("BlockCurrencyDailyRates"), 0)
-                    End If
-                    If rateHistory > 1 And blockCurrencyDailyRates = 0 Then
-                        getRateFromFeed(companyKey, glCompanyKey, currencyID, asOfDate, "")
-                        .RemoveParameters(False)
-                        .AddParameter("@CompanyKey", companyKey, 0, 0)
-                        .AddParameter("@GLCompanyKey", glCompanyKey, 0, 0)
-                        .AddParameter("@CurrencyID", currencyID, 0, 0)
-                        .AddParameter("@AsOfDate", asOfDate, 0, 0)
-                        param = New SqlClient.SqlParameter("@ExchangeRate", 1)
-                        param.SqlDbType = SqlDbType.Decimal
-                        param.Precision = 24
-                        param.Scale = 7
-                        param.Direction = ParameterDirection.Output
-                        .Parameters.Add(param)
-                        param2 = New SqlClient.SqlParameter("@RateHistory", 1)
-                        param2.SqlDbType = SqlDbType.Int
-                        param2.Direction = ParameterDirection.Output
-                        .Parameters.Add(param2)
-                        .ExecNonQuery(CommandType.StoredProcedure, "sptCurrencyGetRate", True)
-                        exchangeRate = .GetParameterValue("@ExchangeRate")
-                        rateHistory = .GetParameterValue("@RateHistory")
-                    End If
-
-                End If
+                If currencyID.Length > 0 Then exchangeRate = getRate(companyKey, glCompanyKey, currencyID, asOfDate, rateHistory)
 
                 data.Add("CurrencyID", currencyID)
                 data.Add("ExchangeRate", exchangeRate)
