@@ -66,11 +66,10 @@ Public Class LDAP
         Dim sRootDN As String
 
         sConnName = "LDAP://" & msServerName
-        sPathName = sConnName
         If miServerPort <> 389 Then
-          sPathName &= ":" & miServerPort
           sConnName &= ":" & miServerPort
         End If
+        sPathName = sConnName
         Dim de As DirectoryEntry
         Dim deRoot As Object
 

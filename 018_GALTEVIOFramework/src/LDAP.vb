@@ -89,17 +89,10 @@ Public Class LDAP
             Dim nativeObj As Object
             Dim adminUser As String = ""
             Dim rootDN As String = ""
-            Dim adsPath As String
             ' ldapPath and adsPath add the port only when it differs from 389.
             Dim ldapPath As String = "LDAP://" & msServerName
-
-            If Not (miServerPort = 389) Then
-                adsPath = "LDAP://" & msServerName & ":" & miServerPort
-                ldapPath &= ":" & miServerPort
-
-            Else
-                adsPath = "LDAP://" & msServerName
-            End If
+            If Not (miServerPort = 389) Then ldapPath &= ":" & miServerPort
+            Dim adsPath As String = ldapPath
 
             ' AdminUserID may be in "user/rootDN" form, for example "admin/dc=example,dc=com".
             ' That root is used only for the admin bind; the search always uses RootDN.
