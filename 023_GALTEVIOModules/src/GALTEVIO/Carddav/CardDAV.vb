@@ -478,12 +478,6 @@ Public Class CardDAV
             Return
         End If
 
-        Dim folderName As String
-
-        If Not contactFolder Is Nothing Then
-            folderName = u.OverrideNull(contactFolder("FolderName"))
-        End If
-
         XMLAppendChild(xmlResponse, responseNode, "href", DAV_NAMESPACE_URI, assignedPath)
 
         d.RemoveParameters()
@@ -520,7 +514,6 @@ Public Class CardDAV
         Dim sf As New Folder
         Dim c As Contact
         Dim newContact As Boolean = False
-        Dim perm As Boolean = False
 
         UrlDetails.clear()
         parseURL(path)
@@ -528,8 +521,7 @@ Public Class CardDAV
 
         checkSecurity(u.OverrideNull(contactFolder("UserKey"), 0L), u.OverrideNull(contactFolder("CMFolderKey"), 0L))
 
-        perm = canEdit
-        If perm = True Then
+        If canEdit Then
             If UrlDetails.folderName = u.OverrideNull(contactFolder("FolderName")) Then
                 sc.init(userKey, companyKey, , "CardDav", New GALTEVIO.Modules.sales.Contact, New GALTEVIO.Modules.sales.Address(companyKey, , "tUser"))
 
