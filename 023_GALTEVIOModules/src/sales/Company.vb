@@ -243,10 +243,12 @@ Namespace sales
 
             sql = "SELECT * FROM vListing_Project (nolock)  "
             If u.OverrideBlank(Functions.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
-                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ") Order By [Project Number]"
+                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ")"
             Else
-                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ") Order By [Project Number]"
+                sql &= "WHERE ClientKey = " & targetCompanyKey
             End If
+            sql &= " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ")"
+            sql &= " Order By [Project Number]"
             dt = DAL.ExecuteDataTable(CommandType.Text, sql)
             addTable(dt, "projects", "")
 
@@ -267,10 +269,12 @@ Namespace sales
 
             sql = "SELECT * FROM vListing_Estimate (nolock) "
             If u.OverrideBlank(Functions.GetPreference(companyKey, "RestrictToGLCompany"), 0) = 1 Then
-                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ") AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ") Order By [Project Number], [Estimate Number]"
+                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND isnull(GLCompanyKey, 0) in (select GLCompanyKey from tUserGLCompanyAccess (nolock) where UserKey = " & userKey & ")"
             Else
-                sql &= "WHERE ClientKey = " & targetCompanyKey & " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ") Order By [Project Number], [Estimate Number]"
+                sql &= "WHERE ClientKey = " & targetCompanyKey
             End If
+            sql &= " AND ClientKey in (select CompanyKey from vListing_Company (nolock) where OwnerCompanyKey = " & companyKey & ")"
+            sql &= " Order By [Project Number], [Estimate Number]"
             dt = DAL.ExecuteDataTable(CommandType.Text, sql)
             addTable(dt, "estimates", "")
 
