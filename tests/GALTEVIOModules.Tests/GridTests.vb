@@ -2,19 +2,12 @@ Public Class GridTests
 
     ''' <summary>The grid's HTML, bound and rendered inside a request on 127.0.0.1.</summary>
     Private Shared Function Rendered(grid As DataGrid) As String
-        ' Mono's System.Web swaps in its web configuration when first touched; App.config's is put back after.
-        Dim configSystem As FieldInfo = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim appConfig As Object = configSystem.GetValue(Nothing)
-        HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New StringWriter()))
-        Dim sw As New StringWriter()
-        Try
-            grid.DataBind()
-            grid.RenderControl(New HtmlTextWriter(sw))
-        Finally
-            HttpContext.Current = Nothing
-            configSystem.SetValue(Nothing, appConfig)
-        End Try
-        Return sw.ToString()
+        Return InRequest(Function()
+                             Dim sw As New StringWriter()
+                             grid.DataBind()
+                             grid.RenderControl(New HtmlTextWriter(sw))
+                             Return sw.ToString()
+                         End Function)
     End Function
 
     ' The grid sorts its view, marks the sorted column, alternates the row classes, encodes text,

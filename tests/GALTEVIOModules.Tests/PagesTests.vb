@@ -56,16 +56,8 @@ Public Class PagesTests
         lines.Columns.Add("LineLevel", GetType(Integer))
         lines.Columns.Add("LineSubject", GetType(String))
         lines.Rows.Add(2, 1, "Banners <300x250> & print")
-        Dim configSystem As FieldInfo = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim appConfig As Object = configSystem.GetValue(Nothing)
-        HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New StringWriter()))
-        Try
-            Assert.Equal("<div style=""margin-left:10px"">Banners &lt;300x250&gt; &amp; print</div>",
-                         PageCall(GetType(GALTEVIO.Modules.Approval.approve_invoice), "FormatSubject", lines.DefaultView(0)))
-        Finally
-            HttpContext.Current = Nothing
-            configSystem.SetValue(Nothing, appConfig)
-        End Try
+        Assert.Equal("<div style=""margin-left:10px"">Banners &lt;300x250&gt; &amp; print</div>",
+                     InRequest(Function() PageCall(GetType(GALTEVIO.Modules.Approval.approve_invoice), "FormatSubject", lines.DefaultView(0))))
     End Sub
 
     ' A no-detail summary line (1) holds a sub item detail line (2), which holds line 3: both are hidden.
