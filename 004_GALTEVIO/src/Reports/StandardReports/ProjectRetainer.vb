@@ -23,7 +23,7 @@ Namespace Reports.StandardReports
                 Dim exportType As Integer = CInt(parms.Item("exportType"))
                 reportName = "PNMonthlyHours"
                 rpt = New rptPNMonthlyHours
-                If exportType = 4 Then
+                If exportType = Framework.ReportRunManager.exportType.EXCEL Then
                     blnNotToWrap = True
                 End If
                 ' Retainer number and client ID only label the conditions text. The query itself
@@ -90,7 +90,7 @@ Namespace Reports.StandardReports
                 Dim exportType As Integer = CInt(parms.Item("exportType"))
                 reportName = "PNMonthlyHoursBudget"
                 rpt = New rptPNMonthlyHoursBudget
-                If exportType = 4 Then
+                If exportType = Framework.ReportRunManager.exportType.EXCEL Then
                     blnNotToWrap = True
                 End If
                 ' The printed date uses the user's time zone. When permissions has none, it falls

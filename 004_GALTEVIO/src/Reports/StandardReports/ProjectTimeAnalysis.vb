@@ -64,7 +64,7 @@ Namespace Reports.StandardReports
             If OverrideBlank(parms("exportType"), 2, "") = ReportRunManager.exportType.EXCEL Then
                 bNoLimit = True
             End If
-            If OverrideBlank(parms("exportType"), 2, "") = 8 Or OverrideBlank(parms("exportType"), 2, "") = 9 Then
+            If OverrideBlank(parms("exportType"), 2, "") = ReportRunManager.exportType.CSV_DATA_ONLY Or OverrideBlank(parms("exportType"), 2, "") = ReportRunManager.exportType.CSV Then
                 bNoLimit = True
                 bStaticReport = True
             End If
