@@ -114,13 +114,13 @@ Partial Public Class ClientInvoice
                 .setFieldValue("ContactName", Left(.getFieldValue("ContactName"), 100))
                 ' The contact is looked up under the client when a client was found (key above
                 ' -1), otherwise under the logged-in company.
-                primaryContactKey = validUser(IIf(clientKey > -1, clientKey, .companyKey), .getFieldValue("ContactName"), -1, -1)
+                primaryContactKey = validUser(IIf(clientKey > -1, clientKey, .companyKey), .getFieldValue("ContactName"), UserType.All, -1)
                 If primaryContactKey > 0 Then
                     .setEntityKey("PrimaryContactKey", primaryContactKey)
                 End If
 
                 ' Validate ApprovedByKey
-                .setEntityKey("ApprovedByKey", validUser(.companyKey, .getFieldValue("ApprovedByKey"), -1, -1))
+                .setEntityKey("ApprovedByKey", validUser(.companyKey, .getFieldValue("ApprovedByKey"), UserType.All, -1))
                 .validDate("ApprovedDate")
 
                 ' Validate Required GLAccounts
