@@ -499,7 +499,7 @@ namespace PaymentGateway {
 					flag = !(CompareText(RequestFields.GetItemText(62), "NULL")== 0);
 					if (!flag) return ""; else {
 						flag = !(TestModeValues.GetCount()== 0);
-						// Entry 1 of ValidationFlags is sent in test mode and entry 0 otherwise.
+						// Entry 1 of TestModeValues is sent in test mode and entry 0 otherwise.
 						if (!flag) return ""; else return TestModeValues.GetItemText(GetTestMode() ? 1 : 0);
 						}
 				case 63: 
@@ -749,7 +749,7 @@ namespace PaymentGateway {
 			if (this.RawRequest.GetLength() > 0) {
 				this.SetRequestBody(this.RawRequest.GetBytes());
 				}
-			this.SetTarget(this.GetGatewayUrl());
+			this.SetUrl(this.GetGatewayUrl());
 			this.Send(2);
 			}
 		catch (CodedException ex) {
@@ -769,7 +769,7 @@ namespace PaymentGateway {
 				this.RunGatewayCall();
 				}
 			else {
-				this.SetTarget(this.GetGatewayUrl());
+				this.SetUrl(this.GetGatewayUrl());
 				this.SubmitForm();
 				}
 			}
@@ -897,11 +897,11 @@ namespace PaymentGateway {
 			flag = !(GetTransactionKind() == 3 && this.GetGatewayNumber() != 61) || this.GetGatewayNumber() == 88;
 			if (!flag) customer.ClearFields();
 			XmlParser.Restart();
-			this.SetState(0);
+			this.ClearLastExchange(0);
 			savedOption.Set(this.GetContentType());
 			// The content type is saved around the reset of format, user and timeout, then
 			// restored.
-			this.SetRequestFormat(2);
+			this.ResetRequest(2);
 			this.SetExtraHeaders(this.GetConfiguredOtherHeaders());
 			SetTimeout(0);
 			SetRequestContentType(savedOption.GetText());

@@ -32,13 +32,6 @@ namespace PaymentGateway {
       AddFormVariable(name, value);
     }
 
-    /// <summary>The URL the request goes to.</summary>
-    public void SetTarget(string url) { SetUrl(url); }
-
-    /// <summary>Request state, format and timeout before a transaction.</summary>
-    public void SetState(int state) { ClearLastExchange(state); }
-    public void SetRequestFormat(int format) { ResetRequest(format); }
-
     /// <summary>The form variables (parts) of the request.</summary>
     public int GetFormPartCount() { return FormVariableCount(); }
     public FormDataPart GetFormPart(int index) { return GetFormVariable(index); }
