@@ -47,7 +47,7 @@ namespace PaymentGateway
 			skip = customer.GetLength() <= 0;
 			if (!skip)
 			{
-				billTo.SetText("<BillTo>");
+				billTo.Set("<BillTo>");
 				billTo.Append(customer.GetText());
 				billTo.Append("</BillTo>");
 			}
@@ -79,7 +79,7 @@ namespace PaymentGateway
 			if (!skip)
 			{
 				startDate = new TextBuffer();
-				startDate.SetText(GetCardStartMonth());
+				startDate.Set(GetCardStartMonth());
 				startDate.Append(GetCardStartYear());
 				AddFormField("DateStart", startDate.GetText());
 			}
@@ -260,7 +260,7 @@ namespace PaymentGateway
 			envelope.Append(">\r\n");
 			envelope.Append("</soap:Body>\r\n");
 			envelope.Append("</soap:Envelope>\r\n");
-			headers.SetText("SoapAction: \"");
+			headers.Set("SoapAction: \"");
 			headers.Append(soapAction.GetText());
 			headers.Append("\"");
 			MarkupParser parser;
@@ -295,7 +295,7 @@ namespace PaymentGateway
 			}
 			avs = new TextBuffer();
 			AddPathSegment(response.GetData());
-			avs.SetText(TryGetProperty("/Envelope/Body/[1]/[1]/AddressAvsResponse"));
+			avs.Set(TryGetProperty("/Envelope/Body/[1]/[1]/AddressAvsResponse"));
 			avs.Append("/");
 			avs.Append(TryGetProperty("/Envelope/Body/[1]/[1]/PostalCodeAvsResponse"));
 			this.OnFieldParsed(5, avs.GetText());
@@ -325,8 +325,8 @@ namespace PaymentGateway
 			TextBuffer element = new TextBuffer();
 			TextBuffer definitionsNs = new TextBuffer();
 			TextBuffer transactionNs = new TextBuffer();
-			definitionsNs.SetText("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
-			transactionNs.SetText("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions.CreditCardTransactionDefinitions");
+			definitionsNs.Set("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
+			transactionNs.Set("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions.CreditCardTransactionDefinitions");
 			level2Data.ReadXml(this.GetLevel2Aggregate());
 			buffer.Append("<CreditCardTransaction xmlns=\"http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters\">");
 			element.Clear();
@@ -380,13 +380,13 @@ namespace PaymentGateway
 			bool skip = !(GetTransactionType() == 7);
 			if (!skip)
 			{
-				cardNs.SetText("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
+				cardNs.Set("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Parameters.CreditCardTransactionParameters");
 			}
 			else
 			{
-				cardNs.SetText("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions.CreditCardTransactionDefinitions");
+				cardNs.Set("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions.CreditCardTransactionDefinitions");
 			}
-			definitionsNs.SetText("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
+			definitionsNs.Set("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
 			buffer.Append("<CreditCard xmlns=\"");
 			buffer.Append(cardNs.GetText());
 			buffer.Append("\">");
@@ -436,7 +436,7 @@ namespace PaymentGateway
 			int result=0;
 			TextBuffer terminal = new TextBuffer();
 			TextBuffer definitionsNs = new TextBuffer();
-			definitionsNs.SetText("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
+			definitionsNs.Set("http://schemas.datacontract.org/2004/07/ThreeDelta.Web.Services.ECLinx.Definitions");
 			terminal.Clear();
 			AppendXmlElement(terminal, "LocationCode", SecurityElement.Escape(GetPaymentWorkSuiteLocationCode()), definitionsNs.GetText());
 			AppendXmlElement(terminal, "MerchantCode", SecurityElement.Escape(GetPaymentWorkSuiteMerchantCode()), definitionsNs.GetText());
@@ -496,7 +496,7 @@ namespace PaymentGateway
 			OperationNames.SetItem(2, "UPDATE");
 			ExecuteOrSend();
 			reply = new TextBuffer();
-			reply.SetText(response.GetData());
+			reply.Set(response.GetData());
 			separator = reply.IndexOf("----");
 			skip = separator < 0;
 			if (!skip) reply.Slice(0, separator);
@@ -582,7 +582,7 @@ namespace PaymentGateway
 			{
 				startDate = new TextBuffer();
 				startDate.Clear();
-				startDate.SetText(GetCardStartMonth());
+				startDate.Set(GetCardStartMonth());
 				startDate.Append("/");
 				startDate.Append(GetCardStartYear());
 				base.Encoder.WriteElement(request, "start_date", startDate.GetText());
@@ -618,7 +618,7 @@ namespace PaymentGateway
 				AppendParam(request, GetFieldValue(36));
 				AppendParam(request, FormatExpirationDate(2));
 				AppendParam(request, GetCardIssueNumber());
-				value.SetText(GetCardStartMonth());
+				value.Set(GetCardStartMonth());
 				value.Append(GetCardStartYear());
 				AppendParam(request, value.GetText());
 				value.Clear();

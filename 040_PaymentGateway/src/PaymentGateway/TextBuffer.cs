@@ -82,10 +82,6 @@ namespace PaymentGateway {
       return 0;
     }
 
-    public void SetText(string text) {
-      Set(text);
-    }
-
     /// <summary>Replaces the text with a number.</summary>
     public void SetNumber(long value) {
       Set(value.ToString(CultureInfo.InvariantCulture));
