@@ -33,7 +33,7 @@ using System;
 			}
 			
 			/// <summary>
-			/// SetClass and SetType run inside the constructor, so an out-of-range class or type
+			/// SetAccountClass and SetAccountType run inside the constructor, so an out-of-range class or type
 			/// throws before the object is returned.
 			/// </summary>
 			public AccountInfo(string RoutingNumber, string AccountNumber, int AccountClass, int AccountType, string CheckNumber, string CompanyName) : base(new System.Object())

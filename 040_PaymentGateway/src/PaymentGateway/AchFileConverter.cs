@@ -1337,7 +1337,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
       // Create StreamWriter from file
       if (outputStream != null) {
         writer = new System.IO.StreamWriter(outputStream);
-        // For a caller's stream, base.K() decides whether the stream is closed afterward. A file
+        // For a caller's stream, base.GetCloseStreams() decides whether the stream is closed afterward. A file
         // this object opened is always closed.
         closeWriter = base.GetCloseStreams();
       }
@@ -1560,17 +1560,17 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           if (!(lastRecordType == 3 || lastRecordType == 4 || lastRecordType == 2)) {
             throw new CodedException(-1, "Detail Record out of sequence.");
           }
-          // The previous Detail Record announced addenda through oo(). A new Detail Record before
+          // The previous Detail Record announced addenda through GetAddendaCount(). A new Detail Record before
           // all of them have arrived breaks the count.
           if (remainingAddenda != 0) {
             throw new CodedException(-1, "Detail Record out of sequence: Expecting Addenda Record.");
           }
           batchEntryCount++;
-          // The value from oo() is the number of Addenda Records that must follow before the next
+          // The value from GetAddendaCount() is the number of Addenda Records that must follow before the next
           // Detail or Batch Control Record.
           remainingAddenda = GetAddendaCount();
           AddToTotals();
-          // The first eight characters of sU() are parsed as a number and added to the batch hash.
+          // The first eight characters of GetRecipientRoutingNumber() are parsed as a number and added to the batch hash.
           // Non-digit characters there make long.Parse throw a FormatException rather than a
           // CodedException.
           batchEntryHash += long.Parse(BufferUtil.Substring(GetRecipientRoutingNumber(), 0, 8));
@@ -1607,7 +1607,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
             }
           }
           else if (GetAddendaType() == 10) {
-            // The comparison uses the last seven characters of oC(). If oC() is shorter than seven
+            // The comparison uses the last seven characters of GetTraceNumber(). If GetTraceNumber() is shorter than seven
             // characters, the start index goes negative.
             if (!(BufferUtil.Substring(GetTraceNumber(), GetTraceNumber().Length - 7, GetTraceNumber().Length).Equals(GetAddendaTrace()))) {
               throw new CodedException(-1, "Detail Record and Addenda Record trace numbers do not match.");
@@ -1694,7 +1694,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           if (batchDebitTotal != GetDebitTotal()) {
             throw new CodedException(-1, "Batch Debit Total mismatch.");
           }
-          // Cg() is parsed as a long, so leading zeros in the record's hash text do not affect the
+          // GetEntryHash() is parsed as a long, so leading zeros in the record's hash text do not affect the
           // comparison. Text that is not numeric throws a FormatException.
           if (batchEntryHash != long.Parse(GetEntryHash())) {
             throw new CodedException(-1, "Batch Entry Hash mismatch.");
@@ -1763,7 +1763,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
   }
 
   private void AddToTotals() {
-    // Only the transaction types listed here are supported. The first group adds sz() to the debit
+    // Only the transaction types listed here are supported. The first group adds GetTransactionAmount() to the debit
     // total, the second adds it to the credit total, and any other type throws, on both the
     // reading and the writing side.
     switch (GetTransactionType()) {
@@ -1814,7 +1814,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
         // Read Batch Header Record
         batchHeader = reader.ReadLine();
         entryClass = BufferUtil.Substring(batchHeader, 50, 53);
-        // A match with tx(10) selects the international layout (schema 1). Anything else selects
+        // A match with GetEntryClassCode(10) selects the international layout (schema 1). Anything else selects
         // the standard one. SetSchemaType also switches the namespace and root element name.
         if (CompareOrdinal(entryClass, GetEntryClassCode(10)) == 0) {
           SetSchemaType(1);
@@ -1856,7 +1856,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
       }
       finally {
         // This runs on success, on end of input and on error alike. Whether each stream is
-        // actually closed depends on base.V() and closeWriter.
+        // actually closed depends on base.GetCloseStreams() and closeWriter.
         CloseStreams(reader, writer);
       }
     }
@@ -1956,8 +1956,8 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
       }
       // Check 'class' attribute of Detail/Addenda records
       if (elementName.Equals("DetailRecord") || elementName.Equals("AddendaRecord")) {
-        // The "class" attribute must name one of the eleven entries of tx(), and it must match the
-        // class index sK() set by the Batch Header.
+        // The "class" attribute must name one of the eleven entries of GetEntryClassCode(), and it must match the
+        // class index GetEntryClass() set by the Batch Header.
         string classAttribute = parser.GetAttribute("class");
         int classIndex = 0;
         for (classIndex = 0; classIndex < 11; classIndex++) {
@@ -1965,7 +1965,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
             break;
           }
         }
-        // The loop finishes with classIndex at 11 only when no entry of tx() matched. This also
+        // The loop finishes with classIndex at 11 only when no entry of GetEntryClassCode() matched. This also
         // happens when the attribute is absent.
         if (classIndex == 11) {
           throw new CodedException(-1, "Missing \"class\" attribute in " + elementName + " element.");
@@ -2173,7 +2173,7 @@ internal sealed class AchFileConverter : ConverterBase, ITransferEvents, IErrorS
           if (elementName.Equals("StandardEntryClass")) {
             entryClass = value;
             // The loop exits with index 11 only when the class is not one of the eleven entries of
-            // tx(). Any other value is stored as the class index through base.G.
+            // GetEntryClassCode(). Any other value is stored as the class index through base.SetEntryClass.
             for (index = 0; index < 11; index++) {
               if (GetEntryClassCode(index).Equals(entryClass)) {
                 base.SetEntryClass(index);

@@ -399,7 +399,7 @@ namespace PaymentGateway {
                 try {
                     inquiryMode = true;
 
-                    // A non-empty value on a set is stored through SetRawBuffer() before the inquiry is sent.
+                    // A non-empty value on a set is stored through SetOriginalTransactionId() before the inquiry is sent.
                     // On a read, or with an empty value, the inquiry uses whatever was stored
                     // before.
                     if ((!setting.IsQuery()) && (LengthOf(setting.GetValue()) > 0)) {

@@ -546,7 +546,7 @@ namespace PaymentGateway
                 bool isError;
                 TextBuffer paymentPath;
                 TextBuffer shipToPath;
-                // A zero result from E means the reply category matched "Error". In that case the
+                // A zero result from CompareIgnoreCase means the reply category matched "Error". In that case the
                 // response code and text are copied into the price and tax-rate fields, and no
                 // counts are read.
                 isError = CompareIgnoreCase(response.GetCode(), "Error") == 0;

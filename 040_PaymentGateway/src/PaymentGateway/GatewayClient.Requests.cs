@@ -465,7 +465,7 @@ private int BuildProfileRequest() {
 	base.Encoder.WriteElement(ae, "Status", FindExtraFieldValue("Status"));
 	if (HasCardOrBillingData()) {
 	  base.Encoder.WriteElement(ae, GetFieldName(14), GetFieldValue(14), true);
-	  // When GetClass() is 0, type 1 maps to "S" and any other type maps to "C". For other
+	  // When GetAccountClass() is 0, type 1 maps to "S" and any other type maps to "C". For other
 	  // classes, only type 0 is accepted and maps to "X"; every other type throws.
 	  if (bankAccount.GetAccountClass() == 0) {
 	    if (bankAccount.GetAccountType() == 1) {

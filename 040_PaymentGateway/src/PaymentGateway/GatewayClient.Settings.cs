@@ -10,8 +10,8 @@ namespace PaymentGateway
         /// </summary>
         protected internal override string ResolveField(IParameterSource ab)
         {
-            // Each block follows the same rule: V tests the setting name, i tells an assignment
-            // from a read, E reads the value as text, W reads it as a number and t reads it as a
+            // Each block follows the same rule: HasName tests the setting name, IsQuery tells an assignment
+            // from a read, GetValue reads the value as text, GetInt reads it as a number and GetBool reads it as a
             // boolean.
             bool ae = !ab.HasName("CardholderPresentCode");
             if (!ae)
@@ -915,7 +915,7 @@ namespace PaymentGateway
             if (!ae)
             {
                 // This setting is only valid when the transaction kind is 3; any other kind throws
-                // error 593. Unlike the other blocks, it does not check i, so a read and a write
+                // error 593. Unlike the other blocks, it does not check IsQuery, so a read and a write
                 // both run ParseStatusIndex and return an empty string.
                 ae = GetTransactionKind() != 3;
                 if (!ae)

@@ -377,8 +377,8 @@ namespace PaymentGateway
             {
                 if (props.IsQuery())
                 {
-                    // When i() is true this reports whether a copy of the text is being kept, as
-                    // "True" or "False". Otherwise t() sets that option.
+                    // When IsQuery() is true this reports whether a copy of the text is being kept, as
+                    // "True" or "False". Otherwise GetBool() sets that option.
                     return "" + HasOutput();
                 }
                 else

@@ -2124,7 +2124,7 @@ namespace PaymentGateway
 				default:
 					OnCharField(0, text.CharAt(0));
 					break;
-			} // switch (text.ti(0))
+			} // switch (text.CharAt(0))
 			UpdateApproval();
 			text.Set(FormKeys.GetItemText(0));
 			text.Slice(1, FormKeys.GetLength(0));

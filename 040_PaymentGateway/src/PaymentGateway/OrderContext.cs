@@ -52,7 +52,7 @@ namespace PaymentGateway
 		}
 		
 		/// <summary>
-		/// Text is stored in a temporary buffer and converted with W; the converted value replaces
+		/// Text is stored in a temporary buffer and converted with ToInt; the converted value replaces
 		/// the mode completely.
 		/// </summary>
 		public int SetMode(string bstrTransactionType)

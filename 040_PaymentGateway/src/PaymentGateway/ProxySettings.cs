@@ -303,7 +303,7 @@ namespace PaymentGateway
                                         flag2 = text2.Equals(text);
                                         break;
                                     }
-                                    // V is applied to the host with the entry's offset; a host
+                                    // Substring is applied to the host with the entry's offset; a host
                                     // shorter than that offset lands in the outer catch and is
                                     // treated as not bypassed.
                                     if (BufferUtil.Substring(text, 0, num).Equals(BufferUtil.Substring(text2, 0, num)))

@@ -327,7 +327,7 @@ namespace PaymentGateway
 			this.SetFlagOne(true);
 			this.SetFlagTwo(true);
 			this.SetFlagThree(false);
-			// Only the two byte lists are cleared through s(). The text fields go through their
+			// Only the two byte lists are cleared through Reset(). The text fields go through their
 			// Add methods above.
 			this.blobs.Reset();
 			this.binaries.Reset();

@@ -12,7 +12,6 @@ namespace PaymentGateway {
       return builder.ToString(start, builder.Length - start);
     }
 
-    // The readable names GatewayClient uses.
     /// <summary>The character at index.</summary>
     public char CharAt(int index) { return builder[index]; }
     public int IndexOf(char value) { return builder.ToString().IndexOf(value); }
