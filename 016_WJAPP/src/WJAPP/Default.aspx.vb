@@ -93,7 +93,7 @@ Public Class _Default
             End If
             If clientDN.Length = 0 Then
                 Try
-                    clientDN = Request.Headers.Get("clientDN")
+                    If Request.ClientCertificate.IsPresent Then clientDN = Request.Headers.Get("clientDN")
                     u.logDebug("clientCDN: " & clientDN)
                 Catch ex As Exception
                 End Try

@@ -154,7 +154,7 @@ Partial Public Class _default
                 End If
                 If msSystemID.Length = 0 Then
                     Try
-                        msSystemID = Request.Headers.Get("clientDN")
+                        If Request.ClientCertificate.IsPresent Then msSystemID = Request.Headers.Get("clientDN")
                     Catch ex As Exception
                     End Try
                 End If
