@@ -89,4 +89,17 @@ Public Class RightsTests
         Assert.True(CBool(handler.getDetailData(Request(New ASObject From {{"VoucherKey", 40}}))("accessDenied")))
     End Sub
 
+    <Fact>
+    Public Sub AdminToolSqlIsRefusedToASignedInUserOffTheAdminSite()
+        ' A signed-in user calls from 127.0.0.1, not from the admin site's server.
+        HttpContext.Current = New HttpContext(New HttpRequest("Data.ashx", "http://127.0.0.1/Data.ashx", ""), New HttpResponse(New StringWriter()))
+        Try
+            Dim handler As New WJAPP.Modules.JaldeLio.ToolsX With {.userKey = 7, .companyKey = 3, .isSynchronous = True}
+            Assert.True(CBool(handler.executeSQL(Request(New ASObject From {{"sql", "UPDATE tCompany SET Locked = 0 WHERE CompanyKey = 3"}}))("accessDenied")))
+            Assert.True(CBool(handler.selectData(Request(New ASObject From {{"sql", "SELECT CompanyName FROM tCompany"}}))("accessDenied")))
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Sub
+
 End Class

@@ -198,7 +198,8 @@ Public Class ToolsX
     End Function
 
     Public Function selectData(request As ASObject) As ASObject
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Try
             Dim d As New GALTEVIO.Framework.DAL
             Dim dt As DataTable = d.ExecuteDataTable(CommandType.Text, parms("sql"))
@@ -222,7 +223,8 @@ Public Class ToolsX
     End Function
 
     Public Function executeSQL(request As ASObject) As ASObject
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Try
             data("results") =
             d.ExecNonQuery(CommandType.Text, parms("sql"), True)
