@@ -63,4 +63,14 @@ Public Class ListingTests
         Assert.Equal({"", "01/2024", "03/2024"}, CType(args(0), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub DynamicReportCalculatedFieldWhoseTextIsNoReportFormulaIsReportedNotRun()
+        Dim svc As New Services
+        svc.response = New com.TheSilentGroup.Fluorine.ASObject
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml("<fields><field name='Margin' calculated='1' displayHeading='Margin'><description>Revenue less Costs</description></field></fields>")
+        GetType(Services).GetMethod("updateDynamicCalculatedFields", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(svc, New Object() {doc.DocumentElement, "field"})
+        Assert.Equal("There was an error calculating 'Margin'. The formula uses ""Revenue"", which a report formula cannot use.", CStr(CType(svc.response("calcWarnings"), Collections.ArrayList)(0)))
+    End Sub
+
 End Class

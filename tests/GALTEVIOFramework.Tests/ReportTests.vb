@@ -116,6 +116,16 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub DynamicCalculatedField_TextThatIsNoReportFormula_IsReportedNotRun()
+        Dim svc As New Services()
+        svc.response = New ASObject()
+        Dim doc As New XmlDocument()
+        doc.LoadXml("<fields><field name='Margin' calculated='1' displayHeading='Margin'><description>Revenue less Costs</description></field></fields>")
+        GetType(Services).GetMethod("updateDynamicCalculatedFields", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(svc, New Object() {doc.DocumentElement, "field"})
+        Assert.Equal("There was an error calculating 'Margin'. The formula uses ""Revenue"", which a report formula cannot use.", CStr(CType(svc.response("calcWarnings"), ArrayList)(0)))
+    End Sub
+
+    <Fact>
     Public Sub ExcelSearchCriteria_LastFieldKeepsItsClosingQuote()
         Dim criteria As String = New Functions().getExcelSearchCriteria(New ASObject From {{"DepartmentKeys", "3|4"}})
         Assert.Equal(" searchCriteria = [ departmentKeys=""3,4"" ], ", criteria)

@@ -64,6 +64,15 @@ Public Class ReportingTests
 
 
     <Fact>
+    Public Sub DynamicReportCalculatedFieldWhoseTextIsNoReportFormulaIsReportedNotRun()
+        Dim field As New ASObject From {{"calculated", "1"}, {"name", "Margin"}, {"displayHeading", "Margin"}, {"innerText", "Revenue less Costs"}}
+        Dim manager = NewManager()
+        manager.response = New ASObject
+        GetType(WJAPP.Framework.Reporting.ReportingManager).GetMethod("updateDynamicCalculatedFields", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(manager, New Object() {New ASObject From {{"children", New Object() {field}}}, "field"})
+        Assert.Equal("There was an error calculating 'Margin'. The formula uses ""Revenue"", which a report formula cannot use.", CStr(CType(manager.response("calcWarnings"), ArrayList)(0)))
+    End Sub
+
+    <Fact>
     Public Sub CsvOfAReportWithAFieldNotShownEndsEachLineWithTheLastShownColumn()
         ' The listing shows Client and keeps Code out of the display.
         Dim table As New DataTable

@@ -403,12 +403,15 @@ Partial Public Class Services
 		For Each fieldNode In dynamicFields.SelectNodes(nodeName)
 			If l.OverrideBlank(l.XMLGetAttrValue(fieldNode, "calculated"), "0") = "1" Then
 				Try
-					calcStmt = l.OverrideBlank(l.XMLGetAttrValue(fieldNode, "name")) & "] = " & l.OverrideBlank(l.XMLGetNodeValue(fieldNode, "description", Nothing))
+					Dim formula As String = l.OverrideBlank(l.XMLGetNodeValue(fieldNode, "description", Nothing))
 					For Each de As DictionaryEntry In rptCalcTrans
-						calcStmt = calcStmt.Replace("[" & Convert.ToString(de.Key) & "]", de.Value)
+						formula = formula.Replace("[" & Convert.ToString(de.Key) & "]", bracketName(Convert.ToString(de.Value)))
 					Next
+					Dim formulaError As String = l.ReportFormulaError(formula)
+					If formulaError.Length > 0 Then Throw New Exception("The formula uses """ & formulaError & """, which a report formula cannot use.")
+					calcStmt = bracketName(l.OverrideBlank(l.XMLGetAttrValue(fieldNode, "name"))) & " = " & formula
 
-					calcStmt = "update #tRpt set [" & calcStmt.Replace("#", "'")
+					calcStmt = "update #tRpt set " & calcStmt.Replace("#", "'")
 					d.ExecNonQuery(CommandType.Text, calcStmt, False)
 
 				Catch ex As Exception

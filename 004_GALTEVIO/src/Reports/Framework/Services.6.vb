@@ -340,8 +340,10 @@ Namespace Reports.Framework
                 If u.OverrideBlank(u.XMLGetAttrValue(nd, "calculated"), "0") = "1" Then
                     Try
                         'isolate the total formula from the filter formula, they're processed separately (after the orginal totals were calculated)
-                        sql = u.OverrideBlank(u.XMLGetAttrValue(nd, "name")) & "] = " &
-                        u.ReportFormulaRename(u.OverrideBlank(u.XMLGetNodeValue(nd, "description", Nothing)), rptCalcTrans)
+                        Dim formula As String = u.ReportFormulaRename(u.OverrideBlank(u.XMLGetNodeValue(nd, "description", Nothing)), rptCalcTrans)
+                        Dim formulaError As String = u.ReportFormulaError(formula)
+                        If formulaError.Length > 0 Then Throw New Exception("The formula uses """ & formulaError & """, which a report formula cannot use.")
+                        sql = u.OverrideBlank(u.XMLGetAttrValue(nd, "name")) & "] = " & formula
                         sql = "update #tRpt set [" & sql.Replace("#", "'")
                         d.ExecNonQuery(CommandType.Text, sql, True)
                     Catch ex As Exception

@@ -271,7 +271,10 @@ Partial Public Class ReportingManager
 				Dim sql As String
 
 				Try
-					sql = quoteName(u.OverrideBlank(node("name")).Replace("#", "'")) & " = " & u.ReportFormulaRename(u.OverrideBlank(node("innerText")), rptCalcTrans).Replace("#", "'")
+					Dim formula As String = u.ReportFormulaRename(u.OverrideBlank(node("innerText")), rptCalcTrans)
+					Dim formulaError As String = u.ReportFormulaError(formula)
+					If formulaError.Length > 0 Then Throw New Exception("The formula uses """ & formulaError & """, which a report formula cannot use.")
+					sql = quoteName(u.OverrideBlank(node("name")).Replace("#", "'")) & " = " & formula.Replace("#", "'")
 					sql = "update #tRpt set " & sql
 
 					d.ExecNonQuery(CommandType.Text, sql, True)

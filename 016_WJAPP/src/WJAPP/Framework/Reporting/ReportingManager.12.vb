@@ -136,12 +136,15 @@ Partial Public Class ReportingManager
             ' Then handle anything that is
             If u.OverrideBlank(curNode("calculated"), "0") = "1" Then
                 Try
-                    sql = u.OverrideBlank(curNode("name")) & "] = " & u.OverrideBlank(curNode("innerText"))
+                    Dim formula As String = u.OverrideBlank(curNode("innerText"))
                     Dim enumerator As IDictionaryEnumerator = rptCalcTrans.GetEnumerator()
                     While enumerator.MoveNext()
-                        sql = sql.Replace("[" & Convert.ToString(enumerator.Key) & "]", CStr(enumerator.Value))
+                        formula = formula.Replace("[" & Convert.ToString(enumerator.Key) & "]", quoteName(CStr(enumerator.Value)))
                     End While
-                    sql = "update #tRpt set [" & sql.Replace("#", "'")
+                    Dim formulaError As String = u.ReportFormulaError(formula)
+                    If formulaError.Length > 0 Then Throw New Exception("The formula uses """ & formulaError & """, which a report formula cannot use.")
+                    sql = quoteName(u.OverrideBlank(curNode("name"))) & " = " & formula
+                    sql = "update #tRpt set " & sql.Replace("#", "'")
                     Call d.ExecNonQuery(CommandType.Text, sql, False)
                 Catch ex As Exception
                     response("calcWarnings").Add("There was an error calculating '" + curNode("displayHeading") + "'. " + ex.Message.Replace(System.Environment.NewLine, " "))
