@@ -75,6 +75,26 @@ Public Class SecurityTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub LeadLookup_UserWithoutViewOtherLeadsRight_GetsOwnLeadsOnly()
+        Dim rights As New GALTEVIO.Framework.Rights(7, 3, False)
+        CType(GetType(GALTEVIO.Framework.Rights).GetField("right", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(rights), ASObject)("viewOtherLeads") = False
+        Dim lookup As New CommonFunctions.Lookup With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = rights}
+        lookup.lead(New ASObject From {{"parameters", New ASObject From {{"viewOtherLeadsRight", True}}}})
+        Dim sql As String = CStr(GetType(CommonFunctions.Lookup).GetField("sql", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(lookup))
+        Assert.Contains(" AND OwnerKey = 7", sql)
+    End Sub
+
+    <Fact>
+    Public Sub OpportunityLookup_UserWithoutViewOtherOppRight_GetsOwnOpportunitiesOnly()
+        Dim rights As New GALTEVIO.Framework.Rights(7, 3, False)
+        CType(GetType(GALTEVIO.Framework.Rights).GetField("right", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(rights), ASObject)("viewOtherOpp") = False
+        Dim lookup As New CommonFunctions.Lookup With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = rights}
+        lookup.opportunity(New ASObject From {{"parameters", New ASObject From {{"viewOtherOppRight", True}}}})
+        Dim sql As String = CStr(GetType(CommonFunctions.Lookup).GetField("sql", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(lookup))
+        Assert.Contains(" AND l.AccountManagerKey = 7", sql)
+    End Sub
+
     Private Shared Sub HttpContextApplication(key As String, value As String)
         System.Web.HttpContext.Current.Application(key) = value
     End Sub

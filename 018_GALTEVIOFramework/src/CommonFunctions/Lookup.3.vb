@@ -207,7 +207,7 @@ Partial Public Class Lookup
     Function company(request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
 
-        Dim viewOtherCompaniesRight As Boolean = u.OverrideBlank(parms("viewOtherCompaniesRight"), False)
+        Dim viewOtherCompaniesRight As Boolean = u.OverrideBlank(parms("viewOtherCompaniesRight"), False) AndAlso (permissions.Admin OrElse getRight("viewOtherCompanies"))
         Dim useCompanyFolders = u.OverrideBlank(parms("useCompanyFolders"), False)
         Dim companyFolders = u.OverrideBlank(parms("companyFolders"))
         Dim parentCompaniesOnly = u.OverrideBlank(parms("parentCompaniesOnly"), False)

@@ -49,7 +49,7 @@ Namespace CommonFunctions
                 folders = String.Join(",", folderKeys)
             End If
 
-            Dim viewOtherContactsRight As Boolean = u.OverrideBlank(parms("viewOtherContactsRight"), False, "")
+            Dim viewOtherContactsRight As Boolean = u.OverrideBlank(parms("viewOtherContactsRight"), False, "") AndAlso (permissions.Admin OrElse permissions.ClientLogin OrElse getRight("viewOtherContacts"))
             Dim requireCompany As Boolean = u.OverrideBlank(parms("requireCompany"), False, "")
             Dim restictCompanyKey As Long = u.OverrideBlank(parms("restictCompanyKey"), 0L, "")
             Dim activeOnly As Boolean = u.OverrideBlank(parms("activeOnly"), False, "")

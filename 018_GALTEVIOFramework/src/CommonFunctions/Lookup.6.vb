@@ -60,7 +60,7 @@ Partial Public Class Lookup
 		If Not initRequest(request) Then Return response
 		Dim useLeadFolders As Boolean = u.OverrideBlank(parms("useLeadFolders"), False, "")
 		Dim folders As String = u.OverrideBlank(parms("folders"))
-		Dim viewOtherLeadsRight As Boolean = u.OverrideBlank(parms("viewOtherLeadsRight"), False, "")
+		Dim viewOtherLeadsRight As Boolean = u.OverrideBlank(parms("viewOtherLeadsRight"), False, "") AndAlso getRight("viewOtherLeads")
 		Dim activeOnly As Boolean = u.OverrideBlank(parms("activeOnly"), False, "")
 
 		sql = "Select CASE WHEN ISNULL(FirstName, '') + ISNULL(LastName, '') = '' THEN CompanyName ELSE FirstName + ' ' + LastName END as LeadName, UserLeadKey, Phone1, Cell, Email, UserRole, Title, OwnerKey, CMFolderKey from tUserLead (nolock) Where CompanyKey = " & companyKey
@@ -176,7 +176,7 @@ Partial Public Class Lookup
 		Dim folders As String = u.OverrideBlank(parms("folders"))
 		Dim requireCompany As Boolean = u.OverrideBlank(parms("requireCompany"), False, "")
 		Dim restrictCompanyKey As Long = u.OverrideBlank(parms("restrictCompanyKey"), 0L, "")
-		Dim viewOtherOppRight As Boolean = u.OverrideBlank(parms("viewOtherOppRight"), False, "")
+		Dim viewOtherOppRight As Boolean = u.OverrideBlank(parms("viewOtherOppRight"), False, "") AndAlso (permissions.Admin OrElse getRight("viewOtherOpp"))
 		Dim activeOnly As Boolean = u.OverrideBlank(parms("activeOnly"), False, "")
 		Dim setIDField As String = u.OverrideBlank(parms("setIDField"), "Subject")
 
