@@ -81,7 +81,7 @@ Public Class comboList
                 If s.Session("LoggedAdministrator") = 1 Then
                     parms("viewOtherCompaniesRight") = True
                 Else
-                    parms("viewOtherCompaniesRight") = s.Right("viewOtherCompaniesRight")
+                    parms("viewOtherCompaniesRight") = s.Right("viewOtherCompanies")
                 End If
                 parms("useCompanyFolders") = useCompanyFolders
                 If useCompanyFolders Then

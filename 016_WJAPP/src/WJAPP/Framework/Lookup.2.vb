@@ -902,7 +902,7 @@ Namespace WJAPP.Framework
 				Case "lead"
 					parms("useLeadFolders") = useLeadFolders
 					parms("folders") = getFolders("tCMFolderLead")
-					parms("viewOtherLeadsRight") = getRight("viewOtherLeadsRight")
+					parms("viewOtherLeadsRight") = getRight("viewOtherLeads")
 					Dim e As New GALTEVIO.Framework.CommonFunctions.Lookup
 					Dim result As ASObject = e.lead(request)
 					dt = result("data")("table")
