@@ -123,6 +123,14 @@ Public Class clients
         ro.addParam("getAll", False)
         ro.addParam("CompanyKey", u.OverrideBlank(aso("CompanyKey"), 0, ""))
         If u.OverrideBlank(aso("CompanyKey"), 0, "") <> 0 Then
+            ' As on the company detail page, a company that is not this company's own is not saved
+            d.RemoveParameters(False)
+            d.AddParameter("@CompanyKey", CLng(u.OverrideBlank(aso("CompanyKey"), 0, "")), 0, 0)
+            r = d.ExecuteDataRow("sptCompanyGet")
+            If r Is Nothing OrElse u.OverrideNull(r("OwnerCompanyKey"), 0L) <> companyKey Then
+                appendError("You do not have the right to update this company", "", 0, "")
+                Exit Sub
+            End If
             asoReturn = co.getData(ro)
             ' No need for a lead: Get the company and address data for the record
             dtrAddress = asoReturn("data")("tAddress")

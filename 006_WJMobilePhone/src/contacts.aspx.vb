@@ -379,6 +379,25 @@ Public Class contacts
 
         Dim userKey As Long = u.OverrideBlank(data("UserKey"), 0L, "")
         Dim contactCompanyKey As Long = u.OverrideBlank(data("CompanyKey"), 0L, "")
+
+        ' As on the contact edit page, the contact must be this company's; its company and the addresses named must be its own
+        d.RemoveParameters(False)
+        d.AddParameter("@UserKey", userKey, 0, 0)
+        d.AddParameter("@OwnerCompanyKey", companyKey, 0, 0)
+        d.AddParameter("@ContactCompanyKey", contactCompanyKey, 0, 0)
+        d.AddParameter("@BAddressKey", CLng(u.OverrideBlank(data("BAddressKey"), 0L, "")), 0, 0)
+        d.AddParameter("@HAddressKey", CLng(u.OverrideBlank(data("HAddressKey"), 0L, "")), 0, 0)
+        d.AddParameter("@OAddressKey", CLng(u.OverrideBlank(data("OAddressKey"), 0L, "")), 0, 0)
+        d.AddParameter("@CAddressKey", CLng(u.OverrideBlank(data("CAddressKey"), 0L, "")), 0, 0)
+        If d.ExecuteDataRow(CommandType.Text, "select UserKey from tUser (nolock) where UserKey = @UserKey and OwnerCompanyKey = @OwnerCompanyKey" & _
+            " and @BAddressKey in (0, isnull(AddressKey, 0)) and @HAddressKey in (0, isnull(HomeAddressKey, 0)) and @OAddressKey in (0, isnull(OtherAddressKey, 0))" & _
+            " and (@ContactCompanyKey = 0 or @ContactCompanyKey in (select CompanyKey from tCompany (nolock) where isnull(OwnerCompanyKey, CompanyKey) = @OwnerCompanyKey))" & _
+            " and (@CAddressKey = 0 or @CAddressKey in (select AddressKey from tAddress (nolock) where CompanyKey = @ContactCompanyKey))") Is Nothing Then
+            appendError("You do not have the right to update this contact", "", 0L, "")
+            sendResponse()
+            Exit Sub
+        End If
+
         Dim oAddress As New sales.Address(companyKey, contactCompanyKey, "tUser", userKey)
 
         ' Addresses are stored in tCompany with a relationship to tUser

@@ -85,6 +85,23 @@ Public Class PageTests
     End Sub
 
     <Fact>
+    Public Sub Contacts_SaveOfAContactNotAmongTheCompanysContactsIsRefused()
+        Dim page As New WJMobile.Phone.contacts()
+        Dim output As New StringWriter()
+        Serve(page, "", output)
+        Try
+            ' No database answers here, so contact 5 is not one of company 1's contacts.
+            Dim contact As New com.TheSilentGroup.Fluorine.ASObject From {{"UserKey", 5}, {"CompanyKey", 3}, {"BAddressKey", 7}, {"BAddress1", "1 Main St"}, {"updateBusinessAddress", True}}
+            SetField(page, "parms", New com.TheSilentGroup.Fluorine.ASObject From {{"data", contact}})
+            SetField(page, "companyKey", 1L)
+            Invoke(page, "updateData")
+            Assert.Contains("do not have the right to update this contact", output.ToString())
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Calendar_SummaryMarksEveryDayOfAMultiDayEvent()
         Dim page As New WJMobile.Phone.calendar()
         Dim calMgr As New GALTEVIO.Framework.MobileCalendarManager(1, 1, "test")
