@@ -18,6 +18,13 @@ Public Class AuthenticationTests
     End Sub
 
     <Fact>
+    Public Sub LegacyTicketStampedInTicksIsTakenOnlyWhileFresh()
+        ' random|user|company|stamp in UTC ticks: a stamp just made goes on, one made two hours ago gets no listing.
+        Assert.Equal(207, Propfind(New ObtaVia.Utilities().Encrypt("42|5|7|" & Date.UtcNow.Ticks)))
+        Assert.NotEqual(207, Propfind(New ObtaVia.Utilities().Encrypt("42|5|7|" & Date.UtcNow.AddHours(-2).Ticks)))
+    End Sub
+
+    <Fact>
     Public Sub DigestChallengeThenBackEndVerifiedLogin()
         Dim challenge As DavRequest = DavSite.Send("PROPFIND", "/webdav/", {"Depth: 0"})
         Assert.Equal(401, challenge.Status)

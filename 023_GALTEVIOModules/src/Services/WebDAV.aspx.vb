@@ -556,9 +556,9 @@ Public Class WebDAV
             refreshDate = OverrideBlank(splitAuth(3), 0, "")
             nowDatetime = Now
             nowDatetime = nowDatetime.ToUniversalTime()
-            nowDatetime = nowDatetime.AddMinutes(15)
+            nowDatetime = nowDatetime.AddMinutes(-15)
             nowTicks = nowDatetime.Ticks
-            If refreshDate > nowTicks Then
+            If AuthTicket.IsServerStamp(refreshDate) AndAlso nowTicks > refreshDate Then
               setAuthenticateResponse(False)
               Exit Sub
             End If
