@@ -42,6 +42,7 @@ Namespace WJAPP.Modules.JaldeLio
 				If d.Populated Then
 					hostedUserKey = u.OverrideBlank(individual("HostedUserKey"), 0L, "")
 					If userKey = 62 And individual("CompanyKey") = 999 Then Response.Write("You are not allowed to access this company") : Exit Sub
+					If Not New GALTEVIO.Framework.RemoteObjectHandler(companyKey, userKey).checkAccess("tCompany", u.OverrideNull(individual("CompanyKey"), 0L), "", True, False, False, "") Then Response.Write("You are not allowed to access this company") : Exit Sub
 					authToken = u.getLegacyAuthToken(u.OverrideBlank(individual("HostedUserKey"), 0L, ""), individual("HostedKey"), 1L, "")
 				Else
 					authToken = ""
