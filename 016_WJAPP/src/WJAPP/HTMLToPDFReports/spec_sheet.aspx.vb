@@ -43,6 +43,7 @@ Namespace WJAPP.HTMLToPDFReports
                 End If
 
             End If
+            If Not checkAccess(If(campaignKey > 0, "tCampaign", If(leadKey > 0, "tLead", "tProject")), If(campaignKey > 0, campaignKey, projectKey), "", True, False, False, "") Then setResponseAccessDenied()
 
             d.RemoveParameters(False)
             If campaignKey > 0 Then
