@@ -57,6 +57,7 @@ Partial Public Class Request
             backupApproverUser = u.getASObjectFromDataRow(f.GetUserRow(approverUser.Item("BackupApprover")))
             backupApproverEmail = u.OverrideBlank(backupApproverUser.Item("Email"))
         End If
+        If isBackupApproval AndAlso u.OverrideNull(approverUser.Item("BackupApprover"), 0) <> Me.userKey Then Return setResponseAccessDenied()
 
         If isBackupApproval Then
             comments = comments & vbLf & "Approved by " & f.GetUserName(approverUser.Item("BackupApprover")) & " as backup approver"
@@ -213,6 +214,7 @@ Partial Public Class Request
             backupApproverUser = u.getASObjectFromDataRow(f.GetUserRow(approverUser.Item("BackupApprover")))
             backupApproverEmail = u.OverrideBlank(backupApproverUser.Item("Email"))
         End If
+        If isBackupApproval AndAlso u.OverrideNull(approverUser.Item("BackupApprover"), 0) <> Me.userKey Then Return setResponseAccessDenied()
 
         If isBackupApproval Then
             comments = comments & vbLf & "Declined by " & f.GetUserName(Me.userKey) & " as backup approver"
