@@ -63,7 +63,7 @@ namespace MELVOTRO.Modules.Notes
             if (!this.checkAccess("", 0, "notes_view", true, false, false, ""))
                 return this.setResponseAccessDenied();
 
-            if (Convert.ToString(parms["entity"]) == "Company" && !this.hasRight("notes_edit", true))
+            if ((Convert.ToString(parms["entity"]) == "Company" || isCompanyNote(((ASObject)parms["note"])["NoteKey"])) && !this.hasRight("notes_edit", true))
                 return this.setResponseAccessDenied();
 
             ASObject note = (ASObject)parms["note"];
@@ -144,7 +144,7 @@ namespace MELVOTRO.Modules.Notes
             if (!this.checkAccess("", 0, "notes_view", true, false, false, ""))
                 return this.setResponseAccessDenied();
 
-            if (Convert.ToString(parms["entity"]) == "Company" && !this.hasRight("notes_edit", true))
+            if ((Convert.ToString(parms["entity"]) == "Company" || isCompanyNote(parms["noteKey"])) && !this.hasRight("notes_edit", true))
                 return this.setResponseAccessDenied();
 
             d.RemoveParameters(false);
@@ -152,6 +152,15 @@ namespace MELVOTRO.Modules.Notes
             d.ExecNonQuery("sptNoteDelete");
 
             return setResponse();
+        }
+
+        // True when the key is one of the company's notes, the list getNotes shows for the company.
+        private bool isCompanyNote(object noteKey)
+        {
+            d.RemoveParameters(false);
+            d.AddParameter("@Entity", "Company");
+            d.AddParameter("@EntityKey", this.companyKey);
+            return d.ExecuteDataTable("sptNoteGetWidgetList").Select("NoteKey = " + u.OverrideBlank(noteKey, 0L, "")).Length > 0;
         }
     }
 }

@@ -68,12 +68,20 @@ Namespace WJAPP.Modules.Notes
 			Return d.ExecuteDataTable("sptNoteGetWidgetList").Rows.Count
 		End Function
 
+		''' <summary>True when the key is one of the company's notes, the list getNotes counts as companyCount.</summary>
+		Private Function isCompanyNote(ByVal noteKey As Object) As Boolean
+			d.RemoveParameters()
+			d.AddParameter("@Entity", "Company")
+			d.AddParameter("@EntityKey", companyKey)
+			Return d.ExecuteDataTable("sptNoteGetWidgetList").Select("NoteKey = " & u.OverrideBlank(noteKey, 0L, "")).Length > 0
+		End Function
+
 		Public Function saveNotes(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 			If Not initRequest(request) Then Return response
 
 			If Not checkAccess("", 0, "notes_view") Then Return setResponseAccessDenied()
 
-			If parms("entity") = "Company" And _
+			If (parms("entity") = "Company" OrElse isCompanyNote(parms("note")("NoteKey"))) And _
 				Not hasRight("notes_edit") Then
 				Return setResponseAccessDenied()
 
@@ -155,7 +163,7 @@ Namespace WJAPP.Modules.Notes
 
 			If Not checkAccess("", 0, "notes_view") Then Return setResponseAccessDenied()
 
-			If parms("entity") = "Company" And _
+			If (parms("entity") = "Company" OrElse isCompanyNote(parms("noteKey"))) And _
 				Not hasRight("notes_edit") Then
 				Return setResponseAccessDenied()
 
