@@ -181,9 +181,19 @@ namespace MELVOTRO.Modules.Admin
             // set the request object then return if there are any errors from Access Security
             if (!initRequest(request, true, false)) return response;
             
+            // A rule other than 0 must be in the company's list, as loadRules reads it.
+            long ruleKey = u.OverrideBlank(((Hashtable)parms)["ruleKey"], 0, "");
+            if (ruleKey != 0)
+            {
+                d.RemoveParameters();
+                d.AddParameter("@CompanyKey", companyKey);
+                d.AddParameter("@UserKey", userKey);
+                if (d.ExecuteDataTable("sptAutoRuleGetList").Select("RuleKey = " + ruleKey).Length == 0) return setResponseAccessDenied();
+            }
+
             d.RemoveParameters();
             // A missing ruleKey becomes 0 and is still passed to the delete procedure.
-            d.AddParameter("@RuleKey", u.OverrideBlank(((Hashtable)parms)["ruleKey"], 0, ""));
+            d.AddParameter("@RuleKey", ruleKey);
             d.ExecNonQuery("sptAutoRuleDelete");
 
             return setResponse();
