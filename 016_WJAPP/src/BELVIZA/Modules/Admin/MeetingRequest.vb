@@ -31,7 +31,7 @@ Public Class MeetingRequest : Inherits RemoteObjectHandler
   Public Function getMeetingType(ByVal request As ASObject) As ASObject
 
     If initRequest(request, True, False) = False Then Return response
-    If checkAccess("", 0, "adminsetup_meetingrequest", True, False, False, "") = False Then Return setResponseAccessDenied()
+    If checkAccess("tCalendarType", u.OverrideBlank(parms("calendarTypeKey"), 0L, ""), "adminsetup_meetingrequest", True, False, False, "") = False Then Return setResponseAccessDenied()
 
     If loaded("loaded") = False Then packageSetup(data, "", "", "", "", "")
 

@@ -70,8 +70,8 @@ namespace MELVOTRO.Modules.Admin.Tracking
 			}
 			else
 			{
-				// Check Access.
-				if(!this.checkAccess("", 0, "adminsetup_meetingrequest", true, false, false, ""))
+				// Check Access; a meeting type key is checked against the company, as CalendarType.getData does.
+				if(!this.checkAccess("tCalendarType", u.OverrideBlank(((Hashtable)this.parms)["calendarTypeKey"], 0, ""), "adminsetup_meetingrequest", true, false, false, ""))
 				{
 					// No access.
 					return this.setResponseAccessDenied();
