@@ -81,7 +81,7 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
         End If
 
         contactKey = OverrideBlank(parms("contactKey"), 0, "")
-        ownerKey = OverrideBlank(parms("ownerKey"), 0, "")
+        ownerKey = OverrideNull(f.GetUserRow(contactKey)?("OwnerKey"), 0)
         socialMediaKey = OverrideBlank(parms("socialMediaKey"), 0, "")
 
         Dim channelName As String = "useContacts"
@@ -142,7 +142,7 @@ Public Class SocialMedia : Inherits RemoteObjectHandler : Implements IValidation
         End If
 
         contactKey = OverrideBlank(parms("contactKey"), 0, "")
-        ownerKey = OverrideBlank(parms("ownerKey"), 0, "")
+        ownerKey = OverrideNull(f.GetUserRow(contactKey)?("OwnerKey"), 0)
         socialMediaKey = OverrideBlank(parms("socialMediaKey"), 0, "")
 
         Dim channelName As String = "useContacts"
