@@ -30,7 +30,9 @@ Namespace WJAPP.API
                                 request.clearParams()
                                 request.addParam("MediaPlanKey", mpk)
                                 Dim result = myModule.deleteData(request)
-                                If result("errors") IsNot Nothing Then
+                                If myModule.accessDenied Then
+                                    appendAccessDenied("mediaplan")
+                                ElseIf result("errors") IsNot Nothing Then
                                     ' Only the first error message is reported.
                                     data.Add("error", result("errors")(0)("message"))
                                     appendError(data)

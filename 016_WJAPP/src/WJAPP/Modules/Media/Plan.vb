@@ -1097,6 +1097,7 @@ Public Class Plan
 
 
         Dim mediaPlanKey As Long = OverrideBlank(parms("MediaPlanKey"), 0)
+        If mediaPlanKey <= 0 OrElse Not checkAccess("tMediaPlan", mediaPlanKey, "media_editplan") Then Return setResponseAccessDenied()
 
         db.RemoveParameters()
         db.AddParameter("@MediaPlanKey", mediaPlanKey)
