@@ -402,7 +402,18 @@ Public Class ToDo
 		Dim setToDoCompleted As Boolean = False
 		Dim markedCompleted As Boolean = False
 
-
+		If hasRight("prjEditToDos") = False Then Return setResponseAccessDenied()
+		If options("changeProject") AndAlso u.OverrideBlank(options("ProjectKey"), 0) > 0 AndAlso checkAccess("tProject", options("ProjectKey")) = False Then Return setResponseAccessDenied()
+		For Each activityKey As String In (selectedKeys & "," & validUpdateProjectKeys & "," & validTaskChangeKeys).Split(","c)
+			If activityKey.Length = 0 Then Continue For
+			Dim drActivity As DataRow = f.GetActivityRow(CLng(activityKey))
+			If drActivity Is Nothing OrElse u.OverrideNull(drActivity("CompanyKey"), 0) <> companyKey OrElse checkAccess("tActivity", CLng(activityKey)) = False Then Return setResponseAccessDenied()
+			If u.OverrideNull(drActivity("ProjectKey"), 0) > 0 AndAlso checkAccess("tProject", drActivity("ProjectKey")) = False Then Return setResponseAccessDenied()
+			Dim assignedUserKey As Long = u.OverrideNull(drActivity("AssignedUserKey"), 0)
+			If assignedUserKey <> 0 And assignedUserKey <> userKey And u.OverrideNull(drActivity("OriginatorUserKey"), 0) <> userKey Then
+				If hasRight("prjEditOtherToDos") = False Then Return setResponseAccessDenied()
+			End If
+		Next
 
 		If options("HasCF") Then
 			hasCustomFields = True
