@@ -163,6 +163,18 @@ Public Class contacts
     Protected Function loadData(Optional sendJSON As Boolean = False) As String
 
         Dim lKey As Long = u.OverrideBlank(parms("UserKey"), 0L, "")
+
+        ' As on save, the contact must be this company's
+        d.RemoveParameters(False)
+        d.AddParameter("@UserKey", lKey, 0, 0)
+        d.AddParameter("@OwnerCompanyKey", companyKey, 0, 0)
+        If d.ExecuteDataRow(CommandType.Text, "select UserKey from tUser (nolock) where UserKey = @UserKey and OwnerCompanyKey = @OwnerCompanyKey") Is Nothing Then
+            appendError("You do not have the right to view this contact", "", 0L, "")
+            If Not sendJSON Then Return SerializeASObject(oResponse)
+            sendResponse()
+            Return ""
+        End If
+
         Dim oContact As New sales.Contact
         Dim dataUser As ASObject = oContact.getUser(lKey)
         Dim user As ASObject = tableToASObject(dataUser("data")("contact"))
@@ -793,6 +805,16 @@ Public Class contacts
 
         Dim companyKey As Long = u.OverrideBlank(parms("data")("CompanyKey"), 0L, "")
 
+        ' As on save, the company must be this company's own
+        d.RemoveParameters(False)
+        d.AddParameter("@CompanyKey", companyKey, 0, 0)
+        d.AddParameter("@OwnerCompanyKey", Me.companyKey, 0, 0)
+        If d.ExecuteDataRow(CommandType.Text, "select CompanyKey from tCompany (nolock) where CompanyKey = @CompanyKey and isnull(OwnerCompanyKey, CompanyKey) = @OwnerCompanyKey") Is Nothing Then
+            appendError("You do not have the right to view this company", "", 0L, "")
+            sendResponse()
+            Exit Sub
+        End If
+
         d.RemoveParameters(False)
         d.AddParameter("@CompanyKey", companyKey, 0, 0)
         Dim dt As DataTable = d.ExecuteDataTable(CommandType.StoredProcedure, "sptCompanyGet")
@@ -807,6 +829,16 @@ Public Class contacts
     Private Sub deleteData()
 
         Dim oContact As New sales.Contact
+
+        ' As on save, the contact must be this company's
+        d.RemoveParameters(False)
+        d.AddParameter("@UserKey", CLng(u.OverrideBlank(parms("UserKey"), 0L, "")), 0, 0)
+        d.AddParameter("@OwnerCompanyKey", companyKey, 0, 0)
+        If d.ExecuteDataRow(CommandType.Text, "select UserKey from tUser (nolock) where UserKey = @UserKey and OwnerCompanyKey = @OwnerCompanyKey") Is Nothing Then
+            appendError("You do not have the right to delete this contact", "", 0L, "")
+            sendResponse()
+            Exit Sub
+        End If
 
         oResponse = oContact.deleteContact(oRequest)
         sendResponse()

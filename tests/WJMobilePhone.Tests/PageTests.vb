@@ -102,6 +102,22 @@ Public Class PageTests
     End Sub
 
     <Fact>
+    Public Sub Contacts_DeleteOfAContactNotAmongTheCompanysContactsIsRefused()
+        Dim page As New WJMobile.Phone.contacts()
+        Dim output As New StringWriter()
+        Serve(page, "", output)
+        Try
+            ' No database answers here, so contact 5 is not one of company 1's contacts.
+            SetField(page, "parms", New com.TheSilentGroup.Fluorine.ASObject From {{"UserKey", 5}})
+            SetField(page, "companyKey", 1L)
+            Invoke(page, "deleteData")
+            Assert.Contains("do not have the right to delete this contact", output.ToString())
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Calendar_SummaryMarksEveryDayOfAMultiDayEvent()
         Dim page As New WJMobile.Phone.calendar()
         Dim calMgr As New GALTEVIO.Framework.MobileCalendarManager(1, 1, "test")
