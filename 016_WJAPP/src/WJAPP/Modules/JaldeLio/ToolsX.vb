@@ -660,7 +660,8 @@ Public Class ToolsX
 
     Public Function GetAllAdministratorUsers(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
 
         Dim q As String = "Select CompanyKey, UserKey, FirstName, LastName, Email, UserID, Password, Administrator from tUser Where Active = 1 and OwnerCompanyKey is null "
         d.RemoveParameters()
@@ -672,7 +673,8 @@ Public Class ToolsX
     End Function
     Public Function GetFullUsers(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
 
         Try
             mlCompanyKey = parms("CompanyKey")
@@ -691,7 +693,8 @@ Public Class ToolsX
 
     Public Function GetClientUsers(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
 
         Try
             mlCompanyKey = parms("CompanyKey")
@@ -710,7 +713,8 @@ Public Class ToolsX
 
     Public Function GetCompanies(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
 
         Dim sSQL As String = "Select tCompany.CompanyKey, tCompany.CompanyName, tAddress.Address1, tAddress.Address2, tAddress.Address3, tAddress.City, tAddress.State, tAddress.PostalCode, tAddress.Country, tPreference.DateJoined from tCompany inner join tPreference on tCompany.CompanyKey = tPreference.CompanyKey left outer join tAddress on tCompany.DefaultAddressKey = tAddress.AddressKey Where tCompany.Active = 1 And tCompany.Locked = 0 and tCompany.OwnerCompanyKey is null"
         d.RemoveParameters()
@@ -725,7 +729,8 @@ Public Class ToolsX
 
     Public Function GetCompanyInfo(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
@@ -741,7 +746,8 @@ Public Class ToolsX
     End Function
     Public Function LockCompany(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
@@ -756,7 +762,8 @@ Public Class ToolsX
     End Function
     Public Function UnlockCompany(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
@@ -772,7 +779,8 @@ Public Class ToolsX
 
     Public Function SetProductVersion(request As ASObject) As ASObject
         Dim newVer As String = ""
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
             newVer = parms("ProductVersion")
@@ -789,7 +797,8 @@ Public Class ToolsX
 
     Public Function CompanyPerformance(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
@@ -804,7 +813,8 @@ Public Class ToolsX
     End Function
     Public Function CompanyPerformance2(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Dim mnMonth As Integer
         Dim mnYear As Integer
         Try
@@ -826,7 +836,8 @@ Public Class ToolsX
 
     Public Function CompanyPerformanceDaily(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Dim useDate As String
         Dim daysData As ArrayList
         Dim dDateStop As Date
@@ -855,7 +866,8 @@ Public Class ToolsX
 
     Public Function UpdateUsers(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Dim dt As DataTable
         Dim dr As DataRow
         Dim usersData As ArrayList
@@ -890,7 +902,8 @@ Public Class ToolsX
 
     Public Function GetActivations(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
 
         Dim d1 As String
         Dim d2 As String
@@ -917,7 +930,8 @@ Public Class ToolsX
     End Function
 
     Public Function GetUserCount(request As ASObject) As ASObject
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
 
 
         Dim q As String
@@ -936,7 +950,8 @@ Public Class ToolsX
 
     Public Function GetFileStorage(ByVal request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
 
         Dim dr As DataRow
         Dim NeedNew As Boolean = False
@@ -1062,7 +1077,8 @@ Public Class ToolsX
 
     Public Function BackupCompany(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
             Dim withPassword As Integer = 0
@@ -1093,7 +1109,8 @@ Public Class ToolsX
     End Function
     Public Function BackupCompanyFromService(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         mlCompanyKey = parms("CompanyKey")
         Dim withPassword As Integer = 0
         Try
@@ -1111,7 +1128,8 @@ Public Class ToolsX
     End Function
     Public Function GetBackupLog(request As ASObject) As ASObject
 
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        initRequest(request)
+        If Not isAdminSite() Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
