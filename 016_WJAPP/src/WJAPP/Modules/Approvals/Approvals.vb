@@ -723,7 +723,7 @@ Namespace WJAPP.Modules.Approvals
                 ' Only allow assigned user or the backup approver
                 Dim usersDV As DataView = approvalProcess.Users
                 If usersDV Is Nothing Then Return response
-                usersDV.RowFilter = "(AssignedUserKey = " & userKey & " OR BackupApprover = " & userKey & ") AND ActiveUser = 1"
+                usersDV.RowFilter = "AssignedUserKey = " & assignedUserKey & " AND (AssignedUserKey = " & userKey & " OR BackupApprover = " & userKey & ") AND ActiveUser = 1"
 
                 Dim stepUserKey As Long
                 Dim stepKey As Long
@@ -946,6 +946,10 @@ Namespace WJAPP.Modules.Approvals
                     backupApproverDetails = getASObjectFromDataRow(GetUserRow(OverrideNull(backupuser.item("BackupApprover"))))
                     BackupApproverEmail = OverrideBlank(backupApproverDetails.item("Email"))
                 End If
+                If isBackupApprover AndAlso OverrideNull(backupuser.item("BackupApprover"), 0) <> userKey Then
+                    appendError(accessDeniedError, "row", CStr(requestKey), "request")
+                    Continue For
+                End If
 
                 If isBackupApprover Then
                     comments &= vbLf & "Approved by " & GetUserName(userKey) & " as backup approver"
@@ -1142,6 +1146,10 @@ Namespace WJAPP.Modules.Approvals
                 If OverrideNull(backupuser.item("BackupApprover"), 0) > 0 Then
                     backupApproverDetails = getASObjectFromDataRow(GetUserRow(OverrideNull(backupuser.item("BackupApprover"))))
                     BackupApproverEmail = OverrideBlank(backupApproverDetails.item("Email"))
+                End If
+                If isBackupApprover AndAlso OverrideNull(backupuser.item("BackupApprover"), 0) <> userKey Then
+                    appendError(accessDeniedError, "row", CStr(requestKey), "request")
+                    Continue For
                 End If
 
 

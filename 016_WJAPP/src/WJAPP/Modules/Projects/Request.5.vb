@@ -94,6 +94,7 @@ Partial Public Class Request
         End If
 
         If Not checkAccess("tRequest", requestKey) Then Return setResponseAccessDenied()
+        If isBackupApprover AndAlso OverrideNull(getASObjectFromDataRow(f.GetUserRow(assignedUserKey)).Item("BackupApprover"), 0) <> userKey Then Return setResponseAccessDenied()
 
         Dim options As New GALTEVIO.Framework.CFManager
 
