@@ -182,6 +182,7 @@ Public Class Meeting
     Function getCF(request As ASObject) As ASObject
         If initRequest(request) Then
             If u.OverrideBlank(parms("calendarTypeKey"), 0, "") > 0 Then
+                If Not checkAccess("tCalendarType", u.OverrideBlank(parms("calendarTypeKey"), 0, ""), " ") Then Return setResponseAccessDenied()
                 db.RemoveParameters(False)
                 db.AddParameter("@CalendarTypeKey", parms("calendarTypeKey"), Nothing, Nothing)
                 Dim rw As DataRow = db.ExecuteDataRow("sptCalendarTypeGet")
