@@ -86,6 +86,11 @@ namespace MELVOTRO.Modules.Admin
             // lookup lists.
             if (u.OverrideBlank(((Hashtable)parms)["ruleKey"], 0, "") > 0)
             {
+                // The rule must be in the company's list, as loadRules reads it.
+                d.RemoveParameters();
+                d.AddParameter("@CompanyKey", companyKey);
+                d.AddParameter("@UserKey", userKey);
+                if (d.ExecuteDataTable("sptAutoRuleGetList").Select("RuleKey = " + u.OverrideBlank(((Hashtable)parms)["ruleKey"], 0, "")).Length == 0) return setResponseAccessDenied();
                 d.RemoveParameters();
                 d.AddParameter("@RuleKey", ((Hashtable)parms)["ruleKey"]);
                 DataSet ds = d.ExecuteDataset("sptAutoRuleGet");
@@ -115,6 +120,15 @@ namespace MELVOTRO.Modules.Admin
             if (!initRequest(request, true, false)) return response;
 
             ASObject rule = (ASObject)((Hashtable)parms)["rule"];
+
+            // A rule other than 0 must be in the company's list, as loadRules reads it.
+            if (u.OverrideBlank(((Hashtable)rule)["RuleKey"], 0, "") != 0)
+            {
+                d.RemoveParameters();
+                d.AddParameter("@CompanyKey", companyKey);
+                d.AddParameter("@UserKey", userKey);
+                if (d.ExecuteDataTable("sptAutoRuleGetList").Select("RuleKey = " + u.OverrideBlank(((Hashtable)rule)["RuleKey"], 0, "")).Length == 0) return setResponseAccessDenied();
+            }
 
             d.RemoveParameters();
             // A blank RuleKey becomes 0, which is passed through to sptAutoRuleUpdate as the
