@@ -166,7 +166,7 @@ Public Class DORLEMEXInterface
             If arr.Length = 4 OrElse arr.Length = 5 Then
                 ' if called by xopen then there will be a timestamp
                 If u.OverrideBlank(request.Headers("DORLEMEXAuthentication")).Length > 0 Then
-                    ' Only the header-delivered ticket has its timestamp checked. Ticks are 100 ns
+                    ' Only the header-delivered ticket has its ticks stamp checked. Ticks are 100 ns
                     ' units, and a server stamp earlier than UTC now less 15 minutes is refused. For
                     ' example, at 10:00 UTC a stamp of 09:00 fails and one of 09:50 passes.
                     Dim compare As Long = u.OverrideBlank(arr(3), 0)
@@ -176,9 +176,17 @@ Public Class DORLEMEXInterface
                     Dim timeStamp As Long = now.Ticks
                     If AuthTicket.IsServerStamp(compare) AndAlso timeStamp > compare Then
                         writeMessage("Not authenticated: ts > compare", ITHit.WebDAV.Logger.LogLevel.Warning)
+                        response.StatusCode = 401
                         Return False
                     End If
                     isServerStamp = AuthTicket.IsServerStamp(compare)
+                End If
+                ' A timestamp that reads as a date is the ticket's expiry, in UTC.
+                Dim expiry As Date
+                If Date.TryParse(arr(3), expiry) AndAlso expiry < DateAndTime.Now.ToUniversalTime Then
+                    writeMessage("Not authenticated: ticket expired", ITHit.WebDAV.Logger.LogLevel.Warning)
+                    response.StatusCode = 401
+                    Return False
                 End If
 
                 ' parse userKey and companyKey after validating possible timestamp
@@ -186,6 +194,7 @@ Public Class DORLEMEXInterface
                 _companyKey = u.OverrideBlank(arr(2), 0)
                 If Not AuthTicket.LegacyAllowed("v1-webdav", _userKey, _companyKey) Then
                     writeMessage("Not authenticated: old-format ticket after AuthTicketLegacyUntil", ITHit.WebDAV.Logger.LogLevel.Warning)
+                    response.StatusCode = 401
                     Return False
                 End If
                 _sec.init(_userKey, _companyKey, getProjectPath(), isServerStamp)
@@ -215,6 +224,7 @@ Public Class DORLEMEXInterface
                 If u.OverrideBlank(request.Headers("DORLEMEXAuthentication")).Length > 0 Then
                     If arr.Length < 3 Then
                         writeMessage("Not authenticated: arr.Length < 3", ITHit.WebDAV.Logger.LogLevel.Warning)
+                        response.StatusCode = 401
                         Return False
                     End If
                     Dim compare As Long = u.OverrideBlank(arr(2), 0)
@@ -224,6 +234,7 @@ Public Class DORLEMEXInterface
                     Dim timeStamp As Long = now.Ticks
                     If AuthTicket.IsServerStamp(compare) AndAlso timeStamp > compare Then
                         writeMessage("Not authenticated: ts > compare", ITHit.WebDAV.Logger.LogLevel.Warning)
+                        response.StatusCode = 401
                         Return False
                     End If
                     isServerStamp = AuthTicket.IsServerStamp(compare)
@@ -234,6 +245,7 @@ Public Class DORLEMEXInterface
                 _companyKey = u.OverrideBlank(arr(1), 0)
                 If Not AuthTicket.LegacyAllowed("v1-webdav", _userKey, _companyKey) Then
                     writeMessage("Not authenticated: old-format ticket after AuthTicketLegacyUntil", ITHit.WebDAV.Logger.LogLevel.Warning)
+                    response.StatusCode = 401
                     Return False
                 End If
                 _sec.init(_userKey, _companyKey, getProjectPath(), isServerStamp)

@@ -25,6 +25,12 @@ Public Class AuthenticationTests
     End Sub
 
     <Fact>
+    Public Sub LegacyTicketPastItsExpiryIsRefused()
+        ' random|user|company|expiry: a ticket that expired yesterday is answered 401.
+        Assert.Equal(401, Propfind(New ObtaVia.Utilities().Encrypt("42|5|7|" & Date.UtcNow.AddDays(-1).ToString())))
+    End Sub
+
+    <Fact>
     Public Sub DigestChallengeThenBackEndVerifiedLogin()
         Dim challenge As DavRequest = DavSite.Send("PROPFIND", "/webdav/", {"Depth: 0"})
         Assert.Equal(401, challenge.Status)

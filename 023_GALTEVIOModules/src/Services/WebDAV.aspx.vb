@@ -538,6 +538,7 @@ Public Class WebDAV
     Dim refreshDate As Long
     Dim nowTicks As Long
     Dim nowDatetime As Date
+    Dim expiryDate As Date
 
     authFromHeaders = OverrideBlank(parms("authFromHeaders"), False, "")
     dorlemexAuthString = OverrideBlank(parms("DORLEMEXAuthentication"))
@@ -562,7 +563,13 @@ Public Class WebDAV
               setAuthenticateResponse(False)
               Exit Sub
             End If
+            authFromHeaders = AuthTicket.IsServerStamp(refreshDate)
           End If
+        End If
+        ' a stamp that reads as a date is the ticket's expiry, in UTC
+        If splitAuth.Length >= 4 AndAlso Date.TryParse(splitAuth(3), expiryDate) AndAlso expiryDate < Now.ToUniversalTime Then
+          setAuthenticateResponse(False)
+          Exit Sub
         End If
 
         security = New GALTEVIO.Framework.MacWebDAVSecurity(Me)

@@ -424,6 +424,9 @@ Namespace WJAPP.Services
                             hasExtra = True
                         End If
                         sessionAuthentication = AuthTicket.LegacyAllowed("v1-webdav", userKey, companyKey)
+                        ' a stamp that reads as a date is the ticket's expiry, in UTC
+                        Dim legacyExpiry As Date
+                        If DORLEMEXAuthArray.Length >= 4 AndAlso Date.TryParse(DORLEMEXAuthArray(3), legacyExpiry) AndAlso legacyExpiry < Now.ToUniversalTime Then sessionAuthentication = False
                     End If
                 End If
 
