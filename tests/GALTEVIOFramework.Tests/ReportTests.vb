@@ -126,6 +126,19 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub ListingCalculatedField_TextThatIsNoReportFormula_IsAnErrorSoTheListingDoesNotRun()
+        Dim svc As New Services()
+        svc.response = New ASObject()
+        Dim doc As New XmlDocument()
+        doc.LoadXml("<report><fields><field name='Margin' calculated='1'><description>Revenue less Costs</description></field></fields><groups/></report>")
+        Dim setField = Sub(name As String, value As Object) GetType(Services).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(svc, value)
+        setField("rptAdvancedOptions", New Hashtable) : setField("rptHideFields", New String() {})
+        setField("rptFields", doc.DocumentElement.SelectSingleNode("fields")) : setField("rptGroups", doc.DocumentElement.SelectSingleNode("groups"))
+        GetType(Services).GetMethod("buildListingSelect", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(svc, Nothing)
+        Assert.Equal("The calculated field &quot;Margin&quot; uses &quot;Revenue&quot;, which a report formula cannot use.", CStr(CType(CType(svc.response("errors"), ArrayList)(0), ASObject)("message")))
+    End Sub
+
+    <Fact>
     Public Sub ExcelSearchCriteria_LastFieldKeepsItsClosingQuote()
         Dim criteria As String = New Functions().getExcelSearchCriteria(New ASObject From {{"DepartmentKeys", "3|4"}})
         Assert.Equal(" searchCriteria = [ departmentKeys=""3,4"" ], ", criteria)

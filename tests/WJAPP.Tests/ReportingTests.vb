@@ -73,6 +73,19 @@ Public Class ReportingTests
     End Sub
 
     <Fact>
+    Public Sub ListingCalculatedFieldWhoseTextIsNoReportFormulaIsRefusedNotSelected()
+        Dim field As New ASObject From {{"calculated", "1"}, {"name", "Margin"}, {"innerText", "Revenue less Costs"}}
+        Dim manager = NewManager()
+        SetField(manager, "rptDef", New ASObject)
+        SetField(manager, "rptHideFields", New String() {})
+        SetField(manager, "rptFields", New ASObject From {{"children", New Object() {field}}})
+        SetField(manager, "rptGroups", New ASObject From {{"children", New Object() {}}})
+        Dim buildSelect = GetType(WJAPP.Framework.Reporting.ReportingManager).GetMethod("buildListingSelect", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Dim ex = Assert.Throws(Of Reflection.TargetInvocationException)(Function() buildSelect.Invoke(manager, Nothing))
+        Assert.Equal("The formula uses ""Revenue"", which a report formula cannot use.", ex.InnerException.Message)
+    End Sub
+
+    <Fact>
     Public Sub CsvOfAReportWithAFieldNotShownEndsEachLineWithTheLastShownColumn()
         ' The listing shows Client and keeps Code out of the display.
         Dim table As New DataTable

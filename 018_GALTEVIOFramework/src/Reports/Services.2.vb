@@ -71,6 +71,8 @@ Namespace Reports
 
                 ' add to CF if necessary (needed for custom sorts)
                 If l.XMLGetAttrValue(xNode, "calculated") = "1" Then
+                    Dim formulaError As String = l.ReportFormulaError(l.XMLGetNodeValue(xNode, "description"))
+                    If formulaError.Length > 0 Then appendError(HttpUtility.HtmlEncode("The calculated field """ & name & """ uses """ & formulaError & """, which a report formula cannot use."), "row", "", "")
                     addCalculatedCF(l.XMLGetNodeValue(xNode, "description"))
                 Else
                     addCF(name, strDataType)
@@ -184,6 +186,8 @@ Namespace Reports
 
                 ' add to CF if necessary (needed for custom sorts)
                 If l.XMLGetAttrValue(xNode, "calculated") = "1" Then
+                    Dim formulaError As String = l.ReportFormulaError(l.XMLGetNodeValue(xNode, "description"))
+                    If formulaError.Length > 0 Then appendError(HttpUtility.HtmlEncode("The calculated field """ & name & """ uses """ & formulaError & """, which a report formula cannot use."), "row", "", "")
                     addCalculatedCF(l.XMLGetNodeValue(xNode, "description"))
                 Else
                     addCF(name, strDataType)

@@ -189,6 +189,8 @@ Partial Public Class ReportingManager
 			End If
 
 			If fld("calculated") = "1" Then
+				Dim formulaError As String = u.ReportFormulaError(fld("innerText"))
+				If formulaError.Length > 0 Then Throw New Exception("The formula uses """ & formulaError & """, which a report formula cannot use.")
 				addCalculatedCF(fld("innerText"))
 			Else
 				addCF(s, strDatatype)
@@ -287,6 +289,8 @@ Partial Public Class ReportingManager
 				End If
 			End If
 			If fld("calculated") = "1" Then
+				Dim formulaError As String = u.ReportFormulaError(fld("innerText"))
+				If formulaError.Length > 0 Then Throw New Exception("The formula uses """ & formulaError & """, which a report formula cannot use.")
 				addCalculatedCF(fld("innerText"))
 			Else
 				addCF(s, strDatatype)
