@@ -698,7 +698,7 @@ Public Class Contact
         Dim rightRequired As String = "useContacts"
         Dim changeValues As New ArrayList
 
-        If userKey = ownerKey = False Then
+        If userKey = ownerKey = False OrElse (contactKey > 0 AndAlso OverrideNull(f.GetUserRow(contactKey)?("OwnerKey"), 0) <> userKey) Then
             rightRequired &= ",editOtherContacts"
         End If
 
