@@ -123,7 +123,7 @@ namespace MELVOTRO.Modules.Notes
             if (!this.checkAccess("", 0, "notes_view", true, false, false, ""))
                 return this.setResponseAccessDenied();
 
-            if (Convert.ToString(parms["entity"]) == "Company" && !this.hasRight("notes_edit", true))
+            if ((u.OverrideBlank(parms["entity"], "Company") == "Company" || isCompanyNote(parms["dragKey"])) && !this.hasRight("notes_edit", true))
                 return this.setResponseAccessDenied();
 
             d.RemoveParameters(false);

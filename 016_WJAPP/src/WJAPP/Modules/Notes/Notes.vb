@@ -143,7 +143,7 @@ Namespace WJAPP.Modules.Notes
 
 			If Not checkAccess("", 0, "notes_view") Then Return setResponseAccessDenied()
 
-			If u.OverrideBlank(parms("entity"), "Company") = "Company" And _
+			If (u.OverrideBlank(parms("entity"), "Company") = "Company" OrElse isCompanyNote(parms("dragKey"))) And _
 				Not hasRight("notes_edit") Then
 				Return setResponseAccessDenied()
 
