@@ -75,6 +75,10 @@ Namespace WJAPP.API
                                 request.clearParams()
                                 request.addParam("MediaPlanKey", mpk)
                                 Dim result = myModule.getData(request)
+                                If myModule.accessDenied Then
+                                    appendAccessDenied("mediaplan")
+                                    Exit Sub
+                                End If
                                 ' The same field list h is given to both the header and the detail
                                 ' conversion.
                                 Dim h As New ArrayList

@@ -153,6 +153,8 @@ Partial Public Class EDI
                         addRowError(parentOutputRecord, resp("errors")(i).ToString, 0)
                     End If
                 Next
+            ElseIf resp.ContainsKey("accessDenied") Then
+                addRowError(resp, "Access Denied", 0)
             Else
                 ' When the key is only inside resp("data"), it is copied to the top level so the
                 ' caller finds it in one place.

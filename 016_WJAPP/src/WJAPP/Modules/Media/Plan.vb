@@ -935,6 +935,7 @@ Public Class Plan
 
 
         Dim mediaPlanKey As Long = OverrideBlank(parms("MediaPlanKey"), 0)
+        If Not checkAccess("tMediaPlan", mediaPlanKey, "media_editplan") Then Return setResponseAccessDenied()
 
         db.RemoveParameters()
         db.AddParameter("@MediaPlanKey", mediaPlanKey)
@@ -957,6 +958,7 @@ Public Class Plan
 
         Dim mediaPlan As ASObject = parms("MediaPlan")
         Dim linesObject As ASObject = parms("lines")
+        If Not checkAccess("tMediaPlan", OverrideBlank(mediaPlan("MediaPlanKey"), 0), "media_editplan") Then Return setResponseAccessDenied()
 
         Dim elapsed As TimeSpan = DateTime.UtcNow - New DateTime(1970, 1, 1, 0, 0, 0, 0)
         Dim timeStamp As Long = Convert.ToInt64(elapsed.TotalSeconds)
@@ -1156,6 +1158,7 @@ Public Class Plan
             For Each keyPart As String In If(keys, "").Split(","c)
                 Dim keyValue As Long
                 If Long.TryParse(keyPart.Trim(), keyValue) Then keyList.Add(keyValue.ToString())
+                If Not checkAccess("tMediaPlan", keyValue, "media_editplan") Then Return setResponseAccessDenied()
             Next
 
             Dim items As String = ""
