@@ -1,4 +1,4 @@
-''' <summary>Changes to records of another user or company (SocialMedia, Plan, ToDo) asked by a user without the right they need.</summary>
+''' <summary>Changes to records of another user or company (SocialMedia, Contact, Plan, ToDo) asked by a user without the right they need.</summary>
 Public Class RecordAccessTests
 
     <Fact>
@@ -12,9 +12,26 @@ Public Class RecordAccessTests
     End Sub
 
     <Fact>
+    Public Sub ContactEditTakesTheOwnerFromTheContactNotTheRequest()
+        ' As above, for the contact itself: the request names user 7 as owner of contact 12.
+        Dim rights = Without("editOtherContacts")
+        CType(GetType(Rights).GetField("right", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(rights), ASObject)("useContacts") = True
+        Dim handler As New WJAPP.Modules.CM.Contact With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = rights}
+        Dim contactData As New ASObject From {{"UserKey", 12}, {"OwnerKey", 7}, {"FirstName", "John"}, {"LastName", "Smith"}}
+        Assert.True(CBool(handler.updateData(Request(New ASObject From {{"contactData", contactData}}))("accessDenied")))
+    End Sub
+
+    <Fact>
     Public Sub MediaPlanIsNotDeletedWithoutThePlanEditRight()
         Dim handler As New WJAPP.Modules.Media.Plan With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("media_editplan")}
         Assert.True(CBool(handler.deleteData(Request(New ASObject From {{"MediaPlanKey", 40}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub MediaPlansAreNotChangedTogetherWithoutThePlanEditRight()
+        Dim handler As New WJAPP.Modules.Media.Plan With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("media_editplan")}
+        Dim options As New ASObject From {{"changeDescription", True}, {"Description", "Spring radio"}, {"changeActive", False}}
+        Assert.True(CBool(handler.updateMultiple(Request(New ASObject From {{"keys", "40,41"}, {"options", options}}))("accessDenied")))
     End Sub
 
     <Fact>
@@ -23,6 +40,14 @@ Public Class RecordAccessTests
         Dim options As New ASObject From {{"changeDescription", True}, {"Notes", "Call the printer"}}
         Dim parameters As New ASObject From {{"columns", "Notes"}, {"selectedKeys", "12,13"}, {"options", options}, {"validUpdateProjectKeys", ""}, {"validTaskChangeKeys", ""}}
         Assert.True(CBool(handler.updateFromGridMultiple(Request(parameters))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub ToDoReassignNeedsTheToDoEditRight()
+        Dim handler As New WJAPP.Modules.Project.ToDo With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("prjEditToDos")}
+        Dim options As New ASObject From {{"changeAssignedTo", True}, {"AssignedUserKey", 7}, {"changeStatus", False}, {"changeCompleted", False}, {"changeProject", False}, {"SendNotification", False}}
+        Dim parameters As New ASObject From {{"todos", New ASObject From {{"ActivityKey", 12}}}, {"options", options}}
+        Assert.True(CBool(handler.updateMultipleToDoReassign(Request(parameters))("accessDenied")))
     End Sub
 
 End Class

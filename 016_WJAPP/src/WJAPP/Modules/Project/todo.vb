@@ -347,6 +347,8 @@ Public Class ToDo
 		Dim drActivityOld As DataRow = Nothing
 		Dim drActivityNew As DataRow = Nothing
 
+		If hasRight("prjEditToDos") = False OrElse Not canEditToDo(activityKey) Then Return setResponseAccessDenied()
+
 		If activityKey > 0 Then
 			d.RemoveParameters()
 			d.AddParameter("@ActivityKey", activityKey)
@@ -405,14 +407,7 @@ Public Class ToDo
 		If hasRight("prjEditToDos") = False Then Return setResponseAccessDenied()
 		If options("changeProject") AndAlso u.OverrideBlank(options("ProjectKey"), 0) > 0 AndAlso checkAccess("tProject", options("ProjectKey")) = False Then Return setResponseAccessDenied()
 		For Each activityKey As String In (selectedKeys & "," & validUpdateProjectKeys & "," & validTaskChangeKeys).Split(","c)
-			If activityKey.Length = 0 Then Continue For
-			Dim drActivity As DataRow = f.GetActivityRow(CLng(activityKey))
-			If drActivity Is Nothing OrElse u.OverrideNull(drActivity("CompanyKey"), 0) <> companyKey OrElse checkAccess("tActivity", CLng(activityKey)) = False Then Return setResponseAccessDenied()
-			If u.OverrideNull(drActivity("ProjectKey"), 0) > 0 AndAlso checkAccess("tProject", drActivity("ProjectKey")) = False Then Return setResponseAccessDenied()
-			Dim assignedUserKey As Long = u.OverrideNull(drActivity("AssignedUserKey"), 0)
-			If assignedUserKey <> 0 And assignedUserKey <> userKey And u.OverrideNull(drActivity("OriginatorUserKey"), 0) <> userKey Then
-				If hasRight("prjEditOtherToDos") = False Then Return setResponseAccessDenied()
-			End If
+			If activityKey.Length > 0 AndAlso Not canEditToDo(CLng(activityKey)) Then Return setResponseAccessDenied()
 		Next
 
 		If options("HasCF") Then
@@ -652,6 +647,15 @@ Public Class ToDo
 		Return response
 	End Function
 
+	''' <summary>The to-do is the company's, its activity and project pass checkAccess, and another user's needs prjEditOtherToDos.</summary>
+	Private Function canEditToDo(ByVal activityKey As Long) As Boolean
+		Dim drActivity As DataRow = f.GetActivityRow(activityKey)
+		If drActivity Is Nothing OrElse u.OverrideNull(drActivity("CompanyKey"), 0) <> companyKey OrElse checkAccess("tActivity", activityKey) = False Then Return False
+		If u.OverrideNull(drActivity("ProjectKey"), 0) > 0 AndAlso checkAccess("tProject", drActivity("ProjectKey")) = False Then Return False
+		Dim assignedUserKey As Long = u.OverrideNull(drActivity("AssignedUserKey"), 0)
+		Return assignedUserKey = 0 OrElse assignedUserKey = userKey OrElse u.OverrideNull(drActivity("OriginatorUserKey"), 0) = userKey OrElse hasRight("prjEditOtherToDos")
+	End Function
+
 	Function updateMultipleToDoReassign(ByVal request As ASObject) As ASObject
 		If initRequest(request) = False Then Return response
 
@@ -666,6 +670,10 @@ Public Class ToDo
 
 		Dim assignedUserKey As Long
 		Dim activityStatusKey As Long
+
+		If hasRight("prjEditToDos") = False Then Return setResponseAccessDenied()
+		If options("changeProject") AndAlso u.OverrideBlank(options("ProjectKey"), 0) > 0 AndAlso checkAccess("tProject", options("ProjectKey")) = False Then Return setResponseAccessDenied()
+		If Not canEditToDo(u.OverrideBlank(todos("ActivityKey"), 0)) Then Return setResponseAccessDenied()
 
 		If options("changeStatus") Then activityStatusKey = u.OverrideBlank(options("ActivityStatusKey"), 0)
 
@@ -1477,6 +1485,7 @@ Public Class ToDo
 	Function updateFromCards(ByVal request As ASObject) As ASObject
 		If initRequest(request) = False Then Return response
 		Dim a As ASObject = parms("item")
+		If hasRight("prjEditToDos") = False OrElse Not canEditToDo(u.OverrideBlank(a("ActivityKey"), 0)) Then Return setResponseAccessDenied()
 
 		d.RemoveParameters()
 		d.AddParameter("@ActivityKey", a("ActivityKey"))
@@ -2091,6 +2100,7 @@ Public Class ToDo
 		If initRequest(request) = False Then Return response
 		Dim activityKey As Long = CLng(parms("ActivityKey"))
 		Dim activity As ASObject = parms("todo")
+		If hasRight("prjEditToDos") = False OrElse Not canEditToDo(activityKey) Then Return setResponseAccessDenied()
 		d.RemoveParameters()
 		d.AddParameter("@ActivityKey", parms("ActivityKey"))
 		d.AddParameter("@Completed", u.OverrideBlank(parms("Completed"), 0))
