@@ -167,14 +167,14 @@ Public Class DORLEMEXInterface
                 ' if called by xopen then there will be a timestamp
                 If u.OverrideBlank(request.Headers("DORLEMEXAuthentication")).Length > 0 Then
                     ' Only the header-delivered ticket has its ticks stamp checked. Ticks are 100 ns
-                    ' units, and a server stamp earlier than UTC now less 15 minutes is refused. For
-                    ' example, at 10:00 UTC a stamp of 09:00 fails and one of 09:50 passes.
+                    ' units; a stamp later than UTC now plus 15 minutes, or a server stamp earlier than
+                    ' UTC now less 15 minutes, is refused. At 10:00 UTC stamps of 10:20 and 09:00 fail.
                     Dim compare As Long = u.OverrideBlank(arr(3), 0)
                     Dim now As Date = DateAndTime.Now
                     now = now.ToUniversalTime
-                    now = now.AddMinutes(-15)
+                    now = now.AddMinutes(15)
                     Dim timeStamp As Long = now.Ticks
-                    If AuthTicket.IsServerStamp(compare) AndAlso timeStamp > compare Then
+                    If compare > timeStamp OrElse AuthTicket.IsServerStamp(compare) AndAlso now.AddMinutes(-30).Ticks > compare Then
                         writeMessage("Not authenticated: ts > compare", ITHit.WebDAV.Logger.LogLevel.Warning)
                         response.StatusCode = 401
                         Return False
@@ -230,9 +230,9 @@ Public Class DORLEMEXInterface
                     Dim compare As Long = u.OverrideBlank(arr(2), 0)
                     Dim now As Date = DateAndTime.Now
                     now = now.ToUniversalTime
-                    now = now.AddMinutes(-15)
+                    now = now.AddMinutes(15)
                     Dim timeStamp As Long = now.Ticks
-                    If AuthTicket.IsServerStamp(compare) AndAlso timeStamp > compare Then
+                    If compare > timeStamp OrElse AuthTicket.IsServerStamp(compare) AndAlso now.AddMinutes(-30).Ticks > compare Then
                         writeMessage("Not authenticated: ts > compare", ITHit.WebDAV.Logger.LogLevel.Warning)
                         response.StatusCode = 401
                         Return False

@@ -557,9 +557,9 @@ Public Class WebDAV
             refreshDate = OverrideBlank(splitAuth(3), 0, "")
             nowDatetime = Now
             nowDatetime = nowDatetime.ToUniversalTime()
-            nowDatetime = nowDatetime.AddMinutes(-15)
+            nowDatetime = nowDatetime.AddMinutes(15)
             nowTicks = nowDatetime.Ticks
-            If AuthTicket.IsServerStamp(refreshDate) AndAlso nowTicks > refreshDate Then
+            If refreshDate > nowTicks OrElse AuthTicket.IsServerStamp(refreshDate) AndAlso nowDatetime.AddMinutes(-30).Ticks > refreshDate Then
               setAuthenticateResponse(False)
               Exit Sub
             End If

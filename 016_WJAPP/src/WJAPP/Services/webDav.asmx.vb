@@ -408,9 +408,9 @@ Namespace WJAPP.Services
                             Dim legacyTimestampEpoch As Long = u.OverrideBlank(DORLEMEXAuthArray(3), 0&)
                             Dim serverNow As Date = Now()
                             serverNow = serverNow.ToUniversalTime
-                            serverNow = serverNow.AddMinutes(-15)
+                            serverNow = serverNow.AddMinutes(15)
                             Dim serverEpoch As Long = serverNow.Ticks
-                            If AuthTicket.IsServerStamp(legacyTimestampEpoch) AndAlso serverEpoch > legacyTimestampEpoch Then
+                            If legacyTimestampEpoch > serverEpoch OrElse AuthTicket.IsServerStamp(legacyTimestampEpoch) AndAlso serverNow.AddMinutes(-30).Ticks > legacyTimestampEpoch Then
                                 setAuthenticateResponse(False)
                                 Exit Sub
                             End If
