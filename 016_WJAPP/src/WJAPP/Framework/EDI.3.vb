@@ -969,6 +969,8 @@ Partial Public Class EDI
                             addRowError(parm, resp("errors")(i).ToString, 0)
                         End If
                     Next
+                ElseIf resp.ContainsKey("accessDenied") Then
+                    addRowError(resp, "Access Denied", 0)
                 Else
                     ' The entity key is copied to the top level of the response when the save
                     ' returned it only under data. This lets callers read the key from one place.
