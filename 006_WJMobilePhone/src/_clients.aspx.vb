@@ -123,7 +123,7 @@ Public Class clients
         ro.addParam("getAll", False)
         ro.addParam("CompanyKey", u.OverrideBlank(aso("CompanyKey"), 0, ""))
         If u.OverrideBlank(aso("CompanyKey"), 0, "") <> 0 Then
-            ' As on the company detail page, a company that is not this company's own is not saved
+            ' As searchClients lists them, a company that is not this company's own is not saved
             d.RemoveParameters(False)
             d.AddParameter("@CompanyKey", CLng(u.OverrideBlank(aso("CompanyKey"), 0, "")), 0, 0)
             r = d.ExecuteDataRow("sptCompanyGet")

@@ -392,7 +392,7 @@ Public Class contacts
         Dim userKey As Long = u.OverrideBlank(data("UserKey"), 0L, "")
         Dim contactCompanyKey As Long = u.OverrideBlank(data("CompanyKey"), 0L, "")
 
-        ' As on the contact edit page, the contact must be this company's; its company and the addresses named must be its own
+        ' As the contact list shows them, the contact must be this company's; its company and the addresses named must be its own
         d.RemoveParameters(False)
         d.AddParameter("@UserKey", userKey, 0, 0)
         d.AddParameter("@OwnerCompanyKey", companyKey, 0, 0)
