@@ -86,11 +86,7 @@ namespace MELVOTRO.Modules.Admin
             // lookup lists.
             if (u.OverrideBlank(((Hashtable)parms)["ruleKey"], 0, "") > 0)
             {
-                // The rule must be in the company's list, as loadRules reads it.
-                d.RemoveParameters();
-                d.AddParameter("@CompanyKey", companyKey);
-                d.AddParameter("@UserKey", userKey);
-                if (d.ExecuteDataTable("sptAutoRuleGetList").Select("RuleKey = " + u.OverrideBlank(((Hashtable)parms)["ruleKey"], 0, "")).Length == 0) return setResponseAccessDenied();
+                if (!isCompanyRule(u.OverrideBlank(((Hashtable)parms)["ruleKey"], 0, ""))) return setResponseAccessDenied();
                 d.RemoveParameters();
                 d.AddParameter("@RuleKey", ((Hashtable)parms)["ruleKey"]);
                 DataSet ds = d.ExecuteDataset("sptAutoRuleGet");
@@ -121,14 +117,9 @@ namespace MELVOTRO.Modules.Admin
 
             ASObject rule = (ASObject)((Hashtable)parms)["rule"];
 
-            // A rule other than 0 must be in the company's list, as loadRules reads it.
-            if (u.OverrideBlank(((Hashtable)rule)["RuleKey"], 0, "") != 0)
-            {
-                d.RemoveParameters();
-                d.AddParameter("@CompanyKey", companyKey);
-                d.AddParameter("@UserKey", userKey);
-                if (d.ExecuteDataTable("sptAutoRuleGetList").Select("RuleKey = " + u.OverrideBlank(((Hashtable)rule)["RuleKey"], 0, "")).Length == 0) return setResponseAccessDenied();
-            }
+            // A rule other than 0 must be the company's.
+            long existingRuleKey = u.OverrideBlank(((Hashtable)rule)["RuleKey"], 0, "");
+            if (existingRuleKey != 0 && !isCompanyRule(existingRuleKey)) return setResponseAccessDenied();
 
             d.RemoveParameters();
             // A blank RuleKey becomes 0, which is passed through to sptAutoRuleUpdate as the
@@ -195,15 +186,9 @@ namespace MELVOTRO.Modules.Admin
             // set the request object then return if there are any errors from Access Security
             if (!initRequest(request, true, false)) return response;
             
-            // A rule other than 0 must be in the company's list, as loadRules reads it.
+            // A rule other than 0 must be the company's.
             long ruleKey = u.OverrideBlank(((Hashtable)parms)["ruleKey"], 0, "");
-            if (ruleKey != 0)
-            {
-                d.RemoveParameters();
-                d.AddParameter("@CompanyKey", companyKey);
-                d.AddParameter("@UserKey", userKey);
-                if (d.ExecuteDataTable("sptAutoRuleGetList").Select("RuleKey = " + ruleKey).Length == 0) return setResponseAccessDenied();
-            }
+            if (ruleKey != 0 && !isCompanyRule(ruleKey)) return setResponseAccessDenied();
 
             d.RemoveParameters();
             // A missing ruleKey becomes 0 and is still passed to the delete procedure.
@@ -248,6 +233,15 @@ namespace MELVOTRO.Modules.Admin
             }
 
             return setResponse();            
+        }
+
+        // True when the rule is in the company's list, as loadRules reads it.
+        private bool isCompanyRule(long ruleKey)
+        {
+            d.RemoveParameters();
+            d.AddParameter("@CompanyKey", companyKey);
+            d.AddParameter("@UserKey", userKey);
+            return d.ExecuteDataTable("sptAutoRuleGetList").Select("RuleKey = " + ruleKey).Length > 0;
         }
     }
 }
