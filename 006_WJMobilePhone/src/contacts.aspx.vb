@@ -160,15 +160,19 @@ Public Class contacts
     End Function
 
 
+    ''' <summary>As on save, the contact must be this company's.</summary>
+    Private Function isCompanyContact(ByVal contactUserKey As Long) As Boolean
+        d.RemoveParameters(False)
+        d.AddParameter("@UserKey", contactUserKey, 0, 0)
+        d.AddParameter("@OwnerCompanyKey", companyKey, 0, 0)
+        Return d.ExecuteDataRow(CommandType.Text, "select UserKey from tUser (nolock) where UserKey = @UserKey and OwnerCompanyKey = @OwnerCompanyKey") IsNot Nothing
+    End Function
+
     Protected Function loadData(Optional sendJSON As Boolean = False) As String
 
         Dim lKey As Long = u.OverrideBlank(parms("UserKey"), 0L, "")
 
-        ' As on save, the contact must be this company's
-        d.RemoveParameters(False)
-        d.AddParameter("@UserKey", lKey, 0, 0)
-        d.AddParameter("@OwnerCompanyKey", companyKey, 0, 0)
-        If d.ExecuteDataRow(CommandType.Text, "select UserKey from tUser (nolock) where UserKey = @UserKey and OwnerCompanyKey = @OwnerCompanyKey") Is Nothing Then
+        If Not isCompanyContact(lKey) Then
             appendError("You do not have the right to view this contact", "", 0L, "")
             If Not sendJSON Then Return SerializeASObject(oResponse)
             sendResponse()
@@ -830,11 +834,7 @@ Public Class contacts
 
         Dim oContact As New sales.Contact
 
-        ' As on save, the contact must be this company's
-        d.RemoveParameters(False)
-        d.AddParameter("@UserKey", CLng(u.OverrideBlank(parms("UserKey"), 0L, "")), 0, 0)
-        d.AddParameter("@OwnerCompanyKey", companyKey, 0, 0)
-        If d.ExecuteDataRow(CommandType.Text, "select UserKey from tUser (nolock) where UserKey = @UserKey and OwnerCompanyKey = @OwnerCompanyKey") Is Nothing Then
+        If Not isCompanyContact(u.OverrideBlank(parms("UserKey"), 0L, "")) Then
             appendError("You do not have the right to delete this contact", "", 0L, "")
             sendResponse()
             Exit Sub
