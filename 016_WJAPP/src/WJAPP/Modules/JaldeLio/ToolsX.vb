@@ -36,6 +36,13 @@ Public Class ToolsX
         End If
     End Function
 
+    ' The admin site's own server calls carry a placeholder ticket that initRequest refuses, so the
+    ' request is read whatever initRequest finds, and only a call from the admin site goes on
+    Private Function initAdminSiteRequest(ByVal request As ASObject) As Boolean
+        initRequest(request)
+        Return isAdminSite()
+    End Function
+
     Public Function loadTools(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
 
@@ -198,8 +205,7 @@ Public Class ToolsX
     End Function
 
     Public Function selectData(request As ASObject) As ASObject
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Try
             Dim d As New GALTEVIO.Framework.DAL
             Dim dt As DataTable = d.ExecuteDataTable(CommandType.Text, parms("sql"))
@@ -223,8 +229,7 @@ Public Class ToolsX
     End Function
 
     Public Function executeSQL(request As ASObject) As ASObject
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Try
             data("results") =
             d.ExecNonQuery(CommandType.Text, parms("sql"), True)
@@ -660,8 +665,7 @@ Public Class ToolsX
 
     Public Function GetAllAdministratorUsers(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
 
         Dim q As String = "Select CompanyKey, UserKey, FirstName, LastName, Email, UserID, Password, Administrator from tUser Where Active = 1 and OwnerCompanyKey is null "
         d.RemoveParameters()
@@ -673,8 +677,7 @@ Public Class ToolsX
     End Function
     Public Function GetFullUsers(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
 
         Try
             mlCompanyKey = parms("CompanyKey")
@@ -693,8 +696,7 @@ Public Class ToolsX
 
     Public Function GetClientUsers(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
 
         Try
             mlCompanyKey = parms("CompanyKey")
@@ -713,8 +715,7 @@ Public Class ToolsX
 
     Public Function GetCompanies(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
 
         Dim sSQL As String = "Select tCompany.CompanyKey, tCompany.CompanyName, tAddress.Address1, tAddress.Address2, tAddress.Address3, tAddress.City, tAddress.State, tAddress.PostalCode, tAddress.Country, tPreference.DateJoined from tCompany inner join tPreference on tCompany.CompanyKey = tPreference.CompanyKey left outer join tAddress on tCompany.DefaultAddressKey = tAddress.AddressKey Where tCompany.Active = 1 And tCompany.Locked = 0 and tCompany.OwnerCompanyKey is null"
         d.RemoveParameters()
@@ -729,8 +730,7 @@ Public Class ToolsX
 
     Public Function GetCompanyInfo(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
@@ -746,8 +746,7 @@ Public Class ToolsX
     End Function
     Public Function LockCompany(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
@@ -762,8 +761,7 @@ Public Class ToolsX
     End Function
     Public Function UnlockCompany(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
@@ -779,8 +777,7 @@ Public Class ToolsX
 
     Public Function SetProductVersion(request As ASObject) As ASObject
         Dim newVer As String = ""
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
             newVer = parms("ProductVersion")
@@ -797,8 +794,7 @@ Public Class ToolsX
 
     Public Function CompanyPerformance(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
@@ -813,8 +809,7 @@ Public Class ToolsX
     End Function
     Public Function CompanyPerformance2(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Dim mnMonth As Integer
         Dim mnYear As Integer
         Try
@@ -836,8 +831,7 @@ Public Class ToolsX
 
     Public Function CompanyPerformanceDaily(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Dim useDate As String
         Dim daysData As ArrayList
         Dim dDateStop As Date
@@ -866,8 +860,7 @@ Public Class ToolsX
 
     Public Function UpdateUsers(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Dim dt As DataTable
         Dim dr As DataRow
         Dim usersData As ArrayList
@@ -902,8 +895,7 @@ Public Class ToolsX
 
     Public Function GetActivations(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
 
         Dim d1 As String
         Dim d2 As String
@@ -930,8 +922,7 @@ Public Class ToolsX
     End Function
 
     Public Function GetUserCount(request As ASObject) As ASObject
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
 
 
         Dim q As String
@@ -950,8 +941,7 @@ Public Class ToolsX
 
     Public Function GetFileStorage(ByVal request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
 
         Dim dr As DataRow
         Dim NeedNew As Boolean = False
@@ -1077,8 +1067,7 @@ Public Class ToolsX
 
     Public Function BackupCompany(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
             Dim withPassword As Integer = 0
@@ -1109,8 +1098,7 @@ Public Class ToolsX
     End Function
     Public Function BackupCompanyFromService(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         mlCompanyKey = parms("CompanyKey")
         Dim withPassword As Integer = 0
         Try
@@ -1128,8 +1116,7 @@ Public Class ToolsX
     End Function
     Public Function GetBackupLog(request As ASObject) As ASObject
 
-        initRequest(request)
-        If Not isAdminSite() Then Return setResponseAccessDenied()
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
         Try
             mlCompanyKey = parms("CompanyKey")
         Catch ex As Exception
