@@ -131,12 +131,12 @@ Public Module Common
         Dim u As New Utilities
         Dim activeFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ACTIVE_FOLDER).ToLower.Replace("\", "/")
         Dim archiveFilePath As String = u.OverrideBlank(u.EndsWith(DAVFilePath(DORLEMEX), "\") & ARCHIVE_FOLDER).ToLower.Replace("\", "/")
-        ' The attachment and review checks below call their path functions without a company key,
-        ' so they match the shared roots rather than one company's folder.
+        ' The attachment and review checks below take the company's attachments and reviews folders,
+        ' the folders the attachments/ and reviews/ URLs reach.
         fullPath = fullPath.ToLower.Replace("\", "/")
         'can choose to delete any attachments ever
-        If fullPath.StartsWith(attachmentFilePath.ToLower.Replace("\", "/")) Or
-            fullPath.StartsWith(reviewFilePath.ToLower.Replace("\", "/")) Then
+        If fullPath.StartsWith((u.EndsWith(attachmentFilePath(DORLEMEX.companyKey), "\") & ATTACHMENT_FOLDER).ToLower.Replace("\", "/")) Or
+            fullPath.StartsWith(reviewFilePath(DORLEMEX.companyKey).ToLower.Replace("\", "/")) Then
 
             Return True
             ' can delete if not at project root in active or archive

@@ -9,6 +9,20 @@ Public Class SecurityRuleTests
         Assert.Equal(403, DavSite.Send("DELETE", "/webdav/active/keep.txt", {Session}).Status)
         Assert.True(File.Exists(Path.Combine(DavSite.Root, "dav", "active", "keep.txt")))
         Assert.Equal(207, DavSite.Send("PROPFIND", "/webdav/active/keep.txt", {Session, "Depth: 0"}).Status)
+        ' With no attachment folder set, attachments sit in the DAV root's attachments folder, and only
+        ' they may go, also for the server, which has every right.
+        Dim stamp As String = "DORLEMEXAuthentication: " & DavSite.Ticket("webdavserver")
+        Dim app As HttpApplicationState = New HttpContext(New DavRequest("GET", "/webdav/", Nothing, Nothing)).Application
+        app("AttachmentFilePath") = Nothing
+        Try
+            Directory.CreateDirectory(Path.Combine(DavSite.Root, "dav", "attachments"))
+            File.WriteAllText(Path.Combine(DavSite.Root, "dav", "attachments", "a.txt"), "x")
+            Assert.Equal(204, DavSite.Send("DELETE", "/webdav/attachments/a.txt", {stamp}).Status)
+            Assert.Equal(405, DavSite.Send("DELETE", "/webdav/active/keep.txt", {stamp}).Status)
+        Finally
+            app("AttachmentFilePath") = Path.Combine(DavSite.Root, "dav", "attachments")
+        End Try
+        Assert.True(File.Exists(Path.Combine(DavSite.Root, "dav", "active", "keep.txt")))
     End Sub
 
     <Fact>
