@@ -46,6 +46,14 @@ Public Class Update
                     With zip
                         Try
                             If .OpenFromMemory(byteArray) Then
+                                ' Every entry must land inside the application root before any file is written.
+                                Dim root As String = Path.GetFullPath(destination).TrimEnd("\"c, Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
+                                For i As Integer = 0 To .NumEntries - 1
+                                    If Not Path.GetFullPath(Path.Combine(root, .GetEntryByIndex(i).FileName.Replace("\", "/"))).StartsWith(root, StringComparison.OrdinalIgnoreCase) Then
+                                        writeMessage("The update holds a file outside the application root: " & .GetEntryByIndex(i).FileName)
+                                        Return False
+                                    End If
+                                Next
                                 Return .Extract(destination)
                             Else
                                 writeMessage("An error occurred white opening the zip")
