@@ -1,4 +1,4 @@
-''' <summary>Setup and batch handlers (Company, GL, RequestX, Request2, Tracking, Forms, ChargeBackBatch, Warehouse, JournalEntry, PayCreditCards, Voucher) asked by a user without the right their change needs.</summary>
+''' <summary>Setup and batch handlers (Company, GL, RequestX, TaskPrioritiesX, Request2, Tracking, Forms, ChargeBackBatch, Warehouse, JournalEntry, PayCreditCards, Voucher) asked by a user without the right their change needs.</summary>
 Public Class RightsTests
 
     <Fact>
@@ -27,6 +27,14 @@ Public Class RightsTests
         Assert.True(CBool(handler.addSelectedSpecSheets(Request(specSheets))("accessDenied")))
         Dim types As New ASObject From {{"requestDefKey", 5}, {"addData", New Object() {New ASObject From {{"DeliverableTypeKey", 4}}}}}
         Assert.True(CBool(handler.addSelectedDeliverableTypes(Request(types))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub TaskPriorityChangesNeedTheOptionListsSetupRight()
+        Dim handler As New TaskPrioritiesX With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("adminsetup_globaloptionslists")}
+        Dim lines As New ASObject From {{"updatedItems", New Object() {New ASObject From {{"TaskPriorityKey", 4}, {"PriorityName", "Urgent"}, {"Active", 1}}}}, {"deletedItems", New Object() {New ASObject From {{"TaskPriorityKey", 5}}}}}
+        Assert.True(CBool(handler.update(Request(New ASObject From {{"lines", lines}}))("accessDenied")))
+        Assert.True(CBool(handler.updateDisplayOrder(Request(New ASObject From {{"dragKey", 4}, {"displayOrder", 1}}))("accessDenied")))
     End Sub
 
     <Fact>

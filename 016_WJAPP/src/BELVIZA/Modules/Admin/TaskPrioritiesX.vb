@@ -21,6 +21,7 @@ Public Class TaskPrioritiesX
         If Not Me.initRequest(request, True) Then
             Return response
         End If
+        If Not hasRight("adminsetup_globaloptionslists") Then Return setResponseAccessDenied()
 
         Dim uReports As New DataManager(parms.Item("lines"))
 
@@ -66,6 +67,7 @@ Public Class TaskPrioritiesX
         If Not Me.initRequest(request, True) Then
             Return response
         End If
+        If Not hasRight("adminsetup_globaloptionslists") Then Return setResponseAccessDenied()
 
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", companyKey)
