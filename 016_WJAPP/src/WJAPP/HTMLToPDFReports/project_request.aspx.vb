@@ -16,6 +16,7 @@ Namespace WJAPP.HTMLToPDFReports
             If Not initRequest(True) Then setResponseAccessDenied()
 
             Dim requestKey As Long = u.OverrideBlank(QS("k", False), 0, "")
+            If Not checkAccess("tRequest", requestKey, "", True, False, False, "") Then setResponseAccessDenied()
             printFormat = u.OverrideBlank(io("PrintFormat"), False, "")
 
             d.RemoveParameters(False)
