@@ -14,7 +14,13 @@ Partial Public Class fileUpload
 
 				Select Case u.OverrideBlank(Request.Form("type")).ToLower
 					Case "reportlogo"
-						If u.GetAppSetting("CommonFilePath").Length = 0 AndAlso u.GetAppSetting("LogoFolder").Length = 0 AndAlso u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
+						' All companies share the logos folder, so a report or login logo takes only this company's names,
+						' the ones the remove calls delete: ReportLogo<companyKey>, ReportLogo<companyKey>-<GL company key>
+						' and LargeLogo<companyKey>.
+						Dim logoName As String = IO.Path.GetFileNameWithoutExtension(u.OverrideBlank(Request.Form("uploadFileName"), uploadFiles(0).FileName)).ToLower
+						If logoName <> "reportlogo" & companyKey AndAlso logoName <> "largelogo" & companyKey AndAlso Not logoName Like "reportlogo" & companyKey & "-#*" Then
+							appendError("Invalid File Name", "", 0L, "")
+						ElseIf u.GetAppSetting("CommonFilePath").Length = 0 AndAlso u.GetAppSetting("LogoFolder").Length = 0 AndAlso u.GetAppSetting("InstallLocation").ToUpper = "DEVELOPMENT" Then
 							Response.Write(writeFile(uploadFiles, Server.MapPath("../logos").Replace("WJAPP", "dorlemex1053")))
 						Else
 							Response.Write(writeFile(uploadFiles, u.LogosFolder()))
