@@ -42,12 +42,14 @@ Public Class chargecodes_detail
                 ClearForm()
                 mbAddMode = True
             Else
+                CheckCodeCompany()
                 GetData()
                 mbAddMode = False
             End If
 
         Else
             ReadForm()
+            CheckCodeCompany()
             Select Case msCommandButton
                 Case "Save"
                     If mbAddMode Then
@@ -121,6 +123,19 @@ Public Class chargecodes_detail
 
     Private Sub Cancel()
         Response.Redirect(msListingPage)
+    End Sub
+
+    ' A code that is not in the session company's list, as loadCBCodes reads it, sends the user
+    ' back to the listing.
+    Private Sub CheckCodeCompany()
+        If mlCBCodeKey = 0 Then Exit Sub
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", s.CompanyKey)
+        d.AddParameter("@Active", -1)
+        Dim dtCodes As DataTable = d.ExecuteDataTable("sptCBCodeGetList")
+        If dtCodes Is Nothing OrElse dtCodes.Select("CBCodeKey = " & mlCBCodeKey).Length = 0 Then
+            Response.Redirect(msListingPage)
+        End If
     End Sub
 
     Private Sub GetData()
