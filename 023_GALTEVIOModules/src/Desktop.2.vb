@@ -186,7 +186,8 @@ Partial Public Class Desktop
 			Dim oRequest As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(requestURL), System.Net.HttpWebRequest)
 			oRequest.Method = "GET"
 
-			Using oResponse As System.Net.WebResponse = oRequest.GetResponse
+			' Only a feed on a public host is fetched; each redirect is checked before it is followed.
+			Using oResponse As System.Net.WebResponse = openFeed(oRequest, 50)
 			Dim oResponseStream As IO.Stream = oResponse.GetResponseStream()
 			Dim readStream As New IO.StreamReader(oResponseStream, System.Text.Encoding.UTF8)
 
@@ -210,6 +211,34 @@ Partial Public Class Desktop
 		setEndTime()
 		Return response
 
+	End Function
+
+	''' <summary>The feed's response, refused when the address or one it redirects to is not on a public host.</summary>
+	Private Function openFeed(ByVal oRequest As System.Net.HttpWebRequest, ByVal redirects As Integer) As System.Net.WebResponse
+		For Each address As System.Net.IPAddress In System.Net.Dns.GetHostAddresses(oRequest.RequestUri.DnsSafeHost)
+			If Not isPublicAddress(address) Then Throw New System.Net.WebException("The feed address " & oRequest.RequestUri.Host & " is not on a public host")
+		Next
+		oRequest.AllowAutoRedirect = False
+		Dim oResponse As System.Net.HttpWebResponse = CType(oRequest.GetResponse, System.Net.HttpWebResponse)
+		Dim location As String = oResponse.Headers("Location")
+		If CInt(oResponse.StatusCode) < 300 OrElse CInt(oResponse.StatusCode) > 399 OrElse String.IsNullOrEmpty(location) Then Return oResponse
+		oResponse.Close()
+		If redirects = 0 Then Throw New System.Net.WebException("Too many automatic redirections were attempted.")
+		Dim oNext As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(New Uri(oRequest.RequestUri, location)), System.Net.HttpWebRequest)
+		oNext.Method = "GET"
+		Return openFeed(oNext, redirects - 1)
+	End Function
+
+	''' <summary>False for unspecified, loopback, private, shared, link-local and multicast addresses.</summary>
+	Private Shared Function isPublicAddress(ByVal address As System.Net.IPAddress) As Boolean
+		If address.IsIPv4MappedToIPv6 Then address = address.MapToIPv4()
+		Dim b As Byte() = address.GetAddressBytes()
+		If address.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
+			Return Not (b(0) = 0 OrElse b(0) = 10 OrElse b(0) = 127 OrElse b(0) >= 224 OrElse (b(0) = 169 AndAlso b(1) = 254) OrElse
+				(b(0) = 172 AndAlso b(1) >= 16 AndAlso b(1) <= 31) OrElse (b(0) = 192 AndAlso b(1) = 168) OrElse (b(0) = 100 AndAlso b(1) >= 64 AndAlso b(1) <= 127))
+		End If
+		Return Not (address.Equals(System.Net.IPAddress.IPv6Any) OrElse System.Net.IPAddress.IsLoopback(address) OrElse address.IsIPv6LinkLocal OrElse
+			address.IsIPv6SiteLocal OrElse address.IsIPv6Multicast OrElse (b(0) And &HFE) = &HFC)
 	End Function
 
 	Public Function getNotes(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
