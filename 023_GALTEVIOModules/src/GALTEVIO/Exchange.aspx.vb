@@ -94,7 +94,7 @@ Public Class Exchange
                     authenticatedUser = ray(0) 
                     authenticatedOption = u.Decrypt(ray(1), True, False)
                     
-                    If Authenticated(authenticatedUser) Then  
+                    If Authenticated(authenticatedUser, authenticatedOption) Then  
                         
                         If validateClient() = True Then 'only do 2003 sync 
                             
@@ -106,7 +106,7 @@ Public Class Exchange
                                     
                                 Case "getusers"
                                     initResponseXML()
-                                    getServerList(authenticatedUser)
+                                    getServerList(authenticatedUser, authenticatedOption)
                                     
                                 Case "sync"
                                     u.logToFile("----------- SERVER STARTING SYNC " & Now().ToString, 2, LOG_FILE)
@@ -873,14 +873,14 @@ Public Class Exchange
         responseXML.AppendChild(ping)
     End Sub
 
-    Private Sub getServerList(userID As String)
+    Private Sub getServerList(userID As String, password As String)
         Dim dv As New DataView
         Dim drv As DataRowView
         Dim userXML As XmlElement = Nothing
         Dim folderXML As XmlElement
         Dim iUserKey As Integer = 0
 
-        If Authenticated(userID) Then  
+        If Authenticated(userID, password) Then  
             'MUST SORT BY UserKey const..
             d.RemoveParameters(False)
             d.AddParameter("@CompanyKey", mlCompanyKey, 0, 0)
@@ -1029,7 +1029,7 @@ Public Class Exchange
     End Sub
     
     
-    Private Function Authenticated(ByVal sUserName As String) As Boolean
+    Private Function Authenticated(ByVal sUserName As String, ByVal sPassword As String) As Boolean
         Dim sPass As String
         Dim sMessage As String
         
@@ -1043,6 +1043,8 @@ Public Class Exchange
         End If 
         
         sPass = u.Decrypt(u.OverrideNull(dataRowUser("Password")), True, False)
+        ' The token's password must be the user's stored one; as at login, a blank one is refused.
+        If String.IsNullOrEmpty(sPassword) OrElse sPass <> sPassword Then Return False
        
         Try
             mlUserKey = dataRowUser("UserKey")
