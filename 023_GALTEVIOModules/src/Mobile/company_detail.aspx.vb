@@ -76,6 +76,7 @@ Namespace Mobile
 					Response.Redirect("company_add.aspx")
 				End If
 				If Not BelongsToOwnerCompany() Then Response.Redirect("company.aspx") 'Stop people from changing contacts of other front end companies
+				If mlDefaultAddressKey > 0 AndAlso Not AddressBelongsToOwnerCompany() Then Response.Redirect("company.aspx") 'Nor loading or saving their addresses
 				LoadCF()
 				Select Case msCommandButton
 					Case "Save"
@@ -132,6 +133,16 @@ Namespace Mobile
 			d.RemoveParameters()
 			d.AddParameter("@CompanyKey", SqlDbType.Int, 16, mlCompanyKey)
 			row = d.ExecuteDataRow("sptCompanyGet")
+			If d.Populated Then
+				If u.OverrideNull(row.Item("OwnerCompanyKey"), 0) <> s.CompanyKey Then Return False
+			End If
+			Return True
+		End Function
+
+		Private Function AddressBelongsToOwnerCompany() As Boolean
+			d.RemoveParameters()
+			d.AddParameter("@AddressKey", SqlDbType.Int, 16, mlDefaultAddressKey)
+			row = d.ExecuteDataRow("sptAddressGet")
 			If d.Populated Then
 				If u.OverrideNull(row.Item("OwnerCompanyKey"), 0) <> s.CompanyKey Then Return False
 			End If
