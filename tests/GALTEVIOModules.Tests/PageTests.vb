@@ -68,4 +68,45 @@ Public Class PageTests
         End Try
     End Sub
 
+    ''' <summary>The user key an e-mail body page takes from a GET with this query string.</summary>
+    Private Shared Function EmailUserKey(pageType As Type, query As String) As Long
+        ' Made without its constructor (Mono's Page reads the web configuration there), with the fields the keys are read with.
+        Dim page As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(pageType)
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        GetType(GALTEVIO.Framework.Page).GetField("u", flags).SetValue(page, New GALTEVIO.Framework.Utilities())
+        GetType(GALTEVIO.Framework.Page).GetField("s", flags).SetValue(page, New GALTEVIO.Framework.DBSession())
+        GetType(GALTEVIO.Framework.Page).GetField("DualModeQS", flags).SetValue(page, True)
+        pageType.GetField("moCF", flags)?.SetValue(page, New CustomFields())
+        Dim context As New HttpContext(New HttpRequest("", "http://127.0.0.1/email.aspx", query), New HttpResponse(New StringWriter()))
+        HttpContext.Current = context
+        ' Mono's Page keeps the request it is handed when it serves one.
+        For Each name In {"_context", "_request", "_response"}
+            Dim field = GetType(System.Web.UI.Page).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic)
+            Dim value As Object = If(name = "_context", context, If(name = "_request", CObj(context.Request), context.Response))
+            If field IsNot Nothing Then field.SetValue(page, value)
+        Next
+        ' With no database the session load after the keys fails; the keys read before it are what counts.
+        Record.Exception(Sub() pageType.GetMethod("Page_Load", flags).Invoke(page, New Object() {page, EventArgs.Empty}))
+        Return CLng(pageType.GetField("mlUserKey", flags).GetValue(page))
+    End Function
+
+    ' The e-mail body pages name their user by the link the server encrypts for them, not by a plain query string.
+    <Fact>
+    Public Sub EmailPages_TakeTheUserOnlyFromTheEncryptedLink()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        Dim keys As String = "UserKey=5&CompanyKey=7&ExpenseEnvelopeKey=9&FormKey=9&ProjectKey=9&ApprovalKey=9&RequestKey=9" &
+            "&InvoiceKey=9&PurchaseOrderKey=9&TimeSheetKey=9&QuoteKey=9&VoucherKey=9"
+        Dim link As String = New GALTEVIO.Framework.Utilities().EncryptQS(keys)
+        For Each pageType In {GetType(GALTEVIO.Modules.ExpenseReport.email_expensereport), GetType(GALTEVIO.Modules.Forms.email_form),
+                              GetType(GALTEVIO.Modules.Project.email_projectsetup), GetType(GALTEVIO.Modules.ProjectReview.email_review),
+                              GetType(GALTEVIO.Modules.Requests.email_request), GetType(GALTEVIO.Modules.Billing.email_invoice),
+                              GetType(GALTEVIO.Modules.Media.email_bc), GetType(GALTEVIO.Modules.Media.email_io),
+                              GetType(GALTEVIO.Modules.Time.emailtimesheet), GetType(GALTEVIO.Modules.Purchasing.email_quote),
+                              GetType(GALTEVIO.Modules.Purchasing.email_po), GetType(GALTEVIO.Modules.Purchasing.email_voucher),
+                              GetType(GALTEVIO.Modules.Purchasing.email_reply)}
+            Assert.Equal(5L, InRequest(Function() EmailUserKey(pageType, link)))
+            Assert.Equal(0L, InRequest(Function() EmailUserKey(pageType, keys)))
+        Next
+    End Sub
+
 End Class

@@ -55,6 +55,10 @@ Namespace ExpenseReport
 
             UsingCalendar = True
 
+            ' The server renders this e-mail body from the link BuildLink encrypts (SMTP.GetBodyFromPage): the
+            ' keys are read from that link alone, never from a plain query string or a post.
+            If IsPostBack Then Exit Sub
+            DualModeQS = False
             mlUserKey = u.OverrideBlank(QS("UserKey"), 0)
             mlCompanyKey = u.OverrideBlank(QS("CompanyKey"), 0)
             miAction = u.OverrideBlank(QS("Action"), 0)

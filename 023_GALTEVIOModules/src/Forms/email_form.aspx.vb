@@ -88,6 +88,10 @@ Partial Class email_form
 
 	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
+		' The server renders this e-mail body from the link BuildLink encrypts (SMTP.GetBodyFromPage): the
+		' keys are read from that link alone, never from a plain query string or a post.
+		If IsPostBack Then Exit Sub
+		DualModeQS = False
 		mlUserKey = u.OverrideBlank(QS("UserKey", False), 0, "")
 		mlCompanyKey = u.OverrideBlank(QS("CompanyKey", False), 0, "")
 		miAction = CShort(u.OverrideBlank(QS("Action", False), 0, ""))

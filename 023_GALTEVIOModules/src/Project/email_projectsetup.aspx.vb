@@ -46,6 +46,10 @@ Namespace Project
 
 		Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
+			' The server renders this e-mail body from the link BuildLink encrypts (SMTP.GetBodyFromPage): the
+			' keys are read from that link alone, never from a plain query string or a post.
+			If IsPostBack Then Exit Sub
+			DualModeQS = False
 			mlUserKey = u.OverrideBlank(QS("UserKey"), 0)
 			mlCompanyKey = u.OverrideBlank(QS("CompanyKey"), 0)
 			mlProjectKey = u.OverrideBlank(QS("ProjectKey"), 0)

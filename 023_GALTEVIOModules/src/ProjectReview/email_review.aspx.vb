@@ -44,6 +44,10 @@ Public Class email_review
 #End Region
 
 	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+		' The server renders this e-mail body from the link BuildLink encrypts (SMTP.GetBodyFromPage): the
+		' keys are read from that link alone, never from a plain query string or a post.
+		If IsPostBack Then Exit Sub
+		DualModeQS = False
 		mlUserKey = u.OverrideBlank(QS("UserKey", False), 0L, "")
 		mlCompanyKey = u.OverrideBlank(QS("CompanyKey", False), 0L, "")
 		mlApprovalKey = u.OverrideBlank(QS("ApprovalKey", False), 0L, "")

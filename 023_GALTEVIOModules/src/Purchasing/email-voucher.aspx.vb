@@ -51,6 +51,10 @@ Public Class email_voucher
 
 	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
+		' The server renders this e-mail body from the link BuildLink encrypts (SMTP.GetBodyFromPage): the
+		' keys are read from that link alone, never from a plain query string or a post.
+		If IsPostBack Then Exit Sub
+		DualModeQS = False
 		'*******************************************************************************
 		'Check Args
 		'  Purpose : Checks required arguments

@@ -81,6 +81,10 @@ Public Class email_po
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Put user code to initialize the page here
+        ' The server renders this e-mail body from the link BuildLink encrypts (SMTP.GetBodyFromPage): the
+        ' keys are read from that link alone, never from a plain query string or a post.
+        If IsPostBack Then Exit Sub
+        DualModeQS = False
         mlUserKey = CType(u.OverrideBlank(QS("UserKey", False), 0, ""), Long)
         mlCompanyKey = CType(u.OverrideBlank(QS("CompanyKey", False), 0, ""), Long)
         miAction = CType(u.OverrideBlank(QS("Action", False), 0, ""), Int32)

@@ -83,6 +83,10 @@ Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs
     ' Put user code to initialize the page here
     Dim lsContactKey As String
 
+    ' The server renders this e-mail body from the link BuildLink encrypts (SMTP.GetBodyFromPage): the
+    ' keys are read from that link alone, never from a plain query string or a post.
+    If IsPostBack Then Exit Sub
+    DualModeQS = False
     lsContactKey = u.OverrideBlank(QS("ContactKey", False))
     mlUserKey = CType(u.OverrideBlank(QS("UserKey", False), 0, ""), Long)
     mlCompanyKey = CType(u.OverrideBlank(QS("CompanyKey", False), 0, ""), Long)

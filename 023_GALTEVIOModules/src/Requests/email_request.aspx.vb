@@ -59,6 +59,10 @@ Partial Class email_request
 
 	Private Sub Page_Load(ByVal Sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		moCF.Session = s
+		' The server renders this e-mail body from the link BuildLink encrypts (SMTP.GetBodyFromPage): the
+		' keys are read from that link alone, never from a plain query string or a post.
+		If IsPostBack Then Exit Sub
+		DualModeQS = False
 		mlUserKey = u.OverrideBlank(QS("UserKey"), 0, "")
 		mlCompanyKey = u.OverrideBlank(QS("CompanyKey"), 0, "")
 		mlRequestKey = u.OverrideBlank(QS("RequestKey"), 0, "")
