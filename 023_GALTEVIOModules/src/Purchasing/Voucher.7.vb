@@ -479,7 +479,7 @@ Namespace Purchasing
                 If currentApprovedByEmail.Length > 0 Then
                     If currentApprovedByEmail <> currentUserEmail Then
                         With smtp
-                            If .GetBodyFromPage(user.CompanyKey, "purchasing", BuildLink("email_voucher.aspx", "UserKey=" & user.UserKey & "&VoucherKey=" & voucherKey & "&CompanyKey=" & user.CompanyKey & "&Action=1")) Then
+                            If .GetBodyFromPage(user.CompanyKey, "purchasing", BuildLink("email-voucher.aspx", "UserKey=" & user.UserKey & "&VoucherKey=" & voucherKey & "&CompanyKey=" & user.CompanyKey & "&Action=1")) Then
                                 .Subject = "A vendor invoice has been sent to you for your approval"
                                 .AddTo(OverrideNull(currentApprovedByEmail))
                                 .From = currentUserEmail
