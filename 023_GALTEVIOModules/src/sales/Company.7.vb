@@ -380,8 +380,8 @@ Partial Public Class Company
 
 		ClientKey = OverrideBlank(parms("ClientKey"))
 
-		IsAdminUser = OverrideBlank(parms("AdminUser"), False, "")
-		UserHasFullAccess = OverrideBlank(parms("HasRightAccessAny"), False, "")
+		IsAdminUser = f.UserIsAdmin(userKey)
+		UserHasFullAccess = f.GetUserRight(userKey, "prjAccessAny")
 
 		Dim hasAcess As Boolean = True
 		Dim sqlstring As String = ""
