@@ -181,6 +181,7 @@ Partial Public Class Contact : Inherits GALTEVIO.Framework.RemoteObjectHandler :
 
         Dim session As New GALTEVIO.Framework.DBSession
         session.Load("user", userKey, False)
+        If Not IsFolderFilter(parms.Item("folderKeys")) Then Return response
 
         Try
             Dim child As Object

@@ -188,6 +188,8 @@ Partial Public Class Contact : Inherits RemoteObjectHandler : Implements IValida
         Dim sqlField As String = u.OverrideBlank(parms("sqlField"))
         Dim sqlDatePart As String = u.OverrideBlank(parms("sqlDatePart"))
         Dim folderKeys = u.OverrideBlank(parms("FolderKeys"))
+        ' The date part is the aggregate of the date column, " max([User Date Updated]) as [User Date Updated],".
+        If Not Regex.IsMatch(sqlDatePart, "^\s*((min|max)\s*\(\s*(\w+|\[[^\]]+\])\s*\)\s*(as\s+)?(\w+|\[[^\]]+\])\s*,)?\s*$", RegexOptions.IgnoreCase) OrElse Not IsFolderFilter(folderKeys) Then Return response
 
         Dim sql As String = "select 0 as selected, '' as status," & sqlDatePart & " count(*) as total," & parms("sqlField") & " from vListing_Contact (nolock) where OwnerCompanyKey = " & companyKey
 
@@ -204,6 +206,7 @@ Partial Public Class Contact : Inherits RemoteObjectHandler : Implements IValida
         Dim keyFields As String() = sqlField.Split(",")
 
         For Each s As String In keyFields
+            If Not Regex.IsMatch(s.Trim(), "^(\w+|\[[^\]]+\])$") Then Return response
             sql &= " and " & s & " is not null "
         Next
 
@@ -224,6 +227,7 @@ Partial Public Class Contact : Inherits RemoteObjectHandler : Implements IValida
         Dim folderKeys = u.OverrideBlank(parms("folderKeys"))
         Dim whereDetail As String = u.OverrideBlank(parms("sqlWhereDetail"))
         Dim orderBy As String = u.OverrideBlank(parms("sqlOrderBy"))
+        If Not IsFolderFilter(folderKeys) Then Return response
 
         If orderBy = 1 Then
             orderBy = " order by [User Date Updated] asc"
@@ -244,10 +248,12 @@ Partial Public Class Contact : Inherits RemoteObjectHandler : Implements IValida
             sql += " ) " + vbCrLf
         End If
 
+        d.RemoveParameters(False)
+        whereDetail = DetailFilter(whereDetail, d)
+        If whereDetail Is Nothing Then Return response
         sql += whereDetail
         sql += orderBy
 
-        d.RemoveParameters(False)
         Dim dtable As System.Data.DataTable = d.ExecuteDataTable(CommandType.Text, sql)
 
         addTable(dtable, "table")
@@ -293,6 +299,31 @@ Partial Public Class Contact : Inherits RemoteObjectHandler : Implements IValida
 
         MyBase.setEndTime()
         Return response
+    End Function
+
+    ''' <summary>
+    ''' The folder filter the contact and lead merge screens send, " and (CMFolderKey in (1,2) or CMFolderKey is null)",
+    ''' or none: the folder keys are whole numbers and no other SQL is taken.
+    ''' </summary>
+    Friend Shared Function IsFolderFilter(ByVal filter As String) As Boolean
+        Const keys As String = "CMFolderKey\s+in\s*\(\s*-?\d+(\s*,\s*-?\d+)*\s*\)"
+        Return Regex.IsMatch(filter & "", "^\s*(and\s+" & keys & "|and\s*\(\s*" & keys & "(\s*or\s+CMFolderKey\s+is\s+null)?\s*\))?\s*$", RegexOptions.IgnoreCase)
+    End Function
+
+    ''' <summary>
+    ''' The detail filter the contact and lead merge screens send, " and [Email] = 'a@b.com' and [Fax] is null",
+    ''' with each value moved into a parameter of dal. Nothing when the filter has another form.
+    ''' </summary>
+    Friend Shared Function DetailFilter(ByVal filter As String, ByVal dal As DAL) As String
+        Const term As String = "\s*and\s+(\w+|\[[^\]]+\])\s*(=\s*N?'((?:[^']|'')*)'|is\s+null)"
+        If Not Regex.IsMatch(filter & "", "^(" & term & ")*\s*$", RegexOptions.IgnoreCase) Then Return Nothing
+        Dim n As Integer = 0
+        Return Regex.Replace(filter & "", term, Function(m As Match)
+                                                   If Not m.Groups(3).Success Then Return " and " & m.Groups(1).Value & " is null"
+                                                   n += 1
+                                                   dal.AddParameter("@Detail" & n, m.Groups(3).Value.Replace("''", "'"))
+                                                   Return " and " & m.Groups(1).Value & " = @Detail" & n
+                                               End Function, RegexOptions.IgnoreCase)
     End Function
 
 End Class

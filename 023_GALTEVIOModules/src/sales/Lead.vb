@@ -685,6 +685,7 @@ Namespace sales
 
             Dim s As New DBSession
             s.Load("user", userKey)
+            If Not Contact.IsFolderFilter(parms("folderKeys")) Then Return response
             Try
                 userLeadRows = parms("rows")
                 fieldList = parms("fieldList")
@@ -978,6 +979,7 @@ Namespace sales
             Dim sqlField As String = u.OverrideBlank(parms("sqlField"))
             Dim mergeDirection As Integer = CInt(u.OverrideBlank(parms("MergeDirection")))
             Dim folderString As String = u.OverrideBlank(parms("FolderKeys"))
+            If Not Contact.IsFolderFilter(folderString) Then Return response
 
             Dim sqlComparison As String = ""
             Dim sqlfieldArray As Array = sqlField.Split(",")
@@ -993,6 +995,7 @@ Namespace sales
             sql = "select 0 as selected, '' as status," & sqlComparison & " count(*) as total," & sqlField
             sql &= " from vListing_UserLead (nolock) where CompanyKey = " & companyKey
             For i = 0 To sqlfieldArray.Length - 1
+                If Not Regex.IsMatch(sqlfieldArray(i).ToString.Trim(), "^(\w+|\[[^\]]+\])$") Then Return response
                 sql &= " and " & sqlfieldArray(i).ToString & " is not null "
             Next
             sql &= folderString
@@ -1019,6 +1022,7 @@ Namespace sales
             Dim mergeDirection As Integer = CInt(u.OverrideBlank(parms("MergeDirection")))
             Dim folderString As String = u.OverrideBlank(parms("FolderKeys"))
             Dim sqlWhereDetail As String = u.OverrideBlank(parms("sqlWhereDetail"))
+            If Not Contact.IsFolderFilter(folderString) Then Return response
 
             Dim s As New DBSession
             s.Load("user", userKey)
@@ -1036,6 +1040,9 @@ Namespace sales
             sql = "select 0 as selected, '' as status, * from vListing_UserLead (nolock) "
             sql &= " where CompanyKey = " & companyKey
 
+            d.RemoveParameters()
+            sqlWhereDetail = Contact.DetailFilter(sqlWhereDetail, d)
+            If sqlWhereDetail Is Nothing Then Return response
             sql &= folderString
             sql &= sqlWhereDetail
 
@@ -1049,7 +1056,6 @@ Namespace sales
 
             sql &= orderBy
 
-            d.RemoveParameters()
             Dim dt As DataTable = d.ExecuteDataTable(CommandType.Text, sql)
             addTable(dt, "table")
 
