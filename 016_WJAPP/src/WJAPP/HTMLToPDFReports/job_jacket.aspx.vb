@@ -31,7 +31,7 @@ Namespace WJAPP.HTMLToPDFReports
             If Not initRequest(True) Then setResponseAccessDenied()
 
             Dim projectKey As Long = u.OverrideBlank(QS("k", False), 0, "")
-            If (projectKey > 0) And Not checkAccess("tProject", projectKey, "", True, False, False, "") Then setResponseAccessDenied()
+            If (projectKey <> 0) And Not checkAccess(If(projectKey < 0, "tCampaign", "tProject"), If(projectKey < 0, projectKey * -1, projectKey), "", True, False, False, "") Then setResponseAccessDenied()
             showSummaryTasksOnly = u.DBBool(u.OverrideBlank(io("ShowSummaryTasksOnly"), 0, ""))
             showEstHours = hasRight("client_hours", True) And Not clientLogin
 
