@@ -279,6 +279,7 @@ Partial Public Class Schedule
         Dim projectKey As Long = OverrideBlank(parms("projectKey"), 0, "")
 
         If Not checkAccess("tProject", projectKey) Then Return setResponseAccessDenied()
+        If Not checkAccess("tTaskUser", OverrideBlank(parms("taskUserKey"), 0, "")) Then Return setResponseAccessDenied()
 
         d.RemoveParameters()
         d.AddParameter("@TaskUserKey", OverrideBlank(parms("taskUserKey"), 0, ""))
