@@ -1,4 +1,4 @@
-''' <summary>Changes to records of another user or company (SocialMedia, Contact, Plan, ToDo) asked by a user without the right they need.</summary>
+''' <summary>Changes to records of another user or company (SocialMedia, Contact, Plan, ToDo, Request) asked by a user without the right they need.</summary>
 Public Class RecordAccessTests
 
     <Fact>
@@ -48,6 +48,15 @@ Public Class RecordAccessTests
         Dim options As New ASObject From {{"changeAssignedTo", True}, {"AssignedUserKey", 7}, {"changeStatus", False}, {"changeCompleted", False}, {"changeProject", False}, {"SendNotification", False}}
         Dim parameters As New ASObject From {{"todos", New ASObject From {{"ActivityKey", 12}}}, {"options", options}}
         Assert.True(CBool(handler.updateMultipleToDoReassign(Request(parameters))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectRequestCustomFieldsAreNotChangedTogetherWithoutTheRequestEditRight()
+        ' User 7 did not make request 40 and may not edit requests.
+        Dim handler As New WJAPP.Modules.Projects.Request With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("pr_editrequests", "client_predit")}
+        Dim cf As New ASObject From {{"fields", New ASObject() {New ASObject From {{"FieldDefKey", 5}}}}, {"values", New ASObject From {{"f5", "Spring"}}}, {"fieldSetKey", 1}}
+        Dim options As New ASObject From {{"CF", cf}, {"change5", 1}}
+        Assert.True(CBool(handler.multipleUpdateRequestCF(Request(New ASObject From {{"keys", "40,41"}, {"options", options}}))("accessDenied")))
     End Sub
 
 End Class

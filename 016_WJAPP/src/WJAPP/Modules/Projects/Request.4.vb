@@ -61,6 +61,7 @@ Partial Public Class Request
                     For Each keyText As String In arKeys
                         Dim keyValue As Long
                         If Long.TryParse(keyText.Trim(), keyValue) Then keyList.Add(keyValue.ToString())
+                        If keyValue > 0 AndAlso Not checkAccess("tRequest", keyValue, "pr_editrequests,client_predit") Then Return setResponseAccessDenied()
                     Next
                     dba.RemoveParameters(False)
                     dba.ExecNonQuery(CommandType.Text, "Update tRequest Set " & fields & " Where RequestKey in (" & String.Join(",", keyList) & ")")
@@ -111,6 +112,10 @@ Partial Public Class Request
 
             Dim arrKeys As String() = keys.Split(",")
             Dim field As String = ""
+            For Each keyText As String In arrKeys
+                Dim requestRow As DataRow = dataFramework.GetProjectRequestRow(CLng(keyText))
+                If Not Me.checkAccess("tRequest", CLng(keyText), "pr_editrequests,client_predit", True) And (requestRow Is Nothing OrElse OverrideNull(requestRow("RequestedByKey"), 0) <> Me.userKey) Then Return Me.setResponseAccessDenied
+            Next
 
             For i As Long = 0 To arrKeys.Length - 1
                 Dim itemKey As Long = arrKeys.GetValue(i)
