@@ -57,6 +57,7 @@ Partial Public Class Request
             backupApproverUser = u.getASObjectFromDataRow(f.GetUserRow(approverUser.Item("BackupApprover")))
             backupApproverEmail = u.OverrideBlank(backupApproverUser.Item("Email"))
         End If
+        If Not checkAccess("tRequest", requestKey) Then Return setResponseAccessDenied()
         If isBackupApproval AndAlso u.OverrideNull(approverUser.Item("BackupApprover"), 0) <> Me.userKey Then Return setResponseAccessDenied()
 
         If isBackupApproval Then
@@ -214,6 +215,7 @@ Partial Public Class Request
             backupApproverUser = u.getASObjectFromDataRow(f.GetUserRow(approverUser.Item("BackupApprover")))
             backupApproverEmail = u.OverrideBlank(backupApproverUser.Item("Email"))
         End If
+        If Not checkAccess("tRequest", requestKey) Then Return setResponseAccessDenied()
         If isBackupApproval AndAlso u.OverrideNull(approverUser.Item("BackupApprover"), 0) <> Me.userKey Then Return setResponseAccessDenied()
 
         If isBackupApproval Then
@@ -386,6 +388,7 @@ Partial Public Class Request
     ' populates: divApprovals.aspx
     Public Function updateApprovalStepUserOrder(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
         If Not initRequest(request, True) Then Return response
+        If Not stepInAccessibleRequest(parms.Item("approvalStepKey")) Then Return setResponseAccessDenied()
         d.RemoveParameters()
         d.AddParameter("@ApprovalStepKey", parms.Item("approvalStepKey"))
         d.AddParameter("@InsertedApprovalStepUserKey", parms.Item("dragKey"))
