@@ -1213,7 +1213,7 @@ Public Class ToDo
 				End If
 			End If
 
-			If projectKey > 0 And fromClient = False Then
+			If projectKey > 0 Then
 				If checkAccess("tProject", todo("ProjectKey")) = False Then Return setResponseAccessDenied()
 			End If
 			If u.OverrideBlank(todo("ReviewDeliverableKey"), 0) > 0 Then
