@@ -252,7 +252,7 @@ Partial Class strata
 
                 If dvCurrent.Count = 0 Then
                     sSQL = "Update tItem Set ItemName = " & dbNode(oNode, "ItemName") & ", ItemID = " & dbNode(oNode, "ItemID") & ", LinkID = " & dbNode(oNode, "LinkID")
-                    sSQL += " Where ItemKey = " & u.SQLKey(u.XMLGetNodeValue(oNode, "ItemKey"))
+                    sSQL += " Where ItemKey = " & u.SQLKey(u.XMLGetNodeValue(oNode, "ItemKey")) & " and CompanyKey = " & mlCompanyKey
 
                     d.ExecNonQuery(CommandType.Text, sSQL, True)
                     If miClientVersion >= MIN_POSITIVE_CLIENT_LOGGING_VERSION Then
@@ -319,7 +319,7 @@ Partial Class strata
 
                 If dvCurrent.Count = 0 Then
                     sSQL = "Update tItem Set ItemName = " & dbNode(oNode, "ItemName") & ", ItemID = " & dbNode(oNode, "ItemID") & ", LinkID = " & dbNode(oNode, "LinkID")
-                    sSQL += " Where ItemKey = " & u.SQLKey(u.XMLGetNodeValue(oNode, "ItemKey"))
+                    sSQL += " Where ItemKey = " & u.SQLKey(u.XMLGetNodeValue(oNode, "ItemKey")) & " and CompanyKey = " & mlCompanyKey
 
                     d.ExecNonQuery(CommandType.Text, sSQL, True)
 
