@@ -44,7 +44,10 @@ Public Class WebDAVHandler
         End If
 
         If method = "GET" And filePath.EndsWith("/crossdomain.xml") Then
-            context.Response.Write("<?xml version=""1.0""?><!DOCTYPE cross-domain-policy SYSTEM ""http://www.macromedia.com/xml/dtds/cross-domain-policy.dtd""><cross-domain-policy><allow-access-from domain=""*"" /></cross-domain-policy>")
+            ' Only plugin content of the application site (the host of DORLEMEXUrl) may call the server.
+            Dim siteUri As Uri = Nothing
+            Uri.TryCreate(Common.DORLEMEXUrl, UriKind.Absolute, siteUri)
+            context.Response.Write("<?xml version=""1.0""?><!DOCTYPE cross-domain-policy SYSTEM ""http://www.macromedia.com/xml/dtds/cross-domain-policy.dtd""><cross-domain-policy>" & If(siteUri Is Nothing, "", "<allow-access-from domain=""" & siteUri.Host & """ />") & "</cross-domain-policy>")
             context.Response.End()
             Return
         End If

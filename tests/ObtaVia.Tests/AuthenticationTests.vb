@@ -50,4 +50,12 @@ Public Class AuthenticationTests
         Assert.Equal(207, login("ann", DavSite.Password))
     End Sub
 
+    <Fact>
+    Public Sub CrossDomainPolicyAllowsOnlyTheApplicationSite()
+        ' Plugin content of another site may not read the server with the user's credentials: only the host of DORLEMEXUrl is allowed.
+        Dim policy As String = DavSite.Send("GET", "/webdav/crossdomain.xml").Text
+        Assert.Contains("<allow-access-from domain=""127.0.0.1"" />", policy)
+        Assert.DoesNotContain("domain=""*""", policy)
+    End Sub
+
 End Class
