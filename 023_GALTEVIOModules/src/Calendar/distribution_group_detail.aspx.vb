@@ -265,6 +265,10 @@ Partial Public Class distribution_group_detail
         If mbAddMode Then Return
         Dim sAddUserKey As String = u.OverrideBlank(Request.Form("AddUserKey"), "")
         If sAddUserKey.Length Then
+            If Not IsListedGroup() Then
+                AppendError("This group can not be changed")
+                Return
+            End If
 
             Dim aAddUserKey() As String = Split(sAddUserKey, "|")
 
@@ -284,12 +288,27 @@ Partial Public Class distribution_group_detail
 
         Dim lKey As Long = u.OverrideBlank(QS("UserKey", False), 0, "")
         If lKey > 0 Then
+            If Not IsListedGroup() Then
+                AppendError("This group can not be changed")
+                Return
+            End If
             d.RemoveParameters()
             d.AddParameter("@DistributionGroupKey", SqlDbType.Int, mlDistributionGroupKey)
             d.AddParameter("@UserKey", SqlDbType.Int, u.OverrideBlank(QS("UserKey", False), 0, ""))
             d.ExecNonQuery("sptDistributionGroupUserDelete")
         End If
     End Sub
+
+    Private Function IsListedGroup() As Boolean
+        'Only the groups in the user's own list (the company's global groups and the user's personal ones), as Delete checks them
+        d.RemoveParameters()
+        d.AddParameter("@CompanyKey", s.CompanyKey)
+        d.AddParameter("@UserKey", s.UserKey)
+        Dim dvGroups As DataView = d.ExecuteDataView("sptDistributionGroupGetList")
+        If dvGroups Is Nothing Then Return False
+        dvGroups.RowFilter = "DistributionGroupKey = " & mlDistributionGroupKey
+        Return dvGroups.Count > 0
+    End Function
 
     Protected Sub GetUserList()
         If mbAddMode Then Return
