@@ -1,9 +1,24 @@
 Public Class DataExchangeTests
 
-    ''' <summary>Import_Process.parseFile on a comma file with qualifier ", header names mapped to "Name".</summary>
-    Private Shared Function Parse(ByVal text As String) As ASObject
-        Dim path As String = System.IO.Path.GetTempFileName()
+    ''' <summary>A request of a site whose folder is the temp folder, as the gateway serves Import_Process.</summary>
+    Private Class SiteRequest
+        Inherits Hosting.SimpleWorkerRequest
+        Public Sub New()
+            MyBase.New("/", System.IO.Path.GetTempPath(), "gateway.aspx", "", New StringWriter())
+        End Sub
+        Public Overrides Function MapPath(virtualPath As String) As String
+            Return System.IO.Path.Combine(System.IO.Path.GetTempPath(), virtualPath.TrimStart("/"c))
+        End Function
+    End Class
+
+    ''' <summary>Import_Process.parseFile on a comma file with qualifier ", header names mapped to "Name", saved in
+    ''' the site's report_files as Import_Upload saves it (or, with outsideUploadFolder, in the temp folder).</summary>
+    Private Shared Function Parse(ByVal text As String, Optional ByVal outsideUploadFolder As Boolean = False) As ASObject
+        Dim folder As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "report_files")
+        Directory.CreateDirectory(folder)
+        Dim path As String = If(outsideUploadFolder, System.IO.Path.GetTempFileName(), System.IO.Path.Combine(folder, System.IO.Path.GetRandomFileName()))
         File.WriteAllText(path, text)
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
         Try
             Dim map As New ASObject
             map("label") = "Name" : map("value") = "CompanyName" : map("section") = "header"
@@ -12,10 +27,14 @@ Public Class DataExchangeTests
             parms("importParms") = "1|1|comma|true|-1|" & path
             Dim request As New ASObject
             request("parameters") = parms
-            Dim import As New Import_Process()
-            import.isSynchronous = True
-            Return import.parseFile(request)
+            Return InRequest(Function()
+                                 HttpContext.Current = New HttpContext(New SiteRequest())
+                                 Dim import As New Import_Process()
+                                 import.isSynchronous = True
+                                 Return import.parseFile(request)
+                             End Function)
         Finally
+            AppDomain.CurrentDomain.SetData(".appVPath", Nothing)
             File.Delete(path)
         End Try
     End Function
@@ -61,6 +80,15 @@ Public Class DataExchangeTests
 
         Dim errors As ArrayList = Parse("Name,Notes,Notes" & vbCrLf & "Acme,x,y" & vbCrLf)("errors")
         Assert.Equal("There are duplicate columns specified", errors(0)("message"))
+    End Sub
+
+    ' A file outside the folder Import_Upload saves into is not read, whatever path the import parameters name.
+    <Fact>
+    Public Sub ParseFile_ReadsOnlyAFileInTheUploadFolder()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        Dim response As ASObject = Parse("Name" & vbCrLf & "Acme" & vbCrLf, True)
+        Assert.Equal("A problem was encountered when parsing this file.", CType(response("errors"), ArrayList)(0)("message"))
+        Assert.Null(CType(response("data"), ASObject)("table"))
     End Sub
 
     ''' <summary>An Export's text after one of its formatters ran over the given rows (and detail rows).</summary>

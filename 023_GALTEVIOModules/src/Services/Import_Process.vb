@@ -202,7 +202,8 @@ Public Class Import_Process
         delimiter = importParms(2)
         inclFieldNames = importParms(3)
         importType = Convert.ToInt32(OverrideBlank(importParms(4), -1, ""))
-        fullPath = importParms(5)
+        ' Import_Upload saves the file in report_files and hands back its path; only a file there is read.
+        fullPath = IO.Path.Combine(HttpContext.Current.Server.MapPath("~/report_files"), IO.Path.GetFileName(importParms(5).Replace("\", "/")))
 
         parentChildMode = CBool(parms.Item("parentChild"))
         linkField = parms.Item("linkField")
