@@ -163,7 +163,6 @@ Public Class WebDAV
     oCN.AddParameter("@UserID", OverrideBlank(parms("userID")), 0, 0)
     dr = oCN.ExecuteDataRow("sptUserGetByID")
     If Not dr Is Nothing Then
-      oResponse("auth") = OverrideNull(dr("Password"))
       oResponse("authcode") = OverrideNull(dr("UserKey"), 0)
       oResponse("ock") = OverrideNull(dr("OwnerCompanyKey"), 0)
       oResponse("ck") = OverrideNull(dr("CompanyKey"), 0)
