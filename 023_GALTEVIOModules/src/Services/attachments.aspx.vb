@@ -32,6 +32,8 @@ Partial Public Class attachments
         Dim byBuffer() As Byte
         Dim lBytesRead As Long
         Dim iAttachmentKey As Long
+        ClientVendorAllowed = True
+        InitPage()
         Dim lCompanyKey As Long = s.CompanyKey
         Dim sFileRoot As String = GetAppSetting("FileRoot")
         If Not sFileRoot.EndsWith("\") Then
