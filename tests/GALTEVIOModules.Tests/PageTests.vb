@@ -109,4 +109,61 @@ Public Class PageTests
         Next
     End Sub
 
+    ''' <summary>A POST of site_admin.aspx from 127.0.0.1 with this form body.</summary>
+    Private Class SiteAdminPost
+        Inherits Hosting.SimpleWorkerRequest
+        Private ReadOnly body As Byte()
+        Public Sub New(form As String, output As TextWriter)
+            MyBase.New("/", Path.GetTempPath(), "site_admin.aspx", "", output)
+            body = Text.Encoding.UTF8.GetBytes(form)
+        End Sub
+        Public Overrides Function GetHttpVerbName() As String
+            Return "POST"
+        End Function
+        Public Overrides Function GetKnownRequestHeader(index As Integer) As String
+            If index = HeaderContentType Then Return "application/x-www-form-urlencoded"
+            If index = HeaderContentLength Then Return body.Length.ToString()
+            Return MyBase.GetKnownRequestHeader(index)
+        End Function
+        Public Overrides Function GetPreloadedEntityBody() As Byte()
+            Return body
+        End Function
+        Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
+            Return True
+        End Function
+    End Class
+
+    ' The site administration service answers only a request the admin site signed: an unsigned one,
+    ' here for the user list with its passwords, is refused before anything is read.
+    <Fact>
+    Public Sub SiteAdmin_RefusesAnUnsignedRequest()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        ' The site's web.config turns request validation to 2.0 mode (the form carries XML); outside a host the same setting is made here.
+        Dim validation As FieldInfo = GetType(HttpRequest).GetField("validateRequestNewMode", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim mode As Object = validation.GetValue(Nothing)
+        validation.SetValue(Nothing, False)
+        Dim status As Integer
+        Try
+            status = InRequest(Function()
+                                   ' Made without its constructor (Mono's Page reads the web configuration there), with the fields the request is read with.
+                                   Dim page As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(GALTEVIO.Modules.Services.site_admin))
+                                   GetType(GALTEVIO.Framework.Page).GetField("u", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(page, New GALTEVIO.Framework.Utilities())
+                                   GetType(GALTEVIO.Modules.Services.site_admin).GetField("xResponseDoc", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(page, New Xml.XmlDocument())
+                                   Dim context As New HttpContext(New SiteAdminPost("xml=" & HttpUtility.UrlEncode("<Request Type=""UpdateUsers"" />"), New StringWriter()))
+                                   HttpContext.Current = context
+                                   ' Mono's Page keeps the request it is handed when it serves one.
+                                   For Each name In {"_context", "_request", "_response"}
+                                       Dim field = GetType(System.Web.UI.Page).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic)
+                                       Dim value As Object = If(name = "_context", context, If(name = "_request", CObj(context.Request), context.Response))
+                                       If field IsNot Nothing Then field.SetValue(page, value)
+                                   Next
+                                   Record.Exception(Sub() GetType(GALTEVIO.Modules.Services.site_admin).GetMethod("Page_Load", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(page, New Object() {page, EventArgs.Empty}))
+                                   Return context.Response.StatusCode
+                               End Function)
+        Finally
+            validation.SetValue(Nothing, mode)
+        End Try
+        Assert.Equal(403, status)
+    End Sub
+
 End Class

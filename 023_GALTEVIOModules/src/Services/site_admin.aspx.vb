@@ -49,6 +49,16 @@ Public Class site_admin
       Server.ScriptTimeout = 1800
       
       sXML = Request.Form("xml")
+
+      ' Only a request the admin site signed is answered.
+      Dim secError As String = ""
+      If Not util.VerifySiteAdminRequest(sXML, Request.Form("ts"), Request.Form("sig"), secError) Then
+        Server.ScriptTimeout = timeout
+        Response.StatusCode = 403
+        Response.Write("<Response error=""unauthorized: " & secError & """ />")
+        Exit Sub
+      End If
+
       Try
         xRequestDoc.LoadXml(Request.Form("xml"))
       Catch exc As Exception
