@@ -1072,10 +1072,15 @@ Namespace WJAPP.Modules.JaldeLio
 
       fixSiteAndPage(Server, Page)
 
+      Dim sts As String = ""
+      Dim sig As String = ""
+      u.SiteAdminSign(Body, sts, sig)
       With req2
         .Path = Page
         .UsePost()
         .AddParam("xml", Body)
+        .AddParam("ts", sts)
+        .AddParam("sig", sig)
       End With
 
       _http2.ConnectTimeout = 180

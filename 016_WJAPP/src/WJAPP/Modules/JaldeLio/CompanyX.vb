@@ -331,7 +331,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
 
     Try
       'Send Lock request to the site
-      strResponse = u.MS_HTTPPost(ServerAddress, "xml=" & xmlDoc.InnerXml.ToString, "/services/site_admin.aspx", u.OverrideNull(server.item("Port")), u.DBBool(server.item("UseSSL")))
+      strResponse = u.MS_HTTPPost(ServerAddress, u.SiteAdminBody(xmlDoc.InnerXml.ToString), "/services/site_admin.aspx", u.OverrideNull(server.item("Port")), u.DBBool(server.item("UseSSL")))
 
       d.RemoveParameters()
       d.AddParameter("@CompanyKey", u.DBValue(parms.item("companyKey"), 0))
@@ -377,7 +377,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
 
     Try
       'Send Lock request to the site
-      strResponse = u.MS_HTTPPost(ServerAddress, "xml=" & xmlDoc.InnerXml.ToString, "/services/site_admin.aspx", u.OverrideNull(server.item("Port")), u.DBBool(server.item("UseSSL")))
+      strResponse = u.MS_HTTPPost(ServerAddress, u.SiteAdminBody(xmlDoc.InnerXml.ToString), "/services/site_admin.aspx", u.OverrideNull(server.item("Port")), u.DBBool(server.item("UseSSL")))
 
       d.RemoveParameters()
       d.AddParameter("@CompanyKey", u.DBValue(companyKey, 0))
@@ -422,7 +422,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
 
     Try
       'Send Unlock request to the site
-      strResponse = u.MS_HTTPPost(ServerAddress, "xml=" & xmlDoc.InnerXml.ToString, "/services/site_admin.aspx", u.OverrideNull(server.item("Port")), u.DBBool(server.item("UseSSL")))
+      strResponse = u.MS_HTTPPost(ServerAddress, u.SiteAdminBody(xmlDoc.InnerXml.ToString), "/services/site_admin.aspx", u.OverrideNull(server.item("Port")), u.DBBool(server.item("UseSSL")))
 
       d.RemoveParameters()
       d.AddParameter("@CompanyKey", u.DBValue(parms.item("companyKey"), 0))
@@ -1412,7 +1412,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
       Dim sPort As String = ""
       If server.item("UseSSL") Then sProto = "https://" Else sProto = "http://"
       If server.item("Port") <> 80 Then sPort = ":" & server.item("Port").ToString
-      strResponse = GALTEVIO.Framework.HTTPService.Send(sProto & server.item("ServerAddress") & sPort & "/services/site_admin.aspx", "xml=" & xmlRequest.InnerXml.ToString, HTTPService.HTTPMethod.HTTP_POST)
+      strResponse = GALTEVIO.Framework.HTTPService.Send(sProto & server.item("ServerAddress") & sPort & "/services/site_admin.aspx", u.SiteAdminBody(xmlRequest.InnerXml.ToString), HTTPService.HTTPMethod.HTTP_POST)
       data.item("response") = "When the back up is completed successfully, an email will be sent to you."
     Catch ex As Exception
       appendError("-490", "row", "", "NJAdmin")
@@ -1452,7 +1452,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
       Dim sPort As String = ""
       If server.item("UseSSL") Then sProto = "https://" Else sProto = "http://"
       If server.item("Port") <> 80 Then sPort = ":" & server.item("Port").ToString
-      strResponse = GALTEVIO.Framework.HTTPService.Send(sProto & server.item("ServerAddress") & sPort & "/services/site_admin.aspx", "xml=" & xmlRequest.InnerXml.ToString, HTTPService.HTTPMethod.HTTP_POST)
+      strResponse = GALTEVIO.Framework.HTTPService.Send(sProto & server.item("ServerAddress") & sPort & "/services/site_admin.aspx", u.SiteAdminBody(xmlRequest.InnerXml.ToString), HTTPService.HTTPMethod.HTTP_POST)
       ds.ReadXml(New System.IO.StringReader(strResponse))
       If ds.Tables.Count > 0 Then
         addTable(ds.Tables(0), "backupLog")
@@ -1502,7 +1502,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
 
     Try
 
-      strServerResponse = GALTEVIO.Framework.HTTPService.Send(sProto & sServer & ":" & sPort & "/services/site_admin.aspx", "xml=" & xmlServerRequest.InnerXml.ToString, HTTPService.HTTPMethod.HTTP_POST)
+      strServerResponse = GALTEVIO.Framework.HTTPService.Send(sProto & sServer & ":" & sPort & "/services/site_admin.aspx", u.SiteAdminBody(xmlServerRequest.InnerXml.ToString), HTTPService.HTTPMethod.HTTP_POST)
       If Len(strServerResponse) = 0 Then
         appendError("No Response from " & sServer, "NJAdmin", "", "")
         Return setResponse()
@@ -1558,7 +1558,7 @@ Public Class CompanyX : Inherits RemoteObjectHandler
 
     Try
 
-      strServerResponse = GALTEVIO.Framework.HTTPService.Send(sProto & sServer & ":" & sPort & "/services/site_admin.aspx", "xml=" & xmlServerRequest.InnerXml.ToString, HTTPService.HTTPMethod.HTTP_POST)
+      strServerResponse = GALTEVIO.Framework.HTTPService.Send(sProto & sServer & ":" & sPort & "/services/site_admin.aspx", u.SiteAdminBody(xmlServerRequest.InnerXml.ToString), HTTPService.HTTPMethod.HTTP_POST)
       If Len(strServerResponse) = 0 Then
         appendError("No Response from " & sServer, "NJAdmin", "", "")
         Return setResponse()
