@@ -1038,7 +1038,7 @@ Public Class RemoteObjectHandler
     Private Function ownReportFile(ByVal reportRoot As String, ByVal relativePath As String) As String
         Dim f As String = u.ResolveUnderRoot(reportRoot, relativePath)
         If f.Length = 0 Then Return ""
-        If Not f.StartsWith(u.EndsWith(Path.GetFullPath(reportRoot), "\") & userKey.ToString & "_", StringComparison.OrdinalIgnoreCase) Then Return ""
+        If Not f.StartsWith(u.EndsWith(Path.GetFullPath(reportRoot), Path.DirectorySeparatorChar) & userKey.ToString & "_", StringComparison.OrdinalIgnoreCase) Then Return ""
         If Not u.FileExists(f) Then Return ""
         Return f
     End Function

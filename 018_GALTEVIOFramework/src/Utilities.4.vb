@@ -683,7 +683,7 @@ Partial Public Class Utilities
             ' A rooted relative path is rejected, because Path.Combine would return it alone and
             ' drop the root.
             If Path.IsPathRooted(relativePath) Then Return ""
-            rootWithSeparator = EndsWith(Path.GetFullPath(root), "\")
+            rootWithSeparator = EndsWith(Path.GetFullPath(root), Path.DirectorySeparatorChar)
             combined = Path.GetFullPath(Path.Combine(rootWithSeparator, relativePath))
         Catch ex As Exception
             Return ""

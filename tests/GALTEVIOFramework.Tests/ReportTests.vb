@@ -144,4 +144,28 @@ Public Class ReportTests
         Assert.Equal(" searchCriteria = [ departmentKeys=""3,4"" ], ", criteria)
     End Sub
 
+    ''' <summary>A handler of a signed-in user, for the rule that picks the user's own report file.</summary>
+    Private Class ReportFileHandler
+        Inherits RemoteObjectHandler
+        Public Function Resolve(fileName As String) As String
+            Return resolveOwnReportFile(fileName)
+        End Function
+    End Class
+
+    ' User 42's report in the shared report_files folder is found, on the host's own path separator.
+    <Fact>
+    Public Sub OwnReportFile_InTheSharedReportFolder_IsFound()
+        Dim root As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Dim file As String = Path.Combine(root, "report_files", "42_statement.pdf")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllText(file, "pdf")
+        WebContext.Begin("CommonFilePath", root, "SaveReportsLocal", "0")
+        Try
+            Assert.Equal(Path.GetFullPath(file), New ReportFileHandler With {.userKey = 42}.Resolve("42_statement.pdf"))
+        Finally
+            WebContext.End("CommonFilePath", "SaveReportsLocal")
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+
 End Class
