@@ -233,13 +233,7 @@ Partial Public Class distribution_group_detail
     End Sub
 
     Private Sub Delete()
-        'Only a group in the user's own list (the company's global groups and the user's personal ones) is deleted
-        d.RemoveParameters()
-        d.AddParameter("@CompanyKey", s.CompanyKey)
-        d.AddParameter("@UserKey", s.UserKey)
-        Dim dvGroups As DataView = d.ExecuteDataView("sptDistributionGroupGetList")
-        dvGroups.RowFilter = "DistributionGroupKey = " & mlDistributionGroupKey
-        If dvGroups.Count = 0 Then
+        If Not IsListedGroup() Then
             AppendError("This group can not be deleted")
             mbAddMode = False
             Return
@@ -300,7 +294,7 @@ Partial Public Class distribution_group_detail
     End Sub
 
     Private Function IsListedGroup() As Boolean
-        'Only the groups in the user's own list (the company's global groups and the user's personal ones), as Delete checks them
+        'Only a group in the user's own list (the company's global groups and the user's personal ones) is deleted or changed
         d.RemoveParameters()
         d.AddParameter("@CompanyKey", s.CompanyKey)
         d.AddParameter("@UserKey", s.UserKey)
