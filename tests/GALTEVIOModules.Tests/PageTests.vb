@@ -68,16 +68,11 @@ Public Class PageTests
         End Try
     End Sub
 
-    ''' <summary>The user key an e-mail body page takes from a GET with this query string.</summary>
-    Private Shared Function EmailUserKey(pageType As Type, query As String) As Long
-        ' Made without its constructor (Mono's Page reads the web configuration there), with the fields the keys are read with.
+    ''' <summary>A page of this type serving the context's request, made without its constructor (Mono's Page reads the
+    ''' web configuration there), with the Utilities it reads the request with.</summary>
+    Private Shared Function ServingPage(pageType As Type, context As HttpContext) As Object
         Dim page As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(pageType)
-        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-        GetType(GALTEVIO.Framework.Page).GetField("u", flags).SetValue(page, New GALTEVIO.Framework.Utilities())
-        GetType(GALTEVIO.Framework.Page).GetField("s", flags).SetValue(page, New GALTEVIO.Framework.DBSession())
-        GetType(GALTEVIO.Framework.Page).GetField("DualModeQS", flags).SetValue(page, True)
-        pageType.GetField("moCF", flags)?.SetValue(page, New CustomFields())
-        Dim context As New HttpContext(New HttpRequest("", "http://127.0.0.1/email.aspx", query), New HttpResponse(New StringWriter()))
+        GetType(GALTEVIO.Framework.Page).GetField("u", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(page, New GALTEVIO.Framework.Utilities())
         HttpContext.Current = context
         ' Mono's Page keeps the request it is handed when it serves one.
         For Each name In {"_context", "_request", "_response"}
@@ -85,6 +80,17 @@ Public Class PageTests
             Dim value As Object = If(name = "_context", context, If(name = "_request", CObj(context.Request), context.Response))
             If field IsNot Nothing Then field.SetValue(page, value)
         Next
+        Return page
+    End Function
+
+    ''' <summary>The user key an e-mail body page takes from a GET with this query string.</summary>
+    Private Shared Function EmailUserKey(pageType As Type, query As String) As Long
+        Dim page As Object = ServingPage(pageType, New HttpContext(New HttpRequest("", "http://127.0.0.1/email.aspx", query), New HttpResponse(New StringWriter())))
+        ' The other fields the keys are read with.
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        GetType(GALTEVIO.Framework.Page).GetField("s", flags).SetValue(page, New GALTEVIO.Framework.DBSession())
+        GetType(GALTEVIO.Framework.Page).GetField("DualModeQS", flags).SetValue(page, True)
+        pageType.GetField("moCF", flags)?.SetValue(page, New CustomFields())
         ' With no database the session load after the keys fails; the keys read before it are what counts.
         Record.Exception(Sub() pageType.GetMethod("Page_Load", flags).Invoke(page, New Object() {page, EventArgs.Empty}))
         Return CLng(pageType.GetField("mlUserKey", flags).GetValue(page))
@@ -145,18 +151,9 @@ Public Class PageTests
         Dim status As Integer
         Try
             status = InRequest(Function()
-                                   ' Made without its constructor (Mono's Page reads the web configuration there), with the fields the request is read with.
-                                   Dim page As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(GALTEVIO.Modules.Services.site_admin))
-                                   GetType(GALTEVIO.Framework.Page).GetField("u", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(page, New GALTEVIO.Framework.Utilities())
-                                   GetType(GALTEVIO.Modules.Services.site_admin).GetField("xResponseDoc", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(page, New Xml.XmlDocument())
                                    Dim context As New HttpContext(New SiteAdminPost("xml=" & HttpUtility.UrlEncode("<Request Type=""UpdateUsers"" />"), New StringWriter()))
-                                   HttpContext.Current = context
-                                   ' Mono's Page keeps the request it is handed when it serves one.
-                                   For Each name In {"_context", "_request", "_response"}
-                                       Dim field = GetType(System.Web.UI.Page).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic)
-                                       Dim value As Object = If(name = "_context", context, If(name = "_request", CObj(context.Request), context.Response))
-                                       If field IsNot Nothing Then field.SetValue(page, value)
-                                   Next
+                                   Dim page As Object = ServingPage(GetType(GALTEVIO.Modules.Services.site_admin), context)
+                                   GetType(GALTEVIO.Modules.Services.site_admin).GetField("xResponseDoc", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(page, New Xml.XmlDocument())
                                    Record.Exception(Sub() GetType(GALTEVIO.Modules.Services.site_admin).GetMethod("Page_Load", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(page, New Object() {page, EventArgs.Empty}))
                                    Return context.Response.StatusCode
                                End Function)
