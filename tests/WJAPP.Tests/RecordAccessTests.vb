@@ -1,4 +1,4 @@
-''' <summary>Changes to records of another user or company (SocialMedia, Contact, Plan, ToDo, Request) asked by a user without the right they need.</summary>
+''' <summary>Changes to records of another user or company (SocialMedia, Contact, Plan, ToDo, Request, file server) asked by a user without the right they need.</summary>
 Public Class RecordAccessTests
 
     <Fact>
@@ -57,6 +57,13 @@ Public Class RecordAccessTests
         Dim cf As New ASObject From {{"fields", New ASObject() {New ASObject From {{"FieldDefKey", 5}}}}, {"values", New ASObject From {{"f5", "Spring"}}}, {"fieldSetKey", 1}}
         Dim options As New ASObject From {{"CF", cf}, {"change5", 1}}
         Assert.True(CBool(handler.multipleUpdateRequestCF(Request(New ASObject From {{"keys", "40,41"}, {"options", options}}))("accessDenied")))
+    End Sub
+
+    <Fact>
+    Public Sub FileServerIsNotAddedWithoutTheGlobalOptionsRight()
+        Dim handler As New WJAPP.Modules.Admin.Company With {.userKey = 7, .companyKey = 3, .isSynchronous = True, .permissions = Without("adminsetup_globaloptions")}
+        Dim server As New ASObject From {{"WebDavServerKey", 0}, {"Type", 0}, {"Name", "Studio"}, {"URL", "https://files.example.com/dav"}}
+        Assert.True(CBool(handler.updateWebDavServer(Request(New ASObject From {{"server", server}}))("accessDenied")))
     End Sub
 
 End Class

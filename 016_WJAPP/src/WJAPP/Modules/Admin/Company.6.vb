@@ -245,6 +245,7 @@ Namespace WJAPP.Modules.Admin
             For Each obj In deleteQueue
                 plaidAccountKey = u.OverrideBlank(obj("PlaidAccountKey"), 0L, "")
                 If plaidAccountKey > 0 Then
+                    If Not isCompanyPlaidAccount(plaidAccountKey, 0) Then Return setResponseAccessDenied()
                     d.RemoveParameters(False)
                     d.AddParameter("@PlaidAccountKey", plaidAccountKey, 0, 0)
                     d.ExecNonQuery("sptPlaidAccountDelete")
@@ -259,6 +260,7 @@ Namespace WJAPP.Modules.Admin
                 plaidAccountLinkKey = u.OverrideBlank(obj("PlaidAccountLinkKey"), 0L, "")
                 plaidAccountKey = u.OverrideBlank(obj("PlaidAccountKey"), 0L, "")
                 glAccountKey = u.OverrideBlank(obj("GLAccountKey"), 0L, "")
+                If Not isCompanyPlaidAccount(plaidAccountKey, plaidAccountLinkKey) Then Return setResponseAccessDenied()
 
                 If plaidAccountLinkKey > 0 And glAccountKey = 0 Then
 
@@ -297,6 +299,18 @@ Namespace WJAPP.Modules.Admin
 
             Return setResponse()
 
+        End Function
+
+        ' The account must be of a bank connection of this company, and a link key must be a link of that account.
+        Private Function isCompanyPlaidAccount(plaidAccountKey As Long, plaidAccountLinkKey As Long) As Boolean
+            d.RemoveParameters(False)
+            d.AddParameter("@CompanyKey", companyKey, 0, 0)
+            d.AddParameter("@PlaidAccountKey", plaidAccountKey, 0, 0)
+            d.AddParameter("@PlaidAccountLinkKey", plaidAccountLinkKey, 0, 0)
+            Return d.ExecuteDataRow(CommandType.Text, "SELECT pa.PlaidAccountKey FROM tPlaidAccount pa (nolock) " & _
+                "JOIN tPlaidItem pi (nolock) ON pi.PlaidItemKey = pa.PlaidItemKey " & _
+                "WHERE pa.PlaidAccountKey = @PlaidAccountKey AND pi.CompanyKey = @CompanyKey " & _
+                "AND (@PlaidAccountLinkKey <= 0 OR EXISTS (SELECT 1 FROM tPlaidAccountLink pal (nolock) WHERE pal.PlaidAccountLinkKey = @PlaidAccountLinkKey AND pal.PlaidAccountKey = pa.PlaidAccountKey))") IsNot Nothing
         End Function
 
         Public Function getOFXGLAccountLinks(request As ASObject) As ASObject
@@ -415,7 +429,10 @@ Namespace WJAPP.Modules.Admin
             Dim strError As String, strAccessKeyID As String, strSecretAccessKey As String
             Dim webDavServerKey As Long
 
+            If Not hasRight("adminsetup_globaloptions", True) Then Return setResponseAccessDenied()
+
             webdavServer = CType(parms("server"), ASObject)
+            If Not checkAccess("tWebDavServer", u.OverrideBlank(webdavServer("WebDavServerKey"), 0L, ""), "", True, False, False, "") Then Return setResponseAccessDenied()
 
             intType = u.OverrideBlank(webdavServer("Type"), 0L, "")
 
@@ -534,7 +551,10 @@ Namespace WJAPP.Modules.Admin
             If Not initRequest(request, True, False) Then Return response
             Dim webdavServerKey As Long
 
+            If Not hasRight("adminsetup_globaloptions", True) Then Return setResponseAccessDenied()
+
             webdavServerKey = u.OverrideBlank(parms("WebDavServerKey"), 0L, "")
+            If Not checkAccess("tWebDavServer", webdavServerKey, "", True, False, False, "") Then Return setResponseAccessDenied()
             d.RemoveParameters(False)
             d.AddParameter("@WebDavServerKey", webdavServerKey, 0, 0)
             d.ExecNonQuery("sptWebDavServerDelete")
