@@ -35,6 +35,7 @@ Public Class Team
                 dt = d.ExecuteDataTable("sptTeamUserGetByEntity")
 
             Case Else
+                If Not isCompanyTeam(parms("TeamKey")) Then Return setResponseAccessDenied()
                 d.RemoveParameters()
                 d.AddParameter("@TeamKey", u.OverrideBlank(parms("TeamKey"), 0))
                 dt = d.ExecuteDataTable("sptTeamUserGetList")
@@ -87,6 +88,7 @@ Public Class Team
 
         Dim result As Long = -1
         Dim TeamKey As Long = u.OverrideBlank(parms("TeamKey"), 0)
+        If TeamKey > 0 AndAlso Not isCompanyTeam(TeamKey) Then Return setResponseAccessDenied
 
         Try
             d.RemoveParameters()
@@ -131,11 +133,20 @@ Public Class Team
         End If
     End Function
 
+    ' A team key from the request must name a team of the caller's company.
+    Private Function isCompanyTeam(ByVal teamKey As Object) As Boolean
+        d.RemoveParameters()
+        d.AddParameter("@TeamKey", u.OverrideBlank(teamKey, 0))
+        d.AddParameter("@CompanyKey", companyKey)
+        Return d.ExecuteDataRow(CommandType.Text, "SELECT TeamKey FROM tTeam (nolock) WHERE TeamKey = @TeamKey AND CompanyKey = @CompanyKey") IsNot Nothing
+    End Function
+
     Public Function deleteTeam(ByVal request As com.TheSilentGroup.Fluorine.ASObject) As com.TheSilentGroup.Fluorine.ASObject
 
         If Not initRequest(request) Then Return response
 
         If Not hasRight("adminsetup_globaloptionslists") Then Return setResponseAccessDenied
+        If Not isCompanyTeam(parms("TeamKey")) Then Return setResponseAccessDenied
 
         d.removeParameters()
         d.addParameter("@TeamKey", parms("TeamKey"))
@@ -155,6 +166,7 @@ Public Class Team
         If Not initRequest(request) Then Return response
 
         If Not hasRight("adminsetup_globaloptionslists") Then Return setResponseAccessDenied
+        If Not isCompanyTeam(parms("TeamKey")) Then Return setResponseAccessDenied
 
         d.removeParameters()
         d.addParameter("@TeamKey", parms("TeamKey"))
@@ -180,6 +192,7 @@ Public Class Team
 
         objArray = parms("users")
         teamKey = u.OverrideBlank(parms("teamKey"))
+        If Not isCompanyTeam(teamKey) Then Return setResponseAccessDenied
 
         If Not objArray Is Nothing Then
             For Each User As Object In objArray

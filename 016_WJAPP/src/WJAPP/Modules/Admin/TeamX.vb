@@ -27,6 +27,7 @@ Public Class TeamX : Inherits RemoteObjectHandler : Implements IValidation
         dm.AddParameter("@EntityKey", OverrideBlank(parms("EntityKey")))
         dt = dm.ExecuteDataTable("sptTeamUserGetByEntity")
       Case Else
+        If Not isCompanyTeam(parms("TeamKey")) Then Return setResponseAccessDenied()
         dm.RemoveParameters()
         dm.AddParameter("@TeamKey", OverrideBlank(parms("TeamKey"), 0L))
         dt = dm.ExecuteDataTable("sptTeamUserGetList")
@@ -62,6 +63,7 @@ Public Class TeamX : Inherits RemoteObjectHandler : Implements IValidation
     If Not hasRight("adminsetup_globaloptionslists") Then Return setResponseAccessDenied()
       Dim result As Long = -1
       Dim teamkey As Long = OverrideBlank(parms("TeamKey"), 0L)
+      If teamkey > 0 AndAlso Not isCompanyTeam(teamkey) Then Return setResponseAccessDenied()
       Try
         dm.RemoveParameters()
         dm.AddParameter("@TeamKey", OverrideBlank(parms("TeamKey"), 0L))
@@ -98,9 +100,18 @@ Public Class TeamX : Inherits RemoteObjectHandler : Implements IValidation
   End Function
 
 
+  ' A team key from the request must name a team of the caller's company.
+  Private Function isCompanyTeam(ByVal teamKey As Object) As Boolean
+    dm.RemoveParameters()
+    dm.AddParameter("@TeamKey", OverrideBlank(teamKey, 0L))
+    dm.AddParameter("@CompanyKey", companyKey)
+    Return dm.ExecuteDataRow(CommandType.Text, "SELECT TeamKey FROM tTeam (nolock) WHERE TeamKey = @TeamKey AND CompanyKey = @CompanyKey") IsNot Nothing
+  End Function
+
   Function deleteTeam(ByVal request As ASObject) As ASObject
     If Not initRequest(request) Then Return response
     If Not hasRight("adminsetup_globaloptionslists") Then Return setResponseAccessDenied()
+    If Not isCompanyTeam(parms("TeamKey")) Then Return setResponseAccessDenied()
 
       dm.RemoveParameters()
       dm.AddParameter("@TeamKey", parms("TeamKey"))
@@ -113,6 +124,7 @@ Public Class TeamX : Inherits RemoteObjectHandler : Implements IValidation
   Function deleteTeamUser(ByVal request As ASObject) As ASObject
     If Not initRequest(request) Then Return response
     If Not hasRight("adminsetup_globaloptionslists") Then Return setResponseAccessDenied()
+    If Not isCompanyTeam(parms("TeamKey")) Then Return setResponseAccessDenied()
 
     dm.RemoveParameters()
     dm.AddParameter("@TeamKey", parms("TeamKey"))
@@ -133,6 +145,7 @@ Public Class TeamX : Inherits RemoteObjectHandler : Implements IValidation
     Dim users As Array
     users = parms("users")
     TeamKey = OverrideBlank(parms("teamKey"))
+    If Not isCompanyTeam(TeamKey) Then Return setResponseAccessDenied()
     If Not users Is Nothing Then
       For Each item As Object In users
         If Not item.Item("UserKey").Equals(DBNull.Value) Then
