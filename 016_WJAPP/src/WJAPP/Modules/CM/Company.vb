@@ -559,8 +559,9 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
             Dim fieldSetKey As Long = cfm.getFieldSetKey("Company", companyKey)
             Dim result As New ASObject
             result = getASObjectFromDataRow(row, pullAll)
-            result("BankAccountNumber") = Decrypt(OverrideBlank(result("BankAccountNumber"), ""), True)
-            result("BankRoutingNumber") = Decrypt(OverrideBlank(result("BankRoutingNumber"), ""), True)
+            Dim viewBankInfo As Boolean = hasRight("purch_viewbankinfo", True)
+            result("BankAccountNumber") = If(viewBankInfo, Decrypt(OverrideBlank(result("BankAccountNumber"), ""), True), "")
+            result("BankRoutingNumber") = If(viewBankInfo, Decrypt(OverrideBlank(result("BankRoutingNumber"), ""), True), "")
             result("CF") = cfm.loadCF(fieldSetKey, OverrideNull(.Item("CustomFieldKey"), 0), , userKey)
 
             If OverrideBlank(result.Item("BillableClient"), 0, "") = 1 Then
@@ -1060,6 +1061,7 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
 
             Dim preferenceRow As ASObject = getASObjectFromDataRow(GetPreferenceRow(companyKey), False)
             Dim creditCardNumber As String
+            Dim storedBankRow As DataRow = If(hasRight("purch_viewbankinfo", True), Nothing, GetCompanyRow(clientCompanyKey))
             Try
                 Dim billableClient As Short = CType(OverrideNull(companyData.Item("BillableClient"), _
                     IIf(OverrideBlank(companyData.Item("CustomerID"), 0, "") = 0, 0, 1)), Short)
@@ -1160,6 +1162,9 @@ Public Class Company : Inherits RemoteObjectHandler : Implements IValidation
                 Dim bankRoutingNumber As String = OverrideBlank(companyData.Item("BankRoutingNumber"), "")
                 If bankRoutingNumber.Length > 0 Then bankRoutingNumber = Encrypt(bankRoutingNumber, True)
                 If bankAccountNumber.Length > 0 Then bankAccountNumber = Encrypt(bankAccountNumber, True)
+                ' getCompany sends the bank numbers blank to a user without purch_viewbankinfo: a blank from such a user keeps the stored ones.
+                If storedBankRow IsNot Nothing AndAlso bankRoutingNumber.Length = 0 Then bankRoutingNumber = OverrideNull(storedBankRow("BankRoutingNumber"))
+                If storedBankRow IsNot Nothing AndAlso bankAccountNumber.Length = 0 Then bankAccountNumber = OverrideNull(storedBankRow("BankAccountNumber"))
                 db.AddParameter("@BankAccountNumber", bankAccountNumber)
                 db.AddParameter("@BankRoutingNumber", bankRoutingNumber)
                 db.AddParameter("@BankAccountName", DBValue(companyData.Item("BankAccountName")))

@@ -234,9 +234,10 @@ Public Class Vendor
         company("IsFavorite") = PM.IsFavorite("purchasing.vendors", company("CompanyKey"), UserKey)
 
         ' Bank numbers are stored encrypted (updateData encrypts them before saving) and are
-        ' decrypted here for the edit screen.
-        company("BankAccountNumber") = Util.Decrypt(company("BankAccountNumber"), True)
-        company("BankRoutingNumber") = Util.Decrypt(company("BankRoutingNumber"), True)
+        ' decrypted here for the edit screen, for a user with purch_viewbankinfo; others get blanks.
+        Dim viewBankInfo As Boolean = hasRight("purch_viewbankinfo")
+        company("BankAccountNumber") = If(viewBankInfo, Util.Decrypt(company("BankAccountNumber"), True), "")
+        company("BankRoutingNumber") = If(viewBankInfo, Util.Decrypt(company("BankRoutingNumber"), True), "")
 
         'Get unpaid balance
         dt = getVouchersUnpaid(vendorKey)
@@ -689,6 +690,9 @@ Public Class Vendor
             ' with an ID, or on edit when the stored row had none. After a clean save it triggers
             ' the new-vendor notification.
             If Util.OverrideBlank(vendorData("VendorID"), "").Length > 0 And Util.OverrideBlank(prevCompanyRow("VendorID"), "").Length = 0 Then vendorIdInvalid = True
+            ' getCompany sends the bank numbers blank to a user without purch_viewbankinfo: a blank from such a user keeps the stored ones.
+            If Not hasRight("purch_viewbankinfo") AndAlso Util.OverrideBlank(vendorData("BankAccountNumber"), "").Length = 0 Then vendorData("BankAccountNumber") = Util.Decrypt(Util.OverrideBlank(prevCompanyRow("BankAccountNumber")), True)
+            If Not hasRight("purch_viewbankinfo") AndAlso Util.OverrideBlank(vendorData("BankRoutingNumber"), "").Length = 0 Then vendorData("BankRoutingNumber") = Util.Decrypt(Util.OverrideBlank(prevCompanyRow("BankRoutingNumber")), True)
         Else
             If checkAccess("tCompany", 0, "addCompanies") = False Then Return setResponseAccessDenied()
             isInsert = True
