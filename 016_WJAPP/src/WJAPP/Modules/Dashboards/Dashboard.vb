@@ -327,12 +327,27 @@ Public Class Dashboard
 
 	Public Function deleteDash(ByVal request As ASObject) As ASObject
 		If Not initRequest(request) Then Return response
+		If Not canChangeDash(u.OverrideBlank(parms("dashKey"), 0)) Then Return setResponseAccessDenied()
 
 		d.RemoveParameters()
 		d.AddParameter("@WidgetDashKey", u.OverrideBlank(parms("dashKey"), 0))
 		d.ExecNonQuery("sptWidgetDashDelete")
 
 		Return setResponse()
+	End Function
+
+	'A dashboard (or the tab's dashboard) must be the company's: the user's own, or a company dashboard (UserKey 0) for a user with the company dashboards right
+	Private Function canChangeDash(ByVal key As Long, Optional ByVal isTab As Boolean = False) As Boolean
+		d.RemoveParameters()
+		d.AddParameter("@Key", key)
+		d.AddParameter("@CompanyKey", companyKey)
+		Dim sql As String = "SELECT wd.UserKey FROM tWidgetDash wd (nolock) WHERE wd.WidgetDashKey = @Key AND wd.CompanyKey = @CompanyKey"
+		If isTab Then sql = "SELECT wd.UserKey FROM tWidgetTab wt (nolock) INNER JOIN tWidgetDash wd (nolock) ON wd.WidgetDashKey = wt.WidgetDashKey WHERE wt.WidgetTabKey = @Key AND wd.CompanyKey = @CompanyKey"
+		Dim dr As DataRow = d.ExecuteDataRow(CommandType.Text, sql)
+		d.RemoveParameters()
+		If dr Is Nothing Then Return False
+		Dim ownerKey As Long = u.OverrideNull(dr("UserKey"), 0)
+		Return ownerKey = userKey OrElse (ownerKey = 0 AndAlso hasRight("adminCompanyDashboards"))
 	End Function
 
 	Public Function saveDashboardLayout(ByVal request As ASObject) As ASObject
@@ -422,6 +437,8 @@ Public Class Dashboard
 		If Not initRequest(request) Then Return response
 
 		Dim tab As ASObject = parms("tab")
+		If u.OverrideBlank(tab("WidgetTabKey"), 0) > 0 AndAlso Not canChangeDash(tab("WidgetTabKey"), True) Then Return setResponseAccessDenied()
+		If u.OverrideBlank(tab("WidgetDashKey"), 0) > 0 AndAlso Not canChangeDash(tab("WidgetDashKey")) Then Return setResponseAccessDenied()
 
 		d.AddParameter("@WidgetTabKey", u.OverrideBlank(tab("WidgetTabKey"), 0))
 		d.AddParameter("@WidgetDashKey", u.OverrideBlank(tab("WidgetDashKey"), 0))
@@ -458,6 +475,7 @@ Public Class Dashboard
 
 	Public Function deleteTab(ByVal request As ASObject) As ASObject
 		If Not initRequest(request) Then Return response
+		If Not canChangeDash(u.OverrideBlank(parms("tabKey"), 0), True) Then Return setResponseAccessDenied()
 
 		d.RemoveParameters()
 		d.AddParameter("@WidgetTabKey", u.OverrideBlank(parms("tabKey"), 0))
