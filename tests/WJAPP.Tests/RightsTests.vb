@@ -105,6 +105,9 @@ Public Class RightsTests
             Dim handler As New WJAPP.Modules.JaldeLio.ToolsX With {.userKey = 7, .companyKey = 3, .isSynchronous = True}
             Assert.True(CBool(handler.executeSQL(Request(New ASObject From {{"sql", "UPDATE tCompany SET Locked = 0 WHERE CompanyKey = 3"}}))("accessDenied")))
             Assert.True(CBool(handler.selectData(Request(New ASObject From {{"sql", "SELECT CompanyName FROM tCompany"}}))("accessDenied")))
+            Assert.True(CBool(handler.execSQL(Request(New ASObject From {{"url", "http://127.0.0.1:1/"}, {"sql", "SELECT CompanyName FROM tCompany"}}))("accessDenied")))
+            Assert.True(CBool(handler.getGridColumns(Request(New ASObject From {{"sql", "SELECT CompanyName FROM tCompany"}}))("accessDenied")))
+            Assert.True(CBool(handler.getGridOptions(Request(New ASObject From {{"sql", "SELECT CompanyName FROM tCompany"}}))("accessDenied")))
         Finally
             HttpContext.Current = Nothing
         End Try

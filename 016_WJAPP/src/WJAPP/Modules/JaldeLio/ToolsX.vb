@@ -83,7 +83,7 @@ Public Class ToolsX
     End Function
 
     Public Function execSQL(ByVal request As ASObject) As ASObject
-        If Not initRequest(request) And Not isAdminSite() Then Return response
+        If Not initAdminSiteRequest(request) Then Return setResponseAccessDenied()
 
         Dim strURL As String = parms("url")
         Dim strSQL As String = parms("sql")
@@ -401,6 +401,7 @@ Public Class ToolsX
 
     Public Function getGridColumns(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
+        If Not isAdminSite() Then Return setResponseAccessDenied()
 
         Dim connection As String = u.OverrideBlank(parms("connection"))
         Dim sql As String = parms("sql")
@@ -441,6 +442,7 @@ Public Class ToolsX
     End Function
     Public Function getGridOptions(ByVal request As ASObject) As ASObject
         If Not initRequest(request) Then Return response
+        If Not isAdminSite() Then Return setResponseAccessDenied()
 
         Dim connection As String = u.OverrideBlank(parms("connection"))
         Dim sql As String = parms("sql")
