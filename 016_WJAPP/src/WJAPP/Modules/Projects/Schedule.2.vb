@@ -232,12 +232,10 @@ Namespace WJAPP.Modules.Projects
             Dim projectRow As ASObject = getASObjectFromDataRow(f.GetProjectRow(projectKey))
             Dim scheduleLockedByKey As Long = u.OverrideBlank(projectRow("ScheduleLockedByKey"), 0)
 
-            ' Either branch only sets allowEdit to True, so the lock never takes away edit rights
-            ' granted by prjedittasks. Without that right, editing is allowed if the user has
-            ' prjUnlockLocked, the schedule is unlocked (key 0), or the current user holds the
-            ' lock.
-            If hasRight("prjUnlockLocked", True) Or (scheduleLockedByKey = 0) Or (scheduleLockedByKey = userKey) Then
-                allowEdit = True
+            ' Editing needs prjedittasks, and the schedule unlocked (key 0), locked by the current
+            ' user, or the prjUnlockLocked right.
+            If Not (hasRight("prjUnlockLocked", True) Or (scheduleLockedByKey = 0) Or (scheduleLockedByKey = userKey)) Then
+                allowEdit = False
             End If
             response("allowEdit") = allowEdit
 
