@@ -16,6 +16,9 @@ Public Class EmailTests
         Public Function NestedSections() As String
             Return beginSection("Heading") & beginSection() & endSection() & endSection()
         End Function
+        Public Function RecordFields(item As ASObject) As String
+            Return dataField("Project", "ProjectName", dataItem:=item) & addressField("Address", "Address1", "Address2", "Address3", "City", "State", "PostalCode", dataItem:=item)
+        End Function
     End Class
 
     <Fact>
@@ -34,6 +37,14 @@ Public Class EmailTests
 
         Assert.Contains(">A<br/>" & vbLf & "B</td>", page.Field("", "A<br/>" & vbLf & "B"))
         Assert.Equal("", page.Field("Notes", "   ", True))
+    End Sub
+
+    <Fact>
+    Public Sub RecordValuesShowAsTypedAndAddressesKeepTheirLineBreaks()
+        Dim item As New ASObject From {{"ProjectName", "Logo <final>"}, {"Address1", "Unit <4>"}, {"City", "Springfield"}, {"State", "IL"}, {"PostalCode", "62701"}}
+        Dim html = New DesignPage().RecordFields(item)
+        Assert.Contains(">Logo &lt;final&gt;</td>", html)
+        Assert.Contains(">Unit &lt;4&gt;<br>Springfield, IL 62701</td>", html)
     End Sub
 
     <Fact>

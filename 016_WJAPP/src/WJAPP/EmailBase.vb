@@ -416,7 +416,7 @@ Public Class EmailBase
 
       If dataItem Is Nothing Then dataItem = row
       If dataItem Is Nothing Then Return ""
-      Return labelAndValue(label, u.OverrideBlank(dataItem(fieldName), override), supressIfBlank, labelColor, valueColor, 3, textSize, insideTableCell, alignValue, False)
+      Return labelAndValue(label, HttpUtility.HtmlEncode(u.OverrideBlank(dataItem(fieldName), override)), supressIfBlank, labelColor, valueColor, 3, textSize, insideTableCell, alignValue, False)
 
    End Function
 
@@ -428,7 +428,7 @@ Public Class EmailBase
       If supressIfBlank Then
          If id.Length + nm.Length = 0 Then Return ""
       End If
-      Return labelAndValue(label, id & " - " & nm, False, labelColor, valueColor, 3, textSize, insideTableCell, alignValue, fullWidth)
+      Return labelAndValue(label, HttpUtility.HtmlEncode(id & " - " & nm), False, labelColor, valueColor, 3, textSize, insideTableCell, alignValue, fullWidth)
 
    End Function
 
@@ -468,13 +468,13 @@ Public Class EmailBase
    Protected Function addressField(label As String, addr1Field As String, addr2Field As String, addr3Field As String, cityField As String, stateField As String, zipField As String, Optional countryField As String = "", Optional supressIfBlank As Boolean = False, Optional dataItem As ASObject = Nothing, Optional labelColor As EmailTextColor = EmailTextColor.Muted, Optional valueColor As EmailTextColor = EmailTextColor.Normal, Optional textSize As EmailTextSize = EmailTextSize.Normal, Optional insideTableCell As Boolean = False, Optional alignValue As HorizontalAlign = HorizontalAlign.Left) As String
       If dataItem Is Nothing Then dataItem = row
       If dataItem Is Nothing Then Return ""
-      Dim addr As String = u.FormatAddress(u.OverrideBlank(dataItem(addr1Field)),
+      Dim addr As String = HttpUtility.HtmlEncode(u.FormatAddress(u.OverrideBlank(dataItem(addr1Field)),
                                 u.OverrideBlank(dataItem(addr2Field)),
                                 u.OverrideBlank(dataItem(addr3Field)),
                                 u.OverrideBlank(dataItem(cityField)),
                                 u.OverrideBlank(dataItem(stateField)),
                                 u.OverrideBlank(dataItem(zipField)),
-                                u.OverrideBlank(dataItem(countryField))).Replace(vbCrLf, "<br>")
+                                u.OverrideBlank(dataItem(countryField)))).Replace(vbCrLf, "<br>")
       Return labelAndValue(label, addr, supressIfBlank, labelColor, valueColor, 3, textSize, insideTableCell, alignValue)
 
    End Function
@@ -671,7 +671,7 @@ Public Class EmailBase
                   If displayType = 3 Then
                      s &= labelAndValue(u.OverrideBlank(item("Caption")), formatDate(txt, DateFormat.ShortFormat), False, txtColor, EmailTextColor.Normal, 3, EmailTextSize.Normal, False, HorizontalAlign.Left, False)
                   Else
-                     s &= labelAndValue(u.OverrideBlank(item("Caption")), txt, False, txtColor, EmailTextColor.Normal, 3, EmailTextSize.Normal, False, HorizontalAlign.Left, False)
+                     s &= labelAndValue(u.OverrideBlank(item("Caption")), IIf(displayType = CFManager.STCFDisplayType.HTMLArea, txt, HttpUtility.HtmlEncode(txt)), False, txtColor, EmailTextColor.Normal, 3, EmailTextSize.Normal, False, HorizontalAlign.Left, False)
                   End If
                End If
             Next
