@@ -163,4 +163,23 @@ Public Class PageTests
         Assert.Equal(403, status)
     End Sub
 
+    ' A failed login on the start page goes back to the error return page only when that page is on this site.
+    <Fact>
+    Public Sub Default_FailedLoginReturnsOnlyToAPageOfThisSite()
+        Assert.True(GALTEVIO.Framework.KeyRing.IsConfigured)
+        Dim statuses As New List(Of Integer)
+        For Each returnPage In {"elsewhere.example/login.htm", "127.0.0.1/login.htm"}
+            ' A form post from 127.0.0.1 (the start page does not read its own name). The new password and its
+            ' confirmation differ, so the login fails before it reads the database.
+            ' (Outside a site Mono sets the redirect's status and then fails to read the site's path for its location.)
+            statuses.Add(InRequest(Function()
+                                       Dim context As New HttpContext(New SiteAdminPost("UserID=pat&Password=a&NewPassword=b&ConfirmPassword=c&ErrorReturnPage=" & returnPage, New StringWriter()))
+                                       Dim page As Object = ServingPage(GetType(GALTEVIO.Modules.Root._default), context)
+                                       Record.Exception(Sub() GetType(GALTEVIO.Modules.Root._default).GetMethod("Page_Load", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(page, New Object() {page, EventArgs.Empty}))
+                                       Return context.Response.StatusCode
+                                   End Function))
+        Next
+        Assert.Equal({200, 302}, statuses)
+    End Sub
+
 End Class
