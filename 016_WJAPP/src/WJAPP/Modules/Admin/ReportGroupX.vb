@@ -36,6 +36,7 @@ Namespace WJAPP.Modules.Admin
 		''	*********************************************
 		Function updateReportGroup(ByVal request As ASObject) As ASObject
 			If Not initRequest(request) Then Return response
+			If Not hasRight("adminsetup_globaloptionslists") Then Return setResponseAccessDenied()
 
 			Dim dm As New DataManager(CType(parms("lines"), ASObject))
 
@@ -93,6 +94,7 @@ Namespace WJAPP.Modules.Admin
 
 		Public Function updateReportGroupDisplayOrder(ByVal request As ASObject) As ASObject
 			If Not initRequest(request) Then Return response
+			If Not hasRight("adminsetup_globaloptionslists") Then Return setResponseAccessDenied()
 
 			d.RemoveParameters()
 			d.AddParameter("@CompanyKey", companyKey)

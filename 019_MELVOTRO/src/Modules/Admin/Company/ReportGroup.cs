@@ -23,6 +23,7 @@ namespace MELVOTRO.Modules.Admin.Company
 		public ASObject updateReportGroup(ASObject request)
 		{
 			if(!initRequest(request)) return response;
+			if(!hasRight("adminsetup_globaloptionslists")) return setResponseAccessDenied();
 			DataManager dm = new DataManager((ASObject)parms["lines"]);
 			DataManager.UpdateMethodCall update = new DataManager.UpdateMethodCall(updateReportGroupLine);
 			response["keyMap"] = updateDM(dm, "lines", "ReportGroupKey", ref update, new DataManager.UpdateMethodCall (updateReportGroupLine), new DataManager.DeleteMethodCall (deleteReportGroupLine), true);
@@ -84,6 +85,7 @@ namespace MELVOTRO.Modules.Admin.Company
 		public ASObject updateReportGroupDisplayOrder(ASObject request)
 		{
 			if(!initRequest(request)) return response;
+			if(!hasRight("adminsetup_globaloptionslists")) return setResponseAccessDenied();
       
 			d.RemoveParameters(); 
 			d.AddParameter("@CompanyKey", companyKey, ParameterDir.Input, ParameterType.Long);
