@@ -35,7 +35,7 @@ Public Class FileBrowser
     ''' followed by the path the client sends): none when the path leaves this project's folder. Outside a project,
     ''' and on servers that reach the item by its ID, the rights given stand.
     ''' </summary>
-    Private Function searchResultSecurity(searchResultItemPath As String, sec As WebDAVSecurityItem) As WebDAVSecurityItem
+    Public Shared Function searchResultSecurity(wd As WebDAV, companyKey As Long, userKey As Long, projectKey As Long, searchResultItemPath As String, sec As WebDAVSecurityItem) As WebDAVSecurityItem
         If projectKey = 0 OrElse Not (wd.serverOptions.isDORLEMEX Or wd.serverOptions.isMac) Then Return sec
         Dim projectFolder As Uri = Nothing, item As Uri = Nothing
         If Not Uri.TryCreate(wd.setPath(""), UriKind.Absolute, projectFolder) OrElse Not Uri.TryCreate(wd.pathEndsWith(wd.webDAVServerURL, False) & searchResultItemPath, UriKind.Absolute, item) Then Return New WebDAVSecurityItem(False)
@@ -507,7 +507,7 @@ Public Class FileBrowser
                 End If
             Else
                 Dim searchResultItemPath As String = u.OverrideBlank(parms("searchResultItemPath")), searchResultItemID As String = u.OverrideBlank(parms("searchResultItemID"))
-                If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then sec = searchResultSecurity(searchResultItemPath, sec)
+                If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then sec = searchResultSecurity(wd, companyKey, userKey, projectKey, searchResultItemPath, sec)
                 If Not sec.deleteFile Then Return setResponseAccessDenied()
                 If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then
                     If wd.deleteFile(wd.pathEndsWith(wd.webDAVServerURL, False) & searchResultItemPath, searchResultItemID, False) Then
@@ -564,7 +564,7 @@ Public Class FileBrowser
 
                 Else
                     Dim searchResultItemPath As String = u.OverrideBlank(parms("searchResultItemPath")), searchResultItemID As String = u.OverrideBlank(parms("searchResultItemID"))
-                    If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then srcSec = searchResultSecurity(searchResultItemPath, srcSec)
+                    If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then srcSec = searchResultSecurity(wd, companyKey, userKey, projectKey, searchResultItemPath, srcSec)
 
                     If Not sec.addFile Then Return setResponseAccessDenied()
                     If moveOrCopy <> "copy" AndAlso Not srcSec.renameMoveFile Then Return setResponseAccessDenied()
@@ -694,7 +694,7 @@ Public Class FileBrowser
             Else
                 If Not sec.renameMoveFile Then Return setResponseAccessDenied()
                 Dim searchResultItemPath As String = u.OverrideBlank(parms("searchResultItemPath")), searchResultItemID As String = u.OverrideBlank(parms("searchResultItemID"))
-                If (searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0) AndAlso Not searchResultSecurity(searchResultItemPath, sec).renameMoveFile Then Return setResponseAccessDenied()
+                If (searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0) AndAlso Not searchResultSecurity(wd, companyKey, userKey, projectKey, searchResultItemPath, sec).renameMoveFile Then Return setResponseAccessDenied()
                 newName = WebDAV.safeFileName(u.OverrideBlank(parms("newName")), serverOpt)
                 If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then
                     wd.renameFile(wd.pathEndsWith(wd.webDAVServerURL, False) & searchResultItemPath, searchResultItemID, newName, False)

@@ -459,6 +459,7 @@ Public Class FileBrowser
             'TFS 1496
             Dim searchResultItemPath = u.OverrideBlank(parms("searchResultItemPath"))
             Dim searchResultItemID = u.OverrideBlank(parms("searchResultItemID"))
+            If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then opt = GALTEVIO.Framework.FileBrowser.searchResultSecurity(wd, companyKey, userKey, projectKey, searchResultItemPath, opt)
             If opt.deleteFile = False Then Return setResponseAccessDenied()
             If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then
                 If wd.deleteFile(wd.pathEndsWith(wd.webDAVServerURL, False) + searchResultItemPath, searchResultItemID, False) Then
@@ -525,6 +526,7 @@ Public Class FileBrowser
                     wd.moveFolder(wd.pathEndsWith(path, False) + itemName, itemID, itemName, newPath, newFolderID, overwrite, True) 'TFS 869
                 End If
             Else
+                If u.OverrideBlank(parms("searchResultItemPath")).Length > 0 Or u.OverrideBlank(parms("searchResultItemID")).Length > 0 Then srcOpt = GALTEVIO.Framework.FileBrowser.searchResultSecurity(wd, companyKey, userKey, projectKey, u.OverrideBlank(parms("searchResultItemPath")), srcOpt)
                 If opt.addFile = False Then Return setResponseAccessDenied()
                 If moveOrCopy <> "copy" And srcOpt.renameMoveFile = False Then Return setResponseAccessDenied()
                 'TFS 1496
@@ -636,6 +638,7 @@ Public Class FileBrowser
             If opt.renameMoveFile = False Then Return setResponseAccessDenied()
             Dim searchResultItemPath = u.OverrideBlank(parms("searchResultItemPath"))
             Dim searchResultItemID = u.OverrideBlank(parms("searchResultItemID"))
+            If (searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0) AndAlso Not GALTEVIO.Framework.FileBrowser.searchResultSecurity(wd, companyKey, userKey, projectKey, searchResultItemPath, opt).renameMoveFile Then Return setResponseAccessDenied()
             newName = WebDAV.safeFileName(u.OverrideBlank(parms("newName")), serverOptions)
             If searchResultItemPath.Length > 0 Or searchResultItemID.Length > 0 Then
                 wd.renameFile(wd.pathEndsWith(wd.webDAVServerURL, False) + searchResultItemPath, searchResultItemID, newName, False)
