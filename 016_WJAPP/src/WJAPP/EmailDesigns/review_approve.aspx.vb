@@ -195,8 +195,8 @@ Public Class review_approve
 
 	Protected Function renderComment(ByVal r As DataRowView) As String
 		If notifyUserTimeZoneIndex = 0 Then notifyUserTimeZoneIndex = u.OverrideBlank(row("TimeZoneIndex"), timeZoneIndex) ' if we have them use that
-		Return labelAndValue(u.OverrideBlank(r("UserName")), formatDateTime(u.ToLocalTime(CDate(r("DateAdded")), notifyUserTimeZoneIndex)), False, EmailTextColor.Normal, EmailTextColor.Muted, 3, EmailTextSize.Normal, False, , False) & _
-				   labelOnly(u.OverrideBlank(r("Comment")), EmailTextColor.Bold, 3, EmailTextSize.Normal, False, , False)
+		Return labelAndValue(Server.HtmlEncode(u.OverrideBlank(r("UserName"))), formatDateTime(u.ToLocalTime(CDate(r("DateAdded")), notifyUserTimeZoneIndex)), False, EmailTextColor.Normal, EmailTextColor.Muted, 3, EmailTextSize.Normal, False, , False) & _
+				   labelOnly(Server.HtmlEncode(u.OverrideBlank(r("Comment"))), EmailTextColor.Bold, 3, EmailTextSize.Normal, False, , False)
 	End Function
 
 	Protected Function renderUserAction() As String

@@ -165,14 +165,14 @@ Public Class review_each_comment
 
 	Protected Function renderComment(ByVal r As DataRowView) As String
 		If notifyUserTimeZoneIndex = 0 Then notifyUserTimeZoneIndex = u.OverrideBlank(row("TimeZoneIndex"), timeZoneIndex) ' if we have them use that
-		Return labelAndValue(u.OverrideBlank(r("UserName")), formatDateTime(u.ToLocalTime(CDate(r("DateAdded")), notifyUserTimeZoneIndex)), False, EmailTextColor.Normal, EmailTextColor.Muted, 3, EmailTextSize.Normal, False, , False) & _
-				   labelOnly(u.OverrideBlank(r("Comment")), EmailTextColor.Bold, 3, EmailTextSize.Normal, False, , False)
+		Return labelAndValue(Server.HtmlEncode(u.OverrideBlank(r("UserName"))), formatDateTime(u.ToLocalTime(CDate(r("DateAdded")), notifyUserTimeZoneIndex)), False, EmailTextColor.Normal, EmailTextColor.Muted, 3, EmailTextSize.Normal, False, , False) & _
+				   labelOnly(Server.HtmlEncode(u.OverrideBlank(r("Comment"))), EmailTextColor.Bold, 3, EmailTextSize.Normal, False, , False)
 	End Function
 
 	Protected Function renderTopComment(ByVal r As DataRow) As String
 		If notifyUserTimeZoneIndex = 0 Then notifyUserTimeZoneIndex = u.OverrideBlank(r("TimeZoneIndex"), timeZoneIndex) ' if we have them use that
-		Return labelAndValue(u.OverrideBlank(r("UserName")), "", False, EmailTextColor.Normal, EmailTextColor.Muted, 3, EmailTextSize.Normal, False, , False) & _
-			   labelOnly(u.OverrideBlank(r("Comment")), EmailTextColor.Bold, 3, EmailTextSize.Normal, False, , False)
+		Return labelAndValue(Server.HtmlEncode(u.OverrideBlank(r("UserName"))), "", False, EmailTextColor.Normal, EmailTextColor.Muted, 3, EmailTextSize.Normal, False, , False) & _
+			   labelOnly(Server.HtmlEncode(u.OverrideBlank(r("Comment"))), EmailTextColor.Bold, 3, EmailTextSize.Normal, False, , False)
 	End Function
 
 	Protected Function getEmailRecipients(ByVal forReviewCommentKey As Long) As String()
