@@ -669,6 +669,12 @@ Partial Public Class Utilities
             Return sString & EndingString
         End If
     End Function
+    ' A return page given by a login form: kept when it is a page of this site or of the site that posted the form; another host gives "".
+    Public Function ReturnPageOfSite(ByVal returnPage As String, ByVal request As HttpRequest) As String
+        Dim returnUri As Uri = Nothing
+        If Uri.TryCreate(returnPage, UriKind.Absolute, returnUri) AndAlso (String.Equals(returnUri.Host, request.Url.Host, StringComparison.OrdinalIgnoreCase) OrElse (request.UrlReferrer IsNot Nothing AndAlso String.Equals(returnUri.Host, request.UrlReferrer.Host, StringComparison.OrdinalIgnoreCase))) Then Return returnPage
+        Return ""
+    End Function
     Public Function ResolveUnderRoot(ByVal root As String, ByVal relativePath As String) As String
         ' An empty string from this function means "rejected", never a valid path.
         If String.IsNullOrEmpty(root) OrElse String.IsNullOrEmpty(relativePath) Then Return ""

@@ -56,10 +56,7 @@ Public Class AppPage
                                 errorReturnPage = "http://" & errorReturnPage
                             End If
                             ' The error return page is a page of this site or of the site that posted the form; another host is not redirected to.
-                            Dim returnUri As Uri = Nothing
-                            If Not Uri.TryCreate(errorReturnPage, UriKind.Absolute, returnUri) OrElse Not (String.Equals(returnUri.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) OrElse (Request.UrlReferrer IsNot Nothing AndAlso String.Equals(returnUri.Host, Request.UrlReferrer.Host, StringComparison.OrdinalIgnoreCase))) Then
-                                errorReturnPage = ""
-                            End If
+                            errorReturnPage = u.ReturnPageOfSite(errorReturnPage, Request)
                         End If
                         If data("ErrorCode") > 0 Then
                             If errorReturnPage.Length > 0 Then

@@ -217,10 +217,7 @@ Partial Public Class _default
                     msErrorReturnPage = "http://" & msErrorReturnPage
                 End If
                 ' The error return page is a page of this site or of the site that posted the form; another host is not redirected to.
-                Dim returnUri As Uri = Nothing
-                If Not Uri.TryCreate(msErrorReturnPage, UriKind.Absolute, returnUri) OrElse Not (String.Equals(returnUri.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) OrElse (Request.UrlReferrer IsNot Nothing AndAlso String.Equals(returnUri.Host, Request.UrlReferrer.Host, StringComparison.OrdinalIgnoreCase))) Then
-                    msErrorReturnPage = ""
-                End If
+                msErrorReturnPage = u.ReturnPageOfSite(msErrorReturnPage, Request)
             End If
 
             Dim oLogin As New GALTEVIO.Framework.CommonFunctions.Login(About.getVersion())

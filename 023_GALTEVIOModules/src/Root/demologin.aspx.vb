@@ -118,10 +118,7 @@ Namespace Root
             lsErrorReturnPage = "http://" & lsErrorReturnPage
           End If
           ' The error return page is a page of this site or of the site that posted the form; another host is not redirected to.
-          Dim returnUri As Uri = Nothing
-          If Not Uri.TryCreate(lsErrorReturnPage, UriKind.Absolute, returnUri) OrElse Not (String.Equals(returnUri.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) OrElse (Request.UrlReferrer IsNot Nothing AndAlso String.Equals(returnUri.Host, Request.UrlReferrer.Host, StringComparison.OrdinalIgnoreCase))) Then
-            lsErrorReturnPage = ""
-          End If
+          lsErrorReturnPage = u.ReturnPageOfSite(lsErrorReturnPage, Request)
         End If
 
         Dim lLogin As New GALTEVIO.Framework.CommonFunctions.Login(About.getVersion)
